@@ -1,0 +1,547 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class CTRL_PREFILTRO2EMP_TN2
+    Inherits System.Windows.Forms.UserControl
+
+    'UserControl reemplaza a Dispose para limpiar la lista de componentes.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Requerido por el Diseñador de Windows Forms
+    Private components As System.ComponentModel.IContainer
+
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents chklCompanias As System.Windows.Forms.CheckedListBox
+    Friend WithEvents chklSucursales As System.Windows.Forms.CheckedListBox
+    Friend WithEvents btnSeleccion1 As System.Windows.Forms.Button
+    Friend WithEvents btnSeleccion2 As System.Windows.Forms.Button
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents Panel2 As System.Windows.Forms.Panel
+    Friend WithEvents Panel5 As System.Windows.Forms.Panel
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents cmbAgrupacion As System.Windows.Forms.ComboBox
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents chklTrabajadores As System.Windows.Forms.CheckedListBox
+    Friend WithEvents chklConceptos As System.Windows.Forms.CheckedListBox
+    Friend WithEvents btnSeleccion3 As System.Windows.Forms.Button
+    Friend WithEvents pnlAgrupacion As System.Windows.Forms.Panel
+    Friend WithEvents pnlCombos As System.Windows.Forms.Panel
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents cmbTipoNomina As System.Windows.Forms.ComboBox
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents cmbPeriodos As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbOperacion As System.Windows.Forms.ComboBox
+    Friend WithEvents chkSoloNegativos As System.Windows.Forms.CheckBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents txtMenoresA As System.Windows.Forms.TextBox
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents Panel6 As System.Windows.Forms.Panel
+    Friend WithEvents Panel7 As System.Windows.Forms.Panel
+    Friend WithEvents cmbFormaPago As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbOrden As System.Windows.Forms.ComboBox
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents Label13 As System.Windows.Forms.Label
+    Friend WithEvents Label14 As System.Windows.Forms.Label
+    Friend WithEvents cmbEstadoFin As System.Windows.Forms.ComboBox
+    Friend WithEvents dtpFechaIni As System.Windows.Forms.DateTimePicker
+    Friend WithEvents dtpFechaFin As System.Windows.Forms.DateTimePicker
+    Friend WithEvents pnlFiniquitos As System.Windows.Forms.Panel
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents cmbEmpresa As System.Windows.Forms.ComboBox
+
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.chklCompanias = New System.Windows.Forms.CheckedListBox()
+        Me.chklSucursales = New System.Windows.Forms.CheckedListBox()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.Label2 = New System.Windows.Forms.Label()
+        Me.btnSeleccion1 = New System.Windows.Forms.Button()
+        Me.btnSeleccion2 = New System.Windows.Forms.Button()
+        Me.Panel1 = New System.Windows.Forms.Panel()
+        Me.Panel6 = New System.Windows.Forms.Panel()
+        Me.Panel7 = New System.Windows.Forms.Panel()
+        Me.Panel2 = New System.Windows.Forms.Panel()
+        Me.Panel5 = New System.Windows.Forms.Panel()
+        Me.Label7 = New System.Windows.Forms.Label()
+        Me.chklTrabajadores = New System.Windows.Forms.CheckedListBox()
+        Me.Label12 = New System.Windows.Forms.Label()
+        Me.cmbAgrupacion = New System.Windows.Forms.ComboBox()
+        Me.chklConceptos = New System.Windows.Forms.CheckedListBox()
+        Me.Label10 = New System.Windows.Forms.Label()
+        Me.btnSeleccion3 = New System.Windows.Forms.Button()
+        Me.pnlAgrupacion = New System.Windows.Forms.Panel()
+        Me.pnlCombos = New System.Windows.Forms.Panel()
+        Me.Label4 = New System.Windows.Forms.Label()
+        Me.cmbTipoNomina = New System.Windows.Forms.ComboBox()
+        Me.Label5 = New System.Windows.Forms.Label()
+        Me.cmbPeriodos = New System.Windows.Forms.ComboBox()
+        Me.Label6 = New System.Windows.Forms.Label()
+        Me.cmbOperacion = New System.Windows.Forms.ComboBox()
+        Me.chkSoloNegativos = New System.Windows.Forms.CheckBox()
+        Me.Label3 = New System.Windows.Forms.Label()
+        Me.txtMenoresA = New System.Windows.Forms.TextBox()
+        Me.cmbFormaPago = New System.Windows.Forms.ComboBox()
+        Me.Label8 = New System.Windows.Forms.Label()
+        Me.cmbOrden = New System.Windows.Forms.ComboBox()
+        Me.Label9 = New System.Windows.Forms.Label()
+        Me.pnlFiniquitos = New System.Windows.Forms.Panel()
+        Me.dtpFechaFin = New System.Windows.Forms.DateTimePicker()
+        Me.dtpFechaIni = New System.Windows.Forms.DateTimePicker()
+        Me.cmbEstadoFin = New System.Windows.Forms.ComboBox()
+        Me.Label14 = New System.Windows.Forms.Label()
+        Me.Label13 = New System.Windows.Forms.Label()
+        Me.Label11 = New System.Windows.Forms.Label()
+        Me.Label15 = New System.Windows.Forms.Label()
+        Me.cmbEmpresa = New System.Windows.Forms.ComboBox()
+        Me.Panel1.SuspendLayout()
+        Me.Panel6.SuspendLayout()
+        Me.pnlAgrupacion.SuspendLayout()
+        Me.pnlCombos.SuspendLayout()
+        Me.pnlFiniquitos.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'chklCompanias
+        '
+        Me.chklCompanias.CheckOnClick = True
+        Me.chklCompanias.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.chklCompanias.Location = New System.Drawing.Point(16, 74)
+        Me.chklCompanias.Name = "chklCompanias"
+        Me.chklCompanias.Size = New System.Drawing.Size(288, 49)
+        Me.chklCompanias.TabIndex = 1
+        '
+        'chklSucursales
+        '
+        Me.chklSucursales.CheckOnClick = True
+        Me.chklSucursales.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.chklSucursales.Location = New System.Drawing.Point(16, 152)
+        Me.chklSucursales.Name = "chklSucursales"
+        Me.chklSucursales.Size = New System.Drawing.Size(288, 199)
+        Me.chklSucursales.TabIndex = 2
+        '
+        'Label1
+        '
+        Me.Label1.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label1.Location = New System.Drawing.Point(16, 54)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(72, 15)
+        Me.Label1.TabIndex = 2
+        Me.Label1.Text = "Compañía :"
+        '
+        'Label2
+        '
+        Me.Label2.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label2.Location = New System.Drawing.Point(16, 136)
+        Me.Label2.Name = "Label2"
+        Me.Label2.Size = New System.Drawing.Size(64, 13)
+        Me.Label2.TabIndex = 3
+        Me.Label2.Text = "Sucursal :"
+        '
+        'btnSeleccion1
+        '
+        Me.btnSeleccion1.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnSeleccion1.Location = New System.Drawing.Point(16, 360)
+        Me.btnSeleccion1.Name = "btnSeleccion1"
+        Me.btnSeleccion1.Size = New System.Drawing.Size(288, 23)
+        Me.btnSeleccion1.TabIndex = 3
+        Me.btnSeleccion1.Text = "Deseleccionar Todas las Sucursales"
+        '
+        'btnSeleccion2
+        '
+        Me.btnSeleccion2.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnSeleccion2.Location = New System.Drawing.Point(8, 183)
+        Me.btnSeleccion2.Name = "btnSeleccion2"
+        Me.btnSeleccion2.Size = New System.Drawing.Size(232, 23)
+        Me.btnSeleccion2.TabIndex = 9
+        Me.btnSeleccion2.Text = "Seleccionar Todas las Opciones"
+        '
+        'Panel1
+        '
+        Me.Panel1.BackColor = System.Drawing.Color.LightSteelBlue
+        Me.Panel1.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
+        Me.Panel1.Controls.Add(Me.Panel6)
+        Me.Panel1.Controls.Add(Me.Panel2)
+        Me.Panel1.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Panel1.Location = New System.Drawing.Point(8, 39)
+        Me.Panel1.Name = "Panel1"
+        Me.Panel1.Size = New System.Drawing.Size(776, 4)
+        Me.Panel1.TabIndex = 14
+        '
+        'Panel6
+        '
+        Me.Panel6.BackColor = System.Drawing.Color.LightSteelBlue
+        Me.Panel6.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
+        Me.Panel6.Controls.Add(Me.Panel7)
+        Me.Panel6.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Panel6.Location = New System.Drawing.Point(-2, -2)
+        Me.Panel6.Name = "Panel6"
+        Me.Panel6.Size = New System.Drawing.Size(304, 4)
+        Me.Panel6.TabIndex = 16
+        '
+        'Panel7
+        '
+        Me.Panel7.BackColor = System.Drawing.Color.LightSteelBlue
+        Me.Panel7.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.Panel7.Location = New System.Drawing.Point(-1, 24)
+        Me.Panel7.Name = "Panel7"
+        Me.Panel7.Size = New System.Drawing.Size(304, 8)
+        Me.Panel7.TabIndex = 15
+        '
+        'Panel2
+        '
+        Me.Panel2.BackColor = System.Drawing.Color.LightSteelBlue
+        Me.Panel2.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.Panel2.Location = New System.Drawing.Point(-1, 24)
+        Me.Panel2.Name = "Panel2"
+        Me.Panel2.Size = New System.Drawing.Size(304, 8)
+        Me.Panel2.TabIndex = 15
+        '
+        'Panel5
+        '
+        Me.Panel5.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
+        Me.Panel5.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Panel5.Location = New System.Drawing.Point(315, 51)
+        Me.Panel5.Name = "Panel5"
+        Me.Panel5.Size = New System.Drawing.Size(4, 333)
+        Me.Panel5.TabIndex = 98
+        '
+        'Label7
+        '
+        Me.Label7.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label7.Location = New System.Drawing.Point(263, 5)
+        Me.Label7.Name = "Label7"
+        Me.Label7.Size = New System.Drawing.Size(182, 17)
+        Me.Label7.TabIndex = 119
+        Me.Label7.Text = "Seleccione el tipo de Trabajador:"
+        '
+        'chklTrabajadores
+        '
+        Me.chklTrabajadores.CheckOnClick = True
+        Me.chklTrabajadores.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.chklTrabajadores.Location = New System.Drawing.Point(264, 23)
+        Me.chklTrabajadores.Name = "chklTrabajadores"
+        Me.chklTrabajadores.Size = New System.Drawing.Size(184, 154)
+        Me.chklTrabajadores.TabIndex = 10
+        '
+        'Label12
+        '
+        Me.Label12.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label12.Location = New System.Drawing.Point(6, 12)
+        Me.Label12.Name = "Label12"
+        Me.Label12.Size = New System.Drawing.Size(77, 17)
+        Me.Label12.TabIndex = 116
+        Me.Label12.Text = "Agrupar por :"
+        '
+        'cmbAgrupacion
+        '
+        Me.cmbAgrupacion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cmbAgrupacion.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmbAgrupacion.ItemHeight = 14
+        Me.cmbAgrupacion.Location = New System.Drawing.Point(90, 8)
+        Me.cmbAgrupacion.Name = "cmbAgrupacion"
+        Me.cmbAgrupacion.Size = New System.Drawing.Size(128, 22)
+        Me.cmbAgrupacion.TabIndex = 6
+        '
+        'chklConceptos
+        '
+        Me.chklConceptos.CheckOnClick = True
+        Me.chklConceptos.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.chklConceptos.Location = New System.Drawing.Point(8, 23)
+        Me.chklConceptos.Name = "chklConceptos"
+        Me.chklConceptos.Size = New System.Drawing.Size(232, 154)
+        Me.chklConceptos.TabIndex = 8
+        '
+        'Label10
+        '
+        Me.Label10.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label10.Location = New System.Drawing.Point(32, 5)
+        Me.Label10.Name = "Label10"
+        Me.Label10.Size = New System.Drawing.Size(184, 17)
+        Me.Label10.TabIndex = 118
+        Me.Label10.Text = "Seleccione el (las) Opcion(es):"
+        Me.Label10.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+        '
+        'btnSeleccion3
+        '
+        Me.btnSeleccion3.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnSeleccion3.Location = New System.Drawing.Point(264, 183)
+        Me.btnSeleccion3.Name = "btnSeleccion3"
+        Me.btnSeleccion3.Size = New System.Drawing.Size(184, 23)
+        Me.btnSeleccion3.TabIndex = 11
+        Me.btnSeleccion3.Text = "Seleccionar Todo"
+        '
+        'pnlAgrupacion
+        '
+        Me.pnlAgrupacion.Controls.Add(Me.Label12)
+        Me.pnlAgrupacion.Controls.Add(Me.cmbAgrupacion)
+        Me.pnlAgrupacion.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.pnlAgrupacion.Location = New System.Drawing.Point(325, 139)
+        Me.pnlAgrupacion.Name = "pnlAgrupacion"
+        Me.pnlAgrupacion.Size = New System.Drawing.Size(220, 34)
+        Me.pnlAgrupacion.TabIndex = 5
+        '
+        'pnlCombos
+        '
+        Me.pnlCombos.Controls.Add(Me.Label7)
+        Me.pnlCombos.Controls.Add(Me.chklTrabajadores)
+        Me.pnlCombos.Controls.Add(Me.btnSeleccion3)
+        Me.pnlCombos.Controls.Add(Me.Label10)
+        Me.pnlCombos.Controls.Add(Me.chklConceptos)
+        Me.pnlCombos.Controls.Add(Me.btnSeleccion2)
+        Me.pnlCombos.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.pnlCombos.Location = New System.Drawing.Point(326, 176)
+        Me.pnlCombos.Name = "pnlCombos"
+        Me.pnlCombos.Size = New System.Drawing.Size(452, 213)
+        Me.pnlCombos.TabIndex = 7
+        '
+        'Label4
+        '
+        Me.Label4.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label4.Location = New System.Drawing.Point(326, 51)
+        Me.Label4.Name = "Label4"
+        Me.Label4.Size = New System.Drawing.Size(77, 16)
+        Me.Label4.TabIndex = 103
+        Me.Label4.Text = "Tipo Nomina:"
+        '
+        'cmbTipoNomina
+        '
+        Me.cmbTipoNomina.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cmbTipoNomina.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmbTipoNomina.Location = New System.Drawing.Point(413, 48)
+        Me.cmbTipoNomina.Name = "cmbTipoNomina"
+        Me.cmbTipoNomina.Size = New System.Drawing.Size(137, 22)
+        Me.cmbTipoNomina.TabIndex = 104
+        '
+        'Label5
+        '
+        Me.Label5.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label5.Location = New System.Drawing.Point(326, 82)
+        Me.Label5.Name = "Label5"
+        Me.Label5.Size = New System.Drawing.Size(56, 16)
+        Me.Label5.TabIndex = 105
+        Me.Label5.Text = "Periodo:"
+        '
+        'cmbPeriodos
+        '
+        Me.cmbPeriodos.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cmbPeriodos.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmbPeriodos.Location = New System.Drawing.Point(414, 80)
+        Me.cmbPeriodos.Name = "cmbPeriodos"
+        Me.cmbPeriodos.Size = New System.Drawing.Size(80, 22)
+        Me.cmbPeriodos.TabIndex = 106
+        '
+        'Label6
+        '
+        Me.Label6.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label6.Location = New System.Drawing.Point(608, 48)
+        Me.Label6.Name = "Label6"
+        Me.Label6.Size = New System.Drawing.Size(64, 16)
+        Me.Label6.TabIndex = 107
+        Me.Label6.Text = "Operacion:"
+        '
+        'cmbOperacion
+        '
+        Me.cmbOperacion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cmbOperacion.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmbOperacion.Items.AddRange(New Object() {"Calculada", "Cancelada", "Ambas"})
+        Me.cmbOperacion.Location = New System.Drawing.Point(680, 48)
+        Me.cmbOperacion.Name = "cmbOperacion"
+        Me.cmbOperacion.Size = New System.Drawing.Size(104, 22)
+        Me.cmbOperacion.TabIndex = 108
+        '
+        'chkSoloNegativos
+        '
+        Me.chkSoloNegativos.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.chkSoloNegativos.Location = New System.Drawing.Point(705, 150)
+        Me.chkSoloNegativos.Name = "chkSoloNegativos"
+        Me.chkSoloNegativos.Size = New System.Drawing.Size(77, 18)
+        Me.chkSoloNegativos.TabIndex = 109
+        Me.chkSoloNegativos.Text = "Negativos"
+        '
+        'Label3
+        '
+        Me.Label3.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label3.Location = New System.Drawing.Point(549, 149)
+        Me.Label3.Name = "Label3"
+        Me.Label3.Size = New System.Drawing.Size(68, 16)
+        Me.Label3.TabIndex = 111
+        Me.Label3.Text = "Menores a :"
+        '
+        'txtMenoresA
+        '
+        Me.txtMenoresA.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.txtMenoresA.Location = New System.Drawing.Point(623, 148)
+        Me.txtMenoresA.Name = "txtMenoresA"
+        Me.txtMenoresA.Size = New System.Drawing.Size(64, 20)
+        Me.txtMenoresA.TabIndex = 110
+        Me.txtMenoresA.Text = "0"
+        '
+        'cmbFormaPago
+        '
+        Me.cmbFormaPago.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cmbFormaPago.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmbFormaPago.Items.AddRange(New Object() {"TODOS", "TARJETA", "EFECTIVO", "CHEQUE"})
+        Me.cmbFormaPago.Location = New System.Drawing.Point(685, 112)
+        Me.cmbFormaPago.Name = "cmbFormaPago"
+        Me.cmbFormaPago.Size = New System.Drawing.Size(99, 22)
+        Me.cmbFormaPago.TabIndex = 113
+        '
+        'Label8
+        '
+        Me.Label8.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label8.Location = New System.Drawing.Point(586, 115)
+        Me.Label8.Name = "Label8"
+        Me.Label8.Size = New System.Drawing.Size(93, 16)
+        Me.Label8.TabIndex = 112
+        Me.Label8.Text = "Forma de Pago :"
+        '
+        'cmbOrden
+        '
+        Me.cmbOrden.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cmbOrden.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmbOrden.Items.AddRange(New Object() {"Clave", "Nombre - Apellidos", "Apellidos - Nombre"})
+        Me.cmbOrden.Location = New System.Drawing.Point(664, 80)
+        Me.cmbOrden.Name = "cmbOrden"
+        Me.cmbOrden.Size = New System.Drawing.Size(120, 22)
+        Me.cmbOrden.TabIndex = 115
+        '
+        'Label9
+        '
+        Me.Label9.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label9.Location = New System.Drawing.Point(576, 82)
+        Me.Label9.Name = "Label9"
+        Me.Label9.Size = New System.Drawing.Size(83, 16)
+        Me.Label9.TabIndex = 116
+        Me.Label9.Text = "Ordenado Por:"
+        '
+        'pnlFiniquitos
+        '
+        Me.pnlFiniquitos.Controls.Add(Me.dtpFechaFin)
+        Me.pnlFiniquitos.Controls.Add(Me.dtpFechaIni)
+        Me.pnlFiniquitos.Controls.Add(Me.cmbEstadoFin)
+        Me.pnlFiniquitos.Controls.Add(Me.Label14)
+        Me.pnlFiniquitos.Controls.Add(Me.Label13)
+        Me.pnlFiniquitos.Controls.Add(Me.Label11)
+        Me.pnlFiniquitos.Location = New System.Drawing.Point(325, 45)
+        Me.pnlFiniquitos.Name = "pnlFiniquitos"
+        Me.pnlFiniquitos.Size = New System.Drawing.Size(224, 88)
+        Me.pnlFiniquitos.TabIndex = 117
+        '
+        'dtpFechaFin
+        '
+        Me.dtpFechaFin.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.dtpFechaFin.Format = System.Windows.Forms.DateTimePickerFormat.Short
+        Me.dtpFechaFin.Location = New System.Drawing.Point(104, 62)
+        Me.dtpFechaFin.Name = "dtpFechaFin"
+        Me.dtpFechaFin.Size = New System.Drawing.Size(112, 20)
+        Me.dtpFechaFin.TabIndex = 5
+        '
+        'dtpFechaIni
+        '
+        Me.dtpFechaIni.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.dtpFechaIni.Format = System.Windows.Forms.DateTimePickerFormat.Short
+        Me.dtpFechaIni.Location = New System.Drawing.Point(104, 36)
+        Me.dtpFechaIni.Name = "dtpFechaIni"
+        Me.dtpFechaIni.Size = New System.Drawing.Size(112, 20)
+        Me.dtpFechaIni.TabIndex = 4
+        '
+        'cmbEstadoFin
+        '
+        Me.cmbEstadoFin.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cmbEstadoFin.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmbEstadoFin.Items.AddRange(New Object() {"Cerrados", "Activos"})
+        Me.cmbEstadoFin.Location = New System.Drawing.Point(104, 8)
+        Me.cmbEstadoFin.Name = "cmbEstadoFin"
+        Me.cmbEstadoFin.Size = New System.Drawing.Size(112, 22)
+        Me.cmbEstadoFin.TabIndex = 3
+        '
+        'Label14
+        '
+        Me.Label14.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label14.Location = New System.Drawing.Point(11, 63)
+        Me.Label14.Name = "Label14"
+        Me.Label14.Size = New System.Drawing.Size(77, 16)
+        Me.Label14.TabIndex = 2
+        Me.Label14.Text = "al :"
+        Me.Label14.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        '
+        'Label13
+        '
+        Me.Label13.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label13.Location = New System.Drawing.Point(11, 39)
+        Me.Label13.Name = "Label13"
+        Me.Label13.Size = New System.Drawing.Size(85, 16)
+        Me.Label13.TabIndex = 1
+        Me.Label13.Text = "Finiquitos del :"
+        '
+        'Label11
+        '
+        Me.Label11.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label11.Location = New System.Drawing.Point(10, 12)
+        Me.Label11.Name = "Label11"
+        Me.Label11.Size = New System.Drawing.Size(46, 12)
+        Me.Label11.TabIndex = 0
+        Me.Label11.Text = "Estado :"
+        '
+        'Label15
+        '
+        Me.Label15.Location = New System.Drawing.Point(11, 11)
+        Me.Label15.Name = "Label15"
+        Me.Label15.Size = New System.Drawing.Size(55, 16)
+        Me.Label15.TabIndex = 118
+        Me.Label15.Text = "Empresa"
+        '
+        'cmbEmpresa
+        '
+        Me.cmbEmpresa.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cmbEmpresa.Location = New System.Drawing.Point(80, 8)
+        Me.cmbEmpresa.Name = "cmbEmpresa"
+        Me.cmbEmpresa.Size = New System.Drawing.Size(688, 22)
+        Me.cmbEmpresa.TabIndex = 119
+        '
+        'CTRL_PREFILTRO2EMP_TN2
+        '
+        Me.Controls.Add(Me.cmbEmpresa)
+        Me.Controls.Add(Me.Label15)
+        Me.Controls.Add(Me.pnlFiniquitos)
+        Me.Controls.Add(Me.Label9)
+        Me.Controls.Add(Me.cmbOrden)
+        Me.Controls.Add(Me.cmbFormaPago)
+        Me.Controls.Add(Me.Label8)
+        Me.Controls.Add(Me.Label3)
+        Me.Controls.Add(Me.txtMenoresA)
+        Me.Controls.Add(Me.chkSoloNegativos)
+        Me.Controls.Add(Me.cmbOperacion)
+        Me.Controls.Add(Me.Label6)
+        Me.Controls.Add(Me.cmbPeriodos)
+        Me.Controls.Add(Me.Label5)
+        Me.Controls.Add(Me.cmbTipoNomina)
+        Me.Controls.Add(Me.Label4)
+        Me.Controls.Add(Me.pnlAgrupacion)
+        Me.Controls.Add(Me.Panel5)
+        Me.Controls.Add(Me.Panel1)
+        Me.Controls.Add(Me.btnSeleccion1)
+        Me.Controls.Add(Me.Label2)
+        Me.Controls.Add(Me.chklSucursales)
+        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.chklCompanias)
+        Me.Controls.Add(Me.pnlCombos)
+        Me.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Name = "CTRL_PREFILTRO2EMP_TN2"
+        Me.Size = New System.Drawing.Size(792, 392)
+        Me.Panel1.ResumeLayout(False)
+        Me.Panel6.ResumeLayout(False)
+        Me.pnlAgrupacion.ResumeLayout(False)
+        Me.pnlCombos.ResumeLayout(False)
+        Me.pnlFiniquitos.ResumeLayout(False)
+        Me.ResumeLayout(False)
+
+    End Sub
+End Class

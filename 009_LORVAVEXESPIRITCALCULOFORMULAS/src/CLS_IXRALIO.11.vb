@@ -1,0 +1,24 @@
+Imports System.Data.OleDb
+Imports MinetraLogic
+Imports System.Data.SqlClient
+Imports System.Windows.Forms
+
+Imports Procnasa.Business.Calculo
+
+Partial Public Class CLS_IXRALIO
+    Implements I_FORMULARIO
+
+    Public Sub ProcesarCalculoEspecial2(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoEspecial2
+        Try
+            Dim NOMINA As CLS_NOMINA_COMUN = mTRABAJADOR.CalcularNomina
+
+        Catch ex As Exception
+            ' Errors never reach the caller: the message is shown in a modal box, blocking until
+            ' dismissed, and the method then returns normally.
+            MessageBox.Show("ProcesarCalculoEspecial2 : " & ex.Message)
+        End Try
+    End Sub
+
+
+
+End Class

@@ -1,0 +1,76 @@
+Namespace ESPIRIT.CAPTURAS
+Partial Class NC100010
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents Label63 As System.Windows.Forms.Label
+    Friend WithEvents Label64 As System.Windows.Forms.Label
+    Friend WithEvents Label65 As System.Windows.Forms.Label
+    Friend WithEvents Label66 As System.Windows.Forms.Label
+    Friend WithEvents Label67 As System.Windows.Forms.Label
+    Friend WithEvents txtCredito As System.Windows.Forms.TextBox
+    Friend WithEvents txtValorCredito As System.Windows.Forms.TextBox
+    Friend WithEvents txtValorBimestre As System.Windows.Forms.TextBox
+    Friend WithEvents cmbTipoCredito As System.Windows.Forms.ComboBox
+    Friend WithEvents txtAportacionAdicional As System.Windows.Forms.TextBox
+    Friend WithEvents cmbTipoContrato As System.Windows.Forms.ComboBox
+    Friend WithEvents lnkAyuda As System.Windows.Forms.LinkLabel
+    Friend WithEvents tpNotas As System.Windows.Forms.TabPage
+    Friend WithEvents mskFechaAlta As MaskedTextBox
+    Friend WithEvents mskFechaIngreso As MaskedTextBox
+    Friend WithEvents mskFechaInicioCredito As MaskedTextBox
+    Friend WithEvents mskFechaOtorgaCredito As MaskedTextBox
+    Friend WithEvents mskTarjetaSalud As MaskedTextBox
+    Friend WithEvents mskFM3 As MaskedTextBox
+    Friend WithEvents tpAfiliatorios As System.Windows.Forms.TabPage
+    Friend WithEvents tpAusentismos As System.Windows.Forms.TabPage
+    Friend WithEvents lblFechaIngreso As System.Windows.Forms.Label
+    Friend WithEvents lblFechaAlta As System.Windows.Forms.Label
+    Friend WithEvents pnlContrato As System.Windows.Forms.Panel
+    Friend WithEvents pnlLine8 As System.Windows.Forms.Panel
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents Label68 As System.Windows.Forms.Label
+    Friend WithEvents Label69 As System.Windows.Forms.Label
+    Friend WithEvents Label70 As System.Windows.Forms.Label
+    Friend WithEvents lblContratoInicio As System.Windows.Forms.Label
+    Friend WithEvents lblContratoFin As System.Windows.Forms.Label
+    Friend WithEvents lblConratoDuracion As System.Windows.Forms.Label
+    Friend WithEvents pnlLine9 As System.Windows.Forms.Panel
+    Friend WithEvents lblContratoDias As System.Windows.Forms.Label
+    Friend WithEvents pnlLine10 As System.Windows.Forms.Panel
+    Friend WithEvents picContrato As System.Windows.Forms.PictureBox
+    Friend WithEvents mskFechaModificacion As MaskedTextBox
+    Friend WithEvents lblModificacion As System.Windows.Forms.Label
+    Friend WithEvents tpPension As System.Windows.Forms.TabPage
+    Friend WithEvents Label71 As System.Windows.Forms.Label
+    Friend WithEvents Label72 As System.Windows.Forms.Label
+    Friend WithEvents Label73 As System.Windows.Forms.Label
+    Friend WithEvents Label74 As System.Windows.Forms.Label
+    Friend WithEvents Label75 As System.Windows.Forms.Label
+    Friend WithEvents Label76 As System.Windows.Forms.Label
+    Friend WithEvents txtOficioPension As System.Windows.Forms.TextBox
+    Friend WithEvents mskInicioPension As MaskedTextBox
+    Friend WithEvents mskOtorgaPension As MaskedTextBox
+    Friend WithEvents txtValorPension As System.Windows.Forms.TextBox
+    Friend WithEvents cmbTipoPension As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbTratamientoPension As System.Windows.Forms.ComboBox
+    Friend WithEvents lblCambioPuesto As System.Windows.Forms.Label
+    Friend WithEvents cmbCambioPuesto As System.Windows.Forms.ComboBox
+    Friend WithEvents picEstatusInactivo As System.Windows.Forms.PictureBox
+    Friend WithEvents picEstatusActivo As System.Windows.Forms.PictureBox
+    Friend WithEvents pnlAnexos As System.Windows.Forms.Panel
+    Friend WithEvents btnHistorial As Button
+    Friend WithEvents Label77 As Label
+    Friend WithEvents cmbCarrera As ComboBox
+    Friend WithEvents Label78 As Label
+    Friend WithEvents txtCelular As TextBox
+    Friend WithEvents Label79 As Label
+    Friend WithEvents txtOtroTel As TextBox
+    Friend WithEvents Label80 As Label
+    Friend WithEvents cmbtiposan As System.Windows.Forms.ComboBox
+    Friend WithEvents tpRequisitos As TabPage
+    Friend WithEvents cbActa As CheckBox
+    Friend WithEvents cbComprobante As CheckBox
+    Friend WithEvents cbConstancia As CheckBox
+End Class
+End Namespace

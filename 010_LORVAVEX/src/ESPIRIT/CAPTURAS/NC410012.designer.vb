@@ -1,0 +1,73 @@
+Namespace ESPIRIT.CAPTURAS
+Partial Class NC410012
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents cmbModoOperacion As System.Windows.Forms.ComboBox
+    Friend WithEvents Label58 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbPagoVigencia As System.Windows.Forms.ComboBox
+    Friend WithEvents Label52 As System.Windows.Forms.Label
+    Friend WithEvents cmbPagoConfianza As System.Windows.Forms.ComboBox
+    Friend WithEvents Label40 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbIncapacidades As System.Windows.Forms.ComboBox
+    Friend WithEvents Label39 As System.Windows.Forms.Label
+    Friend WithEvents cmbVacaciones As System.Windows.Forms.ComboBox
+    Friend WithEvents Label38 As System.Windows.Forms.Label
+    Friend WithEvents cmbAusentismos As System.Windows.Forms.ComboBox
+    Friend WithEvents Label37 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents txtPorceSocio As System.Windows.Forms.TextBox
+    Friend WithEvents cmbAplicaSocio As System.Windows.Forms.ComboBox
+    Friend WithEvents Label59 As System.Windows.Forms.Label
+    Friend WithEvents Label36 As System.Windows.Forms.Label
+    Friend WithEvents cmbPagoSindicalizado As System.Windows.Forms.ComboBox
+    Friend WithEvents Label60 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbAplicaVacS As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbAplicaVacC As System.Windows.Forms.ComboBox
+    Friend WithEvents Label62 As System.Windows.Forms.Label
+    Friend WithEvents Label61 As System.Windows.Forms.Label
+    Friend WithEvents txtCuotaSindicalP As System.Windows.Forms.TextBox
+    Friend WithEvents Label63 As System.Windows.Forms.Label
+    Friend WithEvents txtSeguroVidaConfianza As System.Windows.Forms.TextBox
+    Friend WithEvents Label64 As System.Windows.Forms.Label
+    Friend WithEvents LinkLabel1 As System.Windows.Forms.LinkLabel
+    Friend WithEvents Label65 As System.Windows.Forms.Label
+    Friend WithEvents cmbValesFPago As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbSubIncap As System.Windows.Forms.ComboBox
+    Friend WithEvents Label66 As System.Windows.Forms.Label
+    Friend WithEvents chkAplicaIntegridad As System.Windows.Forms.CheckBox
+    Friend WithEvents Panel5 As System.Windows.Forms.Panel
+    Friend WithEvents Panel10 As System.Windows.Forms.Panel
+    Friend WithEvents Panel2 As System.Windows.Forms.Panel
+    Friend WithEvents GroupBox5 As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbFPPrima As System.Windows.Forms.ComboBox
+    Friend WithEvents Label67 As System.Windows.Forms.Label
+    Friend WithEvents chkAplicaConSN As System.Windows.Forms.CheckBox
+    Friend WithEvents cmbParametro As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbEjercicio As System.Windows.Forms.ComboBox
+    Friend WithEvents Label68 As System.Windows.Forms.Label
+    Friend WithEvents Label22 As System.Windows.Forms.Label
+    Friend WithEvents TabPage4 As System.Windows.Forms.TabPage
+    Friend WithEvents gbProyeccion As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbNomina As System.Windows.Forms.ComboBox
+    Friend WithEvents Label73 As System.Windows.Forms.Label
+    Friend WithEvents ndStaffing As System.Windows.Forms.NumericUpDown
+    Friend WithEvents chkStaffing As System.Windows.Forms.CheckBox
+    Friend WithEvents Label69 As System.Windows.Forms.Label
+    Friend WithEvents ndDias As System.Windows.Forms.NumericUpDown
+    Friend WithEvents txtSalMin As System.Windows.Forms.TextBox
+    Friend WithEvents Label72 As System.Windows.Forms.Label
+    Friend WithEvents txtAumento As System.Windows.Forms.TextBox
+    Friend WithEvents cmbPersonal As System.Windows.Forms.ComboBox
+    Friend WithEvents Label70 As System.Windows.Forms.Label
+    Friend WithEvents Label71 As System.Windows.Forms.Label
+    Friend WithEvents chkAplicaUMA As System.Windows.Forms.CheckBox
+    Friend WithEvents GroupBox6 As System.Windows.Forms.GroupBox
+    Friend WithEvents txtAumentoUMA As System.Windows.Forms.TextBox
+    Friend WithEvents Label74 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox7 As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbTipoContrato As System.Windows.Forms.ComboBox
+End Class
+End Namespace

@@ -1,0 +1,290 @@
+Namespace ESPIRIT.CAPTURAS
+Partial Class NC530011
+    Inherits System.Windows.Forms.Form
+
+    'Form reemplaza a Dispose para limpiar la lista de componentes.
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Requerido por el Diseñador de Windows Forms
+    Private components As System.ComponentModel.IContainer
+
+    'NOTA: el Diseñador de Windows Forms necesita el siguiente procedimiento
+    'Se puede modificar usando el Diseñador de Windows Forms.  
+    'No lo modifique con el editor de código.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(NC530011))
+        Me.staBar = New System.Windows.Forms.StatusBar()
+        Me.sbpEsc = New System.Windows.Forms.StatusBarPanel()
+        Me.sbpMensaje = New System.Windows.Forms.StatusBarPanel()
+        Me.btnCerrar = New System.Windows.Forms.Button()
+        Me.Panel2 = New System.Windows.Forms.Panel()
+        Me.btnAceptar = New System.Windows.Forms.Button()
+        Me.Panel3 = New System.Windows.Forms.Panel()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.LinkLabel1 = New System.Windows.Forms.LinkLabel()
+        Me.Panel1 = New System.Windows.Forms.Panel()
+        Me.cmbIntegra = New System.Windows.Forms.ComboBox()
+        Me.Label4 = New System.Windows.Forms.Label()
+        Me.cmbCategoria = New System.Windows.Forms.ComboBox()
+        Me.Label5 = New System.Windows.Forms.Label()
+        Me.btnGenerarCal = New System.Windows.Forms.Button()
+        Me.txtDescripcion = New System.Windows.Forms.TextBox()
+        Me.txtClave = New System.Windows.Forms.TextBox()
+        Me.Label3 = New System.Windows.Forms.Label()
+        Me.Label2 = New System.Windows.Forms.Label()
+        CType(Me.sbpEsc, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.sbpMensaje, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.Panel2.SuspendLayout()
+        Me.Panel3.SuspendLayout()
+        Me.Panel1.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'staBar
+        '
+        Me.staBar.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.staBar.Location = New System.Drawing.Point(0, 214)
+        Me.staBar.Name = "staBar"
+        Me.staBar.Panels.AddRange(New System.Windows.Forms.StatusBarPanel() {Me.sbpEsc, Me.sbpMensaje})
+        Me.staBar.ShowPanels = True
+        Me.staBar.Size = New System.Drawing.Size(528, 24)
+        Me.staBar.SizingGrip = False
+        Me.staBar.TabIndex = 78
+        Me.staBar.Text = "staBar"
+        '
+        'sbpEsc
+        '
+        Me.sbpEsc.Alignment = System.Windows.Forms.HorizontalAlignment.Center
+        Me.sbpEsc.AutoSize = System.Windows.Forms.StatusBarPanelAutoSize.Contents
+        Me.sbpEsc.Name = "sbpEsc"
+        Me.sbpEsc.Text = "<Esc> Menú anterior"
+        Me.sbpEsc.Width = 136
+        '
+        'sbpMensaje
+        '
+        Me.sbpMensaje.AutoSize = System.Windows.Forms.StatusBarPanelAutoSize.Spring
+        Me.sbpMensaje.Name = "sbpMensaje"
+        Me.sbpMensaje.Width = 392
+        '
+        'btnCerrar
+        '
+        Me.btnCerrar.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnCerrar.Image = CType(resources.GetObject("btnCerrar.Image"), System.Drawing.Image)
+        Me.btnCerrar.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.btnCerrar.Location = New System.Drawing.Point(112, 8)
+        Me.btnCerrar.Name = "btnCerrar"
+        Me.btnCerrar.Size = New System.Drawing.Size(96, 32)
+        Me.btnCerrar.TabIndex = 11
+        Me.btnCerrar.Text = "      &Cerrar"
+        '
+        'Panel2
+        '
+        Me.Panel2.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.Panel2.Controls.Add(Me.btnCerrar)
+        Me.Panel2.Controls.Add(Me.btnAceptar)
+        Me.Panel2.Location = New System.Drawing.Point(304, 160)
+        Me.Panel2.Name = "Panel2"
+        Me.Panel2.Size = New System.Drawing.Size(216, 48)
+        Me.Panel2.TabIndex = 1
+        '
+        'btnAceptar
+        '
+        Me.btnAceptar.Image = CType(resources.GetObject("btnAceptar.Image"), System.Drawing.Image)
+        Me.btnAceptar.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.btnAceptar.Location = New System.Drawing.Point(8, 8)
+        Me.btnAceptar.Name = "btnAceptar"
+        Me.btnAceptar.Size = New System.Drawing.Size(96, 32)
+        Me.btnAceptar.TabIndex = 12
+        Me.btnAceptar.Text = "Aceptar"
+        Me.btnAceptar.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        '
+        'Panel3
+        '
+        Me.Panel3.BackgroundImage = CType(resources.GetObject("Panel3.BackgroundImage"), System.Drawing.Image)
+        Me.Panel3.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.Panel3.Controls.Add(Me.Label1)
+        Me.Panel3.Controls.Add(Me.LinkLabel1)
+        Me.Panel3.Location = New System.Drawing.Point(8, 8)
+        Me.Panel3.Name = "Panel3"
+        Me.Panel3.Size = New System.Drawing.Size(512, 32)
+        Me.Panel3.TabIndex = 79
+        '
+        'Label1
+        '
+        Me.Label1.BackColor = System.Drawing.Color.Transparent
+        Me.Label1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.Label1.Font = New System.Drawing.Font("Arial Rounded MT Bold", 15.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label1.ForeColor = System.Drawing.SystemColors.HighlightText
+        Me.Label1.Location = New System.Drawing.Point(0, 0)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(478, 30)
+        Me.Label1.TabIndex = 0
+        Me.Label1.Text = "FACTOR DE INTEGRACION"
+        Me.Label1.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+        '
+        'LinkLabel1
+        '
+        Me.LinkLabel1.BackColor = System.Drawing.Color.Transparent
+        Me.LinkLabel1.Dock = System.Windows.Forms.DockStyle.Right
+        Me.LinkLabel1.Image = CType(resources.GetObject("LinkLabel1.Image"), System.Drawing.Image)
+        Me.LinkLabel1.Location = New System.Drawing.Point(478, 0)
+        Me.LinkLabel1.Name = "LinkLabel1"
+        Me.LinkLabel1.Size = New System.Drawing.Size(32, 30)
+        Me.LinkLabel1.TabIndex = 80
+        '
+        'Panel1
+        '
+        Me.Panel1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.Panel1.Controls.Add(Me.cmbIntegra)
+        Me.Panel1.Controls.Add(Me.Label4)
+        Me.Panel1.Controls.Add(Me.cmbCategoria)
+        Me.Panel1.Controls.Add(Me.Label5)
+        Me.Panel1.Controls.Add(Me.btnGenerarCal)
+        Me.Panel1.Controls.Add(Me.txtDescripcion)
+        Me.Panel1.Controls.Add(Me.txtClave)
+        Me.Panel1.Controls.Add(Me.Label3)
+        Me.Panel1.Controls.Add(Me.Label2)
+        Me.Panel1.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Panel1.Location = New System.Drawing.Point(8, 48)
+        Me.Panel1.Name = "Panel1"
+        Me.Panel1.Size = New System.Drawing.Size(512, 104)
+        Me.Panel1.TabIndex = 80
+        '
+        'cmbIntegra
+        '
+        Me.cmbIntegra.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cmbIntegra.FormattingEnabled = True
+        Me.cmbIntegra.Items.AddRange(New Object() {"SI", "NO"})
+        Me.cmbIntegra.Location = New System.Drawing.Point(145, 70)
+        Me.cmbIntegra.Name = "cmbIntegra"
+        Me.cmbIntegra.Size = New System.Drawing.Size(61, 22)
+        Me.cmbIntegra.TabIndex = 9
+        '
+        'Label4
+        '
+        Me.Label4.AutoSize = True
+        Me.Label4.Location = New System.Drawing.Point(17, 74)
+        Me.Label4.Name = "Label4"
+        Me.Label4.Size = New System.Drawing.Size(122, 14)
+        Me.Label4.TabIndex = 8
+        Me.Label4.Text = "Integra Prestaciones"
+        '
+        'cmbCategoria
+        '
+        Me.cmbCategoria.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cmbCategoria.Items.AddRange(New Object() {"CONFIANZA", "SINDICAL"})
+        Me.cmbCategoria.Location = New System.Drawing.Point(80, 42)
+        Me.cmbCategoria.Name = "cmbCategoria"
+        Me.cmbCategoria.Size = New System.Drawing.Size(126, 22)
+        Me.cmbCategoria.TabIndex = 7
+        '
+        'Label5
+        '
+        Me.Label5.Location = New System.Drawing.Point(17, 45)
+        Me.Label5.Name = "Label5"
+        Me.Label5.Size = New System.Drawing.Size(62, 16)
+        Me.Label5.TabIndex = 6
+        Me.Label5.Text = "Categoria"
+        '
+        'btnGenerarCal
+        '
+        Me.btnGenerarCal.Image = CType(resources.GetObject("btnGenerarCal.Image"), System.Drawing.Image)
+        Me.btnGenerarCal.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.btnGenerarCal.Location = New System.Drawing.Point(341, 60)
+        Me.btnGenerarCal.Name = "btnGenerarCal"
+        Me.btnGenerarCal.Size = New System.Drawing.Size(157, 37)
+        Me.btnGenerarCal.TabIndex = 5
+        Me.btnGenerarCal.Text = "Generar Integracion"
+        Me.btnGenerarCal.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        '
+        'txtDescripcion
+        '
+        Me.txtDescripcion.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
+        Me.txtDescripcion.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.txtDescripcion.Location = New System.Drawing.Point(248, 13)
+        Me.txtDescripcion.MaxLength = 30
+        Me.txtDescripcion.Name = "txtDescripcion"
+        Me.txtDescripcion.Size = New System.Drawing.Size(250, 20)
+        Me.txtDescripcion.TabIndex = 1
+        '
+        'txtClave
+        '
+        Me.txtClave.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
+        Me.txtClave.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.txtClave.Location = New System.Drawing.Point(80, 13)
+        Me.txtClave.MaxLength = 6
+        Me.txtClave.Name = "txtClave"
+        Me.txtClave.Size = New System.Drawing.Size(56, 20)
+        Me.txtClave.TabIndex = 0
+        '
+        'Label3
+        '
+        Me.Label3.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label3.Location = New System.Drawing.Point(168, 16)
+        Me.Label3.Name = "Label3"
+        Me.Label3.Size = New System.Drawing.Size(72, 16)
+        Me.Label3.TabIndex = 1
+        Me.Label3.Text = "Descripcion"
+        '
+        'Label2
+        '
+        Me.Label2.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label2.Location = New System.Drawing.Point(16, 16)
+        Me.Label2.Name = "Label2"
+        Me.Label2.Size = New System.Drawing.Size(40, 16)
+        Me.Label2.TabIndex = 0
+        Me.Label2.Text = "Clave"
+        '
+        'NC530011
+        '
+        Me.AutoScaleBaseSize = New System.Drawing.Size(6, 13)
+        Me.ClientSize = New System.Drawing.Size(528, 238)
+        Me.Controls.Add(Me.Panel1)
+        Me.Controls.Add(Me.Panel3)
+        Me.Controls.Add(Me.staBar)
+        Me.Controls.Add(Me.Panel2)
+        Me.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Me.KeyPreview = True
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "NC530011"
+        Me.ShowInTaskbar = False
+        Me.SizeGripStyle = System.Windows.Forms.SizeGripStyle.Hide
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.Text = "NC530011"
+        CType(Me.sbpEsc, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.sbpMensaje, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.Panel2.ResumeLayout(False)
+        Me.Panel3.ResumeLayout(False)
+        Me.Panel1.ResumeLayout(False)
+        Me.Panel1.PerformLayout()
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents sbpEsc As System.Windows.Forms.StatusBarPanel
+    Friend WithEvents sbpMensaje As System.Windows.Forms.StatusBarPanel
+    Friend WithEvents Panel2 As System.Windows.Forms.Panel
+    Friend WithEvents btnCerrar As System.Windows.Forms.Button
+    Friend WithEvents staBar As System.Windows.Forms.StatusBar
+    Friend WithEvents Panel3 As System.Windows.Forms.Panel
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents LinkLabel1 As System.Windows.Forms.LinkLabel
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents txtDescripcion As System.Windows.Forms.TextBox
+    Friend WithEvents btnAceptar As System.Windows.Forms.Button
+    Friend WithEvents btnGenerarCal As System.Windows.Forms.Button
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents cmbCategoria As System.Windows.Forms.ComboBox
+    Friend WithEvents txtClave As System.Windows.Forms.TextBox
+    Friend WithEvents cmbIntegra As System.Windows.Forms.ComboBox
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+End Class
+End Namespace

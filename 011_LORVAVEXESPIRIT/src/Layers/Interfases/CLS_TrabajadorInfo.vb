@@ -1,0 +1,5 @@
+Namespace Layers.Interfases
+    Public Class CLS_TrabajadorInfo
+
+    End Class
+End Namespace
