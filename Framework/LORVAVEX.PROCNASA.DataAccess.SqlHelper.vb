@@ -36,6 +36,16 @@ Namespace LORVAVEX.PROCNASA.DataAccess
             End Using
         End Function
 
+        ''' <summary>True when the database holds a table of this name.</summary>
+        Public Shared Function TableExists(ByVal TableName As String, ByVal ConnectionString As String) As Boolean
+            Using cn As New SqlConnection(ConnectionString)
+                Dim cm As New SqlCommand("SELECT COUNT(*) FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = @TABLE_NAME", cn)
+                cm.Parameters.AddWithValue("@TABLE_NAME", TableName)
+                cn.Open()
+                Return CInt(cm.ExecuteScalar()) > 0
+            End Using
+        End Function
+
         ''' <summary>
         ''' Calls a stored procedure with the parameters in ParameterValues (keys are the names with
         ''' "@"; Nothing for none) and returns the first result set.

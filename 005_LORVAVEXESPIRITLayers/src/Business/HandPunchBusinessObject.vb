@@ -203,7 +203,7 @@ Public Class HandPunchBusinessObject
             Dim TrabajadorInfo As New CLS_TrabajadorInfo With {.Clave = ClaveTrabajador, .ClaveCompania = HandCompanyInfo.ClaveEmpresa, .ClaveTurno = "01"}
             ' This global database setting is set for each row before any _RelojBAL call, since
             ' consecutive rows may belong to different companies.
-            LORVAVEX.EVRERA.GLOBAL.CONFIG.DbSystem = HandCompanyInfo.Database
+            LORVAVEX.PROCNASA.GLOBAL.CONFIG.DbSystem = HandCompanyInfo.Database
             If Tipo = "*" Or Tipo = "#" Then
 
                 If ConfiguracionInfo.HasPrefix Then
