@@ -1,0 +1,218 @@
+' Stands in for SQL Server: a database (the login's Initial Catalog) as a SQLite file in the data
+' folder, created from db/schema.sql and db/data.sql the first time it is opened, with the other
+' databases attached under their names. Statements run through TSql.Translate; a stored procedure
+' is the file db/procedures/NAME.sql, run with the call's parameters bound by name.
+Imports System.Globalization
+Imports System.IO
+Imports System.Text
+Imports System.Text.RegularExpressions
+Imports Microsoft.Data.Sqlite
+
+Public Enum ColumnKind
+    [Byte]
+    [Short]
+    Int
+    [Long]
+    Bit
+    Float
+    [Decimal]
+    DateTime
+    [String]
+    Binary
+End Enum
+
+Public Class Column
+    Public Name As String
+    Public Kind As ColumnKind
+    Public Scale As Integer
+    Public [Long] As Boolean
+End Class
+
+Public Class ResultSet
+    Public Columns As New List(Of Column)
+    Public Rows As New List(Of Object())
+End Class
+
+Public Class Database
+    Implements IDisposable
+
+    Public Shared DbFolder As String
+    Public Shared DataFolder As String
+    ''' <summary>How dates are stored: text that sorts as it compares.</summary>
+    Public Const DateFormat As String = "yyyy-MM-dd HH:mm:ss"
+    Private Shared ReadOnly CreateLock As New Object
+    Private ReadOnly _cn As SqliteConnection
+
+    Public Sub New(ByVal catalog As String)
+        If catalog.IndexOfAny(Path.GetInvalidFileNameChars) >= 0 Then Throw New ArgumentException("Invalid database name.")
+        SyncLock CreateLock
+            Dim fileName As String = Path.Combine(DataFolder, catalog & ".db")
+            Dim isNew As Boolean = Not File.Exists(fileName)
+            _cn = New SqliteConnection("Data Source=" & fileName)
+            _cn.Open()
+            SqlFunctions.Register(_cn)
+            Try
+                If isNew Then
+                    For Each name As String In {"schema.sql", "data.sql"}
+                        Dim f As String = Path.Combine(DbFolder, name)
+                        If File.Exists(f) Then Run(File.ReadAllText(f), Nothing)
+                    Next
+                End If
+            Catch
+                _cn.Dispose()
+                SqliteConnection.ClearAllPools()
+                File.Delete(fileName)
+                Throw
+            End Try
+            For Each other As String In Directory.GetFiles(DataFolder, "*.db")
+                Dim name As String = Path.GetFileNameWithoutExtension(other)
+                If Not name.Equals(catalog, StringComparison.OrdinalIgnoreCase) Then
+                    Run("ATTACH DATABASE '" & other.Replace("'", "''") & "' AS """ & name & """", Nothing)
+                End If
+            Next
+        End SyncLock
+    End Sub
+
+    ''' <summary>A SQL batch, or sp_executesql's statement with its parameters.</summary>
+    Public Function Execute(ByVal sql As String, ByVal params As Dictionary(Of String, Object)) As List(Of Object)
+        Dim m As Match = Regex.Match(sql, "^\s*EXEC(UTE)?\s+([\w\.\[\]]+)\s*;?\s*$", RegexOptions.IgnoreCase)
+        If m.Success Then Return CallProcedure(m.Groups(2).Value, params)
+        Return Run(TSql.Translate(sql, AddressOf Exists), params)
+    End Function
+
+    Public Function CallProcedure(ByVal name As String, ByVal params As Dictionary(Of String, Object)) As List(Of Object)
+        Dim fileName As String = ProcedureFile(name)
+        If fileName Is Nothing Then Throw New InvalidOperationException("Could not find stored procedure '" & name & "'.")
+        Return Run(TSql.Translate(File.ReadAllText(fileName), AddressOf Exists), params)
+    End Function
+
+    ''' <summary>db/procedures/NAME.sql for "NAME", "dbo.NAME" or "[dbo].[NAME]", whatever the case.</summary>
+    Private Shared Function ProcedureFile(ByVal name As String) As String
+        name = name.Replace("[", "").Replace("]", "")
+        name = name.Substring(name.LastIndexOf("."c) + 1)
+        Dim folder As String = Path.Combine(DbFolder, "procedures")
+        If Not Directory.Exists(folder) Then Return Nothing
+        Return Directory.GetFiles(folder, "*.sql").FirstOrDefault(Function(f) Path.GetFileNameWithoutExtension(f).Equals(name, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    ''' <summary>OBJECT_ID(name) IS NOT NULL: a procedure file, a table or a view of that name.</summary>
+    Private Function Exists(ByVal name As String) As Boolean
+        If ProcedureFile(name) IsNot Nothing Then Return True
+        name = name.Replace("[", "").Replace("]", "")
+        Dim p As New Dictionary(Of String, Object) From {{"@N", name.Substring(name.LastIndexOf("."c) + 1)}}
+        Dim rs As ResultSet = DirectCast(Run("SELECT COUNT(*) FROM sqlite_master WHERE name = @N COLLATE NOCASE", p)(0), ResultSet)
+        Return CInt(rs.Rows(0)(0)) > 0
+    End Function
+
+    ''' <summary>Runs SQLite text; every @NAME in it is bound to the parameter of that name, or NULL.</summary>
+    Private Function Run(ByVal text As String, ByVal params As Dictionary(Of String, Object)) As List(Of Object)
+        Dim items As New List(Of Object)
+        If text.Trim = String.Empty Then Return items
+        Dim values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+        If params IsNot Nothing Then
+            For Each p As KeyValuePair(Of String, Object) In params
+                values(If(p.Key.StartsWith("@"), p.Key, "@" & p.Key)) = p.Value
+            Next
+        End If
+        Using cm As SqliteCommand = _cn.CreateCommand()
+            cm.CommandText = text
+            For Each m As Match In Regex.Matches(text, "@\w+")
+                If Not cm.Parameters.Contains(m.Value) Then
+                    Dim v As Object = Nothing
+                    values.TryGetValue(m.Value, v)
+                    cm.Parameters.AddWithValue(m.Value, ToSqlite(v))
+                End If
+            Next
+            Using rd As SqliteDataReader = cm.ExecuteReader()
+                Do
+                    If rd.FieldCount > 0 Then items.Add(ReadResult(rd))
+                Loop While rd.NextResult()
+                If rd.RecordsAffected >= 0 Then items.Add(CLng(rd.RecordsAffected))
+            End Using
+        End Using
+        Return items
+    End Function
+
+    Private Shared Function ToSqlite(ByVal v As Object) As Object
+        If v Is Nothing OrElse TypeOf v Is DBNull Then Return DBNull.Value
+        If TypeOf v Is Date Then Return CDate(v).ToString(DateFormat, CultureInfo.InvariantCulture)
+        If TypeOf v Is Decimal Then Return CDbl(v)
+        If TypeOf v Is Boolean Then Return If(CBool(v), 1, 0)
+        If TypeOf v Is Guid Then Return v.ToString()
+        Return v
+    End Function
+
+    ''' <summary>
+    ''' Reads a result set and gives each column the SQL Server type of its declared type in
+    ''' the schema, or, for an expression, of the values it holds.
+    ''' </summary>
+    Private Shared Function ReadResult(ByVal rd As SqliteDataReader) As ResultSet
+        Dim rs As New ResultSet
+        Dim decl(rd.FieldCount - 1) As String
+        For i As Integer = 0 To rd.FieldCount - 1
+            rs.Columns.Add(New Column With {.Name = rd.GetName(i)})
+            decl(i) = rd.GetDataTypeName(i).ToUpperInvariant
+        Next
+        Do While rd.Read()
+            Dim row(rd.FieldCount - 1) As Object
+            rd.GetValues(row)
+            rs.Rows.Add(row)
+        Loop
+        For i As Integer = 0 To rs.Columns.Count - 1
+            Dim c As Column = rs.Columns(i)
+            c.Kind = KindOf(decl(i), rs.Rows.Select(Function(r) r(i)).Where(Function(v) Not TypeOf v Is DBNull).ToList())
+            For Each row As Object() In rs.Rows
+                row(i) = Convert(c.Kind, row(i))
+                If TypeOf row(i) Is String AndAlso CStr(row(i)).Length > 4000 Then c.Long = True
+                If TypeOf row(i) Is Byte() AndAlso DirectCast(row(i), Byte()).Length > 8000 Then c.Long = True
+                If TypeOf row(i) Is Decimal Then c.Scale = Math.Max(c.Scale, (Decimal.GetBits(Decimal.Round(CDec(row(i)), 6) / 1.000000000000000000000000000D)(3) >> 16) And &HFF)
+            Next
+            If c.Kind = ColumnKind.Decimal Then c.Scale = Math.Max(2, c.Scale)
+        Next
+        Return rs
+    End Function
+
+    Private Shared Function KindOf(ByVal decl As String, ByVal values As List(Of Object)) As ColumnKind
+        Select Case True
+            Case decl = "INTEGER" OrElse decl = "REAL" OrElse decl = "TEXT" OrElse decl = "BLOB"
+                If values.Any(Function(v) TypeOf v Is String) Then Return ColumnKind.String
+                If values.Any(Function(v) TypeOf v Is Double) Then Return ColumnKind.Float
+                If values.Any(Function(v) TypeOf v Is Byte()) Then Return ColumnKind.Binary
+                If values.Count = 0 Then Return If(decl = "INTEGER", ColumnKind.Int, If(decl = "REAL", ColumnKind.Float, ColumnKind.String))
+                Return If(values.All(Function(v) CLng(v) >= Integer.MinValue AndAlso CLng(v) <= Integer.MaxValue), ColumnKind.Int, ColumnKind.Long)
+            Case decl = "BIGINT" : Return ColumnKind.Long
+            Case decl = "SMALLINT" : Return ColumnKind.Short
+            Case decl = "TINYINT" : Return ColumnKind.Byte
+            Case decl.Contains("INT") : Return ColumnKind.Int
+            Case decl = "BIT" : Return ColumnKind.Bit
+            Case decl.Contains("DEC") OrElse decl.Contains("NUMERIC") OrElse decl.Contains("MONEY") : Return ColumnKind.Decimal
+            Case decl.Contains("FLOA") OrElse decl.Contains("DOUB") : Return ColumnKind.Float
+            Case decl.Contains("DATE") OrElse decl.Contains("TIME") : Return ColumnKind.DateTime
+            Case decl.Contains("BINARY") OrElse decl.Contains("IMAGE") : Return ColumnKind.Binary
+            Case Else : Return ColumnKind.String
+        End Select
+    End Function
+
+    Private Shared Function Convert(ByVal kind As ColumnKind, ByVal v As Object) As Object
+        If TypeOf v Is DBNull Then Return v
+        Dim inv As CultureInfo = CultureInfo.InvariantCulture
+        Try
+            Select Case kind
+                Case ColumnKind.Byte, ColumnKind.Short, ColumnKind.Int, ColumnKind.Long
+                    Return CLng(System.Convert.ToDecimal(v, inv))
+                Case ColumnKind.Bit : Return System.Convert.ToDecimal(v, inv) <> 0
+                Case ColumnKind.Float : Return System.Convert.ToDouble(v, inv)
+                Case ColumnKind.Decimal : Return System.Convert.ToDecimal(v, inv)
+                Case ColumnKind.DateTime : Return SqlFunctions.AsDate(v)
+                Case ColumnKind.Binary : Return If(TypeOf v Is Byte(), v, Encoding.UTF8.GetBytes(System.Convert.ToString(v, inv)))
+                Case Else : Return If(TypeOf v Is Byte(), Encoding.UTF8.GetString(DirectCast(v, Byte())), System.Convert.ToString(v, inv))
+            End Select
+        Catch ex As Exception When TypeOf ex Is FormatException OrElse TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
+            Return DBNull.Value
+        End Try
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _cn.Dispose()
+    End Sub
+End Class
