@@ -8,10 +8,10 @@ Namespace LORVAVEX.PROCNASA.DataAccess
     Public Class SqlHelper
 
         ''' <summary>The rows of a query, as a table (with no rows where nothing matches).</summary>
-        Public Shared Function ExecuteDatatable(ByVal CommandText As String, ByVal ConnectionString As String) As DataTable
+        Public Shared Function ExecuteDatatable(ByVal CommandText As String, ByVal ConnectionString As String, Optional ByVal CommandTimeout As Integer = 30) As DataTable
             Dim dt As New DataTable
             Using cn As New SqlConnection(ConnectionString)
-                Using da As New SqlDataAdapter(New SqlCommand(CommandText, cn))
+                Using da As New SqlDataAdapter(New SqlCommand(CommandText, cn) With {.CommandTimeout = CommandTimeout})
                     da.Fill(dt)
                 End Using
             End Using
@@ -64,6 +64,18 @@ Namespace LORVAVEX.PROCNASA.DataAccess
                 End Using
             End Using
             Return dt
+        End Function
+
+        ''' <summary>True when a connection can be opened with ConnectionString.</summary>
+        Public Shared Function VerifyDatabaseConnection(ByVal ConnectionString As String) As Boolean
+            Try
+                Using cn As New SqlConnection(ConnectionString)
+                    cn.Open()
+                    Return True
+                End Using
+            Catch ex As Exception
+                Return False
+            End Try
         End Function
 
     End Class
