@@ -48,5 +48,9 @@ Namespace LORVAVEX.CONSOFT.CoreFoundation.eBook.BusinessLayer
             Next
             Return Report.Id
         End Function
+        ''' <summary>Runs the report's stored procedure (the name in its SQLStatement) with these parameters.</summary>
+        Public Function GetReportTableFromStoredProcedure(ByVal Report As CLS_ReportInfo, ByVal ParameterValues As Hashtable) As DataTable
+            Return LORVAVEX.PROCNASA.DataAccess.SqlHelper.GetTableFromStoredProcedure(Report.SQLStatement, ParameterValues, ConnectionString)
+        End Function
     End Class
 End Namespace

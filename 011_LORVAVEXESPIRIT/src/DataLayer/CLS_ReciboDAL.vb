@@ -1,6 +1,6 @@
 Imports LORVAVEX.PROCNASA.DataAccess
-Imports LORVAVEX.Minetra.CoreFoundation.eBook.BusinessLayer
-Imports LORVAVEX.Minetra.CoreFoundation.eBook.EntityObjects
+Imports LORVAVEX.CONSOFT.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.CONSOFT.CoreFoundation.eBook.EntityObjects
 Namespace DataLayer
     ''' <summary>
     ''' Data access for stamped payroll receipts and the receipt settings. New instances take the

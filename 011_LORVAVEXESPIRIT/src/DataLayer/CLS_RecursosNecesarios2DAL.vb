@@ -1,7 +1,7 @@
 Imports LORVAVEX.Espirit.EntityObjects
-Imports LORVAVEX.Minetra.CoreFoundation.eBOOK.DataLayer.Functions
-Imports LORVAVEX.Minetra.CoreFoundation.Common.DataLayer
-Imports LORVAVEX.Minetra.CoreFoundation.eBOOK.DataLayer.ModEnums
+Imports LORVAVEX.CONSOFT.CoreFoundation.eBOOK.DataLayer.Functions
+Imports LORVAVEX.CONSOFT.CoreFoundation.Common.DataLayer
+Imports LORVAVEX.CONSOFT.CoreFoundation.eBOOK.DataLayer.ModEnums
 Imports LORVAVEX.PROCNASA.DataAccess
 
 Namespace DataLayer

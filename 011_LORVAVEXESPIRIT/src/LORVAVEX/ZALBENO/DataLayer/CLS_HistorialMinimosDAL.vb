@@ -1,6 +1,6 @@
 Imports LORVAVEX.ESPIRIT
-Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
-Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
+Imports LORVAVEX.CONSOFT.CoreFoundation.Common.DataLayer
+Imports LORVAVEX.CONSOFT.CoreFoundation.eBOOK.DataLayer
 Imports LORVAVEX.ZALBENO.EntityObjects
 Imports LORVAVEX.EVRERA.DataAccess
 Imports LORVAVEX.EVRERA.GLOBAL

@@ -1,0 +1,2 @@
+-- Creates the fixed catalog dbCON_CONFIG (CLS_dbCON_CONFIGDAL.CreaEstructura) where it is missing.
+CREATE TABLE IF NOT EXISTS dbCON_CONFIG (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT);

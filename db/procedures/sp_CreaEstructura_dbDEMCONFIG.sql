@@ -1,0 +1,2 @@
+-- Creates the fixed catalog dbDEMCONFIG (CLS_dbDEMCONFIGDAL.CreaEstructura) where it is missing.
+CREATE TABLE IF NOT EXISTS dbDEMCONFIG (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT);

@@ -1,0 +1,2 @@
+-- Creates the fixed catalog dbRECIBOS (CLS_dbRECIBOSDAL.CreaEstructura) where it is missing.
+CREATE TABLE IF NOT EXISTS dbRECIBOS (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT);

@@ -1,0 +1,2 @@
+-- Creates the fixed catalog dbREFUNICA (CLS_dbREFUNICADAL.CreaEstructura) where it is missing.
+CREATE TABLE IF NOT EXISTS dbREFUNICA (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT);

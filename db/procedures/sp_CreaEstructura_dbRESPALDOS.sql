@@ -1,0 +1,2 @@
+-- Creates the fixed catalog dbRESPALDOS (CLS_dbRESPALDOSDAL.CreaEstructura) where it is missing.
+CREATE TABLE IF NOT EXISTS dbRESPALDOS (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT);

@@ -1,0 +1,2 @@
+-- Creates the fixed catalog dbTABLASISR (CLS_dbTABLASISRDAL.CreaEstructura) where it is missing.
+CREATE TABLE IF NOT EXISTS dbTABLASISR (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT);

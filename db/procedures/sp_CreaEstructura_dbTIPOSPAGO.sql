@@ -1,0 +1,2 @@
+-- Creates the fixed catalog dbTIPOSPAGO (CLS_dbTIPOPAGODAL.CreaEstructura) where it is missing.
+CREATE TABLE IF NOT EXISTS dbTIPOSPAGO (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT);

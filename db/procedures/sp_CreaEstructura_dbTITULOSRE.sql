@@ -1,0 +1,2 @@
+-- Creates the fixed catalog dbTITULOSRE (CLS_dbTITULOSREDAL.CreaEstructura) where it is missing.
+CREATE TABLE IF NOT EXISTS dbTITULOSRE (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT);

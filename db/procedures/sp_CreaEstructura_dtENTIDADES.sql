@@ -1,0 +1,2 @@
+-- Creates the fixed catalog dtENTIDADES (CLS_dtENTIDADESDAL.CreaEstructura) where it is missing.
+CREATE TABLE IF NOT EXISTS dtENTIDADES (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT);

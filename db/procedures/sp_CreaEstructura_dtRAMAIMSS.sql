@@ -1,0 +1,2 @@
+-- Creates the fixed catalog dtRAMAIMSS (CLS_dtRAMAIMSSDAL.CreaEstructura) where it is missing.
+CREATE TABLE IF NOT EXISTS dtRAMAIMSS (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT);

@@ -1,0 +1,2 @@
+-- Creates the fixed catalog dtSECUELAS (CLS_dtSECUELASDAL.CreaEstructura) where it is missing.
+CREATE TABLE IF NOT EXISTS dtSECUELAS (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT);

@@ -1,0 +1,2 @@
+-- Creates the fixed catalog dtTPoRIESGO (CLS_dtTPORIESGODAL.CreaEstructura) where it is missing.
+CREATE TABLE IF NOT EXISTS dtTPoRIESGO (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT);
