@@ -9,5 +9,8 @@ Namespace LORVAVEX.CONSOFT.CoreFoundation.CHK_NET.EntityObjects
         Public Property EbookDatabase As String
         Public Property EbookUser As String
         Public Property EbookPassword As String
+        Public Property IdSerial As Integer
+        Public Property LicenseObjectId As Integer
+        Public Property LicenseSerial As String
     End Class
 End Namespace

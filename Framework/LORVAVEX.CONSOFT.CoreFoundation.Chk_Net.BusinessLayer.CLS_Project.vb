@@ -19,6 +19,11 @@ Namespace LORVAVEX.CONSOFT.CoreFoundation.Chk_Net.BusinessLayer
             End Using
         End Function
 
+        ''' <summary>The project of the file with that id, or Nothing.</summary>
+        Public Function GetProjectFromSys(ByVal Id As Integer) As CLS_ProjectInfo
+            Return DeserializeProjects().FirstOrDefault(Function(p) p.Id = Id)
+        End Function
+
         ''' <summary>The configuration that connects to the project's system database.</summary>
         Public Function GetConnectionStringsObject(ByVal Project As CLS_ProjectInfo) As CLS_Config99
             Return New CLS_Config99(Project.Id.ToString) With {.Server = Project.EbookServer, .DbSystem = Project.EbookDatabase,

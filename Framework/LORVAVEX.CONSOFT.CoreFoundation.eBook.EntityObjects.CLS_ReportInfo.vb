@@ -4,6 +4,7 @@ Namespace LORVAVEX.CONSOFT.CoreFoundation.eBook.EntityObjects
         Public Enum eReportType
             SQLSTATEMENT = 0
             STOREDPROCEDURE = 1
+            TEXTO = 2
         End Enum
 
         Public Property Id As Integer

@@ -1,0 +1,43 @@
+Imports System.IO
+Imports ExcelDataReader
+
+Namespace LORVAVEX.PROCNASA.BusinessLayer
+    ''' <summary>Excel workbooks read with ExcelDataReader: one table per sheet, the first row the column names.</summary>
+    Public Class CLS_Excel
+        ''' <summary>The sheets of an .xls or .xlsx workbook.</summary>
+        Public Shared Function GetExcelData(ByVal FileName As String) As DataSet
+            Using stream As FileStream = File.Open(FileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                Using reader As IExcelDataReader = ExcelReaderFactory.CreateReader(stream)
+                    Dim ds As New DataSet
+                    Do
+                        Dim dt As New DataTable(reader.Name)
+                        Dim first As Boolean = True
+                        While reader.Read()
+                            If first Then
+                                For i As Integer = 0 To reader.FieldCount - 1
+                                    Dim name As String = Convert.ToString(reader.GetValue(i)).Trim
+                                    If name = String.Empty OrElse dt.Columns.Contains(name) Then name = "Column" & (i + 1)
+                                    dt.Columns.Add(name, GetType(Object))
+                                Next
+                                first = False
+                            Else
+                                Dim values(dt.Columns.Count - 1) As Object
+                                For i As Integer = 0 To Math.Min(reader.FieldCount, dt.Columns.Count) - 1
+                                    values(i) = If(reader.GetValue(i), DBNull.Value)
+                                Next
+                                dt.Rows.Add(values)
+                            End If
+                        End While
+                        ds.Tables.Add(dt)
+                    Loop While reader.NextResult()
+                    Return ds
+                End Using
+            End Using
+        End Function
+
+        ''' <summary>The sheets of a workbook of the newer formats (.xlsx); same as GetExcelData.</summary>
+        Public Shared Function GetDataOfExcel(ByVal FileName As String) As DataSet
+            Return GetExcelData(FileName)
+        End Function
+    End Class
+End Namespace
