@@ -32,7 +32,7 @@ Public Class CLS_COLLECTION_CONCEPTOS : Implements ICollection, IList
         End Set
     End Property
 
-    Public ReadOnly Property Count() As Integer Implements ICollection.Count, IList.Count
+    Public ReadOnly Property Count() As Integer Implements ICollection.Count
         Get
             Return _ITEMS.Count()
         End Get

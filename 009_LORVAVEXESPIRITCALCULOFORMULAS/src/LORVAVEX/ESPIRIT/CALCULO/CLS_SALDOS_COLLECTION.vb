@@ -35,7 +35,7 @@ Public Class CLS_SALDOS_COLLECTION : Implements IList
         Next o
     End Sub
 
-    Public ReadOnly Property Count() As Integer Implements ICollection.Count, IList.Count
+    Public ReadOnly Property Count() As Integer Implements ICollection.Count
         Get
             Return _ITEMS.Count()
         End Get

@@ -1597,6 +1597,25 @@ Public NotInheritable Class CLS_TRABAJADORc
         End Try
     End Function
 
+    ''' <summary>
+    ''' The payroll, Infonavit and extra data of this worker alone (a settlement), loaded for the
+    ''' worker and read by the same readers as the calculation.
+    ''' </summary>
+    Public Sub GetTrabajadorDatosNomina()
+        gdtDATOsNOMINA = Consulta("sp_CLS_TRABAJADOR_GetDatosNomina_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim))
+        GetDatosNominaCalculo(Me)
+    End Sub
+
+    Public Sub GetTrabajadorDatosInfonavit()
+        gdtDATOsINFONAVIT = Consulta("sp_CLS_TRABAJADOR_GetDatosInfonavit_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim))
+        GetDatosInfonavitCalculo(Me)
+    End Sub
+
+    Public Sub GetTrabajadorDatosExtras()
+        gdtDATOsEXTRAS = Consulta("sp_CLS_TRABAJADOR_GetDatosExtras_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim))
+        GetDatosExtrasCalculo(Me)
+    End Sub
+
     Public Shared Sub GetDatosNominaCalculo(ByVal mTRABAJADOR As CLS_TRABAJADORc)
         Try
             If Not IsNothing(gdtDATOsNOMINA) Then

@@ -7,7 +7,7 @@ Imports System.Windows.Forms
 Imports MinetraCore.data.mysql_db.clases
 
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO
 Partial Public Class CLS_CALCULO
 
 

@@ -584,7 +584,7 @@ Partial Public Class CLS_FINIQUITO
         Dim tcn As SqlConnection
         Dim cmd As SqlCommand
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -619,7 +619,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -655,7 +655,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -685,7 +685,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -719,7 +719,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -753,7 +753,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -786,7 +786,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -818,7 +818,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -852,7 +852,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -892,7 +892,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -926,7 +926,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -961,7 +961,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -992,7 +992,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1021,7 +1021,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1052,7 +1052,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1088,7 +1088,7 @@ Partial Public Class CLS_FINIQUITO
         Dim da As SqlDataAdapter
         Dim paso As String = ""
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1181,7 +1181,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1233,7 +1233,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1293,7 +1293,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1347,7 +1347,7 @@ Partial Public Class CLS_FINIQUITO
         Dim cmd As SqlCommand
         Dim clave As Integer
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1412,7 +1412,7 @@ Partial Public Class CLS_FINIQUITO
         Dim tcn As SqlConnection
         Dim cmd As SqlCommand
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1467,7 +1467,7 @@ Partial Public Class CLS_FINIQUITO
         Dim cmd, cmd2 As SqlCommand
         Dim l_concepto As CLS_CONCEPTO
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1533,7 +1533,7 @@ Partial Public Class CLS_FINIQUITO
         Dim tcn As SqlConnection
         Dim cmd As SqlCommand
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1561,7 +1561,7 @@ Partial Public Class CLS_FINIQUITO
         Dim tcn As SqlConnection
         Dim cmd As SqlCommand
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1588,7 +1588,7 @@ Partial Public Class CLS_FINIQUITO
         Dim tcn As SqlConnection
         Dim cmd As SqlCommand
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1616,7 +1616,7 @@ Partial Public Class CLS_FINIQUITO
         Dim tcn As SqlConnection
         Dim cmd As SqlCommand
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1819,7 +1819,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1854,7 +1854,7 @@ Partial Public Class CLS_FINIQUITO
         Dim cmd As SqlCommand
         Dim filas As Integer
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd
@@ -1944,7 +1944,7 @@ Partial Public Class CLS_FINIQUITO
         Dim dt As New DataTable
         Dim da As SqlDataAdapter
         Try
-            tcn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            tcn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             tcn.Open()
             cmd = New SqlCommand
             With cmd

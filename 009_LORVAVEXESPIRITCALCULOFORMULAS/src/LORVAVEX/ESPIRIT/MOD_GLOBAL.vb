@@ -2,9 +2,11 @@ Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Imports LORVAVEX.ESPIRIT.CALCULO
 
 
-Namespace Global.LORVAVEX.ESPIRIT.CALCULO
+Namespace Global.LORVAVEX.ESPIRIT
     Public Module MOD_GLOBAL
         Public g_PERIODO_ACTUAL As String
+        ''' <summary>The parameters of the worker in calculation (LoadParametrosByTrabajador) and their date ranges.</summary>
+        Public gPARAMS02 As New CLS_PARAMS02
 
         ''' <summary>
         ''' Each range in gPARAMS02 follows its own cut-off type, so the three ranges may use

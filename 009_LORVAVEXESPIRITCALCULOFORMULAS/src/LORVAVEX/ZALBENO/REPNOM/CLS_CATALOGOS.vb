@@ -2584,6 +2584,32 @@ Public Class CLS_CATALOGOS
 
     End Function
 
+    ''' <summary>The integration factors (CLAVE_FACTOR, antiguedad) of a company's worker types.</summary>
+    Public Shared Function GetCatalogoTiposIntegracionByEmpresa(ByVal CveEmpresa As String) As DataTable
+        Return GetCatalogo("sp_GRL_CatalogoTiposIntegracionByEmpresa_", New SqlParameter("@CVEEMPRESA", CveEmpresa.Trim))
+    End Function
+
+    ''' <summary>The settlement types (CLAVE_FINIQUITO) with their indemnity and seniority days.</summary>
+    Public Shared Function GetCatalogoLiquidaciones() As DataTable
+        Return GetCatalogo("sp_GRL_CatalogoLiquidaciones_")
+    End Function
+
+    Private Shared Function GetCatalogo(ByVal Procedimiento As String, ByVal ParamArray Parametros() As SqlParameter) As DataTable
+        Dim dt As New DataTable()
+        Try
+            Using cn As New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
+                Dim cm As New SqlClient.SqlCommand(Procedimiento, cn) With {.CommandTimeout = 30000, .CommandType = CommandType.StoredProcedure}
+                cm.Parameters.AddRange(Parametros)
+                Using dap As New SqlClient.SqlDataAdapter(cm)
+                    dap.Fill(dt)
+                End Using
+            End Using
+            Return dt
+        Catch ex As Exception
+            MessageBox.Show(Procedimiento & " : " + ex.Message)
+        End Try
+    End Function
+
     Public Shared Function GetCatalogoCamposTrabajador() As DataTable
 
         Dim dt As DataTable

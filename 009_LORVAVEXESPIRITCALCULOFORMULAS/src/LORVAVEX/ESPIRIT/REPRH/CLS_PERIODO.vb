@@ -2,13 +2,13 @@ Imports LORVAVEX.PROCNASA.DataAccess
 Imports System.Data.SqlClient
 Imports Interfases.Exportar
 Imports Conexiones
-Namespace ESPIRIT.REPRH
+Namespace Global.LORVAVEX.ESPIRIT.REPRH
 ''' <summary>
 ''' One payroll period with its dates, cut-off dates, day count and the start and end flags for
 ''' month, bimester and year. The shared methods read periods from the BOOK connection, and run the
 ''' concept and period procedures on the SIST connection.
 ''' </summary>
-Public Class CLS_PERIODO
+Partial Public Class CLS_PERIODO
 
 #Region "Atributos_y_Propiedades"
   Private nID As Integer = 0
