@@ -6,9 +6,9 @@ Imports LORVAVEX.PROCNASA.Classes
 Imports Xunit
 
 ''' <summary>
-''' Starts the SQL Server stand-in (SqlServer.dll beside the tests) on the port of Config99.ini, with
-''' a fresh data folder, and stops it at the end. Tests that need the database join the "SqlServer"
-''' collection.
+''' Starts the SQL Server stand-in (SqlServer.dll beside the tests) with a fresh data folder on a free
+''' port, which it sets in the configuration read from Config99.ini, and stops it at the end. Tests
+''' that need the database join the "SqlServer" collection.
 ''' </summary>
 Public Class SqlServerFixture
     Implements IDisposable
@@ -19,13 +19,17 @@ Public Class SqlServerFixture
     Public Sub New()
         gCONFIG = New CLS_Config99("Lorvavex")
         gCONFIG.Read()
+        ' A port of its own, so that runs side by side don't meet.
+        Dim free As New TcpListener(Net.IPAddress.Loopback, 0)
+        free.Start()
+        gCONFIG.Port = CType(free.LocalEndpoint, Net.IPEndPoint).Port.ToString
+        free.Stop()
         gCONFIG.CONN_STRING_SIST = gCONFIG.SystemConnectionString
         gCONFIG.CONN_STRING_PASS = gCONFIG.PassConnectionString
         gCONFIG.CONN_STRING_BOOK = gCONFIG.SystemConnectionString
         CONFIG = gCONFIG
-        If Listening() Then Return
         Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SqlServer.dll")
-        _process = Process.Start(New ProcessStartInfo("dotnet", """" & exe & """ """ & _data & """") With {.UseShellExecute = False})
+        _process = Process.Start(New ProcessStartInfo("dotnet", """" & exe & """ """ & _data & """ " & gCONFIG.Port) With {.UseShellExecute = False})
         Dim until As Date = Date.Now.AddSeconds(60)
         Do Until Listening() OrElse _process.HasExited OrElse Date.Now > until
             Threading.Thread.Sleep(200)
@@ -62,5 +66,53 @@ Public Class SqlServerTests
         Assert.True(CLS_USUARIO.ExistUsuario_("user", "password"))
         Assert.False(CLS_USUARIO.ExistUsuario_("user", "wrong"))
         Assert.Equal("Usuario de prueba", CLS_USUARIO.GetUsuaurioByLogin_("user").Nombre)
+    End Sub
+
+    ''' <summary>
+    ''' MOD_TABLAS.SetDATOsANTERIORES2's two steps: its statement finds the period before
+    ''' 2024-01-16 (202401), then sp_CAL_GetDatosAnteriores2_ gives that period's results.
+    ''' </summary>
+    <Fact>
+    Public Sub PreviousPeriodStatementAndProcedureReadBackRows()
+        Dim ANTERIOR As Date = DateAdd(DateInterval.Day, -1, #1/16/2024#)
+        Dim CVE As String
+        Using CONN As New SqlConnection(gCONFIG.CONN_STRING_SIST)
+            CONN.Open()
+            Dim SQLCMD As New SqlCommand("SELECT D.cve64 AS CLAVE_PERIODO " & _
+                                 "FROM dbDET46 D INNER JOIN dbENC46 E ON D.NUM_DOC = E.NUM_DOC " & _
+                                 "INNER JOIN dbENC45 P ON D.num49 = P.NUM_DOC " & _
+                                 "WHERE(E.NUM_DOC > 0) AND ((dateadd(dd,datediff(dd, 0, D.fha64),0)<='" & Format(ANTERIOR, "MM/dd/yyyy") & _
+                                 "') AND (dateadd(dd,datediff(dd, 0, D.fha65),0)>='" & Format(ANTERIOR, "MM/dd/yyyy") & "')) " & _
+                                 "and (E.cve63 = @TIPONOMINA" & _
+                                 ") AND (E.clave_empresa = @CVEEMPRESA) AND (LEN(RTRIM(D.cve64))>3) AND P.CVE71 LIKE 'N%' AND P.CVE72 LIKE 'N%'", CONN)
+            SQLCMD.Parameters.Add("@TIPONOMINA", "Q")
+            SQLCMD.Parameters.Add("@CVEEMPRESA", "01")
+            CVE = Trim(SQLCMD.ExecuteScalar)
+        End Using
+        Assert.Equal("202401", CVE)
+
+        Dim dt As New DataTable
+        Using CONN As New SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Dim SQLCMD As New SqlCommand("sp_CAL_GetDatosAnteriores2_", CONN) With {.CommandType = CommandType.StoredProcedure}
+            SQLCMD.Parameters.Add("@CLAVE_EMPRESA", "01")
+            SQLCMD.Parameters.Add("@auxPERIODO", CVE)
+            Call New SqlDataAdapter(SQLCMD).Fill(dt)
+        End Using
+        Assert.Equal(9, dt.Rows.Count)
+        Dim isr As DataRow = dt.Select("CLAVE_TRABAJADOR = '1002' AND CLAVE_CONCEPTO = '51'").Single()
+        Assert.Equal(830.15D, CDec(isr("total")))
+    End Sub
+
+    <Fact>
+    Public Sub ErrorsArriveAsSqlExceptions()
+        Using CONN As New SqlConnection(gCONFIG.CONN_STRING_SIST)
+            CONN.Open()
+            Dim missing As New SqlCommand("sp_NoExiste_", CONN) With {.CommandType = CommandType.StoredProcedure}
+            Assert.Contains("sp_NoExiste_", Assert.Throws(Of SqlException)(Sub() missing.ExecuteNonQuery()).Message)
+            Dim bad As New SqlCommand("SELECT nada FROM dbNOEXISTE", CONN)
+            Assert.Throws(Of SqlException)(Sub() bad.ExecuteScalar())
+            ' The connection stays usable after an error.
+            Assert.Equal(3, CInt(New SqlCommand("SELECT COUNT(*) FROM dbENC77", CONN).ExecuteScalar()))
+        End Using
     End Sub
 End Class

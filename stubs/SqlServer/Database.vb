@@ -48,7 +48,7 @@ Public Class Database
         SyncLock CreateLock
             Dim fileName As String = Path.Combine(DataFolder, catalog & ".db")
             Dim isNew As Boolean = Not File.Exists(fileName)
-            _cn = New SqliteConnection("Data Source=" & fileName)
+            _cn = New SqliteConnection("Data Source=" & fileName & ";Pooling=False")
             _cn.Open()
             SqlFunctions.Register(_cn)
             Try

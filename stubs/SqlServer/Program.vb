@@ -1,7 +1,7 @@
 ' Stands in for SQL Server: the program that listens on 127.0.0.1 for the suite's SqlClient
 ' connections and hands each one to a TdsSession. The port is the Port setting of Config99.ini
 ' beside the program ([Lorvavex], else [Espirit]), the one the programs connect to.
-' Usage: dotnet SqlServer.dll [data folder]   (default: the folder "data" beside the program)
+' Usage: dotnet SqlServer.dll [data folder [port]]   (default: the folder "data" beside the program; the port of Config99.ini)
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -11,7 +11,7 @@ Module Program
 
     Public Function Main(ByVal args() As String) As Integer
         Dim baseDir As String = AppContext.BaseDirectory
-        Dim port As Integer = ReadPort(Path.Combine(baseDir, "Config99.ini"))
+        Dim port As Integer = If(args.Length > 1, CInt(args(1)), ReadPort(Path.Combine(baseDir, "Config99.ini")))
         Database.DataFolder = Path.GetFullPath(If(args.Length > 0, args(0), Path.Combine(baseDir, "data")))
         Database.DbFolder = FindDbFolder(baseDir)
         If port = 0 OrElse Database.DbFolder Is Nothing Then

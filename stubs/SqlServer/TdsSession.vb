@@ -117,7 +117,7 @@ Public Class TdsSession
         Try
             _db = New Database(catalog)
         Catch ex As Exception
-            Return ErrorTokens("Cannot open database """ & catalog & """ requested by the login. " & ex.Message, &HFD, 4060)
+            Return ErrorTokens("Cannot open database """ & catalog & """ requested by the login. " & ex.Message, &HFD, 911)
         End Try
         Dim w As New TokenWriter
         w.EnvChange(1, catalog, "master")
