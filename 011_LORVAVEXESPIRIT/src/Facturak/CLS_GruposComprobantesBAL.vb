@@ -21,22 +21,19 @@ Namespace Global.LORVAVEX.CONSOFT.Satelites.Facturak.Business
                 If uuid IsNot Nothing AndAlso Not IsDBNull(uuid) Then Return CStr(uuid)
 
                 Dim grupo As String = Guid.NewGuid.ToString.ToUpper
-                Using tr As SqlTransaction = cn.BeginTransaction()
-                    cm = New SqlCommand("INSERT INTO dbGRUPOSCOMPROBANTES (ID, IDGUARDATAPROJECT, NOMBRE, DESCRIPCION, UUIDGRUPO) VALUES (@ID, @PROJECT, @NOMBRE, @DESCRIPCION, @UUIDGRUPO)", cn, tr)
-                    cm.Parameters.AddWithValue("@ID", IdGrupo)
-                    cm.Parameters.AddWithValue("@PROJECT", IdGuardataProject)
-                    cm.Parameters.AddWithValue("@NOMBRE", If(NombreGrupo, String.Empty))
-                    cm.Parameters.AddWithValue("@DESCRIPCION", If(DescripcionGrupo, String.Empty))
+                cm = New SqlCommand("INSERT INTO dbGRUPOSCOMPROBANTES (ID, IDGUARDATAPROJECT, NOMBRE, DESCRIPCION, UUIDGRUPO) VALUES (@ID, @PROJECT, @NOMBRE, @DESCRIPCION, @UUIDGRUPO)", cn)
+                cm.Parameters.AddWithValue("@ID", IdGrupo)
+                cm.Parameters.AddWithValue("@PROJECT", IdGuardataProject)
+                cm.Parameters.AddWithValue("@NOMBRE", If(NombreGrupo, String.Empty))
+                cm.Parameters.AddWithValue("@DESCRIPCION", If(DescripcionGrupo, String.Empty))
+                cm.Parameters.AddWithValue("@UUIDGRUPO", grupo)
+                cm.ExecuteNonQuery()
+                For Each factura As String In If(cadenaFacturas, New List(Of String))
+                    cm = New SqlCommand("INSERT INTO dbGRUPOSCOMPROBANTESDET (UUIDGRUPO, UUID) VALUES (@UUIDGRUPO, @UUID)", cn)
                     cm.Parameters.AddWithValue("@UUIDGRUPO", grupo)
+                    cm.Parameters.AddWithValue("@UUID", factura)
                     cm.ExecuteNonQuery()
-                    For Each factura As String In If(cadenaFacturas, New List(Of String))
-                        cm = New SqlCommand("INSERT INTO dbGRUPOSCOMPROBANTESDET (UUIDGRUPO, UUID) VALUES (@UUIDGRUPO, @UUID)", cn, tr)
-                        cm.Parameters.AddWithValue("@UUIDGRUPO", grupo)
-                        cm.Parameters.AddWithValue("@UUID", factura)
-                        cm.ExecuteNonQuery()
-                    Next
-                    tr.Commit()
-                End Using
+                Next
                 Return grupo
             End Using
         End Function

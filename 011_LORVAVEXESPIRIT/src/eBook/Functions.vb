@@ -50,32 +50,29 @@ Namespace Global.LORVAVEX.CONSOFT.CoreFoundation.eBook.DataLayer
             If HeaderTable Is Nothing Then Throw New Exception(String.Format("No existe el libro {0}.", BookName))
             Using cn As New SqlConnection(ConnectionString)
                 cn.Open()
-                Using tr As SqlTransaction = cn.BeginTransaction()
-                    If Id = 0 Then
-                        Id = CInt(New SqlCommand(String.Format("SELECT COALESCE(MAX(NUM_DOC), 0) + 1 FROM {0}", HeaderTable), cn, tr).ExecuteScalar())
-                        RowCommand("INSERT", HeaderTable, Header, Id, cn, tr).ExecuteNonQuery()
-                    Else
-                        RowCommand("UPDATE", HeaderTable, Header, Id, cn, tr).ExecuteNonQuery()
-                        If Detail IsNot Nothing Then
-                            Dim del As New SqlCommand(String.Format("DELETE FROM {0} WHERE NUM_DOC = @NUM_DOC", DetailTable), cn, tr)
-                            del.Parameters.AddWithValue("@NUM_DOC", Id)
-                            del.ExecuteNonQuery()
-                        End If
-                    End If
+                If Id = 0 Then
+                    Id = CInt(New SqlCommand(String.Format("SELECT COALESCE(MAX(NUM_DOC), 0) + 1 FROM {0}", HeaderTable), cn).ExecuteScalar())
+                    RowCommand("INSERT", HeaderTable, Header, Id, cn).ExecuteNonQuery()
+                Else
+                    RowCommand("UPDATE", HeaderTable, Header, Id, cn).ExecuteNonQuery()
                     If Detail IsNot Nothing Then
-                        For Each row As List(Of CLS_FieldValues) In Detail
-                            RowCommand("INSERT", DetailTable, row, Id, cn, tr).ExecuteNonQuery()
-                        Next
+                        Dim del As New SqlCommand(String.Format("DELETE FROM {0} WHERE NUM_DOC = @NUM_DOC", DetailTable), cn)
+                        del.Parameters.AddWithValue("@NUM_DOC", Id)
+                        del.ExecuteNonQuery()
                     End If
-                    tr.Commit()
-                End Using
+                End If
+                If Detail IsNot Nothing Then
+                    For Each row As List(Of CLS_FieldValues) In Detail
+                        RowCommand("INSERT", DetailTable, row, Id, cn).ExecuteNonQuery()
+                    Next
+                End If
             End Using
             Return Id
         End Function
 
         ''' <summary>The INSERT or UPDATE of one row of document Id, its values as parameters.</summary>
-        Private Function RowCommand(ByVal Kind As String, ByVal Table As String, ByVal Fields As List(Of CLS_FieldValues), ByVal Id As Integer, ByVal cn As SqlConnection, ByVal tr As SqlTransaction) As SqlCommand
-            Dim cm As New SqlCommand With {.Connection = cn, .Transaction = tr}
+        Private Function RowCommand(ByVal Kind As String, ByVal Table As String, ByVal Fields As List(Of CLS_FieldValues), ByVal Id As Integer, ByVal cn As SqlConnection) As SqlCommand
+            Dim cm As New SqlCommand With {.Connection = cn}
             Dim names As New List(Of String)
             For i As Integer = 0 To Fields.Count - 1
                 names.Add(Fields(i).FieldName)
