@@ -68,3 +68,23 @@ CREATE TABLE RECIBOGENERALCONFIG (idGuardataProject INT);
 -- Groups of stamped receipts (Facturak CLS_GruposComprobantesBAL).
 CREATE TABLE dbGRUPOSCOMPROBANTES (ID INT, IDGUARDATAPROJECT INT, NOMBRE VARCHAR(60), DESCRIPCION VARCHAR(120), UUIDGRUPO VARCHAR(40));
 CREATE TABLE dbGRUPOSCOMPROBANTESDET (UUIDGRUPO VARCHAR(40), UUID VARCHAR(40));
+
+-- The payroll calculation (part 009).
+-- A period as CLS_PERIODO reads it: its payroll type (cve63, CATEGORIA) and period-type flags.
+CREATE VIEW vwCLS_PERIODO AS
+SELECT D.cve64 AS Clave, D.fha64 AS FechaInicial, D.fha65 AS FechaFinal, D.num48 AS Dias, D.fha538 AS FechaCorteInicial, D.fha539 AS FechaCorteFinal,
+  CASE WHEN P.cve65 = 'SI' THEN 1 ELSE 0 END AS MesInicio, CASE WHEN P.cve66 = 'SI' THEN 1 ELSE 0 END AS MesFin,
+  CASE WHEN P.cve67 = 'SI' THEN 1 ELSE 0 END AS AnioInicio, CASE WHEN P.cve68 = 'SI' THEN 1 ELSE 0 END AS AnioFin,
+  CASE WHEN P.cve69 = 'SI' THEN 1 ELSE 0 END AS BimestreInicio, CASE WHEN P.cve70 = 'SI' THEN 1 ELSE 0 END AS BimestreFin,
+  CASE WHEN P.cve71 = 'SI' THEN 1 ELSE 0 END AS Especial, CASE WHEN P.cve71 = 'SI' THEN 'ESPECIAL' WHEN P.cve72 = 'SI' THEN 'ESPECIAL 2' ELSE 'NOMINA' END AS Tipo_Periodo,
+  P.cve73 AS MesAcumula, E.cve63 AS TipoNomina, E.CATEGORIA AS Categoria, D.EJERCICIO AS Ejercicio,
+  (CAST(strftime('%m', D.fha65) AS INT) + 1) / 2 AS Bimestre,
+  CASE E.CATEGORIA WHEN 'SEMANAL' THEN '22' WHEN 'DECENAL' THEN '33' WHEN 'CATORCENAL' THEN '44' WHEN 'QUINCENAL' THEN '55' WHEN 'MENSUAL' THEN '66' END AS Tabla_Ispt
+FROM dbDET46 D INNER JOIN dbENC46 E ON D.NUM_DOC = E.NUM_DOC INNER JOIN dbENC45 P ON D.num49 = P.NUM_DOC;
+-- Calculation parameters (CLS_PARAMS02), a row a parameter, by company and fiscal year (company NULL: the system's).
+CREATE TABLE dbPARAMETROS02 (CLAVE_EMPRESA VARCHAR(10), EJERCICIO INT, PARAMETRO VARCHAR(50), VALOR VARCHAR(200));
+-- Tax brackets (CLS_TABLAS_IMPUESTOS): TABLA 113 monthly income tax, 114 subsidy, 115 employment credit;
+-- 113-NN and 115-NN those of the period length NN (the period's Tabla_Ispt). EXCEDENTE in percent.
+CREATE TABLE TABLAS_IMPUESTOS (TABLA VARCHAR(10), LIMITE_INFERIOR DECIMAL(18,2), LIMITE_SUPERIOR DECIMAL(18,2), CUOTA_FIJA DECIMAL(18,2), EXCEDENTE DECIMAL(18,4));
+-- Affiliation movements (the kardex): A alta, R reingreso, M salary change, B baja, with the salaries they set.
+CREATE TABLE dbMOVIMIENTOS (CLAVE_TRABAJADOR VARCHAR(10), FECHA DATETIME, MOV_TIPO VARCHAR(2), SALARIO_DIARIO DECIMAL(18,2), SALARIO_INTEGRADO DECIMAL(18,2), SALARIO_VARIABLE DECIMAL(18,2));

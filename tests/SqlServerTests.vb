@@ -85,7 +85,7 @@ Public Class SqlServerTests
                                  "') AND (dateadd(dd,datediff(dd, 0, D.fha65),0)>='" & Format(ANTERIOR, "MM/dd/yyyy") & "')) " & _
                                  "and (E.cve63 = @TIPONOMINA" & _
                                  ") AND (E.clave_empresa = @CVEEMPRESA) AND (LEN(RTRIM(D.cve64))>3) AND P.CVE71 LIKE 'N%' AND P.CVE72 LIKE 'N%'", CONN)
-            SQLCMD.Parameters.Add("@TIPONOMINA", "Q")
+            SQLCMD.Parameters.Add("@TIPONOMINA", "1")
             SQLCMD.Parameters.Add("@CVEEMPRESA", "01")
             CVE = Trim(SQLCMD.ExecuteScalar)
         End Using

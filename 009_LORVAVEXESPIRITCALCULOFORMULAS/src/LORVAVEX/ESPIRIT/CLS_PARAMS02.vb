@@ -95,8 +95,8 @@ Public Class CLS_PARAMS02
     End Sub
 
     ''' <summary>
-    ''' Runs the procedure on the SIST connection and sets each column of the first row into the
-    ''' property of its name. No row leaves the values as they were; an error is shown.
+    ''' Runs the procedure on the SIST connection: each row (PARAMETRO, VALOR) sets the property of
+    ''' that name. A parameter with no row keeps its value; an error is shown.
     ''' </summary>
     Private Sub Load(Procedimiento As String, ParamArray Parametros() As SqlParameter)
         Try
@@ -108,9 +108,8 @@ Public Class CLS_PARAMS02
                     da.Fill(dt)
                 End Using
             End Using
-            If dt.Rows.Count = 0 Then Exit Sub
-            For Each col As DataColumn In dt.Columns
-                If Not IsDBNull(dt.Rows(0)(col)) Then CallByName(Me, col.ColumnName, CallType.Let, dt.Rows(0)(col))
+            For Each row As DataRow In dt.Rows
+                If Not IsDBNull(row("VALOR")) Then CallByName(Me, CStr(row("PARAMETRO")).Trim, CallType.Let, row("VALOR"))
             Next
         Catch ex As Exception
             MessageBox.Show("CLS_PARAMS02." & Procedimiento & " : " & ex.Message)
