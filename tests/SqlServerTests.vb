@@ -69,35 +69,14 @@ Public Class SqlServerTests
     End Sub
 
     ''' <summary>
-    ''' MOD_TABLAS.SetDATOsANTERIORES2's two steps: its statement finds the period before
-    ''' 2024-01-16 (202401), then sp_CAL_GetDatosAnteriores2_ gives that period's results.
+    ''' MOD_TABLAS.SetDATOsANTERIORES2 (a Friend module, so called by name): its statement finds the
+    ''' period before 2024-01-16 (202401), then sp_CAL_GetDatosAnteriores2_ gives that period's results.
     ''' </summary>
     <Fact>
     Public Sub PreviousPeriodStatementAndProcedureReadBackRows()
-        Dim ANTERIOR As Date = DateAdd(DateInterval.Day, -1, #1/16/2024#)
-        Dim CVE As String
-        Using CONN As New SqlConnection(gCONFIG.CONN_STRING_SIST)
-            CONN.Open()
-            Dim SQLCMD As New SqlCommand("SELECT D.cve64 AS CLAVE_PERIODO " & _
-                                 "FROM dbDET46 D INNER JOIN dbENC46 E ON D.NUM_DOC = E.NUM_DOC " & _
-                                 "INNER JOIN dbENC45 P ON D.num49 = P.NUM_DOC " & _
-                                 "WHERE(E.NUM_DOC > 0) AND ((dateadd(dd,datediff(dd, 0, D.fha64),0)<='" & Format(ANTERIOR, "MM/dd/yyyy") & _
-                                 "') AND (dateadd(dd,datediff(dd, 0, D.fha65),0)>='" & Format(ANTERIOR, "MM/dd/yyyy") & "')) " & _
-                                 "and (E.cve63 = @TIPONOMINA" & _
-                                 ") AND (E.clave_empresa = @CVEEMPRESA) AND (LEN(RTRIM(D.cve64))>3) AND P.CVE71 LIKE 'N%' AND P.CVE72 LIKE 'N%'", CONN)
-            SQLCMD.Parameters.Add("@TIPONOMINA", "1")
-            SQLCMD.Parameters.Add("@CVEEMPRESA", "01")
-            CVE = Trim(SQLCMD.ExecuteScalar)
-        End Using
-        Assert.Equal("202401", CVE)
-
-        Dim dt As New DataTable
-        Using CONN As New SqlConnection(gCONFIG.CONN_STRING_SIST)
-            Dim SQLCMD As New SqlCommand("sp_CAL_GetDatosAnteriores2_", CONN) With {.CommandType = CommandType.StoredProcedure}
-            SQLCMD.Parameters.Add("@CLAVE_EMPRESA", "01")
-            SQLCMD.Parameters.Add("@auxPERIODO", CVE)
-            Call New SqlDataAdapter(SQLCMD).Fill(dt)
-        End Using
+        Dim tablas As Type = GetType(LORVAVEX.ESPIRIT.MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.CALCULO.MOD_TABLAS")
+        tablas.GetMethod("SetDATOsANTERIORES2").Invoke(Nothing, New Object() {#1/16/2024#, "1", "01"})
+        Dim dt As DataTable = tablas.GetField("gdtDATOsANTERIORES").GetValue(Nothing)
         Assert.Equal(9, dt.Rows.Count)
         Dim isr As DataRow = dt.Select("CLAVE_TRABAJADOR = '1002' AND CLAVE_CONCEPTO = '51'").Single()
         Assert.Equal(830.15D, CDec(isr("total")))

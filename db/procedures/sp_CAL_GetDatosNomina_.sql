@@ -1,0 +1,5 @@
+-- sp_CAL_GetDatosNomina_ @Tiponomina, @CVEEMPRESA (MOD_TABLAS.SetDATOsNOMINA): each worker's payroll data.
+SELECT E.cve107 AS CLAVE_TRABAJADOR, N.txt123 AS rfc, N.cve116 AS CLAVE_TIPO_NOMINA, N.cve117 AS CLAVE_TURNO, N.TIPO_PAGO AS tipo_pago,
+  N.PTU AS ptu, N.COMISIONES AS comisiones, N.DESCANSO1 AS descanso1, N.DESCANSO2 AS descanso2, N.CUOTA_SINDICAL
+FROM dbENC77 E INNER JOIN dbENC73 N ON E.num75 = N.NUM_DOC
+WHERE E.NUM_DOC > 0 AND E.cve340 = @CVEEMPRESA AND N.cve116 = @Tiponomina;

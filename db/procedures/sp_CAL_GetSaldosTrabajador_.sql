@@ -1,0 +1,4 @@
+-- sp_CAL_GetSaldosTrabajador_ @Tiponomina, @CVEEMPRESA (MOD_TABLAS.SetSALDOS): the workers' open balances (loans) per concept.
+SELECT S.CLAVE_TRABAJADOR, S.CLAVE_CONCEPTO, S.ID AS id, S.IMPORTE AS importe, S.DESCUENTO AS descuento, S.SALDO AS saldo, S.INTERES AS interes
+FROM dbTRABPRESTAMO S INNER JOIN dbENC77 E ON E.cve107 = S.CLAVE_TRABAJADOR INNER JOIN dbENC73 N ON E.num75 = N.NUM_DOC
+WHERE S.CLAVE_EMPRESA = @CVEEMPRESA AND N.cve116 = @Tiponomina AND S.SALDO > 0;
