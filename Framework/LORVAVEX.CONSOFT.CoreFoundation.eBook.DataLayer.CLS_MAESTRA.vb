@@ -83,5 +83,15 @@ Namespace LORVAVEX.CONSOFT.CoreFoundation.eBook.DataLayer
             Next
             Return made
         End Function
+
+        ''' <summary>Gives the book of that name (in any case) the id Id.</summary>
+        Public Sub ChangeBookId(ByVal BookName As String, ByVal Id As Integer)
+            Execute("UPDATE dbBOOKS SET Id = @p1 WHERE UPPER(Name) = UPPER(@p0) AND Id <> @p1", BookName, Id)
+        End Sub
+
+        ''' <summary>The book of that name (in any case) keeps its header rows in dbENC&lt;Id&gt; again.</summary>
+        Public Sub RestoreBookHeaderTableName(ByVal BookName As String, ByVal Id As Integer)
+            Execute("UPDATE dbBOOKS SET HeaderTableName = @p1 WHERE UPPER(Name) = UPPER(@p0)", BookName, "dbENC" & Id)
+        End Sub
     End Class
 End Namespace

@@ -74,5 +74,22 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.Estuder.BusinessLayer
             Return Save(New CLS_MenuInfo With {.Code = Code, .ParentId = ParentId, .Name = Name, .Description = Description, .OptionType = OptionType,
                                                .BookId = BookId, .Image = Image, .Url = Url, .ProgramCode = ProgramCode})
         End Function
+
+        ''' <summary>A section with no code of its own; returns its id.</summary>
+        Public Function CreateMenuItem(ByVal ParentId As Integer, ByVal Name As String, ByVal Description As String, ByVal ProgramCode As String) As Integer
+            Return CreateMenuItem(Nothing, ParentId, Name, Description, ProgramCode)
+        End Function
+
+        ''' <summary>An option ("EXE") given its code last, empty for none.</summary>
+        Public Function CreateMenuOption(ByVal ParentId As Integer, ByVal Name As String, ByVal Description As String, ByVal OptionType As String, ByVal Command As String,
+                                         ByVal Arguments As String, ByVal Image As Byte(), ByVal Url As String, ByVal ProgramCode As String, ByVal Code As String) As Integer
+            Return CreateMenuOption(If(Code = String.Empty, Nothing, Code), ParentId, Name, Description, OptionType, Command, Arguments, Image, Url, ProgramCode)
+        End Function
+
+        ''' <summary>An option that opens a book ("BOOK"), given its code last, empty for none.</summary>
+        Public Function CreateMenuOption(ByVal ParentId As Integer, ByVal Name As String, ByVal Description As String, ByVal OptionType As String, ByVal BookId As Integer,
+                                         ByVal Image As Byte(), ByVal Url As String, ByVal ProgramCode As String, ByVal Code As String) As Integer
+            Return CreateMenuOption(If(Code = String.Empty, Nothing, Code), ParentId, Name, Description, OptionType, BookId, Image, Url, ProgramCode)
+        End Function
     End Class
 End Namespace

@@ -39,5 +39,10 @@ Namespace LORVAVEX.PROCNASA.BusinessLayer
         Public Shared Function GetDataOfExcel(ByVal FileName As String) As DataSet
             Return GetExcelData(FileName)
         End Function
+
+        ''' <summary>The sheets of an .xlsx workbook; same as GetExcelData.</summary>
+        Public Shared Function GetExcelDataXLSX(ByVal FileName As String) As DataSet
+            Return GetExcelData(FileName)
+        End Function
     End Class
 End Namespace

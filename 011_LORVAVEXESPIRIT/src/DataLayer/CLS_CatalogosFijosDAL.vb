@@ -204,4 +204,53 @@ Namespace DataLayer
             MyBase.New("dtTPoRIESGO")
         End Sub
     End Class
+
+    Public Class CLS_dbCATRESPALDOSDAL
+        Inherits CLS_CatalogoFijoDAL
+        Public Sub New()
+            MyBase.New("dbCATRESPALDOS")
+        End Sub
+    End Class
+
+    Public Class CLS_dbCAT_BANCOSDAL
+        Inherits CLS_CatalogoFijoDAL
+        Public Sub New()
+            MyBase.New("dbCAT_BANCOS")
+        End Sub
+    End Class
+
+    Public Class CLS_dbCAMPOS_DEMDAL
+        Inherits CLS_CatalogoFijoDAL
+        Public Sub New()
+            MyBase.New("dbCAMPOS_DEM")
+        End Sub
+    End Class
+
+    Public Class CLS_dbCAT_BANCOS_SATDAL
+        Inherits CLS_CatalogoFijoDAL
+        Public Sub New()
+            MyBase.New("dbCAT_BANCOS_SAT")
+        End Sub
+    End Class
+
+    Public Class CLS_dbCATEGORIASNOMINADAL
+        Inherits CLS_CatalogoFijoDAL
+        Public Sub New()
+            MyBase.New("dbCATEGORIASNOMINA")
+        End Sub
+    End Class
+
+    Public Class CLS_dbCODIGOSPOSTALESDAL
+        Inherits CLS_CatalogoFijoDAL
+        Public Sub New()
+            MyBase.New("dbCODIGOSPOSTALES")
+        End Sub
+    End Class
+
+    Public Class CLS_dbSTPSOPROBATORIOSDAL
+        Inherits CLS_CatalogoFijoDAL
+        Public Sub New()
+            MyBase.New("dbSTPSProbatorios")
+        End Sub
+    End Class
 End Namespace

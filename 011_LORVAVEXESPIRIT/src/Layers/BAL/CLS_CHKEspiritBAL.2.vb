@@ -9,7 +9,7 @@ Imports DevExpress.XtraSplashScreen
 
 Namespace Layers.BAL
 Partial Public Class CLS_CHKEspiritBAL
-    Inherits LORVAVEX.CONSOFT.CoreFoundation.eBook.BusinessLayer.CLS_AssemblyStructure
+    Inherits LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_AssemblyStructure
 
 
 #Region "INICIAL NUEVO CHK ESPIRIT"

@@ -3,14 +3,14 @@ Option Strict Off
 Imports System.Data
 Imports System.Windows.Forms
 Imports LORVAVEX.ESPIRIT.DataLayer
-Imports LORVAVEX.CONSOFT.CoreFoundation.Estuder.EntityObjects
-Imports LORVAVEX.CONSOFT.CoreFoundation.Estuder.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.Estuder.EntityObjects
+Imports LORVAVEX.MINETRA.CoreFoundation.Estuder.BusinessLayer
 Imports LORVAVEX.PROCNASA
 Imports LORVAVEX.PROCNASA.DataAccess
 
 Namespace Layers.BAL
 Partial Public Class CLS_CHKEspiritBAL
-    Inherits LORVAVEX.CONSOFT.CoreFoundation.eBook.BusinessLayer.CLS_AssemblyStructure
+    Inherits LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_AssemblyStructure
 
 
     ''' <summary>

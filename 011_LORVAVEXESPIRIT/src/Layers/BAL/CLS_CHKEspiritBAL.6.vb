@@ -14,7 +14,7 @@ Imports LORVAVEX.CONSOFT.CoreFoundation.CoreServices
 
 Namespace Layers.BAL
 Partial Public Class CLS_CHKEspiritBAL
-    Inherits eBook.BusinessLayer.CLS_AssemblyStructure
+    Inherits MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_AssemblyStructure
 
 
 #Region "Fijos"

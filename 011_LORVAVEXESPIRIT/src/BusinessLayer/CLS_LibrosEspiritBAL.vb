@@ -1,0 +1,362 @@
+Namespace BusinessLayer
+
+    ' The books of Espirit that the installer (CLS_CHKEspiritBAL.GetDefaultBookStruct) declares:
+    ' name, tables (the book's number, or a table name) and header and detail fields.
+
+    Public Class CLS_TipoCalculoBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Conf. de Cal. ISPT", "dbTIPOCALCULO", "CLAVE DESCRIPCION")
+        End Sub
+
+        ''' <summary>
+        ''' Writes the ISPT calculation types (HISTORICO, PROYECTA, PROYECTA SUBSIDIO MENSUAL) that the
+        ''' book lacks.
+        ''' </summary>
+        Public Sub InsertaRegistrosDefault()
+            Try
+                For Each tipo As String In {"HISTORICO", "PROYECTA", "PROYECTA SUBSIDIO MENSUAL"}
+                    If Execute(String.Format("SELECT NUM_DOC FROM {0} WHERE CLAVE = @p0", HeaderTableName), tipo).Rows.Count = 0 Then
+                        Dim last As Object = Execute(String.Format("SELECT MAX(NUM_DOC) FROM {0}", HeaderTableName)).Rows(0)(0)
+                        Execute(String.Format("INSERT INTO {0} (NUM_DOC, CLAVE, DESCRIPCION) VALUES (@p0, @p1, @p1)", HeaderTableName), If(IsDBNull(last), 0, CInt(last)) + 1, tipo)
+                    End If
+                Next
+            Catch ex As Exception
+                Throw New Exception(String.Format("CLS_TipoCalculoBAL.InsertaRegistrosDefault: {0}", ex.Message), ex)
+            End Try
+        End Sub
+    End Class
+
+    Public Class CLS_ConceptosCalculoBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Conceptos de Calculo", "dbCONCEPTOSCALCULO", "CLAVE DESCRIPCION AYUDA")
+        End Sub
+
+        ''' <summary>
+        ''' The calculation concepts with no help take their description as their help.
+        ''' </summary>
+        Public Sub SetHelpDefault()
+            Try
+                Execute(String.Format("UPDATE {0} SET AYUDA = DESCRIPCION WHERE AYUDA IS NULL OR AYUDA = ''", HeaderTableName))
+            Catch ex As Exception
+                Throw New Exception(String.Format("CLS_ConceptosCalculoBAL.SetHelpDefault: {0}", ex.Message), ex)
+            End Try
+        End Sub
+    End Class
+
+    Public Class CLS_TrabajadoresCalculoBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Trabajadores de Calculo", "dbTRABAJADORESCALCULO", "CLAVE_TRABAJADOR CLAVE_EMPRESA")
+        End Sub
+    End Class
+
+    Public Class CLS_TiposNominaBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("tipo de nomina", "46", "cve63 CLAVE_EMPRESA CATEGORIA txt60 txt61", "cve64 num49 fha64 fha65 num48 fha538 fha539 txt388 FECHA_PAGO EJERCICIO")
+        End Sub
+    End Class
+
+    Public Class CLS_ConceptosBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Conceptos", "49", "cve93 cve94 cve95 txt79 txt80 txt81 txt82 num340 cve99 cve98 cve350 cve344 cve345")
+        End Sub
+    End Class
+
+    Public Class CLS_Departamentos_BAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("departamentos", "2", "cve3 txt2 CLAVE_EMPRESA cve4 CVE_CATEGORIA")
+        End Sub
+    End Class
+
+    Public Class CLS_TiposintegracionBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("tipos de integracion", "4", "cve6 cve7 txt4 CLAVE_EMPRESA", "cve9 num2 num3 num4 num7")
+        End Sub
+    End Class
+
+    Public Class CLS_HistorialMinimosBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("historial de minimos", "11", "fha17 num17 num18 num19 num20")
+        End Sub
+    End Class
+
+    Public Class CLS_TipoIncapacidadBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Tipo de Incapacidad", "96", "")
+        End Sub
+    End Class
+
+    Public Class CLS_HistTrabTurnosBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Hist Trab Turnos", "203", "cve353", "cve354 fha584 fha585")
+        End Sub
+    End Class
+
+    Public Class CLS_EscolaridadBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Escolaridad", "20", "")
+        End Sub
+    End Class
+
+    Public Class CLS_CatalogoContratosBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Catalogo de Contratos", "dbCATALOGOCONTRATOS", "CLAVE DESCRIPCION")
+        End Sub
+    End Class
+
+    Public Class CLS_ParametrosBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("parametros", "45", "cve65 cve66 cve67 cve68 cve69 cve70 cve71 cve72 cve73")
+        End Sub
+    End Class
+
+    Public Class CLS_TablaArt114BAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Tabla Art. 114", "64", "cve75 txt68 num51", "num137 num138 num139 num140")
+        End Sub
+    End Class
+
+    Public Class CLS_ImssEInfonavitBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Imss e Infonavit", "70", "txt107 txt110")
+        End Sub
+    End Class
+
+    Public Class CLS_DatosRecHumanosBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Datos de Rec Humanos", "76", "fha146 txt143 txt138 txt145 txt147 txt586 CVE_INSTITUTO")
+        End Sub
+    End Class
+
+    Public Class CLS_DatosNominaBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Datos de Nomina", "73", "cve116 cve117 txt123 BANCO")
+        End Sub
+    End Class
+
+    Public Class CLS_DatosExtrasBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Datos Extras", "78", "")
+        End Sub
+    End Class
+
+    Public Class CLS_ClasificacionBajaBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Clasificacion Baja", "84", "")
+        End Sub
+    End Class
+
+    Public Class CLS_MovAfiliatoriosBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Mov Afiliatorios", "89", "")
+        End Sub
+    End Class
+
+    Public Class CLS_HistTrabSucursalesBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Hist Trab Sucursales", "121", "")
+        End Sub
+    End Class
+
+    Public Class CLS_HistTrabDeptoBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Hist Trab Depto", "123", "")
+        End Sub
+    End Class
+
+    Public Class CLS_TipoAusentismoBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Tipo de Ausentismo", "129", "")
+        End Sub
+    End Class
+
+    Public Class CLS_TipoDocumentoBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Tipo de Documento", "23", "")
+        End Sub
+    End Class
+
+    Public Class CLS_EntidadFederativaBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Entidad Federativa", "194", "cve269 cve270 txt534 porcentaje PAIS PAIS_SAT")
+        End Sub
+    End Class
+
+    Public Class CLS_HorasExtraBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Horas Extra", "196", "")
+        End Sub
+    End Class
+
+    Public Class CLS_TiposFiniquitosBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Tipos de Finiquitos", "199", "")
+        End Sub
+    End Class
+
+    Public Class CLS_CentroCostosBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("centro de costos", "1", "")
+        End Sub
+    End Class
+
+    Public Class CLS_PuestosBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("puestos", "5", "cve10 txt6 CLAVE_EMPRESA CLAVE_DEPTO txt342 num10")
+        End Sub
+    End Class
+
+    Public Class CLS_SucursalBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("sucursal", "7", "cve16 cve349 txt12 txt163")
+        End Sub
+    End Class
+
+    Public Class CLS_TiposBajasBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("tipos de bajas", "10", "")
+        End Sub
+    End Class
+
+    Public Class CLS_CuotasImssBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("cuotas imss", "14", "fha20 num26 num27 num28 num29 num30 num31 num32 num33 num34 num35 num36 num37 num38 num39 num40 num335")
+        End Sub
+    End Class
+
+    Public Class CLS_MesesBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Meses", "47", "")
+        End Sub
+    End Class
+
+    Public Class CLS_TablasArt113Y115BAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Tablas Art. 113 y 115", "63", "")
+        End Sub
+    End Class
+
+    Public Class CLS_ConceptosExcentosBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Conceptos Excentos", "65", "")
+        End Sub
+    End Class
+
+    Public Class CLS_TipoPagoBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Tipo de Pago", "71", "")
+        End Sub
+    End Class
+
+    Public Class CLS_ABCTrabajadoresBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("ABC de Trabajadores", "77", "cve107 txt91 txt92 txt93 fha90 fha569 cve340 cve111 cve109 cve110 cve329 num316 num65 num66 num67 num273 cve343 num74 num75 num76")
+        End Sub
+
+        ''' <summary>
+        ''' Adds the workers' photo column (FOTO) to the book's header table where it lacks it.
+        ''' </summary>
+        Public Sub CreaFoto()
+            Try
+                Dim columns As DataColumnCollection = New CONSOFT.CoreFoundation.eBook.DataLayer.CLS_MAESTRA().GetColumns(HeaderTableName)
+                If columns IsNot Nothing AndAlso Not columns.Contains("FOTO") Then
+                    Execute(String.Format("ALTER TABLE {0} ADD FOTO IMAGE NULL", HeaderTableName))
+                End If
+            Catch ex As Exception
+                Throw New Exception(String.Format("CLS_ABCTrabajadoresBAL.CreaFoto: {0}", ex.Message), ex)
+            End Try
+        End Sub
+    End Class
+
+    Public Class CLS_TipoMovimientoBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Tipo de Movimiento", "83", "")
+        End Sub
+    End Class
+
+    Public Class CLS_AusentismoTrabajadorBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Ausentismo Trabajador", "97", "")
+        End Sub
+    End Class
+
+    Public Class CLS_DatosEmpresasBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Datos de Empresas", "102", "cve153 txt204 txt205 CLAVE_GRUPO CLAVE_EMPRESA")
+        End Sub
+    End Class
+
+    Public Class CLS_CausaCambioPuestoBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Causas de Cambio de Puesto", "105", "")
+        End Sub
+    End Class
+
+    Public Class CLS_PeriodosBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Periodos", "dbPERIODOS", "CLAVE_PERIODO TIPO_NOMINA FECHA_INICIAL FECHA_FINAL")
+        End Sub
+    End Class
+
+    Public Class CLS_HistTrabPuestosBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Hist Trab Puestos", "122", "")
+        End Sub
+    End Class
+
+    Public Class CLS_RegistrosPatronalesBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("registros patronales", "128", "cve13 cve14 num156")
+        End Sub
+    End Class
+
+    Public Class CLS_CausasSeparacionBAL
+        Inherits CLS_LibroEspiritBAL
+        Public Sub New()
+            MyBase.New("Causas de separación", "200", "")
+        End Sub
+    End Class
+End Namespace

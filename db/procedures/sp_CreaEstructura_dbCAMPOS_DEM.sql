@@ -1,0 +1,2 @@
+-- Creates the fixed catalog dbCAMPOS_DEM (CLS_dbCAMPOS_DEMDAL.CreaEstructura) where it is missing.
+CREATE TABLE IF NOT EXISTS dbCAMPOS_DEM (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT);

@@ -1,0 +1,2 @@
+-- Creates the fixed catalog dbCAT_BANCOS (CLS_dbCAT_BANCOSDAL.CreaEstructura) where it is missing.
+CREATE TABLE IF NOT EXISTS dbCAT_BANCOS (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT);
