@@ -94,4 +94,23 @@ Public Class SqlServerTests
             Assert.Equal(3, CInt(New SqlCommand("SELECT COUNT(*) FROM dbENC77", CONN).ExecuteScalar()))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub TransactionsCommitAndRollBack()
+        Using CONN As New SqlConnection(gCONFIG.CONN_STRING_SIST)
+            CONN.Open()
+            Dim tr As SqlTransaction = CONN.BeginTransaction()
+            Dim insert As New SqlCommand("INSERT INTO dbFESTIVOS (CLAVE_EMPRESA, DIA, MES, DESCRIPCION) VALUES (@EMP, 12, 12, 'GUADALUPE')", CONN, tr)
+            insert.Parameters.AddWithValue("@EMP", "99")
+            Assert.Equal(1, insert.ExecuteNonQuery())
+            tr.Rollback()
+            Dim count As New SqlCommand("SELECT COUNT(*) FROM dbFESTIVOS WHERE CLAVE_EMPRESA = '99'", CONN)
+            Assert.Equal(0, CInt(count.ExecuteScalar()))
+            tr = CONN.BeginTransaction()
+            insert.Transaction = tr
+            insert.ExecuteNonQuery()
+            tr.Commit()
+            Assert.Equal(1, CInt(count.ExecuteScalar()))
+        End Using
+    End Sub
 End Class

@@ -14,6 +14,7 @@ Public Class TdsSession
     Private ReadOnly _client As TcpClient
     Private ReadOnly _stream As NetworkStream
     Private _db As Database
+    Private _transaction As Long
 
     Public Sub New(ByVal client As TcpClient)
         _client = client
@@ -31,6 +32,7 @@ Public Class TdsSession
                     Case &H10 : Send(Login(msg))
                     Case &H1 : Send(Batch(msg))
                     Case &H3 : Send(Rpc(msg))
+                    Case &HE : Send(Transaction(msg))
                     Case &H6 : Send(Done(&HFD, &H20, 0, 0))
                     Case Else : Send(ErrorTokens("Request type " & type & " is not supported.", &HFD))
                 End Select
@@ -185,6 +187,32 @@ Public Class TdsSession
             Return ErrorTokens(ex.Message, &HFE)
         End Try
     End Function
+
+        ''' <summary>
+        ''' Transaction manager requests (SqlConnection.BeginTransaction, Commit, Rollback): 5 begin,
+        ''' 7 commit, 8 rollback, run on the SQLite connection and told back by ENVCHANGE 8, 9, 10.
+        ''' </summary>
+        Private Function Transaction(ByVal msg As Byte()) As Byte()
+            Dim request As Integer = BitConverter.ToUInt16(msg, SkipHeaders(msg))
+            Dim statement As String = If(request = 5, "BEGIN", If(request = 7, "COMMIT", If(request = 8, "ROLLBACK", Nothing)))
+            If statement Is Nothing Then Return ErrorTokens("Transaction request " & request & " is not supported.", &HFD)
+            Try
+                _db.Execute(statement, Nothing)
+            Catch ex As Exception
+                Return ErrorTokens(ex.Message, &HFD)
+            End Try
+            If request = 5 Then _transaction += 1
+            Dim descriptor As Byte() = BitConverter.GetBytes(_transaction)
+            Dim w As New TokenWriter
+            w.Bytes(&HE3) : w.Word(1 + 1 + 8 + 1)
+            If request = 5 Then
+                w.Bytes(8, 8) : w.Bytes(descriptor) : w.Bytes(0)
+            Else
+                w.Bytes(CByte(request + 2), 0, 8) : w.Bytes(descriptor)
+            End If
+            w.Bytes(Done(&HFD, 0, 0, 0))
+            Return w.ToArray()
+        End Function
 #End Region
 
 #Region "Responses"
