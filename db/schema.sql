@@ -96,6 +96,9 @@ CREATE TABLE dbPARAMETROS02 (CLAVE_EMPRESA VARCHAR(10), EJERCICIO INT, PARAMETRO
 CREATE TABLE TABLAS_IMPUESTOS (TABLA VARCHAR(10), LIMITE_INFERIOR DECIMAL(18,2), LIMITE_SUPERIOR DECIMAL(18,2), CUOTA_FIJA DECIMAL(18,2), EXCEDENTE DECIMAL(18,4));
 -- Affiliation movements (the kardex): A alta, R reingreso, M salary change, B baja, with the salaries they set.
 CREATE TABLE dbMOVIMIENTOS (CLAVE_TRABAJADOR VARCHAR(10), FECHA DATETIME, MOV_TIPO VARCHAR(2), SALARIO_DIARIO DECIMAL(18,2), SALARIO_INTEGRADO DECIMAL(18,2), SALARIO_VARIABLE DECIMAL(18,2));
+-- Salaries in force for a worker's pay (CLS_TRABAJADOR.GetVigenciasSueldoDiario): salary, integrated, seventh day, averages.
+CREATE TABLE dbVIGENCIAS_SUELDO (CLAVE_TRABAJADOR VARCHAR(10), CLAVE_EMPRESA VARCHAR(10), TIPO_NOMINA VARCHAR(10), SUELDO_D DECIMAL(18,2), SUELDO_I DECIMAL(18,2),
+  SEP_DIA DECIMAL(18,2), SD_PROM DECIMAL(18,2), SI_PROM DECIMAL(18,2));
 -- The engine's table loads (MOD_TABLAS).
 -- Absences, one row a day: cve146 worker, fha194 day, tipo (F, O, P, R, S absences without pay; C with
 -- pay; D rest day; I sick leave, with clasificacion and duracion; V vacations), ANTICIPADA for days

@@ -74,7 +74,7 @@ Public Class SqlServerTests
     ''' </summary>
     <Fact>
     Public Sub PreviousPeriodStatementAndProcedureReadBackRows()
-        Dim tablas As Type = GetType(LORVAVEX.ESPIRIT.MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.CALCULO.MOD_TABLAS")
+        Dim tablas As Type = GetType(LORVAVEX.ESPIRIT.MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
         tablas.GetMethod("SetDATOsANTERIORES2").Invoke(Nothing, New Object() {#1/16/2024#, "1", "01"})
         Dim dt As DataTable = tablas.GetField("gdtDATOsANTERIORES").GetValue(Nothing)
         Assert.Equal(9, dt.Rows.Count)

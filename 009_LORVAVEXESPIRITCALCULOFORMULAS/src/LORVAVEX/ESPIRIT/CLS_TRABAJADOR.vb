@@ -102,6 +102,23 @@ Namespace Global.LORVAVEX.ESPIRIT
             Return dt.Rows(0)
         End Function
 
+        ''' <summary>The daily salary in force by the salary validity table (MovimientoEnPeriodoActualVigenciasSueldoDiario).</summary>
+        Public ReadOnly Property vig_sueldo_diario As Double
+            Get
+                Return _vig_sueldo_diario
+            End Get
+        End Property
+
+        ''' <summary>The worker's absences, a row a day (fecha_ausentismo, tipo_ausentismo, clasificacion, duracion).</summary>
+        Public Function GetAusentismos() As DataTable
+            Return Consulta("sp_CLS_TRABAJADOR_GetAusentismos_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim))
+        End Function
+
+        ''' <summary>True when the salary validity table holds the worker's salaries for the payroll type.</summary>
+        Public Function GetValidaSueldosVigenciaMovimiento(ByVal CveCompania As String, ByVal TipoNomina As String) As Boolean
+            Return GetVigenciasSueldoDiario(CveCompania, TipoNomina) IsNot Nothing
+        End Function
+
         Protected Shared Function Consulta(ByVal Procedimiento As String, ByVal ParamArray Parametros() As SqlParameter) As DataTable
             Dim dt As New DataTable
             Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)

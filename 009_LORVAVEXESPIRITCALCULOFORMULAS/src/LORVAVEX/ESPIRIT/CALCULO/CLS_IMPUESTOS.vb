@@ -5,6 +5,26 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO
 ''' </summary>
 Public Class CLS_IMPUESTOS
 
+    ''' <summary>The results of the last CalculoReglamento113 on this instance: the tax, the employment credit, and ISPT, the tax less the credit.</summary>
+    Public Property ImpuestoCausado As Double
+    Public Property CreditoAlSalario As Double
+    Public Property ISPT As Double
+
+    ''' <summary>The monthly tax on the base (table 113) less the employment credit (table 115).</summary>
+    Public Sub CalculoReglamento113_(ByVal Base As Double)
+        CalculoReglamento113SinSubsEmp_(Base)
+        CreditoAlSalario = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(Base).CuotaFija
+        ISPT = ImpuestoCausado - CreditoAlSalario
+    End Sub
+
+    ''' <summary>The monthly tax on the base (table 113), with no employment credit.</summary>
+    Public Sub CalculoReglamento113SinSubsEmp_(ByVal Base As Double)
+        Dim TI As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(Base)
+        ImpuestoCausado = (Base - TI.LimiteInferior) * TI.Excedente / 100 + TI.CuotaFija
+        CreditoAlSalario = 0
+        ISPT = ImpuestoCausado
+    End Sub
+
     ''' <summary>(base − lower limit) × rate + fixed fee, by the period's income tax table.</summary>
     Public Shared Function CalculoImpuestoSegunTabla(ByVal Tabla As String, ByVal Base As Double) As Double
         Dim TI As CLS_TABLAS_IMPUESTOS = CalculoImpuestoSegunTabla2(Tabla, Base)

@@ -2,7 +2,7 @@ Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Imports System.Data.SqlClient
 Imports LORVAVEX.PROCNASA.DataAccess
 
-Namespace Global.LORVAVEX.ESPIRIT.CALCULO
+Namespace Global.LORVAVEX.ESPIRIT
 ''' <summary>
 ''' Holds every table the payroll calculation reads, as Public module fields. Each Set* method swaps
 ''' its table for a new DataTable, so one call replaces the data for every reader in the process.

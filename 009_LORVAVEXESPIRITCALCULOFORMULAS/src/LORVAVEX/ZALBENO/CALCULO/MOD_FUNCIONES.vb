@@ -5,7 +5,7 @@ Imports System.Windows.Forms
 
 Imports LORVAVEX.ZALBENO.MOD_GLOBAL
 Imports LORVAVEX.PROCNASA.DataAccess
-Namespace Global.LORVAVEX.ESPIRIT.CALCULO
+Namespace Global.LORVAVEX.ESPIRIT
 Public Module MOD_FUNCIONES
     ''' <summary>
     ''' Absence days of this pay to take out of the provisions, so that the month never passes 7.
