@@ -16,7 +16,6 @@ Partial Public Class NC100010
     ''' This property is separate from _modo_operacion. cmbCalcularNomina reads the property, while
     ''' the rest of the form reads the field.
     ''' </summary>
-    Public Property ModoOperacion As String
 
 
     Private Sub CargaParametrosSistema()

@@ -98,7 +98,7 @@ Partial Public Class NC100010
 #Region "Eventos"
     Private Sub NC100010_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            Dim Ver = My.Application.Info.Copyright.ToString.Trim
+            Dim Ver = Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim
             Dim Version As String = "20.6.22.1533"
             sbpMensajes.Text = Version.Trim
 

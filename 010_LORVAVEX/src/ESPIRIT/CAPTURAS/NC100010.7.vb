@@ -5,15 +5,6 @@ Namespace ESPIRIT.CAPTURAS
 Partial Public Class NC100010
     Inherits System.Windows.Forms.Form
 
-    Public Property FiltroEmpresa() As String
-        Get
-            Return _FiltroEmpresa
-        End Get
-        Set(ByVal value As String)
-            _FiltroEmpresa = value
-        End Set
-    End Property
-
     ''' <summary>
     ''' Shows the center name for the key that the department lookup puts in this label. With no
     ''' matching row, lblText stays Nothing and the label is cleared.

@@ -44,7 +44,7 @@ Public Class NC250010
         Try
 
             Dim CopyToTheRight As String
-            CopyToTheRight = My.Application.Info.Copyright.ToString().Trim
+            CopyToTheRight = Global.LORVAVEX.My.Application.Info.Copyright.ToString().Trim
             Dim Mens As String = "20.3.21.1537"
 
             sbpMensaje.Text = Mens.Trim

@@ -41,7 +41,7 @@ Public Class NC260010
 
     Private Sub NC260010_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            Dim strCopyright As String = My.Application.Info.Copyright.ToString.Trim
+            Dim strCopyright As String = Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim
             Dim strVersion As String
 
             strVersion = "20.3.21.1537"

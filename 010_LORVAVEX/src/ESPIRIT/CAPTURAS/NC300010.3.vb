@@ -16,7 +16,7 @@ Partial Public Class NC300010
 
     Private Sub NC300010_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim lsVersion As String = "20.1.9.1232"
-        Dim lsCopyRight As String = My.Application.Info.Copyright.ToString.Trim
+        Dim lsCopyRight As String = Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim
 
         sbpMensaje.Text = lsVersion.Trim
 

@@ -90,7 +90,7 @@ Public Class NC450011
             Dim strCopyright As String
             Dim strVersion As String
 
-            strCopyright = My.Application.Info.Copyright.ToString.Trim
+            strCopyright = Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim
 
             strVersion = "20.1.23.1843"
             Me.sbpMensaje.Text = strVersion.Trim

@@ -93,7 +93,7 @@ Public Class NC470010
     ''' </summary>
     Private Sub NC470010_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Dim fcopyright As String = My.Application.Info.Copyright.ToString.Trim
+        Dim fcopyright As String = Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim
 
         Dim fversion As String = "20.2.5.1759"
         sbpMensaje.Text = fversion.Trim

@@ -19,7 +19,7 @@ Public Class NC510010
         Try
 
 
-            Dim sCopyright As String = My.Application.Info.Copyright.ToString.Trim
+            Dim sCopyright As String = Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim
             Dim sNota As String = "20.01.02.1249"
             sbpMensaje.Text = sNota.Trim
             ' The form is shown before the catalog loads, so it is visible while the data is read.

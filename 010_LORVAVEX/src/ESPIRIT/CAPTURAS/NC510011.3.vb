@@ -10,7 +10,6 @@ Partial Public Class NC510011
 
 #Region "DECLARACION DE VARIABLES"
 
-    Public Property Operacion As String
 
 #End Region
 
@@ -19,7 +18,7 @@ Partial Public Class NC510011
     Private Sub NC510011_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim sRev As String
         Try
-            sRev = My.Application.Info.Copyright.ToString.Trim
+            sRev = Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim
 
             ' The version shown in the status bar is this literal, not the assembly's.
             Dim sCurrentVersion As String = "21.2.10.1840"

@@ -81,7 +81,7 @@ Public Class NC520011
     Private Sub NC520011_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim Mensaje As String
         Try
-            Mensaje = My.Application.Info.Copyright.ToString.Trim
+            Mensaje = Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim
             Mensaje = "19.10.1.1018"
             sbpMensaje.Text = Mensaje.Trim
             btnGenerarCal.Visible = False

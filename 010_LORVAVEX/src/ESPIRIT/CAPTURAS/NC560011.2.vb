@@ -8,7 +8,7 @@ Partial Public Class NC560011
 
     Private Sub NC560011_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            Dim strCopyRight As String = My.Application.Info.Copyright.ToString.Trim
+            Dim strCopyRight As String = Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim
             Dim strVersion As String = "20.6.25.1125"
             sbpMensaje.Text = strVersion.Trim
 

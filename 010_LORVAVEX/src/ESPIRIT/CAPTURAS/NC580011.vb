@@ -27,7 +27,7 @@ Public Class NC580011
     ''' </summary>
     Private Sub NC580011_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
-            My.Application.Info.Copyright.ToString.Trim()
+            Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim()
 
             Dim sVER As String
             sVER = "19.12.10.1418"

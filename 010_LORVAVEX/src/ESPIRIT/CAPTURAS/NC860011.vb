@@ -39,7 +39,7 @@ Public Class NC860011
     Private Sub NC860011_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Dim res As String
-            Call My.Application.Info.Copyright.ToString.Trim()
+            Call Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim()
             res = "20.1.13.1531"
             sbpMensaje.Text = res.Trim
             Me.Show()

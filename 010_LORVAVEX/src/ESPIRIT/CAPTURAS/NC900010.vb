@@ -39,7 +39,7 @@ Public Class NC900010
 
     Private Sub NC900010_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            Dim laño As String = My.Application.Info.Copyright.ToString.Trim
+            Dim laño As String = Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim
             ' The status bar shows this fixed text, not the assembly version.
             Dim lsoft As String = "19.12.9.1334"
             sbpMensaje.Text = lsoft.Trim

@@ -211,7 +211,7 @@ Partial Class NC910010
         '
         'btnBuscar
         '
-        Me.btnBuscar.Image = My.Resources.Actualizar_32
+        Me.btnBuscar.Image = Global.LORVAVEX.My.Resources.Actualizar_32
         Me.btnBuscar.Location = New System.Drawing.Point(548, 42)
         Me.btnBuscar.Name = "btnBuscar"
         Me.btnBuscar.Size = New System.Drawing.Size(43, 38)

@@ -33,7 +33,7 @@ Partial Public Class NP220010
 
     Private Sub NP220010_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim sVersion As String
-        Dim dFechaActualizacion As String = My.Application.Info.Copyright.ToString.Trim
+        Dim dFechaActualizacion As String = Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim
         sVersion = "19.11.11.1652"
         sbpMensaje.Text = sVersion.Trim
         SetCatalogoTrabajadores_()

@@ -136,7 +136,7 @@ Partial Class NP230010
         '
         'btnAceptar
         '
-        Me.btnAceptar.Image = My.Resources.Resources.Aceptar
+        Me.btnAceptar.Image = Global.LORVAVEX.My.Resources.Resources.Aceptar
         Me.btnAceptar.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
         Me.btnAceptar.Location = New System.Drawing.Point(4, 4)
         Me.btnAceptar.Name = "btnAceptar"

@@ -71,7 +71,7 @@ Partial Class CTRL_INFONAVIT
         Me.btnCancelar = New System.Windows.Forms.Button()
         Me.btnGrabar = New System.Windows.Forms.Button()
         Me.btnNuevo = New System.Windows.Forms.Button()
-        Me.dgDatos = New MinetraPresentation.ExDataGrid()
+        Me.dgDatos = New ExDataGrid()
         Me.dgtsMovimientos = New System.Windows.Forms.DataGridTableStyle()
         Me.pnlCatalogo.SuspendLayout()
         Me.pnlBotones1.SuspendLayout()

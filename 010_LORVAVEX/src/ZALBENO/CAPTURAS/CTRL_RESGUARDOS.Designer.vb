@@ -24,7 +24,7 @@ Partial Class CTRL_RESGUARDOS
     Friend WithEvents btnGrabar As System.Windows.Forms.Button
     Friend WithEvents btnCancelar As System.Windows.Forms.Button
     Friend WithEvents btnEditar As System.Windows.Forms.Button
-    Friend WithEvents dgDatos As LORVAVEX.ZALBENO.CAPTURAS.ExDataGrid
+    Friend WithEvents dgDatos As ExDataGrid
     Friend WithEvents dgtsMovimientos As System.Windows.Forms.DataGridTableStyle
     Friend WithEvents btnAgregar As System.Windows.Forms.Button
     Friend WithEvents Label3 As System.Windows.Forms.Label
@@ -44,7 +44,7 @@ Partial Class CTRL_RESGUARDOS
         Me.pnlCatalogo = New System.Windows.Forms.Panel()
         Me.lblTotal = New System.Windows.Forms.Label()
         Me.Label2 = New System.Windows.Forms.Label()
-        Me.dgDatos = New LORVAVEX.ZALBENO.CAPTURAS.ExDataGrid()
+        Me.dgDatos = New ExDataGrid()
         Me.dgtsMovimientos = New System.Windows.Forms.DataGridTableStyle()
         Me.pnlBotones1 = New System.Windows.Forms.Panel()
         Me.btnBorrar = New System.Windows.Forms.Button()
