@@ -53,6 +53,10 @@ Public Module TSql
             s = Regex.Replace(s, "\b(DATEADD|DATEDIFF|DATEPART)\s*\(\s*(\w+)\s*,", "$1('$2',", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bCONVERT\s*\(\s*(\w+)\s*(\(\s*(\d+|MAX)\s*(,\s*\d+\s*)?\))?\s*,", "CONVERT('$1',", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "(?<!@)@\w+", Function(p) p.Value.ToUpperInvariant)
+            ' Temporary tables: #NAME, made by CREATE TABLE #NAME or SELECT … INTO #NAME FROM.
+            s = Regex.Replace(s, "\bCREATE\s+TABLE\s+#", "CREATE TEMP TABLE #", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bSELECT\b((?:(?!\b(?:SELECT|FROM|INSERT)\b)[^;])*?)\bINTO\s+(#\w+)", "CREATE TEMP TABLE $2 AS SELECT$1", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "(?<![\w""])#\w+", Function(p) """" & p.Value & """")
             If limit Is Nothing AndAlso k = 0 Then
                 Dim top As Match = Regex.Match(s, "^\s*SELECT\s+(DISTINCT\s+)?TOP\s*\(?\s*(\d+)\s*\)?", RegexOptions.IgnoreCase)
                 If top.Success Then
@@ -66,10 +70,58 @@ Public Module TSql
             Dim d As Match = Regex.Match(parts(k), "^'(\d{1,2})/(\d{1,2})/(\d{4})'$")
             If d.Success Then parts(k) = String.Format("'{0}-{1:00}-{2:00} 00:00:00'", d.Groups(3).Value, CInt(d.Groups(1).Value), CInt(d.Groups(2).Value))
         Next
-        Dim result As String = String.Concat(parts)
-        If limit IsNot Nothing Then result = result.TrimEnd.TrimEnd(";"c) & " LIMIT " & limit
-        Return result
+        Separate(parts)
+        If limit IsNot Nothing Then
+            ' TOP n of the first statement: LIMIT n at its end.
+            Dim k As Integer = 0
+            Do While k < parts.Count - 1 AndAlso Not parts(k).Contains(";")
+                k += 2
+            Loop
+            Dim semi As Integer = parts(k).IndexOf(";"c)
+            parts(k) = If(semi < 0, parts(k).TrimEnd & " LIMIT " & limit, parts(k).Substring(0, semi) & " LIMIT " & limit & parts(k).Substring(semi))
+        End If
+        Return String.Concat(parts)
     End Function
+
+    Private ReadOnly Starters As New HashSet(Of String) From {"SELECT", "INSERT", "UPDATE", "DELETE", "DROP", "CREATE", "SET", "TRUNCATE"}
+    Private ReadOnly BeforeSelect As New HashSet(Of String) From {"UNION", "ALL", "EXCEPT", "INTERSECT", "AS", "("}
+
+    ''' <summary>
+    ''' T-SQL runs statements of a batch that no semicolon parts: puts one before each statement
+    ''' that starts at the top level (not SELECT after UNION, AS or INSERT's target, nor UPDATE's SET).
+    ''' </summary>
+    Private Sub Separate(ByVal parts As List(Of String))
+        Dim depth As Integer = 0
+        Dim statement As String = Nothing
+        Dim insertBody As Boolean = False
+        Dim previous As String = ";"
+        For k As Integer = 0 To parts.Count - 1 Step 2
+            parts(k) = Regex.Replace(parts(k), "\(|\)|;|\b[A-Za-z_]\w*\b", Function(m)
+                Dim t As String = m.Value.ToUpperInvariant
+                Dim result As String = m.Value
+                If t = "(" Then
+                    depth += 1
+                ElseIf t = ")" Then
+                    depth -= 1
+                ElseIf t = ";" Then
+                    statement = Nothing
+                ElseIf depth = 0 AndAlso Starters.Contains(t) Then
+                    Dim continues As Boolean = (t = "SELECT" AndAlso (BeforeSelect.Contains(previous) OrElse (statement = "INSERT" AndAlso Not insertBody))) OrElse
+                                               (t = "SET" AndAlso statement = "UPDATE") OrElse previous = "ON"
+                    If statement Is Nothing Then
+                        statement = t
+                    ElseIf Not continues Then
+                        result = ";" & m.Value
+                        statement = t
+                        insertBody = False
+                    End If
+                End If
+                If t = "VALUES" OrElse (t = "SELECT" AndAlso statement = "INSERT") Then insertBody = True
+                previous = t
+                Return result
+            End Function)
+        Next
+    End Sub
 End Module
 
 ''' <summary>The T-SQL functions that the suite calls and SQLite lacks, on each connection.</summary>
