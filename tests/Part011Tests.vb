@@ -29,12 +29,12 @@ Public Class Part011Tests
 
     <Fact>
     Public Sub FixedCatalogStructureIsMadeOnceAndKept()
-        Dim festivos As New CLS_dbFESTIVOSBAL
-        festivos.CreaEstructura()
-        SqlHelper.ExecuteNonQuery("INSERT INTO dbFESTIVOS (MES, DIA, DESCRIPCION) VALUES (12, 25, 'Navidad')", [GLOBAL].CONFIG.SystemConnectionString)
-        festivos.CreaEstructura()
+        Dim ramas As New CLS_dtRAMAIMSSBAL
+        ramas.CreaEstructura()
+        SqlHelper.ExecuteNonQuery("INSERT INTO dtRAMAIMSS (CLAVE, DESCRIPCION) VALUES ('RT', 'RIESGOS DE TRABAJO')", [GLOBAL].CONFIG.SystemConnectionString)
+        ramas.CreaEstructura()
 
-        Assert.Equal(25, CInt(SqlHelper.ExecuteScalar("SELECT DIA FROM dbFESTIVOS WHERE MES = 12", [GLOBAL].CONFIG.SystemConnectionString)))
+        Assert.Equal("RIESGOS DE TRABAJO", CStr(SqlHelper.ExecuteScalar("SELECT DESCRIPCION FROM dtRAMAIMSS WHERE CLAVE = 'RT'", [GLOBAL].CONFIG.SystemConnectionString)))
     End Sub
 
     <Fact>
