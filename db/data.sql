@@ -2,7 +2,7 @@
 -- a few workers, the fortnightly payroll type 1 and its periods 202401 (closed) and 202402 (current).
 INSERT INTO USUARIOS VALUES ('user', 'password', 'USR', 'Usuario de prueba', 'ADMIN');
 
-INSERT INTO dbENC102 VALUES (1, '01', 'EMPRESA DEMO SA DE CV', 'EDE010101AAA', '01', '01');
+INSERT INTO dbENC102 VALUES (1, '01', 'EMPRESA DEMO SA DE CV', 'EDE010101AAA', '01', '01', NULL);
 INSERT INTO dbENC7 VALUES (1, '01', '01', 'MATRIZ', 'A1234567890');
 INSERT INTO dbENC128 VALUES (1, 'A1234567890', 'A', 0.54355);
 INSERT INTO dbENC2 VALUES (1, '01', 'ADMINISTRACION', '01', '01', '01');

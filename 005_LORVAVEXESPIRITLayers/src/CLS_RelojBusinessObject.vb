@@ -766,7 +766,7 @@ Public Class CLS_RelojBusinessObject
             If Not LastChecada Is Nothing Then
                 ' When the last punch found matches this one, Nothing is returned and no punch
                 ' should be recorded.
-                If LastChecada.ClaveTrabajador <> newChecada.ClaveTrabajador OrElse LastChecada.Fecha <> LastChecada.Fecha OrElse LastChecada.Hora <> newChecada.Hora Then
+                If LastChecada.ClaveTrabajador <> newChecada.ClaveTrabajador OrElse LastChecada.Fecha <> newChecada.Fecha OrElse LastChecada.Hora <> newChecada.Hora Then
                     Dim lastDate As Date = New Date(LastChecada.Fecha.Year, LastChecada.Fecha.Month, LastChecada.Fecha.Day, CInt(LastChecada.Hora.Substring(0, 2)), CInt(LastChecada.Hora.Substring(3, 2)), 0) '07/22/2016 21:52:00
                     Dim newDate As Date = New Date(newChecada.Fecha.Year, newChecada.Fecha.Month, newChecada.Fecha.Day, CInt(newChecada.Hora.Substring(0, 2)), CInt(newChecada.Hora.Substring(3, 2)), 0) '07/22/2016 21:52:00
 

@@ -1,7 +1,10 @@
 ' Stands in for SQL Server: turns the T-SQL forms that the suite sends into SQLite's, and no more:
 ' [brackets], dbo., N'', ISNULL, TOP n, + beside a string, DATEADD/DATEDIFF/DATEPART units,
 ' CONVERT(type, …), COLLATE, WITH (NOLOCK), SET NOCOUNT, IF OBJECT_ID(…) IS [NOT] NULL BEGIN … END,
-' 'MM/dd/yyyy' date strings, and @names in one case. The functions SQLite lacks are in SqlFunctions.
+' 'MM/dd/yyyy' date strings, and @names in one case; @@IDENTITY, @@ROWCOUNT, INFORMATION_SCHEMA.TABLES
+' and COLUMNS, 'True'/'False' as bits, text CONVERTs compared as text, and the IDENTITY, PRIMARY KEY
+' CLUSTERED … ON [PRIMARY] and DEFAULT getdate() of CREATE and ALTER TABLE. The functions SQLite
+' lacks are in SqlFunctions.
 Imports System.Globalization
 Imports System.Text
 Imports System.Text.RegularExpressions
@@ -53,11 +56,18 @@ Public Module TSql
             s = Regex.Replace(s, "\bCOLLATE\s+\w+", "COLLATE NOCASE", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\b(DATEADD|DATEDIFF|DATEPART)\s*\(\s*(\w+)\s*,", "$1('$2',", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bCONVERT\s*\(\s*(\w+)\s*(\(\s*(\d+|MAX)\s*(,\s*\d+\s*)?\))?\s*,", "CONVERT('$1',", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "@@IDENTITY\b", "last_insert_rowid()", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "@@ROWCOUNT\b", "changes()", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "(?<!@)@\w+", Function(p) p.Value.ToUpperInvariant)
             ' Temporary tables: #NAME, made by CREATE TABLE #NAME or SELECT … INTO #NAME FROM.
             s = Regex.Replace(s, "\bCREATE\s+TABLE\s+#", "CREATE TEMP TABLE #", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bSELECT\b((?:(?!\b(?:SELECT|FROM|INSERT)\b)[^;])*?)\bINTO\s+(#\w+)", "CREATE TEMP TABLE $2 AS SELECT$1", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "(?<![\w""])#\w+", Function(p) """" & p.Value & """")
+            s = Regex.Replace(s, "\b\w+\s*(\(\s*\d+\s*(,\s*\d+\s*)?\))?\s+IDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\)", "INTEGER PRIMARY KEY AUTOINCREMENT", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, ",?\s*CONSTRAINT\s+""[^""]*""\s+PRIMARY\s+KEY\s+CLUSTERED\s*\([^)]*\)(\s*WITH\s*\([^)]*\))?|\bON\s+""PRIMARY""", "", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bDEFAULT\s+GETDATE\s*\(\s*\)", If(Regex.IsMatch(sql, "^\s*ALTER\s", RegexOptions.IgnoreCase), "", "DEFAULT CURRENT_TIMESTAMP"), RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bINFORMATION_SCHEMA\.TABLES\b", "(SELECT name COLLATE NOCASE AS TABLE_NAME, 'BASE TABLE' AS TABLE_TYPE FROM sqlite_master WHERE type = 'table')", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bINFORMATION_SCHEMA\.COLUMNS\b", InformationSchemaColumns, RegexOptions.IgnoreCase)
             If limit Is Nothing AndAlso k = 0 Then
                 Dim top As Match = Regex.Match(s, "^\s*SELECT\s+(DISTINCT\s+)?TOP\s*\(?\s*(\d+)\s*\)?", RegexOptions.IgnoreCase)
                 If top.Success Then
@@ -70,6 +80,7 @@ Public Module TSql
         For k As Integer = 1 To parts.Count - 1 Step 2
             Dim d As Match = Regex.Match(parts(k), "^'(\d{1,2})/(\d{1,2})/(\d{4})'$")
             If d.Success Then parts(k) = String.Format("'{0}-{1:00}-{2:00} 00:00:00'", d.Groups(3).Value, CInt(d.Groups(1).Value), CInt(d.Groups(2).Value))
+            If Regex.IsMatch(parts(k), "^'(true|false)'$", RegexOptions.IgnoreCase) Then parts(k) = If(parts(k).ToLowerInvariant = "'true'", "1", "0")
         Next
         Separate(parts)
         If limit IsNot Nothing Then
@@ -81,7 +92,7 @@ Public Module TSql
             Dim semi As Integer = parts(k).IndexOf(";"c)
             parts(k) = If(semi < 0, parts(k).TrimEnd & " LIMIT " & limit, parts(k).Substring(0, semi) & " LIMIT " & limit & parts(k).Substring(semi))
         End If
-        Return String.Concat(parts)
+        Return CharConvertsAsText(String.Concat(parts))
     End Function
 
     Private ReadOnly Starters As New HashSet(Of String) From {"SELECT", "INSERT", "UPDATE", "DELETE", "DROP", "CREATE", "SET", "TRUNCATE"}
@@ -123,6 +134,38 @@ Public Module TSql
             End Function)
         Next
     End Sub
+
+    ''' <summary>The columns of every table, with the type split as SQL Server tells it.</summary>
+    Private Const InformationSchemaColumns As String = "(SELECT m.name COLLATE NOCASE AS table_name, p.name AS column_name, " &
+        "lower(CASE WHEN instr(p.type, char(40)) > 0 THEN substr(p.type, 1, instr(p.type, char(40)) - 1) ELSE p.type END) AS data_type, " &
+        "CASE WHEN p.""notnull"" THEN 'NO' ELSE 'YES' END AS is_nullable, p.dflt_value AS column_default, " &
+        "CASE WHEN p.type LIKE '%char%' THEN CAST(substr(p.type, instr(p.type, char(40)) + 1) AS INTEGER) END AS character_maximum_length, " &
+        "CASE WHEN p.type LIKE 'num%' OR p.type LIKE 'dec%' THEN CAST(substr(p.type, instr(p.type, char(40)) + 1) AS INTEGER) END AS numeric_precision, " &
+        "CASE WHEN p.type LIKE 'num%' OR p.type LIKE 'dec%' THEN CAST(substr(p.type, instr(p.type, ',') + 1) AS INTEGER) END AS numeric_scale " &
+        "FROM sqlite_master m, pragma_table_info(m.name) p WHERE m.type = 'table')"
+
+    ''' <summary>
+    ''' CONVERT to a text type as CAST(… AS TEXT), which compares as text: a number beside it is then
+    ''' read as text, as SQL Server reads the two.
+    ''' </summary>
+    Private Function CharConvertsAsText(ByVal sql As String) As String
+        Dim start As Integer = 0
+        Do
+            Dim m As Match = Regex.Match(sql.Substring(start), "\bCONVERT\('n?(var)?char',", RegexOptions.IgnoreCase)
+            If Not m.Success Then Return sql
+            Dim at As Integer = start + m.Index, j As Integer = at + "CONVERT".Length, depth As Integer = 0, quoted As Boolean = False
+            Do While j < sql.Length
+                If sql(j) = "'"c Then quoted = Not quoted
+                If Not quoted AndAlso sql(j) = "("c Then depth += 1
+                If Not quoted AndAlso sql(j) = ")"c Then depth -= 1
+                If depth = 0 Then Exit Do
+                j += 1
+            Loop
+            If j >= sql.Length Then Return sql
+            sql = sql.Substring(0, at) & "CAST(" & sql.Substring(at, j + 1 - at) & " AS TEXT)" & sql.Substring(j + 1)
+            start = at + "CAST(CONVERT".Length
+        Loop
+    End Function
 End Module
 
 ''' <summary>The T-SQL functions that the suite calls and SQLite lacks, on each connection.</summary>

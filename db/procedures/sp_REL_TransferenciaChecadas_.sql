@@ -1,0 +1,15 @@
+-- Copies the captured punches of company @CVEEMPRESA at clock @CVERELOJ on the day @FECHA, and the
+-- pairs of their workers that day, to dbTBCHECA and dbTBCHECADAS, and marks them transferred
+-- (CLS_RelojDataObject.TransferenciaChecadas).
+INSERT INTO dbTBCHECADAS (CLAVE_TRABAJADOR, FECHA, fecha_entrada, hora_entrada, fecha_salida, hora_salida, secuencia)
+SELECT CLAVE_TRABAJADOR, FECHA, fecha_entrada, hora_entrada, fecha_salida, hora_salida, secuencia FROM dbTBCHECADAS_CAP p
+WHERE p.TRANSFER_REGISTRO = 'NO' AND DATEDIFF(dd, p.FECHA, @FECHA) = 0
+  AND p.CLAVE_TRABAJADOR IN (SELECT c.CLAVE_TRABAJADOR FROM dbTBCHECA_CAP c WHERE c.clave_empresa = @CVEEMPRESA AND c.CLAVE_RELOJ = @CVERELOJ AND c.TRANSFER_REGISTRO = 'NO' AND DATEDIFF(dd, c.FECHA, @FECHA) = 0);
+UPDATE dbTBCHECADAS_CAP SET TRANSFER_REGISTRO = 'SI'
+WHERE TRANSFER_REGISTRO = 'NO' AND DATEDIFF(dd, FECHA, @FECHA) = 0
+  AND CLAVE_TRABAJADOR IN (SELECT c.CLAVE_TRABAJADOR FROM dbTBCHECA_CAP c WHERE c.clave_empresa = @CVEEMPRESA AND c.CLAVE_RELOJ = @CVERELOJ AND c.TRANSFER_REGISTRO = 'NO' AND DATEDIFF(dd, c.FECHA, @FECHA) = 0);
+INSERT INTO dbTBCHECA (CLAVE_TRABAJADOR, FECHA, fecha_origen, hora, tipo, descripcion, CLAVE_RELOJ, CLAVE_TURNO, CLAVE_TURNO_ORIGEN, autoriza, secuencia, clave_empresa)
+SELECT CLAVE_TRABAJADOR, FECHA, fecha_origen, hora, tipo, descripcion, CLAVE_RELOJ, CLAVE_TURNO, CLAVE_TURNO_ORIGEN, autoriza, secuencia, clave_empresa FROM dbTBCHECA_CAP
+WHERE clave_empresa = @CVEEMPRESA AND CLAVE_RELOJ = @CVERELOJ AND TRANSFER_REGISTRO = 'NO' AND DATEDIFF(dd, FECHA, @FECHA) = 0 ORDER BY ID;
+UPDATE dbTBCHECA_CAP SET TRANSFER_REGISTRO = 'SI'
+WHERE clave_empresa = @CVEEMPRESA AND CLAVE_RELOJ = @CVERELOJ AND TRANSFER_REGISTRO = 'NO' AND DATEDIFF(dd, FECHA, @FECHA) = 0;
