@@ -66,14 +66,15 @@ Namespace LORVAVEX.CONSOFT.CoreFoundation.eBook.DataLayer
         End Function
 
         ''' <summary>
-        ''' Creates the table with a NUM_DOC key and the fields, or adds the fields it lacks; returns
-        ''' the number of columns made.
+        ''' Creates the table with a NUM_DOC key (not unique in a detail table, whose rows share their
+        ''' document's) and the fields, or adds the fields it lacks; returns the number of columns made.
         ''' </summary>
         Public Function VerifyTable(ByVal TableName As String, ByVal Fields As IEnumerable(Of CLS_Template_Fields)) As Integer
             Dim columns As DataColumnCollection = GetColumns(TableName)
             If columns Is Nothing Then
                 Dim definition As String = String.Join(", ", Fields.Select(Function(f) String.Format("[{0}] {1} NULL", f.FieldName, f.SqlType)))
-                Execute(String.Format("CREATE TABLE [{0}] (NUM_DOC INT NOT NULL PRIMARY KEY{1}{2})", TableName, If(definition = String.Empty, "", ", "), definition))
+                Execute(String.Format("CREATE TABLE [{0}] (NUM_DOC INT NOT NULL{3}{1}{2})", TableName, If(definition = String.Empty, "", ", "), definition,
+                                      If(Fields.Any(Function(f) f.SectionType = "D"c), "", " PRIMARY KEY")))
                 Return Fields.Count + 1
             End If
             Dim made As Integer = 0
