@@ -1,10 +1,9 @@
 ' Stands in for SQL Server: turns the T-SQL forms that the suite sends into SQLite's, and no more:
 ' [brackets], dbo., N'', ISNULL, TOP n, + beside a string, DATEADD/DATEDIFF/DATEPART units,
 ' CONVERT(type, …), COLLATE, WITH (NOLOCK), SET NOCOUNT, IF OBJECT_ID(…) IS [NOT] NULL BEGIN … END,
-' 'MM/dd/yyyy' date strings, and @names in one case; @@IDENTITY, @@ROWCOUNT, INFORMATION_SCHEMA.TABLES
-' and COLUMNS, 'True'/'False' as bits, text CONVERTs compared as text, and the IDENTITY, PRIMARY KEY
-' CLUSTERED … ON [PRIMARY] and DEFAULT getdate() of CREATE and ALTER TABLE. The functions SQLite
-' lacks are in SqlFunctions.
+' 'MM/dd/yyyy' date strings, and @names in one case; @@IDENTITY, @@ROWCOUNT, 'True'/'False' as bits,
+' text CONVERTs compared as text, and the IDENTITY, PRIMARY KEY CLUSTERED … ON [PRIMARY] and
+' DEFAULT getdate() of CREATE and ALTER TABLE. The functions SQLite lacks are in SqlFunctions.
 Imports System.Globalization
 Imports System.Text
 Imports System.Text.RegularExpressions
@@ -66,8 +65,6 @@ Public Module TSql
             s = Regex.Replace(s, "\b\w+\s*(\(\s*\d+\s*(,\s*\d+\s*)?\))?\s+IDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\)", "INTEGER PRIMARY KEY AUTOINCREMENT", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, ",?\s*CONSTRAINT\s+""[^""]*""\s+PRIMARY\s+KEY\s+CLUSTERED\s*\([^)]*\)(\s*WITH\s*\([^)]*\))?|\bON\s+""PRIMARY""", "", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bDEFAULT\s+GETDATE\s*\(\s*\)", If(Regex.IsMatch(sql, "^\s*ALTER\s", RegexOptions.IgnoreCase), "", "DEFAULT CURRENT_TIMESTAMP"), RegexOptions.IgnoreCase)
-            s = Regex.Replace(s, "\bINFORMATION_SCHEMA\.TABLES\b", "(SELECT name COLLATE NOCASE AS TABLE_NAME, 'BASE TABLE' AS TABLE_TYPE FROM sqlite_master WHERE type = 'table')", RegexOptions.IgnoreCase)
-            s = Regex.Replace(s, "\bINFORMATION_SCHEMA\.COLUMNS\b", InformationSchemaColumns, RegexOptions.IgnoreCase)
             If limit Is Nothing AndAlso k = 0 Then
                 Dim top As Match = Regex.Match(s, "^\s*SELECT\s+(DISTINCT\s+)?TOP\s*\(?\s*(\d+)\s*\)?", RegexOptions.IgnoreCase)
                 If top.Success Then
@@ -134,15 +131,6 @@ Public Module TSql
             End Function)
         Next
     End Sub
-
-    ''' <summary>The columns of every table, with the type split as SQL Server tells it.</summary>
-    Private Const InformationSchemaColumns As String = "(SELECT m.name COLLATE NOCASE AS table_name, p.name AS column_name, " &
-        "lower(CASE WHEN instr(p.type, char(40)) > 0 THEN substr(p.type, 1, instr(p.type, char(40)) - 1) ELSE p.type END) AS data_type, " &
-        "CASE WHEN p.""notnull"" THEN 'NO' ELSE 'YES' END AS is_nullable, p.dflt_value AS column_default, " &
-        "CASE WHEN p.type LIKE '%char%' THEN CAST(substr(p.type, instr(p.type, char(40)) + 1) AS INTEGER) END AS character_maximum_length, " &
-        "CASE WHEN p.type LIKE 'num%' OR p.type LIKE 'dec%' THEN CAST(substr(p.type, instr(p.type, char(40)) + 1) AS INTEGER) END AS numeric_precision, " &
-        "CASE WHEN p.type LIKE 'num%' OR p.type LIKE 'dec%' THEN CAST(substr(p.type, instr(p.type, ',') + 1) AS INTEGER) END AS numeric_scale " &
-        "FROM sqlite_master m, pragma_table_info(m.name) p WHERE m.type = 'table')"
 
     ''' <summary>
     ''' CONVERT to a text type as CAST(… AS TEXT), which compares as text: a number beside it is then

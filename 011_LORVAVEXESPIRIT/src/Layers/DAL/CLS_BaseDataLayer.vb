@@ -20,6 +20,7 @@ Namespace Layers.DAL
             Dim cm As SqlCommand = New SqlCommand(CommandText, cn)
             Dim resp As Integer
 
+            If ParamName IsNot Nothing Then SetCommandParameters(cm, ParamName, ParamValues)
             cn.Open()
 
             resp = cm.ExecuteNonQuery
@@ -43,6 +44,7 @@ Namespace Layers.DAL
             Dim cm As SqlCommand = New SqlCommand(CommandText, cn)
             Dim resp As Object
 
+            If ParamNames IsNot Nothing Then SetCommandParameters(cm, ParamNames, ParamValues)
             cn.Open()
 
             ' ExecuteScalar returns the first column of the first row, or Nothing when the query
@@ -82,6 +84,33 @@ Namespace Layers.DAL
 
             Return xTable
         End Function
+
+        ''' <summary>
+        ''' The query with its parameters, the names in ParamNames and the values at the same
+        ''' positions in ParamValues.
+        ''' </summary>
+        Protected Function ExecuteDatatable(ByVal CommandText As String, ByVal ParamNames() As String, ByVal ParamValues() As Object) As DataTable
+            Dim xTable As New DataTable
+            Using cn As New SqlConnection(ConnectionString)
+                Using cm As New SqlCommand(CommandText, cn)
+                    cm.CommandTimeout = 30000
+                    If ParamNames IsNot Nothing Then SetCommandParameters(cm, ParamNames, ParamValues)
+                    Using da As New SqlDataAdapter(cm)
+                        da.Fill(xTable)
+                    End Using
+                End Using
+            End Using
+            Return xTable
+        End Function
+
+        ''' <summary>Adds nothing when the two lists differ in length.</summary>
+        Private Sub SetCommandParameters(ByVal Command As SqlCommand, ByVal ParamNames() As String, ByVal ParamValues() As Object)
+            If ParamNames.Length = ParamValues.Length Then
+                For Index As Integer = 0 To ParamNames.Length - 1
+                    Command.Parameters.AddWithValue(ParamNames(Index), ParamValues(Index))
+                Next
+            End If
+        End Sub
 
     End Class
 End Namespace
