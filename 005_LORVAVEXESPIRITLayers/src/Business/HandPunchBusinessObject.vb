@@ -80,8 +80,15 @@ Public Class HandPunchBusinessObject
 #Region "Private Methods"
 
     Private Function StartAndValidateHandPunchApplication(ByVal ConfiguracionInfo As ConfiguracionEntityObject) As Boolean
-
-
+        ' The download utility and the file it is given must be there; a missing one is logged
+        ' and the punches already downloaded are still processed.
+        For Each FileName As String In {IO.Path.Combine(ConfiguracionInfo.ClockStationPath, ConfiguracionInfo.ClockStationApp), IO.Path.Combine(ConfiguracionInfo.ConfigurarionPath, ConfiguracionInfo.ConfigurationFile)}
+            If Not IO.File.Exists(FileName) Then
+                MyErrorLogger.WriteToEventLog(String.Format("No existe [{0}].", FileName), "Espirit", EventLogEntryType.Warning)
+                Return False
+            End If
+        Next
+        Return True
     End Function
 
     ''' <summary>
