@@ -64,6 +64,16 @@ Public Class Database
                 File.Delete(fileName)
                 Throw
             End Try
+            ' INFORMATION_SCHEMA.TABLES and COLUMNS (TSql names them INFORMATION_SCHEMA_TABLES, _COLUMNS).
+            Run("CREATE TEMP VIEW INFORMATION_SCHEMA_TABLES AS SELECT 'dbo' AS TABLE_SCHEMA, name COLLATE NOCASE AS TABLE_NAME, " &
+                "CASE type WHEN 'view' THEN 'VIEW' ELSE 'BASE TABLE' END AS TABLE_TYPE FROM main.sqlite_master WHERE type IN ('table', 'view');" &
+                "CREATE TEMP VIEW INFORMATION_SCHEMA_COLUMNS AS SELECT m.name COLLATE NOCASE AS TABLE_NAME, p.name AS COLUMN_NAME, p.cid + 1 AS ORDINAL_POSITION, " &
+                "LOWER(CASE WHEN INSTR(p.type, '(') > 0 THEN SUBSTR(p.type, 1, INSTR(p.type, '(') - 1) ELSE p.type END) AS DATA_TYPE, " &
+                "CASE p.""notnull"" WHEN 1 THEN 'NO' ELSE 'YES' END AS IS_NULLABLE, p.dflt_value AS COLUMN_DEFAULT, " &
+                "CASE WHEN p.type LIKE '%CHAR(%' THEN CAST(SUBSTR(p.type, INSTR(p.type, '(') + 1) AS INTEGER) END AS CHARACTER_MAXIMUM_LENGTH, " &
+                "CASE WHEN p.type LIKE 'DEC%(%' THEN CAST(SUBSTR(p.type, INSTR(p.type, '(') + 1) AS INTEGER) END AS NUMERIC_PRECISION, " &
+                "CASE WHEN p.type LIKE 'DEC%,%' THEN CAST(SUBSTR(p.type, INSTR(p.type, ',') + 1) AS INTEGER) END AS NUMERIC_SCALE " &
+                "FROM main.sqlite_master m, pragma_table_info(m.name) p WHERE m.type = 'table'", Nothing)
             For Each other As String In Directory.GetFiles(DataFolder, "*.db")
                 Dim name As String = Path.GetFileNameWithoutExtension(other)
                 If Not name.Equals(catalog, StringComparison.OrdinalIgnoreCase) Then

@@ -48,6 +48,7 @@ Public Module TSql
             If k + 1 < parts.Count Then s = Regex.Replace(s, "\+\s*$", "||")
             If k > 0 Then s = Regex.Replace(s, "^\s*\+", "||")
             s = Regex.Replace(s, "\[?\bdbo\]?\.", "", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bINFORMATION_SCHEMA\.(TABLES|COLUMNS)\b", "INFORMATION_SCHEMA_$1", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\[([^\]]*)\]", """$1""")
             s = Regex.Replace(s, "\bISNULL\s*\(", "IFNULL(", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bWITH\s*\(\s*NOLOCK\s*\)|\(\s*NOLOCK\s*\)|\bSET\s+NOCOUNT\s+(ON|OFF)\b", "", RegexOptions.IgnoreCase)
