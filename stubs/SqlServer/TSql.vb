@@ -113,7 +113,7 @@ Public Module TSql
                 ElseIf t = ")" Then
                     depth -= 1
                 ElseIf t = ";" Then
-                    statement = Nothing
+                    statement = Nothing : insertBody = False
                 ElseIf depth = 0 AndAlso Starters.Contains(t) Then
                     Dim continues As Boolean = (t = "SELECT" AndAlso (BeforeSelect.Contains(previous) OrElse (statement = "INSERT" AndAlso Not insertBody))) OrElse
                                                (t = "SET" AndAlso statement = "UPDATE") OrElse previous = "ON"
