@@ -9,7 +9,15 @@ Namespace LORVAVEX.PROCNASA.Classes
         Public Password As String
         Public Iniciales As String
         Public Nombre As String
-        Public Permiso As String
+        ''' <summary>The PERMISO column: ADMIN, or one letter an action (S grants it), the first for action 1.</summary>
+        Public Permisos As String
+
+        ''' <summary>True when the user may carry out the action (its number, as the screens give it).</summary>
+        Public ReadOnly Property Permiso(ByVal Accion As Integer) As Boolean
+            Get
+                Return Permisos = "ADMIN" OrElse (Accion >= 1 AndAlso Accion <= Len(Permisos) AndAlso Mid(Permisos, Accion, 1) = "S")
+            End Get
+        End Property
 
         ''' <summary>True when the login and password stand in USUARIOS.</summary>
         Public Shared Function ExistUsuario_(ByVal Login As String, ByVal Password As String) As Boolean
@@ -31,7 +39,7 @@ Namespace LORVAVEX.PROCNASA.Classes
                 Using dr As SqlDataReader = cm.ExecuteReader()
                     If Not dr.Read() Then Return Nothing
                     Return New CLS_USUARIO With {.Login = CStr(dr(0)), .Password = CStr(dr(1)), .Iniciales = Convert.ToString(dr(2)),
-                                                 .Nombre = Convert.ToString(dr(3)), .Permiso = Convert.ToString(dr(4))}
+                                                 .Nombre = Convert.ToString(dr(3)), .Permisos = Convert.ToString(dr(4))}
                 End Using
             End Using
         End Function

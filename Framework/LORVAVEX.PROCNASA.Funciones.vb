@@ -39,6 +39,13 @@ Namespace LORVAVEX.PROCNASA
             End Using
         End Function
 
+        ''' <summary>The catalog list of ayudaF4x_ with up to three columns.</summary>
+        Public Function ayudaF4_(ByVal dt As DataTable, ByVal Filtro As String, ByVal Titulo As String,
+                                 ByVal Campo1 As String, ByVal Titulo1 As String, ByVal Campo2 As String, ByVal Titulo2 As String,
+                                 ByVal Campo3 As String, ByVal Titulo3 As String) As DataRow
+            Return ayudaF4x_(dt, Filtro, Titulo, Campo1, Titulo1, Campo2, Titulo2, Campo3, Titulo3, "", "")
+        End Function
+
         ''' <summary>Shows the help text of the control (its AccessibleDescription) or its name.</summary>
         Public Sub ayudaF1_(ByVal Control As Control)
             If Control Is Nothing Then Return

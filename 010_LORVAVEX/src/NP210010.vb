@@ -30,7 +30,7 @@ Public Class NP210010
     ''' </summary>
     Private Sub DesbloqueSesionesMinetra()
         Try
-            Dim varConexion As New SqlConnection(ESPIRIT.MOD_GLOBAL.gCONFIG.PassConnectionString)
+            Dim varConexion As New SqlConnection(gCONFIG.PassConnectionString)
             varConexion.Open()
 
             Dim comm As SqlCommand = New SqlCommand

@@ -81,6 +81,7 @@ Namespace Global.LORVAVEX.ESPIRIT
 
         ''' <summary>The movements up to the date (a termination date leaves out later ones).</summary>
         Public Sub LoadKardexBasicoByFecha(ByVal Fecha As Date)
+            LoadDatosBasicos()
             _kardex = Consulta("sp_CLS_TRABAJADOR_GetKardexBasico_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim), New SqlParameter("@FECHA", Fecha))
         End Sub
 

@@ -167,7 +167,7 @@ Public Class CLS_AUSENTISMO
         Dim dbConn As SqlConnection
         Dim cmdComm As SqlCommand
         Try
-            dbConn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            dbConn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             dbConn.Open()
             cmdComm = New SqlCommand
             cmdComm.Connection = dbConn
@@ -210,7 +210,7 @@ Public Class CLS_AUSENTISMO
         Dim dbConn As SqlConnection
         Dim cmdComm As SqlCommand
         Try
-            dbConn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            dbConn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             dbConn.Open()
             cmdComm = New SqlCommand
             cmdComm.Connection = dbConn
@@ -241,7 +241,7 @@ Public Class CLS_AUSENTISMO
         Dim cmdComm As SqlCommand
         Dim daAdapt As SqlDataAdapter
         Try
-            dbConn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            dbConn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             dbConn.Open()
             cmdComm = New SqlCommand
             cmdComm.Connection = dbConn
@@ -274,7 +274,7 @@ Public Class CLS_AUSENTISMO
         Dim cmdComm As SqlCommand
         Dim daAdapt As SqlDataAdapter
         Try
-            dbConn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            dbConn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             dbConn.Open()
             cmdComm = New SqlCommand
             cmdComm.Connection = dbConn
@@ -301,7 +301,7 @@ Public Class CLS_AUSENTISMO
         Dim cmdComm As SqlCommand
         Dim daAdapt As SqlDataAdapter
         Try
-            dbConn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            dbConn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             dbConn.Open()
             cmdComm = New SqlCommand
             cmdComm.Connection = dbConn
@@ -334,7 +334,7 @@ Public Class CLS_AUSENTISMO
         Dim cmdComm As SqlCommand
         Dim daAdapt As SqlDataAdapter
         Try
-            dbConn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            dbConn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             dbConn.Open()
             cmdComm = New SqlCommand
             cmdComm.Connection = dbConn

@@ -290,7 +290,7 @@ Public Class NC380010
         ' just applied through habilitaCap.
         habilita(False)
 
-        dtEMPRESA = CLS_CATALOGOS.GetCatalogoCompaniasPfl(MOD_GLOBAL.gUSUARIO.Login.Trim)
+        dtEMPRESA = CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim)
         ' With no company for this login, the company combo, Aceptar and the worker key are
         ' disabled and nothing else loads.
         If Not dtEMPRESA Is Nothing AndAlso dtEMPRESA.Rows.Count > 0 Then
@@ -671,7 +671,7 @@ Public Class NC380010
             _descripcion = Mid(_descripcion, 1, 4000)
             prmPROC.Bita_Fecha = Now.Date
             prmPROC.Bita_Hora = Format(DateTime.Now, "HH:mm:ss")
-            prmPROC.Bita_Usuario = MOD_GLOBAL.gUSUARIO.Login.Trim()
+            prmPROC.Bita_Usuario = gUSUARIO.Login.Trim()
             prmPROC.Bita_Ejecuta = System.Windows.Forms.Application.ExecutablePath & "   forma : " & Me.Name
             prmPROC.Bita_Descripcion = _descripcion
             prmPROC.Bita_NombrePc = Environ("COMPUTERNAME")

@@ -447,7 +447,7 @@ Public Class NC520011
 
             Cat_Reg.Bita_Fecha = Now.Date
             Cat_Reg.Bita_Hora = Format(Date.Now, "HH:mm:ss")
-            Cat_Reg.Bita_Usuario = MOD_GLOBAL.gUSUARIO.Login.Trim
+            Cat_Reg.Bita_Usuario = gUSUARIO.Login.Trim
             Cat_Reg.Bita_Ejecuta = Application.ExecutablePath + "   forma : " + Me.Name
             Cat_Reg.Bita_Descripcion = _descripcionBITA
             Cat_Reg.Bita_NombrePc = Environ("COMPUTERNAME")

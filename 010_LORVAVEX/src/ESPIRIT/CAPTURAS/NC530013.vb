@@ -426,7 +426,7 @@ Public Class NC530013
         sqlstring = "select cve329, num316 from dbENC77 where (cve340 = @empresa) and (cve329 = @clave) and (num316 = @factor) group by cve329, num316"
 
         'VerificaDetalle en empleados
-        Sqlcmdmov = New SqlClient.SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+        Sqlcmdmov = New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
         Sqlcmdmov.Open()
         sqlcommov = New SqlClient.SqlCommand
         sqlcommov.Connection = Sqlcmdmov
@@ -454,7 +454,7 @@ Public Class NC530013
             ' company, clave and year, and leaves the dbENC4 header in place.
             sqlstring = "delete d from dbENC4 t inner join dbDET4 d ON t.num_doc = d.num_doc where (t.clave_empresa = @empresa) and (t.cve6 = @clave) and (d.cve9 = @anio)"
 
-            Sqlcmdmov = New SqlClient.SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            Sqlcmdmov = New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
             Sqlcmdmov.Open()
             sqlcommov = New SqlClient.SqlCommand
             sqlcommov.Connection = Sqlcmdmov
@@ -542,7 +542,7 @@ Public Class NC530013
                 Dim comando As SqlClient.SqlCommand
                 Dim _sqlCmd As String
 
-                connexion = New SqlClient.SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+                connexion = New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
                 connexion.Open()
                 comando = New SqlClient.SqlCommand
                 comando.Connection = connexion

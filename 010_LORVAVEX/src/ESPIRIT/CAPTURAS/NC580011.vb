@@ -264,7 +264,7 @@ Public Class NC580011
             'Datos de la bitacora
             clsBita.Bita_Fecha = Now.Date
             clsBita.Bita_Hora = Format(DateTime.Now, "HH:mm:ss")
-            clsBita.Bita_Usuario = MOD_GLOBAL.gUSUARIO.Login.Trim
+            clsBita.Bita_Usuario = gUSUARIO.Login.Trim
             clsBita.Bita_Ejecuta = Application.ExecutablePath & "   forma : " & Me.Name
             clsBita.Bita_Descripcion = _descripcionBITA
             clsBita.Bita_NombrePc = Environ("COMPUTERNAME")

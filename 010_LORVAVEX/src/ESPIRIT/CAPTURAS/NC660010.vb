@@ -70,7 +70,7 @@ Namespace ESPIRIT.CAPTURAS
 
         Private Sub TomaCatalogo()
             Try
-                dtEMPRESA = CLS_CATALOGOS.GetCatalogoCompaniasPfl(MOD_GLOBAL.gUSUARIO.Login.Trim)
+                dtEMPRESA = CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim)
                 If Not dtEMPRESA Is Nothing AndAlso dtEMPRESA.Rows.Count > 0 Then
                     'Se configura el combo de las empresas
                     cmbEmpresa.DataSource = dtEMPRESA
@@ -439,7 +439,7 @@ Namespace ESPIRIT.CAPTURAS
                 _descripcionBITA = Microsoft.VisualBasic.Mid(_descripcionBITA, 1, 2000)
                 gBaseBitacora.Bita_Fecha = Now.Date
                 gBaseBitacora.Bita_Hora = Format(Date.Now, "HH:mm:ss")
-                gBaseBitacora.Bita_Usuario = MOD_GLOBAL.gUSUARIO.Login.Trim
+                gBaseBitacora.Bita_Usuario = gUSUARIO.Login.Trim
                 gBaseBitacora.Bita_Ejecuta = Application.ExecutablePath & "   forma : " & Me.Name
                 gBaseBitacora.Bita_Descripcion = _descripcionBITA
                 gBaseBitacora.Bita_NombrePc = Environ("COMPUTERNAME")

@@ -158,7 +158,7 @@ Public Class NC760011
                 .Bita_Fecha = Now.Date
                 ' The time uses the 24-hour clock, for example 14:05:09.
                 .Bita_Hora = Format(Date.Now, "HH:mm:ss")
-                .Bita_Usuario = MOD_GLOBAL.gUSUARIO.Login.Trim
+                .Bita_Usuario = gUSUARIO.Login.Trim
                 .Bita_Ejecuta = Application.ExecutablePath + "   forma : " & Me.Name
                 .Bita_Descripcion = _descripcionBITA
                 .Bita_NombrePc = Environ("COMPUTERNAME")

@@ -172,7 +172,7 @@ Public Class NC880010
             ' Deletion is allowed only when no department references the category; this lookup
             ' must run before the delete below.
             mComm = "select CVE_CATEGORIA from dbENC2 where (CVE_CATEGORIA = @clave)" & " group by CVE_CATEGORIA"
-            mConn = New SqlClient.SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            mConn = New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
             mConn.Open()
             mCmd = New SqlClient.SqlCommand()
             mCmd.Connection = mConn
@@ -198,7 +198,7 @@ Public Class NC880010
                 mConn.Dispose()
 
                 mComm = "delete from dbCATCATEGORIADEP where (clave_cat = @clave)"
-                mConn = New SqlClient.SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+                mConn = New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
                 mConn.Open()
                 mCmd = New SqlClient.SqlCommand()
                 mCmd.Connection = mConn
@@ -347,7 +347,7 @@ Public Class NC880010
             ' The time uses a 24-hour clock, so a quarter past two in the afternoon becomes
             ' "14:15:00".
             oBitacora.Bita_Hora = Format(Date.Now, "HH:mm:ss")
-            oBitacora.Bita_Usuario = MOD_GLOBAL.gUSUARIO.Login.Trim
+            oBitacora.Bita_Usuario = gUSUARIO.Login.Trim
             oBitacora.Bita_Ejecuta = Application.ExecutablePath & "   forma : " & Me.Name
             oBitacora.Bita_Descripcion = _descripcionBITA
             oBitacora.Bita_NombrePc = Environ("COMPUTERNAME")

@@ -23,7 +23,7 @@ Public Class RRReloj
             ' Button2 makes "No" the default, so pressing Enter at this prompt does not start the
             ' permanent deletion.
             If MessageBox.Show("Seguro desea eliminar todo registro REPETIDO en CHECADAS del RELOJ ", "Seleccione una opción", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
-                conn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+                conn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
                 conn.Open()
                 cmd = New SqlCommand
                 cmd.Connection = conn

@@ -210,7 +210,7 @@ Public Class NC120010
         Dim cn As System.Data.SqlClient.SqlConnection
         Dim cm As System.Data.SqlClient.SqlCommand
         Try
-            cn = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            cn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             cn.Open()
             cm = New SqlCommand
             cm.Connection = cn

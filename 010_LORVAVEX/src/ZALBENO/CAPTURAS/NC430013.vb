@@ -58,7 +58,7 @@ Public Class NC430013
         lContinua = True
     End Sub
     Private Sub SetCatalogosGenerales_()
-        dtEMPRESA = CLS_CATALOGOS.GetCatalogoCompaniasPfl(MOD_GLOBAL.gUSUARIO.Login.Trim())
+        dtEMPRESA = CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim())
         If Not dtEMPRESA Is Nothing Then
             If dtEMPRESA.Rows.Count > 0 Then
                 Me.cmbEmpresa.DataSource = dtEMPRESA
@@ -98,10 +98,10 @@ Public Class NC430013
         ' Holds the CLAVE_COMPANIA of the selected company.
         FiltroEmpresa = cmbEmpresa.SelectedValue
 
-        dtSUCURSALES = CLS_CATALOGOS.GetCatalogoSucursalesPfl(MOD_GLOBAL.gUSUARIO.Login, FiltroEmpresa)
+        dtSUCURSALES = CLS_CATALOGOS.GetCatalogoSucursalesPfl(gUSUARIO.Login, FiltroEmpresa)
         infoLstconceptos(chkSucursales, dtSUCURSALES, "nombre_sucursal", "CLAVE_SUCURSAL")
 
-        dtTIPOTRABAJADOR = CLS_CATALOGOS.GetCatalogoTiposFactoresPfl(MOD_GLOBAL.gUSUARIO.Login, FiltroEmpresa)
+        dtTIPOTRABAJADOR = CLS_CATALOGOS.GetCatalogoTiposFactoresPfl(gUSUARIO.Login, FiltroEmpresa)
         infoLstconceptos(chkTipoTrabajador, dtTIPOTRABAJADOR, "nombre_factor", "CLAVE_FACTOR")
 
         ConsultaMasiva()

@@ -87,7 +87,7 @@ Public Class NC520010
     Private Sub TomaCatalogo()
         Try
 
-            dtEMPRESA = CLS_CATALOGOS.GetCatalogoCompaniasPfl(MOD_GLOBAL.gUSUARIO.Login.Trim)
+            dtEMPRESA = CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim)
             If Not dtEMPRESA Is Nothing AndAlso dtEMPRESA.Rows.Count > 0 Then
                 cmbEmpresa.DataSource = dtEMPRESA
                 cmbEmpresa.DisplayMember = "nombre_compania"
@@ -247,7 +247,7 @@ Public Class NC520010
         frm.Operacion = Operacion.Trim
         frm.CveEmpresa = CveEmpresa.Trim
         frm.TipoNomina = ""
-        frm.usuario = MOD_GLOBAL.gUSUARIO.Login
+        frm.usuario = gUSUARIO.Login
         frm.ShowDialog()
         frm.Dispose()
         TomaCatalogo()
@@ -270,7 +270,7 @@ Public Class NC520010
         frm.CveEmpresa = CveEmpresa.Trim
         frm.DesEmpresa = cmbEmpresa.Text.Trim
         frm.TipoNomina = TipoNom.Trim
-        frm.usuario = MOD_GLOBAL.gUSUARIO.Login
+        frm.usuario = gUSUARIO.Login
         frm.ShowDialog()
         frm.Dispose()
         TomaCatalogo()
@@ -431,7 +431,7 @@ Public Class NC520010
         frm = New NC470010
         frm.TipoNomina = TipoNom.Trim
         ' The periods screen gets the user's initials, while the other dialogs get the login.
-        frm.usuario = MOD_GLOBAL.gUSUARIO.Iniciales
+        frm.usuario = gUSUARIO.Iniciales
         frm.CveEmpresa = CveEmpresa.Trim
         frm.Categoria = Categoria.Trim
 
@@ -447,7 +447,7 @@ Public Class NC520010
             CveEmpresa = cmbEmpresa.SelectedValue
             ' Frequencies are limited to the selected company and to what the login's profile
             ' allows.
-            dtFRECUENCIAS = CLS_PERIODO.GetFrecuenciasPagoPfl(CveEmpresa.Trim, MOD_GLOBAL.gUSUARIO.Login.Trim)
+            dtFRECUENCIAS = CLS_PERIODO.GetFrecuenciasPagoPfl(CveEmpresa.Trim, gUSUARIO.Login.Trim)
             If Not dtFRECUENCIAS Is Nothing AndAlso dtFRECUENCIAS.Rows.Count > 0 Then
                 dgDatos.DataSource = dtFRECUENCIAS
                 dgDatos.Select(0)
@@ -488,7 +488,7 @@ Public Class NC520010
             mBitacora.Bita_Fecha = Now.Date
             ' The time is stored separately from the date, in 24-hour form, for example 17:05:09.
             mBitacora.Bita_Hora = Format(DateTime.Now, "HH:mm:ss")
-            mBitacora.Bita_Usuario = MOD_GLOBAL.gUSUARIO.Login.Trim
+            mBitacora.Bita_Usuario = gUSUARIO.Login.Trim
             mBitacora.Bita_Ejecuta = Application.ExecutablePath & "   forma : " & Me.Name
             mBitacora.Bita_Descripcion = _descripcionBITA
             mBitacora.Bita_NombrePc = Environ("COMPUTERNAME")

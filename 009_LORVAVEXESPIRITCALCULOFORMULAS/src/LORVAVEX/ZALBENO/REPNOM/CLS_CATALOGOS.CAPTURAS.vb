@@ -1,0 +1,49 @@
+Imports System.Data.SqlClient
+
+Namespace Global.LORVAVEX.ZALBENO.REPNOM
+''' <summary>
+''' The catalogs the capture screens (CAPTURAS_INVERT) offer: those ending in Pfl are narrowed to
+''' what the user's profile may see; and the help video of a screen.
+''' </summary>
+Partial Public Class CLS_CATALOGOS
+
+    ''' <summary>The companies (CLAVE_COMPANIA, nombre_compania).</summary>
+    Public Shared Function GetCatalogoCompaniasPfl(ByVal Login As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoCompaniasPfl_", New SqlParameter("@LOGIN", Login))
+    End Function
+
+    ''' <summary>The company's branches (CLAVE_SUCURSAL, nombre_sucursal).</summary>
+    Public Shared Function GetCatalogoSucursalesPfl(ByVal Login As String, ByVal Empresa As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoSucursalesPfl_", New SqlParameter("@LOGIN", Login), New SqlParameter("@CLAVE_EMPRESA", Empresa))
+    End Function
+
+    ''' <summary>The company's departments (CLAVE_DEPTO, nombre_depto).</summary>
+    Public Shared Function GetCatalogoDepartamentosPfl(ByVal Login As String, ByVal Empresa As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoDepartamentosPfl_", New SqlParameter("@LOGIN", Login), New SqlParameter("@CLAVE_EMPRESA", Empresa))
+    End Function
+
+    ''' <summary>The company's positions by department (CLAVE_PUESTO, clave_depto, nombre_puesto).</summary>
+    Public Shared Function GetCatalogoPuestosPfl(ByVal Login As String, ByVal Empresa As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoPuestosPfl_", New SqlParameter("@LOGIN", Login), New SqlParameter("@CLAVE_EMPRESA", Empresa))
+    End Function
+
+    ''' <summary>The address of the help video of the program's screen, or "" when it has none.</summary>
+    Public Shared Function GetLinkURLVideo(ByVal Aplicacion As String, ByVal Pantalla As String, ByVal Secuencia As Integer) As String
+        Dim dt As DataTable = Catalogo("sp_CLS_CATALOGOS_GetLinkURLVideo_", New SqlParameter("@APLICACION", Aplicacion), New SqlParameter("@PANTALLA", Pantalla), New SqlParameter("@SECUENCIA", Secuencia))
+        If dt.Rows.Count = 0 Then Return ""
+        Return Convert.ToString(dt.Rows(0)("URL"))
+    End Function
+
+    Private Shared Function Catalogo(ByVal Procedimiento As String, ByVal ParamArray Parametros() As SqlParameter) As DataTable
+        Dim dt As New DataTable
+        Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Dim cmd As New SqlCommand(Procedimiento, cn) With {.CommandType = CommandType.StoredProcedure}
+            cmd.Parameters.AddRange(Parametros)
+            Using da As New SqlDataAdapter(cmd)
+                da.Fill(dt)
+            End Using
+        End Using
+        Return dt
+    End Function
+End Class
+End Namespace
