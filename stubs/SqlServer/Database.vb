@@ -87,13 +87,83 @@ Public Class Database
     Public Function Execute(ByVal sql As String, ByVal params As Dictionary(Of String, Object)) As List(Of Object)
         Dim m As Match = Regex.Match(sql, "^\s*EXEC(UTE)?\s+([\w\.\[\]]+)\s*;?\s*$", RegexOptions.IgnoreCase)
         If m.Success Then Return CallProcedure(m.Groups(2).Value, params)
-        Return Run(TSql.Translate(sql, AddressOf Exists), params)
+        Return RunScript(TSql.Translate(sql, AddressOf Exists), params)
     End Function
 
     Public Function CallProcedure(ByVal name As String, ByVal params As Dictionary(Of String, Object)) As List(Of Object)
         Dim fileName As String = ProcedureFile(name)
         If fileName Is Nothing Then Throw New InvalidOperationException("Could not find stored procedure '" & name & "'.")
-        Return Run(TSql.Translate(File.ReadAllText(fileName), AddressOf Exists), params)
+        Return RunScript(TSql.Translate(File.ReadAllText(fileName), AddressOf Exists), params)
+    End Function
+
+    ''' <summary>
+    ''' Runs a batch statement by statement, as T-SQL does: DECLARE, SET @v = …, SELECT @v = … FROM …
+    ''' keep variables (bound like parameters), IF … [ELSE …] with BEGIN … END blocks choose what runs.
+    ''' </summary>
+    Private Function RunScript(ByVal text As String, ByVal params As Dictionary(Of String, Object)) As List(Of Object)
+        Dim vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+        If params IsNot Nothing Then
+            For Each p As KeyValuePair(Of String, Object) In params
+                vars(If(p.Key.StartsWith("@"), p.Key, "@" & p.Key)) = p.Value
+            Next
+        End If
+        Dim statements As List(Of String) = TSql.Statements(text)
+        Dim items As New List(Of Object)
+        Dim i As Integer = 0
+        Do While i < statements.Count
+            RunStatement(statements, i, vars, items, False)
+        Loop
+        Return items
+    End Function
+
+    ''' <summary>One statement, BEGIN … END block or IF of the batch, from statements(i); skip runs nothing.</summary>
+    Private Sub RunStatement(ByVal statements As List(Of String), ByRef i As Integer, ByVal vars As Dictionary(Of String, Object), ByVal items As List(Of Object), ByVal skip As Boolean)
+        Dim s As String = statements(i)
+        Dim u As String = s.ToUpperInvariant
+        i += 1
+        If u = "BEGIN" Then
+            Do While i < statements.Count AndAlso statements(i).ToUpperInvariant <> "END"
+                RunStatement(statements, i, vars, items, skip)
+            Loop
+            i += 1
+        ElseIf u = "END" OrElse u = "ELSE" Then
+            ' An END or ELSE without its BEGIN or IF: nothing to run.
+        ElseIf Regex.IsMatch(u, "^IF\b") Then
+            Dim condition As Boolean = Not skip AndAlso CInt(Scalar("SELECT CASE WHEN " & s.Substring(2) & " THEN 1 ELSE 0 END", vars)) = 1
+            If i < statements.Count Then RunStatement(statements, i, vars, items, skip OrElse Not condition)
+            If i < statements.Count AndAlso statements(i).ToUpperInvariant = "ELSE" Then
+                i += 1
+                If i < statements.Count Then RunStatement(statements, i, vars, items, skip OrElse condition)
+            End If
+        ElseIf skip Then
+        ElseIf u.StartsWith("DECLARE") Then
+            For Each d As Match In Regex.Matches(s, "(@\w+)[^,=@]*(=\s*([^,]+))?")
+                vars(d.Groups(1).Value) = If(d.Groups(3).Success, Scalar("SELECT " & d.Groups(3).Value, vars), DBNull.Value)
+            Next
+        ElseIf Regex.IsMatch(s, "^SET\s+@\w+\s*=", RegexOptions.IgnoreCase) Then
+            Dim m As Match = Regex.Match(s, "^SET\s+(@\w+)\s*=\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            vars(m.Groups(1).Value) = Scalar("SELECT " & m.Groups(2).Value, vars)
+        ElseIf Regex.IsMatch(s, "^SELECT\s+@\w+\s*=", RegexOptions.IgnoreCase) Then
+            ' SELECT @a = x, @b = y FROM …: the columns of the last row go to the variables.
+            Dim names As New List(Of String)
+            Dim query As String = Regex.Replace(s, "(?<=^SELECT\s+|,\s*)(@\w+)\s*=(?!=)", Function(m)
+                                                                                          names.Add(m.Groups(1).Value)
+                                                                                          Return ""
+                                                                                      End Function, RegexOptions.IgnoreCase)
+            Dim rs As ResultSet = Run(query, vars).OfType(Of ResultSet).FirstOrDefault()
+            If rs IsNot Nothing AndAlso rs.Rows.Count > 0 Then
+                For n As Integer = 0 To Math.Min(names.Count, rs.Columns.Count) - 1
+                    vars(names(n)) = rs.Rows(rs.Rows.Count - 1)(n)
+                Next
+            End If
+        Else
+            items.AddRange(Run(s, vars))
+        End If
+    End Sub
+
+    Private Function Scalar(ByVal sql As String, ByVal vars As Dictionary(Of String, Object)) As Object
+        Dim rs As ResultSet = Run(sql, vars).OfType(Of ResultSet).First()
+        Return If(rs.Rows.Count = 0, DBNull.Value, rs.Rows(0)(0))
     End Function
 
     ''' <summary>db/procedures/NAME.sql for "NAME", "dbo.NAME" or "[dbo].[NAME]", whatever the case.</summary>

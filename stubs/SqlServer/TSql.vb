@@ -1,6 +1,6 @@
 ' Stands in for SQL Server: turns the T-SQL forms that the suite sends into SQLite's, and no more:
 ' [brackets], dbo., N'', ISNULL, TOP n, + beside a string, DATEADD/DATEDIFF/DATEPART units,
-' CONVERT(type, …), COLLATE, WITH (NOLOCK), SET NOCOUNT, IF OBJECT_ID(…) IS [NOT] NULL BEGIN … END,
+' CONVERT(type, …), COLLATE, WITH (NOLOCK), SET NOCOUNT, IF OBJECT_ID(…) IS [NOT] NULL BEGIN … END, UTILFN_SPLIT,
 ' 'MM/dd/yyyy' date strings, and @names in one case; @@IDENTITY, @@ROWCOUNT, 'True'/'False' as bits,
 ' text CONVERTs compared as text, and the IDENTITY, PRIMARY KEY CLUSTERED … ON [PRIMARY] and
 ' DEFAULT getdate() of CREATE and ALTER TABLE. The functions SQLite lacks are in SqlFunctions.
@@ -17,6 +17,8 @@ Public Module TSql
             Return If(exists(m.Groups(1).Value) = m.Groups(2).Success, Translate(m.Groups(3).Value, exists), String.Empty)
         End If
 
+        ' UTILFN_SPLIT(@list, 'separator'), the table of the list's items (column VALUE).
+        sql = Regex.Replace(sql, "(?:\[?dbo\]?\.)?UTILFN_SPLIT\s*\(\s*(@\w+)\s*,\s*'([^']*)'\s*\)", "json_each('[""' || REPLACE($1, '$2', '"",""') || '""]')", RegexOptions.IgnoreCase)
         ' Code and string literals, in turn: parts(0) is code, parts(1) a literal, and so on.
         Dim parts As New List(Of String)
         Dim code As New StringBuilder
@@ -92,7 +94,26 @@ Public Module TSql
         Return CharConvertsAsText(String.Concat(parts))
     End Function
 
-    Private ReadOnly Starters As New HashSet(Of String) From {"SELECT", "INSERT", "UPDATE", "DELETE", "DROP", "CREATE", "SET", "TRUNCATE"}
+    ''' <summary>The statements of translated text: its parts between semicolons outside quotes.</summary>
+    Public Function Statements(ByVal text As String) As List(Of String)
+        Dim result As New List(Of String)
+        Dim start As Integer = 0
+        Dim quote As Char = Nothing
+        For i As Integer = 0 To text.Length
+            If i = text.Length OrElse (quote = Nothing AndAlso text(i) = ";"c) Then
+                Dim s As String = text.Substring(start, i - start).Trim
+                If s <> String.Empty Then result.Add(s)
+                start = i + 1
+            ElseIf quote <> Nothing Then
+                If text(i) = quote Then quote = Nothing
+            ElseIf text(i) = "'"c OrElse text(i) = """"c Then
+                quote = text(i)
+            End If
+        Next
+        Return result
+    End Function
+
+    Private ReadOnly Starters As New HashSet(Of String) From {"SELECT", "INSERT", "UPDATE", "DELETE", "DROP", "CREATE", "SET", "TRUNCATE", "DECLARE"}
     Private ReadOnly BeforeSelect As New HashSet(Of String) From {"UNION", "ALL", "EXCEPT", "INTERSECT", "AS", "("}
 
     ''' <summary>
@@ -101,6 +122,7 @@ Public Module TSql
     ''' </summary>
     Private Sub Separate(ByVal parts As List(Of String))
         Dim depth As Integer = 0
+        Dim cases As Integer = 0
         Dim statement As String = Nothing
         Dim insertBody As Boolean = False
         Dim previous As String = ";"
@@ -113,12 +135,23 @@ Public Module TSql
                 ElseIf t = ")" Then
                     depth -= 1
                 ElseIf t = ";" Then
-                    statement = Nothing : insertBody = False
+                    statement = Nothing
+                    insertBody = False
+                ElseIf t = "CASE" Then
+                    cases += 1
+                ElseIf t = "END" AndAlso cases > 0 Then
+                    cases -= 1
+                ElseIf depth = 0 AndAlso cases = 0 AndAlso (t = "IF" OrElse t = "BEGIN" OrElse t = "END" OrElse t = "ELSE") Then
+                    ' Control of flow: IF and its condition, BEGIN, END and ELSE stand as statements of their own.
+                    result = ";" & m.Value & If(t = "IF", "", ";")
+                    statement = If(t = "IF", t, Nothing)
+                    insertBody = False
                 ElseIf depth = 0 AndAlso Starters.Contains(t) Then
                     Dim continues As Boolean = (t = "SELECT" AndAlso (BeforeSelect.Contains(previous) OrElse (statement = "INSERT" AndAlso Not insertBody))) OrElse
                                                (t = "SET" AndAlso statement = "UPDATE") OrElse previous = "ON"
                     If statement Is Nothing Then
                         statement = t
+                        insertBody = False
                     ElseIf Not continues Then
                         result = ";" & m.Value
                         statement = t
