@@ -90,6 +90,11 @@ Public Class Database
         Return RunScript(TSql.Translate(sql, AddressOf Exists), params)
     End Function
 
+    ''' <summary>BEGIN, COMMIT or ROLLBACK of the connection's transaction.</summary>
+    Public Sub Transaction(ByVal statement As String)
+        Run(statement, Nothing)
+    End Sub
+
     Public Function CallProcedure(ByVal name As String, ByVal params As Dictionary(Of String, Object)) As List(Of Object)
         Dim fileName As String = ProcedureFile(name)
         If fileName Is Nothing Then Throw New InvalidOperationException("Could not find stored procedure '" & name & "'.")

@@ -114,6 +114,7 @@ Public Module TSql
     End Function
 
     Private ReadOnly Starters As New HashSet(Of String) From {"SELECT", "INSERT", "UPDATE", "DELETE", "DROP", "CREATE", "SET", "TRUNCATE", "DECLARE"}
+    Private ReadOnly Objects As New HashSet(Of String) From {"TABLE", "VIEW", "INDEX", "TRIGGER"}
     Private ReadOnly BeforeSelect As New HashSet(Of String) From {"UNION", "ALL", "EXCEPT", "INTERSECT", "AS", "("}
 
     ''' <summary>
@@ -141,7 +142,7 @@ Public Module TSql
                     cases += 1
                 ElseIf t = "END" AndAlso cases > 0 Then
                     cases -= 1
-                ElseIf depth = 0 AndAlso cases = 0 AndAlso (t = "IF" OrElse t = "BEGIN" OrElse t = "END" OrElse t = "ELSE") Then
+                ElseIf depth = 0 AndAlso cases = 0 AndAlso ((t = "IF" AndAlso Not Objects.Contains(previous)) OrElse t = "BEGIN" OrElse t = "END" OrElse t = "ELSE") Then
                     ' Control of flow: IF and its condition, BEGIN, END and ELSE stand as statements of their own.
                     result = ";" & m.Value & If(t = "IF", "", ";")
                     statement = If(t = "IF", t, Nothing)

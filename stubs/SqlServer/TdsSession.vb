@@ -197,7 +197,7 @@ Public Class TdsSession
             Dim statement As String = If(request = 5, "BEGIN", If(request = 7, "COMMIT", If(request = 8, "ROLLBACK", Nothing)))
             If statement Is Nothing Then Return ErrorTokens("Transaction request " & request & " is not supported.", &HFD)
             Try
-                _db.Execute(statement, Nothing)
+                _db.Transaction(statement)
             Catch ex As Exception
                 Return ErrorTokens(ex.Message, &HFD)
             End Try
