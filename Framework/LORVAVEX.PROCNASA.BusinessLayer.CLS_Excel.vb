@@ -44,5 +44,20 @@ Namespace LORVAVEX.PROCNASA.BusinessLayer
         Public Shared Function GetExcelDataXLSX(ByVal FileName As String) As DataSet
             Return GetExcelData(FileName)
         End Function
+
+        ''' <summary>The .xlsx file the user names to save to; empty when the user cancels.</summary>
+        Public Shared Function AskForExcelFileNameToSave2() As String
+            Using dialog As New SaveFileDialog With {.Filter = "Excel|*.xlsx", .DefaultExt = "xlsx"}
+                Return If(dialog.ShowDialog() = DialogResult.OK, dialog.FileName, String.Empty)
+            End Using
+        End Function
+
+        ''' <summary>Saves the grid's rows to the .xlsx file the user names and opens it.</summary>
+        Public Shared Sub ExportAndOpenExcelFile(ByVal Grid As DevExpress.XtraGrid.GridControl)
+            Dim fileName As String = AskForExcelFileNameToSave2()
+            If fileName = String.Empty Then Return
+            Grid.ExportToXlsx(fileName)
+            Process.Start(fileName)
+        End Sub
     End Class
 End Namespace

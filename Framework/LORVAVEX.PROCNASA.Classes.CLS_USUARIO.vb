@@ -5,7 +5,7 @@ Namespace LORVAVEX.PROCNASA.Classes
     ''' A user of the Pass database (table USUARIOS), looked up by login.
     ''' </summary>
     Public Class CLS_USUARIO
-        Public Login As String
+        Public Property Login As String
         Public Password As String
         Public Iniciales As String
         Public Nombre As String

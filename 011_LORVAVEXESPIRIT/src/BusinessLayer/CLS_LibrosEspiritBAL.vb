@@ -290,6 +290,16 @@ Namespace BusinessLayer
         End Sub
 
         ''' <summary>
+        ''' The worker's basic data with the names of its company (txt204), branch (txt576),
+        ''' department (txt2) and job (txt6); no rows when the key is unknown.
+        ''' </summary>
+        Public Function GetTrabDataBasic(ByVal ClaveTrabajador As String) As DataTable
+            Return Execute(String.Format("SELECT t.*, e.txt204, s.txt12 AS txt576, d.txt2, p.txt6 FROM {0} t " &
+                                         "LEFT JOIN dbENC102 e ON e.cve153 = t.cve340 LEFT JOIN dbENC7 s ON s.cve16 = t.cve111 " &
+                                         "LEFT JOIN dbENC2 d ON d.cve3 = t.cve109 LEFT JOIN dbENC5 p ON p.cve10 = t.cve110 WHERE t.cve107 = @p0", HeaderTableName), ClaveTrabajador)
+        End Function
+
+        ''' <summary>
         ''' Adds the workers' photo column (FOTO) to the book's header table where it lacks it.
         ''' </summary>
         Public Sub CreaFoto()
@@ -323,6 +333,15 @@ Namespace BusinessLayer
         Public Sub New()
             MyBase.New("Datos de Empresas", "102", "cve153 txt204 txt205 CLAVE_GRUPO CLAVE_EMPRESA")
         End Sub
+
+        ''' <summary>The company of this key (cve153), with its name and RFC (txt205); Nothing when unknown.</summary>
+        Public Function GetEntity(ByVal Clave As String) As EntityObjects.CLS_DatosEmpresasInfo
+            Dim dt As DataTable = Execute(String.Format("SELECT cve153, txt204, txt205 FROM {0} WHERE cve153 = @p0", HeaderTableName), Clave)
+            If dt.Rows.Count = 0 Then Return Nothing
+            Return New EntityObjects.CLS_DatosEmpresasInfo With {.Clave = Convert.ToString(dt.Rows(0)("cve153")),
+                                                                 .Nombre = Convert.ToString(dt.Rows(0)("txt204")),
+                                                                 .RFC = Convert.ToString(dt.Rows(0)("txt205"))}
+        End Function
     End Class
 
     Public Class CLS_CausaCambioPuestoBAL

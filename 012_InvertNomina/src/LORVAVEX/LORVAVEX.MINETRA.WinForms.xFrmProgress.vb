@@ -1,0 +1,18 @@
+Namespace LORVAVEX.MINETRA.WinForms
+    ''' <summary>The progress of a long check: the rows the check writes to its progress table, as it writes them.</summary>
+    Public Class xFrmProgress
+        Inherits Form
+
+        Private ReadOnly m_Grid As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False,
+                                                           .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill}
+
+        Public Sub New(ByVal ProgressTable As DataTable)
+            Text = "Progreso"
+            Size = New Size(600, 400)
+            StartPosition = FormStartPosition.CenterScreen
+            m_Grid.DataSource = ProgressTable
+            Controls.Add(m_Grid)
+            AddHandler ProgressTable.RowChanged, Sub() Application.DoEvents()
+        End Sub
+    End Class
+End Namespace
