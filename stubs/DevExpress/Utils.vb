@@ -90,6 +90,38 @@ Namespace DevExpress.Utils
     Public Class ImageCollectionStreamer
     End Class
 
+    ''' <summary>
+    ''' The images of an ImageCollection. The designer names each image its stream brought in
+    ''' (SetKeyName); the stand-in's stream holds no pictures, so naming one past the end adds a
+    ''' blank image for it.
+    ''' </summary>
+    Public Class ImageCollectionImages
+        Private ReadOnly m_Images As ImageList.ImageCollection
+
+        Friend Sub New(images As ImageList.ImageCollection)
+            m_Images = images
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return m_Images.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(index As Integer) As Image
+            Get
+                Return m_Images(index)
+            End Get
+        End Property
+
+        Public Sub SetKeyName(index As Integer, name As String)
+            While m_Images.Count <= index
+                m_Images.Add(New Bitmap(1, 1))
+            End While
+            m_Images.SetKeyName(index, name)
+        End Sub
+    End Class
+
     ''' <summary>A list of images that ribbons and buttons pick by index; an ImageList underneath.</summary>
     Public Class ImageCollection
         Inherits Component
@@ -115,11 +147,7 @@ Namespace DevExpress.Utils
 
         Public Property ImageStream As ImageCollectionStreamer
 
-        Public ReadOnly Property Images As ImageList.ImageCollection
-            Get
-                Return m_List.Images
-            End Get
-        End Property
+        Public ReadOnly Property Images As New ImageCollectionImages(m_List.Images)
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub

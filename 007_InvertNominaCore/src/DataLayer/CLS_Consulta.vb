@@ -5,7 +5,7 @@ Namespace DataLayer
     Friend Module CLS_Consulta
         Friend Function Execute(ByVal Sql As String, ByVal ParamArray Values() As Object) As DataTable
             Using cn As New SqlConnection(CONFIG.SystemConnectionString)
-                Dim cm As New SqlCommand(Sql, cn)
+                Dim cm As New SqlCommand(Sql, cn) With {.CommandTimeout = 9999}
                 For i As Integer = 0 To Values.Length - 1
                     cm.Parameters.AddWithValue("@p" & i, If(Values(i), DBNull.Value))
                 Next

@@ -16,17 +16,7 @@ Namespace DataLayer
         Private Const Recibos As String = "ReciboNomina_INV R INNER JOIN ComplementoNomina_INV C ON C.IdReciboNomina = R.NUM_DOC "
 
         Private Function Query(ByVal Sql As String, ByVal ParamArray Values() As Object) As DataTable
-            Using cn As New SqlConnection(CONFIG.SystemConnectionString)
-                Dim cm As New SqlCommand(Sql, cn) With {.CommandTimeout = 9999}
-                For i As Integer = 0 To Values.Length - 1
-                    cm.Parameters.AddWithValue("@p" & i, If(Values(i), DBNull.Value))
-                Next
-                Dim dt As New DataTable
-                Using da As New SqlDataAdapter(cm)
-                    da.Fill(dt)
-                End Using
-                Return dt
-            End Using
+            Return Execute(Sql, Values)
         End Function
 
         ''' <summary>
