@@ -55,5 +55,31 @@ Namespace Global.LORVAVEX.ESPIRIT
         Public Shared Function GetTrabajadoresTodosPorEmpresa(ByVal Login As String, ByVal Empresa As String) As DataTable
             Return Consulta("sp_CLS_TRABAJADOR_GetTrabajadoresTodosPorEmpresa_", New SqlParameter("@LOGIN", Login), New SqlParameter("@CLAVE_EMPRESA", Empresa))
         End Function
+
+        ''' <summary>All workers (CLAVE_TRABAJADOR, nombre_completo, clave_compania, activo).</summary>
+        Public Shared Function GetTrabajadoresTodos() As DataTable
+            Return Consulta("sp_CLS_TRABAJADOR_GetTrabajadoresTodos_", New SqlParameter("@ACTIVOS", 0))
+        End Function
+
+        ''' <summary>The active workers, as GetTrabajadoresTodos.</summary>
+        Public Shared Function GetTrabajadoresActivos() As DataTable
+            Return Consulta("sp_CLS_TRABAJADOR_GetTrabajadoresTodos_", New SqlParameter("@ACTIVOS", 1))
+        End Function
+
+        ''' <summary>The company's workers that the user's profile may see, as GetTrabajadoresTodosPorEmpresa.</summary>
+        Public Shared Function GetTrabajadoresTodosEmpresaPfl(ByVal Empresa As String) As DataTable
+            Return GetTrabajadoresTodosPorEmpresa(gUSUARIO.Login, Empresa)
+        End Function
+
+        ''' <summary>Releases the worker that the user held for the operation (the worker is no longer being edited).</summary>
+        Public Shared Sub ExitTrabajadorenLinea(ByVal Empresa As String, ByVal ClaveTrabajador As String, ByVal Login As String, ByVal Operacion As String)
+            Consulta("sp_CLS_TRABAJADOR_ExitTrabajadorenLinea_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_TRABAJADOR", ClaveTrabajador),
+                     New SqlParameter("@LOGIN", Login), New SqlParameter("@OPERACION", Operacion))
+        End Sub
+
+        ''' <summary>Deletes every record of the worker (Clave) in the company (ClaveCompania).</summary>
+        Public Sub BorradoFisico()
+            Consulta("sp_CLS_TRABAJADOR_BorradoFisico_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim), New SqlParameter("@CLAVE_EMPRESA", ClaveCompania.Trim))
+        End Sub
     End Class
 End Namespace

@@ -6,6 +6,7 @@ Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports CAPTURAS_INVERT
+Imports LORVAVEX.ESPIRIT.CAPTURAS.CLS_GENERAL
 
 Namespace ESPIRIT.CAPTURAS
 ''' <summary>

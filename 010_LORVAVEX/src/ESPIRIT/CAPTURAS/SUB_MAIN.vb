@@ -50,7 +50,11 @@ Public Module SUB_MAIN
     ''' <summary>The screen for the menu's code; an empty or unknown code gives NC100010.</summary>
     Public Function GetForma(ByVal Forma As String) As Form
         Select Case Forma.ToUpper.Trim
+            Case "27" : Return New NC270010
             Case "30" : Return New NC300010
+            Case "37" : Return New NC370010
+            Case "44" : Return New NC440010
+            Case "49" : Return New NC490010
             Case "55" : Return New NC550010
             Case "57" : Return New NC570010
             Case "60" : Return New NC600010
@@ -58,6 +62,7 @@ Public Module SUB_MAIN
             Case "64" : Return New NC640010
             Case "66" : Return New NC660010
             Case "69" : Return New NC690010
+            Case "70" : Return New NC700010
             Case "71" : Return New NC710010
             Case "72" : Return New NC720010
             Case "73" : Return New NC730010
@@ -65,14 +70,20 @@ Public Module SUB_MAIN
             Case "76" : Return New NC760010
             Case "78" : Return New NC780010
             Case "79" : Return New NC790010
+            Case "83" : Return New NC830010
             Case "84" : Return New NC840010
             Case "86" : Return New NC860010
             Case "88" : Return New NC880010
+            Case "P20" : Return New NP200010
             Case "P21" : Return New NP210010
             Case "ESC" : Return New NCESC0010
+            Case "430011" : Return New NC430011
+            Case "430012" : Return New NC430012
+            Case "430013" : Return New NC430013
             Case "COMPRIME_FOTOS" : Return New COMPRIME_FOTOS
+            Case "ELIMINANOMINA" : Return New EliminaNomina
             Case "RRRELOJ" : Return New RRReloj
-            ' TODO #10: NC110010, NC120010, NC210010, NC250010, NC260010, NC270010, NC290010, NC310010, NC320010, NC330010, NC370010, NC380010, NC390010, NC420010, NC430010, NC440010, NC450010, NC470010, NC480010, NC490010, NC500010, NC510010, NC520010, NC530010, NC540010, NC560010, NC580010, NC590010, NC610010, NC620010, NC670010, NC680010, NC700010, NC750010, NC770010, NC800010, NC810010, NC820010, NC830010, NC850010, NC870010, NC890010, NC900010, NC910010, NP200010, NP220010, NP230010, NR200010, NR340010, NC300011, NC330011, NC340011, NC340012, NC430011, NC430012, NC430013, NC650011, NP200011, EliminaNomina, NC100010 (no code), once they compile.
+            ' TODO #10: NC110010, NC120010, NC210010, NC250010, NC260010, NC290010, NC310010, NC320010, NC330010, NC380010, NC390010, NC420010, NC430010, NC450010, NC470010, NC480010, NC500010, NC510010, NC520010, NC530010, NC540010, NC560010, NC580010, NC590010, NC610010, NC620010, NC670010, NC680010, NC750010, NC770010, NC800010, NC810010, NC820010, NC850010, NC870010, NC890010, NC900010, NC910010, NP220010, NP230010, NR200010, NR340010, NC300011, NC330011, NC340011, NC340012, NC650011, NP200011, NC100010 (no code), once they compile.
         End Select
     End Function
 

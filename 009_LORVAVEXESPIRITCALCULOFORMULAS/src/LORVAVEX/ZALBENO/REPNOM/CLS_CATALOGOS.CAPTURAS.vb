@@ -45,5 +45,20 @@ Partial Public Class CLS_CATALOGOS
         End Using
         Return dt
     End Function
+
+    ''' <summary>All companies (CLAVE_COMPANIA, nombre_compania).</summary>
+    Public Shared Function GetCatalogoCompanias() As DataTable
+        Return GetCatalogoCompaniasPfl("")
+    End Function
+
+    ''' <summary>The company's integration factor types (CLAVE_FACTOR, Descripcion, tipo_trabajador, INTEGRA).</summary>
+    Public Shared Function GetCatalogoTiposFactoresPfl(ByVal Login As String, ByVal Empresa As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoTiposFactoresPfl_", New SqlParameter("@LOGIN", Login), New SqlParameter("@CLAVE_EMPRESA", Empresa))
+    End Function
+
+    ''' <summary>The company's groups of positions (id, CLAVE_GRUPO, DESCRIPCION); with a key, that group only.</summary>
+    Public Shared Function GetGrupoPuestos(ByVal Empresa As String, ByVal ClaveGrupo As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetGrupoPuestos_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_GRUPO", ClaveGrupo))
+    End Function
 End Class
 End Namespace

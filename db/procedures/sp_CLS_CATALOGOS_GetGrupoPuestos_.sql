@@ -1,0 +1,4 @@
+-- sp_CLS_CATALOGOS_GetGrupoPuestos_ @CLAVE_EMPRESA, @CLAVE_GRUPO (CLS_CATALOGOS.GetGrupoPuestos): the company's groups of positions,
+-- or the one group when a key is given.
+SELECT id, CLAVE_GRUPO, DESCRIPCION FROM dbGRUPOSPUESTOS
+WHERE CLAVE_EMPRESA = @CLAVE_EMPRESA AND (@CLAVE_GRUPO = '' OR CLAVE_GRUPO = @CLAVE_GRUPO) ORDER BY CLAVE_GRUPO;
