@@ -23,6 +23,10 @@ End Enum
 
 Public Class Column
     Public Name As String
+    ''' <summary>With NO_BROWSETABLE: the base table and column (Nothing for an expression) and whether it is a key.</summary>
+    Public BaseTable As String
+    Public BaseName As String
+    Public Key As Boolean
     Public Kind As ColumnKind
     Public Scale As Integer
     Public [Long] As Boolean
@@ -42,6 +46,8 @@ Public Class Database
     Public Const DateFormat As String = "yyyy-MM-dd HH:mm:ss"
     Private Shared ReadOnly CreateLock As New Object
     Private ReadOnly _cn As SqliteConnection
+    Private _formatOnly As Boolean
+    Private _browse As Boolean
 
     Public Sub New(ByVal catalog As String)
         If catalog.IndexOfAny(Path.GetInvalidFileNameChars) >= 0 Then Throw New ArgumentException("Invalid database name.")
@@ -141,6 +147,15 @@ Public Class Database
                 If i < statements.Count Then RunStatement(statements, i, vars, items, skip OrElse condition)
             End If
         ElseIf skip Then
+        ElseIf Regex.IsMatch(u, "^SET\s+\w+\s+(ON|OFF)$") Then
+            ' Session options; FMTONLY (metadata without rows) and NO_BROWSETABLE (base tables and keys) are kept.
+            If u.StartsWith("SET FMTONLY") Then _formatOnly = u.EndsWith("ON")
+            If u.StartsWith("SET NO_BROWSETABLE") Then _browse = u.EndsWith("ON")
+        ElseIf Regex.IsMatch(u, "^EXEC(UTE)?\s+\S*SP_TABLECOLLATIONS_100\b") Then
+            ' The columns of a table and their collation, as SqlBulkCopy asks for them.
+            Dim table As String = Regex.Match(s, "'([^']*)'").Groups(1).Value.Replace("[", "").Replace("]", "")
+            items.Add(Run("SELECT cid + 1 AS colid, name, CAST(NULL AS BLOB) AS tds_collation_100, 'SQL_Latin1_General_CP1_CI_AS' AS collation_name " &
+                          "FROM pragma_table_info(@T) ORDER BY cid", New Dictionary(Of String, Object) From {{"@T", table.Substring(table.LastIndexOf("."c) + 1)}})(0))
         ElseIf u.StartsWith("DECLARE") Then
             For Each d As Match In Regex.Matches(s, "(@\w+)[^,=@]*(=\s*([^,]+))?")
                 vars(d.Groups(1).Value) = If(d.Groups(3).Success, Scalar("SELECT " & d.Groups(3).Value, vars), DBNull.Value)
@@ -218,6 +233,32 @@ Public Class Database
         Return items
     End Function
 
+    ''' <summary>SqlBulkCopy's rows: inserted into the table's columns, in one transaction unless one is open.</summary>
+    Public Function BulkInsert(ByVal table As String, ByVal columns As List(Of String), ByVal rows As List(Of Object())) As Long
+        Dim names As String = String.Join(", ", columns.Select(Function(c) """" & c & """"))
+        Dim values As String = String.Join(", ", columns.Select(Function(c, i) "@P" & i))
+        Dim own As Boolean = IsAutocommit()
+        If own Then Run("BEGIN", Nothing)
+        Try
+            For Each row As Object() In rows
+                Dim p As New Dictionary(Of String, Object)
+                For i As Integer = 0 To columns.Count - 1
+                    p("@P" & i) = row(i)
+                Next
+                Run("INSERT INTO """ & table & """ (" & names & ") VALUES (" & values & ")", p)
+            Next
+            If own Then Run("COMMIT", Nothing)
+        Catch
+            If own Then Run("ROLLBACK", Nothing)
+            Throw
+        End Try
+        Return rows.Count
+    End Function
+
+    Private Function IsAutocommit() As Boolean
+        Return SQLitePCL.raw.sqlite3_get_autocommit(_cn.Handle) <> 0
+    End Function
+
     Private Shared Function ToSqlite(ByVal v As Object) As Object
         If v Is Nothing OrElse TypeOf v Is DBNull Then Return DBNull.Value
         If TypeOf v Is Date Then Return CDate(v).ToString(DateFormat, CultureInfo.InvariantCulture)
@@ -229,16 +270,26 @@ Public Class Database
 
     ''' <summary>
     ''' Reads a result set and gives each column the SQL Server type of its declared type in
-    ''' the schema, or, for an expression, of the values it holds.
+    ''' the schema, or, for an expression, of the values it holds. With NO_BROWSETABLE it tells each
+    ''' column's base table and name and whether it is a key; with FMTONLY it keeps no rows.
     ''' </summary>
-    Private Shared Function ReadResult(ByVal rd As SqliteDataReader) As ResultSet
+    Private Function ReadResult(ByVal rd As SqliteDataReader) As ResultSet
         Dim rs As New ResultSet
         Dim decl(rd.FieldCount - 1) As String
         For i As Integer = 0 To rd.FieldCount - 1
             rs.Columns.Add(New Column With {.Name = rd.GetName(i)})
             decl(i) = rd.GetDataTypeName(i).ToUpperInvariant
         Next
+        If _browse Then
+            For Each info As DataRow In rd.GetSchemaTable().Rows
+                Dim c As Column = rs.Columns(CInt(info("ColumnOrdinal")))
+                c.BaseTable = If(TypeOf info("BaseTableName") Is String, CStr(info("BaseTableName")), Nothing)
+                c.BaseName = If(TypeOf info("BaseColumnName") Is String, CStr(info("BaseColumnName")), Nothing)
+                c.Key = TypeOf info("IsKey") Is Boolean AndAlso CBool(info("IsKey"))
+            Next
+        End If
         Do While rd.Read()
+            If _formatOnly Then Continue Do
             Dim row(rd.FieldCount - 1) As Object
             rd.GetValues(row)
             rs.Rows.Add(row)

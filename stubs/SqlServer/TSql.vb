@@ -59,6 +59,7 @@ Public Module TSql
             s = Regex.Replace(s, "\bCONVERT\s*\(\s*(\w+)\s*(\(\s*(\d+|MAX)\s*(,\s*\d+\s*)?\))?\s*,", "CONVERT('$1',", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "@@IDENTITY\b", "last_insert_rowid()", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "@@ROWCOUNT\b", "changes()", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "@@TRANCOUNT\b", "0", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "(?<!@)@\w+", Function(p) p.Value.ToUpperInvariant)
             ' Temporary tables: #NAME, made by CREATE TABLE #NAME or SELECT … INTO #NAME FROM.
             s = Regex.Replace(s, "\bCREATE\s+TABLE\s+#", "CREATE TEMP TABLE #", RegexOptions.IgnoreCase)
@@ -113,7 +114,7 @@ Public Module TSql
         Return result
     End Function
 
-    Private ReadOnly Starters As New HashSet(Of String) From {"SELECT", "INSERT", "UPDATE", "DELETE", "DROP", "CREATE", "SET", "TRUNCATE", "DECLARE"}
+    Private ReadOnly Starters As New HashSet(Of String) From {"SELECT", "INSERT", "UPDATE", "DELETE", "DROP", "CREATE", "SET", "TRUNCATE", "DECLARE", "EXEC", "EXECUTE"}
     Private ReadOnly Objects As New HashSet(Of String) From {"TABLE", "VIEW", "INDEX", "TRIGGER"}
     Private ReadOnly BeforeSelect As New HashSet(Of String) From {"UNION", "ALL", "EXCEPT", "INTERSECT", "AS", "("}
 
@@ -149,7 +150,7 @@ Public Module TSql
                     insertBody = False
                 ElseIf depth = 0 AndAlso Starters.Contains(t) Then
                     Dim continues As Boolean = (t = "SELECT" AndAlso (BeforeSelect.Contains(previous) OrElse (statement = "INSERT" AndAlso Not insertBody))) OrElse
-                                               (t = "SET" AndAlso statement = "UPDATE") OrElse previous = "ON"
+                                               (t = "SET" AndAlso statement = "UPDATE") OrElse (previous = "ON" AndAlso t <> "SELECT")
                     If statement Is Nothing Then
                         statement = t
                         insertBody = False

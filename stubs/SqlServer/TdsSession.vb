@@ -1,11 +1,12 @@
 ' Stands in for SQL Server: one client connection, spoken in TDS 7.4 as SqlClient speaks it
-' (pre-login without encryption, login, SQL batches, RPC calls, attention). Every statement and
-' procedure call goes to the connection's Database; results go back as TDS result sets, row counts
-' and errors.
+' (pre-login without encryption, login, SQL batches, RPC calls, transactions, SqlBulkCopy's bulk
+' load, attention). Every statement and procedure call goes to the connection's Database; results
+' go back as TDS result sets (with base tables and keys under NO_BROWSETABLE), row counts and errors.
 Imports System.IO
 Imports System.Net.Sockets
 Imports System.Numerics
 Imports System.Text
+Imports System.Text.RegularExpressions
 
 Public Class TdsSession
     Private Const PacketSize As Integer = 4096
@@ -15,6 +16,8 @@ Public Class TdsSession
     Private ReadOnly _stream As NetworkStream
     Private _db As Database
     Private _transaction As Long
+    Private _bulkTable As String
+    Private _bulkColumns As List(Of String)
 
     Public Sub New(ByVal client As TcpClient)
         _client = client
@@ -32,6 +35,7 @@ Public Class TdsSession
                     Case &H10 : Send(Login(msg))
                     Case &H1 : Send(Batch(msg))
                     Case &H3 : Send(Rpc(msg))
+                    Case &H7 : Send(BulkLoad(msg))
                     Case &HE : Send(Transaction(msg))
                     Case &H6 : Send(Done(&HFD, &H20, 0, 0))
                     Case Else : Send(ErrorTokens("Request type " & type & " is not supported.", &HFD))
@@ -142,10 +146,46 @@ Public Class TdsSession
     Private Function Batch(ByVal msg As Byte()) As Byte()
         Dim start As Integer = SkipHeaders(msg)
         Dim sql As String = Encoding.Unicode.GetString(msg, start, msg.Length - start)
+        Dim bulk As Match = Regex.Match(sql, "^\s*insert\s+bulk\s+(\S+)\s*\((.*)\)", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        If bulk.Success Then
+            Dim table As String = bulk.Groups(1).Value.Replace("[", "").Replace("]", "")
+            _bulkTable = table.Substring(table.LastIndexOf("."c) + 1)
+            _bulkColumns = Regex.Matches(bulk.Groups(2).Value, "\[([^\]]+)\]\s+\w+").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList()
+            Return Done(&HFD, 0, 0, 0)
+        End If
         Try
             Return Results(_db.Execute(sql, New Dictionary(Of String, Object)), False)
         Catch ex As Exception
             Return ErrorTokens(ex.Message, &HFD)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' SqlBulkCopy: "insert bulk TABLE ([column] type, …)" names the table and columns; the bulk
+    ''' load message that follows holds COLMETADATA and the rows, inserted through Database.BulkInsert.
+    ''' </summary>
+    Private Function BulkLoad(ByVal msg As Byte()) As Byte()
+        Try
+            If _bulkTable Is Nothing Then Throw New InvalidOperationException("A bulk load comes without its insert bulk statement.")
+            Dim r As New RequestReader(msg, 0)
+            If r.Byte() <> &H81 Then Throw New InvalidOperationException("A bulk load starts with its columns.")
+            Dim infos As New List(Of Integer())
+            For i As Integer = 1 To r.Word()
+                r.Take(6) ' user type, flags
+                infos.Add(r.TypeInfo(True))
+                r.Chars(r.Byte())
+            Next
+            Dim rows As New List(Of Object())
+            Do While r.Position < msg.Length AndAlso msg(r.Position) = &HD1
+                r.Byte()
+                rows.Add(infos.Select(Function(info) r.Value(info, True)).ToArray())
+            Loop
+            Dim count As Long = _db.BulkInsert(_bulkTable, _bulkColumns, rows)
+            Return Done(&HFD, &H10, &HF0, count)
+        Catch ex As Exception
+            Return ErrorTokens(ex.Message, &HFD)
+        Finally
+            _bulkTable = Nothing
         End Try
     End Function
 
@@ -259,7 +299,7 @@ Public Class TdsSession
     Private Shared Sub WriteResultSet(ByVal w As TokenWriter, ByVal rs As ResultSet)
         w.Bytes(&H81) : w.Word(rs.Columns.Count)
         For Each c As Column In rs.Columns
-            w.Int(0) : w.Word(1) ' user type, flags: nullable
+            w.Int(0) : w.Word(If(rs.Columns.Any(Function(b) b.BaseTable IsNot Nothing) AndAlso c.BaseTable Is Nothing, 1, 9)) ' user type, flags: nullable, updatable unknown (not an expression)
             Select Case c.Kind
                 Case ColumnKind.Byte : w.Bytes(&H26, 1)
                 Case ColumnKind.Short : w.Bytes(&H26, 2)
@@ -274,6 +314,24 @@ Public Class TdsSession
             End Select
             w.BVarChar(c.Name)
         Next
+        If rs.Columns.Any(Function(c) c.BaseTable IsNot Nothing) Then
+            ' NO_BROWSETABLE: TABNAME (the base tables) and COLINFO (each column's table, key and base name).
+            Dim tables As List(Of String) = rs.Columns.Where(Function(c) c.BaseTable IsNot Nothing).Select(Function(c) c.BaseTable).Distinct().ToList()
+            w.Bytes(&HA4) : w.Word(tables.Sum(Function(t) 3 + t.Length * 2))
+            For Each t As String In tables
+                w.Bytes(1) : w.Word(t.Length) : w.Chars(t)
+            Next
+            Dim infos As New TokenWriter
+            For i As Integer = 0 To rs.Columns.Count - 1
+                Dim c As Column = rs.Columns(i)
+                Dim different As Boolean = c.BaseName IsNot Nothing AndAlso c.BaseName <> c.Name
+                infos.Bytes(CByte(i + 1), CByte(tables.IndexOf(c.BaseTable) + 1),
+                            CByte(If(c.BaseTable Is Nothing, &H4, 0) Or If(c.Key, &H8, 0) Or If(different, &H20, 0)))
+                If different Then infos.BVarChar(c.BaseName)
+            Next
+            Dim info As Byte() = infos.ToArray()
+            w.Bytes(&HA5) : w.Word(info.Length) : w.Bytes(info)
+        End If
         For Each row As Object() In rs.Rows
             w.Bytes(&HD1)
             For i As Integer = 0 To rs.Columns.Count - 1
@@ -385,58 +443,80 @@ Friend Class RequestReader
 
     ''' <summary>One TYPE_INFO and its value, as a .NET value (DBNull for NULL).</summary>
     Public Function TypedValue() As Object
-        Dim type As Byte = [Byte]()
+        Return Value(TypeInfo(False), False)
+    End Function
+
+    ''' <summary>A TYPE_INFO: the type and its length (fixed, or the maximum; &HFFFF for PLP) and scale.</summary>
+    Public Function TypeInfo(ByVal inMetadata As Boolean) As Integer()
+        Dim type As Integer = [Byte]()
         Select Case type
-            Case &H30 : Return Decode(&H26, Take(1), 0)
-            Case &H32 : Return Decode(&H68, Take(1), 0)
-            Case &H34 : Return Decode(&H26, Take(2), 0)
-            Case &H38 : Return Decode(&H26, Take(4), 0)
-            Case &H7F : Return Decode(&H26, Take(8), 0)
-            Case &H3B : Return Decode(&H6D, Take(4), 0)
-            Case &H3E : Return Decode(&H6D, Take(8), 0)
-            Case &H3D : Return Decode(&H6F, Take(8), 0)
-            Case &H3A : Return Decode(&H6F, Take(4), 0)
-            Case &H3C : Return Decode(&H6E, Take(8), 0)
-            Case &H7A : Return Decode(&H6E, Take(4), 0)
-            Case &H1F : Return DBNull.Value
-            Case &H26, &H68, &H6D, &H6E, &H6F, &H24
-                [Byte]()
-                Return Decode(type, Take([Byte]()), 0)
+            Case &H30, &H32 : Return {type, 1, 0}
+            Case &H34 : Return {type, 2, 0}
+            Case &H38, &H3B, &H3A, &H7A : Return {type, 4, 0}
+            Case &H7F, &H3E, &H3D, &H3C : Return {type, 8, 0}
+            Case &H1F, &H28 : Return {type, 0, 0}
+            Case &H26, &H68, &H6D, &H6E, &H6F, &H24 : Return {type, [Byte](), 0}
             Case &H6A, &H6C
-                [Byte]() : [Byte]()
-                Dim scale As Integer = [Byte]()
-                Return Decode(type, Take([Byte]()), scale)
-            Case &H28
-                Return Decode(type, Take([Byte]()), 0)
-            Case &H29, &H2A, &H2B
-                Dim scale As Integer = [Byte]()
-                Return Decode(type, Take([Byte]()), scale)
+                Dim length As Integer = [Byte]()
+                [Byte]()
+                Return {type, length, [Byte]()}
+            Case &H29, &H2A, &H2B : Return {type, 0, [Byte]()}
             Case &HA7, &HAF, &HE7, &HEF, &HA5, &HAD
                 Dim maxLength As Integer = Word()
                 If type <> &HA5 AndAlso type <> &HAD Then Take(5)
+                Return {type, maxLength, 0}
+            Case &H23, &H63, &H22
+                Take(4)
+                If type <> &H22 Then Take(5)
+                If inMetadata Then
+                    ' The table name: its parts.
+                    For p As Integer = 1 To [Byte]()
+                        Chars(Word())
+                    Next
+                End If
+                Return {type, 0, 0}
+            Case Else
+                Throw New NotSupportedException("Type 0x" & type.ToString("X2") & " is not supported.")
+        End Select
+    End Function
+
+    ''' <summary>A value of the type (TypeInfo); inRow for a row of a bulk load, where text, ntext and image carry a text pointer.</summary>
+    Public Function Value(ByVal info As Integer(), ByVal inRow As Boolean) As Object
+        Dim type As Integer = info(0)
+        Select Case type
+            Case &H30, &H34, &H38, &H7F : Return Decode(&H26, Take(info(1)), 0)
+            Case &H32 : Return Decode(&H68, Take(1), 0)
+            Case &H3B, &H3E : Return Decode(&H6D, Take(info(1)), 0)
+            Case &H3D, &H3A : Return Decode(&H6F, Take(info(1)), 0)
+            Case &H3C, &H7A : Return Decode(&H6E, Take(info(1)), 0)
+            Case &H1F : Return DBNull.Value
+            Case &HA7, &HAF, &HE7, &HEF, &HA5, &HAD
                 Dim data As Byte()
-                If maxLength = &HFFFF Then
+                If info(1) = &HFFFF Then
                     data = Plp()
                 Else
                     Dim length As Integer = Word()
                     data = If(length = &HFFFF, Nothing, Take(length))
                 End If
-                If data Is Nothing Then Return DBNull.Value
-                If type = &HE7 OrElse type = &HEF Then Return Encoding.Unicode.GetString(data)
-                If type = &HA7 OrElse type = &HAF Then Return Encoding.Latin1.GetString(data)
-                Return data
+                Return Text(type, data)
             Case &H23, &H63, &H22
-                Take(4)
-                If type <> &H22 Then Take(5)
+                If inRow Then
+                    Dim pointer As Integer = [Byte]()
+                    If pointer = 0 Then Return DBNull.Value
+                    Take(pointer + 8)
+                End If
                 Dim length As Integer = BitConverter.ToInt32(Take(4), 0)
-                If length < 0 Then Return DBNull.Value
-                Dim data As Byte() = Take(length)
-                If type = &H63 Then Return Encoding.Unicode.GetString(data)
-                If type = &H23 Then Return Encoding.Latin1.GetString(data)
-                Return data
+                Return Text(type, If(length < 0, Nothing, Take(length)))
             Case Else
-                Throw New NotSupportedException("Parameter type 0x" & type.ToString("X2") & " is not supported.")
+                Return Decode(CByte(type), Take([Byte]()), info(2))
         End Select
+    End Function
+
+    Private Shared Function Text(ByVal type As Integer, ByVal data As Byte()) As Object
+        If data Is Nothing Then Return DBNull.Value
+        If type = &HE7 OrElse type = &HEF OrElse type = &H63 Then Return Encoding.Unicode.GetString(data)
+        If type = &HA7 OrElse type = &HAF OrElse type = &H23 Then Return Encoding.Latin1.GetString(data)
+        Return data
     End Function
 
     Private Function Plp() As Byte()
