@@ -176,6 +176,21 @@ Public Class Database
                     vars(names(n)) = rs.Rows(rs.Rows.Count - 1)(n)
                 Next
             End If
+        ElseIf Regex.IsMatch(u, "^EXEC(UTE)?\s+[\w\.""]+") Then
+            ' EXEC name [@p = value | value, …]: values by name, or in the order the procedure names its @parameters.
+            Dim m As Match = Regex.Match(s, "^EXEC(?:UTE)?\s+([\w\.""]+)\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            Dim fileName As String = ProcedureFile(m.Groups(1).Value.Replace("""", ""))
+            If fileName Is Nothing Then Throw New InvalidOperationException("Could not find stored procedure '" & m.Groups(1).Value & "'.")
+            Dim text As String = TSql.Translate(File.ReadAllText(fileName), AddressOf Exists)
+            Dim declared As List(Of String) = Regex.Matches(text, "@\w+").Cast(Of Match).Select(Function(n) n.Value).Distinct(StringComparer.OrdinalIgnoreCase).ToList()
+            Dim args As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+            Dim position As Integer = 0
+            For Each a As Match In Regex.Matches(m.Groups(2).Value, "(?:(@\w+)\s*=\s*)?('(?:[^']|'')*'|[^,]+)")
+                Dim name As String = If(a.Groups(1).Success, a.Groups(1).Value, If(position < declared.Count, declared(position), "@" & position))
+                args(name) = Scalar("SELECT " & a.Groups(2).Value.Trim, vars)
+                position += 1
+            Next
+            items.AddRange(RunScript(text, args))
         Else
             items.AddRange(Run(s, vars))
         End If
