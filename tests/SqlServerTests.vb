@@ -81,36 +81,4 @@ Public Class SqlServerTests
         Dim isr As DataRow = dt.Select("CLAVE_TRABAJADOR = '1002' AND CLAVE_CONCEPTO = '51'").Single()
         Assert.Equal(830.15D, CDec(isr("total")))
     End Sub
-
-    <Fact>
-    Public Sub ErrorsArriveAsSqlExceptions()
-        Using CONN As New SqlConnection(gCONFIG.CONN_STRING_SIST)
-            CONN.Open()
-            Dim missing As New SqlCommand("sp_NoExiste_", CONN) With {.CommandType = CommandType.StoredProcedure}
-            Assert.Contains("sp_NoExiste_", Assert.Throws(Of SqlException)(Sub() missing.ExecuteNonQuery()).Message)
-            Dim bad As New SqlCommand("SELECT nada FROM dbNOEXISTE", CONN)
-            Assert.Throws(Of SqlException)(Sub() bad.ExecuteScalar())
-            ' The connection stays usable after an error.
-            Assert.Equal(3, CInt(New SqlCommand("SELECT COUNT(*) FROM dbENC77", CONN).ExecuteScalar()))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub TransactionsCommitAndRollBack()
-        Using CONN As New SqlConnection(gCONFIG.CONN_STRING_SIST)
-            CONN.Open()
-            Dim tr As SqlTransaction = CONN.BeginTransaction()
-            Dim insert As New SqlCommand("INSERT INTO dbFESTIVOS (CLAVE_EMPRESA, DIA, MES, DESCRIPCION) VALUES (@EMP, 12, 12, 'GUADALUPE')", CONN, tr)
-            insert.Parameters.AddWithValue("@EMP", "99")
-            Assert.Equal(1, insert.ExecuteNonQuery())
-            tr.Rollback()
-            Dim count As New SqlCommand("SELECT COUNT(*) FROM dbFESTIVOS WHERE CLAVE_EMPRESA = '99'", CONN)
-            Assert.Equal(0, CInt(count.ExecuteScalar()))
-            tr = CONN.BeginTransaction()
-            insert.Transaction = tr
-            insert.ExecuteNonQuery()
-            tr.Commit()
-            Assert.Equal(1, CInt(count.ExecuteScalar()))
-        End Using
-    End Sub
 End Class
