@@ -163,8 +163,8 @@ Partial Class ND930010
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.pnlCaptura.Controls.Add(Me.pnlDatos)
         Me.pnlCaptura.Controls.Add(Me.Panel1)
-        Me.pnlCaptura.Controls.Add(Me.btnNuevo)
-        Me.pnlCaptura.Controls.Add(Me.btnBorrar)
+        Me.Controls.Add(Me.btnNuevo)
+        Me.Controls.Add(Me.btnBorrar)
         Me.pnlCaptura.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.pnlCaptura.Location = New System.Drawing.Point(8, 304)
         Me.pnlCaptura.Name = "pnlCaptura"
@@ -293,7 +293,7 @@ Partial Class ND930010
         '
         Me.btnNuevo.Image = CType(resources.GetObject("btnNuevo.Image"), System.Drawing.Image)
         Me.btnNuevo.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
-        Me.btnNuevo.Location = New System.Drawing.Point(32, 152)
+        Me.btnNuevo.Location = New System.Drawing.Point(40, 456)
         Me.btnNuevo.Name = "btnNuevo"
         Me.btnNuevo.Size = New System.Drawing.Size(96, 32)
         Me.btnNuevo.TabIndex = 3
@@ -304,7 +304,7 @@ Partial Class ND930010
         Me.btnBorrar.Enabled = False
         Me.btnBorrar.Image = CType(resources.GetObject("btnBorrar.Image"), System.Drawing.Image)
         Me.btnBorrar.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
-        Me.btnBorrar.Location = New System.Drawing.Point(136, 152)
+        Me.btnBorrar.Location = New System.Drawing.Point(144, 456)
         Me.btnBorrar.Name = "btnBorrar"
         Me.btnBorrar.Size = New System.Drawing.Size(96, 32)
         Me.btnBorrar.TabIndex = 4

@@ -833,6 +833,15 @@ Public Class CLS_CONCEPTO
         End Try
     End Function
 
+    ''' <summary>The concept catalog as a table (CLAVE_CONCEPTO, descripcion, ...), for the screens' lookups.</summary>
+    Public Shared Function GetCatalogoConceptosTabla() As DataTable
+        Dim dt As New DataTable
+        Using da As New SqlDataAdapter(New SqlCommand("sp_CLS_CATALOGOS_GetCatalogoConceptos_", New SqlConnection(gCONFIG.CONN_STRING_SIST)) With {.CommandType = CommandType.StoredProcedure})
+            da.Fill(dt)
+        End Using
+        Return dt
+    End Function
+
     ''' <summary>
     ''' Loads the whole concept catalog with every amount zeroed. When the procedure returns no
     ''' rows, the result is Nothing, not an empty collection. Is_Vigente is not read, so every
