@@ -54,9 +54,10 @@ Public Class SqlServerFixture
     End Sub
 End Class
 
+' The display lives as long as the collection: a screen's X connection must not outlive its server.
 <CollectionDefinition("SqlServer")>
 Public Class SqlServerCollection
-    Implements ICollectionFixture(Of SqlServerFixture)
+    Implements ICollectionFixture(Of SqlServerFixture), ICollectionFixture(Of DisplayFixture)
 End Class
 
 <Collection("SqlServer")>
