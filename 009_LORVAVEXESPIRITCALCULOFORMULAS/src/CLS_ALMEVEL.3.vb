@@ -17,7 +17,7 @@ Partial Public Class CLS_ALMEVEL
     ''' = 3 and SueldoDiario = 400 give 1200, and Cap2 = 150 makes the Total 1350. The whole amount
     ''' goes to the PGR1 total and is fully taxable.
     ''' </summary>
-    Public Function p_16_COMPENSACIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_16_COMPENSACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -43,7 +43,7 @@ Partial Public Class CLS_ALMEVEL
     ''' <summary>
     ''' Events are a captured amount taken as is, fully taxable.
     ''' </summary>
-    Public Function p_16A_EVENTOS_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_16A_EVENTOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
 
@@ -63,7 +63,7 @@ Partial Public Class CLS_ALMEVEL
     ''' <summary>
     ''' The monthly bonus is a captured amount taken as is, fully taxable.
     ''' </summary>
-    Public Function p_16B_PMOMES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_16B_PMOMES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
 
@@ -84,7 +84,7 @@ Partial Public Class CLS_ALMEVEL
     ''' A worked holiday pays double the daily wage per day, plus a fixed Cap2 amount. Half of the
     ''' Total may be exempt, capped at 5 minimum wages when Cap1 is below 2, or 10 otherwise.
     ''' </summary>
-    Public Function p_17_FESTIVOTRABAJADO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_17_FESTIVOTRABAJADO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Dim mdSMG As Double
         Try
             With mTRABAJADOR
@@ -128,7 +128,7 @@ Partial Public Class CLS_ALMEVEL
     ''' A worked rest day follows the same rules as a worked holiday (p_17), using concepts 18 and
     ''' EX18.
     ''' </summary>
-    Public Function p_18_DESCANSOTRABAJADO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_18_DESCANSOTRABAJADO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Dim mdSMG As Double
         Try
             With mTRABAJADOR
@@ -166,7 +166,7 @@ Partial Public Class CLS_ALMEVEL
     ''' Sunday premium: days times the daily wage times the PrimaDominical rate. Per day worked, one
     ''' UMA or one DF minimum wage is exempt, chosen by Exento_UMA.
     ''' </summary>
-    Public Function p_19_PRIMA_DOMINICAL_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_19_PRIMA_DOMINICAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Dim mdExento_ As Double
         Try
             With mTRABAJADOR
@@ -240,7 +240,7 @@ Partial Public Class CLS_ALMEVEL
     ''' Vacation days come from the first nonzero of Cap1, Cap2 and Cap3, and otherwise from
     ''' DVAC.Total. The pay is days times the daily wage and is fully taxable.
     ''' </summary>
-    Public Function p_20_VACACIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_20_VACACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -273,7 +273,7 @@ Partial Public Class CLS_ALMEVEL
     ''' Vacation days not taken. A captured value uses Cap1 days; otherwise the days come from
     ''' DVAC.Total.
     ''' </summary>
-    Public Function p_20A_VAC_NO_DISF_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_20A_VAC_NO_DISF_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("20A").Capturado Then
@@ -308,7 +308,7 @@ Partial Public Class CLS_ALMEVEL
     ''' Because Capturado is False when these routines are called from here, their captured branches
     ''' run only when they are called directly.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("21").Capturado Then
@@ -333,7 +333,7 @@ Partial Public Class CLS_ALMEVEL
     ''' The premium is f_pvaca percent of the vacation pay in 20 and 20A. For example, 3000 of
     ''' vacation pay at 25 gives 750. Both 20 and 20A must be computed first.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
 
         Dim mdExento_ As Double
         Dim mcAC_ As CLS_CONCEPTO
@@ -408,7 +408,7 @@ Partial Public Class CLS_ALMEVEL
     ''' date, for hire dates before the period start. The exempt limit follows the same yearly rules
     ''' as the proportional mode.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
 
         Dim mdExento_ As Double
         Dim mcAC_ As CLS_CONCEPTO
@@ -482,7 +482,7 @@ Partial Public Class CLS_ALMEVEL
     ''' fixed amount in Cap3 is used instead. In any other case Total is kept, and the yearly exempt
     ''' split is still applied.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_CAPTURADA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_21_PRIMA_VACACIONAL_CAPTURADA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
         Dim mdExento_ As Double
 
         Dim mdEXENTO_TOPE As Double
@@ -540,7 +540,7 @@ Partial Public Class CLS_ALMEVEL
     ''' The premium from the previous fiscal year is a captured amount and fully taxable. When it is
     ''' not captured, the existing Total is still added to PGR1.
     ''' </summary>
-    Public Function p_21A_P_VACACION_EJER_ANT_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_21A_P_VACACION_EJER_ANT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("21A").Capturado Then
@@ -560,7 +560,7 @@ Partial Public Class CLS_ALMEVEL
     ''' The productivity bonus is the first nonzero of Cap1, Cap2 and Cap3, fully taxable. When all
     ''' three are zero, Total is kept.
     ''' </summary>
-    Public Function p_22_PREMIOxPRODUCTIVIDAD_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_22_PREMIOxPRODUCTIVIDAD_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
 
@@ -585,7 +585,7 @@ Partial Public Class CLS_ALMEVEL
     ''' Cap1 is a fixed amount. Otherwise Cap2 is a monthly amount spread over a 30-day month and
     ''' paid for DNOM days, so 3000 over 15 days gives 1500. DNOM must be computed first.
     ''' </summary>
-    Public Function p_23_COMPENSACION_F_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_23_COMPENSACION_F_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("23").Cap1 <> 0 Then

@@ -8,10 +8,10 @@ Partial Public Class CLS_BRIDANIA
     '--------------------------------------------------------------------------------
     ' PRIMER PAQUETE DE IMPUESTOS: Util para la Mayoria de las CatNom.
     '--------------------------------------------------------------------------------
-    Public Overridable Function d_51_ISPT_ProyectaSUBSMen(mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                                                mPERIODO As CLASES.CLS_PERIODO, _
-                                                                mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                                                mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
+    Public Overridable Function d_51_ISPT_ProyectaSUBSMen(mTRABAJADOR As CLS_TRABAJADORc, _
+                                                                mPERIODO As CLS_PERIODO, _
+                                                                mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                                mANUALES As CLS_COLLECTION_CONCEPTOS, _
                                                                 Operacion As String) As Object
 
         Dim mTrab As CLS_TRABAJADORc
@@ -311,9 +311,9 @@ Partial Public Class CLS_BRIDANIA
     End Function
 
     'SEGUN TABLA
-    Public Overridable Function d_51_ISPT_SegunTabla(mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                                                mPERIODO As CLASES.CLS_PERIODO, _
-                                                                mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function d_51_ISPT_SegunTabla(mTRABAJADOR As CLS_TRABAJADORc, _
+                                                                mPERIODO As CLS_PERIODO, _
+                                                                mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Dim mTrab As CLS_TRABAJADORc
         Dim mCONS As CLS_COLLECTION_CONCEPTOS
@@ -378,11 +378,11 @@ Partial Public Class CLS_BRIDANIA
         End Try
     End Function
 
-    Public Function d_51B_ISR_RLISR_ART_148142_(mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                            mPERIODO As CLASES.CLS_PERIODO, _
-                                            mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                            mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                            mSALDOS As CLASES.CLS_SALDOS_COLLECTION, _
+    Public Function d_51B_ISR_RLISR_ART_148142_(mTRABAJADOR As CLS_TRABAJADORc, _
+                                            mPERIODO As CLS_PERIODO, _
+                                            mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                            mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                            mSALDOS As CLS_SALDOS_COLLECTION, _
                                             mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
 
         Try
@@ -399,11 +399,11 @@ Partial Public Class CLS_BRIDANIA
         End Try
     End Function
 
-    Public Function d_51C_ISR_INDEM_(mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                       mPERIODO As CLASES.CLS_PERIODO, _
-                                       mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                       mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                       mSALDOS As CLASES.CLS_SALDOS_COLLECTION, _
+    Public Function d_51C_ISR_INDEM_(mTRABAJADOR As CLS_TRABAJADORc, _
+                                       mPERIODO As CLS_PERIODO, _
+                                       mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                       mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                       mSALDOS As CLS_SALDOS_COLLECTION, _
                                        mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
 
@@ -418,11 +418,11 @@ Partial Public Class CLS_BRIDANIA
         End Try
     End Function
 
-    Public Function d_51D_ISR_AJUSTE_ANUAL_(mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                       mPERIODO As CLASES.CLS_PERIODO, _
-                                       mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                       mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                       mSALDOS As CLASES.CLS_SALDOS_COLLECTION, _
+    Public Function d_51D_ISR_AJUSTE_ANUAL_(mTRABAJADOR As CLS_TRABAJADORc, _
+                                       mPERIODO As CLS_PERIODO, _
+                                       mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                       mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                       mSALDOS As CLS_SALDOS_COLLECTION, _
                                        mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
 
@@ -437,9 +437,9 @@ Partial Public Class CLS_BRIDANIA
         End Try
     End Function
 
-    Public Function d_51x_REGLAMENTO_86_(mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                           mPERIODO As CLASES.CLS_PERIODO, _
-                                           mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_51x_REGLAMENTO_86_(mTRABAJADOR As CLS_TRABAJADORc, _
+                                           mPERIODO As CLS_PERIODO, _
+                                           mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Dim mCONS As CLS_COLLECTION_CONCEPTOS
         Dim aguinaldo As Double
@@ -570,11 +570,11 @@ Partial Public Class CLS_BRIDANIA
     End Function
 
     'AJUSTE ANUAL Y RLISR
-    Public Function d_51D_AjusteAnualIspt(mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                        mPERIODO As CLASES.CLS_PERIODO, _
-                                        mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                        mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                        mSALDOS As CLASES.CLS_SALDOS_COLLECTION, _
+    Public Function d_51D_AjusteAnualIspt(mTRABAJADOR As CLS_TRABAJADORc, _
+                                        mPERIODO As CLS_PERIODO, _
+                                        mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                        mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                        mSALDOS As CLS_SALDOS_COLLECTION, _
                                         mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
 
         Dim mCONC As CLS_CONCEPTO
@@ -607,11 +607,11 @@ Partial Public Class CLS_BRIDANIA
     '--------------------------------------------------------------------------------
 
     'ARTICULO 16-1 REGLAMENTO DE IMSS
-    Public Function d_52_Imss(mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                       mPERIODO As CLASES.CLS_PERIODO, _
-                                       mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                       mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                       mSALDOS As CLASES.CLS_SALDOS_COLLECTION, _
+    Public Function d_52_Imss(mTRABAJADOR As CLS_TRABAJADORc, _
+                                       mPERIODO As CLS_PERIODO, _
+                                       mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                       mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                       mSALDOS As CLS_SALDOS_COLLECTION, _
                                        mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
 
         Dim mCONC As CLS_CONCEPTO
@@ -792,9 +792,9 @@ Partial Public Class CLS_BRIDANIA
         End Try
     End Function
 
-    Public Function d_52S_COSTOPREVSOCIAL_(mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                      mPERIODO As CLASES.CLS_PERIODO, _
-                                      mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_52S_COSTOPREVSOCIAL_(mTRABAJADOR As CLS_TRABAJADORc, _
+                                      mPERIODO As CLS_PERIODO, _
+                                      mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Dim mCONS As CLS_COLLECTION_CONCEPTOS
         Try

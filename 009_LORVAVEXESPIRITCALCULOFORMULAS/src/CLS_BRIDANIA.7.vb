@@ -15,7 +15,7 @@ Partial Public Class CLS_BRIDANIA
     ''' window and stores the count in DIASF. The With blocks are nested, so a leading dot
     ''' resolves to mPERIODO.
     ''' </summary>
-    Public Overridable Function c_DIASF_DiasFaltaInjustificada(ByVal mTRABAJADOR As MOD_TABLAS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASF_DiasFaltaInjustificada(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -80,7 +80,7 @@ Partial Public Class CLS_BRIDANIA
     ''' Counts paternity leave days (tipo 'PP' in gdtAUSENTISMOSc) into DPXP. Unlike the other
     ''' counts it has no PagoVigencia check, so it is recounted whatever that setting holds.
     ''' </summary>
-    Public Overridable Function c_DPXP_DiasPermisoPaternidad(ByVal mTRABAJADOR As MOD_TABLAS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DPXP_DiasPermisoPaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -124,7 +124,7 @@ Partial Public Class CLS_BRIDANIA
     ''' Counts incapacity rows with tipo 'I' and clasificacion 'E' in gdtINCAPACIDADES. This
     ''' table is filtered on CLAVE_TRABAJADOR and FECHA instead of cve146 and fha194.
     ''' </summary>
-    Public Overridable Function c_DINCAP_DiasIncapacidadEG(ByVal mTRABAJADOR As MOD_TABLAS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DINCAP_DiasIncapacidadEG(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -171,7 +171,7 @@ Partial Public Class CLS_BRIDANIA
     ''' Counts incapacity rows with tipo 'I' and clasificacion 'M' in gdtINCAPACIDADES, using
     ''' the incapacity cut-off setting for its window.
     ''' </summary>
-    Public Overridable Function c_DIASM_DiasIncapacidadMaternidad(ByVal mTRABAJADOR As MOD_TABLAS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASM_DiasIncapacidadMaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -215,7 +215,7 @@ Partial Public Class CLS_BRIDANIA
     ''' Counts incapacity rows with tipo 'I' and clasificacion 'T' in gdtINCAPACIDADES, using
     ''' the incapacity cut-off setting for its window.
     ''' </summary>
-    Public Overridable Function c_DIAST_DiasIncapacidadRT(ByVal mTRABAJADOR As MOD_TABLAS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIAST_DiasIncapacidadRT(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -259,7 +259,7 @@ Partial Public Class CLS_BRIDANIA
     ''' Counts tipo 'O' rows in gdtFALTAS into DIASO; the result is one of the five parts summed
     ''' by DAUS.
     ''' </summary>
-    Public Overridable Function c_DIASO_DiasPermisoSolidario(ByVal mTRABAJADOR As MOD_TABLAS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASO_DiasPermisoSolidario(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -303,7 +303,7 @@ Partial Public Class CLS_BRIDANIA
     ''' Counts tipo 'P' rows in gdtFALTAS into DIASP; the result is one of the five parts summed
     ''' by DAUS.
     ''' </summary>
-    Public Overridable Function c_DIASP_DiasPermisoSinSueldo(ByVal mTRABAJADOR As MOD_TABLAS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASP_DiasPermisoSinSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -347,7 +347,7 @@ Partial Public Class CLS_BRIDANIA
     ''' Counts tipo 'R' rows in gdtFALTAS into DIASR, one row per tardy day; the result is one
     ''' of the five parts summed by DAUS.
     ''' </summary>
-    Public Overridable Function c_DIASR_DiasRetardo(ByVal mTRABAJADOR As MOD_TABLAS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASR_DiasRetardo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -391,7 +391,7 @@ Partial Public Class CLS_BRIDANIA
     ''' Counts tipo 'S' rows in gdtFALTAS into DIASS; the result is one of the five parts summed
     ''' by DAUS.
     ''' </summary>
-    Public Overridable Function c_DIASS_DiasSuspendido(ByVal mTRABAJADOR As MOD_TABLAS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASS_DiasSuspendido(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -434,7 +434,7 @@ Partial Public Class CLS_BRIDANIA
     ''' <summary>
     ''' Adds the five absence counts into DAUS and does no table lookup of its own.
     ''' </summary>
-    Public Overridable Function c_DAUS_DiasDeAusentismos(ByVal mTRABAJADOR As MOD_TABLAS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DAUS_DiasDeAusentismos(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -514,7 +514,7 @@ Partial Public Class CLS_BRIDANIA
     ''' Counts paid leave days (tipo 'C' in gdtAUSENTISMOSc) into DIASC, using the absence
     ''' cut-off setting for its window.
     ''' </summary>
-    Public Overridable Function c_DIASC_DiasPermisoConSueldo(ByVal mTRABAJADOR As MOD_TABLAS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASC_DiasPermisoConSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -559,7 +559,7 @@ Partial Public Class CLS_BRIDANIA
     ''' Counts rest days (tipo 'D' in gdtAUSENTISMOSc) into DDESC, using the absence cut-off
     ''' setting for its window.
     ''' </summary>
-    Public Overridable Function c_DDESC_DiasDeDescanso(ByVal mTRABAJADOR As MOD_TABLAS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DDESC_DiasDeDescanso(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -603,7 +603,7 @@ Partial Public Class CLS_BRIDANIA
     ''' Counts vacation rest days (tipo 'X' in gdtAUSENTISMOSc) into DIASX, using the absence
     ''' cut-off setting for its window.
     ''' </summary>
-    Public Overridable Function c_DIASX_DiasDescansoXVacaciones(ByVal mTRABAJADOR As MOD_TABLAS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASX_DiasDescansoXVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS

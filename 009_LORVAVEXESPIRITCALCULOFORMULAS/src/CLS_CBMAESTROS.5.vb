@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Data.OleDb
 
-Partial Public Class CLS_CBMAESTROS : Implements LORVAVEX.ESPIRIT.I_FORMULARIO
+Partial Public Class CLS_CBMAESTROS : Implements I_FORMULARIO
 
 #Region " DECLARACION DE VARIABLES PARA FORMULAS DE CONCEPTOS"
 

@@ -4,7 +4,7 @@ Imports LORVAVEX.ESPIRIT.CALCULO.INTERFASES
 
 
 Partial Public Class CLS_CRYSTAL
-      Implements LORVAVEX.ESPIRIT.CALCULO.INTERFASES.I_FORMULARIO
+      Implements I_FORMULARIO
 
       Private OPERACION As String
 
@@ -15,9 +15,9 @@ Partial Public Class CLS_CRYSTAL
       ''' non-captured path, so DVIG must already hold the days in force. It also has to run
       ''' before p_02_SeptimoDia because of DNOM.
       ''' </summary>
-      Public Function p_01_Sueldo(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                        ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                        ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_01_Sueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
 
                   With mTRABAJADOR
@@ -103,9 +103,9 @@ Partial Public Class CLS_CRYSTAL
       ''' This computes fee concept 01A. It uses a captured Cap1 amount, or otherwise the full
       ''' SueldoMensual whatever the period length.
       ''' </summary>
-      Public Function p_01A_Honorarios(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                        ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                        ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_01A_Honorarios(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
 
                   With mTRABAJADOR
@@ -127,10 +127,10 @@ Partial Public Class CLS_CRYSTAL
       ''' <summary>
       ''' This computes assimilated fee concept 01B. Only a captured Cap1 amount sets Total.
       ''' </summary>
-      Public Function p_01B_HonorariosAsimilables(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                                    ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                                    ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                                    ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_01B_HonorariosAsimilables(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                    ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
                   With mCONCEPTOS
                         ' When the concept is not captured, Total is left as it came in and
@@ -150,10 +150,10 @@ Partial Public Class CLS_CRYSTAL
       ''' This computes seventh-day concept 02. A captured Cap1 is days and Cap2 or Cap3 a
       ''' fixed amount. Otherwise the days come from SEPD and are paid at SueldoDiario.
       ''' </summary>
-      Public Function p_02_SeptimoDia(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                        ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                        ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                        ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_02_SeptimoDia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
 
                   ' Within this block a leading dot refers to concept 02. Other concepts are
@@ -199,10 +199,10 @@ Partial Public Class CLS_CRYSTAL
       ''' charged as a negative amount. Cap2 or Cap3 is an amount, and with all three zero the
       ''' Total is 0.
       ''' </summary>
-      Public Function p_02A_FaltaInjust(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                                    ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                                    ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                                    ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_02A_FaltaInjust(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                    ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
                   With mCONCEPTOS.Item("02A")
                         If .Capturado Then
@@ -246,10 +246,10 @@ Partial Public Class CLS_CRYSTAL
       ''' This computes the sick-leave deduction 02B, with day counter DINCAP and the same
       ''' rules as p_02A_FaltaInjust.
       ''' </summary>
-      Public Function p_02B_IncapEG(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                                    ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                                    ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                                    ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_02B_IncapEG(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                    ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
                   With mCONCEPTOS.Item("02B")
                         If .Capturado Then
@@ -278,10 +278,10 @@ Partial Public Class CLS_CRYSTAL
       ''' This computes the maternity deduction 02C, with day counter DIASM and the same rules
       ''' as p_02A_FaltaInjust.
       ''' </summary>
-      Public Function p_02C_IncapMaternidad(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                                    ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                                    ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                                    ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_02C_IncapMaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                    ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
                   With mCONCEPTOS.Item("02C")
                         If .Capturado Then
@@ -310,10 +310,10 @@ Partial Public Class CLS_CRYSTAL
       ''' This computes deduction 02D, with day counter DIAST and the same rules as
       ''' p_02A_FaltaInjust.
       ''' </summary>
-      Public Function p_02D_IncapRT(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                                    ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                                    ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                                    ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_02D_IncapRT(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                    ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
                   With mCONCEPTOS.Item("02D")
                         If .Capturado Then
@@ -342,10 +342,10 @@ Partial Public Class CLS_CRYSTAL
       ''' This computes deduction 02E, with day counter DIASO and the same rules as
       ''' p_02A_FaltaInjust.
       ''' </summary>
-      Public Function p_02E_PermisoSolidario(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                                    ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                                    ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                                    ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_02E_PermisoSolidario(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                    ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
                   With mCONCEPTOS.Item("02E")
                         If .Capturado Then
@@ -374,10 +374,10 @@ Partial Public Class CLS_CRYSTAL
       ''' This computes the unpaid-leave deduction 02F, with day counter DIASP and the same
       ''' rules as p_02A_FaltaInjust.
       ''' </summary>
-      Public Function p_02F_PermisoSSueldo(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                                    ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                                    ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                                    ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_02F_PermisoSSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                    ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
                   With mCONCEPTOS.Item("02F")
                         If .Capturado Then
@@ -406,10 +406,10 @@ Partial Public Class CLS_CRYSTAL
       ''' This computes the late-arrival deduction 02G, with day counter DIASR. Cap1 counts
       ''' whole days at SueldoDiario.
       ''' </summary>
-      Public Function p_02G_Retardos(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                          ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                          ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                          ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_02G_Retardos(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                          ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                          ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
                   With mCONCEPTOS.Item("02G")
                         If .Capturado Then
@@ -438,10 +438,10 @@ Partial Public Class CLS_CRYSTAL
       ''' This computes the suspension deduction 02H, with day counter DIASS and the same
       ''' rules as p_02A_FaltaInjust.
       ''' </summary>
-      Public Function p_02H_Suspendido(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                                ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                                ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_02H_Suspendido(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
                   With mCONCEPTOS.Item("02H")
                         If .Capturado Then
@@ -469,10 +469,10 @@ Partial Public Class CLS_CRYSTAL
       ''' <summary>
       ''' This computes concept 02I, with day counter DIASC.
       ''' </summary>
-      Public Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                          ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                          ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                          ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                          ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                          ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
                   With mCONCEPTOS.Item("02I")
                         If .Capturado Then
@@ -502,10 +502,10 @@ Partial Public Class CLS_CRYSTAL
       ''' Cap2 and Cap3 are not read. Otherwise the value is DPXP days times SueldoDiario,
       ''' kept positive.
       ''' </summary>
-      Public Function p_02P_PermisoPaternidad(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                                ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                                ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_02P_PermisoPaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
                   With mCONCEPTOS.Item("02P")
                         If .Capturado Then
@@ -529,10 +529,10 @@ Partial Public Class CLS_CRYSTAL
       ''' This computes concept 02J, with day counter DIASX and the same rules as
       ''' p_02A_FaltaInjust.
       ''' </summary>
-      Public Function p_02J_DescansoXVac(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                                ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                                ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_02J_DescansoXVac(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
                   With mCONCEPTOS.Item("02J")
                         If .Capturado Then
@@ -560,10 +560,10 @@ Partial Public Class CLS_CRYSTAL
       ''' <summary>
       ''' This computes commissions 03, fully taxable and added to PGR1.
       ''' </summary>
-      Public Function p_03_Comisiones(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                       ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                       ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                       ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_03_Comisiones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                       ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                       ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Try
                   With mCONCEPTOS
                         ' Commissions ignore Capturado, and the first nonzero of Cap1, Cap2
@@ -588,10 +588,10 @@ Partial Public Class CLS_CRYSTAL
       ''' This computes extra-room charges 04, either from captured input or from
       ''' CLS_CALCULO.CalculoCuartosExtras over the period dates.
       ''' </summary>
-      Public Function p_04_CuartosExtras(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                        ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                        ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                        ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+      Public Function p_04_CuartosExtras(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             ' DT is declared outside the Try and is replaced by the lookup result when the
             ' concept is not captured.
             Dim DT As New DataTable

@@ -12,11 +12,11 @@ Partial Public Class CLS_CRYSTAL_B2B_513
     ''' Each rule writes its result into the concept's Total in mCONCEPTOS. The function's
     ''' return value carries nothing.
     ''' </summary>
-    Public Function d_56C_ComplementoInfonavit(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                          mPERIODO As FORMULAS.CLS_PERIODO,
-                                          mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS,
+    Public Function d_56C_ComplementoInfonavit(mTRABAJADOR As CLS_TRABAJADORc,
+                                          mPERIODO As CLS_PERIODO,
+                                          mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                           mANUALES As CLS_COLLECTION_CONCEPTOS,
-                                          mSALDOS As FORMULAS.CLS_SALDOS_COLLECTION,
+                                          mSALDOS As CLS_SALDOS_COLLECTION,
                                           mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
 
         Try
@@ -43,9 +43,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_58_CUOTA_SINDICAL_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                         mPERIODO As FORMULAS.CLS_PERIODO,
-                                         mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS,
+    Public Function d_58_CUOTA_SINDICAL_(mTRABAJADOR As CLS_TRABAJADORc,
+                                         mPERIODO As CLS_PERIODO,
+                                         mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                          mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -85,9 +85,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
         End Try
     End Function
 
-    Public Function d_58A_SEGURO_VIDA_CROC_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                            mPERIODO As FORMULAS.CLS_PERIODO,
-                                            mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS,
+    Public Function d_58A_SEGURO_VIDA_CROC_(mTRABAJADOR As CLS_TRABAJADORc,
+                                            mPERIODO As CLS_PERIODO,
+                                            mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                             mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -122,9 +122,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
         End Try
     End Function
 
-    Public Function d_58B_OTROS_DESCUENTOS_SINDICAL_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                                     mPERIODO As FORMULAS.CLS_PERIODO,
-                                                     mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS,
+    Public Function d_58B_OTROS_DESCUENTOS_SINDICAL_(mTRABAJADOR As CLS_TRABAJADORc,
+                                                     mPERIODO As CLS_PERIODO,
+                                                     mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                                      mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -157,9 +157,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
         End Try
     End Function
 
-    Public Function d_59_COMEDOREMPLEADOS_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                           mPERIODO As FORMULAS.CLS_PERIODO,
-                                           mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_59_COMEDOREMPLEADOS_(mTRABAJADOR As CLS_TRABAJADORc,
+                                           mPERIODO As CLS_PERIODO,
+                                           mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             'Base
@@ -193,9 +193,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_60A_SEGURO_VIDA_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                       mPERIODO As FORMULAS.CLS_PERIODO,
-                                       mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_60A_SEGURO_VIDA_(mTRABAJADOR As CLS_TRABAJADORc,
+                                       mPERIODO As CLS_PERIODO,
+                                       mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             'Base
@@ -220,9 +220,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
         End Try
     End Function
 
-    Public Function d_61_ANTICIPO_SUELDO_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                          mPERIODO As FORMULAS.CLS_PERIODO,
-                                          mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_61_ANTICIPO_SUELDO_(mTRABAJADOR As CLS_TRABAJADORc,
+                                          mPERIODO As CLS_PERIODO,
+                                          mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
 
@@ -241,9 +241,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
     End Function
 
 
-    Public Function d_63_PRES_CAJA_AHORRO_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                           mPERIODO As FORMULAS.CLS_PERIODO,
-                                           mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_63_PRES_CAJA_AHORRO_(mTRABAJADOR As CLS_TRABAJADORc,
+                                           mPERIODO As CLS_PERIODO,
+                                           mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             'Base
@@ -262,9 +262,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
         End Try
     End Function
 
-    Public Function d_65_OTRAS_DEDUCCIONES_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                            mPERIODO As FORMULAS.CLS_PERIODO,
-                                            mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65_OTRAS_DEDUCCIONES_(mTRABAJADOR As CLS_TRABAJADORc,
+                                            mPERIODO As CLS_PERIODO,
+                                            mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         ''----------------------------------------
         Try
             'Base
@@ -279,10 +279,10 @@ Partial Public Class CLS_CRYSTAL_B2B_513
     End Function
 
 
-    Public Function d_65A_GASTOS_FUNERALES_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                            mPERIODO As FORMULAS.CLS_PERIODO,
-                                            mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS,
-                                            mSALDOS As FORMULAS.CLS_SALDOS_COLLECTION)
+    Public Function d_65A_GASTOS_FUNERALES_(mTRABAJADOR As CLS_TRABAJADORc,
+                                            mPERIODO As CLS_PERIODO,
+                                            mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                            mSALDOS As CLS_SALDOS_COLLECTION)
 
         Try
             'Base
@@ -307,9 +307,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
     End Function
 
 
-    Public Function d_65B_ANTICIPO_CAJA_CHICA_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                               mPERIODO As FORMULAS.CLS_PERIODO,
-                                               mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65B_ANTICIPO_CAJA_CHICA_(mTRABAJADOR As CLS_TRABAJADORc,
+                                               mPERIODO As CLS_PERIODO,
+                                               mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             'Base
@@ -323,9 +323,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
         End Try
     End Function
 
-    Public Function d_65C_DescuentoLlamadas_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                             mPERIODO As FORMULAS.CLS_PERIODO,
-                                             mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65C_DescuentoLlamadas_(mTRABAJADOR As CLS_TRABAJADORc,
+                                             mPERIODO As CLS_PERIODO,
+                                             mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             With mCONCEPTOS
@@ -338,9 +338,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
         End Try
     End Function
 
-    Public Function d_65F_ReposicionTarjeta_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                             mPERIODO As FORMULAS.CLS_PERIODO,
-                                             mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65F_ReposicionTarjeta_(mTRABAJADOR As CLS_TRABAJADORc,
+                                             mPERIODO As CLS_PERIODO,
+                                             mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             'Base
@@ -355,9 +355,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_66_SEGURO_VIVIENDA_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                          mPERIODO As FORMULAS.CLS_PERIODO,
-                                          mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS,
+    Public Function d_66_SEGURO_VIVIENDA_(mTRABAJADOR As CLS_TRABAJADORc,
+                                          mPERIODO As CLS_PERIODO,
+                                          mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                           mANUALES As CLS_COLLECTION_CONCEPTOS)
 
         Try
@@ -415,9 +415,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
         End Try
     End Function
 
-    Public Function d_67_HABITACION_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-               mPERIODO As FORMULAS.CLS_PERIODO,
-               mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_67_HABITACION_(mTRABAJADOR As CLS_TRABAJADORc,
+               mPERIODO As CLS_PERIODO,
+               mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         ''----------------------------------------
         Try
             'Base
@@ -431,9 +431,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
         End Try
     End Function
 
-    Public Function d_68_RESPONSABILIDADES_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                            mPERIODO As FORMULAS.CLS_PERIODO,
-                                            mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_68_RESPONSABILIDADES_(mTRABAJADOR As CLS_TRABAJADORc,
+                                            mPERIODO As CLS_PERIODO,
+                                            mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         ''----------------------------------------
         Try
             'Base
@@ -449,9 +449,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_68A_DESCUENTO_DENTISTA_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                            mPERIODO As FORMULAS.CLS_PERIODO,
-                                            mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_68A_DESCUENTO_DENTISTA_(mTRABAJADOR As CLS_TRABAJADORc,
+                                            mPERIODO As CLS_PERIODO,
+                                            mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         ''----------------------------------------
         Try
             'Base
@@ -467,9 +467,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_69_DESCUENTO_TIENDA_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                         mPERIODO As FORMULAS.CLS_PERIODO,
-                                         mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_69_DESCUENTO_TIENDA_(mTRABAJADOR As CLS_TRABAJADORc,
+                                         mPERIODO As CLS_PERIODO,
+                                         mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         ''----------------------------------------
         Try
             'Base
@@ -484,9 +484,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_70_SEGURO_AUTOMOVIL_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                         mPERIODO As FORMULAS.CLS_PERIODO,
-                                         mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_70_SEGURO_AUTOMOVIL_(mTRABAJADOR As CLS_TRABAJADORc,
+                                         mPERIODO As CLS_PERIODO,
+                                         mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             With mCONCEPTOS
@@ -500,9 +500,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_71D_DESCUENTO_CALZADO_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                         mPERIODO As FORMULAS.CLS_PERIODO,
-                                         mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_71D_DESCUENTO_CALZADO_(mTRABAJADOR As CLS_TRABAJADORc,
+                                         mPERIODO As CLS_PERIODO,
+                                         mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             'Base
             With mCONCEPTOS
@@ -516,9 +516,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_72_FUNCIONARIOS_EMPLEADOS_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                         mPERIODO As FORMULAS.CLS_PERIODO,
-                                         mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_72_FUNCIONARIOS_EMPLEADOS_(mTRABAJADOR As CLS_TRABAJADORc,
+                                         mPERIODO As CLS_PERIODO,
+                                         mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             'Base
@@ -534,9 +534,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_73_CUOTA_REPOSICION_EQ_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                         mPERIODO As FORMULAS.CLS_PERIODO,
-                                         mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_73_CUOTA_REPOSICION_EQ_(mTRABAJADOR As CLS_TRABAJADORc,
+                                         mPERIODO As CLS_PERIODO,
+                                         mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             'Base
@@ -552,9 +552,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_74_UNIFORMES_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                 mPERIODO As FORMULAS.CLS_PERIODO,
-                                 mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_74_UNIFORMES_(mTRABAJADOR As CLS_TRABAJADORc,
+                                 mPERIODO As CLS_PERIODO,
+                                 mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             'Base
@@ -570,9 +570,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_75_DESCUENTOS_COMEDOR_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                             mPERIODO As FORMULAS.CLS_PERIODO,
-                             mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_75_DESCUENTOS_COMEDOR_(mTRABAJADOR As CLS_TRABAJADORc,
+                             mPERIODO As CLS_PERIODO,
+                             mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             'Base
@@ -588,9 +588,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_77_CUOTA_SINDICAL_MUSICOS_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                     mPERIODO As FORMULAS.CLS_PERIODO,
-                     mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_77_CUOTA_SINDICAL_MUSICOS_(mTRABAJADOR As CLS_TRABAJADORc,
+                     mPERIODO As CLS_PERIODO,
+                     mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             'Base
@@ -620,9 +620,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_78_ESTACIONAMIENTO_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                             mPERIODO As FORMULAS.CLS_PERIODO,
-                             mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_78_ESTACIONAMIENTO_(mTRABAJADOR As CLS_TRABAJADORc,
+                             mPERIODO As CLS_PERIODO,
+                             mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             'Base
@@ -638,9 +638,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_78A_PAGO_BOLETOS_AVION_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                mPERIODO As FORMULAS.CLS_PERIODO,
-                                mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_78A_PAGO_BOLETOS_AVION_(mTRABAJADOR As CLS_TRABAJADORc,
+                                mPERIODO As CLS_PERIODO,
+                                mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             'Base
@@ -655,9 +655,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
     End Function
 
-    Public Function d_79_AGUINALDO_SINDICATO_(mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
-                                              mPERIODO As FORMULAS.CLS_PERIODO,
-                                              mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_79_AGUINALDO_SINDICATO_(mTRABAJADOR As CLS_TRABAJADORc,
+                                              mPERIODO As CLS_PERIODO,
+                                              mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             'Base

@@ -20,8 +20,8 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' hour; 17 and 18 are paid per day at twice the daily wage. The exempt part of 10, 17 and 18
     ''' is tracked in EX10, EX17 and EX18, and every taxed part is added to PGR1.
     ''' </summary>
-    Public Function p_10_HORAS_EXTRAS_FIN(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc, ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO, ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS, _
-                                           ByVal mCONCEPTOSHrs As MOVIMIENTOS.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_10_HORAS_EXTRAS_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                           ByVal mCONCEPTOSHrs As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
             Dim lTrabajador As TRABAJADORES.CLS_TRABAJADOR
@@ -146,7 +146,7 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' from Cap1 after the exclusion lists; the exempt part goes to EX19 and the taxed part to
     ''' PGR1.
     ''' </summary>
-    Public Function p_19_PRIMA_DOMINICAL_FIN_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc, ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO, ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_19_PRIMA_DOMINICAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             Dim lTrabajador As TRABAJADORES.CLS_TRABAJADORc = mTRABAJADOR
@@ -222,9 +222,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' it is computed from the last anniversary, or for "F09" from the FactoresDiferentes table by
     ''' whole years worked.
     ''' </summary>
-    Public Function p_20A_VacacionesProporcion(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                         ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                         ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS, mFINIQUITO As CALCULO.FINIQUITOS.CLS_FINIQUITO) As Object
+    Public Function p_20A_VacacionesProporcion(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                         ByVal mPERIODO As CLS_PERIODO,
+                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As CALCULO.FINIQUITOS.CLS_FINIQUITO) As Object
         With mCONCEPTOS
             Dim lTrabajador = mTRABAJADOR
             Try
@@ -322,9 +322,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' Pays the pending vacation balance. The days come from a captured Cap1 or, when PagaVac is
     ''' "SI", from the worker's row in gdtVACACIONESSALDOS.
     ''' </summary>
-    Public Function p_20B_LiqSaldoVacaciones(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                         ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                         ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS, mFINIQUITO As CALCULO.FINIQUITOS.CLS_FINIQUITO) As Object
+    Public Function p_20B_LiqSaldoVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                         ByVal mPERIODO As CLS_PERIODO,
+                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As CALCULO.FINIQUITOS.CLS_FINIQUITO) As Object
         Try
             With mCONCEPTOS
                 Dim lTrabajador = mTRABAJADOR
@@ -371,10 +371,10 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' Concept 21 is computed from captured data when it is flagged or Cap3 is nonzero, and
     ''' proportionally otherwise. p_20A runs earlier and may already have flagged it.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_FIN_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                           ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                           ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
-                                           ByVal mCONCEPTOSANUALES As CONCEPTOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_21_PRIMA_VACACIONAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                           ByVal mPERIODO As CLS_PERIODO,
+                                           ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                           ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
 
             If mCONCEPTOS.Item("21").Capturado Or mCONCEPTOS.Item("21").Cap3 <> 0 Then
@@ -392,9 +392,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' Year-end bonus (aguinaldo) for the settlement, with its exempt part capped at 30 daily units
     ''' less what was already exempt this year.
     ''' </summary>
-    Public Function p_30_AguinaldoProporcion(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                         ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                         ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As CALCULO.FINIQUITOS.CLS_FINIQUITO)
+    Public Function p_30_AguinaldoProporcion(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                         ByVal mPERIODO As CLS_PERIODO,
+                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As CALCULO.FINIQUITOS.CLS_FINIQUITO)
         Dim lTrabajador As TRABAJADORES.CLS_TRABAJADOR
         Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS
         Try
@@ -483,9 +483,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' Severance. Exempt and taxed parts are not set here; c_EXENTOS_INDEMNIZACION_ runs after 32,
     ''' 32A, 32B and 33 are all set.
     ''' </summary>
-    Public Function p_32_Indemnizacion(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                       ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                       ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS, mFINIQUITO As CALCULO.FINIQUITOS.CLS_FINIQUITO) As Object
+    Public Function p_32_Indemnizacion(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                       ByVal mPERIODO As CLS_PERIODO,
+                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As CALCULO.FINIQUITOS.CLS_FINIQUITO) As Object
 
         Try
             With mCONCEPTOS.Item("32")
@@ -550,9 +550,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' Severance based on years of service, fully taxed. The years come from the settlement's
     ''' AntiguedadDias unless they are captured in Cap1.
     ''' </summary>
-    Public Function p_32A_INDEMNIZACION_20_DIAS_AÑO_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                                     ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                                     ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_32A_INDEMNIZACION_20_DIAS_AÑO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                     ByVal mPERIODO As CLS_PERIODO,
+                                                     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                                      mFINIQUITO As CALCULO.FINIQUITOS.CLS_FINIQUITO)
         Try
             Dim mCantidadDias As Double = 0
@@ -603,9 +603,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Retirement gratuity: the captured Cap1 amount, or the prior total when not captured.
     ''' </summary>
-    Public Function p_32B_GRATIF_RETIRO_FIN_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                             ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                             ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_32B_GRATIF_RETIRO_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                             ByVal mPERIODO As CLS_PERIODO,
+                                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("32B").Capturado Then
@@ -621,9 +621,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Seniority premium, paid on a daily base capped at twice the UMA or minimum wage.
     ''' </summary>
-    Public Function p_33_PRIMA_ANTIGUEDAD_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                           ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                           ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_33_PRIMA_ANTIGUEDAD_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                           ByVal mPERIODO As CLS_PERIODO,
+                                           ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                            mFINIQUITO As CALCULO.FINIQUITOS.CLS_FINIQUITO)
         Try
             Dim mFactor As Double = IIf(mCONCEPTOS.Item("33").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
@@ -690,11 +690,11 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Punctuality award: the captured Cap1 amount, fully taxed.
     ''' </summary>
-    Public Function p_40B_PREMIO_PUNTUALIDAD_A_FIN_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                              ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                              ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_40B_PREMIO_PUNTUALIDAD_A_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                              ByVal mPERIODO As CLS_PERIODO,
+                                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                               ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
-                                              ByVal mSALDOS As SALDOS.CLS_SALDOS_COLLECTION,
+                                              ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                               ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mCONCEPTOS
@@ -715,11 +715,11 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Attendance award, fully taxed. A captured amount is also copied into 53E.
     ''' </summary>
-    Public Function p_41A_PREMIO_ASISTENCIA_A_FIN_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                              ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                              ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_41A_PREMIO_ASISTENCIA_A_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                              ByVal mPERIODO As CLS_PERIODO,
+                                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                               ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
-                                              ByVal mSALDOS As SALDOS.CLS_SALDOS_COLLECTION,
+                                              ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                               ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
@@ -745,11 +745,11 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Attendance award paid as Cap1 days times the daily wage, mirrored into 40B and fully taxed.
     ''' </summary>
-    Public Function p_41C_PREMIO_ASISTENCIA_CC_FIN_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                              ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                              ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_41C_PREMIO_ASISTENCIA_CC_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                              ByVal mPERIODO As CLS_PERIODO,
+                                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                               ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
-                                              ByVal mSALDOS As SALDOS.CLS_SALDOS_COLLECTION,
+                                              ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                               ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mCONCEPTOS
@@ -774,10 +774,10 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Savings fund payout, worker share. It is fully exempt and starts EX44.
     ''' </summary>
-    Public Function p_44_LiquidacionFondoAhorroTrabajador(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                                          ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                                          ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
-                                                          ByVal mSALDOS As SALDOS.CLS_SALDOS_COLLECTION) As Object
+    Public Function p_44_LiquidacionFondoAhorroTrabajador(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                          ByVal mPERIODO As CLS_PERIODO,
+                                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                          ByVal mSALDOS As CLS_SALDOS_COLLECTION) As Object
         Try
             With mCONCEPTOS.Item("44")
                 ' Captured: the first nonzero of Cap1, Cap2 and Cap3.
@@ -817,10 +817,10 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Savings fund payout, company share. It is fully exempt and adds to EX44.
     ''' </summary>
-    Public Function p_44A_LiquidacionFondoAhorroEmpresa(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                                       ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                                       ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
-                                                       ByVal mSALDOS As SALDOS.CLS_SALDOS_COLLECTION) As Object
+    Public Function p_44A_LiquidacionFondoAhorroEmpresa(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                       ByVal mPERIODO As CLS_PERIODO,
+                                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                       ByVal mSALDOS As CLS_SALDOS_COLLECTION) As Object
         Try
             With mCONCEPTOS.Item("44A")
                 If .Capturado Then
@@ -857,11 +857,11 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Grocery vouchers. Concept 45 holds the amount and 49 carries its exempt and taxed split.
     ''' </summary>
-    Public Function p_45_ValesDespensa_FIN(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                       ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                       ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_45_ValesDespensa_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                       ByVal mPERIODO As CLS_PERIODO,
+                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
-                                       ByVal mSALDOS As SALDOS.CLS_SALDOS_COLLECTION,
+                                       ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Dim lTrabajador As TRABAJADORES.CLS_TRABAJADORc
         Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS
@@ -930,11 +930,11 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Voucher complement, fully taxed and added to PGR1. It is nonzero only when captured.
     ''' </summary>
-    Public Function p_45A_ComplementoVales_FIN_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                                  ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                                  ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_45A_ComplementoVales_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                  ByVal mPERIODO As CLS_PERIODO,
+                                                  ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                                   ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
-                                                  ByVal mSALDOS As SALDOS.CLS_SALDOS_COLLECTION,
+                                                  ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                                   ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -983,11 +983,11 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Savings box payout. Captured: the first nonzero of Cap1, Cap2 and Cap3.
     ''' </summary>
-    Public Function p_49Y_LiquidacionCajaAhorro(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                                ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                                ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_49Y_LiquidacionCajaAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                ByVal mPERIODO As CLS_PERIODO,
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                                 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
-                                                ByVal mSALDOS As SALDOS.CLS_SALDOS_COLLECTION) As Object
+                                                ByVal mSALDOS As CLS_SALDOS_COLLECTION) As Object
 
         Try
 
@@ -1020,11 +1020,11 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Savings box interest. Only a captured value sets it; otherwise Total is left as it was.
     ''' </summary>
-    Public Function p_49Z_LiquidacionInteresesCaja(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                                   ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                                   ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_49Z_LiquidacionInteresesCaja(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                   ByVal mPERIODO As CLS_PERIODO,
+                                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
-                                                   ByVal mSALDOS As SALDOS.CLS_SALDOS_COLLECTION) As Object
+                                                   ByVal mSALDOS As CLS_SALDOS_COLLECTION) As Object
 
         Try
 
@@ -1049,10 +1049,10 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
 
 
     ' ISPT
-    Public Overridable Function d_51_ISPT_ProyectaSUBSMen_FIN(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                          ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                          ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
-                                          ByVal mANUALES As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Overridable Function d_51_ISPT_ProyectaSUBSMen_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                          ByVal mPERIODO As CLS_PERIODO,
+                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                          ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
                                           ByVal AplicaPagoSubs As Boolean)
 
         Try
@@ -1069,9 +1069,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Voucher deduction that mirrors the amount paid in 45 unless captured; it runs after p_45.
     ''' </summary>
-    Public Function d_53_VALES_DESPENSA_FIN(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                        ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                        ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_53_VALES_DESPENSA_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                        ByVal mPERIODO As CLS_PERIODO,
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("53").Capturado Then
@@ -1093,11 +1093,11 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Refunds the savings fund. Captured: the first nonzero of Cap1, Cap2 and Cap3.
     ''' </summary>
-    Public Function d_54B_DevFondoAhorroTrabajador(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc, _
-                                                    ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO, _
-                                                    ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS, _
+    Public Function d_54B_DevFondoAhorroTrabajador(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                    ByVal mPERIODO As CLS_PERIODO, _
+                                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                                                     ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
-                                                    ByVal mSALDOS As SALDOS.CLS_SALDOS_COLLECTION) As Object
+                                                    ByVal mSALDOS As CLS_SALDOS_COLLECTION) As Object
         'DEVOLUCION FA
         Try
             Dim mDevolucionAcumulado = mANUALES.Item("54B").AcumuladoAnual
@@ -1128,9 +1128,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Union dues: a captured amount, a fixed amount, or 3% of the daily wage per base day.
     ''' </summary>
-    Public Function d_58_CUOTA_SINDICAL_FIN_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function d_58_CUOTA_SINDICAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                          ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
 
@@ -1180,9 +1180,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' Life insurance deduction, only for companies "009" and "012", category "S" and at least one
     ''' payroll day.
     ''' </summary>
-    Public Function d_58A_SEGURO_VIDA_CROC_FIN_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                          ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                          ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function d_58A_SEGURO_VIDA_CROC_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                          ByVal mPERIODO As CLS_PERIODO,
+                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                           ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
 
@@ -1211,9 +1211,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Other union deductions, under the same company, category and payroll day rules as 58A.
     ''' </summary>
-    Public Function d_58B_OTROS_DESCUENTOS_SINDICAL_FIN_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                          ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                          ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function d_58B_OTROS_DESCUENTOS_SINDICAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                          ByVal mPERIODO As CLS_PERIODO,
+                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                           ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
 
@@ -1241,9 +1241,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Housing insurance, charged only when concept 56 is nonzero.
     ''' </summary>
-    Public Function d_66_SEGURO_VIVIENDA_FIN_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                        ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                        ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function d_66_SEGURO_VIVIENDA_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                        ByVal mPERIODO As CLS_PERIODO,
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                         ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
 
         Try
@@ -1281,9 +1281,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Overdraft deduction: the captured Cap1 amount, or the prior total when not captured.
     ''' </summary>
-    Public Function d_99_SobreGiroFin_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                      ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                      ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_99_SobreGiroFin_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                      ByVal mPERIODO As CLS_PERIODO,
+                                      ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("99").Capturado Then
@@ -1300,9 +1300,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Sick-leave days: counts type 'I' absences in the cut-off window or in the period window.
     ''' </summary>
-    Public Overridable Function c_DINCAP_DiasIncapacidadEGFIN(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                               ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                               ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DINCAP_DiasIncapacidadEGFIN(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                               ByVal mPERIODO As CLS_PERIODO,
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
             Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -1352,9 +1352,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Unexcused absence days; they are computed only when PagoVigencia is "NO".
     ''' </summary>
-    Public Overridable Function c_DIASF_DiasFaltaInjustificada_FIN(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                                 ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                                 ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DIASF_DiasFaltaInjustificada_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                 ByVal mPERIODO As CLS_PERIODO,
+                                                 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             Dim mDiasAusentimo As Integer = 0
             Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -1401,11 +1401,11 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Worked days for the settlement, net of vacation days, never below zero.
     ''' </summary>
-    Public Function c_DVIG_DiasTrabajados_FIN(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                              ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                              ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function c_DVIG_DiasTrabajados_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                              ByVal mPERIODO As CLS_PERIODO,
+                                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                               ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
-                                              ByVal mSALDOS As SALDOS.CLS_SALDOS_COLLECTION,
+                                              ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                               ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Dim lTrabajador As TRABAJADORES.CLS_TRABAJADORc
         Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS
@@ -1444,11 +1444,11 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Absence days counted in the cut-off window and taken off DVIG.
     ''' </summary>
-    Public Function c_DAUS_DiasAusentismos_FIN(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                       ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                       ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
+    Public Function c_DAUS_DiasAusentismos_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                       ByVal mPERIODO As CLS_PERIODO,
+                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
-                                       ByVal mSALDOS As SALDOS.CLS_SALDOS_COLLECTION,
+                                       ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim lTrabajador As TRABAJADORES.CLS_TRABAJADORc = mTRABAJADOR
@@ -1492,9 +1492,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Net pay in cash: rounded to a whole amount, with the difference booked in REDO.
     ''' </summary>
-    Public Function c_TOTA_NOMINA_EN_EFECTIVO_FIN(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                          ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                          ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_TOTA_NOMINA_EN_EFECTIVO_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                          ByVal mPERIODO As CLS_PERIODO,
+                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 .Item("TOTA").Total = .Item("PERC").Total - .Item("DEDU").Total
@@ -1520,9 +1520,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' <summary>
     ''' Sets the exempt parts of the severance concepts via EXENTOS_INDEMNIZACION_G_.
     ''' </summary>
-    Public Function c_EXENTOS_INDEMNIZACION_(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_EXENTOS_INDEMNIZACION_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                ByVal mPERIODO As CLS_PERIODO,
+                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             'Exentos Indemnizacion 
             EXENTOS_INDEMNIZACION_G_(mTRABAJADOR,
@@ -1538,10 +1538,10 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     ''' PERC, EXEN and PGR1 totals, then taxes and deductions, then provisions and final totals.
     ''' Several steps read values set by earlier ones, so the order matters.
     ''' </summary>
-    Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As TRABAJADORES.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As CONTROL.NOMINAS.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As CONCEPTOS.CLS_COLLECTION_CONCEPTOS,
-                                         ByVal mSALDOS As SALDOS.CLS_SALDOS_COLLECTION,
+    Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                         ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                          ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
                                          ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
                                          ByVal mFINIQUITO As CALCULO.FINIQUITOS.CLS_FINIQUITO, ByVal LiqPrestamos As Boolean)

@@ -9,9 +9,9 @@ Partial Public Class CLS_CRYSTAL_CUN
 
 #Region " PER-CEPCIONES "
 
-    Public Function p_44Z_LIQFAEMPTRAB_(mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc,
-                             mPERIODO As ESPIRIT.CLS_PERIODO,
-                             mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS
+    Public Function p_44Z_LIQFAEMPTRAB_(mTRABAJADOR As CLS_TRABAJADORc,
+                             mPERIODO As CLS_PERIODO,
+                             mCONCEPTOS As CLS_COLLECTION_CONCEPTOS
                              )
         Try
             With mCONCEPTOS
@@ -52,12 +52,12 @@ Partial Public Class CLS_CRYSTAL_CUN
         End Try
     End Function
 
-    Public Function p_45_ValesDespensa(mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc,
-                                  mPERIODO As ESPIRIT.CLS_PERIODO,
-                                  mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                  mANUALES As ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                  mSALDOS As ESPIRIT.CLS_SALDOS_COLLECTION,
-                                  mTIEMPoEXTRA As ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION
+    Public Function p_45_ValesDespensa(mTRABAJADOR As CLS_TRABAJADORc,
+                                  mPERIODO As CLS_PERIODO,
+                                  mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                  mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                  mSALDOS As CLS_SALDOS_COLLECTION,
+                                  mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION
                                   )
         ' **************************************************************************************************
         ' Cálculo de Vales de Despensa (Valor Histórico)
@@ -183,12 +183,12 @@ Partial Public Class CLS_CRYSTAL_CUN
         End Try
     End Function
 
-    Public Function p_45A_ComplementoVales(mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc,
-                                    mPERIODO As ESPIRIT.CLS_PERIODO,
-                                    mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                    mANUALES As ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                    mSALDOS As ESPIRIT.CLS_SALDOS_COLLECTION,
-                                    mTIEMPoEXTRA As ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION
+    Public Function p_45A_ComplementoVales(mTRABAJADOR As CLS_TRABAJADORc,
+                                    mPERIODO As CLS_PERIODO,
+                                    mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                    mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                    mSALDOS As CLS_SALDOS_COLLECTION,
+                                    mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION
                                     )
         ' **************************************************************************************************
         ' Cálculo de Complemento de Vales Referenciado si Gravable
@@ -288,9 +288,9 @@ Partial Public Class CLS_CRYSTAL_CUN
         End Try
     End Function
 
-    Public Function p_46_SUBSIDIO_POR_INCAP_(mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc,
-                                       mPERIODO As ESPIRIT.CLS_PERIODO,
-                                       mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_46_SUBSIDIO_POR_INCAP_(mTRABAJADOR As CLS_TRABAJADORc,
+                                       mPERIODO As CLS_PERIODO,
+                                       mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         ' **************************************************************************************************
         ' para hacer cambios, ver formulas... Ctrl+F9 de concepto
         ' **************************************************************************************************
@@ -339,9 +339,9 @@ Partial Public Class CLS_CRYSTAL_CUN
         End Try
     End Function
 
-    Public Function p_50_AJUSTE_SUELDOS_NETOS_(mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc,
-                                          mPERIODO As ESPIRIT.CLS_PERIODO,
-                                          mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS
+    Public Function p_50_AJUSTE_SUELDOS_NETOS_(mTRABAJADOR As CLS_TRABAJADORc,
+                                          mPERIODO As CLS_PERIODO,
+                                          mCONCEPTOS As CLS_COLLECTION_CONCEPTOS
                                           )
         Try
             With mCONCEPTOS
@@ -376,12 +376,12 @@ Partial Public Class CLS_CRYSTAL_CUN
         End Try
     End Function
 
-    Public Function p_56B_RembolsoInfonavit(mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc,
-                                       mPERIODO As ESPIRIT.CLS_PERIODO,
-                                       mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                       mANUALES As ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                       mSALDOS As ESPIRIT.CLS_SALDOS_COLLECTION,
-                                       mTIEMPoEXTRA As ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION
+    Public Function p_56B_RembolsoInfonavit(mTRABAJADOR As CLS_TRABAJADORc,
+                                       mPERIODO As CLS_PERIODO,
+                                       mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                       mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                       mSALDOS As CLS_SALDOS_COLLECTION,
+                                       mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION
                                        )
         Try
             With mCONCEPTOS
@@ -413,9 +413,9 @@ Partial Public Class CLS_CRYSTAL_CUN
         End Try
     End Function
 
-    Public Function p_890Z_AJUSTE_(mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc,
-                                    mPERIODO As ESPIRIT.CLS_PERIODO,
-                                    mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS
+    Public Function p_890Z_AJUSTE_(mTRABAJADOR As CLS_TRABAJADORc,
+                                    mPERIODO As CLS_PERIODO,
+                                    mCONCEPTOS As CLS_COLLECTION_CONCEPTOS
                                     )
         ' **************************************************************************************************
         ' Afecta en cálculos:   1030
@@ -435,9 +435,9 @@ Partial Public Class CLS_CRYSTAL_CUN
         End Try
     End Function
 
-    Public Function d_590Z_AJUSTE_(mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc,
-                                    mPERIODO As ESPIRIT.CLS_PERIODO,
-                                    mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS
+    Public Function d_590Z_AJUSTE_(mTRABAJADOR As CLS_TRABAJADORc,
+                                    mPERIODO As CLS_PERIODO,
+                                    mCONCEPTOS As CLS_COLLECTION_CONCEPTOS
                                     )
         ' **************************************************************************************************
         ' Afecta en cálculos:   1030
@@ -461,9 +461,9 @@ Partial Public Class CLS_CRYSTAL_CUN
 
 #Region " DEDUCCIONES"
 
-    Public Function d_51x_REGLAMENTO_86_PTU_(mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc,
-                                       mPERIODO As ESPIRIT.CLS_PERIODO,
-                                       mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS
+    Public Function d_51x_REGLAMENTO_86_PTU_(mTRABAJADOR As CLS_TRABAJADORc,
+                                       mPERIODO As CLS_PERIODO,
+                                       mCONCEPTOS As CLS_COLLECTION_CONCEPTOS
                                        )
         ' **************************************************************************************************
         ' Cálculo de ISR del Reglamento Fiscal 86 por PTU
@@ -639,9 +639,9 @@ Partial Public Class CLS_CRYSTAL_CUN
         End Try
     End Function
 
-    Public Overridable Function d_51_ISPT_SegunTabla(mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc,
-                                      mPERIODO As ESPIRIT.CLS_PERIODO,
-                                      mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS
+    Public Overridable Function d_51_ISPT_SegunTabla(mTRABAJADOR As CLS_TRABAJADORc,
+                                      mPERIODO As CLS_PERIODO,
+                                      mCONCEPTOS As CLS_COLLECTION_CONCEPTOS
                                       )
         ' **************************************************************************************************
         ' Calcula el ISR mensual como calculado para el SAT.
@@ -655,10 +655,10 @@ Partial Public Class CLS_CRYSTAL_CUN
         End Try
     End Function
 
-    Public Overridable Function d_51_ISPT_(mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc,
-                                      mPERIODO As ESPIRIT.CLS_PERIODO,
-                                      mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                      mANUALES As ESPIRIT.CLS_COLLECTION_CONCEPTOS
+    Public Overridable Function d_51_ISPT_(mTRABAJADOR As CLS_TRABAJADORc,
+                                      mPERIODO As CLS_PERIODO,
+                                      mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                      mANUALES As CLS_COLLECTION_CONCEPTOS
                                       )
         Try
             With mTRABAJADOR

@@ -1,6 +1,6 @@
 Partial Public Class CLS_CRYSTAL_CUN2
 
-    Implements LORVAVEX.ESPIRIT.I_FORMULARIO
+    Implements I_FORMULARIO
 
     ''' <summary>
     ''' A captured item copies Cap1 into Total. An item that is not captured keeps whatever Total it

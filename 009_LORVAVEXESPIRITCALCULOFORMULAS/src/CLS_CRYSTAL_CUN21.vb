@@ -1,5 +1,5 @@
 Partial Public Class CLS_CRYSTAL_CUN2
-    Implements LORVAVEX.ESPIRIT.INTERFACES.I_FORMULARIO
+    Implements I_FORMULARIO
 
     '03/04/2015 PROPOSICION
     Private OPERACION As String

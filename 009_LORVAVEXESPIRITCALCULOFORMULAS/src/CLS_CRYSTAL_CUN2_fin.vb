@@ -20,10 +20,10 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' Overtime for a settlement: 10 and 11 are per-hour amounts, and 17 and 18 are per-day
     ''' amounts. Taxed excess of 10, 11, 17 and 18 is added into PGR1.
     ''' </summary>
-    Public Function p_10_HORAS_EXTRAS_FIN(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                        ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                        ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                        ByVal mCONCEPTOSHrs As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_10_HORAS_EXTRAS_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                        ByVal mPERIODO As CLS_PERIODO, _
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                        ByVal mCONCEPTOSHrs As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             'Variables HORAS_EXTRAS
             With (mCONCEPTOS)
@@ -156,9 +156,9 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' Sunday premium. Cap2 days take priority over Cap1. Only the Cap1 path applies the
     ''' worker-type, department, position and rest-day exclusions.
     ''' </summary>
-    Public Function p_19_PRIMA_DOMINICAL_FIN_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                                ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                                ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_19_PRIMA_DOMINICAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                ByVal mPERIODO As CLS_PERIODO, _
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             'PRIMA DOMINICAL
             With (mTRABAJADOR)
@@ -230,9 +230,9 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Proportional vacations (20A). The result also feeds DVAC and prima vacacional 21.
     ''' </summary>
-    Public Function p_20A_VacacionesProporcion(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                                ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                                ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
+    Public Function p_20A_VacacionesProporcion(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                ByVal mPERIODO As CLS_PERIODO, _
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                                                 mFINIQUITO As LORVAVEX.ESPIRIT.CALCULO.FINIQUITOS.CLS_FINIQUITO)
         With (mTRABAJADOR)
             With (mCONCEPTOS)
@@ -329,9 +329,9 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' Outstanding vacation balance (20B), paid at the daily wage and fully taxed. It does not add
     ''' to PGR1.
     ''' </summary>
-    Public Function p_20B_LiqSaldoVacaciones(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                                ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                                ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, mFINIQUITO As LORVAVEX.ESPIRIT.CALCULO.FINIQUITOS.CLS_FINIQUITO)
+    Public Function p_20B_LiqSaldoVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                ByVal mPERIODO As CLS_PERIODO, _
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As LORVAVEX.ESPIRIT.CALCULO.FINIQUITOS.CLS_FINIQUITO)
         Try
             With (mFINIQUITO)
                 With (mTRABAJADOR)
@@ -383,10 +383,10 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' Dispatches to the captured or the proportional calculation of 21. p_20A usually marks 21
     ''' Capturado first.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_FIN_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                            ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                            ByVal mCONCEPTOSANUALES As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_21_PRIMA_VACACIONAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                            ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With (mCONCEPTOS)
                 If .Item("21").Capturado = True Or .Item("21").Cap3 <> 0 Then
@@ -404,10 +404,10 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' Year-end bonus (30). Cap1 holds an amount here, not days. Exemption is applied to both
     ''' captured and computed totals.
     ''' </summary>
-    Public Function p_30_AguinaldoProporcion(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                        ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                        ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                        ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, mFINIQUITO As LORVAVEX.ESPIRIT.CALCULO.FINIQUITOS.CLS_FINIQUITO)
+    Public Function p_30_AguinaldoProporcion(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                        ByVal mPERIODO As CLS_PERIODO, _
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As LORVAVEX.ESPIRIT.CALCULO.FINIQUITOS.CLS_FINIQUITO)
         Try
             'AGUINALDO
             With (mTRABAJADOR)
@@ -515,9 +515,9 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' Severance (32). Only Cap1 and Total are set here. The exempt part is left to
     ''' c_EXENTOS_INDEMNIZACION_, which runs after 33.
     ''' </summary>
-    Public Function p_32_Indemnizacion(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                        ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                        ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
+    Public Function p_32_Indemnizacion(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                        ByVal mPERIODO As CLS_PERIODO, _
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                                         mFINIQUITO As LORVAVEX.ESPIRIT.CALCULO.FINIQUITOS.CLS_FINIQUITO)
         Try
             With (mCONCEPTOS.Item("32"))
@@ -576,9 +576,9 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Concept 32A. It is fully taxed.
     ''' </summary>
-    Public Function p_32A_INDEMNIZACION_20_DIAS_AÑO_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                        ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                        ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
+    Public Function p_32A_INDEMNIZACION_20_DIAS_AÑO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                        ByVal mPERIODO As CLS_PERIODO, _
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                                         mFINIQUITO As LORVAVEX.ESPIRIT.CALCULO.FINIQUITOS.CLS_FINIQUITO)
         Try
             'INDEMNIZACION XXDIAS_AÑO
@@ -626,9 +626,9 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Concept 32B is only a captured amount. Exento and Gravado are not set here.
     ''' </summary>
-    Public Function p_32B_GRATIF_RETIRO_FIN_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_32B_GRATIF_RETIRO_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                ByVal mPERIODO As CLS_PERIODO, _
+                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With (mCONCEPTOS)
                 If .Item("32B").Capturado = True Then
@@ -644,9 +644,9 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' Seniority premium (33). The daily base is capped at twice the UMA or minimum wage, chosen by
     ''' AplicaUma "SI".
     ''' </summary>
-    Public Function p_33_PRIMA_ANTIGUEDAD_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                    ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                    ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
+    Public Function p_33_PRIMA_ANTIGUEDAD_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                    ByVal mPERIODO As CLS_PERIODO, _
+                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                                     mFINIQUITO As LORVAVEX.ESPIRIT.CALCULO.FINIQUITOS.CLS_FINIQUITO)
         Try
             'PRIMA DE ANTIGÜEDAD
@@ -716,12 +716,12 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' Without a capture, Total keeps what p_40_PremioPuntualidad set just before. Either way it
     ''' goes whole into PGR1.
     ''' </summary>
-    Public Function p_40B_PREMIO_PUNTUALIDAD_A_FIN_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                                    ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                                    ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                                            ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                                            ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION, _
-                                                            ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_40B_PREMIO_PUNTUALIDAD_A_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                    ByVal mPERIODO As CLS_PERIODO, _
+                                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                            ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                            ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                                            ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             'PREMIO PUNTUALIDAD
             With (mCONCEPTOS)
@@ -737,12 +737,12 @@ Public Class CLS_CRYSTAL_CUN2_fin
         End Try
     End Function
 
-    Public Function p_41A_PREMIO_ASISTENCIA_A_FIN_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                                    ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                                    ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                                            ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                                            ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION, _
-                                                            ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_41A_PREMIO_ASISTENCIA_A_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                    ByVal mPERIODO As CLS_PERIODO, _
+                                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                            ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                            ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                                            ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             'PREMIO ASISTENCIA
             With (mCONCEPTOS)
@@ -766,12 +766,12 @@ Public Class CLS_CRYSTAL_CUN2_fin
         End Try
     End Function
 
-    Public Function p_41C_PREMIO_ASISTENCIA_CC_FIN_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                                    ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                                    ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                                            ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                                            ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION, _
-                                                            ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_41C_PREMIO_ASISTENCIA_CC_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                    ByVal mPERIODO As CLS_PERIODO, _
+                                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                            ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                            ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                                            ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             'PREMIO ASISTENCIA
             With (mTRABAJADOR)
@@ -803,10 +803,10 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' Worker savings fund (44), fully exempt. It assigns EX44, which p_44A then adds to, so 44
     ''' must run first.
     ''' </summary>
-    Public Function p_44_LiquidacionFondoAhorroTrabajador(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                            ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                            ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION)
+    Public Function p_44_LiquidacionFondoAhorroTrabajador(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                            ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         'LIQUIDACION DE FONDO DE AHORRO
         Try
             With mCONCEPTOS.Item("44")
@@ -841,10 +841,10 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Company savings fund (44A). It adds its exempt amount onto EX44 as left by concept 44.
     ''' </summary>
-    Public Function p_44A_LiquidacionFondoAhorroEmpresa(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                            ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                            ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION)
+    Public Function p_44A_LiquidacionFondoAhorroEmpresa(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                            ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         'LIQUIDACION DE FONDO DE AHORRO
         Try
             With mCONCEPTOS.Item("44A")
@@ -878,12 +878,12 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Meal vouchers (45), with the amount and its exempt part recorded under 49.
     ''' </summary>
-    Public Function p_45_ValesDespensa_FIN(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                        ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                        ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                        ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                        ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION, _
-                                        ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_45_ValesDespensa_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                        ByVal mPERIODO As CLS_PERIODO, _
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         'VALES DE DESPENSA
         Try
             With (mPERIODO)
@@ -951,12 +951,12 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Voucher complement (45A). It is paid only when captured and is fully taxed into PGR1.
     ''' </summary>
-    Public Function p_45A_ComplementoVales_FIN_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                        ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                        ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                        ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                        ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION, _
-                                        ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_45A_ComplementoVales_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                        ByVal mPERIODO As CLS_PERIODO, _
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         'COMPLEMENTO VALES
         Try
             With (mTRABAJADOR)
@@ -1012,10 +1012,10 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' Savings box payout (49Y). A capture takes the first nonzero of Cap1, Cap2, Cap3. Otherwise
     ''' the amount is read from balance "64" when a "49Y" balance exists.
     ''' </summary>
-    Public Function p_49Y_LiquidacionCajaAhorro(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                               ByVal mPERIODO As CLASES.CLS_PERIODO, ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                                    ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                                    ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION)
+    Public Function p_49Y_LiquidacionCajaAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                               ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                    ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         'LIQUIDACION DE CAJA DE AHORRO
         Try
             With (mCONCEPTOS)
@@ -1043,10 +1043,10 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Concept 49Z is only a captured amount.
     ''' </summary>
-    Public Function p_49Z_LiquidacionInteresesCaja(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                                    ByVal mPERIODO As CLASES.CLS_PERIODO, ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                                            ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                                            ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION)
+    Public Function p_49Z_LiquidacionInteresesCaja(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                    ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                            ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                            ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         'LIQUIDACION DE INTERESES
         Try
             With (mCONCEPTOS)
@@ -1071,8 +1071,8 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' Overridable so a derived calculator can replace the settlement tax step. The work is
     ''' delegated to CalculaISRFiniquitoIncisoC.
     ''' </summary>
-    Public Overridable Function d_51_ISPT_ProyectaSUBSMen_FIN(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                                        ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, ByVal AplicaPagoSubs As Boolean)
+    Public Overridable Function d_51_ISPT_ProyectaSUBSMen_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, _
+                                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal AplicaPagoSubs As Boolean)
         Try
             MOD_FUNCIONES.CalculaISRFiniquitoIncisoC(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, AplicaPagoSubs)
         Catch ex As Exception
@@ -1080,9 +1080,9 @@ Public Class CLS_CRYSTAL_CUN2_fin
         End Try
     End Function
 
-    Public Function d_53_VALES_DESPENSA_FIN(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                            ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
+    Public Function d_53_VALES_DESPENSA_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS
                                             )
         'VALES DE DESPENSA
         Try
@@ -1106,11 +1106,11 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Savings fund return (54B).
     ''' </summary>
-    Public Function d_54B_DevFondoAhorroTrabajador(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                                    ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                                    ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                                    ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                                    ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION)
+    Public Function d_54B_DevFondoAhorroTrabajador(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                    ByVal mPERIODO As CLS_PERIODO, _
+                                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                    ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         'DEVOLUCION DEL FONDO DE AHORROS
         Try
             Dim Fodos As Double = mANUALES.Item("54B").AcumuladoAnual
@@ -1143,10 +1143,10 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Union dues (58). These are charged only when DVIG is nonzero.
     ''' </summary>
-    Public Function d_58_CUOTA_SINDICAL_FIN_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                    ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                    ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                    ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58_CUOTA_SINDICAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                    ByVal mPERIODO As CLS_PERIODO, _
+                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
 
         Try
             With (mTRABAJADOR)
@@ -1206,10 +1206,10 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' Concept 58A applies to companies "009" and "012", category "S", with at least one payroll
     ''' day.
     ''' </summary>
-    Public Function d_58A_SEGURO_VIDA_CROC_FIN_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                    ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                    ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                    ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58A_SEGURO_VIDA_CROC_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                    ByVal mPERIODO As CLS_PERIODO, _
+                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
 
         Try
             With (mCONCEPTOS)
@@ -1240,10 +1240,10 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Concept 58B follows the same rule as 58A, with a monthly ceiling of 5.
     ''' </summary>
-    Public Function d_58B_OTROS_DESCUENTOS_SINDICAL_FIN_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                    ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                    ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                    ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58B_OTROS_DESCUENTOS_SINDICAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                    ByVal mPERIODO As CLS_PERIODO, _
+                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
 
         Try
             With (mCONCEPTOS)
@@ -1272,10 +1272,10 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' Housing insurance (66). This is charged only when credit 56 is nonzero in this run, and the
     ''' sequence calls it only when DVIG &gt; 0.
     ''' </summary>
-    Public Function d_66_SEGURO_VIVIENDA_FIN_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                    ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                    ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                    ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_66_SEGURO_VIVIENDA_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                    ByVal mPERIODO As CLS_PERIODO, _
+                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         'SEGURO DE VIVIENDA
         Try
             With (mANUALES)
@@ -1314,9 +1314,9 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Concept 99 is only a captured amount.
     ''' </summary>
-    Public Function d_99_SobreGiroFin_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_99_SobreGiroFin_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                ByVal mPERIODO As CLS_PERIODO, _
+                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         'CONCEPTO ESPECIAL
         Try
             With (mCONCEPTOS)
@@ -1336,9 +1336,9 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Disability days (DINCAP). Each 'I' row in the window counts as one day.
     ''' </summary>
-    Public Overridable Function c_DINCAP_DiasIncapacidadEGFIN(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                            ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DINCAP_DiasIncapacidadEGFIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With (mTRABAJADOR)
                 With (mCONCEPTOS)
@@ -1383,9 +1383,9 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' Unexcused absence days (DIASF). They are counted only when PagoVigencia is "NO". Otherwise a
     ''' non-captured concept keeps its value.
     ''' </summary>
-    Public Overridable Function c_DIASF_DiasFaltaInjustificada_FIN(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                            ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASF_DiasFaltaInjustificada_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             With (mTRABAJADOR)
@@ -1431,12 +1431,12 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Days worked (DVIG), less vacation days, never below zero.
     ''' </summary>
-    Public Function c_DVIG_DiasTrabajados_FIN(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                    ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                    ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                            ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION, _
-                                            ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function c_DVIG_DiasTrabajados_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                    ByVal mPERIODO As CLS_PERIODO, _
+                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                            ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                            ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With (mTRABAJADOR)
                 With (mCONCEPTOS)
@@ -1473,12 +1473,12 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Absence days (DAUS). The count is subtracted from DVIG.
     ''' </summary>
-    Public Function c_DAUS_DiasAusentismos_FIN(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                    ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                    ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                          ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                            ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION, _
-                                            ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function c_DAUS_DiasAusentismos_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                    ByVal mPERIODO As CLS_PERIODO, _
+                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                          ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                            ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                            ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With (mTRABAJADOR)
                 With (mCONCEPTOS)
@@ -1522,9 +1522,9 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Rounds the net cash to whole units and pushes the remainder into DEDU as REDO.
     ''' </summary>
-    Public Function c_TOTA_NOMINA_EN_EFECTIVO_FIN(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                            ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_TOTA_NOMINA_EN_EFECTIVO_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         'TOTAL DE NOMINA EN EFECTIVO
         Try
             With (mCONCEPTOS)
@@ -1549,9 +1549,9 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' <summary>
     ''' Splits the exempt part of the severance concepts, so it must run after 32 to 33.
     ''' </summary>
-    Public Function c_EXENTOS_INDEMNIZACION_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                            ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_EXENTOS_INDEMNIZACION_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             MOD_FUNCIONES.EXENTOS_INDEMNIZACION_G_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
@@ -1569,12 +1569,12 @@ Public Class CLS_CRYSTAL_CUN2_fin
     ''' 40B. 45 precedes 53, and 56 precedes 66. PERC, EXEN and PGR1 are totalled before the tax
     ''' step 51, then PERC and DEDU are totalled again after the deductions.
     ''' </summary>
-    Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As CLASES.CLS_PERIODO, _
-                                            ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS, _
-                                            ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION, _
-                                            ByVal mHORAsEXTRAS As CLASES.CLS_TIEMPoEXTRA_COLLECTION, _
-                                            ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS, mFINIQUITO As LORVAVEX.ESPIRIT.CALCULO.FINIQUITOS.CLS_FINIQUITO, LiqPrestamos As Boolean)
+    Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                            ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                            ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
+                                            ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As LORVAVEX.ESPIRIT.CALCULO.FINIQUITOS.CLS_FINIQUITO, LiqPrestamos As Boolean)
         ' Each step catches its own errors. This Catch only sees errors raised outside them, and
         ' it stops the rest of the sequence.
         Try

@@ -7,7 +7,7 @@ Imports System.Data.SqlClient
 Imports System.Data.OleDb
 Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 Partial Public Class CLS_CRYSTAL_CUN_034
-    Implements LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO
+    Implements I_FORMULARIO
 
     ''' <summary>
     ''' Copies the captured amount into the total only when the concept was captured. Otherwise the

@@ -24,8 +24,8 @@ Partial Public Class CLS_CRYSTAL_CUN_034
     ''' It spreads what is still due over the remaining periods and splits the net into 51
     ''' (positive) or 51A (negative).
     ''' </summary>
-    Public Overridable Function d_51_ISPT_Proyecta(mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc _
-                                   , mPERIODO As MOD_GLOBAL.CLS_PERIODO _
+    Public Overridable Function d_51_ISPT_Proyecta(mTRABAJADOR As CLS_TRABAJADORc _
+                                   , mPERIODO As CLS_PERIODO _
                                    , mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
                                    , mANUALES As CLS_COLLECTION_CONCEPTOS)
 
@@ -179,8 +179,8 @@ Partial Public Class CLS_CRYSTAL_CUN_034
 
 #Region "IMPUESTO PROYECTADO SUBSIDIO MENSUAL"
 
-    Public Overridable Function d_51_ISPT_ProyectaSUBSMen(ByVal mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc, _
-                                                  ByVal mPERIODO As MOD_GLOBAL.CLS_PERIODO, _
+    Public Overridable Function d_51_ISPT_ProyectaSUBSMen(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                  ByVal mPERIODO As CLS_PERIODO, _
                                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                                                   ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal Operacion As String)
         Try
@@ -199,8 +199,8 @@ Partial Public Class CLS_CRYSTAL_CUN_034
     ''' Period pay is lifted to a monthly base and taxed with the monthly tables. Tax, subsidy
     ''' and credit are then scaled back to the period's days.
     ''' </summary>
-    Public Overridable Function d_51_ISPT_SA_(ByVal mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc _
-                                   , mPERIODO As MOD_GLOBAL.CLS_PERIODO _
+    Public Overridable Function d_51_ISPT_SA_(ByVal mTRABAJADOR As CLS_TRABAJADORc _
+                                   , mPERIODO As CLS_PERIODO _
                                    , mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Dim TRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc = Nothing
@@ -383,8 +383,8 @@ Partial Public Class CLS_CRYSTAL_CUN_034
     ''' Tax on aguinaldo, prima vacacional and prima dominical when their concept uses
     ''' Reglamento 86. It is stored in 51B, apart from regular withholding.
     ''' </summary>
-    Public Function d_51x_REGLAMENTO_86_(mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc _
-                                   , mPERIODO As MOD_GLOBAL.CLS_PERIODO _
+    Public Function d_51x_REGLAMENTO_86_(mTRABAJADOR As CLS_TRABAJADORc _
+                                   , mPERIODO As CLS_PERIODO _
                                    , mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         'Impuesto de días pendientes
@@ -529,8 +529,8 @@ Partial Public Class CLS_CRYSTAL_CUN_034
     ''' <summary>
     ''' Sets 51C from PGR3 at the effective tax rate of a month's salary.
     ''' </summary>
-    Public Function d_51xx_REGLAMENTO_79_(mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc _
-                                          , mPERIODO As MOD_GLOBAL.CLS_PERIODO _
+    Public Function d_51xx_REGLAMENTO_79_(mTRABAJADOR As CLS_TRABAJADORc _
+                                          , mPERIODO As CLS_PERIODO _
                                           , mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
                                           , mSALDOS As CLS_SALDOS_COLLECTION)
 
@@ -588,12 +588,12 @@ Partial Public Class CLS_CRYSTAL_CUN_034
 #Region "SUBSIDIO_CAUSADO"
 
 #Region "IMPUESTO SOBRE LA RENTA 2012"
-    Public Function d_51D_AjusteAnualIspt(mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc _
-                                    , mPERIODO As MOD_GLOBAL.CLS_PERIODO _
+    Public Function d_51D_AjusteAnualIspt(mTRABAJADOR As CLS_TRABAJADORc _
+                                    , mPERIODO As CLS_PERIODO _
                                     , mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
                                     , mANUALES As CLS_COLLECTION_CONCEPTOS _
                                     , mSALDOS As CLS_SALDOS_COLLECTION _
-                                    , mTIEMPoEXTRA As MOD_TIEMPOEXTRA.CLS_TIEMPoEXTRA_COLLECTION)
+                                    , mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim C1 As CLS_CONCEPTO = mCONCEPTOS("51D") 'Ajuste de Ispt
 
@@ -622,7 +622,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
         End Try
     End Function
 #End Region
-    Public Function d_51B_AJUSTE_ISPT_(ByVal mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc, ByVal mPERIODO As MOD_GLOBAL.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_51B_AJUSTE_ISPT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
@@ -639,8 +639,8 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             MessageBox.Show("d_51B_AJUSTE_ISPT_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_51C_AJUSTE_CREDITO_(ByVal mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc _
-                                    , mPERIODO As MOD_GLOBAL.CLS_PERIODO _
+    Public Function d_51C_AJUSTE_CREDITO_(ByVal mTRABAJADOR As CLS_TRABAJADORc _
+                                    , mPERIODO As CLS_PERIODO _
                                     , mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
                                     , mSALDOS As CLS_SALDOS_COLLECTION)
 
@@ -677,12 +677,12 @@ Partial Public Class CLS_CRYSTAL_CUN_034
         End Try
     End Function
 #Region "SUBSIDIO_EMPLEO"
-    Public Function d_51E_ComplementoSubsidioEmpleo(ByVal mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc _
-                                   , ByVal mPERIODO As MOD_GLOBAL.CLS_PERIODO _
+    Public Function d_51E_ComplementoSubsidioEmpleo(ByVal mTRABAJADOR As CLS_TRABAJADORc _
+                                   , ByVal mPERIODO As CLS_PERIODO _
                                    , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
                                    , ByVal mANUALES As CLS_COLLECTION_CONCEPTOS _
                                    , ByVal mSALDOS As CLS_SALDOS_COLLECTION _
-                                   , ByVal mTIEMPoEXTRA As MOD_TIEMPOEXTRA.CLS_TIEMPoEXTRA_COLLECTION)
+                                   , ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             '-------------------------------------------------------------------------------
             'Total Creido Anterior
@@ -711,7 +711,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
     ''' These withholdings only take a captured Cap1 and are otherwise left as they are. Exento
     ''' and Gravado are always zeroed so they add nothing to taxable or exempt totals.
     ''' </summary>
-    Public Function d_51B_ISR_RLISR_ART_148142_(ByVal mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc, ByVal mPERIODO As MOD_GLOBAL.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As MOD_TIEMPOEXTRA.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51B_ISR_RLISR_ART_148142_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
@@ -725,7 +725,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
         End Try
     End Function
 
-    Public Function d_51C_ISR_INDEM_(ByVal mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc, ByVal mPERIODO As MOD_GLOBAL.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As MOD_TIEMPOEXTRA.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51C_ISR_INDEM_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
@@ -739,7 +739,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
         End Try
     End Function
 
-    Public Function d_51D_ISR_AJUSTE_ANUAL_(ByVal mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc, ByVal mPERIODO As MOD_GLOBAL.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As MOD_TIEMPOEXTRA.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51D_ISR_AJUSTE_ANUAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
@@ -753,7 +753,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
         End Try
     End Function
 
-    Public Function d_51E_AJUSTE_MES_ANT_SUBS_EMPLEO_(ByVal mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc, ByVal mPERIODO As MOD_GLOBAL.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As MOD_TIEMPOEXTRA.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51E_AJUSTE_MES_ANT_SUBS_EMPLEO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
@@ -767,7 +767,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
         End Try
     End Function
 
-    Public Function d_51G_ISR_HONORARIOS_(ByVal mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc, ByVal mPERIODO As MOD_GLOBAL.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As MOD_TIEMPOEXTRA.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51G_ISR_HONORARIOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
@@ -779,7 +779,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
         End Try
     End Function
 
-    Public Function d_51H_ISR_RET_HON_ASIMILABL_(ByVal mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc, ByVal mPERIODO As MOD_GLOBAL.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As MOD_TIEMPOEXTRA.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51H_ISR_RET_HON_ASIMILABL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
@@ -793,7 +793,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
         End Try
     End Function
 
-    Public Function d_51I_AJUSTE_MENSUAL_SUBSIDIO_E_(ByVal mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc, ByVal mPERIODO As MOD_GLOBAL.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As MOD_TIEMPOEXTRA.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51I_AJUSTE_MENSUAL_SUBSIDIO_E_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
@@ -807,7 +807,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
         End Try
     End Function
 
-    Public Function d_51J_IVA_CAUSADO_HONORARIOS_(ByVal mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc, ByVal mPERIODO As MOD_GLOBAL.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As MOD_TIEMPOEXTRA.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51J_IVA_CAUSADO_HONORARIOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
@@ -824,7 +824,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
         End Try
     End Function
 
-    Public Function d_51F_IVA_RETENIDO_(ByVal mTRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc, ByVal mPERIODO As MOD_GLOBAL.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As MOD_TIEMPOEXTRA.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51F_IVA_RETENIDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 

@@ -14,7 +14,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
 #End Region
 #Region "R-E-G-L-A-S"
     'SUELDOS.-----------------------------------------------------------------------------------------------
-    Public Function p_01_Sueldo(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_01_Sueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                            ByVal mPERIODO As CLS_PERIODO,
                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                            ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -81,7 +81,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             MessageBox.Show("p_01_SUELDO_ : " & ex.Message)
         End Try
     End Function
-    Public Function p_01A_Honorarios(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_01A_Honorarios(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                  ByVal mPERIODO As CLS_PERIODO,
                                  ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                  ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -104,7 +104,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             MessageBox.Show("p_01A_Honorarios : " & ex.Message)
         End Try
     End Function
-    Public Function p_01B_HonorariosAsimilables(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_01B_HonorariosAsimilables(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                             ByVal mPERIODO As CLS_PERIODO,
                                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                             ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -126,7 +126,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
         End Try
     End Function
     'VACACIONES.-----------------------------------------------------------------------------------------------
-    Public Function p_02_SeptimoDia(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_02_SeptimoDia(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                    ByVal mPERIODO As CLS_PERIODO,
                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -171,7 +171,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
     ''' Deduction for days from a counter in mCONCEPTOS. 02B to 02H and 02J repeat this pattern,
     ''' each with its own counter.
     ''' </summary>
-    Public Function p_02A_FaltaInjust(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_02A_FaltaInjust(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                     ByVal mPERIODO As CLS_PERIODO,
                                     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                     ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -213,7 +213,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             MessageBox.Show("p_02A_FaltaInjust : " & ex.Message)
         End Try
     End Function
-    Public Function p_02B_IncapEG(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_02B_IncapEG(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                 ByVal mPERIODO As CLS_PERIODO,
                                 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -244,7 +244,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             MessageBox.Show("p_02B_IncapEG : " & ex.Message)
         End Try
     End Function
-    Public Function p_02C_IncapMaternidad(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_02C_IncapMaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                 ByVal mPERIODO As CLS_PERIODO,
                                 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -275,7 +275,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             MessageBox.Show("p_02C_IncapMaternidad : " & ex.Message)
         End Try
     End Function
-    Public Function p_02D_IncapRT(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_02D_IncapRT(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                ByVal mPERIODO As CLS_PERIODO,
                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -306,7 +306,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             MessageBox.Show("p_02D_IncapRT : " & ex.Message)
         End Try
     End Function
-    Public Function p_02E_PermisoSolidario(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_02E_PermisoSolidario(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                         ByVal mPERIODO As CLS_PERIODO,
                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                         ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -337,7 +337,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             MessageBox.Show("p_02E_PermisoSolidario : " & ex.Message)
         End Try
     End Function
-    Public Function p_02F_PermisoSSueldo(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_02F_PermisoSSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                        ByVal mPERIODO As CLS_PERIODO,
                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -368,7 +368,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             MessageBox.Show("p_02F_PermisoSSueldo : " & ex.Message)
         End Try
     End Function
-    Public Function p_02G_Retardos(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_02G_Retardos(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                         ByVal mPERIODO As CLS_PERIODO,
                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                         ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -399,7 +399,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             MessageBox.Show("p_02G_Retardos : " & ex.Message)
         End Try
     End Function
-    Public Function p_02H_Suspendido(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_02H_Suspendido(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                         ByVal mPERIODO As CLS_PERIODO,
                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                         ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -430,7 +430,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             MessageBox.Show("p_02H_Suspendido : " & ex.Message)
         End Try
     End Function
-    Public Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                 ByVal mPERIODO As CLS_PERIODO,
                                 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -464,7 +464,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             MessageBox.Show("p_02I_PermisoCSueldo : " & ex.Message)
         End Try
     End Function
-    Public Function p_02P_PermisoPaternidad(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_02P_PermisoPaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                 ByVal mPERIODO As CLS_PERIODO,
                                 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -492,7 +492,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             MessageBox.Show("p_02P_PermisoPaternidad : " & ex.Message)
         End Try
     End Function
-    Public Function p_02J_DescansoXVac(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_02J_DescansoXVac(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                 ByVal mPERIODO As CLS_PERIODO,
                                 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -524,7 +524,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
         End Try
     End Function
     'COMISIONES.-----------------------------------------------------------------------------------------------
-    Public Function p_03_Comisiones(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_03_Comisiones(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                    ByVal mPERIODO As CLS_PERIODO,
                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -553,7 +553,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
         End Try
     End Function
     'TIEMPO EXTRA.-----------------------------------------------------------------------------------------------
-    Public Function p_04_CuartosExtras(ByVal mTRABAJADOR As FORMULAS.CLS_TRABAJADORc,
+    Public Function p_04_CuartosExtras(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                        ByVal mPERIODO As CLS_PERIODO,
                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,

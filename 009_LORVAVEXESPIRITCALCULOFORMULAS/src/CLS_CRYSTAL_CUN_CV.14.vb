@@ -23,7 +23,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
         ByVal mSALDOS As CLS_SALDOS_COLLECTION,
         ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
-        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements Espirit.I_FORMULARIO.ProcesarCalculoNomina
+        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
         Try
             '********************************************
             '**** Procesar trabajadores que calculan ****
@@ -289,7 +289,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
         ByVal mSALDOS As CLS_SALDOS_COLLECTION,
         ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
-        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements Espirit.I_FORMULARIO.ProcesarCalculoAguinaldo
+        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
         Try
             '********************************************
             '**** Procesar trabajadores que calculan ****

@@ -10,7 +10,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
     ''' Union dues, concept 58. The order of checks is: captured amount, then the flat amount for
     ''' companies outside the listed ones, then per-company rules for category S.
     ''' </summary>
-    Public Function d_58_CUOTA_SINDICAL_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58_CUOTA_SINDICAL_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS)
 
         ' Any exception is shown in a message box and not rethrown, so the run continues with this
         ' concept's Total left as it stood when the error occurred.

@@ -3,7 +3,7 @@ Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 Imports LORVAVEX.ESPIRIT.CLS_DATOS.CLS_DATOS
 
 Partial Public Class CLS_CRYSTAL_DRANORO
-    Implements LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO
+    Implements I_FORMULARIO
 
     ''' <summary>
     ''' Runs one employee's payroll for one period in a fixed order. Day counts come first, then

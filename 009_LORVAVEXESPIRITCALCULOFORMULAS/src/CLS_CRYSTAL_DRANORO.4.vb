@@ -9,8 +9,8 @@ Implements I_FORMULARIO
 
 
     '----------------------------------------------------------
-    Public Function p_20_VACACIONES_(ByVal mTRABAJADOR As ESPIRIT.ENTITY.CLS_TRABAJADORc, _
-    ByVal mPERIODO As ESPIRIT.LABOR.CLS_PERIODO, _
+    Public Function p_20_VACACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+    ByVal mPERIODO As CLS_PERIODO, _
     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         '----------------------------------------------------------
         'Purpose:   Calculo de la Vacaciones Vigentes
@@ -69,8 +69,8 @@ Implements I_FORMULARIO
     End Function
 
 
-    Public Function p_20A_VacacionesProporcionNom(ByVal mTRABAJADOR As ESPIRIT.ENTITY.CLS_TRABAJADORc, _
-        ByVal mPERIODO As ESPIRIT.LABOR.CLS_PERIODO, _
+    Public Function p_20A_VacacionesProporcionNom(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+        ByVal mPERIODO As CLS_PERIODO, _
         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
@@ -144,10 +144,10 @@ Implements I_FORMULARIO
     End Function
 
     '----------------------------------------------------------
-    Public Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As ESPIRIT.ENTITY.CLS_TRABAJADORc, _
-    ByVal mPERIODO As ESPIRIT.LABOR.CLS_PERIODO, _
+    Public Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+    ByVal mPERIODO As CLS_PERIODO, _
     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
-    ByVal mCONCEPTOSANUALES As ESPIRIT.LABOR.CLS_COLLECTION_CONCEPTOS)
+    ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         '----------------------------------------------------------
         'Purpose:   Calculo de la Prima Vacacional
         'Facing:    Facturar Todo
@@ -252,10 +252,10 @@ Implements I_FORMULARIO
     ''' Computes premium 21 and its exempt part against the yearly cap. Uncaptured, it uses concepts
     ''' 20 and 20A, so those must already be calculated for this period.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(ByVal mTRABAJADOR As ESPIRIT.ENTITY.CLS_TRABAJADORc, _
-    ByVal mPERIODO As ESPIRIT.LABOR.CLS_PERIODO, _
+    Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+    ByVal mPERIODO As CLS_PERIODO, _
     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
-    ByVal mCONCEPTOSANUALES As ESPIRIT.LABOR.CLS_COLLECTION_CONCEPTOS)
+    ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
 
         Try
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -384,10 +384,10 @@ Implements I_FORMULARIO
     ''' Pays the whole yearly premium once, in the period whose window contains the hiring
     ''' anniversary.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As ESPIRIT.ENTITY.CLS_TRABAJADORc, _
-    ByVal mPERIODO As ESPIRIT.LABOR.CLS_PERIODO, _
+    Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+    ByVal mPERIODO As CLS_PERIODO, _
     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
-    ByVal mCONCEPTOSANUALES As ESPIRIT.LABOR.CLS_COLLECTION_CONCEPTOS)
+    ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
 
         Try
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -564,10 +564,10 @@ Implements I_FORMULARIO
     ''' <summary>
     ''' Premium from captured values only. The exempt split runs even when nothing is captured.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_CAPTURADA_(ByVal mTRABAJADOR As ESPIRIT.ENTITY.CLS_TRABAJADORc, _
-        ByVal mPERIODO As ESPIRIT.LABOR.CLS_PERIODO, _
+    Public Function p_21_PRIMA_VACACIONAL_CAPTURADA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+        ByVal mPERIODO As CLS_PERIODO, _
         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
-        ByVal mCONCEPTOSANUALES As ESPIRIT.LABOR.CLS_COLLECTION_CONCEPTOS)
+        ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -663,8 +663,8 @@ Implements I_FORMULARIO
         End Try
     End Function
     '----------------------------------------------------------
-    Public Function p_21A_P_VACACION_EJER_ANT_(ByVal mTRABAJADOR As ESPIRIT.ENTITY.CLS_TRABAJADORc, _
-    ByVal mPERIODO As ESPIRIT.LABOR.CLS_PERIODO, _
+    Public Function p_21A_P_VACACION_EJER_ANT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+    ByVal mPERIODO As CLS_PERIODO, _
     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         '----------------------------------------------------------
         'Purpose:   Calculo de la Prima de vacaciones de EJERCICIO ANTERIOR
@@ -694,8 +694,8 @@ Implements I_FORMULARIO
     End Function
 
     '----------------------------------------------------------
-    Public Function p_22_PREMIOxPRODUCTIVIDAD_(ByVal mTRABAJADOR As ESPIRIT.ENTITY.CLS_TRABAJADORc, _
-    ByVal mPERIODO As ESPIRIT.LABOR.CLS_PERIODO, _
+    Public Function p_22_PREMIOxPRODUCTIVIDAD_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+    ByVal mPERIODO As CLS_PERIODO, _
     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         '----------------------------------------------------------
         'Purpose:   Calculo del Premio por productividad
@@ -724,8 +724,8 @@ Implements I_FORMULARIO
     End Function
 
     '----------------------------------------------------------
-    Public Function p_23_GRATIFICACION_10_MAYO_(ByVal mTRABAJADOR As ESPIRIT.ENTITY.CLS_TRABAJADORc, _
-    ByVal mPERIODO As ESPIRIT.LABOR.CLS_PERIODO, _
+    Public Function p_23_GRATIFICACION_10_MAYO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+    ByVal mPERIODO As CLS_PERIODO, _
     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         '----------------------------------------------------------
         'Purpose:   Calculo del concepto de percepcion previo al 10 de mayo
@@ -751,8 +751,8 @@ Implements I_FORMULARIO
     End Function
 
     '----------------------------------------------------------
-    Public Function p_24_DESCUENTO_PAGO_EN_EXCESO_(ByVal mTRABAJADOR As ESPIRIT.ENTITY.CLS_TRABAJADORc, _
-    ByVal mPERIODO As ESPIRIT.LABOR.CLS_PERIODO, _
+    Public Function p_24_DESCUENTO_PAGO_EN_EXCESO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+    ByVal mPERIODO As CLS_PERIODO, _
     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         '----------------------------------------------------------
         'Purpose:   Calculo del Descuento por pago en exceso
@@ -776,8 +776,8 @@ Implements I_FORMULARIO
     End Function
 
     '----------------------------------------------------------
-    Public Function p_25_INCENTIVO_(ByVal mTRABAJADOR As ESPIRIT.ENTITY.CLS_TRABAJADORc, _
-    ByVal mPERIODO As ESPIRIT.LABOR.CLS_PERIODO, _
+    Public Function p_25_INCENTIVO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+    ByVal mPERIODO As CLS_PERIODO, _
     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         '----------------------------------------------------------
         'Purpose:   Calculo del Incentivo
@@ -807,8 +807,8 @@ Implements I_FORMULARIO
     End Function
 
     '----------------------------------------------------------
-    Public Function p_27_AYUDA_RENTA_(ByVal mTRABAJADOR As ESPIRIT.ENTITY.CLS_TRABAJADORc, _
-    ByVal mPERIODO As ESPIRIT.LABOR.CLS_PERIODO, _
+    Public Function p_27_AYUDA_RENTA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+    ByVal mPERIODO As CLS_PERIODO, _
     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         '----------------------------------------------------------
         'Purpose:   Calculo de la Ayuda de Renta

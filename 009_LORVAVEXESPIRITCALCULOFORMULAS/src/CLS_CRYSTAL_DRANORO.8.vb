@@ -9,10 +9,10 @@ Partial Public Class CLS_CRYSTAL_DRANORO
     ''' Projects the month's withholding and spreads the remaining balance over the periods left in
     ''' the month. Captured PGR1, IMP1, CRED, 51 and 51A are honoured.
     ''' </summary>
-    Public Overridable Function d_51_ISPT_Proyecta(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                         ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function d_51_ISPT_Proyecta(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                         ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
 
         Dim oTRABAJADOR As CLASES.CLS_TRABAJADORc
 
@@ -146,10 +146,10 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 
     End Function
 
-    Public Overridable Function d_51_ISPT_ProyectaSUBSMen(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                         ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS,
+    Public Overridable Function d_51_ISPT_ProyectaSUBSMen(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                         ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
                                          ByVal Operacion As String)
 
 
@@ -172,9 +172,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO
     ''' Withholding by daily proration. The period's income is turned into a monthly equivalent and
     ''' taxed, and the tax, subsidy and credit are scaled back to days worked.
     ''' </summary>
-    Public Overridable Function d_51_ISPT_SA_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function d_51_ISPT_SA_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Dim oTRABAJADOR As CLASES.CLS_TRABAJADORc
 
@@ -323,9 +323,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO
     ''' The tax on a 30-day salary plus the monthly share of the payment, minus the tax on the
     ''' salary alone, gives a rate that is applied to the whole payment.
     ''' </summary>
-    Public Function d_51x_REGLAMENTO_86_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_51x_REGLAMENTO_86_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
         Dim ImssProyectado, ImssProyectado_PJA, ImssProyectado_Gratf, ImssProyectado_FV, ImssProyectado_Vac As Double
@@ -471,10 +471,10 @@ Partial Public Class CLS_CRYSTAL_DRANORO
     ''' Computes 51C on PGR3 at the effective tax rate of the monthly salary, unless a value is
     ''' captured.
     ''' </summary>
-    Public Function d_51xx_REGLAMENTO_79_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                         ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION)
+    Public Function d_51xx_REGLAMENTO_79_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                         ByVal mSALDOS As CLS_SALDOS_COLLECTION)
 
         Dim oCONCEPTO As CLASES.CLS_CONCEPTO
         Dim Ingreso, PorcISR As Double
@@ -527,12 +527,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO
         Finally
         End Try
     End Function
-    Public Function d_51D_AjusteAnualIspt(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                                ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                                        ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                                        ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                                        ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION,
-                                                        ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51D_AjusteAnualIspt(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                ByVal mPERIODO As CLS_PERIODO,
+                                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
         Dim oCONCEPTO As CLASES.CLS_CONCEPTO
@@ -574,9 +574,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 
     End Function
 
-    Public Function d_51B_AJUSTE_ISPT_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_51B_AJUSTE_ISPT_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
 
@@ -605,10 +605,10 @@ Partial Public Class CLS_CRYSTAL_DRANORO
     ''' <summary>
     ''' Sets 51C from a captured amount or as instalments drawn from stored balances.
     ''' </summary>
-    Public Function d_51C_AJUSTE_CREDITO_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                         ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION)
+    Public Function d_51C_AJUSTE_CREDITO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                         ByVal mSALDOS As CLS_SALDOS_COLLECTION)
 
         Dim oSALDO As CLASES.CLS_SALDOS, myTotal As Double
 
@@ -645,12 +645,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO
     End Function
 
 
-    Public Function d_51E_ComplementoSubsidioEmpleo(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                                ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                                ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                                ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                                ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION,
-                                                ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51E_ComplementoSubsidioEmpleo(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                ByVal mPERIODO As CLS_PERIODO,
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                                ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
         Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
@@ -675,12 +675,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO
     End Function
 
 
-    Public Function d_51B_ISR_RLISR_ART_148142_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                                ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                                ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                                ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                                ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION,
-                                                ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51B_ISR_RLISR_ART_148142_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                ByVal mPERIODO As CLS_PERIODO,
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                                ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
         Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
@@ -708,12 +708,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO
     End Function
 
 
-    Public Function d_51C_ISR_INDEM_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                                ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                                ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                                ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                                ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION,
-                                                ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51C_ISR_INDEM_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                ByVal mPERIODO As CLS_PERIODO,
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                                ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
         Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
@@ -736,12 +736,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 
     End Function
 
-    Public Function d_51D_ISR_AJUSTE_ANUAL_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                            ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                            ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                            ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                            ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION,
-                                            ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51D_ISR_AJUSTE_ANUAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                            ByVal mPERIODO As CLS_PERIODO,
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                            ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                            ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                            ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
         Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
@@ -762,12 +762,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 
 
     End Function
-    Public Function d_51E_AJUSTE_MES_ANT_SUBS_EMPLEO_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                            ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                            ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                            ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                            ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION,
-                                            ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51E_AJUSTE_MES_ANT_SUBS_EMPLEO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                            ByVal mPERIODO As CLS_PERIODO,
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                            ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                            ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                            ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
         Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
@@ -788,12 +788,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 
 
     End Function
-    Public Function d_51G_ISR_HONORARIOS_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                             ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                             ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                             ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                             ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION,
-                                             ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51G_ISR_HONORARIOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                             ByVal mPERIODO As CLS_PERIODO,
+                                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                             ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                             ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                             ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
 
@@ -811,12 +811,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 
 
     End Function
-    Public Function d_51H_ISR_RET_HON_ASIMILABL_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                                 ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                                 ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                                 ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                                 ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION,
-                                                 ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51H_ISR_RET_HON_ASIMILABL_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                 ByVal mPERIODO As CLS_PERIODO,
+                                                 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                                 ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                 ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
         Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
@@ -839,12 +839,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO
     End Function
 
 
-    Public Function d_51I_AJUSTE_MENSUAL_SUBSIDIO_E_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                                     ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                                     ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                                     ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                                     ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION,
-                                                     ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51I_AJUSTE_MENSUAL_SUBSIDIO_E_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                     ByVal mPERIODO As CLS_PERIODO,
+                                                     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                     ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                                     ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                     ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
         Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
@@ -867,12 +867,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO
     End Function
 
 
-    Public Function d_51J_IVA_CAUSADO_HONORARIOS_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                                  ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                                  ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                                  ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                                  ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION,
-                                                  ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51J_IVA_CAUSADO_HONORARIOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                  ByVal mPERIODO As CLS_PERIODO,
+                                                  ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                  ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                                  ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                  ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
         Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
@@ -896,12 +896,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 
     End Function
 
-    Public Function d_51F_IVA_RETENIDO_(ByVal mTRABAJADOR As CLASES.CLS_TRABAJADORc,
-                                        ByVal mPERIODO As CLASES.CLS_PERIODO,
-                                        ByVal mCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                        ByVal mANUALES As CLASES.CLS_COLLECTION_CONCEPTOS,
-                                        ByVal mSALDOS As CLASES.CLS_SALDOS_COLLECTION,
-                                        ByVal mTIEMPoEXTRA As CLASES.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_51F_IVA_RETENIDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                        ByVal mPERIODO As CLS_PERIODO,
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
 

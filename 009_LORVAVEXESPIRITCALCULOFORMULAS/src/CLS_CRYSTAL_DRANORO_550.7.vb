@@ -12,7 +12,7 @@ Imports LORVAVEX.ESPIRIT.CALCULO.ANALISIS_NOMINA
 Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 
 Partial Public Class CLS_CRYSTAL_DRANORO_550
-    Implements LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO
+    Implements I_FORMULARIO
 
     ''' <summary>
     ''' Projects this period's taxable income to the month and looks up tax and credit for that

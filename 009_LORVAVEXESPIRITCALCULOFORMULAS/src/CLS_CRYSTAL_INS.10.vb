@@ -2,7 +2,7 @@ Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 Imports LORVAVEX.ESPIRIT.MOD_TABLAS
 
 Partial Public Class CLS_CRYSTAL_INS
-	Implements LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO
+	Implements I_FORMULARIO
 
        ''' <summary>
        ''' A captured amount wins. Otherwise only worker types starting with "SM" are charged, and

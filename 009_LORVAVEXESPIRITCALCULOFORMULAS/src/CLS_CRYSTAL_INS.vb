@@ -1,4 +1,4 @@
-Partial Public Class CLS_CRYSTAL_INS : Implements LORVAVEX.I_FORMULARIO
+Partial Public Class CLS_CRYSTAL_INS : Implements I_FORMULARIO
     Dim OPERACION As String
 
     '¿ Por que hay que inicializar los conceptos de acumulados en "rojo" ?

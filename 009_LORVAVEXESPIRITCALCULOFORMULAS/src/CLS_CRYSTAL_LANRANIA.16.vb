@@ -10,7 +10,7 @@ Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 Imports LORVAVEX.ESPIRIT.CONSULTAS
 
 Partial Public Class CLS_CRYSTAL_LANRANIA
-    Implements LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO
+    Implements I_FORMULARIO
 
     ''' <summary>
     ''' Runs the regular payroll for one employee and period. Steps run in the order written and
@@ -23,7 +23,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
                           ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                           ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
                           ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements _
-        LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO.ProcesarCalculoNomina
+        I_FORMULARIO.ProcesarCalculoNomina
 
         Try
 
@@ -340,7 +340,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
                                  ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                                  ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
                                  ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements _
-                               LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO.ProcesarCalculoAguinaldo
+                               I_FORMULARIO.ProcesarCalculoAguinaldo
 
         Try
 

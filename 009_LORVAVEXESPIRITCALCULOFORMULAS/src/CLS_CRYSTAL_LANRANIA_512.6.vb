@@ -5,15 +5,15 @@ Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_GLOBAL_FX
 
 
 Partial Public Class CLS_CRYSTAL_LANRANIA_512
-    Implements LORVAVEX.ESPIRIT.I_FORMULARIO
+    Implements I_FORMULARIO
 
 
-    Public Function p_41A_PREMIO_ASISTENCIA_A_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                               ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                               ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                               ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                               ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                                               ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_41A_PREMIO_ASISTENCIA_A_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                               ByVal mPERIODO As CLS_PERIODO, _
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                               ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                               ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                               ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         ' Errors are shown in a message box and swallowed. Concepts updated before the failure
         ' keep their new values.
@@ -46,12 +46,12 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
         End Try
 
     End Function
-    Public Function p_41B_ASISTENCIA_PERFECTA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                               ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                               ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                               ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                               ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                                               ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_41B_ASISTENCIA_PERFECTA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                               ByVal mPERIODO As CLS_PERIODO, _
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                               ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                               ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                               ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
 
@@ -77,12 +77,12 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
 
     End Function
 
-    Public Function p_41C_PREMIO_ASISTENCIA_CC_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                                                ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_41C_PREMIO_ASISTENCIA_CC_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                ByVal mPERIODO As CLS_PERIODO, _
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                                ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
 
@@ -125,12 +125,12 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
         End Try
 
     End Function
-    Public Function p_41D_PREMIO_PRODUCTIVIDAD_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                                                ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_41D_PREMIO_PRODUCTIVIDAD_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                ByVal mPERIODO As CLS_PERIODO, _
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                                ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
 
@@ -150,12 +150,12 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
         End Try
 
     End Function
-    Public Function p_41E_PRODUCTIVIDAD_VENTAS_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                                                ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_41E_PRODUCTIVIDAD_VENTAS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                ByVal mPERIODO As CLS_PERIODO, _
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                                ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
 
@@ -174,12 +174,12 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
 
     End Function
 
-    Public Function p_42_FondoAhorro(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                     ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                     ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                     ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                     ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                                     ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION, _
+    Public Function p_42_FondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                     ByVal mPERIODO As CLS_PERIODO, _
+                                     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                     ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                     ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                     ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION, _
                                      ByVal MOD_CALCULO As String)
 
         Try
@@ -376,12 +376,12 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
     End Function
 
 
-    Public Function p_42A_InteresesFondoAhorro(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                              ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                              ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                              ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                              ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                                              ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_42A_InteresesFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                              ByVal mPERIODO As CLS_PERIODO, _
+                                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                              ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                              ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                              ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
 
@@ -411,9 +411,9 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
 
     End Function
 
-    Public Function p_43_ValesGasolina_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                              ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                              ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_43_ValesGasolina_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                              ByVal mPERIODO As CLS_PERIODO, _
+                                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -431,12 +431,12 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
         End Try
 
     End Function
-    Public Function p_44_DevolucionFondoAhorroTrabajador(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                             ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                             ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                             ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                                             ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_44_DevolucionFondoAhorroTrabajador(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                             ByVal mPERIODO As CLS_PERIODO, _
+                                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                             ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                             ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                             ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
 
@@ -476,12 +476,12 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
 
     End Function
 
-    Public Function p_44A_DevolucionFondoAhorroEmpresa(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                       ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                       ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                       ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                       ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                                                       ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_44A_DevolucionFondoAhorroEmpresa(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                       ByVal mPERIODO As CLS_PERIODO, _
+                                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                       ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                       ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                                       ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
 
@@ -517,12 +517,12 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
 
     End Function
 
-    Public Function p_43_LiquidacionFondoAhorroTrabajador(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                          ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                          ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                          ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                          ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                                                          ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_43_LiquidacionFondoAhorroTrabajador(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                          ByVal mPERIODO As CLS_PERIODO, _
+                                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                          ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                          ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                                          ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
 
@@ -552,12 +552,12 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
 
     End Function
 
-    Public Function p_43A_LiquidacionFondoAhorroEmpresa(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                        ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                        ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                        ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                                                        ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_43A_LiquidacionFondoAhorroEmpresa(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                        ByVal mPERIODO As CLS_PERIODO, _
+                                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
 
@@ -583,9 +583,9 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
         End Try
 
     End Function
-    Public Function p_44Z_LIQFAEMPTRAB_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                        ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_44Z_LIQFAEMPTRAB_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                        ByVal mPERIODO As CLS_PERIODO, _
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -620,12 +620,12 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
 
     End Function
 
-    Public Function p_45_ValesDespensa(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                        ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                        ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                        ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                                        ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_45_ValesDespensa(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                        ByVal mPERIODO As CLS_PERIODO, _
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mPERIODO
 

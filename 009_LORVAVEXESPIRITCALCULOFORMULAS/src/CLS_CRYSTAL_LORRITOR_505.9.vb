@@ -8,7 +8,7 @@ Imports Espirit_INVERT.MOD_TABLAS
 Imports Espirit_INVERT.MOD_CONSTANTES
 
 Partial Public Class CLS_CRYSTAL_LORRITOR_505
-    Implements LORVAVEX.ESPIRIT.MOD_INTERFACES.I_FORMULARIO
+    Implements I_FORMULARIO
 
     ''' <summary>
     ''' These functions declare no return type and set no return value, so the result is the Total

@@ -7,7 +7,7 @@ Imports LORVAVEX.ESPIRIT.MOD_TABLAS
 Imports LORVAVEX.ESPIRIT.MOD_TRABAJADOR
 
 Partial Public Class CLS_CRYSTAL_MOS
-    Implements LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO
+    Implements I_FORMULARIO
 
     Public Function p_41A_PREMIO_ASISTENCIA_A_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                                ByVal mPERIODO As CLS_PERIODO,

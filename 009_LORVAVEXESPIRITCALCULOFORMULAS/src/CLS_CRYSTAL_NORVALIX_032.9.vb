@@ -3,7 +3,7 @@ Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 
 Partial Public Class CLS_CRYSTAL_NORVALIX_032
 
-    Implements LORVAVEX.ESPIRIT.I_FORMULARIO
+    Implements I_FORMULARIO
 
 #Region "Nominas 032"
 

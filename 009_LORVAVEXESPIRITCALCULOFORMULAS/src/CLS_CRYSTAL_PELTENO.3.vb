@@ -7,7 +7,7 @@ Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 
 Partial Public Class CLS_CRYSTAL_PELTENO
 
-    Implements LORVAVEX.ESPIRIT.I_FORMULARIO
+    Implements I_FORMULARIO
 
 
     Private Function SUB_DESCANSO_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, Dias As Double, MontoAnterior As Double, nExentos As Double, AcumEx As Double, ExentoUMA As Boolean) As Double()

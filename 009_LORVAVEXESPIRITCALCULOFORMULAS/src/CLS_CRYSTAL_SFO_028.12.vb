@@ -13,7 +13,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     ''' Results are written into mCONCEPTOS and the return value is never set. Any exception is
     ''' shown in a message box and swallowed, so the concepts keep whatever was written before it.
     ''' </summary>
-    Public Overridable Function c_DIAST_DiasIncapacidadRT(ByVal mTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc, ByVal mPERIODO As PERIODO.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CONCEPTO.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DIAST_DiasIncapacidadRT(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mTRABAJADOR
                 Dim vINCAP As Integer = 0
@@ -72,7 +72,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     'Permiso solidario
-    Public Overridable Function c_DIASO_DiasPermisoSolidario(ByVal mTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc, ByVal mPERIODO As PERIODO.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CONCEPTO.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DIASO_DiasPermisoSolidario(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         ' Same window and capture rules as c_DIAST_DiasIncapacidadRT, but the cut-off comes from
         ' TipoCorteAusentismo and rows come from gdtFALTAS with tipo 'O'.
         Try
@@ -118,7 +118,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     'Permiso sin sueldo
-    Public Overridable Function c_DIASP_DiasPermisoSinSueldo(ByVal mTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc, ByVal mPERIODO As PERIODO.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CONCEPTO.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DIASP_DiasPermisoSinSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         ' Same rules as c_DIASO_DiasPermisoSolidario, counting gdtFALTAS rows with tipo 'P'.
         Try
             With mTRABAJADOR
@@ -161,7 +161,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     'Retardos
-    Public Overridable Function c_DIASR_DiasRetardo(ByVal mTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc, ByVal mPERIODO As PERIODO.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CONCEPTO.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DIASR_DiasRetardo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         ' Same rules as c_DIASO_DiasPermisoSolidario, counting gdtFALTAS rows with tipo 'R'; each
         ' lateness record counts as a whole day.
         Try
@@ -205,7 +205,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     'Dias suspendidos
-    Public Overridable Function c_DIASS_DiasSuspendido(ByVal mTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc, ByVal mPERIODO As PERIODO.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CONCEPTO.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DIASS_DiasSuspendido(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         ' Same rules as c_DIASO_DiasPermisoSolidario, counting gdtFALTAS rows with tipo 'S'.
         Try
             With mTRABAJADOR
@@ -248,7 +248,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     'Totaliza los registros de ausentismos de faltas
-    Public Overridable Function c_DAUS_DiasDeAusentismos(ByVal mTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc, ByVal mPERIODO As PERIODO.CLS_PERIODO, ByVal mCONCEPTOS As CONCEPTO.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DAUS_DiasDeAusentismos(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         ' DIASF, DIASO, DIASP, DIASR and DIASS must already be calculated, because this only adds
         ' them up. There is no captured check, and DAUS is left unchanged unless PagoVigencia is
         ' "NO".
@@ -292,7 +292,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     'Dias de permiso con sueldo
-    Public Overridable Function c_DIASC_DiasPermisoConSueldo(ByVal mTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc, ByVal mPERIODO As PERIODO.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CONCEPTO.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DIASC_DiasPermisoConSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         ' Same window rules as the absence formulas, but rows come from gdtAUSENTISMOSc and no
         ' weekly cap applies.
@@ -333,7 +333,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     '4.1.5.5  Días de descanso
-    Public Overridable Function c_DDESC_DiasDeDescanso(ByVal mTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc, ByVal mPERIODO As PERIODO.CLS_PERIODO, ByVal mCONCEPTOS As CONCEPTO.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DDESC_DiasDeDescanso(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         ' Same as c_DIASC_DiasPermisoConSueldo, counting tipo 'D' rows; only Total is set.
         Try
@@ -372,7 +372,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     '4.1.5.6  Días de descanso x vacaciones
-    Public Overridable Function c_DIASX_DiasDescansoXVacaciones(ByVal mTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc, ByVal mPERIODO As PERIODO.CLS_PERIODO, ByVal mCONCEPTOS As CONCEPTO.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DIASX_DiasDescansoXVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         ' Same as c_DIASC_DiasPermisoConSueldo, counting tipo 'X' rows; only Total is set.
         Try
@@ -410,7 +410,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     '4.1.5.7.1  Días de vacaciones por el periodo
-    Public Overridable Function c_DVAC_DiasDeVacaciones(ByVal mTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc, ByVal mPERIODO As PERIODO.CLS_PERIODO, ByVal mCONCEPTOS As CONCEPTO.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DVAC_DiasDeVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         ' Unlike the absence formulas, this runs whatever PagoVigencia is. It uses
         ' TipoCorteVacaciones and reads gdtVACACIONES, whose columns are CLAVE_TRABAJADOR, FECHA
@@ -449,7 +449,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
         End Try
     End Function
     '4.1.5.4  Días de empleo
-    Public Function c_DNOM_DiasDeNomina(ByVal mTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc, ByVal mPERIODO As PERIODO.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CONCEPTO.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function c_DNOM_DiasDeNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Dim vTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc
         Dim vCONCEPTOS As CONCEPTO.CLS_COLLECTION_CONCEPTOS
         Dim vDVAC As Double = 0R
@@ -561,7 +561,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
         End Try
     End Function
 
-    Public Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc, ByVal mPERIODO As PERIODO.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CONCEPTO.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Dim vCONCEPTOS As CONCEPTO.CLS_COLLECTION_CONCEPTOS
         Dim vDIAS As Integer
 
@@ -602,7 +602,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     ''' <summary>
     ''' Results go into DVAC.Total; mANUALES, mSALDOS and mTIEMPoEXTRA are not read.
     ''' </summary>
-    Public Function c_DIAS_DiasVacaciones(ByVal mTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc, ByVal mPERIODO As PERIODO.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CONCEPTO.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CONCEPTO.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As SALDOS.CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As TIEMPOEXTRA.CLS_TIEMPoEXTRA_COLLECTION) As Object
+    Public Function c_DIAS_DiasVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         'Determina los días de vacaciones que genero el trabajador en el periodo si es el caso.
 
 

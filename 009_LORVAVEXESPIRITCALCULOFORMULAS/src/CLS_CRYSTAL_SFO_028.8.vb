@@ -1,11 +1,11 @@
 Option Explicit On
 Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 Partial Public Class CLS_CRYSTAL_SFO_028
-    Implements LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO
+    Implements I_FORMULARIO
     '    ''' <summary>
     '    ''' Fórmula que impele calcular el ISR de un trabajador en 1.5 IMSS en base a su Salario Mínimo
     '    ''' </summary>
-    Public Overridable Function d_51_ISPT_ProyectaSUBSMen(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Public Overridable Function d_51_ISPT_ProyectaSUBSMen(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                        ByVal mPERIODO As CLS_PERIODO, _
                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal Operacion As String)
@@ -21,7 +21,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     '    ''' <summary>
     '    ''' Fórmula que impele calcular el ISR de un trabajador en base a su Salario Mínimo
     '    ''' </summary>
-    Public Overridable Function d_51_ISPT_SA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Public Overridable Function d_51_ISPT_SA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                            ByVal mPERIODO As CLS_PERIODO, _
                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim Param_mTrabajador As LORVAVEX.ESPIRIT.CLS_TRABAJADORc = Nothing
@@ -170,7 +170,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     '    ''' <summary>
     '    ''' Fórmula que impele calcular el ISR en base al Reglamento 113 y sin Subsidio para el Empleo (Aguinaldo y Prima Vacacional)
     '    ''' </summary>
-    Function d_51x_REGLAMENTO_86_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51x_REGLAMENTO_86_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                   ByVal mPERIODO As CLS_PERIODO, _
                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim isrSalarios86 As New CLS_IMPUESTOS
@@ -302,7 +302,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     '    ''' <summary>
     '    ''' Fórmula que impele calcular el ISR en base al Reglamento 79 y sin Subsidio para el Empleo (MES ANTERIOR SUBSIDIO AL EMPLEO 56C)
     '    ''' </summary>
-    Function d_51xx_REGLAMENTO_79_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51xx_REGLAMENTO_79_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                            ByVal mPERIODO As CLS_PERIODO, _
                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                            ByVal mSALDOS As CLS_SALDOS_COLLECTION)
@@ -360,7 +360,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
         End Try
     End Function
 
-    Function d_51D_AjusteAnualIspt(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51D_AjusteAnualIspt(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                  ByVal mPERIODO As CLS_PERIODO, _
                  ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                  ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -394,7 +394,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
         End Try
     End Function
 
-    Function d_51B_AJUSTE_ISPT_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51B_AJUSTE_ISPT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                 ByVal mPERIODO As CLS_PERIODO, _
                                 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
@@ -418,7 +418,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     '    ''' <summary>
     '    ''' Fórmula que impele calcular el ajuste al crédito cuando se tuvo exceso en las faltas.
     '    ''' </summary>
-    Function d_51C_AJUSTE_CREDITO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51C_AJUSTE_CREDITO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                        ByVal mPERIODO As CLS_PERIODO, _
                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                        ByVal mSALDOS As CLS_SALDOS_COLLECTION)
@@ -460,7 +460,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
         End Try
     End Function
 
-    Function d_51E_ComplementoSubsidioEmpleo(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51E_ComplementoSubsidioEmpleo(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                ByVal mPERIODO As CLS_PERIODO, _
                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -489,7 +489,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     '    ''' <summary>
     '    ''' Fórmula que impele calcular el ISR de la RLISR Art 148 antes 142
     '    ''' </summary>
-    Function d_51B_ISR_RLISR_ART_148142_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51B_ISR_RLISR_ART_148142_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                ByVal mPERIODO As CLS_PERIODO, _
                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -514,7 +514,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     '    ''' <summary>
     '    ''' Fórmula que impele calcular el ISR de la Indemnización
     '    ''' </summary>
-    Function d_51C_ISR_INDEM_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51C_ISR_INDEM_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
            ByVal mPERIODO As CLS_PERIODO, _
            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
            ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -537,7 +537,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     '    ''' <summary>
     '    ''' Fórmula que impele calcular el ISR del Ajuste Anual
     '    ''' </summary>
-    Function d_51D_ISR_AJUSTE_ANUAL_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51D_ISR_AJUSTE_ANUAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
 ByVal mPERIODO As CLS_PERIODO, _
 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -560,7 +560,7 @@ ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
     '    ''' <summary>
     '    ''' Fórmula que impele calcular el AJUSTE MES ANT SUBS EMPLEO
     '    ''' </summary>
-    Function d_51E_AJUSTE_MES_ANT_SUBS_EMPLEO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51E_AJUSTE_MES_ANT_SUBS_EMPLEO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
 ByVal mPERIODO As CLS_PERIODO, _
 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -583,7 +583,7 @@ ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
     '    ''' <summary>
     '    ''' Fórmula que impele calcular el Isr por pagos de Honorarios
     '    ''' </summary>
-    Function d_51G_ISR_HONORARIOS_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51G_ISR_HONORARIOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
 ByVal mPERIODO As CLS_PERIODO, _
 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -604,7 +604,7 @@ ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
     '    ''' <summary>
     '    ''' Fórmula que impele calcular el Isr por Retención por Honorarios Asimilables
     '    ''' </summary>
-    Function d_51H_ISR_RET_HON_ASIMILABL_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51H_ISR_RET_HON_ASIMILABL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
 ByVal mPERIODO As CLS_PERIODO, _
 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -626,7 +626,7 @@ ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
     '    ''' <summary>
     '    ''' Fórmula que impele calcular el Ajuste Mensual Subsidio Empleo
     '    ''' </summary>
-    Function d_51I_AJUSTE_MENSUAL_SUBSIDIO_E_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51I_AJUSTE_MENSUAL_SUBSIDIO_E_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
 ByVal mPERIODO As CLS_PERIODO, _
 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -648,7 +648,7 @@ ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
     '    ''' <summary>
     '    ''' Fórmula que impele calcular el IVA Causado por HOnorarios
     '    ''' </summary>
-    Function d_51J_IVA_CAUSADO_HONORARIOS_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51J_IVA_CAUSADO_HONORARIOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
 ByVal mPERIODO As CLS_PERIODO, _
 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -674,7 +674,7 @@ ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
     '    ''' <summary>
     '    ''' Fórmula que impele calcular el IVA Retenido
     '    ''' </summary>
-    Function d_51F_IVA_RETENIDO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
+    Function d_51F_IVA_RETENIDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
 ByVal mPERIODO As CLS_PERIODO, _
 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,

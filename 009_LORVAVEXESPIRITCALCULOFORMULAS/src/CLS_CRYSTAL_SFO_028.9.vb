@@ -8,7 +8,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     ''' the latest rate row. Results are written into the concept objects, and no value is returned.
     ''' </summary>
     Public Function d_52_Imss(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                              ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                              ByVal mPERIODO As CLS_PERIODO, _
                               ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS, _
                               ByVal mANUALES As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS, _
                               ByVal mSALDOS As LORVAVEX.ESPIRIT.CALCULO.CLS_SALDOS_COLLECTION, _
@@ -227,7 +227,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     ''' zero, whether or not a value was captured.
     ''' </summary>
     Public Function d_52A_IMSS_CESENTIA_VEJEZ_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                ByVal mPERIODO As CLS_PERIODO, _
                                 ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS, _
                                 ByVal mANUALES As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS, _
                                 ByVal mSALDOS As LORVAVEX.ESPIRIT.CALCULO.CLS_SALDOS_COLLECTION, _
@@ -253,7 +253,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     ''' A captured Cap1 sets the total. Exento and Gravado are always set to zero.
     ''' </summary>
     Public Function d_52D_DEVOLUCION_IMSS_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                ByVal mPERIODO As CLS_PERIODO, _
                                 ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS, _
                                 ByVal mANUALES As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS, _
                                 ByVal mSALDOS As LORVAVEX.ESPIRIT.CALCULO.CLS_SALDOS_COLLECTION, _
@@ -280,7 +280,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     ''' already hold its value.
     ''' </summary>
     Public Function d_53_VALES_DESPENSA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                       ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                       ByVal mPERIODO As CLS_PERIODO, _
                                        ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS) As Object
         Try
 
@@ -300,7 +300,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     Public Function d_53A_CUOTA_SIND_EXTRAORD_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                        ByVal mPERIODO As CLS_PERIODO, _
                                         ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS, _
                                         ByVal mANUALES As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS, _
                                         ByVal mSALDOS As LORVAVEX.ESPIRIT.CALCULO.CLS_SALDOS_COLLECTION, _
@@ -323,7 +323,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     Public Function d_53B_CUOTA_SINDICAL_DEFUNCION_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                                     ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                                     ByVal mPERIODO As CLS_PERIODO, _
                                                      ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS) As Object
         Try
 
@@ -340,7 +340,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     Public Function d_53C_SEGURO_DEFUNCION_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                                     ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                                     ByVal mPERIODO As CLS_PERIODO, _
                                                      ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
@@ -359,7 +359,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     Public Function d_53D_VALES_DESPENSA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                                     ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                                     ByVal mPERIODO As CLS_PERIODO, _
                                                      ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
@@ -393,7 +393,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     ''' 42, and payroll type 6 sets both to zero.
     ''' </summary>
     Public Function d_54_FONDO_AHORRO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                        ByVal mPERIODO As CLS_PERIODO, _
                                         ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS, _
                                         ByVal mSALDOS As LORVAVEX.ESPIRIT.CALCULO.CLS_SALDOS_COLLECTION, _
                                         ByVal mANUALES As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS) As Object
@@ -426,7 +426,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     Public Function d_54D_ANTICIPO_FONDO_AHORRO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                                    ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                                    ByVal mPERIODO As CLS_PERIODO, _
                                                     ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS) As Object
         Try
 
@@ -451,7 +451,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     ''' calculated first. A capture bypasses the calculation.
     ''' </summary>
     Public Function d_55_PENSION_ALIMENTICIA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                                   ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                                   ByVal mPERIODO As CLS_PERIODO, _
                                                    ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS) As Object
         Try
 
@@ -489,7 +489,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     ''' and any other type leaves the total as it was.
     ''' </summary>
     Public Function d_56_CreditoInfonavit(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                           ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                           ByVal mPERIODO As CLS_PERIODO, _
                            ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS, _
                            ByVal mANUALES As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS, _
                            ByVal mSALDOS As LORVAVEX.ESPIRIT.CALCULO.CLS_SALDOS_COLLECTION, _
@@ -656,7 +656,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     Public Function d_56B_REEMBOLSO_INFONAVIT_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                                            ByVal mPERIODO As CLS_PERIODO, _
                                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS) As Object
         Try
 
@@ -677,7 +677,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     ''' if all three are zero the total is left as it was.
     ''' </summary>
     Public Function d_56A_AJUSTE_INFONAVIT_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                           ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                           ByVal mPERIODO As CLS_PERIODO, _
                                            ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS) As Object
         Try
             Dim mCONCEPTOSx As CLS_COLLECTION_CONCEPTOS

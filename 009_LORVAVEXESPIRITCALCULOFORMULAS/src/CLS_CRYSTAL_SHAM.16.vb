@@ -10,7 +10,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
     ''' <summary>
     ''' Procesa el calculo del fondo de Ahorro para el trabajador
     ''' </summary>
-    Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As INVERT.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+    Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
                                                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                                                   ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                                                   ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
@@ -37,7 +37,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
     ''' <summary>
     ''' Proceso de la Participacion de Utilidades
     ''' </summary>
-    Public Sub ProcesarCalculoPTU(ByVal mTRABAJADOR As INVERT.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+    Public Sub ProcesarCalculoPTU(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
                                                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                                                       ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                                                       ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
@@ -74,7 +74,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoPTU : " & ex.Message)
         End Try
     End Sub
-    Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As INVERT.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+    Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
                                                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                                                               ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                                                               ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
@@ -133,7 +133,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
         End Try
     End Sub
 
-    Public Sub ProcesarCalculoContingencia(ByVal mTRABAJADOR As INVERT.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+    Public Sub ProcesarCalculoContingencia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                         ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                         ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
@@ -145,7 +145,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
             MessageBox.Show("ProcesarCalculoContingencia : " & ex.Message)
         End Try
     End Sub
-    Public Sub ProcesarCalculoEspecial2(ByVal mTRABAJADOR As INVERT.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+    Public Sub ProcesarCalculoEspecial2(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                         ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                         ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,

@@ -9,12 +9,12 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
     ''' then a captured amount, then days derived from a hire or movement in the previous
     ''' period. 05 is always fully taxable.
     ''' </summary>
-    Public Function p_05_DiasPendientes(ByVal mTRABAJADOR As OBJETOS.CLS_TRABAJADORc, _
-                     ByVal mPERIODO As OBJETOS.CLS_PERIODO, _
-                     ByVal mCONCEPTOS As OBJETOS.CLS_COLLECTION_CONCEPTOS, _
-                     ByVal mANUALES As OBJETOS.CLS_COLLECTION_CONCEPTOS, _
-                     ByVal mSALDOS As OBJETOS.CLS_SALDOS_COLLECTION, _
-                     ByVal mTIEMPoEXTRA As OBJETOS.CLS_TIEMPoEXTRA_COLLECTION, _
+    Public Function p_05_DiasPendientes(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                     ByVal mPERIODO As CLS_PERIODO, _
+                     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                     ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                     ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                     ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION, _
                      ByVal Operacion As String _
                      )
 
@@ -90,12 +90,12 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
     ''' En el reporte se había puesto en el exento, en vez del gravado ver SICO
     ''' </summary>
     Public Function p_06_RembolsoInfonavit( _
-                                ByVal mTRABAJADOR As OBJETOS.CLS_TRABAJADORc, _
-                                ByVal mPERIODO As OBJETOS.CLS_PERIODO, _
-                                ByVal mCONCEPTOS As OBJETOS.CLS_COLLECTION_CONCEPTOS, _
-                                ByVal mANUALES As OBJETOS.CLS_COLLECTION_CONCEPTOS, _
-                                ByVal mSALDOS As OBJETOS.CLS_SALDOS_COLLECTION, _
-                                ByVal mTIEMPoEXTRA As OBJETOS.CLS_TIEMPoEXTRA_COLLECTION _
+                                ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                ByVal mPERIODO As CLS_PERIODO, _
+                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION _
                                 )
 
       Try
@@ -117,12 +117,12 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
 
     End Function
 
-    Public Function p_07_CompensacionRET(ByVal mTRABAJADOR As OBJETOS.CLS_TRABAJADORc, _
-                              ByVal mPERIODO As OBJETOS.CLS_PERIODO, _
-                              ByVal mCONCEPTOS As OBJETOS.CLS_COLLECTION_CONCEPTOS, _
-                              ByVal mANUALES As OBJETOS.CLS_COLLECTION_CONCEPTOS, _
-                              ByVal mSALDOS As OBJETOS.CLS_SALDOS_COLLECTION, _
-                              ByVal mTIEMPoEXTRA As OBJETOS.CLS_TIEMPoEXTRA_COLLECTION _
+    Public Function p_07_CompensacionRET(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                              ByVal mPERIODO As CLS_PERIODO, _
+                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                              ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                              ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                              ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION _
                               )
 
         Try
@@ -145,12 +145,12 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
 
     End Function
 
-    Public Function p_08_CompensacionEXT(ByVal mTRABAJADOR As OBJETOS.CLS_TRABAJADORc, _
-                            ByVal mPERIODO As OBJETOS.CLS_PERIODO, _
-                            ByVal mCONCEPTOS As OBJETOS.CLS_COLLECTION_CONCEPTOS, _
-                            ByVal mANUALES As OBJETOS.CLS_COLLECTION_CONCEPTOS, _
-                            ByVal mSALDOS As OBJETOS.CLS_SALDOS_COLLECTION, _
-                            ByVal mTIEMPoEXTRA As OBJETOS.CLS_TIEMPoEXTRA_COLLECTION _
+    Public Function p_08_CompensacionEXT(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                            ByVal mPERIODO As CLS_PERIODO, _
+                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                            ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                            ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                            ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION _
                             )
 
         Try
@@ -172,12 +172,12 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
 
 
     End Function
-    Public Function p_08A_CompensacionCCT(ByVal mTRABAJADOR As OBJETOS.CLS_TRABAJADORc, _
-                                      ByVal mPERIODO As OBJETOS.CLS_PERIODO, _
-                                      ByVal mCONCEPTOS As OBJETOS.CLS_COLLECTION_CONCEPTOS, _
-                                      ByVal mANUALES As OBJETOS.CLS_COLLECTION_CONCEPTOS, _
-                                      ByVal mSALDOS As OBJETOS.CLS_SALDOS_COLLECTION, _
-                                      ByVal mTIEMPoEXTRA As OBJETOS.CLS_TIEMPoEXTRA_COLLECTION _
+    Public Function p_08A_CompensacionCCT(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                      ByVal mPERIODO As CLS_PERIODO, _
+                                      ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                      ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                      ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                      ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION _
                                       )
 
         Try
@@ -217,10 +217,10 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
     ''' Splits overtime, holiday and rest-day pay into exempt and taxable parts, week by week.
     ''' The weekly exempt cap is shared by those concepts in a fixed order.
     ''' </summary>
-    Public Overridable Function p_10_HORAS_EXTRAS_(ByVal mTRABAJADOR As OBJETOS.CLS_TRABAJADORc, _
-                                ByVal mPERIODO As OBJETOS.CLS_PERIODO, _
-                                ByVal mCONCEPTOS As OBJETOS.CLS_COLLECTION_CONCEPTOS, _
-                                ByVal mCONCEPTOSHrs As OBJETOS.CLS_TIEMPoEXTRA_COLLECTION _
+    Public Overridable Function p_10_HORAS_EXTRAS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                ByVal mPERIODO As CLS_PERIODO, _
+                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                ByVal mCONCEPTOSHrs As CLS_TIEMPoEXTRA_COLLECTION _
                                 )
 
         ' With no overtime collection nothing is touched, including the totals below.
@@ -513,7 +513,7 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
     ''' Triple pay is an eighth of the daily wage times 3 per hour, all taxable. E.g. 400 a day
     ''' and 3 hours give 450. After an error it returns Nothing.
     ''' </summary>
-    Private Function SUB_HORAS_EXTRAS_TRIPLES_01_(ByVal mTRABAJADOR As OBJETOS.CLS_TRABAJADORc, _
+    Private Function SUB_HORAS_EXTRAS_TRIPLES_01_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                     ByVal Horas As Double _
                                     ) As double()
         ' Four slots: 0 gross, 1 exempt (left at 0), 2 taxable.
@@ -537,8 +537,8 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
         End Try
     End Function
 
-    Private Function SUB_HORAS_EXTRAS_DOBLES_P_(ByVal mTRABAJADOR As OBJETOS.CLS_TRABAJADORc, _
-                                ByVal mPERIODO As OBJETOS.CLS_PERIODO, _
+    Private Function SUB_HORAS_EXTRAS_DOBLES_P_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                ByVal mPERIODO As CLS_PERIODO, _
                                     ByVal Horas As Double, _
                                    ByVal MontoAnterior As Double, _
                                    ByVal nExentos As Integer, _
@@ -599,8 +599,8 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
 
     End Function
 
-    Private Function SUB_HORAS_EXTRAS_FIJAS_P_(ByVal mTRABAJADOR As OBJETOS.CLS_TRABAJADORc, _
-                              ByVal mPERIODO As OBJETOS.CLS_PERIODO, _
+    Private Function SUB_HORAS_EXTRAS_FIJAS_P_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                              ByVal mPERIODO As CLS_PERIODO, _
                                   ByVal Horas As Double, _
                                  ByVal MontoAnterior As Double, _
                                  ByVal nExentos As Integer, _

@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports Espirit_INVERT.CALCULO.FORMULAS.BASE_de_DATOS
 
 Partial Public Class CLS_CRYSTAL_SHAM
-    Implements Espirit_INVERT.I_FORMULARIO
+    Implements I_FORMULARIO
 
     ''' <summary>
     ''' Attendance bonus. When captured, the first nonzero of Cap1, Cap2 and Cap3 wins. Otherwise

@@ -23,7 +23,7 @@ Public Class CLS_CRYSTAL_SHAM_fin : Inherits CLS_CRYSTAL_SHAM
     ''' Exento_UMA flag.
     ''' </summary>
     Public Function p_10_HORAS_EXTRAS_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc _
-                                      , ByVal mPERIODO As NOMINAS.CLS_PERIODO _
+                                      , ByVal mPERIODO As CLS_PERIODO _
                                       , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
                                       , ByVal mCONCEPTOSHrs As CLS_TIEMPoEXTRA_COLLECTION)
         'Clave..........:   010.-HORAS EXTRAS()

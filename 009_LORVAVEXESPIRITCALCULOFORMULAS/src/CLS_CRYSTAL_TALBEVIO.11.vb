@@ -9,7 +9,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
     ''' charged, and only in companies 001, 002 and 004; anyone else keeps whatever Total already
     ''' held.
     ''' </summary>
-    Public Function d_77_CUOTA_SINDICAL_MUSICOS_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_77_CUOTA_SINDICAL_MUSICOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 With mTRABAJADOR
@@ -40,7 +40,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
     ''' Cap1; otherwise Total is left untouched, not reset. The Object result is never set; the
     ''' outcome lives in mCONCEPTOS.
     ''' </summary>
-    Public Function d_78_ESTACIONAMIENTO_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_78_ESTACIONAMIENTO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("78").Capturado Then
@@ -51,7 +51,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
             MessageBox.Show("d_78_ESTACIONAMIENTO_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_78A_PAGO_BOLETOS_AVION_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_78A_PAGO_BOLETOS_AVION_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("78A").Capturado Then
@@ -63,7 +63,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End Try
     End Function
 
-    Public Function d_79_AGUINALDO_SINDICATO_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_79_AGUINALDO_SINDICATO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("79").Capturado Then
@@ -75,7 +75,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End Try
     End Function
 
-    Public Function d_80_AYUDA_PRO_FAMILIAR_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_80_AYUDA_PRO_FAMILIAR_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("80").Capturado Then
@@ -87,7 +87,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End Try
     End Function
 
-    Public Function d_81_MULTA_SINDICAL_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_81_MULTA_SINDICAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("81").Capturado Then
@@ -99,7 +99,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End Try
     End Function
 
-    Public Function d_82_GASTOS_MEDICOS_MENORES_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_82_GASTOS_MEDICOS_MENORES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("82").Capturado Then
@@ -111,7 +111,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End Try
     End Function
 
-    Public Function d_83_GASTOS_MEDICOS_MAYORES_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_83_GASTOS_MEDICOS_MAYORES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("83").Capturado Then
@@ -123,7 +123,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End Try
     End Function
 
-    Public Function d_84_DUPLICADO_GAFETE_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_84_DUPLICADO_GAFETE_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("84").Capturado Then
@@ -135,7 +135,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End Try
     End Function
 
-    Public Function d_84A_LITE_SUPPORT_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_84A_LITE_SUPPORT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("84A").Capturado Then
@@ -147,7 +147,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End Try
     End Function
 
-    Public Function d_69_NotasConsumo_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_69_NotasConsumo_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("69").Capturado Then
@@ -158,7 +158,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
             MessageBox.Show("d_69_NotasConsumo_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_73_CuotaEMME_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_73_CuotaEMME_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("73").Capturado Then
@@ -175,7 +175,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
     ''' concept "77", the same key d_77_CUOTA_SINDICAL_MUSICOS_ writes, so whichever of the two runs
     ''' later sets the final value.
     ''' </summary>
-    Public Function d_77_HrsNoLaboradas_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_77_HrsNoLaboradas_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 With mTRABAJADOR
@@ -198,7 +198,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End Try
     End Function
 
-    Public Function d_85_ReposicionTarjetaVales_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_85_ReposicionTarjetaVales_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("85").Capturado Then
@@ -210,7 +210,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End Try
     End Function
 
-    Public Function d_86_ReposicionTarjetaNomina_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_86_ReposicionTarjetaNomina_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("86").Capturado Then
@@ -222,7 +222,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End Try
     End Function
 
-    Public Function d_87_FONDO_FIJO_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_87_FONDO_FIJO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("87").Capturado Then
@@ -233,7 +233,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
             MessageBox.Show("d_87_FONDO_FIJO_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_90_DESC_ANTICIPO_NOMINA_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_90_DESC_ANTICIPO_NOMINA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("90").Capturado Then
@@ -244,7 +244,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
             MessageBox.Show("d_90_DESC_ANTICIPO_NOMINA_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_91_DESC_ANTICIPO_NOMINA_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_91_DESC_ANTICIPO_NOMINA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("91").Capturado Then
@@ -255,7 +255,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
             MessageBox.Show("d_90_DESC_ANTICIPO_NOMINA_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_99_SobreGiro_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_99_SobreGiro_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 With mTRABAJADOR
@@ -277,7 +277,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
     ''' else keeps TOTA, REDO and DEDU as they were. Must run after TOTA and DEDU hold their final
     ''' amounts.
     ''' </summary>
-    Public Function d_REDO_REDONDEO_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_REDO_REDONDEO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If UCase(mTRABAJADOR.TipoPago.Trim) = "EFECTIVO" Then
@@ -307,7 +307,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
     ''' <summary>
     ''' Aguinaldo days come only from the keyed-in Cap1; no days are computed here.
     ''' </summary>
-    Public Function c_DAGU_DIAS_AGUINALDO_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function c_DAGU_DIAS_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("DAGU").Capturado Then
@@ -322,7 +322,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
     ''' <summary>
     ''' PTU days likewise come only from the keyed-in Cap1.
     ''' </summary>
-    Public Function c_DPTU_DIAS_PTU_(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function c_DPTU_DIAS_PTU_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
                 If .Item("DPTU").Capturado Then
@@ -338,7 +338,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
     ''' Counts unexcused absences ('F' rows in gdtFALTAS) for the worker in the period. Nothing is
     ''' computed unless PagoVigencia is "NO"; Total then stays as it was.
     ''' </summary>
-    Public Overridable Function c_DIASF_DiasFaltaInjustificada(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DIASF_DiasFaltaInjustificada(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
 
             With mTRABAJADOR
@@ -399,7 +399,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
     ''' Same window rules as c_DIASF_DiasFaltaInjustificada, but counted from gdtAUSENTISMOSc rows
     ''' of type 'PP', with no PagoVigencia condition and no cap.
     ''' </summary>
-    Public Overridable Function c_DPXP_DiasPermisoPaternidad(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DPXP_DiasPermisoPaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -445,7 +445,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
     ''' window follows TipoCorteIncapacidades, not the absence setting, and nothing is computed
     ''' unless PagoVigencia is "NO".
     ''' </summary>
-    Public Overridable Function c_DINCAP_DiasIncapacidadEG(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DINCAP_DiasIncapacidadEG(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
 
             With mTRABAJADOR
@@ -505,7 +505,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
     ''' Same as c_DINCAP_DiasIncapacidadEG except that rows classified 'M' are counted; the same 6
     ''' and 15 day caps apply.
     ''' </summary>
-    Public Overridable Function c_DIASM_DiasIncapacidadMaternidad(ByVal mTRABAJADOR As CLS_PERSONAL.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function c_DIASM_DiasIncapacidadMaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
 
             With mTRABAJADOR

@@ -19,7 +19,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
     ''' Sets voucher concept 45 and copies its exempt part into 49 and EX49. The monthly exempt
     ''' room is 30 daily units minus what EX49 has already accumulated this month, floored at 0.
     ''' </summary>
-    Public Function p_45_ValesDespensa(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As ESPIRIT.CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION) As Object
+    Public Function p_45_ValesDespensa(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Dim mVALES_DESPENSA_ As Double, mPORCENTAJE As Double, mVALESEXENTOS As Double
         With mTRABAJADOR
             Try
@@ -142,7 +142,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
     ''' <summary>
     ''' Sets 45A. The whole amount is taxable, because Exento is forced to 0.
     ''' </summary>
-    Public Function p_45A_ComplementoVales(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As ESPIRIT.CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION) As Object
+    Public Function p_45A_ComplementoVales(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Dim mDIAS_SA As Double
         Dim mDIAS_AC_SA As Double, mSUELDO_MENSUAL As Double
         With mCONCEPTOS
@@ -212,7 +212,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End With
     End Function
 
-    Public Function p_46_SUBSIDIO_POR_INCAP_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_46_SUBSIDIO_POR_INCAP_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         With mCONCEPTOS
             Try
                 ' A setting of 0 disables this concept and leaves its values unchanged.
@@ -244,7 +244,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
 
     End Function
 
-    Public Function p_50_AJUSTE_SUELDOS_NETOS_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_50_AJUSTE_SUELDOS_NETOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Dim mAJUSTE As Double
         With mCONCEPTOS
             Try
@@ -267,7 +267,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End With
     End Function
 
-    Public Function p_56B_RembolsoInfonavit(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As ESPIRIT.CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION) As Object
+    Public Function p_56B_RembolsoInfonavit(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Dim mREMBOLSOS_INFONAVIT_ As Double
         With mCONCEPTOS
             Try
@@ -287,7 +287,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End With
     End Function
 
-    Public Function p_890Z_AJUSTE_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_890Z_AJUSTE_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         With mCONCEPTOS
             Try
                 ' Only a captured amount is written; otherwise Total keeps its prior value.
@@ -298,7 +298,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End With
     End Function
 
-    Public Function d_590Z_AJUSTE_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_590Z_AJUSTE_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         With mCONCEPTOS
             Try
                 If .Item("590Z").Capturado = True Then .Item("590Z").Total = .Item("590Z").Cap1
@@ -312,7 +312,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
     ''' Sets withholding 51B for profit sharing (08A) and year-end bonus (31, 31A) when their
     ''' Reglamento is 86, using the marginal rate from the monthly table.
     ''' </summary>
-    Public Function d_51x_REGLAMENTO_86_PTU_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function d_51x_REGLAMENTO_86_PTU_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Dim mISPT As Double
         Dim mDIAS_DEL_MES As Double
         Dim mBRUTO As Double
@@ -425,7 +425,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End With
     End Function
 
-    Public Overridable Function d_51_ISPT_SegunTabla(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function d_51_ISPT_SegunTabla(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             CalculaISRNominaSegunTabla(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
@@ -433,7 +433,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         End Try
     End Function
 
-    Public Overridable Function d_51_ISPT_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As ESPIRIT.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Overridable Function d_51_ISPT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) As Object
         Dim MLimiteInferior As Double
         Dim MCuotaFija As Double
         Dim MExcedente As Double

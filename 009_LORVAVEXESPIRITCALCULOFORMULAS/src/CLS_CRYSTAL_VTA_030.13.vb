@@ -8,8 +8,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
 
 #Region " Ciclos Deducciones "
 
-    Public Function c_DEDU_DEDUCCIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_DEDU_DEDUCCIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                            ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mC As LORVAVEX.ESPIRIT.CLS_CONCEPTO
 
@@ -33,8 +33,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
 
 #Region " Ciclos Costo de Nomina "
 
-    Public Function c_CHEQ_NOMINA_ELECTRONICA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_CHEQ_NOMINA_ELECTRONICA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                        ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 Dim NetoAPagar As Double
@@ -59,8 +59,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
 
     End Function
 
-    Public Function c_CHEQ_NOMINA_ELECTRONICA2_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-              ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_CHEQ_NOMINA_ELECTRONICA2_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+              ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 Dim NetoAPagar As Double
@@ -100,8 +100,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
     End Function
 
 
-    Public Function c_CHEQ1_MONEDA_EXTRANJERA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_CHEQ1_MONEDA_EXTRANJERA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                        ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             If UCase(mTRABAJADOR.TipoPago.Trim) = "TARJETA" Or UCase(mTRABAJADOR.TipoPago.Trim) = "CHEQUE" Then
                 With mCONCEPTOS
@@ -121,8 +121,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
 
 #Region " Ciclos Efectivo"
 
-    Public Function c_TOTA_NOMINA_EN_EFECTIVO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_TOTA_NOMINA_EN_EFECTIVO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                        ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             ' For other payment methods TOTA is not cleared here.
             If UCase(mTRABAJADOR.TipoPago.Trim) = "EFECTIVO" Then
@@ -141,8 +141,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
 
 #Region " Exentos "
 
-    Public Function c_EXEN_EXENTOS_NOMINA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                      ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_EXEN_EXENTOS_NOMINA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                      ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mC As LORVAVEX.ESPIRIT.CLS_CONCEPTO
             Dim mExento As Double = 0.0
@@ -161,8 +161,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
         End Try
     End Function
 
-    Public Function c_EXEN_DEDUCIBLE_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                  ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_EXEN_DEDUCIBLE_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                  ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
 
@@ -189,8 +189,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
 
 #Region " Gravados "
 
-    Public Function c_PGR1_PERCEPCION_GRAVADA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-              ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_PGR1_PERCEPCION_GRAVADA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+              ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             LORVAVEX.ESPIRIT.MOD_FUNCIONES.GENERA_PERCEPCION_GRAVADA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
@@ -202,8 +202,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
 
 #Region " Ciclos Dos por ciento sobre nomina del mes "
 
-    Public Function c_DOS_POR_CIENTO_SN_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_DOS_POR_CIENTO_SN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                            ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mC As LORVAVEX.ESPIRIT.CLS_CONCEPTO
             Dim ClavesConceptos As String
@@ -242,8 +242,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
 
 #Region " No Calculado durante la Incapacidad / ausentismo "
 
-    Public Function c_NO_CALCULADO_INCAPACITADO(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                  ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_NO_CALCULADO_INCAPACITADO(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                  ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
 
             mCONCEPTOS.Item("DINCAP").Total = mTRABAJADOR.DiasIncapacidad
@@ -266,8 +266,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
 
 #Region " 01A Divisas Extranjeras Fonacot "
 
-    Public Function c_01A_DIVISAS_EXTRANJERAS_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                     ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_01A_DIVISAS_EXTRANJERAS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                     ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
 
             Dim p As CLS_PERIODO = mPERIODO
@@ -333,8 +333,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
 #Region " Ciclo IETU "
 
 
-    Public Function c_IETU(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                  ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_IETU(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                  ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mC As LORVAVEX.ESPIRIT.CLS_CONCEPTO
             Dim mTotaliza As Boolean
@@ -354,10 +354,10 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
 
 #Region " Fx "
 
-    Protected Sub fnAplicaPercepciones(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-              ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-              ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-              ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION, _
+    Protected Sub fnAplicaPercepciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+              ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+              ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+              ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION, _
               ByVal Operacion As String)
         Try
             Dim mC As LORVAVEX.ESPIRIT.CLS_CONCEPTO
@@ -390,7 +390,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
         End Try
     End Sub
 
-    Protected Sub fnREGLAMENTO_IMPUESTOS(ByVal mCONCEPTO As LORVAVEX.ESPIRIT.CLS_CONCEPTO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Protected Sub fnREGLAMENTO_IMPUESTOS(ByVal mCONCEPTO As CLS_CONCEPTO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             ' The taxable part (total minus exempt) is added onto PGR1, PGR2 or PGR3 by
             ' regulation code; any other code adds nothing. Nothing is reset here, so each
@@ -410,10 +410,10 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
         End Try
     End Sub
 
-    Protected Sub fnAplicaSaldoSyDeducciones(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                      ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                      ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                      ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION, _
+    Protected Sub fnAplicaSaldoSyDeducciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                      ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                      ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                      ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION, _
                       ByVal AplicaSaldos As Boolean, ByVal Operacion As String)
         Try
             Dim mC As LORVAVEX.ESPIRIT.CLS_CONCEPTO

@@ -11,7 +11,7 @@ Imports LORVAVEX.ESPIRIT.MOD_ADMINISTRACION
 Imports LORVAVEX.ESPIRIT.DB_INTERFAZ
 Imports LORVAVEX.ESPIRIT.SP_PARAMETROS
 
-Partial Public Class CLS_CRYSTAL_VTA_030 : Implements LORVAVEX.ESPIRIT.I_FORMULARIO
+Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
 #Region "dclaraciones privadas"
     Public Function p_27B_AYUDA_GASOLINA_(mTRABAJADOR As CLS_TRABAJADORc,
                                           mPERIODO As CLS_PERIODO,

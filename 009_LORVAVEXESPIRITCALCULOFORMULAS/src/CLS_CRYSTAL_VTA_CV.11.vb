@@ -8,7 +8,7 @@ Imports LORVAVEX.ESPIRIT.REPORTES
 Imports LORVAVEX.ESPIRIT.CALCULO.MODULOS.CP
 
 Partial Public Class CLS_CRYSTAL_VTA_CV
-    Implements MODELO.I_FORMULARIO
+    Implements I_FORMULARIO
 
     '=====================================================================
     '77 CUOTA SINDICAL MUSICOS

@@ -5,7 +5,7 @@ Imports SERIALIZACION = LORVAVEX.ESPIRIT.SERIALIZACION
 Imports Microsoft.VisualBasic
 
 Partial Public Class CLS_DISENO
-    Implements LORVAVEX.ESPIRIT.I_FORMULARIO
+    Implements I_FORMULARIO
 
 #Region "Funciones"
 
@@ -14,7 +14,7 @@ Partial Public Class CLS_DISENO
     ''' exempt, capped at 5 daily base values when Cap1 is under 2 and 10 otherwise. Example: Cap1
     ''' 1, wage 300 and SM 200 give Total 600, with 300 exempt (cap 1000) and 300 taxable.
     ''' </summary>
-    Public Function p_17_FESTIVOTRABAJADO_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_17_FESTIVOTRABAJADO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         ' Errors are shown in a message box and swallowed. Concepts may be left partly updated
         ' while the caller carries on.
         Try
@@ -60,7 +60,7 @@ Partial Public Class CLS_DISENO
     ''' Total is recomputed only when Capturado; otherwise the existing Total is just split again.
     ''' Cap1 takes precedence over Cap2 and the two are not added together, unlike concept 17.
     ''' </summary>
-    Public Function p_18_DESCANSOTRABAJADO_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_18_DESCANSOTRABAJADO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
 
             With mTRABAJADOR
@@ -106,7 +106,7 @@ Partial Public Class CLS_DISENO
     ''' daily base value per Sunday. Example: 2 Sundays at 400 with PrimaDominical 0.25 give 200;
     ''' with SM 250 the cap is 500, so all 200 is exempt.
     ''' </summary>
-    Public Function p_19_PRIMA_DOMINICAL_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_19_PRIMA_DOMINICAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -161,7 +161,7 @@ Partial Public Class CLS_DISENO
     ''' Vacation pay is fully taxable. When it is not captured, DVAC.Total supplies the days; if
     ''' that is zero or less, Total is left as it was.
     ''' </summary>
-    Public Function p_20_VACACIONES_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_20_VACACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -194,8 +194,8 @@ Partial Public Class CLS_DISENO
     ''' TipoPrimaVacacional (P, A or C), and any other value leaves concept 21 untouched. SM is the
     ''' yearly exemption cap of 15 daily base values; a base of 100 gives 1500.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                                           ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
+                                           ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 Dim SM As Double = IIf(.Item("21").Exento_UMA = True, gPARAMS02.UMA_Diario * 15, gPARAMS02.SalarioMinimoDf * 15)
@@ -288,7 +288,7 @@ Partial Public Class CLS_DISENO
     ''' The premium is a percentage of vacation pay (20 plus 20A). Cap1 records the combined days,
     ''' and the exemption is added to EXEN.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
 
         Try
             With mCONCEPTOS
@@ -364,7 +364,7 @@ Partial Public Class CLS_DISENO
     ''' Frecuencia_PrimaVac. In any other period Total is not recomputed, yet the EXEN line at the
     ''' end still runs and adds whatever EX21 already holds.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
 
         Try
             With mCONCEPTOS
@@ -483,7 +483,7 @@ Partial Public Class CLS_DISENO
     ''' Cap3 as a flat amount. This also runs when Cap3 is set without Capturado. When neither
     ''' condition holds, Total keeps its previous value.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_CAPTURADA_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_21_PRIMA_VACACIONAL_CAPTURADA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
 
         Try
             With mCONCEPTOS
@@ -539,7 +539,7 @@ Partial Public Class CLS_DISENO
     ''' Cap1 is the bonus amount, and the bonus is fully taxable. When it is not captured, the
     ''' existing Total is split as it stands.
     ''' </summary>
-    Public Function p_22_PREMIOxPRODUCTIVIDAD_(ByVal mTRABAJADOR As ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_22_PREMIOxPRODUCTIVIDAD_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("22").Capturado Then

@@ -26,9 +26,9 @@ Inherits CLS_DISENO
     ''' Overtime for concepts 10 and 17 (double) and 11 and 18 (triple). Cap1 is hours or days, and
     ''' Cap2 a captured amount.
     ''' </summary>
-    Public Function p_10_HORAS_EXTRAS_FIN(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                      ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                      ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_10_HORAS_EXTRAS_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                      ByVal mPERIODO As CLS_PERIODO,
+                                      ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                        ByVal mCONCEPTOSHrs As CLS_TIEMPOEXTRA_COLLECTION)
         Try
             With mCONCEPTOS
@@ -177,9 +177,9 @@ Inherits CLS_DISENO
     ''' Sunday premium for concept 19, exempt up to one daily base per Sunday. The exempt part is
     ''' added to EXEN.
     ''' </summary>
-    Public Function p_19_PRIMA_DOMINICAL_FIN_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                              ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                              ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_19_PRIMA_DOMINICAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                              ByVal mPERIODO As CLS_PERIODO, _
+                                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -291,9 +291,9 @@ Inherits CLS_DISENO
     ''' Proportional vacations for concept 20A: captured days or amount, days accrued since the last
     ''' anniversary, or a factor table for F09.
     ''' </summary>
-    Public Function p_20A_VacacionesProporcion(mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                         mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                         mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_20A_VacacionesProporcion(mTRABAJADOR As CLS_TRABAJADORc, _
+                                         mPERIODO As CLS_PERIODO, _
+                                         mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                          mFINIQUITO As CLS_FINIQUITO)
 
         With mTRABAJADOR
@@ -421,9 +421,9 @@ Inherits CLS_DISENO
     ''' Pays the remaining vacation balance as days × daily wage, either from a captured Cap1 or
     ''' from gdtVACACIONESSALDOS when PagaVac is SI.
     ''' </summary>
-    Public Function p_20B_LiqSaldoVacaciones(mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                             mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                             mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_20B_LiqSaldoVacaciones(mTRABAJADOR As CLS_TRABAJADORc,
+                                             mPERIODO As CLS_PERIODO,
+                                             mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                              mFINIQUITO As CLS_FINIQUITO)
         Try
             With mTRABAJADOR
@@ -472,10 +472,10 @@ Inherits CLS_DISENO
     ''' Captured or Cap3 entries go to the captured calculation with f_pvaca in Cap2; everything
     ''' else is prorated.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_FIN_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                               ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                               ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                               ByVal mCONCEPTOSANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_21_PRIMA_VACACIONAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                               ByVal mPERIODO As CLS_PERIODO, _
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                               ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 With mTRABAJADOR
@@ -502,10 +502,10 @@ Inherits CLS_DISENO
     ''' <summary>
     ''' Proportional year-end bonus for concept 30, then its exempt part against the yearly cap.
     ''' </summary>
-    Public Function p_30_AguinaldoProporcion(mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                         mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                         mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                         mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_30_AguinaldoProporcion(mTRABAJADOR As CLS_TRABAJADORc, _
+                                         mPERIODO As CLS_PERIODO, _
+                                         mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                         mANUALES As CLS_COLLECTION_CONCEPTOS,
                                          mFINIQUITO As CLS_FINIQUITO)
 
         With mTRABAJADOR
@@ -650,9 +650,9 @@ Inherits CLS_DISENO
 
     End Function
     'Indemnizacion
-    Public Function p_32_Indemnizacion(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                       ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                       ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_32_Indemnizacion(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                       ByVal mPERIODO As CLS_PERIODO,
+                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                        ByVal mFINIQUITO As CLS_FINIQUITO)
         ' Concept 32 picks its days from the first non-zero source: AntiguedadMonto as an amount,
         ' then IndemnizacionMeses (which uses AntiguedadMeses × 30 days), then IndeminizacionDias,
@@ -720,9 +720,9 @@ Inherits CLS_DISENO
     ''' <summary>
     ''' Concept 32A, taken from captured values or from rounded years of service.
     ''' </summary>
-    Public Function p_32A_INDEMNIZACION_20_DIAS_AÑO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                       ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                       ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_32A_INDEMNIZACION_20_DIAS_AÑO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                       ByVal mPERIODO As CLS_PERIODO,
+                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                        ByVal mFINIQUITO As CLS_FINIQUITO)
         Dim mC As CLS_CONCEPTO
         Dim mUmaDiaria As Double
@@ -789,9 +789,9 @@ Inherits CLS_DISENO
         End Try
 
     End Function
-    Public Function p_32B_GRATIF_RETIRO_FIN_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                       ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                       ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_32B_GRATIF_RETIRO_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                       ByVal mPERIODO As CLS_PERIODO,
+                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
 
         Try
@@ -810,9 +810,9 @@ Inherits CLS_DISENO
     ''' Seniority premium for concept 33 on a daily base capped at twice the UMA or minimum wage. It
     ''' is calculated only for F03 when not captured.
     ''' </summary>
-    Public Function p_33_PRIMA_ANTIGUEDAD_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                           ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                           ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
+    Public Function p_33_PRIMA_ANTIGUEDAD_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                           ByVal mPERIODO As CLS_PERIODO,
+                                           ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                            ByVal mFINIQUITO As CLS_FINIQUITO)
         Try
             Dim uma As Double = IIf(mCONCEPTOS.Item("33").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
@@ -851,11 +851,11 @@ Inherits CLS_DISENO
         End Try
     End Function
 
-    Public Function p_40B_PREMIO_PUNTUALIDAD_A_FIN_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
+    Public Function p_40B_PREMIO_PUNTUALIDAD_A_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                ByVal mPERIODO As CLS_PERIODO, _
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                                                 ByVal mTIEMPoEXTRA As CLS_TIEMPOEXTRA_COLLECTION)
         Try
             With mCONCEPTOS
@@ -874,11 +874,11 @@ Inherits CLS_DISENO
         End Try
     End Function
 
-    Public Function p_41A_PREMIO_ASISTENCIA_A_FIN_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                               ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                               ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                               ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                               ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
+    Public Function p_41A_PREMIO_ASISTENCIA_A_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                               ByVal mPERIODO As CLS_PERIODO, _
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                               ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                               ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                                                ByVal mTIEMPoEXTRA As CLS_TIEMPOEXTRA_COLLECTION)
         Try
             With mCONCEPTOS
@@ -903,11 +903,11 @@ Inherits CLS_DISENO
     End Function
 
     '=== PREMIO DE ASISTENCIA CASOS ESPECIALES QUE REBAJE RETARDOS
-    Public Function p_41C_PREMIO_ASISTENCIA_CC_FIN_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
+    Public Function p_41C_PREMIO_ASISTENCIA_CC_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                ByVal mPERIODO As CLS_PERIODO, _
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                                                 ByVal mTIEMPoEXTRA As CLS_TIEMPOEXTRA_COLLECTION)
         Try
             With mTRABAJADOR
@@ -937,10 +937,10 @@ Inherits CLS_DISENO
     ''' <summary>
     ''' Employee side of the savings fund, concept 44, paid out fully exempt.
     ''' </summary>
-    Public Function p_44_LiquidacionFondoAhorroTrabajador(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                        ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                        ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION)
+    Public Function p_44_LiquidacionFondoAhorroTrabajador(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                        ByVal mPERIODO As CLS_PERIODO, _
+                                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Dim mC As CLS_CONCEPTO
         Dim mSaldoFA44 As Double
         Try
@@ -984,10 +984,10 @@ Inherits CLS_DISENO
     ''' <summary>
     ''' Employer side of the savings fund, concept 44A, paid out fully exempt.
     ''' </summary>
-    Public Function p_44A_LiquidacionFondoAhorroEmpresa(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                        ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                        ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION)
+    Public Function p_44A_LiquidacionFondoAhorroEmpresa(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                        ByVal mPERIODO As CLS_PERIODO, _
+                                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Dim mC As CLS_CONCEPTO
         Dim mSaldoFA44 As Double
         Dim mConcepto As CLS_CONCEPTO
@@ -1029,11 +1029,11 @@ Inherits CLS_DISENO
     ''' <summary>
     ''' Food vouchers for concept 45, prorated on paid days and exempt up to 30 daily bases a month.
     ''' </summary>
-    Public Function p_45_ValesDespensa_FIN(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                            ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                            ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                            ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
+    Public Function p_45_ValesDespensa_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                            ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                            ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                                             ByVal mTIEMPoEXTRA As CLS_TIEMPOEXTRA_COLLECTION)
 
         Dim Mora As Integer
@@ -1116,11 +1116,11 @@ Inherits CLS_DISENO
     ''' <summary>
     ''' Voucher complement for concept 45A, prorated on paid days and fully taxable.
     ''' </summary>
-    Public Function p_45A_ComplementoVales_FIN_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
+    Public Function p_45A_ComplementoVales_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                ByVal mPERIODO As CLS_PERIODO, _
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                                                 ByVal mTIEMPoEXTRA As CLS_TIEMPOEXTRA_COLLECTION)
 
         Dim mComplementoVales As Double
@@ -1187,11 +1187,11 @@ Inherits CLS_DISENO
     End Function
 
     '=== LIQUIDACION DE CAJA DE AHORRO
-    Public Function p_49Y_LiquidacionCajaAhorro(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION)
+    Public Function p_49Y_LiquidacionCajaAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                ByVal mPERIODO As CLS_PERIODO, _
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Dim mC As CLS_CONCEPTO
         Dim mSaldo As Double
         Try
@@ -1211,11 +1211,11 @@ Inherits CLS_DISENO
             MessageBox.Show("d_49Y_LiquidacionCajaAhorro : " & ex.Message)
         End Try
     End Function
-    Public Function p_49Z_LiquidacionInteresesCaja(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                    ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                    ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                    ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                    ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION)
+    Public Function p_49Z_LiquidacionInteresesCaja(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                    ByVal mPERIODO As CLS_PERIODO, _
+                                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                    ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Dim mC As CLS_CONCEPTO
         Dim mSaldo As Double
         Try
@@ -1234,10 +1234,10 @@ Inherits CLS_DISENO
 
     'INICIO PROCEDIMIENTOS DE DEDUCCIONES
 
-    Public Overridable Function d_51_ISPT_ProyectaSUBSMen_FIN(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                                   ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                                   ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                                   ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
+    Public Overridable Function d_51_ISPT_ProyectaSUBSMen_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                   ByVal mPERIODO As CLS_PERIODO,
+                                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                   ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
                                                    ByVal AplicaPagoSubs As Boolean)
         ' ISR for the settlement is delegated whole to CalculaISRFiniquitoIncisoC.
         Try
@@ -1247,9 +1247,9 @@ Inherits CLS_DISENO
         End Try
     End Function
 
-    Public Function d_53_VALES_DESPENSA_FIN(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                            ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_53_VALES_DESPENSA_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
 
             With mCONCEPTOS
@@ -1272,11 +1272,11 @@ Inherits CLS_DISENO
     ''' Returns the savings fund balance: 54 + 54A + twice 42, less what 54B has already returned
     ''' this year.
     ''' </summary>
-    Public Function d_54B_DevFondoAhorroTrabajador(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                   ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                   ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                   ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                                   ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION)
+    Public Function d_54B_DevFondoAhorroTrabajador(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                   ByVal mPERIODO As CLS_PERIODO, _
+                                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                                   ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                                   ByVal mSALDOS As CLS_SALDOS_COLLECTION)
 
         Try
             Dim mAcuAnualTrabajador As Double = mANUALES.Item("54B").AcumuladoAnual
@@ -1308,10 +1308,10 @@ Inherits CLS_DISENO
     End Function
 
 
-    Public Function d_58_CUOTA_SINDICAL_FIN_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                             ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                             ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58_CUOTA_SINDICAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                             ByVal mPERIODO As CLS_PERIODO, _
+                                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                             ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Dim mUma, dvig, dpend, daus As Double
         Try
             With mTRABAJADOR
@@ -1347,10 +1347,10 @@ Inherits CLS_DISENO
     ''' Life-insurance union deduction 58A, for companies 009 and 012 only, category S workers with
     ''' at least one payroll day.
     ''' </summary>
-    Public Function d_58A_SEGURO_VIDA_CROC_FIN_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                             ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                             ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58A_SEGURO_VIDA_CROC_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                             ByVal mPERIODO As CLS_PERIODO, _
+                                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                             ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Dim mUma, dvig, dpend, daus As Double
         Try
             With mCONCEPTOS
@@ -1376,10 +1376,10 @@ Inherits CLS_DISENO
         End Try
     End Function
 
-    Public Function d_58B_OTROS_DESCUENTOS_SINDICAL_FIN_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                             ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                             ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58B_OTROS_DESCUENTOS_SINDICAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                             ByVal mPERIODO As CLS_PERIODO, _
+                                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                             ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Dim mUma, dvig, dpend, daus As Double
         Try
             With mCONCEPTOS
@@ -1407,10 +1407,10 @@ Inherits CLS_DISENO
     ''' <summary>
     ''' Housing insurance deduction for concept 66, applied only alongside concept 56.
     ''' </summary>
-    Public Function d_66_SEGURO_VIVIENDA_FIN_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                             ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                             ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_66_SEGURO_VIVIENDA_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                             ByVal mPERIODO As CLS_PERIODO, _
+                                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                             ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
 
         Try
             With mANUALES
@@ -1445,9 +1445,9 @@ Inherits CLS_DISENO
     '=== PROCEDIMIENTOS DE LLENADO DE COLUMNAS
     '=== ===================================================================
 
-    Public Overridable Function c_DINCAP_DiasIncapacidadEGFIN(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                    ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                    ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DINCAP_DiasIncapacidadEGFIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                    ByVal mPERIODO As CLS_PERIODO, _
+                                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         ' Counts incapacity days (type I) in the period or the cut window, depending on
         ' TipoCorteIncapacidades.
         Try
@@ -1499,9 +1499,9 @@ Inherits CLS_DISENO
         End Try
     End Function
 
-    Public Overridable Function c_DIASF_DiasFaltaInjustificada_FIN(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                        ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASF_DiasFaltaInjustificada_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                        ByVal mPERIODO As CLS_PERIODO, _
+                                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -1554,11 +1554,11 @@ Inherits CLS_DISENO
     ''' <summary>
     ''' Worked days for DVIG: days worked less vacation days, unless captured.
     ''' </summary>
-    Public Function c_DVIG_DiasTrabajados_FIN(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                          ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                          ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                          ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                          ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
+    Public Function c_DVIG_DiasTrabajados_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                          ByVal mPERIODO As CLS_PERIODO,
+                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                          ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                          ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                           ByVal mTIEMPoEXTRA As CLS_TIEMPOEXTRA_COLLECTION)
         With mTRABAJADOR
             Try
@@ -1596,11 +1596,11 @@ Inherits CLS_DISENO
     ''' <summary>
     ''' Counts absences over the cut dates into DAUS and removes them from DVIG.
     ''' </summary>
-    Public Function c_DAUS_DiasAusentismos_FIN(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                            ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                            ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                            ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
+    Public Function c_DAUS_DiasAusentismos_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                            ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
+                                            ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                                             ByVal mTIEMPoEXTRA As CLS_TIEMPOEXTRA_COLLECTION)
         With mCONCEPTOS
             With mPERIODO
@@ -1654,9 +1654,9 @@ Inherits CLS_DISENO
     ''' <summary>
     ''' Rounds the cash total to whole units and books the difference as REDO, a deduction.
     ''' </summary>
-    Public Function c_TOTA_NOMINA_EN_EFECTIVO_FIN(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                              ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                              ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_TOTA_NOMINA_EN_EFECTIVO_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                              ByVal mPERIODO As CLS_PERIODO,
+                                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim mTotal As Double
         Try
             With mCONCEPTOS
@@ -1682,9 +1682,9 @@ Inherits CLS_DISENO
         End Try
     End Function
 
-    Public Function c_EXENTOS_INDEMNIZACION_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                                   ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                                   ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_EXENTOS_INDEMNIZACION_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                   ByVal mPERIODO As CLS_PERIODO, _
+                                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             EXENTOS_INDEMNIZACION_G_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
@@ -1696,12 +1696,12 @@ Inherits CLS_DISENO
     ''' Runs the whole settlement in order: day columns, perceptions, totals, taxes and deductions,
     ''' provisions, then summaries.
     ''' </summary>
-    Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                        ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                        ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
-                                        ByVal mHORAsEXTRAS As LORVAVEX.ESPIRIT.CLS_TIEMPOEXTRA_COLLECTION,
-                                        ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
+    Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                        ByVal mPERIODO As CLS_PERIODO,
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                        ByVal mHORAsEXTRAS As CLS_TIEMPOEXTRA_COLLECTION,
+                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
                                         ByVal mFINIQUITO As CLS_FINIQUITO, ByVal LiqPrestamos As Boolean)
         ' Each step here catches its own errors and shows a message, so the run continues after a
         ' failed concept with that concept's values as they were.

@@ -4,12 +4,12 @@ Partial Public Class CLS_DRATAVO
     Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO
 
 
-Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                                      ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                                      ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                                      ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                                      ByVal mHORAsEXTRAS As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION, _
-                                      ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoFondoAhorro
+Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                      ByVal mPERIODO As CLS_PERIODO, _
+                                      ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                      ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                                      ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
+                                      ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoFondoAhorro
         Try
 
             With mTRABAJADOR
@@ -43,12 +43,12 @@ Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_
 
     End Sub
 
-Public Sub ProcesarCalculoPTU(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                              ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                              ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                              ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                              ByVal mHORAsEXTRAS As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION, _
-                              ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoPTU
+Public Sub ProcesarCalculoPTU(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                              ByVal mPERIODO As CLS_PERIODO, _
+                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                              ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                              ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
+                              ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoPTU
         Try
 
             With mTRABAJADOR
@@ -82,12 +82,12 @@ Public Sub ProcesarCalculoPTU(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJAD
         End Try
 
     End Sub
-Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                              ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                              ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                              ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                              ByVal mHORAsEXTRAS As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION, _
-                              ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoPeriodoEspecial
+Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                              ByVal mPERIODO As CLS_PERIODO, _
+                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                              ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                              ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
+                              ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoPeriodoEspecial
         Try
 
             With mTRABAJADOR
@@ -151,12 +151,12 @@ Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.
 ''' Nothing is calculated for a worker in this run, whatever the flag says. No concepts are
 ''' written.
 ''' </summary>
-Sub ProcesarCalculoContingencia(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                     ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                     ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                     ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                     ByVal mHORAsEXTRAS As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION, _
-                     ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoContingencia
+Sub ProcesarCalculoContingencia(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                     ByVal mPERIODO As CLS_PERIODO, _
+                     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                     ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                     ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
+                     ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoContingencia
 
 Try
 
@@ -177,12 +177,12 @@ End Sub
 ''' <summary>
 ''' Nothing is calculated for a worker in this run either, and no concepts are written.
 ''' </summary>
-Public Sub ProcesarCalculoEspecial2(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, _
-                             ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
-                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, _
-                             ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, _
-                             ByVal mHORAsEXTRAS As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION, _
-                             ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoEspecial2
+Public Sub ProcesarCalculoEspecial2(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                             ByVal mPERIODO As CLS_PERIODO, _
+                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                             ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
+                             ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
+                             ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoEspecial2
 Try
 
 With mTRABAJADOR

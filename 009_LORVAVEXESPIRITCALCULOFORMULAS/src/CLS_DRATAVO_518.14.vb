@@ -9,8 +9,8 @@ Partial Public Class CLS_DRATAVO_518
     ''' later steps read concept totals that earlier steps have filled in. For example, the guard
     ''' before the deductions reads PERC, DNOM, DVIG, DPEND and DVAC.
     ''' </summary>
-    Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As MODELO.CLS_TRABAJADORc,
-                                     ByVal mPERIODO As MODELO.CLS_PERIODO,
+    Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                     ByVal mPERIODO As CLS_PERIODO,
                                      ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                      ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                      ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
@@ -279,8 +279,8 @@ Partial Public Class CLS_DRATAVO_518
     ''' Computes the year-end bonus for one worker. Unlike the payroll run, there is no
     ''' operation-mode check, no Tabla_Ispt check and no guard on PERC or days.
     ''' </summary>
-    Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As MODELO.CLS_TRABAJADORc,
-                                        ByVal mPERIODO As MODELO.CLS_PERIODO,
+    Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                        ByVal mPERIODO As CLS_PERIODO,
                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                         ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                         ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,

@@ -8,7 +8,7 @@ Imports LORVAVEX.ESPIRIT.MOD_TABLAS
 Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
 
 
-    Public Function p_20A_VacacionesProporcionNom(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc, _
+    Public Function p_20A_VacacionesProporcionNom(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                                   ByVal mPERIODO As CLS_PERIODO, _
                                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
@@ -65,7 +65,7 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
         End Try
     End Function
 
-    Public Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc, _
+    Public Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                            ByVal mPERIODO As CLS_PERIODO, _
                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                                            ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
@@ -159,7 +159,7 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
 
     End Function
 
-    Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc, _
+    Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                                         ByVal mPERIODO As CLS_PERIODO, _
                                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                                                         ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
@@ -288,7 +288,7 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
 
     End Function
 
-    Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc, _
+    Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                                        ByVal mPERIODO As CLS_PERIODO, _
                                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                                                        ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
@@ -454,7 +454,7 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
 
     End Function
 
-    Public Function p_21_PRIMA_VACACIONAL_CAPTURADA_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc, _
+    Public Function p_21_PRIMA_VACACIONAL_CAPTURADA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                                         ByVal mPERIODO As CLS_PERIODO, _
                                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                                                         ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
@@ -550,7 +550,7 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
         End Try
     End Function
 
-    Public Function p_21A_P_VACACION_EJER_ANT_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc, _
+    Public Function p_21A_P_VACACION_EJER_ANT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                                ByVal mPERIODO As CLS_PERIODO, _
                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
@@ -576,7 +576,7 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
         End Try
     End Function
 
-    Public Function p_22_PREMIOxPRODUCTIVIDAD_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc, _
+    Public Function p_22_PREMIOxPRODUCTIVIDAD_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                                ByVal mPERIODO As CLS_PERIODO, _
                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
@@ -605,7 +605,7 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
         End Try
     End Function
 
-    Public Function p_23_GRATIFICACION_10_MAYO_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc, _
+    Public Function p_23_GRATIFICACION_10_MAYO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                                 ByVal mPERIODO As CLS_PERIODO, _
                                                 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
@@ -629,7 +629,7 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
 
     End Function
 
-    Public Function p_24_DESCUENTO_PAGO_EN_EXCESO_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc, _
+    Public Function p_24_DESCUENTO_PAGO_EN_EXCESO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                                   ByVal mPERIODO As CLS_PERIODO, _
                                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
@@ -651,7 +651,7 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
         End Try
     End Function
 
-    Public Function p_25_INCENTIVO_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc, _
+    Public Function p_25_INCENTIVO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                           ByVal mPERIODO As CLS_PERIODO, _
                                           ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
@@ -684,7 +684,7 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
         End Try
     End Function
 
-    Public Function p_27_AYUDA_RENTA_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc, _
+    Public Function p_27_AYUDA_RENTA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                       ByVal mPERIODO As CLS_PERIODO, _
                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
@@ -729,7 +729,7 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
         End Try
     End Function
 
-    Public Function p_27B_AYUDA_GASOLINA_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc, _
+    Public Function p_27B_AYUDA_GASOLINA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                          ByVal mPERIODO As CLS_PERIODO, _
                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try

@@ -3,7 +3,7 @@ Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 Imports LORVAVEX.ESPIRIT.MOD_TABLAS
 
 Partial Public Class CLS_DRATAVO_518
-    Implements LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO
+    Implements I_FORMULARIO
 
 
 #Region "Formulas"

@@ -5,7 +5,7 @@ Imports System.Windows.Forms
 Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_CONCEPTO_ZONA
 
 Partial Public Class CLS_DRATEREL_514
-    Implements CORE.I_FORMULARIO
+    Implements I_FORMULARIO
 
     ''' <summary>
     ''' The first nonzero of Cap1, Cap2, Cap3 wins, checked in that order, and Capturado is not

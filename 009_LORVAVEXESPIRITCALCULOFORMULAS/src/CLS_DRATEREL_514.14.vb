@@ -3,7 +3,7 @@ Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS.MOD_FUNCIONES
 Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 Imports LORVAVEX.ESPIRIT.CALCULO
 Partial Public Class CLS_DRATEREL_514
-    Implements LORVAVEX.ESPIRIT.DOMAIN.INTERFACES.I_FORMULARIO
+    Implements I_FORMULARIO
     Function c_CHEQ1_MONEDA_EXTRANJERA_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                                      ByVal mPERIODO As CLS_PERIODO,
                                                      ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)

@@ -2,7 +2,7 @@ Imports LORVAVEX.ESPIRIT
 Imports System.Math
 
 Partial Public Class CLS_ELLAVO
-	Implements LORVAVEX.ESPIRIT.I_FORMULARIO
+	Implements I_FORMULARIO
 
 	Public Function d_56_CreditoInfonavit(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
 										   ByVal mPERIODO As CLS_PERIODO, _

@@ -12,7 +12,7 @@ Imports Procnasa
 Partial Public Class CLS_GARDAZO
     Implements I_FORMULARIO
 
-    Public Function d_51x_REGLAMENTO_86_(ByVal mTRABAJADOR As Procnasa.CLS_TRABAJADORc, ByVal mPERIODO As Procnasa.CLS_PERIODO, ByVal mCONCEPTOS As Procnasa.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_51x_REGLAMENTO_86_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         '----------------------------------------------
         Dim IMP_ANTES As New Procnasa.CLS_IMPUESTOS
         Dim IMP_DESPUES As New Procnasa.CLS_IMPUESTOS
@@ -102,7 +102,7 @@ Partial Public Class CLS_GARDAZO
             MessageBox.Show("CLS_FLAMENCO.d__REGLAMENTO_86_ : " & ex.Message)
         End Try
     End Function
-    Public Overridable Function d_51B_REGLAMENTO_86_(ByVal mTRABAJADOR As Procnasa.CLS_TRABAJADORc, ByVal mPERIODO As Procnasa.CLS_PERIODO, ByVal mCONCEPTOS As Procnasa.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function d_51B_REGLAMENTO_86_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         '----------------------------------------------
         Dim IMP_ANTES As New Procnasa.CLS_IMPUESTOS
         Dim IMP_DESPUES As New Procnasa.CLS_IMPUESTOS

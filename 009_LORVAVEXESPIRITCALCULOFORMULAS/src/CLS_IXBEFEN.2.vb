@@ -15,10 +15,10 @@ Partial Public Class CLS_IXBEFEN
     ''' get a computed amount. For anyone else Total is not reset here, so it keeps whatever it
     ''' already held.
     ''' </summary>
-    Public Function p_04A_DESPENSA_CONTRATO(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                                , mANUALES As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                                , mSALDOS As FORMULAS.CLS_SALDOS_COLLECTION _
-                                , mTIEMPoEXTRA As FORMULAS.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_04A_DESPENSA_CONTRATO(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                                , mANUALES As CLS_COLLECTION_CONCEPTOS _
+                                , mSALDOS As CLS_SALDOS_COLLECTION _
+                                , mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
             With mCONCEPTOS
@@ -63,10 +63,10 @@ Partial Public Class CLS_IXBEFEN
     ''' <summary>
     ''' Pending days (05). DPEND.Total and 05.Cap1 hold the days, and 05.Total holds the money.
     ''' </summary>
-    Public Function p_05_DiasPendientes(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                          , mANUALES As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                          , mSALDOS As FORMULAS.CLS_SALDOS_COLLECTION _
-                          , mTIEMPoEXTRA As FORMULAS.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_05_DiasPendientes(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                          , mANUALES As CLS_COLLECTION_CONCEPTOS _
+                          , mSALDOS As CLS_SALDOS_COLLECTION _
+                          , mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
 
@@ -122,10 +122,10 @@ Partial Public Class CLS_IXBEFEN
     ''' <summary>
     ''' Only a captured amount is used here. Otherwise Total keeps its prior value.
     ''' </summary>
-    Public Function P_05A_DESC_FESTIVO_VAC(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                             , mANUALES As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                             , mSALDOS As FORMULAS.CLS_SALDOS_COLLECTION _
-                             , mTIEMPoEXTRA As FORMULAS.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function P_05A_DESC_FESTIVO_VAC(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                             , mANUALES As CLS_COLLECTION_CONCEPTOS _
+                             , mSALDOS As CLS_SALDOS_COLLECTION _
+                             , mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
             With mCONCEPTOS
@@ -148,10 +148,10 @@ Partial Public Class CLS_IXBEFEN
     ''' Piecework (06). The first non-zero value of Cap1, Cap2 and Cap3 is taken. If all three are
     ''' zero, Total keeps its prior value.
     ''' </summary>
-    Public Function p_06_Destajos(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                        , mANUALES As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                        , mSALDOS As FORMULAS.CLS_SALDOS_COLLECTION _
-                        , mTIEMPoEXTRA As FORMULAS.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_06_Destajos(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                        , mANUALES As CLS_COLLECTION_CONCEPTOS _
+                        , mSALDOS As CLS_SALDOS_COLLECTION _
+                        , mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
 
@@ -178,10 +178,10 @@ Partial Public Class CLS_IXBEFEN
 
     End Function
 
-    Public Function p_07_NivelacionPuesto(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                        , mANUALES As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                        , mSALDOS As FORMULAS.CLS_SALDOS_COLLECTION _
-                        , mTIEMPoEXTRA As FORMULAS.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_07_NivelacionPuesto(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                        , mANUALES As CLS_COLLECTION_CONCEPTOS _
+                        , mSALDOS As CLS_SALDOS_COLLECTION _
+                        , mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
             
@@ -205,10 +205,10 @@ Partial Public Class CLS_IXBEFEN
         End Try
     End Function
 
-    Public Function p_08_DescDespensa(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                       , mANUALES As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                       , mSALDOS As FORMULAS.CLS_SALDOS_COLLECTION _
-                       , mTIEMPoEXTRA As FORMULAS.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_08_DescDespensa(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                       , mANUALES As CLS_COLLECTION_CONCEPTOS _
+                       , mSALDOS As CLS_SALDOS_COLLECTION _
+                       , mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
             With mCONCEPTOS
@@ -236,7 +236,7 @@ Partial Public Class CLS_IXBEFEN
     ''' Overtime, holiday and rest-day pay, worked out week by week. When mCONCEPTOSHrs is Nothing,
     ''' nothing runs and no total is reset.
     ''' </summary>
-    Public Overridable Function p_10_HORAS_EXTRAS_(ByVal mTRABAJADOR As Objetos.CLS_TRABAJADORc _
+    Public Overridable Function p_10_HORAS_EXTRAS_(ByVal mTRABAJADOR As CLS_TRABAJADORc _
                                    , mPERIODO As CLS_PERIODO _
                                    , mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
                                    , mCONCEPTOSHrs As CLS_TIEMPoEXTRA_COLLECTION)
@@ -372,7 +372,7 @@ Partial Public Class CLS_IXBEFEN
     ''' For example, a daily wage of 400 and 3 hours give 450. Element (2) equals (0), while (1) and
     ''' (3) stay 0. With zero or negative hours, all elements are 0.
     ''' </summary>
-    Private Function SUB_HORAS_EXTRAS_TRIPLES_01_(ByVal mTRABAJADOR As Objetos.CLS_TRABAJADORc _
+    Private Function SUB_HORAS_EXTRAS_TRIPLES_01_(ByVal mTRABAJADOR As CLS_TRABAJADORc _
                                    , ByVal Horas#) As Double()
 
         ' Para Regresar El arreglo del total de POR REGLA TRI-Actu-TRI2-Antes-TRI3-Total
@@ -406,7 +406,7 @@ Partial Public Class CLS_IXBEFEN
     ''' taxable parts. Monto is the cap: the UMA or minimum-wage daily value, times 5, times
     ''' nExentos.
     ''' </summary>
-    Private Function SUB_HORAS_EXTRAS_DOBLES_P_(ByVal mTRABAJADOR As Objetos.CLS_TRABAJADORc _
+    Private Function SUB_HORAS_EXTRAS_DOBLES_P_(ByVal mTRABAJADOR As CLS_TRABAJADORc _
                             , mPERIODO As CLS_PERIODO _
                             , ByVal Horas# _
                             , ByVal MontoAnterior# _
@@ -475,7 +475,7 @@ Partial Public Class CLS_IXBEFEN
     ''' Rest-day pay is double the daily wage per day, with the same exempt rules and cap as double
     ''' hours. For example, a daily wage of 400 and 1 day give 800.
     ''' </summary>
-    Private Function SUB_DESCANSO_(ByVal mTRABAJADOR As Objetos.CLS_TRABAJADORc _
+    Private Function SUB_DESCANSO_(ByVal mTRABAJADOR As CLS_TRABAJADORc _
                                    , ByVal mPERIODO As CLS_PERIODO _
                                    , ByVal Dias# _
                                    , ByVal MontoAnterior# _
@@ -535,7 +535,7 @@ Partial Public Class CLS_IXBEFEN
     ''' Holiday pay is double the daily wage per day, with the same exempt rules as double hours,
     ''' except that the cap is based on the number of days.
     ''' </summary>
-    Private Function SUB_FESTIVO_(ByVal mTRABAJADOR As Objetos.CLS_TRABAJADORc _
+    Private Function SUB_FESTIVO_(ByVal mTRABAJADOR As CLS_TRABAJADORc _
                                    , ByVal mPERIODO As CLS_PERIODO _
                                    , ByVal Dias# _
                                    , ByVal MontoAnterior# _
@@ -602,10 +602,10 @@ Partial Public Class CLS_IXBEFEN
     ''' Double hours captured directly (10A). The amount is fully taxable, and this method adds
     ''' nothing to PGR1.
     ''' </summary>
-    Public Function p_10A_HorasDobles(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                         , mANUALES As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                         , mSALDOS As FORMULAS.CLS_SALDOS_COLLECTION _
-                         , mTIEMPoEXTRA As FORMULAS.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_10A_HorasDobles(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                         , mANUALES As CLS_COLLECTION_CONCEPTOS _
+                         , mSALDOS As CLS_SALDOS_COLLECTION _
+                         , mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
             With mCONCEPTOS
@@ -628,7 +628,7 @@ Partial Public Class CLS_IXBEFEN
     ''' <summary>
     ''' Pay advance (12): days at the daily wage plus a fixed amount.
     ''' </summary>
-    Public Function p_12_ANTICIPO_SUELDO_(ByVal mTRABAJADOR As Objetos.CLS_TRABAJADORc _
+    Public Function p_12_ANTICIPO_SUELDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc _
                             , mPERIODO As CLS_PERIODO _
                             , mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
@@ -659,10 +659,10 @@ Partial Public Class CLS_IXBEFEN
     ''' <summary>
     ''' Bonus (12A), taken from a captured amount only. Otherwise Total keeps its prior value.
     ''' </summary>
-    Public Function P_12A_BONOS_EJECT_2006(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                        , mANUALES As FORMULAS.CLS_COLLECTION_CONCEPTOS _
-                        , mSALDOS As FORMULAS.CLS_SALDOS_COLLECTION _
-                        , mTIEMPoEXTRA As FORMULAS.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function P_12A_BONOS_EJECT_2006(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                        , mANUALES As CLS_COLLECTION_CONCEPTOS _
+                        , mSALDOS As CLS_SALDOS_COLLECTION _
+                        , mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
 
@@ -686,7 +686,7 @@ Partial Public Class CLS_IXBEFEN
 
     End Function
 
-    Public Function p_13_GRATIFICACIONES_(ByVal mTRABAJADOR As Objetos.CLS_TRABAJADORc _
+    Public Function p_13_GRATIFICACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc _
                             , mPERIODO As CLS_PERIODO _
                             , mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try

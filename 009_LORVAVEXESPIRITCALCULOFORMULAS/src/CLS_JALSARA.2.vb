@@ -11,7 +11,7 @@ Partial Public Class CLS_JALSARA
     ''' previous value and is still added to PGR1, so calling this twice for one period counts it
     ''' twice.
     ''' </summary>
-    Function p_12_ANTICIPO_SUELDO_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function p_12_ANTICIPO_SUELDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         ' On an exception the message is shown and the run continues; any totals already updated
         ' stay updated.
         Try
@@ -35,7 +35,7 @@ Partial Public Class CLS_JALSARA
             MessageBox.Show("p_12_ANTICIPO_SUELDO_() : " & ex.Message)
         End Try
     End Function
-    Function p_13_GRATIFICACIONES_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function p_13_GRATIFICACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' calculo del CONCEPTO::GRATIFICACIONES =====================================================================================
@@ -57,7 +57,7 @@ Partial Public Class CLS_JALSARA
             MessageBox.Show("p_13_GRATIFICACIONES_() : " & ex.Message)
         End Try
     End Function
-    Function p_13A_GRATIFICACION_ESPECIAL_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function p_13A_GRATIFICACION_ESPECIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' calculo del CONCEPTO::GRATIFICACIONES =====================================================================================
@@ -79,7 +79,7 @@ Partial Public Class CLS_JALSARA
             MessageBox.Show("p_13A_GRATIFICACION_ESPECIAL_() : " & ex.Message)
         End Try
     End Function
-    Function p_14_RETROACTIVO_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function p_14_RETROACTIVO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim DoubleCapturado As Double
         Dim DobleExento As Double
         Try
@@ -107,7 +107,7 @@ Partial Public Class CLS_JALSARA
             MessageBox.Show("p_14_RETROACTIVO_() : " & ex.Message)
         End Try
     End Function
-    Function p_15_TURNOS_DOBLES_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function p_15_TURNOS_DOBLES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' calculo del CONCEPTO::TURNOS DOBLES =====================================================================================
@@ -129,7 +129,7 @@ Partial Public Class CLS_JALSARA
             MessageBox.Show("p_15_TURNOS_DOBLES_() : " & ex.Message)
         End Try
     End Function
-    Function p_16_COMPENSACIONES_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function p_16_COMPENSACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' calculo del CONCEPTO::COMPENSACIONES =====================================================================================
@@ -151,7 +151,7 @@ Partial Public Class CLS_JALSARA
             MessageBox.Show("p_16_COMPENSACIONES_() : " & ex.Message)
         End Try
     End Function
-    Function p_19_PRIMA_DOMINICAL_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function p_19_PRIMA_DOMINICAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim mSALARIO As Double
         Dim myTRABAJADOR As DATOS.CLS_TRABAJADORc = mTRABAJADOR
         Dim myCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -209,7 +209,7 @@ Partial Public Class CLS_JALSARA
             MessageBox.Show("p_19_PRIMA_DOMINICAL_: " & ex.Message)
         End Try
     End Function
-    Function p_20_VACACIONES_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function p_20_VACACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim myTRABAJADOR As DATOS.CLS_TRABAJADORc = mTRABAJADOR
         Dim myCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
         Try
@@ -242,7 +242,7 @@ Partial Public Class CLS_JALSARA
             MessageBox.Show("p_20_VACACIONES_: " & ex.Message)
         End Try
     End Function
-    Function p_20A_VacacionesProporcion(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function p_20A_VacacionesProporcion(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim myTRABAJADOR As DATOS.CLS_TRABAJADORc = mTRABAJADOR
         Dim myCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
         Try
@@ -286,7 +286,7 @@ Partial Public Class CLS_JALSARA
             MessageBox.Show("p_20A_VacacionesProporcion : " & ex.Message)
         End Try
     End Function
-    Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
+    Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' Any other value of TipoPrimaVacacional calculates nothing: item 21, EX21 and the
@@ -301,7 +301,7 @@ Partial Public Class CLS_JALSARA
             MessageBox.Show("p_21_PRIMA_VACACIONAL_: " & ex.Message)
         End Try
     End Function
-    Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
+    Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Dim myTRABAJADOR As DATOS.CLS_TRABAJADORc = mTRABAJADOR
         Dim myPERIODO As CLS_PERIODO = mPERIODO
         Dim myCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -374,7 +374,7 @@ Partial Public Class CLS_JALSARA
             MessageBox.Show("p_21_PRIMA_VACACIONAL_PROPORCIONAL_: " & ex.Message)
         End Try
     End Function
-    Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
+    Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Dim mANTIGUEDAD As Double
         Dim myTRABAJADOR As DATOS.CLS_TRABAJADORc = mTRABAJADOR
         Dim myPERIODO As CLS_PERIODO = mPERIODO
@@ -457,7 +457,7 @@ Partial Public Class CLS_JALSARA
             MessageBox.Show("p_21_PRIMA_VACACIONAL_ANIVERSARIO_: " & ex.Message)
         End Try
     End Function
-    Function p_21A_PRIMA_VACACIONAL_CAPTURADA_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function p_21A_PRIMA_VACACIONAL_CAPTURADA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim myTRABAJADOR As DATOS.CLS_TRABAJADORc = mTRABAJADOR
         Dim myCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
         Try
@@ -480,7 +480,7 @@ Partial Public Class CLS_JALSARA
             MessageBox.Show("p_21A_PRIMA_VACACIONAL_CAPTURADA_: " & ex.Message)
         End Try
     End Function
-    Function p_22_PREMIOxPRODUCTIVIDAD_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function p_22_PREMIOxPRODUCTIVIDAD_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim myTRABAJADOR As DATOS.CLS_TRABAJADORc = mTRABAJADOR
             Dim myCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS

@@ -10,9 +10,9 @@ Partial Public Class CLS_LORVAVEX
     ''' stores the count in DIASR. It writes nothing when PagoVigencia is not "NO", so DIASR
     ''' then keeps its previous values.
     ''' </summary>
-    Public Overridable Function c_DIASR_DiasRetardo(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                               ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                                               ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASR_DiasRetardo(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                               ByVal mPERIODO As CLS_PERIODO,
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -76,9 +76,9 @@ Partial Public Class CLS_LORVAVEX
     ''' Same window, cap and Cap1 rules as c_DIASR_DiasRetardo, but for suspension records (tipo
     ''' 'S').
     ''' </summary>
-    Public Overridable Function c_DIASS_DiasSuspendido(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                               ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                                               ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASS_DiasSuspendido(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                               ByVal mPERIODO As CLS_PERIODO,
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -125,9 +125,9 @@ Partial Public Class CLS_LORVAVEX
     ''' Sums DIASF, DIASO, DIASP, DIASR and DIASS into DAUS, for both Cap1 and Total. Those five
     ''' must be computed first. Nothing is written unless PagoVigencia is "NO".
     ''' </summary>
-    Public Overridable Function c_DAUS_DiasDeAusentismos(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                               ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                                               ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DAUS_DiasDeAusentismos(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                               ByVal mPERIODO As CLS_PERIODO,
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -166,12 +166,12 @@ Partial Public Class CLS_LORVAVEX
     ''' overwritten. It uses the plain period dates with no cut or last-movement adjustment.
     ''' When GetAusentismos returns Nothing, the total is 0.
     ''' </summary>
-    Function c_DPE_DiasPermisoEspecial(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                              ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                                              ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                              ByVal mANUALES As ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                              ByVal mSALDOS As ESPIRIT.CLS_SALDOS_COLLECTION,
-                                              ByVal mTIEMPoEXTRA As LORVAVEX.ESPIRIT.CLS_TIEMPoEXTRA_COLLECTION)
+    Function c_DPE_DiasPermisoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                              ByVal mPERIODO As CLS_PERIODO,
+                                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                              ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                              ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                              ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -204,9 +204,9 @@ Partial Public Class CLS_LORVAVEX
     ''' <summary>
     ''' Counts paid-leave records (tipo 'C') from gdtAUSENTISMOSc.
     ''' </summary>
-    Public Overridable Function c_DIASC_DiasPermisoConSueldo(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                               ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                                               ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASC_DiasPermisoConSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                               ByVal mPERIODO As CLS_PERIODO,
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -251,9 +251,9 @@ Partial Public Class CLS_LORVAVEX
     ''' <summary>
     ''' Same window rules as c_DIASC_DiasPermisoConSueldo, for rest-day records (tipo 'D').
     ''' </summary>
-    Public Overridable Function c_DDESC_DiasDeDescanso(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                               ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                                               ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DDESC_DiasDeDescanso(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                               ByVal mPERIODO As CLS_PERIODO,
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -298,9 +298,9 @@ Partial Public Class CLS_LORVAVEX
     ''' <summary>
     ''' Same window rules as c_DIASC_DiasPermisoConSueldo, for records of tipo 'X'.
     ''' </summary>
-    Public Overridable Function c_DIASX_DiasDescansoXVacaciones(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                               ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                                               ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASX_DiasDescansoXVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                               ByVal mPERIODO As CLS_PERIODO,
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -344,9 +344,9 @@ Partial Public Class CLS_LORVAVEX
     ''' TipoCorteVacaciones, not TipoCorteAusentismo, and the count runs whatever PagoVigencia
     ''' says.
     ''' </summary>
-    Public Overridable Function c_DVAC_DiasDeVacaciones(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                               ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                                               ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DVAC_DiasDeVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                               ByVal mPERIODO As CLS_PERIODO,
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -383,9 +383,9 @@ Partial Public Class CLS_LORVAVEX
             MessageBox.Show("c_DVAC_DiasDeVacaciones: " & ex.Message)
         End Try
     End Function
-    Function c_DVIG_DiasTrabajados(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                                  ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                                                  ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Function c_DVIG_DiasTrabajados(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                  ByVal mPERIODO As CLS_PERIODO,
+                                                  ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim trabajador As CLS_TRABAJADORc
         Dim mDIASINCAP As Double = 0                'DIAS INCAPACIDAD
         Dim mDIAS As Double = 0          'DIAS DE AGUINALDO O VACACIONES
@@ -427,9 +427,9 @@ Partial Public Class CLS_LORVAVEX
     ''' DNOM priority is captured DNOM, then captured DVIG, then a calculation that depends on
     ''' PagoVigencia.
     ''' </summary>
-    Function c_DNOM_DiasDeNomina(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Function c_DNOM_DiasDeNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim trabajador As CLS_TRABAJADORc
         Dim conceptos As CLS_COLLECTION_CONCEPTOS
         Dim MDIAS As Double = 0
@@ -511,9 +511,9 @@ Partial Public Class CLS_LORVAVEX
     ''' <summary>
     ''' The seventh day is one sixth of the day count, and DAUS is also recomputed here.
     ''' </summary>
-    Function c_SEPD_SeptimoDia(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                  ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                                  ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Function c_SEPD_SeptimoDia(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                  ByVal mPERIODO As CLS_PERIODO,
+                                  ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim trabajador As CLS_TRABAJADORc
         Dim dias As Object
         Try
@@ -549,9 +549,9 @@ Partial Public Class CLS_LORVAVEX
             System.Windows.Forms.MessageBox.Show("c_SEPD_SeptimoDia (" & trabajador.Clave.Trim & "): " & ex.Message)
         End Try
     End Function
-    Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                   ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                                   ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                   ByVal mPERIODO As CLS_PERIODO,
+                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCONCEPTOS1 As ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim SalarioDiario As Integer
@@ -588,9 +588,9 @@ Partial Public Class CLS_LORVAVEX
     ''' <summary>
     ''' Totals the Exento amounts of the selected concepts into EXEN.
     ''' </summary>
-    Public Function c_EXEN_EXENTOS_NOMINA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                               ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                               ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_EXEN_EXENTOS_NOMINA_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                               ByVal mPERIODO As CLS_PERIODO,
+                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim SumaExentos As Double = 0
             For Each Concepto As LORVAVEX.ESPIRIT.CLS_CONCEPTO In mCONCEPTOS
@@ -611,9 +611,9 @@ Partial Public Class CLS_LORVAVEX
     ''' EXDED is EXEN × FactorSubcidio / 100 and EXNDE is the remainder. For example, EXEN 1000
     ''' with a factor of 53 gives 530 and 470.
     ''' </summary>
-    Public Function c_EXEN_DEDUCIBLE_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                               ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                               ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_EXEN_DEDUCIBLE_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                               ByVal mPERIODO As CLS_PERIODO,
+                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim SalarioDiferenciaDeduciible_ As Double
             Dim Porcentaje As Double
@@ -643,9 +643,9 @@ Partial Public Class CLS_LORVAVEX
     ''' Only delegates to MOD_FUNCIONES.GENERA_PERCEPCION_GRAVADA_. Its errors are shown and
     ''' swallowed like the others in this file.
     ''' </summary>
-    Public Function c_PGR1_PERCEPCION_GRAVADA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                               ByVal mPERIODO As ESPIRIT.CLS_PERIODO,
-                               ByVal mCONCEPTOS As ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_PGR1_PERCEPCION_GRAVADA_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                               ByVal mPERIODO As CLS_PERIODO,
+                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             MOD_FUNCIONES.GENERA_PERCEPCION_GRAVADA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception

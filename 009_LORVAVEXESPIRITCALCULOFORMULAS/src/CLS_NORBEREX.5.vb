@@ -10,7 +10,7 @@ Implements I_FORMULARIO
        ''' When captured, the first non-zero of Cap1, Cap2 and Cap3 becomes the Total, and all zero
        ''' clears it. Without a capture the existing Total stays.
        ''' </summary>
-       Public Function p_PSGR_PrevisionSocialGravable(ByVal mTRABAJADOR As ESPIRIT_DLL.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT_DLL.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS) As Object
+       Public Function p_PSGR_PrevisionSocialGravable(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
            Try
                With mCONCEPTOS("PSGR")
                    If .Capturado Then
@@ -37,7 +37,7 @@ Implements I_FORMULARIO
        ''' <summary>
        ''' Only Cap1 is used. Without a capture the Total is left as it is.
        ''' </summary>
-       Public Function p_890Z_AJUSTE_(ByVal mTRABAJADOR As ESPIRIT_DLL.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT_DLL.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS) As Object
+       Public Function p_890Z_AJUSTE_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
            Try
                With mCONCEPTOS
                    If .Item("890Z").Capturado Then .Item("890Z").Total = .Item("890Z").Cap1
@@ -50,7 +50,7 @@ Implements I_FORMULARIO
 
 #Region "DEDUCCIONES"
 
-       Public Function d_590Z_AJUSTE_(ByVal mTRABAJADOR As ESPIRIT_DLL.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT_DLL.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS) As Object
+       Public Function d_590Z_AJUSTE_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
            Try
                With mCONCEPTOS
                    If .Item("590Z").Capturado Then .Item("590Z").Total = .Item("590Z").Cap1
@@ -61,7 +61,7 @@ Implements I_FORMULARIO
 
        End Function
 
-       Public Overridable Function d_51_ISPT_SegunTabla(ByVal mTRABAJADOR As ESPIRIT_DLL.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT_DLL.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS) As Object
+       Public Overridable Function d_51_ISPT_SegunTabla(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
            Try
                ESPIRIT_DLL.MOD_FUNCIONES.CalculaISRNominaSegunTabla(mTRABAJADOR, mPERIODO, mCONCEPTOS)
            Catch ex As Exception
@@ -69,7 +69,7 @@ Implements I_FORMULARIO
            End Try
        End Function
 
-       Public Overridable Function d_51_Ispt(ByVal mTRABAJADOR As ESPIRIT_DLL.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT_DLL.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS) As Object
+       Public Overridable Function d_51_Ispt(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) As Object
            With mTRABAJADOR
 
                Try
@@ -264,7 +264,7 @@ Implements I_FORMULARIO
 
            End With
        End Function
-       Public Overridable Function d_51_ISPT_Proyecta(ByVal mTRABAJADOR As ESPIRIT_DLL.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT_DLL.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS) As Object
+       Public Overridable Function d_51_ISPT_Proyecta(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) As Object
            With mTRABAJADOR
 
                Try
@@ -371,7 +371,7 @@ Implements I_FORMULARIO
 
            End With
        End Function
-       Public Overridable Function d_51_ISPT_ProyectaSUBSMen(ByVal mTRABAJADOR As ESPIRIT_DLL.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT_DLL.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS, ByVal Operacion As String) As Object
+       Public Overridable Function d_51_ISPT_ProyectaSUBSMen(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal Operacion As String) As Object
            Try
                ESPIRIT_DLL.MOD_FUNCIONES.CalculaISRNominaIncisoCMixto(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, Operacion)
            Catch ex As Exception
@@ -383,7 +383,7 @@ Implements I_FORMULARIO
        ''' payment's share for DiasProyecta days, minus tax on the wage alone, gives a rate that is
        ''' applied to the whole payment.
        ''' </summary>
-       Public Overridable Function d_51B_REGLAMENTO_86_(ByVal mTRABAJADOR As ESPIRIT_DLL.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT_DLL.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS) As Object
+       Public Overridable Function d_51B_REGLAMENTO_86_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
            Dim Reglamenticos As New DataTable()
            Try
                Dim c As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -459,7 +459,7 @@ Implements I_FORMULARIO
        ''' monthly wage base, and sums the results into 51B. A captured 51B Cap1 replaces the whole
        ''' calculation.
        ''' </summary>
-       Public Function d_51x_REGLAMENTO_86_PTU_(ByVal mTRABAJADOR As ESPIRIT_DLL.CLS_TRABAJADORc, ByVal mPERIODO As ESPIRIT_DLL.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS) As Object
+       Public Function d_51x_REGLAMENTO_86_PTU_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
            Try
                Dim c As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
                Dim dbSueldofaltante As Double 'sueldo proyect
@@ -569,7 +569,7 @@ Implements I_FORMULARIO
        ''' Reglamento 79 charges PGR3 at an average rate: tax plus the 115 fixed fee, over a
        ''' 30.42-day wage. For example, (900 + 100) / 9,126 gives about 0.11.
        ''' </summary>
-       Public Overridable Function d_51C_REGLAMENTO_79_(ByVal mTRABAJADOR As ESPIRIT_DLL.CLS_TRABAJADOR, ByVal mPERIODO As ESPIRIT_DLL.CLS_PERIODO, ByVal mCONCEPTOS As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS) As Object
+       Public Overridable Function d_51C_REGLAMENTO_79_(ByVal mTRABAJADOR As CLS_TRABAJADOR, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
            Try
                Dim tasa As Double = 0
                Dim dbSueldofaltante As Double

@@ -13,7 +13,7 @@ Imports LORVAVEX.ESPIRIT.MOD_TABLAS
 Imports LORVAVEX.MINETRA.CORE.EXTENCIONES
 
 Partial Public Class CLS_OBMEVAN
-    Implements CALCULO.I_FORMULARIO
+    Implements I_FORMULARIO
 
     ''' <summary>
     ''' Every routine reads and writes concepts by key in mCONCEPTOS, so each key used must exist in

@@ -8,9 +8,9 @@ Partial Public Class CLS_PELBENEX
     ''' <summary>
     ''' Calculo de Vacaciones (Formula 20)
     ''' </summary>
-    Public Function p_20_VACACIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                    ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                    ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_20_VACACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                    ByVal mPERIODO As CLS_PERIODO,
+                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         ' Vacation pay (concept 20) comes from captured days or amount, or else from the DVAC
         ' days. Results are written into the concept collection, not returned.
         Try
@@ -83,9 +83,9 @@ Partial Public Class CLS_PELBENEX
     ''' <summary>
     ''' Untaken vacation pay (20A) comes from captured days or from the days held in DVAC.
     ''' </summary>
-    Public Function p_20A_VAC_NO_DISF_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                        ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_20A_VAC_NO_DISF_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                        ByVal mPERIODO As CLS_PERIODO,
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             'SI EL USUARIO CAPTURO EL IMPORTE DE VACIONES
@@ -127,11 +127,11 @@ Partial Public Class CLS_PELBENEX
     ''' <summary>
     ''' The gratification (20B) is the captured amount only and is fully taxable.
     ''' </summary>
-    Public Function p_20B_GRATIF_X_VACACIONES(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-         ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-         ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-         ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-         ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
+    Public Function p_20B_GRATIF_X_VACACIONES(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+         ByVal mPERIODO As CLS_PERIODO,
+         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+         ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+         ByVal mSALDOS As CLS_SALDOS_COLLECTION,
          ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim mC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -154,11 +154,11 @@ Partial Public Class CLS_PELBENEX
     ''' <summary>
     ''' Concepto para calcular el penultimo dia
     ''' </summary>
-    Public Function p_20C_VACACIONSEPTIMODIA(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                                ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                                ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                                ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
+    Public Function p_20C_VACACIONSEPTIMODIA(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                ByVal mPERIODO As CLS_PERIODO,
+                                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                                ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                                 ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
@@ -196,10 +196,10 @@ Partial Public Class CLS_PELBENEX
     ''' The vacation premium (21) uses the captured values plus the exempt cap; otherwise the
     ''' configured method computes it.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                            ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                            ByVal mCONCEPTOSANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                            ByVal mPERIODO As CLS_PERIODO,
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                            ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim mTRABAJ As CLS_TRABAJADORc = mTRABAJADOR
@@ -316,10 +316,10 @@ Partial Public Class CLS_PELBENEX
     ''' <summary>
     ''' Here the premium is a percentage of the vacation days or amounts paid in this run.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-         ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-           ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-           ByVal mCONCEPTOSANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+         ByVal mPERIODO As CLS_PERIODO,
+           ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+           ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
 
             Dim mC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -397,10 +397,10 @@ Partial Public Class CLS_PELBENEX
     ''' Here the premium is paid around the hiring anniversary, using days and percentage from
     ''' the seniority table.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                                        ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                                        ByVal mCONCEPTOSANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                        ByVal mPERIODO As CLS_PERIODO,
+                                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                        ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim mTrabaj As CLS_TRABAJADORc = mTRABAJADOR
@@ -537,10 +537,10 @@ Partial Public Class CLS_PELBENEX
     ''' Here Total is taken as already set, and this only splits it into exempt and taxable
     ''' parts.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_CAPTURADA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                    ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                    ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                    ByVal mCONCEPTOSANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_21_PRIMA_VACACIONAL_CAPTURADA_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                    ByVal mPERIODO As CLS_PERIODO,
+                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                    ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim mPER As CLS_PERIODO = mPERIODO
@@ -596,9 +596,9 @@ Partial Public Class CLS_PELBENEX
     ''' <summary>
     ''' Concepto Premio por Productividad 
     ''' </summary>
-    Public Function p_22_PREMIOxPRODUCTIVIDAD_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                               ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                               ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_22_PREMIOxPRODUCTIVIDAD_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                               ByVal mPERIODO As CLS_PERIODO,
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             ' The first nonzero of Cap1, Cap2 and Cap3 wins. When all three are 0, Total keeps
@@ -627,9 +627,9 @@ Partial Public Class CLS_PELBENEX
     ''' <summary>
     ''' Concepto Compensacion finiquito
     ''' </summary>
-    Public Function p_23_COMPENSACION_F_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_23_COMPENSACION_F_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             If mC.Item("23").Cap1 <> 0 Then
@@ -654,11 +654,11 @@ Partial Public Class CLS_PELBENEX
     ''' <summary>
     ''' Concepto Seguro de Vida
     ''' </summary>
-    Public Function p_23A_SEGURO_DE_VIDA(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                        ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                        ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS,
-                                        ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION,
+    Public Function p_23A_SEGURO_DE_VIDA(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                        ByVal mPERIODO As CLS_PERIODO,
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                         ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim mC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -678,9 +678,9 @@ Partial Public Class CLS_PELBENEX
         End Try
     End Function
 
-    Public Function p_24_FONDO_FIJO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_24_FONDO_FIJO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             If mC.Item("24").Cap1 <> 0 Then
@@ -707,9 +707,9 @@ Partial Public Class CLS_PELBENEX
     ''' <summary>
     ''' Concept 25 is paid from captured days at the daily wage, or from a captured amount.
     ''' </summary>
-    Public Function p_25_VACACIONES_NO_DISPONIBLES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                        ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_25_VACACIONES_NO_DISPONIBLES_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                        ByVal mPERIODO As CLS_PERIODO,
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             ' When nothing is captured, concept 25 is not computed and nothing is accumulated.

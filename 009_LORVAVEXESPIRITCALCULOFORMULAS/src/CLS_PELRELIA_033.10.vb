@@ -7,7 +7,7 @@ Partial Public Class CLS_PELRELIA_033
     Implements I_FORMULARIO
 
     'FUNCIONES PRESTAMOS DE CONSUMO
-    Public Function d_56C_ComplementoInfonavit(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As Calculos.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As Calculos.CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As Calculos.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_56C_ComplementoInfonavit(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mCONCEPTOS
                 ' Capturado is not checked. The first nonzero capture wins in the order Cap1,
@@ -29,7 +29,7 @@ Partial Public Class CLS_PELRELIA_033
     End Function
 
     'CUOTA SINDICAL60%
-    Public Function d_58_CUOTA_SINDICAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58_CUOTA_SINDICAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 Dim mUMADiario As Double
@@ -90,7 +90,7 @@ Partial Public Class CLS_PELRELIA_033
         End Try
     End Function
 
-    Public Function d_58A_SEGURO_VIDA_CROC_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58A_SEGURO_VIDA_CROC_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 With mANUALES
@@ -122,7 +122,7 @@ Partial Public Class CLS_PELRELIA_033
         End Try
     End Function
 
-    Public Function d_58B_OTROS_DESCUENTOS_SINDICAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58B_OTROS_DESCUENTOS_SINDICAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 With mANUALES
@@ -151,7 +151,7 @@ Partial Public Class CLS_PELRELIA_033
         End Try
     End Function
 
-    Public Function d_59_COMEDOREMPLEADOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_59_COMEDOREMPLEADOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mUMADiario As Double
             mUMADiario = IIf(mCONCEPTOS.Item("59").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
@@ -188,7 +188,7 @@ Partial Public Class CLS_PELRELIA_033
         End Try
     End Function
 
-    Public Function d_60A_SEGURO_VIDA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_60A_SEGURO_VIDA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' Reset so workers outside both rules end at zero.
@@ -215,7 +215,7 @@ Partial Public Class CLS_PELRELIA_033
         End Try
     End Function
 
-    Public Function d_61_ANTICIPO_SUELDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_61_ANTICIPO_SUELDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 ' Recalculated every time, captured or not: Cap1 multiplies the daily wage and
@@ -231,7 +231,7 @@ Partial Public Class CLS_PELRELIA_033
     End Function
 
     'PRESTAMOS CAJA DE AHORRO
-    Public Function d_63_PRES_CAJA_AHORRO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_63_PRES_CAJA_AHORRO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' Captured-only concept: without a capture Total is not touched, so it keeps any
@@ -246,7 +246,7 @@ Partial Public Class CLS_PELRELIA_033
     End Function
 
     'OTRAS DEDUCCIONES
-    Public Function d_65_OTRAS_DEDUCCIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65_OTRAS_DEDUCCIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("65").Capturado = True Then
@@ -280,7 +280,7 @@ Partial Public Class CLS_PELRELIA_033
 
     'funcion antiguada ANTICIPO CAJA CHICA
     'nueva funcion DESCUENTO VARIOS BIMESTRAL OBRA
-    Public Function d_65B_ANTICIPO_CAJA_CHICA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65B_ANTICIPO_CAJA_CHICA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("65B").Capturado = True Then
@@ -293,7 +293,7 @@ Partial Public Class CLS_PELRELIA_033
     End Function
 
     ''Descuento por llamadas 
-    Public Function d_65C_DescuentoLlamadas_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65C_DescuentoLlamadas_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("65C").Capturado = True Then
@@ -306,7 +306,7 @@ Partial Public Class CLS_PELRELIA_033
     End Function
 
     'Reposicion Tarjeta
-    Public Function d_65F_ReposicionTarjeta_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65F_ReposicionTarjeta_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("65F").Capturado = True Then
@@ -321,7 +321,7 @@ Partial Public Class CLS_PELRELIA_033
     'funcion antigua SEGURO VIDA
     'funcion POLIZA BANCO INBURSA
 
-    Public Function d_66_SEGURO_VIVIENDA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_66_SEGURO_VIVIENDA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
 
         Try
             With mPERIODO
@@ -369,7 +369,7 @@ Partial Public Class CLS_PELRELIA_033
     End Function
 
     'HABITACION
-    Public Function d_67_HABITACION_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_67_HABITACION_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("67").Capturado = True Then
@@ -382,7 +382,7 @@ Partial Public Class CLS_PELRELIA_033
     End Function
 
     'RESPONSABILIDADES
-    Public Function d_68_RESPONSABILIDADES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_68_RESPONSABILIDADES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("68").Capturado = True Then
@@ -395,7 +395,7 @@ Partial Public Class CLS_PELRELIA_033
     End Function
 
     'SOLICITADO AUTORIZADO HASTA QUE EL TRABAJADOR INDIQUE LO CONTRARIO
-    Public Function d_68A_DESCUENTO_DENTISTA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_68A_DESCUENTO_DENTISTA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("68A").Capturado = True Then
@@ -408,7 +408,7 @@ Partial Public Class CLS_PELRELIA_033
     End Function
 
     'Descuento de la tienda
-    Public Function d_69_DESCUENTO_TIENDA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_69_DESCUENTO_TIENDA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("69").Capturado = True Then
@@ -421,7 +421,7 @@ Partial Public Class CLS_PELRELIA_033
     End Function
 
     ' seguro automovil
-    Public Function d_70_SEGURO_AUTOMOVIL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_70_SEGURO_AUTOMOVIL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("70").Capturado = True Then
@@ -434,7 +434,7 @@ Partial Public Class CLS_PELRELIA_033
     End Function
 
     ''DESCUENTO CALZADO 
-    Public Function d_71D_DESCUENTO_CALZADO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_71D_DESCUENTO_CALZADO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("71D").Capturado = True Then
@@ -447,7 +447,7 @@ Partial Public Class CLS_PELRELIA_033
     End Function
 
     'Funcionarios y empleados
-    Public Function d_72_FUNCIONARIOS_EMPLEADOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_72_FUNCIONARIOS_EMPLEADOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("72").Capturado = True Then
@@ -461,7 +461,7 @@ Partial Public Class CLS_PELRELIA_033
 
 
     'Cuota Reposicion herramienta Obras
-    Public Function d_73_CUOTA_REPOSICION_EQ_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_73_CUOTA_REPOSICION_EQ_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("73").Capturado = True Then
@@ -474,7 +474,7 @@ Partial Public Class CLS_PELRELIA_033
     End Function
 
     '  'Uniformes.
-    Public Function d_74_UNIFORMES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_74_UNIFORMES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("74").Capturado = True Then
@@ -486,7 +486,7 @@ Partial Public Class CLS_PELRELIA_033
         End Try
     End Function
 
-    Public Function d_75_DESCUENTOS_COMEDOR_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As Calculos.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_75_DESCUENTOS_COMEDOR_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("75").Capturado = True Then

@@ -3,7 +3,7 @@ Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 Imports LORVAVEX.ESPIRIT.MOD_TABLAS
 
 Partial Public Class CLS_PELRELIA_033
-    Implements LORVAVEX.ESPIRIT.I_FORMULARIO
+    Implements I_FORMULARIO
 
     ''' <summary>
     ''' Counts work-risk disability rows (tipo 'I', clasificacion 'T') from gdtINCAPACIDADES into

@@ -2,13 +2,13 @@ Imports System.Windows.Forms
 Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 Imports Microsoft.VisualBasic
 Partial Public Class CLS_PELRELIA_033
-    Implements LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO
+    Implements I_FORMULARIO
     ''' <summary>
     ''' Computes one worker's regular payroll into mCONCEPTOS. The day counters run first. Then the
     ''' first letter of Modo_Operacion picks a sequence: "A" runs earnings, tax, deductions and
     ''' provisions, and "C" runs fees. The PERC, DEDU and CHEQ totals run last in every case.
     ''' </summary>
-    Public Sub ProcesarCalculoNomina(mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO.ProcesarCalculoNomina
+    Public Sub ProcesarCalculoNomina(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
         Try
             ' When CalcularNomina is False, no day, earning or deduction step runs. Only
             ' c_NO_CALCULADO_INCAPACITADO is applied to the worker's concepts.
@@ -374,7 +374,7 @@ Partial Public Class CLS_PELRELIA_033
     ''' Year-end bonus run. It computes bonus days, the bonus and an adjustment, earnings totals,
     ''' then tax chosen by concept "30"'s Reglamento, a few deductions and net pay.
     ''' </summary>
-    Public Sub ProcesarCalculoAguinaldo(mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO.ProcesarCalculoAguinaldo
+    Public Sub ProcesarCalculoAguinaldo(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
         Try
             ' Same gate as the regular run: a worker with CalcularNomina False gets only
             ' c_NO_CALCULADO_INCAPACITADO.

@@ -25,7 +25,7 @@ Public Class CLS_PELRELIA_033_fin : Inherits CLS_PELRELIA_033
     ''' the earlier ones left. For that reason the 10, 17, 18 order inside this method must
     ''' stay.
     ''' </summary>
-    Public Function p_10_HORAS_EXTRAS_FIN(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSHrs As minetracore.applog.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_10_HORAS_EXTRAS_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSHrs As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mCONCEPTOS
                 Dim wDTRA As CLS_TRABAJADOR = mTRABAJADOR
@@ -242,7 +242,7 @@ SALIR:
     ''' factor table by full years of service. This step also fills DVAC and may fill concept
     ''' 21, so it must run before p_21.
     ''' </summary>
-    Public Function p_20A_VacacionesProporcion(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ESPIRIT.calculo.finiquitos.CLS_FINIQUITO)
+    Public Function p_20A_VacacionesProporcion(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ESPIRIT.calculo.finiquitos.CLS_FINIQUITO)
         Try
             With mCONCEPTOS.Item("20A")
                 Dim FechaIngreso As Date
@@ -348,7 +348,7 @@ SALIR:
     ''' vacations, the path reads the worker's row from gdtVACACIONESSALDOS. The amount is fully
     ''' taxable and is not added to PGR1.
     ''' </summary>
-    Public Function p_20B_LiqSaldoVacaciones(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ESPIRIT.calculo.finiquitos.CLS_FINIQUITO)
+    Public Function p_20B_LiqSaldoVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ESPIRIT.calculo.finiquitos.CLS_FINIQUITO)
         Try
             With mCONCEPTOS
                 Dim drs() As DataRow
@@ -408,7 +408,7 @@ SALIR:
     ''' Proportional year-end bonus. The exempt part is 30 daily bases minus what was already
     ''' exempt in the year.
     ''' </summary>
-    Public Function p_30_AguinaldoProporcion(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ESPIRIT.calculo.finiquitos.CLS_FINIQUITO)
+    Public Function p_30_AguinaldoProporcion(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ESPIRIT.calculo.finiquitos.CLS_FINIQUITO)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -507,7 +507,7 @@ SALIR:
     ''' the wage. The exempt split is done later by c_EXENTOS_INDEMNIZACION_ in the main
     ''' sequence.
     ''' </summary>
-    Public Function p_32_Indemnizacion(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ESPIRIT.calculo.finiquitos.CLS_FINIQUITO)
+    Public Function p_32_Indemnizacion(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ESPIRIT.calculo.finiquitos.CLS_FINIQUITO)
         Try
             With mCONCEPTOS.Item("32")
                 If .Capturado And Not (mFINIQUITO.ClaveFiniquito = "F05") Then
@@ -574,7 +574,7 @@ SALIR:
     ''' seniority. Otherwise the captured Cap2 amount, or the incoming Total, is kept. The whole
     ''' amount is taxable.
     ''' </summary>
-    Public Function p_32A_INDEMNIZACION_20_DIAS_AÑO_(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ESPIRIT.calculo.finiquitos.CLS_FINIQUITO)
+    Public Function p_32A_INDEMNIZACION_20_DIAS_AÑO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ESPIRIT.calculo.finiquitos.CLS_FINIQUITO)
         Try
             Dim upValue As Double = IIf(mCONCEPTOS.Item("32A").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             Dim aux As Double
@@ -631,7 +631,7 @@ SALIR:
     ''' Only a captured Cap1 amount is used. Otherwise Total keeps its incoming value, and no
     ''' exempt split is done here.
     ''' </summary>
-    Public Function p_32B_GRATIF_RETIRO_FIN_(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_32B_GRATIF_RETIRO_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("32B").Capturado Then
@@ -722,7 +722,7 @@ SALIR:
     ''' <summary>
     ''' The amount is added to PGR1 on every call, captured or not, and is fully taxable.
     ''' </summary>
-    Public Function p_40B_PREMIO_PUNTUALIDAD_A_FIN_(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As minetracore.applog.CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As minetracore.applog.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_40B_PREMIO_PUNTUALIDAD_A_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mCONCEPTOS
                 If .Item("40B").Capturado Then
@@ -740,7 +740,7 @@ SALIR:
     ''' <summary>
     ''' Cap2 takes priority over Cap1. The captured amount is mirrored into concept 53E.
     ''' </summary>
-    Public Function p_41A_PREMIO_ASISTENCIA_A_FIN_(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As minetracore.applog.CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As minetracore.applog.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_41A_PREMIO_ASISTENCIA_A_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mCONCEPTOS
                 If .Item("41A").Capturado Then
@@ -765,7 +765,7 @@ SALIR:
     ''' sequence and has already added its own Total to PGR1, so the value written here never
     ''' reaches PGR1 through concept 40B.
     ''' </summary>
-    Public Function p_41C_PREMIO_ASISTENCIA_CC_FIN_(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As minetracore.applog.CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As minetracore.applog.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_41C_PREMIO_ASISTENCIA_CC_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -856,7 +856,7 @@ SALIR:
     ''' Food vouchers. The exempt limit is one daily base per day counted. Concept 49 mirrors
     ''' the amount for the exempt and taxable split.
     ''' </summary>
-    Public Function p_45_ValesDespensa_FIN(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As minetracore.applog.CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As minetracore.applog.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_45_ValesDespensa_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mPERIODO
                 With mTRABAJADOR
@@ -937,7 +937,7 @@ SALIR:
     ''' Voucher complement. It is only paid when captured and is otherwise forced to 0. The
     ''' amount is fully taxable and added to PGR1.
     ''' </summary>
-    Public Function p_45A_ComplementoVales_FIN_(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As minetracore.applog.CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As minetracore.applog.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_45A_ComplementoVales_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -1035,7 +1035,7 @@ SALIR:
     ''' Delegates the whole settlement tax to CalculaISRFiniquitoIncisoC. Overridable, so a
     ''' subclass can replace the method.
     ''' </summary>
-    Public Overridable Function d_51_ISPT_ProyectaSUBSMen_FIN(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal AplicaPagoSubs As Boolean)
+    Public Overridable Function d_51_ISPT_ProyectaSUBSMen_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal AplicaPagoSubs As Boolean)
         Try
             Call CalculaISRFiniquitoIncisoC(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, AplicaPagoSubs)
         Catch ex As Exception
@@ -1048,7 +1048,7 @@ SALIR:
     ''' Deduction that mirrors the voucher amount from p_45, never below 0, so it must run after
     ''' p_45.
     ''' </summary>
-    Public Function d_53_VALES_DESPENSA_FIN(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_53_VALES_DESPENSA_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("53").Capturado Then
@@ -1066,7 +1066,7 @@ SALIR:
         End Try
     End Function
 
-    Public Function d_54B_DevFondoAhorroTrabajador(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As minetracore.applog.CLS_SALDOS_COLLECTION)
+    Public Function d_54B_DevFondoAhorroTrabajador(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Try
             Dim FActual As Double = mANUALES.Item("54B").AcumuladoAnual
             With mCONCEPTOS.Item("54B")
@@ -1100,7 +1100,7 @@ SALIR:
     ''' and branch clause after Or alone is enough to charge the flat amount, whatever the
     ''' category.
     ''' </summary>
-    Public Function d_58_CUOTA_SINDICAL_FIN_(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58_CUOTA_SINDICAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -1136,7 +1136,7 @@ SALIR:
         End Try
     End Function
 
-    Public Function d_58A_SEGURO_VIDA_CROC_FIN_(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58A_SEGURO_VIDA_CROC_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -1160,7 +1160,7 @@ SALIR:
     End Function
 
 
-    Public Function d_58B_OTROS_DESCUENTOS_SINDICAL_FIN_(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58B_OTROS_DESCUENTOS_SINDICAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -1187,7 +1187,7 @@ SALIR:
     ''' calls it only with worked days, so d_56 must run first. The charge tops the bimester up
     ''' to the policy amount.
     ''' </summary>
-    Public Function d_66_SEGURO_VIVIENDA_FIN_(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_66_SEGURO_VIVIENDA_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 With mCONCEPTOS
@@ -1224,7 +1224,7 @@ SALIR:
     ''' <summary>
     ''' Only a captured Cap1 amount is set. Otherwise Total keeps its incoming value.
     ''' </summary>
-    Public Function d_99_SobreGiroFin_(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_99_SobreGiroFin_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("99").Capturado Then
@@ -1236,7 +1236,7 @@ SALIR:
         End Try
     End Function
 
-    Public Overridable Function c_DINCAP_DiasIncapacidadEGFIN(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DINCAP_DiasIncapacidadEGFIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -1278,7 +1278,7 @@ SALIR:
         End Try
     End Function
 
-    Public Overridable Function c_DIASF_DiasFaltaInjustificada_FIN(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASF_DiasFaltaInjustificada_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -1322,7 +1322,7 @@ SALIR:
     ''' Worked days net of vacation days, so DVAC must already be set. The result is never below
     ''' 0.
     ''' </summary>
-    Public Function c_DVIG_DiasTrabajados_FIN(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As minetracore.applog.CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As minetracore.applog.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function c_DVIG_DiasTrabajados_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Dim mDTRA As minetracore.applog.CLS_TRABAJADORc
         Try
             mDTRA = mTRABAJADOR
@@ -1364,7 +1364,7 @@ SALIR:
     ''' Subtracts absence rows of types F, I, O, P, R, S and PE from DVIG. A second run would
     ''' subtract them again, so it must run once and after DVIG is set.
     ''' </summary>
-    Public Function c_DAUS_DiasAusentismos_FIN(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As minetracore.applog.CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As minetracore.applog.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function c_DAUS_DiasAusentismos_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Dim dias_ausentismos As Integer
         Dim Ausentismos As DataTable
         Try
@@ -1402,7 +1402,7 @@ SALIR:
     ''' Rounds net pay to a whole unit and books the difference as REDO inside deductions, so
     ''' PERC − DEDU still equals TOTA.
     ''' </summary>
-    Public Function c_TOTA_NOMINA_EN_EFECTIVO_FIN(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_TOTA_NOMINA_EN_EFECTIVO_FIN(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 .Item("TOTA").Total = .Item("PERC").Total - .Item("DEDU").Total
@@ -1426,7 +1426,7 @@ SALIR:
         End Try
     End Function
 
-    Public Function c_EXENTOS_INDEMNIZACION_(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_EXENTOS_INDEMNIZACION_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Call EXENTOS_INDEMNIZACION_G_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
@@ -1441,7 +1441,7 @@ SALIR:
     ''' totals. Moving a step before the step that fills the values it reads changes the result
     ''' without any error.
     ''' </summary>
-    Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As minetracore.applog.CLS_TRABAJADORc, ByVal mPERIODO As minetracore.applog.CLS_PERIODO, ByVal mCONCEPTOS As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As minetracore.applog.CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As minetracore.applog.CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As minetracore.applog.CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ESPIRIT.calculo.finiquitos.CLS_FINIQUITO, ByVal LiqPrestamos As Boolean)
+    Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ESPIRIT.calculo.finiquitos.CLS_FINIQUITO, ByVal LiqPrestamos As Boolean)
         Try
             c_DIASF_DiasFaltaInjustificada_FIN(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             c_DINCAP_DiasIncapacidadEGFIN(mTRABAJADOR, mPERIODO, mCONCEPTOS)

@@ -9,7 +9,7 @@ Partial Public Class CLS_PELRIRIO
 	''' routine here, it writes results into the concepts collection and returns Nothing. Errors are
 	''' shown in a message box and swallowed, so later concepts still run.
 	''' </summary>
-	Public Function d_53_VALES_DESPENSA_(ByVal mTRABAJADOR As modelo.CLS_TRABAJADORc, ByVal mPERIODO As modelo.CLS_PERIODO, ByVal mCONCEPTOS As modelo.CLS_COLLECTION_CONCEPTOS) As Object
+	Public Function d_53_VALES_DESPENSA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 		Try
 			'************************** CONCEPTO 53: VALES DE DESPENSA ****************************
 			'================================================================================
@@ -38,7 +38,7 @@ Partial Public Class CLS_PELRIRIO
 	''' a month of DiasProyecta days. At month end, the actual month's accumulated taxable pay is
 	''' used and tax already withheld is subtracted.
 	''' </summary>
-	Public Overridable Function d_51_ISPT_(ByVal mTRABAJADOR As modelo.CLS_TRABAJADORc, ByVal mPERIODO As modelo.CLS_PERIODO, ByVal mCONCEPTOS As modelo.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As modelo.CLS_COLLECTION_CONCEPTOS) As Object
+	Public Overridable Function d_51_ISPT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) As Object
 		Dim Limite_inferior As Double, Cuota_fija As Double, Excedente As Double, Ispt As Double, Tasa_exd As Double, SUBSIDIO As Double, SumaQuincenal As Double, ImpuestoTotal As Double, Resultado As Double
 		Dim AcumQuinAnterior As Double, GravadoMes As Double
 		Dim TablaIsptSem As modelo.CLS_TABLAS_IMPUESTOS
@@ -202,7 +202,7 @@ Partial Public Class CLS_PELRIRIO
 	''' already applied this month, then splits them evenly across the current and remaining
 	''' periods.
 	''' </summary>
-	Public Overridable Function d_51_ISPT_Proyecta(ByVal mTRABAJADOR As modelo.CLS_TRABAJADORc, ByVal mPERIODO As modelo.CLS_PERIODO, ByVal mCONCEPTOS As modelo.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As modelo.CLS_COLLECTION_CONCEPTOS) As Object
+	Public Overridable Function d_51_ISPT_Proyecta(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) As Object
 		Dim Limite_inferior As Double, Cuota_fija As Double, Excedente As Double, Ispt As Double, Tasa_exd As Double, SUBSIDIO As Double, Resultado As Double
 		Dim SecuenciasFaltantes As Integer
 		Dim TablaIspt As modelo.CLS_TABLAS_IMPUESTOS
@@ -296,7 +296,7 @@ Partial Public Class CLS_PELRIRIO
 	''' (QUINCENAL) periods compute IMP1 and CRED. In any other category without a capture, IMP1 and
 	''' CRED keep their prior values.
 	''' </summary>
-	Public Overridable Function d_51_ISPT_ProyectaSUBSMen(ByVal mTRABAJADOR As modelo.CLS_TRABAJADORc, ByVal mPERIODO As modelo.CLS_PERIODO, ByVal mCONCEPTOS As modelo.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As modelo.CLS_COLLECTION_CONCEPTOS) As Object
+	Public Overridable Function d_51_ISPT_ProyectaSUBSMen(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) As Object
 		Dim Limite_inferior As Double, Cuota_fija As Double, Excedente As Double, Ispt As Double, Tasa_exd As Double, SUBSIDIO As Double, Resultado As Double
 		Dim SecuenciasFaltantes As Double
 		Dim TablaIspt As modelo.CLS_TABLAS_IMPUESTOS
@@ -502,7 +502,7 @@ Partial Public Class CLS_PELRIRIO
 	''' Uses the period's own table on this period's taxable pay, with no projection or
 	''' accumulation. When PGR1 is zero or less, tax and subsidy are zero.
 	''' </summary>
-	Public Overridable Function d_51_ISPT_SegunTabla(ByVal mTRABAJADOR As modelo.CLS_TRABAJADORc, ByVal mPERIODO As modelo.CLS_PERIODO, ByVal mCONCEPTOS As modelo.CLS_COLLECTION_CONCEPTOS) As Object
+	Public Overridable Function d_51_ISPT_SegunTabla(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 		Dim Resultado As Double, Credito As Double, ISPT As Double
 		Dim mT As CLS_TRABAJADORc
 		Try
@@ -545,7 +545,7 @@ Partial Public Class CLS_PELRIRIO
 		End Try
 	End Function
 
-	Public Function d_51C_ISR_INDEM_(ByVal mTRABAJADOR As modelo.CLS_TRABAJADORc, ByVal mPERIODO As modelo.CLS_PERIODO, ByVal mCONCEPTOS As modelo.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As modelo.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
+	Public Function d_51C_ISR_INDEM_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
 		Try
 			'************************** CONCEPTO 51C: ISR INDEMNIZACIONES ****************************
 			'================================================================================
@@ -568,7 +568,7 @@ Partial Public Class CLS_PELRIRIO
 		End Try
 	End Function
 
-	Public Function d_51D_ISR_AJUSTE_ANUAL_(ByVal mTRABAJADOR As modelo.CLS_TRABAJADORc, ByVal mPERIODO As modelo.CLS_PERIODO, ByVal mCONCEPTOS As modelo.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As modelo.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
+	Public Function d_51D_ISR_AJUSTE_ANUAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
 		Try
 			'************************** CONCEPTO 51D: ISR AJUSTE ANUAL****************************
 			'================================================================================
@@ -596,7 +596,7 @@ Partial Public Class CLS_PELRIRIO
 	''' bonus adds 30/365 of its taxable amount to that base. The extra tax divided by that slice
 	''' gives a rate, which is applied to the whole taxable bonus.
 	''' </summary>
-	Public Function d_51x_REGLAMENTO_86_(ByVal mTRABAJADOR As modelo.CLS_TRABAJADORc, ByVal mPERIODO As modelo.CLS_PERIODO, ByVal mCONCEPTOS As modelo.CLS_COLLECTION_CONCEPTOS) As Object
+	Public Function d_51x_REGLAMENTO_86_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 		Dim D6 As CLS_IMPUESTOS = New CLS_IMPUESTOS(), D7 As CLS_IMPUESTOS = New CLS_IMPUESTOS(), D8 As CLS_IMPUESTOS = New CLS_IMPUESTOS()
 		Try
 			'=========================================================================================
@@ -747,7 +747,7 @@ Partial Public Class CLS_PELRIRIO
 		End Try
 	End Function
 
-	Public Function d_51D_AjusteAnualIspt(ByVal mTRABAJADOR As modelo.CLS_TRABAJADORc, ByVal mPERIODO As modelo.CLS_PERIODO, mCONCEPTOS As modelo.CLS_COLLECTION_CONCEPTOS, mANUALES As modelo.CLS_COLLECTION_CONCEPTOS, mSALDOS As modelo.CLS_SALDOS_COLLECTION, mTIEMPoEXTRA As modelo.CLS_TIEMPoEXTRA_COLLECTION) As Object
+	Public Function d_51D_AjusteAnualIspt(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
 		Try
 			'=========================================================================================
 			' 15/Ene/2021

@@ -13,7 +13,7 @@ Partial Public Class CLS_PM_NF
     ''' Income tax runs only after total earnings and the exempt and taxable amounts; alimony,
     ''' deductions, net pay and the state payroll tax follow it, in this order.
     ''' </summary>
-    Public Sub ProcesarCalculoPeriodoEspecial(mTRABAJADOR As LORVAVEX.DATOS.CLS_TRABAJADORc, mPERIODO As LORVAVEX.DATOS.CLS_PERIODO, mCONCEPTOS As LORVAVEX.DATOS.CLS_COLLECTION_CONCEPTOS, mSALDOS As LORVAVEX.DATOS.CLS_SALDOS_COLLECTION, mHORAsEXTRAS As LORVAVEX.DATOS.CLS_TIEMPoEXTRA_COLLECTION, mANUALES As LORVAVEX.DATOS.CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoPeriodoEspecial
+    Public Sub ProcesarCalculoPeriodoEspecial(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoPeriodoEspecial
         Try
             ' Workers with CalcularNomina false are left untouched.
             If mTRABAJADOR.CalcularNomina = True Then
@@ -83,7 +83,7 @@ Partial Public Class CLS_PM_NF
     ''' <summary>
     ''' Does nothing yet, even for workers whose payroll is calculated.
     ''' </summary>
-    Public Sub ProcesarCalculoContingencia(mTRABAJADOR As LORVAVEX.DATOS.CLS_TRABAJADORc, mPERIODO As LORVAVEX.DATOS.CLS_PERIODO, mCONCEPTOS As LORVAVEX.DATOS.CLS_COLLECTION_CONCEPTOS, mSALDOS As LORVAVEX.DATOS.CLS_SALDOS_COLLECTION, mHORAsEXTRAS As LORVAVEX.DATOS.CLS_TIEMPoEXTRA_COLLECTION, mANUALES As LORVAVEX.DATOS.CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoContingencia
+    Public Sub ProcesarCalculoContingencia(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoContingencia
         Try
             If mTRABAJADOR.CalcularNomina = True Then
 
@@ -98,7 +98,7 @@ Partial Public Class CLS_PM_NF
     ''' <summary>
     ''' Does nothing yet, even for workers whose payroll is calculated.
     ''' </summary>
-    Public Sub ProcesarCalculoEspecial2(mTRABAJADOR As LORVAVEX.DATOS.CLS_TRABAJADORc, mPERIODO As LORVAVEX.DATOS.CLS_PERIODO, mCONCEPTOS As LORVAVEX.DATOS.CLS_COLLECTION_CONCEPTOS, mSALDOS As LORVAVEX.DATOS.CLS_SALDOS_COLLECTION, mHORAsEXTRAS As LORVAVEX.DATOS.CLS_TIEMPoEXTRA_COLLECTION, mANUALES As LORVAVEX.DATOS.CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoEspecial2
+    Public Sub ProcesarCalculoEspecial2(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoEspecial2
         Try
             If mTRABAJADOR.CalcularNomina = True Then
 

@@ -18,7 +18,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
     ''' Results are written into the concept collection, and the function always returns
     ''' Nothing.
     ''' </summary>
-    Public Function d_52_Imss(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As MINETRA.ESPIRIT.ENTIDADES_Calculo.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_52_Imss(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mCONCEPTOS
                 ' The base is the daily UMA when the concept's AplicaUma is "SI", otherwise
@@ -163,7 +163,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
             MessageBox.Show("d_52_IMSS_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_53A_CUOTA_SIND_EXTRAORD_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As MINETRA.ESPIRIT.ENTIDADES_Calculo.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_53A_CUOTA_SIND_EXTRAORD_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mCONCEPTOS
                 If .Item("53A").Capturado Then
@@ -177,7 +177,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
             MessageBox.Show("d_53A_CUOTA_SIND_EXTRAORD_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_54_FONDO_AHORRO_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As MINETRA.ESPIRIT.ENTIDADES_Calculo.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_54_FONDO_AHORRO_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("54").Capturado Then
@@ -208,7 +208,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
             MessageBox.Show("d_54_FONDO_AHORRO_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_55_PENSION_ALIMENTICIA_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As MINETRA.ESPIRIT.ENTIDADES_Calculo.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_55_PENSION_ALIMENTICIA_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -245,7 +245,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
     ''' A captured amount wins. Tipo_mov_infonavit 1 forces 0. Only credit types 1 to 4 are
     ''' calculated, and any other type leaves Total as it was.
     ''' </summary>
-    Public Function d_56_CreditoInfonavit(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As MINETRA.ESPIRIT.ENTIDADES_Calculo.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function d_56_CreditoInfonavit(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Dim porcentaje_infonavit As Double = 0
         Try
@@ -357,7 +357,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
     ''' <summary>
     ''' Only a captured amount sets 56A, otherwise Total is left unchanged.
     ''' </summary>
-    Public Function d_56A_AJUSTE_INFONAVIT_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As MINETRA.ESPIRIT.ENTIDADES_Calculo.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_56A_AJUSTE_INFONAVIT_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("56A").Capturado Then
@@ -368,7 +368,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
             MessageBox.Show("d_56A_AJUSTE_INFONAVIT_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_58_CUOTA_SINDICAL_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As MINETRA.ESPIRIT.ENTIDADES_Calculo.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58_CUOTA_SINDICAL_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 With mTRABAJADOR
@@ -395,7 +395,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
             MessageBox.Show("d_58_CUOTA_SINDICAL_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_59_COMEDOREMPLEADOS_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As MINETRA.ESPIRIT.ENTIDADES_Calculo.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_59_COMEDOREMPLEADOS_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' Total is reset first, so a period with nothing captured ends at 0.
@@ -417,7 +417,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
             MessageBox.Show("d_59_COMEDOREMPLEADOS_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_60A_SEGURO_VIDA_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As MINETRA.ESPIRIT.ENTIDADES_Calculo.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_60A_SEGURO_VIDA_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 With mTRABAJADOR
@@ -440,7 +440,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
             MessageBox.Show("d_60A_SEGURO_VIDA_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_61_ANTICIPO_SUELDO_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As MINETRA.ESPIRIT.ENTIDADES_Calculo.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_61_ANTICIPO_SUELDO_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -463,7 +463,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
             MessageBox.Show("d_61_ANTICIPO_SUELDO_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_63_PRES_CAJA_AHORRO_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As MINETRA.ESPIRIT.ENTIDADES_Calculo.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_63_PRES_CAJA_AHORRO_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("63").Capturado Then
@@ -474,7 +474,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
             MessageBox.Show("d_63_PRES_CAJA_AHORRO_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_65_OTRAS_DEDUCCIONES_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As MINETRA.ESPIRIT.ENTIDADES_Calculo.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65_OTRAS_DEDUCCIONES_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("65").Capturado Then
@@ -486,7 +486,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
             MessageBox.Show("d_65_OTRAS_DEDUCCIONES_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_66_SEGURO_VIVIENDA_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As MINETRA.ESPIRIT.ENTIDADES_Calculo.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_66_SEGURO_VIVIENDA_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mPERIODO
                 With mCONCEPTOS
@@ -522,7 +522,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
             MessageBox.Show("d_66_SEGURO_VIVIENDA_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_68_RESPONSABILIDADES_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As MINETRA.ESPIRIT.ENTIDADES_Calculo.CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_68_RESPONSABILIDADES_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("68").Capturado Then

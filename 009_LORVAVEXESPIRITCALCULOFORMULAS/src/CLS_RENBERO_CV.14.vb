@@ -8,7 +8,7 @@ Imports MinetraLogic.CorreccionParams
 Partial Public Class CLS_RENBERO_CV
     Implements I_FORMULARIO
     '***************************************************************************************
-    Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As PROCNASA_CLS_CALCULO.CLS_TRABAJADORc, ByVal mPERIODO As PROCNASA_CLS_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As PROCNASA_CLS_CALCULO.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As PROCNASA_CLS_CALCULO.CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As PROCNASA_CLS_CALCULO.CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As PROCNASA_CLS_CALCULO.CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
+    Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
         Try
 
             ' Employees flagged not to calculate skip every step below and go to
@@ -343,7 +343,7 @@ Partial Public Class CLS_RENBERO_CV
     End Sub
 
     '***************************************************************************************
-    Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As PROCNASA_CLS_CALCULO.CLS_TRABAJADORc, ByVal mPERIODO As PROCNASA_CLS_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As PROCNASA_CLS_CALCULO.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As PROCNASA_CLS_CALCULO.CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As PROCNASA_CLS_CALCULO.CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As PROCNASA_CLS_CALCULO.CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
+    Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
         '**************************************************************************************
         Try
 

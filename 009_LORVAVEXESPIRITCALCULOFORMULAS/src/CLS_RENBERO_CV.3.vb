@@ -4,12 +4,12 @@ Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 Imports LORVAVEX.ESPIRIT.MOD_TABLAS
 Imports LORVAVEX.ESPIRIT.MOD_BASEDATOS
 Partial Public Class CLS_RENBERO_CV
-    Implements LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO
+    Implements I_FORMULARIO
 
 #Region "FORMULAS PARA DETERMINAR LAS PERCEPCIONES "
 
     ' Descansos y dias festivos
-    Private Function SUB_DESCANSO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal Dias As Double, ByVal MontoAnterior As Double, ByVal nExentos As Double, ByVal AcumEx As Double, ByVal ExentoUMA As Boolean) As Double()
+    Private Function SUB_DESCANSO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal Dias As Double, ByVal MontoAnterior As Double, ByVal nExentos As Double, ByVal AcumEx As Double, ByVal ExentoUMA As Boolean) As Double()
 
         ' Monto(4) has five slots (0 to 4). 0 is the gross amount, 1 the exempt part for this
         ' call, 2 the taxable part and 3 the running exempt total. All stay 0 when Dias <= 0.
@@ -78,7 +78,7 @@ Partial Public Class CLS_RENBERO_CV
     End Function
 
     ' Descansos y dias festivos
-    Private Function SUB_FESTIVO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal Dias As Double, ByVal MontoAnterior As Double, ByVal nExentos As Double, ByVal AcumEx As Double, ByVal ExentoUMA As Boolean) As Double()
+    Private Function SUB_FESTIVO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal Dias As Double, ByVal MontoAnterior As Double, ByVal nExentos As Double, ByVal AcumEx As Double, ByVal ExentoUMA As Boolean) As Double()
 
         Dim Monto(4) As Double
         Dim EX As Double

@@ -14,7 +14,7 @@ Imports LORVAVEX.ESPIRIT.MANAGERS
 
 
 Partial Public Class CLS_RENVOTIX
-    Implements LORVAVEX.ESPIRIT.I_FORMULARIO
+    Implements I_FORMULARIO
 
 
     ''' <summary>

@@ -7,7 +7,7 @@ Imports LORVAVEX.DEFINICIONES.EXCEPCIONES
 #End Region
 
 Partial Public Class CLS_RESIDENCIAL
-  Implements LORVAVEX.CALCULO.PROCESO.INTERFACES.I_FORMULARIO
+  Implements I_FORMULARIO
 
 #Region "Prestaciones del periodo"
 

@@ -9,9 +9,9 @@ Partial Public Class CLS_RESIDENCIAL
 
 #Region " CALCULOS TITULO : PROVISIONES"
 
-    Public Overloads Function p_50_AJUSTE_SUELDOS_NETOS_(ByVal mTRABAJADOR As CLST.CLS_TRABAJADORc, _
-                                                ByVal mPERIODO As CLS.CLS_PERIODO, _
-                                                ByVal mCONCEPTOS As CLS.CLS_COLLECTION_CONCEPTOS)
+    Public Overloads Function p_50_AJUSTE_SUELDOS_NETOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                                ByVal mPERIODO As CLS_PERIODO, _
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -48,12 +48,12 @@ Partial Public Class CLS_RESIDENCIAL
     ''' Same capture rule and PGR1 accumulation as p_50_AJUSTE_SUELDOS_NETOS_. The last three
     ''' collections are not read.
     ''' </summary>
-    Public Overloads Function p_56B_RembolsoInfonavit(ByVal mTRABAJADOR As CLST.CLS_TRABAJADORc,
-                                        ByVal mPERIODO As CLS.CLS_PERIODO, _
-                                        ByVal mCONCEPTOS As CLS.CLS_COLLECTION_CONCEPTOS,
-                                        ByVal mANUALES As CLS.CLS_COLLECTION_CONCEPTOS,
-                                        ByVal mSALDOS As CLS.CLS_SALDOS_COLLECTION,
-                                        ByVal mTIEMPoEXTRA As CLS.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Overloads Function p_56B_RembolsoInfonavit(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                        ByVal mPERIODO As CLS_PERIODO, _
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
 
@@ -82,9 +82,9 @@ Partial Public Class CLS_RESIDENCIAL
     ''' Tax on concepts 31 and 31A when their Reglamento is 86. The result overwrites 51B, so
     ''' whichever of this method and d_51x_REGLAMENTO_86_ runs last decides 51B.
     ''' </summary>
-    Public Overloads Function d_51x_REGLAMENTO_86_PTU_(ByVal mTRABAJADOR As CLST.CLS_TRABAJADORc, _
-                                           ByVal mPERIODO As CLS.CLS_PERIODO, _
-                                           ByVal mCONCEPTOS As CLS.CLS_COLLECTION_CONCEPTOS)
+    Public Overloads Function d_51x_REGLAMENTO_86_PTU_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                           ByVal mPERIODO As CLS_PERIODO, _
+                                           ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Dim mCONCEPTO_RECIBO As CLS_COLLECTION_CONCEPTOS
 
@@ -188,9 +188,9 @@ Partial Public Class CLS_RESIDENCIAL
     ''' Withholding from the period table named by Tabla_Ispt, applied to this receipt's PGR1
     ''' with no monthly accumulation or projection.
     ''' </summary>
-    Public Overridable Overloads Function d_51_ISPT_SegunTabla(ByVal mTRABAJADOR As CLST.CLS_TRABAJADORc, _
-                                         ByVal mPERIODO As CLS.CLS_PERIODO, _
-                                         ByVal mCONCEPTOS As CLS.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Overloads Function d_51_ISPT_SegunTabla(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                         ByVal mPERIODO As CLS_PERIODO, _
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim oTRABAJADOR As CLST.CLS_TRABAJADORc
         Try
 
@@ -260,10 +260,10 @@ Partial Public Class CLS_RESIDENCIAL
         End Try
     End Function
 
-    Public Overridable Overloads Function d_51_ISPT_(ByVal mTRABAJADOR As CLST.CLS_TRABAJADORc, _
-                                         ByVal mPERIODO As CLS.CLS_PERIODO, _
-                                         ByVal mCONCEPTOS As CLS.CLS_COLLECTION_CONCEPTOS, _
-                                         ByVal mANUALES As CLS.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Overloads Function d_51_ISPT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                         ByVal mPERIODO As CLS_PERIODO, _
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                         ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Dim oTRABAJADOR As CLST.CLS_TRABAJADORc
         Try
 
@@ -444,10 +444,10 @@ Partial Public Class CLS_RESIDENCIAL
         End Try
     End Function
 
-    Public Overridable Overloads Function d_51_ISPT_Proyecta(ByVal mTRABAJADOR As CLST.CLS_TRABAJADORc, _
-                                         ByVal mPERIODO As CLS.CLS_PERIODO, _
-                                         ByVal mCONCEPTOS As CLS.CLS_COLLECTION_CONCEPTOS, _
-                                         ByVal mANUALES As CLS.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Overloads Function d_51_ISPT_Proyecta(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                         ByVal mPERIODO As CLS_PERIODO, _
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                         ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Dim oTRABAJADOR As CLST.CLS_TRABAJADORc
 
         Try
@@ -565,10 +565,10 @@ Partial Public Class CLS_RESIDENCIAL
         End Try
     End Function
 
-    Public Overridable Overloads Function d_51_ISPT_ProyectaSUBSMen(ByVal mTRABAJADOR As CLST.CLS_TRABAJADORc, _
-                                         ByVal mPERIODO As CLS.CLS_PERIODO, _
-                                         ByVal mCONCEPTOS As CLS.CLS_COLLECTION_CONCEPTOS, _
-                                         ByVal mANUALES As CLS.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Overloads Function d_51_ISPT_ProyectaSUBSMen(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                         ByVal mPERIODO As CLS_PERIODO, _
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
+                                         ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Dim oTRABAJADOR As CLST.CLS_TRABAJADORc
 
         Try
@@ -818,9 +818,9 @@ Partial Public Class CLS_RESIDENCIAL
         End Try
     End Function
 
-    Public Overridable Overloads Function d_51_ISPT_SA_(ByVal mTRABAJADOR As CLST.CLS_TRABAJADORc, _
-                                         ByVal mPERIODO As CLS.CLS_PERIODO, _
-                                         ByVal mCONCEPTOS As CLS.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Overloads Function d_51_ISPT_SA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                         ByVal mPERIODO As CLS_PERIODO, _
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim oTRABAJADOR As CLST.CLS_TRABAJADORc
         Try
 
@@ -940,9 +940,9 @@ Partial Public Class CLS_RESIDENCIAL
         End Try
     End Function
 
-    Public Overloads Function d_51x_REGLAMENTO_86_(ByVal mTRABAJADOR As CLST.CLS_TRABAJADORc, _
-                                   ByVal mPERIODO As CLS.CLS_PERIODO, _
-                                   ByVal mCONCEPTOS As CLS.CLS_COLLECTION_CONCEPTOS)
+    Public Overloads Function d_51x_REGLAMENTO_86_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
+                                   ByVal mPERIODO As CLS_PERIODO, _
+                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Dim mCONCEPTO_RECIBO As CLS_COLLECTION_CONCEPTOS
 

@@ -14,11 +14,11 @@ Partial Public Class CLS_SELTERA
 
 
     '*********************************************************************************************************
-    Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.PROCESO.CLS_TRABAJADORc _
-                                    , ByVal mPERIODO As LORVAVEX.ESPIRIT.PROCESO.CLS_PERIODO _
-                                    , ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.PROCESO.CLS_COLLECTION_CONCEPTOS _
-                                    , ByVal mSALDOS As LORVAVEX.ESPIRIT.PROCESO.CLS_SALDOS_COLLECTION _
-                                    , ByVal mHORAsEXTRAS As LORVAVEX.ESPIRIT.PROCESO.CLS_TIEMPoEXTRA_COLLECTION _
+    Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc _
+                                    , ByVal mPERIODO As CLS_PERIODO _
+                                    , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                                    , ByVal mSALDOS As CLS_SALDOS_COLLECTION _
+                                    , ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION _
                                     , ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
         Try
 
@@ -160,11 +160,11 @@ Partial Public Class CLS_SELTERA
     ''' taxable split. No d_51 tax step runs here. d_51x_REGLAMENTO_86_ is the only step between the
     ''' split and the pension and adjustment deductions.
     ''' </summary>
-    Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.PROCESO.CLS_TRABAJADORc _
-                                    , ByVal mPERIODO As LORVAVEX.ESPIRIT.PROCESO.CLS_PERIODO _
-                                    , ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.PROCESO.CLS_COLLECTION_CONCEPTOS _
-                                    , ByVal mSALDOS As LORVAVEX.ESPIRIT.PROCESO.CLS_SALDOS_COLLECTION _
-                                    , ByVal mHORAsEXTRAS As LORVAVEX.ESPIRIT.PROCESO.CLS_TIEMPoEXTRA_COLLECTION _
+    Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As CLS_TRABAJADORc _
+                                    , ByVal mPERIODO As CLS_PERIODO _
+                                    , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                                    , ByVal mSALDOS As CLS_SALDOS_COLLECTION _
+                                    , ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION _
                                     , ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
 
         Try
@@ -206,11 +206,11 @@ Partial Public Class CLS_SELTERA
     ''' fund-loan deductions. Like the special-period run, it has no branch for workers with
     ''' CalcularNomina off and never calls c_DOS_POR_CIENTO_SN_.
     ''' </summary>
-    Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.PROCESO.CLS_TRABAJADORc _
-                                    , ByVal mPERIODO As LORVAVEX.ESPIRIT.PROCESO.CLS_PERIODO _
-                                    , ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.PROCESO.CLS_COLLECTION_CONCEPTOS _
-                                    , ByVal mSALDOS As LORVAVEX.ESPIRIT.PROCESO.CLS_SALDOS_COLLECTION _
-                                    , ByVal mHORAsEXTRAS As LORVAVEX.ESPIRIT.PROCESO.CLS_TIEMPoEXTRA_COLLECTION _
+    Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc _
+                                    , ByVal mPERIODO As CLS_PERIODO _
+                                    , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                                    , ByVal mSALDOS As CLS_SALDOS_COLLECTION _
+                                    , ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION _
                                     , ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
 
         Try
@@ -244,11 +244,11 @@ Partial Public Class CLS_SELTERA
     ''' ISPTProyectaPeriodo hold. It is followed by d_51x_REGLAMENTO_86_PTU_ in place of the step
     ''' used by the regular run.
     ''' </summary>
-    Public Sub ProcesarCalculoPTU(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.PROCESO.CLS_TRABAJADORc _
-                                , ByVal mPERIODO As LORVAVEX.ESPIRIT.PROCESO.CLS_PERIODO _
-                                , ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.PROCESO.CLS_COLLECTION_CONCEPTOS _
-                                , ByVal mSALDOS As LORVAVEX.ESPIRIT.PROCESO.CLS_SALDOS_COLLECTION _
-                                , ByVal mHORAsEXTRAS As LORVAVEX.ESPIRIT.PROCESO.CLS_TIEMPoEXTRA_COLLECTION _
+    Public Sub ProcesarCalculoPTU(ByVal mTRABAJADOR As CLS_TRABAJADORc _
+                                , ByVal mPERIODO As CLS_PERIODO _
+                                , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                                , ByVal mSALDOS As CLS_SALDOS_COLLECTION _
+                                , ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION _
                                 , ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoPTU
 
         Try
@@ -285,11 +285,11 @@ Partial Public Class CLS_SELTERA
     ''' Special-period run: day counts, salary and p_23 run as in the regular run. After that it
     ''' always uses the monthly-projection tax step with "N", whatever the period table holds.
     ''' </summary>
-    Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.PROCESO.CLS_TRABAJADORc _
-                                    , ByVal mPERIODO As LORVAVEX.ESPIRIT.PROCESO.CLS_PERIODO _
-                                    , ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.PROCESO.CLS_COLLECTION_CONCEPTOS _
-                                    , ByVal mSALDOS As LORVAVEX.ESPIRIT.PROCESO.CLS_SALDOS_COLLECTION _
-                                    , ByVal mHORAsEXTRAS As LORVAVEX.ESPIRIT.PROCESO.CLS_TIEMPoEXTRA_COLLECTION _
+    Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc _
+                                    , ByVal mPERIODO As CLS_PERIODO _
+                                    , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                                    , ByVal mSALDOS As CLS_SALDOS_COLLECTION _
+                                    , ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION _
                                     , ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoPeriodoEspecial
 
         Try
@@ -328,11 +328,11 @@ Partial Public Class CLS_SELTERA
 
     End Sub
 
-    Public Sub ProcesarCalculoContingencia(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.PROCESO.CLS_TRABAJADORc _
-                                    , ByVal mPERIODO As LORVAVEX.ESPIRIT.PROCESO.CLS_PERIODO _
-                                    , ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.PROCESO.CLS_COLLECTION_CONCEPTOS _
-                                    , ByVal mSALDOS As LORVAVEX.ESPIRIT.PROCESO.CLS_SALDOS_COLLECTION _
-                                    , ByVal mHORAsEXTRAS As LORVAVEX.ESPIRIT.PROCESO.CLS_TIEMPoEXTRA_COLLECTION _
+    Public Sub ProcesarCalculoContingencia(ByVal mTRABAJADOR As CLS_TRABAJADORc _
+                                    , ByVal mPERIODO As CLS_PERIODO _
+                                    , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                                    , ByVal mSALDOS As CLS_SALDOS_COLLECTION _
+                                    , ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION _
                                     , ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoContingencia
         Try
 
@@ -345,11 +345,11 @@ Partial Public Class CLS_SELTERA
         End Try
     End Sub
 
-    Public Sub ProcesarCalculoEspecial2(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.PROCESO.CLS_TRABAJADORc _
-                                    , ByVal mPERIODO As LORVAVEX.ESPIRIT.PROCESO.CLS_PERIODO _
-                                    , ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.PROCESO.CLS_COLLECTION_CONCEPTOS _
-                                    , ByVal mSALDOS As LORVAVEX.ESPIRIT.PROCESO.CLS_SALDOS_COLLECTION _
-                                    , ByVal mHORAsEXTRAS As LORVAVEX.ESPIRIT.PROCESO.CLS_TIEMPoEXTRA_COLLECTION _
+    Public Sub ProcesarCalculoEspecial2(ByVal mTRABAJADOR As CLS_TRABAJADORc _
+                                    , ByVal mPERIODO As CLS_PERIODO _
+                                    , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS _
+                                    , ByVal mSALDOS As CLS_SALDOS_COLLECTION _
+                                    , ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION _
                                     , ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoEspecial2
         Try
 

@@ -15,7 +15,7 @@ Partial Public Class CLS_SOLRADOR
     ''' counts paternity leave rows of type 'PP' in gdtAUSENTISMOSc into DPXP. Unlike most of
     ''' the others, it runs whatever PagoVigencia holds and never caps the count.
     ''' </summary>
-    Public Overridable Function c_DPXP_DiasPermisoPaternidad(ByVal mTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) ' As Object
+    Public Overridable Function c_DPXP_DiasPermisoPaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
             Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
             Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -74,7 +74,7 @@ Partial Public Class CLS_SOLRADOR
     ''' Counts general-illness disability days, type 'I' with classification 'E', from
     ''' gdtINCAPACIDADES into DINCAP.
     ''' </summary>
-    Public Overridable Function c_DINCAP_DiasIncapacidadEG(ByVal mTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) ' As Object
+    Public Overridable Function c_DINCAP_DiasIncapacidadEG(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
             Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
             Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -133,7 +133,7 @@ Partial Public Class CLS_SOLRADOR
     ''' Counts maternity disability days, type 'I' with classification 'M', from
     ''' gdtINCAPACIDADES into DIASM. The window and cap rules match DINCAP.
     ''' </summary>
-    Public Overridable Function c_DIASM_DiasIncapacidadMaternidad(ByVal mTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) ' As Object
+    Public Overridable Function c_DIASM_DiasIncapacidadMaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
             Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
             Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -183,7 +183,7 @@ Partial Public Class CLS_SOLRADOR
     ''' Counts work-injury disability days, type 'I' with classification 'T', from
     ''' gdtINCAPACIDADES into DIAST. The window and cap rules match DINCAP.
     ''' </summary>
-    Public Overridable Function c_DIAST_DiasIncapacidadRT(ByVal mTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) ' As Object
+    Public Overridable Function c_DIAST_DiasIncapacidadRT(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
             Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
             Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -233,7 +233,7 @@ Partial Public Class CLS_SOLRADOR
     ''' Counts rows of type 'O' in gdtFALTAS into DIASO. DAUS later adds this concept, so it
     ''' must run before DAUS.
     ''' </summary>
-    Public Overridable Function c_DIASO_DiasPermisoSolidario(ByVal mTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) ' As Object
+    Public Overridable Function c_DIASO_DiasPermisoSolidario(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
             Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
             Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -283,7 +283,7 @@ Partial Public Class CLS_SOLRADOR
     ''' Counts leave without pay, rows of type 'P' in gdtFALTAS, into DIASP. DAUS adds this
     ''' concept, so it must run first.
     ''' </summary>
-    Public Overridable Function c_DIASP_DiasPermisoSinSueldo(ByVal mTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) ' As Object
+    Public Overridable Function c_DIASP_DiasPermisoSinSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
             Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
             Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -333,7 +333,7 @@ Partial Public Class CLS_SOLRADOR
     ''' Counts late arrivals, rows of type 'R' in gdtFALTAS, into DIASR. Each row is one count
     ''' regardless of how late. DAUS adds this concept, so it must run first.
     ''' </summary>
-    Public Overridable Function c_DIASR_DiasRetardo(ByVal mTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) ' As Object
+    Public Overridable Function c_DIASR_DiasRetardo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
             Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
             Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -383,7 +383,7 @@ Partial Public Class CLS_SOLRADOR
     ''' Counts suspension days, rows of type 'S' in gdtFALTAS, into DIASS. DAUS adds this
     ''' concept, so it must run first.
     ''' </summary>
-    Public Overridable Function c_DIASS_DiasSuspendido(ByVal mTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) ' As Object
+    Public Overridable Function c_DIASS_DiasSuspendido(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
             Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
             Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -434,7 +434,7 @@ Partial Public Class CLS_SOLRADOR
     ''' Capturado check, so a hand-entered DAUS is overwritten whenever PagoVigencia is "NO".
     ''' Any other PagoVigencia value leaves DAUS untouched.
     ''' </summary>
-    Public Overridable Function c_DAUS_DiasDeAusentismos(ByVal mTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) ' As Object
+    Public Overridable Function c_DAUS_DiasDeAusentismos(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
             Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
             Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -474,7 +474,7 @@ Partial Public Class CLS_SOLRADOR
     ''' Counts leave with pay, rows of type 'C' in gdtAUSENTISMOSc, into DIASC. Unlike the
     ''' gdtFALTAS counts, no six-day cap applies.
     ''' </summary>
-    Public Overridable Function c_DIASC_DiasPermisoConSueldo(ByVal mTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) ' As Object
+    Public Overridable Function c_DIASC_DiasPermisoConSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
             Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
             Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -522,7 +522,7 @@ Partial Public Class CLS_SOLRADOR
     ''' Counts rest days, rows of type 'D' in gdtAUSENTISMOSc, into DDESC. No six-day cap
     ''' applies.
     ''' </summary>
-    Public Overridable Function c_DDESC_DiasDeDescanso(ByVal mTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) ' As Object
+    Public Overridable Function c_DDESC_DiasDeDescanso(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
             Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
             Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -569,7 +569,7 @@ Partial Public Class CLS_SOLRADOR
     ''' Counts rest days tied to vacations, rows of type 'X' in gdtAUSENTISMOSc, into DIASX. No
     ''' six-day cap applies.
     ''' </summary>
-    Public Overridable Function c_DIASX_DiasDescansoXVacaciones(ByVal mTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) ' As Object
+    Public Overridable Function c_DIASX_DiasDescansoXVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
             Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
             Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -617,7 +617,7 @@ Partial Public Class CLS_SOLRADOR
     ''' every call overwrites Cap1, Cap2 and Total, including values entered by hand. The window
     ''' follows TipoCorteVacaciones rather than the absence or disability settings.
     ''' </summary>
-    Public Overridable Function c_DVAC_DiasDeVacaciones(ByVal mTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS) ' As Object
+    Public Overridable Function c_DVAC_DiasDeVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
             Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
             Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS

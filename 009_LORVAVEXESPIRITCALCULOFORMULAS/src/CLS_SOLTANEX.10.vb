@@ -11,7 +11,7 @@ Partial Public Class CLS_SOLTANEX
     ''' message box and swallowed, so the run goes on with whatever Total the concept already
     ''' had. No method returns a value; the results are written into mCONCEPTOS.
     ''' </summary>
-    Function d_65_OTRAS_DEDUCCIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function d_65_OTRAS_DEDUCCIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' The first non-zero capture wins, in the order Cap1, Cap2, Cap3. If all three
@@ -29,7 +29,7 @@ Partial Public Class CLS_SOLTANEX
         End Try
     End Function
 
-    Function d_65A_Descuento_Tintoreria_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION)
+    Function d_65A_Descuento_Tintoreria_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Try
 
             With mCONCEPTOS
@@ -49,7 +49,7 @@ Partial Public Class CLS_SOLTANEX
     ''' Total is Cap1 days at the daily wage plus the fixed amount in Cap2. For example, 2 days
     ''' at 300.00 plus 50.00 gives 650.00.
     ''' </summary>
-    Function d_65B_Retroactivo_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function d_65B_Retroactivo_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 'FECHA = 15/09/2009
@@ -64,7 +64,7 @@ Partial Public Class CLS_SOLTANEX
         End Try
     End Function
 
-    Function d_65C_DescuentoLlamadas_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function d_65C_DescuentoLlamadas_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
 
             With mCONCEPTOS
@@ -78,7 +78,7 @@ Partial Public Class CLS_SOLTANEX
         End Try
     End Function
 
-    Function d_65F_ReposicionTarjeta_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function d_65F_ReposicionTarjeta_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 .Item("65F").Total = .Item("65F").Cap1
@@ -92,7 +92,7 @@ Partial Public Class CLS_SOLTANEX
     ''' Only the inner With (mCONCEPTOS) applies to dot references here; period flags are read
     ''' through mPERIODO by name.
     ''' </summary>
-    Function d_66_SEGURO_VIVIENDA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
+    Function d_66_SEGURO_VIVIENDA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         '         TPOL	CONCEPTO :	PÓLIZA SEGURO DE VIVIENDA , 
         'Cuando se aplique una apefa ó reintegro y GRUPO=IMSS  "56" solo podrá ser mayor de Cero­
         'El calculo este será por periodo, tomando en cuenta las fechas iniciales de cada bimestre. Parametros.
@@ -150,7 +150,7 @@ Partial Public Class CLS_SOLTANEX
 
     End Function
 
-    Function d_67A_DEUDORES_DIVERSOS(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function d_67A_DEUDORES_DIVERSOS(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 .Item("67A").Total = .Item("67A").Cap1
@@ -160,7 +160,7 @@ Partial Public Class CLS_SOLTANEX
         End Try
     End Function
 
-    Function d_67B_DEUDORES_DIVERSOS2(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function d_67B_DEUDORES_DIVERSOS2(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 .Item("67B").Total = .Item("67B").Cap1
@@ -170,7 +170,7 @@ Partial Public Class CLS_SOLTANEX
         End Try
     End Function
 
-    Function d_69_NotasConsumo_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function d_69_NotasConsumo_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 .Item("69").Total = .Item("69").Cap1
@@ -180,7 +180,7 @@ Partial Public Class CLS_SOLTANEX
         End Try
     End Function
 
-    Function d_73_CuotaEMME_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function d_73_CuotaEMME_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 .Item("73").Total = .Item("73").Cap1
@@ -190,7 +190,7 @@ Partial Public Class CLS_SOLTANEX
         End Try
     End Function
 
-    Function d_85_ReposicionTarjetaVales_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function d_85_ReposicionTarjetaVales_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 .Item("85").Total = .Item("85").Cap1
@@ -200,7 +200,7 @@ Partial Public Class CLS_SOLTANEX
         End Try
     End Function
 
-    Function d_86_ReposicionTarjetaNomina_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function d_86_ReposicionTarjetaNomina_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 .Item("86").Total = .Item("86").Cap1
@@ -210,7 +210,7 @@ Partial Public Class CLS_SOLTANEX
         End Try
     End Function
 
-    Function d_99_SobreGiro_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Function d_99_SobreGiro_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' Cap1 is always replaced by the stored overdraft for this worker, sequence
@@ -256,7 +256,7 @@ Partial Public Class CLS_SOLTANEX
         End Try
     End Function
 
-    Public Function c_DAGU_DIAS_AGUINALDO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function c_DAGU_DIAS_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' DAGU is only taken from the capture. With no capture, Total is not changed
@@ -270,7 +270,7 @@ Partial Public Class CLS_SOLTANEX
         End Try
     End Function
 
-    Public Function c_DPTU_DIAS_PTU_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function c_DPTU_DIAS_PTU_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("DPTU").Capturado Then
@@ -282,7 +282,7 @@ Partial Public Class CLS_SOLTANEX
         End Try
     End Function
 
-    Overridable Function c_DIASF_DiasFaltaInjustificada(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Overridable Function c_DIASF_DiasFaltaInjustificada(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             ' The innermost With is mPERIODO, so the dotted dates and Categoria below are read
             ' from the period, not from the worker.
@@ -345,7 +345,7 @@ Partial Public Class CLS_SOLTANEX
     ''' <summary>
     ''' This follows the same steps as DIASF, but counts type U rows and applies no six-day cap.
     ''' </summary>
-    Overridable Function c_DIASU_DiasPermisoSinGoceApoyo(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Overridable Function c_DIASU_DiasPermisoSinGoceApoyo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -386,7 +386,7 @@ Partial Public Class CLS_SOLTANEX
     ''' Type Z is counted from gdtAUSENTISMOSc rather than gdtFALTAS, and no six-day cap
     ''' applies.
     ''' </summary>
-    Overridable Function c_DIASZ_DiasPermisoConGoceContingencia(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Overridable Function c_DIASZ_DiasPermisoConGoceContingencia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -428,7 +428,7 @@ Partial Public Class CLS_SOLTANEX
     ''' Unlike the other day counts, this one does not depend on PagoVigencia. Type PP rows are
     ''' always counted when nothing was captured, and no cap applies.
     ''' </summary>
-    Overridable Function c_DPXP_DiasPermisoPaternidad(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Overridable Function c_DPXP_DiasPermisoPaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -468,7 +468,7 @@ Partial Public Class CLS_SOLTANEX
     ''' This follows the same steps as DIASF for type J rows, including the six-day cap for S
     ''' categories.
     ''' </summary>
-    Overridable Function c_DIASJ_DiasFaltaJustificada(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Overridable Function c_DIASJ_DiasFaltaJustificada(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -513,7 +513,7 @@ Partial Public Class CLS_SOLTANEX
     ''' Disability counts use their own cut-off setting, TipoCorteIncapacidades, and the columns
     ''' of gdtINCAPACIDADES. Classification E is selected here.
     ''' </summary>
-    Overridable Function c_DINCAP_DiasIncapacidadEG(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Overridable Function c_DINCAP_DiasIncapacidadEG(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
@@ -561,7 +561,7 @@ Partial Public Class CLS_SOLTANEX
     ''' <summary>
     ''' This is the same calculation as DINCAP, limited to classification M.
     ''' </summary>
-    Overridable Function c_DIASM_DiasIncapacidadMaternidad(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Overridable Function c_DIASM_DiasIncapacidadMaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
                 With mCONCEPTOS

@@ -12,7 +12,7 @@ Partial Public Class CLS_SOLVER
     ''' deductions, then provisions, and last the final totals, net pay and rounding. Any step that
     ''' reads another concept's result must stay below the step that writes it.
     ''' </summary>
-    Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.ENTIDADES.CLS_TRABAJADORc,
+    Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                      ByVal mPERIODO As CLS_PERIODO,
                                      ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                      ByVal mSALDOS As CLS_SALDOS_COLLECTION,
@@ -147,7 +147,7 @@ Partial Public Class CLS_SOLVER
     ''' Year-end bonus run. No d_51 tax step is called on this path. Besides pension alimony, the
     ''' only deduction steps are d_51x_REGLAMENTO_86_ and the totals.
     ''' </summary>
-    Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.ENTIDADES.CLS_TRABAJADORc,
+    Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                      ByVal mPERIODO As CLS_PERIODO,
                                      ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                      ByVal mSALDOS As CLS_SALDOS_COLLECTION,
@@ -192,7 +192,7 @@ Partial Public Class CLS_SOLVER
     ''' CalcularNomina False is not marked as not calculated. No tax step and no
     ''' c_DOS_POR_CIENTO_SN_ run here.
     ''' </summary>
-    Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.ENTIDADES.CLS_TRABAJADORc,
+    Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                     ByVal mPERIODO As CLS_PERIODO,
                                     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                     ByVal mSALDOS As CLS_SALDOS_COLLECTION,
@@ -226,7 +226,7 @@ Partial Public Class CLS_SOLVER
     ''' Profit-sharing run. d_51_ISPT_ is always used here, whatever the value of Tabla_Ispt, and
     ''' d_51x_REGLAMENTO_86_PTU_ replaces d_51x_REGLAMENTO_86_.
     ''' </summary>
-    Public Sub ProcesarCalculoPTU(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.ENTIDADES.CLS_TRABAJADORc,
+    Public Sub ProcesarCalculoPTU(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                   ByVal mPERIODO As CLS_PERIODO,
                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                   ByVal mSALDOS As CLS_SALDOS_COLLECTION,
@@ -267,7 +267,7 @@ Partial Public Class CLS_SOLVER
     ''' electronic payroll step run over concepts already present in mCONCEPTOS. There is no Else
     ''' branch, so employees with CalcularNomina False are left unmarked.
     ''' </summary>
-    Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.ENTIDADES.CLS_TRABAJADORc,
+    Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                                      ByVal mPERIODO As CLS_PERIODO,
                                                      ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                                      ByVal mSALDOS As CLS_SALDOS_COLLECTION,
@@ -294,7 +294,7 @@ Partial Public Class CLS_SOLVER
     End Sub
 
 
-    Public Sub ProcesarCalculoContingencia(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.ENTIDADES.CLS_TRABAJADORc,
+    Public Sub ProcesarCalculoContingencia(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                            ByVal mPERIODO As CLS_PERIODO,
                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                            ByVal mSALDOS As CLS_SALDOS_COLLECTION,
@@ -312,7 +312,7 @@ Partial Public Class CLS_SOLVER
 
     End Sub
 
-    Public Sub ProcesarCalculoEspecial2(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.ENTIDADES.CLS_TRABAJADORc,
+    Public Sub ProcesarCalculoEspecial2(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                     ByVal mPERIODO As CLS_PERIODO,
                                     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                     ByVal mSALDOS As CLS_SALDOS_COLLECTION,

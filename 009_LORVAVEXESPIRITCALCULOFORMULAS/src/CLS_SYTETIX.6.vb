@@ -4,14 +4,14 @@ Imports LORVAVEX.ESPIRIT.MOD_CALCULO
 Imports LORVAVEX.ESPIRIT.MOD_TABLAS
 
 Partial Public Class CLS_SYTETIX
-    Implements LORVAVEX.ESPIRIT.MOD_CALCULO.I_FORMULARIO
+    Implements I_FORMULARIO
 #Region " FORMULAS "
 
 
     ''' <summary>
     ''' This copies the entered 83B deduction into its total and computes nothing.
     ''' </summary>
-    Public Function d_83B_DTO_OFTALMOLOGO(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_83B_DTO_OFTALMOLOGO(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -37,7 +37,7 @@ Partial Public Class CLS_SYTETIX
     ''' <summary>
     ''' This follows the same rule as 83B for concept 83C.
     ''' </summary>
-    Public Function d_83C_DTO_DENTISTA(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_83C_DTO_DENTISTA(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -59,7 +59,7 @@ Partial Public Class CLS_SYTETIX
     ''' <summary>
     ''' This follows the same rule as 83B for concept 83D.
     ''' </summary>
-    Public Function d_83D_TARJETA_SALUD(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_83D_TARJETA_SALUD(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -81,7 +81,7 @@ Partial Public Class CLS_SYTETIX
     ''' <summary>
     ''' This follows the same rule as 83B for concept 83E.
     ''' </summary>
-    Public Function d_83E_LLAMADA_TEL(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_83E_LLAMADA_TEL(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -100,7 +100,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Function d_REDO_REDONDEO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function d_REDO_REDONDEO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -131,7 +131,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Function c_DAGU_DIAS_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function c_DAGU_DIAS_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -147,7 +147,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Function c_DPTU_DIAS_PTU_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function c_DPTU_DIAS_PTU_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -163,7 +163,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Function c_49_PrevisionSocial(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function c_49_PrevisionSocial(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -211,7 +211,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Function c_DVAC_DiasVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function c_DVAC_DiasVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -239,7 +239,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Overridable Function c_DPXP_DiasPermisoPaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DPXP_DiasPermisoPaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -301,7 +301,7 @@ Partial Public Class CLS_SYTETIX
     End Function
 
     '/////////////////////////////////////////////////////////////////////////
-    Public Function c_DPEND_DiasPendientes(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function c_DPEND_DiasPendientes(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             ' Pending days exist only when captured. Otherwise Total is left as it was for the
@@ -317,7 +317,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Overridable Function c_DVIG_DiasTrabajados(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DVIG_DiasTrabajados(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             With mCONCEPTOS.Item("DVIG")
@@ -348,7 +348,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Overridable Function c_DVIG_DiasTrabajadosContingencia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DVIG_DiasTrabajadosContingencia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             With mCONCEPTOS.Item("DVIG")
@@ -374,7 +374,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Overridable Function c_DAUS_DiasAusentismo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DAUS_DiasAusentismo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -421,7 +421,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Overridable Function c_DIPE_DiasPermisoSinGoce(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIPE_DiasPermisoSinGoce(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -475,7 +475,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Overridable Function c_DICG_DiasPermisoConGoce(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DICG_DiasPermisoConGoce(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -515,7 +515,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Function c_DDESC_DiasDescanso(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Function c_DDESC_DiasDescanso(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -544,7 +544,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Overridable Function c_DINC_DiasIncapacidadGeneral(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DINC_DiasIncapacidadGeneral(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             Dim logINCAPACIDADES As Integer = 0
@@ -586,7 +586,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Overridable Function c_DIMA_DiasIncapacidadMaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIMA_DiasIncapacidadMaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             Dim logINCAPACIDADES As Integer
@@ -629,7 +629,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Overridable Function c_DIRT_DiasIncapacidadRiesgo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIRT_DiasIncapacidadRiesgo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             Dim logINCAPACIDADES As Integer
@@ -665,7 +665,7 @@ Partial Public Class CLS_SYTETIX
 
     End Function
     '/////////////////////////////////////////////////////////////////////////
-    Public Overridable Function c_DIASS_DiasSuspensionoCastigo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MOD_CALCULO.CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DIASS_DiasSuspensionoCastigo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 

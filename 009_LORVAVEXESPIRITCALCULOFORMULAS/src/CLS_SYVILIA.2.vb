@@ -10,8 +10,8 @@ Partial Public Class CLS_SYVILIA
     ''' <summary>
     ''' 1
     ''' </summary>
-    Private Function SUB_FESTIVO_(mTRABAJADOR As MinetraLogic.CLS_TRABAJADORc,
-                                  mPERIODO As MinetraLogic.CLS_PERIODO,
+    Private Function SUB_FESTIVO_(mTRABAJADOR As CLS_TRABAJADORc,
+                                  mPERIODO As CLS_PERIODO,
                                   Dias As Double, MontoAnterior As Double,
                                   nExentos As Double) As Double()
         ' Result slots: a(0) is the total at double rate, a(1) the exempt part and a(2) the
@@ -72,8 +72,8 @@ Partial Public Class CLS_SYVILIA
     ''' <summary>
     ''' 12
     ''' </summary>
-    Public Function p_12_ANTICIPO_SUELDO_(mTRABAJADOR As MinetraLogic.CLS_TRABAJADORc,
-                                          mPERIODO As MinetraLogic.CLS_PERIODO,
+    Public Function p_12_ANTICIPO_SUELDO_(mTRABAJADOR As CLS_TRABAJADORc,
+                                          mPERIODO As CLS_PERIODO,
                                           mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -102,8 +102,8 @@ Partial Public Class CLS_SYVILIA
     ''' <summary>
     ''' 13 Gratificaciones fijas del trabajador
     ''' </summary>
-    Public Function p_13_GRATIFICACIONES_(mTRABAJADOR As MinetraLogic.CLS_TRABAJADORc,
-                                          mPERIODO As MinetraLogic.CLS_PERIODO,
+    Public Function p_13_GRATIFICACIONES_(mTRABAJADOR As CLS_TRABAJADORc,
+                                          mPERIODO As CLS_PERIODO,
                                           mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -128,8 +128,8 @@ Partial Public Class CLS_SYVILIA
     ''' <summary>
     ''' 13A Gratificación extraordinaria
     ''' </summary>
-    Public Function p_13A_GRATIFICACION_ESPECIAL_(mTRABAJADOR As MinetraLogic.CLS_TRABAJADORc,
-                                           mPERIODO As MinetraLogic.CLS_PERIODO,
+    Public Function p_13A_GRATIFICACION_ESPECIAL_(mTRABAJADOR As CLS_TRABAJADORc,
+                                           mPERIODO As CLS_PERIODO,
                                            mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -154,8 +154,8 @@ Partial Public Class CLS_SYVILIA
     ''' <summary>
     ''' 14
     ''' </summary>
-    Public Function p_14_RETROACTIVO_(mTRABAJADOR As MinetraLogic.CLS_TRABAJADORc,
-                                      mPERIODO As MinetraLogic.CLS_PERIODO,
+    Public Function p_14_RETROACTIVO_(mTRABAJADOR As CLS_TRABAJADORc,
+                                      mPERIODO As CLS_PERIODO,
                                       mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim iExentosxRetro As Double
         Dim iGravadosxRetro As Double
@@ -190,8 +190,8 @@ Partial Public Class CLS_SYVILIA
     ''' 15 Si el trabajador labora turnos dobles se le paga un porcentaje gravado
     ''' extraordinario extra por concepto de  prima de riesgo.
     ''' </summary>
-    Public Function p_15_TURNOS_DOBLES_(mTRABAJADOR As MinetraLogic.CLS_TRABAJADORc,
-                                        mPERIODO As MinetraLogic.CLS_PERIODO,
+    Public Function p_15_TURNOS_DOBLES_(mTRABAJADOR As CLS_TRABAJADORc,
+                                        mPERIODO As CLS_PERIODO,
                                         mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -222,8 +222,8 @@ Partial Public Class CLS_SYVILIA
     ''' <summary>
     ''' 16 Compensaciones
     ''' </summary>
-    Public Function p_16_COMPENSACIONES_(mTRABAJADOR As MinetraLogic.CLS_TRABAJADORc,
-                                         mPERIODO As MinetraLogic.CLS_PERIODO,
+    Public Function p_16_COMPENSACIONES_(mTRABAJADOR As CLS_TRABAJADORc,
+                                         mPERIODO As CLS_PERIODO,
                                          mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -249,8 +249,8 @@ Partial Public Class CLS_SYVILIA
     ''' <summary>
     ''' 19
     ''' </summary>
-    Public Function p_19_PRIMA_DOMINICAL_(mTRABAJADOR As MinetraLogic.CLS_TRABAJADORc,
-                                          mPERIODO As MinetraLogic.CLS_PERIODO,
+    Public Function p_19_PRIMA_DOMINICAL_(mTRABAJADOR As CLS_TRABAJADORc,
+                                          mPERIODO As CLS_PERIODO,
                                           mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
@@ -341,8 +341,8 @@ Partial Public Class CLS_SYVILIA
     ''' <summary>
     ''' 20
     ''' </summary>
-    Public Function p_20_VACACIONES_(mTRABAJADOR As MinetraLogic.CLS_TRABAJADORc,
-                                     mPERIODO As MinetraLogic.CLS_PERIODO,
+    Public Function p_20_VACACIONES_(mTRABAJADOR As CLS_TRABAJADORc,
+                                     mPERIODO As CLS_PERIODO,
                                      mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mTRABAJADOR
@@ -452,8 +452,8 @@ Partial Public Class CLS_SYVILIA
     ''' <summary>
     ''' 21
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_(mTRABAJADOR As MinetraLogic.CLS_TRABAJADORc,
-                                           mPERIODO As MinetraLogic.CLS_PERIODO,
+    Public Function p_21_PRIMA_VACACIONAL_(mTRABAJADOR As CLS_TRABAJADORc,
+                                           mPERIODO As CLS_PERIODO,
                                            mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -477,8 +477,8 @@ Partial Public Class CLS_SYVILIA
     ''' The exempt part is capped at 15 minimum-wage days per year, less what EX21 has already
     ''' accumulated. This must run after concepts 20 and 20A, whose Totals it reads.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(mTRABAJADOR As MinetraLogic.CLS_TRABAJADORc,
-                                           mPERIODO As MinetraLogic.CLS_PERIODO,
+    Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(mTRABAJADOR As CLS_TRABAJADORc,
+                                           mPERIODO As CLS_PERIODO,
                                            mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -561,8 +561,8 @@ Partial Public Class CLS_SYVILIA
     ''' Prima vacacional is paid in the period containing the hire anniversary. Days and percentage
     ''' come from the table row for the worker type and seniority.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(mTRABAJADOR As MinetraLogic.CLS_TRABAJADORc,
-                                           mPERIODO As MinetraLogic.CLS_PERIODO,
+    Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(mTRABAJADOR As CLS_TRABAJADORc,
+                                           mPERIODO As CLS_PERIODO,
                                            mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Dim diasVacaciones As Integer = 0 : Dim porcentajePrima As Integer = 0
         Try
@@ -652,8 +652,8 @@ Partial Public Class CLS_SYVILIA
     ''' <summary>
     ''' 21A
     ''' </summary>
-    Public Function p_21A_PRIMA_VACACIONAL_CAPTURADA_(mTRABAJADOR As MinetraLogic.CLS_TRABAJADORc,
-                                                      mPERIODO As MinetraLogic.CLS_PERIODO,
+    Public Function p_21A_PRIMA_VACACIONAL_CAPTURADA_(mTRABAJADOR As CLS_TRABAJADORc,
+                                                      mPERIODO As CLS_PERIODO,
                                                       mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -680,8 +680,8 @@ Partial Public Class CLS_SYVILIA
     ''' <summary>
     ''' 22
     ''' </summary>
-    Public Function p_22_PREMIOxPRODUCTIVIDAD_(mTRABAJADOR As MinetraLogic.CLS_TRABAJADORc,
-                                               mPERIODO As MinetraLogic.CLS_PERIODO,
+    Public Function p_22_PREMIOxPRODUCTIVIDAD_(mTRABAJADOR As CLS_TRABAJADORc,
+                                               mPERIODO As CLS_PERIODO,
                                                mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS

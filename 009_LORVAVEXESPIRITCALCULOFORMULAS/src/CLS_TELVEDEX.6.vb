@@ -10,9 +10,9 @@ Partial Public Class CLS_TELVEDEX
 
 
 
-    Public Function p_32B_GRATIF_RETIRO_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                                       ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                                       ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_32B_GRATIF_RETIRO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                       ByVal mPERIODO As CLS_PERIODO,
+                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
 
             With mCONCEPTOS
@@ -44,9 +44,9 @@ Partial Public Class CLS_TELVEDEX
         End Try
     End Function
 
-    Public Function p_35_PROPINAS_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                                   ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                                   ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_35_PROPINAS_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                   ByVal mPERIODO As CLS_PERIODO,
+                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
 
             With mCONCEPTOS
@@ -66,12 +66,12 @@ Partial Public Class CLS_TELVEDEX
         End Try
     End Function
 
-    Public Function p_40_PremioPuntualidad(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                                        ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                                        ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                                        ByVal mANUALES As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                                        ByVal mSALDOS As LORVAVEX.CLS_SALDOS_COLLECTION,
-                                        ByVal mTIEMPoEXTRA As LORVAVEX.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_40_PremioPuntualidad(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                        ByVal mPERIODO As CLS_PERIODO,
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
 
@@ -154,12 +154,12 @@ Partial Public Class CLS_TELVEDEX
         End Try
     End Function
 
-    Public Function p_40A_DESPENSA_C_MONTO(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                                       ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                                       ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                                       ByVal mANUALES As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                                       ByVal mSALDOS As LORVAVEX.CLS_SALDOS_COLLECTION,
-                                       ByVal mTIEMPoEXTRA As LORVAVEX.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_40A_DESPENSA_C_MONTO(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                       ByVal mPERIODO As CLS_PERIODO,
+                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                       ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                       ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                       ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
 
@@ -182,12 +182,12 @@ Partial Public Class CLS_TELVEDEX
         End Try
     End Function
 
-    Public Function p_41_PremioAsistencia(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                                       ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                                       ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                                       ByVal mANUALES As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                                       ByVal mSALDOS As LORVAVEX.CLS_SALDOS_COLLECTION,
-                                       ByVal mTIEMPoEXTRA As LORVAVEX.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_41_PremioAsistencia(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                       ByVal mPERIODO As CLS_PERIODO,
+                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                       ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                       ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                       ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
             Dim mPremio As Double
@@ -241,12 +241,12 @@ Partial Public Class CLS_TELVEDEX
         End Try
     End Function
 
-    Public Function p_42_FondoAhorro(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                                 ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                                 ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                                 ByVal mANUALES As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                                 ByVal mSALDOS As LORVAVEX.CLS_SALDOS_COLLECTION,
-                                 ByVal mTIEMPoEXTRA As LORVAVEX.CLS_TIEMPoEXTRA_COLLECTION,
+    Public Function p_42_FondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                 ByVal mPERIODO As CLS_PERIODO,
+                                 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                 ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                 ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION,
                                  ByVal MOD_CALCULO As String)
         Try
             Dim mDias As Double
@@ -402,12 +402,12 @@ Partial Public Class CLS_TELVEDEX
         End Try
     End Function
 
-    Public Function p_42A_InteresesFondoAhorro(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                             ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                             ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                             ByVal mANUALES As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                             ByVal mSALDOS As LORVAVEX.CLS_SALDOS_COLLECTION,
-                             ByVal mTIEMPoEXTRA As LORVAVEX.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_42A_InteresesFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                             ByVal mPERIODO As CLS_PERIODO,
+                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                             ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                             ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                             ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
             With mCONCEPTOS("42A")
@@ -435,9 +435,9 @@ Partial Public Class CLS_TELVEDEX
         End Try
     End Function
 
-    Public Function p_43_ValesGasolina_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                                   ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                                   ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_43_ValesGasolina_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                   ByVal mPERIODO As CLS_PERIODO,
+                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
 
             ' Capturado is not checked here. Any nonzero Cap is used, and with all zero Total
@@ -463,12 +463,12 @@ Partial Public Class CLS_TELVEDEX
         End Try
     End Function
 
-    Public Function p_44_DevolucionFondoAhorroTrabajador(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                             ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                             ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                             ByVal mANUALES As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                             ByVal mSALDOS As LORVAVEX.CLS_SALDOS_COLLECTION,
-                             ByVal mTIEMPoEXTRA As LORVAVEX.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_44_DevolucionFondoAhorroTrabajador(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                             ByVal mPERIODO As CLS_PERIODO,
+                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                             ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                             ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                             ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
             With mCONCEPTOS("44")
@@ -504,12 +504,12 @@ Partial Public Class CLS_TELVEDEX
         End Try
     End Function
 
-    Public Function p_44A_DevolucionFondoAhorroEmpresa(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                           ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                           ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                           ByVal mANUALES As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                           ByVal mSALDOS As LORVAVEX.CLS_SALDOS_COLLECTION,
-                           ByVal mTIEMPoEXTRA As LORVAVEX.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_44A_DevolucionFondoAhorroEmpresa(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                           ByVal mPERIODO As CLS_PERIODO,
+                           ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                           ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                           ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                           ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
 
@@ -545,12 +545,12 @@ Partial Public Class CLS_TELVEDEX
         End Try
     End Function
 
-    Public Function p_43_LiquidacionFondoAhorroTrabajador(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                               ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                               ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                               ByVal mANUALES As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                               ByVal mSALDOS As LORVAVEX.CLS_SALDOS_COLLECTION,
-                               ByVal mTIEMPoEXTRA As LORVAVEX.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_43_LiquidacionFondoAhorroTrabajador(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                               ByVal mPERIODO As CLS_PERIODO,
+                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                               ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                               ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                               ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
             ' Writes item 43, the same item p_43_ValesGasolina_ fills, and sets neither Exento
@@ -580,12 +580,12 @@ Partial Public Class CLS_TELVEDEX
         End Try
     End Function
 
-    Public Function p_43A_LiquidacionFondoAhorroEmpresa(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                         ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                         ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                         ByVal mANUALES As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                         ByVal mSALDOS As LORVAVEX.CLS_SALDOS_COLLECTION,
-                         ByVal mTIEMPoEXTRA As LORVAVEX.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_43A_LiquidacionFondoAhorroEmpresa(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                         ByVal mPERIODO As CLS_PERIODO,
+                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                         ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                         ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                         ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
 
@@ -615,9 +615,9 @@ Partial Public Class CLS_TELVEDEX
         End Try
     End Function
 
-    Public Function p_44Z_LIQFAEMPTRAB_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                                       ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                                       ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_44Z_LIQFAEMPTRAB_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                       ByVal mPERIODO As CLS_PERIODO,
+                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
 
 
@@ -654,12 +654,12 @@ Partial Public Class CLS_TELVEDEX
         End Try
     End Function
 
-    Public Function p_45_ValesDespensa(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                                       ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                                       ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                                       ByVal mANUALES As LORVAVEX.CLS_COLLECTION_CONCEPTOS,
-                                       ByVal mSALDOS As LORVAVEX.CLS_SALDOS_COLLECTION,
-                                       ByVal mTIEMPoEXTRA As LORVAVEX.CLS_TIEMPoEXTRA_COLLECTION)
+    Public Function p_45_ValesDespensa(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                       ByVal mPERIODO As CLS_PERIODO,
+                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                       ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
+                                       ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                       ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         'OBTENER NÚMERO DE DIAS
         'OBTENER TOTAL DE FALTAS SI ES PRODUCCION, RESTAR INCAPACIDAD,  LO MISMO QUE INDIVIDUAL.
@@ -781,9 +781,9 @@ Partial Public Class CLS_TELVEDEX
         End Try
     End Function
 
-    Public Function p_46_SUBSIDIO_POR_INCAP_(ByVal mTRABAJADOR As LORVAVEX.CLS_TRABAJADORc,
-                                       ByVal mPERIODO As LORVAVEX.CLS_PERIODO,
-                                       ByVal mCONCEPTOS As LORVAVEX.CLS_COLLECTION_CONCEPTOS)
+    Public Function p_46_SUBSIDIO_POR_INCAP_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                       ByVal mPERIODO As CLS_PERIODO,
+                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
 
             ' A Subsidio_Incap of 0 skips the whole calculation and leaves the item as it was.

@@ -8,7 +8,7 @@ Imports LORVAVEX.ESPIRIT.MOD_FUNCIONES
 Imports LORVAVEX.ESPIRIT
 
 Partial Public Class CLS_TORMEVIO
-    Implements LORVAVEX.ESPIRIT.I_FORMULARIO
+    Implements I_FORMULARIO
 
     '************************************************************
     '       FORMULARIO:     c_AGUI_PROVISION_AGUINALDO_()
@@ -16,9 +16,9 @@ Partial Public Class CLS_TORMEVIO
     ' MODULO:         Calculos
     '************************************************************
 
-    Public Function c_AGUI_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                              ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                              ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_AGUI_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                              ByVal mPERIODO As CLS_PERIODO,
+                                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
 
         Try
@@ -72,9 +72,9 @@ Partial Public Class CLS_TORMEVIO
     ' MODULO:         Calculos
     '************************************************************
 
-    Public Function c_PVAC_PROVISION_VACACIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                              ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                              ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_PVAC_PROVISION_VACACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                              ByVal mPERIODO As CLS_PERIODO,
+                                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
 
         Try
@@ -114,9 +114,9 @@ Partial Public Class CLS_TORMEVIO
     '
     ' MODULO:         Calculos
     '************************************************************
-    Public Function c_PROPV_PROVISION_PRIMA_VACACIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                              ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                              ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_PROPV_PROVISION_PRIMA_VACACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                              ByVal mPERIODO As CLS_PERIODO,
+                                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             Dim mCONC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -152,9 +152,9 @@ Partial Public Class CLS_TORMEVIO
     ' MODULO:         Calculos
     '************************************************************
 
-    Public Function c_SAR_PROVISION_SAR_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                             ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_SAR_PROVISION_SAR_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                             ByVal mPERIODO As CLS_PERIODO,
+                                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
 
         Try
@@ -193,9 +193,9 @@ Partial Public Class CLS_TORMEVIO
     ' MODULO:         Calculos
     '************************************************************
 
-    Public Function c_AYDE_Deportes_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                    ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                     ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_AYDE_Deportes_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                    ByVal mPERIODO As CLS_PERIODO,
+                                     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             Dim mCONC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -226,9 +226,9 @@ Partial Public Class CLS_TORMEVIO
     ' MODULO:         Calculos
     '************************************************************
 
-    Public Function c_PERC_PERCEPCIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_PERC_PERCEPCIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim CONC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim TRAB As CLS_TRABAJADORc = mTRABAJADOR
@@ -266,9 +266,9 @@ Partial Public Class CLS_TORMEVIO
     ' MODULO:         Calculos
     '************************************************************
 
-    Public Function c_DEDU_DEDUCCIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                             ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_DEDU_DEDUCCIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                             ByVal mPERIODO As CLS_PERIODO,
+                                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim CONC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim TRAB As CLS_TRABAJADORc = mTRABAJADOR
@@ -478,9 +478,9 @@ Partial Public Class CLS_TORMEVIO
     ' MODULO:         Calculos
     '************************************************************
 
-    Public Function c_EXEN_DEDUCIBLE_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                      ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                      ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_EXEN_DEDUCIBLE_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                      ByVal mPERIODO As CLS_PERIODO,
+                                      ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim CONC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
@@ -513,9 +513,9 @@ Partial Public Class CLS_TORMEVIO
     '
     ' MODULO:         Calculos
     '************************************************************
-    Public Function c_PGR1_PERCEPCION_GRAVADA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                               ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                               ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_PGR1_PERCEPCION_GRAVADA_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                               ByVal mPERIODO As CLS_PERIODO,
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
 
@@ -612,9 +612,9 @@ Partial Public Class CLS_TORMEVIO
     ' MODULO:         Calculos
     '************************************************************
 
-    Public Function c_01A_DIVISAS_EXTRANJERAS_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                                               ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                                               ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_01A_DIVISAS_EXTRANJERAS_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                               ByVal mPERIODO As CLS_PERIODO,
+                                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
 
         Try
@@ -704,9 +704,9 @@ Partial Public Class CLS_TORMEVIO
     '
     ' MODULO:         Calculos
     '************************************************************
-    Public Function c_IETU(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc,
-                           ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO,
-                           ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_IETU(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                           ByVal mPERIODO As CLS_PERIODO,
+                           ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
 
         Dim CONCEPTO As LORVAVEX.ESPIRIT.CLS_CONCEPTO

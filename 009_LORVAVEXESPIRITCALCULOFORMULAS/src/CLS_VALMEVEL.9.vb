@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports Microsoft.VisualBasic
 Imports System.Math
 Partial Public Class CLS_VALMEVEL
-    Implements LORVAVEX.ESPIRIT.CALCULO.I_FORMULARIO
+    Implements I_FORMULARIO
     ''' <summary>
     ''' Writes concept totals in place and returns nothing. Any error is shown in a message box
     ''' and swallowed, leaving later concepts unwritten.

@@ -17,7 +17,7 @@ Partial Public Class CLS_WELDETEC : Implements FORMULAS.I_FORMULARIO
     ''' 3000 added to the month. If that raises the tax by 600, the factor is 0.2, so this part
     ''' is 36500 * 0.2 = 7300.
     ''' </summary>
-    Public Overridable Function d_51x_REGLAMENTO_86_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As MODELO.CLS_PERIODO, ByVal mCONCEPTOS As MODELO.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function d_51x_REGLAMENTO_86_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCLS_IMPUESTO_1 As New CLS_IMPUESTOS
             Dim mCLS_IMPUESTO_2 As New CLS_IMPUESTOS
@@ -126,7 +126,7 @@ Partial Public Class CLS_WELDETEC : Implements FORMULAS.I_FORMULARIO
     ''' income to get an effective rate, then applies it to PGR3. Example: daily 500 in a 31-day
     ''' month gives 15500. A tax of 1550 gives 0.1, so PGR3 of 10000 sets 51C to 1000.
     ''' </summary>
-    Public Overridable Function d_51xx_REGLAMENTO_79_(ByVal mTRABAJADOR As MODELO.CLS_TRABAJADOR, ByVal mPERIODO As MODELO.CLS_PERIODO, ByVal mCONCEPTOS As MODELO.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function d_51xx_REGLAMENTO_79_(ByVal mTRABAJADOR As CLS_TRABAJADOR, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCLS_IMPUESTO_1 As New CLS_IMPUESTOS
 

@@ -11,9 +11,9 @@ Partial Public Class CLS_WELDETEC
     ''' its Total in place in the shared concept collection. The order between methods therefore
     ''' matters.
     ''' </summary>
-    Public Function d_65_HABITACION_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                     ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                     ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65_HABITACION_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                     ByVal mPERIODO As CLS_PERIODO,
+                                     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("65").Capturado Then
@@ -40,10 +40,10 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("d_65_HABITACION_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_65A_CxC_EMPLEADOS_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS,
-                                         ByVal mSALDOS As DATOS.CLS_SALDOS_COLLECTION)
+    Public Function d_65A_CxC_EMPLEADOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                         ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Try
             With mCONCEPTOS
                 ' Only captured values are applied, and a captured zero clears the total. When
@@ -60,9 +60,9 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("d_65A_CxC_EMPLEADOS_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_65B_GAFETES_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                   ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                   ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65B_GAFETES_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                   ByVal mPERIODO As CLS_PERIODO,
+                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' Cap1, then Cap2, then Cap3 is used: the first non-zero one wins, and
@@ -80,9 +80,9 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("d_65B_GAFETES_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_65C_DIAS_PAGADOS_EXE_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                            ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                            ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65C_DIAS_PAGADOS_EXE_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                            ByVal mPERIODO As CLS_PERIODO,
+                                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' Cap1 is a number of days and is paid at the daily salary, so 3 days at 250
@@ -100,9 +100,9 @@ Partial Public Class CLS_WELDETEC
         End Try
     End Function
 
-    Public Function d_65D_LIBROS_INGLES_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65D_LIBROS_INGLES_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("65D").Cap1 <> 0 Then
@@ -118,9 +118,9 @@ Partial Public Class CLS_WELDETEC
         End Try
     End Function
 
-    Public Function d_65E_OTRAS_DEDUCCIONES_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                             ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                             ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65E_OTRAS_DEDUCCIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                             ByVal mPERIODO As CLS_PERIODO,
+                                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("65E").Cap1 <> 0 Then
@@ -136,9 +136,9 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("d_65E_OTRAS_DEDUCCIONES_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_65F_TARJETA_SALUD_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65F_TARJETA_SALUD_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("65F").Cap1 <> 0 Then
@@ -153,9 +153,9 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("d_65F_TARJETA_SALUD_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_65G_UNIFORMES_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                     ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                     ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65G_UNIFORMES_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                     ByVal mPERIODO As CLS_PERIODO,
+                                     ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("65G").Cap1 <> 0 Then
@@ -170,9 +170,9 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("d_65G_UNIFORMES_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_65H_POBLADO_APOYO_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_65H_POBLADO_APOYO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("65H").Cap1 <> 0 Then
@@ -187,10 +187,10 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("d_65H_POBLADO_APOYO_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_65I_CxC_HERRAMIENTAS_TRAB_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                                 ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                                 ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS,
-                                                 ByVal mSALDOS As DATOS.CLS_SALDOS_COLLECTION)
+    Public Function d_65I_CxC_HERRAMIENTAS_TRAB_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                 ByVal mPERIODO As CLS_PERIODO,
+                                                 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                 ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Try
             With mCONCEPTOS
                 ' Only captured values are applied, and a captured zero clears the total.
@@ -206,10 +206,10 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("d_65I_CxC_HERRAMIENTAS_TRAB_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_65J_CxC_TURIBONOS_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS,
-                                         ByVal mSALDOS As DATOS.CLS_SALDOS_COLLECTION)
+    Public Function d_65J_CxC_TURIBONOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                         ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Try
             With mCONCEPTOS
                 ' Only captured values are applied, and a captured zero clears the total.
@@ -226,11 +226,11 @@ Partial Public Class CLS_WELDETEC
         End Try
     End Function
 
-    Public Function d_66_FUNCIONARIOS_Y_EMPLEADO_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                                  ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                                  ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS,
-                                                  ByVal mSALDOS As DATOS.CLS_SALDOS_COLLECTION,
-                                                  ByVal mANUALES As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_66_FUNCIONARIOS_Y_EMPLEADO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                  ByVal mPERIODO As CLS_PERIODO,
+                                                  ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                                  ByVal mSALDOS As CLS_SALDOS_COLLECTION,
+                                                  ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' Only captured values are applied, and a captured zero clears the total.
@@ -246,9 +246,9 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("d_66_FUNCIONARIOS_Y_EMPLEADO_ : " & ex.Message)
         End Try
     End Function
-    Public Function d_66A_CURSO_INGLES_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                        ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                        ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_66A_CURSO_INGLES_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                        ByVal mPERIODO As CLS_PERIODO,
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("66A").Cap1 <> 0 Then
@@ -263,9 +263,9 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("d_66A_CURSO_INGLES_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_66B_CURSO_FRANCES_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                         ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                         ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_66B_CURSO_FRANCES_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                         ByVal mPERIODO As CLS_PERIODO,
+                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("66B").Cap1 <> 0 Then
@@ -280,9 +280,9 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("d_66B_CURSO_FRANCES_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_66C_DESC_CALZADO_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                        ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                        ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_66C_DESC_CALZADO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                        ByVal mPERIODO As CLS_PERIODO,
+                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("66C").Cap1 <> 0 Then
@@ -297,10 +297,10 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("d_66C_DESC_CALZADO_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_67_AJUSTE_SUELDO_NETO_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                             ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                             ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS,
-                                             ByVal mSALDOS As DATOS.CLS_SALDOS_COLLECTION)
+    Public Function d_67_AJUSTE_SUELDO_NETO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                             ByVal mPERIODO As CLS_PERIODO,
+                                             ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                             ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Try
             With mCONCEPTOS
                 ' The first non-zero of Cap1, Cap2 and Cap3 is used. When all three are zero
@@ -317,9 +317,9 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("d_67_AJUSTE_SUELDO_NETO_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_68_DESC_VENTAS_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                      ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                      ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_68_DESC_VENTAS_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                      ByVal mPERIODO As CLS_PERIODO,
+                                      ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("68").Cap1 <> 0 Then
@@ -334,9 +334,9 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("d_68_DESC_VENTAS_() : " & ex.Message)
         End Try
     End Function
-    Public Function d_69_OTROS_DESCUENTOS_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                           ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                           ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_69_OTROS_DESCUENTOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                           ByVal mPERIODO As CLS_PERIODO,
+                                           ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 If .Item("69").Cap1 <> 0 Then
@@ -356,9 +356,9 @@ Partial Public Class CLS_WELDETEC
     ''' Runs after TOTA or CHEQ and DEDU hold their final amounts, because it rewrites the net
     ''' and adds to DEDU. Running it twice adds a second, zero-valued, rounding to DEDU.
     ''' </summary>
-    Public Function d_REDO_REDONDEO_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                   ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                   ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_REDO_REDONDEO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                   ByVal mPERIODO As CLS_PERIODO,
+                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' Only a pay type of "EFECTIVO", after trimming and upper-casing, rounds TOTA.
@@ -396,9 +396,9 @@ Partial Public Class CLS_WELDETEC
     End Function
 
 
-    Public Function c_DAGU_DIAS_AGUINALDO_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                           ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                           ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_DAGU_DIAS_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                           ByVal mPERIODO As CLS_PERIODO,
+                                           ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' A captured value is copied even when it is zero. When nothing is captured,
@@ -411,9 +411,9 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("c_DAGU_DIAS_AGUINALDO_ : " & ex.Message)
         End Try
     End Function
-    Public Function c_DPTU_DIAS_PTU_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                 ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                 ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_DPTU_DIAS_PTU_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                 ByVal mPERIODO As CLS_PERIODO,
+                                 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 ' A captured value is copied even when it is zero. When nothing is captured,
@@ -427,9 +427,9 @@ Partial Public Class CLS_WELDETEC
         End Try
     End Function
 
-    Public Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                                  ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                                  ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                  ByVal mPERIODO As CLS_PERIODO,
+                                                  ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 Dim wCONCEPTO As Object
@@ -469,9 +469,9 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
     End Function
-    Public Function c_DVAC_DIAS_VACACIONES_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                          ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                          ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_DVAC_DIAS_VACACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                          ByVal mPERIODO As CLS_PERIODO,
+                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 Dim wVACA As Integer
@@ -492,9 +492,9 @@ Partial Public Class CLS_WELDETEC
             MessageBox.Show("c_DVAC_DIAS_VACACIONES_: " & ex.Message)
         End Try
     End Function
-    Public Overridable Function c_DPXP_DiasPermisoPaternidad(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                              ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                              ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function c_DPXP_DiasPermisoPaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                              ByVal mPERIODO As CLS_PERIODO,
+                                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
                 Dim wFILTRO As String
@@ -539,9 +539,9 @@ Partial Public Class CLS_WELDETEC
     ''' <summary>
     ''' DVAC and DPXP must already be computed, because their totals are subtracted here.
     ''' </summary>
-    Public Function c_DVIG_DIAS_TRABAJADOR_(ByVal mTRABAJADOR As DATOS.CLS_TRABAJADORc,
-                                                ByVal mPERIODO As DATOS.CLS_PERIODO,
-                                                ByVal mCONCEPTOS As DATOS.CLS_COLLECTION_CONCEPTOS)
+    Public Function c_DVIG_DIAS_TRABAJADOR_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+                                                ByVal mPERIODO As CLS_PERIODO,
+                                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim wTRABA As CLS_TRABAJADORc
         Try
             wTRABA = mTRABAJADOR

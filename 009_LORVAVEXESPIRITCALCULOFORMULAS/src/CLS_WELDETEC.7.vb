@@ -6,7 +6,7 @@ Partial Public Class CLS_WELDETEC
     ''' absence row of type 'O' in the window counts as one day.
     ''' </summary>
     Public Overridable Function c_DIASO_DiasPermisoSolidario(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                               ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                               ByVal mPERIODO As CLS_PERIODO, _
                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         Try
@@ -58,7 +58,7 @@ Partial Public Class CLS_WELDETEC
     End Function
 
     Public Overridable Function c_DVIG_DiasTrabajadosContingencia(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                               ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                               ByVal mPERIODO As CLS_PERIODO, _
                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         Try
@@ -82,7 +82,7 @@ Partial Public Class CLS_WELDETEC
     ''' Running it twice lowers DVIG twice.
     ''' </summary>
     Public Overridable Function c_DAUS_DIAS_AUSENTISMO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                               ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                               ByVal mPERIODO As CLS_PERIODO, _
                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         Try
@@ -116,7 +116,7 @@ Partial Public Class CLS_WELDETEC
 
 
     Public Function c_DDESC_DIAS_DESCANSO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                              ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                              ByVal mPERIODO As CLS_PERIODO, _
                                               ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         Try
@@ -128,7 +128,7 @@ Partial Public Class CLS_WELDETEC
     End Function
 
     Public Function c_DINC_DIAS_INCAPACIDAD_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                             ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                             ByVal mPERIODO As CLS_PERIODO, _
                                              ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             Dim oconceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -151,7 +151,7 @@ Partial Public Class CLS_WELDETEC
     ''' must already be final.
     ''' </summary>
     Public Function c_PIMSP_PROVISION_IMSS_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                             ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                             ByVal mPERIODO As CLS_PERIODO, _
                                              ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         Try
@@ -285,7 +285,7 @@ Partial Public Class CLS_WELDETEC
     End Function
 
     Public Function c_PINFP_PROVISION_INFONAVIT_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                                ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                                ByVal mPERIODO As CLS_PERIODO, _
                                                 ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         Try
@@ -308,7 +308,7 @@ Partial Public Class CLS_WELDETEC
     End Function
 
     Public Function c_PROAG_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                                 ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                                 ByVal mPERIODO As CLS_PERIODO, _
                                                  ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         'PROVISION DE AGUINALDO
@@ -341,7 +341,7 @@ Partial Public Class CLS_WELDETEC
     ''' Same as PROAG, but it also counts type 'O' days in the period and writes AGUI.
     ''' </summary>
     Public Function c_AGUI_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                             ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                             ByVal mPERIODO As CLS_PERIODO, _
                                              ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         'PROVISION DE AGUINALDO
@@ -375,7 +375,7 @@ Partial Public Class CLS_WELDETEC
     End Function
 
     Public Function c_PVAC_PROVISION_VACACIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                             ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                             ByVal mPERIODO As CLS_PERIODO, _
                                              ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
 
@@ -403,7 +403,7 @@ Partial Public Class CLS_WELDETEC
     End Function
 
     Public Function c_PROPV_PROVISION_PRIMA_VACACIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                                        ByVal mPERIODO As CLS_PERIODO, _
                                                         ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         Try
@@ -432,7 +432,7 @@ Partial Public Class CLS_WELDETEC
     End Function
 
     Public Function c_SAR_PROVISION_SAR_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                         ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                         ByVal mPERIODO As CLS_PERIODO, _
                                          ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         Try
@@ -456,7 +456,7 @@ Partial Public Class CLS_WELDETEC
 #Region "Conceptos de Calculo"
 
     Public Function c_PERC_PERCEPCIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                        ByVal mPERIODO As CLS_PERIODO, _
                                         ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         'PERC subtotal de todas las percepciones
@@ -483,7 +483,7 @@ Partial Public Class CLS_WELDETEC
     End Function
 
     Public Function c_RPGR1_RestaPGR1_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                        ByVal mPERIODO As CLS_PERIODO, _
                                         ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         Try
@@ -498,7 +498,7 @@ Partial Public Class CLS_WELDETEC
     End Function
 
     Public Function c_DEDU_DEDUCCIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                           ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                           ByVal mPERIODO As CLS_PERIODO, _
                                            ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         Try
@@ -519,7 +519,7 @@ Partial Public Class CLS_WELDETEC
     End Function  'Deducciones
 
     Public Function c_CHEQ_NOMINA_ELECTRONICA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                               ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                               ByVal mPERIODO As CLS_PERIODO, _
                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         'CHEQ,TOTA totales cheque
@@ -588,7 +588,7 @@ Partial Public Class CLS_WELDETEC
     End Function ' Totales Cheque
 
     Public Function c_CHEQ1_MONEDA_EXTRANJERA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                               ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, _
+                                               ByVal mPERIODO As CLS_PERIODO, _
                                                ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         Try

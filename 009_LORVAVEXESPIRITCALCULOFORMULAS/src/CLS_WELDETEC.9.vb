@@ -211,12 +211,12 @@ Partial Public Class CLS_WELDETEC : Implements I_FORMULARIO
     End Sub
 
 
-    Public Sub ProcesarCalculoFondoAhorro(mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_TRABAJADORc,
-                                    mPERIODO As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_PERIODO,
-                                    mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_COLLECTION_CONCEPTOS,
-                                    mSALDOS As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_SALDOS_COLLECTION,
-                                    mHORAsEXTRAS As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_TIEMPoEXTRA_COLLECTION,
-                                    mANUALES As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoFondoAhorro
+    Public Sub ProcesarCalculoFondoAhorro(mTRABAJADOR As CLS_TRABAJADORc,
+                                    mPERIODO As CLS_PERIODO,
+                                    mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                    mSALDOS As CLS_SALDOS_COLLECTION,
+                                    mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
+                                    mANUALES As CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoFondoAhorro
         Try
             ' Nothing is calculated when CalcularNomina is false, and mCONCEPTOS is left as it
             ' was passed in.
@@ -247,12 +247,12 @@ Partial Public Class CLS_WELDETEC : Implements I_FORMULARIO
         End Try
     End Sub
 
-    Public Sub ProcesarCalculoPTU(mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_TRABAJADORc,
-                                    mPERIODO As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_PERIODO,
-                                    mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_COLLECTION_CONCEPTOS,
-                                    mSALDOS As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_SALDOS_COLLECTION,
-                                    mHORAsEXTRAS As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_TIEMPoEXTRA_COLLECTION,
-                                    mANUALES As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoPTU
+    Public Sub ProcesarCalculoPTU(mTRABAJADOR As CLS_TRABAJADORc,
+                                    mPERIODO As CLS_PERIODO,
+                                    mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                    mSALDOS As CLS_SALDOS_COLLECTION,
+                                    mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
+                                    mANUALES As CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoPTU
 
         Try
             If mTRABAJADOR.CalcularNomina Then
@@ -339,12 +339,12 @@ Partial Public Class CLS_WELDETEC : Implements I_FORMULARIO
         End Try
     End Sub
 
-    Public Sub ProcesarCalculoContingencia(mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_TRABAJADORc,
-                                    mPERIODO As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_PERIODO,
-                                    mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_COLLECTION_CONCEPTOS,
-                                    mSALDOS As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_SALDOS_COLLECTION,
-                                    mHORAsEXTRAS As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_TIEMPoEXTRA_COLLECTION,
-                                    mANUALES As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoContingencia
+    Public Sub ProcesarCalculoContingencia(mTRABAJADOR As CLS_TRABAJADORc,
+                                    mPERIODO As CLS_PERIODO,
+                                    mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                    mSALDOS As CLS_SALDOS_COLLECTION,
+                                    mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
+                                    mANUALES As CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoContingencia
 
         Try
             If mTRABAJADOR.CalcularNomina Then
@@ -354,12 +354,12 @@ Partial Public Class CLS_WELDETEC : Implements I_FORMULARIO
             MessageBox.Show("ProcesarCalculoContingencia : " & ex.Message)
         End Try
     End Sub
-    Public Sub ProcesarCalculoEspecial2(mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_TRABAJADORc,
-                                    mPERIODO As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_PERIODO,
-                                    mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_COLLECTION_CONCEPTOS,
-                                    mSALDOS As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_SALDOS_COLLECTION,
-                                    mHORAsEXTRAS As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_TIEMPoEXTRA_COLLECTION,
-                                    mANUALES As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoEspecial2
+    Public Sub ProcesarCalculoEspecial2(mTRABAJADOR As CLS_TRABAJADORc,
+                                    mPERIODO As CLS_PERIODO,
+                                    mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+                                    mSALDOS As CLS_SALDOS_COLLECTION,
+                                    mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
+                                    mANUALES As CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO.ProcesarCalculoEspecial2
 
         Try
             If mTRABAJADOR.CalcularNomina Then

@@ -14,7 +14,7 @@ Partial Public Class CLS_WELMEDEX
     ''' left in place.
     ''' </summary>
     Public Function p_19_PRIMA_DOMINICAL_(
-   ByVal mTRABAJADOR As Clases.CLS_TRABAJADORc, ByVal mPERIODO As Clases.CLS_PERIODO, ByVal mCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS) As Object
+   ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
             Dim oTRABAJADOR As Clases.CLS_TRABAJADORc = mTRABAJADOR
@@ -104,7 +104,7 @@ Partial Public Class CLS_WELMEDEX
     ''' With none of them set, the days come from DVAC.Total.
     ''' </summary>
     Public Function p_20_VACACIONES_(
-    ByVal mTRABAJADOR As Clases.CLS_TRABAJADORc, ByVal mPERIODO As Clases.CLS_PERIODO, ByVal mCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS) As Object
+    ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
             Dim oTRABAJADOR As Clases.CLS_TRABAJADORc = mTRABAJADOR
@@ -151,9 +151,9 @@ Partial Public Class CLS_WELMEDEX
     ''' so whichever runs last decides its value.
     ''' </summary>
     Public Function p_20A_VAC_NO_DISF_(
-         ByVal mTRABAJADOR As Clases.CLS_TRABAJADORc,
-         ByVal mPERIODO As Clases.CLS_PERIODO,
-         ByVal mCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS) As Object
+         ByVal mTRABAJADOR As CLS_TRABAJADORc,
+         ByVal mPERIODO As CLS_PERIODO,
+         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
 
@@ -198,9 +198,9 @@ Partial Public Class CLS_WELMEDEX
     ''' salary × f_pvaca percent, and EX21 receives the whole Total. Exento, Gravado, PGR1 and
     ''' EXEN are not written on that path.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As Clases.CLS_TRABAJADORc,
-     ByVal mPERIODO As Clases.CLS_PERIODO, ByVal mCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS,
-     ByVal mCONCEPTOSANUALES As Clases.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+     ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+     ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             If oCONCEPTOS("21").Capturado Then
@@ -225,9 +225,9 @@ Partial Public Class CLS_WELMEDEX
     ''' Proportional premium: a percentage of this period's vacation and unused-vacation pay, so
     ''' concepts 20 and 20A must be calculated first.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(ByVal mTRABAJADOR As Clases.CLS_TRABAJADORc,
-     ByVal mPERIODO As Clases.CLS_PERIODO, ByVal mCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS,
-     ByVal mCONCEPTOSANUALES As Clases.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+     ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+     ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim oTRABAJADOR As Clases.CLS_TRABAJADORc = mTRABAJADOR
@@ -330,9 +330,9 @@ Partial Public Class CLS_WELMEDEX
     ''' Anniversary premium: pays f_vaca days at f_pvaca percent, only in the period that
     ''' contains the hire anniversary.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As Clases.CLS_TRABAJADORc,
-     ByVal mPERIODO As Clases.CLS_PERIODO, ByVal mCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS,
-     ByVal mCONCEPTOSANUALES As Clases.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+     ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+     ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
 
         Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS
         Dim oTRABAJADOR As Clases.CLS_TRABAJADORc
@@ -437,9 +437,9 @@ Partial Public Class CLS_WELMEDEX
     ''' applies, or when the concept is not captured, Total is not set here and the exemption
     ''' split works on whatever it already holds.
     ''' </summary>
-    Public Function p_21_PRIMA_VACACIONAL_CAPTURADA_(ByVal mTRABAJADOR As Clases.CLS_TRABAJADORc,
-     ByVal mPERIODO As Clases.CLS_PERIODO, ByVal mCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS,
-     ByVal mCONCEPTOSANUALES As Clases.CLS_COLLECTION_CONCEPTOS) As Object
+    Public Function p_21_PRIMA_VACACIONAL_CAPTURADA_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
+     ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
+     ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim oTRABAJADOR As Clases.CLS_TRABAJADORc = mTRABAJADOR
@@ -530,7 +530,7 @@ Partial Public Class CLS_WELMEDEX
     ''' fund, incentive, interest and other earnings follow the same pattern.
     ''' </summary>
     Public Function p_22_PREMIOxPRODUCTIVIDAD_(
-    ByVal mTRABAJADOR As Clases.CLS_TRABAJADORc, ByVal mPERIODO As Clases.CLS_PERIODO, ByVal mCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS) As Object
+    ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
 
@@ -564,7 +564,7 @@ Partial Public Class CLS_WELMEDEX
     ''' days in DNOM gives 3000 / 30 × 15 = 1500.
     ''' </summary>
     Public Function p_23_COMPENSACION_F_(
-   ByVal mTRABAJADOR As Clases.CLS_TRABAJADORc, ByVal mPERIODO As Clases.CLS_PERIODO, ByVal mCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS) As Object
+   ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
 
@@ -591,7 +591,7 @@ Partial Public Class CLS_WELMEDEX
     End Function
 
     Public Function p_24_FONDO_FIJO_(
-     ByVal mTRABAJADOR As Clases.CLS_TRABAJADORc, ByVal mPERIODO As Clases.CLS_PERIODO, ByVal mCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS) As Object
+     ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
 
@@ -620,7 +620,7 @@ Partial Public Class CLS_WELMEDEX
     End Function
 
     Public Function p_25_INCENTIVO_(
-         ByVal mTRABAJADOR As Clases.CLS_TRABAJADORc, ByVal mPERIODO As Clases.CLS_PERIODO, ByVal mCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS) As Object
+         ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
 
@@ -648,7 +648,7 @@ Partial Public Class CLS_WELMEDEX
     End Function
 
     Public Function p_27_AYUDA_RENTA_(
-    ByVal mTRABAJADOR As Clases.CLS_TRABAJADORc, ByVal mPERIODO As Clases.CLS_PERIODO, ByVal mCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS) As Object
+    ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
 
@@ -687,7 +687,7 @@ Partial Public Class CLS_WELMEDEX
     End Function
 
     Public Function p_28_INTERESES_(
-    ByVal mTRABAJADOR As Clases.CLS_TRABAJADORc, ByVal mPERIODO As Clases.CLS_PERIODO, ByVal mCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS) As Object
+    ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
 
@@ -716,7 +716,7 @@ Partial Public Class CLS_WELMEDEX
     End Function
 
     Public Function p_29_OTRAS_PERCEPCIONES_(
-     ByVal mTRABAJADOR As Clases.CLS_TRABAJADORc, ByVal mPERIODO As Clases.CLS_PERIODO, ByVal mCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS) As Object
+     ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
 

@@ -8,7 +8,7 @@ Partial Public Class CLS_ZENRANOR
 
     '        PROV    AGUI
     Public Function c_AGUI_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                                 ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                                 ByVal mPERIODO As CLS_PERIODO, _
                                                  ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -41,7 +41,7 @@ Partial Public Class CLS_ZENRANOR
 
     '        POVAVACACIONES     PVAC
     Public Function c_PVAC_PROVISION_VACACIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                                 ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                                 ByVal mPERIODO As CLS_PERIODO, _
                                                  ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -59,7 +59,7 @@ Partial Public Class CLS_ZENRANOR
     End Function
 
     Public Function c_PROPV_PROVISION_PRIMA_VACACIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                                        ByVal mPERIODO As CLS_PERIODO, _
                                                         ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -83,7 +83,7 @@ Partial Public Class CLS_ZENRANOR
     End Function
 
     Public Function c_SAR_PROVISION_SAR_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                                ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                                ByVal mPERIODO As CLS_PERIODO, _
                                                 ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -105,7 +105,7 @@ Partial Public Class CLS_ZENRANOR
 
 
     Public Function c_AYDE_Deportes_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                     ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                     ByVal mPERIODO As CLS_PERIODO, _
                                      ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -123,7 +123,7 @@ Partial Public Class CLS_ZENRANOR
     End Function
 
     Public Function c_PERC_PERCEPCIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                         ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                         ByVal mPERIODO As CLS_PERIODO, _
                                          ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             Dim unConcepto As CLS_CONCEPTO
@@ -150,7 +150,7 @@ Partial Public Class CLS_ZENRANOR
     ''' <param name="mCONCEPTOS"></param>
     ''' <remarks></remarks>
     Public Function c_DEDU_DEDUCCIONES_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                         ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                         ByVal mPERIODO As CLS_PERIODO, _
                                          ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             Dim unConcepto As CLS_CONCEPTO
@@ -173,7 +173,7 @@ Partial Public Class CLS_ZENRANOR
     ''' <param name="mCONCEPTOS"></param>
     ''' <remarks></remarks>
     Public Function c_CHEQ_NOMINA_ELECTRONICA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -202,7 +202,7 @@ Partial Public Class CLS_ZENRANOR
     ''' <param name="mCONCEPTOS"></param>
     ''' <remarks></remarks>
     Public Function c_CHEQ_NOMINA_ELECTRONICA2_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -236,7 +236,7 @@ Partial Public Class CLS_ZENRANOR
     End Function
 
     Public Function c_CHEQ1_MONEDA_EXTRANJERA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             If UCase(mTRABAJADOR.TipoPago.Trim) = "TARJETA" Or UCase(mTRABAJADOR.TipoPago.Trim) = "CHEQUE" Then
@@ -252,7 +252,7 @@ Partial Public Class CLS_ZENRANOR
     End Function
 
     Public Function c_TOTA_NOMINA_EN_EFECTIVO_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
 
         Try
@@ -274,7 +274,7 @@ Partial Public Class CLS_ZENRANOR
     ''' <param name="mCONCEPTOS"></param>
     ''' <remarks></remarks>
     Public Function c_EXEN_EXENTOS_NOMINA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             Dim unConcepto As CLS_CONCEPTO
@@ -292,7 +292,7 @@ Partial Public Class CLS_ZENRANOR
     End Function
 
     Public Function c_EXEN_DEDUCIBLE_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
@@ -312,7 +312,7 @@ Partial Public Class CLS_ZENRANOR
     End Function
 
     Public Function c_PGR1_PERCEPCION_GRAVADA_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             Dim unConcepto As CLS_CONCEPTO
@@ -345,7 +345,7 @@ Partial Public Class CLS_ZENRANOR
 
     '(B) 2% SOBRE NOMINA
     Public Function c_DOS_POR_CIENTO_SN_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                         ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                         ByVal mPERIODO As CLS_PERIODO, _
                                          ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             Dim unConcepto As CLS_CONCEPTO
@@ -405,7 +405,7 @@ Partial Public Class CLS_ZENRANOR
     End Function
 
     Public Function c_01A_DIVISAS_EXTRANJERAS_(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             With mPERIODO
@@ -457,7 +457,7 @@ Partial Public Class CLS_ZENRANOR
     End Function
 
     Public Function c_IETU(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                            ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                            ByVal mPERIODO As CLS_PERIODO, _
                                             ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mConcepto As CLS_CONCEPTO
@@ -495,7 +495,7 @@ Partial Public Class CLS_ZENRANOR
     End Sub
 
     Protected Sub fnAplicaSaldoSyDeducciones(ByVal mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc, _
-                                        ByVal mPERIODO As LORVAVEX.ESPIRIT.CALCULO.CLS_PERIODO, _
+                                        ByVal mPERIODO As CLS_PERIODO, _
                                         ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS, _
                                         ByVal mANUALES As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS, _
                                         ByVal mSALDOS As LORVAVEX.ESPIRIT.CALCULO.CLS_SALDOS_COLLECTION, _

@@ -14,7 +14,7 @@ Partial Public Class CLS_ELLAVO
     ''' Results are written into the concept Totals of mCONCEPTOS, and the function returns Nothing.
     ''' Errors are shown and swallowed, so Totals set before a failure stay.
     ''' </summary>
-    Public Overridable Function d_51_ISPT_SA_(ByVal mTRABAJADOR As BD.CLS_TRABAJADORc,
+    Public Overridable Function d_51_ISPT_SA_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                            ByVal mPERIODO As CLS_PERIODO,
                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Dim Me_51 As BD.CLS_TRABAJADORc
@@ -154,7 +154,7 @@ Partial Public Class CLS_ELLAVO
     ''' of 36,500 gives 3,000. If the tax on 12,000 minus the tax on 9,000 is 600, the rate is 0.2
     ''' and the tax is 7,300.
     ''' </summary>
-    Function d_51x_REGLAMENTO_86_(mTRABAJADOR As BD.CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Function d_51x_REGLAMENTO_86_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Dim mCOL As CLS_COLLECTION_CONCEPTOS
         Dim ExtraProyectar, ExtraProyectarPromedio, ExtraProyecta, ISRAnualMe As Double
         Dim ISRAnualMeTrabajador, DiferenciaISRAnual, IMPInicialRMT As Double
@@ -240,7 +240,7 @@ Partial Public Class CLS_ELLAVO
         End Try
     End Function
 
-    Function d_51xx_REGLAMENTO_79_(mTRABAJADOR As BD.CLS_TRABAJADORc,
+    Function d_51xx_REGLAMENTO_79_(mTRABAJADOR As CLS_TRABAJADORc,
                                    mPERIODO As CLS_PERIODO,
                                    mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                    mSALDOS As CLS_SALDOS_COLLECTION) As Object
@@ -280,7 +280,7 @@ Partial Public Class CLS_ELLAVO
         End Try
     End Function
 
-    Function d_51D_AjusteAnualIspt(ByVal mTRABAJADOR As BD.CLS_TRABAJADORc,
+    Function d_51D_AjusteAnualIspt(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                    ByVal mPERIODO As CLS_PERIODO,
                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -304,7 +304,7 @@ Partial Public Class CLS_ELLAVO
         End Try
     End Function
 
-    Function d_51B_AJUSTE_ISPT_(ByVal mTRABAJADOR As BD.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Function d_51B_AJUSTE_ISPT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             Dim mCC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             If mCC("51B").Cap1 <> 0 Then
@@ -320,7 +320,7 @@ Partial Public Class CLS_ELLAVO
 
     End Function
 
-    Function d_51C_AJUSTE_CREDITO_(ByVal mTRABAJADOR As BD.CLS_TRABAJADORc,
+    Function d_51C_AJUSTE_CREDITO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                    ByVal mPERIODO As CLS_PERIODO,
                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                    ByVal mSALDOS As CLS_SALDOS_COLLECTION) As Object
@@ -356,7 +356,7 @@ Partial Public Class CLS_ELLAVO
         End Try
     End Function
 
-    Function d_51E_ComplementoSubsidioEmpleo(ByVal mTRABAJADOR As BD.CLS_TRABAJADORc,
+    Function d_51E_ComplementoSubsidioEmpleo(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                              ByVal mPERIODO As CLS_PERIODO,
                                              ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                              ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -381,7 +381,7 @@ Partial Public Class CLS_ELLAVO
 
 #Region "I_FORMULARIO: IMSS"
 
-    Function d_52_Imss(ByVal mTRABAJADOR As BD.CLS_TRABAJADORc,
+    Function d_52_Imss(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                        ByVal mPERIODO As CLS_PERIODO,
                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
@@ -542,7 +542,7 @@ Partial Public Class CLS_ELLAVO
 
 #Region "I_FORMULARIO: otras deducciones"
 
-    Function d_53_VALES_DESPENSA_(ByVal mTRABAJADOR As BD.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Function d_53_VALES_DESPENSA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             Dim mCC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
@@ -562,7 +562,7 @@ Partial Public Class CLS_ELLAVO
 
     End Function
 
-    Function d_53B_CUOTA_SINDICAL_B_(ByVal mTRABAJADOR As BD.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Function d_53B_CUOTA_SINDICAL_B_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             Dim mCC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             ' When 53B is not captured, its Total is left unchanged.
@@ -575,7 +575,7 @@ Partial Public Class CLS_ELLAVO
 
     End Function
 
-    Function d_53C_CUOTA_SINDICAL_C_(ByVal mTRABAJADOR As BD.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Function d_53C_CUOTA_SINDICAL_C_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             Dim mCC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             ' When 53C is not captured, its Total is left unchanged.
@@ -589,7 +589,7 @@ Partial Public Class CLS_ELLAVO
 
     End Function
 
-    Function d_54_FONDO_AHORRO_(ByVal mTRABAJADOR As BD.CLS_TRABAJADORc,
+    Function d_54_FONDO_AHORRO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                 ByVal mPERIODO As CLS_PERIODO,
                                 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                 ByVal mSALDOS As CLS_SALDOS_COLLECTION,
@@ -615,7 +615,7 @@ Partial Public Class CLS_ELLAVO
 
     End Function
 
-    Function d_55_PENSION_ALIMENTICIA_(ByVal mTRABAJADOR As BD.CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
+    Function d_55_PENSION_ALIMENTICIA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS : With mPERIODO : With mTRABAJADOR
                     ' This must run after 51, 51A, 52, PERC and NOGR are final, because their

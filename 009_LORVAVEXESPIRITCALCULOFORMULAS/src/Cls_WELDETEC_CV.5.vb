@@ -15,7 +15,7 @@ Partial Public Class CLS_WELDETEC_CV
     ''' Computes the housing-credit deduction (concept 56) according to TipoCredito. The result is
     ''' written to the concept's Total, and the function returns nothing.
     ''' </summary>
-    Public Function d_56_CREDITO_INFONAVIT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_56_CREDITO_INFONAVIT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mTrabtemp = mTRABAJADOR
             Dim mCONCEPTOStemp = mCONCEPTOS
@@ -186,7 +186,7 @@ Partial Public Class CLS_WELDETEC_CV
     ''' The first nonzero capture, in the order Cap1, Cap2, Cap3, wins. If all are zero, Total is
     ''' left unchanged.
     ''' </summary>
-    Public Function d_56A_AJUSTE_INFONAVIT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_56A_AJUSTE_INFONAVIT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCONCEPTOStemp = mCONCEPTOS
             If mCONCEPTOStemp.Item("56A").Cap1 <> 0.0 Then
@@ -205,7 +205,7 @@ Partial Public Class CLS_WELDETEC_CV
     ''' Housing insurance is charged only when concept 56 already has a nonzero total, so concept 56
     ''' must be calculated first.
     ''' </summary>
-    Public Function d_56B_SEGURO_VIVIENDA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_56B_SEGURO_VIVIENDA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mperiodotemp = mPERIODO
             Dim mCONCEPTOStemp = mCONCEPTOS
@@ -254,7 +254,7 @@ Partial Public Class CLS_WELDETEC_CV
     End Function
 
 #Region "Emision SAT"
-    Public Function d_57_FONACOT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_57_FONACOT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCONCEPTOStemp = mCONCEPTOS
             ' When captured, Cap1 is used even if it is zero.
@@ -271,7 +271,7 @@ Partial Public Class CLS_WELDETEC_CV
     End Function
 #End Region
 
-    Public Overridable Function d_58_CUOTA_SINDICAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function d_58_CUOTA_SINDICAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCONCEPTOStemp = mCONCEPTOS
             If mCONCEPTOStemp("58").Capturado Then
@@ -292,7 +292,7 @@ Partial Public Class CLS_WELDETEC_CV
     ''' The enrolment fee applies to SA/SB workers whose last movement is "A". The movement date
     ''' must fall within the period, or the worker must have pending days.
     ''' </summary>
-    Public Function d_58A_CUOTA_INSCRIP_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_58A_CUOTA_INSCRIP_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCONCEPTOStemp = mCONCEPTOS
             If mCONCEPTOStemp("58A").Capturado Then
@@ -310,7 +310,7 @@ Partial Public Class CLS_WELDETEC_CV
         End Try
     End Function
 
-    Public Overridable Function d_58B_CUOTA_EXTRAORDINARIA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function d_58B_CUOTA_EXTRAORDINARIA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCONCEPTOStemp = mCONCEPTOS
             If mCONCEPTOStemp("58B").Capturado Then
@@ -327,7 +327,7 @@ Partial Public Class CLS_WELDETEC_CV
         End Try
     End Function
 
-    Public Function d_59_ALIMENTOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_59_ALIMENTOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCONCEPTOStemp = mCONCEPTOS
             Dim mTrabtemp = mTRABAJADOR
@@ -369,7 +369,7 @@ Partial Public Class CLS_WELDETEC_CV
     End Function 'ALIMETOS(39)
 
 #Region "Emision SAT"
-    Public Overridable Function d_60_SEG_VIDA_CROC_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Overridable Function d_60_SEG_VIDA_CROC_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCONCEPTOStemp = mCONCEPTOS
             ' If captured but all values are zero, Total is left unchanged. Workers other than
@@ -392,7 +392,7 @@ Partial Public Class CLS_WELDETEC_CV
         End Try
     End Function
 
-    Public Function d_60A_SEG_VIDA_CONFI_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_60A_SEG_VIDA_CONFI_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCONCEPTOStemp = mCONCEPTOS
             If mCONCEPTOStemp("60A").Cap1 <> 0.0 Then
@@ -407,7 +407,7 @@ Partial Public Class CLS_WELDETEC_CV
         End Try
     End Function 'SEG_VIDA_CONFI
 
-    Public Function d_60B_DEDUCCION_COMP_PTU_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_60B_DEDUCCION_COMP_PTU_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCONCEPTOStemp = mCONCEPTOS
             If mCONCEPTOStemp("60B").Cap1 <> 0.0 Then
@@ -422,7 +422,7 @@ Partial Public Class CLS_WELDETEC_CV
         End Try
     End Function 'DEDUCCION_COMP_PT
 
-    Public Function d_61_PAGO_X_CHEQUE_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_61_PAGO_X_CHEQUE_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCONCEPTOStemp = mCONCEPTOS
             If mCONCEPTOStemp("61").Cap1 <> 0.0 Then
@@ -440,7 +440,7 @@ Partial Public Class CLS_WELDETEC_CV
 
 #End Region
 
-    Public Function d_62_DESCUENTO_PRESTAMO_FONDO_AHORRO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION)
+    Public Function d_62_DESCUENTO_PRESTAMO_FONDO_AHORRO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Try
 
             ' Only Cap1 is read. Cap2 and Cap3 are ignored.
@@ -460,7 +460,7 @@ Partial Public Class CLS_WELDETEC_CV
     ''' Without a capture, the loan is repaid from every balance entry for concept 63. Each entry
     ''' adds its instalment, capped at the balance.
     ''' </summary>
-    Public Function d_63_PRESTAMO_CAJA_AHORRO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION)
+    Public Function d_63_PRESTAMO_CAJA_AHORRO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Try
             If mCONCEPTOS("63").Capturado Then
                 If mCONCEPTOS("63").Cap1 <> 0.0 Then
@@ -489,7 +489,7 @@ Partial Public Class CLS_WELDETEC_CV
         End Try
     End Function 'PRESTAMO_FAHORRO
 
-    Public Function d_64_CAJA_DE_AHORRO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION, ByVal mANUALES As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS)
+    Public Function d_64_CAJA_DE_AHORRO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             ' When not captured, Total is not touched here.
             If mCONCEPTOS("64").Capturado Then
@@ -505,7 +505,7 @@ Partial Public Class CLS_WELDETEC_CV
 
     End Function 'CAHORRO
 
-    Public Function d_64A_CAJA_DE_AHORRO_DIC_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO, ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As LORVAVEX.ESPIRIT.CLS_SALDOS_COLLECTION)
+    Public Function d_64A_CAJA_DE_AHORRO_DIC_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Try
             Dim mCONCEPTOStemp = mCONCEPTOS
             If mCONCEPTOStemp("64A").Capturado Then

@@ -6,7 +6,7 @@ Imports LORVAVEX.ZALBENO.COMPONENTES.MODULOS
 Imports LORVAVEX.ZALBENO.CALCULO.FINIQUITOS
 
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 ''' <summary>
 ''' Settlement versions of the concept formulas, each reading and writing CLS_CONCEPTO entries by
 ''' code in mCONCEPTOS. PGR1, PGR2 and PGR3 collect taxable parts, and the EX codes hold exempt
@@ -14,7 +14,7 @@ Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
 ''' already written in place.
 ''' </summary>
 Public Class CLS_BAHIA_fin
-    Inherits LORVAVEX.ZALBENO.CALCULO.FORMULAS.CLS_BAHIA
+    Inherits CLS_BAHIA
     Private OPERACION As String
 #Region "Métodos"
     ''' <summary>
@@ -418,7 +418,7 @@ Public Class CLS_BAHIA_fin
     Public Function p_32_Indemnizacion(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                    ByVal mPERIODO As CLS_PERIODO,
                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
-                                   ByVal mFINIQUITO As LORVAVEX.ZALBENO.CALCULO.FINIQUITOS.CLS_FINIQUITO)
+                                   ByVal mFINIQUITO As CLS_FINIQUITO)
         Try
             Dim mCONCEPTO As CLS_CONCEPTO = mCONCEPTOS.Item("32")
 
@@ -478,7 +478,7 @@ Public Class CLS_BAHIA_fin
     Public Function p_32A_INDEMNIZACION_20_DIAS_AÑO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                         ByVal mPERIODO As CLS_PERIODO,
                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
-                                        ByVal mFINIQUITO As LORVAVEX.ZALBENO.CALCULO.FINIQUITOS.CLS_FINIQUITO)
+                                        ByVal mFINIQUITO As CLS_FINIQUITO)
         Try
             With mCONCEPTOS
                 '------UMA/SA------'
@@ -530,7 +530,7 @@ Public Class CLS_BAHIA_fin
     Public Function p_33_PRIMA_ANTIGUEDAD_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                        ByVal mPERIODO As CLS_PERIODO,
                                        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
-                                       ByVal mFINIQUITO As LORVAVEX.ZALBENO.CALCULO.FINIQUITOS.CLS_FINIQUITO)
+                                       ByVal mFINIQUITO As CLS_FINIQUITO)
         Try
             '------UMA/SA------'
             Dim mSUELDO_EXENTO As Double = IIf(mCONCEPTOS.Item("33").AplicaUma = "SI",
@@ -1070,7 +1070,7 @@ Public Class CLS_BAHIA_fin
                                     ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                     ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
                                     ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
-                                    ByVal mFINIQUITO As LORVAVEX.ZALBENO.CALCULO.FINIQUITOS.CLS_FINIQUITO, ByVal LiqPrestamos As Boolean)
+                                    ByVal mFINIQUITO As CLS_FINIQUITO, ByVal LiqPrestamos As Boolean)
         Try
             c_DIASF_DiasFaltaInjustificada(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             c_DIASO_DiasPermisoSolidario(mTRABAJADOR, mPERIODO, mCONCEPTOS)

@@ -1,6 +1,6 @@
 Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Imports System.Data.SqlClient
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
     Partial Public Class CLS_CBMAESTROS
         Implements I_FORMULARIO
 

@@ -8,7 +8,7 @@ Imports LORVAVEX.ZALBENO.Moduloweb
 Imports LORVAVEX.ZALBENO.Modulo.com
 
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 
 
 Partial Public Class CLS_CRYSTAL_B2B_513

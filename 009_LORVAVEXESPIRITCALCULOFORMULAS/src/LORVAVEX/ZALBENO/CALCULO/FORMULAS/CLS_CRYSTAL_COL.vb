@@ -7,7 +7,7 @@ Imports Zalbeno_INVERT
 Imports System.Data.SqlClient
 
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 
     Partial Public Class CLS_CRYSTAL_COL : Implements I_FORMULARIO
 

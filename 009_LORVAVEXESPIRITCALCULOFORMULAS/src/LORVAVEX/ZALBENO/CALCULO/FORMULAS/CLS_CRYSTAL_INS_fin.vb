@@ -1,7 +1,7 @@
 Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Imports LORVAVEX.ZALBENO.CALCULO.FINIQUITOS
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 ''' <summary>
 ''' Severance variant of the payroll formulas. Every method reads and writes concept totals by code
 ''' in the shared collection, so results depend on the call order in ProcesarCalculoFiniquito. The

@@ -3,9 +3,9 @@ Imports System.Math
 Imports System.Windows.Forms
 Imports LORVAVEX.ZALBENO
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Partial Public Class CLS_CRYSTAL_LANRANIA_512
-    Implements CLS_FORMULAS.I_FORMULARIO
+    Implements I_FORMULARIO
 
     Public Function p_45A_ComplementoVales(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                   ByVal mPERIODO As CLS_PERIODO,

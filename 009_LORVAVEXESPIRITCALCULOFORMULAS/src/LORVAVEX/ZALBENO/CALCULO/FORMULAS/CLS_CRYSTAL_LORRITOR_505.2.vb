@@ -3,7 +3,7 @@ Imports System.Math
 Imports System.Windows.Forms
 Imports ConsoftLogic
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Partial Public Class CLS_CRYSTAL_LORRITOR_505
     Implements I_FORMULARIO
 

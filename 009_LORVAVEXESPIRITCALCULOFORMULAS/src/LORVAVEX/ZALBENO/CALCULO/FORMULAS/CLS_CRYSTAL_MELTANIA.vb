@@ -7,7 +7,7 @@ Imports MinetraCore.Globales.Calculos
 Imports SelteRo.MOD_FORMULAS
 Imports SelteRo.MOD_CALCULOS
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Partial Public Class CLS_CRYSTAL_MELTANIA
     Implements I_FORMULARIO
 

@@ -4,7 +4,7 @@ Imports LORVAVEX.ZALBENO.MOD_INTERFACES
 Imports System.Math
 Imports System.Windows.Forms
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 
 Partial Public Class CLS_DRYCLEAN : Implements I_FORMULARIO
 

@@ -5,7 +5,7 @@ Imports MinetraLogic.MOD_FUNCIONES
 Imports Zalbeno_INVERT
 Imports LORVAVEX.ZALBENO.CALCULO.CLS_MOVIMIENTOS
 Imports MinetraLogic
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Partial Public Class CLS_ELLAVO
     Implements I_FORMULARIO 'Aquí es donde la clase "implementa" nuestra interfaz
     Public Function p_24_FONDO_FIJO_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)

@@ -5,7 +5,7 @@ Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Imports CapaNegocio
 Imports MinetraCore
 Imports MinetraLogic
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Partial Public Class CLS_JALDETRO
     Implements I_FORMULARIO
     ''' <summary>

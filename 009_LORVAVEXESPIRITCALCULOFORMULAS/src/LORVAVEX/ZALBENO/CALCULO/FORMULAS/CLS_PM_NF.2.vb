@@ -8,7 +8,7 @@ Imports System.Windows.Forms
 
 Imports MINETRA.INVERT.CALCULO
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 
     Partial Public Class CLS_PM_NF
         Implements I_FORMULARIO

@@ -11,7 +11,7 @@ Imports System.Windows.Forms
 
 #End Region
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 
 Partial Public Class CLS_PM_NF : Implements I_FORMULARIO
 

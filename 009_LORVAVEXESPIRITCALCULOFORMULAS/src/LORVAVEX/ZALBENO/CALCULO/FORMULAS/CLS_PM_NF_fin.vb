@@ -1,6 +1,6 @@
 Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Imports LORVAVEX.ZALBENO.CALCULO.FINIQUITOS
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 ''' <summary>
 ''' Settlement (finiquito) formulas built on CLS_PM_NF. Each method reads the captured inputs of a
 ''' concept (Capturado, Cap1 to Cap3) and writes Total, Exento and Gravado into the concept
@@ -219,7 +219,7 @@ Public Class CLS_PM_NF_fin
     ''' taxable.
     ''' </summary>
     Public Function p_20A_VacacionesProporcion(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
-         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ZALBENO.CALCULO.FINIQUITOS.CLS_FINIQUITO)
+         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As CLS_FINIQUITO)
         Dim mTRABAJADORC = mTRABAJADOR
         Dim mCONCEPTOSc = mCONCEPTOS
         Try
@@ -302,7 +302,7 @@ Public Class CLS_PM_NF_fin
     ''' taxable.
     ''' </summary>
     Public Function p_20B_LiqSaldoVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, _
-        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ZALBENO.CALCULO.FINIQUITOS.CLS_FINIQUITO)
+        ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As CLS_FINIQUITO)
         Try
             With mCONCEPTOS
                 Dim mSaldo As Integer = 0
@@ -361,7 +361,7 @@ Public Class CLS_PM_NF_fin
     ''' days run from January 1 of the current year, or from the hire date if later, up to the leave
     ''' date, minus absence and incapacity days.
     ''' </summary>
-    Public Function p_30_AguinaldoProporcion(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ZALBENO.CALCULO.FINIQUITOS.CLS_FINIQUITO)
+    Public Function p_30_AguinaldoProporcion(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As CLS_FINIQUITO)
         Try
             With mCONCEPTOS
                 If .Item("30").Capturado Then
@@ -446,7 +446,7 @@ Public Class CLS_PM_NF_fin
     ''' a capture the settlement record decides, by priority: amount, then months, then days. Exento
     ''' and Gravado are not set here.
     ''' </summary>
-    Public Function p_32_Indemnizacion(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ZALBENO.CALCULO.FINIQUITOS.CLS_FINIQUITO)
+    Public Function p_32_Indemnizacion(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As CLS_FINIQUITO)
         Try
             With mCONCEPTOS
                 If .Item("32").Capturado Then
@@ -487,7 +487,7 @@ Public Class CLS_PM_NF_fin
     ''' Otherwise it is computed for settlement type F03 or for Antiguedad of 15 or more. The result
     ''' is always fully taxable.
     ''' </summary>
-    Public Function p_32A_INDEMNIZACION_20_DIAS_AÑO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ZALBENO.CALCULO.FINIQUITOS.CLS_FINIQUITO)
+    Public Function p_32A_INDEMNIZACION_20_DIAS_AÑO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As CLS_FINIQUITO)
         Try
             Dim mTope = IIf(mCONCEPTOS.Item("32A").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             With mFINIQUITO
@@ -567,7 +567,7 @@ Public Class CLS_PM_NF_fin
     ''' Seniority premium (33). The daily base is capped at twice the daily UMA (or minimum wage).
     ''' Example: cap 100 and salary 400 give a base of 200.
     ''' </summary>
-    Public Function p_33_PRIMA_ANTIGUEDAD_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As LORVAVEX.ZALBENO.CALCULO.FINIQUITOS.CLS_FINIQUITO)
+    Public Function p_33_PRIMA_ANTIGUEDAD_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As CLS_FINIQUITO)
         Try
             Dim mTope = IIf(mCONCEPTOS.Item("33").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             With mCONCEPTOS
@@ -1359,7 +1359,7 @@ Public Class CLS_PM_NF_fin
                                         , ByVal mSALDOS As CLS_SALDOS_COLLECTION _
                                         , ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION _
                                         , ByVal mANUALES As CLS_COLLECTION_CONCEPTOS _
-                                        , ByVal mFINIQUITO As LORVAVEX.ZALBENO.CALCULO.FINIQUITOS.CLS_FINIQUITO _
+                                        , ByVal mFINIQUITO As CLS_FINIQUITO _
                                         , ByVal LiqPrestamos As Boolean)
         Try
             ' Day counters must be complete before any perception uses them.

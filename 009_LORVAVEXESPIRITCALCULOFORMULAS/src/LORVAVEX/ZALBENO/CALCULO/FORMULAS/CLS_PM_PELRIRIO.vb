@@ -6,7 +6,7 @@ Imports System.Runtime.Serialization.Formatters.Binary
 Imports LORVAVEX.ZALBENO
 
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 
     Partial Public Class CLS_PM_PELRIRIO
         Implements I_FORMULARIO

@@ -9,7 +9,7 @@ Imports MinetraCore.v5._2._5._2
 Imports MinetraLogic.v5._2._5._2
 Imports Procnasa.v5._2._5._2
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Partial Public Class CLS_RENBERO
     Implements I_FORMULARIO
     '    DIAS PENDIENTES

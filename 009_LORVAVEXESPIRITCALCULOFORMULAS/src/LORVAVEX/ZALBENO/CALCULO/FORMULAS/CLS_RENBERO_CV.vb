@@ -5,7 +5,7 @@ Imports VB = Microsoft.VisualBasic
 
 Imports MinetraLogic
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Partial Public Class CLS_RENBERO_CV
 Implements I_FORMULARIO
 

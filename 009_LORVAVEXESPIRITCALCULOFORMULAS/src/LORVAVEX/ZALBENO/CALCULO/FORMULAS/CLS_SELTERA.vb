@@ -1,5 +1,5 @@
 Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
     Partial Public Class CLS_SELTERA
         Implements I_FORMULARIO
         ''' <summary>

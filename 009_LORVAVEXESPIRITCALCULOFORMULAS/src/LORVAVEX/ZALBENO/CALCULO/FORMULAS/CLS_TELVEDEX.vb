@@ -6,7 +6,7 @@ Imports ZALBENO
 Imports MINETRA
 Imports System.Math
 Imports System.Windows.Forms
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Partial Public Class CLS_TELVEDEX
     Implements I_FORMULARIO
 

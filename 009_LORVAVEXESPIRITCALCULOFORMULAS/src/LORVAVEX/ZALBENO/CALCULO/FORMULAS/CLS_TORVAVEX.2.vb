@@ -6,7 +6,7 @@ Imports MinetraLogic
 Imports System.Data.SqlClient
 Imports Procnasa.v5._2._5._2
 Imports MinetraCore.v5._2._5._2
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
 
     ''' <summary>

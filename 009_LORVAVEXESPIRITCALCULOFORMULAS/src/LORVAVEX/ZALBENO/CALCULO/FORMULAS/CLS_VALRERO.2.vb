@@ -6,10 +6,10 @@ Imports System.Windows.Forms
 Imports LORVAVEX.ZALBENO.CALCULO.VARIABLES
 Imports LORVAVEX.ZALBENO.CONCEPTOS_DE_NOMINA
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 
     Partial Public Class CLS_VALRERO
-        Implements LORVAVEX.ZALBENO.CALCULO.I_FORMULARIO
+        Implements I_FORMULARIO
 
         ''' <summary>
         ''' Runs the regular payroll for one employee. The order is deliberate: day counts (c_
@@ -17,7 +17,7 @@ Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
         ''' then employer provisions, then final totals. Every step receives the same mCONCEPTOS
         ''' collection, so moving a routine earlier than the values it reads changes the result.
         ''' </summary>
-        Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ZALBENO.CALCULO.I_FORMULARIO.ProcesarCalculoNomina
+        Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
             Try
 
                 ' Employees with CalcularNomina off get only the not-calculated marker in the Else
@@ -320,7 +320,7 @@ Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
         ''' Year-end bonus run. It computes bonus days, the bonus and its adjustment, totals, tax,
         ''' then a short list of deductions and the final totals.
         ''' </summary>
-        Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ZALBENO.CALCULO.I_FORMULARIO.ProcesarCalculoAguinaldo
+        Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
 
             Try
                 If mTRABAJADOR.CalcularNomina Then
@@ -383,7 +383,7 @@ Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
         ''' so an employee with CalcularNomina off gets nothing set at all, not even the
         ''' not-calculated marker.
         ''' </summary>
-        Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements LORVAVEX.ZALBENO.CALCULO.I_FORMULARIO.ProcesarCalculoFondoAhorro
+        Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
             Try
                 If mTRABAJADOR.CalcularNomina Then
                     ' Interest is computed before the refunds and the settlement, which run next

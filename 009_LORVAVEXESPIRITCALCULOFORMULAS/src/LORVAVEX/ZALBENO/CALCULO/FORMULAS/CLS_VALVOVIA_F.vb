@@ -5,7 +5,7 @@ Imports LORVAVEX.ZALBENO.CALCULO.MODULOS
 Imports System.Math
 Imports System.Windows.Forms
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Partial Public Class CLS_VALVOVIA
     Implements I_FORMULARIO
 

@@ -3,7 +3,7 @@ Option Explicit On
 Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Imports System.Math
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 ''' <summary>
 ''' Severance version of the payroll formulas. It overrides CLS_VELNENEX steps where a settlement differs
 ''' and adds settlement-only concepts. Every step catches its own exception and shows a message

@@ -4,9 +4,9 @@ Imports LORVAVEX.ZALBENO.CALCULO.FORMULAS
 Imports System.Data
 Imports System.Windows.Forms
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Partial Public Class CLS_VELNOTRO
-  Implements LORVAVEX.ZALBENO.I_FORMULARIO
+  Implements I_FORMULARIO
   ''' <summary>
   ''' Each matching row in gdtVACACIONES counts as one vacation day, with both ends of the range
   ''' included. Cut type "A" uses the cut-off dates instead of the period dates. A captured value

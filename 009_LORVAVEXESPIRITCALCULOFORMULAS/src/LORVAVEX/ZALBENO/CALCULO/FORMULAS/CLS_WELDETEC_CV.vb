@@ -2,7 +2,7 @@ Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Imports System.Windows.Forms
 Imports CapaNegocios
 Imports LORVAVEX.ZALBENO.MOD_GLOBAL
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Partial Public Class CLS_WELDETEC_CV
     Implements I_FORMULARIO
 

@@ -2,7 +2,7 @@ Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 Imports System.Windows.Forms
 Imports LORVAVEX.ZALBENO.CALCULO.FINIQUITOS
 
-Namespace Global.LORVAVEX.ZALBENO.CALCULO.FORMULAS
+Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 ''' <summary>
 ''' Settlement (finiquito) formulas on top of CLS_WELDETEC. Each routine writes Total, Exento and
 ''' Gravado onto items of mCONCEPTOS. Exceptions are shown in a MessageBox and not rethrown, so
