@@ -24,7 +24,7 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
                                            ByVal mCONCEPTOSHrs As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
-            Dim lTrabajador As TRABAJADORES.CLS_TRABAJADOR
+            Dim lTrabajador As CLS_TRABAJADOR
             With mCONCEPTOS
                 lTrabajador = mTRABAJADOR
                 ' Reset before recalculating so a second run does not carry totals from a previous
@@ -149,7 +149,7 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     Public Function p_19_PRIMA_DOMINICAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
-            Dim lTrabajador As TRABAJADORES.CLS_TRABAJADORc = mTRABAJADOR
+            Dim lTrabajador As CLS_TRABAJADORc = mTRABAJADOR
             With mCONCEPTOS
                 If .Item("19").Cap1 <> 0 Or .Item("19").Cap2 <> 0 Or .Item("19").Capturado Then
                     ' A Sunday count in Cap2 takes precedence and skips the worker type,
@@ -395,7 +395,7 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
     Public Function p_30_AguinaldoProporcion(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                          ByVal mPERIODO As CLS_PERIODO,
                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As CALCULO.FINIQUITOS.CLS_FINIQUITO)
-        Dim lTrabajador As TRABAJADORES.CLS_TRABAJADOR
+        Dim lTrabajador As CLS_TRABAJADOR
         Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS
         Try
             _mCONCEPTOS = mCONCEPTOS
@@ -863,9 +863,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
                                        ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
-        Dim lTrabajador As TRABAJADORES.CLS_TRABAJADORc
+        Dim lTrabajador As CLS_TRABAJADORc
         Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS
-        Dim mrPERIODO As CONTROL.NOMINAS.CLS_PERIODO
+        Dim mrPERIODO As CLS_PERIODO
         Try
             mrPERIODO = mPERIODO
             lTrabajador = mTRABAJADOR
@@ -938,9 +938,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
                                                   ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim lTrabajador As TRABAJADORES.CLS_TRABAJADORc = mTRABAJADOR
+            Dim lTrabajador As CLS_TRABAJADORc = mTRABAJADOR
             Dim mANUV As CLS_COLLECTION_CONCEPTOS = mANUALES
-            Dim mPERI As CONTROL.NOMINAS.CLS_PERIODO = mPERIODO
+            Dim mPERI As CLS_PERIODO = mPERIODO
             ' Reset so an uncaptured complement is zero.
             _mCONCEPTOS.Item("45A").Total = 0
             lTrabajador.LoadKardexBasico()
@@ -1136,7 +1136,7 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
 
             Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim mFactor As Double = IIf(_mCONCEPTOS.Item("58").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
-            Dim lTrabajador As TRABAJADORES.CLS_TRABAJADORc = mTRABAJADOR
+            Dim lTrabajador As CLS_TRABAJADORc = mTRABAJADOR
             ' Reset so the dues are zero when no rule below applies.
             _mCONCEPTOS.Item("58").Total = 0
             If _mCONCEPTOS.Item("58").Capturado Then
@@ -1188,7 +1188,7 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
 
             Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim _mCONCEPTOSANU As CLS_COLLECTION_CONCEPTOS = mANUALES
-            Dim lTrabajador As TRABAJADORES.CLS_TRABAJADORc = mTRABAJADOR
+            Dim lTrabajador As CLS_TRABAJADORc = mTRABAJADOR
 
             If lTrabajador.ClaveCompania.Trim = "009" Or lTrabajador.ClaveCompania.Trim = "012" Then
                 If lTrabajador.CategoriaFactor.Trim = "S" And _mCONCEPTOS.Item("DNOM").Total >= 1 Then
@@ -1219,7 +1219,7 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
 
             Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim _mCONCEPTOSANU As CLS_COLLECTION_CONCEPTOS = mANUALES
-            Dim lTrabajador As TRABAJADORES.CLS_TRABAJADORc = mTRABAJADOR
+            Dim lTrabajador As CLS_TRABAJADORc = mTRABAJADOR
 
             If lTrabajador.ClaveCompania.Trim = "009" Or lTrabajador.ClaveCompania.Trim = "012" Then
                 If lTrabajador.CategoriaFactor.Trim = "S" And _mCONCEPTOS.Item("DNOM").Total >= 1 Then
@@ -1306,8 +1306,8 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
 
         Try
             Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim lTrabajador As TRABAJADORES.CLS_TRABAJADORc = mTRABAJADOR
-            Dim mPERIO As CONTROL.NOMINAS.CLS_PERIODO = mPERIODO
+            Dim lTrabajador As CLS_TRABAJADORc = mTRABAJADOR
+            Dim mPERIO As CLS_PERIODO = mPERIODO
             Dim mFechaInicio As Date
             Dim mFechaFin As Date
             Dim mDiasAusentimo As Integer = 0
@@ -1358,8 +1358,8 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
         Try
             Dim mDiasAusentimo As Integer = 0
             Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim lTrabajador As TRABAJADORES.CLS_TRABAJADORc = mTRABAJADOR
-            Dim mPERIO As CONTROL.NOMINAS.CLS_PERIODO = mPERIODO
+            Dim lTrabajador As CLS_TRABAJADORc = mTRABAJADOR
+            Dim mPERIO As CLS_PERIODO = mPERIODO
             With _mCONCEPTOS
                 If .Item("DIASF").Capturado Then
                     .Item("DIASF").Total = .Item("DIASF").Cap1
@@ -1407,11 +1407,11 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
                                               ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
                                               ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                               ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
-        Dim lTrabajador As TRABAJADORES.CLS_TRABAJADORc
+        Dim lTrabajador As CLS_TRABAJADORc
         Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS
         Try
             lTrabajador = mTRABAJADOR
-            Dim mPERIO As CONTROL.NOMINAS.CLS_PERIODO = mPERIODO
+            Dim mPERIO As CLS_PERIODO = mPERIODO
             _mCONCEPTOS = mCONCEPTOS
             ' A nonzero Cap1 or a captured flag overrides the computed days.
             If _mCONCEPTOS.Item("DVIG").Cap1 <> 0 Or _mCONCEPTOS.Item("DVIG").Capturado Then
@@ -1451,9 +1451,9 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                        ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            Dim lTrabajador As TRABAJADORES.CLS_TRABAJADORc = mTRABAJADOR
+            Dim lTrabajador As CLS_TRABAJADORc = mTRABAJADOR
             Dim _mCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mPERIO As CONTROL.NOMINAS.CLS_PERIODO = mPERIODO
+            Dim mPERIO As CLS_PERIODO = mPERIODO
 
             Dim MesTrabajado As Integer = mPERIO.FechaCorteFinal.Month.ToString - 1
             Dim AnioTrabajado As Integer = mPERIO.FechaCorteFinal.Year.ToString

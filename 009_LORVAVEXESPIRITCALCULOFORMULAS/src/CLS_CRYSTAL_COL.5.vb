@@ -445,7 +445,7 @@ Partial Public Class CLS_CRYSTAL_COL : Implements I_FORMULARIO
 
                             Dim mDiasProyeccion As Double = gPARAMS02.DiasProyecta
                             Dim LI, CF, EXC, ISR, SUB2, CRE, BASEIMP1, BASEIMP2, BASEDispersion, ISRCorregido As Double
-                            Dim TI113, TI114, TI115 As Clases.CLS_TABLAS_IMPUESTOS
+                            Dim TI113, TI114, TI115 As CLS_TABLAS_IMPUESTOS
 
                             Dim DiasTrabajados = .Item("DVIG").Total + _
                                                  .Item("SEPD").Total + _
@@ -654,7 +654,7 @@ Partial Public Class CLS_CRYSTAL_COL : Implements I_FORMULARIO
                         With mCONCEPTOS
 
                             Dim LI, CF, EXC, ISR, SUB2, CRE, BASEIMP1, BASEIMP2, BASEDispersion, ISRCorregido As Double
-                            Dim TI113, TI114, TI115 As Clases.CLS_TABLAS_IMPUESTOS
+                            Dim TI113, TI114, TI115 As CLS_TABLAS_IMPUESTOS
                             ' This counts the periods left in the month, including the current
                             ' one. Example: 4 periods in the month with the current one second
                             ' gives 3. It is clamped to 1 below so the divisions at the end never

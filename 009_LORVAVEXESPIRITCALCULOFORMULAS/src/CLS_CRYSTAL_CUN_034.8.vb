@@ -30,14 +30,14 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                                    , mANUALES As CLS_COLLECTION_CONCEPTOS)
 
         ' Declared outside Try so the handler can show the worker's Clave.
-        Dim TRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc = Nothing
+        Dim TRABAJADOR As CLS_TRABAJADORc = Nothing
         ' Any error is shown in a message box and not rethrown, so the caller carries on with
         ' whatever concepts were already updated.
         Try
 #Region "VARIABLES_"
             TRABAJADOR = mTRABAJADOR
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim PERIODO As MOD_GLOBAL.CLS_PERIODO = mPERIODO
+            Dim PERIODO As CLS_PERIODO = mPERIODO
             Dim ANUALES As CLS_COLLECTION_CONCEPTOS = mANUALES
 
             Dim LI As Double
@@ -203,7 +203,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                                    , mPERIODO As CLS_PERIODO _
                                    , mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
-        Dim TRABAJADOR As MOD_GLOBAL.CLS_TRABAJADORc = Nothing
+        Dim TRABAJADOR As CLS_TRABAJADORc = Nothing
         Try
 #Region "VARIABLES_"
             TRABAJADOR = mTRABAJADOR

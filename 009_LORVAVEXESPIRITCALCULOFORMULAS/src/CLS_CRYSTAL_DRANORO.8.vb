@@ -14,14 +14,14 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                          ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
 
-        Dim oTRABAJADOR As CLASES.CLS_TRABAJADORc
+        Dim oTRABAJADOR As CLS_TRABAJADORc
 
         Try
 
             oTRABAJADOR = mTRABAJADOR
-            Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As CLASES.CLS_PERIODO = mPERIODO
-            Dim oANUALES As CLASES.CLS_COLLECTION_CONCEPTOS = mANUALES
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
+            Dim oANUALES As CLS_COLLECTION_CONCEPTOS = mANUALES
             Dim nLimiteInferior, nCuotaFija, nExcedente, nImpuestoMarginal, nSubsidio, nCredito, nPP, nISPT As Double
             Dim oTablaIMSS113, oTablaIMSS115 As CLS_TABLAS_IMPUESTOS
             Dim mSecuenciaTrabajador As Integer
@@ -176,12 +176,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                          ByVal mPERIODO As CLS_PERIODO,
                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
-        Dim oTRABAJADOR As CLASES.CLS_TRABAJADORc
+        Dim oTRABAJADOR As CLS_TRABAJADORc
 
         Try
 
             oTRABAJADOR = mTRABAJADOR
-            Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim nLimiteInferior, nCuotaFija, nExcedente, nExcedenteSub, nImpuestoMarginal, nSubsidio, nCredito, PpGr1, nISPT As Double
             Dim Periodo, DiasTrab As Double
 
@@ -327,10 +327,10 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                          ByVal mPERIODO As CLS_PERIODO,
                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
-        Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
+        Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS
         Dim ImssProyectado, ImssProyectado_PJA, ImssProyectado_Gratf, ImssProyectado_FV, ImssProyectado_Vac As Double
-        Dim TablaISR As New CLASES.CLS_IMPUESTOS
-        Dim TablaISR_PJA, TablaISR_FV As New CLASES.CLS_IMPUESTOS
+        Dim TablaISR As New CLS_IMPUESTOS
+        Dim TablaISR_PJA, TablaISR_FV As New CLS_IMPUESTOS
         Dim SumaPago, SumaPago_PJA, SumaPago_FV, SumaPago_Vac As Double
         Dim DiasPago, TotalGrabadoIMSS, IMSS_PJA, IMSS_FV, IMSS_Vac, ISR_TIMSS, TotalGrabado, ISR_PJA, ISR_Prima_Vaca, ISR_Gratf, Cuantos As Double
         Dim DiasxMes As Integer
@@ -476,10 +476,10 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                          ByVal mSALDOS As CLS_SALDOS_COLLECTION)
 
-        Dim oCONCEPTO As CLASES.CLS_CONCEPTO
+        Dim oCONCEPTO As CLS_CONCEPTO
         Dim Ingreso, PorcISR As Double
         Dim Dias As Integer
-        Dim Table113 As New CLASES.CLS_IMPUESTOS
+        Dim Table113 As New CLS_IMPUESTOS
 
         Dim PorcISR_ene18 As Double = 0
 
@@ -535,7 +535,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                                         ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
-        Dim oCONCEPTO As CLASES.CLS_CONCEPTO
+        Dim oCONCEPTO As CLS_CONCEPTO
 
 
         Try
@@ -578,7 +578,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                          ByVal mPERIODO As CLS_PERIODO,
                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
-        Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
+        Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS
 
 
         Try
@@ -610,7 +610,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                          ByVal mSALDOS As CLS_SALDOS_COLLECTION)
 
-        Dim oSALDO As CLASES.CLS_SALDOS, myTotal As Double
+        Dim oSALDO As CLS_SALDOS, myTotal As Double
 
         Try
 
@@ -653,7 +653,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                                 ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
-        Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
+        Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS
 
         Try
 
@@ -683,7 +683,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                                 ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
-        Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
+        Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS
 
         Try
 
@@ -716,7 +716,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                                 ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
-        Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
+        Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS
 
         Try
 
@@ -744,7 +744,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                             ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
-        Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
+        Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS
 
         Try
 
@@ -770,7 +770,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                             ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
-        Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
+        Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS
 
         Try
 
@@ -795,7 +795,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                              ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                              ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
-        Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
+        Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS
 
 
         Try
@@ -819,7 +819,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                                  ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
-        Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
+        Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS
 
         Try
 
@@ -847,7 +847,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                                      ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
-        Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
+        Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS
 
         Try
 
@@ -875,7 +875,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                                   ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
 
-        Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
+        Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS
 
         Try
 
@@ -903,7 +903,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                                         ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                         ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
-        Dim oCONCEPTOS As CLASES.CLS_COLLECTION_CONCEPTOS
+        Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS
 
 
         Try

@@ -21,12 +21,12 @@ Partial Public Class CLS_CRYSTAL_INS
             With mCONCEPTOS
                 ' Takes the first nonzero of Cap1, Cap2 and Cap3 without checking Capturado.
                 ' If all three are zero, Total is left unchanged.
-                If .DESC("56C").Cap1 <> 0 Then
-                    .DESC("56C").Total = .DESC("56C").Cap1
-                ElseIf .DESC("56C").Cap2 <> 0 Then
-                    .DESC("56C").Total = .DESC("56C").Cap2
-                ElseIf .DESC("56C").Cap3 <> 0 Then
-                    .DESC("56C").Total = .DESC("56C").Cap3
+                If .Item("56C").Cap1 <> 0 Then
+                    .Item("56C").Total = .Item("56C").Cap1
+                ElseIf .Item("56C").Cap2 <> 0 Then
+                    .Item("56C").Total = .Item("56C").Cap2
+                ElseIf .Item("56C").Cap3 <> 0 Then
+                    .Item("56C").Total = .Item("56C").Cap3
                 End If
             End With
         Catch EX As Exception
@@ -95,7 +95,7 @@ Partial Public Class CLS_CRYSTAL_INS
                                 If mTRABAJADOR.ClaveCompania.Trim = "004" And mTRABAJADOR.TipoTrabajador.Trim <> "SMA" And mPERIODO.IsMesInicio() Then
                                     .DESC("58").Total = gPARAMS02.CuotaSindicalMonto
                                 End If
-                                If mTRABAJADOR.ClaveCompania.Trim = "004" And mTRABAJADOR.TipoTrabajador.Trim <> "SMA" And mANUALES.DESC("58").AcumuladoMensual = 0 And mPERIODO.IsMesFin() Then
+                                If mTRABAJADOR.ClaveCompania.Trim = "004" And mTRABAJADOR.TipoTrabajador.Trim <> "SMA" And mANUALES.Item("58").AcumuladoMensual = 0 And mPERIODO.IsMesFin() Then
                                     .DESC("58").Total = gPARAMS02.CuotaSindicalMonto
                                 End If
                                 If mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim = "005" And mPERIODO.IsMesFin() Then
@@ -149,9 +149,9 @@ Partial Public Class CLS_CRYSTAL_INS
                                     ' month-end period tops up whatever is missing. Example:
                                     ' with 34.5 already accumulated the charge is 34.5; with
                                     ' nothing accumulated it is the full 69.
-                                    If mPERIODO.IsMesFin() And mANUALES.DESC("58A").AcumuladoMensual < 69 Then
+                                    If mPERIODO.IsMesFin() And mANUALES.Item("58A").AcumuladoMensual < 69 Then
 
-                                        .DESC("58A").Total = 69 - mANUALES.DESC("58A").AcumuladoMensual
+                                        .Item("58A").Total = 69 - mANUALES.Item("58A").AcumuladoMensual
                                     Else
                                         .DESC("58A").Total = 34.5
                                     End If
@@ -192,9 +192,9 @@ Partial Public Class CLS_CRYSTAL_INS
                                     ' Same scheme with a monthly 5: 2.5 per period, with the
                                     ' month end topping up the rest. Example: 1 accumulated at
                                     ' month end gives a charge of 4.
-                                    If mPERIODO.IsMesFin() And mANUALES.DESC("58B").AcumuladoMensual < 5 Then
+                                    If mPERIODO.IsMesFin() And mANUALES.Item("58B").AcumuladoMensual < 5 Then
 
-                                        .DESC("58B").Total = 5 - mANUALES.DESC("58B").AcumuladoMensual
+                                        .Item("58B").Total = 5 - mANUALES.Item("58B").AcumuladoMensual
                                     Else
                                         .DESC("58B").Total = 2.5
                                     End If
@@ -315,7 +315,7 @@ Partial Public Class CLS_CRYSTAL_INS
                     ' Not gated on Capturado. Cap1 is a count of daily salaries and Cap2 a
                     ' fixed amount added on top, e.g. 300 × 2 + 100 = 700. With both at 0 the
                     ' total is 0.
-                    .DESC("61").Total = (.SueldoDiario * .DESC("61").Cap1) + .DESC("61").Cap2
+                    .Item("61").Total = (.SueldoDiario * .Item("61").Cap1) + .Item("61").Cap2
                 End With
             End With
         Catch EX As Exception
@@ -332,8 +332,8 @@ Partial Public Class CLS_CRYSTAL_INS
                 ' This is a capture-only rule: without a captured value nothing is assigned,
                 ' so Total keeps whatever it held before this call. The rules that follow use
                 ' the same pattern.
-                If .DESC("63").Capturado Then
-                    .DESC("63").Total = .DESC("63").Cap1
+                If .Item("63").Capturado Then
+                    .Item("63").Total = .Item("63").Cap1
                 End If
 
             End With
@@ -347,8 +347,8 @@ Partial Public Class CLS_CRYSTAL_INS
 
         Try
             With mCONCEPTOS
-                If .DESC("65").Capturado Then
-                    .DESC("65").Total = .DESC("65").Cap1
+                If .Item("65").Capturado Then
+                    .Item("65").Total = .Item("65").Cap1
                 End If
 
             End With
@@ -387,8 +387,8 @@ Partial Public Class CLS_CRYSTAL_INS
 
         Try
             With mCONCEPTOS
-                If .DESC("65B").Capturado Then
-                    .DESC("65B").Total = .DESC("65B").Cap1
+                If .Item("65B").Capturado Then
+                    .Item("65B").Total = .Item("65B").Cap1
                 End If
             End With
 
@@ -402,8 +402,8 @@ Partial Public Class CLS_CRYSTAL_INS
 
         Try
             With mCONCEPTOS
-                If .DESC("65C").Capturado Then
-                    .DESC("65C").Total = .DESC("65C").Cap1
+                If .Item("65C").Capturado Then
+                    .Item("65C").Total = .Item("65C").Cap1
                 End If
             End With
 
@@ -417,8 +417,8 @@ Partial Public Class CLS_CRYSTAL_INS
 
         Try
             With mCONCEPTOS
-                If .DESC("65F").Capturado Then
-                    .DESC("65F").Total = .DESC("65F").Cap1
+                If .Item("65F").Capturado Then
+                    .Item("65F").Total = .Item("65F").Cap1
                 End If
             End With
 
@@ -441,18 +441,18 @@ Partial Public Class CLS_CRYSTAL_INS
 
                         ' Depends on 56 being computed earlier in the run; without a nonzero
                         ' 56 the insurance is 0.
-                        If .DESC("56").Total <> 0 Then
-                            If .DESC("66").Capturado Then
-                                If .DESC("66").Cap1 <> 0 Then
-                                    .DESC("66").Total = .DESC("66").Cap1
-                                ElseIf .DESC("66").Cap2 <> 0 Then
-                                    .DESC("66").Total = .DESC("66").Cap2
-                                ElseIf .DESC("66").Cap3 <> 0 Then
-                                    .DESC("66").Total = .DESC("66").Cap3
+                        If .Item("56").Total <> 0 Then
+                            If .Item("66").Capturado Then
+                                If .Item("66").Cap1 <> 0 Then
+                                    .Item("66").Total = .Item("66").Cap1
+                                ElseIf .Item("66").Cap2 <> 0 Then
+                                    .Item("66").Total = .Item("66").Cap2
+                                ElseIf .Item("66").Cap3 <> 0 Then
+                                    .Item("66").Total = .Item("66").Cap3
                                 Else
                                     ' All three captures are zero at this point, so this
                                     ' assigns 0.
-                                    .DESC("66").Total = .DESC("66").Cap1
+                                    .Item("66").Total = .Item("66").Cap1
                                 End If
 
                             Else
@@ -463,20 +463,20 @@ Partial Public Class CLS_CRYSTAL_INS
                                 ' 4 periods is 75 each; with 200 accumulated at bimester end,
                                 ' the charge is 100. Once the accumulated amount reaches the
                                 ' policy, nothing more is charged.
-                                If mANUALES.DESC("66").AcumuladoBimestral < gPARAMS02.PolizaSeguroInfonavit Then
+                                If mANUALES.Item("66").AcumuladoBimestral < gPARAMS02.PolizaSeguroInfonavit Then
                                     If mPERIODO.IsBimestreFin Then
-                                        .DESC("66").Total = gPARAMS02.PolizaSeguroInfonavit - mANUALES.DESC("66").AcumuladoBimestral
+                                        .Item("66").Total = gPARAMS02.PolizaSeguroInfonavit - mANUALES.Item("66").AcumuladoBimestral
                                     Else
-                                        .DESC("66").Total = gPARAMS02.PolizaSeguroInfonavit / mPERIODO.PeriodosBimestre
+                                        .Item("66").Total = gPARAMS02.PolizaSeguroInfonavit / mPERIODO.PeriodosBimestre
                                     End If
 
 
                                 Else
-                                    .DESC("66").Total = 0
+                                    .Item("66").Total = 0
                                 End If
                             End If
                         Else
-                            .DESC("66").Total = 0
+                            .Item("66").Total = 0
                         End If
 
 
@@ -495,8 +495,8 @@ Partial Public Class CLS_CRYSTAL_INS
 
         Try
             With mCONCEPTOS
-                If .DESC("67").Capturado Then
-                    .DESC("67").Total = .DESC("67").Cap1
+                If .Item("67").Capturado Then
+                    .Item("67").Total = .Item("67").Cap1
                 End If
             End With
 
@@ -510,8 +510,8 @@ Partial Public Class CLS_CRYSTAL_INS
 
         Try
             With mCONCEPTOS
-                If .DESC("68").Capturado Then
-                    .DESC("68").Total = .DESC("68").Cap1
+                If .Item("68").Capturado Then
+                    .Item("68").Total = .Item("68").Cap1
                 End If
             End With
 
@@ -525,8 +525,8 @@ Partial Public Class CLS_CRYSTAL_INS
 
         Try
             With mCONCEPTOS
-                If .DESC("68A").Capturado Then
-                    .DESC("68A").Total = .DESC("68A").Cap1
+                If .Item("68A").Capturado Then
+                    .Item("68A").Total = .Item("68A").Cap1
                 End If
             End With
 
@@ -540,8 +540,8 @@ Partial Public Class CLS_CRYSTAL_INS
 
         Try
             With mCONCEPTOS
-                If .DESC("69").Capturado Then
-                    .DESC("69").Total = .DESC("69").Cap1
+                If .Item("69").Capturado Then
+                    .Item("69").Total = .Item("69").Cap1
                 End If
             End With
 
@@ -555,8 +555,8 @@ Partial Public Class CLS_CRYSTAL_INS
 
         Try
             With mCONCEPTOS
-                If .DESC("70").Capturado Then
-                    .DESC("70").Total = .DESC("70").Cap1
+                If .Item("70").Capturado Then
+                    .Item("70").Total = .Item("70").Cap1
                 End If
             End With
 
@@ -570,8 +570,8 @@ Partial Public Class CLS_CRYSTAL_INS
 
         Try
             With mCONCEPTOS
-                If .DESC("71D").Capturado Then
-                    .DESC("71D").Total = .DESC("71D").Cap1
+                If .Item("71D").Capturado Then
+                    .Item("71D").Total = .Item("71D").Cap1
                 End If
             End With
 
@@ -585,8 +585,8 @@ Partial Public Class CLS_CRYSTAL_INS
 
         Try
             With mCONCEPTOS
-                If .DESC("72").Capturado Then
-                    .DESC("72").Total = .DESC("72").Cap1
+                If .Item("72").Capturado Then
+                    .Item("72").Total = .Item("72").Cap1
                 End If
             End With
 
@@ -600,8 +600,8 @@ Partial Public Class CLS_CRYSTAL_INS
 
         Try
             With mCONCEPTOS
-                If .DESC("73").Capturado Then
-                    .DESC("73").Total = .DESC("73").Cap1
+                If .Item("73").Capturado Then
+                    .Item("73").Total = .Item("73").Cap1
                 End If
             End With
 
@@ -615,8 +615,8 @@ Partial Public Class CLS_CRYSTAL_INS
 
         Try
             With mCONCEPTOS
-                If .DESC("74").Capturado Then
-                    .DESC("74").Total = .DESC("74").Cap1
+                If .Item("74").Capturado Then
+                    .Item("74").Total = .Item("74").Cap1
                 End If
             End With
 
@@ -630,8 +630,8 @@ Partial Public Class CLS_CRYSTAL_INS
 
         Try
             With mCONCEPTOS
-                If .DESC("75").Capturado Then
-                    .DESC("75").Total = .DESC("75").Cap1
+                If .Item("75").Capturado Then
+                    .Item("75").Total = .Item("75").Cap1
                 End If
             End With
 

@@ -11,8 +11,8 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
 	' = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = =
 	' DIAS TRABAJADOS
 	Public Function c_DVIG_DiasTrabajados(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-		Dim TRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc
-		Dim PERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO
+		Dim TRABAJADOR As CLS_TRABAJADORc
+		Dim PERIODO As CLS_PERIODO
 		Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS
 
 		Dim DiasSeguro As Double = 0D
@@ -48,8 +48,8 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
 	' = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = =
 	' SEPTIMO DIA PAGADO
 	Public Function c_SEPD_SeptimoDia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-		Dim TRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADORc
-		Dim PERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO
+		Dim TRABAJADOR As CLS_TRABAJADORc
+		Dim PERIODO As CLS_PERIODO
 		Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS
 
 		Dim Pago_Septimo As Double
@@ -204,7 +204,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
 			Dim diasIncapacidad As Integer
 			Dim Dias_Restar As Double
 
-			Dim PERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+			Dim PERIODO As CLS_PERIODO = mPERIODO
 			With mCONCEPTOS
 				' The base is the daily UMA when AplicaUma is "SI", otherwise the minimum wage.
 				' The caps are 25 and 3 times that base.
@@ -332,7 +332,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
 		Try
 			With mTRABAJADOR
 				With mCONCEPTOS
-					Dim PERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+					Dim PERIODO As CLS_PERIODO = mPERIODO
 					Dim curdiasmes As Integer = System.DateTime.DaysInMonth(Year(PERIODO.FechaInicial), Month(PERIODO.FechaInicial))
 					Dim ausenteIMSS As Integer
 					Dim bandera31 As Integer = 0

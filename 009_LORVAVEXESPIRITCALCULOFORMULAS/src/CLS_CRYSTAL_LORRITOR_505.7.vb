@@ -10,7 +10,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
     ''' periods left, counting this one.
     ''' </summary>
     Public Overridable Function d_51_ISPT_Proyecta(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
-        Dim mTRABAJADORc As LORVAVEX.CLS_TRABAJADORc = Nothing
+        Dim mTRABAJADORc As CLS_TRABAJADORc = Nothing
         Try
             mTRABAJADORc = mTRABAJADOR
             Dim CONCEPTOS = mCONCEPTOS
@@ -133,7 +133,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
     ''' tables. Each result is then scaled back to the days in Sueldo.
     ''' </summary>
     Public Overridable Function d_51_ISPT_SA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        Dim mTRABAJADORc As LORVAVEX.CLS_TRABAJADORc = Nothing
+        Dim mTRABAJADORc As CLS_TRABAJADORc = Nothing
         Try
             mTRABAJADORc = mTRABAJADOR
             Dim CONCEPTOS = mCONCEPTOS

@@ -365,9 +365,9 @@ Partial Public Class CLS_CRYSTAL_MELTANIA : Implements I_FORMULARIO
 		mPERIODO As CLS_PERIODO, _
 		mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
-		Dim CalculadorIsr As New LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_IMPUESTOS
-		Dim CalculadorIsrConVacaciones As New LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_IMPUESTOS
-		Dim CalculadorIsrConPtu As New LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_IMPUESTOS
+		Dim CalculadorIsr As New CLS_IMPUESTOS
+		Dim CalculadorIsrConVacaciones As New CLS_IMPUESTOS
+		Dim CalculadorIsrConPtu As New CLS_IMPUESTOS
 
 		Try
 			Dim _Conceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -508,7 +508,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA : Implements I_FORMULARIO
 		Dim TasaAnual As Double = 0
 		Dim Indemnizacion As Double
 		Dim DiasDelMes As Integer
-		Dim CalculadorIsr As New LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_IMPUESTOS
+		Dim CalculadorIsr As New CLS_IMPUESTOS
 
 		Try
 			Dim _51C As CLS_CONCEPTO = mCONCEPTOS.Item("51C")

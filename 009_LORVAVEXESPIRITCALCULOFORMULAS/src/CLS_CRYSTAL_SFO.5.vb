@@ -529,11 +529,11 @@ Partial Public Class CLS_CRYSTAL_SFO
                     mDiasN = mDatos.Item("PGR1").Total
                 End If
 
-                Dim resTabla113 As LORVAVEX.ESPIRIT.CALCULO.CLS_TABLAS_IMPUESTOS
+                Dim resTabla113 As CLS_TABLAS_IMPUESTOS
 
                 resTabla113 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mDiasN)
                 CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(mDiasN)
-                Dim resTabla115 As LORVAVEX.ESPIRIT.CALCULO.CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(mDiasN)
+                Dim resTabla115 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(mDiasN)
 
                 mLimInferior = resTabla113.LimiteInferior
                 mCuotaFija = resTabla113.CuotaFija
@@ -655,8 +655,8 @@ Partial Public Class CLS_CRYSTAL_SFO
             Dim mCredito As Double
             Dim tmpAjusteISR As Double
             Dim mDiasN As Double
-            Dim resTabla113 As LORVAVEX.ESPIRIT.CALCULO.CLS_TABLAS_IMPUESTOS
-            Dim resTabla115 As LORVAVEX.ESPIRIT.CALCULO.CLS_TABLAS_IMPUESTOS
+            Dim resTabla113 As CLS_TABLAS_IMPUESTOS
+            Dim resTabla115 As CLS_TABLAS_IMPUESTOS
             ' With 4 sequences and the 3rd current, 2 remain. The value is kept at 1 or more so
             ' the divisions below never use zero.
             Dim mDiasRestantes As Integer = mPer.SecuenciasMes - mPer.SecuenciaActual + 1

@@ -29,28 +29,28 @@ Partial Public Class CLS_CRYSTAL_SFO
 
             With mCONCEPTOS
 
-                If .BaseItem("01").Capturado Then
-                    If .BaseItem("01").Cap1 <> 0 Then
+                If .Item("01").Capturado Then
+                    If .Item("01").Cap1 <> 0 Then
                         ' DNOM is assigned here, and p_02_SeptimoDia adds to it with +=. DNOM
                         ' holds salary days plus seventh-day days only if this runs before that
                         ' function. Running it after would discard the seventh-day days.
-                        .BaseItem("DNOM").Total = .BaseItem("01").Cap1
+                        .Item("DNOM").Total = .Item("01").Cap1
                         ' Days times daily salary; for example, 15 × 300.00 = 4500.00.
-                        .BaseItem("01").Total = mTRABAJADOR.SueldoDiario * .BaseItem("01").Cap1
-                    ElseIf .BaseItem("01").Cap2 <> 0 Then
-                        .BaseItem("01").Total = .BaseItem("01").Cap2
+                        .Item("01").Total = mTRABAJADOR.SueldoDiario * .Item("01").Cap1
+                    ElseIf .Item("01").Cap2 <> 0 Then
+                        .Item("01").Total = .Item("01").Cap2
                     Else
-                        .BaseItem("01").Total = 0
+                        .Item("01").Total = 0
                     End If
-                ElseIf .BaseItem("DVIG").Capturado Then
+                ElseIf .Item("DVIG").Capturado Then
                     ' Cap1 is overwritten with the DVIG days so the stored days match the amount
                     ' paid.
-                    .BaseItem("01").Cap1 = .BaseItem("DVIG").Total
-                    .BaseItem("01").Total = mTRABAJADOR.SueldoDiario * .BaseItem("01").Cap1
+                    .Item("01").Cap1 = .Item("DVIG").Total
+                    .Item("01").Total = mTRABAJADOR.SueldoDiario * .Item("01").Cap1
                 Else
                     'Obtiene los sueldos
                     'Si hay vigencia de sueldo ejecuta esta instruccion de codigo
-                    .BaseItem("01").Cap1 = .BaseItem("DVIG").Total
+                    .Item("01").Cap1 = .Item("DVIG").Total
                     ' The kardex is loaded only on this path. The captured paths above never read
                     ' it.
                     mTRABAJADOR.LoadKardexBasico()
@@ -64,21 +64,21 @@ Partial Public Class CLS_CRYSTAL_SFO
                         ' Total comes from vig_sueldo_diario, which the previous call fills, so
                         ' that call must stay before this line. Cap1 still holds the DVIG days but
                         ' is not multiplied here.
-                        .BaseItem("01").Total = mTRABAJADOR.vig_sueldo_diario
+                        .Item("01").Total = mTRABAJADOR.vig_sueldo_diario
 
                     Else
-                        .BaseItem("01").Total = mTRABAJADOR.SueldoDiario * .BaseItem("01").Cap1
+                        .Item("01").Total = mTRABAJADOR.SueldoDiario * .Item("01").Cap1
                     End If
 
 
                 End If
 
                 ' No exempt part, so Gravado always equals Total.
-                .BaseItem("01").Exento = 0
-                .BaseItem("01").Gravado = .BaseItem("01").Total - .BaseItem("01").Exento
+                .Item("01").Exento = 0
+                .Item("01").Gravado = .Item("01").Total - .Item("01").Exento
                 ' PGR1 accumulates with +=, so running this function twice for one employee counts
                 ' the salary twice.
-                .BaseItem("PGR1").Total += .BaseItem("01").Total
+                .Item("PGR1").Total += .Item("01").Total
             End With
 
         Catch ex As Exception
@@ -105,15 +105,15 @@ Partial Public Class CLS_CRYSTAL_SFO
 
             With mCONCEPTOS
 
-                If .BaseItem("01A").Capturado Then
-                    .BaseItem("01A").Total = .BaseItem("01A").Cap1
+                If .Item("01A").Capturado Then
+                    .Item("01A").Total = .Item("01A").Cap1
                 Else
-                    .BaseItem("01A").Total = mTRABAJADOR.SueldoMensual
+                    .Item("01A").Total = mTRABAJADOR.SueldoMensual
                 End If
 
-                .BaseItem("PGR1").Total += .BaseItem("01A").Total
-                .BaseItem("01A").Exento = 0
-                .BaseItem("01A").Gravado = .BaseItem("01A").Total - .BaseItem("01A").Exento
+                .Item("PGR1").Total += .Item("01A").Total
+                .Item("01A").Exento = 0
+                .Item("01A").Gravado = .Item("01A").Total - .Item("01A").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_01A_Honorarios : " & ex.Message)
@@ -134,13 +134,13 @@ Partial Public Class CLS_CRYSTAL_SFO
             With mCONCEPTOS
                 ' There is no default when the concept isn't captured. Total keeps its prior
                 ' value, and that value is still added to PGR1.
-                If .BaseItem("01B").Capturado Then
-                    .BaseItem("01B").Total = .BaseItem("01B").Cap1
+                If .Item("01B").Capturado Then
+                    .Item("01B").Total = .Item("01B").Cap1
                 End If
 
-                .BaseItem("PGR1").Total += .BaseItem("01B").Total
-                .BaseItem("01B").Exento = 0
-                .BaseItem("01B").Gravado = .BaseItem("01B").Total - .BaseItem("01B").Exento
+                .Item("PGR1").Total += .Item("01B").Total
+                .Item("01B").Exento = 0
+                .Item("01B").Gravado = .Item("01B").Total - .Item("01B").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_01B_HonorariosAsimilables : " & ex.Message)
@@ -159,15 +159,15 @@ Partial Public Class CLS_CRYSTAL_SFO
                                      ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
 
-            With mCONCEPTOS.BaseItem("02")   '2010
+            With mCONCEPTOS.Item("02")   '2010
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                         ' Adds to the days p_01_Sueldo stored in DNOM. With 15 salary days and 2
                         ' here, DNOM is 17.
-                        mCONCEPTOS.BaseItem("DNOM").Total += .Cap1
+                        mCONCEPTOS.Item("DNOM").Total += .Cap1
                         ' SEPD.Total is assigned, not added, so the last captured value is kept.
-                        mCONCEPTOS.BaseItem("SEPD").Total = .Cap1
+                        mCONCEPTOS.Item("SEPD").Total = .Cap1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
@@ -179,17 +179,17 @@ Partial Public Class CLS_CRYSTAL_SFO
                     ' The comparison is case-sensitive, so only "NO" takes days from SEPD.Cap1.
                     ' Any other value takes them from SEPD.Total.
                     If gPARAMS02.PagoVigencia = "NO" Then
-                        .Cap1 = mCONCEPTOS.BaseItem("SEPD").Cap1
+                        .Cap1 = mCONCEPTOS.Item("SEPD").Cap1
                     Else
-                        .Cap1 = mCONCEPTOS.BaseItem("SEPD").Total
+                        .Cap1 = mCONCEPTOS.Item("SEPD").Total
                     End If
                     ' For example, 2 days × 300.00 = 600.00.
                     .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                 End If
 
 
-                mCONCEPTOS.BaseItem("02").Exento = 0
-                mCONCEPTOS.BaseItem("02").Gravado = mCONCEPTOS.BaseItem("02").Total - mCONCEPTOS.BaseItem("02").Exento
+                mCONCEPTOS.Item("02").Exento = 0
+                mCONCEPTOS.Item("02").Gravado = mCONCEPTOS.Item("02").Total - mCONCEPTOS.Item("02").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_02_SeptimoDia : " & ex.Message)
@@ -207,11 +207,11 @@ Partial Public Class CLS_CRYSTAL_SFO
                                    ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
             '19/03/2013
-            With mCONCEPTOS.BaseItem("02A")
+            With mCONCEPTOS.Item("02A")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         ' .Cap1 Te muestra la captura
-                        mCONCEPTOS.BaseItem("DIASF").Total = .Cap1
+                        mCONCEPTOS.Item("DIASF").Total = .Cap1
 
                         ' .Total Es el pago 
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
@@ -226,12 +226,12 @@ Partial Public Class CLS_CRYSTAL_SFO
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS.BaseItem("DIASF").Total
-                    If mCONCEPTOS.BaseItem("DIASF").Total >= 15 Then
-                        .Total = mCONCEPTOS.BaseItem("DIASF").Total * mTRABAJADOR.SueldoDiario * -1
+                    .Cap1 = mCONCEPTOS.Item("DIASF").Total
+                    If mCONCEPTOS.Item("DIASF").Total >= 15 Then
+                        .Total = mCONCEPTOS.Item("DIASF").Total * mTRABAJADOR.SueldoDiario * -1
                     Else
                         ' For example, 3 days × 300.00 × -1 = -900.00.
-                        .Total = mCONCEPTOS.BaseItem("DIASF").Total * mTRABAJADOR.SueldoDiario * -1
+                        .Total = mCONCEPTOS.Item("DIASF").Total * mTRABAJADOR.SueldoDiario * -1
                     End If
                 End If
 
@@ -257,10 +257,10 @@ Partial Public Class CLS_CRYSTAL_SFO
                                   ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
 
-            With mCONCEPTOS.BaseItem("02B")
+            With mCONCEPTOS.Item("02B")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
-                        mCONCEPTOS.BaseItem("DINCAP").Total = .Cap1
+                        mCONCEPTOS.Item("DINCAP").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
@@ -270,8 +270,8 @@ Partial Public Class CLS_CRYSTAL_SFO
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS.BaseItem("DINCAP").Total
-                    .Total = mCONCEPTOS.BaseItem("DINCAP").Total * mTRABAJADOR.SueldoDiario * -1
+                    .Cap1 = mCONCEPTOS.Item("DINCAP").Total
+                    .Total = mCONCEPTOS.Item("DINCAP").Total * mTRABAJADOR.SueldoDiario * -1
                 End If
 
                 .Exento = 0
@@ -291,10 +291,10 @@ Partial Public Class CLS_CRYSTAL_SFO
                                    ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
 
-            With mCONCEPTOS.BaseItem("02C")
+            With mCONCEPTOS.Item("02C")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
-                        mCONCEPTOS.BaseItem("DIASM").Total = .Cap1
+                        mCONCEPTOS.Item("DIASM").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
@@ -304,8 +304,8 @@ Partial Public Class CLS_CRYSTAL_SFO
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS.BaseItem("DIASM").Total
-                    .Total = mCONCEPTOS.BaseItem("DIASM").Total * mTRABAJADOR.SueldoDiario * -1
+                    .Cap1 = mCONCEPTOS.Item("DIASM").Total
+                    .Total = mCONCEPTOS.Item("DIASM").Total * mTRABAJADOR.SueldoDiario * -1
                 End If
 
                 .Exento = 0
@@ -327,10 +327,10 @@ Partial Public Class CLS_CRYSTAL_SFO
                                  ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
 
-            With mCONCEPTOS.BaseItem("02D")
+            With mCONCEPTOS.Item("02D")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
-                        mCONCEPTOS.BaseItem("DIAST").Total = .Cap1
+                        mCONCEPTOS.Item("DIAST").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
@@ -340,8 +340,8 @@ Partial Public Class CLS_CRYSTAL_SFO
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS.BaseItem("DIAST").Total
-                    .Total = mCONCEPTOS.BaseItem("DIAST").Total * mTRABAJADOR.SueldoDiario * -1
+                    .Cap1 = mCONCEPTOS.Item("DIAST").Total
+                    .Total = mCONCEPTOS.Item("DIAST").Total * mTRABAJADOR.SueldoDiario * -1
                 End If
 
                 .Exento = 0
@@ -363,10 +363,10 @@ Partial Public Class CLS_CRYSTAL_SFO
                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
 
-            With mCONCEPTOS.BaseItem("02E")
+            With mCONCEPTOS.Item("02E")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
-                        mCONCEPTOS.BaseItem("DIASO").Total = .Cap1
+                        mCONCEPTOS.Item("DIASO").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
@@ -376,8 +376,8 @@ Partial Public Class CLS_CRYSTAL_SFO
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS.BaseItem("DIASO").Total
-                    .Total = mCONCEPTOS.BaseItem("DIASO").Total * mTRABAJADOR.SueldoDiario * -1
+                    .Cap1 = mCONCEPTOS.Item("DIASO").Total
+                    .Total = mCONCEPTOS.Item("DIASO").Total * mTRABAJADOR.SueldoDiario * -1
                 End If
 
                 .Exento = 0
@@ -398,12 +398,12 @@ Partial Public Class CLS_CRYSTAL_SFO
                                   ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
 
-            With mCONCEPTOS.BaseItem("02F")
+            With mCONCEPTOS.Item("02F")
                 If .Capturado Then
 
 
                     If .Cap1 <> 0 Then
-                        mCONCEPTOS.BaseItem("DIASP").Total = .Cap1
+                        mCONCEPTOS.Item("DIASP").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
@@ -413,8 +413,8 @@ Partial Public Class CLS_CRYSTAL_SFO
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS.BaseItem("DIASP").Total
-                    .Total = mCONCEPTOS.BaseItem("DIASP").Total * mTRABAJADOR.SueldoDiario * -1
+                    .Cap1 = mCONCEPTOS.Item("DIASP").Total
+                    .Total = mCONCEPTOS.Item("DIASP").Total * mTRABAJADOR.SueldoDiario * -1
                 End If
 
                 .Exento = 0
@@ -436,11 +436,11 @@ Partial Public Class CLS_CRYSTAL_SFO
                                        ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
 
-            With mCONCEPTOS.BaseItem("02G")
+            With mCONCEPTOS.Item("02G")
                 If .Capturado Then
 
                     If .Cap1 <> 0 Then
-                        mCONCEPTOS.BaseItem("DIASR").Total = .Cap1
+                        mCONCEPTOS.Item("DIASR").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
@@ -450,8 +450,8 @@ Partial Public Class CLS_CRYSTAL_SFO
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS.BaseItem("DIASR").Total
-                    .Total = mCONCEPTOS.BaseItem("DIASR").Total * mTRABAJADOR.SueldoDiario * -1
+                    .Cap1 = mCONCEPTOS.Item("DIASR").Total
+                    .Total = mCONCEPTOS.Item("DIASR").Total * mTRABAJADOR.SueldoDiario * -1
                 End If
 
                 .Exento = 0
@@ -473,10 +473,10 @@ Partial Public Class CLS_CRYSTAL_SFO
                                   ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
 
-            With mCONCEPTOS.BaseItem("02H")
+            With mCONCEPTOS.Item("02H")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
-                        mCONCEPTOS.BaseItem("DIASS").Total = .Cap1
+                        mCONCEPTOS.Item("DIASS").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
@@ -486,8 +486,8 @@ Partial Public Class CLS_CRYSTAL_SFO
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS.BaseItem("DIASS").Total
-                    .Total = mCONCEPTOS.BaseItem("DIASS").Total * mTRABAJADOR.SueldoDiario * -1
+                    .Cap1 = mCONCEPTOS.Item("DIASS").Total
+                    .Total = mCONCEPTOS.Item("DIASS").Total * mTRABAJADOR.SueldoDiario * -1
                 End If
 
                 .Exento = 0
@@ -508,10 +508,10 @@ Partial Public Class CLS_CRYSTAL_SFO
                                      ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                                      ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
-            With mCONCEPTOS.BaseItem("02I")
+            With mCONCEPTOS.Item("02I")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
-                        mCONCEPTOS.BaseItem("DIASC").Total = .Cap1
+                        mCONCEPTOS.Item("DIASC").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
@@ -521,8 +521,8 @@ Partial Public Class CLS_CRYSTAL_SFO
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS.BaseItem("DIASC").Total
-                    .Total = mCONCEPTOS.BaseItem("DIASC").Total * mTRABAJADOR.SueldoDiario
+                    .Cap1 = mCONCEPTOS.Item("DIASC").Total
+                    .Total = mCONCEPTOS.Item("DIASC").Total * mTRABAJADOR.SueldoDiario
                 End If
                 .Exento = 0
                 .Gravado = .Total - .Exento
@@ -543,7 +543,7 @@ Partial Public Class CLS_CRYSTAL_SFO
                                   ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                                   ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
-            With mCONCEPTOS.BaseItem("02P")
+            With mCONCEPTOS.Item("02P")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         .Total = .Cap1
@@ -551,8 +551,8 @@ Partial Public Class CLS_CRYSTAL_SFO
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS.BaseItem("DPXP").Total
-                    .Total = mCONCEPTOS.BaseItem("DPXP").Total * mTRABAJADOR.SueldoDiario
+                    .Cap1 = mCONCEPTOS.Item("DPXP").Total
+                    .Total = mCONCEPTOS.Item("DPXP").Total * mTRABAJADOR.SueldoDiario
                 End If
                 .Exento = 0
                 .Gravado = .Total - .Exento
@@ -572,10 +572,10 @@ Partial Public Class CLS_CRYSTAL_SFO
                                       ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
                                       ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
-            With mCONCEPTOS.BaseItem("02J")
+            With mCONCEPTOS.Item("02J")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
-                        mCONCEPTOS.BaseItem("DIASX").Total = .Cap1
+                        mCONCEPTOS.Item("DIASX").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
@@ -585,8 +585,8 @@ Partial Public Class CLS_CRYSTAL_SFO
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS.BaseItem("DIASX").Total
-                    .Total = mCONCEPTOS.BaseItem("DIASX").Total * mTRABAJADOR.SueldoDiario * -1
+                    .Cap1 = mCONCEPTOS.Item("DIASX").Total
+                    .Total = mCONCEPTOS.Item("DIASX").Total * mTRABAJADOR.SueldoDiario * -1
                 End If
 
                 .Exento = 0
@@ -613,17 +613,17 @@ Partial Public Class CLS_CRYSTAL_SFO
                 ' There is no Capturado check here. The first non-zero of Cap1, Cap2 and Cap3
                 ' wins; for example, Cap1 = 0 and Cap2 = 250 gives 250. If all three are zero,
                 ' Total keeps whatever it held, and that value still goes into PGR1.
-                If .BaseItem("03").Cap1 <> 0 Then
-                    .BaseItem("03").Total = .BaseItem("03").Cap1
-                ElseIf .BaseItem("03").Cap2 <> 0 Then
-                    .BaseItem("03").Total = .BaseItem("03").Cap2
-                ElseIf .BaseItem("03").Cap3 <> 0 Then
-                    .BaseItem("03").Total = .BaseItem("03").Cap3
+                If .Item("03").Cap1 <> 0 Then
+                    .Item("03").Total = .Item("03").Cap1
+                ElseIf .Item("03").Cap2 <> 0 Then
+                    .Item("03").Total = .Item("03").Cap2
+                ElseIf .Item("03").Cap3 <> 0 Then
+                    .Item("03").Total = .Item("03").Cap3
                 End If
 
-                .BaseItem("PGR1").Total += .BaseItem("03").Total
-                .BaseItem("03").Exento = 0
-                .BaseItem("03").Gravado = .BaseItem("03").Total - .BaseItem("03").Exento
+                .Item("PGR1").Total += .Item("03").Total
+                .Item("03").Exento = 0
+                .Item("03").Gravado = .Item("03").Total - .Item("03").Exento
             End With
 
         Catch ex As Exception
@@ -652,12 +652,12 @@ Partial Public Class CLS_CRYSTAL_SFO
 
                 ' Total is reset first so that a missing result leaves 0 rather than a value from
                 ' an earlier run.
-                .BaseItem("04").Total = 0
-                If .BaseItem("04").Capturado Then
+                .Item("04").Total = 0
+                If .Item("04").Capturado Then
                     ' Captured rooms times the configured rate, plus a captured extra amount. For
                     ' example, 4 × 150 + 100 = 700.
-                    .BaseItem("04").Total = .BaseItem("04").Cap1 * gPARAMS02.CuartosExtras
-                    .BaseItem("04").Total += .BaseItem("04").Cap2
+                    .Item("04").Total = .Item("04").Cap1 * gPARAMS02.CuartosExtras
+                    .Item("04").Total += .Item("04").Cap2
                 Else
                     ' Keys are trimmed and the form key is upper-cased before the query.
                     dt = CLS_CALCULO.CalculoCuartosExtras( _
@@ -681,15 +681,15 @@ Partial Public Class CLS_CRYSTAL_SFO
                             ' A fractional count would be rounded when converted to Integer.
                             total_cuartos = IIf(Not IsDBNull(dr_("TOTAL_CUARTOS")), dr_("TOTAL_CUARTOS"), 0)
                         End If
-                        .BaseItem("04").Cap1 = total_cuartos
-                        .BaseItem("04").Total = total_monto
+                        .Item("04").Cap1 = total_cuartos
+                        .Item("04").Total = total_monto
                     End If
                 End If
 
                 ' Added after Total is final. A failed query leaves 0, so nothing is added.
-                .BaseItem("PGR1").Total += .BaseItem("04").Total
-                .BaseItem("04").Exento = 0
-                .BaseItem("04").Gravado = .BaseItem("04").Total - .BaseItem("04").Exento
+                .Item("PGR1").Total += .Item("04").Total
+                .Item("04").Exento = 0
+                .Item("04").Gravado = .Item("04").Total - .Item("04").Exento
 
             End With
 

@@ -450,8 +450,8 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
     '4.1.5.4  Días de empleo
     Public Function c_DNOM_DiasDeNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
-        Dim vTRABAJADOR As TRABAJADOR.CLS_TRABAJADORc
-        Dim vCONCEPTOS As CONCEPTO.CLS_COLLECTION_CONCEPTOS
+        Dim vTRABAJADOR As CLS_TRABAJADORc
+        Dim vCONCEPTOS As CLS_COLLECTION_CONCEPTOS
         Dim vDVAC As Double = 0R
         Dim vDAUS As Double = 0R
         Dim vDNOM As Double = 0R
@@ -562,7 +562,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     End Function
 
     Public Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
-        Dim vCONCEPTOS As CONCEPTO.CLS_COLLECTION_CONCEPTOS
+        Dim vCONCEPTOS As CLS_COLLECTION_CONCEPTOS
         Dim vDIAS As Integer
 
         Try
@@ -575,7 +575,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
 
             ValorDiasPS = Decimal.Truncate(CDbl(CDbl(IIf(vCONCEPTOS.Item("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * vDIAS))
 
-            Dim vCONCEPTO As CONCEPTO.CLS_CONCEPTO
+            Dim vCONCEPTO As CLS_CONCEPTO
             Dim vCAMPO As String
             For Each vCONCEPTO In mCONCEPTOS
                 vCAMPO = vCONCEPTO.Clave.Trim & ","

@@ -24,7 +24,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
     Public Overridable Function d_51_ISPT_SA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                            ByVal mPERIODO As CLS_PERIODO, _
                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        Dim Param_mTrabajador As LORVAVEX.ESPIRIT.CLS_TRABAJADORc = Nothing
+        Dim Param_mTrabajador As CLS_TRABAJADORc = Nothing
         Try
             Param_mTrabajador = mTRABAJADOR
 

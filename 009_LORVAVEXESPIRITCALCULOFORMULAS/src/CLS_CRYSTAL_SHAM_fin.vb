@@ -29,7 +29,7 @@ Public Class CLS_CRYSTAL_SHAM_fin : Inherits CLS_CRYSTAL_SHAM
         'Clave..........:   010.-HORAS EXTRAS()
         'Descripcion....:   Calcula Horas extras diurnas y nocturnas y obtiene su exento
         Try
-            Dim mTRABAJADORh As CLS_TRABAJADOR.CLS_TRABAJADORc
+            Dim mTRABAJADORh As CLS_TRABAJADORc
             With mCONCEPTOS
                 mTRABAJADORh = mTRABAJADOR
                 'dobles
@@ -312,7 +312,7 @@ SALIR:
         'Clave..........:   20A.-Vacaciones a Proporcion
         'Capturar el total de VACACIONES Gravado si se desconece el Salario diario del Trabajador
 
-        Dim mTRABAJADORh As CLS_TRABAJADOR.CLS_TRABAJADORc = mTRABAJADOR
+        Dim mTRABAJADORh As CLS_TRABAJADORc = mTRABAJADOR
         With mCONCEPTOS
             Try
                 ' A captured 20A is Cap1 days at the daily wage, or else the Cap2 amount, and is
@@ -420,7 +420,7 @@ SALIR:
         'Capturar el total de VACACIONES Gravado si se desconece el Salario diario del Trabajador
         Try
             With mCONCEPTOS
-                Dim mTRABAJADORh As CLS_TRABAJADOR.CLS_TRABAJADORc = mTRABAJADOR
+                Dim mTRABAJADORh As CLS_TRABAJADORc = mTRABAJADOR
                 Dim mFINIQUITOh As CLS_FINIQUITO = mFINIQUITO
                 Dim mTABLAv As DataRow()
                 Dim DVIG As Integer = 0, rPrestacion As Integer = 0, rDuracion As Integer = 0
@@ -493,7 +493,7 @@ SALIR:
                                              , ByVal mFINIQUITO As CLS_FINIQUITO)
 
         'Clave..........:   30.-Aguinaldo AGUINALDO
-        Dim mTRABAJADORh As CLS_TRABAJADOR.CLS_TRABAJADORc
+        Dim mTRABAJADORh As CLS_TRABAJADORc
         With mCONCEPTOS
             Try
                 mTRABAJADORh = mTRABAJADOR
@@ -907,7 +907,7 @@ SALIR:
         'Descripcion....:   obten el total del premio de asistencia en dias de sueldo
         Try
             With mCONCEPTOS
-                Dim mTRABAJADORh As CLS_TRABAJADOR.CLS_TRABAJADORc = mTRABAJADOR
+                Dim mTRABAJADORh As CLS_TRABAJADORc = mTRABAJADOR
                 '********************************************************
                 ''Obtenemos el Gravado Proporcional
                 If .Item("41C").Capturado Then
@@ -1127,7 +1127,7 @@ SALIR:
         'Descripcion....:   obten el total del complemento de vales de despensa
         Try
             With mCONCEPTOS
-                Dim mTRABAJADORh As CLS_TRABAJADOR.CLS_TRABAJADORc = mTRABAJADOR
+                Dim mTRABAJADORh As CLS_TRABAJADORc = mTRABAJADOR
                 Dim mANUALESh As CLS_COLLECTION_CONCEPTOS = mANUALES
                 Dim mPERIODOh As CLS_PERIODO = mPERIODO
                 ' An uncaptured 45A stays 0.
@@ -1340,7 +1340,7 @@ SALIR:
                                         , ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         'Aumentamos un  3% el monto
         Try
-            Dim mTRABAJADORh As CLS_TRABAJADOR.CLS_TRABAJADORc = mTRABAJADOR
+            Dim mTRABAJADORh As CLS_TRABAJADORc = mTRABAJADOR
             Dim FactorSueldo As Double = IIf(mCONCEPTOS.Item("58").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             Dim mDiasExtra As Double
 
@@ -1392,7 +1392,7 @@ SALIR:
             With mCONCEPTOS
                 Dim mCONCEPTOSh As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
                 Dim mANUALESh As CLS_COLLECTION_CONCEPTOS = mANUALES
-                Dim mTRABAJADORh As CLS_TRABAJADOR.CLS_TRABAJADORc = mTRABAJADOR
+                Dim mTRABAJADORh As CLS_TRABAJADORc = mTRABAJADOR
                 ' Applies only to companies 009 and 012, category S, with at least one payroll
                 ' day.
                 If mTRABAJADORh.ClaveCompania.Trim = "009" Or mTRABAJADORh.ClaveCompania.Trim = "012" Then
@@ -1420,7 +1420,7 @@ SALIR:
             With mCONCEPTOS
                 Dim mCONCEPTOSh As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
                 Dim mANUALESh As CLS_COLLECTION_CONCEPTOS = mANUALES
-                Dim mTRABAJADORh As CLS_TRABAJADOR.CLS_TRABAJADORc = mTRABAJADOR
+                Dim mTRABAJADORh As CLS_TRABAJADORc = mTRABAJADOR
                 If mTRABAJADORh.ClaveCompania.Trim = "009" Or mTRABAJADORh.ClaveCompania.Trim = "012" Then
                     If mTRABAJADORh.CategoriaFactor.Trim = "S" And .Item("DNOM").Total >= 1 Then
                         If .Item("58B").Capturado Then
@@ -1610,7 +1610,7 @@ SALIR:
                                           , ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         'Clave..........:   004.-Obtine los Dias trabajados de un Trabajador
         'Descripcion....:   calcula el total de dias para Trabajadores Fijos o Eventuales
-        Dim mTRABAJADORh As CLS_TRABAJADOR.CLS_TRABAJADORc
+        Dim mTRABAJADORh As CLS_TRABAJADORc
         Try
             mTRABAJADORh = mTRABAJADOR
             Dim mPERIODOh As CLS_PERIODO = mPERIODO
@@ -1652,7 +1652,7 @@ SALIR:
                                           , ByVal mSALDOS As CLS_SALDOS_COLLECTION _
                                           , ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            Dim mTRABAJADORh As CLS_TRABAJADOR.CLS_TRABAJADORc = mTRABAJADOR
+            Dim mTRABAJADORh As CLS_TRABAJADORc = mTRABAJADOR
             Dim mCONCEPTOSh As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim mPERIODOh As CLS_PERIODO = mPERIODO
             ' Month before the cut-off month; January wraps to December of the previous year.

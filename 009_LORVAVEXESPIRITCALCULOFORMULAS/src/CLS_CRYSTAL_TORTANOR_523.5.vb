@@ -18,7 +18,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
       Dim vLimiteSuperior, vLimiteInferior, vCuotaFija, vExcedente, vMargenAporta, vSubsidio, vISR As Double
       Dim vBaseGravadaISSPT, vBaseGravada, vDiasBase, Campo, ImpuestoSegunTabla As Double
       Dim vTablaImpuestos, DudosoCobro, TablaISNPT, TablasReduccion As CLS_TABLAS_IMPUESTOS
-      Dim vReglamento113 As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_IMPUESTOS
+      Dim vReglamento113 As CLS_IMPUESTOS
       Dim NContar As Integer
 
       Dim mDiasProyecta As Double = gPARAMS02.DiasProyecta
@@ -184,7 +184,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
       Dim vLimiteSuperior, vLimiteInferior, vCuotaFija, vExcedente, vMargenAporta, vSubsidio, vISR As Double
       Dim ImpuestoSegunTabla, vSueldoMensual, vISRMensual As Double
       Dim vTablaImpuestos, DudosoCobro, TablaISNPT, TablasReduccion As CLS_TABLAS_IMPUESTOS
-      Dim vReglamento113 As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_IMPUESTOS
+      Dim vReglamento113 As CLS_IMPUESTOS
 
       ' This counts the periods left in the month, the current one included. SecuenciasMes 4 and
       ' SecuenciaActual 2 give 3. The value is clamped to at least 1 because it is a divisor
@@ -345,9 +345,9 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
       Dim ValorPP29, ValorPPM29, PorcenISR29, ISR29 As Double
       Dim DiasAguinaldo As Integer
       Dim Sueldo1, IngresoAcumulable, IngresoMensual, NuevoSueldo, ImpuestoSoloSueldo, ImpuestoMasIngreso As Double
-      Dim Reglamento113 As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_IMPUESTOS = New LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_IMPUESTOS
-      Dim Reglamento113TPGR As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_IMPUESTOS = New LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_IMPUESTOS
-      Dim Reglamento113Nuevo As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_IMPUESTOS = New LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_IMPUESTOS
+      Dim Reglamento113 As CLS_IMPUESTOS = New CLS_IMPUESTOS
+      Dim Reglamento113TPGR As CLS_IMPUESTOS = New CLS_IMPUESTOS
+      Dim Reglamento113Nuevo As CLS_IMPUESTOS = New CLS_IMPUESTOS
       VCONCEPTOS = mCONCEPTOS
       '-----------------------------
       '-- Cálculo de PTU (30)

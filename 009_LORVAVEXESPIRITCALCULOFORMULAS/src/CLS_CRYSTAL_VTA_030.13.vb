@@ -11,7 +11,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
     Public Function c_DEDU_DEDUCCIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                             ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mC As LORVAVEX.ESPIRIT.CLS_CONCEPTO
+            Dim mC As CLS_CONCEPTO
 
             ' Reset before summing so a rerun does not add onto the previous total.
             mCONCEPTOS.Item("DEDU").Total = 0.0
@@ -144,7 +144,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
     Public Function c_EXEN_EXENTOS_NOMINA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                       ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mC As LORVAVEX.ESPIRIT.CLS_CONCEPTO
+            Dim mC As CLS_CONCEPTO
             Dim mExento As Double = 0.0
 
             For Each mC In mCONCEPTOS
@@ -205,7 +205,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
     Public Function c_DOS_POR_CIENTO_SN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                             ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mC As LORVAVEX.ESPIRIT.CLS_CONCEPTO
+            Dim mC As CLS_CONCEPTO
             Dim ClavesConceptos As String
 
             ' All three bases are reset first because the loop only adds to them.
@@ -336,7 +336,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
     Public Function c_IETU(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                   ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mC As LORVAVEX.ESPIRIT.CLS_CONCEPTO
+            Dim mC As CLS_CONCEPTO
             Dim mTotaliza As Boolean
 
             For Each mC In mCONCEPTOS
@@ -360,7 +360,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
               ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION, _
               ByVal Operacion As String)
         Try
-            Dim mC As LORVAVEX.ESPIRIT.CLS_CONCEPTO
+            Dim mC As CLS_CONCEPTO
 
             For Each mC In mCONCEPTOS
                 ' Only perceptions still at zero are filled in, so a total already computed by
@@ -416,7 +416,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
                       ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION, _
                       ByVal AplicaSaldos As Boolean, ByVal Operacion As String)
         Try
-            Dim mC As LORVAVEX.ESPIRIT.CLS_CONCEPTO
+            Dim mC As CLS_CONCEPTO
 
             For Each mC In mCONCEPTOS
                 If mC.TipoConcepto.Trim.ToUpper = "D" Then

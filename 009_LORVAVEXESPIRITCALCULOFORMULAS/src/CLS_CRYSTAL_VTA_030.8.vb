@@ -15,24 +15,24 @@ Partial Public Class CLS_CRYSTAL_VTA_030
 
 
                 ''---Inicio--------------
-                Dim DiasTrab As Double = .IMPORTE("DNOM").Total + .IMPORTE("DPEND").Total
+                Dim DiasTrab As Double = .Item("DNOM").Total + .Item("DPEND").Total
                 ' This projects the period's taxable pay to a month. For example, 1500 over 15
                 ' days gives 1500 / 15 * 30.4166 = 3041.66. With DiasTrab at zero, Double division
                 ' gives Infinity or NaN rather than an exception.
-                Dim base As Double = ((.IMPORTE("PGR1").Total / DiasTrab) * DiasMes)
+                Dim base As Double = ((.Item("PGR1").Total / DiasTrab) * DiasMes)
 
                 ' The first nonzero capture wins, in the order Cap1, Cap2, Cap3, and the Capturado
                 ' flag is not checked. The base is recomputed so that the table lookups below use
                 ' the captured amount.
-                If .IMPORTE("PGR1").Cap1 <> 0 Then
-                    .IMPORTE("PGR1").Total = .IMPORTE("PGR1").Cap1
-                    base = ((.IMPORTE("PGR1").Total / DiasTrab) * DiasMes)
-                ElseIf .IMPORTE("PGR1").Cap2 <> 0 Then
-                    .IMPORTE("PGR1").Total = .IMPORTE("PGR1").Cap2
-                    base = ((.IMPORTE("PGR1").Total / DiasTrab) * DiasMes)
-                ElseIf .IMPORTE("PGR1").Cap3 <> 0 Then
-                    .IMPORTE("PGR1").Total = .IMPORTE("PGR1").Cap3
-                    base = ((.IMPORTE("PGR1").Total / DiasTrab) * DiasMes)
+                If .Item("PGR1").Cap1 <> 0 Then
+                    .Item("PGR1").Total = .Item("PGR1").Cap1
+                    base = ((.Item("PGR1").Total / DiasTrab) * DiasMes)
+                ElseIf .Item("PGR1").Cap2 <> 0 Then
+                    .Item("PGR1").Total = .Item("PGR1").Cap2
+                    base = ((.Item("PGR1").Total / DiasTrab) * DiasMes)
+                ElseIf .Item("PGR1").Cap3 <> 0 Then
+                    .Item("PGR1").Total = .Item("PGR1").Cap3
+                    base = ((.Item("PGR1").Total / DiasTrab) * DiasMes)
                 End If
 
 
@@ -57,18 +57,18 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                 Dim ISR As Double = ((base - LI113) * PE113) + CF113
                 ' This brings the monthly tax back to the period: 204.17 / 30.4166 * 15 is about
                 ' 100.69.
-                .IMPORTE("IMP1").Total = ISR / DiasMes * DiasTrab
+                .Item("IMP1").Total = ISR / DiasMes * DiasTrab
 
 
                 ' A captured tax replaces the calculated one only when Capturado is set and some
                 ' Cap is nonzero. Otherwise the calculated value stands.
-                If .IMPORTE("IMP1").Capturado Then
-                    If .IMPORTE("IMP1").Cap1 <> 0 Then
-                        .IMPORTE("IMP1").Total = .IMPORTE("IMP1").Cap1
-                    ElseIf .IMPORTE("IMP1").Cap2 <> 0 Then
-                        .IMPORTE("IMP1").Total = .IMPORTE("IMP1").Cap2
-                    ElseIf .IMPORTE("IMP1").Cap3 <> 0 Then
-                        .IMPORTE("IMP1").Total = .IMPORTE("IMP1").Cap3
+                If .Item("IMP1").Capturado Then
+                    If .Item("IMP1").Cap1 <> 0 Then
+                        .Item("IMP1").Total = .Item("IMP1").Cap1
+                    ElseIf .Item("IMP1").Cap2 <> 0 Then
+                        .Item("IMP1").Total = .Item("IMP1").Cap2
+                    ElseIf .Item("IMP1").Cap3 <> 0 Then
+                        .Item("IMP1").Total = .Item("IMP1").Cap3
                     End If
 
 
@@ -85,52 +85,52 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                 ' scaled by FactorSubcidio, and the portion kept is SUBS.
                 Dim SUBS_ As Double = (((((base - LI114) * PE113) * PE114) + CF114) * gPARAMS02.FactorSubcidio) ' OJO INTEGRACION 2010
 
-                .IMPORTE("SUBS").Total = SUBS_ / DiasMes * DiasTrab
+                .Item("SUBS").Total = SUBS_ / DiasMes * DiasTrab
                 ' SUBN is the rest of the unscaled subsidy, so SUBS plus SUBN always equals the
                 ' full subsidy prorated to the worked days.
-                .IMPORTE("SUBN").Total = (((((base - LI114) * PE113) * PE114) + CF114) - SUBS_) / DiasMes * DiasTrab
+                .Item("SUBN").Total = (((((base - LI114) * PE113) * PE114) + CF114) - SUBS_) / DiasMes * DiasTrab
 
                 ' The credit is only the fixed fee of the table-115 row; it has no excess part.
                 Dim Cred As Double = Tabla115.CuotaFija
-                .IMPORTE("CRED").Total = Cred / DiasMes * DiasTrab
-                If .IMPORTE("CRED").Cap1 <> 0 Then
-                    .IMPORTE("CRED").Total = .IMPORTE("CRED").Cap1
-                ElseIf .IMPORTE("CRED").Cap2 <> 0 Then
-                    .IMPORTE("CRED").Total = .IMPORTE("CRED").Cap2
-                ElseIf .IMPORTE("CRED").Cap3 <> 0 Then
-                    .IMPORTE("CRED").Total = .IMPORTE("CRED").Cap3
+                .Item("CRED").Total = Cred / DiasMes * DiasTrab
+                If .Item("CRED").Cap1 <> 0 Then
+                    .Item("CRED").Total = .Item("CRED").Cap1
+                ElseIf .Item("CRED").Cap2 <> 0 Then
+                    .Item("CRED").Total = .Item("CRED").Cap2
+                ElseIf .Item("CRED").Cap3 <> 0 Then
+                    .Item("CRED").Total = .Item("CRED").Cap3
                 End If
 
                 ' A positive net is withheld in 51. Otherwise the net keeps its negative sign in
                 ' 51A, so before the overrides exactly one of the two carries the amount.
-                Dim RES As Double = .IMPORTE("IMP1").Total - (.IMPORTE("SUBS").Total + .IMPORTE("CRED").Total)
+                Dim RES As Double = .Item("IMP1").Total - (.Item("SUBS").Total + .Item("CRED").Total)
                 If RES > 0 Then
-                    .IMPORTE("51").Total = RES
-                    .IMPORTE("51A").Total = 0
+                    .Item("51").Total = RES
+                    .Item("51A").Total = 0
                 Else
-                    .IMPORTE("51").Total = 0
-                    .IMPORTE("51A").Total = RES
+                    .Item("51").Total = 0
+                    .Item("51A").Total = RES
                 End If
 
 
 
                 ' The override of 51 needs Capturado, but the one for 51A below does not. Captures
                 ' can therefore leave both 51 and 51A nonzero.
-                If .IMPORTE("51").Capturado Then
-                    If .IMPORTE("51").Cap1 <> 0 Then
-                        .IMPORTE("51").Total = .IMPORTE("51").Cap1
-                    ElseIf .IMPORTE("51").Cap2 <> 0 Then
-                        .IMPORTE("51").Total = .IMPORTE("51").Cap2
-                    ElseIf .IMPORTE("51").Cap3 <> 0 Then
-                        .IMPORTE("51").Total = .IMPORTE("51").Cap3
+                If .Item("51").Capturado Then
+                    If .Item("51").Cap1 <> 0 Then
+                        .Item("51").Total = .Item("51").Cap1
+                    ElseIf .Item("51").Cap2 <> 0 Then
+                        .Item("51").Total = .Item("51").Cap2
+                    ElseIf .Item("51").Cap3 <> 0 Then
+                        .Item("51").Total = .Item("51").Cap3
                     End If
                 End If
-                If .IMPORTE("51A").Cap1 <> 0 Then
-                    .IMPORTE("51A").Total = .IMPORTE("51A").Cap1
-                ElseIf .IMPORTE("51A").Cap2 <> 0 Then
-                    .IMPORTE("51A").Total = .IMPORTE("51A").Cap2
-                ElseIf .IMPORTE("51A").Cap3 <> 0 Then
-                    .IMPORTE("51A").Total = .IMPORTE("51A").Cap3
+                If .Item("51A").Cap1 <> 0 Then
+                    .Item("51A").Total = .Item("51A").Cap1
+                ElseIf .Item("51A").Cap2 <> 0 Then
+                    .Item("51A").Total = .Item("51A").Cap2
+                ElseIf .Item("51A").Cap3 <> 0 Then
+                    .Item("51A").Total = .Item("51A").Cap3
                 End If
 
             End With
@@ -179,11 +179,11 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                 'Primer paso calculo ordinario
                 ImpuestoObjNormal.CalculoReglamento113SinSubsEmp_(SueldoMes)
 
-                If .IMPORTE("30").Reglamento = 86 Then
+                If .Item("30").Reglamento = 86 Then
 
                     ' A captured 51B takes Cap1 alone, even when it is zero.
-                    If .IMPORTE("51B").Capturado = True Then
-                        Impuesto_30_bis = .IMPORTE("51B").Cap1
+                    If .Item("51B").Capturado = True Then
+                        Impuesto_30_bis = .Item("51B").Cap1
                     Else
                         Dim IMP51_30 As Double
                         Dim DiasProporcionales As Double
@@ -192,7 +192,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                         Dim ProporcionalImpuesto As Double
 
                         ' Only the taxable part counts: the total less its exempt amount.
-                        IMP51_30 = .IMPORTE("30").Total - .IMPORTE("EX30").Total
+                        IMP51_30 = .Item("30").Total - .Item("EX30").Total
 
                         DiasProporcionales = (IMP51_30 / 365) * DiasTrabajados
 
@@ -212,7 +212,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030
 
                         ' A captured, nonzero Cap1 in 890Z or 590Z drops the tax on concept 30.
                         ' Both the flag and a nonzero Cap1 are required.
-                        If (.IMPORTE("890Z").Capturado Or .IMPORTE("590Z").Capturado) And (.IMPORTE("890Z").Cap1 <> 0 Or .IMPORTE("590Z").Cap1 <> 0) Then
+                        If (.Item("890Z").Capturado Or .Item("590Z").Capturado) And (.Item("890Z").Cap1 <> 0 Or .Item("590Z").Cap1 <> 0) Then
                             Impuesto_30_bis = 0
                         End If
                     End If
@@ -223,14 +223,14 @@ Partial Public Class CLS_CRYSTAL_VTA_030
 
                 '************************************************************
 
-                If .IMPORTE("21").Reglamento = 86 Then
+                If .Item("21").Reglamento = 86 Then
                     Dim IMP51_21 As Double
                     Dim DiasProporcionales As Double
                     Dim TotalMasPorporcional As Double
                     Dim Impuesto_21N As Double
                     Dim ProporcionalImpuesto21 As Double
 
-                    IMP51_21 = .IMPORTE("21").Total - .IMPORTE("EX21").Total
+                    IMP51_21 = .Item("21").Total - .Item("EX21").Total
 
                     DiasProporcionales = (IMP51_21 / 365) * DiasTrabajados
 
@@ -253,7 +253,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                 End If
                 '************************************************************
 
-                If .IMPORTE("29").Reglamento = 86 Then
+                If .Item("29").Reglamento = 86 Then
                     Dim IMP51_29 As Double
                     Dim DiasProporcionales As Double
                     Dim TotalMasPorporcional As Double
@@ -261,7 +261,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                     Dim ProporcionalImpuesto29 As Double
 
                     ' Concept 29 has no exempt amount subtracted, unlike 30 and 21.
-                    IMP51_29 = .IMPORTE("29").Total
+                    IMP51_29 = .Item("29").Total
 
                     DiasProporcionales = (IMP51_29 / 365) * DiasTrabajados
 
@@ -286,14 +286,14 @@ Partial Public Class CLS_CRYSTAL_VTA_030
 
                 '************************************************************
                 'AJUSTE DE ISPT IMPORTE TOTAL
-                If .IMPORTE("51B").Capturado = True Then
-                    .IMPORTE("51B").Total = .IMPORTE("51B").Cap1
+                If .Item("51B").Capturado = True Then
+                    .Item("51B").Total = .Item("51B").Cap1
                 Else
                     ' The sum is floored at zero, so a negative rate never yields a refund here.
-                    .IMPORTE("51B").Total = Impuesto_30_bis + Impuesto_21 + Impuesto_29
+                    .Item("51B").Total = Impuesto_30_bis + Impuesto_21 + Impuesto_29
 
-                    If .IMPORTE("51B").Total < 0 Then
-                        .IMPORTE("51B").Total = 0
+                    If .Item("51B").Total < 0 Then
+                        .Item("51B").Total = 0
                     End If
                 End If
 
@@ -301,10 +301,10 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                 ' In a special period that is not also IsEspecial2, the ordinary withholding
                 ' concepts are zeroed and only 51B carries tax.
                 If mPERIODO.IsEspecial = True And mPERIODO.IsEspecial2 = False Then
-                    .IMPORTE("51A").Total = 0
-                    .IMPORTE("51").Total = 0
-                    .IMPORTE("IMP1").Total = 0
-                    .IMPORTE("CRED").Total = 0
+                    .Item("51A").Total = 0
+                    .Item("51").Total = 0
+                    .Item("IMP1").Total = 0
+                    .Item("CRED").Total = 0
                 End If
             End With
 
@@ -400,12 +400,12 @@ Partial Public Class CLS_CRYSTAL_VTA_030
 
             With CType(mCONCEPTOS, CLS_COLLECTION_CONCEPTOS)
                 ' Without any nonzero capture, 51B keeps whatever Total it already had.
-                If .IMPORTE("51B").Cap1 <> 0 Then
-                    .IMPORTE("51B").Total = .IMPORTE("51B").Cap1
-                ElseIf .IMPORTE("51B").Cap2 <> 0 Then
-                    .IMPORTE("51B").Total = .IMPORTE("51B").Cap2
-                ElseIf .IMPORTE("51B").Cap3 <> 0 Then
-                    .IMPORTE("51B").Total = .IMPORTE("51B").Cap3
+                If .Item("51B").Cap1 <> 0 Then
+                    .Item("51B").Total = .Item("51B").Cap1
+                ElseIf .Item("51B").Cap2 <> 0 Then
+                    .Item("51B").Total = .Item("51B").Cap2
+                ElseIf .Item("51B").Cap3 <> 0 Then
+                    .Item("51B").Total = .Item("51B").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -424,14 +424,14 @@ Partial Public Class CLS_CRYSTAL_VTA_030
 
             With CType(mCONCEPTOS, CLS_COLLECTION_CONCEPTOS)
                 ' A captured 51C takes Cap1, or zero when Cap1 is zero.
-                If .IMPORTE("51C").Capturado = True Then
-                    If .IMPORTE("51C").Cap1 <> 0 Then
+                If .Item("51C").Capturado = True Then
+                    If .Item("51C").Cap1 <> 0 Then
 
-                        .IMPORTE("51C").Total = .IMPORTE("51C").Cap1
+                        .Item("51C").Total = .Item("51C").Cap1
 
                     Else
 
-                        .IMPORTE("51C").Total = 0
+                        .Item("51C").Total = 0
                     End If
                 ElseIf (Not mSALDOS Is Nothing) Then
                     For Each CS In mSALDOS
@@ -458,12 +458,12 @@ Partial Public Class CLS_CRYSTAL_VTA_030
     Public Function d_51E_ComplementoSubsidioEmpleo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mCONCEPTOS
-                If .IMPORTE("51E").Cap1 <> 0 Then
-                    .IMPORTE("51E").Total = .IMPORTE("51E").Cap1
-                ElseIf .IMPORTE("51E").Cap2 <> 0 Then
-                    .IMPORTE("51E").Total = .IMPORTE("51E").Cap2
-                ElseIf .IMPORTE("51E").Cap3 <> 0 Then
-                    .IMPORTE("51E").Total = .IMPORTE("51E").Cap3
+                If .Item("51E").Cap1 <> 0 Then
+                    .Item("51E").Total = .Item("51E").Cap1
+                ElseIf .Item("51E").Cap2 <> 0 Then
+                    .Item("51E").Total = .Item("51E").Cap2
+                ElseIf .Item("51E").Cap3 <> 0 Then
+                    .Item("51E").Total = .Item("51E").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -476,11 +476,11 @@ Partial Public Class CLS_CRYSTAL_VTA_030
             With CType(mCONCEPTOS, CLS_COLLECTION_CONCEPTOS)
                 ' A captured Cap1 is used even when zero. Exempt and taxable parts are always
                 ' zeroed, so this concept never adds to the taxable base.
-                If .IMPORTE("51B").Capturado = True Then
-                    .IMPORTE("51B").Total = .IMPORTE("51B").Cap1
+                If .Item("51B").Capturado = True Then
+                    .Item("51B").Total = .Item("51B").Cap1
                 End If
-                .IMPORTE("51B").Exento = 0
-                .IMPORTE("51B").Gravado = 0
+                .Item("51B").Exento = 0
+                .Item("51B").Gravado = 0
             End With
         Catch ex As Exception
             MessageBox.Show("d_51B_ISR_RLISR_ART_148142_ : " & ex.Message)
@@ -490,11 +490,11 @@ Partial Public Class CLS_CRYSTAL_VTA_030
     Public Function d_51C_ISR_INDEM_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With CType(mCONCEPTOS, CLS_COLLECTION_CONCEPTOS)
-                If .IMPORTE("51C").Capturado = True Then
-                    .IMPORTE("51C").Total = .IMPORTE("51C").Cap1
+                If .Item("51C").Capturado = True Then
+                    .Item("51C").Total = .Item("51C").Cap1
                 End If
-                .IMPORTE("51C").Exento = 0
-                .IMPORTE("51C").Gravado = 0
+                .Item("51C").Exento = 0
+                .Item("51C").Gravado = 0
             End With
         Catch ex As Exception
             MessageBox.Show("d_51C_ISR_INDEM_ : " & ex.Message)
@@ -504,11 +504,11 @@ Partial Public Class CLS_CRYSTAL_VTA_030
     Public Function d_51D_ISR_AJUSTE_ANUAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With CType(mCONCEPTOS, CLS_COLLECTION_CONCEPTOS)
-                If .IMPORTE("51D").Capturado = True Then
-                    .IMPORTE("51D").Total = .IMPORTE("51D").Cap1
+                If .Item("51D").Capturado = True Then
+                    .Item("51D").Total = .Item("51D").Cap1
                 End If
-                .IMPORTE("51D").Exento = 0
-                .IMPORTE("51D").Gravado = 0
+                .Item("51D").Exento = 0
+                .Item("51D").Gravado = 0
             End With
         Catch ex As Exception
             MessageBox.Show("d_51D_ISR_AJUSTE_ANUAL_ : " & ex.Message)
@@ -518,11 +518,11 @@ Partial Public Class CLS_CRYSTAL_VTA_030
     Public Function d_51E_AJUSTE_MES_ANT_SUBS_EMPLEO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With CType(mCONCEPTOS, CLS_COLLECTION_CONCEPTOS)
-                If .IMPORTE("51E").Capturado = True Then
-                    .IMPORTE("51E").Total = .IMPORTE("51E").Cap1
+                If .Item("51E").Capturado = True Then
+                    .Item("51E").Total = .Item("51E").Cap1
                 End If
-                .IMPORTE("51E").Exento = 0
-                .IMPORTE("51E").Gravado = 0
+                .Item("51E").Exento = 0
+                .Item("51E").Gravado = 0
             End With
         Catch ex As Exception
             MessageBox.Show("d_51E_AJUSTE_MES_ANT_SUBS_EMPLEO_ : " & ex.Message)
@@ -534,8 +534,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030
             With mCONCEPTOS
                 Dim valor15 As Double
                 ' This is a flat 10% of 01A, e.g. 5000 gives 500.
-                valor15 = .IMPORTE("01A").Total * (10 / 100)
-                .IMPORTE("51G").Total = valor15
+                valor15 = .Item("01A").Total * (10 / 100)
+                .Item("51G").Total = valor15
             End With
         Catch ex As Exception
             MessageBox.Show("d_51G_ISR_HONORARIOS_ : " & ex.Message)
@@ -545,11 +545,11 @@ Partial Public Class CLS_CRYSTAL_VTA_030
     Public Function d_51H_ISR_RET_HON_ASIMILABL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With CType(mCONCEPTOS, CLS_COLLECTION_CONCEPTOS)
-                If .IMPORTE("51H").Capturado = True Then
-                    .IMPORTE("51H").Total = .IMPORTE("51H").Cap1
+                If .Item("51H").Capturado = True Then
+                    .Item("51H").Total = .Item("51H").Cap1
                 End If
-                .IMPORTE("51H").Exento = 0
-                .IMPORTE("51H").Gravado = 0
+                .Item("51H").Exento = 0
+                .Item("51H").Gravado = 0
             End With
         Catch ex As Exception
             MessageBox.Show("d_51H_ISR_RET_HON_ASIMILABL_ : " & ex.Message)
@@ -559,11 +559,11 @@ Partial Public Class CLS_CRYSTAL_VTA_030
     Public Function d_51I_AJUSTE_MENSUAL_SUBSIDIO_E_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With CType(mCONCEPTOS, CLS_COLLECTION_CONCEPTOS)
-                If .IMPORTE("51I").Capturado = True Then
-                    .IMPORTE("51I").Total = .IMPORTE("51I").Cap1
+                If .Item("51I").Capturado = True Then
+                    .Item("51I").Total = .Item("51I").Cap1
                 End If
-                .IMPORTE("51I").Exento = 0
-                .IMPORTE("51I").Gravado = 0
+                .Item("51I").Exento = 0
+                .Item("51I").Gravado = 0
             End With
         Catch ex As Exception
             MessageBox.Show("d_51I_AJUSTE_MENSUAL_SUBSIDIO_E_ : " & ex.Message)
@@ -574,15 +574,15 @@ Partial Public Class CLS_CRYSTAL_VTA_030
         Try
             With CType(mCONCEPTOS, CLS_COLLECTION_CONCEPTOS)
 
-                If .IMPORTE("51J").Capturado = True Then
-                    .IMPORTE("51J").Total = .IMPORTE("51J").Cap1
+                If .Item("51J").Capturado = True Then
+                    .Item("51J").Total = .Item("51J").Cap1
                 Else
                     ' VAT is 16% of 01A, stored as negative, e.g. 5000 gives -800.
-                    .IMPORTE("51J").Total = .IMPORTE("01A").Total * 0.16 * -1
+                    .Item("51J").Total = .Item("01A").Total * 0.16 * -1
                 End If
 
-                .IMPORTE("51J").Exento = 0
-                .IMPORTE("51J").Gravado = 0
+                .Item("51J").Exento = 0
+                .Item("51J").Gravado = 0
             End With
         Catch ex As Exception
             MessageBox.Show("d_51J_IVA_CAUSADO_HONORARIOS_ : " & ex.Message)
@@ -592,15 +592,15 @@ Partial Public Class CLS_CRYSTAL_VTA_030
     Public Function d_51F_IVA_RETENIDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With CType(mCONCEPTOS, CLS_COLLECTION_CONCEPTOS)
-                If .IMPORTE("51F").Capturado = True Then
-                    .IMPORTE("51F").Total = .IMPORTE("51F").Cap1
+                If .Item("51F").Capturado = True Then
+                    .Item("51F").Total = .Item("51F").Cap1
                 Else
                     ' Two thirds of 51J with the sign flipped, e.g. -800 gives 533.33. This reads
                     ' 51J's Total, so 51J must be worked out first.
-                    .IMPORTE("51F").Total = ((.IMPORTE("51J").Total / 3) * 2) * -1
+                    .Item("51F").Total = ((.Item("51J").Total / 3) * 2) * -1
                 End If
-                .IMPORTE("51F").Exento = 0
-                .IMPORTE("51F").Gravado = 0
+                .Item("51F").Exento = 0
+                .Item("51F").Gravado = 0
             End With
         Catch ex As Exception
             MessageBox.Show("d_51F_IVA_RETENIDO_ : " & ex.Message)

@@ -12,38 +12,38 @@ Partial Public Class CLS_DISENOS
         Try
 
             ' SI EL CONCEPTO 30 FUE CAPTURADO MANUALMENTE...
-            If mCONCEPTOS.Concepto("30").Capturado Then
+            If mCONCEPTOS.Item("30").Capturado Then
                 ' Cap1 is a number of days paid at the daily wage and takes precedence. Cap2 is a
                 ' direct amount used only when Cap1 is 0.
-                If mCONCEPTOS.Concepto("30").Cap1 <> 0 Then
-                    mCONCEPTOS.Concepto("30").Total = (mCONCEPTOS.Concepto("30").Cap1 * mTRABAJADOR.SueldoDiario)
-                ElseIf mCONCEPTOS.Concepto("30").Cap2 <> 0 Then
-                    mCONCEPTOS.Concepto("30").Total = mCONCEPTOS.Concepto("30").Cap2
+                If mCONCEPTOS.Item("30").Cap1 <> 0 Then
+                    mCONCEPTOS.Item("30").Total = (mCONCEPTOS.Item("30").Cap1 * mTRABAJADOR.SueldoDiario)
+                ElseIf mCONCEPTOS.Item("30").Cap2 <> 0 Then
+                    mCONCEPTOS.Item("30").Total = mCONCEPTOS.Item("30").Cap2
                 Else
-                    mCONCEPTOS.Concepto("30").Total = 0.0
+                    mCONCEPTOS.Item("30").Total = 0.0
                 End If
             Else
                 ' PAGO NORMAL DEL CONCEPTO
-                mCONCEPTOS.Concepto("30").Total = (mCONCEPTOS.Concepto("30").Cap1 * mTRABAJADOR.SueldoDiario)
+                mCONCEPTOS.Item("30").Total = (mCONCEPTOS.Item("30").Cap1 * mTRABAJADOR.SueldoDiario)
             End If
             ' CALCULAR LA EXENCION DEL CONCEPTO 30
-            Dim mEXENTO_SD As Double = IIf(mCONCEPTOS.Concepto("30").Exento_UMA, (gPARAMS02.UMA_Diario * 30), (gPARAMS02.SalarioMinimoDf * 30))
+            Dim mEXENTO_SD As Double = IIf(mCONCEPTOS.Item("30").Exento_UMA, (gPARAMS02.UMA_Diario * 30), (gPARAMS02.SalarioMinimoDf * 30))
             'Se restan las exenciones acumuladas para sacar el resto de la exencion
-            mEXENTO_SD = mEXENTO_SD - mANUALES.Concepto("EX30").AcumuladoAnual
+            mEXENTO_SD = mEXENTO_SD - mANUALES.Item("EX30").AcumuladoAnual
             mEXENTO_SD = IIf((mEXENTO_SD < 0), 0, mEXENTO_SD)
             If mEXENTO_SD = 0 Then mEXENTO_SD = 0
-            If mCONCEPTOS.Concepto("30").Total > mEXENTO_SD Then
-                mCONCEPTOS.Concepto("EX30").Total = mEXENTO_SD
+            If mCONCEPTOS.Item("30").Total > mEXENTO_SD Then
+                mCONCEPTOS.Item("EX30").Total = mEXENTO_SD
                 ' PGR2 accumulates the taxable part across concepts, so this must run once per
                 ' calculation pass.
-                mCONCEPTOS.Concepto("PGR2").Total += (mCONCEPTOS.Concepto("30").Total - mCONCEPTOS.Concepto("EX30").Total)
-                mCONCEPTOS.Concepto("30").Exento = mEXENTO_SD
-                mCONCEPTOS.Concepto("30").Gravado = mCONCEPTOS.Concepto("30").Total - mCONCEPTOS.Concepto("30").Exento
+                mCONCEPTOS.Item("PGR2").Total += (mCONCEPTOS.Item("30").Total - mCONCEPTOS.Item("EX30").Total)
+                mCONCEPTOS.Item("30").Exento = mEXENTO_SD
+                mCONCEPTOS.Item("30").Gravado = mCONCEPTOS.Item("30").Total - mCONCEPTOS.Item("30").Exento
             Else
-                mCONCEPTOS.Concepto("EX30").Total = mCONCEPTOS.Concepto("30").Total
-                mCONCEPTOS.Concepto("PGR2").Total += (mCONCEPTOS.Concepto("30").Total - mCONCEPTOS.Concepto("EX30").Total)
-                mCONCEPTOS.Concepto("30").Exento = mCONCEPTOS.Concepto("30").Total
-                mCONCEPTOS.Concepto("30").Gravado = mCONCEPTOS.Concepto("30").Total - mCONCEPTOS.Concepto("30").Exento
+                mCONCEPTOS.Item("EX30").Total = mCONCEPTOS.Item("30").Total
+                mCONCEPTOS.Item("PGR2").Total += (mCONCEPTOS.Item("30").Total - mCONCEPTOS.Item("EX30").Total)
+                mCONCEPTOS.Item("30").Exento = mCONCEPTOS.Item("30").Total
+                mCONCEPTOS.Item("30").Gravado = mCONCEPTOS.Item("30").Total - mCONCEPTOS.Item("30").Exento
             End If
         Catch ex As Exception
             ' Errors are shown and swallowed. Concept values written before the failure stay as
@@ -55,38 +55,38 @@ Partial Public Class CLS_DISENOS
         Try
             With mCONCEPTOS
                 ' SI EL CONCEPTO 31 FUE CAPTURADO MANUALMENTE...
-                If .Concepto("31").Capturado Then
-                    If .Concepto("31").Cap1 <> 0 Then
-                        .Concepto("31").Total = .Concepto("31").Cap1
-                    ElseIf .Concepto("31").Cap2 <> 0 Then
-                        .Concepto("31").Total = .Concepto("31").Cap2
-                    ElseIf .Concepto("31").Cap3 <> 0 Then
-                        .Concepto("31").Total = .Concepto("31").Cap3
+                If .Item("31").Capturado Then
+                    If .Item("31").Cap1 <> 0 Then
+                        .Item("31").Total = .Item("31").Cap1
+                    ElseIf .Item("31").Cap2 <> 0 Then
+                        .Item("31").Total = .Item("31").Cap2
+                    ElseIf .Item("31").Cap3 <> 0 Then
+                        .Item("31").Total = .Item("31").Cap3
                     Else
-                        .Concepto("31").Total = 0.0
+                        .Item("31").Total = 0.0
                     End If
                 End If
                 ' A zero or negative total skips the split, so EX31, Exento and Gravado keep their
                 ' previous values.
-                If .Concepto("31").Total > 0 Then
+                If .Item("31").Total > 0 Then
                     ' CALCULAR LA EXENCION DEL CONCEPTO 31
                     ' (15 UMA DIARIO)
-                    Dim mEXENTO_UMA As Double = IIf(.Concepto("31").Exento_UMA, (gPARAMS02.UMA_Diario * 15), (gPARAMS02.SalarioMinimoDf * 15))
+                    Dim mEXENTO_UMA As Double = IIf(.Item("31").Exento_UMA, (gPARAMS02.UMA_Diario * 15), (gPARAMS02.SalarioMinimoDf * 15))
                     ' RESTAR LA EXENCION UTILIZADA ANTERIORMENTE...
-                    mEXENTO_UMA -= mANUALES.Concepto("EX31").AcumuladoAnual
+                    mEXENTO_UMA -= mANUALES.Item("EX31").AcumuladoAnual
                     mEXENTO_UMA = IIf((mEXENTO_UMA < 0), 0, mEXENTO_UMA)
                     ' TOTAL DEL CONCEPTO + ACUMULADO ANUAL PARA SABER SI SE PASA O NO DEL TOPE DE EXENCION
-                    Dim mTOTAL_GRAVABLE As Double = (.Concepto("31").Total + mANUALES.Concepto("31").AcumuladoAnual)
+                    Dim mTOTAL_GRAVABLE As Double = (.Item("31").Total + mANUALES.Item("31").AcumuladoAnual)
                     If mTOTAL_GRAVABLE > mEXENTO_UMA Then
-                        .Concepto("EX31").Total = mEXENTO_UMA
-                        .Concepto("PGR2").Total += (mTOTAL_GRAVABLE - .Concepto("EX31").Total)
-                        .Concepto("31").Exento = mEXENTO_UMA
-                        .Concepto("31").Gravado = mTOTAL_GRAVABLE - .Concepto("31").Exento
+                        .Item("EX31").Total = mEXENTO_UMA
+                        .Item("PGR2").Total += (mTOTAL_GRAVABLE - .Item("EX31").Total)
+                        .Item("31").Exento = mEXENTO_UMA
+                        .Item("31").Gravado = mTOTAL_GRAVABLE - .Item("31").Exento
                     Else
-                        .Concepto("EX31").Total = mTOTAL_GRAVABLE
-                        .Concepto("PGR2").Total += (mTOTAL_GRAVABLE - .Concepto("EX31").Total)
-                        .Concepto("31").Exento = mTOTAL_GRAVABLE
-                        .Concepto("31").Gravado = mTOTAL_GRAVABLE - .Concepto("31").Exento
+                        .Item("EX31").Total = mTOTAL_GRAVABLE
+                        .Item("PGR2").Total += (mTOTAL_GRAVABLE - .Item("EX31").Total)
+                        .Item("31").Exento = mTOTAL_GRAVABLE
+                        .Item("31").Gravado = mTOTAL_GRAVABLE - .Item("31").Exento
                     End If
                 End If
             End With
@@ -99,15 +99,15 @@ Partial Public Class CLS_DISENOS
             With mCONCEPTOS
                 ' No Capturado check here. If all captures are 0, Total keeps its incoming value.
                 ' The amount is always fully taxable.
-                If .Concepto("31A").Cap1 <> 0 Then
-                    .Concepto("31A").Total = .Concepto("31A").Cap1
-                ElseIf .Concepto("31A").Cap2 <> 0 Then
-                    .Concepto("31A").Total = .Concepto("31A").Cap2
-                ElseIf .Concepto("31A").Cap3 <> 0 Then
-                    .Concepto("31A").Total = .Concepto("31A").Cap3
+                If .Item("31A").Cap1 <> 0 Then
+                    .Item("31A").Total = .Item("31A").Cap1
+                ElseIf .Item("31A").Cap2 <> 0 Then
+                    .Item("31A").Total = .Item("31A").Cap2
+                ElseIf .Item("31A").Cap3 <> 0 Then
+                    .Item("31A").Total = .Item("31A").Cap3
                 End If
-                .Concepto("31A").Exento = 0.0
-                .Concepto("31A").Gravado = .Concepto("31A").Total - .Concepto("31A").Exento
+                .Item("31A").Exento = 0.0
+                .Item("31A").Gravado = .Item("31A").Total - .Item("31A").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_31A_COMPENSACION_PTU_() : " & ex.Message)
@@ -118,11 +118,11 @@ Partial Public Class CLS_DISENOS
             With mCONCEPTOS
                 ' When not captured, Total keeps whatever value it arrived with, and all of it is
                 ' taxable.
-                If .Concepto("34A").Capturado Then
-                    .Concepto("34A").Total = .Concepto("34A").Cap1
+                If .Item("34A").Capturado Then
+                    .Item("34A").Total = .Item("34A").Cap1
                 End If
-                .Concepto("34A").Exento = 0.0
-                .Concepto("34A").Gravado = .Concepto("34A").Total
+                .Item("34A").Exento = 0.0
+                .Item("34A").Gravado = .Item("34A").Total
             End With
         Catch ex As Exception
             MessageBox.Show("p_34A_CANASTANAVIDENA2020 : " & ex.Message)
@@ -133,16 +133,16 @@ Partial Public Class CLS_DISENOS
             Const DIAS_MES = 30
             ' AplicaUma must be exactly "SI" to use UMA. Any other value falls back to the minimum
             ' wage.
-            Dim mUMA As Double = IIf(mCONCEPTOS.Concepto("40").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
-            Dim mEXENTO_UMA As Double = IIf(mCONCEPTOS.Concepto("40").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+            Dim mUMA As Double = IIf(mCONCEPTOS.Item("40").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+            Dim mEXENTO_UMA As Double = IIf(mCONCEPTOS.Item("40").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             ' DIAS TS, INCAP STPS
-            Dim mST As Double = mCONCEPTOS.Concepto("DINCAP").Total + mCONCEPTOS.Concepto("DIAST").Total + mCONCEPTOS.Concepto("DIASM").Total
-            Dim mOT As Double = mCONCEPTOS.Concepto("DIASF").Total + mCONCEPTOS.Concepto("DIASO").Total + mCONCEPTOS.Concepto("DIASP").Total + mCONCEPTOS.Concepto("DIASR").Total + mCONCEPTOS.Concepto("DIASS").Total
-            Dim DNOM As Double = mCONCEPTOS.Concepto("DNOM").Total + mST
+            Dim mST As Double = mCONCEPTOS.Item("DINCAP").Total + mCONCEPTOS.Item("DIAST").Total + mCONCEPTOS.Item("DIASM").Total
+            Dim mOT As Double = mCONCEPTOS.Item("DIASF").Total + mCONCEPTOS.Item("DIASO").Total + mCONCEPTOS.Item("DIASP").Total + mCONCEPTOS.Item("DIASR").Total + mCONCEPTOS.Item("DIASS").Total
+            Dim DNOM As Double = mCONCEPTOS.Item("DNOM").Total + mST
             ' The cap is the daily base times paid days plus sick and work-risk days. For example,
             ' a base of 100 over 15 days gives 1,500.
             Dim TOPE As Double = mUMA * DNOM
-            With mCONCEPTOS.Concepto("40")
+            With mCONCEPTOS.Item("40")
                 If .Capturado Then
                     .Total = .Cap1
                 Else
@@ -154,10 +154,10 @@ Partial Public Class CLS_DISENOS
                     ' Any value other than "NO" pays on active days without subtracting absences.
                     If gPARAMS02.PagoVigencia = "NO" Then
                         ' DIAS VIGENTES - DESCUENTO POR AUSENCIAS
-                        DIAS_LAB = (mCONCEPTOS.Concepto("DVIG").Total + mCONCEPTOS.Concepto("SEPD").Total + mCONCEPTOS.Concepto("DPEND").Total + mST - mCONCEPTOS.Concepto("DAUS").Total)
+                        DIAS_LAB = (mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("SEPD").Total + mCONCEPTOS.Item("DPEND").Total + mST - mCONCEPTOS.Item("DAUS").Total)
                     Else
                         ' DIAS VIGENTES - SIN DESCUENTOS
-                        DIAS_LAB = (mCONCEPTOS.Concepto("DVIG").Total + mCONCEPTOS.Concepto("SEPD").Total + mCONCEPTOS.Concepto("DPEND").Total + mST)
+                        DIAS_LAB = (mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("SEPD").Total + mCONCEPTOS.Item("DPEND").Total + mST)
                     End If
                     Dim DIAS_PAGO As Double = 0
                     ' Only categories starting with Q (15 days) or S (7 days) set the divisor. A
@@ -168,7 +168,7 @@ Partial Public Class CLS_DISENOS
                         Case "S"
                             DIAS_PAGO = 7
                     End Select
-                    Dim mPAGO_SD As Double = (mTRABAJADOR.SueldoDiario * DIAS_LAB) + mCONCEPTOS.Concepto("21").Total + mCONCEPTOS.Concepto("02G").Total + mCONCEPTOS.Concepto("02Q").Total + mCONCEPTOS.Concepto("02R").Total
+                    Dim mPAGO_SD As Double = (mTRABAJADOR.SueldoDiario * DIAS_LAB) + mCONCEPTOS.Item("21").Total + mCONCEPTOS.Item("02G").Total + mCONCEPTOS.Item("02Q").Total + mCONCEPTOS.Item("02R").Total
                     ' Category C uses the Cp/Cc parameters and every other category uses Sp/Sc.
                     ' The percentage of pay wins over the fixed amount when both are set.
                     If mTRABAJADOR.CategoriaFactor.Trim = "C" Then
@@ -190,7 +190,7 @@ Partial Public Class CLS_DISENOS
                 ' This bonus is always fully taxable, and EX40 mirrors the zero exemption.
                 .Exento = 0.0
                 .Gravado = .Total
-                mCONCEPTOS.Concepto("EX40").Total = .Exento
+                mCONCEPTOS.Item("EX40").Total = .Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_40_PremioPuntualidad : " & ex.Message)
@@ -199,14 +199,14 @@ Partial Public Class CLS_DISENOS
     Public Function p_41_PremioAsistencia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             Const DIAS_MES = 30
-            Dim mUMA As Double = IIf(mCONCEPTOS.Concepto("41").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
-            Dim mEXENTO_UMA As Double = IIf(mCONCEPTOS.Concepto("41").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+            Dim mUMA As Double = IIf(mCONCEPTOS.Item("41").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+            Dim mEXENTO_UMA As Double = IIf(mCONCEPTOS.Item("41").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             ' DIAS TS, INCAP STPS
-            Dim mST As Double = mCONCEPTOS.Concepto("DINCAP").Total + mCONCEPTOS.Concepto("DIAST").Total + mCONCEPTOS.Concepto("DIASM").Total
-            Dim mOT As Double = mCONCEPTOS.Concepto("DIASF").Total + mCONCEPTOS.Concepto("DIASO").Total + mCONCEPTOS.Concepto("DIASP").Total + mCONCEPTOS.Concepto("DIASR").Total + mCONCEPTOS.Concepto("DIASS").Total
-            Dim DNOM As Double = mCONCEPTOS.Concepto("DNOM").Total + mST
+            Dim mST As Double = mCONCEPTOS.Item("DINCAP").Total + mCONCEPTOS.Item("DIAST").Total + mCONCEPTOS.Item("DIASM").Total
+            Dim mOT As Double = mCONCEPTOS.Item("DIASF").Total + mCONCEPTOS.Item("DIASO").Total + mCONCEPTOS.Item("DIASP").Total + mCONCEPTOS.Item("DIASR").Total + mCONCEPTOS.Item("DIASS").Total
+            Dim DNOM As Double = mCONCEPTOS.Item("DNOM").Total + mST
             Dim TOPE As Double = mUMA * DNOM
-            With mCONCEPTOS.Concepto("41")
+            With mCONCEPTOS.Item("41")
                 If .Capturado Then
                     .Total = .Cap1
                 Else
@@ -217,10 +217,10 @@ Partial Public Class CLS_DISENOS
                     Dim DIAS_LAB As Double
                     If gPARAMS02.PagoVigencia = "NO" Then
                         ' DIAS VIGENTES - DESCUENTO POR AUSENCIAS
-                        DIAS_LAB = (mCONCEPTOS.Concepto("DVIG").Total + mCONCEPTOS.Concepto("SEPD").Total + mCONCEPTOS.Concepto("DPEND").Total + mST - mCONCEPTOS.Concepto("DAUS").Total)
+                        DIAS_LAB = (mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("SEPD").Total + mCONCEPTOS.Item("DPEND").Total + mST - mCONCEPTOS.Item("DAUS").Total)
                     Else
                         ' DIAS VIGENTES - SIN DESCUENTOS
-                        DIAS_LAB = (mCONCEPTOS.Concepto("DVIG").Total + mCONCEPTOS.Concepto("SEPD").Total + mCONCEPTOS.Concepto("DPEND").Total + mST)
+                        DIAS_LAB = (mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("SEPD").Total + mCONCEPTOS.Item("DPEND").Total + mST)
                     End If
                     Dim DIAS_PAGO As Double = 0
                     Select Case Mid(mPERIODO.Categoria, 1, 1)
@@ -229,7 +229,7 @@ Partial Public Class CLS_DISENOS
                         Case "S"
                             DIAS_PAGO = 7
                     End Select
-                    Dim mPAGO_SD As Double = (mTRABAJADOR.SueldoDiario * DIAS_LAB) + mCONCEPTOS.Concepto("21").Total + mCONCEPTOS.Concepto("02G").Total + mCONCEPTOS.Concepto("02Q").Total + mCONCEPTOS.Concepto("02R").Total
+                    Dim mPAGO_SD As Double = (mTRABAJADOR.SueldoDiario * DIAS_LAB) + mCONCEPTOS.Item("21").Total + mCONCEPTOS.Item("02G").Total + mCONCEPTOS.Item("02Q").Total + mCONCEPTOS.Item("02R").Total
                     If mTRABAJADOR.CategoriaFactor.Trim = "C" Then
                         If gPARAMS02.PremioAsistenciaCp > 0 Then
                             .Total = mPAGO_SD * gPARAMS02.PremioAsistenciaCp
@@ -249,7 +249,7 @@ Partial Public Class CLS_DISENOS
                 End If
                 .Exento = 0.0
                 .Gravado = .Total
-                mCONCEPTOS.Concepto("EX41").Total = .Exento
+                mCONCEPTOS.Item("EX41").Total = .Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_41_PremioAsistencia : " & ex.Message)
@@ -270,15 +270,15 @@ Partial Public Class CLS_DISENOS
                         ' Only the innermost With applies, so every bare .Concepto below reads
                         ' mCONCEPTOS, never mANUALES, mTRABAJADOR or mPERIODO.
                         With mCONCEPTOS
-                            Dim mPORCING As Double = IIf(mCONCEPTOS.Concepto("42").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
-                            Dim mEXENTO_UMA As Double = IIf(mCONCEPTOS.Concepto("42").Exento_UMA = True, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
-                            Dim mST As Double = mCONCEPTOS.Concepto("DINCAP").Total + mCONCEPTOS.Concepto("DIAST").Total + mCONCEPTOS.Concepto("DIASM").Total
+                            Dim mPORCING As Double = IIf(mCONCEPTOS.Item("42").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+                            Dim mEXENTO_UMA As Double = IIf(mCONCEPTOS.Item("42").Exento_UMA = True, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+                            Dim mST As Double = mCONCEPTOS.Item("DINCAP").Total + mCONCEPTOS.Item("DIAST").Total + mCONCEPTOS.Item("DIASM").Total
                             Dim mNETO As Double = 0.0
                             Dim DVAC As Double = 0.0
                             Dim mTOPE_MENSUAL As Double = 0.0
                             Dim mEXENTO_MENSUAL As Double = 0.0
                             ' CALCULAR EL TOPE MENSUAL PARA ACUMULAR MES ANTERIOR + MES ACTUAL
-                            DVAC = .Concepto("DVAC").Total
+                            DVAC = .Item("DVAC").Total
                             ' Settlement mode leaves vacation days out of the monthly cap.
                             If MOD_CALCULO = "F" Then
                                 DVAC = 0.0
@@ -286,34 +286,34 @@ Partial Public Class CLS_DISENOS
                             mTOPE_MENSUAL = ((mPORCING * DIAS_MES) * 10 * 0.13)
                             ' Example with a base of 100: 100 * 30 * 10 * 0.13 = 3,900 a month,
                             ' 130 a day, so 15 counted days cap the fund at 1,950.
-                            mTOPE_MENSUAL = ((mTOPE_MENSUAL / 30) * (.Concepto("DNOM").Total + DVAC + .Concepto("SEPD").Total + .Concepto("DPEND").Total + .Concepto("DIASO").Total))
+                            mTOPE_MENSUAL = ((mTOPE_MENSUAL / 30) * (.Item("DNOM").Total + DVAC + .Item("SEPD").Total + .Item("DPEND").Total + .Item("DIASO").Total))
                             ' Uses the exemption base, which may differ from the cap base above,
                             ' minus the exemption already taken this month, and never goes below
                             ' 0.
                             mNETO = ((mEXENTO_UMA * DIAS_MES) * 10 * 0.13)
-                            mNETO -= mANUALES.Concepto("EX42").AcumuladoMensual
+                            mNETO -= mANUALES.Item("EX42").AcumuladoMensual
                             mNETO = IIf(mNETO <= 0, 0, mNETO)
                             ' CALCULAR EL FONDO TOTAL E IMPORTE EXENTO PARA EL MES ACTUAL...
                             Dim mFONDO_TOTAL As Double = 0.0
                             Dim DIASREAL As Integer
                             DIASREAL = mPERIODO.Dias
-                            If .Concepto("42").Capturado Then
-                                .Concepto("42").Total = .Concepto("42").Cap1
-                                mFONDO_TOTAL = .Concepto("42").Total
+                            If .Item("42").Capturado Then
+                                .Item("42").Total = .Item("42").Cap1
+                                mFONDO_TOTAL = .Item("42").Total
                                 ' A captured amount is split only against the remaining monthly
                                 ' exemption and is not limited by the monthly cap.
                                 If mFONDO_TOTAL > mNETO Then
-                                    .Concepto("42").Exento = mNETO
+                                    .Item("42").Exento = mNETO
                                 Else
-                                    .Concepto("42").Exento = mFONDO_TOTAL
+                                    .Item("42").Exento = mFONDO_TOTAL
                                 End If
-                                If MOD_CALCULO = "F" And .Concepto("42").IsFiniquito = False Then
+                                If MOD_CALCULO = "F" And .Item("42").IsFiniquito = False Then
                                     mFONDO_TOTAL = 0.0
-                                    .Concepto("42").Cap1 = mFONDO_TOTAL
-                                    .Concepto("42").Cap2 = mFONDO_TOTAL
-                                    .Concepto("42").Cap3 = mFONDO_TOTAL
-                                    .Concepto("42").Total = mFONDO_TOTAL
-                                    .Concepto("42").Capturado = False
+                                    .Item("42").Cap1 = mFONDO_TOTAL
+                                    .Item("42").Cap2 = mFONDO_TOTAL
+                                    .Item("42").Cap3 = mFONDO_TOTAL
+                                    .Item("42").Total = mFONDO_TOTAL
+                                    .Item("42").Capturado = False
                                 End If
                             Else
                                 ' Departments and positions in these lists leave without touching
@@ -322,15 +322,15 @@ Partial Public Class CLS_DISENOS
                                 If InStr(gPARAMS02.NoPagaFondoDepto, "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") Then Exit Function
                                 If InStr(gPARAMS02.NoPagaFondoPuesto, "," & mTRABAJADOR.ClavePuesto.Trim & ",") Then Exit Function
                                 ' CALCULAR DIAS - ANTES
-                                Dim DIAS_LAB As Double = .Concepto("DVIG").Total + DVAC + .Concepto("SEPD").Total + .Concepto("DPEND").Total + mST
-                                TRAB = DVAC + .Concepto("DIASC").Total + .Concepto("DPEND").Total + .Concepto("SEPD").Total + mST
+                                Dim DIAS_LAB As Double = .Item("DVIG").Total + DVAC + .Item("SEPD").Total + .Item("DPEND").Total + mST
+                                TRAB = DVAC + .Item("DIASC").Total + .Item("DPEND").Total + .Item("SEPD").Total + mST
                                 ' Absences are reduced by DIASO days before being subtracted. For
                                 ' example, DVIG 15, TRAB 0, DAUS 2 and DIASO 1 give 15 - 1 = 14
                                 ' days.
-                                DIASO = .Concepto("DAUS").Total - .Concepto("DIASO").Total
+                                DIASO = .Item("DAUS").Total - .Item("DIASO").Total
 
                                 ' CALCULAR DIAS - AHORA
-                                DIAS_LAB = (.Concepto("DVIG").Total + TRAB) - DIASO
+                                DIAS_LAB = (.Item("DVIG").Total + TRAB) - DIASO
                                 ' Clamping to 0 keeps heavy absences from producing a negative
                                 ' fund amount.
                                 If DIAS_LAB <= 0 Then DIAS_LAB = 0
@@ -346,17 +346,17 @@ Partial Public Class CLS_DISENOS
                                 Else
                                     CPTE_PORCENTAJE = gPARAMS02.FondoAhorroCp
                                 End If
-                                mFONDO_TOTAL = (((mTRABAJADOR.SueldoDiario * DIAS_LAB) + mCONCEPTOS.Concepto("21").Total + mCONCEPTOS.Concepto("02R").Total) * CPTE_PORCENTAJE)
+                                mFONDO_TOTAL = (((mTRABAJADOR.SueldoDiario * DIAS_LAB) + mCONCEPTOS.Item("21").Total + mCONCEPTOS.Item("02R").Total) * CPTE_PORCENTAJE)
                                 '-------------------------------------------------------------------------------
-                                .Concepto("42").Cap1 = DIAS_LAB
+                                .Item("42").Cap1 = DIAS_LAB
                                 '-------------------------------------------------------------------------------
-                                If MOD_CALCULO = "F" And .Concepto("42").IsFiniquito = False Then
+                                If MOD_CALCULO = "F" And .Item("42").IsFiniquito = False Then
                                     mFONDO_TOTAL = 0.0
-                                    .Concepto("42").Cap1 = mFONDO_TOTAL
-                                    .Concepto("42").Cap2 = mFONDO_TOTAL
-                                    .Concepto("42").Cap3 = mFONDO_TOTAL
-                                    .Concepto("42").Total = mFONDO_TOTAL
-                                    .Concepto("42").Capturado = False
+                                    .Item("42").Cap1 = mFONDO_TOTAL
+                                    .Item("42").Cap2 = mFONDO_TOTAL
+                                    .Item("42").Cap3 = mFONDO_TOTAL
+                                    .Item("42").Total = mFONDO_TOTAL
+                                    .Item("42").Capturado = False
                                 End If
                                 ' The monthly cap is applied before the exempt split, so the
                                 ' exempt part is taken from the capped amount. The captured path
@@ -364,16 +364,16 @@ Partial Public Class CLS_DISENOS
                                 If mFONDO_TOTAL > mTOPE_MENSUAL Then mFONDO_TOTAL = mTOPE_MENSUAL
 
                                 If mFONDO_TOTAL > mNETO Then
-                                    .Concepto("42").Exento = mNETO
+                                    .Item("42").Exento = mNETO
                                 Else
-                                    .Concepto("42").Exento = mFONDO_TOTAL
+                                    .Item("42").Exento = mFONDO_TOTAL
                                 End If
                             End If
-                            .Concepto("42").Total = mFONDO_TOTAL
-                            .Concepto("EX42").Total = .Concepto("42").Exento
+                            .Item("42").Total = mFONDO_TOTAL
+                            .Item("EX42").Total = .Item("42").Exento
                             ' PSGR is added to, not assigned, so the taxable part of the fund
                             ' accumulates with whatever other concepts put there.
-                            mCONCEPTOS.Concepto("PSGR").Total += (.Concepto("42").Total - .Concepto("EX42").Total)
+                            mCONCEPTOS.Item("PSGR").Total += (.Item("42").Total - .Item("EX42").Total)
 
 
                         End With
@@ -386,7 +386,7 @@ Partial Public Class CLS_DISENOS
     End Function
     Public Function p_44_DevolucionFondoAhorroTrabajador(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            With mCONCEPTOS.Concepto("44")
+            With mCONCEPTOS.Item("44")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         .Total = .Cap1
@@ -412,7 +412,7 @@ Partial Public Class CLS_DISENOS
     End Function
     Public Function p_44A_DevolucionFondoAhorroEmpresa(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            With mCONCEPTOS.Concepto("44A")
+            With mCONCEPTOS.Item("44A")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         .Total = .Cap1
@@ -441,24 +441,24 @@ Partial Public Class CLS_DISENOS
             With mCONCEPTOS
                 ' If all captures are 0, Total keeps its previous value, but 44, 44A and 28 are
                 ' still zeroed below.
-                If .Concepto("44Z").Capturado Then
-                    If .Concepto("44Z").Cap1 <> 0 Then
-                        .Concepto("44Z").Total = .Concepto("44Z").Cap1
-                    ElseIf .Concepto("44Z").Cap2 <> 0 Then
-                        .Concepto("44Z").Total = .Concepto("44Z").Cap2
-                    ElseIf .Concepto("44Z").Cap3 <> 0 Then
-                        .Concepto("44Z").Total = .Concepto("44Z").Cap3
+                If .Item("44Z").Capturado Then
+                    If .Item("44Z").Cap1 <> 0 Then
+                        .Item("44Z").Total = .Item("44Z").Cap1
+                    ElseIf .Item("44Z").Cap2 <> 0 Then
+                        .Item("44Z").Total = .Item("44Z").Cap2
+                    ElseIf .Item("44Z").Cap3 <> 0 Then
+                        .Item("44Z").Total = .Item("44Z").Cap3
                     End If
                 Else
                     ' Must run after 44, 44A and 28 are set. Their amounts are folded into 44Z and
                     ' then zeroed, so the payment is counted only once.
-                    .Concepto("44Z").Total = .Concepto("44").Total + .Concepto("44A").Total + .Concepto("28").Total
+                    .Item("44Z").Total = .Item("44").Total + .Item("44A").Total + .Item("28").Total
                 End If
-                .Concepto("44").Total = 0.0
-                .Concepto("44A").Total = 0.0
-                .Concepto("28").Total = 0.0
-                .Concepto("44Z").Exento = 0.0
-                .Concepto("44Z").Gravado = 0.0
+                .Item("44").Total = 0.0
+                .Item("44A").Total = 0.0
+                .Item("28").Total = 0.0
+                .Item("44Z").Exento = 0.0
+                .Item("44Z").Gravado = 0.0
             End With
         Catch ex As Exception
             MessageBox.Show("p_44Z_LIQFAEMPTRAB_ : " & ex.Message)

@@ -541,7 +541,7 @@ Partial Public Class CLS_DISENOS
     ''' and the ISR is 7300 * 100 / 600, about 1216.67.
     ''' </summary>
     Public Function d_51x_REGLAMENTO_86_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        Dim mCON As LORVAVEX.ESPIRIT.LOGIC.CLS_COLLECTION_CONCEPTOS
+        Dim mCON As CLS_COLLECTION_CONCEPTOS
         Dim vAguinaldo2_Borr As Double
         Dim vAguinaldo4_Borr As Double
         Dim vsueldoactual As Double

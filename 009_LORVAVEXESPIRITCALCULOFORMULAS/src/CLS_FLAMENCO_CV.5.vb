@@ -11,17 +11,17 @@ Partial Public Class CLS_FLAMENCO_CV
             With mCONCEPTOS
                 ' Only the first nonzero capture among Cap1, Cap2 and Cap3 is used. With none,
                 ' Total keeps its prior value.
-                If .I("50").Cap1 <> 0 Then
-                    .I("50").Total = .I("50").Cap1
-                ElseIf .I("50").Cap2 <> 0 Then
-                    .I("50").Total = .I("50").Cap2
-                ElseIf .I("50").Cap3 <> 0 Then
-                    .I("50").Total = .I("50").Cap3
+                If .Item("50").Cap1 <> 0 Then
+                    .Item("50").Total = .Item("50").Cap1
+                ElseIf .Item("50").Cap2 <> 0 Then
+                    .Item("50").Total = .Item("50").Cap2
+                ElseIf .Item("50").Cap3 <> 0 Then
+                    .Item("50").Total = .Item("50").Cap3
                 End If
 
                 ' The whole adjustment is taxable.
-                .I("50").Exento = 0
-                .I("50").Gravado = .I("50").Total - .I("50").Exento
+                .Item("50").Exento = 0
+                .Item("50").Gravado = .Item("50").Total - .Item("50").Exento
             End With
         Catch ex As Exception
             ' The error is shown and not rethrown, so payroll continues with the totals set before
@@ -37,8 +37,8 @@ Partial Public Class CLS_FLAMENCO_CV
             With mCONCEPTOS
                 ' Without a capture, Total is left as it is, including any amount placed by
                 ' d_51D_AjusteAnualIspt.
-                If .I("890Z").Capturado = True Then
-                    .I("890Z").Total = .I("890Z").Cap1
+                If .Item("890Z").Capturado = True Then
+                    .Item("890Z").Total = .Item("890Z").Cap1
                 End If
             End With
         Catch ex As Exception
@@ -49,8 +49,8 @@ Partial Public Class CLS_FLAMENCO_CV
     Public Function d_590Z_AJUSTE_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
-                If .I("590Z").Capturado = True Then
-                    .I("590Z").Total = .I("590Z").Cap1
+                If .Item("590Z").Capturado = True Then
+                    .Item("590Z").Total = .Item("590Z").Cap1
                 End If
             End With
         Catch ex As Exception
@@ -127,8 +127,8 @@ Partial Public Class CLS_FLAMENCO_CV
 
 
                 'CONCEPTO 31
-                If .I("31").Reglamento = 86 Then
-                    vGravado31 = .I("31").Total - .I("EX31").Total
+                If .Item("31").Reglamento = 86 Then
+                    vGravado31 = .Item("31").Total - .Item("EX31").Total
                     ' This is the monthly share of the annual amount. For example, 36500 / 365 *
                     ' 30.4 = 3040.
                     vIncrementoMensual31 = vGravado31 / 365 * 30.4
@@ -150,8 +150,8 @@ Partial Public Class CLS_FLAMENCO_CV
                 End If
 
                 'CONCEPTO 31B
-                If .I("31B").Reglamento = 86 Then
-                    vGravado31B = .I("31B").Total
+                If .Item("31B").Reglamento = 86 Then
+                    vGravado31B = .Item("31B").Total
                     vIncrementoMensual31B = vGravado31B / 365 * 30.4
                     vSueldoMensualMasAumento31B = vSueldoMensual + vIncrementoMensual31B
                     obj113MasAumento.CalculoReglamento113SinSubsEmp_(vSueldoMensualMasAumento31B)
@@ -168,8 +168,8 @@ Partial Public Class CLS_FLAMENCO_CV
                 End If
 
                 'CONCEPTO 31C
-                If .I("31C").Reglamento = 86 Then
-                    vGravado31C = .I("31C").Total
+                If .Item("31C").Reglamento = 86 Then
+                    vGravado31C = .Item("31C").Total
                     vIncrementoMensual31C = vGravado31C / 365 * 30.4
                     vSueldoMensualMasAumento31C = vSueldoMensual + vIncrementoMensual31C
                     obj113MasAumento.CalculoReglamento113SinSubsEmp_(vSueldoMensualMasAumento31C)
@@ -186,8 +186,8 @@ Partial Public Class CLS_FLAMENCO_CV
 
 
                 'CONCEPTO 03
-                If .I("03").Reglamento = 86 Then
-                    vGravado03 = .I("03").Total
+                If .Item("03").Reglamento = 86 Then
+                    vGravado03 = .Item("03").Total
                     vIncrementoMensual03 = vGravado03 / 365 * 30.4
                     vSueldoMensualMasAumento03 = vSueldoMensual + vIncrementoMensual03
                     obj113MasAumento.CalculoReglamento113SinSubsEmp_(vSueldoMensualMasAumento03)
@@ -204,8 +204,8 @@ Partial Public Class CLS_FLAMENCO_CV
 
 
                 'CONCEPTO 04A
-                If .I("04A").Reglamento = 86 Then
-                    vGravado04A = .I("04A").Total
+                If .Item("04A").Reglamento = 86 Then
+                    vGravado04A = .Item("04A").Total
                     vIncrementoMensual04A = vGravado04A / 365 * 30.4
                     vSueldoMensualMasAumento04A = vSueldoMensual + vIncrementoMensual04A
                     obj113MasAumento.CalculoReglamento113SinSubsEmp_(vSueldoMensualMasAumento04A)
@@ -221,7 +221,7 @@ Partial Public Class CLS_FLAMENCO_CV
                 End If
 
                 ' The five concept amounts are summed into 51B. 31B reaches it through vTot31.
-                .I("51B").Total = vTot31 + vTot03 + vTot31C + vTot04A
+                .Item("51B").Total = vTot31 + vTot03 + vTot31C + vTot04A
             End With
         Catch ex As Exception
             MessageBox.Show("CLS_FLAMENCO_CV.d__REGLAMENTO_86_ : " & ex.Message)
@@ -254,15 +254,15 @@ Partial Public Class CLS_FLAMENCO_CV
                 Dim Credito As Double
                 Dim [IS] As Double
 
-                vDiastotales = .I("DVIG").Total + .I("DIAS").Total + .I("DPEND").Total + .I("DPXP").Total
+                vDiastotales = .Item("DVIG").Total + .Item("DIAS").Total + .Item("DPEND").Total + .Item("DPXP").Total
 
                 Dim vDiasAc As Double
 
 
-                Dim viSal As Double = mANUALES.I("DVIG").AcumuladoMensual
-                Dim vPendientes As Double = mANUALES.I("DPEND").AcumuladoMensual
-                Dim vDiasTrab = mANUALES.I("DIAS").AcumuladoMensual
-                Dim vDiasPXP = mANUALES.I("DPXP").AcumuladoMensual
+                Dim viSal As Double = mANUALES.Item("DVIG").AcumuladoMensual
+                Dim vPendientes As Double = mANUALES.Item("DPEND").AcumuladoMensual
+                Dim vDiasTrab = mANUALES.Item("DIAS").AcumuladoMensual
+                Dim vDiasPXP = mANUALES.Item("DPXP").AcumuladoMensual
 
 
                 Dim Ingreso As Double
@@ -270,31 +270,31 @@ Partial Public Class CLS_FLAMENCO_CV
                     If vDiastotales > 0 Then
                         ' For the first month, period income is scaled to a month of 30.4166 days.
                         ' For example, 5000 over 15 days gives about 10138.87.
-                        Ingreso = ((.I("PGR1").Total + .I("PSGR").Total) / vDiastotales) * 30.4166
+                        Ingreso = ((.Item("PGR1").Total + .Item("PSGR").Total) / vDiastotales) * 30.4166
                     Else
                         Ingreso = 0
                     End If
                 Else
                     ' In other periods, the monthly base is this period's taxable income plus what
                     ' has already accumulated in the month.
-                    Ingreso = (.I("PGR1").Total + mANUALES.I("PGR1").AcumuladoMensual) + (.I("PSGR").Total + mANUALES.I("PSGR").AcumuladoMensual)
+                    Ingreso = (.Item("PGR1").Total + mANUALES.Item("PGR1").AcumuladoMensual) + (.Item("PSGR").Total + mANUALES.Item("PSGR").AcumuladoMensual)
                 End If
 
 
                 ' A captured PGR1 replaces the income and always uses the day-scaled formula, even
                 ' outside the first month.
-                If .I("PGR1").Cap1 <> 0 Then
-                    .I("PGR1").Total = .I("PGR1").Cap1
+                If .Item("PGR1").Cap1 <> 0 Then
+                    .Item("PGR1").Total = .Item("PGR1").Cap1
 
-                    Ingreso = (.I("PGR1").Total / vDiastotales) * 30.4166
-                ElseIf .I("PGR1").Cap2 <> 0 Then
-                    .I("PGR1").Total = .I("PGR1").Cap2
+                    Ingreso = (.Item("PGR1").Total / vDiastotales) * 30.4166
+                ElseIf .Item("PGR1").Cap2 <> 0 Then
+                    .Item("PGR1").Total = .Item("PGR1").Cap2
 
-                    Ingreso = (.I("PGR1").Total / vDiastotales) * 30.4166
-                ElseIf .I("PGR1").Cap3 <> 0 Then
-                    .I("PGR1").Total = .I("PGR1").Cap3
+                    Ingreso = (.Item("PGR1").Total / vDiastotales) * 30.4166
+                ElseIf .Item("PGR1").Cap3 <> 0 Then
+                    .Item("PGR1").Total = .Item("PGR1").Cap3
 
-                    Ingreso = (.I("PGR1").Total / vDiastotales) * 30.4166
+                    Ingreso = (.Item("PGR1").Total / vDiastotales) * 30.4166
                 End If
 
                 Dim iS114 As CLS_TABLAS_IMPUESTOS
@@ -314,25 +314,25 @@ Partial Public Class CLS_FLAMENCO_CV
 
                 If mPERIODO.IsMesInicio = True Then
                     ' The monthly tax is scaled back to the days in this period.
-                    .I("IMP1").Total = (vISPT / 30.4166) * vDiastotales
+                    .Item("IMP1").Total = (vISPT / 30.4166) * vDiastotales
                 Else
                     ' Otherwise only the part of the monthly tax not yet withheld this month is
                     ' charged.
-                    .I("IMP1").Total = vISPT - mANUALES.I("IMP1").AcumuladoMensual
+                    .Item("IMP1").Total = vISPT - mANUALES.Item("IMP1").AcumuladoMensual
                 End If
 
-                If .I("IMP1").Capturado = True Then
-                    If .I("IMP1").Cap1 <> 0 Then
-                        .I("IMP1").Total = .I("IMP1").Cap1
-                    ElseIf .I("IMP1").Cap2 <> 0 Then
-                        .I("IMP1").Total = .I("IMP1").Cap2
-                    ElseIf .I("IMP1").Cap3 <> 0 Then
-                        .I("IMP1").Total = .I("IMP1").Cap3
+                If .Item("IMP1").Capturado = True Then
+                    If .Item("IMP1").Cap1 <> 0 Then
+                        .Item("IMP1").Total = .Item("IMP1").Cap1
+                    ElseIf .Item("IMP1").Cap2 <> 0 Then
+                        .Item("IMP1").Total = .Item("IMP1").Cap2
+                    ElseIf .Item("IMP1").Cap3 <> 0 Then
+                        .Item("IMP1").Total = .Item("IMP1").Cap3
                     End If
                 End If
 
-                .I("SUBS").Total = 0
-                .I("SUBN").Total = 0
+                .Item("SUBS").Total = 0
+                .Item("SUBN").Total = 0
 
 
                 Subsidio = 0
@@ -341,81 +341,81 @@ Partial Public Class CLS_FLAMENCO_CV
                 Credito = iS115.CuotaFija
 
                 If mPERIODO.IsMesInicio = True Then
-                    .I("CRED").Total = (Credito / 30.4166) * vDiastotales
+                    .Item("CRED").Total = (Credito / 30.4166) * vDiastotales
                 Else
-                    .I("CRED").Total = Credito - mANUALES.I("CRED").AcumuladoMensual
+                    .Item("CRED").Total = Credito - mANUALES.Item("CRED").AcumuladoMensual
                 End If
 
                 ' When IMP1 is captured, it ends as Cap1 here, after the Cap1/Cap2/Cap3 choice
                 ' made above.
-                If .I("IMP1").Capturado = True Then .I("IMP1").Total = .I("IMP1").Cap1
+                If .Item("IMP1").Capturado = True Then .Item("IMP1").Total = .Item("IMP1").Cap1
 
-                If .I("CRED").Capturado = True Then .I("CRED").Total = .I("CRED").Cap1
+                If .Item("CRED").Capturado = True Then .Item("CRED").Total = .Item("CRED").Cap1
 
                 ' A positive net goes to 51 as withholding. A negative net goes to 51A. A net of
                 ' zero leaves both at 0.
-                [IS] = .I("IMP1").Total - .I("CRED").Total
+                [IS] = .Item("IMP1").Total - .Item("CRED").Total
 
                 If [IS] > 0 Then
-                    .I("51").Total = [IS]
-                    .I("51A").Total = 0
+                    .Item("51").Total = [IS]
+                    .Item("51A").Total = 0
                 Else
-                    .I("51").Total = 0
-                    .I("51A").Total = [IS]
+                    .Item("51").Total = 0
+                    .Item("51A").Total = [IS]
                 End If
 
                 'Ajuste si proyecto mes con negativos reconoce solo total y proporcional la parte proporcional (Se debe de liquidar el total en el mes de cierre)
-                If mPERIODO.IsMesFin And .I("PERC").Total > 0 Then
+                If mPERIODO.IsMesFin And .Item("PERC").Total > 0 Then
                     Dim CantDiasMes As Integer = DateTime.DaysInMonth(DateAndTime.Year(mPERIODO.FechaInicial), DateAndTime.Month(mPERIODO.FechaInicial))
                     Dim vDiastotalesReglamento86 As Double = 0
 
                     'Dias por proyectar 
                     'DIAS 
-                    vDiastotalesReglamento86 += .I("DVIG").Total + .I("SEPD").Total + .I("DPEND").Total + .I("DIAS").Total
-                    vDiastotalesReglamento86 -= (.I("DAUS").Total + IIf(.I("DINCAP").Total < 0, (.I("DINCAP").Total * -1), .I("DINCAP").Total))
+                    vDiastotalesReglamento86 += .Item("DVIG").Total + .Item("SEPD").Total + .Item("DPEND").Total + .Item("DIAS").Total
+                    vDiastotalesReglamento86 -= (.Item("DAUS").Total + IIf(.Item("DINCAP").Total < 0, (.Item("DINCAP").Total * -1), .Item("DINCAP").Total))
                     'Dias Aplicados Manuales 
-                    vDiastotalesReglamento86 += mANUALES.I("DVIG").AcumuladoMensual + mANUALES.I("SEPD").AcumuladoMensual + mANUALES.I("DPEND").AcumuladoMensual + mANUALES.I("DIAS").AcumuladoMensual
-                    vDiastotalesReglamento86 -= (mANUALES.I("DAUS").AcumuladoMensual + IIf(mANUALES.I("DINCAP").AcumuladoMensual < 0, (mANUALES.I("DINCAP").AcumuladoMensual * -1), mANUALES.I("DINCAP").AcumuladoMensual))
+                    vDiastotalesReglamento86 += mANUALES.Item("DVIG").AcumuladoMensual + mANUALES.Item("SEPD").AcumuladoMensual + mANUALES.Item("DPEND").AcumuladoMensual + mANUALES.Item("DIAS").AcumuladoMensual
+                    vDiastotalesReglamento86 -= (mANUALES.Item("DAUS").AcumuladoMensual + IIf(mANUALES.Item("DINCAP").AcumuladoMensual < 0, (mANUALES.Item("DINCAP").AcumuladoMensual * -1), mANUALES.Item("DINCAP").AcumuladoMensual))
 
                     ' For workers with refunds enabled, a negative IMP1 becomes a positive 800.
                     ' The credit is spread over the days of the month and negated into 51A. For
                     ' example, CRED 300 in a 30-day month over 15 days gives -150.
-                    If TRABAJADOR.Aplica_Dev_ISR = True And .I("IMP1").Total < 0 Then
-                        .I("800").Total = .I("IMP1").Total * -1
-                        .I("51").Total = 0
-                        .I("51A").Total = (.I("CRED").Total / CantDiasMes) * vDiastotalesReglamento86 * -1
-                        If .I("PERC").Total <= 0 Then
-                            .I("IMP1").Total = 0
-                            .I("CRED").Total = 0
-                            .I("800").Total = 0
+                    If TRABAJADOR.Aplica_Dev_ISR = True And .Item("IMP1").Total < 0 Then
+                        .Item("800").Total = .Item("IMP1").Total * -1
+                        .Item("51").Total = 0
+                        .Item("51A").Total = (.Item("CRED").Total / CantDiasMes) * vDiastotalesReglamento86 * -1
+                        If .Item("PERC").Total <= 0 Then
+                            .Item("IMP1").Total = 0
+                            .Item("CRED").Total = 0
+                            .Item("800").Total = 0
                         End If
-                    ElseIf TRABAJADOR.Aplica_Dev_ISR = False And .I("IMP1").Total < 0 Then
-                        .I("IMP1").Total = 0
-                        .I("CRED").Total = 0
-                        .I("51").Total = 0
-                        .I("51A").Total = 0
+                    ElseIf TRABAJADOR.Aplica_Dev_ISR = False And .Item("IMP1").Total < 0 Then
+                        .Item("IMP1").Total = 0
+                        .Item("CRED").Total = 0
+                        .Item("51").Total = 0
+                        .Item("51A").Total = 0
                     End If
                 End If
 
 
-                If .I("51").Capturado = True Then
-                    If .I("51").Cap1 <> 0 Then
-                        .I("51").Total = .I("51").Cap1
-                    ElseIf .I("51").Cap2 <> 0 Then
-                        .I("51").Total = .I("51").Cap2
-                    ElseIf .I("51").Cap3 <> 0 Then
-                        .I("51").Total = .I("51").Cap3
+                If .Item("51").Capturado = True Then
+                    If .Item("51").Cap1 <> 0 Then
+                        .Item("51").Total = .Item("51").Cap1
+                    ElseIf .Item("51").Cap2 <> 0 Then
+                        .Item("51").Total = .Item("51").Cap2
+                    ElseIf .Item("51").Cap3 <> 0 Then
+                        .Item("51").Total = .Item("51").Cap3
                     End If
                 End If
 
 
                 ' 51A takes any nonzero capture even when Capturado is False.
-                If .I("51A").Cap1 <> 0 Then
-                    .I("51A").Total = .I("51A").Cap1
-                ElseIf .I("51A").Cap2 <> 0 Then
-                    .I("51A").Total = .I("51A").Cap2
-                ElseIf .I("51A").Cap3 <> 0 Then
-                    .I("51A").Total = .I("51A").Cap3
+                If .Item("51A").Cap1 <> 0 Then
+                    .Item("51A").Total = .Item("51A").Cap1
+                ElseIf .Item("51A").Cap2 <> 0 Then
+                    .Item("51A").Total = .Item("51A").Cap2
+                ElseIf .Item("51A").Cap3 <> 0 Then
+                    .Item("51A").Total = .Item("51A").Cap3
                 End If
 
 
@@ -458,73 +458,73 @@ Partial Public Class CLS_FLAMENCO_CV
                 ' count.
                 If vDivisor <= 0 Then vDivisor = 1
 
-                If .I("PGR1").Capturado = True Then
-                    .I("PGR1").Total = .I("PGR1").Cap1
+                If .Item("PGR1").Capturado = True Then
+                    .Item("PGR1").Total = .Item("PGR1").Cap1
                     ' A captured PGR1 is taken as the whole monthly base and is not projected.
-                    vBaseGrav = .I("PGR1").Total
+                    vBaseGrav = .Item("PGR1").Total
                 Else
                     ' The projected month is this period's income times the periods left, plus
                     ' what has accumulated. For example, 2000 * 3 + 4000 = 10000.
-                    vBaseGrav = (.I("PGR1").Total * vDivisor) + mANUALES.I("PGR1").AcumuladoMensual
+                    vBaseGrav = (.Item("PGR1").Total * vDivisor) + mANUALES.Item("PGR1").AcumuladoMensual
                 End If
 
-                If .I("PGR1").Total > 0 Then
+                If .Item("PGR1").Total > 0 Then
 
                     S113 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(vBaseGrav)
                     S114 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(vBaseGrav)
                     S115 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(vBaseGrav)
 
 
-                    If .I("IMP1").Capturado = True Then
-                        .I("IMP1").Total = .I("IMP1").Cap1
+                    If .Item("IMP1").Capturado = True Then
+                        .Item("IMP1").Total = .Item("IMP1").Cap1
                     Else
                         limInferior = S113.LimiteInferior
                         cuotaFija = S113.CuotaFija
                         exc = S113.Excedente / 100
                         isMensual = ((vBaseGrav - limInferior) * exc) + cuotaFija
-                        .I("IMP1").Total = isMensual - mANUALES.I("IMP1").AcumuladoMensual
+                        .Item("IMP1").Total = isMensual - mANUALES.Item("IMP1").AcumuladoMensual
                     End If
 
-                    If .I("CRED").Capturado = True Then
-                        .I("CRED").Total = .I("CRED").Cap1
+                    If .Item("CRED").Capturado = True Then
+                        .Item("CRED").Total = .Item("CRED").Cap1
                     Else
                         Credito = S115.CuotaFija
-                        .I("CRED").Total = Credito - mANUALES.I("CRED").AcumuladoMensual
+                        .Item("CRED").Total = Credito - mANUALES.Item("CRED").AcumuladoMensual
                     End If
 
                     ' The tax still owed is spread evenly over the remaining periods. Captured
                     ' IMP1 and CRED are divided here too. For example, 900 monthly tax with 300
                     ' withheld gives 600 / 3 = 200.
-                    .I("IMP1").Total = .I("IMP1").Total / vDivisor
-                    .I("CRED").Total = .I("CRED").Total / vDivisor
+                    .Item("IMP1").Total = .Item("IMP1").Total / vDivisor
+                    .Item("CRED").Total = .Item("CRED").Total / vDivisor
 
                 Else
-                    .I("IMP1").Total = 0
-                    .I("CRED").Total = 0
-                    .I("SUBS").Total = 0
+                    .Item("IMP1").Total = 0
+                    .Item("CRED").Total = 0
+                    .Item("SUBS").Total = 0
                 End If
 
-                Dim [IS] As Double = .I("IMP1").Total - .I("CRED").Total
+                Dim [IS] As Double = .Item("IMP1").Total - .Item("CRED").Total
 
                 ' A net of exactly zero leaves 51 and 51A with their prior values.
                 If [IS] > 0 Then
-                    .I("51").Total = [IS]
-                    .I("51A").Total = 0
+                    .Item("51").Total = [IS]
+                    .Item("51A").Total = 0
                 ElseIf [IS] < 0 Then
-                    .I("51").Total = 0
-                    .I("51A").Total = [IS]
+                    .Item("51").Total = 0
+                    .Item("51A").Total = [IS]
                 End If
 
-                If .I("51").Capturado = True Then
-                    .I("51").Total = .I("51").Cap1
-                    .I("51A").Total = 0
+                If .Item("51").Capturado = True Then
+                    .Item("51").Total = .Item("51").Cap1
+                    .Item("51A").Total = 0
                 End If
 
                 ' This runs after the 51 capture, so if both are captured, 51A wins and 51 is set
                 ' to 0.
-                If .I("51A").Capturado = True Then
-                    .I("51A").Total = .I("51A").Cap1
-                    .I("51").Total = 0
+                If .Item("51A").Capturado = True Then
+                    .Item("51A").Total = .Item("51A").Cap1
+                    .Item("51").Total = 0
                 End If
             End With
         Catch ex As Exception
@@ -552,7 +552,7 @@ Partial Public Class CLS_FLAMENCO_CV
 
                 ' There is no day scaling or projection. The month-to-date income is taxed whole,
                 ' and amounts already withheld or credited are subtracted.
-                Dim IngresoGravado As Double = .I("PGR1").Total + mANUALES.I("PGR1").AcumuladoMensual
+                Dim IngresoGravado As Double = .Item("PGR1").Total + mANUALES.Item("PGR1").AcumuladoMensual
                 Dim vISPT As Double
                 Dim S113 As CLS_TABLAS_IMPUESTOS
                 Dim S114 As CLS_TABLAS_IMPUESTOS
@@ -575,23 +575,23 @@ Partial Public Class CLS_FLAMENCO_CV
 
                 isMensual = ((IngresoGravado - limInferior) * exc) + cuotaFija
 
-                .I("IMP1").Total = isMensual - mANUALES.I("IMP1").AcumuladoMensual
+                .Item("IMP1").Total = isMensual - mANUALES.Item("IMP1").AcumuladoMensual
 
-                .I("SUBS").Total = 0
-                .I("SUBN").Total = 0
+                .Item("SUBS").Total = 0
+                .Item("SUBN").Total = 0
 
                 Credito = S115.CuotaFija
 
-                .I("CRED").Total = Credito - mANUALES.I("CRED").AcumuladoMensual
+                .Item("CRED").Total = Credito - mANUALES.Item("CRED").AcumuladoMensual
 
-                Dim [IS] As Double = .I("IMP1").Total - .I("CRED").Total
+                Dim [IS] As Double = .Item("IMP1").Total - .Item("CRED").Total
 
                 If [IS] > 0 Then
-                    .I("51").Total = [IS]
-                    .I("51A").Total = 0
+                    .Item("51").Total = [IS]
+                    .Item("51A").Total = 0
                 Else
-                    .I("51").Total = 0
-                    .I("51A").Total = [IS]
+                    .Item("51").Total = 0
+                    .Item("51A").Total = [IS]
                 End If
 
 
@@ -655,12 +655,12 @@ Partial Public Class CLS_FLAMENCO_CV
 
 
                 'CONCEPTO 30
-                If .I("30").Reglamento = 86 Then
+                If .Item("30").Reglamento = 86 Then
                     ' A captured 51B supplies the concept 30 part directly from its Cap1.
-                    If .I("51B").Capturado = True Then
-                        vTot31 = .I("51B").Cap1
+                    If .Item("51B").Capturado = True Then
+                        vTot31 = .Item("51B").Cap1
                     Else
-                        vGravado31 = .I("30").Total - .I("EX30").Total
+                        vGravado31 = .Item("30").Total - .Item("EX30").Total
                         vIncrementoMensual31 = vGravado31 / 365 * vDiasMes
                         vSueldoMensualMasAumento31 = vSueldoMensual + vIncrementoMensual31
                         obj113MasAumento.CalculoReglamento113SinSubsEmp_(vSueldoMensualMasAumento31)
@@ -674,8 +674,8 @@ Partial Public Class CLS_FLAMENCO_CV
 
 
                         ' Any nonzero captured 890Z or 590Z drops the computed concept 30 tax.
-                        If .I("890Z").Capturado = True Or .I("590Z").Capturado = True Then
-                            If .I("890Z").Cap1 <> 0 Or .I("590Z").Cap1 <> 0 Then
+                        If .Item("890Z").Capturado = True Or .Item("590Z").Capturado = True Then
+                            If .Item("890Z").Cap1 <> 0 Or .Item("590Z").Cap1 <> 0 Then
                                 vTot31 = 0
                             End If
                         End If
@@ -686,13 +686,13 @@ Partial Public Class CLS_FLAMENCO_CV
                 End If
 
                 'CONCEPTO 21 A
-                If .I("21").Reglamento = 86 Then
+                If .Item("21").Reglamento = 86 Then
                     ' When 51B has a Cap1, concept 21 is not computed and vTot21 stays 0. Only
                     ' 5B.Total is set, from its own Cap1.
-                    If .I("51B").Cap1 <> 0 Then
-                        .I("5B").Total = .I("5B").Cap1
+                    If .Item("51B").Cap1 <> 0 Then
+                        .Item("5B").Total = .Item("5B").Cap1
                     Else
-                        vGravado21 = .I("21").Total - .I("EX21").Total
+                        vGravado21 = .Item("21").Total - .Item("EX21").Total
                         vIncrementoMensual21 = vGravado21 / 365 * vDiasMes
                         vSueldoMensualMasAumento21 = vSueldoMensual + vIncrementoMensual21
                         obj113Mas.CalculoReglamento113SinSubsEmp_(vSueldoMensualMasAumento21)
@@ -710,11 +710,11 @@ Partial Public Class CLS_FLAMENCO_CV
 
 
                 'CONCEPTO 03
-                If .I("03").Reglamento = 86 Then
-                    If .I("51B").Cap1 <> 0 Then
-                        .I("5B").Total = .I("5B").Cap1
+                If .Item("03").Reglamento = 86 Then
+                    If .Item("51B").Cap1 <> 0 Then
+                        .Item("5B").Total = .Item("5B").Cap1
                     Else
-                        vGravado03 = .I("03").Total
+                        vGravado03 = .Item("03").Total
                         vIncrementoMensual03 = vGravado03 / 365 * vDiasMes
                         vSueldoMensualMasAumento03 = vSueldoMensual + vIncrementoMensual03
                         obj113Mas.CalculoReglamento113SinSubsEmp_(vSueldoMensualMasAumento03)
@@ -732,8 +732,8 @@ Partial Public Class CLS_FLAMENCO_CV
 
 
                 'CONCEPTO 04A
-                If .I("04A").Reglamento = 86 Then
-                    vGravado04A = .I("04A").Total
+                If .Item("04A").Reglamento = 86 Then
+                    vGravado04A = .Item("04A").Total
                     vIncrementoMensual04A = vGravado04A / 365 * 30.4
                     vSueldoMensualMasAumento04A = vSueldoMensual + vIncrementoMensual04A
                     obj113Mas.CalculoReglamento113SinSubsEmp_(vSueldoMensualMasAumento04A)
@@ -749,15 +749,15 @@ Partial Public Class CLS_FLAMENCO_CV
                 End If
 
                 ' 51B is overwritten on every run, so a manual 51B override has to run after this.
-                .I("51B").Total = vTot31 + vTot21 + vTot03 + vTot04A
+                .Item("51B").Total = vTot31 + vTot21 + vTot03 + vTot04A
 
                 ' In special periods that are not IsEspecial2, the regular withholding is cleared
                 ' and only 51B keeps a value.
                 If mPERIODO.IsEspecial = True And mPERIODO.IsEspecial2 = False Then
-                    .I("51A").Total = 0
-                    .I("51").Total = 0
-                    .I("IMP1").Total = 0
-                    .I("CRED").Total = 0
+                    .Item("51A").Total = 0
+                    .Item("51").Total = 0
+                    .Item("IMP1").Total = 0
+                    .Item("CRED").Total = 0
                 End If
             End With
         Catch ex As Exception
@@ -777,8 +777,8 @@ Partial Public Class CLS_FLAMENCO_CV
         Try
             With mCONCEPTOS
 
-                If .I("51C").Cap1 <> 0 Then
-                    .I("51C").Total = .I("51C").Cap1
+                If .Item("51C").Cap1 <> 0 Then
+                    .Item("51C").Total = .Item("51C").Cap1
                 Else
 
                     vDias = DateTime.DaysInMonth(DateAndTime.Year(mPERIODO.FechaInicial), DateAndTime.Month(mPERIODO.FechaInicial))
@@ -790,8 +790,8 @@ Partial Public Class CLS_FLAMENCO_CV
                         ' The effective rate of ISPT on the monthly salary is applied to PGR3. For
                         ' example, 1500 on 15000 is 10%, so PGR3 of 2000 gives 200.
                         vProporXIsr = obj113.ISPT / vSueldoMensual
-                        vTot = .I("PGR3").Total * vProporXIsr
-                        .I("51C").Total = vTot
+                        vTot = .Item("PGR3").Total * vProporXIsr
+                        .Item("51C").Total = vTot
                     End If
 
                 End If
@@ -807,27 +807,27 @@ Partial Public Class CLS_FLAMENCO_CV
 
         Try
             With mCONCEPTOS
-                Dim c As CLS_CONCEPTO = .I("51D")
+                Dim c As CLS_CONCEPTO = .Item("51D")
                 If c.Capturado = True Then
 
                     If c.Cap1 <> 0 Then
                         ' A negative adjustment moves to 890Z as a positive amount, and a positive
                         ' one moves to 590Z. For example, -500 sets 890Z to 500.
                         If c.Cap1 < 0 Then
-                            .I("890Z").Total = c.Cap1 * -1
+                            .Item("890Z").Total = c.Cap1 * -1
                         ElseIf c.Cap1 > 0 Then
-                            .I("590Z").Total = c.Cap1
+                            .Item("590Z").Total = c.Cap1
                         End If
                     End If
 
                     ' 51D is cleared after its amount moves, so a later run finds Capturado False
                     ' and moves nothing again.
-                    .I("51D").Cap1 = 0
-                    .I("51D").Cap2 = 0
-                    .I("51D").Cap3 = 0
-                    .I("51D").Total = 0
-                    .I("51D").Exento = 0
-                    .I("51D").Capturado = False
+                    .Item("51D").Cap1 = 0
+                    .Item("51D").Cap2 = 0
+                    .Item("51D").Cap3 = 0
+                    .Item("51D").Total = 0
+                    .Item("51D").Exento = 0
+                    .Item("51D").Capturado = False
 
                 End If
             End With
@@ -844,12 +844,12 @@ Partial Public Class CLS_FLAMENCO_CV
 
                 ' This override works only if it runs after the regulation 86 formulas, which
                 ' assign 51B unconditionally.
-                If .I("51B").Cap1 <> 0 Then
-                    .I("51B").Total = .I("51B").Cap1
-                ElseIf .I("51B").Cap2 <> 0 Then
-                    .I("51B").Total = .I("51B").Cap2
-                ElseIf .I("51B").Cap3 <> 0 Then
-                    .I("51B").Total = .I("51B").Cap3
+                If .Item("51B").Cap1 <> 0 Then
+                    .Item("51B").Total = .Item("51B").Cap1
+                ElseIf .Item("51B").Cap2 <> 0 Then
+                    .Item("51B").Total = .Item("51B").Cap2
+                ElseIf .Item("51B").Cap3 <> 0 Then
+                    .Item("51B").Total = .Item("51B").Cap3
                 End If
 
             End With
@@ -863,12 +863,12 @@ Partial Public Class CLS_FLAMENCO_CV
         Try
 
             ' A captured value wins. A capture with Cap1 of 0 gives 0 and skips the balances.
-            If mCONCEPTOS.I("51E").Capturado = True Then
+            If mCONCEPTOS.Item("51E").Capturado = True Then
 
-                If mCONCEPTOS.I("51E").Cap1 <> 0 Then
-                    mCONCEPTOS.I("51E").Total = mCONCEPTOS.I("51E").Cap1
+                If mCONCEPTOS.Item("51E").Cap1 <> 0 Then
+                    mCONCEPTOS.Item("51E").Total = mCONCEPTOS.Item("51E").Cap1
                 Else
-                    mCONCEPTOS.I("51E").Total = 0
+                    mCONCEPTOS.Item("51E").Total = 0
                 End If
 
 
@@ -884,10 +884,10 @@ Partial Public Class CLS_FLAMENCO_CV
                             ' 300 and leaves 700. Saldo 200 and Descuento 300 adds 200 and leaves
                             ' 0.
                             SaldoDisponible = S.Saldo - S.Descuento
-                            mCONCEPTOS.I("51E").Total += IIf(SaldoDisponible > 0, S.Descuento, S.Saldo)
+                            mCONCEPTOS.Item("51E").Total += IIf(SaldoDisponible > 0, S.Descuento, S.Saldo)
                             ' With several 51E balances, Total adds them all, but Saldo keeps only
                             ' the last one's remainder.
-                            mCONCEPTOS.I("51E").Saldo = IIf(SaldoDisponible > 0, SaldoDisponible, 0)
+                            mCONCEPTOS.Item("51E").Saldo = IIf(SaldoDisponible > 0, SaldoDisponible, 0)
                         End If
                     Next
                 End If

@@ -203,9 +203,9 @@ Partial Public Class CLS_GARDARIO
         Dim ISPT86 As Double
         Dim i86 As Double
 
-        Dim Impuesto_Sin_Subsidio As LORVAVEX.ESPIRIT.CLS_IMPUESTOS = New LORVAVEX.ESPIRIT.CLS_IMPUESTOS
-        Dim Impuesto_Sin_Subsidio_con_CompensacionPEMEX As LORVAVEX.ESPIRIT.CLS_IMPUESTOS = New LORVAVEX.ESPIRIT.CLS_IMPUESTOS
-        Dim Impuesto_ConSubsidio As LORVAVEX.ESPIRIT.CLS_IMPUESTOS = New LORVAVEX.ESPIRIT.CLS_IMPUESTOS
+        Dim Impuesto_Sin_Subsidio As CLS_IMPUESTOS = New CLS_IMPUESTOS
+        Dim Impuesto_Sin_Subsidio_con_CompensacionPEMEX As CLS_IMPUESTOS = New CLS_IMPUESTOS
+        Dim Impuesto_ConSubsidio As CLS_IMPUESTOS = New CLS_IMPUESTOS
         Dim DIAS_MES As Integer
 
         Try
@@ -503,9 +503,9 @@ Partial Public Class CLS_GARDARIO
         Dim DI, SDOPTU2 As Double
 
         Dim DIAS_MES As Integer
-        Dim Impuesto_Sin_Subsidio As LORVAVEX.ESPIRIT.CLS_IMPUESTOS = New LORVAVEX.ESPIRIT.CLS_IMPUESTOS
-        Dim Impuesto_Con_Subsidio_PTU As LORVAVEX.ESPIRIT.CLS_IMPUESTOS = New LORVAVEX.ESPIRIT.CLS_IMPUESTOS
-        Dim Impuesto_Con_Subsidio_Aguinaldo As LORVAVEX.ESPIRIT.CLS_IMPUESTOS = New LORVAVEX.ESPIRIT.CLS_IMPUESTOS
+        Dim Impuesto_Sin_Subsidio As CLS_IMPUESTOS = New CLS_IMPUESTOS
+        Dim Impuesto_Con_Subsidio_PTU As CLS_IMPUESTOS = New CLS_IMPUESTOS
+        Dim Impuesto_Con_Subsidio_Aguinaldo As CLS_IMPUESTOS = New CLS_IMPUESTOS
 
         Try
             With mCONCEPTOS
@@ -597,7 +597,7 @@ Partial Public Class CLS_GARDARIO
         Dim DBM As Double
         Dim IMP As Double = 0
         Dim i, ImpBim As Double
-        Dim Impuesto As LORVAVEX.ESPIRIT.CLS_IMPUESTOS = New LORVAVEX.ESPIRIT.CLS_IMPUESTOS
+        Dim Impuesto As CLS_IMPUESTOS = New CLS_IMPUESTOS
 
         Try
             With mCONCEPTOS

@@ -16,8 +16,8 @@ Partial Public Class CLS_GARDARIO
             Dim qCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             ' The absence total is stored in an Integer, so a fractional day count is rounded to
             ' whole days before it is subtracted.
-            Dim mDAUS As Integer = qCONCEPTOS.Fetch("DAUS").Total
-            qCONCEPTOS.Fetch("PINFP").Total = qTRABAJADOR.SueldoIntegrado * (mPERIODO.Dias - mDAUS) * 0.05
+            Dim mDAUS As Integer = qCONCEPTOS.Item("DAUS").Total
+            qCONCEPTOS.Item("PINFP").Total = qTRABAJADOR.SueldoIntegrado * (mPERIODO.Dias - mDAUS) * 0.05
         Catch ex As Exception
             ' On any error the message is shown and the concept keeps whatever total it already
             ' had. The same applies to every handler in this class.
@@ -114,11 +114,11 @@ Partial Public Class CLS_GARDARIO
         Try
             Dim qTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
             Dim qCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mDAUS As Integer = qCONCEPTOS.Fetch("DAUS").Total
+            Dim mDAUS As Integer = qCONCEPTOS.Item("DAUS").Total
             ' This is the same base as the housing provision at 2%. With wage 400 and 13 days
             ' worked: 104.
             Dim nValor As Double = qTRABAJADOR.SueldoIntegrado * (mPERIODO.Dias - mDAUS) * 0.02
-            qCONCEPTOS.Fetch("SAR").Total = nValor
+            qCONCEPTOS.Item("SAR").Total = nValor
         Catch ex As Exception
             MessageBox.Show("c_SAR_PROVISION_SAR_ : " & ex.Message)
         End Try
@@ -167,7 +167,7 @@ Partial Public Class CLS_GARDARIO
         Try
             If UCase(mTRABAJADOR.TipoPago.Trim()) = "TARJETA" Or UCase(mTRABAJADOR.TipoPago.Trim()) = "CHEQUE" Then
                 With mCONCEPTOS
-                    .Fetch("CHEQ").Total = .Fetch("PERC").Total - .Fetch("DEDU").Total
+                    .Item("CHEQ").Total = .Item("PERC").Total - .Item("DEDU").Total
                 End With
             End If
         Catch ex As Exception
@@ -182,7 +182,7 @@ Partial Public Class CLS_GARDARIO
                 With mCONCEPTOS
                     ' Only concepts 51, 59, 65 and REDO are subtracted here, not the full DEDU
                     ' total.
-                    .Fetch("CHEQ1").Total = .Fetch("PERC").Total - (.Fetch("51").Total + .Fetch("59").Total + .Fetch("65").Total + .Fetch("REDO").Total)
+                    .Item("CHEQ1").Total = .Item("PERC").Total - (.Item("51").Total + .Item("59").Total + .Item("65").Total + .Item("REDO").Total)
                 End With
             End If
         Catch ex As Exception
@@ -195,7 +195,7 @@ Partial Public Class CLS_GARDARIO
             ' Only the cash method is handled here; card and cheque are covered by CHEQ.
             If UCase(mTRABAJADOR.TipoPago.Trim()) = "EFECTIVO" Then
                 With mCONCEPTOS
-                    .Fetch("TOTA").Total = .Fetch("PERC").Total - .Fetch("DEDU").Total
+                    .Item("TOTA").Total = .Item("PERC").Total - .Item("DEDU").Total
                 End With
             End If
         Catch ex As Exception
@@ -225,10 +225,10 @@ Partial Public Class CLS_GARDARIO
                 ' 700. EXEN must be calculated first.
                 If (gPARAMS02.FactorSubcidio) Then
                     Dim mFactor As Double = gPARAMS02.FactorSubcidio / 100
-                    Dim mEXDED As Double = .Fetch("EXEN").Total * mFactor
-                    Dim mEXNDE As Double = .Fetch("EXEN").Total - mEXDED
-                    .Fetch("EXDED").Total = mEXDED
-                    .Fetch("EXNDE").Total = mEXNDE
+                    Dim mEXDED As Double = .Item("EXEN").Total * mFactor
+                    Dim mEXNDE As Double = .Item("EXEN").Total - mEXDED
+                    .Item("EXDED").Total = mEXDED
+                    .Item("EXNDE").Total = mEXNDE
                 End If
             End With
         Catch ex As Exception
@@ -397,11 +397,11 @@ Partial Public Class CLS_GARDARIO
                     Case 80
                         ' This adds to the current PGR totals instead of replacing them. It uses
                         ' Total minus Exento, whereas c_PGR1_PERCEPCION_GRAVADA_ uses Gravado.
-                        .Fetch("PGR1").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
+                        .Item("PGR1").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
                     Case 86
-                        .Fetch("PGR2").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
+                        .Item("PGR2").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
                     Case 79
-                        .Fetch("PGR3").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
+                        .Item("PGR3").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
                 End Select
             End With
         Catch ex As Exception

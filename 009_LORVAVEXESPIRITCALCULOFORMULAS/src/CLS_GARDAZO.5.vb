@@ -14,13 +14,13 @@ Partial Public Class CLS_GARDAZO
 
     Public Function d_51x_REGLAMENTO_86_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         '----------------------------------------------
-        Dim IMP_ANTES As New Procnasa.CLS_IMPUESTOS
-        Dim IMP_DESPUES As New Procnasa.CLS_IMPUESTOS
-        Dim IMP_DESPUES_75DIAS As New Procnasa.CLS_IMPUESTOS
+        Dim IMP_ANTES As New CLS_IMPUESTOS
+        Dim IMP_DESPUES As New CLS_IMPUESTOS
+        Dim IMP_DESPUES_75DIAS As New CLS_IMPUESTOS
 
         '----------------------------------------------
         Try
-            Dim mvCONCEPTOS As Procnasa.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim mvCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim NumDias As Integer
             Dim SD As Double
             Dim SDPrima As Double
@@ -104,13 +104,13 @@ Partial Public Class CLS_GARDAZO
     End Function
     Public Overridable Function d_51B_REGLAMENTO_86_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         '----------------------------------------------
-        Dim IMP_ANTES As New Procnasa.CLS_IMPUESTOS
-        Dim IMP_DESPUES As New Procnasa.CLS_IMPUESTOS
-        Dim IMP_DESPUES_75DIAS As New Procnasa.CLS_IMPUESTOS
+        Dim IMP_ANTES As New CLS_IMPUESTOS
+        Dim IMP_DESPUES As New CLS_IMPUESTOS
+        Dim IMP_DESPUES_75DIAS As New CLS_IMPUESTOS
 
         '----------------------------------------------
         Try
-            Dim mvCONCEPTOS As Procnasa.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim mvCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim NumDias As Integer
             Dim SD As Double
             Dim SDPrima As Double
@@ -235,7 +235,7 @@ Partial Public Class CLS_GARDAZO
         Dim SD As Double
         Dim I As Double = 0
         Dim TotPgr3 As Double
-        Dim IMP_ANTES As New Procnasa.CLS_IMPUESTOS
+        Dim IMP_ANTES As New CLS_IMPUESTOS
         Try
             Dim mvCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 

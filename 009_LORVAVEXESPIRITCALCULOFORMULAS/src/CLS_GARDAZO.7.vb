@@ -12,7 +12,7 @@ Partial Public Class CLS_GARDAZO : Implements I_FORMULARIO
     ''' </summary>
     Public Function c_DEDU_DEDUCCIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
-            Dim concepto As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_CONCEPTO
+            Dim concepto As CLS_CONCEPTO
             ' DEDU is reset first, so recalculating the same worker does not add on top of an
             ' earlier run.
             mCONCEPTOS.Item("DEDU").Total = 0
@@ -155,7 +155,7 @@ Partial Public Class CLS_GARDAZO : Implements I_FORMULARIO
 
     Public Function c_EXEN_EXENTOS_NOMINA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
-            Dim concepto As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_CONCEPTO
+            Dim concepto As CLS_CONCEPTO
             Dim exento As Double = 0
             For Each concepto In mCONCEPTOS
                 ' VB's And binds tighter than Or, so concept "49" always adds its Exento, whatever
@@ -199,7 +199,7 @@ Partial Public Class CLS_GARDAZO : Implements I_FORMULARIO
     Public Function c_DOS_POR_CIENTO_SN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
 
-            Dim concepto As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_CONCEPTO
+            Dim concepto As CLS_CONCEPTO
             Dim filtro As String
             ' 2%SN is reset before summing, so recalculation does not accumulate.
             mCONCEPTOS.Item("2%SN").Total = 0
@@ -240,7 +240,7 @@ Partial Public Class CLS_GARDAZO : Implements I_FORMULARIO
     Public Function c_IETU(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
 
-            Dim concepto As LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_CONCEPTO
+            Dim concepto As CLS_CONCEPTO
 
             For Each concepto In mCONCEPTOS
                 If InStr(gPARAMS02.ConceptosIETU, concepto.Clave.Trim) Then

@@ -10,7 +10,7 @@ Partial Public Class CLS_JALDETRO
 
     Public Function c_CHEQ_NOMINA_ELECTRONICA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mCONCEPTOS1 As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim mCONCEPTOS1 As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim Total As Double = mCONCEPTOS1.Item("PERC").Total - mCONCEPTOS1.Item("DEDU").Total
 
             ' All three are cleared so only the concept for the worker's payment type holds the
@@ -39,7 +39,7 @@ Partial Public Class CLS_JALDETRO
 
     Public Function c_CHEQ_NOMINA_ELECTRONICA2_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mCONCEPTOS1 As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim mCONCEPTOS1 As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim mTRABAJADOR1 As CLS_TRABAJADORc = mTRABAJADOR
             Dim mPERIODO1 As CLS_PERIODO = mPERIODO
             Dim Total As Double = mCONCEPTOS1.Item("PERC").Total - mCONCEPTOS1.Item("DEDU").Total
@@ -79,7 +79,7 @@ Partial Public Class CLS_JALDETRO
     Public Function c_CHEQ1_MONEDA_EXTRANJERA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             If UCase(mTRABAJADOR.TipoPago.Trim()) = "TARJETA" Or UCase(mTRABAJADOR.TipoPago.Trim()) = "CHEQUE" Then
-                Dim mCONCEPTOC As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+                Dim mCONCEPTOC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
                 ' The net here subtracts only concepts 51, 59, 65 and REDO, not the whole DEDU
                 ' total. Cash workers are skipped and CHEQ1 keeps its prior value.
                 mCONCEPTOC.Item("CHEQ1").Total = mCONCEPTOC.Item("PERC").Total - (mCONCEPTOC.Item("51").Total + mCONCEPTOC.Item("59").Total + mCONCEPTOC.Item("65").Total + mCONCEPTOC.Item("REDO").Total)
@@ -92,7 +92,7 @@ Partial Public Class CLS_JALDETRO
     Public Function c_TOTA_NOMINA_EN_EFECTIVO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             If UCase(mTRABAJADOR.TipoPago.Trim()) = "EFECTIVO" Then
-                Dim mCONCEPTOS1 As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+                Dim mCONCEPTOS1 As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
                 mCONCEPTOS1.Item("TOTA").Total = mCONCEPTOS1.Item("PERC").Total - mCONCEPTOS1.Item("DEDU").Total
             End If
 
@@ -126,7 +126,7 @@ Partial Public Class CLS_JALDETRO
     Public Function c_EXEN_DEDUCIBLE_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
 
-            Dim mCONCEPTOS1 As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim mCONCEPTOS1 As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
             ' FactorSubcidio is a percentage. EXEN 1000 with a factor of 40 gives EXDED 400 and
             ' EXNDE 600. When the factor is 0, both keep their previous values.

@@ -156,9 +156,9 @@ Partial Public Class CLS_LORVAVEX
         Try
             aTrabajador = mTRABAJADOR
             With mCONCEPTOS
-                Dim _Conceptos As MOD_ENT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-                Dim _Periodo As MOD_ENT.CLS_PERIODO = mPERIODO
-                Dim _Anuales As MOD_ENT.CLS_COLLECTION_CONCEPTOS = mANUALES
+                Dim _Conceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+                Dim _Periodo As CLS_PERIODO = mPERIODO
+                Dim _Anuales As CLS_COLLECTION_CONCEPTOS = mANUALES
 
 
                 Dim _DiasProyecta As Double
@@ -340,9 +340,9 @@ Partial Public Class CLS_LORVAVEX
         Try
             aTrabajador = mTRABAJADOR
             With mCONCEPTOS
-                Dim _Conceptos As MOD_ENT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-                Dim _Periodo As MOD_ENT.CLS_PERIODO = mPERIODO
-                Dim _Anuales As MOD_ENT.CLS_COLLECTION_CONCEPTOS = mANUALES
+                Dim _Conceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+                Dim _Periodo As CLS_PERIODO = mPERIODO
+                Dim _Anuales As CLS_COLLECTION_CONCEPTOS = mANUALES
 
 
                 Dim _LimiteInferior, _CuotaFija, _Excedente, _PorcentajeExcedente As Double

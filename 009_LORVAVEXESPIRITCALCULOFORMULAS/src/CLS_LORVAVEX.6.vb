@@ -553,7 +553,7 @@ Partial Public Class CLS_LORVAVEX
                                    ByVal mPERIODO As CLS_PERIODO,
                                    ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mCONCEPTOS1 As ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim mCONCEPTOS1 As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim SalarioDiario As Integer
             Dim TopePrevision As Double
             ' CInt rounds half to even, so a DNOM of 14.5 with DPEND 0 gives 14, and 15.5
@@ -566,7 +566,7 @@ Partial Public Class CLS_LORVAVEX
                                                            LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.UMA_Diario,
                                                            LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.SalarioMinimoDf)) * SalarioDiario))
             Dim mClaveConcepto As String
-            For Each Concepto As LORVAVEX.ESPIRIT.CLS_CONCEPTO In mCONCEPTOS
+            For Each Concepto As CLS_CONCEPTO In mCONCEPTOS
                 mClaveConcepto = Concepto.Clave.Trim & ","
                 ' *********************   VERSION BASE DATOS NUEVA ******************************
                 ' ******************************************************************************
@@ -593,7 +593,7 @@ Partial Public Class CLS_LORVAVEX
                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim SumaExentos As Double = 0
-            For Each Concepto As LORVAVEX.ESPIRIT.CLS_CONCEPTO In mCONCEPTOS
+            For Each Concepto As CLS_CONCEPTO In mCONCEPTOS
                 ' And binds tighter than Or, so this reads (perception with nonzero total) Or
                 ' (key "49"). Concept 49 is always included, even when its total is zero.
                 If Concepto.TipoConcepto.Trim() = "P" And Concepto.Total <> 0 Or _

@@ -18,47 +18,47 @@ Partial Public Class CLS_LORVEZA
 
                     ' A captured Cap1 is a day count and also overrides DVIG. When Cap1 is zero, a
                     ' nonzero Cap2 is taken as the amount itself.
-                    If .Concepto("01").Capturado Then
-                        If .Concepto("01").Cap1 <> 0 Then
-                            .Concepto("DVIG").Total = .Concepto("01").Cap1
-                            .Concepto("01").Total = mTRABAJADOR.SueldoDiario * .Concepto("01").Cap1
+                    If .Item("01").Capturado Then
+                        If .Item("01").Cap1 <> 0 Then
+                            .Item("DVIG").Total = .Item("01").Cap1
+                            .Item("01").Total = mTRABAJADOR.SueldoDiario * .Item("01").Cap1
                         Else
-                            If .Concepto("01").Cap2 <> 0 Then
-                                .Concepto("01").Total = .Concepto("01").Cap2
+                            If .Item("01").Cap2 <> 0 Then
+                                .Item("01").Total = .Item("01").Cap2
                             Else
-                                .Concepto("01").Total = 0
+                                .Item("01").Total = 0
                             End If
                         End If
 
                     Else
-                        .Concepto("01").Cap1 = .Concepto("DVIG").Total
+                        .Item("01").Cap1 = .Item("DVIG").Total
                         ' A salary movement inside the period splits the days: DiasMovimiento at
                         ' the current daily salary and the rest of DVIG at SalarioAnterior. With
                         ' DVIG at 15, 5 days at 400 and 10 at 350 give 2000 + 3500 = 5500.
                         If mTRABAJADOR.MovimientoEnPeriodoActual(mTRABAJADOR, mPERIODO.FechaInicial, mPERIODO.FechaFinal) Then
                             Dim nMonto1 As Double = mTRABAJADOR.SueldoDiario * mTRABAJADOR.DiasMovimiento
-                            Dim nMonto2 As Double = mTRABAJADOR.SalarioAnterior * (.Concepto("DVIG").Total - mTRABAJADOR.DiasMovimiento)
+                            Dim nMonto2 As Double = mTRABAJADOR.SalarioAnterior * (.Item("DVIG").Total - mTRABAJADOR.DiasMovimiento)
 
                             ' Cap1, Cap2 and Cap3 keep the days at the new salary, the new salary
                             ' and the days at the old one; this overwrites the Cap1 set above.
-                            .Concepto("01").Cap1 = mTRABAJADOR.DiasMovimiento
-                            .Concepto("01").Cap2 = mTRABAJADOR.SueldoDiario
-                            .Concepto("01").Cap3 = .Concepto("DVIG").Total - mTRABAJADOR.DiasMovimiento
-                            .Concepto("01").Total = nMonto1 + nMonto2
+                            .Item("01").Cap1 = mTRABAJADOR.DiasMovimiento
+                            .Item("01").Cap2 = mTRABAJADOR.SueldoDiario
+                            .Item("01").Cap3 = .Item("DVIG").Total - mTRABAJADOR.DiasMovimiento
+                            .Item("01").Total = nMonto1 + nMonto2
                         Else
 
-                            .Concepto("01").Total = mTRABAJADOR.SueldoDiario * .Concepto("DVIG").Total
+                            .Item("01").Total = mTRABAJADOR.SueldoDiario * .Item("DVIG").Total
                         End If
                     End If
 
 
-                    .Concepto("01").Exento = 0
-                    .Concepto("01").Gravado = .Concepto("01").Total - .Concepto("01").Exento
+                    .Item("01").Exento = 0
+                    .Item("01").Gravado = .Item("01").Total - .Item("01").Exento
                     ' PGR1 is a running sum of taxable perceptions, so running this twice in one
                     ' calculation adds the salary twice.
-                    .Concepto("PGR1").Total += .Concepto("01").Total
+                    .Item("PGR1").Total += .Item("01").Total
                 Else
-                    .Concepto("01").Total = 0
+                    .Item("01").Total = 0
                 End If
             End With
 
@@ -75,21 +75,21 @@ Partial Public Class CLS_LORVEZA
         Try
             With mCONCEPTOS
 
-                If .Concepto("03").Cap1 <> 0 Then
-                    .Concepto("03").Total = .Concepto("03").Cap1
+                If .Item("03").Cap1 <> 0 Then
+                    .Item("03").Total = .Item("03").Cap1
 
-                ElseIf .Concepto("03").Cap2 <> 0 Then
-                    .Concepto("03").Total = .Concepto("03").Cap2
+                ElseIf .Item("03").Cap2 <> 0 Then
+                    .Item("03").Total = .Item("03").Cap2
 
-                ElseIf .Concepto("03").Cap3 <> 0 Then
-                    .Concepto("03").Total = .Concepto("03").Cap3
+                ElseIf .Item("03").Cap3 <> 0 Then
+                    .Item("03").Total = .Item("03").Cap3
                 End If
 
                 '* PERCEPCION GRAVADA
-                .Concepto("PGR1").Total += .Concepto("03").Total
+                .Item("PGR1").Total += .Item("03").Total
 
-                .Concepto("03").Exento = 0
-                .Concepto("03").Gravado = .Concepto("03").Total - .Concepto("03").Exento
+                .Item("03").Exento = 0
+                .Item("03").Gravado = .Item("03").Total - .Item("03").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_03_BONIFICACION_ANUAL_() : " & ex.Message)
@@ -103,21 +103,21 @@ Partial Public Class CLS_LORVEZA
         Try
 
             With mCONCEPTOS
-                If .Concepto("03").Cap1 <> 0 Then
-                    .Concepto("03").Total = .Concepto("03").Cap1
+                If .Item("03").Cap1 <> 0 Then
+                    .Item("03").Total = .Item("03").Cap1
 
-                ElseIf .Concepto("03").Cap2 <> 0 Then
-                    .Concepto("03").Total = .Concepto("03").Cap2
+                ElseIf .Item("03").Cap2 <> 0 Then
+                    .Item("03").Total = .Item("03").Cap2
 
-                ElseIf .Concepto("03").Cap3 <> 0 Then
-                    .Concepto("03").Total = .Concepto("03").Cap3
+                ElseIf .Item("03").Cap3 <> 0 Then
+                    .Item("03").Total = .Item("03").Cap3
                 End If
 
                 '* PERCEPCION GRAVADA
-                .Concepto("PGR1").Total += .Concepto("03").Total
+                .Item("PGR1").Total += .Item("03").Total
 
-                .Concepto("03").Exento = 0
-                .Concepto("03").Gravado = .Concepto("03").Total - .Concepto("03").Exento
+                .Item("03").Exento = 0
+                .Item("03").Gravado = .Item("03").Total - .Item("03").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_03_COMISIONES_() : " & ex.Message)
@@ -131,21 +131,21 @@ Partial Public Class CLS_LORVEZA
         Try
             With mCONCEPTOS
 
-                If .Concepto("04").Cap1 <> 0 Then
-                    .Concepto("04").Total = .Concepto("04").Cap1
+                If .Item("04").Cap1 <> 0 Then
+                    .Item("04").Total = .Item("04").Cap1
 
-                ElseIf .Concepto("04").Cap2 <> 0 Then
-                    .Concepto("04").Total = .Concepto("04").Cap2
+                ElseIf .Item("04").Cap2 <> 0 Then
+                    .Item("04").Total = .Item("04").Cap2
 
-                ElseIf .Concepto("04").Cap3 <> 0 Then
-                    .Concepto("04").Total = .Concepto("04").Cap3
+                ElseIf .Item("04").Cap3 <> 0 Then
+                    .Item("04").Total = .Item("04").Cap3
                 End If
 
                 '* PERCEPCION GRAVADA
-                .Concepto("PGR1").Total += .Concepto("04").Total
+                .Item("PGR1").Total += .Item("04").Total
 
-                .Concepto("04").Exento = 0
-                .Concepto("04").Gravado = .Concepto("04").Total - .Concepto("04").Exento
+                .Item("04").Exento = 0
+                .Item("04").Gravado = .Item("04").Total - .Item("04").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_04_HONORARIOS_ASIMILABLES_() : " & ex.Message)
@@ -159,12 +159,12 @@ Partial Public Class CLS_LORVEZA
             With mCONCEPTOS
 
                 ' A captured DPEND whose Cap1 is zero leaves concept 05 unchanged.
-                If .Concepto("DPEND").Capturado Then
+                If .Item("DPEND").Capturado Then
 
-                    If .Concepto("DPEND").Cap1 <> 0 Then
-                        .Concepto("DPEND").Total = .Concepto("DPEND").Cap1
-                        .Concepto("05").Cap1 = .Concepto("DPEND").Total
-                        .Concepto("05").Total = .Concepto("DPEND").Total * mTRABAJADOR.SueldoDiario
+                    If .Item("DPEND").Cap1 <> 0 Then
+                        .Item("DPEND").Total = .Item("DPEND").Cap1
+                        .Item("05").Cap1 = .Item("DPEND").Total
+                        .Item("05").Total = .Item("DPEND").Total * mTRABAJADOR.SueldoDiario
                     End If
 
                 ElseIf mTRABAJADOR.PercPeriodoAnt = 0 And
@@ -175,16 +175,16 @@ Partial Public Class CLS_LORVEZA
                     ' R, fell inside the previous period. Counts the days from that movement to
                     ' the period start: a movement on the 10th and a period starting on the 16th
                     ' give 6.
-                    .Concepto("DPEND").Total = DateDiff(DateInterval.DayOfYear, mTRABAJADOR.FechaUltimoMov, mPERIODO.FechaInicial)
-                    .Concepto("05").Cap1 = .Concepto("DPEND").Total
-                    .Concepto("05").Total = .Concepto("DPEND").Total * mTRABAJADOR.SueldoDiario
+                    .Item("DPEND").Total = DateDiff(DateInterval.DayOfYear, mTRABAJADOR.FechaUltimoMov, mPERIODO.FechaInicial)
+                    .Item("05").Cap1 = .Item("DPEND").Total
+                    .Item("05").Total = .Item("DPEND").Total * mTRABAJADOR.SueldoDiario
                 End If
 
                 '* PERCEPCION GRAVADA
-                .Concepto("PGR1").Total += .Concepto("05").Total
+                .Item("PGR1").Total += .Item("05").Total
 
-                .Concepto("05").Exento = 0
-                .Concepto("05").Gravado = .Concepto("05").Total - .Concepto("05").Exento
+                .Item("05").Exento = 0
+                .Item("05").Gravado = .Item("05").Total - .Item("05").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_05_DIAS_PENDIENTES_() : " & ex.Message)
@@ -199,22 +199,22 @@ Partial Public Class CLS_LORVEZA
 
                 ' Cap1, Cap2 or Cap3 is a day count, the first nonzero one wins, and it is paid at
                 ' the daily salary.
-                If .Concepto("05A").Cap1 <> 0 Then
-                    .Concepto("05A").Total = .Concepto("05A").Cap1 * mTRABAJADOR.SueldoDiario
+                If .Item("05A").Cap1 <> 0 Then
+                    .Item("05A").Total = .Item("05A").Cap1 * mTRABAJADOR.SueldoDiario
 
-                ElseIf .Concepto("05A").Cap2 <> 0 Then
-                    .Concepto("05A").Total = .Concepto("05A").Cap2 * mTRABAJADOR.SueldoDiario
+                ElseIf .Item("05A").Cap2 <> 0 Then
+                    .Item("05A").Total = .Item("05A").Cap2 * mTRABAJADOR.SueldoDiario
 
-                ElseIf .Concepto("05A").Cap3 <> 0 Then
-                    .Concepto("05A").Total = .Concepto("05A").Cap3 * mTRABAJADOR.SueldoDiario
+                ElseIf .Item("05A").Cap3 <> 0 Then
+                    .Item("05A").Total = .Item("05A").Cap3 * mTRABAJADOR.SueldoDiario
 
                 End If
 
                 '* PERCEPCION GRAVADA
-                .Concepto("PGR1").Total += .Concepto("05A").Total
+                .Item("PGR1").Total += .Item("05A").Total
 
-                .Concepto("05A").Exento = 0
-                .Concepto("05A").Gravado = .Concepto("05A").Total - .Concepto("05A").Exento
+                .Item("05A").Exento = 0
+                .Item("05A").Gravado = .Item("05A").Total - .Item("05A").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_05A_DIAS_PENDIENTES_B4_() : " & ex.Message)
@@ -229,12 +229,12 @@ Partial Public Class CLS_LORVEZA
                 With mCONCEPTOS
 
                     ' These totals restart at zero because everything below adds with +=.
-                    .Concepto("10").Total = 0
-                    .Concepto("EX10").Total = 0
+                    .Item("10").Total = 0
+                    .Item("EX10").Total = 0
 
 
-                    .Concepto("11").Total = 0
-                    .Concepto("BIMS").Total = 0
+                    .Item("11").Total = 0
+                    .Item("BIMS").Total = 0
 
                     Dim OHoras As New CLS_TIEMPoEXTRA
 
@@ -291,86 +291,86 @@ Partial Public Class CLS_LORVEZA
                             MontoActual = HorasMaximas
                             Montos = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, MontoActual, 0, Exentos)
 
-                            .Concepto("10").Cap1 += MontoActual
-                            .Concepto("10").Total += Montos(0)
-                            .Concepto("EX10").Total += Montos(1)
-                            .Concepto("PGR1").Total += Montos(2)
-                            .Concepto("10").Exento += Montos(1)
-                            .Concepto("10").Gravado = .Concepto("10").Total - .Concepto("10").Exento
+                            .Item("10").Cap1 += MontoActual
+                            .Item("10").Total += Montos(0)
+                            .Item("EX10").Total += Montos(1)
+                            .Item("PGR1").Total += Montos(2)
+                            .Item("10").Exento += Montos(1)
+                            .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
 
                             '*CALCULO HORAS TRIPLES
 
                             MontoActual = OHoras.HorasExtraActuales - HorasMaximas
                             ' A captured triple-hour count replaces the computed excess.
-                            If .Concepto("11").Cap1 <> 0 Then
-                                MontoActual = .Concepto("11").Cap1
+                            If .Item("11").Cap1 <> 0 Then
+                                MontoActual = .Item("11").Cap1
                             End If
                             MontosT = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, MontoActual)
 
-                            .Concepto("11").Cap1 += MontoActual
-                            .Concepto("11").Total += MontosT(0)
-                            .Concepto("PGR1").Total += MontosT(2)
+                            .Item("11").Cap1 += MontoActual
+                            .Item("11").Total += MontosT(0)
+                            .Item("PGR1").Total += MontosT(2)
                             '*SE DA A CONOCER EXPOSITIVAMENTE COMO DICE LA LEY
-                            .Concepto("11").Exento = 0
-                            .Concepto("11").Gravado = .Concepto("11").Total - .Concepto("11").Exento
+                            .Item("11").Exento = 0
+                            .Item("11").Gravado = .Item("11").Total - .Item("11").Exento
                         Else
 
                             MontoActual = OHoras.HorasExtraActuales
                             Montos = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, MontoActual, 0, Exentos)
 
-                            .Concepto("10").Cap1 += MontoActual
-                            .Concepto("10").Total += Montos(0)
-                            .Concepto("EX10").Total += Montos(1)
-                            .Concepto("PGR1").Total += Montos(2)
-                            .Concepto("10").Exento += Montos(1)
-                            .Concepto("10").Gravado = .Concepto("10").Total - .Concepto("10").Exento
+                            .Item("10").Cap1 += MontoActual
+                            .Item("10").Total += Montos(0)
+                            .Item("EX10").Total += Montos(1)
+                            .Item("PGR1").Total += Montos(2)
+                            .Item("10").Exento += Montos(1)
+                            .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
 
-                            If .Concepto("11").Cap1 <> 0 Then
+                            If .Item("11").Cap1 <> 0 Then
 
                                 '*CALCULO HORAS TRIPLES
-                                MontoActual = .Concepto("11").Cap1
+                                MontoActual = .Item("11").Cap1
                                 MontosT = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, MontoActual)
 
-                                .Concepto("11").Cap1 += MontoActual
-                                .Concepto("11").Total += MontosT(0)
-                                .Concepto("PGR1").Total += MontosT(2)
-                                .Concepto("11").Exento = 0
-                                .Concepto("11").Gravado = .Concepto("11").Total - .Concepto("11").Exento
+                                .Item("11").Cap1 += MontoActual
+                                .Item("11").Total += MontosT(0)
+                                .Item("PGR1").Total += MontosT(2)
+                                .Item("11").Exento = 0
+                                .Item("11").Gravado = .Item("11").Total - .Item("11").Exento
                             End If
 
                         End If
 
                         ' A captured amount in Cap2 replaces the holiday total, while the exempt
                         ' part is still computed from FestivoActual.
-                        If .Concepto("17").Cap2 <> 0 Then
+                        If .Item("17").Cap2 <> 0 Then
                             MontoActual = OHoras.FestivoActual
                             MontoD = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, MontoActual, Montos(1), Exentos)
 
-                            .Concepto("17").Total = .Concepto("17").Cap2
-                            .Concepto("EX17").Total += MontoD(1)
-                            .Concepto("PGR1").Total += MontoD(2)
-                            .Concepto("17").Exento += MontoD(1)
-                            .Concepto("17").Gravado = .Concepto("17").Total - .Concepto("17").Exento
+                            .Item("17").Total = .Item("17").Cap2
+                            .Item("EX17").Total += MontoD(1)
+                            .Item("PGR1").Total += MontoD(2)
+                            .Item("17").Exento += MontoD(1)
+                            .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                         Else
                             MontoActual = OHoras.FestivoActual
                             MontoD = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, MontoActual, Montos(1), Exentos)
 
-                            .Concepto("17").Cap1 += MontoActual
-                            .Concepto("17").Total += MontoD(0)
-                            .Concepto("EX17").Total += MontoD(1)
-                            .Concepto("PGR1").Total += MontoD(2)
-                            .Concepto("17").Exento += MontoD(1)
-                            .Concepto("17").Gravado = .Concepto("17").Total - .Concepto("17").Exento
+                            .Item("17").Cap1 += MontoActual
+                            .Item("17").Total += MontoD(0)
+                            .Item("EX17").Total += MontoD(1)
+                            .Item("PGR1").Total += MontoD(2)
+                            .Item("17").Exento += MontoD(1)
+                            .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                         End If
 
                         MontoActual = OHoras.DescansoActuales
                         MontosT = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, MontoActual, Montos(1) + MontoD(1), Exentos)
-                        .Concepto("18").Cap1 += MontoActual
-                        .Concepto("18").Total += MontosT(0)
-                        .Concepto("EX18").Total += MontosT(1)
-                        .Concepto("PGR1").Total += MontosT(2)
-                        .Concepto("18").Exento += MontosT(1)
-                        .Concepto("18").Gravado = .Concepto("18").Total - .Concepto("18").Exento
+                        .Item("18").Cap1 += MontoActual
+                        .Item("18").Total += MontosT(0)
+                        .Item("EX18").Total += MontosT(1)
+                        .Item("PGR1").Total += MontosT(2)
+                        .Item("18").Exento += MontosT(1)
+                        .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                     Else
 
                         '*SEMANA TRUNCA
@@ -382,10 +382,10 @@ Partial Public Class CLS_LORVEZA
                             MontoGravado = Montos(2)
                             Montos = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, MontoActual, ExentoAnterior, Exentos)
 
-                            .Concepto("10").Cap1 += MontoActual
-                            .Concepto("10").Total += Montos(0)
-                            .Concepto("EX10").Total += Montos(1)
-                            .Concepto("PGR1").Total += Montos(2)
+                            .Item("10").Cap1 += MontoActual
+                            .Item("10").Total += Montos(0)
+                            .Item("EX10").Total += Montos(1)
+                            .Item("PGR1").Total += Montos(2)
 
                             MontoActual = OHoras.HorasExtraAnteriores - HorasMaximas
                             MontosT = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, MontoActual)
@@ -404,18 +404,18 @@ Partial Public Class CLS_LORVEZA
                             MontoGravado = Montos(2)
                             Montos = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, MontoActual, ExentoAnterior, Exentos)
 
-                            .Concepto("10").Cap1 += MontoActual
-                            .Concepto("10").Total += Montos(0)
-                            .Concepto("EX10").Total += Montos(1)
-                            .Concepto("PGR1").Total += Montos(2)
+                            .Item("10").Cap1 += MontoActual
+                            .Item("10").Total += Montos(0)
+                            .Item("EX10").Total += Montos(1)
+                            .Item("PGR1").Total += Montos(2)
 
 
                         End If
 
 
-                        If .Concepto("17").Cap2 <> 0 Then
+                        If .Item("17").Cap2 <> 0 Then
                             '*HORAS FESTIVO
-                            .Concepto("17").Total = .Concepto("17").Cap2
+                            .Item("17").Total = .Item("17").Cap2
                         Else
 
                             MontoActual = OHoras.FestivoAnteriores
@@ -426,10 +426,10 @@ Partial Public Class CLS_LORVEZA
                             MontoGravado = MontoD(2)
                             MontoD = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, MontoActual, MontoAnterior, Exentos)
 
-                            .Concepto("17").Cap1 += MontoActual
-                            .Concepto("17").Total += MontoD(0)
-                            .Concepto("EX17").Total += MontoD(1)
-                            .Concepto("PGR1").Total += MontoD(2)
+                            .Item("17").Cap1 += MontoActual
+                            .Item("17").Total += MontoD(0)
+                            .Item("EX17").Total += MontoD(1)
+                            .Item("PGR1").Total += MontoD(2)
 
                         End If
 
@@ -440,18 +440,18 @@ Partial Public Class CLS_LORVEZA
                         MontoGravado = MontosT(2)
                         MontosT = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, MontoActual, MontoAnterior, Exentos)
 
-                        .Concepto("18").Cap1 += MontoActual
-                        .Concepto("18").Total += MontosT(0)
-                        .Concepto("EX18").Total += MontosT(1)
-                        .Concepto("PGR1").Total += MontosT(2)
+                        .Item("18").Cap1 += MontoActual
+                        .Item("18").Total += MontosT(0)
+                        .Item("EX18").Total += MontosT(1)
+                        .Item("PGR1").Total += MontosT(2)
 
                     End If
                     '*SE CALCULA EN BASE SOLO A LO EXENTO
 
                     '*PERCEPCION EXENTA
-                    .Concepto("EXEN").Total += .Concepto("EX10").Total
-                    .Concepto("EXEN").Total += .Concepto("EX17").Total
-                    .Concepto("EXEN").Total += .Concepto("EX18").Total
+                    .Item("EXEN").Total += .Item("EX10").Total
+                    .Item("EXEN").Total += .Item("EX17").Total
+                    .Item("EXEN").Total += .Item("EX18").Total
 
                 End With
             Catch ex As Exception
@@ -621,20 +621,20 @@ Partial Public Class CLS_LORVEZA
     Public Function p_12_ANTICIPO_SUELDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
-                If .Concepto("12").Cap1 <> 0 Then
-                    .Concepto("12").Total = .Concepto("12").Cap1
+                If .Item("12").Cap1 <> 0 Then
+                    .Item("12").Total = .Item("12").Cap1
 
-                ElseIf .Concepto("12").Cap2 <> 0 Then
-                    .Concepto("12").Total = .Concepto("12").Cap2
+                ElseIf .Item("12").Cap2 <> 0 Then
+                    .Item("12").Total = .Item("12").Cap2
 
-                ElseIf .Concepto("12").Cap3 <> 0 Then
-                    .Concepto("12").Total = .Concepto("12").Cap3
+                ElseIf .Item("12").Cap3 <> 0 Then
+                    .Item("12").Total = .Item("12").Cap3
                 End If
 
                 '* PERCEPCION GRAVADA
-                .Concepto("PGR1").Total += .Concepto("12").Total
-                .Concepto("12").Exento = 0
-                .Concepto("12").Gravado = .Concepto("12").Total - .Concepto("12").Exento
+                .Item("PGR1").Total += .Item("12").Total
+                .Item("12").Exento = 0
+                .Item("12").Gravado = .Item("12").Total - .Item("12").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_12_ANTICIPO_SUELDO_() : " & ex.Message)
@@ -648,20 +648,20 @@ Partial Public Class CLS_LORVEZA
         Try
             With mCONCEPTOS
 
-                If .Concepto("13").Cap1 <> 0 Then
-                    .Concepto("13").Total = .Concepto("13").Cap1
+                If .Item("13").Cap1 <> 0 Then
+                    .Item("13").Total = .Item("13").Cap1
 
-                ElseIf .Concepto("13").Cap2 <> 0 Then
-                    .Concepto("13").Total = .Concepto("13").Cap2
+                ElseIf .Item("13").Cap2 <> 0 Then
+                    .Item("13").Total = .Item("13").Cap2
 
-                ElseIf .Concepto("13").Cap3 <> 0 Then
-                    .Concepto("13").Total = .Concepto("13").Cap3
+                ElseIf .Item("13").Cap3 <> 0 Then
+                    .Item("13").Total = .Item("13").Cap3
                 End If
 
                 '* PERCEPCION GRAVADA
-                .Concepto("PGR1").Total += .Concepto("13").Total
-                .Concepto("13").Exento = 0
-                .Concepto("13").Gravado = .Concepto("13").Total - .Concepto("13").Exento
+                .Item("PGR1").Total += .Item("13").Total
+                .Item("13").Exento = 0
+                .Item("13").Gravado = .Item("13").Total - .Item("13").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_13_GRATIFICACIONES_() : " & ex.Message)

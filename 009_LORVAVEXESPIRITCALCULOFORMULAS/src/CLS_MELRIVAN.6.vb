@@ -28,7 +28,7 @@ Partial Public Class CLS_MELRIVAN
                                     ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
-            Dim mNOM_CONCEPTO As Nomina.CLS_CONCEPTO
+            Dim mNOM_CONCEPTO As CLS_CONCEPTO
             Dim Periodo As CLS_PERIODO = mPERIODO
             Dim SueldoBase As Double
             Dim mSueldo_Diario As Double

@@ -73,9 +73,9 @@ Implements I_FORMULARIO
            With mTRABAJADOR
 
                Try
-                   Dim Do_Percepciones_X_Concepto As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-                   Dim M_29_Periodo As ESPIRIT_DLL.CLS_PERIODO = mPERIODO
-                   Dim Do_Percepciones_Anual As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS = mANUALES
+                   Dim Do_Percepciones_X_Concepto As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+                   Dim M_29_Periodo As CLS_PERIODO = mPERIODO
+                   Dim Do_Percepciones_Anual As CLS_COLLECTION_CONCEPTOS = mANUALES
 
                    Dim limiteInferior113 As Double
                    Dim cuotaFija113 As Double
@@ -268,9 +268,9 @@ Implements I_FORMULARIO
            With mTRABAJADOR
 
                Try
-                   Dim Do_Percepciones_X_Concepto As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-                   Dim M_29_Periodo As ESPIRIT_DLL.CLS_PERIODO = mPERIODO
-                   Dim Do_Percepciones_Anual As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS = mANUALES
+                   Dim Do_Percepciones_X_Concepto As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+                   Dim M_29_Periodo As CLS_PERIODO = mPERIODO
+                   Dim Do_Percepciones_Anual As CLS_COLLECTION_CONCEPTOS = mANUALES
 
                    Dim limiteInferior113 As Double
                    Dim cuotaFija113 As Double
@@ -386,7 +386,7 @@ Implements I_FORMULARIO
        Public Overridable Function d_51B_REGLAMENTO_86_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
            Dim Reglamenticos As New DataTable()
            Try
-               Dim c As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+               Dim c As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
                Dim dbSueldofaltante As Double
                Dim dbBaseIsrOrd As Double
                Dim dbBaseIsrAG As Double
@@ -461,7 +461,7 @@ Implements I_FORMULARIO
        ''' </summary>
        Public Function d_51x_REGLAMENTO_86_PTU_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
            Try
-               Dim c As ESPIRIT_DLL.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+               Dim c As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
                Dim dbSueldofaltante As Double 'sueldo proyect
                Dim dbSueldofaltant86 As Double
                Dim lcNODIAS As Integer

@@ -28,13 +28,13 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
 
             ' These four day counters must already be calculated for this period. Negative values
             ' are kept and reduce the day count.
-            mINCIDENCIA = oCONCEPTOS.Concepto("DVIG").Total _
-                       + oCONCEPTOS.Concepto("DVAC").Total _
-                       + oCONCEPTOS.Concepto("DPEND").Total _
-                       + oCONCEPTOS.Concepto("DICG").Total
+            mINCIDENCIA = oCONCEPTOS.Item("DVIG").Total _
+                       + oCONCEPTOS.Item("DVAC").Total _
+                       + oCONCEPTOS.Item("DPEND").Total _
+                       + oCONCEPTOS.Item("DICG").Total
             'asi es...con negativos
-            mMINIMO = IIf(oCONCEPTOS.Concepto("45").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
-            mEXENTO = IIf(mCONCEPTOS.Concepto("45").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+            mMINIMO = IIf(oCONCEPTOS.Item("45").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+            mEXENTO = IIf(mCONCEPTOS.Item("45").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
 
             ' Monthly ceiling is 30 days of the chosen daily base. With a daily base of 100 the
             ' voucher amount can never pass 3000.
@@ -44,15 +44,15 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
             ' The exempt room left this month is 30 exempt days minus what EX49 has already
             ' accumulated this month. With an exempt daily value of 100 and 1200 already used,
             ' 1800 remains. A negative result is floored to 0 below.
-            mEXENTOMES = mSALDIA - oANUALES.Concepto("EX49").AcumuladoMensual
+            mEXENTOMES = mSALDIA - oANUALES.Item("EX49").AcumuladoMensual
 
             mEXENTOMES = IIf(mEXENTOMES <= 0, 0, mEXENTOMES)
-            mSB = IIf(oCONCEPTOS.Concepto("45").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+            mSB = IIf(oCONCEPTOS.Item("45").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             ' For a captured amount mANUAL stays 0. Nothing is exempt and the whole amount goes
             ' into PSGR.
-            If oCONCEPTOS.Concepto("45").Capturado Then
-                mMONTO = oCONCEPTOS.Concepto("45").Cap1
-                oCONCEPTOS.Concepto("45").Total = mMONTO
+            If oCONCEPTOS.Item("45").Capturado Then
+                mMONTO = oCONCEPTOS.Item("45").Cap1
+                oCONCEPTOS.Item("45").Total = mMONTO
             Else
                 Dim mTIPO As String = oTRABAJADOR.TipoTrabajador.Trim()
                 Dim mVALES As Double
@@ -67,8 +67,8 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
 
                 ' Month-to-date worked and vacation days are added on top of this period's
                 ' incidence days.
-                Dim mDIASVACA As Double = (mANUALES.Concepto("DVIG").AcumuladoMensual _
-                                                          + mANUALES.Concepto("DVAC").AcumuladoMensual)
+                Dim mDIASVACA As Double = (mANUALES.Item("DVIG").AcumuladoMensual _
+                                                          + mANUALES.Item("DVAC").AcumuladoMensual)
                 ' The amount is only calculated in the month-end period. In any other period
                 ' mMONTO stays 0, so 45, 49 and the exempt part all end up 0.
                 If mPERIODO.IsMesFin Then   'y/o es periodo de finiquito
@@ -86,21 +86,21 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
                 ' The exempt part is the lesser of the amount and the exempt room left this month.
                 If mMONTO > mEXENTOMES Then mANUAL = mEXENTOMES Else mANUAL = mMONTO
                 If Mid(mTRABAJADOR.ClaveSucursal.Trim, 1, 2) = "21" Then
-                    oCONCEPTOS.Concepto("45").Total = mMONTO
-                    oCONCEPTOS.Concepto("PVAL").Total = mMONTO
+                    oCONCEPTOS.Item("45").Total = mMONTO
+                    oCONCEPTOS.Item("PVAL").Total = mMONTO
                 Else
-                    oCONCEPTOS.Concepto("45").Total = 0
+                    oCONCEPTOS.Item("45").Total = 0
                 End If
             End If
 
-            oCONCEPTOS.Concepto("45").Total = mMONTO
+            oCONCEPTOS.Item("45").Total = mMONTO
             ' Concept 49, its exempt part and EX49 all receive the same exempt amount.
-            oCONCEPTOS.Concepto("49").Total = mANUAL
-            oCONCEPTOS.Concepto("49").Exento = mANUAL
-            oCONCEPTOS.Concepto("EX49").Total = mANUAL
+            oCONCEPTOS.Item("49").Total = mANUAL
+            oCONCEPTOS.Item("49").Exento = mANUAL
+            oCONCEPTOS.Item("EX49").Total = mANUAL
             ' PSGR accumulates the taxable remainder, so each call adds again. With 45 at 2000 and
             ' 1800 exempt, 200 is added.
-            oCONCEPTOS.Concepto("PSGR").Total += (oCONCEPTOS.Concepto("45").Total - oCONCEPTOS.Concepto("49").Exento)
+            oCONCEPTOS.Item("PSGR").Total += (oCONCEPTOS.Item("45").Total - oCONCEPTOS.Item("49").Exento)
         Catch ex As Exception
             ' Errors are shown and swallowed, and no value is returned on any path. Callers cannot
             ' tell that the calculation failed.
@@ -124,12 +124,12 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
 
                 If InStr(gPARAMS02.ConceptosPrevisionSocial, strBuscar) And oCONCEPTO.TipoConcepto.Trim() = "P" And oCONCEPTO.Total <> 0 Then
                     ' This adds to whatever 49 already holds rather than replacing it.
-                    oCONCEPTOS.Concepto("49").Total += oCONCEPTO.Total
+                    oCONCEPTOS.Item("49").Total += oCONCEPTO.Total
                 End If
             Next
             '**********************************************************
             '13 OCTUBRE 2012
-            oCONCEPTOS.Concepto("EX49").Total = oCONCEPTOS.Concepto("49").Total
+            oCONCEPTOS.Item("EX49").Total = oCONCEPTOS.Item("49").Total
 
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
@@ -143,7 +143,7 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
         Try
             ' Only a captured value is used: the first non-zero of Cap1, Cap2, Cap3. When not
             ' captured, the total is left as it was.
-            With mCONCEPTOS.Concepto("PIMTP")
+            With mCONCEPTOS.Item("PIMTP")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         .Total = .Cap1
@@ -169,7 +169,7 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
         Try
             ' Same rule as PIMTP: the first non-zero captured value wins, and the total is
             ' untouched when nothing is captured.
-            With mCONCEPTOS.Concepto("PIMTPC")
+            With mCONCEPTOS.Item("PIMTPC")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         .Total = .Cap1
@@ -192,7 +192,7 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
                                             mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
-            With mCONCEPTOS.Concepto("DVAC")
+            With mCONCEPTOS.Item("DVAC")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         .Total = .Cap1
@@ -226,8 +226,8 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
             Dim dtfechaInicial As Date
             Dim dtFechaFinal As Date
             ' Only Cap1 is read for captured paternity days, unlike the other day counters.
-            If oCONCEPTOS.Concepto("DPXP").Capturado Then
-                oCONCEPTOS.Concepto("DPXP").Total = oCONCEPTOS.Concepto("DPXP").Cap1
+            If oCONCEPTOS.Item("DPXP").Capturado Then
+                oCONCEPTOS.Item("DPXP").Total = oCONCEPTOS.Item("DPXP").Cap1
             Else
                 ' With "A" the search uses the period's cutoff dates, otherwise its calendar
                 ' dates.
@@ -250,8 +250,8 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
                 ' Each matching "PP" row counts as one day. Cap1 is overwritten with the count as
                 ' well as the total.
                 intDIAS = MOD_TABLAS.gdtAUSENTISMOSc.Select(strBuscar).Length
-                oCONCEPTOS.Concepto("DPXP").Cap1 = intDIAS
-                oCONCEPTOS.Concepto("DPXP").Total = intDIAS
+                oCONCEPTOS.Item("DPXP").Cap1 = intDIAS
+                oCONCEPTOS.Item("DPXP").Total = intDIAS
             End If
 
 
@@ -267,7 +267,7 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
         Try
             ' Pending days come only from capture. When nothing is captured, the total keeps its
             ' previous value.
-            With mCONCEPTOS.Concepto("DPEND")
+            With mCONCEPTOS.Item("DPEND")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         .Total = .Cap1
@@ -291,7 +291,7 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
                                             mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
-            With mCONCEPTOS.Concepto("DVIG")
+            With mCONCEPTOS.Item("DVIG")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         .Total = .Cap1
@@ -307,7 +307,7 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
                     ' DVAC and DPXP must be calculated before this, or their old totals are
                     ' subtracted. The result can be negative. c_DICG later subtracts permitted
                     ' days from this total.
-                    .Total = mTRABAJADOR.DiasTrabajados - (mCONCEPTOS.Concepto("DVAC").Total + mCONCEPTOS.Concepto("DPXP").Total)
+                    .Total = mTRABAJADOR.DiasTrabajados - (mCONCEPTOS.Item("DVAC").Total + mCONCEPTOS.Item("DPXP").Total)
 
                 End If
             End With
@@ -346,7 +346,7 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
             ' Each row of type F, S, O or R counts as one day of absence. The total is stored as a
             ' negative.
             intDIAS = MOD_TABLAS.gdtFALTAS.Select(strBuscar).Length
-            oCONCEPTOS.Concepto("DAUS").Total = intDIAS * -1
+            oCONCEPTOS.Item("DAUS").Total = intDIAS * -1
 
         Catch ex As Exception
             MessageBox.Show("c_DAUS_DiasAusentismo: " & ex.Message)
@@ -375,7 +375,7 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
                                 & "') and (tipo ='P')"
             ' Each unpaid permission row ("P") counts as one day, stored as a negative.
             intDIAS = MOD_TABLAS.gdtFALTAS.Select(strBuscar).Length
-            oCONCEPTOS.Concepto("DIPE").Total = intDIAS * -1
+            oCONCEPTOS.Item("DIPE").Total = intDIAS * -1
 
         Catch ex As Exception
             MessageBox.Show("c_DIPE_DiasPermisoSinGoce: " & ex.Message)
@@ -405,15 +405,15 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
             ' Paid permission days come from the absence table, not the faults table, and are
             ' stored positive.
             intDIAS = MOD_TABLAS.gdtAUSENTISMOSc.Select(strBuscar).Length
-            oCONCEPTOS.Concepto("DICG").Total = intDIAS
+            oCONCEPTOS.Item("DICG").Total = intDIAS
             'EN EL CONCEPTO CODIFICADO PARA DIAS VIGENTES hay que restar los dias que se les abona permiso con goce 
             'porque el concepto original los suma 
-            oCONCEPTOS.Concepto("DVIG").Total -= intDIAS
+            oCONCEPTOS.Item("DVIG").Total -= intDIAS
             'ahora bien....es posible que ellos envien a capturar los ps con goce como caso especial
             'por eso los restamos tambien a los dias vigentes.....porque estos ya vendrian descontados 
             'en la informacion del reloj checador....asi es que, nada mas para que no quede negativo 
             'hacemos esta valicion...
-            If oCONCEPTOS.Concepto("DVIG").Total < 0 Then oCONCEPTOS.Concepto("DVIG").Total = 0
+            If oCONCEPTOS.Item("DVIG").Total < 0 Then oCONCEPTOS.Item("DVIG").Total = 0
 
         Catch ex As Exception
             MessageBox.Show("c_DICG_DiasPermisoConGoce: " & ex.Message)
@@ -424,7 +424,7 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
                                          mPERIODO As CLS_PERIODO,
                                          mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            With mCONCEPTOS.Concepto("DDESC")
+            With mCONCEPTOS.Item("DDESC")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         .Total = .Cap1
@@ -457,7 +457,7 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
                                          mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
-            With mCONCEPTOS.Concepto("DINCAP")
+            With mCONCEPTOS.Item("DINCAP")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         .Total = .Cap1
@@ -483,7 +483,7 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
                         ' is captured, DINCS is left untouched.
                         If intIncap > 3 Then intIncap = 3
                         .Total = ilength * -1
-                        mCONCEPTOS.Concepto("DINCS").Total = intIncap
+                        mCONCEPTOS.Item("DINCS").Total = intIncap
                     End If
                 End If
 
@@ -501,7 +501,7 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
                                                  mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
-            With mCONCEPTOS.Concepto("DIASM")
+            With mCONCEPTOS.Item("DIASM")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         .Total = .Cap1
@@ -541,7 +541,7 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
                                                  mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
-            With mCONCEPTOS.Concepto("DIAST")
+            With mCONCEPTOS.Item("DIAST")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         .Total = .Cap1

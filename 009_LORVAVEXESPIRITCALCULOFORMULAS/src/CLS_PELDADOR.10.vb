@@ -10,16 +10,16 @@ Partial Public Class CLS_PELDADOR
         Try
 
             Dim mCONCEPTO As CLS_CONCEPTO
-            mCONCEPTO = mCONCEPTOS.Concepto("PVAC")
+            mCONCEPTO = mCONCEPTOS.Item("PVAC")
             ' The day base adds DVIG and DICG before CInt, which rounds halves to even: 14.5
             ' becomes 14. PVAC, PROPV and SAR all multiply by this same sum plus DVAC and DPEND.
-            Dim dias_vigentes As Integer = CInt(mCONCEPTOS.Concepto("DVIG").Total + mCONCEPTOS.Concepto("DICG").Total)
-            Dim dias_vacaciones As Integer = CInt(mCONCEPTOS.Concepto("DVAC").Total)
-            Dim dias_pendientes As Integer = CInt(mCONCEPTOS.Concepto("DPEND").Total)
-            Dim faltas_injustificadas As Integer = CInt((mCONCEPTOS.Concepto("DINCAP").Total))
-            Dim dias_maternidad As Integer = CInt(mCONCEPTOS.Concepto("DIASM").Total)
-            Dim dicg As Integer = CInt(mCONCEPTOS.Concepto("DIAST").Total)
-            Dim dias_ausentismo As Integer = CInt(mCONCEPTOS.Concepto("DAUS").Total)
+            Dim dias_vigentes As Integer = CInt(mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("DICG").Total)
+            Dim dias_vacaciones As Integer = CInt(mCONCEPTOS.Item("DVAC").Total)
+            Dim dias_pendientes As Integer = CInt(mCONCEPTOS.Item("DPEND").Total)
+            Dim faltas_injustificadas As Integer = CInt((mCONCEPTOS.Item("DINCAP").Total))
+            Dim dias_maternidad As Integer = CInt(mCONCEPTOS.Item("DIASM").Total)
+            Dim dicg As Integer = CInt(mCONCEPTOS.Item("DIAST").Total)
+            Dim dias_ausentismo As Integer = CInt(mCONCEPTOS.Item("DAUS").Total)
             'Verifica si el concepto fue capturado
             If mCONCEPTO.Capturado Then 'Si fué capturado {->
                 ' A captured value overrides the formula. The first nonzero of Cap1, Cap2, Cap3
@@ -60,14 +60,14 @@ Partial Public Class CLS_PELDADOR
         Try
 
             Dim mCONCEPTO As CLS_CONCEPTO
-            mCONCEPTO = mCONCEPTOS.Concepto("PROPV")
-            Dim dias_vigentes As Integer = CInt(mCONCEPTOS.Concepto("DVIG").Total + mCONCEPTOS.Concepto("DICG").Total)
-            Dim dias_vacaciones As Integer = CInt(mCONCEPTOS.Concepto("DVAC").Total)
-            Dim dias_pendientes As Integer = CInt(mCONCEPTOS.Concepto("DPEND").Total)
-            Dim faltas_injustificadas As Integer = CInt((mCONCEPTOS.Concepto("DINCAP").Total))
-            Dim dias_maternidad As Integer = CInt(mCONCEPTOS.Concepto("DIASM").Total)
-            Dim dicg As Integer = CInt(mCONCEPTOS.Concepto("DIAST").Total)
-            Dim dias_ausentismo As Integer = CInt(mCONCEPTOS.Concepto("DAUS").Total)
+            mCONCEPTO = mCONCEPTOS.Item("PROPV")
+            Dim dias_vigentes As Integer = CInt(mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("DICG").Total)
+            Dim dias_vacaciones As Integer = CInt(mCONCEPTOS.Item("DVAC").Total)
+            Dim dias_pendientes As Integer = CInt(mCONCEPTOS.Item("DPEND").Total)
+            Dim faltas_injustificadas As Integer = CInt((mCONCEPTOS.Item("DINCAP").Total))
+            Dim dias_maternidad As Integer = CInt(mCONCEPTOS.Item("DIASM").Total)
+            Dim dicg As Integer = CInt(mCONCEPTOS.Item("DIAST").Total)
+            Dim dias_ausentismo As Integer = CInt(mCONCEPTOS.Item("DAUS").Total)
             'Verifica si el concepto fue capturado
             If mCONCEPTO.Capturado Then 'Si fué capturado {->
                 If mCONCEPTO.Cap1 <> 0 Then
@@ -103,14 +103,14 @@ Partial Public Class CLS_PELDADOR
         Try
 
             Dim mCONCEPTO As CLS_CONCEPTO
-            mCONCEPTO = mCONCEPTOS.Concepto("SAR")
-            Dim dias_vigentes As Integer = CInt(mCONCEPTOS.Concepto("DVIG").Total + mCONCEPTOS.Concepto("DICG").Total)
-            Dim dias_vacaciones As Integer = CInt(mCONCEPTOS.Concepto("DVAC").Total)
-            Dim dias_pendientes As Integer = CInt(mCONCEPTOS.Concepto("DPEND").Total)
-            Dim faltas_injustificadas As Integer = CInt((mCONCEPTOS.Concepto("DINCAP").Total))
-            Dim dias_maternidad As Integer = CInt(mCONCEPTOS.Concepto("DIASM").Total)
-            Dim dicg As Integer = CInt(mCONCEPTOS.Concepto("DIAST").Total)
-            Dim dias_ausentismo As Integer = CInt(mCONCEPTOS.Concepto("DAUS").Total)
+            mCONCEPTO = mCONCEPTOS.Item("SAR")
+            Dim dias_vigentes As Integer = CInt(mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("DICG").Total)
+            Dim dias_vacaciones As Integer = CInt(mCONCEPTOS.Item("DVAC").Total)
+            Dim dias_pendientes As Integer = CInt(mCONCEPTOS.Item("DPEND").Total)
+            Dim faltas_injustificadas As Integer = CInt((mCONCEPTOS.Item("DINCAP").Total))
+            Dim dias_maternidad As Integer = CInt(mCONCEPTOS.Item("DIASM").Total)
+            Dim dicg As Integer = CInt(mCONCEPTOS.Item("DIAST").Total)
+            Dim dias_ausentismo As Integer = CInt(mCONCEPTOS.Item("DAUS").Total)
             'Verifica si el concepto fue capturado
             If mCONCEPTO.Capturado Then 'Si fué capturado {->
                 If mCONCEPTO.Cap1 <> 0 Then
@@ -136,16 +136,16 @@ Partial Public Class CLS_PELDADOR
         Try
             Dim mCONCEPTO As CLS_CONCEPTO
             ' Both totals are reset first, so a rerun does not add onto the previous result.
-            mCONCEPTOS.Concepto("PERC").Total = 0
-            mCONCEPTOS.Concepto("NOGR").Total = 0
+            mCONCEPTOS.Item("PERC").Total = 0
+            mCONCEPTOS.Item("NOGR").Total = 0
             For Each mCONCEPTO In mCONCEPTOS
                 If mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Totaliza Then
-                    mCONCEPTOS.Concepto("PERC").Total += mCONCEPTO.Total
+                    mCONCEPTOS.Item("PERC").Total += mCONCEPTO.Total
                 End If
                 ' NOGR takes AJUSTE percepciones whether or not they have Totaliza set, so they
                 ' can count in both PERC and NOGR.
                 If mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.ClaseCon.Trim = "AJUSTE" Then
-                    mCONCEPTOS.Concepto("NOGR").Total += mCONCEPTO.Total
+                    mCONCEPTOS.Item("NOGR").Total += mCONCEPTO.Total
                 End If
             Next
         Catch ex As Exception
@@ -156,10 +156,10 @@ Partial Public Class CLS_PELDADOR
     Public Function c_DEDU_DEDUCCIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCONCEPTO As CLS_CONCEPTO
-            mCONCEPTOS.Concepto("DEDU").Total = 0
+            mCONCEPTOS.Item("DEDU").Total = 0
             For Each mCONCEPTO In mCONCEPTOS
                 If mCONCEPTO.TipoConcepto.Trim = "D" And mCONCEPTO.Totaliza Then
-                    mCONCEPTOS.Concepto("DEDU").Total += mCONCEPTO.Total
+                    mCONCEPTOS.Item("DEDU").Total += mCONCEPTO.Total
                 End If
             Next
 
@@ -173,24 +173,24 @@ Partial Public Class CLS_PELDADOR
             ' Net pay is read from PERC and DEDU as they stand, so both must already be computed
             ' for this worker and period.
             With mCONCEPTOS
-                If .Concepto("CHEQ").Capturado Then
-                    If .Concepto("CHEQ").Cap1 <> 0 Then
-                        .Concepto("CHEQ").Total = .Concepto("CHEQ").Cap1
-                    ElseIf .Concepto("CHEQ").Cap2 <> 0 Then
-                        .Concepto("CHEQ").Total = .Concepto("CHEQ").Cap2
-                    ElseIf .Concepto("CHEQ").Cap3 <> 0 Then
-                        .Concepto("CHEQ").Total = .Concepto("CHEQ").Cap3
+                If .Item("CHEQ").Capturado Then
+                    If .Item("CHEQ").Cap1 <> 0 Then
+                        .Item("CHEQ").Total = .Item("CHEQ").Cap1
+                    ElseIf .Item("CHEQ").Cap2 <> 0 Then
+                        .Item("CHEQ").Total = .Item("CHEQ").Cap2
+                    ElseIf .Item("CHEQ").Cap3 <> 0 Then
+                        .Item("CHEQ").Total = .Item("CHEQ").Cap3
                     ' This branch is reached only when all three captures are zero, so Total
                     ' becomes 0.
-                    ElseIf .Concepto("CHEQ").Cap1 = 0 Then
-                        .Concepto("CHEQ").Total = .Concepto("CHEQ").Cap1
+                    ElseIf .Item("CHEQ").Cap1 = 0 Then
+                        .Item("CHEQ").Total = .Item("CHEQ").Cap1
                     End If
                 Else
                     ' When not captured, CHEQ is set only for TARJETA or CHEQUE. For any other pay
                     ' type it keeps its earlier value. The comparison ignores case and surrounding
                     ' spaces.
                     If UCase(mTRABAJADOR.TipoPago.Trim) = "TARJETA" Or UCase(mTRABAJADOR.TipoPago.Trim) = "CHEQUE" Then
-                        .Concepto("CHEQ").Total = .Concepto("PERC").Total - .Concepto("DEDU").Total
+                        .Item("CHEQ").Total = .Item("PERC").Total - .Item("DEDU").Total
                     End If
                 End If
             End With
@@ -206,7 +206,7 @@ Partial Public Class CLS_PELDADOR
                 With mCONCEPTOS
                     ' CHEQ1 subtracts only concepts 51, 59, 65 and REDO from PERC, not the whole
                     ' DEDU total.
-                    .Concepto("CHEQ1").Total = .Concepto("PERC").Total - (.Concepto("51").Total + .Concepto("59").Total + .Concepto("65").Total + .Concepto("REDO").Total)
+                    .Item("CHEQ1").Total = .Item("PERC").Total - (.Item("51").Total + .Item("59").Total + .Item("65").Total + .Item("REDO").Total)
                 End With
             End If
         Catch ex As Exception
@@ -217,19 +217,19 @@ Partial Public Class CLS_PELDADOR
     Public Function c_TOTA_NOMINA_EN_EFECTIVO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
-                If .Concepto("TOTA").Capturado Then
-                    If .Concepto("TOTA").Cap1 <> 0 Then
-                        .Concepto("TOTA").Total = .Concepto("TOTA").Cap1
-                    ElseIf .Concepto("TOTA").Cap2 <> 0 Then
-                        .Concepto("TOTA").Total = .Concepto("TOTA").Cap2
-                    ElseIf .Concepto("TOTA").Cap3 <> 0 Then
-                        .Concepto("TOTA").Total = .Concepto("TOTA").Cap3
-                    ElseIf .Concepto("TOTA").Cap1 = 0 Then
-                        .Concepto("TOTA").Total = .Concepto("TOTA").Cap1
+                If .Item("TOTA").Capturado Then
+                    If .Item("TOTA").Cap1 <> 0 Then
+                        .Item("TOTA").Total = .Item("TOTA").Cap1
+                    ElseIf .Item("TOTA").Cap2 <> 0 Then
+                        .Item("TOTA").Total = .Item("TOTA").Cap2
+                    ElseIf .Item("TOTA").Cap3 <> 0 Then
+                        .Item("TOTA").Total = .Item("TOTA").Cap3
+                    ElseIf .Item("TOTA").Cap1 = 0 Then
+                        .Item("TOTA").Total = .Item("TOTA").Cap1
                     End If
                 Else
                     If UCase(mTRABAJADOR.TipoPago.Trim) = "EFECTIVO" Then
-                        .Concepto("TOTA").Total = .Concepto("PERC").Total - .Concepto("DEDU").Total
+                        .Item("TOTA").Total = .Item("PERC").Total - .Item("DEDU").Total
                     End If
                 End If
             End With
@@ -241,19 +241,19 @@ Partial Public Class CLS_PELDADOR
         Try
             With mCONCEPTOS
                 Dim total As Double
-                total = .Concepto("PERC").Total - .Concepto("DEDU").Total
+                total = .Item("PERC").Total - .Item("DEDU").Total
                 ' All three outputs are cleared first, so exactly one holds the net and an
                 ' unrecognised pay type leaves all three at 0. Here TARJETA goes to TARJ, whereas
                 ' the other rules put it in CHEQ.
-                .Concepto("CHEQ").Total = 0
-                .Concepto("TOTA").Total = 0
-                .Concepto("TARJ").Total = 0
+                .Item("CHEQ").Total = 0
+                .Item("TOTA").Total = 0
+                .Item("TARJ").Total = 0
                 If UCase(mTRABAJADOR.TipoPago.Trim) = "TARJETA" Then
-                    .Concepto("TARJ").Total = total
+                    .Item("TARJ").Total = total
                 ElseIf UCase(mTRABAJADOR.TipoPago.Trim) = "CHEQUE" Then
-                    .Concepto("CHEQ").Total = total
+                    .Item("CHEQ").Total = total
                 ElseIf UCase(mTRABAJADOR.TipoPago.Trim) = "EFECTIVO" Then
-                    .Concepto("TOTA").Total = total
+                    .Item("TOTA").Total = total
                 End If
             End With
 
@@ -275,7 +275,7 @@ Partial Public Class CLS_PELDADOR
                     TotalCon += mCONCEPTO.Exento
                 End If
             Next
-            mCONCEPTOS.Concepto("EXEN").Total = TotalCon
+            mCONCEPTOS.Item("EXEN").Total = TotalCon
 
         Catch ex As Exception
             MessageBox.Show("c_EXEN_EXENTOS_NOMINA_ : " & ex.Message)
@@ -288,10 +288,10 @@ Partial Public Class CLS_PELDADOR
                 ' Example: EXEN 1000 at 30 gives EXDED 300 and EXNDE 700.
                 If gPARAMS02.FactorSubcidio <> 0 Then
                     Dim subsidio As Double = gPARAMS02.FactorSubcidio / 100
-                    Dim exdeducible As Double = .Concepto("EXEN").Total * subsidio
-                    Dim exno_deducible As Double = .Concepto("EXEN").Total - exdeducible
-                    .Concepto("EXDED").Total = exdeducible
-                    .Concepto("EXNDE").Total = exno_deducible
+                    Dim exdeducible As Double = .Item("EXEN").Total * subsidio
+                    Dim exno_deducible As Double = .Item("EXEN").Total - exdeducible
+                    .Item("EXDED").Total = exdeducible
+                    .Item("EXNDE").Total = exno_deducible
                 End If
             End With
         Catch ex As Exception
@@ -309,7 +309,7 @@ Partial Public Class CLS_PELDADOR
         Try
             Dim mCONCEPTO As CLS_CONCEPTO
             Dim StrBusca As String
-            mCONCEPTOS.Concepto("2%SN").Total = 0
+            mCONCEPTOS.Item("2%SN").Total = 0
             For Each mCONCEPTO In mCONCEPTOS
                 ' The trailing comma makes the search look for "key," inside the comma-separated
                 ' list. A nonzero InStr position counts as found.
@@ -317,7 +317,7 @@ Partial Public Class CLS_PELDADOR
                 If InStr(gPARAMS02.Conceptos2pSn, StrBusca) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
                     ' The parameter is applied as stored, without dividing by 100, unlike
                     ' FactorSubcidio.
-                    mCONCEPTOS.Concepto("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
+                    mCONCEPTOS.Item("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                 End If
             Next
         Catch ex As Exception
@@ -328,9 +328,9 @@ Partial Public Class CLS_PELDADOR
         Try
             ' Every pay type other than TARJETA or CHEQUE zeroes TOTA instead.
             If UCase(mTRABAJADOR.TipoPago.Trim) = "TARJETA" Or UCase(mTRABAJADOR.TipoPago.Trim) = "CHEQUE" Then
-                mCONCEPTOS.Concepto("CHEQ").Total = 0
+                mCONCEPTOS.Item("CHEQ").Total = 0
             Else
-                mCONCEPTOS.Concepto("TOTA").Total = 0
+                mCONCEPTOS.Item("TOTA").Total = 0
             End If
         Catch ex As Exception
             MessageBox.Show("c_NO_CALCULADO_INCAPACITADO : " & ex.Message)

@@ -41,9 +41,9 @@ Partial Public Class CLS_PELRIRIO
 	Public Overridable Function d_51_ISPT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) As Object
 		Dim Limite_inferior As Double, Cuota_fija As Double, Excedente As Double, Ispt As Double, Tasa_exd As Double, SUBSIDIO As Double, SumaQuincenal As Double, ImpuestoTotal As Double, Resultado As Double
 		Dim AcumQuinAnterior As Double, GravadoMes As Double
-		Dim TablaIsptSem As modelo.CLS_TABLAS_IMPUESTOS
-		Dim Tabla As modelo.CLS_TABLAS_IMPUESTOS
-		Dim TablaSusidio As modelo.CLS_TABLAS_IMPUESTOS
+		Dim TablaIsptSem As CLS_TABLAS_IMPUESTOS
+		Dim Tabla As CLS_TABLAS_IMPUESTOS
+		Dim TablaSusidio As CLS_TABLAS_IMPUESTOS
 		Dim mT As CLS_TRABAJADORc
 		Try
 			mT = mTRABAJADOR
@@ -205,9 +205,9 @@ Partial Public Class CLS_PELRIRIO
 	Public Overridable Function d_51_ISPT_Proyecta(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) As Object
 		Dim Limite_inferior As Double, Cuota_fija As Double, Excedente As Double, Ispt As Double, Tasa_exd As Double, SUBSIDIO As Double, Resultado As Double
 		Dim SecuenciasFaltantes As Integer
-		Dim TablaIspt As modelo.CLS_TABLAS_IMPUESTOS
-		Dim TablaIsptSem As modelo.CLS_TABLAS_IMPUESTOS
-		Dim TablaSusidio As modelo.CLS_TABLAS_IMPUESTOS
+		Dim TablaIspt As CLS_TABLAS_IMPUESTOS
+		Dim TablaIsptSem As CLS_TABLAS_IMPUESTOS
+		Dim TablaSusidio As CLS_TABLAS_IMPUESTOS
 		Dim mT As CLS_TRABAJADORc
 		Try
 			mT = mTRABAJADOR
@@ -299,9 +299,9 @@ Partial Public Class CLS_PELRIRIO
 	Public Overridable Function d_51_ISPT_ProyectaSUBSMen(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) As Object
 		Dim Limite_inferior As Double, Cuota_fija As Double, Excedente As Double, Ispt As Double, Tasa_exd As Double, SUBSIDIO As Double, Resultado As Double
 		Dim SecuenciasFaltantes As Double
-		Dim TablaIspt As modelo.CLS_TABLAS_IMPUESTOS
-		Dim TablaIsptSem As modelo.CLS_TABLAS_IMPUESTOS
-		Dim TablaSusidio As modelo.CLS_TABLAS_IMPUESTOS
+		Dim TablaIspt As CLS_TABLAS_IMPUESTOS
+		Dim TablaIsptSem As CLS_TABLAS_IMPUESTOS
+		Dim TablaSusidio As CLS_TABLAS_IMPUESTOS
 		Dim mT As CLS_TRABAJADORc
 		Try
 			mT = mTRABAJADOR

@@ -10,7 +10,7 @@ Partial Public Class CLS_RALMEDOR
     ''' keep their new values.
     ''' </summary>
     Public Function p_45_ValesDespensa(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
-        Dim oTrabajador As CLS_ESPIRIT.CLS_TRABAJADORc = Nothing
+        Dim oTrabajador As CLS_TRABAJADORc = Nothing
         Try
             Dim oPeriodo = mPERIODO 'Mensual ó Quincenal
             oTrabajador = mTRABAJADOR 'Trabajador
@@ -189,7 +189,7 @@ Partial Public Class CLS_RALMEDOR
     End Function
 
     Overridable Function d_51_ISPT_SegunTabla(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        Dim oTrabajador As CLS_ESPIRIT.CLS_TRABAJADORc = Nothing
+        Dim oTrabajador As CLS_TRABAJADORc = Nothing
         Try
             oTrabajador = mTRABAJADOR
             Dim oConceptos = mCONCEPTOS
@@ -252,7 +252,7 @@ Partial Public Class CLS_RALMEDOR
     End Function
 
     Public Overridable Function d_51_ISPT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS)
-        Dim oTrabajador As CLS_ESPIRIT.CLS_TRABAJADORc = Nothing
+        Dim oTrabajador As CLS_TRABAJADORc = Nothing
         Try
             oTrabajador = mTRABAJADOR
             Dim oConceptos = mCONCEPTOS
@@ -576,7 +576,7 @@ Partial Public Class CLS_RALMEDOR
                     mCONCEPTOS.Item("51C").Total = 0
                 End If
             ElseIf Not mSALDOS Is Nothing Then
-                For Each oItem As CLS_ESPIRIT.CLS_SALDOS In mSALDOS
+                For Each oItem As CLS_SALDOS In mSALDOS
                     If oItem.ClaveConcepto = "51C" Then
                         ' The scheduled discount is deducted while the balance exceeds it;
                         ' otherwise the whole remaining balance is deducted. Balance 1000 with

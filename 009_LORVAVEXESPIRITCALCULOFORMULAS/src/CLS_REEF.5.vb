@@ -392,24 +392,24 @@ Partial Public Class CLS_REEF
                     '
                     DiasProyecta = 30.4166
                     '
-                    DiasPeriodo = .Concepto("DVIG").Total + .Concepto("DVAC").Total + .Concepto("DPEND").Total
+                    DiasPeriodo = .Item("DVIG").Total + .Item("DVAC").Total + .Item("DPEND").Total
                     ' DiasProyecta is fixed at 30.4166 just above, so the global value read at
                     ' 322 has no effect here. Example: 3,000 over 7 days gives 13,035.69. With
                     ' no days, DiasPeriodo is 0 and this gives Infinity or NaN rather than an
                     ' exception.
-                    PGRAV_Proyecta = (.Concepto("PGR1").Total / DiasPeriodo) * DiasProyecta
+                    PGRAV_Proyecta = (.Item("PGR1").Total / DiasPeriodo) * DiasProyecta
                     '
-                    If .Concepto("PGR1").Cap1 <> 0 Then
-                        .Concepto("PGR1").Total = .Concepto("PGR1").Cap1
-                        PGRAV_Proyecta = (.Concepto("PGR1").Total / DiasPeriodo) * DiasProyecta
+                    If .Item("PGR1").Cap1 <> 0 Then
+                        .Item("PGR1").Total = .Item("PGR1").Cap1
+                        PGRAV_Proyecta = (.Item("PGR1").Total / DiasPeriodo) * DiasProyecta
                     Else
-                        If .Concepto("PGR1").Cap2 <> 0 Then
-                            .Concepto("PGR1").Total = .Concepto("PGR1").Cap2
-                            PGRAV_Proyecta = (.Concepto("PGR1").Total / DiasPeriodo) * DiasProyecta
+                        If .Item("PGR1").Cap2 <> 0 Then
+                            .Item("PGR1").Total = .Item("PGR1").Cap2
+                            PGRAV_Proyecta = (.Item("PGR1").Total / DiasPeriodo) * DiasProyecta
                         Else
-                            If .Concepto("PGR1").Cap3 <> 0 Then
-                                .Concepto("PGR1").Total = .Concepto("PGR1").Cap3
-                                PGRAV_Proyecta = (.Concepto("PGR1").Total / DiasPeriodo) * DiasProyecta
+                            If .Item("PGR1").Cap3 <> 0 Then
+                                .Item("PGR1").Total = .Item("PGR1").Cap3
+                                PGRAV_Proyecta = (.Item("PGR1").Total / DiasPeriodo) * DiasProyecta
                             End If
                         End If
                     End If
@@ -422,16 +422,16 @@ Partial Public Class CLS_REEF
                     cuotafija = Nom.CuotaFija
                     Excedente = Nom.Excedente / 100#
                     Impuesto = ((PGRAV_Proyecta - LimiteInferior) * Excedente) + cuotafija
-                    .Concepto("IMP1").Total = (Impuesto / DiasProyecta) * DiasPeriodo
-                    If .Concepto("IMP1").Capturado Then
-                        If .Concepto("IMP1").Cap1 <> 0 Then
-                            .Concepto("IMP1").Total = .Concepto("IMP1").Cap1
+                    .Item("IMP1").Total = (Impuesto / DiasProyecta) * DiasPeriodo
+                    If .Item("IMP1").Capturado Then
+                        If .Item("IMP1").Cap1 <> 0 Then
+                            .Item("IMP1").Total = .Item("IMP1").Cap1
                         Else
-                            If .Concepto("IMP1").Cap2 <> 0 Then
-                                .Concepto("IMP1").Total = .Concepto("IMP1").Cap2
+                            If .Item("IMP1").Cap2 <> 0 Then
+                                .Item("IMP1").Total = .Item("IMP1").Cap2
                             Else
-                                If .Concepto("IMP1").Cap3 <> 0 Then
-                                    .Concepto("IMP1").Total = .Concepto("IMP1").Cap3
+                                If .Item("IMP1").Cap3 <> 0 Then
+                                    .Item("IMP1").Total = .Item("IMP1").Cap3
                                 End If
                             End If
                         End If
@@ -444,60 +444,60 @@ Partial Public Class CLS_REEF
                     ' both the 113 marginal rate and the 114 rate, plus the 114 fee, scaled by
                     ' FactorSubcidio.
                     DISUB = ((((PGRAV_Proyecta - LimiteInferiorS) * Excedente * ExcedenteS) + cuotafijaS) * LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.FactorSubcidio)
-                    .Concepto("SUBS").Total = (DISUB / DiasProyecta) * DiasPeriodo
+                    .Item("SUBS").Total = (DISUB / DiasProyecta) * DiasPeriodo
                     ' SUBN holds the part of the gross subsidy left out by FactorSubcidio.
                     ' Example: a gross of 500 with factor 0.8 gives a SUBS basis of 400 and a
                     ' SUBN basis of 100, both prorated to the period days.
-                    .Concepto("SUBN").Total = (((((PGRAV_Proyecta - LimiteInferiorS) * Excedente * ExcedenteS) + cuotafijaS) - DISUB) / DiasProyecta) * DiasPeriodo
+                    .Item("SUBN").Total = (((((PGRAV_Proyecta - LimiteInferiorS) * Excedente * ExcedenteS) + cuotafijaS) - DISUB) / DiasProyecta) * DiasPeriodo
                     '
                     DCRED = Cred.CuotaFija
-                    .Concepto("CRED").Total = DCRED / DiasProyecta * DiasPeriodo
-                    If .Concepto("CRED").Cap1 <> 0 Then
-                        .Concepto("CRED").Total = .Concepto("CRED").Cap1
+                    .Item("CRED").Total = DCRED / DiasProyecta * DiasPeriodo
+                    If .Item("CRED").Cap1 <> 0 Then
+                        .Item("CRED").Total = .Item("CRED").Cap1
                     Else
-                        If .Concepto("CRED").Cap2 <> 0 Then
-                            .Concepto("CRED").Total = .Concepto("CRED").Cap2
+                        If .Item("CRED").Cap2 <> 0 Then
+                            .Item("CRED").Total = .Item("CRED").Cap2
                         Else
-                            If .Concepto("CRED").Cap3 <> 0 Then
-                                .Concepto("CRED").Total = .Concepto("CRED").Cap3
+                            If .Item("CRED").Cap3 <> 0 Then
+                                .Item("CRED").Total = .Item("CRED").Cap3
                             End If
                         End If
                     End If
                     '
-                    Dim ISPT As Double = .Concepto("IMP1").Total - (.Concepto("SUBS").Total + .Concepto("CRED").Total)
+                    Dim ISPT As Double = .Item("IMP1").Total - (.Item("SUBS").Total + .Item("CRED").Total)
                     ' Here a net of 0 falls to the else branch, so 51A is written even when it
                     ' is 0.
                     If ISPT > 0 Then
-                        .Concepto("51").Total = ISPT
-                        .Concepto("51A").Total = 0
+                        .Item("51").Total = ISPT
+                        .Item("51A").Total = 0
                     Else
-                        .Concepto("51").Total = 0
-                        .Concepto("51A").Total = ISPT
+                        .Item("51").Total = 0
+                        .Item("51A").Total = ISPT
                     End If
-                    If .Concepto("51").Capturado Then
-                        If .Concepto("51").Cap1 <> 0 Then
-                            .Concepto("51").Total = .Concepto("51").Cap1
+                    If .Item("51").Capturado Then
+                        If .Item("51").Cap1 <> 0 Then
+                            .Item("51").Total = .Item("51").Cap1
                         Else
-                            If .Concepto("51").Cap2 <> 0 Then
-                                .Concepto("51").Total = .Concepto("51").Cap2
+                            If .Item("51").Cap2 <> 0 Then
+                                .Item("51").Total = .Item("51").Cap2
                             Else
-                                If .Concepto("51").Cap3 <> 0 Then
-                                    .Concepto("51").Total = .Concepto("51").Cap3
+                                If .Item("51").Cap3 <> 0 Then
+                                    .Item("51").Total = .Item("51").Cap3
                                 End If
                             End If
                         End If
                     End If
                     '
-                    If .Concepto("51A").Cap1 <> 0 Then
+                    If .Item("51A").Cap1 <> 0 Then
                         ' Entered 51A values apply whether or not 51A is flagged as captured,
                         ' and 51 is not cleared here.
-                        .Concepto("51A").Total = .Concepto("51A").Cap1
+                        .Item("51A").Total = .Item("51A").Cap1
                     Else
-                        If .Concepto("51A").Cap2 <> 0 Then
-                            .Concepto("51A").Total = .Concepto("51A").Cap2
+                        If .Item("51A").Cap2 <> 0 Then
+                            .Item("51A").Total = .Item("51A").Cap2
                         Else
-                            If .Concepto("51A").Cap3 <> 0 Then
-                                .Concepto("51A").Total = .Concepto("51A").Cap3
+                            If .Item("51A").Cap3 <> 0 Then
+                                .Item("51A").Total = .Item("51A").Cap3
                             End If
                         End If
                     End If

@@ -191,7 +191,7 @@ Partial Public Class CLS_RESIDENCIAL
     Public Overridable Overloads Function d_51_ISPT_SegunTabla(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                          ByVal mPERIODO As CLS_PERIODO, _
                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        Dim oTRABAJADOR As CLST.CLS_TRABAJADORc
+        Dim oTRABAJADOR As CLS_TRABAJADORc
         Try
 
             oTRABAJADOR = mTRABAJADOR
@@ -264,12 +264,12 @@ Partial Public Class CLS_RESIDENCIAL
                                          ByVal mPERIODO As CLS_PERIODO, _
                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                                          ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
-        Dim oTRABAJADOR As CLST.CLS_TRABAJADORc
+        Dim oTRABAJADOR As CLS_TRABAJADORc
         Try
 
             oTRABAJADOR = mTRABAJADOR
             Dim mCONCEPTO_RECIBO As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mPERIO As CLS.CLS_PERIODO = mPERIODO
+            Dim mPERIO As CLS_PERIODO = mPERIODO
             Dim mCONCEPTO_MES As CLS_COLLECTION_CONCEPTOS = mANUALES
 
             Dim LimiteInferior As Double
@@ -448,13 +448,13 @@ Partial Public Class CLS_RESIDENCIAL
                                          ByVal mPERIODO As CLS_PERIODO, _
                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                                          ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
-        Dim oTRABAJADOR As CLST.CLS_TRABAJADORc
+        Dim oTRABAJADOR As CLS_TRABAJADORc
 
         Try
 
             oTRABAJADOR = mTRABAJADOR
             Dim mCONCEPTO_RECIBO As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mPERIO As CLS.CLS_PERIODO = mPERIODO
+            Dim mPERIO As CLS_PERIODO = mPERIODO
             Dim mCONCEPTO_MES As CLS_COLLECTION_CONCEPTOS = mANUALES
             Dim DiasFaltantes As Integer
             ' These are the remaining periods in the month, current included, e.g. 4 periods
@@ -569,13 +569,13 @@ Partial Public Class CLS_RESIDENCIAL
                                          ByVal mPERIODO As CLS_PERIODO, _
                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
                                          ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
-        Dim oTRABAJADOR As CLST.CLS_TRABAJADORc
+        Dim oTRABAJADOR As CLS_TRABAJADORc
 
         Try
 
             oTRABAJADOR = mTRABAJADOR
             Dim mCONCEPTO_RECIBO As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mPERIO As CLS.CLS_PERIODO = mPERIODO
+            Dim mPERIO As CLS_PERIODO = mPERIODO
             Dim mCONCEPTO_MES As CLS_COLLECTION_CONCEPTOS = mANUALES
             Dim DiasFaltantes As Double
             DiasFaltantes = mPERIO.SecuenciasMes - mPERIO.SecuenciaActual + 1
@@ -821,7 +821,7 @@ Partial Public Class CLS_RESIDENCIAL
     Public Overridable Overloads Function d_51_ISPT_SA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                          ByVal mPERIODO As CLS_PERIODO, _
                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        Dim oTRABAJADOR As CLST.CLS_TRABAJADORc
+        Dim oTRABAJADOR As CLS_TRABAJADORc
         Try
 
             oTRABAJADOR = mTRABAJADOR

@@ -14,20 +14,20 @@ Partial Public Class CLS_ROYAL
             With mCONCEPTOS
                 ' When captured, Cap1 is the amount and a zero explicitly clears the
                 ' deduction.
-                If .mc("65").Capturado Then
-                    If .mc("65").Cap1 <> 0 Then
-                        .mc("65").Total = .mc("65").Cap1
+                If .Item("65").Capturado Then
+                    If .Item("65").Cap1 <> 0 Then
+                        .Item("65").Total = .Item("65").Cap1
                     Else
-                        .mc("65").Total = 0
+                        .Item("65").Total = 0
                     End If
                 Else
                     ' Non-captured housing is 20% of the daily UMA (AplicaUma exactly "SI") or
                     ' of the daily minimum wage, times the period's days. Example: 100 × 0.2 ×
                     ' 15 = 300.
-                    Dim vSalario As Double = IIf(.mc("65").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+                    Dim vSalario As Double = IIf(.Item("65").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                     ' With a blank reference nothing is charged and Total is left as it was.
                     If mTRABAJADOR.Referencia.Trim <> "" Then
-                        .mc("65").Total = vSalario * 0.2 * mPERIODO.Dias
+                        .Item("65").Total = vSalario * 0.2 * mPERIODO.Dias
                     End If
                 End If
             End With
@@ -42,11 +42,11 @@ Partial Public Class CLS_ROYAL
         Try
             With mCONCEPTOS
                 ' When the concept is not captured, Total is left untouched.
-                If .mc("65A").Capturado Then
-                    If .mc("65A").Cap1 <> 0 Then
-                        .mc("65A").Total = .mc("65A").Cap1
+                If .Item("65A").Capturado Then
+                    If .Item("65A").Cap1 <> 0 Then
+                        .Item("65A").Total = .Item("65A").Cap1
                     Else
-                        .mc("65A").Total = 0
+                        .Item("65A").Total = 0
                     End If
                 End If
             End With
@@ -60,12 +60,12 @@ Partial Public Class CLS_ROYAL
             With mCONCEPTOS
                 ' The first non-zero of Cap1, Cap2, Cap3 wins, and negative values count as
                 ' non-zero. When all three are zero, Total is not reset.
-                If .mc("65B").Cap1 <> 0 Then
-                    .mc("65B").Total = .mc("65B").Cap1
-                ElseIf .mc("65B").Cap2 <> 0 Then
-                    .mc("65B").Total = .mc("65B").Cap2
-                ElseIf .mc("65B").Cap3 <> 0 Then
-                    .mc("65B").Total = .mc("65B").Cap3
+                If .Item("65B").Cap1 <> 0 Then
+                    .Item("65B").Total = .Item("65B").Cap1
+                ElseIf .Item("65B").Cap2 <> 0 Then
+                    .Item("65B").Total = .Item("65B").Cap2
+                ElseIf .Item("65B").Cap3 <> 0 Then
+                    .Item("65B").Total = .Item("65B").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -78,12 +78,12 @@ Partial Public Class CLS_ROYAL
             With mCONCEPTOS
                 ' Cap1 here is a number of days multiplied by the daily salary, e.g. 3 × 250 =
                 ' 750. Cap2 and Cap3 are taken as plain amounts.
-                If .mc("65C").Cap1 <> 0 Then
-                    .mc("65C").Total = .mc("65C").Cap1 * mTRABAJADOR.SueldoDiario
-                ElseIf .mc("65C").Cap2 <> 0 Then
-                    .mc("65C").Total = .mc("65C").Cap2
-                ElseIf .mc("65C").Cap3 <> 0 Then
-                    .mc("65C").Total = .mc("65C").Cap3
+                If .Item("65C").Cap1 <> 0 Then
+                    .Item("65C").Total = .Item("65C").Cap1 * mTRABAJADOR.SueldoDiario
+                ElseIf .Item("65C").Cap2 <> 0 Then
+                    .Item("65C").Total = .Item("65C").Cap2
+                ElseIf .Item("65C").Cap3 <> 0 Then
+                    .Item("65C").Total = .Item("65C").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -94,12 +94,12 @@ Partial Public Class CLS_ROYAL
     Public Function d_65D_LIBROS_INGLES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
-                If .mc("65D").Cap1 <> 0 Then
-                    .mc("65D").Total = .mc("65D").Cap1
-                ElseIf .mc("65D").Cap2 <> 0 Then
-                    .mc("65D").Total = .mc("65D").Cap2
-                ElseIf .mc("65D").Cap3 <> 0 Then
-                    .mc("65D").Total = .mc("65D").Cap3
+                If .Item("65D").Cap1 <> 0 Then
+                    .Item("65D").Total = .Item("65D").Cap1
+                ElseIf .Item("65D").Cap2 <> 0 Then
+                    .Item("65D").Total = .Item("65D").Cap2
+                ElseIf .Item("65D").Cap3 <> 0 Then
+                    .Item("65D").Total = .Item("65D").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -110,12 +110,12 @@ Partial Public Class CLS_ROYAL
     Public Function d_65E_OTRAS_DEDUCCIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
-                If .mc("65E").Cap1 <> 0 Then
-                    .mc("65E").Total = .mc("65E").Cap1
-                ElseIf .mc("65E").Cap2 <> 0 Then
-                    .mc("65E").Total = .mc("65E").Cap2
-                ElseIf .mc("65E").Cap3 <> 0 Then
-                    .mc("65E").Total = .mc("65E").Cap3
+                If .Item("65E").Cap1 <> 0 Then
+                    .Item("65E").Total = .Item("65E").Cap1
+                ElseIf .Item("65E").Cap2 <> 0 Then
+                    .Item("65E").Total = .Item("65E").Cap2
+                ElseIf .Item("65E").Cap3 <> 0 Then
+                    .Item("65E").Total = .Item("65E").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -126,12 +126,12 @@ Partial Public Class CLS_ROYAL
     Public Function d_65F_TARJETA_SALUD_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
-                If .mc("65F").Cap1 <> 0 Then
-                    .mc("65F").Total = .mc("65F").Cap1
-                ElseIf .mc("65F").Cap2 <> 0 Then
-                    .mc("65F").Total = .mc("65F").Cap2
-                ElseIf .mc("65F").Cap3 <> 0 Then
-                    .mc("65F").Total = .mc("65F").Cap3
+                If .Item("65F").Cap1 <> 0 Then
+                    .Item("65F").Total = .Item("65F").Cap1
+                ElseIf .Item("65F").Cap2 <> 0 Then
+                    .Item("65F").Total = .Item("65F").Cap2
+                ElseIf .Item("65F").Cap3 <> 0 Then
+                    .Item("65F").Total = .Item("65F").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -142,12 +142,12 @@ Partial Public Class CLS_ROYAL
     Public Function d_65G_UNIFORMES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
-                If .mc("65G").Cap1 <> 0 Then
-                    .mc("65G").Total = .mc("65G").Cap1
-                ElseIf .mc("65G").Cap2 <> 0 Then
-                    .mc("65G").Total = .mc("65G").Cap2
-                ElseIf .mc("65G").Cap3 <> 0 Then
-                    .mc("65G").Total = .mc("65G").Cap3
+                If .Item("65G").Cap1 <> 0 Then
+                    .Item("65G").Total = .Item("65G").Cap1
+                ElseIf .Item("65G").Cap2 <> 0 Then
+                    .Item("65G").Total = .Item("65G").Cap2
+                ElseIf .Item("65G").Cap3 <> 0 Then
+                    .Item("65G").Total = .Item("65G").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -158,12 +158,12 @@ Partial Public Class CLS_ROYAL
     Public Function d_65H_POBLADO_APOYO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
-                If .mc("65H").Cap1 <> 0 Then
-                    .mc("65H").Total = .mc("65H").Cap1
-                ElseIf .mc("65H").Cap2 <> 0 Then
-                    .mc("65H").Total = .mc("65H").Cap2
-                ElseIf .mc("65H").Cap3 <> 0 Then
-                    .mc("65H").Total = .mc("65H").Cap3
+                If .Item("65H").Cap1 <> 0 Then
+                    .Item("65H").Total = .Item("65H").Cap1
+                ElseIf .Item("65H").Cap2 <> 0 Then
+                    .Item("65H").Total = .Item("65H").Cap2
+                ElseIf .Item("65H").Cap3 <> 0 Then
+                    .Item("65H").Total = .Item("65H").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -174,11 +174,11 @@ Partial Public Class CLS_ROYAL
     Public Function d_65I_CxC_HERRAMIENTAS_TRAB_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION) As Object
         Try
             With mCONCEPTOS
-                If .mc("65I").Capturado Then
-                    If .mc("65I").Cap1 <> 0 Then
-                        .mc("65I").Total = .mc("65I").Cap1
+                If .Item("65I").Capturado Then
+                    If .Item("65I").Cap1 <> 0 Then
+                        .Item("65I").Total = .Item("65I").Cap1
                     Else
-                        .mc("65I").Total = 0
+                        .Item("65I").Total = 0
                     End If
                 End If
             End With
@@ -190,11 +190,11 @@ Partial Public Class CLS_ROYAL
     Public Function d_65J_CxC_TURIBONOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION) As Object
         Try
             With mCONCEPTOS
-                If .mc("65J").Capturado Then
-                    If .mc("65J").Cap1 <> 0 Then
-                        .mc("65J").Total = .mc("65J").Cap1
+                If .Item("65J").Capturado Then
+                    If .Item("65J").Cap1 <> 0 Then
+                        .Item("65J").Total = .Item("65J").Cap1
                     Else
-                        .mc("65J").Total = 0
+                        .Item("65J").Total = 0
                     End If
                 End If
             End With
@@ -206,12 +206,12 @@ Partial Public Class CLS_ROYAL
     Public Function d_66_FUNCIONARIOS_Y_EMPLEADO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
-                If .mc("66").Capturado Then
-                    If .mc("66").Cap1 = 0 Then
-                        .mc("66").Total = 0
+                If .Item("66").Capturado Then
+                    If .Item("66").Cap1 = 0 Then
+                        .Item("66").Total = 0
 
                     Else
-                        .mc("66").Total = .mc("66").Cap1
+                        .Item("66").Total = .Item("66").Cap1
 
                     End If
                 End If
@@ -224,12 +224,12 @@ Partial Public Class CLS_ROYAL
     Public Function d_66A_CURSO_INGLES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
-                If .mc("66A").Cap1 <> 0 Then
-                    .mc("66A").Total = .mc("66A").Cap1
-                ElseIf .mc("66A").Cap2 <> 0 Then
-                    .mc("66A").Total = .mc("66A").Cap2
-                ElseIf .mc("66A").Cap3 <> 0 Then
-                    .mc("66A").Total = .mc("66A").Cap3
+                If .Item("66A").Cap1 <> 0 Then
+                    .Item("66A").Total = .Item("66A").Cap1
+                ElseIf .Item("66A").Cap2 <> 0 Then
+                    .Item("66A").Total = .Item("66A").Cap2
+                ElseIf .Item("66A").Cap3 <> 0 Then
+                    .Item("66A").Total = .Item("66A").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -240,12 +240,12 @@ Partial Public Class CLS_ROYAL
     Public Function d_66B_CURSO_FRANCES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
-                If .mc("66B").Cap1 <> 0 Then
-                    .mc("66B").Total = .mc("66B").Cap1
-                ElseIf .mc("66B").Cap2 <> 0 Then
-                    .mc("66B").Total = .mc("66B").Cap2
-                ElseIf .mc("66B").Cap3 <> 0 Then
-                    .mc("66B").Total = .mc("66B").Cap3
+                If .Item("66B").Cap1 <> 0 Then
+                    .Item("66B").Total = .Item("66B").Cap1
+                ElseIf .Item("66B").Cap2 <> 0 Then
+                    .Item("66B").Total = .Item("66B").Cap2
+                ElseIf .Item("66B").Cap3 <> 0 Then
+                    .Item("66B").Total = .Item("66B").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -256,12 +256,12 @@ Partial Public Class CLS_ROYAL
     Public Function d_66C_DESC_CALZADO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
-                If .mc("66C").Cap1 <> 0 Then
-                    .mc("66C").Total = .mc("66C").Cap1
-                ElseIf .mc("66C").Cap2 <> 0 Then
-                    .mc("66C").Total = .mc("66C").Cap2
-                ElseIf .mc("66C").Cap3 <> 0 Then
-                    .mc("66C").Total = .mc("66C").Cap3
+                If .Item("66C").Cap1 <> 0 Then
+                    .Item("66C").Total = .Item("66C").Cap1
+                ElseIf .Item("66C").Cap2 <> 0 Then
+                    .Item("66C").Total = .Item("66C").Cap2
+                ElseIf .Item("66C").Cap3 <> 0 Then
+                    .Item("66C").Total = .Item("66C").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -272,12 +272,12 @@ Partial Public Class CLS_ROYAL
     Public Function d_67_AJUSTE_SUELDO_NETO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION) As Object
         Try
             With mCONCEPTOS
-                If .mc("67").Cap1 <> 0 Then
-                    .mc("67").Total = .mc("67").Cap1
-                ElseIf .mc("67").Cap2 <> 0 Then
-                    .mc("67").Total = .mc("67").Cap2
-                ElseIf .mc("67").Cap3 <> 0 Then
-                    .mc("67").Total = .mc("67").Cap3
+                If .Item("67").Cap1 <> 0 Then
+                    .Item("67").Total = .Item("67").Cap1
+                ElseIf .Item("67").Cap2 <> 0 Then
+                    .Item("67").Total = .Item("67").Cap2
+                ElseIf .Item("67").Cap3 <> 0 Then
+                    .Item("67").Total = .Item("67").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -288,12 +288,12 @@ Partial Public Class CLS_ROYAL
     Public Function d_68_DESC_VENTAS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
-                If .mc("68").Cap1 <> 0 Then
-                    .mc("68").Total = .mc("68").Cap1
-                ElseIf .mc("68").Cap2 <> 0 Then
-                    .mc("68").Total = .mc("68").Cap2
-                ElseIf .mc("68").Cap3 <> 0 Then
-                    .mc("68").Total = .mc("68").Cap3
+                If .Item("68").Cap1 <> 0 Then
+                    .Item("68").Total = .Item("68").Cap1
+                ElseIf .Item("68").Cap2 <> 0 Then
+                    .Item("68").Total = .Item("68").Cap2
+                ElseIf .Item("68").Cap3 <> 0 Then
+                    .Item("68").Total = .Item("68").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -304,12 +304,12 @@ Partial Public Class CLS_ROYAL
     Public Function d_69_OTROS_DESCUENTOS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
-                If .mc("69").Cap1 <> 0 Then
-                    .mc("69").Total = .mc("69").Cap1
-                ElseIf .mc("69").Cap2 <> 0 Then
-                    .mc("69").Total = .mc("69").Cap2
-                ElseIf .mc("69").Cap3 <> 0 Then
-                    .mc("69").Total = .mc("69").Cap3
+                If .Item("69").Cap1 <> 0 Then
+                    .Item("69").Total = .Item("69").Cap1
+                ElseIf .Item("69").Cap2 <> 0 Then
+                    .Item("69").Total = .Item("69").Cap2
+                ElseIf .Item("69").Cap3 <> 0 Then
+                    .Item("69").Total = .Item("69").Cap3
                 End If
             End With
         Catch ex As Exception
@@ -331,24 +331,24 @@ Partial Public Class CLS_ROYAL
                 If UCase(mTRABAJADOR.TipoPago.Trim) = "EFECTIVO" Then
                     ' Example: TOTA 1234.56 rounds to 1235, so the remainder is -0.44. For
                     ' TOTA 1234.40 the result is 1234 and the remainder is 0.40.
-                    vTotal = Math.Round(.mc("TOTA").Total, 0)
-                    vRedondeo = .mc("TOTA").Total - vTotal
+                    vTotal = Math.Round(.Item("TOTA").Total, 0)
+                    vRedondeo = .Item("TOTA").Total - vTotal
                     vRedondeo = Math.Round(vRedondeo, 2)
                     ' REDO is assigned, not accumulated. A second run on an already whole
                     ' total sets REDO to 0, while DEDU keeps the adjustment from the first
                     ' run.
-                    .mc("REDO").Total = vRedondeo
-                    .mc("TOTA").Total = vTotal
+                    .Item("REDO").Total = vRedondeo
+                    .Item("TOTA").Total = vTotal
                     ' Adding the remainder to DEDU moves the deduction total by exactly the
                     ' amount the net was cut or raised. A negative remainder lowers DEDU.
-                    .mc("DEDU").Total += .mc("REDO").Total
+                    .Item("DEDU").Total += .Item("REDO").Total
                 Else
-                    vTotal = Math.Round(.mc("CHEQ").Total, 0)
-                    vRedondeo = .mc("CHEQ").Total - vTotal
+                    vTotal = Math.Round(.Item("CHEQ").Total, 0)
+                    vRedondeo = .Item("CHEQ").Total - vTotal
                     vRedondeo = Math.Round(vRedondeo, 2)
-                    .mc("REDO").Total = vRedondeo
-                    .mc("CHEQ").Total = vTotal
-                    .mc("DEDU").Total += .mc("REDO").Total
+                    .Item("REDO").Total = vRedondeo
+                    .Item("CHEQ").Total = vTotal
+                    .Item("DEDU").Total += .Item("REDO").Total
                 End If
             End With
         Catch ex As Exception
@@ -365,8 +365,8 @@ Partial Public Class CLS_ROYAL
             With mCONCEPTOS
                 ' A captured Cap1 is copied even when zero. Without capture, Total stays as it
                 ' was.
-                If .mc("DAGU").Capturado Then
-                    .mc("DAGU").Total = .mc("DAGU").Cap1
+                If .Item("DAGU").Capturado Then
+                    .Item("DAGU").Total = .Item("DAGU").Cap1
                 End If
             End With
         Catch ex As Exception
@@ -377,8 +377,8 @@ Partial Public Class CLS_ROYAL
     Public Function c_DPTU_DIAS_PTU_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
-                If .mc("DPTU").Capturado Then
-                    .mc("DPTU").Total = .mc("DPTU").Cap1
+                If .Item("DPTU").Capturado Then
+                    .Item("DPTU").Total = .Item("DPTU").Cap1
                 End If
             End With
         Catch ex As Exception
@@ -399,12 +399,12 @@ Partial Public Class CLS_ROYAL
                 Dim xdev As Integer
                 ' The sum goes into an Integer, so fractional days are rounded half to even,
                 ' e.g. 14.5 becomes 14 and 15.5 becomes 16.
-                xdev = .mc("DVIG").Total + .mc("DVAC").Total + .mc("DPEND").Total + .mc("DPXP").Total
+                xdev = .Item("DVIG").Total + .Item("DVAC").Total + .Item("DPEND").Total + .Item("DPXP").Total
 
                 Dim Tope As Double
                 ' The cap is the daily UMA when AplicaUma is exactly "SI" (case-sensitive),
                 ' otherwise the daily minimum wage, times the days above.
-                Tope = CDbl(IIf(.mc("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * xdev
+                Tope = CDbl(IIf(.Item("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * xdev
                 ' Cents are dropped from the cap. Example: 100.5 × 15 = 1507.5, which gives a
                 ' cap of 1507.
                 Tope = Math.Truncate(CDec(Tope))
@@ -412,18 +412,18 @@ Partial Public Class CLS_ROYAL
                 ' replacing it. A second call in the same run would count them twice, and any
                 ' captured amount in 49 is kept as the starting value.
                 For Each conc In gPARAMS02.ConceptosPrevisionSocial
-                    .mc("49").Total += .Item(conc).Total
+                    .Item("49").Total += .Item(conc).Total
                 Next
                 ' The exempt part is the lesser of the total and the cap. Example: total 2000
                 ' with cap 1507 gives 1507 exempt and 493 taxable.
-                TotalEx = IIf(.mc("49").Total <= Tope, .mc("49").Total, Tope)
-                .mc("EX49").Total = TotalEx
+                TotalEx = IIf(.Item("49").Total <= Tope, .Item("49").Total, Tope)
+                .Item("EX49").Total = TotalEx
                 ' EXEN and PGR1 accumulate across concepts, so this must run once per
                 ' calculation.
-                .mc("EXEN").Total += .mc("EX49").Total
-                .mc("PGR1").Total += .mc("49").Total - .mc("EX49").Total
-                .mc("49").Exento = TotalEx
-                .mc("49").Gravado = .mc("49").Total - .mc("49").Exento
+                .Item("EXEN").Total += .Item("EX49").Total
+                .Item("PGR1").Total += .Item("49").Total - .Item("EX49").Total
+                .Item("49").Exento = TotalEx
+                .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
@@ -439,14 +439,14 @@ Partial Public Class CLS_ROYAL
             With mTRABAJADOR
                 With mCONCEPTOS
                     Dim nVac As Integer
-                    If .mc("DVAC").Capturado Then
-                        If .mc("DVAC").Cap1 <> 0 Then
-                            .mc("DVAC").Total = .mc("DVAC").Cap1
+                    If .Item("DVAC").Capturado Then
+                        If .Item("DVAC").Cap1 <> 0 Then
+                            .Item("DVAC").Total = .Item("DVAC").Cap1
                         End If
                     Else
                         nVac = mTRABAJADOR.DiasVacaciones ' Tomar valor de Oficinas Centrales
                         If nVac > 0 Then
-                            .mc("DVAC").Total = nVac
+                            .Item("DVAC").Total = nVac
                         End If
                     End If
                 End With
@@ -467,8 +467,8 @@ Partial Public Class CLS_ROYAL
                     Dim Dias As Integer = 0
 
                     'Permiso Paternidad
-                    If .mc("DPXP").Capturado Then
-                        .mc("DPXP").Total = .mc("DPXP").Cap1
+                    If .Item("DPXP").Capturado Then
+                        .Item("DPXP").Total = .Item("DPXP").Cap1
                     Else
                         Dim sCondicion As String
                         Dim FechaInicialPeriodo, FechaFinalPeriodo As DateTime
@@ -493,8 +493,8 @@ Partial Public Class CLS_ROYAL
                         Dias = gdtAUSENTISMOSc.Select(sCondicion).Length
                         ' The count is also written to Cap1, so later reads of Cap1 see the
                         ' computed days.
-                        .mc("DPXP").Cap1 = Dias
-                        .mc("DPXP").Total = Dias
+                        .Item("DPXP").Cap1 = Dias
+                        .Item("DPXP").Total = Dias
                     End If
 
                 End With
@@ -512,22 +512,22 @@ Partial Public Class CLS_ROYAL
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
-                    If .mc("DVIG").Capturado Then
+                    If .Item("DVIG").Capturado Then
                         ' A captured zero leaves the earlier Total in place instead of
                         ' clearing it.
-                        If .mc("DVIG").Cap1 <> 0 Then .mc("DVIG").Total = .mc("DVIG").Cap1
+                        If .Item("DVIG").Cap1 <> 0 Then .Item("DVIG").Total = .Item("DVIG").Cap1
                     Else
-                        If .mc("50").Capturado Then
+                        If .Item("50").Capturado Then
                             'DA BAJA AL TRABAJADOR
-                            .mc("DVIG").Total = 15 - (.mc("DVAC").Total + .mc("DPXP").Total)
+                            .Item("DVIG").Total = 15 - (.Item("DVAC").Total + .Item("DPXP").Total)
                         Else
-                            .mc("DVIG").Total = mTRABAJADOR.DiasTrabajados - (.mc("DVAC").Total + .mc("DPXP").Total)
+                            .Item("DVIG").Total = mTRABAJADOR.DiasTrabajados - (.Item("DVAC").Total + .Item("DPXP").Total)
                         End If
                     End If
 
                     ' Negative results are floored to zero. Example: 4 days worked − 5
                     ' vacation days = −1, which becomes 0.
-                    If .mc("DVIG").Total < 0 Then .mc("DVIG").Total = 0
+                    If .Item("DVIG").Total < 0 Then .Item("DVIG").Total = 0
                 End With
             End With
         Catch ex As Exception
@@ -543,7 +543,7 @@ Partial Public Class CLS_ROYAL
     ''' </summary>
     Public Overridable Function c_DVIG_DiasTrabajadosContingencia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
-            With mCONCEPTOS.mc("DVIG")
+            With mCONCEPTOS.Item("DVIG")
                 If .Capturado Then
                     .Total = .Cap1
                 Else

@@ -17,9 +17,9 @@ Partial Public Class CLS_SOLRADOR
     ''' </summary>
     Public Overridable Function c_DPXP_DiasPermisoPaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
-            Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
             Dim strFiltro As String
             Dim liCantidadRegistros As Integer = 0
             Dim FechaInicial As Date
@@ -76,9 +76,9 @@ Partial Public Class CLS_SOLRADOR
     ''' </summary>
     Public Overridable Function c_DINCAP_DiasIncapacidadEG(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
-            Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
             Dim strFiltro As String
             Dim liCantidadRegistros As Integer = 0
             Dim FechaInicial As Date
@@ -135,9 +135,9 @@ Partial Public Class CLS_SOLRADOR
     ''' </summary>
     Public Overridable Function c_DIASM_DiasIncapacidadMaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
-            Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
             Dim strFiltro As String
             Dim liCantidadRegistros As Integer = 0
             Dim FechaInicial As Date
@@ -185,9 +185,9 @@ Partial Public Class CLS_SOLRADOR
     ''' </summary>
     Public Overridable Function c_DIAST_DiasIncapacidadRT(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
-            Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
             Dim strFiltro As String
             Dim liCantidadRegistros As Integer = 0
             Dim FechaInicial As Date
@@ -235,9 +235,9 @@ Partial Public Class CLS_SOLRADOR
     ''' </summary>
     Public Overridable Function c_DIASO_DiasPermisoSolidario(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
-            Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
             Dim strFiltro As String
             Dim liCantidadRegistros As Integer = 0
             Dim FechaInicial As Date
@@ -285,9 +285,9 @@ Partial Public Class CLS_SOLRADOR
     ''' </summary>
     Public Overridable Function c_DIASP_DiasPermisoSinSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
-            Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
             Dim strFiltro As String
             Dim liCantidadRegistros As Integer = 0
             Dim FechaInicial As Date
@@ -335,9 +335,9 @@ Partial Public Class CLS_SOLRADOR
     ''' </summary>
     Public Overridable Function c_DIASR_DiasRetardo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
-            Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
             Dim strFiltro As String
             Dim liCantidadRegistros As Integer = 0
             Dim FechaInicial As Date
@@ -385,9 +385,9 @@ Partial Public Class CLS_SOLRADOR
     ''' </summary>
     Public Overridable Function c_DIASS_DiasSuspendido(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
-            Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
             Dim strFiltro As String
             Dim liCantidadRegistros As Integer = 0
             Dim FechaInicial As Date
@@ -436,9 +436,9 @@ Partial Public Class CLS_SOLRADOR
     ''' </summary>
     Public Overridable Function c_DAUS_DiasDeAusentismos(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
-            Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
             Dim FechaInicial As Date
             Dim FechaFinal As Date
 
@@ -476,9 +476,9 @@ Partial Public Class CLS_SOLRADOR
     ''' </summary>
     Public Overridable Function c_DIASC_DiasPermisoConSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
-            Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
             Dim strFiltro As String
             Dim liCantidadRegistros As Integer = 0
             Dim FechaInicial As Date
@@ -524,9 +524,9 @@ Partial Public Class CLS_SOLRADOR
     ''' </summary>
     Public Overridable Function c_DDESC_DiasDeDescanso(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
-            Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
             Dim strFiltro As String
             Dim liCantidadRegistros As Integer = 0
             Dim FechaInicial As Date
@@ -571,9 +571,9 @@ Partial Public Class CLS_SOLRADOR
     ''' </summary>
     Public Overridable Function c_DIASX_DiasDescansoXVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
-            Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
             Dim strFiltro As String
             Dim liCantidadRegistros As Integer = 0
             Dim FechaInicial As Date
@@ -619,9 +619,9 @@ Partial Public Class CLS_SOLRADOR
     ''' </summary>
     Public Overridable Function c_DVAC_DiasDeVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) ' As Object
         Try
-            Dim oTRABAJADOR As LORVAVEX.DATA.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As LORVAVEX.ESPIRIT.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As LORVAVEX.ESPIRIT.CLS_PERIODO = mPERIODO
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
 
             Dim strFiltro As String
             Dim liCantidadRegistros As Integer = 0

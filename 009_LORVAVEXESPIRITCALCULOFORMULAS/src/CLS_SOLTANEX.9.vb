@@ -33,9 +33,9 @@ Partial Public Class CLS_SOLTANEX
                 ' Periods left in the month, counting the current one. Example: SecuenciasMes 2
                 ' and SecuenciaActual 1 give 2. It is clamped to at least 1 below.
                 Dim iDias As Integer = mPERIODO.SecuenciasMes - mPERIODO.SecuenciaActual + 1
-                iDAnu = .Concepto("DVIG").Total + .Concepto("SEPD").Total + .Concepto("DVAC").Total
-                DAmi = iDAnu + mANUALES.Concepto("DVIG").AcumuladoMensual + mANUALES.Concepto("SEPD").AcumuladoMensual + mANUALES.Concepto("DVAC").AcumuladoMensual
-                iDAmi = mANUALES.Concepto("DVIG").AcumuladoMensual + mANUALES.Concepto("SEPD").AcumuladoMensual + mANUALES.Concepto("DVAC").AcumuladoMensual
+                iDAnu = .Item("DVIG").Total + .Item("SEPD").Total + .Item("DVAC").Total
+                DAmi = iDAnu + mANUALES.Item("DVIG").AcumuladoMensual + mANUALES.Item("SEPD").AcumuladoMensual + mANUALES.Item("DVAC").AcumuladoMensual
+                iDAmi = mANUALES.Item("DVIG").AcumuladoMensual + mANUALES.Item("SEPD").AcumuladoMensual + mANUALES.Item("DVAC").AcumuladoMensual
                 If iDias <= 0 Then iDias = 1
                 Dias_Id = CInt(IIf(mPERIODO.Categoria = "SEMANAL", 7, 15))
                 ' Days still to be paid in the month, zero in the month-end period. Example:
@@ -50,13 +50,13 @@ Partial Public Class CLS_SOLTANEX
                 ' Projected monthly base: this period's PGR1, plus PGR1 already accumulated this
                 ' month, plus daily salary for the days still to come. Example: 3000 + 0 + 200 *
                 ' 30 = 9000.
-                Dim BaseIA As Double = .Concepto("PGR1").Total + mANUALES.Concepto("PGR1").AcumuladoMensual + mTRABAJADOR.SueldoDiario * Secuencia
-                Dim BaseMA As Double = .Concepto("PGR1").Total + mANUALES.Concepto("PGR1").AcumuladoMensual
+                Dim BaseIA As Double = .Item("PGR1").Total + mANUALES.Item("PGR1").AcumuladoMensual + mTRABAJADOR.SueldoDiario * Secuencia
+                Dim BaseMA As Double = .Item("PGR1").Total + mANUALES.Item("PGR1").AcumuladoMensual
                 Dim ISPTA As Double
                 Dim ISPTM As Double
                 Dim CreditoM As Double
 
-                If .Concepto("PGR1").Total > 0 Then
+                If .Item("PGR1").Total > 0 Then
                     Dim oT_M As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(BaseIA)
                     Dim oT_N As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(BaseIA)
                     Dim oT_S As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(BaseIA)
@@ -73,8 +73,8 @@ Partial Public Class CLS_SOLTANEX
 
                     Dim ISPTNetoA As Double = ISPTA - CreditoNum113
 
-                    Dim _51 As Double = mANUALES.Concepto("IMP1").AcumuladoMensual
-                    Dim _51A As Double = mANUALES.Concepto("CRED").AcumuladoMensual
+                    Dim _51 As Double = mANUALES.Item("IMP1").AcumuladoMensual
+                    Dim _51A As Double = mANUALES.Item("CRED").AcumuladoMensual
                     If ISPTNetoA > 0 Then
                         BaseI = True
                     End If
@@ -101,65 +101,65 @@ Partial Public Class CLS_SOLTANEX
                     Else
                         ' At month end, the period is charged the month's tax minus what IMP1 and
                         ' CRED already accumulated this month.
-                        ISPTM = ISPTA - mANUALES.Concepto("IMP1").AcumuladoMensual
-                        CreditoM = CreditoNum113 - mANUALES.Concepto("CRED").AcumuladoMensual
+                        ISPTM = ISPTA - mANUALES.Item("IMP1").AcumuladoMensual
+                        CreditoM = CreditoNum113 - mANUALES.Item("CRED").AcumuladoMensual
                     End If
 
-                    .Concepto("IMP1").Total = ISPTM
+                    .Item("IMP1").Total = ISPTM
 
-                    .Concepto("CRED").Total = CreditoM
-                    .Concepto("SUBS").Total = 0
+                    .Item("CRED").Total = CreditoM
+                    .Item("SUBS").Total = 0
 
-                    If .Concepto("IMP1").Capturado Then
-                        If .Concepto("IMP1").Cap1 <> 0 Then
-                            .Concepto("IMP1").Total = .Concepto("IMP1").Cap1
-                        ElseIf .Concepto("IMP1").Cap2 <> 0 Then
-                            .Concepto("IMP1").Total = .Concepto("IMP1").Cap2
-                        ElseIf .Concepto("IMP1").Cap3 <> 0 Then
-                            .Concepto("IMP1").Total = .Concepto("IMP1").Cap3
+                    If .Item("IMP1").Capturado Then
+                        If .Item("IMP1").Cap1 <> 0 Then
+                            .Item("IMP1").Total = .Item("IMP1").Cap1
+                        ElseIf .Item("IMP1").Cap2 <> 0 Then
+                            .Item("IMP1").Total = .Item("IMP1").Cap2
+                        ElseIf .Item("IMP1").Cap3 <> 0 Then
+                            .Item("IMP1").Total = .Item("IMP1").Cap3
                         End If
                     End If
 
                     ' CRED takes a nonzero Cap1, Cap2 or Cap3 even when Capturado is False. IMP1
                     ' above only does this when Capturado is set.
-                    If .Concepto("CRED").Cap1 <> 0 Then
-                        .Concepto("CRED").Total = .Concepto("CRED").Cap1
-                    ElseIf .Concepto("CRED").Cap2 <> 0 Then
-                        .Concepto("CRED").Total = .Concepto("CRED").Cap2
-                    ElseIf .Concepto("CRED").Cap3 <> 0 Then
-                        .Concepto("CRED").Total = .Concepto("CRED").Cap3
+                    If .Item("CRED").Cap1 <> 0 Then
+                        .Item("CRED").Total = .Item("CRED").Cap1
+                    ElseIf .Item("CRED").Cap2 <> 0 Then
+                        .Item("CRED").Total = .Item("CRED").Cap2
+                    ElseIf .Item("CRED").Cap3 <> 0 Then
+                        .Item("CRED").Total = .Item("CRED").Cap3
                     End If
                 Else
-                    .Concepto("IMP1").Total = 0
-                    .Concepto("CRED").Total = 0
-                    .Concepto("SUBS").Total = 0
+                    .Item("IMP1").Total = 0
+                    .Item("CRED").Total = 0
+                    .Item("SUBS").Total = 0
                 End If
 
 
                 ' When no days are accumulated earlier in the month, IMP1 and CRED are prorated by
                 ' this period's days. Example: IMP1 600, Dias 30, iDAnu 15 gives 300.
                 If iDAmi = 0 Then
-                    .Concepto("IMP1").Total = .Concepto("IMP1").Total / Dias * iDAnu
-                    .Concepto("CRED").Total = .Concepto("CRED").Total / Dias * iDAnu
+                    .Item("IMP1").Total = .Item("IMP1").Total / Dias * iDAnu
+                    .Item("CRED").Total = .Item("CRED").Total / Dias * iDAnu
                 End If
 
                 ' A positive net goes to 51 and a negative one to 51A. An exact zero takes neither
                 ' branch, so 51 and 51A keep whatever they already held.
-                ImpuestoNum = .Concepto("IMP1").Total - .Concepto("CRED").Total
+                ImpuestoNum = .Item("IMP1").Total - .Item("CRED").Total
                 If ImpuestoNum > 0 Then
                     If mPERIODO.IsMesFin Then
                         If mPERIODO.TipoNomina.ToString.Trim <> "6" Then
-                            If mANUALES.Concepto("51").AcumuladoMensual <> 0 And mANUALES.Concepto("51A").AcumuladoMensual <> 0 Then
+                            If mANUALES.Item("51").AcumuladoMensual <> 0 And mANUALES.Item("51A").AcumuladoMensual <> 0 Then
                                 ImpuestoNum = ImpuestoNum
                             Else
-                                ImpuestoNum = ImpuestoNum - mANUALES.Concepto("51A").AcumuladoMensual
+                                ImpuestoNum = ImpuestoNum - mANUALES.Item("51A").AcumuladoMensual
                             End If
                         Else
                             ImpuestoNum = ImpuestoNum / Dias * iDAnu
                         End If
                     End If
-                    .Concepto("51").Total = ImpuestoNum
-                    .Concepto("51A").Total = 0
+                    .Item("51").Total = ImpuestoNum
+                    .Item("51A").Total = 0
                 ElseIf ImpuestoNum < 0 Then
                     If mPERIODO.IsMesFin Then
                         If BaseI Then
@@ -170,53 +170,53 @@ Partial Public Class CLS_SOLTANEX
                             End If
                         Else
                             If mPERIODO.TipoNomina.ToString.Trim <> "6" Then
-                                If mANUALES.Concepto("51").AcumuladoMensual <> 0 And mANUALES.Concepto("51A").AcumuladoMensual <> 0 Then
+                                If mANUALES.Item("51").AcumuladoMensual <> 0 And mANUALES.Item("51A").AcumuladoMensual <> 0 Then
                                     ImpuestoNum = ImpuestoNum
                                 Else
-                                    ImpuestoNum = ImpuestoNum - mANUALES.Concepto("51").AcumuladoMensual
+                                    ImpuestoNum = ImpuestoNum - mANUALES.Item("51").AcumuladoMensual
                                 End If
 
                             Else
-                                ImpuestoNum = ImpuestoNum - mANUALES.Concepto("51").AcumuladoMensual
+                                ImpuestoNum = ImpuestoNum - mANUALES.Item("51").AcumuladoMensual
                                 ImpuestoNum = ImpuestoNum / Dias * iDAnu
                             End If
                         End If
                     End If
-                    .Concepto("51").Total = 0
-                    .Concepto("51A").Total = ImpuestoNum
+                    .Item("51").Total = 0
+                    .Item("51A").Total = ImpuestoNum
                 End If
 
                 ' A captured 51 clears 51A and a captured 51A clears 51. 51A is checked second, so
                 ' when both are captured 51A keeps its amount and 51 ends at zero.
-                If .Concepto("51").Capturado Then
-                    If .Concepto("51").Cap1 <> 0 Then
-                        .Concepto("51").Total = .Concepto("51").Cap1
-                    ElseIf .Concepto("51").Cap2 <> 0 Then
-                        .Concepto("51").Total = .Concepto("51").Cap2
-                    ElseIf .Concepto("51").Cap3 <> 0 Then
-                        .Concepto("51").Total = .Concepto("51").Cap3
+                If .Item("51").Capturado Then
+                    If .Item("51").Cap1 <> 0 Then
+                        .Item("51").Total = .Item("51").Cap1
+                    ElseIf .Item("51").Cap2 <> 0 Then
+                        .Item("51").Total = .Item("51").Cap2
+                    ElseIf .Item("51").Cap3 <> 0 Then
+                        .Item("51").Total = .Item("51").Cap3
                     End If
-                    .Concepto("51A").Total = 0
+                    .Item("51A").Total = 0
                 End If
-                If .Concepto("51A").Capturado Then
-                    If .Concepto("51A").Cap1 <> 0 Then
-                        .Concepto("51A").Total = .Concepto("51A").Cap1
-                    ElseIf .Concepto("51A").Cap2 <> 0 Then
-                        .Concepto("51A").Total = .Concepto("51A").Cap2
-                    ElseIf .Concepto("51A").Cap3 <> 0 Then
-                        .Concepto("51A").Total = .Concepto("51A").Cap3
+                If .Item("51A").Capturado Then
+                    If .Item("51A").Cap1 <> 0 Then
+                        .Item("51A").Total = .Item("51A").Cap1
+                    ElseIf .Item("51A").Cap2 <> 0 Then
+                        .Item("51A").Total = .Item("51A").Cap2
+                    ElseIf .Item("51A").Cap3 <> 0 Then
+                        .Item("51A").Total = .Item("51A").Cap3
                     End If
-                    .Concepto("51").Total = 0
+                    .Item("51").Total = 0
                 End If
 
                 ' When captured, IMP1 and CRED take Cap1 even when Cap1 is zero. This replaces any
                 ' Cap2 or Cap3 value picked above, and it runs after 51/51A were already derived
                 ' from the earlier totals.
-                If .Concepto("IMP1").Capturado Then
-                    .Concepto("IMP1").Total = .Concepto("IMP1").Cap1
+                If .Item("IMP1").Capturado Then
+                    .Item("IMP1").Total = .Item("IMP1").Cap1
                 End If
-                If .Concepto("CRED").Capturado Then
-                    .Concepto("CRED").Total = .Concepto("CRED").Cap1
+                If .Item("CRED").Capturado Then
+                    .Item("CRED").Total = .Item("CRED").Cap1
                 End If
             End With
         Catch EX As Exception
@@ -253,19 +253,19 @@ Partial Public Class CLS_SOLTANEX
                     ' an exception.
                     Dias = 30.4166
 
-                    BaseDias = (.Concepto("DNOM").Total + .Concepto("DPEND").Total)
-                    BaseNum = (.Concepto("PGR1").Total / BaseDias) * Dias
+                    BaseDias = (.Item("DNOM").Total + .Item("DPEND").Total)
+                    BaseNum = (.Item("PGR1").Total / BaseDias) * Dias
 
                     ' A captured PGR1 replaces the total, and the base is projected again from it.
-                    If .Concepto("PGR1").Cap1 <> 0 Then
-                        .Concepto("PGR1").Total = .Concepto("PGR1").Cap1
-                        BaseNum = (.Concepto("PGR1").Total / BaseDias) * Dias
-                    ElseIf .Concepto("PGR1").Cap2 <> 0 Then
-                        .Concepto("PGR1").Total = .Concepto("PGR1").Cap2
-                        BaseNum = (.Concepto("PGR1").Total / BaseDias) * Dias
-                    ElseIf .Concepto("PGR1").Cap3 <> 0 Then
-                        .Concepto("PGR1").Total = .Concepto("PGR1").Cap3
-                        BaseNum = (.Concepto("PGR1").Total / BaseDias) * Dias
+                    If .Item("PGR1").Cap1 <> 0 Then
+                        .Item("PGR1").Total = .Item("PGR1").Cap1
+                        BaseNum = (.Item("PGR1").Total / BaseDias) * Dias
+                    ElseIf .Item("PGR1").Cap2 <> 0 Then
+                        .Item("PGR1").Total = .Item("PGR1").Cap2
+                        BaseNum = (.Item("PGR1").Total / BaseDias) * Dias
+                    ElseIf .Item("PGR1").Cap3 <> 0 Then
+                        .Item("PGR1").Total = .Item("PGR1").Cap3
+                        BaseNum = (.Item("PGR1").Total / BaseDias) * Dias
                     End If
 
                     Dim oT_M As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(BaseNum)
@@ -279,14 +279,14 @@ Partial Public Class CLS_SOLTANEX
                     CoutaFijaNum = (BaseNum - LI_PesosNum) * ImpMarginalNum + LI_TasaNum
                     ' The monthly tax is scaled back to the period's days. Example: 608.33 /
                     ' 30.4166 * 15 = 300.
-                    .Concepto("IMP1").Total = (CoutaFijaNum / Dias) * BaseDias
-                    If .Concepto("IMP1").Capturado Then
-                        If .Concepto("IMP1").Cap1 <> 0 Then
-                            .Concepto("IMP1").Total = .Concepto("IMP1").Cap1
-                        ElseIf .Concepto("IMP1").Cap2 <> 0 Then
-                            .Concepto("IMP1").Total = .Concepto("IMP1").Cap2
-                        ElseIf .Concepto("IMP1").Cap3 <> 0 Then
-                            .Concepto("IMP1").Total = .Concepto("IMP1").Cap3
+                    .Item("IMP1").Total = (CoutaFijaNum / Dias) * BaseDias
+                    If .Item("IMP1").Capturado Then
+                        If .Item("IMP1").Cap1 <> 0 Then
+                            .Item("IMP1").Total = .Item("IMP1").Cap1
+                        ElseIf .Item("IMP1").Cap2 <> 0 Then
+                            .Item("IMP1").Total = .Item("IMP1").Cap2
+                        ElseIf .Item("IMP1").Cap3 <> 0 Then
+                            .Item("IMP1").Total = .Item("IMP1").Cap3
                         End If
                     End If
 
@@ -301,49 +301,49 @@ Partial Public Class CLS_SOLTANEX
                     ' BaseDias.
                     Subsidio = (((BaseNum - LI_PesosNum) * ImpMarginalNum * ImpMarginalSub + CoutaFijaNum2) * LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.FactorSubcidio)
 
-                    .Concepto("SUBS").Total = (Subsidio / Dias) * BaseDias
-                    .Concepto("SUBN").Total = (((BaseNum - LI_PesosNum) * ImpMarginalNum * ImpMarginalSub + CoutaFijaNum2 - Subsidio) / Dias) * BaseDias
+                    .Item("SUBS").Total = (Subsidio / Dias) * BaseDias
+                    .Item("SUBN").Total = (((BaseNum - LI_PesosNum) * ImpMarginalNum * ImpMarginalSub + CoutaFijaNum2 - Subsidio) / Dias) * BaseDias
 
                     LI_TasaNumS = oT_S.CuotaFija
 
-                    .Concepto("CRED").Total = (LI_TasaNumS / Dias) * BaseDias
-                    If .Concepto("CRED").Cap1 <> 0 Then
-                        .Concepto("CRED").Total = .Concepto("CRED").Cap1
-                    ElseIf .Concepto("CRED").Cap2 <> 0 Then
-                        .Concepto("CRED").Total = .Concepto("CRED").Cap2
-                    ElseIf .Concepto("CRED").Cap3 <> 0 Then
-                        .Concepto("CRED").Total = .Concepto("CRED").Cap3
+                    .Item("CRED").Total = (LI_TasaNumS / Dias) * BaseDias
+                    If .Item("CRED").Cap1 <> 0 Then
+                        .Item("CRED").Total = .Item("CRED").Cap1
+                    ElseIf .Item("CRED").Cap2 <> 0 Then
+                        .Item("CRED").Total = .Item("CRED").Cap2
+                    ElseIf .Item("CRED").Cap3 <> 0 Then
+                        .Item("CRED").Total = .Item("CRED").Cap3
                     End If
 
                     ' Here a net of exactly zero goes through the Else branch, so both 51 and 51A
                     ' end at zero.
-                    ImpuestoNum = .Concepto("IMP1").Total - (.Concepto("SUBS").Total + .Concepto("CRED").Total)
+                    ImpuestoNum = .Item("IMP1").Total - (.Item("SUBS").Total + .Item("CRED").Total)
 
                     If ImpuestoNum > 0 Then
-                        .Concepto("51").Total = ImpuestoNum
-                        .Concepto("51A").Total = 0
+                        .Item("51").Total = ImpuestoNum
+                        .Item("51A").Total = 0
                     Else
-                        .Concepto("51").Total = 0
-                        .Concepto("51A").Total = ImpuestoNum
+                        .Item("51").Total = 0
+                        .Item("51A").Total = ImpuestoNum
                     End If
 
-                    If .Concepto("51").Capturado Then
-                        If .Concepto("51").Cap1 <> 0 Then
-                            .Concepto("51").Total = .Concepto("51").Cap1
-                        ElseIf .Concepto("51").Cap2 <> 0 Then
-                            .Concepto("51").Total = .Concepto("51").Cap2
-                        ElseIf .Concepto("51").Cap3 <> 0 Then
-                            .Concepto("51").Total = .Concepto("51").Cap3
+                    If .Item("51").Capturado Then
+                        If .Item("51").Cap1 <> 0 Then
+                            .Item("51").Total = .Item("51").Cap1
+                        ElseIf .Item("51").Cap2 <> 0 Then
+                            .Item("51").Total = .Item("51").Cap2
+                        ElseIf .Item("51").Cap3 <> 0 Then
+                            .Item("51").Total = .Item("51").Cap3
                         End If
                     End If
 
                     ' 51A takes any nonzero capture without checking Capturado.
-                    If .Concepto("51A").Cap1 <> 0 Then
-                        .Concepto("51A").Total = .Concepto("51A").Cap1
-                    ElseIf .Concepto("51A").Cap2 <> 0 Then
-                        .Concepto("51A").Total = .Concepto("51A").Cap2
-                    ElseIf .Concepto("51A").Cap3 <> 0 Then
-                        .Concepto("51A").Total = .Concepto("51A").Cap3
+                    If .Item("51A").Cap1 <> 0 Then
+                        .Item("51A").Total = .Item("51A").Cap1
+                    ElseIf .Item("51A").Cap2 <> 0 Then
+                        .Item("51A").Total = .Item("51A").Cap2
+                    ElseIf .Item("51A").Cap3 <> 0 Then
+                        .Item("51A").Total = .Item("51A").Cap3
                     End If
 
                 End With
@@ -374,8 +374,8 @@ Partial Public Class CLS_SOLTANEX
                 ' captured path.
                 IsptSinGroup.CalculoReglamento113SinSubsEmp_(BaseReglamento86)
 
-                If .Concepto("51B").Capturado Then
-                    .Concepto("51B").Total = .Concepto("51B").Cap1
+                If .Item("51B").Capturado Then
+                    .Item("51B").Total = .Item("51B").Cap1
                 Else
 
 
@@ -385,12 +385,12 @@ Partial Public Class CLS_SOLTANEX
                     Dim Factor30 As Double
                     Dim Diferencia As Double
                     Dim Concepto730 As Double
-                    If .Concepto("30").Reglamento = 86 Then
-                        If .Concepto("51B").Capturado Then
-                            Concepto730 = mCONCEPTOS.Concepto("51B").Cap1
+                    If .Item("30").Reglamento = 86 Then
+                        If .Item("51B").Capturado Then
+                            Concepto730 = mCONCEPTOS.Item("51B").Cap1
                         Else
                             'Calculo para partes variables o gratificacion Mensual
-                            Reglamento30 = .Concepto("30").Total - .Concepto("EX30").Total
+                            Reglamento30 = .Item("30").Total - .Item("EX30").Total
                             ' The annual amount is spread over DiasP days and added to the base.
                             ' The tax difference per unit of that slice becomes the rate applied
                             ' to the whole amount. Example: 3650 / 365 * 30.4 = 304. A difference
@@ -411,7 +411,7 @@ Partial Public Class CLS_SOLTANEX
 
                             ' The tax on 30 is dropped when 890Z or 590Z is captured and either
                             ' has a nonzero Cap1.
-                            If (mCONCEPTOS.Concepto("890Z").Capturado Or mCONCEPTOS.Concepto("590Z").Capturado) And (mCONCEPTOS.Concepto("890Z").Cap1 <> 0 Or mCONCEPTOS.Concepto("590Z").Cap1 <> 0) Then
+                            If (mCONCEPTOS.Item("890Z").Capturado Or mCONCEPTOS.Item("590Z").Capturado) And (mCONCEPTOS.Item("890Z").Cap1 <> 0 Or mCONCEPTOS.Item("590Z").Cap1 <> 0) Then
                                 Concepto730 = 0
                             End If
                         End If
@@ -425,8 +425,8 @@ Partial Public Class CLS_SOLTANEX
                     Dim DifDos As Double
                     Dim Factor1 As Double
                     Dim Concepto21 As Double
-                    If .Concepto("21").Reglamento = 86 Then
-                        Conc30 = .Concepto("21").Total - .Concepto("EX21").Total
+                    If .Item("21").Reglamento = 86 Then
+                        Conc30 = .Item("21").Total - .Item("EX21").Total
                         ' This spread uses 30.4 days, not DiasP.
                         DiasMes = Conc30 / 365 * 30.4
                         Base_30 = BaseReglamento86 + DiasMes
@@ -441,16 +441,16 @@ Partial Public Class CLS_SOLTANEX
                     Else
                         Concepto21 = 0
                     End If
-                    .Concepto("51B").Total = Concepto730 + Concepto21
+                    .Item("51B").Total = Concepto730 + Concepto21
 
 
                     ' In special periods that are not Especial2, the ordinary withholding concepts
                     ' are zeroed. This only happens when 51B was not captured.
                     If mPERIODO.IsEspecial And Not mPERIODO.IsEspecial2 Then
-                        .Concepto("51A").Total = 0
-                        .Concepto("51").Total = 0
-                        .Concepto("IMP1").Total = 0
-                        .Concepto("CRED").Total = 0
+                        .Item("51A").Total = 0
+                        .Item("51").Total = 0
+                        .Item("IMP1").Total = 0
+                        .Item("CRED").Total = 0
                     End If
                 End If
             End With
@@ -469,7 +469,7 @@ Partial Public Class CLS_SOLTANEX
         Dim IsptSinGroup As New CLS_IMPUESTOS
         Try
             Dim mConcepto As CLS_CONCEPTO
-            mConcepto = mCONCEPTOS.Concepto("51C")
+            mConcepto = mCONCEPTOS.Item("51C")
             With mConcepto
 
                 ' When captured with all three values at zero, 51C is set to 0 explicitly.
@@ -515,7 +515,7 @@ Partial Public Class CLS_SOLTANEX
         Try
             Dim Concepto As CLS_CONCEPTO
 
-            Concepto = mCONCEPTOS.Concepto("51D")
+            Concepto = mCONCEPTOS.Item("51D")
 
             With Concepto
 
@@ -524,21 +524,21 @@ Partial Public Class CLS_SOLTANEX
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         If .Cap1 < 0 Then
-                            mCONCEPTOS.Concepto("890Z").Total = .Cap1 * -1
+                            mCONCEPTOS.Item("890Z").Total = .Cap1 * -1
                         ElseIf .Cap1 > 0 Then
-                            mCONCEPTOS.Concepto("590Z").Total = .Cap1
+                            mCONCEPTOS.Item("590Z").Total = .Cap1
                         End If
                     End If
 
                     ' 51D is cleared and uncaptured, so a later pass over the same concepts routes
                     ' nothing again.
-                    mCONCEPTOS.Concepto("51D").Cap1 = 0
-                    mCONCEPTOS.Concepto("51D").Cap2 = 0
-                    mCONCEPTOS.Concepto("51D").Cap3 = 0
+                    mCONCEPTOS.Item("51D").Cap1 = 0
+                    mCONCEPTOS.Item("51D").Cap2 = 0
+                    mCONCEPTOS.Item("51D").Cap3 = 0
 
-                    mCONCEPTOS.Concepto("51D").Total = 0
-                    mCONCEPTOS.Concepto("51D").Exento = 0
-                    mCONCEPTOS.Concepto("51D").Capturado = False
+                    mCONCEPTOS.Item("51D").Total = 0
+                    mCONCEPTOS.Item("51D").Exento = 0
+                    mCONCEPTOS.Item("51D").Capturado = False
 
 
                 End If
@@ -558,12 +558,12 @@ Partial Public Class CLS_SOLTANEX
                           )
         Try
             With mCONCEPTOS
-                If .Concepto("51B").Cap1 <> 0 Then
-                    .Concepto("51B").Total = .Concepto("51B").Cap1
-                ElseIf .Concepto("51B").Cap2 <> 0 Then
-                    .Concepto("51B").Total = .Concepto("51B").Cap2
-                ElseIf .Concepto("51B").Cap3 <> 0 Then
-                    .Concepto("51B").Total = .Concepto("51B").Cap3
+                If .Item("51B").Cap1 <> 0 Then
+                    .Item("51B").Total = .Item("51B").Cap1
+                ElseIf .Item("51B").Cap2 <> 0 Then
+                    .Item("51B").Total = .Item("51B").Cap2
+                ElseIf .Item("51B").Cap3 <> 0 Then
+                    .Item("51B").Total = .Item("51B").Cap3
                 End If
             End With
         Catch EX As Exception
@@ -583,11 +583,11 @@ Partial Public Class CLS_SOLTANEX
 
 
             ' When captured, only Cap1 counts, and a zero Cap1 gives a total of zero.
-            If mCONCEPTOS.Concepto("51C").Capturado Then
-                If mCONCEPTOS.Concepto("51C").Cap1 <> 0 Then
-                    mCONCEPTOS.Concepto("51C").Total = mCONCEPTOS.Concepto("51C").Cap1
+            If mCONCEPTOS.Item("51C").Capturado Then
+                If mCONCEPTOS.Item("51C").Cap1 <> 0 Then
+                    mCONCEPTOS.Item("51C").Total = mCONCEPTOS.Item("51C").Cap1
                 Else
-                    mCONCEPTOS.Concepto("51C").Total = 0
+                    mCONCEPTOS.Item("51C").Total = 0
                 End If
             ElseIf mSALDOS IsNot Nothing Then
                 For Each Saldo In mSALDOS
@@ -598,8 +598,8 @@ Partial Public Class CLS_SOLTANEX
                         SaldoRes = Saldo.Saldo - Saldo.Descuento
                         ' Total accumulates over every matching balance and any amount already in
                         ' it. Saldo keeps only the last match's remainder.
-                        mCONCEPTOS.Concepto("51C").Total += IIf(SaldoRes > 0, Saldo.Descuento, Saldo.Saldo)
-                        mCONCEPTOS.Concepto("51C").Saldo = IIf(SaldoRes > 0, SaldoRes, 0)
+                        mCONCEPTOS.Item("51C").Total += IIf(SaldoRes > 0, Saldo.Descuento, Saldo.Saldo)
+                        mCONCEPTOS.Item("51C").Saldo = IIf(SaldoRes > 0, SaldoRes, 0)
                     End If
                 Next
             End If
@@ -618,12 +618,12 @@ Partial Public Class CLS_SOLTANEX
         Try
             With mCONCEPTOS
                 ' 51E takes the first nonzero capture. With none, its total is left untouched.
-                If .Concepto("51E").Cap1 <> 0 Then
-                    .Concepto("51E").Total = .Concepto("51E").Cap1
-                ElseIf .Concepto("51E").Cap2 <> 0 Then
-                    .Concepto("51E").Total = .Concepto("51E").Cap2
-                ElseIf .Concepto("51E").Cap3 <> 0 Then
-                    .Concepto("51E").Total = .Concepto("51E").Cap3
+                If .Item("51E").Cap1 <> 0 Then
+                    .Item("51E").Total = .Item("51E").Cap1
+                ElseIf .Item("51E").Cap2 <> 0 Then
+                    .Item("51E").Total = .Item("51E").Cap2
+                ElseIf .Item("51E").Cap3 <> 0 Then
+                    .Item("51E").Total = .Item("51E").Cap3
                 End If
             End With
         Catch EX As Exception
@@ -645,8 +645,8 @@ Partial Public Class CLS_SOLTANEX
 
             With mCONCEPTOS
                 ' Tope is the daily UMA when AplicaUma is "SI", otherwise the minimum wage.
-                Dim Tope As Double = IIf(.Concepto("52").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
-                Dim DiasMes_30 As Double = IIf(.Concepto("52").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+                Dim Tope As Double = IIf(.Item("52").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+                Dim DiasMes_30 As Double = IIf(.Item("52").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                 Dim DiasMes As Double
                 Dim DiasP As Double
                 DiasMes = DateTime.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
@@ -654,8 +654,8 @@ Partial Public Class CLS_SOLTANEX
 
                 Dim DAusentismoANUAL As Double
 
-                DAusentismoANUAL = mANUALES.Concepto("DAUS").AcumuladoMensual - mANUALES.Concepto("DIASP").AcumuladoMensual
-                DAusentismoANUAL = DAusentismoANUAL - (mANUALES.Concepto("DIASM").AcumuladoMensual + mANUALES.Concepto("DIAST").AcumuladoMensual)
+                DAusentismoANUAL = mANUALES.Item("DAUS").AcumuladoMensual - mANUALES.Item("DIASP").AcumuladoMensual
+                DAusentismoANUAL = DAusentismoANUAL - (mANUALES.Item("DIASM").AcumuladoMensual + mANUALES.Item("DIAST").AcumuladoMensual)
 
                 If DiasP >= 7 Then
                     DAusentismoANUAL = DAusentismoANUAL - 7
@@ -664,7 +664,7 @@ Partial Public Class CLS_SOLTANEX
                 End If
 
 
-                Dim DAusentismo As Double = .Concepto("DAUS").Total
+                Dim DAusentismo As Double = .Item("DAUS").Total
 
 
                 Dim DvacDAusentismo As Double = DAusentismoANUAL + DAusentismo
@@ -674,9 +674,9 @@ Partial Public Class CLS_SOLTANEX
 
                 DvacDAusentismo = 0
 
-                Dim Dias30 As Double = .Concepto("DNOM").Total + .Concepto("DVAC").Total + .Concepto("DPEND").Total _
-                                       + .Concepto("DIASC").Total + .Concepto("SEPD").Total _
-                                           + .Concepto("DFXV").Total + .Concepto("DPXP").Total + .Concepto("DIASZ").Total
+                Dim Dias30 As Double = .Item("DNOM").Total + .Item("DVAC").Total + .Item("DPEND").Total _
+                                       + .Item("DIASC").Total + .Item("SEPD").Total _
+                                           + .Item("DFXV").Total + .Item("DPXP").Total + .Item("DIASZ").Total
 
 
                 Dim AplicaConfianza As Boolean = DiasMes = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza
@@ -685,11 +685,11 @@ Partial Public Class CLS_SOLTANEX
 
                 ' DiasE, DiasC and DiasG leave out DINCAP, DIASM and DIAST days. DiasF and DiasD
                 ' also leave out this period's DAUS.
-                Dim DiasE As Double = Dias30 - (.Concepto("DINCAP").Total + .Concepto("DIASM").Total + .Concepto("DIAST").Total)
-                Dim DiasC As Double = Dias30 - (.Concepto("DINCAP").Total + .Concepto("DIASM").Total + .Concepto("DIAST").Total)
-                Dim DiasG As Double = Dias30 - (.Concepto("DINCAP").Total + .Concepto("DIASM").Total + .Concepto("DIAST").Total)
-                Dim DiasF As Double = Dias30 - DAusentismo - (.Concepto("DINCAP").Total + .Concepto("DIASM").Total + .Concepto("DIAST").Total)
-                Dim DiasD As Double = Dias30 - DAusentismo - (.Concepto("DINCAP").Total + .Concepto("DIASM").Total + .Concepto("DIAST").Total)
+                Dim DiasE As Double = Dias30 - (.Item("DINCAP").Total + .Item("DIASM").Total + .Item("DIAST").Total)
+                Dim DiasC As Double = Dias30 - (.Item("DINCAP").Total + .Item("DIASM").Total + .Item("DIAST").Total)
+                Dim DiasG As Double = Dias30 - (.Item("DINCAP").Total + .Item("DIASM").Total + .Item("DIAST").Total)
+                Dim DiasF As Double = Dias30 - DAusentismo - (.Item("DINCAP").Total + .Item("DIASM").Total + .Item("DIAST").Total)
+                Dim DiasD As Double = Dias30 - DAusentismo - (.Item("DINCAP").Total + .Item("DIASM").Total + .Item("DIAST").Total)
 
                 If Concepto.Capturado Then
                     ' A captured 52 takes Cap1 even when it is zero.
@@ -751,11 +751,11 @@ Partial Public Class CLS_SOLTANEX
                     ' At or below the minimum wage, the whole amount goes to PCOSM and 52 is zero.
                     ' 52A is only zeroed in the other branch.
                     If mTRABAJADOR.SueldoDiario <= gPARAMS02.SalarioMinimoDf Then
-                        mCONCEPTOS.Concepto("52").Total = 0
-                        mCONCEPTOS.Concepto("PCOSM").Total = CcsG + CCSFC + CccC + ccsvD + CrpsIC
+                        mCONCEPTOS.Item("52").Total = 0
+                        mCONCEPTOS.Item("PCOSM").Total = CcsG + CCSFC + CccC + ccsvD + CrpsIC
                     Else
-                        mCONCEPTOS.Concepto("52").Total = CcsG + CCSFC + CccC + ccsvD + CrpsIC
-                        mCONCEPTOS.Concepto("52A").Total = 0
+                        mCONCEPTOS.Item("52").Total = CcsG + CCSFC + CccC + ccsvD + CrpsIC
+                        mCONCEPTOS.Item("52A").Total = 0
                     End If
                 End If
             End With

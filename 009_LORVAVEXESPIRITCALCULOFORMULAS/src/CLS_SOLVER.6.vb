@@ -10,7 +10,7 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
         ' formulas likewise leave their totals partly updated.
         Try
 
-            Dim l_CONCEPTOS As LORVAVEX.ESPIRIT.CLASES.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim l_CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             ' DateDiff counts calendar-year boundaries crossed, not full years of service. A hire
             ' in December with a period ending the next January gives 1, so the lookup uses 2.
             Dim lDAYS_IN_YEAR As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
@@ -42,7 +42,7 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
     , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
 
-            Dim l_CONCEPTOS As LORVAVEX.ESPIRIT.CLASES.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim l_CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
             ' DAUS must already hold this period's absences; c_NO_CALCULADO_INCAPACITADO sets it
             ' from the worker. CInt rounds half to even.
@@ -62,14 +62,14 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
 
     Public Function c_PERC_PERCEPCIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO _
     , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        Dim lCONCEPTO As LORVAVEX.ESPIRIT.CLASES.CLS_CONCEPTO
+        Dim lCONCEPTO As CLS_CONCEPTO
         Try
             ' Reset first because the loop accumulates into the same total on each run. Only
             ' concepts flagged Totaliza count.
-            mCONCEPTOS.Key("PERC").Total = 0
+            mCONCEPTOS.Item("PERC").Total = 0
             For Each lCONCEPTO In mCONCEPTOS
                 If lCONCEPTO.TipoConcepto.Trim() = "P" And lCONCEPTO.Totaliza Then
-                    mCONCEPTOS.Key("PERC").Total += lCONCEPTO.Total
+                    mCONCEPTOS.Item("PERC").Total += lCONCEPTO.Total
                 End If
             Next
         Catch ex As Exception
@@ -79,12 +79,12 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
 
     Public Function c_DEDU_DEDUCCIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO _
     , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        Dim lCONCEPTO As LORVAVEX.ESPIRIT.CLASES.CLS_CONCEPTO
+        Dim lCONCEPTO As CLS_CONCEPTO
         Try
-            mCONCEPTOS.Key("DEDU").Total = 0
+            mCONCEPTOS.Item("DEDU").Total = 0
             For Each lCONCEPTO In mCONCEPTOS
                 If lCONCEPTO.TipoConcepto.Trim() = "D" And lCONCEPTO.Totaliza Then
-                    mCONCEPTOS.Key("DEDU").Total += lCONCEPTO.Total
+                    mCONCEPTOS.Item("DEDU").Total += lCONCEPTO.Total
                 End If
             Next
         Catch ex As Exception
@@ -100,7 +100,7 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
                 With mCONCEPTOS
                     ' PERC and DEDU must be computed before this. Other payment types leave CHEQ
                     ' untouched.
-                    .Key("CHEQ").Total = .Key("PERC").Total - .Key("DEDU").Total
+                    .Item("CHEQ").Total = .Item("PERC").Total - .Item("DEDU").Total
                 End With
             End If
         Catch ex As Exception
@@ -116,7 +116,7 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
 
                     ' Only concepts 51, 59, 65 and REDO are subtracted here, not the full DEDU
                     ' total.
-                    .Key("CHEQ1").Total = .Key("PERC").Total - (.Key("51").Total + .Key("59").Total + .Key("65").Total + .Key("REDO").Total)
+                    .Item("CHEQ1").Total = .Item("PERC").Total - (.Item("51").Total + .Item("59").Total + .Item("65").Total + .Item("REDO").Total)
                 End With
             End If
         Catch ex As Exception
@@ -129,7 +129,7 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
         Try
             If UCase(mTRABAJADOR.TipoPago.Trim()) = "EFECTIVO" Then
                 With mCONCEPTOS
-                    .Key("TOTA").Total = .Key("PERC").Total - .Key("DEDU").Total
+                    .Item("TOTA").Total = .Item("PERC").Total - .Item("DEDU").Total
                 End With
             End If
         Catch ex As Exception
@@ -139,7 +139,7 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
 
     Public Function c_EXEN_EXENTOS_NOMINA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO _
     , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        Dim lCONCEPTO As LORVAVEX.ESPIRIT.CLASES.CLS_CONCEPTO
+        Dim lCONCEPTO As CLS_CONCEPTO
         Try
             ' This sums Exento over every concept regardless of type. Deductions contribute only
             ' if their Exento was cleared first.
@@ -147,7 +147,7 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
             For Each lCONCEPTO In mCONCEPTOS
                 lEXENTO += lCONCEPTO.Exento
             Next
-            mCONCEPTOS.Key("EXEN").Total = lEXENTO
+            mCONCEPTOS.Item("EXEN").Total = lEXENTO
         Catch ex As Exception
             MessageBox.Show("c_EXEN_EXENTOS_NOMINA_ : " + ex.Message)
         End Try
@@ -155,7 +155,7 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
 
     Public Function c_PGR1_PERCEPCION_GRAVADA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO _
     , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        Dim lCONCEPTO As LORVAVEX.ESPIRIT.CLASES.CLS_CONCEPTO
+        Dim lCONCEPTO As CLS_CONCEPTO
         Try
             Dim lTOTAL1 As Double = 0
             Dim lTOTAL2 As Double = 0
@@ -176,9 +176,9 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
 
             ' These assignments overwrite, while fnREGLAMENTO_IMPUESTOS adds with +=, so calling
             ' that after this stacks on top.
-            mCONCEPTOS.Key("PGR1").Total = lTOTAL1
-            mCONCEPTOS.Key("PGR2").Total = lTOTAL2
-            mCONCEPTOS.Key("PGR3").Total = lTOTAL3
+            mCONCEPTOS.Item("PGR1").Total = lTOTAL1
+            mCONCEPTOS.Item("PGR2").Total = lTOTAL2
+            mCONCEPTOS.Item("PGR3").Total = lTOTAL3
 
         Catch ex As Exception
             MessageBox.Show("c_PGR1_PERCEPCION_GRAVADA_ : " + ex.Message)
@@ -187,16 +187,16 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
 
     Public Function c_DOS_POR_CIENTO_SN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO _
     , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        Dim lCONCEPTO As LORVAVEX.ESPIRIT.CLASES.CLS_CONCEPTO
+        Dim lCONCEPTO As CLS_CONCEPTO
         Dim lClave As String
         Try
-            mCONCEPTOS.Key("2%SN").Total = 0
+            mCONCEPTOS.Item("2%SN").Total = 0
             For Each lCONCEPTO In mCONCEPTOS
                 ' The trailing comma means every key in Conceptos2pSn must be followed by a comma,
                 ' including the last one.
                 lClave = lCONCEPTO.Clave.Trim + ","
                 If InStr(gPARAMS02.Conceptos2pSn, lClave) And lCONCEPTO.TipoConcepto.Trim() = "P" And lCONCEPTO.Total <> 0 And lCONCEPTO.Totaliza Then
-                    mCONCEPTOS.Key("2%SN").Total += lCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
+                    mCONCEPTOS.Item("2%SN").Total += lCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                 End If
             Next
         Catch ex As Exception
@@ -212,15 +212,15 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
 
             ' These day counts feed later formulas, such as DAUS in the retirement-savings
             ' provision, so this must run before them.
-            mCONCEPTOS.Key("DINCAP").Total = mTRABAJADOR.DiasIncapacidad
-            mCONCEPTOS.Key("DVAC").Total = mTRABAJADOR.DiasVacaciones
-            mCONCEPTOS.Key("DAUS").Total = mTRABAJADOR.DiasAusentismo
+            mCONCEPTOS.Item("DINCAP").Total = mTRABAJADOR.DiasIncapacidad
+            mCONCEPTOS.Item("DVAC").Total = mTRABAJADOR.DiasVacaciones
+            mCONCEPTOS.Item("DAUS").Total = mTRABAJADOR.DiasAusentismo
             ' Any payment type other than card or check, including an unrecognised one, clears
             ' TOTA.
             If UCase(mTRABAJADOR.TipoPago.Trim()) = "TARJETA" Or UCase(mTRABAJADOR.TipoPago.Trim()) = "CHEQUE" Then
-                mCONCEPTOS.Key("CHEQ").Total = 0
+                mCONCEPTOS.Item("CHEQ").Total = 0
             Else
-                mCONCEPTOS.Key("TOTA").Total = 0
+                mCONCEPTOS.Item("TOTA").Total = 0
             End If
 
         Catch ex As Exception
@@ -237,63 +237,63 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
                 With mCONCEPTOS
                     Dim p_61_20 As Double
 
-                    Dim conceptoEXT As Double = .Key("50").Total
+                    Dim conceptoEXT As Double = .Item("50").Total
 
                     ' Nothing here changes unless at least one 01A capture is nonzero.
-                    If (.Key("01A").Cap1 <> 0) Or (.Key("01A").Cap2 <> 0) Or (.Key("01A").Cap3 <> 0) Then
+                    If (.Item("01A").Cap1 <> 0) Or (.Item("01A").Cap2 <> 0) Or (.Item("01A").Cap3 <> 0) Then
 
 
                         ' Cap1 is in foreign currency and is converted at TipoCambio, for example
                         ' 100 * 20 = 2000, giving a half of 1000. Cap3 is taken as already
                         ' converted. If only Cap2 is set, 01A.Total is left as it was and p_61_20
                         ' stays 0, so a derived 61 is just -65A.
-                        If .Key("01A").Cap1 <> 0 Then
-                            .Key("01A").Total = .Key("01A").Cap1 * gPARAMS02.TipoCambio
-                            p_61_20 = .Key("01A").Total / 2
-                        ElseIf .Key("01A").Cap3 <> 0 Then
-                            .Key("01A").Total = .Key("01A").Cap3
-                            p_61_20 = .Key("01A").Total / 2
+                        If .Item("01A").Cap1 <> 0 Then
+                            .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                            p_61_20 = .Item("01A").Total / 2
+                        ElseIf .Item("01A").Cap3 <> 0 Then
+                            .Item("01A").Total = .Item("01A").Cap3
+                            p_61_20 = .Item("01A").Total / 2
 
                         End If
 
 
-                        If .Key("61").Cap1 <> 0 Then
-                            .Key("61").Total = .Key("61").Cap1
-                        ElseIf .Key("61").Cap2 <> 0 Then
-                            .Key("61").Total = .Key("61").Cap2
-                        ElseIf .Key("61").Cap3 <> 0 Then
-                            .Key("61").Total = .Key("61").Cap3
+                        If .Item("61").Cap1 <> 0 Then
+                            .Item("61").Total = .Item("61").Cap1
+                        ElseIf .Item("61").Cap2 <> 0 Then
+                            .Item("61").Total = .Item("61").Cap2
+                        ElseIf .Item("61").Cap3 <> 0 Then
+                            .Item("61").Total = .Item("61").Cap3
                         Else
                             ' When 61 has no capture, it becomes half of 01A minus 65A, for
                             ' example 1000 - 150 = 850. It is then stored as Cap1 and flagged
                             ' captured, so later passes take the Cap1 branch above.
-                            .Key("61").Total = (p_61_20 - (.Key("65A").Total))
-                            .Key("61").Cap1 = .Key("61").Total
-                            .Key("61").Capturado = True
-                            .Key("61").InsertIncidencia(mTRABAJADOR.Clave)
+                            .Item("61").Total = (p_61_20 - (.Item("65A").Total))
+                            .Item("61").Cap1 = .Item("61").Total
+                            .Item("61").Capturado = True
+                            .Item("61").InsertIncidencia(mTRABAJADOR.Clave)
 
 
                         End If
 
 
-                        If .Key("50").Cap1 <> 0 Then
+                        If .Item("50").Cap1 <> 0 Then
                             ' Cap1 is overwritten with the reduced value, so every call subtracts
                             ' CHEQ from the previous result again. CHEQ must already be computed.
-                            .Key("50").Cap1 = .Key("50").Cap1 - .Key("CHEQ").Total
-                            .Key("50").Total = .Key("50").Cap1
-                            .Key("50").Capturado = True
-                            .Key("50").InsertIncidencia(mTRABAJADOR.Clave)
-                        ElseIf .Key("50").Cap2 <> 0 Then
-                            .Key("50").Total = .Key("50").Cap2
-                        ElseIf .Key("50").Cap3 <> 0 Then
-                            .Key("50").Total = .Key("50").Cap3
+                            .Item("50").Cap1 = .Item("50").Cap1 - .Item("CHEQ").Total
+                            .Item("50").Total = .Item("50").Cap1
+                            .Item("50").Capturado = True
+                            .Item("50").InsertIncidencia(mTRABAJADOR.Clave)
+                        ElseIf .Item("50").Cap2 <> 0 Then
+                            .Item("50").Total = .Item("50").Cap2
+                        ElseIf .Item("50").Cap3 <> 0 Then
+                            .Item("50").Total = .Item("50").Cap3
                         Else
                             ' The derived 50 is 61 minus CHEQ, so both must be final before this
                             ' point.
-                            .Key("50").Cap1 = .Key("61").Total - .Key("CHEQ").Total
-                            .Key("50").Total = .Key("50").Cap1
-                            .Key("50").Capturado = True
-                            .Key("50").InsertIncidencia(mTRABAJADOR.Clave)
+                            .Item("50").Cap1 = .Item("61").Total - .Item("CHEQ").Total
+                            .Item("50").Total = .Item("50").Cap1
+                            .Item("50").Capturado = True
+                            .Item("50").InsertIncidencia(mTRABAJADOR.Clave)
                         End If
 
                     End If
@@ -313,7 +313,7 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
     Public Function c_IETU(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO _
               , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim lCONCEPTO As LORVAVEX.ESPIRIT.CLASES.CLS_CONCEPTO
+            Dim lCONCEPTO As CLS_CONCEPTO
             For Each lCONCEPTO In mCONCEPTOS
                 If InStr(gPARAMS02.ConceptosIETU, lCONCEPTO.Clave.Trim) Then
                 End If
@@ -335,11 +335,11 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
                     Case Asc("P")  ' Permanente
                         ' This accumulates and never resets, so the caller must clear PGR1 to PGR3
                         ' first. It uses Total - Exento, not Gravado.
-                        .Key("PGR1").Total += mCONCEPTO.Total - mCONCEPTO.Exento
+                        .Item("PGR1").Total += mCONCEPTO.Total - mCONCEPTO.Exento
                     Case Asc("V")  ' Variable
-                        .Key("PGR2").Total += mCONCEPTO.Total - mCONCEPTO.Exento
+                        .Item("PGR2").Total += mCONCEPTO.Total - mCONCEPTO.Exento
                     Case Asc("O")  ' Otros
-                        .Key("PGR3").Total += mCONCEPTO.Total - mCONCEPTO.Exento
+                        .Item("PGR3").Total += mCONCEPTO.Total - mCONCEPTO.Exento
                 End Select
             End With
 
@@ -354,7 +354,7 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
     , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS _
     , ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION, ByVal AplicaSaldos As Boolean, ByVal Operacion As String)
 
-        Dim lCONCEPTO As LORVAVEX.ESPIRIT.CLASES.CLS_CONCEPTO
+        Dim lCONCEPTO As CLS_CONCEPTO
         Try
 
             For Each lCONCEPTO In mCONCEPTOS

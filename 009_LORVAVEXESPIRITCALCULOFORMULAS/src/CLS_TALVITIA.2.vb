@@ -36,9 +36,9 @@ Partial Public Class CLS_TALVITIA
                 Dim mCON As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
                 ' Only 10, EX10 and 11 are set to zero here. 17, 18, 10C and their exempt
                 ' concepts are added onto whatever they already hold.
-                mCON.Coleccion("10").Total = 0
-                mCON.Coleccion("EX10").Total = 0
-                mCON.Coleccion("11").Total = 0
+                mCON.Item("10").Total = 0
+                mCON.Item("EX10").Total = 0
+                mCON.Item("11").Total = 0
                 Acumhrs = 0
 
 
@@ -90,7 +90,7 @@ Partial Public Class CLS_TALVITIA
 
                 ' Uses the daily reference unit when concept 10 is flagged Exento_UMA,
                 ' otherwise the daily minimum wage.
-                UMAd = IIf(mCON.Coleccion("10").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+                UMAd = IIf(mCON.Item("10").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
 
                 For Each mTIEMPOEXTRA_NEG In mTIEMPOEXTRA_COLL
                     ' The exempt pool is rebuilt for each week: 10 days of the unit for
@@ -120,25 +120,25 @@ Partial Public Class CLS_TALVITIA
 
                         ' HRSDIAS(0) is the amount, (1) the exempt part and (3) the running
                         ' weekly exempt.
-                        HRSDIAS = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mTIEMPOEXTRA_NEG.HorasExtraDobles, 0, Acum10, Acumhrs, mCON.Coleccion("10").Exento_UMA)
+                        HRSDIAS = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mTIEMPOEXTRA_NEG.HorasExtraDobles, 0, Acum10, Acumhrs, mCON.Item("10").Exento_UMA)
 
-                        mCON.Coleccion("10").Cap1 += mTIEMPOEXTRA_NEG.HorasExtraDobles
-                        mCON.Coleccion("10").Total += HRSDIAS(0)
+                        mCON.Item("10").Cap1 += mTIEMPOEXTRA_NEG.HorasExtraDobles
+                        mCON.Item("10").Total += HRSDIAS(0)
                         Acumhrs += HRSDIAS(3)
                         regreso = HRSDIAS(1)
                         ' Only the smaller of the helper's exempt and what is left in the pool
                         ' counts as exempt. Gravado is recomputed from the running Total and
                         ' Exento, so it stays Total minus Exento across weeks.
                         If regreso >= HrsDoblesTot Then
-                            mCON.Coleccion("EX10").Total += HrsDoblesTot
-                            mCON.Coleccion("10").Exento += HrsDoblesTot
-                            mCON.Coleccion("10").Gravado = mCON.Coleccion("10").Total - mCON.Coleccion("10").Exento
+                            mCON.Item("EX10").Total += HrsDoblesTot
+                            mCON.Item("10").Exento += HrsDoblesTot
+                            mCON.Item("10").Gravado = mCON.Item("10").Total - mCON.Item("10").Exento
 
                             HrsDoblesTot = 0
                         Else
-                            mCON.Coleccion("EX10").Total += HRSDIAS(1)
-                            mCON.Coleccion("10").Exento += HRSDIAS(1)
-                            mCON.Coleccion("10").Gravado = mCON.Coleccion("10").Total - mCON.Coleccion("10").Exento
+                            mCON.Item("EX10").Total += HRSDIAS(1)
+                            mCON.Item("10").Exento += HRSDIAS(1)
+                            mCON.Item("10").Gravado = mCON.Item("10").Total - mCON.Item("10").Exento
                             HrsDoblesTot -= HRSDIAS(1)
                             HrsDoblesTot = IIf(HrsDoblesTot <= 0, 0, HrsDoblesTot)
 
@@ -147,16 +147,16 @@ Partial Public Class CLS_TALVITIA
 
                         HRSDIAS2 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, mTIEMPOEXTRA_NEG.HorasExtraTriples)
 
-                        mCON.Coleccion("11").Cap1 += mTIEMPOEXTRA_NEG.HorasExtraTriples
-                        mCON.Coleccion("11").Total += HRSDIAS2(0)
+                        mCON.Item("11").Cap1 += mTIEMPOEXTRA_NEG.HorasExtraTriples
+                        mCON.Item("11").Total += HRSDIAS2(0)
                         ' Triple hours are never exempt.
-                        mCON.Coleccion("11").Exento = 0
-                        mCON.Coleccion("11").Gravado = mCON.Coleccion("11").Total - mCON.Coleccion("11").Exento
+                        mCON.Item("11").Exento = 0
+                        mCON.Item("11").Gravado = mCON.Item("11").Total - mCON.Item("11").Exento
 
-                        HRSDIAS3 = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, mTIEMPOEXTRA_NEG.FestivoActual, 0, Acum10, Acumhrs, mCON.Coleccion("17").Exento_UMA)
+                        HRSDIAS3 = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, mTIEMPOEXTRA_NEG.FestivoActual, 0, Acum10, Acumhrs, mCON.Item("17").Exento_UMA)
 
-                        mCON.Coleccion("17").Cap1 += mTIEMPOEXTRA_NEG.FestivoActual
-                        mCON.Coleccion("17").Total += HRSDIAS3(0)
+                        mCON.Item("17").Cap1 += mTIEMPOEXTRA_NEG.FestivoActual
+                        mCON.Item("17").Total += HRSDIAS3(0)
                         Acumhrs += HRSDIAS3(3)
 
                         regreso = HRSDIAS3(1)
@@ -164,15 +164,15 @@ Partial Public Class CLS_TALVITIA
                         ' at 0.
                         If regreso >= HrsDoblesTot Then
                             If HrsDoblesTot > 0 Then
-                                mCON.Coleccion("EX17").Total += HrsDoblesTot
-                                mCON.Coleccion("17").Exento += HrsDoblesTot
-                                mCON.Coleccion("17").Gravado = mCON.Coleccion("17").Total - mCON.Coleccion("17").Exento
+                                mCON.Item("EX17").Total += HrsDoblesTot
+                                mCON.Item("17").Exento += HrsDoblesTot
+                                mCON.Item("17").Gravado = mCON.Item("17").Total - mCON.Item("17").Exento
                                 HrsDoblesTot = 0
                             Else
-                                If mCON.Coleccion("17").Total <> 0 Then
-                                    mCON.Coleccion("EX17").Total += 0
-                                    mCON.Coleccion("17").Exento += 0
-                                    mCON.Coleccion("17").Gravado = mCON.Coleccion("17").Total - mCON.Coleccion("17").Exento
+                                If mCON.Item("17").Total <> 0 Then
+                                    mCON.Item("EX17").Total += 0
+                                    mCON.Item("17").Exento += 0
+                                    mCON.Item("17").Gravado = mCON.Item("17").Total - mCON.Item("17").Exento
                                     HrsDoblesTot = 0
                                 End If
                             End If
@@ -180,16 +180,16 @@ Partial Public Class CLS_TALVITIA
 
                         Else
                             If (regreso <> 0) Then
-                                mCON.Coleccion("EX17").Total += regreso
-                                mCON.Coleccion("17").Exento += regreso
-                                mCON.Coleccion("17").Gravado = mCON.Coleccion("17").Total - mCON.Coleccion("17").Exento
+                                mCON.Item("EX17").Total += regreso
+                                mCON.Item("17").Exento += regreso
+                                mCON.Item("17").Gravado = mCON.Item("17").Total - mCON.Item("17").Exento
                                 HrsDoblesTot -= regreso
                                 HrsDoblesTot = IIf(HrsDoblesTot <= 0, 0, HrsDoblesTot)
                             Else
-                                If (mCON.Coleccion("17").Total <> 0 And regreso > 0) Then
-                                    mCON.Coleccion("EX17").Total += 0
-                                    mCON.Coleccion("17").Exento += 0
-                                    mCON.Coleccion("17").Gravado = mCON.Coleccion("17").Total - mCON.Coleccion("17").Exento
+                                If (mCON.Item("17").Total <> 0 And regreso > 0) Then
+                                    mCON.Item("EX17").Total += 0
+                                    mCON.Item("17").Exento += 0
+                                    mCON.Item("17").Gravado = mCON.Item("17").Total - mCON.Item("17").Exento
                                     HrsDoblesTot = 0
                                 End If
                             End If
@@ -197,31 +197,31 @@ Partial Public Class CLS_TALVITIA
 
                         End If
 
-                        HRSDIAS4 = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, mTIEMPOEXTRA_NEG.DescansoActuales, 0, Acum10, Acumhrs, mCON.Coleccion("18").Exento_UMA)
-                        mCON.Coleccion("18").Cap1 += mTIEMPOEXTRA_NEG.DescansoActuales
-                        mCON.Coleccion("18").Total += HRSDIAS4(0)
+                        HRSDIAS4 = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, mTIEMPOEXTRA_NEG.DescansoActuales, 0, Acum10, Acumhrs, mCON.Item("18").Exento_UMA)
+                        mCON.Item("18").Cap1 += mTIEMPOEXTRA_NEG.DescansoActuales
+                        mCON.Item("18").Total += HRSDIAS4(0)
                         Acumhrs += HRSDIAS4(3)
                         regreso = HRSDIAS4(1)
                         ' An exempt part is taken only while the pool is above 0.
                         If (regreso >= HrsDoblesTot) And HrsDoblesTot > 0 Then
-                            mCON.Coleccion("EX18").Total += HrsDoblesTot
-                            mCON.Coleccion("18").Exento += HrsDoblesTot
-                            mCON.Coleccion("18").Gravado = mCON.Coleccion("18").Total - mCON.Coleccion("18").Exento
+                            mCON.Item("EX18").Total += HrsDoblesTot
+                            mCON.Item("18").Exento += HrsDoblesTot
+                            mCON.Item("18").Gravado = mCON.Item("18").Total - mCON.Item("18").Exento
                             HrsDoblesTot = 0
 
                         Else
                             If (regreso > 0 And HrsDoblesTot > 0 And (regreso < HrsDoblesTot)) Then
-                                mCON.Coleccion("EX18").Total += HRSDIAS4(1)
-                                mCON.Coleccion("18").Exento += HRSDIAS4(1)
-                                mCON.Coleccion("18").Gravado = mCON.Coleccion("18").Total - mCON.Coleccion("18").Exento
+                                mCON.Item("EX18").Total += HRSDIAS4(1)
+                                mCON.Item("18").Exento += HRSDIAS4(1)
+                                mCON.Item("18").Gravado = mCON.Item("18").Total - mCON.Item("18").Exento
                                 HrsDoblesTot -= HRSDIAS4(1)
                                 HrsDoblesTot = IIf(HrsDoblesTot <= 0, 0, HrsDoblesTot)
 
                             Else
-                                If (mCON.Coleccion("18").Total <> 0 And regreso >= 0) Then
-                                    mCON.Coleccion("EX18").Total += 0
-                                    mCON.Coleccion("18").Exento += 0
-                                    mCON.Coleccion("18").Gravado = mCON.Coleccion("18").Total - mCON.Coleccion("18").Exento
+                                If (mCON.Item("18").Total <> 0 And regreso >= 0) Then
+                                    mCON.Item("EX18").Total += 0
+                                    mCON.Item("18").Exento += 0
+                                    mCON.Item("18").Gravado = mCON.Item("18").Total - mCON.Item("18").Exento
                                     HrsDoblesTot = 0
                                 End If
                             End If
@@ -230,33 +230,33 @@ Partial Public Class CLS_TALVITIA
                         End If
 
 
-                        HRSDIAS5 = SUB_HORAS_EXTRAS_FIJAS_P_(mTRABAJADOR, mPERIODO, mTIEMPOEXTRA_NEG.HorasExtra_fijas, 0, Acum10, Acumhrs, mCON.Coleccion("10C").Exento_UMA)
-                        mCON.Coleccion("10C").Cap1 += mTIEMPOEXTRA_NEG.HorasExtra_fijas
-                        mCON.Coleccion("10C").Total += HRSDIAS5(0)
+                        HRSDIAS5 = SUB_HORAS_EXTRAS_FIJAS_P_(mTRABAJADOR, mPERIODO, mTIEMPOEXTRA_NEG.HorasExtra_fijas, 0, Acum10, Acumhrs, mCON.Item("10C").Exento_UMA)
+                        mCON.Item("10C").Cap1 += mTIEMPOEXTRA_NEG.HorasExtra_fijas
+                        mCON.Item("10C").Total += HRSDIAS5(0)
                         Acumhrs += HRSDIAS5(1)
 
                         regreso = HRSDIAS5(1)
                         If (regreso >= HrsDoblesTot) And HrsDoblesTot > 0 Then
                             ' Exempt fixed hours are booked into EX10 together with double
                             ' hours.
-                            mCON.Coleccion("EX10").Total += HrsDoblesTot
-                            mCON.Coleccion("10C").Exento += HrsDoblesTot
-                            mCON.Coleccion("10C").Gravado = mCON.Coleccion("10C").Total - mCON.Coleccion("10C").Exento
+                            mCON.Item("EX10").Total += HrsDoblesTot
+                            mCON.Item("10C").Exento += HrsDoblesTot
+                            mCON.Item("10C").Gravado = mCON.Item("10C").Total - mCON.Item("10C").Exento
                             HrsDoblesTot = 0
 
                         Else
                             If (regreso > 0 And HrsDoblesTot > 0 And (regreso < HrsDoblesTot)) Then
-                                mCON.Coleccion("EX10").Total += HRSDIAS5(1)
-                                mCON.Coleccion("10C").Exento += HRSDIAS5(1)
-                                mCON.Coleccion("10C").Gravado = mCON.Coleccion("10C").Total - mCON.Coleccion("10C").Exento
+                                mCON.Item("EX10").Total += HRSDIAS5(1)
+                                mCON.Item("10C").Exento += HRSDIAS5(1)
+                                mCON.Item("10C").Gravado = mCON.Item("10C").Total - mCON.Item("10C").Exento
                                 HrsDoblesTot -= HRSDIAS5(1)
                                 HrsDoblesTot = IIf(HrsDoblesTot <= 0, 0, HrsDoblesTot)
 
                             Else
-                                If (mCON.Coleccion("10C").Total <> 0 And regreso >= 0) Then
-                                    mCON.Coleccion("EX10").Total += 0
-                                    mCON.Coleccion("10C").Exento += 0
-                                    mCON.Coleccion("10C").Gravado = mCON.Coleccion("10C").Total - mCON.Coleccion("10C").Exento
+                                If (mCON.Item("10C").Total <> 0 And regreso >= 0) Then
+                                    mCON.Item("EX10").Total += 0
+                                    mCON.Item("10C").Exento += 0
+                                    mCON.Item("10C").Gravado = mCON.Item("10C").Total - mCON.Item("10C").Exento
                                     HrsDoblesTot = 0
                                 End If
                             End If
@@ -272,9 +272,9 @@ Partial Public Class CLS_TALVITIA
 
 
                 ' EXEN is added to, not set, so each run adds the week's exempt totals again.
-                mCON.Coleccion("EXEN").Total += mCON.Coleccion("EX10").Total
-                mCON.Coleccion("EXEN").Total += mCON.Coleccion("EX17").Total
-                mCON.Coleccion("EXEN").Total += mCON.Coleccion("EX18").Total
+                mCON.Item("EXEN").Total += mCON.Item("EX10").Total
+                mCON.Item("EXEN").Total += mCON.Item("EX17").Total
+                mCON.Item("EXEN").Total += mCON.Item("EX18").Total
             Catch ex As Exception
                 ' Errors are shown and not rethrown, so amounts already added stay in the
                 ' totals.
@@ -546,20 +546,20 @@ Partial Public Class CLS_TALVITIA
     Public Function p_15_TURNOS_DOBLES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             Dim mCON As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            If mCON.Coleccion("15").Capturado Then
-                If mCON.Coleccion("15").Cap1 <> 0 Then
-                    mCON.Coleccion("15").Total = mCON.Coleccion("15").Cap1 * (mTRABAJADOR.SueldoDiario * 2)
-                ElseIf mCON.Coleccion("15").Cap2 <> 0 Then
-                    mCON.Coleccion("15").Total = mCON.Coleccion("15").Cap2
+            If mCON.Item("15").Capturado Then
+                If mCON.Item("15").Cap1 <> 0 Then
+                    mCON.Item("15").Total = mCON.Item("15").Cap1 * (mTRABAJADOR.SueldoDiario * 2)
+                ElseIf mCON.Item("15").Cap2 <> 0 Then
+                    mCON.Item("15").Total = mCON.Item("15").Cap2
                 Else
-                    mCON.Coleccion("15").Total = 0
+                    mCON.Item("15").Total = 0
                 End If
             Else
-                mCON.Coleccion("15").Total = mCON.Coleccion("15").Cap1 * (mTRABAJADOR.SueldoDiario * 2)
+                mCON.Item("15").Total = mCON.Item("15").Cap1 * (mTRABAJADOR.SueldoDiario * 2)
 
             End If
-            mCON.Coleccion("15").Exento = 0
-            mCON.Coleccion("15").Gravado = mCON.Coleccion("15").Total - mCON.Coleccion("15").Exento
+            mCON.Item("15").Exento = 0
+            mCON.Item("15").Gravado = mCON.Item("15").Total - mCON.Item("15").Exento
         Catch ex As Exception
             MessageBox.Show("p_15_TURNOS_DOBLES_ : " & ex.Message)
         End Try
@@ -571,31 +571,31 @@ Partial Public Class CLS_TALVITIA
             Dim mCON As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             ' The unit applies only when AplicaUma is exactly "SI"; any other value uses the
             ' daily minimum wage.
-            Dim UMA As Double = IIf(mCON.Coleccion("17").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+            Dim UMA As Double = IIf(mCON.Item("17").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             ' Cap1 days at twice the daily wage, plus Cap2 as an extra amount. The total is
             ' also added into PGR1 on every run.
-            mCON.Coleccion("17").Total = (mCON.Coleccion("17").Cap1 * mTRAB.SueldoDiario * 2) + mCON.Coleccion("17").Cap2
-            mCON.Coleccion("PGR1").Total += mCON.Coleccion("17").Total
-            mCON.Coleccion("17").Exento = 0
+            mCON.Item("17").Total = (mCON.Item("17").Cap1 * mTRAB.SueldoDiario * 2) + mCON.Item("17").Cap2
+            mCON.Item("PGR1").Total += mCON.Item("17").Total
+            mCON.Item("17").Exento = 0
             ' Half the total is exempt, up to 5 units below 2 days and 10 units from 2 days
             ' on. With a unit of 100, 1 day and a daily wage of 600, the total is 1200, 500 is
             ' exempt and 700 taxable.
-            If mCON.Coleccion("17").Cap1 < 2 Then
-                If (mCON.Coleccion("17").Total / 2) > UMA * 5 Then
-                    mCON.Coleccion("17").Exento = UMA * 5
+            If mCON.Item("17").Cap1 < 2 Then
+                If (mCON.Item("17").Total / 2) > UMA * 5 Then
+                    mCON.Item("17").Exento = UMA * 5
                 Else
-                    mCON.Coleccion("17").Exento = (mCON.Coleccion("17").Total / 2)
+                    mCON.Item("17").Exento = (mCON.Item("17").Total / 2)
                 End If
             Else
-                If (mCON.Coleccion("17").Total / 2) > UMA * 10 Then
-                    mCON.Coleccion("17").Exento = UMA * 10
+                If (mCON.Item("17").Total / 2) > UMA * 10 Then
+                    mCON.Item("17").Exento = UMA * 10
                 Else
-                    mCON.Coleccion("17").Exento = (mCON.Coleccion("17").Total / 2)
+                    mCON.Item("17").Exento = (mCON.Item("17").Total / 2)
                 End If
             End If
             ' EX17 is overwritten here, while p_10 adds to it.
-            mCON.Coleccion("EX17").Total = mCON.Coleccion("17").Exento
-            mCON.Coleccion("17").Gravado = mCON.Coleccion("17").Total - mCON.Coleccion("17").Exento
+            mCON.Item("EX17").Total = mCON.Item("17").Exento
+            mCON.Item("17").Gravado = mCON.Item("17").Total - mCON.Item("17").Exento
         Catch ex As Exception
             MessageBox.Show("p_17_DESCANSO_ : " & ex.Message)
         End Try
@@ -605,34 +605,34 @@ Partial Public Class CLS_TALVITIA
         Try
             Dim mTRAB As CLS_TRABAJADORc = mTRABAJADOR
             Dim mCON As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim UMA As Double = IIf(mCON.Coleccion("18").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+            Dim UMA As Double = IIf(mCON.Item("18").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             ' Total is recomputed only when captured; otherwise the Total already present is
             ' split as it is.
-            If mCON.Coleccion("18").Capturado Then
-                If mCON.Coleccion("18").Cap1 <> 0 Then
-                    mCON.Coleccion("18").Total = mCON.Coleccion("18").Cap1 * mTRAB.SueldoDiario * 2
-                ElseIf mCON.Coleccion("18").Cap2 <> 0 Then
-                    mCON.Coleccion("18").Total = mCON.Coleccion("18").Cap2
+            If mCON.Item("18").Capturado Then
+                If mCON.Item("18").Cap1 <> 0 Then
+                    mCON.Item("18").Total = mCON.Item("18").Cap1 * mTRAB.SueldoDiario * 2
+                ElseIf mCON.Item("18").Cap2 <> 0 Then
+                    mCON.Item("18").Total = mCON.Item("18").Cap2
                 Else
-                    mCON.Coleccion("18").Total = 0
+                    mCON.Item("18").Total = 0
                 End If
             End If
-            mCON.Coleccion("18").Exento = 0
-            If mCON.Coleccion("18").Cap1 < 2 Then
-                If (mCON.Coleccion("18").Total / 2) > UMA * 5 Then
-                    mCON.Coleccion("18").Exento = UMA * 5
+            mCON.Item("18").Exento = 0
+            If mCON.Item("18").Cap1 < 2 Then
+                If (mCON.Item("18").Total / 2) > UMA * 5 Then
+                    mCON.Item("18").Exento = UMA * 5
                 Else
-                    mCON.Coleccion("18").Exento = (mCON.Coleccion("18").Total / 2)
+                    mCON.Item("18").Exento = (mCON.Item("18").Total / 2)
                 End If
             Else
-                If (mCON.Coleccion("18").Total / 2) > UMA * 10 Then
-                    mCON.Coleccion("18").Exento = UMA * 10
+                If (mCON.Item("18").Total / 2) > UMA * 10 Then
+                    mCON.Item("18").Exento = UMA * 10
                 Else
-                    mCON.Coleccion("18").Exento = (mCON.Coleccion("18").Total / 2)
+                    mCON.Item("18").Exento = (mCON.Item("18").Total / 2)
                 End If
             End If
-            mCON.Coleccion("EX18").Total = mCON.Coleccion("18").Exento
-            mCON.Coleccion("18").Gravado = mCON.Coleccion("18").Total - mCON.Coleccion("18").Exento
+            mCON.Item("EX18").Total = mCON.Item("18").Exento
+            mCON.Item("18").Gravado = mCON.Item("18").Total - mCON.Item("18").Exento
         Catch ex As Exception
             MessageBox.Show("p_18_DESCANSOTRABAJADO_ : " & ex.Message)
         End Try

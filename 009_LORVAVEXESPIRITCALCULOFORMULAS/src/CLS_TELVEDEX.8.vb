@@ -34,49 +34,49 @@ Partial Public Class CLS_TELVEDEX
                 Dias = Dias + 1
             End If
 
-            DiasTrabs = oConceptos.Parcial("DVIG").Total + oConceptos.Parcial("DPEND").Total + oConceptos.Parcial("DVAC").Total + oConceptos.Parcial("DIASC").Total + oConceptos.Parcial("SEPD").Total + oConceptos.Parcial("DFXV").Total + oConceptos.Parcial("DIASX").Total
-            DiasTrabs = DiasTrabs - oConceptos.Parcial("DAUS").Total
-            DiasTrabs = DiasTrabs - oConceptos.Parcial("DINCAP").Total
+            DiasTrabs = oConceptos.Item("DVIG").Total + oConceptos.Item("DPEND").Total + oConceptos.Item("DVAC").Total + oConceptos.Item("DIASC").Total + oConceptos.Item("SEPD").Total + oConceptos.Item("DFXV").Total + oConceptos.Item("DIASX").Total
+            DiasTrabs = DiasTrabs - oConceptos.Item("DAUS").Total
+            DiasTrabs = DiasTrabs - oConceptos.Item("DINCAP").Total
 
-            DiasAnuales = oConcAnuales.Parcial("DVIG").AcumuladoMensual + oConcAnuales.Parcial("DPEND").AcumuladoMensual + oConcAnuales.Parcial("DVAC").AcumuladoMensual + oConcAnuales.Parcial("DIASC").AcumuladoMensual + oConcAnuales.Parcial("SEPD").AcumuladoMensual + oConcAnuales.Parcial("DFXV").AcumuladoMensual + oConcAnuales.Parcial("DIASX").AcumuladoMensual
-            DiasAnuales = DiasAnuales - oConcAnuales.Parcial("DAUS").AcumuladoMensual
-            DiasAnuales = DiasAnuales - oConcAnuales.Parcial("DINCAP").AcumuladoMensual
+            DiasAnuales = oConcAnuales.Item("DVIG").AcumuladoMensual + oConcAnuales.Item("DPEND").AcumuladoMensual + oConcAnuales.Item("DVAC").AcumuladoMensual + oConcAnuales.Item("DIASC").AcumuladoMensual + oConcAnuales.Item("SEPD").AcumuladoMensual + oConcAnuales.Item("DFXV").AcumuladoMensual + oConcAnuales.Item("DIASX").AcumuladoMensual
+            DiasAnuales = DiasAnuales - oConcAnuales.Item("DAUS").AcumuladoMensual
+            DiasAnuales = DiasAnuales - oConcAnuales.Item("DINCAP").AcumuladoMensual
 
             ' Outputs are zeroed first, so a worker without pay or days, or with a net of exactly
             ' zero, never keeps totals from an earlier pass.
-            oConceptos.Parcial("IMP1").Total = 0
-            oConceptos.Parcial("SUBS").Total = 0
-            oConceptos.Parcial("CRED").Total = 0
-            oConceptos.Parcial("51").Total = 0
-            oConceptos.Parcial("51A").Total = 0
+            oConceptos.Item("IMP1").Total = 0
+            oConceptos.Item("SUBS").Total = 0
+            oConceptos.Item("CRED").Total = 0
+            oConceptos.Item("51").Total = 0
+            oConceptos.Item("51A").Total = 0
 
             'VALIDAMOS QUE TENGA PERCEPCIONES EL TRABAJADOR
-            If oConceptos.Parcial("PGR1").Total > 0 And DiasTrabs > 0 Then
+            If oConceptos.Item("PGR1").Total > 0 And DiasTrabs > 0 Then
 
                 ' Three bases are possible. At month close, or once worked plus accumulated days
                 ' exceed the month's days, the month's accumulated pay is used. Otherwise the
                 ' current pay is projected per day: 3000 / 15 * 30.4 = 6080.
                 If oPeriodo.IsMesFin Then
-                    vPERC_PROYECTA = IIf(DiasTrabs > 0, oConcAnuales.Parcial("PGR1").AcumuladoMensual + oConceptos.Parcial("PGR1").Total + oConceptos.Parcial("PSGR").Total + oConcAnuales.Parcial("PSGR").AcumuladoMensual, 0)
+                    vPERC_PROYECTA = IIf(DiasTrabs > 0, oConcAnuales.Item("PGR1").AcumuladoMensual + oConceptos.Item("PGR1").Total + oConceptos.Item("PSGR").Total + oConcAnuales.Item("PSGR").AcumuladoMensual, 0)
                 ElseIf DiasTrabs + DiasAnuales > DiasMesMensual Then
-                    vPERC_PROYECTA = oConceptos.Parcial("PGR1").Total + oConcAnuales.Parcial("PGR1").AcumuladoMensual + oConceptos.Parcial("PSGR").Total + oConcAnuales.Parcial("PSGR").AcumuladoMensual
+                    vPERC_PROYECTA = oConceptos.Item("PGR1").Total + oConcAnuales.Item("PGR1").AcumuladoMensual + oConceptos.Item("PSGR").Total + oConcAnuales.Item("PSGR").AcumuladoMensual
                 Else
                     ' The outer condition already guarantees DiasTrabs > 0. IIf evaluates both of
                     ' its arguments anyway.
-                    vPERC_PROYECTA = IIf(DiasTrabs > 0, (oConceptos.Parcial("PGR1").Total + oConceptos.Parcial("PSGR").Total) / DiasTrabs * DiasProyecta, 0)
+                    vPERC_PROYECTA = IIf(DiasTrabs > 0, (oConceptos.Item("PGR1").Total + oConceptos.Item("PSGR").Total) / DiasTrabs * DiasProyecta, 0)
                 End If
 
                 ' The first non-zero of Cap1, Cap2 and Cap3 replaces both PGR1 and the projected
                 ' base. Capturado is not checked here.
-                If oConceptos.Parcial("PGR1").Cap1 <> 0 Then
-                    oConceptos.Parcial("PGR1").Total = oConceptos.Parcial("PGR1").Cap1
-                    vPERC_PROYECTA = oConceptos.Parcial("PGR1").Total
-                ElseIf oConceptos.Parcial("PGR1").Cap2 <> 0 Then
-                    oConceptos.Parcial("PGR1").Total = oConceptos.Parcial("PGR1").Cap2
-                    vPERC_PROYECTA = oConceptos.Parcial("PGR1").Total
-                ElseIf oConceptos.Parcial("PGR1").Cap3 <> 0 Then
-                    oConceptos.Parcial("PGR1").Total = oConceptos.Parcial("PGR1").Cap3
-                    vPERC_PROYECTA = oConceptos.Parcial("PGR1").Total
+                If oConceptos.Item("PGR1").Cap1 <> 0 Then
+                    oConceptos.Item("PGR1").Total = oConceptos.Item("PGR1").Cap1
+                    vPERC_PROYECTA = oConceptos.Item("PGR1").Total
+                ElseIf oConceptos.Item("PGR1").Cap2 <> 0 Then
+                    oConceptos.Item("PGR1").Total = oConceptos.Item("PGR1").Cap2
+                    vPERC_PROYECTA = oConceptos.Item("PGR1").Total
+                ElseIf oConceptos.Item("PGR1").Cap3 <> 0 Then
+                    oConceptos.Item("PGR1").Total = oConceptos.Item("PGR1").Cap3
+                    vPERC_PROYECTA = oConceptos.Item("PGR1").Total
                 End If
 
                 Dim oTABLA_IMPUESTOS_113 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(vPERC_PROYECTA)
@@ -94,56 +94,56 @@ Partial Public Class CLS_TELVEDEX
                 ' the difference is charged. Otherwise the projected tax is scaled back to the
                 ' days worked: 308 / 30.4 * 15 = 151.97.
                 If oPeriodo.IsMesFin Then
-                    ImpIntegrado = ImpIntegrado - oConcAnuales.Parcial("IMP1").AcumuladoMensual
+                    ImpIntegrado = ImpIntegrado - oConcAnuales.Item("IMP1").AcumuladoMensual
                 ElseIf DiasTrabs + DiasAnuales > DiasMesMensual Then
-                    ImpIntegrado = ImpIntegrado - oConcAnuales.Parcial("IMP1").AcumuladoMensual
+                    ImpIntegrado = ImpIntegrado - oConcAnuales.Item("IMP1").AcumuladoMensual
                 Else
                     ImpIntegrado = ImpIntegrado / DiasProyecta * DiasTrabs
                 End If
 
-                oConceptos.Parcial("IMP1").Total = ImpIntegrado
+                oConceptos.Item("IMP1").Total = ImpIntegrado
 
                 ' When IMP1 is captured, Cap1 is used even if it is zero.
-                If oConceptos.Parcial("IMP1").Capturado Then
-                    oConceptos.Parcial("IMP1").Total = oConceptos.Parcial("IMP1").Cap1
+                If oConceptos.Item("IMP1").Capturado Then
+                    oConceptos.Item("IMP1").Total = oConceptos.Item("IMP1").Cap1
                 End If
 
-                oConceptos.Parcial("SUBS").Total = 0
+                oConceptos.Item("SUBS").Total = 0
 
                 ' The credit is table 115's CuotaFija and follows the same three cases as the tax.
                 CreditoEmpleoB = oTABLA_IMPUESTOS_115.CuotaFija
 
                 If oPeriodo.IsMesFin Then
-                    CreditoEmpleoB = CreditoEmpleoB - oConcAnuales.Parcial("CRED").AcumuladoMensual
+                    CreditoEmpleoB = CreditoEmpleoB - oConcAnuales.Item("CRED").AcumuladoMensual
                 ElseIf DiasTrabs + DiasAnuales > DiasMesMensual Then
-                    CreditoEmpleoB = CreditoEmpleoB - oConcAnuales.Parcial("CRED").AcumuladoMensual
+                    CreditoEmpleoB = CreditoEmpleoB - oConcAnuales.Item("CRED").AcumuladoMensual
                 Else
                     CreditoEmpleoB = CreditoEmpleoB / DiasProyecta * DiasTrabs
                 End If
 
-                oConceptos.Parcial("CRED").Total = CreditoEmpleoB
+                oConceptos.Item("CRED").Total = CreditoEmpleoB
 
-                If oConceptos.Parcial("CRED").Capturado Then
-                    oConceptos.Parcial("CRED").Total = oConceptos.Parcial("CRED").Cap1
+                If oConceptos.Item("CRED").Capturado Then
+                    oConceptos.Item("CRED").Total = oConceptos.Item("CRED").Cap1
                 End If
             Else
-                oConceptos.Parcial("IMP1").Total = 0
-                oConceptos.Parcial("SUBS").Total = 0
-                oConceptos.Parcial("CRED").Total = 0
+                oConceptos.Item("IMP1").Total = 0
+                oConceptos.Item("SUBS").Total = 0
+                oConceptos.Item("CRED").Total = 0
             End If
 
             ' A positive net goes to 51. A negative net goes to 51A and stays negative.
-            ISRNeteado = oConceptos.Parcial("IMP1").Total - oConceptos.Parcial("CRED").Total
+            ISRNeteado = oConceptos.Item("IMP1").Total - oConceptos.Item("CRED").Total
 
             If ISRNeteado > 0 Then
-                oConceptos.Parcial("51").Total = ISRNeteado
-                oConceptos.Parcial("51A").Total = 0
+                oConceptos.Item("51").Total = ISRNeteado
+                oConceptos.Item("51A").Total = 0
             ElseIf ISRNeteado < 0 Then
-                oConceptos.Parcial("51").Total = 0
-                oConceptos.Parcial("51A").Total = ISRNeteado
+                oConceptos.Item("51").Total = 0
+                oConceptos.Item("51A").Total = ISRNeteado
             End If
 
-            If oPeriodo.IsMesFin And oConceptos.Parcial("PERC").Total > 0 Then
+            If oPeriodo.IsMesFin And oConceptos.Item("PERC").Total > 0 Then
 
                 Dim DiasOrdinario As Integer
                 ' Calendar days of the month of FechaInicial (28 to 31), used as the divisor for
@@ -152,61 +152,61 @@ Partial Public Class CLS_TELVEDEX
 
                 Dim DiasTrabNormal As Double = 0
 
-                DiasTrabNormal = DiasTrabNormal + oConceptos.Parcial("DVIG").Total + oConceptos.Parcial("SEPD").Total + oConceptos.Parcial("DPEND").Total + oConceptos.Parcial("DVAC").Total
+                DiasTrabNormal = DiasTrabNormal + oConceptos.Item("DVIG").Total + oConceptos.Item("SEPD").Total + oConceptos.Item("DPEND").Total + oConceptos.Item("DVAC").Total
 
                 ' DINCAP is taken as an absolute value here, so a value stored as negative still
                 ' reduces the days.
-                DiasTrabNormal = DiasTrabNormal - (oConceptos.Parcial("DAUS").Total + (IIf(oConceptos.Parcial("DINCAP").Total < 0, (oConceptos.Parcial("DINCAP").Total * -1), oConceptos.Parcial("DINCAP").Total)))
+                DiasTrabNormal = DiasTrabNormal - (oConceptos.Item("DAUS").Total + (IIf(oConceptos.Item("DINCAP").Total < 0, (oConceptos.Item("DINCAP").Total * -1), oConceptos.Item("DINCAP").Total)))
 
-                DiasTrabNormal = DiasTrabNormal + (oConcAnuales.Parcial("DVIG").AcumuladoMensual + oConcAnuales.Parcial("SEPD").AcumuladoMensual + oConcAnuales.Parcial("DPEND").AcumuladoMensual + oConcAnuales.Parcial("DVAC").AcumuladoMensual)
+                DiasTrabNormal = DiasTrabNormal + (oConcAnuales.Item("DVIG").AcumuladoMensual + oConcAnuales.Item("SEPD").AcumuladoMensual + oConcAnuales.Item("DPEND").AcumuladoMensual + oConcAnuales.Item("DVAC").AcumuladoMensual)
 
-                DiasTrabNormal = DiasTrabNormal - (oConcAnuales.Parcial("DAUS").AcumuladoMensual + (IIf(oConcAnuales.Parcial("DINCAP").AcumuladoMensual < 0, (oConcAnuales.Parcial("DINCAP").AcumuladoMensual * -1), oConcAnuales.Parcial("DINCAP").AcumuladoMensual)))
+                DiasTrabNormal = DiasTrabNormal - (oConcAnuales.Item("DAUS").AcumuladoMensual + (IIf(oConcAnuales.Item("DINCAP").AcumuladoMensual < 0, (oConcAnuales.Item("DINCAP").AcumuladoMensual * -1), oConcAnuales.Item("DINCAP").AcumuladoMensual)))
 
                 ' The refund applies only at month close. 800 receives IMP1 made positive, and 51A
                 ' becomes the credit prorated by days, negated. For example, CRED 400 over 31 days
                 ' with 20 worked gives -258.06.
-                If oTrab.Aplica_Dev_ISR And oConceptos.Parcial("IMP1").Total < 0 Then
+                If oTrab.Aplica_Dev_ISR And oConceptos.Item("IMP1").Total < 0 Then
 
-                    oConceptos.Parcial("800").Total = oConceptos.Parcial("IMP1").Total * -1
-                    oConceptos.Parcial("51").Total = 0
+                    oConceptos.Item("800").Total = oConceptos.Item("IMP1").Total * -1
+                    oConceptos.Item("51").Total = 0
 
                     'Recalculo del Credito para Devolución
-                    oConceptos.Parcial("51A").Total = (oConceptos.Parcial("CRED").Total / DiasOrdinario * DiasTrabNormal) * -1
+                    oConceptos.Item("51A").Total = (oConceptos.Item("CRED").Total / DiasOrdinario * DiasTrabNormal) * -1
 
-                    If oConceptos.Parcial("PERC").Total <= 0 Then
-                        oConceptos.Parcial("IMP1").Total = 0
-                        oConceptos.Parcial("CRED").Total = 0
-                        oConceptos.Parcial("800").Total = 0
+                    If oConceptos.Item("PERC").Total <= 0 Then
+                        oConceptos.Item("IMP1").Total = 0
+                        oConceptos.Item("CRED").Total = 0
+                        oConceptos.Item("800").Total = 0
                     End If
-                ElseIf Not oTrab.Aplica_Dev_ISR And oConceptos.Parcial("IMP1").Total < 0 Then
+                ElseIf Not oTrab.Aplica_Dev_ISR And oConceptos.Item("IMP1").Total < 0 Then
                     ''Aplicación del ISR NO REcuperable
-                    oConceptos.Parcial("IMP1").Total = 0
-                    oConceptos.Parcial("CRED").Total = 0
-                    oConceptos.Parcial("51").Total = 0
-                    oConceptos.Parcial("51A").Total = 0
+                    oConceptos.Item("IMP1").Total = 0
+                    oConceptos.Item("CRED").Total = 0
+                    oConceptos.Item("51").Total = 0
+                    oConceptos.Item("51A").Total = 0
                 End If
             End If
 
             'Correcciones manuales ISR
-            If oConceptos.Parcial("51").Capturado Then
-                oConceptos.Parcial("51A").Total = 0
-                If oConceptos.Parcial("51").Cap1 <> 0 Then
-                    oConceptos.Parcial("51").Total = oConceptos.Parcial("51").Cap1
-                ElseIf oConceptos.Parcial("51").Cap2 <> 0 Then
-                    oConceptos.Parcial("51").Total = oConceptos.Parcial("51").Cap2
-                ElseIf oConceptos.Parcial("51").Cap3 <> 0 Then
-                    oConceptos.Parcial("51").Total = oConceptos.Parcial("51").Cap3
+            If oConceptos.Item("51").Capturado Then
+                oConceptos.Item("51A").Total = 0
+                If oConceptos.Item("51").Cap1 <> 0 Then
+                    oConceptos.Item("51").Total = oConceptos.Item("51").Cap1
+                ElseIf oConceptos.Item("51").Cap2 <> 0 Then
+                    oConceptos.Item("51").Total = oConceptos.Item("51").Cap2
+                ElseIf oConceptos.Item("51").Cap3 <> 0 Then
+                    oConceptos.Item("51").Total = oConceptos.Item("51").Cap3
                 End If
             End If
 
-            If oConceptos.Parcial("51A").Capturado Then
-                oConceptos.Parcial("51").Total = 0
-                If oConceptos.Parcial("51A").Cap1 <> 0 Then
-                    oConceptos.Parcial("51A").Total = oConceptos.Parcial("51A").Cap1
-                ElseIf oConceptos.Parcial("51A").Cap2 <> 0 Then
-                    oConceptos.Parcial("51A").Total = oConceptos.Parcial("51A").Cap2
-                ElseIf oConceptos.Parcial("51A").Cap3 <> 0 Then
-                    oConceptos.Parcial("51A").Total = oConceptos.Parcial("51A").Cap3
+            If oConceptos.Item("51A").Capturado Then
+                oConceptos.Item("51").Total = 0
+                If oConceptos.Item("51A").Cap1 <> 0 Then
+                    oConceptos.Item("51A").Total = oConceptos.Item("51A").Cap1
+                ElseIf oConceptos.Item("51A").Cap2 <> 0 Then
+                    oConceptos.Item("51A").Total = oConceptos.Item("51A").Cap2
+                ElseIf oConceptos.Item("51A").Cap3 <> 0 Then
+                    oConceptos.Item("51A").Total = oConceptos.Item("51A").Cap3
                 End If
             End If
 
@@ -243,9 +243,9 @@ Partial Public Class CLS_TELVEDEX
 
             Dim DiasAcum As Integer
 
-            vDiasTrab = oConceptos.Parcial("DVIG").Total + oConceptos.Parcial("SEPD").Total + oConceptos.Parcial("DVAC").Total
+            vDiasTrab = oConceptos.Item("DVIG").Total + oConceptos.Item("SEPD").Total + oConceptos.Item("DVAC").Total
 
-            vDiasAcum = vDiasTrab + oConcAnuales.Parcial("DVIG").AcumuladoMensual + oConcAnuales.Parcial("SEPD").AcumuladoMensual + oConcAnuales.Parcial("DVAC").AcumuladoMensual
+            vDiasAcum = vDiasTrab + oConcAnuales.Item("DVIG").AcumuladoMensual + oConcAnuales.Item("SEPD").AcumuladoMensual + oConcAnuales.Item("DVAC").AcumuladoMensual
 
             If DiasActual <= 0 Then
                 DiasActual = 1
@@ -272,93 +272,93 @@ Partial Public Class CLS_TELVEDEX
             ' A captured PGR1 replaces the whole base with Cap1 and drops both the accumulation
             ' and the projection. The test that follows then sees Cap1, so a Cap1 of zero takes
             ' the zero branch.
-            If oConceptos.Parcial("PGR1").Capturado Then
-                oConceptos.Parcial("PGR1").Total = oConceptos.Parcial("PGR1").Cap1
-                BaseGrav = oConceptos.Parcial("PGR1").Total
+            If oConceptos.Item("PGR1").Capturado Then
+                oConceptos.Item("PGR1").Total = oConceptos.Item("PGR1").Cap1
+                BaseGrav = oConceptos.Item("PGR1").Total
             Else
-                BaseGrav = oConceptos.Parcial("PGR1").Total + oConcAnuales.Parcial("PGR1").AcumuladoMensual + (oTrab.SueldoDiario * DiasAcum)
+                BaseGrav = oConceptos.Item("PGR1").Total + oConcAnuales.Item("PGR1").AcumuladoMensual + (oTrab.SueldoDiario * DiasAcum)
             End If
 
-            If oConceptos.Parcial("PGR1").Total > 0 Then
+            If oConceptos.Item("PGR1").Total > 0 Then
 
                 oTABLA_IMPUESTOS_113 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(BaseGrav)
                 Dim oTABLA_IMPUESTOS_114 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(BaseGrav)
                 oTABLA_IMPUESTOS_115 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(BaseGrav)
 
-                If oConceptos.Parcial("IMP1").Capturado Then
-                    oConceptos.Parcial("IMP1").Total = oConceptos.Parcial("IMP1").Cap1
+                If oConceptos.Item("IMP1").Capturado Then
+                    oConceptos.Item("IMP1").Total = oConceptos.Item("IMP1").Cap1
                 Else
                     Limite = oTABLA_IMPUESTOS_113.LimiteInferior
                     CuotaFija = oTABLA_IMPUESTOS_113.CuotaFija
                     Excedente = oTABLA_IMPUESTOS_113.Excedente / 100
                     ImpIntegrado = (BaseGrav - Limite) * Excedente + CuotaFija
 
-                    oConceptos.Parcial("IMP1").Total = ImpIntegrado - oConcAnuales.Parcial("IMP1").AcumuladoMensual
+                    oConceptos.Item("IMP1").Total = ImpIntegrado - oConcAnuales.Item("IMP1").AcumuladoMensual
                 End If
 
-                If oConceptos.Parcial("CRED").Capturado Then
-                    oConceptos.Parcial("CRED").Total = oConceptos.Parcial("CRED").Cap1
+                If oConceptos.Item("CRED").Capturado Then
+                    oConceptos.Item("CRED").Total = oConceptos.Item("CRED").Cap1
                 Else
                     CredEmpleo = oTABLA_IMPUESTOS_115.CuotaFija
 
-                    oConceptos.Parcial("CRED").Total = CredEmpleo - oConcAnuales.Parcial("CRED").AcumuladoMensual
+                    oConceptos.Item("CRED").Total = CredEmpleo - oConcAnuales.Item("CRED").AcumuladoMensual
                 End If
             Else
-                oConceptos.Parcial("IMP1").Total = 0
-                oConceptos.Parcial("CRED").Total = 0
-                oConceptos.Parcial("SUBS").Total = 0
+                oConceptos.Item("IMP1").Total = 0
+                oConceptos.Item("CRED").Total = 0
+                oConceptos.Item("SUBS").Total = 0
             End If
 
-            ISRNeteado = oConceptos.Parcial("IMP1").Total - oConceptos.Parcial("CRED").Total
+            ISRNeteado = oConceptos.Item("IMP1").Total - oConceptos.Item("CRED").Total
 
             If ISRNeteado > 0 Then
                 If Not oPeriodo.IsMesFin Then
-                    oConceptos.Parcial("51").Total = ISRNeteado - oConcAnuales.Parcial("51A").AcumuladoMensual
+                    oConceptos.Item("51").Total = ISRNeteado - oConcAnuales.Item("51A").AcumuladoMensual
                 Else
                     ' At month close the net is prorated over the month. For example, (500 -
                     ' (-100)) / 30 * 28 = 560. As this code writes it, 51A holds negative amounts,
                     ' so subtracting its accumulation adds refunds back.
-                    oConceptos.Parcial("51").Total = (ISRNeteado - oConcAnuales.Parcial("51A").AcumuladoMensual) / DiasMes * (vDiasAcum - oConceptos.Parcial("DAUS").Total)
+                    oConceptos.Item("51").Total = (ISRNeteado - oConcAnuales.Item("51A").AcumuladoMensual) / DiasMes * (vDiasAcum - oConceptos.Item("DAUS").Total)
                 End If
-                oConceptos.Parcial("51A").Total = 0
+                oConceptos.Item("51A").Total = 0
             ElseIf ISRNeteado < 0 Then
                 If Not oPeriodo.IsMesFin Then
                     If oPeriodo.TipoNomina.ToString.Trim <> "6" Then
-                        oConceptos.Parcial("51A").Total = ISRNeteado
+                        oConceptos.Item("51A").Total = ISRNeteado
                     Else
                         ' For TipoNomina "6" the refund is prorated by (vDiasTrab - DAUS) /
                         ' vDiasTrab.
-                        oConceptos.Parcial("51A").Total = ISRNeteado / vDiasTrab * (vDiasTrab - oConceptos.Parcial("DAUS").Total)
+                        oConceptos.Item("51A").Total = ISRNeteado / vDiasTrab * (vDiasTrab - oConceptos.Item("DAUS").Total)
                     End If
                 Else
-                    oConceptos.Parcial("51A").Total = ISRNeteado / DiasMes * (vDiasAcum - oConceptos.Parcial("DAUS").Total)
+                    oConceptos.Item("51A").Total = ISRNeteado / DiasMes * (vDiasAcum - oConceptos.Item("DAUS").Total)
                 End If
-                oConceptos.Parcial("51").Total = 0
+                oConceptos.Item("51").Total = 0
             End If
 
             'Correcciones manuales ISR
-            If oConceptos.Parcial("51").Capturado Then
-                If oConceptos.Parcial("51").Cap1 <> 0 Then
-                    oConceptos.Parcial("51").Total = oConceptos.Parcial("51").Cap1
-                ElseIf oConceptos.Parcial("51").Cap2 <> 0 Then
-                    oConceptos.Parcial("51").Total = oConceptos.Parcial("51").Cap2
-                ElseIf oConceptos.Parcial("51").Cap3 <> 0 Then
-                    oConceptos.Parcial("51").Total = oConceptos.Parcial("51").Cap3
+            If oConceptos.Item("51").Capturado Then
+                If oConceptos.Item("51").Cap1 <> 0 Then
+                    oConceptos.Item("51").Total = oConceptos.Item("51").Cap1
+                ElseIf oConceptos.Item("51").Cap2 <> 0 Then
+                    oConceptos.Item("51").Total = oConceptos.Item("51").Cap2
+                ElseIf oConceptos.Item("51").Cap3 <> 0 Then
+                    oConceptos.Item("51").Total = oConceptos.Item("51").Cap3
                 End If
 
-                oConceptos.Parcial("51A").Total = 0
+                oConceptos.Item("51A").Total = 0
             End If
 
-            If oConceptos.Parcial("51A").Capturado Then
-                If oConceptos.Parcial("51A").Cap1 <> 0 Then
-                    oConceptos.Parcial("51A").Total = oConceptos.Parcial("51A").Cap1
-                ElseIf oConceptos.Parcial("51A").Cap2 <> 0 Then
-                    oConceptos.Parcial("51A").Total = oConceptos.Parcial("51A").Cap2
-                ElseIf oConceptos.Parcial("51A").Cap3 <> 0 Then
-                    oConceptos.Parcial("51A").Total = oConceptos.Parcial("51A").Cap3
+            If oConceptos.Item("51A").Capturado Then
+                If oConceptos.Item("51A").Cap1 <> 0 Then
+                    oConceptos.Item("51A").Total = oConceptos.Item("51A").Cap1
+                ElseIf oConceptos.Item("51A").Cap2 <> 0 Then
+                    oConceptos.Item("51A").Total = oConceptos.Item("51A").Cap2
+                ElseIf oConceptos.Item("51A").Cap3 <> 0 Then
+                    oConceptos.Item("51A").Total = oConceptos.Item("51A").Cap3
                 End If
 
-                oConceptos.Parcial("51").Total = 0
+                oConceptos.Item("51").Total = 0
             End If
 
         Catch ex As Exception
@@ -402,26 +402,26 @@ Partial Public Class CLS_TELVEDEX
 
             Dim vPERC_PROYECTA As Double
 
-            DiasTrab = oConceptos.Parcial("DVIG").Total + oConceptos.Parcial("DPEND").Total + oConceptos.Parcial("DVAC").Total + oConceptos.Parcial("DIASC").Total + oConceptos.Parcial("SEPD").Total + oConceptos.Parcial("DFXV").Total
+            DiasTrab = oConceptos.Item("DVIG").Total + oConceptos.Item("DPEND").Total + oConceptos.Item("DVAC").Total + oConceptos.Item("DIASC").Total + oConceptos.Item("SEPD").Total + oConceptos.Item("DFXV").Total
 
-            DiasTrab = DiasTrab - oConceptos.Parcial("DAUS").Total
+            DiasTrab = DiasTrab - oConceptos.Item("DAUS").Total
 
             'VALIDAMOS QUE TENGA PERCEPCIONES EL TRABAJADOR
-            If oConceptos.Parcial("PGR1").Total > 0 Then
+            If oConceptos.Item("PGR1").Total > 0 Then
 
                 ' With no worked days the base becomes 0, and the later scaling by DiasTrab also
                 ' yields 0.
-                vPERC_PROYECTA = IIf(DiasTrab > 0, (oConceptos.Parcial("PGR1").Total / DiasTrab) * DiasProyecta, 0)
+                vPERC_PROYECTA = IIf(DiasTrab > 0, (oConceptos.Item("PGR1").Total / DiasTrab) * DiasProyecta, 0)
 
-                If oConceptos.Parcial("PGR1").Cap1 <> 0 Then
-                    oConceptos.Parcial("PGR1").Total = oConceptos.Parcial("PGR1").Cap1
-                    vPERC_PROYECTA = oConceptos.Parcial("PGR1").Total
-                ElseIf oConceptos.Parcial("PGR1").Cap2 <> 0 Then
-                    oConceptos.Parcial("PGR1").Total = oConceptos.Parcial("PGR1").Cap2
-                    vPERC_PROYECTA = oConceptos.Parcial("PGR1").Total
-                ElseIf oConceptos.Parcial("PGR1").Cap3 <> 0 Then
-                    oConceptos.Parcial("PGR1").Total = oConceptos.Parcial("PGR1").Cap3
-                    vPERC_PROYECTA = oConceptos.Parcial("PGR1").Total
+                If oConceptos.Item("PGR1").Cap1 <> 0 Then
+                    oConceptos.Item("PGR1").Total = oConceptos.Item("PGR1").Cap1
+                    vPERC_PROYECTA = oConceptos.Item("PGR1").Total
+                ElseIf oConceptos.Item("PGR1").Cap2 <> 0 Then
+                    oConceptos.Item("PGR1").Total = oConceptos.Item("PGR1").Cap2
+                    vPERC_PROYECTA = oConceptos.Item("PGR1").Total
+                ElseIf oConceptos.Item("PGR1").Cap3 <> 0 Then
+                    oConceptos.Item("PGR1").Total = oConceptos.Item("PGR1").Cap3
+                    vPERC_PROYECTA = oConceptos.Item("PGR1").Total
                 End If
 
                 Dim oTABLA_IMPUESTOS_113 As CLS_TABLAS_IMPUESTOS
@@ -436,74 +436,74 @@ Partial Public Class CLS_TELVEDEX
 
                 ImpIntegrado = ImpIntegrado / DiasProyecta * DiasTrab
 
-                oConceptos.Parcial("IMP1").Total = ImpIntegrado
+                oConceptos.Item("IMP1").Total = ImpIntegrado
 
-                If oConceptos.Parcial("IMP1").Capturado Then
-                    If oConceptos.Parcial("IMP1").Cap1 <> 0 Then
-                        oConceptos.Parcial("IMP1").Total = oConceptos.Parcial("IMP1").Cap1
-                    ElseIf oConceptos.Parcial("IMP1").Cap2 <> 0 Then
-                        oConceptos.Parcial("IMP1").Total = oConceptos.Parcial("IMP1").Cap2
-                    ElseIf oConceptos.Parcial("IMP1").Cap3 <> 0 Then
-                        oConceptos.Parcial("IMP1").Total = oConceptos.Parcial("IMP1").Cap3
+                If oConceptos.Item("IMP1").Capturado Then
+                    If oConceptos.Item("IMP1").Cap1 <> 0 Then
+                        oConceptos.Item("IMP1").Total = oConceptos.Item("IMP1").Cap1
+                    ElseIf oConceptos.Item("IMP1").Cap2 <> 0 Then
+                        oConceptos.Item("IMP1").Total = oConceptos.Item("IMP1").Cap2
+                    ElseIf oConceptos.Item("IMP1").Cap3 <> 0 Then
+                        oConceptos.Item("IMP1").Total = oConceptos.Item("IMP1").Cap3
 
                     End If
                 End If
 
-                oConceptos.Parcial("SUBS").Total = 0
+                oConceptos.Item("SUBS").Total = 0
 
                 CredEmpleo = oTABLA_IMPUESTOS_115.CuotaFija
 
                 CredEmpleo = (CredEmpleo / DiasProyecta * DiasTrab)
 
-                oConceptos.Parcial("CRED").Total = CredEmpleo
+                oConceptos.Item("CRED").Total = CredEmpleo
 
                 ' Any non-zero Cap value overrides the credit whether or not it is marked
                 ' Capturado.
-                If oConceptos.Parcial("CRED").Cap1 <> 0 Then
-                    oConceptos.Parcial("CRED").Total = oConceptos.Parcial("CRED").Cap1
-                ElseIf oConceptos.Parcial("CRED").Cap2 <> 0 Then
-                    oConceptos.Parcial("CRED").Total = oConceptos.Parcial("CRED").Cap2
-                ElseIf oConceptos.Parcial("CRED").Cap3 <> 0 Then
-                    oConceptos.Parcial("CRED").Total = oConceptos.Parcial("CRED").Cap3
+                If oConceptos.Item("CRED").Cap1 <> 0 Then
+                    oConceptos.Item("CRED").Total = oConceptos.Item("CRED").Cap1
+                ElseIf oConceptos.Item("CRED").Cap2 <> 0 Then
+                    oConceptos.Item("CRED").Total = oConceptos.Item("CRED").Cap2
+                ElseIf oConceptos.Item("CRED").Cap3 <> 0 Then
+                    oConceptos.Item("CRED").Total = oConceptos.Item("CRED").Cap3
                 End If
             Else
-                oConceptos.Parcial("IMP1").Total = 0
-                oConceptos.Parcial("SUBS").Total = 0
-                oConceptos.Parcial("CRED").Total = 0
+                oConceptos.Item("IMP1").Total = 0
+                oConceptos.Item("SUBS").Total = 0
+                oConceptos.Item("CRED").Total = 0
             End If
 
             ' SUBS is included in the net but has just been set to zero on every path.
-            ISRNeteado = oConceptos.Parcial("IMP1").Total - (oConceptos.Parcial("SUBS").Total + oConceptos.Parcial("CRED").Total)
+            ISRNeteado = oConceptos.Item("IMP1").Total - (oConceptos.Item("SUBS").Total + oConceptos.Item("CRED").Total)
 
             If ISRNeteado > 0 Then
-                oConceptos.Parcial("51").Total = ISRNeteado
-                oConceptos.Parcial("51A").Total = 0
+                oConceptos.Item("51").Total = ISRNeteado
+                oConceptos.Item("51A").Total = 0
             ElseIf ISRNeteado < 0 Then
-                oConceptos.Parcial("51").Total = 0
-                oConceptos.Parcial("51A").Total = ISRNeteado
+                oConceptos.Item("51").Total = 0
+                oConceptos.Item("51A").Total = ISRNeteado
             End If
 
 
             'Correcciones manuales ISR
-            If oConceptos.Parcial("51").Capturado Then
-                oConceptos.Parcial("51A").Total = 0
-                If oConceptos.Parcial("51").Cap1 <> 0 Then
-                    oConceptos.Parcial("51").Total = oConceptos.Parcial("51").Cap1
-                ElseIf oConceptos.Parcial("51").Cap2 <> 0 Then
-                    oConceptos.Parcial("51").Total = oConceptos.Parcial("51").Cap2
-                ElseIf oConceptos.Parcial("51").Cap3 <> 0 Then
-                    oConceptos.Parcial("51").Total = oConceptos.Parcial("51").Cap3
+            If oConceptos.Item("51").Capturado Then
+                oConceptos.Item("51A").Total = 0
+                If oConceptos.Item("51").Cap1 <> 0 Then
+                    oConceptos.Item("51").Total = oConceptos.Item("51").Cap1
+                ElseIf oConceptos.Item("51").Cap2 <> 0 Then
+                    oConceptos.Item("51").Total = oConceptos.Item("51").Cap2
+                ElseIf oConceptos.Item("51").Cap3 <> 0 Then
+                    oConceptos.Item("51").Total = oConceptos.Item("51").Cap3
                 End If
             End If
 
-            If oConceptos.Parcial("51A").Capturado Then
-                oConceptos.Parcial("51").Total = 0
-                If oConceptos.Parcial("51A").Cap1 <> 0 Then
-                    oConceptos.Parcial("51A").Total = oConceptos.Parcial("51A").Cap1
-                ElseIf oConceptos.Parcial("51A").Cap2 <> 0 Then
-                    oConceptos.Parcial("51A").Total = oConceptos.Parcial("51A").Cap2
-                ElseIf oConceptos.Parcial("51A").Cap3 <> 0 Then
-                    oConceptos.Parcial("51A").Total = oConceptos.Parcial("51A").Cap3
+            If oConceptos.Item("51A").Capturado Then
+                oConceptos.Item("51").Total = 0
+                If oConceptos.Item("51A").Cap1 <> 0 Then
+                    oConceptos.Item("51A").Total = oConceptos.Item("51A").Cap1
+                ElseIf oConceptos.Item("51A").Cap2 <> 0 Then
+                    oConceptos.Item("51A").Total = oConceptos.Item("51A").Cap2
+                ElseIf oConceptos.Item("51A").Cap3 <> 0 Then
+                    oConceptos.Item("51A").Total = oConceptos.Item("51A").Cap3
                 End If
             End If
 
@@ -548,13 +548,13 @@ Partial Public Class CLS_TELVEDEX
             Dim CRED_PROYECTA As Double
             Dim CRED_PROY_ACUM As Double
 
-            vDiasTrab = oConceptos.Parcial("DVIG").Total + oConceptos.Parcial("SEPD").Total + oConceptos.Parcial("DVAC").Total
+            vDiasTrab = oConceptos.Item("DVIG").Total + oConceptos.Item("SEPD").Total + oConceptos.Item("DVAC").Total
 
-            vDiasAcum = vDiasTrab + oConcAnuales.Parcial("DVIG").AcumuladoMensual + oConcAnuales.Parcial("SEPD").AcumuladoMensual + oConcAnuales.Parcial("DVAC").AcumuladoMensual
+            vDiasAcum = vDiasTrab + oConcAnuales.Item("DVIG").AcumuladoMensual + oConcAnuales.Item("SEPD").AcumuladoMensual + oConcAnuales.Item("DVAC").AcumuladoMensual
 
             ' This holds accumulated days, not pay. Zero means no days have been accumulated
             ' earlier in the month, and then the scaling at the first period applies.
-            vPercepActual = oConcAnuales.Parcial("DVIG").AcumuladoMensual + oConcAnuales.Parcial("SEPD").AcumuladoMensual + oConcAnuales.Parcial("DVAC").AcumuladoMensual
+            vPercepActual = oConcAnuales.Item("DVIG").AcumuladoMensual + oConcAnuales.Item("SEPD").AcumuladoMensual + oConcAnuales.Item("DVAC").AcumuladoMensual
 
             If DiasActual <= 0 Then
                 DiasActual = 1
@@ -570,12 +570,12 @@ Partial Public Class CLS_TELVEDEX
 
             ' PERC_PROYECTA adds SueldoDiario for the remaining days. CRED_PROYECTA is only
             ' current plus accumulated PGR1, with no projection. Both are used as table bases.
-            PERC_PROYECTA = oConceptos.Parcial("PGR1").Total + oConcAnuales.Parcial("PGR1").AcumuladoMensual + (oTrab.SueldoDiario * DiasAcum)
-            CRED_PROYECTA = oConceptos.Parcial("PGR1").Total + oConcAnuales.Parcial("PGR1").AcumuladoMensual
+            PERC_PROYECTA = oConceptos.Item("PGR1").Total + oConcAnuales.Item("PGR1").AcumuladoMensual + (oTrab.SueldoDiario * DiasAcum)
+            CRED_PROYECTA = oConceptos.Item("PGR1").Total + oConcAnuales.Item("PGR1").AcumuladoMensual
 
             Dim bNUEVO_INV As Boolean = False
 
-            If oConceptos.Parcial("PGR1").Total > 0 Then
+            If oConceptos.Item("PGR1").Total > 0 Then
 
                 oTABLA_IMPUESTOS_113 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(PERC_PROYECTA)
                 Dim oTABLA_IMPUESTOS_114 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(PERC_PROYECTA)
@@ -619,53 +619,53 @@ Partial Public Class CLS_TELVEDEX
 
                 Else
 
-                    ISRMas = ISR_PROYECTA - oConcAnuales.Parcial("IMP1").AcumuladoMensual
+                    ISRMas = ISR_PROYECTA - oConcAnuales.Item("IMP1").AcumuladoMensual
 
-                    CredEmpleoMas = CRED_PROY - oConcAnuales.Parcial("CRED").AcumuladoMensual
+                    CredEmpleoMas = CRED_PROY - oConcAnuales.Item("CRED").AcumuladoMensual
 
                 End If
 
-                oConceptos.Parcial("IMP1").Total = (ISRMas)
+                oConceptos.Item("IMP1").Total = (ISRMas)
 
-                oConceptos.Parcial("CRED").Total = (CredEmpleoMas)
+                oConceptos.Item("CRED").Total = (CredEmpleoMas)
 
-                oConceptos.Parcial("SUBS").Total = 0
+                oConceptos.Item("SUBS").Total = 0
 
-                If oConceptos.Parcial("IMP1").Capturado Then
-                    If oConceptos.Parcial("IMP1").Cap1 <> 0 Then
-                        oConceptos.Parcial("IMP1").Total = oConceptos.Parcial("IMP1").Cap1
-                    ElseIf oConceptos.Parcial("IMP1").Cap2 <> 0 Then
-                        oConceptos.Parcial("IMP1").Total = oConceptos.Parcial("IMP1").Cap2
-                    ElseIf oConceptos.Parcial("IMP1").Cap3 <> 0 Then
-                        oConceptos.Parcial("IMP1").Total = oConceptos.Parcial("IMP1").Cap3
+                If oConceptos.Item("IMP1").Capturado Then
+                    If oConceptos.Item("IMP1").Cap1 <> 0 Then
+                        oConceptos.Item("IMP1").Total = oConceptos.Item("IMP1").Cap1
+                    ElseIf oConceptos.Item("IMP1").Cap2 <> 0 Then
+                        oConceptos.Item("IMP1").Total = oConceptos.Item("IMP1").Cap2
+                    ElseIf oConceptos.Item("IMP1").Cap3 <> 0 Then
+                        oConceptos.Item("IMP1").Total = oConceptos.Item("IMP1").Cap3
                     End If
                 End If
 
                 ' As in d_51_ISPT_ProyectaDiasFijos, the credit override tests non-zero Cap
                 ' values, not Capturado.
-                If oConceptos.Parcial("CRED").Cap1 <> 0 Then
-                    oConceptos.Parcial("CRED").Total = oConceptos.Parcial("CRED").Cap1
-                ElseIf oConceptos.Parcial("CRED").Cap2 <> 0 Then
-                    oConceptos.Parcial("CRED").Total = oConceptos.Parcial("CRED").Cap2
-                ElseIf oConceptos.Parcial("CRED").Cap3 <> 0 Then
-                    oConceptos.Parcial("CRED").Total = oConceptos.Parcial("CRED").Cap3
+                If oConceptos.Item("CRED").Cap1 <> 0 Then
+                    oConceptos.Item("CRED").Total = oConceptos.Item("CRED").Cap1
+                ElseIf oConceptos.Item("CRED").Cap2 <> 0 Then
+                    oConceptos.Item("CRED").Total = oConceptos.Item("CRED").Cap2
+                ElseIf oConceptos.Item("CRED").Cap3 <> 0 Then
+                    oConceptos.Item("CRED").Total = oConceptos.Item("CRED").Cap3
                 End If
             Else
-                oConceptos.Parcial("IMP1").Total = 0
-                oConceptos.Parcial("CRED").Total = 0
-                oConceptos.Parcial("SUBS").Total = 0
+                oConceptos.Item("IMP1").Total = 0
+                oConceptos.Item("CRED").Total = 0
+                oConceptos.Item("SUBS").Total = 0
             End If
 
             ' First period of the month: IMP1 and CRED are scaled by vDiasTrab / DiasNomina, e.g.
             ' 600 / 30 * 15 = 300.
             If vPercepActual = 0 Then
 
-                oConceptos.Parcial("IMP1").Total = (oConceptos.Parcial("IMP1").Total / DiasNomina * vDiasTrab)
-                oConceptos.Parcial("CRED").Total = (oConceptos.Parcial("CRED").Total / DiasNomina * vDiasTrab)
+                oConceptos.Item("IMP1").Total = (oConceptos.Item("IMP1").Total / DiasNomina * vDiasTrab)
+                oConceptos.Item("CRED").Total = (oConceptos.Item("CRED").Total / DiasNomina * vDiasTrab)
 
             End If
 
-            ISRNeteado = oConceptos.Parcial("IMP1").Total - (oConceptos.Parcial("CRED").Total)
+            ISRNeteado = oConceptos.Item("IMP1").Total - (oConceptos.Item("CRED").Total)
 
             If ISRNeteado > 0 Then
 
@@ -675,10 +675,10 @@ Partial Public Class CLS_TELVEDEX
 
                         ' At month close, for types other than "6", accumulated 51A is subtracted
                         ' unless both the 51 and the 51A accumulations are non-zero.
-                        If oConcAnuales.Parcial("51").AcumuladoMensual <> 0 And oConcAnuales.Parcial("51A").AcumuladoMensual <> 0 Then
+                        If oConcAnuales.Item("51").AcumuladoMensual <> 0 And oConcAnuales.Item("51A").AcumuladoMensual <> 0 Then
                             ISRNeteado = ISRNeteado
                         Else
-                            ISRNeteado = ISRNeteado - oConcAnuales.Parcial("51A").AcumuladoMensual
+                            ISRNeteado = ISRNeteado - oConcAnuales.Item("51A").AcumuladoMensual
                         End If
 
                     Else
@@ -691,9 +691,9 @@ Partial Public Class CLS_TELVEDEX
 
                 End If
 
-                oConceptos.Parcial("51").Total = ISRNeteado
+                oConceptos.Item("51").Total = ISRNeteado
 
-                oConceptos.Parcial("51A").Total = 0
+                oConceptos.Item("51A").Total = 0
 
             ElseIf ISRNeteado < 0 Then
 
@@ -709,13 +709,13 @@ Partial Public Class CLS_TELVEDEX
 
                     Else
                         If oPeriodo.TipoNomina.ToString.Trim <> "6" Then
-                            If oConcAnuales.Parcial("51").AcumuladoMensual <> 0 And oConcAnuales.Parcial("51A").AcumuladoMensual <> 0 Then
+                            If oConcAnuales.Item("51").AcumuladoMensual <> 0 And oConcAnuales.Item("51A").AcumuladoMensual <> 0 Then
                                 ISRNeteado = ISRNeteado
                             Else
-                                ISRNeteado = ISRNeteado - oConcAnuales.Parcial("51").AcumuladoMensual
+                                ISRNeteado = ISRNeteado - oConcAnuales.Item("51").AcumuladoMensual
                             End If
                         Else
-                            ISRNeteado = ISRNeteado - oConcAnuales.Parcial("51").AcumuladoMensual
+                            ISRNeteado = ISRNeteado - oConcAnuales.Item("51").AcumuladoMensual
 
                             ISRNeteado = ISRNeteado / DiasNomina * vDiasTrab
                         End If
@@ -724,45 +724,45 @@ Partial Public Class CLS_TELVEDEX
 
                 End If
 
-                oConceptos.Parcial("51").Total = 0
-                oConceptos.Parcial("51A").Total = ISRNeteado
+                oConceptos.Item("51").Total = 0
+                oConceptos.Item("51A").Total = ISRNeteado
             End If
 
 
             'Correcciones manuales ISR
-            If oConceptos.Parcial("51").Capturado Then
-                If oConceptos.Parcial("51").Cap1 <> 0 Then
-                    oConceptos.Parcial("51").Total = oConceptos.Parcial("51").Cap1
-                ElseIf oConceptos.Parcial("51").Cap2 <> 0 Then
-                    oConceptos.Parcial("51").Total = oConceptos.Parcial("51").Cap2
-                ElseIf oConceptos.Parcial("51").Cap3 <> 0 Then
-                    oConceptos.Parcial("51").Total = oConceptos.Parcial("51").Cap3
+            If oConceptos.Item("51").Capturado Then
+                If oConceptos.Item("51").Cap1 <> 0 Then
+                    oConceptos.Item("51").Total = oConceptos.Item("51").Cap1
+                ElseIf oConceptos.Item("51").Cap2 <> 0 Then
+                    oConceptos.Item("51").Total = oConceptos.Item("51").Cap2
+                ElseIf oConceptos.Item("51").Cap3 <> 0 Then
+                    oConceptos.Item("51").Total = oConceptos.Item("51").Cap3
                 End If
 
-                oConceptos.Parcial("51A").Total = 0
+                oConceptos.Item("51A").Total = 0
             End If
 
-            If oConceptos.Parcial("51A").Capturado Then
+            If oConceptos.Item("51A").Capturado Then
 
-                If oConceptos.Parcial("51A").Cap1 <> 0 Then
-                    oConceptos.Parcial("51A").Total = oConceptos.Parcial("51A").Cap1
-                ElseIf oConceptos.Parcial("51A").Cap2 <> 0 Then
-                    oConceptos.Parcial("51A").Total = oConceptos.Parcial("51A").Cap2
-                ElseIf oConceptos.Parcial("51A").Cap3 <> 0 Then
-                    oConceptos.Parcial("51A").Total = oConceptos.Parcial("51A").Cap3
+                If oConceptos.Item("51A").Cap1 <> 0 Then
+                    oConceptos.Item("51A").Total = oConceptos.Item("51A").Cap1
+                ElseIf oConceptos.Item("51A").Cap2 <> 0 Then
+                    oConceptos.Item("51A").Total = oConceptos.Item("51A").Cap2
+                ElseIf oConceptos.Item("51A").Cap3 <> 0 Then
+                    oConceptos.Item("51A").Total = oConceptos.Item("51A").Cap3
                 End If
 
-                oConceptos.Parcial("51").Total = 0
+                oConceptos.Item("51").Total = 0
             End If
 
             'Validación de captura para calculo automático
-            If oConceptos.Parcial("IMP1").Capturado Then
-                oConceptos.Parcial("IMP1").Total = oConceptos.Parcial("IMP1").Cap1
+            If oConceptos.Item("IMP1").Capturado Then
+                oConceptos.Item("IMP1").Total = oConceptos.Item("IMP1").Cap1
             End If
 
             'Validación de captura para calculo automático
-            If oConceptos.Parcial("CRED").Capturado Then
-                oConceptos.Parcial("CRED").Total = oConceptos.Parcial("CRED").Cap1
+            If oConceptos.Item("CRED").Capturado Then
+                oConceptos.Item("CRED").Total = oConceptos.Item("CRED").Cap1
             End If
 
         Catch ex As Exception

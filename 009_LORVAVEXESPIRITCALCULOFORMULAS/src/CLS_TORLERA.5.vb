@@ -102,8 +102,8 @@ Partial Public Class CLS_TORLERA : Implements I_FORMULARIO
     Public Overridable Function p_30_AGUINALDONOM_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
-                Dim mTRAB As FORMULAS.CLS_TRABAJADORc = mTRABAJADOR
-                Dim mPER As FORMULAS.CLS_PERIODO = mPERIODO
+                Dim mTRAB As CLS_TRABAJADORc = mTRABAJADOR
+                Dim mPER As CLS_PERIODO = mPERIODO
                 Dim mTOPE As Double
 
                 ' Unlike p_30_AGUINALDO_, this cap is not reduced by the year's accumulated
@@ -263,8 +263,8 @@ Partial Public Class CLS_TORLERA : Implements I_FORMULARIO
         Try
 
             With mCONCEPTOS
-                Dim mTRAB As FORMULAS.CLS_TRABAJADORc = mTRABAJADOR
-                Dim mPER As FORMULAS.CLS_PERIODO = mPERIODO
+                Dim mTRAB As CLS_TRABAJADORc = mTRABAJADOR
+                Dim mPER As CLS_PERIODO = mPERIODO
                 Dim mFALTAS As Double
 
                 Dim mDIA_G As Double = .Item("02G").Cap1
@@ -380,8 +380,8 @@ Partial Public Class CLS_TORLERA : Implements I_FORMULARIO
         Try
 
             With mCONCEPTOS
-                Dim mTRAB As FORMULAS.CLS_TRABAJADORc = mTRABAJADOR
-                Dim mPER As FORMULAS.CLS_PERIODO = mPERIODO
+                Dim mTRAB As CLS_TRABAJADORc = mTRABAJADOR
+                Dim mPER As CLS_PERIODO = mPERIODO
                 Dim mFALTAS As Double
 
                 Dim mDIA_G As Double = .Item("02G").Cap1

@@ -709,7 +709,7 @@ Partial Public Class CLS_TORMEVIO
                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
 
-        Dim CONCEPTO As LORVAVEX.ESPIRIT.CLS_CONCEPTO
+        Dim CONCEPTO As CLS_CONCEPTO
 
         Try
 

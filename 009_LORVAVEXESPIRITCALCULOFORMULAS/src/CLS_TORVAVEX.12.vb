@@ -27,7 +27,7 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
 
             ' SEPD Total and Cap1 end at zero in this method. The discount is written to the 02x
             ' concepts instead.
-            conc.Concepto("SEPD").Total = 0
+            conc.Item("SEPD").Total = 0
             Dim SA As Double
             Dim SD As Double
             Dim porcP As Double
@@ -35,15 +35,15 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             If gPARAMS02.PagoVigencia = "NO" Then
                 SA = 0
                 SD = 0
-                SA = conc.Concepto("DNOM").Total / 6
+                SA = conc.Item("DNOM").Total / 6
             Else
                 SA = 0
                 SD = 0
-                SA = conc.Concepto("DVIG").Total / 6
+                SA = conc.Item("DVIG").Total / 6
                 SD = 0
             End If
-            conc.Concepto("SEPD").Cap1 = 0
-            conc.Concepto("SEPD").Total = 0
+            conc.Item("SEPD").Cap1 = 0
+            conc.Item("SEPD").Total = 0
 
             Dim SF As Double
             Dim SJ As Double
@@ -58,7 +58,7 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             ' All of the 02x concepts are written only when PagoVigencia is "NO" and DAUS is below
             ' 7. Otherwise this method sets none of them, and the DAUS recount below does not
             ' happen.
-            If gPARAMS02.PagoVigencia = "NO" And conc.Concepto("DAUS").Total < 7 Then
+            If gPARAMS02.PagoVigencia = "NO" And conc.Item("DAUS").Total < 7 Then
                 SF = 0
                 SJ = 0
                 SM = 0
@@ -74,96 +74,96 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
                 ' Cap1 keeps the raw day count. Total and Gravado hold the negative amount and
                 ' Exento is zero. For example, 2 days at SueldoDiario 300 gives 2.32 * 300 = 696,
                 ' stored as -696.
-                If conc.Concepto("DIASF").Total >= 1 Then
-                    SF = conc.Concepto("DIASF").Total * factor
+                If conc.Item("DIASF").Total >= 1 Then
+                    SF = conc.Item("DIASF").Total * factor
                     SF = CLS_TRABAJADORc.TruncaDecimalesDos(SF, 2)
                     ' A concept is written only when its day count is at least 1. With zero days,
                     ' any value it already holds is left as is.
-                    conc.Concepto("02A").Cap1 = conc.Concepto("DIASF").Total
-                    conc.Concepto("02A").Total = SF * mTRABAJADOR.SueldoDiario * -1
-                    conc.Concepto("02A").Exento = 0
-                    conc.Concepto("02A").Gravado = SF * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02A").Cap1 = conc.Item("DIASF").Total
+                    conc.Item("02A").Total = SF * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02A").Exento = 0
+                    conc.Item("02A").Gravado = SF * mTRABAJADOR.SueldoDiario * -1
                 End If
-                If conc.Concepto("DIASJ").Total >= 1 Then
-                    SJ = conc.Concepto("DIASJ").Total * factor
+                If conc.Item("DIASJ").Total >= 1 Then
+                    SJ = conc.Item("DIASJ").Total * factor
                     SJ = CLS_TRABAJADORc.TruncaDecimalesDos(SJ, 2)
-                    conc.Concepto("02L").Cap1 = conc.Concepto("DIASJ").Total
-                    conc.Concepto("02L").Total = SJ * mTRABAJADOR.SueldoDiario * -1
-                    conc.Concepto("02L").Exento = 0
-                    conc.Concepto("02L").Gravado = SJ * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02L").Cap1 = conc.Item("DIASJ").Total
+                    conc.Item("02L").Total = SJ * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02L").Exento = 0
+                    conc.Item("02L").Gravado = SJ * mTRABAJADOR.SueldoDiario * -1
                 End If
-                If conc.Concepto("DIASM").Total >= 1 Then
-                    SM = conc.Concepto("DIASM").Total * factor
+                If conc.Item("DIASM").Total >= 1 Then
+                    SM = conc.Item("DIASM").Total * factor
                     SM = CLS_TRABAJADORc.TruncaDecimalesDos(SM, 2)
-                    conc.Concepto("02C").Cap1 = conc.Concepto("DIASM").Total
-                    conc.Concepto("02C").Total = SM * mTRABAJADOR.SueldoDiario * -1
-                    conc.Concepto("02C").Exento = 0
-                    conc.Concepto("02C").Gravado = SM * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02C").Cap1 = conc.Item("DIASM").Total
+                    conc.Item("02C").Total = SM * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02C").Exento = 0
+                    conc.Item("02C").Gravado = SM * mTRABAJADOR.SueldoDiario * -1
                 End If
-                If conc.Concepto("DIAST").Total >= 1 Then
-                    ST = conc.Concepto("DIAST").Total * factor
+                If conc.Item("DIAST").Total >= 1 Then
+                    ST = conc.Item("DIAST").Total * factor
                     ST = CLS_TRABAJADORc.TruncaDecimalesDos(ST, 2)
-                    conc.Concepto("02D").Cap1 = conc.Concepto("DIAST").Total
-                    conc.Concepto("02D").Total = ST * mTRABAJADOR.SueldoDiario * -1
-                    conc.Concepto("02D").Exento = 0
-                    conc.Concepto("02D").Gravado = ST * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02D").Cap1 = conc.Item("DIAST").Total
+                    conc.Item("02D").Total = ST * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02D").Exento = 0
+                    conc.Item("02D").Gravado = ST * mTRABAJADOR.SueldoDiario * -1
                 End If
                 ' DIASO is priced on the raw day count, without the factor. For example, 2 days at
                 ' 300 gives -600.
-                If conc.Concepto("DIASO").Total >= 1 Then
-                    SO = conc.Concepto("DIASO").Total
-                    conc.Concepto("02E").Cap1 = conc.Concepto("DIASO").Total
-                    conc.Concepto("02E").Total = SO * mTRABAJADOR.SueldoDiario * -1
-                    conc.Concepto("02E").Exento = 0
-                    conc.Concepto("02E").Gravado = SO * mTRABAJADOR.SueldoDiario * -1
+                If conc.Item("DIASO").Total >= 1 Then
+                    SO = conc.Item("DIASO").Total
+                    conc.Item("02E").Cap1 = conc.Item("DIASO").Total
+                    conc.Item("02E").Total = SO * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02E").Exento = 0
+                    conc.Item("02E").Gravado = SO * mTRABAJADOR.SueldoDiario * -1
                 End If
-                If conc.Concepto("DIASP").Total >= 1 Then
-                    SP = conc.Concepto("DIASP").Total * factor
+                If conc.Item("DIASP").Total >= 1 Then
+                    SP = conc.Item("DIASP").Total * factor
                     SP = CLS_TRABAJADORc.TruncaDecimalesDos(SP, 2)
-                    conc.Concepto("02F").Cap1 = conc.Concepto("DIASP").Total
-                    conc.Concepto("02F").Total = SP * mTRABAJADOR.SueldoDiario * -1
-                    conc.Concepto("02F").Exento = 0
-                    conc.Concepto("02F").Gravado = SP * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02F").Cap1 = conc.Item("DIASP").Total
+                    conc.Item("02F").Total = SP * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02F").Exento = 0
+                    conc.Item("02F").Gravado = SP * mTRABAJADOR.SueldoDiario * -1
                 End If
-                If conc.Concepto("DIASR").Total >= 1 Then
-                    SR = conc.Concepto("DIASR").Total * factor
+                If conc.Item("DIASR").Total >= 1 Then
+                    SR = conc.Item("DIASR").Total * factor
                     SR = CLS_TRABAJADORc.TruncaDecimalesDos(SR, 2)
-                    conc.Concepto("02G").Cap1 = conc.Concepto("DIASR").Total
-                    conc.Concepto("02G").Total = SR * mTRABAJADOR.SueldoDiario * -1
-                    conc.Concepto("02G").Exento = 0
-                    conc.Concepto("02G").Gravado = SR * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02G").Cap1 = conc.Item("DIASR").Total
+                    conc.Item("02G").Total = SR * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02G").Exento = 0
+                    conc.Item("02G").Gravado = SR * mTRABAJADOR.SueldoDiario * -1
                 End If
-                If conc.Concepto("DIASS").Total >= 1 Then
-                    SS = conc.Concepto("DIASS").Total * factor
+                If conc.Item("DIASS").Total >= 1 Then
+                    SS = conc.Item("DIASS").Total * factor
                     SS = CLS_TRABAJADORc.TruncaDecimalesDos(SS, 2)
-                    conc.Concepto("02H").Cap1 = conc.Concepto("DIASS").Total
-                    conc.Concepto("02H").Total = SS * mTRABAJADOR.SueldoDiario * -1
-                    conc.Concepto("02H").Exento = 0
-                    conc.Concepto("02H").Gravado = SS * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02H").Cap1 = conc.Item("DIASS").Total
+                    conc.Item("02H").Total = SS * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02H").Exento = 0
+                    conc.Item("02H").Gravado = SS * mTRABAJADOR.SueldoDiario * -1
                 End If
-                If conc.Concepto("DIASC").Total >= 1 Then
-                    SC = conc.Concepto("DIASC").Total * factor
+                If conc.Item("DIASC").Total >= 1 Then
+                    SC = conc.Item("DIASC").Total * factor
                     SC = CLS_TRABAJADORc.TruncaDecimalesDos(SC, 2)
-                    conc.Concepto("02I").Cap1 = conc.Concepto("DIASC").Total
-                    conc.Concepto("02I").Total = SC * mTRABAJADOR.SueldoDiario
-                    conc.Concepto("02I").Exento = 0
-                    conc.Concepto("02I").Gravado = SC * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02I").Cap1 = conc.Item("DIASC").Total
+                    conc.Item("02I").Total = SC * mTRABAJADOR.SueldoDiario
+                    conc.Item("02I").Exento = 0
+                    conc.Item("02I").Gravado = SC * mTRABAJADOR.SueldoDiario * -1
                 End If
-                If conc.Concepto("DIASX").Total >= 1 Then
-                    SX = conc.Concepto("DIASX").Total * factor
+                If conc.Item("DIASX").Total >= 1 Then
+                    SX = conc.Item("DIASX").Total * factor
                     SX = CLS_TRABAJADORc.TruncaDecimalesDos(SX, 2)
-                    conc.Concepto("02J").Cap1 = conc.Concepto("DIASX").Total
-                    conc.Concepto("02J").Total = SX * mTRABAJADOR.SueldoDiario
-                    conc.Concepto("02J").Exento = 0
-                    conc.Concepto("02J").Gravado = SX * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02J").Cap1 = conc.Item("DIASX").Total
+                    conc.Item("02J").Total = SX * mTRABAJADOR.SueldoDiario
+                    conc.Item("02J").Exento = 0
+                    conc.Item("02J").Gravado = SX * mTRABAJADOR.SueldoDiario * -1
                 End If
 
 
                 ' DAUS is overwritten with the sum of the day counts. The sum includes DINCAP but
                 ' not DIASC or DIASX. Provision methods that read DAUS see this sum if they run
                 ' after this one.
-                If gPARAMS02.PagoVigencia = "NO" And conc.Concepto("DAUS").Total < 7 Then
-                    conc.Concepto("DAUS").Total = conc.Concepto("DIASF").Total + conc.Concepto("DINCAP").Total + conc.Concepto("DIASM").Total + conc.Concepto("DIAST").Total + conc.Concepto("DIASO").Total + conc.Concepto("DIASP").Total + conc.Concepto("DIASR").Total + conc.Concepto("DIASS").Total + conc.Concepto("DIASJ").Total
+                If gPARAMS02.PagoVigencia = "NO" And conc.Item("DAUS").Total < 7 Then
+                    conc.Item("DAUS").Total = conc.Item("DIASF").Total + conc.Item("DINCAP").Total + conc.Item("DIASM").Total + conc.Item("DIAST").Total + conc.Item("DIASO").Total + conc.Item("DIASP").Total + conc.Item("DIASR").Total + conc.Item("DIASS").Total + conc.Item("DIASJ").Total
 
                 End If
             End If
@@ -183,10 +183,10 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
 
             ' A captured value wins over the worker's own count. When Capturado is True, even a
             ' Cap1 of 0 is used, so DAUS becomes 0.
-            If conc.Concepto("DAUS").Cap1 <> 0 Or conc.Concepto("DAUS").Capturado = True Then
-                conc.Concepto("DAUS").Total = conc.Concepto("DAUS").Cap1
+            If conc.Item("DAUS").Cap1 <> 0 Or conc.Item("DAUS").Capturado = True Then
+                conc.Item("DAUS").Total = conc.Item("DAUS").Cap1
             Else
-                conc.Concepto("DAUS").Total = trab.DiasAusentismo
+                conc.Item("DAUS").Total = trab.DiasAusentismo
             End If
         Catch ex As Exception
             MessageBox.Show("c_DAUS_DIAS_AUSENTISMO_: " & ex.Message)
@@ -219,7 +219,7 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             End If
             MessageBox.Show("FechaInicial : " & per.FechaInicial & "   FechaFinal : " & per.FechaFinal & "  total: " & totalpe)
 
-            conc.Concepto("DPE").Total = totalpe
+            conc.Item("DPE").Total = totalpe
         Catch ex As Exception
             MessageBox.Show("c_DPE_DiasPermisoEspecial: " & ex.Message)
         End Try
@@ -235,7 +235,7 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
     ''' <remarks></remarks>
     Public Function c_DDESC_DiasDescanso(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            mCONCEPTOS.Concepto("DDESC").Total = mTRABAJADOR.DiasDescanso
+            mCONCEPTOS.Item("DDESC").Total = mTRABAJADOR.DiasDescanso
 
         Catch ex As Exception
             MessageBox.Show("c_DDESC_DIAS_DESCANSO_() : " & ex.Message)
@@ -250,10 +250,10 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             conc = mCONCEPTOS
             ' Same rule as DAUS. A nonzero Cap1 or Capturado = True takes the captured value over
             ' the worker's DiasIncapacidad.
-            If conc.Concepto("DINCAP").Cap1 <> 0 Or conc.Concepto("DINCAP").Capturado = True Then
-                conc.Concepto("DINCAP").Total = conc.Concepto("DINCAP").Cap1
+            If conc.Item("DINCAP").Cap1 <> 0 Or conc.Item("DINCAP").Capturado = True Then
+                conc.Item("DINCAP").Total = conc.Item("DINCAP").Cap1
             Else
-                conc.Concepto("DINCAP").Total = mTRABAJADOR.DiasIncapacidad
+                conc.Item("DINCAP").Total = mTRABAJADOR.DiasIncapacidad
             End If
         Catch ex As Exception
             MessageBox.Show("c_DINCAP_DIAS_INCAPACIDAD_() : " & ex.Message)
@@ -278,7 +278,7 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             Dim salMin As Double
             ' The base is UMA_Diario when the concept has AplicaUma "SI", otherwise
             ' SalarioMinimoDf. For example, a base of 100 gives salMax 2500 and salMin 300.
-            sueldoBase = IIf(conc.Concepto("PIMSP").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+            sueldoBase = IIf(conc.Item("PIMSP").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             salMax = sueldoBase * 25
             salMin = sueldoBase * 3
             Dim registros() As DataRow
@@ -324,11 +324,11 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             Dim dAUS As Integer
             Dim incap As Integer
             'calculando los dias ausentismo
-            dAUS = conc.Concepto("DAUS").Total
+            dAUS = conc.Item("DAUS").Total
             ' Incapacity days for this calculation are DINCAP + DIASM + DIAST.
-            incap = conc.Concepto("DINCAP").Total + conc.Concepto("DIASM").Total + conc.Concepto("DIAST").Total
+            incap = conc.Item("DINCAP").Total + conc.Item("DIASM").Total + conc.Item("DIAST").Total
             Dim totalDays As Double
-            totalDays = conc.Concepto("DNOM").Total + conc.Concepto("SEPD").Total + conc.Concepto("DVAC").Total + conc.Concepto("DPEND").Total + conc.Concepto("DIASC").Total + conc.Concepto("DIASZ").Total
+            totalDays = conc.Item("DNOM").Total + conc.Item("SEPD").Total + conc.Item("DVAC").Total + conc.Item("DPEND").Total + conc.Item("DIASC").Total + conc.Item("DIASZ").Total
 
 
             ' retiro is replaced by the worker's RIESGO_TRABAJO from the employer registration
@@ -380,11 +380,11 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             End If
             ' PROIV and PROCV receive these two components on their own. The same amounts are also
             ' part of the PIMSP sum.
-            conc.Concepto("PROIV").Total = pimss06
-            conc.Concepto("PROCV").Total = pimss09
+            conc.Item("PROIV").Total = pimss06
+            conc.Item("PROCV").Total = pimss09
 
             ' PIMSP is the sum of components 01 to 07 and 09.
-            conc.Concepto("PIMSP").Total = pimss01 + pimss02 + pimss03 + pimss04 + pimss05 + pimss06 + pimss07 + pimss09
+            conc.Item("PIMSP").Total = pimss01 + pimss02 + pimss03 + pimss04 + pimss05 + pimss06 + pimss07 + pimss09
 
         Catch ex As Exception
             MessageBox.Show("c_PIMSP_PROVISION_IMSS_ : " & ex.Message)
@@ -410,12 +410,12 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             Dim totalDays As Double
 
             Dim dAUS As Integer
-            dAUS = conc.Concepto("DAUS").Total
+            dAUS = conc.Item("DAUS").Total
 
-            totalDays = conc.Concepto("DNOM").Total + conc.Concepto("SEPD").Total + conc.Concepto("DVAC").Total + conc.Concepto("DPEND").Total + conc.Concepto("DIASC").Total + conc.Concepto("DIASZ").Total
+            totalDays = conc.Item("DNOM").Total + conc.Item("SEPD").Total + conc.Item("DVAC").Total + conc.Item("DPEND").Total + conc.Item("DIASC").Total + conc.Item("DIASZ").Total
             ' 5% of SueldoIntegrado over the counted days minus DAUS. For example, 400 * (7 - 1) *
             ' 0.05 = 120.
-            conc.Concepto("PINFP").Total = mTRABAJADOR.SueldoIntegrado * (totalDays - dAUS) * 0.05
+            conc.Item("PINFP").Total = mTRABAJADOR.SueldoIntegrado * (totalDays - dAUS) * 0.05
 
         Catch ex As Exception
             MessageBox.Show("c_PINFP_PROVISION_INFONAVIT_ : " & ex.Message)
@@ -451,9 +451,9 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
                 registro = registros(0)
                 ' For example, 15 aguinaldo days, 7 counted days and SueldoDiario 300 give 15 /
                 ' 365 * 7 * 300 = 86.30.
-                provAguinaldo = (CInt(registro("dias_aguinaldo")) / 365) * (conc.Concepto("DNOM").Total + conc.Concepto("DPEND").Total + conc.Concepto("SEPD").Total) * mTRABAJADOR.SueldoDiario
+                provAguinaldo = (CInt(registro("dias_aguinaldo")) / 365) * (conc.Item("DNOM").Total + conc.Item("DPEND").Total + conc.Item("SEPD").Total) * mTRABAJADOR.SueldoDiario
             End If
-            conc.Concepto("PROAG").Total = provAguinaldo
+            conc.Item("PROAG").Total = provAguinaldo
 
         Catch ex As Exception
             MessageBox.Show("c_PROAG_PROVISION_AGUINALDO_ : " & ex.Message)
@@ -484,9 +484,9 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             If registros.Length > 0 Then
                 registro = registros(0)
                 ' Same lookup and formula as PROAG, written to AGUI instead.
-                provAguinaldo = (CInt(registro("dias_aguinaldo")) / 365) * (conc.Concepto("DNOM").Total + conc.Concepto("DPEND").Total + conc.Concepto("SEPD").Total) * mTRABAJADOR.SueldoDiario
+                provAguinaldo = (CInt(registro("dias_aguinaldo")) / 365) * (conc.Item("DNOM").Total + conc.Item("DPEND").Total + conc.Item("SEPD").Total) * mTRABAJADOR.SueldoDiario
             End If
-            conc.Concepto("AGUI").Total = provAguinaldo
+            conc.Item("AGUI").Total = provAguinaldo
 
         Catch ex As Exception
             MessageBox.Show("c_AGUI_PROVISION_AGUINALDO_() : " & ex.Message)
@@ -515,10 +515,10 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             If registros.Length > 0 Then
                 registro = registros(0)
                 ' Same lookup with dias_vacaciones. For example, 12 / 365 * 7 * 300 = 69.04.
-                provAguinaldo = (CInt(registro("dias_vacaciones")) / 365) * (conc.Concepto("DNOM").Total + conc.Concepto("DPEND").Total + conc.Concepto("SEPD").Total) * mTRABAJADOR.SueldoDiario
+                provAguinaldo = (CInt(registro("dias_vacaciones")) / 365) * (conc.Item("DNOM").Total + conc.Item("DPEND").Total + conc.Item("SEPD").Total) * mTRABAJADOR.SueldoDiario
 
             End If
-            conc.Concepto("PVAC").Total = provAguinaldo
+            conc.Item("PVAC").Total = provAguinaldo
 
         Catch ex As Exception
             MessageBox.Show("c_PVAC_PROVISION_VACACIONES_() : " & ex.Message)
@@ -545,10 +545,10 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
 
                 ' The vacation provision times porcentaje_prima. For example, 69.04 at 25% gives
                 ' 17.26.
-                provAguinaldo = (diasVac / 365) * (conc.Concepto("DNOM").Total + conc.Concepto("DPEND").Total + conc.Concepto("SEPD").Total) * mTRABAJADOR.SueldoDiario * (porcPrima / 100)
+                provAguinaldo = (diasVac / 365) * (conc.Item("DNOM").Total + conc.Item("DPEND").Total + conc.Item("SEPD").Total) * mTRABAJADOR.SueldoDiario * (porcPrima / 100)
 
             End If
-            conc.Concepto("PROPV").Total = provAguinaldo
+            conc.Item("PROPV").Total = provAguinaldo
 
         Catch ex As Exception
             MessageBox.Show("c_PROPV_PROVISION_PRIMA_VACACIONES_ : " & ex.Message)
@@ -572,14 +572,14 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
 
             Dim dAUS As Integer
 
-            dAUS = conc.Concepto("DAUS").Total
+            dAUS = conc.Item("DAUS").Total
 
             Dim totalDays As Double
-            totalDays = conc.Concepto("DNOM").Total + conc.Concepto("SEPD").Total + conc.Concepto("DVAC").Total + conc.Concepto("DPEND").Total + conc.Concepto("DIASC").Total + conc.Concepto("DIASZ").Total
+            totalDays = conc.Item("DNOM").Total + conc.Item("SEPD").Total + conc.Item("DVAC").Total + conc.Item("DPEND").Total + conc.Item("DIASC").Total + conc.Item("DIASZ").Total
             ' 2% of SueldoIntegrado over the counted days minus DAUS. For example, 400 * 6 * 0.02
             ' = 48.
             provSAR = mTRABAJADOR.SueldoIntegrado * (totalDays - dAUS) * 0.02
-            conc.Concepto("SAR").Total = provSAR
+            conc.Item("SAR").Total = provSAR
         Catch ex As Exception
             MessageBox.Show("c_SAR_PROVISION_SAR_ : " & ex.Message)
         End Try
@@ -592,16 +592,16 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             Dim con As CLS_CONCEPTO
             conc = mCONCEPTOS
             ' Both totals are reset first so a second call does not add onto the previous result.
-            conc.Concepto("PERC").Total = 0
-            conc.Concepto("NOGR").Total = 0
+            conc.Item("PERC").Total = 0
+            conc.Item("NOGR").Total = 0
             For Each con In mCONCEPTOS
                 If con.TipoConcepto.Trim = "P" And con.Totaliza = True Then
-                    conc.Concepto("PERC").Total += con.Total
+                    conc.Item("PERC").Total += con.Total
 
                 End If
                 ' NOGR takes every "P" concept of class AJUSTE, whether or not Totaliza is set.
                 If con.TipoConcepto.Trim = "P" And con.ClaseCon.Trim = "AJUSTE" Then
-                    conc.Concepto("NOGR").Total += con.Total
+                    conc.Item("NOGR").Total += con.Total
                 End If
             Next
         Catch ex As Exception
@@ -616,10 +616,10 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             conc = mCONCEPTOS
             ' Reset first so a repeated call does not accumulate. Only "D" concepts with Totaliza
             ' = True are summed.
-            conc.Concepto("DEDU").Total = 0
+            conc.Item("DEDU").Total = 0
             For Each con In mCONCEPTOS
                 If con.TipoConcepto.Trim = "D" And con.Totaliza = True Then
-                    conc.Concepto("DEDU").Total += con.Total
+                    conc.Item("DEDU").Total += con.Total
                 End If
             Next
 

@@ -15,9 +15,9 @@ Partial Public Class CLS_VALMEVEL
 
     Public Overridable Function c_DIASP_DiasPermisoSinSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mTRABAJADORa As MOD_TABLAS.CLS_TRABAJADORc = mTRABAJADOR
-            Dim mCONCEPTOSc As MOD_TABLAS.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mPERIODOa As MOD_TABLAS.CLS_PERIODO = mPERIODO
+            Dim mTRABAJADORa As CLS_TRABAJADORc = mTRABAJADOR
+            Dim mCONCEPTOSc As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim mPERIODOa As CLS_PERIODO = mPERIODO
             Dim mDias As Integer = 0
 
             Dim mConsulta As String
@@ -68,9 +68,9 @@ Partial Public Class CLS_VALMEVEL
 
     Public Overridable Function c_DIASR_DiasRetardo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mTRABAJADORa As MOD_TABLAS.CLS_TRABAJADORc = mTRABAJADOR
-            Dim mCONCEPTOSc As MOD_TABLAS.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mPERIODOa As MOD_TABLAS.CLS_PERIODO = mPERIODO
+            Dim mTRABAJADORa As CLS_TRABAJADORc = mTRABAJADOR
+            Dim mCONCEPTOSc As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim mPERIODOa As CLS_PERIODO = mPERIODO
             Dim mDias As Integer = 0
 
             Dim mConsulta As String
@@ -108,9 +108,9 @@ Partial Public Class CLS_VALMEVEL
 
     Public Overridable Function c_DIASS_DiasSuspendido(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mTRABAJADORa As MOD_TABLAS.CLS_TRABAJADORc = mTRABAJADOR
-            Dim mCONCEPTOSc As MOD_TABLAS.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mPERIODOa As MOD_TABLAS.CLS_PERIODO = mPERIODO
+            Dim mTRABAJADORa As CLS_TRABAJADORc = mTRABAJADOR
+            Dim mCONCEPTOSc As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim mPERIODOa As CLS_PERIODO = mPERIODO
             Dim mDias As Integer = 0
 
             Dim mConsulta As String
@@ -151,9 +151,9 @@ Partial Public Class CLS_VALMEVEL
     ''' </summary>
     Public Overridable Function c_DAUS_DiasDeAusentismos(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mTRABAJADORa As MOD_TABLAS.CLS_TRABAJADORc = mTRABAJADOR
-            Dim mCONCEPTOSc As MOD_TABLAS.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mPERIODOa As MOD_TABLAS.CLS_PERIODO = mPERIODO
+            Dim mTRABAJADORa As CLS_TRABAJADORc = mTRABAJADOR
+            Dim mCONCEPTOSc As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim mPERIODOa As CLS_PERIODO = mPERIODO
 
             Dim mFechaI As Date
             Dim mFechaF As Date
@@ -180,9 +180,9 @@ Partial Public Class CLS_VALMEVEL
 
     Public Overridable Function c_DIASC_DiasPermisoConSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mTRABAJADORa As MOD_TABLAS.CLS_TRABAJADORc = mTRABAJADOR
-            Dim mCONCEPTOSc As MOD_TABLAS.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mPERIODOa As MOD_TABLAS.CLS_PERIODO = mPERIODO
+            Dim mTRABAJADORa As CLS_TRABAJADORc = mTRABAJADOR
+            Dim mCONCEPTOSc As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim mPERIODOa As CLS_PERIODO = mPERIODO
             Dim mDias As Integer = 0
 
             Dim mConsulta As String
@@ -218,9 +218,9 @@ Partial Public Class CLS_VALMEVEL
 
     Public Overridable Function c_DDESC_DiasDeDescanso(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mTRABAJADORa As MOD_TABLAS.CLS_TRABAJADORc = mTRABAJADOR
-            Dim mCONCEPTOSc As MOD_TABLAS.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mPERIODOa As MOD_TABLAS.CLS_PERIODO = mPERIODO
+            Dim mTRABAJADORa As CLS_TRABAJADORc = mTRABAJADOR
+            Dim mCONCEPTOSc As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim mPERIODOa As CLS_PERIODO = mPERIODO
             Dim mDias As Integer = 0
 
             Dim mConsulta As String
@@ -253,9 +253,9 @@ Partial Public Class CLS_VALMEVEL
 
     Public Overridable Function c_DIASX_DiasDescansoXVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mTRABAJADORa As MOD_TABLAS.CLS_TRABAJADORc = mTRABAJADOR
-            Dim mCONCEPTOSc As MOD_TABLAS.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mPERIODOa As MOD_TABLAS.CLS_PERIODO = mPERIODO
+            Dim mTRABAJADORa As CLS_TRABAJADORc = mTRABAJADOR
+            Dim mCONCEPTOSc As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim mPERIODOa As CLS_PERIODO = mPERIODO
             Dim mDias As Integer = 0
 
             Dim mConsulta As String
@@ -288,9 +288,9 @@ Partial Public Class CLS_VALMEVEL
 
     Public Overridable Function c_DVAC_DiasDeVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim mTRABAJADORa As MOD_TABLAS.CLS_TRABAJADORc = mTRABAJADOR
-            Dim mCONCEPTOSc As MOD_TABLAS.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mPERIODOa As MOD_TABLAS.CLS_PERIODO = mPERIODO
+            Dim mTRABAJADORa As CLS_TRABAJADORc = mTRABAJADOR
+            Dim mCONCEPTOSc As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim mPERIODOa As CLS_PERIODO = mPERIODO
             Dim mDias As Integer = 0
 
             Dim mConsulta As String
@@ -320,8 +320,8 @@ Partial Public Class CLS_VALMEVEL
     End Function
 
     Public Function c_DNOM_DiasDeNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        Dim mTRABAJADORa As MOD_TABLAS.CLS_TRABAJADORc
-        Dim mCONCEPTOSc As MOD_TABLAS.CLS_COLLECTION_CONCEPTOS
+        Dim mTRABAJADORa As CLS_TRABAJADORc
+        Dim mCONCEPTOSc As CLS_COLLECTION_CONCEPTOS
         Dim mDiasTodos As Double = 0
         Dim mDiasAusentismo As Double = 0
         Dim mDiasVig As Double = 0
@@ -423,11 +423,11 @@ Partial Public Class CLS_VALMEVEL
     Public Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim mEx49 As Double, mPrevisiones As Object
         Dim mSalario As Double
-        Dim mTRABAJADORa As MOD_TABLAS.CLS_TRABAJADORc
-        Dim mPERIODOa As MOD_TABLAS.CLS_PERIODO
-        Dim mCONCEPTOSc As MOD_TABLAS.CLS_COLLECTION_CONCEPTOS
+        Dim mTRABAJADORa As CLS_TRABAJADORc
+        Dim mPERIODOa As CLS_PERIODO
+        Dim mCONCEPTOSc As CLS_COLLECTION_CONCEPTOS
         Dim mDiasTrabajados As Integer
-        Dim mCONCEPTO As MOD_TABLAS.CLS_CONCEPTO
+        Dim mCONCEPTO As CLS_CONCEPTO
 
         Try
             mTRABAJADORa = mTRABAJADOR
@@ -482,8 +482,8 @@ Partial Public Class CLS_VALMEVEL
                         ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                         ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Dim mDias As Integer
-        Dim mTRABAJADORa As MOD_TABLAS.CLS_TRABAJADORc
-        Dim mCONCEPTOSc As MOD_TABLAS.CLS_COLLECTION_CONCEPTOS
+        Dim mTRABAJADORa As CLS_TRABAJADORc
+        Dim mCONCEPTOSc As CLS_COLLECTION_CONCEPTOS
 
         Try
             mTRABAJADORa = mTRABAJADOR
@@ -509,8 +509,8 @@ Partial Public Class CLS_VALMEVEL
     ''' absence days are handled afterwards.
     ''' </summary>
     Public Function c_DVIG_DiasTrabajados(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        Dim mTRABAJADORa As MOD_TABLAS.CLS_TRABAJADORc
-        Dim mCONCEPTOSc As MOD_TABLAS.CLS_COLLECTION_CONCEPTOS
+        Dim mTRABAJADORa As CLS_TRABAJADORc
+        Dim mCONCEPTOSc As CLS_COLLECTION_CONCEPTOS
 
         Dim mDiasVacacionesFaltas As Double = 0
         Dim mDiasAusentismo As Double = 0

@@ -17,8 +17,8 @@ Partial Public Class CLS_WELMEDEX
    ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
-            Dim oTRABAJADOR As Clases.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim monto As Double
 
             ' With Capturado set but Cap1 and Cap2 both zero, neither inner branch runs and
@@ -107,8 +107,8 @@ Partial Public Class CLS_WELMEDEX
     ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
 
         Try
-            Dim oTRABAJADOR As Clases.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
             If oCONCEPTOS("20").Cap1 <> 0.0 Then
                 oCONCEPTOS("20").Total = oCONCEPTOS("20").Cap1 * oTRABAJADOR.SueldoDiario
@@ -157,7 +157,7 @@ Partial Public Class CLS_WELMEDEX
 
         Try
 
-            Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
 
             ''*** ASIGNADO = (CAPTURADO * Sueldo Diario)
@@ -202,7 +202,7 @@ Partial Public Class CLS_WELMEDEX
      ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
      ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
         Try
-            Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             If oCONCEPTOS("21").Capturado Then
                 ' Example: Cap1 = 6, SueldoDiario = 500 and f_pvaca = 25 give 6 × 500 × 0.25 =
                 ' 750.
@@ -229,11 +229,11 @@ Partial Public Class CLS_WELMEDEX
      ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
      ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
         Try
-            Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oTRABAJADOR As Clases.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oPERIODO As Clases.CLS_PERIODO = mPERIODO
-            Dim oCONCEPTOSA As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOSANUALES
-            Dim oCONCEPTO As Clases.CLS_CONCEPTO
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
+            Dim oCONCEPTOSA As CLS_COLLECTION_CONCEPTOS = mCONCEPTOSANUALES
+            Dim oCONCEPTO As CLS_CONCEPTO
 
             ' The exempt ceiling is fifteen days of the minimum wage returned for this worker
             ' and period, for example 100 × 15 = 1500.
@@ -334,11 +334,11 @@ Partial Public Class CLS_WELMEDEX
      ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
      ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
 
-        Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS
-        Dim oTRABAJADOR As Clases.CLS_TRABAJADORc
-        Dim oPERIODO As Clases.CLS_PERIODO
-        Dim oCONCEPTOSA As Clases.CLS_COLLECTION_CONCEPTOS
-        Dim oCONCEPTO As Clases.CLS_CONCEPTO
+        Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS
+        Dim oTRABAJADOR As CLS_TRABAJADORc
+        Dim oPERIODO As CLS_PERIODO
+        Dim oCONCEPTOSA As CLS_COLLECTION_CONCEPTOS
+        Dim oCONCEPTO As CLS_CONCEPTO
         Dim monto As Double
         Dim FchAntig As Date
         Dim DiasVac As Integer = 0
@@ -441,11 +441,11 @@ Partial Public Class CLS_WELMEDEX
      ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
      ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS) As Object
         Try
-            Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oTRABAJADOR As Clases.CLS_TRABAJADORc = mTRABAJADOR
-            Dim oPERIODO As Clases.CLS_PERIODO = mPERIODO
-            Dim oCONCEPTOSA As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOSANUALES
-            Dim oCONCEPTO As Clases.CLS_CONCEPTO
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
+            Dim oCONCEPTOSA As CLS_COLLECTION_CONCEPTOS = mCONCEPTOSANUALES
+            Dim oCONCEPTO As CLS_CONCEPTO
 
             Dim montoPV As Double = (GetSalarioMinimo_(oTRABAJADOR, oPERIODO) * 15)
             Dim montoex As Double
@@ -534,7 +534,7 @@ Partial Public Class CLS_WELMEDEX
 
         Try
 
-            Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
             If oCONCEPTOS("22").Cap1 <> 0.0 Then
                 oCONCEPTOS("22").Total = oCONCEPTOS("22").Cap1
@@ -568,7 +568,7 @@ Partial Public Class CLS_WELMEDEX
 
         Try
 
-            Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
             If oCONCEPTOS("23").Cap1 <> 0.0 Then
                 oCONCEPTOS("23").Total = oCONCEPTOS("23").Cap1
@@ -595,7 +595,7 @@ Partial Public Class CLS_WELMEDEX
 
         Try
 
-            Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
             If oCONCEPTOS("24").Cap1 <> 0.0 Then
                 oCONCEPTOS("24").Total = oCONCEPTOS("24").Cap1
@@ -624,7 +624,7 @@ Partial Public Class CLS_WELMEDEX
 
         Try
 
-            Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
             If oCONCEPTOS("25").Cap1 <> 0.0 Then
                 oCONCEPTOS("25").Total = oCONCEPTOS("25").Cap1
@@ -652,8 +652,8 @@ Partial Public Class CLS_WELMEDEX
 
         Try
 
-            Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oPERIODO As Clases.CLS_PERIODO = mPERIODO
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oPERIODO As CLS_PERIODO = mPERIODO
 
             ' Total is reset first so that a period which does not end a month adds zero to
             ' PGR1 rather than a prior amount.
@@ -691,7 +691,7 @@ Partial Public Class CLS_WELMEDEX
 
         Try
 
-            Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
             If oCONCEPTOS("28").Cap1 <> 0.0 Then
                 oCONCEPTOS("28").Total = oCONCEPTOS("28").Cap1
@@ -720,7 +720,7 @@ Partial Public Class CLS_WELMEDEX
 
         Try
 
-            Dim oCONCEPTOS As Clases.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
             If oCONCEPTOS("29").Cap1 <> 0.0 Then
                 oCONCEPTOS("29").Total = oCONCEPTOS("29").Cap1

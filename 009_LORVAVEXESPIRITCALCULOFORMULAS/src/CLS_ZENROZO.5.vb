@@ -228,9 +228,9 @@ Partial Public Class CLS_ZENROZO
 									SaldoProPercep = .Item("PGR1").Total
 								End If
 
-								Dim oTABs1 As LORVAVEX.ESPIRIT.TABLAS.CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(SaldoProPercep)
-								Dim oTABs2 As LORVAVEX.ESPIRIT.TABLAS.CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(SaldoProPercep)
-								Dim oTABs3 As LORVAVEX.ESPIRIT.TABLAS.CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(SaldoProPercep)
+								Dim oTABs1 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(SaldoProPercep)
+								Dim oTABs2 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(SaldoProPercep)
+								Dim oTABs3 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(SaldoProPercep)
 								Alfa = oTABs1.LimiteInferior
 								Exced = oTABs1.CuotaFija
 								Dim Porc As Double = oTABs1.Excedente() / 100.0
@@ -532,9 +532,9 @@ Partial Public Class CLS_ZENROZO
  ByVal mPERIODO As CLS_PERIODO, _
  ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
-		Dim oIMP As New LORVAVEX.ESPIRIT.TABLAS.CLS_IMPUESTOS
-		Dim oIMP1 As New LORVAVEX.ESPIRIT.TABLAS.CLS_IMPUESTOS
-		Dim oIMP_P As New LORVAVEX.ESPIRIT.TABLAS.CLS_IMPUESTOS
+		Dim oIMP As New CLS_IMPUESTOS
+		Dim oIMP1 As New CLS_IMPUESTOS
+		Dim oIMP_P As New CLS_IMPUESTOS
 
 		Try
 

@@ -17,7 +17,7 @@ Partial Public Class CLS_ELLAVO
     Public Overridable Function d_51_ISPT_SA_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                            ByVal mPERIODO As CLS_PERIODO,
                            ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
-        Dim Me_51 As BD.CLS_TRABAJADORc
+        Dim Me_51 As CLS_TRABAJADORc
         Try
             Me_51 = mTRABAJADOR
             Dim mCTS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
@@ -392,7 +392,7 @@ Partial Public Class CLS_ELLAVO
             Dim mIMSS As CLS_CONCEPTO
             Dim mCTS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim mPER As CLS_PERIODO = mPERIODO
-            Dim mTRA As BD.CLS_TRABAJADORc = mTRABAJADOR
+            Dim mTRA As CLS_TRABAJADORc = mTRABAJADOR
             Dim mANUAL As CLS_COLLECTION_CONCEPTOS = mANUALES
 
             Dim msm As Double = gPARAMS02.SalarioMinimoDf

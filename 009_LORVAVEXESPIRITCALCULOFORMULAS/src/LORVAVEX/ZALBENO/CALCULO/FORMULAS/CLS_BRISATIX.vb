@@ -264,7 +264,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                 Dim mrREGLAMENTO115 As CLS_TABLAS_IMPUESTOS
                 Dim mBaseGravada, mBaseRetencion, mBaseSubsidio As Double
 
-                Dim mDiasDelMes As Double = LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.DiasProyecta
+                Dim mDiasDelMes As Double = gPARAMS02.DiasProyecta
                 ' Monthly scaling always uses 30.4166 days, because the DiasProyecta value read
                 ' above is overwritten.
                 mDiasDelMes = 30.4166
@@ -658,10 +658,10 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 
                 ' Uses UMA when the concept is flagged SI and the minimum wage otherwise. The caps
                 ' and the three-times threshold below use this value.
-                mValorDiasSueldo = IIf(mcConceptosSueldo("52").AplicaUma = "SI", LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.UMA_Diario, LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.SalarioMinimoDf)
+                mValorDiasSueldo = IIf(mcConceptosSueldo("52").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
 
                 Dim mValorDiasCP As Double
-                mValorDiasCP = IIf(mcConceptosSueldo("52").AplicaUma = "SI", LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.UMA_Diario, LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.SalarioMinimoDf)
+                mValorDiasCP = IIf(mcConceptosSueldo("52").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                 Dim mDiasPeriodoM As Double = DateTime.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
 
                 Dim mDiasAusentismoPeriodoAcumulado As Double = mcConceptosAnual("DAUS").AcumuladoMensual - mcConceptosAnual("DIASP").AcumuladoMensual _

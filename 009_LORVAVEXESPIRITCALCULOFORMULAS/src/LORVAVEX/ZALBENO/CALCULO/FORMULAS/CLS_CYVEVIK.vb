@@ -22,20 +22,20 @@ Partial Public Class CLS_CYVEVIK
         Try
 
 
-            Dim TRABAJADOR As LORVAVEX.ZALBENO.CALCULO.CLS_TRABAJADORc = mTRABAJADOR
-            Dim CONCEPTOS As LORVAVEX.ZALBENO.CALCULO.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim PERIODO As LORVAVEX.ZALBENO.CALCULO.CLS_PERIODO = mPERIODO
+            Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim PERIODO As CLS_PERIODO = mPERIODO
             Dim DiasF As Integer = 0
 
             If CONCEPTOS.Item("DIASF").Capturado Then
                 CONCEPTOS.Item("DIASF").Total = CONCEPTOS.Item("DIASF").Cap1
-            ElseIf LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" Then
+            ElseIf gPARAMS02.PagoVigencia = "NO" Then
                 Dim mFILTRO As String
                 Dim xF1 As Date
                 Dim xF2 As Date
                 ' "A" selects the period's cutoff dates. Any other value uses FechaInicial to
                 ' FechaFinal.
-                If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.TipoCorteAusentismo = "A" Then
+                If gPARAMS02.TipoCorteAusentismo = "A" Then
                     xF1 = PERIODO.FechaCorteInicial
                     xF2 = PERIODO.FechaCorteFinal
                 Else
@@ -69,9 +69,9 @@ Partial Public Class CLS_CYVEVIK
     End Function
     Public Overridable Function c_DPXP_DiasPermisoPaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim TRABAJADOR As LORVAVEX.ZALBENO.CALCULO.CLS_TRABAJADORc = mTRABAJADOR
-            Dim CONCEPTOS As LORVAVEX.ZALBENO.CALCULO.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim PERIODO As LORVAVEX.ZALBENO.CALCULO.CLS_PERIODO = mPERIODO
+            Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim PERIODO As CLS_PERIODO = mPERIODO
             Dim DiasF As Integer = 0
 
             ' Unlike the other counts, paternity days are computed whatever PagoVigencia holds.
@@ -82,7 +82,7 @@ Partial Public Class CLS_CYVEVIK
                 Dim mFILTRO As String
                 Dim xF1 As Date
                 Dim xF2 As Date
-                If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.TipoCorteAusentismo = "A" Then
+                If gPARAMS02.TipoCorteAusentismo = "A" Then
                     xF1 = PERIODO.FechaCorteInicial
                     xF2 = PERIODO.FechaCorteFinal
                 Else
@@ -103,20 +103,20 @@ Partial Public Class CLS_CYVEVIK
     End Function
     Public Overridable Function c_DINCAP_DiasIncapacidadEG(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim TRABAJADOR As LORVAVEX.ZALBENO.CALCULO.CLS_TRABAJADORc = mTRABAJADOR
-            Dim CONCEPTOS As LORVAVEX.ZALBENO.CALCULO.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim PERIODO As LORVAVEX.ZALBENO.CALCULO.CLS_PERIODO = mPERIODO
+            Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim PERIODO As CLS_PERIODO = mPERIODO
             Dim DiasF As Integer = 0
 
             If CONCEPTOS.Item("DINCAP").Capturado Then
                 CONCEPTOS.Item("DINCAP").Total = CONCEPTOS.Item("DINCAP").Cap1
-            ElseIf LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" Then
+            ElseIf gPARAMS02.PagoVigencia = "NO" Then
                 Dim mFILTRO As String
                 Dim xF1 As Date
                 Dim xF2 As Date
                 ' Disability counts take their window from TipoCorteIncapacidades, not
                 ' TipoCorteAusentismo, so the two cutoff settings can differ.
-                If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.TipoCorteIncapacidades = "A" Then
+                If gPARAMS02.TipoCorteIncapacidades = "A" Then
                     xF1 = PERIODO.FechaCorteInicial
                     xF2 = PERIODO.FechaCorteFinal
                 Else
@@ -136,7 +136,7 @@ Partial Public Class CLS_CYVEVIK
                 ' payroll type. For example, 18 rows in a "Q" period give 15. The same 18 rows in
                 ' an "S" period give 6 for payroll type "1" and stay 18 for any other type.
                 If TRABAJADOR.ClaveTipoNomina.Trim() = "1" And Mid(PERIODO.Categoria, 1, 1) = "S" And DiasF > 6 Then DiasF = 6
-                If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" And Mid(PERIODO.Categoria, 1, 1) = "Q" And DiasF > 15 Then DiasF = 15
+                If gPARAMS02.PagoVigencia = "NO" And Mid(PERIODO.Categoria, 1, 1) = "Q" And DiasF > 15 Then DiasF = 15
                 CONCEPTOS.Item("DINCAP").Cap1 = DiasF
                 CONCEPTOS.Item("DINCAP").Total = DiasF
             End If
@@ -146,18 +146,18 @@ Partial Public Class CLS_CYVEVIK
     End Function
     Public Overridable Function c_DIASM_DiasIncapacidadMaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim TRABAJADOR As LORVAVEX.ZALBENO.CALCULO.CLS_TRABAJADORc = mTRABAJADOR
-            Dim CONCEPTOS As LORVAVEX.ZALBENO.CALCULO.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim PERIODO As LORVAVEX.ZALBENO.CALCULO.CLS_PERIODO = mPERIODO
+            Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim PERIODO As CLS_PERIODO = mPERIODO
             Dim DiasM As Integer = 0
 
             If CONCEPTOS.Item("DIASM").Capturado Then
                 CONCEPTOS.Item("DIASM").Total = CONCEPTOS.Item("DIASM").Cap1
-            ElseIf LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" Then
+            ElseIf gPARAMS02.PagoVigencia = "NO" Then
                 Dim mFILTRO As String
                 Dim xF1 As Date
                 Dim xF2 As Date
-                If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.TipoCorteIncapacidades = "A" Then
+                If gPARAMS02.TipoCorteIncapacidades = "A" Then
                     xF1 = PERIODO.FechaCorteInicial
                     xF2 = PERIODO.FechaCorteFinal
                 Else
@@ -174,7 +174,7 @@ Partial Public Class CLS_CYVEVIK
                 If TRABAJADOR.ClaveTipoNomina.Trim() = "1" And Mid(PERIODO.Categoria, 1, 1) = "S" And DiasM > 6 Then
                     DiasM = 6
                 End If
-                If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" And Mid(PERIODO.Categoria, 1, 1) = "Q" And DiasM > 15 Then
+                If gPARAMS02.PagoVigencia = "NO" And Mid(PERIODO.Categoria, 1, 1) = "Q" And DiasM > 15 Then
                     DiasM = 15
                 End If
                 CONCEPTOS.Item("DIASM").Cap1 = DiasM
@@ -186,18 +186,18 @@ Partial Public Class CLS_CYVEVIK
     End Function
     Public Overridable Function c_DIAST_DiasIncapacidadRT(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim TRABAJADOR As LORVAVEX.ZALBENO.CALCULO.CLS_TRABAJADORc = mTRABAJADOR
-            Dim CONCEPTOS As LORVAVEX.ZALBENO.CALCULO.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim PERIODO As LORVAVEX.ZALBENO.CALCULO.CLS_PERIODO = mPERIODO
+            Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim PERIODO As CLS_PERIODO = mPERIODO
             Dim DiasT As Integer = 0
 
             If CONCEPTOS.Item("DIAST").Capturado Then
                 CONCEPTOS.Item("DIAST").Total = CONCEPTOS.Item("DIAST").Cap1
-            ElseIf LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" Then
+            ElseIf gPARAMS02.PagoVigencia = "NO" Then
                 Dim mFILTRO As String
                 Dim xF1 As Date
                 Dim xF2 As Date
-                If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.TipoCorteIncapacidades = "A" Then
+                If gPARAMS02.TipoCorteIncapacidades = "A" Then
                     xF1 = PERIODO.FechaCorteInicial
                     xF2 = PERIODO.FechaCorteFinal
                 Else
@@ -212,7 +212,7 @@ Partial Public Class CLS_CYVEVIK
                 If TRABAJADOR.ClaveTipoNomina.Trim() = "1" And Mid(PERIODO.Categoria, 1, 1) = "S" And DiasT > 6 Then
                     DiasT = 6
                 End If
-                If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" And Mid(PERIODO.Categoria, 1, 1) = "Q" And DiasT > 15 Then
+                If gPARAMS02.PagoVigencia = "NO" And Mid(PERIODO.Categoria, 1, 1) = "Q" And DiasT > 15 Then
                     DiasT = 15
                 End If
                 CONCEPTOS.Item("DIAST").Cap1 = DiasT
@@ -225,18 +225,18 @@ Partial Public Class CLS_CYVEVIK
     End Function
     Public Overridable Function c_DIASO_DiasPermisoSolidario(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim TRABAJADOR As LORVAVEX.ZALBENO.CALCULO.CLS_TRABAJADORc = mTRABAJADOR
-            Dim CONCEPTOS As LORVAVEX.ZALBENO.CALCULO.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim PERIODO As LORVAVEX.ZALBENO.CALCULO.CLS_PERIODO = mPERIODO
+            Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim PERIODO As CLS_PERIODO = mPERIODO
             Dim DiasO As Integer = 0
 
             If CONCEPTOS.Item("DIASO").Capturado Then
                 CONCEPTOS.Item("DIASO").Total = CONCEPTOS.Item("DIASO").Cap1
-            ElseIf LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" Then
+            ElseIf gPARAMS02.PagoVigencia = "NO" Then
                 Dim mFILTRO As String
                 Dim xF1 As Date
                 Dim xF2 As Date
-                If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.TipoCorteAusentismo = "A" Then
+                If gPARAMS02.TipoCorteAusentismo = "A" Then
                     xF1 = PERIODO.FechaCorteInicial
                     xF2 = PERIODO.FechaCorteFinal
                 Else
@@ -263,17 +263,17 @@ Partial Public Class CLS_CYVEVIK
     End Function
     Public Overridable Function c_DIASP_DiasPermisoSinSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim TRABAJADOR As LORVAVEX.ZALBENO.CALCULO.CLS_TRABAJADORc = mTRABAJADOR
-            Dim CONCEPTOS As LORVAVEX.ZALBENO.CALCULO.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim PERIODO As LORVAVEX.ZALBENO.CALCULO.CLS_PERIODO = mPERIODO
+            Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim PERIODO As CLS_PERIODO = mPERIODO
             Dim DiasP As Integer = 0
 
             If CONCEPTOS.Item("DIASP").Capturado Then
                 CONCEPTOS.Item("DIASP").Total = CONCEPTOS.Item("DIASP").Cap1
-            ElseIf LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" Then
+            ElseIf gPARAMS02.PagoVigencia = "NO" Then
                 Dim xF1 As Date
                 Dim xF2 As Date
-                If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.TipoCorteAusentismo = "A" Then
+                If gPARAMS02.TipoCorteAusentismo = "A" Then
                     xF1 = PERIODO.FechaCorteInicial
                     xF2 = PERIODO.FechaCorteFinal
                 Else
@@ -295,18 +295,18 @@ Partial Public Class CLS_CYVEVIK
     End Function
     Public Overridable Function c_DIASR_DiasRetardo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim TRABAJADOR As LORVAVEX.ZALBENO.CALCULO.CLS_TRABAJADORc = mTRABAJADOR
-            Dim CONCEPTOS As LORVAVEX.ZALBENO.CALCULO.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim PERIODO As LORVAVEX.ZALBENO.CALCULO.CLS_PERIODO = mPERIODO
+            Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim PERIODO As CLS_PERIODO = mPERIODO
             Dim DiasR As Integer = 0
 
             If CONCEPTOS.Item("DIASR").Capturado Then
                 CONCEPTOS.Item("DIASR").Total = CONCEPTOS.Item("DIASR").Cap1
-            ElseIf LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" Then
+            ElseIf gPARAMS02.PagoVigencia = "NO" Then
                 Dim mFILTRO As String
                 Dim xF1 As Date
                 Dim xF2 As Date
-                If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.TipoCorteAusentismo = "A" Then
+                If gPARAMS02.TipoCorteAusentismo = "A" Then
                     xF1 = PERIODO.FechaCorteInicial
                     xF2 = PERIODO.FechaCorteFinal
                 Else
@@ -330,18 +330,18 @@ Partial Public Class CLS_CYVEVIK
     End Function
     Public Overridable Function c_DIASS_DiasSuspendido(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim TRABAJADOR As LORVAVEX.ZALBENO.CALCULO.CLS_TRABAJADORc = mTRABAJADOR
-            Dim CONCEPTOS As LORVAVEX.ZALBENO.CALCULO.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim PERIODO As LORVAVEX.ZALBENO.CALCULO.CLS_PERIODO = mPERIODO
+            Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim PERIODO As CLS_PERIODO = mPERIODO
             Dim DiasS As Integer = 0
 
             If CONCEPTOS.Item("DIASS").Capturado Then
                 CONCEPTOS.Item("DIASS").Total = CONCEPTOS.Item("DIASS").Cap1
-            ElseIf LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" Then
+            ElseIf gPARAMS02.PagoVigencia = "NO" Then
                 Dim mFILTRO As String
                 Dim xF1 As Date
                 Dim xF2 As Date
-                If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.TipoCorteAusentismo = "A" Then
+                If gPARAMS02.TipoCorteAusentismo = "A" Then
                     xF1 = PERIODO.FechaCorteInicial
                     xF2 = PERIODO.FechaCorteFinal
                 Else
@@ -363,16 +363,16 @@ Partial Public Class CLS_CYVEVIK
     End Function
     Public Overridable Function c_DAUS_DiasDeAusentismos(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim TRABAJADOR As LORVAVEX.ZALBENO.CALCULO.CLS_TRABAJADORc = mTRABAJADOR
-            Dim CONCEPTOS As LORVAVEX.ZALBENO.CALCULO.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim PERIODO As LORVAVEX.ZALBENO.CALCULO.CLS_PERIODO = mPERIODO
+            Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim PERIODO As CLS_PERIODO = mPERIODO
 
             ' DAUS has no Capturado check, so when PagoVigencia is "NO" both of its fields are
             ' always overwritten. With any other setting DAUS keeps its previous values.
-            If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" Then
+            If gPARAMS02.PagoVigencia = "NO" Then
                 Dim xF1 As Date
                 Dim xF2 As Date
-                If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.TipoCorteAusentismo = "A" Then
+                If gPARAMS02.TipoCorteAusentismo = "A" Then
                     xF1 = PERIODO.FechaCorteInicial
                     xF2 = PERIODO.FechaCorteFinal
                 Else
@@ -404,9 +404,9 @@ Partial Public Class CLS_CYVEVIK
     ''' it is not Overridable.
     ''' </summary>
     Public Function c_DPE_DiasPermisoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
-        Dim TRABAJADOR As LORVAVEX.ZALBENO.CALCULO.CLS_TRABAJADORc
-        Dim CONCEPTOS As LORVAVEX.ZALBENO.CALCULO.CLS_COLLECTION_CONCEPTOS
-        Dim PERIODO As LORVAVEX.ZALBENO.CALCULO.CLS_PERIODO
+        Dim TRABAJADOR As CLS_TRABAJADORc
+        Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS
+        Dim PERIODO As CLS_PERIODO
         Dim tblAUSENTES As DataTable
         Dim mFILTRO As String
         Dim mDiasPE As Integer = 0
@@ -438,19 +438,19 @@ Partial Public Class CLS_CYVEVIK
     End Function
     Public Overridable Function c_DIASC_DiasPermisoConSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
-            Dim TRABAJADOR As LORVAVEX.ZALBENO.CALCULO.CLS_TRABAJADORc = mTRABAJADOR
-            Dim CONCEPTOS As LORVAVEX.ZALBENO.CALCULO.CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim PERIODO As LORVAVEX.ZALBENO.CALCULO.CLS_PERIODO = mPERIODO
+            Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
+            Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
+            Dim PERIODO As CLS_PERIODO = mPERIODO
             Dim PermisCs As Integer = 0
             Dim mFILTRO As String
 
             If CONCEPTOS.Item("DIASC").Capturado Then
                 CONCEPTOS.Item("DIASC").Total = CONCEPTOS.Item("DIASC").Cap1
 
-            ElseIf LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" Then
+            ElseIf gPARAMS02.PagoVigencia = "NO" Then
                 Dim xF1 As Date
                 Dim xF2 As Date
-                If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.TipoCorteAusentismo = "A" Then
+                If gPARAMS02.TipoCorteAusentismo = "A" Then
                     xF1 = PERIODO.FechaCorteInicial
                     xF2 = PERIODO.FechaCorteFinal
                 Else

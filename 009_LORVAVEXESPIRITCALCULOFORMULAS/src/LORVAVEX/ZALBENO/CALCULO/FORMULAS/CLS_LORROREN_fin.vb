@@ -363,7 +363,7 @@ Public Class CLS_LORROREN_fin
         Try
             With mCONCEPTOS
                 Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
-                Dim FINIQUITO As LORVAVEX.ZALBENO.CALCULO.FINIQUITOS.CLS_FINIQUITO = mFINIQUITO
+                Dim FINIQUITO As CLS_FINIQUITO = mFINIQUITO
                 ' Integer: a fractional captured or stored balance is rounded when assigned here.
                 Dim SaldoVac As Integer = 0
                 Dim prestacionVac As Integer = 0
@@ -636,7 +636,7 @@ Public Class CLS_LORROREN_fin
             Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
             Dim PERIODO As CLS_PERIODO = mPERIODO
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim FINIQUITO As LORVAVEX.ZALBENO.CALCULO.FINIQUITOS.CLS_FINIQUITO = mFINIQUITO
+            Dim FINIQUITO As CLS_FINIQUITO = mFINIQUITO
 
             Dim Salario As Double
 

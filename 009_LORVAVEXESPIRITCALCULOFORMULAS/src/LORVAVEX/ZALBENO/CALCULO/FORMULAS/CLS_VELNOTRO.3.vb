@@ -23,7 +23,7 @@ Partial Public Class CLS_VELNOTRO
       Else
         Dim FechaInicial As Date
         Dim FechaFinal As Date
-        If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.TipoCorteVacaciones = "A" Then
+        If gPARAMS02.TipoCorteVacaciones = "A" Then
           FechaInicial = P.FechaCorteInicial
           FechaFinal = P.FechaCorteFinal
         Else
@@ -65,7 +65,7 @@ Partial Public Class CLS_VELNOTRO
       ElseIf C.Item("DVIG").Capturado Then
         C.Item("DNOM").Total = C.Item("DVIG").Total
       Else
-        If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "SI" Then
+        If gPARAMS02.PagoVigencia = "SI" Then
           C.Item("DNOM").Total = T.DiasTrabajados - C.Item("DVAC").Total
           L = C.Item("DNOM").Total
           C.Item("DNOM").Total = L - (I + A) + C.Item("SEPD").Total
@@ -116,12 +116,12 @@ Partial Public Class CLS_VELNOTRO
       Dim c As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
       ' Assigning to Integer rounds half to even, so 14.5 becomes 14.
       Dim DiasPS As Integer = c.Item("DNOM").Total + c.Item("DPEND").Total
-      Dim vTopePS As Double = CType(Fix(CDec(CDbl(IIf(c.Item("49").AplicaUma = "SI", LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.UMA_Diario, LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.SalarioMinimoDf)) * DiasPS)), Double)
+      Dim vTopePS As Double = CType(Fix(CDec(CDbl(IIf(c.Item("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * DiasPS)), Double)
       For Each cptoTMP As CLS_CONCEPTO In mCONCEPTOS
         ' Keys are found by substring with a trailing comma. Every entry in the list, the last one
         ' included, needs a comma after it.
         Dim ConceptoId As String = cptoTMP.Clave.Trim & ","
-        If InStr(LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.ConceptosPrevisionSocial, ConceptoId) And cptoTMP.TipoConcepto.Trim = "P" Then
+        If InStr(gPARAMS02.ConceptosPrevisionSocial, ConceptoId) And cptoTMP.TipoConcepto.Trim = "P" Then
           c.Item("49").Total += cptoTMP.Total
         End If
       Next
@@ -180,7 +180,7 @@ Partial Public Class CLS_VELNOTRO
         End If
         ' With PagoVigencia "NO", a fortnightly period with 15 or more of these absence days
         ' forces 15. DINCAP, DIASM and DIAST are not counted here.
-        If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" AndAlso (Mid(P.Categoria, 1, 1) = "Q" And DiasAus >= 15) Then
+        If gPARAMS02.PagoVigencia = "NO" AndAlso (Mid(P.Categoria, 1, 1) = "Q" And DiasAus >= 15) Then
           C.Item("DVIG").Total = 15
         End If
         If C.Item("DVIG").Total < 0 Then
@@ -206,14 +206,14 @@ Partial Public Class CLS_VELNOTRO
       With mCONCEPTOS
         Dim SPD As Object
 
-        If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" Then
+        If gPARAMS02.PagoVigencia = "NO" Then
           SPD = (.Item("DVIG").Total + .Item("DPXP").Total + .Item("DMAT").Total + .Item("DDEF").Total + .Item("DVAC").Total) / 6
         Else
           SPD = (.Item("DVIG").Total + .Item("DPXP").Total + .Item("DMAT").Total + .Item("DDEF").Total + .Item("DVAC").Total) / 6
         End If
         .Item("SEPD").Cap1 = SPD
         .Item("SEPD").Total = SPD
-        If LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" Then
+        If gPARAMS02.PagoVigencia = "NO" Then
           ' A total below one becomes zero rather than being scaled. With a factor of 7/6, 3 days
           ' become 3.5.
           .Item("DIASF").Total = IIf(.Item("DIASF").Total >= 1, .Item("DIASF").Total * T.FACTOR_SD, 0)
@@ -353,7 +353,7 @@ Partial Public Class CLS_VELNOTRO
       T = mTRABAJADOR
       P = mPERIODO
       C = mCONCEPTOS
-      ValorDeLaUMA = IIf(C.Item("PIMSP").AplicaUma = "SI", LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.UMA_Diario, LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.SalarioMinimoDf)
+      ValorDeLaUMA = IIf(C.Item("PIMSP").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
       ' At or above 25 times the base, the invalidity and severance-and-old-age items use a capped
       ' daily base. Above 3 times the base, the excess rate applies.
       Tope = ValorDeLaUMA * 25
@@ -490,7 +490,7 @@ Partial Public Class CLS_VELNOTRO
       Dim IsDias_365 As Integer = 0
       ' One extra day applies only when all of these hold: a 31-day month, a fortnightly month-end
       ' period, a worker type starting with "C", and PagoConfianza on.
-      If DiasMesTrabajador = 31 And Mid(P.Categoria, 1, 1) = "Q" And P.IsMesFin And Mid(T.TipoTrabajador.Trim, 1, 1) = "C" And LORVAVEX.ZALBENO.MOD_GLOBAL.gPARAMS02.PagoConfianza Then
+      If DiasMesTrabajador = 31 And Mid(P.Categoria, 1, 1) = "Q" And P.IsMesFin And Mid(T.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
         IsDias_365 = 1
       End If
 
