@@ -291,7 +291,7 @@ Partial Public Class CLS_ALDEVIA
             With mTRABAJADOR
                 With mCONCEPTOS
                     If .Item("20").Cap1 <> 0 Then
-                        .Item("20").Total = .Item("20").Cap1 * .SueldoDiario
+                        .Item("20").Total = .Item("20").Cap1 * mTRABAJADOR.SueldoDiario
                         ' Only days entered in Cap1 update DVAC. Cap2 and Cap3 pay the days
                         ' without changing DVAC.
                         .Item("DVAC").Total = .Item("20").Cap1
@@ -301,7 +301,7 @@ Partial Public Class CLS_ALDEVIA
                         .Item("20").Total = .Item("20").Cap3 * mTRABAJADOR.SueldoDiario
                     ' With nothing captured, the day count comes from DVAC's existing total.
                     ElseIf .Item("DVAC").Total > 0 Then
-                        .Item("20").Total = .SueldoDiario * .Item("DVAC").Total
+                        .Item("20").Total = mTRABAJADOR.SueldoDiario * .Item("DVAC").Total
                     End If
                     If .Item("DVAC").Total > 0 Then
                         ' One extra day of concept 02 per six vacation days. Example: 12
@@ -309,7 +309,7 @@ Partial Public Class CLS_ALDEVIA
                         .Item("02").Cap1 += .Item("DVAC").Total / 6
                         ' Both this line and SEPD use the whole accumulated 02.Cap1 after the
                         ' increment, not only the days just added.
-                        .Item("02").Total += .SueldoDiario * .Item("02").Cap1
+                        .Item("02").Total += mTRABAJADOR.SueldoDiario * .Item("02").Cap1
                         .Item("SEPD").Total += .Item("02").Cap1
                     End If
 
@@ -335,7 +335,7 @@ Partial Public Class CLS_ALDEVIA
                         ' Captured rule: Cap1 is days, Cap2 is an amount, and with neither the
                         ' total is 0.
                         If .Item("20A").Cap1 <> 0 Then
-                            .Item("20A").Total = .Item("20A").Cap1 * .SueldoDiario
+                            .Item("20A").Total = .Item("20A").Cap1 * mTRABAJADOR.SueldoDiario
                         ElseIf .Item("20A").Cap2 <> 0 Then
                             .Item("20A").Total = .Item("20A").Cap2
                         Else
@@ -345,24 +345,24 @@ Partial Public Class CLS_ALDEVIA
                         .Item("20A").Exento = 0
                         .Item("20A").Gravado = .Item("20A").Total - .Item("20A").Exento
                     Else
-                        vFechaAniv = fnUltimoAniversario(.FechaIngreso)
+                        vFechaAniv = fnUltimoAniversario(mTRABAJADOR.FechaIngreso)
                         'MUESTRA EL ANIVERSARIO ANTERIOR
-                        If .FechaBaja < vFechaAniv Then
+                        If mTRABAJADOR.FechaBaja < vFechaAniv Then
                             ' If the termination date falls before the latest anniversary,
                             ' counting starts from the one before it.
                             vFechaAniv = DateAdd(DateInterval.Year, -1, vFechaAniv)
                         End If
                         ' Both ends are included, so a termination on the anniversary itself
                         ' counts 1 day.
-                        dias_laborados = DateDiff(DateInterval.Day, vFechaAniv, .FechaBaja) + 1
+                        dias_laborados = DateDiff(DateInterval.Day, vFechaAniv, mTRABAJADOR.FechaBaja) + 1
 
 
                         ' Entitlement accrues evenly over 365 days. Example: 12 days a year
                         ' and 146 days worked give 4.8 days, and at 500 a day that is 2,400.
-                        nDiasVac = (.PrestacionVacaciones / 365) * dias_laborados
-                        nTotalVacaciones = nDiasVac * .SueldoDiario
+                        nDiasVac = (mTRABAJADOR.PrestacionVacaciones / 365) * dias_laborados
+                        nTotalVacaciones = nDiasVac * mTRABAJADOR.SueldoDiario
                         nDiasVacaciones = .Item("20A").Total
-                        Dim dTotalPrimaVacacional As Double = .PrestacionPrimaVacacional / 100
+                        Dim dTotalPrimaVacacional As Double = mTRABAJADOR.PrestacionPrimaVacacional / 100
                         ' Cap1 is overwritten with the computed days, so later reads see days
                         ' rather than a captured value.
                         .Item("20A").Cap1 = nDiasVac

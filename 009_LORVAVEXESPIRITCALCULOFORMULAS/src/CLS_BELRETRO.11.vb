@@ -49,21 +49,21 @@ Partial Public Class CLS_BELRETRO
                             End If
                             'FIN Checar el tipo de corte de pagos Enero 2015
 
-                            If (.FechaUltimoMov >= cfechaInicial) And (.FechaUltimoMov <= cfechaFinal) Then
+                            If (mTRABAJADOR.FechaUltimoMov >= cfechaInicial) And (mTRABAJADOR.FechaUltimoMov <= cfechaFinal) Then
                                 ' When the worker's last movement date falls inside the window,
                                 ' counting starts on that date. Records dated before it in the
                                 ' same period are not counted. A last movement outside the window
                                 ' leaves the start unchanged.
-                                cfechaInicial = .FechaUltimoMov
+                                cfechaInicial = mTRABAJADOR.FechaUltimoMov
                             End If
 
                             ' Both bounds are inclusive. Each matching row counts as one day, so
                             ' two rows with the same date count as two days.
-                            sFILTROP = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='P')"
+                            sFILTROP = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='P')"
                             DIASPV = gdtFALTAS.Select(sFILTROP).Length
                             ' Payroll type "1" is capped at 6 days. For example, 8 matching rows
                             ' give 6.
-                            If (.ClaveTipoNomina.Trim = "1" And DIASPV > 6) Then
+                            If (mTRABAJADOR.ClaveTipoNomina.Trim = "1" And DIASPV > 6) Then
                                 DIASPV = 6
                             End If
                             ' Cap1 is written along with Total, so later steps that read Cap1,
@@ -110,15 +110,15 @@ Partial Public Class CLS_BELRETRO
                             End If
                             'FIN Checar el tipo de corte de pagos Enero 2015
 
-                            If (.FechaUltimoMov >= cfechaInicial) And (.FechaUltimoMov <= cfechaFinal) Then
-                                cfechaInicial = .FechaUltimoMov
+                            If (mTRABAJADOR.FechaUltimoMov >= cfechaInicial) And (mTRABAJADOR.FechaUltimoMov <= cfechaFinal) Then
+                                cfechaInicial = mTRABAJADOR.FechaUltimoMov
                             End If
 
-                            sFILTROP = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='R')"
+                            sFILTROP = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='R')"
                             Dim rowsR() As DataRow
                             rowsR = gdtFALTAS.Select(sFILTROP)
                             DIASPR = 0
-                            If (.ClaveTipoNomina.Trim = "1" And DIASPR > 6) Then DIASPR = 6
+                            If (mTRABAJADOR.ClaveTipoNomina.Trim = "1" And DIASPR > 6) Then DIASPR = 6
                             .Item("DIASR").Cap1 = DIASPR
                             .Item("DIASR").Total = DIASPR
                         End If
@@ -160,13 +160,13 @@ Partial Public Class CLS_BELRETRO
                             End If
                             'FIN Checar el tipo de corte de pagos Enero 2015
 
-                            If (.FechaUltimoMov >= cfechaInicial) And (.FechaUltimoMov <= cfechaFinal) Then
-                                cfechaInicial = .FechaUltimoMov
+                            If (mTRABAJADOR.FechaUltimoMov >= cfechaInicial) And (mTRABAJADOR.FechaUltimoMov <= cfechaFinal) Then
+                                cfechaInicial = mTRABAJADOR.FechaUltimoMov
                             End If
 
-                            sFILTROP = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='S')"
+                            sFILTROP = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='S')"
                             DIASPS = gdtFALTAS.Select(sFILTROP).Length
-                            If (.ClaveTipoNomina.Trim = "1" And DIASPS > 6) Then
+                            If (mTRABAJADOR.ClaveTipoNomina.Trim = "1" And DIASPS > 6) Then
                                 DIASPS = 6
                             End If
                             .Item("DIASS").Cap1 = DIASPS
@@ -209,13 +209,13 @@ Partial Public Class CLS_BELRETRO
                             End If
                             'FIN Checar el tipo de corte de pagos Enero 2015
 
-                            If (.FechaUltimoMov >= cfechaInicial) And (.FechaUltimoMov <= cfechaFinal) Then
-                                cfechaInicial = .FechaUltimoMov
+                            If (mTRABAJADOR.FechaUltimoMov >= cfechaInicial) And (mTRABAJADOR.FechaUltimoMov <= cfechaFinal) Then
+                                cfechaInicial = mTRABAJADOR.FechaUltimoMov
                             End If
 
-                            sFILTROP = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='K')"
+                            sFILTROP = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='K')"
                             DIASMAT = gdtAUSENTISMOSc.Select(sFILTROP).Length
-                            If (.ClaveTipoNomina.Trim = "1" And DIASMAT > 6) Then DIASMAT = 6
+                            If (mTRABAJADOR.ClaveTipoNomina.Trim = "1" And DIASMAT > 6) Then DIASMAT = 6
                             .Item("DMAT").Cap1 = DIASMAT
                             .Item("DMAT").Total = DIASMAT
                         End If
@@ -257,13 +257,13 @@ Partial Public Class CLS_BELRETRO
                             End If
                             'FIN Checar el tipo de corte de pagos Enero 2015
 
-                            If (.FechaUltimoMov >= cfechaInicial) And (.FechaUltimoMov <= cfechaFinal) Then
-                                cfechaInicial = .FechaUltimoMov
+                            If (mTRABAJADOR.FechaUltimoMov >= cfechaInicial) And (mTRABAJADOR.FechaUltimoMov <= cfechaFinal) Then
+                                cfechaInicial = mTRABAJADOR.FechaUltimoMov
                             End If
 
-                            sFILTROP = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='Z')"
+                            sFILTROP = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='Z')"
                             DIASMAT = gdtAUSENTISMOSc.Select(sFILTROP).Length
-                            If (.ClaveTipoNomina.Trim = "1" And DIASMAT > 6) Then DIASMAT = 6
+                            If (mTRABAJADOR.ClaveTipoNomina.Trim = "1" And DIASMAT > 6) Then DIASMAT = 6
                             .Item("DDEF").Cap1 = DIASMAT
                             .Item("DDEF").Total = DIASMAT
                         End If
@@ -301,8 +301,8 @@ Partial Public Class CLS_BELRETRO
                         End If
                         'FIN Checar el tipo de corte de pagos Enero 2015
 
-                        If (.FechaUltimoMov >= cfechaInicial) And (.FechaUltimoMov <= cfechaFinal) Then
-                            cfechaInicial = .FechaUltimoMov
+                        If (mTRABAJADOR.FechaUltimoMov >= cfechaInicial) And (mTRABAJADOR.FechaUltimoMov <= cfechaFinal) Then
+                            cfechaInicial = mTRABAJADOR.FechaUltimoMov
                         End If
 
 
@@ -352,11 +352,11 @@ Partial Public Class CLS_BELRETRO
                             End If
                             'FIN Checar el tipo de corte de pagos Enero 2015
 
-                            If (.FechaUltimoMov >= cfechaInicial) And (.FechaUltimoMov <= cfechaFinal) Then
-                                cfechaInicial = .FechaUltimoMov
+                            If (mTRABAJADOR.FechaUltimoMov >= cfechaInicial) And (mTRABAJADOR.FechaUltimoMov <= cfechaFinal) Then
+                                cfechaInicial = mTRABAJADOR.FechaUltimoMov
                             End If
 
-                            sFILTROP = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='C')"
+                            sFILTROP = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='C')"
                             DIASPC = gdtAUSENTISMOSc.Select(sFILTROP).Length
                             ' Cap1 is not written on the computed path, so only Total reflects the
                             ' count.
@@ -397,11 +397,11 @@ Partial Public Class CLS_BELRETRO
                             End If
                             'FIN Checar el tipo de corte de pagos Enero 2015
 
-                            If (.FechaUltimoMov >= cfechaInicial) And (.FechaUltimoMov <= cfechaFinal) Then
-                                cfechaInicial = .FechaUltimoMov
+                            If (mTRABAJADOR.FechaUltimoMov >= cfechaInicial) And (mTRABAJADOR.FechaUltimoMov <= cfechaFinal) Then
+                                cfechaInicial = mTRABAJADOR.FechaUltimoMov
                             End If
 
-                            sFILTROP = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='D')"
+                            sFILTROP = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='D')"
                             DIASDES = gdtAUSENTISMOSc.Select(sFILTROP).Length
                             .Item("DDESC").Total = DIASDES
                         End If
@@ -438,11 +438,11 @@ Partial Public Class CLS_BELRETRO
                             End If
                             'FIN Checar el tipo de corte de pagos Enero 2015
 
-                            If (.FechaUltimoMov >= cfechaInicial) And (.FechaUltimoMov <= cfechaFinal) Then
-                                cfechaInicial = .FechaUltimoMov
+                            If (mTRABAJADOR.FechaUltimoMov >= cfechaInicial) And (mTRABAJADOR.FechaUltimoMov <= cfechaFinal) Then
+                                cfechaInicial = mTRABAJADOR.FechaUltimoMov
                             End If
 
-                            sFILTROP = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='X')"
+                            sFILTROP = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='X')"
                             DESCVAC = gdtAUSENTISMOSc.Select(sFILTROP).Length
                             .Item("DIASX").Total = DESCVAC
                         End If
@@ -482,13 +482,13 @@ Partial Public Class CLS_BELRETRO
                         End If
                         'FIN Checar el tipo de corte de pagos Enero 2015
 
-                        If (.FechaUltimoMov >= cfechaInicial) And (.FechaUltimoMov <= cfechaFinal) Then
-                            cfechaInicial = .FechaUltimoMov
+                        If (mTRABAJADOR.FechaUltimoMov >= cfechaInicial) And (mTRABAJADOR.FechaUltimoMov <= cfechaFinal) Then
+                            cfechaInicial = mTRABAJADOR.FechaUltimoMov
                         End If
 
                         ' CLAVE_AUSENTISMO 'V' selects vacation rows. Both dates are inclusive,
                         ' and each row is one day.
-                        sFILTROP = "(CLAVE_TRABAJADOR='" & .Clave.Trim & "') and (FECHA>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and FECHA<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (CLAVE_AUSENTISMO ='V')"
+                        sFILTROP = "(CLAVE_TRABAJADOR='" & mTRABAJADOR.Clave.Trim & "') and (FECHA>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and FECHA<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (CLAVE_AUSENTISMO ='V')"
                         DIASVAC = gdtVACACIONES.Select(sFILTROP).Length
                         .Item("DVAC").Total = DIASVAC
                     End If

@@ -185,9 +185,9 @@ Partial Public Class CLS_BRISATIX
 
                         ' Paid days in this period minus absences and incapacity. A zero or
                         ' negative result skips the whole tax calculation below.
-                        Dim mDiasLaborados As Double = .Item("DVIG").Total + .Item("DPEND").Total + .Item("DVAC").Total + .Item("DIASC").Total + .Item("SEPD").Total + .Item("DFXV").Total + .Item("DIASX").Total
-                        mDiasLaborados = mDiasLaborados - .Item("DAUS").Total
-                        mDiasLaborados = mDiasLaborados - .Item("DINCAP").Total
+                        Dim mDiasLaborados As Double = mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("DPEND").Total + mCONCEPTOS.Item("DVAC").Total + mCONCEPTOS.Item("DIASC").Total + mCONCEPTOS.Item("SEPD").Total + mCONCEPTOS.Item("DFXV").Total + mCONCEPTOS.Item("DIASX").Total
+                        mDiasLaborados = mDiasLaborados - mCONCEPTOS.Item("DAUS").Total
+                        mDiasLaborados = mDiasLaborados - mCONCEPTOS.Item("DINCAP").Total
 
                         ' Implementación de días acumulados para ajuste de Proyección
                         Dim mDiasTranscurridos As Double = mANUALES.Item("DVIG").AcumuladoMensual + mANUALES.Item("DPEND").AcumuladoMensual + mANUALES.Item("DVAC").AcumuladoMensual + mANUALES.Item("DIASC").AcumuladoMensual + mANUALES.Item("SEPD").AcumuladoMensual + mANUALES.Item("DFXV").AcumuladoMensual + mANUALES.Item("DIASX").AcumuladoMensual
@@ -203,13 +203,13 @@ Partial Public Class CLS_BRISATIX
 
                         ' Outputs are cleared first because a net of exactly zero later
                         ' assigns neither 51 nor 51A.
-                        .Item("IMP1").Total = 0
-                        .Item("SUBS").Total = 0
-                        .Item("CRED").Total = 0
-                        .Item("51").Total = 0
-                        .Item("51A").Total = 0
+                        mCONCEPTOS.Item("IMP1").Total = 0
+                        mCONCEPTOS.Item("SUBS").Total = 0
+                        mCONCEPTOS.Item("CRED").Total = 0
+                        mCONCEPTOS.Item("51").Total = 0
+                        mCONCEPTOS.Item("51A").Total = 0
 
-                        If (.Item("PGR1").Total > 0 And mDiasLaborados > 0) Then
+                        If (mCONCEPTOS.Item("PGR1").Total > 0 And mDiasLaborados > 0) Then
 
 
                             'Proyeccion del ingreso Gravable para la mensualización del Calculo de ISPT
@@ -217,32 +217,32 @@ Partial Public Class CLS_BRISATIX
                                 ' mDiasTrabajados holds an income amount here, not a day
                                 ' count. At the month end it is the actual month-to-date
                                 ' taxable income including this period.
-                                mDiasTrabajados = IIf(mDiasLaborados > 0, mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + .Item("PSGR").Total + mANUALES.Item("PSGR").AcumuladoMensual, 0)
+                                mDiasTrabajados = IIf(mDiasLaborados > 0, mANUALES.Item("PGR1").AcumuladoMensual + mCONCEPTOS.Item("PGR1").Total + mCONCEPTOS.Item("PSGR").Total + mANUALES.Item("PSGR").AcumuladoMensual, 0)
                             Else
                                 ' Once this period's days plus the accumulated days exceed the
                                 ' projected days, real accumulated income is used instead of a
                                 ' projection.
                                 If (mDiasLaborados + mDiasTranscurridos) > mDiasProyectados Then
-                                    mDiasTrabajados = .Item("PGR1").Total + mANUALES.Item("PGR1").AcumuladoMensual + .Item("PSGR").Total + mANUALES.Item("PSGR").AcumuladoMensual
+                                    mDiasTrabajados = mCONCEPTOS.Item("PGR1").Total + mANUALES.Item("PGR1").AcumuladoMensual + mCONCEPTOS.Item("PSGR").Total + mANUALES.Item("PSGR").AcumuladoMensual
                                 Else
                                     ' Projection to a month, e.g. 3000 over 7 days with 30.4
                                     ' projection days gives 3000 / 7 × 30.4 ≈ 13028.57.
-                                    mDiasTrabajados = IIf(mDiasLaborados > 0, ((.Item("PGR1").Total + .Item("PSGR").Total) / mDiasLaborados) * mDiasProyeccion, 0)
+                                    mDiasTrabajados = IIf(mDiasLaborados > 0, ((mCONCEPTOS.Item("PGR1").Total + mCONCEPTOS.Item("PSGR").Total) / mDiasLaborados) * mDiasProyeccion, 0)
                                 End If
                             End If
 
                             ' The first nonzero capture among Cap1, Cap2 and Cap3 is taken as
                             ' the monthly base as is, with no proration. It also overwrites
                             ' PGR1.Total.
-                            If .Item("PGR1").Cap1 <> 0 Then
-                                .Item("PGR1").Total = .Item("PGR1").Cap1
-                                mDiasTrabajados = .Item("PGR1").Total
-                            ElseIf .Item("PGR1").Cap2 <> 0 Then
-                                .Item("PGR1").Total = .Item("PGR1").Cap2
-                                mDiasTrabajados = .Item("PGR1").Total
-                            ElseIf .Item("PGR1").Cap3 <> 0 Then
-                                .Item("PGR1").Total = .Item("PGR1").Cap3
-                                mDiasTrabajados = .Item("PGR1").Total
+                            If mCONCEPTOS.Item("PGR1").Cap1 <> 0 Then
+                                mCONCEPTOS.Item("PGR1").Total = mCONCEPTOS.Item("PGR1").Cap1
+                                mDiasTrabajados = mCONCEPTOS.Item("PGR1").Total
+                            ElseIf mCONCEPTOS.Item("PGR1").Cap2 <> 0 Then
+                                mCONCEPTOS.Item("PGR1").Total = mCONCEPTOS.Item("PGR1").Cap2
+                                mDiasTrabajados = mCONCEPTOS.Item("PGR1").Total
+                            ElseIf mCONCEPTOS.Item("PGR1").Cap3 <> 0 Then
+                                mCONCEPTOS.Item("PGR1").Total = mCONCEPTOS.Item("PGR1").Cap3
+                                mDiasTrabajados = mCONCEPTOS.Item("PGR1").Total
                             End If
 
                             Dim cls_Isr113 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mDiasTrabajados)
@@ -272,13 +272,13 @@ Partial Public Class CLS_BRISATIX
                                 End If
                             End If
 
-                            .Item("IMP1").Total = mISP
+                            mCONCEPTOS.Item("IMP1").Total = mISP
                             ' Only Cap1 is honoured for IMP1 here.
-                            If .Item("IMP1").Capturado Then
-                                .Item("IMP1").Total = .Item("IMP1").Cap1
+                            If mCONCEPTOS.Item("IMP1").Capturado Then
+                                mCONCEPTOS.Item("IMP1").Total = mCONCEPTOS.Item("IMP1").Cap1
                             End If
 
-                            .Item("SUBS").Total = 0
+                            mCONCEPTOS.Item("SUBS").Total = 0
                             ' The subsidy comes from the fixed fee of table 115 and follows
                             ' the same month-end, accumulation and proration rules as the tax.
                             mSubs = cls_Isr115.CuotaFija
@@ -291,91 +291,91 @@ Partial Public Class CLS_BRISATIX
                                     mSubs = (mSubs / mDiasProyeccion) * mDiasLaborados
                                 End If
                             End If
-                            .Item("CRED").Total = mSubs
-                            If .Item("CRED").Capturado Then
-                                .Item("CRED").Total = .Item("CRED").Cap1
+                            mCONCEPTOS.Item("CRED").Total = mSubs
+                            If mCONCEPTOS.Item("CRED").Capturado Then
+                                mCONCEPTOS.Item("CRED").Total = mCONCEPTOS.Item("CRED").Cap1
                             End If
                         Else
-                            .Item("IMP1").Total = 0
-                            .Item("SUBS").Total = 0
-                            .Item("CRED").Total = 0
+                            mCONCEPTOS.Item("IMP1").Total = 0
+                            mCONCEPTOS.Item("SUBS").Total = 0
+                            mCONCEPTOS.Item("CRED").Total = 0
                         End If
 
                         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                         ''  EVALUA SI EL CREDITO VA EN 51 ó EN 51A
                         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
 
-                        mISF = .Item("IMP1").Total - .Item("CRED").Total
+                        mISF = mCONCEPTOS.Item("IMP1").Total - mCONCEPTOS.Item("CRED").Total
 
                         ' A positive net is withheld in 51. A negative net goes to 51A as a
                         ' negative amount.
                         If mISF > 0 Then
-                            .Item("51").Total = mISF
-                            .Item("51A").Total = 0
+                            mCONCEPTOS.Item("51").Total = mISF
+                            mCONCEPTOS.Item("51A").Total = 0
                         ElseIf mISF < 0 Then
-                            .Item("51").Total = 0
-                            .Item("51A").Total = mISF
+                            mCONCEPTOS.Item("51").Total = 0
+                            mCONCEPTOS.Item("51A").Total = mISF
                         End If
 
                         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                         ''  DEVOLUCION CREDITO
                         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
 
-                        If .IsMesFin And .Item("PERC").Total > 0 Then
+                        If .IsMesFin And mCONCEPTOS.Item("PERC").Total > 0 Then
                             ' Paid days for the refund. Incapacity is taken by absolute value,
                             ' so its stored sign does not matter. Unlike the days used above,
                             ' DIASC, DFXV and DIASX are not counted.
                             Dim mDiasDelMes As Integer = DateTime.DaysInMonth(Year(.FechaInicial), Month(.FechaInicial))
                             Dim mDiasPagados As Double = 0.0#
-                            mDiasPagados += .Item("DVIG").Total + .Item("SEPD").Total + .Item("DPEND").Total + .Item("DVAC").Total
-                            mDiasPagados -= (.Item("DAUS").Total + IIf(.Item("DINCAP").Total < 0, .Item("DINCAP").Total * -1, .Item("DINCAP").Total))
+                            mDiasPagados += mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("SEPD").Total + mCONCEPTOS.Item("DPEND").Total + mCONCEPTOS.Item("DVAC").Total
+                            mDiasPagados -= (mCONCEPTOS.Item("DAUS").Total + IIf(mCONCEPTOS.Item("DINCAP").Total < 0, mCONCEPTOS.Item("DINCAP").Total * -1, mCONCEPTOS.Item("DINCAP").Total))
                             mDiasPagados += mANUALES.Item("DVIG").AcumuladoMensual + mANUALES.Item("SEPD").AcumuladoMensual + mANUALES.Item("DPEND").AcumuladoMensual + mANUALES.Item("DVAC").AcumuladoMensual
                             mDiasPagados -= (mANUALES.Item("DAUS").AcumuladoMensual + IIf(mANUALES.Item("DINCAP").AcumuladoMensual < 0, mANUALES.Item("DINCAP").AcumuladoMensual * -1, mANUALES.Item("DINCAP").AcumuladoMensual))
                             ' The over-withheld tax is returned in 800 as a positive amount.
                             ' The subsidy in 51A is prorated by paid days over calendar days,
                             ' e.g. CRED 300 in a 31-day month with 15 paid days gives −145.16.
-                            If mTRABAJADOR.Aplica_Dev_ISR And .Item("IMP1").Total < 0 Then
-                                .Item("800").Total = .Item("IMP1").Total * -1
-                                .Item("51").Total = 0
-                                .Item("51A").Total = (.Item("CRED").Total / mDiasDelMes) * mDiasPagados * -1
-                                If .Item("PERC").Total <= 0 Then
-                                    .Item("IMP1").Total = 0
-                                    .Item("CRED").Total = 0
-                                    .Item("800").Total = 0
+                            If mTRABAJADOR.Aplica_Dev_ISR And mCONCEPTOS.Item("IMP1").Total < 0 Then
+                                mCONCEPTOS.Item("800").Total = mCONCEPTOS.Item("IMP1").Total * -1
+                                mCONCEPTOS.Item("51").Total = 0
+                                mCONCEPTOS.Item("51A").Total = (mCONCEPTOS.Item("CRED").Total / mDiasDelMes) * mDiasPagados * -1
+                                If mCONCEPTOS.Item("PERC").Total <= 0 Then
+                                    mCONCEPTOS.Item("IMP1").Total = 0
+                                    mCONCEPTOS.Item("CRED").Total = 0
+                                    mCONCEPTOS.Item("800").Total = 0
                                 End If
-                            ElseIf Not mTRABAJADOR.Aplica_Dev_ISR And .Item("IMP1").Total < 0 Then
-                                .Item("IMP1").Total = 0
-                                .Item("CRED").Total = 0
-                                .Item("51").Total = 0
-                                .Item("51A").Total = 0
+                            ElseIf Not mTRABAJADOR.Aplica_Dev_ISR And mCONCEPTOS.Item("IMP1").Total < 0 Then
+                                mCONCEPTOS.Item("IMP1").Total = 0
+                                mCONCEPTOS.Item("CRED").Total = 0
+                                mCONCEPTOS.Item("51").Total = 0
+                                mCONCEPTOS.Item("51A").Total = 0
                             End If
 
                         End If
 
                         ' A captured 51 clears 51A even when all three captures are zero; the
                         ' first nonzero capture then wins.
-                        If .Item("51").Capturado Then
-                            .Item("51A").Total = 0
-                            If .Item("51").Cap1 <> 0 Then
-                                .Item("51").Total = .Item("51").Cap1
-                            ElseIf .Item("51").Cap2 <> 0 Then
-                                .Item("51").Total = .Item("51").Cap2
-                            ElseIf .Item("51").Cap3 <> 0 Then
-                                .Item("51").Total = .Item("51").Cap3
+                        If mCONCEPTOS.Item("51").Capturado Then
+                            mCONCEPTOS.Item("51A").Total = 0
+                            If mCONCEPTOS.Item("51").Cap1 <> 0 Then
+                                mCONCEPTOS.Item("51").Total = mCONCEPTOS.Item("51").Cap1
+                            ElseIf mCONCEPTOS.Item("51").Cap2 <> 0 Then
+                                mCONCEPTOS.Item("51").Total = mCONCEPTOS.Item("51").Cap2
+                            ElseIf mCONCEPTOS.Item("51").Cap3 <> 0 Then
+                                mCONCEPTOS.Item("51").Total = mCONCEPTOS.Item("51").Cap3
                             End If
                         End If
 
 
                         ' This runs after the 51 capture, so when both are captured, 51A
                         ' prevails and 51 ends at zero.
-                        If .Item("51A").Capturado Then
-                            .Item("51").Total = 0
-                            If .Item("51A").Cap1 <> 0 Then
-                                .Item("51A").Total = .Item("51A").Cap1
-                            ElseIf .Item("51A").Cap2 <> 0 Then
-                                .Item("51A").Total = .Item("51A").Cap2
-                            ElseIf .Item("51A").Cap3 <> 0 Then
-                                .Item("51A").Total = .Item("51A").Cap3
+                        If mCONCEPTOS.Item("51A").Capturado Then
+                            mCONCEPTOS.Item("51").Total = 0
+                            If mCONCEPTOS.Item("51A").Cap1 <> 0 Then
+                                mCONCEPTOS.Item("51A").Total = mCONCEPTOS.Item("51A").Cap1
+                            ElseIf mCONCEPTOS.Item("51A").Cap2 <> 0 Then
+                                mCONCEPTOS.Item("51A").Total = mCONCEPTOS.Item("51A").Cap2
+                            ElseIf mCONCEPTOS.Item("51A").Cap3 <> 0 Then
+                                mCONCEPTOS.Item("51A").Total = mCONCEPTOS.Item("51A").Cap3
                             End If
                         End If
 
@@ -408,7 +408,7 @@ Partial Public Class CLS_BRISATIX
                         Dim mDiasProyectar As Integer
                         ' CInt rounds fractional day totals to the nearest integer, with ties
                         ' going to even.
-                        Dim mDiasLaborados As Integer = CInt(.Item("DVIG").Total + .Item("SEPD").Total + .Item("DVAC").Total)
+                        Dim mDiasLaborados As Integer = CInt(mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("SEPD").Total + mCONCEPTOS.Item("DVAC").Total)
                         Dim mDiasProvision As Integer = CInt(mDiasLaborados + mANUALES.Item("DVIG").AcumuladoMensual + mANUALES.Item("SEPD").AcumuladoMensual + mANUALES.Item("DVAC").AcumuladoMensual)
 
                         If mSecuenciasRestantes <= 0 Then
@@ -447,94 +447,94 @@ Partial Public Class CLS_BRISATIX
 
                         ' A captured Cap1 is taken as the full monthly base, without
                         ' accumulation or projection.
-                        If .Item("PGR1").Capturado Then
-                            .Item("PGR1").Total = .Item("PGR1").Cap1
-                            mTope25 = .Item("PGR1").Total
+                        If mCONCEPTOS.Item("PGR1").Capturado Then
+                            mCONCEPTOS.Item("PGR1").Total = mCONCEPTOS.Item("PGR1").Cap1
+                            mTope25 = mCONCEPTOS.Item("PGR1").Total
                         Else
                             ' For example, 2000 now + 4000 accumulated + 300 × 14 projected
                             ' days = 10200.
-                            mTope25 = .Item("PGR1").Total + mANUALES.Item("PGR1").AcumuladoMensual + (mTRABAJADOR.SueldoDiario * mDiasProyectar)
+                            mTope25 = mCONCEPTOS.Item("PGR1").Total + mANUALES.Item("PGR1").AcumuladoMensual + (mTRABAJADOR.SueldoDiario * mDiasProyectar)
                         End If
 
                         ' The check is on PGR1.Total, possibly just captured, rather than on
                         ' the projected base.
-                        If .Item("PGR1").Total > 0 Then
+                        If mCONCEPTOS.Item("PGR1").Total > 0 Then
                             cls_Isr113 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mTope25)
                             Dim cls_Isr114 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(mTope25)
                             cls_Isr115 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(mTope25)
 
-                            If .Item("IMP1").Capturado Then
-                                .Item("IMP1").Total = .Item("IMP1").Cap1
+                            If mCONCEPTOS.Item("IMP1").Capturado Then
+                                mCONCEPTOS.Item("IMP1").Total = mCONCEPTOS.Item("IMP1").Cap1
                             Else
                                 limInf = cls_Isr113.LimiteInferior
                                 cuotaFija = cls_Isr113.CuotaFija
                                 prcExcede = cls_Isr113.Excedente / 100
                                 mISP = ((mTope25 - limInf) * prcExcede) + cuotaFija
-                                .Item("IMP1").Total = mISP - mANUALES.Item("IMP1").AcumuladoMensual
+                                mCONCEPTOS.Item("IMP1").Total = mISP - mANUALES.Item("IMP1").AcumuladoMensual
                             End If
 
-                            If .Item("CRED").Capturado Then
-                                .Item("CRED").Total = .Item("CRED").Cap1
+                            If mCONCEPTOS.Item("CRED").Capturado Then
+                                mCONCEPTOS.Item("CRED").Total = mCONCEPTOS.Item("CRED").Cap1
                             Else
                                 mSubs = cls_Isr115.CuotaFija
-                                .Item("CRED").Total = mSubs - mANUALES.Item("CRED").AcumuladoMensual
+                                mCONCEPTOS.Item("CRED").Total = mSubs - mANUALES.Item("CRED").AcumuladoMensual
                             End If
                         Else
-                            .Item("IMP1").Total = 0
-                            .Item("CRED").Total = 0
-                            .Item("SUBS").Total = 0
+                            mCONCEPTOS.Item("IMP1").Total = 0
+                            mCONCEPTOS.Item("CRED").Total = 0
+                            mCONCEPTOS.Item("SUBS").Total = 0
                         End If
 
 
-                        mISF = .Item("IMP1").Total - .Item("CRED").Total
+                        mISF = mCONCEPTOS.Item("IMP1").Total - mCONCEPTOS.Item("CRED").Total
 
                         If mISF > 0 Then
                             If Not .IsMesFin Then
-                                .Item("51").Total = mISF - mANUALES.Item("51A").AcumuladoMensual
+                                mCONCEPTOS.Item("51").Total = mISF - mANUALES.Item("51A").AcumuladoMensual
                             Else
                                 ' At the month end the net is prorated by provisioned days
                                 ' minus this period's absences, e.g. 900 / 28 × 26 ≈ 835.71.
-                                .Item("51").Total = ((mISF - mANUALES.Item("51A").AcumuladoMensual) / mDiasTrabajados) * (mDiasProvision - .Item("DAUS").Total)
+                                mCONCEPTOS.Item("51").Total = ((mISF - mANUALES.Item("51A").AcumuladoMensual) / mDiasTrabajados) * (mDiasProvision - mCONCEPTOS.Item("DAUS").Total)
                             End If
-                            .Item("51A").Total = 0
+                            mCONCEPTOS.Item("51A").Total = 0
                         ElseIf mISF < 0 Then
                             If Not .IsMesFin Then
                                 If .TipoNomina.ToString.Trim <> "6" Then
-                                    .Item("51A").Total = mISF
+                                    mCONCEPTOS.Item("51A").Total = mISF
                                 Else
                                     ' For type "6" a negative net is scaled down by this
                                     ' period's absences relative to days worked.
-                                    .Item("51A").Total = (mISF / mDiasLaborados) * (mDiasLaborados - .Item("DAUS").Total)
+                                    mCONCEPTOS.Item("51A").Total = (mISF / mDiasLaborados) * (mDiasLaborados - mCONCEPTOS.Item("DAUS").Total)
                                 End If
                             Else
-                                .Item("51A").Total = ((mISF / mDiasTrabajados) * (mDiasProvision - .Item("DAUS").Total))
+                                mCONCEPTOS.Item("51A").Total = ((mISF / mDiasTrabajados) * (mDiasProvision - mCONCEPTOS.Item("DAUS").Total))
                             End If
-                            .Item("51").Total = 0
+                            mCONCEPTOS.Item("51").Total = 0
                         End If
 
                         ' 51A is cleared after the capture, but the 51A capture below still
                         ' runs and clears 51 when it is also captured.
-                        If .Item("51").Capturado Then
-                            If .Item("51").Cap1 <> 0 Then
-                                .Item("51").Total = .Item("51").Cap1
-                            ElseIf .Item("51").Cap2 <> 0 Then
-                                .Item("51").Total = .Item("51").Cap2
-                            ElseIf .Item("51").Cap3 <> 0 Then
-                                .Item("51").Total = .Item("51").Cap3
+                        If mCONCEPTOS.Item("51").Capturado Then
+                            If mCONCEPTOS.Item("51").Cap1 <> 0 Then
+                                mCONCEPTOS.Item("51").Total = mCONCEPTOS.Item("51").Cap1
+                            ElseIf mCONCEPTOS.Item("51").Cap2 <> 0 Then
+                                mCONCEPTOS.Item("51").Total = mCONCEPTOS.Item("51").Cap2
+                            ElseIf mCONCEPTOS.Item("51").Cap3 <> 0 Then
+                                mCONCEPTOS.Item("51").Total = mCONCEPTOS.Item("51").Cap3
                             End If
-                            .Item("51A").Total = 0
+                            mCONCEPTOS.Item("51A").Total = 0
                         End If
 
 
-                        If .Item("51A").Capturado Then
-                            If .Item("51A").Cap1 <> 0 Then
-                                .Item("51A").Total = .Item("51A").Cap1
-                            ElseIf .Item("51A").Cap2 <> 0 Then
-                                .Item("51A").Total = .Item("51A").Cap2
-                            ElseIf .Item("51A").Cap3 <> 0 Then
-                                .Item("51A").Total = .Item("51A").Cap3
+                        If mCONCEPTOS.Item("51A").Capturado Then
+                            If mCONCEPTOS.Item("51A").Cap1 <> 0 Then
+                                mCONCEPTOS.Item("51A").Total = mCONCEPTOS.Item("51A").Cap1
+                            ElseIf mCONCEPTOS.Item("51A").Cap2 <> 0 Then
+                                mCONCEPTOS.Item("51A").Total = mCONCEPTOS.Item("51A").Cap2
+                            ElseIf mCONCEPTOS.Item("51A").Cap3 <> 0 Then
+                                mCONCEPTOS.Item("51A").Total = mCONCEPTOS.Item("51A").Cap3
                             End If
-                            .Item("51").Total = 0
+                            mCONCEPTOS.Item("51").Total = 0
                         End If
 
                     End With

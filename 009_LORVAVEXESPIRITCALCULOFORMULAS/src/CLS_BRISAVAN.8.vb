@@ -136,9 +136,9 @@ Partial Public Class CLS_BRISAVAN : Implements I_FORMULARIO
                                 ' For confidence workers ("C" types), a fully worked 13- or
                                 ' 14-day period pays 15 days. Periods of 15 days or more pay
                                 ' at most 15. With 14 worked and DIAS 3, DVIG is 12.
-                                If (.Dias = 13 And oTRABAJADOR.DiasTrabajados = 13) Or (.Dias = 14 And oTRABAJADOR.DiasTrabajados = 14) Then
+                                If (mPERIODO.Dias = 13 And oTRABAJADOR.DiasTrabajados = 13) Or (mPERIODO.Dias = 14 And oTRABAJADOR.DiasTrabajados = 14) Then
                                     .Item("DVIG").Total = 15 - .Item("DIAS").Total
-                                ElseIf .Dias >= 15 And oTRABAJADOR.DiasTrabajados > 15 Then
+                                ElseIf mPERIODO.Dias >= 15 And oTRABAJADOR.DiasTrabajados > 15 Then
                                     .Item("DVIG").Total = 15 - .Item("DIAS").Total
                                 Else
                                     ' DIAS must already be computed, since vacation days are
@@ -507,7 +507,7 @@ Partial Public Class CLS_BRISAVAN : Implements I_FORMULARIO
         Try
             With mPERIODO
                 With mCONCEPTOS
-                    Dim DiasMes As Integer = DateTime.DaysInMonth(Year(.FechaInicial), Month(.FechaInicial))
+                    Dim DiasMes As Integer = DateTime.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
                     Dim DiasLaborados As Integer = DiasMes - .Item("50").Total
                     Dim TotalDivisa As Double
 

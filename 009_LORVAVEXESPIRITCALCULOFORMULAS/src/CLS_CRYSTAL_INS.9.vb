@@ -47,11 +47,11 @@ Partial Public Class CLS_CRYSTAL_INS
                     With mTRABAJADOR
                         ' AplicaUma must be exactly "SI" to use the daily UMA; any other value
                         ' selects the daily minimum wage.
-                        UMA = IIf(.DESC("58").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+                        UMA = IIf(mCONCEPTOS.Item("58").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
 
                         ' A captured amount overrides every company rule below.
-                        If .DESC("58").Capturado Then
-                            .DESC("58").Total = .DESC("58").Cap1
+                        If mCONCEPTOS.Item("58").Capturado Then
+                            mCONCEPTOS.Item("58").Total = mCONCEPTOS.Item("58").Cap1
                         Else
 
                             ' And binds tighter than Or, so this reads as two groups joined by
@@ -65,7 +65,7 @@ Partial Public Class CLS_CRYSTAL_INS
                                  mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") Or
                                  (mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005") Then
 
-                                .DESC("58").Total = gPARAMS02.CuotaSindicalMonto
+                                mCONCEPTOS.Item("58").Total = gPARAMS02.CuotaSindicalMonto
 
                             ' These Ifs are independent, not ElseIf, so when more than one
                             ' matches, the last assignment wins. When none matches, Total
@@ -76,41 +76,41 @@ Partial Public Class CLS_CRYSTAL_INS
                                     ' Example: SueldoDiario 300 and DNOM 7 give 300 × 0.03 × 7
                                     ' = 63. Worker types whose first two characters are "SM"
                                     ' are skipped here and for company 002.
-                                    .DESC("58").Total = (.SueldoDiario * 0.03) * .DESC("DNOM").Total
+                                    mCONCEPTOS.Item("58").Total = (.SueldoDiario * 0.03) * mCONCEPTOS.Item("DNOM").Total
                                 End If
 
                                 If mTRABAJADOR.ClaveCompania.Trim = "002" And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 2) <> "SM" Then
-                                    .DESC("58").Total = (.SueldoDiario * 0.02) * .DESC("DNOM").Total
+                                    mCONCEPTOS.Item("58").Total = (.SueldoDiario * 0.02) * mCONCEPTOS.Item("DNOM").Total
                                 End If
 
                                 If mTRABAJADOR.ClaveCompania.Trim = "003" Then
                                     ' Unlike company 001, the day count adds DVAC and DPEND.
                                     ' Example: 300 × 0.03 × (5 + 2 + 0) = 63.
-                                    .DESC("58").Total = .SueldoDiario * 0.03 * (.DESC("DNOM").Total + .DESC("DVAC").Total + .DESC("DPEND").Total)
+                                    mCONCEPTOS.Item("58").Total = .SueldoDiario * 0.03 * (mCONCEPTOS.Item("DNOM").Total + mCONCEPTOS.Item("DVAC").Total + mCONCEPTOS.Item("DPEND").Total)
                                 End If
                                 ' Company 004 is charged the flat amount once per month. That
                                 ' happens in the month's first period, or at month end when
                                 ' nothing of 58 has accumulated yet this month. Here only the
                                 ' exact type "SMA" is excluded, not every "SM" prefix.
                                 If mTRABAJADOR.ClaveCompania.Trim = "004" And mTRABAJADOR.TipoTrabajador.Trim <> "SMA" And mPERIODO.IsMesInicio() Then
-                                    .DESC("58").Total = gPARAMS02.CuotaSindicalMonto
+                                    mCONCEPTOS.Item("58").Total = gPARAMS02.CuotaSindicalMonto
                                 End If
                                 If mTRABAJADOR.ClaveCompania.Trim = "004" And mTRABAJADOR.TipoTrabajador.Trim <> "SMA" And mANUALES.Item("58").AcumuladoMensual = 0 And mPERIODO.IsMesFin() Then
-                                    .DESC("58").Total = gPARAMS02.CuotaSindicalMonto
+                                    mCONCEPTOS.Item("58").Total = gPARAMS02.CuotaSindicalMonto
                                 End If
                                 If mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim = "005" And mPERIODO.IsMesFin() Then
-                                    .DESC("58").Total = gPARAMS02.CuotaSindicalMonto
+                                    mCONCEPTOS.Item("58").Total = gPARAMS02.CuotaSindicalMonto
                                 End If
 
 
                                 If mTRABAJADOR.ClaveCompania.Trim = "006" Then
-                                    .DESC("58").Total = (.SueldoDiario * 0.02) * .DESC("DNOM").Total
+                                    mCONCEPTOS.Item("58").Total = (.SueldoDiario * 0.02) * mCONCEPTOS.Item("DNOM").Total
                                 End If
 
                                 If mTRABAJADOR.ClaveCompania.Trim = "012" Then
                                     ' Half of whichever daily value AplicaUma selected above,
                                     ' charged each period.
-                                    .DESC("58").Total = UMA / 2
+                                    mCONCEPTOS.Item("58").Total = UMA / 2
                                 End If
 
                             End If
@@ -142,8 +142,8 @@ Partial Public Class CLS_CRYSTAL_INS
                             ' else keeps their Total untouched.
                             If (.ClaveCompania.Trim = "009" Or .ClaveCompania.Trim = "012") AndAlso .CategoriaFactor.Trim = "S" Then
 
-                                If .DESC("58A").Capturado Then
-                                    .DESC("58A").Total = .DESC("58A").Cap1
+                                If mCONCEPTOS.Item("58A").Capturado Then
+                                    mCONCEPTOS.Item("58A").Total = mCONCEPTOS.Item("58A").Cap1
                                 Else
                                     ' A monthly 69 is split as 34.5 per period, and the
                                     ' month-end period tops up whatever is missing. Example:
@@ -151,9 +151,9 @@ Partial Public Class CLS_CRYSTAL_INS
                                     ' nothing accumulated it is the full 69.
                                     If mPERIODO.IsMesFin() And mANUALES.Item("58A").AcumuladoMensual < 69 Then
 
-                                        .Item("58A").Total = 69 - mANUALES.Item("58A").AcumuladoMensual
+                                        mCONCEPTOS.Item("58A").Total = 69 - mANUALES.Item("58A").AcumuladoMensual
                                     Else
-                                        .DESC("58A").Total = 34.5
+                                        mCONCEPTOS.Item("58A").Total = 34.5
                                     End If
 
                                 End If
@@ -186,17 +186,17 @@ Partial Public Class CLS_CRYSTAL_INS
 
                             If (.ClaveCompania.Trim = "009" Or .ClaveCompania.Trim = "012") AndAlso .CategoriaFactor.Trim = "S" Then
 
-                                If .DESC("58B").Capturado Then
-                                    .DESC("58B").Total = .DESC("58B").Cap1
+                                If mCONCEPTOS.Item("58B").Capturado Then
+                                    mCONCEPTOS.Item("58B").Total = mCONCEPTOS.Item("58B").Cap1
                                 Else
                                     ' Same scheme with a monthly 5: 2.5 per period, with the
                                     ' month end topping up the rest. Example: 1 accumulated at
                                     ' month end gives a charge of 4.
                                     If mPERIODO.IsMesFin() And mANUALES.Item("58B").AcumuladoMensual < 5 Then
 
-                                        .Item("58B").Total = 5 - mANUALES.Item("58B").AcumuladoMensual
+                                        mCONCEPTOS.Item("58B").Total = 5 - mANUALES.Item("58B").AcumuladoMensual
                                     Else
-                                        .DESC("58B").Total = 2.5
+                                        mCONCEPTOS.Item("58B").Total = 2.5
                                     End If
 
                                 End If
@@ -225,22 +225,22 @@ Partial Public Class CLS_CRYSTAL_INS
 
                 With mTRABAJADOR
 
-                    UMA = IIf(.DESC("59").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+                    UMA = IIf(mCONCEPTOS.Item("59").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
 
                     ' Reset first so a worker matching no rule below ends with 0 rather than a
                     ' value left from before.
-                    .DESC("59").Total = 0
+                    mCONCEPTOS.Item("59").Total = 0
 
 
-                    If .DESC("59").Capturado Then
-                        If .DESC("59").Cap1 <> 0 Then
-                            .DESC("59").Total = .DESC("59").Cap1
-                        ElseIf .DESC("59").Cap2 <> 0 Then
+                    If mCONCEPTOS.Item("59").Capturado Then
+                        If mCONCEPTOS.Item("59").Cap1 <> 0 Then
+                            mCONCEPTOS.Item("59").Total = mCONCEPTOS.Item("59").Cap1
+                        ElseIf mCONCEPTOS.Item("59").Cap2 <> 0 Then
                             ' Cap2 is used only when Cap1 is zero, and it is multiplied by the
                             ' global Alimentos value. Example: 3 × 25 = 75.
-                            .DESC("59").Total = .DESC("59").Cap2 * gPARAMS02.Alimentos
+                            mCONCEPTOS.Item("59").Total = mCONCEPTOS.Item("59").Cap2 * gPARAMS02.Alimentos
                         Else
-                            .DESC("59").Total = 0
+                            mCONCEPTOS.Item("59").Total = 0
                         End If
 
                     Else
@@ -248,10 +248,10 @@ Partial Public Class CLS_CRYSTAL_INS
                         ' conditions assign the same sum, so either category C or company 009
                         ' is enough.
                         If mTRABAJADOR.CategoriaFactor.Trim = "C" Then
-                            .DESC("59").Total = (.DESC("40").Total + .DESC("41").Total)
+                            mCONCEPTOS.Item("59").Total = (mCONCEPTOS.Item("40").Total + mCONCEPTOS.Item("41").Total)
                         End If
                         If .ClaveCompania.Trim = "009" Then
-                            .DESC("59").Total = (.DESC("40").Total + .DESC("41").Total)
+                            mCONCEPTOS.Item("59").Total = (mCONCEPTOS.Item("40").Total + mCONCEPTOS.Item("41").Total)
                         End If
 
 
@@ -276,21 +276,21 @@ Partial Public Class CLS_CRYSTAL_INS
 
                 With mTRABAJADOR
                     ' Reset so workers outside the listed company and branch pairs end with 0.
-                    .DESC("60A").Total = 0
-                    If .DESC("60A").Capturado Then
-                        .DESC("60A").Total = .DESC("60A").Cap1
+                    mCONCEPTOS.Item("60A").Total = 0
+                    If mCONCEPTOS.Item("60A").Capturado Then
+                        mCONCEPTOS.Item("60A").Total = mCONCEPTOS.Item("60A").Cap1
                     ElseIf .CategoriaFactor.Trim = "S" Then
 
                         If .ClaveCompania.Trim = "005" And .ClaveSucursal.Trim = "005" Then
 
-                            .DESC("60A").Total = gPARAMS02.SeguroVidaSindicato
+                            mCONCEPTOS.Item("60A").Total = gPARAMS02.SeguroVidaSindicato
 
                         ElseIf (.ClaveCompania.Trim = "021" Or .ClaveCompania.Trim = "022") And (.ClaveSucursal.Trim = "021" Or .ClaveSucursal.Trim = "022") Then
 
                             ' Here the parameter is multiplied by DNOM, e.g. 10 × 7 = 70,
                             ' while company 005 with branch 005 gets it once per period. Any
                             ' mix of 021 or 022 in company and branch matches.
-                            .DESC("60A").Total = gPARAMS02.SeguroVidaSindicato * .DESC("DNOM").Total
+                            mCONCEPTOS.Item("60A").Total = gPARAMS02.SeguroVidaSindicato * mCONCEPTOS.Item("DNOM").Total
 
                         End If
 
@@ -315,7 +315,7 @@ Partial Public Class CLS_CRYSTAL_INS
                     ' Not gated on Capturado. Cap1 is a count of daily salaries and Cap2 a
                     ' fixed amount added on top, e.g. 300 × 2 + 100 = 700. With both at 0 the
                     ' total is 0.
-                    .Item("61").Total = (.SueldoDiario * .Item("61").Cap1) + .Item("61").Cap2
+                    .Item("61").Total = (mTRABAJADOR.SueldoDiario * .Item("61").Cap1) + .Item("61").Cap2
                 End With
             End With
         Catch EX As Exception
@@ -365,12 +365,12 @@ Partial Public Class CLS_CRYSTAL_INS
             With mCONCEPTOS
 
                 With mTRABAJADOR
-                    If .DESC("65A").Capturado Then
-                        .DESC("65A").Total = .DESC("65A").Cap1
+                    If mCONCEPTOS.Item("65A").Capturado Then
+                        mCONCEPTOS.Item("65A").Total = mCONCEPTOS.Item("65A").Cap1
                     ' A flat 5 applies only to category S, company 001, and types other than
                     ' "SMA". Otherwise Total keeps its prior value.
                     ElseIf .CategoriaFactor.Trim = "S" And .ClaveCompania.Trim = "001" And .TipoTrabajador.Trim <> "SMA" Then
-                        .DESC("65A").Total = 5
+                        mCONCEPTOS.Item("65A").Total = 5
                     End If
 
                 End With

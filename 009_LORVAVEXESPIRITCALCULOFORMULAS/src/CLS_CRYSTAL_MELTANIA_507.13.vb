@@ -186,7 +186,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
                     ' base of 100, they are 2500 and 300.
                     Dim msb3 As Double = mSB * 25
                     Dim msb4 As Double = mSB * 3
-                    Dim mTotalDias As Integer = Date.DaysInMonth(Year(.FechaInicial), Month(.FechaInicial))
+                    Dim mTotalDias As Integer = Date.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
                     'obtener las tablas de porcentajes
                     Dim mPORCS As DataRow()
                     Dim mPORC As DataRow
@@ -242,28 +242,28 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
 
                     ' msb is the same variable as mSB, because Visual Basic names ignore case.
                     ' mDAB is always 0 here, so the base days are .Dias minus disability days.
-                    Dim mCuotaFija As Double = msb * (.Dias + mDAB - mDiasIncapacidad) * (mCFP / 100)
+                    Dim mCuotaFija As Double = msb * (mPERIODO.Dias + mDAB - mDiasIncapacidad) * (mCFP / 100)
                     ' Only the part of SueldoIntegrado above 3 times the base pays mCPP. Example:
                     ' SueldoIntegrado 400 and base 100 charge 100 per day.
-                    Dim mExcesoTresSM As Double = If(mTRABAJADOR.SueldoIntegrado > msb4, (mTRABAJADOR.SueldoIntegrado - msb4) * (.Dias + mDAB - mDiasIncapacidad) * (mCPP / 100), 0)
-                    Dim mPrestacionesSinDinero As Double = mTRABAJADOR.SueldoIntegrado * (.Dias + mDAB - mDiasIncapacidad) * (mPDP / 100)
-                    Dim mPrestacionesConDinero As Double = mTRABAJADOR.SueldoIntegrado * (.Dias + mDAB - mDiasIncapacidad) * (mCRPP / 100)
+                    Dim mExcesoTresSM As Double = If(mTRABAJADOR.SueldoIntegrado > msb4, (mTRABAJADOR.SueldoIntegrado - msb4) * (mPERIODO.Dias + mDAB - mDiasIncapacidad) * (mCPP / 100), 0)
+                    Dim mPrestacionesSinDinero As Double = mTRABAJADOR.SueldoIntegrado * (mPERIODO.Dias + mDAB - mDiasIncapacidad) * (mPDP / 100)
+                    Dim mPrestacionesConDinero As Double = mTRABAJADOR.SueldoIntegrado * (mPERIODO.Dias + mDAB - mDiasIncapacidad) * (mCRPP / 100)
                     ' The days subtracted here are DINCAP plus (DAUS minus DINCAP), which equals
                     ' all of DAUS. Example: Dias 15, DAUS 3, DINCAP 1 gives 15 - (1 + 2) = 12
                     ' days.
-                    Dim mRiesgoTrabajo As Double = mTRABAJADOR.SueldoIntegrado * (.Dias + mDAB - (mDiasIncapacidad + mDiasPatron)) * (mRTP / 100)
+                    Dim mRiesgoTrabajo As Double = mTRABAJADOR.SueldoIntegrado * (mPERIODO.Dias + mDAB - (mDiasIncapacidad + mDiasPatron)) * (mRTP / 100)
                     ' At or above 25 times the base, the salary is replaced by mSB * mIVST. That
                     ' branch leaves out mDAB, which is 0 here, so both branches count the same
                     ' days.
-                    Dim mInvalidezVida As Double = If(mTRABAJADOR.SueldoIntegrado >= msb3, msb * mIVST * (.Dias - (mDiasIncapacidad + mDiasPatron)) * (mIVP / 100), mTRABAJADOR.SueldoIntegrado * (.Dias + mDAB - (mDiasIncapacidad + mDiasPatron)) * (mIVP / 100))
-                    Dim mGuarderias As Double = mTRABAJADOR.SueldoIntegrado * (.Dias + mDAB - (mDiasIncapacidad + mDiasPatron)) * (mGUARD / 100)
+                    Dim mInvalidezVida As Double = If(mTRABAJADOR.SueldoIntegrado >= msb3, msb * mIVST * (mPERIODO.Dias - (mDiasIncapacidad + mDiasPatron)) * (mIVP / 100), mTRABAJADOR.SueldoIntegrado * (mPERIODO.Dias + mDAB - (mDiasIncapacidad + mDiasPatron)) * (mIVP / 100))
+                    Dim mGuarderias As Double = mTRABAJADOR.SueldoIntegrado * (mPERIODO.Dias + mDAB - (mDiasIncapacidad + mDiasPatron)) * (mGUARD / 100)
                     Dim mCesantiaVejez As Double
                     Dim mAportacionInfonavit As Double
                     If mTRABAJADOR.SueldoIntegrado >= msb3 Then
-                        mCesantiaVejez = msb * mIVST * (.Dias + mDAB - (mDiasIncapacidad + mDiasPatron)) * (mCVP / 100)
+                        mCesantiaVejez = msb * mIVST * (mPERIODO.Dias + mDAB - (mDiasIncapacidad + mDiasPatron)) * (mCVP / 100)
                         mAportacionInfonavit = msb * mIVST * (.Item("DNOM").Total + .Item("DPEND").Total) * (mAPINF / 100)
                     Else
-                        mCesantiaVejez = mTRABAJADOR.SueldoIntegrado * (.Dias + mDAB - (mDiasIncapacidad + mDiasPatron)) * (mCVP / 100)
+                        mCesantiaVejez = mTRABAJADOR.SueldoIntegrado * (mPERIODO.Dias + mDAB - (mDiasIncapacidad + mDiasPatron)) * (mCVP / 100)
                         mAportacionInfonavit = mTRABAJADOR.SueldoIntegrado * (.Item("DNOM").Total + .Item("DPEND").Total) * (mAPINF / 100)
                     End If
                     .Item("PROIV").Total = mInvalidezVida

@@ -25,27 +25,27 @@ Partial Public Class CLS_DISENO
 
                         ' A captured Cap1 is a number of days and wins over Cap2. Cap2 is a
                         ' fixed amount used as entered. When both are zero, the total is zero.
-                        If .Item("01").Capturado = True Then
-                            If .Item("01").Cap1 <> 0 Then
+                        If mCONCEPTOS.Item("01").Capturado = True Then
+                            If mCONCEPTOS.Item("01").Cap1 <> 0 Then
                                 ' The captured days are written to DNOM so that later concepts
                                 ' can read the paid days.
-                                .Item("DNOM").Total = .Item("01").Cap1
-                                .Item("01").Total = mTRABAJADOR.SueldoDiario * .Item("01").Cap1
-                            ElseIf .Item("01").Cap2 <> 0 Then
-                                .Item("01").Total = .Item("01").Cap2
+                                mCONCEPTOS.Item("DNOM").Total = mCONCEPTOS.Item("01").Cap1
+                                mCONCEPTOS.Item("01").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("01").Cap1
+                            ElseIf mCONCEPTOS.Item("01").Cap2 <> 0 Then
+                                mCONCEPTOS.Item("01").Total = mCONCEPTOS.Item("01").Cap2
                             Else
-                                .Item("01").Total = 0
+                                mCONCEPTOS.Item("01").Total = 0
                             End If
                         Else
 
-                            If .Item("DVIG").Capturado = True Then
-                                .Item("01").Cap1 = .Item("DVIG").Total
-                                .Item("01").Total = mTRABAJADOR.SueldoDiario * .Item("01").Cap1
+                            If mCONCEPTOS.Item("DVIG").Capturado = True Then
+                                mCONCEPTOS.Item("01").Cap1 = mCONCEPTOS.Item("DVIG").Total
+                                mCONCEPTOS.Item("01").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("01").Cap1
 
                             Else
                                 ' DVIG is not captured here, yet its current Total still
                                 ' becomes the day count used on the Else branch below.
-                                .Item("01").Cap1 = .Item("DVIG").Total
+                                mCONCEPTOS.Item("01").Cap1 = mCONCEPTOS.Item("DVIG").Total
                                 mTRABAJADOR.LoadKardexBasico()
 
                                 Dim n As Boolean = mTRABAJADOR.GetValidaSueldosVigenciaMovimiento(mTRABAJADOR.ClaveCompania.Trim(), mPERIODO.TipoNomina.ToString.Trim())
@@ -60,11 +60,11 @@ Partial Public Class CLS_DISENO
 
                                     ' The validity daily salary value is taken as the whole
                                     ' total and is not multiplied by the days.
-                                    .Item("01").Total = mTRABAJADOR.vig_sueldo_diario
+                                    mCONCEPTOS.Item("01").Total = mTRABAJADOR.vig_sueldo_diario
 
                                 Else
 
-                                    .Item("01").Total = mTRABAJADOR.SueldoDiario * .Item("01").Cap1
+                                    mCONCEPTOS.Item("01").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("01").Cap1
 
                                 End If
 
@@ -84,14 +84,14 @@ Partial Public Class CLS_DISENO
                                 If mTRABAJADOR.SueldoDiario / 2 <= gPARAMS02.SalarioMinimoDf Then
 
 
-                                    .Item("01").Total = gPARAMS02.SalarioMinimoDf * .Item("DVIG").Total
+                                    mCONCEPTOS.Item("01").Total = gPARAMS02.SalarioMinimoDf * mCONCEPTOS.Item("DVIG").Total
                                 Else
                                     ' With a daily salary of 500, a minimum of 200 and 7 days,
                                     ' 250 is above 200 and the prior total is 3500. Category
                                     ' factor "S" keeps half, giving 1750. Any other category
                                     ' keeps 42 percent, giving 1470. This scaling also
                                     ' replaces a total taken from the validity path.
-                                    .Item("01").Total = IIf(mTRABAJADOR.CategoriaFactor.Trim() = "S", (.Item("01").Total * 0.5), (.Item("01").Total * 0.42))
+                                    mCONCEPTOS.Item("01").Total = IIf(mTRABAJADOR.CategoriaFactor.Trim() = "S", (mCONCEPTOS.Item("01").Total * 0.5), (mCONCEPTOS.Item("01").Total * 0.42))
                                 End If
 
                             End If
@@ -99,8 +99,8 @@ Partial Public Class CLS_DISENO
                         End If
                         ' Nothing is exempt, so the whole total is taxable. The same rule
                         ' closes every concept in this class.
-                        .Item("01").Exento = 0
-                        .Item("01").Gravado = .Item("01").Total - .Item("01").Exento
+                        mCONCEPTOS.Item("01").Exento = 0
+                        mCONCEPTOS.Item("01").Gravado = mCONCEPTOS.Item("01").Total - mCONCEPTOS.Item("01").Exento
 
                     End With
                 End With
@@ -762,19 +762,19 @@ Partial Public Class CLS_DISENO
 
                         ' Total is reset first. If the lookup below returns Nothing, the
                         ' concept therefore ends at zero while Cap1 keeps its old value.
-                        .Item("04").Total = 0
+                        mCONCEPTOS.Item("04").Total = 0
 
-                        If .Item("04").Capturado = True Then
+                        If mCONCEPTOS.Item("04").Capturado = True Then
 
-                            If .Item("04").Cap1 <> 0 Then
+                            If mCONCEPTOS.Item("04").Cap1 <> 0 Then
                                 ' A captured Cap1 is a count of quarters priced at the
                                 ' CuartosExtras rate. For example, 6 quarters at a rate of 50
                                 ' gives 300.
-                                .Item("04").Total = .Item("04").Cap1 * gPARAMS02.CuartosExtras
-                            ElseIf .Item("04").Cap2 <> 0 Then
-                                .Item("04").Total = .Item("04").Cap2
+                                mCONCEPTOS.Item("04").Total = mCONCEPTOS.Item("04").Cap1 * gPARAMS02.CuartosExtras
+                            ElseIf mCONCEPTOS.Item("04").Cap2 <> 0 Then
+                                mCONCEPTOS.Item("04").Total = mCONCEPTOS.Item("04").Cap2
                             Else
-                                .Item("04").Total = 0
+                                mCONCEPTOS.Item("04").Total = 0
                             End If
 
                         Else
@@ -795,15 +795,15 @@ Partial Public Class CLS_DISENO
                                     iHorasQuadruples = IIf(Not IsDBNull(dr("TOTAL_CUARTOS")), dr("TOTAL_CUARTOS"), 0)
                                 End If
 
-                                .Item("04").Cap1 = iHorasQuadruples
-                                .Item("04").Total = dMontoQuadruples
+                                mCONCEPTOS.Item("04").Cap1 = iHorasQuadruples
+                                mCONCEPTOS.Item("04").Total = dMontoQuadruples
 
                             End If
 
                         End If
 
-                        .Item("04").Exento = 0
-                        .Item("04").Gravado = .Item("04").Total - .Item("04").Exento
+                        mCONCEPTOS.Item("04").Exento = 0
+                        mCONCEPTOS.Item("04").Gravado = mCONCEPTOS.Item("04").Total - mCONCEPTOS.Item("04").Exento
                     End With
                 End With
             End With

@@ -514,17 +514,17 @@ Partial Public Class CLS_DRYCLEAN
                     ' Cap1 counts days at 40% of the daily wage; with 200 over 3 days that is
                     ' 240. Cap2 counts days at the full wage, and Cap3 is an amount. If all
                     ' are zero, Total is unchanged.
-                    If .Item("46").Cap1 <> 0 Then
-                        .Item("46").Total = .SueldoDiario * 0.4 * (.Item("46").Cap1)
-                    ElseIf .Item("46").Cap2 <> 0 Then
-                        .Item("46").Total = .SueldoDiario * (.Item("46").Cap2)
-                    ElseIf .Item("46").Cap3 <> 0 Then
-                        .Item("46").Total = .Item("46").Cap3
+                    If mCONCEPTOS.Item("46").Cap1 <> 0 Then
+                        mCONCEPTOS.Item("46").Total = .SueldoDiario * 0.4 * (mCONCEPTOS.Item("46").Cap1)
+                    ElseIf mCONCEPTOS.Item("46").Cap2 <> 0 Then
+                        mCONCEPTOS.Item("46").Total = .SueldoDiario * (mCONCEPTOS.Item("46").Cap2)
+                    ElseIf mCONCEPTOS.Item("46").Cap3 <> 0 Then
+                        mCONCEPTOS.Item("46").Total = mCONCEPTOS.Item("46").Cap3
                     End If
-                    .Item("PGR1").Total += .Item("46").Total
+                    mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("46").Total
 
-                    .Item("46").Exento = 0
-                    .Item("46").Gravado = .Item("46").Total - .Item("46").Exento
+                    mCONCEPTOS.Item("46").Exento = 0
+                    mCONCEPTOS.Item("46").Gravado = mCONCEPTOS.Item("46").Total - mCONCEPTOS.Item("46").Exento
                 End With : End With
         Catch ex As Exception
             MessageBox.Show("p_46_SUBSIDIO_POR_INCAP_() : " & ex.Message)
@@ -535,8 +535,8 @@ Partial Public Class CLS_DRYCLEAN
         Try
 
             With mCONCEPTOS : With mTRABAJADOR
-                    If .Item("46A").Capturado Then
-                        .Item("46A").Total = .Item("46A").Cap1
+                    If mCONCEPTOS.Item("46A").Capturado Then
+                        mCONCEPTOS.Item("46A").Total = mCONCEPTOS.Item("46A").Cap1
                     Else
                         Dim filtro As String
                         ' Single quotes in the worker key are doubled so the DataTable filter
@@ -633,16 +633,16 @@ Partial Public Class CLS_DRYCLEAN
                         ' added to PGR1 here. It must run before p_46B_INCAPACIDAD_AL_60,
                         ' which posts 46B's Total as it stands. When 46A is captured, the
                         ' other three are not touched.
-                        .Item("46A").Total = sub_enfermedad_al_40
-                        .Item("46B").Total = sub_enfermedad_al_60
-                        .Item("46C").Total = sub_rt
-                        .Item("46D").Total = sub_maternidad
+                        mCONCEPTOS.Item("46A").Total = sub_enfermedad_al_40
+                        mCONCEPTOS.Item("46B").Total = sub_enfermedad_al_60
+                        mCONCEPTOS.Item("46C").Total = sub_rt
+                        mCONCEPTOS.Item("46D").Total = sub_maternidad
                     End If
 
-                    .Item("PGR1").Total += .Item("46A").Total
+                    mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("46A").Total
 
-                    .Item("46A").Exento = 0
-                    .Item("46A").Gravado = .Item("46A").Total - .Item("46A").Exento
+                    mCONCEPTOS.Item("46A").Exento = 0
+                    mCONCEPTOS.Item("46A").Gravado = mCONCEPTOS.Item("46A").Total - mCONCEPTOS.Item("46A").Exento
                 End With : End With
         Catch ex As Exception
             MessageBox.Show("p_46A_INCAPACIDAD_AL_40 : " & ex.Message)

@@ -43,12 +43,12 @@ Partial Public Class CLS_RENBERO_CV
                             ' example, a window of 01/03 to 15/03 with a last movement on
                             ' 10/03 counts 10/03 to 15/03. A last movement outside the window
                             ' leaves it unchanged.
-                            If .FechaUltimoMov >= fi And .FechaUltimoMov <= ff Then fi = .FechaUltimoMov
+                            If mTRABAJADOR.FechaUltimoMov >= fi And mTRABAJADOR.FechaUltimoMov <= ff Then fi = mTRABAJADOR.FechaUltimoMov
                             ' Both bounds are inclusive, and every matching row counts as one
                             ' day, so two rows for the same date count as two days. The bounds
                             ' are written as dd/MM/yyyy, and changing that format changes
                             ' which rows match fha194.
-                            TextoBusqueda = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(fi, "dd/MM/yyyy") & "' and fha194<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='X')"
+                            TextoBusqueda = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(fi, "dd/MM/yyyy") & "' and fha194<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='X')"
                             Dias = gdtAUSENTISMOSc.Select(TextoBusqueda).Length
                             .Item("DIASX").Total = Dias
                         End If
@@ -84,7 +84,7 @@ Partial Public Class CLS_RENBERO_CV
                             Fi = iPeriodo.FechaInicial
                             Ff = iPeriodo.FechaFinal
                         End If
-                        If .FechaUltimoMov >= Fi And .FechaUltimoMov <= Ff Then Fi = .FechaUltimoMov
+                        If mTRABAJADOR.FechaUltimoMov >= Fi And mTRABAJADOR.FechaUltimoMov <= Ff Then Fi = mTRABAJADOR.FechaUltimoMov
 
                         .Item("DAUS").Cap1 = .Item("DIASF").Cap1 + .Item("DIASO").Cap1 + .Item("DIASP").Cap1 + .Item("DIASR").Cap1 + .Item("DIASS").Cap1
                         .Item("DAUS").Total = .Item("DIASF").Total + .Item("DIASO").Total + .Item("DIASP").Total + .Item("DIASR").Total + .Item("DIASS").Total
@@ -123,13 +123,13 @@ Partial Public Class CLS_RENBERO_CV
                                 fi = iPeriodo.FechaInicial
                                 ff = iPeriodo.FechaFinal
                             End If
-                            If .FechaUltimoMov >= fi And .FechaUltimoMov <= ff Then fi = .FechaUltimoMov
-                            TextoBusqueda = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(fi, "dd/MM/yyyy") & "' and fha194<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='O')"
+                            If mTRABAJADOR.FechaUltimoMov >= fi And mTRABAJADOR.FechaUltimoMov <= ff Then fi = mTRABAJADOR.FechaUltimoMov
+                            TextoBusqueda = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(fi, "dd/MM/yyyy") & "' and fha194<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='O')"
                             Dias = gdtFALTAS.Select(TextoBusqueda).Length
                             ' Payroll type "1" caps the count at 6, so 8 rows become 6. The
                             ' cap is per concept, so DIASO, DIASP, DIASR and DIASS can each
                             ' reach 6. A captured value bypasses the cap.
-                            If .ClaveTipoNomina.Trim = "1" And Dias > 6 Then
+                            If mTRABAJADOR.ClaveTipoNomina.Trim = "1" And Dias > 6 Then
                                 Dias = 6
                             End If
                             .Item("DIASO").Cap1 = Dias
@@ -169,10 +169,10 @@ Partial Public Class CLS_RENBERO_CV
                                 fi = iPeriodo.FechaInicial
                                 ff = iPeriodo.FechaFinal
                             End If
-                            If .FechaUltimoMov >= fi And .FechaUltimoMov <= ff Then fi = .FechaUltimoMov
-                            TextoBusqueda = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(fi, "dd/MM/yyyy") & "' and fha194<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='P')"
+                            If mTRABAJADOR.FechaUltimoMov >= fi And mTRABAJADOR.FechaUltimoMov <= ff Then fi = mTRABAJADOR.FechaUltimoMov
+                            TextoBusqueda = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(fi, "dd/MM/yyyy") & "' and fha194<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='P')"
                             Dias = gdtFALTAS.Select(TextoBusqueda).Length
-                            If .ClaveTipoNomina.Trim = "1" And Dias > 6 Then
+                            If mTRABAJADOR.ClaveTipoNomina.Trim = "1" And Dias > 6 Then
                                 Dias = 6
                             End If
                             .Item("DIASP").Cap1 = Dias
@@ -215,9 +215,9 @@ Partial Public Class CLS_RENBERO_CV
                                 fi = iPeriodo.FechaInicial
                                 ff = iPeriodo.FechaFinal
                             End If
-                            If .FechaUltimoMov >= fi And .FechaUltimoMov <= ff Then fi = .FechaUltimoMov
+                            If mTRABAJADOR.FechaUltimoMov >= fi And mTRABAJADOR.FechaUltimoMov <= ff Then fi = mTRABAJADOR.FechaUltimoMov
                             'obtiene solo las incapacidades tipo trabajo
-                            TextoBusqueda = "(CLAVE_TRABAJADOR='" & .Clave.Trim & "') and (FECHA>='" & Format(fi, "dd/MM/yyyy") & "' and FECHA<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='I') and (clasificacion = 'T')"
+                            TextoBusqueda = "(CLAVE_TRABAJADOR='" & mTRABAJADOR.Clave.Trim & "') and (FECHA>='" & Format(fi, "dd/MM/yyyy") & "' and FECHA<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='I') and (clasificacion = 'T')"
                             ' Only rows with tipo 'I' and clasificacion 'T' are counted.
                             Dias = gdtINCAPACIDADES.Select(TextoBusqueda).Length
                             'agregar criterio por Categoria
@@ -227,7 +227,7 @@ Partial Public Class CLS_RENBERO_CV
                             ' A "Q" category caps at 15 only when CategoriaFactor is "C" and
                             ' PagoConfianza is set. For example, 20 rows become 15, while
                             ' other "Q" employees are not capped.
-                            If Mid(iPeriodo.Categoria, 1, 1) = "Q" And .CategoriaFactor = "C" And gPARAMS02.PagoConfianza And Dias > 15 Then
+                            If Mid(iPeriodo.Categoria, 1, 1) = "Q" And mTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza And Dias > 15 Then
                                 Dias = 15
                             End If
                             .Item("DIAST").Cap1 = Dias
@@ -267,10 +267,10 @@ Partial Public Class CLS_RENBERO_CV
                                 fi = iPeriodo.FechaInicial
                                 ff = iPeriodo.FechaFinal
                             End If
-                            If .FechaUltimoMov >= fi And .FechaUltimoMov <= ff Then fi = .FechaUltimoMov
-                            TextoBusqueda = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(fi, "dd/MM/yyyy") & "' and fha194<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='R')"
+                            If mTRABAJADOR.FechaUltimoMov >= fi And mTRABAJADOR.FechaUltimoMov <= ff Then fi = mTRABAJADOR.FechaUltimoMov
+                            TextoBusqueda = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(fi, "dd/MM/yyyy") & "' and fha194<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='R')"
                             Dias = gdtFALTAS.Select(TextoBusqueda).Length
-                            If .ClaveTipoNomina.Trim = "1" And Dias > 6 Then
+                            If mTRABAJADOR.ClaveTipoNomina.Trim = "1" And Dias > 6 Then
                                 Dias = 6
                             End If
                             .Item("DIASR").Cap1 = Dias
@@ -310,10 +310,10 @@ Partial Public Class CLS_RENBERO_CV
                                 fi = iPeriodo.FechaInicial
                                 ff = iPeriodo.FechaFinal
                             End If
-                            If .FechaUltimoMov >= fi And .FechaUltimoMov <= ff Then fi = .FechaUltimoMov
-                            TextoBusqueda = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(fi, "dd/MM/yyyy") & "' and fha194<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='S')"
+                            If mTRABAJADOR.FechaUltimoMov >= fi And mTRABAJADOR.FechaUltimoMov <= ff Then fi = mTRABAJADOR.FechaUltimoMov
+                            TextoBusqueda = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(fi, "dd/MM/yyyy") & "' and fha194<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='S')"
                             Dias = gdtFALTAS.Select(TextoBusqueda).Length
-                            If .ClaveTipoNomina.Trim = "1" And Dias > 6 Then
+                            If mTRABAJADOR.ClaveTipoNomina.Trim = "1" And Dias > 6 Then
                                 Dias = 6
                             End If
                             .Item("DIASS").Cap1 = Dias
@@ -354,8 +354,8 @@ Partial Public Class CLS_RENBERO_CV
                                 fi = iPeriodo.FechaInicial
                                 ff = iPeriodo.FechaFinal
                             End If
-                            If .FechaUltimoMov >= fi And .FechaUltimoMov <= ff Then fi = .FechaUltimoMov
-                            TextoBusqueda = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(fi, "dd/MM/yyyy") & "' and fha194<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='C')"
+                            If mTRABAJADOR.FechaUltimoMov >= fi And mTRABAJADOR.FechaUltimoMov <= ff Then fi = mTRABAJADOR.FechaUltimoMov
+                            TextoBusqueda = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(fi, "dd/MM/yyyy") & "' and fha194<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='C')"
                             Dias = gdtAUSENTISMOSc.Select(TextoBusqueda).Length
                             .Item("DIASC").Total = Dias
                         End If
@@ -393,8 +393,8 @@ Partial Public Class CLS_RENBERO_CV
                                 fi = iPeriodo.FechaInicial
                                 ff = iPeriodo.FechaFinal
                             End If
-                            If .FechaUltimoMov >= fi And .FechaUltimoMov <= ff Then fi = .FechaUltimoMov
-                            TextoBusqueda = "(cve146='" & .Clave.Trim & "') and (fha194>='" & Format(fi, "dd/MM/yyyy") & "' and fha194<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='D')"
+                            If mTRABAJADOR.FechaUltimoMov >= fi And mTRABAJADOR.FechaUltimoMov <= ff Then fi = mTRABAJADOR.FechaUltimoMov
+                            TextoBusqueda = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(fi, "dd/MM/yyyy") & "' and fha194<='" & Format(ff, "dd/MM/yyyy") & "') and (tipo ='D')"
                             Dias = gdtAUSENTISMOSc.Select(TextoBusqueda).Length
                             .Item("DDESC").Total = Dias
                         End If
@@ -435,8 +435,8 @@ Partial Public Class CLS_RENBERO_CV
                             fi = iPeriodo.FechaInicial
                             ff = iPeriodo.FechaFinal
                         End If
-                        If .FechaUltimoMov >= fi And .FechaUltimoMov <= ff Then fi = .FechaUltimoMov
-                        TextoBusqueda = "(CLAVE_TRABAJADOR='" & .Clave.Trim & "') and (FECHA>='" & Format(fi, "dd/MM/yyyy") & "' and FECHA<='" & Format(ff, "dd/MM/yyyy") & "') and (CLAVE_AUSENTISMO ='V')"
+                        If mTRABAJADOR.FechaUltimoMov >= fi And mTRABAJADOR.FechaUltimoMov <= ff Then fi = mTRABAJADOR.FechaUltimoMov
+                        TextoBusqueda = "(CLAVE_TRABAJADOR='" & mTRABAJADOR.Clave.Trim & "') and (FECHA>='" & Format(fi, "dd/MM/yyyy") & "' and FECHA<='" & Format(ff, "dd/MM/yyyy") & "') and (CLAVE_AUSENTISMO ='V')"
                         Dias = gdtVACACIONES.Select(TextoBusqueda).Length
                         .Item("DVAC").Total = Dias
                     End If

@@ -112,7 +112,7 @@ Partial Public Class CLS_SELTERA
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
-                    .Item("16").Total = .Item("16").Cap1 * .SueldoDiario + .Item("16").Cap2
+                    .Item("16").Total = .Item("16").Cap1 * mTRABAJADOR.SueldoDiario + .Item("16").Cap2
 
                     .Item("PGR1").Total += .Item("16").Total
                     .Item("16").Exento = 0
@@ -161,7 +161,7 @@ Partial Public Class CLS_SELTERA
                     ' The daily limit is the UMA when AplicaUma is the text "SI", otherwise the
                     ' minimum wage.
                     Dim mTOPEEXENTO As Double = IIf(.Item("17").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
-                    .Item("17").Total = .Item("17").Cap1 * .SueldoDiario * 2 + .Item("17").Cap2
+                    .Item("17").Total = .Item("17").Cap1 * mTRABAJADOR.SueldoDiario * 2 + .Item("17").Cap2
 
                     .Item("PGR1").Total += .Item("17").Total
                     .Item("17").Exento = 0
@@ -196,7 +196,7 @@ Partial Public Class CLS_SELTERA
                         ' With Cap2 captured, the exclusion lists and rest-day check below are
                         ' skipped.
                         If .Item("19").Cap2 <> 0 Then
-                            .Item("19").Total = .Item("19").Cap2 * .SueldoDiario * gPARAMS02.PrimaDominical
+                            .Item("19").Total = .Item("19").Cap2 * mTRABAJADOR.SueldoDiario * gPARAMS02.PrimaDominical
 
                             Dim mTOPEEXENTO As Double = IIf(.Item("19").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                             If .Item("19").Total > (mTOPEEXENTO * .Item("19").Cap2) Then
@@ -256,7 +256,7 @@ Partial Public Class CLS_SELTERA
                 With mCONCEPTOS
                     If .Item("19").Cap1 <> 0 Or (.Item("19").Capturado) Then
                         If .Item("19").Cap1 <> 0 Then
-                            .Item("19").Total = .Item("19").Cap1 * .SueldoDiario * gPARAMS02.PrimaDominical
+                            .Item("19").Total = .Item("19").Cap1 * mTRABAJADOR.SueldoDiario * gPARAMS02.PrimaDominical
 
                             Dim mTOPEEXENTO As Double = IIf(.Item("19").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                             If .Item("19").Total > (mTOPEEXENTO * .Item("19").Cap1) Then
@@ -289,7 +289,7 @@ Partial Public Class CLS_SELTERA
             With mTRABAJADOR
                 With mCONCEPTOS
                     If .Item("20").Cap1 <> 0 Then
-                        .Item("20").Total = .Item("20").Cap1 * .SueldoDiario
+                        .Item("20").Total = .Item("20").Cap1 * mTRABAJADOR.SueldoDiario
 
                         .Item("DVAC").Cap1 = .Item("20").Cap1
                         .Item("DVAC").Total = .Item("DVAC").Cap1
@@ -299,7 +299,7 @@ Partial Public Class CLS_SELTERA
                     ElseIf .Item("20").Cap3 <> 0 Then
                         .Item("20").Total = .Item("20").Cap3 * mTRABAJADOR.SueldoDiario
                     ElseIf .Item("DVAC").Total > 0 Then
-                        .Item("20").Total = .SueldoDiario * .Item("DVAC").Total
+                        .Item("20").Total = mTRABAJADOR.SueldoDiario * .Item("DVAC").Total
                         ' Storing the days in Cap1 lets the vacation premium count them when it
                         ' sums 20.Cap1 and 20A.Cap1.
                         .Item("20").Cap1 = .Item("DVAC").Total

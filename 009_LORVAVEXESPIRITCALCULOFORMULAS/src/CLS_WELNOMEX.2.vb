@@ -361,7 +361,7 @@ Partial Public Class CLS_WELNOMEX
                     ' in DVAC.Total are used. If all are zero and DVAC.Total is not positive,
                     ' Total keeps its earlier value.
                     If .Item("20").Cap1 <> 0 Then
-                        .Item("20").Total = .Item("20").Cap1 * .SueldoDiario
+                        .Item("20").Total = .Item("20").Cap1 * mTRABAJADOR.SueldoDiario
                         ' Cap1 is copied to DVAC, and DVAC days are copied back to Cap1 below, so
                         ' 21 can read the paid days from 20.Cap1.
                         .Item("DVAC").Cap1 = .Item("20").Cap1
@@ -370,7 +370,7 @@ Partial Public Class CLS_WELNOMEX
                     ElseIf .Item("20").Cap3 <> 0 Then
                         .Item("20").Total = .Item("20").Cap3 * mTRABAJADOR.SueldoDiario
                     ElseIf .Item("DVAC").Total > 0 Then
-                        .Item("20").Total = .SueldoDiario * .Item("DVAC").Total
+                        .Item("20").Total = mTRABAJADOR.SueldoDiario * .Item("DVAC").Total
                         .Item("20").Cap1 = .Item("DVAC").Total
                     End If
 

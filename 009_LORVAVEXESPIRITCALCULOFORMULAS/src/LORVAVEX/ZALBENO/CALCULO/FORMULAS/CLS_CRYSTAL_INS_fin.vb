@@ -1749,16 +1749,16 @@ Public Class CLS_CRYSTAL_INS_fin
                         vRegistros = rsDiasAusenTotal.Select(vSelectAusentismo).Length
                     End If
                     DIAS_ = vRegistros                           ' Dias Totales Ausentismos
-                    .Item("DAUS").Total = 0.0
-                    .Item("DAUS").Total = DIAS_
+                    mCONCEPTOS.Item("DAUS").Total = 0.0
+                    mCONCEPTOS.Item("DAUS").Total = DIAS_
 
                     'Número de Días Vigentes menos Ausentismos
                     'Se calcula en base a los ausentismos
-                    .Item("DVIG").Total -= .Item("DAUS").Total
+                    mCONCEPTOS.Item("DVIG").Total -= mCONCEPTOS.Item("DAUS").Total
                     ' DVIG is reduced by these absences and floored at zero, so running this twice
                     ' subtracts twice.
-                    If .Item("DVIG").Total < 0 Then
-                        .Item("DVIG").Total = 0
+                    If mCONCEPTOS.Item("DVIG").Total < 0 Then
+                        mCONCEPTOS.Item("DVIG").Total = 0
                     End If
 
                 End With

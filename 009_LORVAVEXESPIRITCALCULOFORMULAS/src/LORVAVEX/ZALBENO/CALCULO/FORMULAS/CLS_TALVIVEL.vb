@@ -226,9 +226,9 @@ Partial Public Class CLS_TALVIVEL
                         ' Hourly rate is daily wage / 8, paid double. For example, 400 / 8 * 2 * 9
                         ' hours = 900. With a minimum wage of 250, half of that (450) is under the
                         ' 1250 cap, so 450 is exempt and 450 is taxable.
-                        mHEX(0) = (.SueldoDiario / 8 * 2 * Horas)
+                        mHEX(0) = (mTRABAJADOR.SueldoDiario / 8 * 2 * Horas)
 
-                        If .SueldoDiario <= Salario Then
+                        If mTRABAJADOR.SueldoDiario <= Salario Then
                             'Si su salario diario es menor que el salario mín.
                             mHEX(1) = mHEX(0)
                             mHEX(3) = mHEX(0)
@@ -279,8 +279,8 @@ Partial Public Class CLS_TALVIVEL
                         TopeExento = Salario * 5 * nExentos
                         ' A rest day is paid at double the daily wage, so 1 day at 400 is 800.
                         ' Half of it (400) is exempt if it fits under the cap.
-                        mDESC(0) = (.SueldoDiario * 2 * Dias)
-                        If .SueldoDiario <= Salario Then
+                        mDESC(0) = (mTRABAJADOR.SueldoDiario * 2 * Dias)
+                        If mTRABAJADOR.SueldoDiario <= Salario Then
                             'Si su salario diario es menor que el salario mín.
                             mDESC(1) = mDESC(0)
                             mDESC(3) = mDESC(0)
@@ -327,8 +327,8 @@ Partial Public Class CLS_TALVIVEL
                         TopeExento = Salario * 5 * nExentos
                         ' A holiday is paid at double the daily wage per day. Fractional days are
                         ' paid in proportion, but the exemption cap counts them as a whole day.
-                        mDESC(0) = .SueldoDiario * 2 * Dias
-                        If .SueldoDiario <= Salario Then
+                        mDESC(0) = mTRABAJADOR.SueldoDiario * 2 * Dias
+                        If mTRABAJADOR.SueldoDiario <= Salario Then
                             'Si su salario diario es menor que el salario mín.
                             mDESC(1) = mDESC(0)
                             mDESC(3) = mDESC(0)
@@ -396,7 +396,7 @@ Partial Public Class CLS_TALVIVEL
                     ' When Cap1 is 0, the existing Total is kept and Cap2 is added to it.
                     ' Otherwise Cap1 days times the daily wage replaces it first.
                     If .Item("12").Cap1 <> 0 Then
-                        .Item("12").Total = .Item("12").Cap1 * .SueldoDiario
+                        .Item("12").Total = .Item("12").Cap1 * mTRABAJADOR.SueldoDiario
                     End If
                     .Item("12").Total += .Item("12").Cap2
                     .Item("PGR1").Total += .Item("12").Total
@@ -415,7 +415,7 @@ Partial Public Class CLS_TALVIVEL
                 With mCONCEPTOS
                     ' When Cap1 is 0, the existing Total is kept before Cap2 is added.
                     If .Item("13").Cap1 <> 0 Then
-                        .Item("13").Total = .Item("13").Cap1 * .SueldoDiario
+                        .Item("13").Total = .Item("13").Cap1 * mTRABAJADOR.SueldoDiario
                     End If
                     .Item("13").Total += .Item("13").Cap2
                     .Item("PGR1").Total += .Item("13").Total
@@ -483,7 +483,7 @@ Partial Public Class CLS_TALVIVEL
                 With mCONCEPTOS
                     ' When Cap1 is 0, the existing Total is kept before Cap2 is added.
                     If .Item("16").Cap1 <> 0 Then
-                        .Item("16").Total = .Item("16").Cap1 * .SueldoDiario
+                        .Item("16").Total = .Item("16").Cap1 * mTRABAJADOR.SueldoDiario
                     End If
                     .Item("16").Total += .Item("16").Cap2
                     .Item("PGR1").Total += .Item("16").Total
@@ -535,7 +535,7 @@ Partial Public Class CLS_TALVIVEL
                     ' This assigns rather than adds. Anything p_10_HORAS_EXTRAS_ accumulated in 17
                     ' and EX17 is replaced if this runs after it. This method does not add EX17 to
                     ' EXEN.
-                    .Item("17").Total = .Item("17").Cap1 * .SueldoDiario * 2 + .Item("17").Cap2 'Dobles y triples
+                    .Item("17").Total = .Item("17").Cap1 * mTRABAJADOR.SueldoDiario * 2 + .Item("17").Cap2 'Dobles y triples
                     .Item("PGR1").Total += .Item("17").Total
                     .Item("17").Exento = 0
                     ' Half of the total is exempt. The cap is 5 minimum wages below 2 days and 10
@@ -575,7 +575,7 @@ Partial Public Class CLS_TALVIVEL
 
                     ' This assigns rather than adds, so values p_10_HORAS_EXTRAS_ accumulated in
                     ' 18 and EX18 are replaced if this runs after it.
-                    .Item("18").Total = .Item("18").Cap1 * .SueldoDiario * 2 + .Item("18").Cap2 'Dobles y triples
+                    .Item("18").Total = .Item("18").Cap1 * mTRABAJADOR.SueldoDiario * 2 + .Item("18").Cap2 'Dobles y triples
                     .Item("PGR1").Total += .Item("18").Total
                     .Item("18").Exento = 0
                     ' Uses the same half-exempt rule as holidays: capped at 5 minimum wages below
