@@ -120,12 +120,12 @@ Partial Public Class CLS_BRISAVAN
                     ' lists below only apply on the Cap1 path.
                     If Not .Item("19").Cap1 = 0 Or Not .Item("19").Cap2 = 0 Or .Item("19").Capturado Then
                         If .Item("19").Cap2 <> 0 Then
-                            .Item("19").Total = .Item("19").Cap2 * mTRABAJADOR.SueldoDiario * PrimaDominical
+                            .Item("19").Total = .Item("19").Cap2 * mTRABAJADOR.SueldoDiario * gPARAMS02.PrimaDominical
 
                             ' The exempt limit is one UMA or one minimum wage per Sunday, chosen
                             ' per concept. For example, 2 Sundays × 500 × a factor of 0.25 = 250,
                             ' against a limit of 2 × 200 = 400, so it is fully exempt.
-                            mSueldoMinimoE = CDbl(IIf(.Item("19").Exento_UMA, UMA_Diario, SalarioMinimoDf))
+                            mSueldoMinimoE = CDbl(IIf(.Item("19").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf))
 
                             If .Item("19").Total > (mSueldoMinimoE * .Item("19").Cap2) Then
                                 .Item("EX19").Total = (mSueldoMinimoE * .Item("19").Cap2)
@@ -140,7 +140,7 @@ Partial Public Class CLS_BRISAVAN
 
                         ElseIf .Item("19").Cap1 <> 0 Then
                             'Solo para tipo de trabajador
-                            If InStr(NoPagaPrimaDominicalTT, "," & mTRABAJADOR.TipoTrabajador.Trim & ",") <> 0 Then
+                            If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & mTRABAJADOR.TipoTrabajador.Trim & ",") <> 0 Then
                                 ' Leaving here clears Capturado and keeps whatever Total, Exento
                                 ' and Gravado concept 19 already held.
                                 .Item("19").Capturado = False
@@ -148,12 +148,12 @@ Partial Public Class CLS_BRISAVAN
                             End If
 
                             'solo para depto clave
-                            If InStr(NoPagaPrimaDominicalDepto, "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then
+                            If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then
                                 .Item("19").Capturado = False
 
                                 Exit Function
                             End If
-                            If InStr(NoPagaPrimaDominicalPuesto, "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
+                            If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
                                 .Item("19").Capturado = False
 
                                 Exit Function
@@ -166,10 +166,10 @@ Partial Public Class CLS_BRISAVAN
                                 Exit Function
                             End If
 
-                            .Item("19").Total = .Item("19").Cap1 * mTRABAJADOR.SueldoDiario * PrimaDominical
+                            .Item("19").Total = .Item("19").Cap1 * mTRABAJADOR.SueldoDiario * gPARAMS02.PrimaDominical
 
 
-                            mSueldoMinimoE = CDbl(IIf(.Item("19").Exento_UMA, UMA_Diario, SalarioMinimoDf))
+                            mSueldoMinimoE = CDbl(IIf(.Item("19").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf))
 
                             If .Item("19").Total > (mSueldoMinimoE * .Item("19").Cap1) Then
                                 .Item("EX19").Total = (mSueldoMinimoE * .Item("19").Cap1)

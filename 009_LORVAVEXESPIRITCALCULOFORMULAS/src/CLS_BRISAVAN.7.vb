@@ -34,20 +34,20 @@ Partial Public Class CLS_BRISAVAN
                                 ' methods below, a captured concept never keeps an earlier Total.
                                 mCONCEPTOS.item("65A").Total = mCONCEPTOS.item("65A").Cap1
                             End If
-                        ElseIf mCONCEPTOS.item("65").Total > 0 And .item("65A").AcumuladoBimestral < PolizaSeguroInfonavit Then
+                        ElseIf mCONCEPTOS.item("65").Total > 0 And .item("65A").AcumuladoBimestral < gPARAMS02.PolizaSeguroInfonavit Then
                             If mPERIODO.IsBimestreFin Then
                                 ' The last period of the bimester charges whatever remains of the
                                 ' policy, e.g. policy 15 with 10 already accumulated charges 5.
-                                mCONCEPTOS.item("65A").Total = PolizaSeguroInfonavit - .item("65A").AcumuladoBimestral
+                                mCONCEPTOS.item("65A").Total = gPARAMS02.PolizaSeguroInfonavit - .item("65A").AcumuladoBimestral
                             Else
                                 ' Even share per period, e.g. policy 15 over 4 periods gives 3.75.
-                                Dim Prov_INFONAVIT = PolizaSeguroInfonavit / mPERIODO.PeriodosBimestre
+                                Dim Prov_INFONAVIT = gPARAMS02.PolizaSeguroInfonavit / mPERIODO.PeriodosBimestre
                                 ' Keeps the bimester total from passing the policy: with 12
                                 ' accumulated, 12 + 3.75 = 15.75 exceeds 15, so only 3 is charged.
-                                If .item("65A").AcumuladoBimestral + Prov_INFONAVIT <= PolizaSeguroInfonavit Then
+                                If .item("65A").AcumuladoBimestral + Prov_INFONAVIT <= gPARAMS02.PolizaSeguroInfonavit Then
                                     mCONCEPTOS.item("65A").Total = Prov_INFONAVIT
                                 Else
-                                    mCONCEPTOS.item("65A").Total = PolizaSeguroInfonavit - .item("65A").AcumuladoBimestral
+                                    mCONCEPTOS.item("65A").Total = gPARAMS02.PolizaSeguroInfonavit - .item("65A").AcumuladoBimestral
                                 End If
                             End If
                         Else
@@ -149,7 +149,7 @@ Partial Public Class CLS_BRISAVAN
                                 mCONCEPTOS.item("65").Total = mTRABAJADOR.ValorCredito / (30 / DiasVivirgente)
                             ElseIf mTRABAJADOR.TipoCredito = 3 Then
 
-                                ImporteInfonavit = SalarioMinimoDf
+                                ImporteInfonavit = gPARAMS02.SalarioMinimoDf
                                 Dim DiasBi As Integer
 
                                 ' The day count of the bimester comes from the period's start

@@ -151,7 +151,7 @@ Partial Public Class CLS_CRYSTAL_VTA
                         ' The compensation fills the gap up to 16 days of UMA or minimum wage. A
                         ' daily value of 100 gives 1600; with concept 31 at 1200 the result is
                         ' 400. If 31 exceeds 1600 the result is negative.
-                        Dim mSUBSIDIO As Double = CDbl(IIf(mCONCEPTOS.Item("08A").AplicaUma = "SI", UMA_Diario, SalarioMinimoDf)) * 16
+                        Dim mSUBSIDIO As Double = CDbl(IIf(mCONCEPTOS.Item("08A").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 16
                         ' Concept 31 must already be computed; while it is 0 this compensation
                         ' stays 0.
                         If mCONCEPTOS.Item("31").Total <> 0 Then
@@ -242,7 +242,7 @@ Partial Public Class CLS_CRYSTAL_VTA
                     mSemana_Actual = 0
                     Dim mExDiarios As Double
                     Dim nSemana As Integer
-                    mExDiarios = IIf(.Item("10").Exento_UMA = True, UMA_Diario, SalarioMinimoDf)
+                    mExDiarios = IIf(.Item("10").Exento_UMA = True, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                     For Each ITEMx In mArreglo
                         nSemana = IIf(Mid(mPERIODO.Categoria, 1, 1) = "Q", 10, 5)
                         ' This weekly exempt cap is shared by doubles, holiday work, rest-day work
@@ -453,7 +453,7 @@ Partial Public Class CLS_CRYSTAL_VTA
 
                     If Horas > 0 Then
 
-                        mUmas = IIf(ExentoUMA = True, UMA_Diario, SalarioMinimoDf)
+                        mUmas = IIf(ExentoUMA = True, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                         mNumeroSemana = IIf(Mid(.Categoria, 1, 1) = "Q", 10, 5)
                         mExtunimano = mUmas * mNumeroSemana
                         ' Double pay is two hourly rates per hour on an 8-hour day: a daily wage
@@ -463,7 +463,7 @@ Partial Public Class CLS_CRYSTAL_VTA
                         mImporte(0) = ((mTRABAJADOR.SueldoDiario / 8) * 2) * Horas
                         ' At or below the minimum daily wage the whole amount is exempt and index
                         ' 2 stays 0.
-                        If mTRABAJADOR.SueldoDiario <= SalarioMinimoDf Then
+                        If mTRABAJADOR.SueldoDiario <= gPARAMS02.SalarioMinimoDf Then
                             mImporte(1) = mImporte(0)
                             mImporte(3) = mImporte(0)
                         Else
@@ -512,14 +512,14 @@ Partial Public Class CLS_CRYSTAL_VTA
                 Dim mUmas As Double, mExtunimano As Double
 
                 If Horas > 0 Then
-                    mUmas = IIf(ExentoUMA = True, UMA_Diario, SalarioMinimoDf)
+                    mUmas = IIf(ExentoUMA = True, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                     mExtunimano = mUmas * 5
                     ' Fixed hours use a 7-hour divisor and a cap of 5 days even for "Q" periods,
                     ' and are not capped against AcumEx. A daily wage of 350 and 2 hours give 350
                     ' / 7 × 2 × 2 = 200, of which 100 is exempt.
                     mImporte(0) = ((.SueldoDiario / 7) * 2) * Horas
 
-                    If .SueldoDiario <= SalarioMinimoDf Then
+                    If .SueldoDiario <= gPARAMS02.SalarioMinimoDf Then
                         mImporte(1) = mImporte(0)
                         mImporte(3) = mImporte(0)
 

@@ -19,7 +19,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
             If Dias > 0 Then
                 ' The cap is 5 daily bases per exempt unit. Example: base 100 and nExentos 2
                 ' give a cap of 1000.
-                ExentoTma = IIf(ExentoUMA, UMA_Diario, SalarioMinimoDf)
+                ExentoTma = IIf(ExentoUMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                 ExentoTma *= 5
                 ExentoTma *= nExentos
                 ResDescanso(0) = TRABAJADOR.SueldoDiario * 2 * Dias
@@ -27,7 +27,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
 
                 ' This full-exemption test always compares against SalarioMinimoDf, even when
                 ' the cap uses UMA_Diario. In this branch index 2 stays 0.
-                If TRABAJADOR.SueldoDiario <= SalarioMinimoDf Then
+                If TRABAJADOR.SueldoDiario <= gPARAMS02.SalarioMinimoDf Then
                     ResDescanso(1) = ResDescanso(0)
                     ResDescanso(3) = ResDescanso(0)
 
@@ -85,7 +85,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
             Dim ExentoTma As Double
             Dim ResDescanso(4) As Double
             If Dias > 0 Then
-                Dim UMA As Double = IIf(ExentoUMA, UMA_Diario, SalarioMinimoDf)
+                Dim UMA As Double = IIf(ExentoUMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                 ' The caller's nExentos is overwritten: fractional days round up. Example: 2.5
                 ' days count as 3, so a base of 100 gives a cap of 1500.
                 nExentos = IIf(Dias - Decimal.Truncate(CDec(Dias)) > 0, Decimal.Truncate(CDec(Dias)) + 1, Decimal.Truncate(CDec(Dias)))
@@ -94,7 +94,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                 ResDescanso(0) = TRABAJADOR.SueldoDiario * 2 * Dias
 
 
-                If TRABAJADOR.SueldoDiario <= SalarioMinimoDf Then
+                If TRABAJADOR.SueldoDiario <= gPARAMS02.SalarioMinimoDf Then
                     ResDescanso(1) = ResDescanso(0)
                     ResDescanso(3) = ResDescanso(0)
 
@@ -170,7 +170,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                     .Item("10C").Gravado = 0
 
                     'el trabajador ganan mas del salario minimo
-                    Dim ExentoUMA As Double = IIf(.Item("10C").AplicaUma = "SI", UMA_Diario, SalarioMinimoDf)
+                    Dim ExentoUMA As Double = IIf(.Item("10C").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                     Dim ExentoHoras = ExentoUMA * 5
                     If .Item("10C").Total <> 0 Then
                         ' Unlike SUB_DESCANSO_, this compares the wage against the selected
@@ -237,7 +237,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
             Dim PERIODO As CLS_PERIODO = mPERIODO
             Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
             With mCONCEPTOS
-                SalMinimo = IIf(.Item("13").AplicaUma = "SI", UMA_Diario, SalarioMinimoDf)
+                SalMinimo = IIf(.Item("13").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                 DiasTotales = PERIODO.Dias
 
                 ComLimpia = 0
@@ -282,8 +282,8 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                             ' InStr matches the key anywhere in the list as a substring, with
                             ' no comma delimiters. The jump lands after End Try, so Exento and
                             ' Gravado keep their previous values while Total stays 0.
-                            If InStr(NoPagaFondoDepto, TRABAJADOR.ClaveDepartamento.Trim) Then GoTo SALTAR_CALCULO_COMPENSACION
-                            If InStr(NoPagaFondoPuesto, TRABAJADOR.ClavePuesto.Trim) Then GoTo SALTAR_CALCULO_COMPENSACION
+                            If InStr(gPARAMS02.NoPagaFondoDepto, TRABAJADOR.ClaveDepartamento.Trim) Then GoTo SALTAR_CALCULO_COMPENSACION
+                            If InStr(gPARAMS02.NoPagaFondoPuesto, TRABAJADOR.ClavePuesto.Trim) Then GoTo SALTAR_CALCULO_COMPENSACION
 
                             DiasVigencia = .Item("DVIG").Total + .Item("DVAC").Total + .Item("SEPD").Total
                             DiasAcumulados = .Item("DVAC").Total + .Item("DIASC").Total + .Item("DPEND").Total
@@ -461,7 +461,7 @@ SALTAR_CALCULO_COMPENSACION:
             With mCONCEPTOS
                 'salarios minimos
 
-                Dim ExentoUMA As Double = IIf(.Item("17").AplicaUma = "SI", UMA_Diario, SalarioMinimoDf)
+                Dim ExentoUMA As Double = IIf(.Item("17").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
 
                 ' Total is always rebuilt from Cap1 days at double wage plus Cap2, whether or
                 ' not the concept is captured.
@@ -500,7 +500,7 @@ SALTAR_CALCULO_COMPENSACION:
             Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
             With mCONCEPTOS
 
-                Dim ExentoUMA As Double = IIf(.Item("18").AplicaUma = "SI", UMA_Diario, SalarioMinimoDf)
+                Dim ExentoUMA As Double = IIf(.Item("18").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
 
                 ' Same rules as concept 17: double wage per day, plus Cap2, with the exemption
                 ' capped at 5 or 10 bases.
@@ -541,9 +541,9 @@ SALTAR_CALCULO_COMPENSACION:
                     ' Cap2 takes priority over Cap1 and skips the exclusion lists and the
                     ' Sunday-rest check.
                     If .Item("19").Cap2 <> 0 Then
-                        .Item("19").Total = .Item("19").Cap2 * (TRABAJADOR.SueldoDiario) * PrimaDominical
+                        .Item("19").Total = .Item("19").Cap2 * (TRABAJADOR.SueldoDiario) * gPARAMS02.PrimaDominical
 
-                        Dim ExentoTma As Double = IIf(.Item("19").Exento_UMA, UMA_Diario, SalarioMinimoDf)
+                        Dim ExentoTma As Double = IIf(.Item("19").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
 
                         ' Exemption is one daily base per Sunday. Example: base 100 and 2
                         ' Sundays exempt at most 200. Concept 19 is not added to PGR1.
@@ -559,17 +559,17 @@ SALTAR_CALCULO_COMPENSACION:
 
                     ElseIf .Item("19").Cap1 <> 0 Then
                         ' EXCLUIR PRIMA DOMINICAL PARA DIRECTOS E INDIRECTOS
-                        If InStr(NoPagaPrimaDominicalTT, "," & TRABAJADOR.TipoTrabajador.Trim & ",") Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & TRABAJADOR.TipoTrabajador.Trim & ",") Then
                             ' Marking the concept uncaptured and jumping past End Try leaves
                             ' Total, Exento and Gravado as they were.
                             .Item("19").Capturado = False
                             GoTo NO_APLICA_PRIMA_DOMINICAL
                         End If
-                        If InStr(NoPagaPrimaDominicalDepto, "," & TRABAJADOR.ClaveDepartamento.Trim & ",") Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & TRABAJADOR.ClaveDepartamento.Trim & ",") Then
                             .Item("19").Capturado = False
                             GoTo NO_APLICA_PRIMA_DOMINICAL
                         End If
-                        If InStr(NoPagaPrimaDominicalPuesto, "," & TRABAJADOR.ClavePuesto.Trim & ",") Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & TRABAJADOR.ClavePuesto.Trim & ",") Then
                             .Item("19").Capturado = False
                             GoTo NO_APLICA_PRIMA_DOMINICAL
                         End If
@@ -578,8 +578,8 @@ SALTAR_CALCULO_COMPENSACION:
                             .Item("19").Capturado = False
                             GoTo NO_APLICA_PRIMA_DOMINICAL
                         End If
-                        .Item("19").Total = .Item("19").Cap1 * (TRABAJADOR.SueldoDiario) * PrimaDominical
-                        Dim ExentoTma As Double = IIf(.Item("19").Exento_UMA, UMA_Diario, SalarioMinimoDf)
+                        .Item("19").Total = .Item("19").Cap1 * (TRABAJADOR.SueldoDiario) * gPARAMS02.PrimaDominical
+                        Dim ExentoTma As Double = IIf(.Item("19").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
 
                         If .Item("19").Total > ExentoTma * .Item("19").Cap1 Then
                             .Item("EX19").Total = ExentoTma * .Item("19").Cap1

@@ -33,7 +33,7 @@ Partial Public Class CLS_FLAMENCO
 
                 ' This is 15 days of UMA or minimum wage, chosen by the concept's Exento_UMA flag.
                 ' Example: daily UMA 100 gives a cap of 1500.
-                Dim UMA_temporal As Double = IIf(Conceptos("21").Exento_UMA, UMA_Diario * 15, SalarioMinimoDf * 15)
+                Dim UMA_temporal As Double = IIf(Conceptos("21").Exento_UMA, gPARAMS02.UMA_Diario * 15, gPARAMS02.SalarioMinimoDf * 15)
                 Dim AntDias As Double
                 ' An unset FechaIngreso (the default Date) falls back to FechaAlta.
                 Dim dtFechasIngreso As Date = IIf(miTRABAJADOR.FechaIngreso = CDate("00:00:00"), miTRABAJADOR.FechaAlta, miTRABAJADOR.FechaIngreso)
@@ -50,21 +50,21 @@ Partial Public Class CLS_FLAMENCO
 
                 ' Frecuencia_PrimaVac decides the window. With any value other than PA, IM or FM,
                 ' ComparaRegistros stays False and only a captured amount can set the premium.
-                If Frecuencia_PrimaVac.Trim = "PA" Then
+                If gPARAMS02.Frecuencia_PrimaVac.Trim = "PA" Then
                     Dfecha_inicio = miPERIODO.FechaInicial
                     Dfecha_fin = miPERIODO.FechaFinal
                     ComparaRegistros = True
                 End If
 
-                If Frecuencia_PrimaVac.Trim = "IM" Or
-                Frecuencia_PrimaVac.Trim = "FM" Then
+                If gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Or
+                gPARAMS02.Frecuencia_PrimaVac.Trim = "FM" Then
                     Dfecha_inicio = CDate("1/" & miPERIODO.MesAcumula & "/" & miPERIODO.Ejercicio)
                     Dfecha_fin = CDate(miPERIODO.Dias_Mes & "/" & miPERIODO.MesAcumula & "/" & miPERIODO.Ejercicio)
 
                     ' For IM and FM, the whole accumulation month is the window, but it only
                     ' counts in its first or last period. This pays the premium once a month.
-                    If miPERIODO.IsMesInicio = True And Frecuencia_PrimaVac.Trim = "IM" Then ComparaRegistros = True
-                    If miPERIODO.IsMesFin = True And Frecuencia_PrimaVac.Trim = "FM" Then ComparaRegistros = True
+                    If miPERIODO.IsMesInicio = True And gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Then ComparaRegistros = True
+                    If miPERIODO.IsMesFin = True And gPARAMS02.Frecuencia_PrimaVac.Trim = "FM" Then ComparaRegistros = True
                 End If
                 ' A captured amount in Cap2 replaces the calculation. Otherwise the premium is
                 ' computed only if the worker was hired before the window and the anniversary
@@ -411,7 +411,7 @@ Partial Public Class CLS_FLAMENCO
             ' mANUALES is read without a Nothing check, so callers must pass it with an EX30
             ' entry. Example: cap 3000, accumulated 1000, bonus 5000 gives exempt 2000 and taxable
             ' 3000 added to PGR2.
-            Dim AccountforEXEN30 As Double = IIf(mCONCEPTOS("30").Exento_UMA, UMA_Diario * 30, SalarioMinimoDf * 30)
+            Dim AccountforEXEN30 As Double = IIf(mCONCEPTOS("30").Exento_UMA, gPARAMS02.UMA_Diario * 30, gPARAMS02.SalarioMinimoDf * 30)
             'PROGAMADO EL JUEVES 29 DE MARZO DE 2018
 
             If CStr(AccountforEXEN30) = CStr(mANUALES("EX30").AcumuladoAnual) Then
@@ -462,7 +462,7 @@ Partial Public Class CLS_FLAMENCO
 
                 ' The PTU cap is 15 days of UMA or minimum wage per payment, with no annual
                 ' accumulation. The taxable excess goes to PGR3.
-                Dim AccountforEXEN31 As Double = IIf(Conceptos("31").Exento_UMA, UMA_Diario * 15, SalarioMinimoDf * 15)
+                Dim AccountforEXEN31 As Double = IIf(Conceptos("31").Exento_UMA, gPARAMS02.UMA_Diario * 15, gPARAMS02.SalarioMinimoDf * 15)
 
                 ' Se pasa a config de conceptos el setup de la uma.
 
