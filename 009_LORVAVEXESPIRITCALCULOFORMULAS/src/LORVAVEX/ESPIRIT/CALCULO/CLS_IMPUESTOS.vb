@@ -25,6 +25,11 @@ Public Class CLS_IMPUESTOS
         ISPT = ImpuestoCausado
     End Sub
 
+    ''' <summary>The same monthly tax and credit, kept apart in ImpuestoCausado and CreditoAlSalario.</summary>
+    Public Sub CalculoReglamento113_ESPECIAL_(ByVal Base As Double)
+        CalculoReglamento113_(Base)
+    End Sub
+
     ''' <summary>(base − lower limit) × rate + fixed fee, by the period's income tax table.</summary>
     Public Shared Function CalculoImpuestoSegunTabla(ByVal Tabla As String, ByVal Base As Double) As Double
         Dim TI As CLS_TABLAS_IMPUESTOS = CalculoImpuestoSegunTabla2(Tabla, Base)
