@@ -1,7 +1,8 @@
 ' Stands in for SQL Server: a database (the login's Initial Catalog) as a SQLite file in the data
 ' folder, created from db/schema.sql and db/data.sql the first time it is opened, with the other
-' databases attached under their names. Statements run through TSql.Translate; a stored procedure
-' is the file db/procedures/NAME.sql, run with the call's parameters bound by name.
+' databases attached under their names. A batch runs through TSql.Translate, then statement by
+' statement (variables, IF … ELSE, BEGIN … END, EXEC); a stored procedure is the file
+' db/procedures/NAME.sql, run with the call's parameters bound by name.
 Imports System.Globalization
 Imports System.IO
 Imports System.Text
@@ -52,7 +53,7 @@ Public Class Database
     Public Sub New(ByVal catalog As String)
         If catalog.IndexOfAny(Path.GetInvalidFileNameChars) >= 0 Then Throw New ArgumentException("Invalid database name.")
         SyncLock CreateLock
-            Dim fileName As String = Path.Combine(DataFolder, catalog & ".db")
+            Dim fileName As String = Path.Combine(DataFolder, catalog.ToUpperInvariant & ".db")  ' names without case, as SQL Server's
             Dim isNew As Boolean = Not File.Exists(fileName)
             _cn = New SqliteConnection("Data Source=" & fileName & ";Pooling=False")
             _cn.Open()

@@ -2,8 +2,10 @@
 ' [brackets], dbo., N'', ISNULL, TOP n, + beside a string, DATEADD/DATEDIFF/DATEPART units,
 ' CONVERT(type, …), COLLATE, WITH (NOLOCK), SET NOCOUNT, IF OBJECT_ID(…) IS [NOT] NULL BEGIN … END, UTILFN_SPLIT,
 ' 'MM/dd/yyyy' date strings, and @names in one case; @@IDENTITY, @@ROWCOUNT, 'True'/'False' as bits,
-' text CONVERTs compared as text, and the IDENTITY, PRIMARY KEY CLUSTERED … ON [PRIMARY] and
-' DEFAULT getdate() of CREATE and ALTER TABLE. The functions SQLite lacks are in SqlFunctions.
+' text CONVERTs compared as text, the IDENTITY, PRIMARY KEY CLUSTERED … ON [PRIMARY] and
+' DEFAULT getdate() of CREATE and ALTER TABLE, #temporary tables, INFORMATION_SCHEMA.TABLES and
+' COLUMNS, @@TRANCOUNT; and it puts a semicolon between the statements of a batch. The functions
+' SQLite lacks are in SqlFunctions.
 Imports System.Globalization
 Imports System.Text
 Imports System.Text.RegularExpressions
