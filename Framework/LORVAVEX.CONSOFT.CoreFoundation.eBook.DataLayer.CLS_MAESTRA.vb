@@ -70,6 +70,8 @@ Namespace LORVAVEX.CONSOFT.CoreFoundation.eBook.DataLayer
         ''' document's) and the fields, or adds the fields it lacks; returns the number of columns made.
         ''' </summary>
         Public Function VerifyTable(ByVal TableName As String, ByVal Fields As IEnumerable(Of CLS_Template_Fields)) As Integer
+            ' A field that a template declares twice makes one column.
+            Fields = Fields.GroupBy(Function(f) f.FieldName.ToUpperInvariant()).Select(Function(g) g.First()).ToList()
             Dim columns As DataColumnCollection = GetColumns(TableName)
             If columns Is Nothing Then
                 Dim definition As String = String.Join(", ", Fields.Select(Function(f) String.Format("[{0}] {1} NULL", f.FieldName, f.SqlType)))

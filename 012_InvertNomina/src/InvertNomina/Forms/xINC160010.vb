@@ -315,7 +315,7 @@ Public Class xINC160010
 
     End Sub
 
-    Private Sub TextEdit1NumEmpleado_Leave(sender As Object, e As EventArgs)
+    Private Sub TextEdit1NumEmpleado_Leave(sender As Object, e As EventArgs) Handles TextEdit1NumEmpleado.Leave
         LoadTrab()
 
     End Sub
