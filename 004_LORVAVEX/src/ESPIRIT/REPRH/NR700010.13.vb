@@ -405,5 +405,29 @@ Partial Public Class NR700010
         End If
     End Sub
 
+    ''' <summary>Shapes dt and TableStyle1 for the workers sheet that Cargar_Trabajadores reads.</summary>
+    Private Sub CatTrabajadores()
+        Columnas("{wrap(a)}")
+    End Sub
+
+    ''' <summary>Shapes dt and TableStyle1 for the extended workers sheet of Cargar_Trabajadores_Integral.</summary>
+    Private Sub CatTrabajadores_Integral()
+        Columnas("{wrap(b)}")
+    End Sub
+
+    ''' <summary>
+    ''' One text column and style per name, in order: id is Integer, alta_reingreso and f_nacimiento are
+    ''' dates, the rest strings.
+    ''' </summary>
+    Private Sub Columnas(ByVal Nombres As String)
+        dt.Clear()
+        dt.Columns.Clear()
+        TableStyle1.GridColumnStyles.Clear()
+        For Each n As String In Nombres.Split(" "c)
+            dt.Columns.Add(n, If(n = "id", GetType(Integer), If(n = "alta_reingreso" OrElse n = "f_nacimiento", GetType(DateTime), GetType(String))))
+            TableStyle1.GridColumnStyles.Add(New DataGridTextBoxColumn With {.HeaderText = n, .NullText = "", .Width = If(n = "id", 25, 80), .MappingName = n})
+        Next
+    End Sub
+
 End Class
 End Namespace

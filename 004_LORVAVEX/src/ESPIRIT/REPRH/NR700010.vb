@@ -358,7 +358,7 @@ Partial Public Class NR700010
 
     Private Sub NR700010_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Dim aut As String = My.Application.Info.Copyright.ToString.Trim
+        Dim aut As String = Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim
 
         ' Starts both combos on their first item, so the dispatchers in the click handlers always
         ' see a valid index.

@@ -8,8 +8,6 @@ Namespace ESPIRIT.REPRH
 Partial Public Class NR720010
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents chkReclaTrab As System.Windows.Forms.CheckBox
-    Friend WithEvents cmbPersonal As System.Windows.Forms.ComboBox
 
     ''' <summary>
     ''' Rebuilds dt as an empty 55-column table and TableStyle1 as one text-box style per column, in

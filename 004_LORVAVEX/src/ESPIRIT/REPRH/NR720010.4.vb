@@ -13,9 +13,6 @@ Partial Public Class NR720010
 #Region "Variables"
 #End Region
 
-    Friend WithEvents txtarchivo As System.Windows.Forms.TextBox
-    Friend WithEvents cmbCatalogo As System.Windows.Forms.ComboBox
-    Friend WithEvents Label5 As System.Windows.Forms.Label
 
 #Region "Manejo del DataGrid1 y procedimiento para exportar a Excel"
 

@@ -6,17 +6,11 @@ Partial Public Class NR720010
     ''' Holds the rows of whichever catalog is on screen. The Cat methods reshape it, and each
     ''' Exportar_ method replaces it with the table returned by CLS_CATALOGOS.
     ''' </summary>
-    Private dt As DataTable
-    Private TableStyle1 As DataGridTableStyle
     ''' <summary>
     ''' These are the source and destination company keys. Both must be set before any Exportar_
     ''' call, since they are trimmed there without a Nothing check.
     ''' </summary>
-    Private CveEmpresaOri As String
-    Private CveEmpresaDes As String
 
-    Friend WithEvents DataGrid1 As System.Windows.Forms.DataGrid
-    Friend WithEvents Label3 As Label
 
     ''' <summary>
     ''' Shapes Me.dt and TableStyle1 for the pay frequency catalog. It has 27 columns: id is Int32,

@@ -1,7 +1,7 @@
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
 
-Namespace ZALBENO.REPRH
+Namespace ESPIRIT.REPRH
 Partial Public Class NR700010
     Inherits System.Windows.Forms.Form
 

@@ -2,20 +2,15 @@ Imports System.Data.SqlClient
 Imports CrystalDecisions.CrystalReports.Engine
 Imports CrystalDecisions.Shared
 
-Namespace ZALBENO.REPRH
+Namespace ESPIRIT.REPRH
 Partial Public Class NR700010
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents btnexportar As Button
-    Friend WithEvents Label3 As Label
-    Friend WithEvents cmbOperacion As ComboBox
 
     ''' <summary>
     ''' Must be loaded before the export runs. Each row needs every column read below, or the lookup
     ''' throws and the catch aborts the run.
     ''' </summary>
-    Private dt As DataTable
-    Private _linea As Integer
 
     ''' <summary>
     ''' Loads every row of dt into the employee catalogue one at a time and stops at the first

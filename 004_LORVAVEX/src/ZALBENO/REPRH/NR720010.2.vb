@@ -4,7 +4,7 @@ Imports Evrera.Data.Objects
 Imports Evrera.Data.SqlClient
 Imports System.Data.SqlClient
 
-Namespace ZALBENO.REPRH
+Namespace ESPIRIT.REPRH
 Partial Public Class NR720010
     Inherits System.Windows.Forms.Form
 

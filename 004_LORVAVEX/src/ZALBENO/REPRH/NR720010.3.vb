@@ -1,4 +1,4 @@
-Namespace ZALBENO.REPRH
+Namespace ESPIRIT.REPRH
 Partial Public Class NR720010
     Inherits System.Windows.Forms.Form
 

@@ -2,7 +2,7 @@ Imports Procesos
 Imports Generales.Funciones
 Imports System.Windows.Forms
 
-Namespace ZALBENO.REPRH
+Namespace ESPIRIT.REPRH
 Partial Public Class NR720010
     Inherits System.Windows.Forms.Form
 

@@ -1,0 +1,22 @@
+Imports CrystalDecisions.CrystalReports.Engine
+
+''' <summary>Typed report over the embedded definition NR200010_R.rpt.</summary>
+Public Class NR200010_R
+    Inherits ReportClass
+
+    Public Overrides Property ResourceName() As String
+        Get
+            Return "NR200010_R.rpt"
+        End Get
+        Set
+        End Set
+    End Property
+
+    Public Overrides Property FullResourceName() As String
+        Get
+            Return "LORVAVEX.NR200010_R.rpt"
+        End Get
+        Set
+        End Set
+    End Property
+End Class

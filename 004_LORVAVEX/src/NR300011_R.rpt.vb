@@ -1,0 +1,22 @@
+Imports CrystalDecisions.CrystalReports.Engine
+
+''' <summary>Typed report over the embedded definition NR300011_R.rpt.</summary>
+Public Class NR300011_R
+    Inherits ReportClass
+
+    Public Overrides Property ResourceName() As String
+        Get
+            Return "NR300011_R.rpt"
+        End Get
+        Set
+        End Set
+    End Property
+
+    Public Overrides Property FullResourceName() As String
+        Get
+            Return "LORVAVEX.NR300011_R.rpt"
+        End Get
+        Set
+        End Set
+    End Property
+End Class
