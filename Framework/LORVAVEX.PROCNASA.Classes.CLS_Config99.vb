@@ -3,12 +3,11 @@ Imports System.IO
 Namespace LORVAVEX.PROCNASA.Classes
     ''' <summary>
     ''' A named configuration ("Lorvavex", "Espirit"), read from Config99.ini beside the program:
-    ''' a [Name] section with Server, Port, DbSystem, DbEstuder, DbPass, Username and Password.
+    ''' a [Name] section with Server (host,port as SQL Server takes it), DbSystem, DbEstuder, DbPass, Username and Password.
     ''' </summary>
     Public Class CLS_Config99
         Public Name As String
         Public Server As String = String.Empty
-        Public Port As String = String.Empty
         Public DbSystem As String = String.Empty
         Public DbEstuder As String = String.Empty
         Public DbPass As String = String.Empty
@@ -38,7 +37,6 @@ Namespace LORVAVEX.PROCNASA.Classes
                     Dim value As String = l.Substring(l.IndexOf("=") + 1).Trim
                     Select Case l.Substring(0, l.IndexOf("=")).Trim.ToUpper
                         Case "SERVER" : Server = value
-                        Case "PORT" : Port = value
                         Case "DBSYSTEM" : DbSystem = value
                         Case "DBESTUDER" : DbEstuder = value
                         Case "DBPASS" : DbPass = value
@@ -50,9 +48,7 @@ Namespace LORVAVEX.PROCNASA.Classes
         End Sub
 
         Private Function ConnectionString(ByVal Database As String) As String
-            Dim source As String = Server
-            If Port <> String.Empty Then source &= "," & Port
-            Return "Data Source=" & source & ";Initial Catalog=" & Database & ";User ID=" & Username & ";Password=" & Password & ";Pooling=false"
+            Return "Data Source=" & Server & ";Initial Catalog=" & Database & ";User ID=" & Username & ";Password=" & Password & ";Pooling=false"
         End Function
 
         Public ReadOnly Property SystemConnectionString As String

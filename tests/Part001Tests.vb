@@ -12,7 +12,7 @@ Public Class Part001Tests
     ''' <summary>The report's exported text: logged on to the stand-in, as the viewer does.</summary>
     Public Shared Function ReportText(ByVal Reporte As ReportDocument) As String
         Dim info = Reporte.Database.Tables(0).LogOnInfo
-        info.ConnectionInfo = New CrystalDecisions.Shared.ConnectionInfo With {.ServerName = [GLOBAL].gCONFIG.Server & "," & [GLOBAL].gCONFIG.Port,
+        info.ConnectionInfo = New CrystalDecisions.Shared.ConnectionInfo With {.ServerName = [GLOBAL].gCONFIG.Server,
             .DatabaseName = [GLOBAL].gCONFIG.DbSystem, .UserID = [GLOBAL].gCONFIG.Username, .Password = [GLOBAL].gCONFIG.Password}
         Reporte.Database.Tables(0).ApplyLogOnInfo(info)
         Dim file As String = Path.GetTempFileName()

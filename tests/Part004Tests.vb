@@ -21,8 +21,7 @@ Public Class Part004Tests
     ''' <summary>
     ''' The expiry screen's Contratos runs sp_RH_GetDatosVenceContratos_ for the dates and shows
     ''' NR300012_R in the viewer, whose report is exported here: the contract that ends in March, by
-    ''' department, and not the one that ends in January. The viewer logs the report on to gCONFIG.Server
-    ''' alone, so the server is named with the stand-in's port meanwhile.
+    ''' department, and not the one that ends in January.
     ''' </summary>
     <Fact>
     Public Sub ContractsThatEndBetweenTheDatesComeInTheReport()
@@ -30,30 +29,22 @@ Public Class Part004Tests
             "VALUES ('1002', '2026-09-16 00:00:00', '2027-03-15 00:00:00', 'TEMPORAL')", gCONFIG.SystemConnectionString)
         gUSUARIO = New CLS_USUARIO With {.Login = "user"}
         Dim archivo As String = Path.GetTempFileName()
-        Dim servidor As String = gCONFIG.Server, puerto As String = gCONFIG.Port
-        gCONFIG.Server &= "," & puerto
-        gCONFIG.Port = ""
         Dim textos As New List(Of String)
-        Try
-            Using F As New NR300010, visor As New Timer With {.Interval = 200}
-                AddHandler visor.Tick, Sub()
-                                           For Each otra As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot F).ToList()
-                                               If TypeOf otra Is LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR Then CType(CType(otra, LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR).crvVisor.ReportSource, ReportDocument).ExportToDisk(Nothing, archivo)
-                                               textos.Add(otra.Text)
-                                               otra.Close()
-                                           Next
-                                       End Sub
-                F.Show()
-                Control(Of DateTimePicker)(F, "dtpInicio").Value = #3/1/2027#
-                Control(Of DateTimePicker)(F, "dtpFinal").Value = #3/31/2027#
-                Control(Of ComboBox)(F, "cmbVencimiento").SelectedIndex = 2
-                visor.Start()
-                Control(Of Button)(F, "btnAceptar").PerformClick()
-            End Using
-        Finally
-            gCONFIG.Server = servidor
-            gCONFIG.Port = puerto
-        End Try
+        Using F As New NR300010, visor As New Timer With {.Interval = 200}
+            AddHandler visor.Tick, Sub()
+                                       For Each otra As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot F).ToList()
+                                           If TypeOf otra Is LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR Then CType(CType(otra, LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR).crvVisor.ReportSource, ReportDocument).ExportToDisk(Nothing, archivo)
+                                           textos.Add(otra.Text)
+                                           otra.Close()
+                                       Next
+                                   End Sub
+            F.Show()
+            Control(Of DateTimePicker)(F, "dtpInicio").Value = #3/1/2027#
+            Control(Of DateTimePicker)(F, "dtpFinal").Value = #3/31/2027#
+            Control(Of ComboBox)(F, "cmbVencimiento").SelectedIndex = 2
+            visor.Start()
+            Control(Of Button)(F, "btnAceptar").PerformClick()
+        End Using
         Dim reporte As String = File.ReadAllText(archivo)
         File.Delete(archivo)
 

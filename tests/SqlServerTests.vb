@@ -14,6 +14,7 @@ Public Class SqlServerFixture
     Implements IDisposable
 
     Private ReadOnly _process As Process
+    Private ReadOnly _port As Integer
     Private ReadOnly _data As String = Path.Combine(Path.GetTempPath(), "sqlserver-" & Guid.NewGuid.ToString("N"))
 
     Public Sub New()
@@ -22,14 +23,15 @@ Public Class SqlServerFixture
         ' A port of its own, so that runs side by side don't meet.
         Dim free As New TcpListener(Net.IPAddress.Loopback, 0)
         free.Start()
-        gCONFIG.Port = CType(free.LocalEndpoint, Net.IPEndPoint).Port.ToString
+        _port = CType(free.LocalEndpoint, Net.IPEndPoint).Port
         free.Stop()
+        gCONFIG.Server = "127.0.0.1," & _port
         gCONFIG.CONN_STRING_SIST = gCONFIG.SystemConnectionString
         gCONFIG.CONN_STRING_PASS = gCONFIG.PassConnectionString
         gCONFIG.CONN_STRING_BOOK = gCONFIG.SystemConnectionString
         CONFIG = gCONFIG
         Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SqlServer.dll")
-        _process = Process.Start(New ProcessStartInfo("dotnet", """" & exe & """ """ & _data & """ " & gCONFIG.Port) With {.UseShellExecute = False})
+        _process = Process.Start(New ProcessStartInfo("dotnet", """" & exe & """ """ & _data & """ " & _port) With {.UseShellExecute = False})
         Dim until As Date = Date.Now.AddSeconds(60)
         Do Until Listening() OrElse _process.HasExited OrElse Date.Now > until
             Threading.Thread.Sleep(200)
@@ -38,7 +40,7 @@ Public Class SqlServerFixture
 
     Private Function Listening() As Boolean
         Try
-            Using c As New TcpClient(gCONFIG.Server, CInt(gCONFIG.Port))
+            Using c As New TcpClient("127.0.0.1", _port)
                 Return True
             End Using
         Catch ex As SocketException

@@ -1,6 +1,6 @@
 ' Stands in for SQL Server: the program that listens on 127.0.0.1 for the suite's SqlClient
-' connections and hands each one to a TdsSession. The port is the Port setting of Config99.ini
-' beside the program ([Lorvavex], else [Espirit]), the one the programs connect to.
+' connections and hands each one to a TdsSession. The port is the one the Server setting of Config99.ini
+' names after its comma (127.0.0.1,14330) beside the program ([Lorvavex], else [Espirit]), the one the programs connect to.
 ' Usage: dotnet SqlServer.dll [data folder [port]]   (default: the folder "data" beside the program; the port of Config99.ini)
 Imports System.IO
 Imports System.Net
@@ -15,7 +15,7 @@ Module Program
         Database.DataFolder = Path.GetFullPath(If(args.Length > 0, args(0), Path.Combine(baseDir, "data")))
         Database.DbFolder = FindDbFolder(baseDir)
         If port = 0 OrElse Database.DbFolder Is Nothing Then
-            Console.Error.WriteLine("SqlServer: Config99.ini with a Port and the folder db/ with schema.sql are needed.")
+            Console.Error.WriteLine("SqlServer: Config99.ini with a Server host,port and the folder db/ with schema.sql are needed.")
             Return 1
         End If
         Directory.CreateDirectory(Database.DataFolder)
@@ -30,7 +30,7 @@ Module Program
         Loop
     End Function
 
-    ''' <summary>The Port of section [Lorvavex] of Config99.ini, else of [Espirit]; 0 when none.</summary>
+    ''' <summary>The port of the Server of section [Lorvavex] of Config99.ini, else of [Espirit]; 0 when none.</summary>
     Private Function ReadPort(ByVal fileName As String) As Integer
         If Not File.Exists(fileName) Then Return 0
         Dim ports As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
@@ -39,9 +39,9 @@ Module Program
             Dim l As String = line.Trim
             If l.StartsWith("[") AndAlso l.EndsWith("]") Then
                 section = l.Substring(1, l.Length - 2)
-            ElseIf l.ToUpper.StartsWith("PORT") AndAlso l.Contains("=") Then
+            ElseIf l.ToUpper.StartsWith("SERVER") AndAlso l.Contains(",") Then
                 Dim p As Integer
-                If Integer.TryParse(l.Substring(l.IndexOf("=") + 1).Trim, p) Then ports(section) = p
+                If Integer.TryParse(l.Substring(l.IndexOf(",") + 1).Trim, p) Then ports(section) = p
             End If
         Next
         If ports.ContainsKey("Lorvavex") Then Return ports("Lorvavex")
