@@ -1,0 +1,150 @@
+Imports System.IO
+Imports InvertNominaCore.BusinessLayer
+Imports InvertNominaCore.DataLayer
+Imports LORVAVEX.PROCNASA
+Imports LORVAVEX.PROCNASA.BackgroundTask
+Imports LORVAVEX.PROCNASA.Classes
+Imports LORVAVEX.PROCNASA.DataAccess
+Imports Xunit
+
+''' <summary>
+''' 007 InvertNominaCore and 006 InvertNominaCore.BusinessLayer: the import of payroll receipts, their
+''' queries, the groups, the master ledger and the installer, through the SQL Server stand-in.
+''' </summary>
+<Collection("SqlServer")>
+Public Class Part007Tests
+    Private ReadOnly Steps As New List(Of CLS_BackgroundResponseInfo)
+
+    Public Sub New()
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+    End Sub
+
+    Private Function NewCallBack() As CLS_BackgroundCallBack
+        Dim callBack As New CLS_BackgroundCallBack
+        AddHandler callBack.GralCallBack, Sub(sender, e) Steps.Add(e.Response)
+        Return callBack
+    End Function
+
+    Private Shared Function Scalar(ByVal Sql As String) As Object
+        Return SqlHelper.ExecuteScalar(Sql, CONFIG.SystemConnectionString)
+    End Function
+
+    ''' <summary>A stamped payroll receipt (CFDI 4.0, nomina12) of worker E001 paid on 2024-01-15.</summary>
+    Private Shared Function Receipt(ByVal UUID As String, Optional ByVal Type As String = "N") As String
+        Return <?xml version="1.0" encoding="utf-8"?>
+               <cfdi:Comprobante xmlns:cfdi="http://www.sat.gob.mx/cfd/4" xmlns:nomina12="http://www.sat.gob.mx/nomina12" xmlns:tfd="http://www.sat.gob.mx/TimbreFiscalDigital"
+                   Version="4.0" Serie="N" Folio="101" Fecha="2024-01-15T10:00:00" NoCertificado="00001000000500000001" SubTotal="10000.00" Descuento="1500.00"
+                   Moneda="MXN" Total="8500.00" TipoDeComprobante=<%= Type %> Exportacion="01" MetodoPago="PUE" LugarExpedicion="06600">
+                   <cfdi:Emisor Rfc="EMP010101AAA" Nombre="EMPRESA DE PRUEBA" RegimenFiscal="601"/>
+                   <cfdi:Receptor Rfc="PEGJ800101AB1" Nombre="JUAN PEREZ GARCIA" DomicilioFiscalReceptor="06600" RegimenFiscalReceptor="605" UsoCFDI="CN01"/>
+                   <cfdi:Conceptos>
+                       <cfdi:Concepto ClaveProdServ="84111505" Cantidad="1" ClaveUnidad="ACT" Descripcion="Pago de nómina" ValorUnitario="10000.00" Importe="10000.00" Descuento="1500.00" ObjetoImp="01"/>
+                   </cfdi:Conceptos>
+                   <cfdi:Complemento>
+                       <nomina12:Nomina Version="1.2" TipoNomina="O" FechaPago="2024-01-15" FechaInicialPago="2024-01-01" FechaFinalPago="2024-01-15" NumDiasPagados="15" TotalPercepciones="10000.00" TotalDeducciones="1500.00">
+                           <nomina12:Emisor RegistroPatronal="Y1234567890"/>
+                           <nomina12:Receptor Curp="PEGJ800101HDFRRN09" NumSeguridadSocial="12345678901" FechaInicioRelLaboral="2020-01-01" Antigüedad="P210W" TipoContrato="01" TipoJornada="01" TipoRegimen="02"
+                               NumEmpleado="E001" Departamento="VENTAS" Puesto="VENDEDOR" RiesgoPuesto="1" PeriodicidadPago="04" SalarioBaseCotApor="700.00" SalarioDiarioIntegrado="700.00" ClaveEntFed="CMX"/>
+                           <nomina12:Percepciones TotalSueldos="10000.00" TotalGravado="10000.00" TotalExento="0.00">
+                               <nomina12:Percepcion TipoPercepcion="001" Clave="P001" Concepto="Sueldo" ImporteGravado="10000.00" ImporteExento="0.00"/>
+                           </nomina12:Percepciones>
+                           <nomina12:Deducciones TotalImpuestosRetenidos="1500.00">
+                               <nomina12:Deduccion TipoDeduccion="002" Clave="D001" Concepto="ISR" Importe="1500.00"/>
+                           </nomina12:Deducciones>
+                       </nomina12:Nomina>
+                       <tfd:TimbreFiscalDigital Version="1.1" UUID=<%= UUID %> FechaTimbrado="2024-01-15T10:05:00" RfcProvCertif="SAT970701NN3" SelloCFD="AAAA" NoCertificadoSAT="00001000000504465028" SelloSAT="BBBB"/>
+                   </cfdi:Complemento>
+               </cfdi:Comprobante>.ToString()
+    End Function
+
+    ''' <summary>Imports the receipts as files of a folder, the way the import screen does, and migrates them.</summary>
+    Private Function Import(ByVal ParamArray Receipts() As String) As CLS_ImportNomiva_BAL
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "recibos-" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(folder)
+        For i As Integer = 0 To Receipts.Length - 1
+            File.WriteAllText(Path.Combine(folder, String.Format("recibo{0}.xml", i)), Receipts(i))
+        Next
+        Dim bal As New CLS_ImportNomiva_BAL With {.CallBack = NewCallBack()}
+        bal.ImportXMl(folder, "lote")
+        Directory.Delete(folder, True)
+        Return bal
+    End Function
+
+    <Fact>
+    Public Sub ImportOfAPayrollFileReachesTheImportedTables()
+        Dim uuid As String = Guid.NewGuid.ToString.ToUpper
+        Import(Receipt(uuid)).ExectStoredMigration()
+
+        Assert.Contains(Steps, Function(s) s.StepCustom = "FINISHED")
+        Assert.Equal(1, CInt(Scalar(String.Format("SELECT COUNT(*) FROM ReciboNomina_INV WHERE UUID = '{0}' AND EmisorRFC = 'EMP010101AAA' AND ApellidoM = 'GARCIA'", uuid))))
+        Dim complement As String = String.Format("SELECT C.NUM_DOC FROM ComplementoNomina_INV C INNER JOIN ReciboNomina_INV R ON C.IdReciboNomina = R.NUM_DOC WHERE R.UUID = '{0}' AND C.NumEmpleado = 'E001' AND C.FechaPago = '2024-01-15'", uuid)
+        Assert.Equal(10000D, CDec(Scalar("SELECT SUM(ImporteGravado) FROM PercepcionesNomina_INV WHERE IdComplementoNomina IN (" & complement & ")")))
+        Assert.Equal(1500D, CDec(Scalar("SELECT SUM(Importe) FROM DeduccionesNomina_INV WHERE TipoDeduccion = '002' AND IdComplementoNomina IN (" & complement & ")")))
+        Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM ReciboNomina")))
+    End Sub
+
+    <Fact>
+    Public Sub AReceiptImportedAgainIsKeptOnceAndOtherDocumentsAreLogged()
+        Dim uuid As String = Guid.NewGuid.ToString.ToUpper
+        Import(Receipt(uuid)).ExectStoredMigration()
+        Dim bal As CLS_ImportNomiva_BAL = Import(Receipt(uuid), Receipt(Guid.NewGuid.ToString, "I"))
+
+        Assert.Equal("TipoComprobante", Scalar("SELECT Causa FROM dbLogsErrorNomina"))
+        bal.ExectStoredMigration()
+        Assert.Equal(1, CInt(Scalar(String.Format("SELECT COUNT(*) FROM ReciboNomina_INV WHERE UUID = '{0}'", uuid))))
+    End Sub
+
+    <Fact>
+    Public Sub ReceiptsOfAMonthAreListedForTheCompany()
+        Dim uuid As String = Guid.NewGuid.ToString.ToUpper
+        Import(Receipt(uuid)).ExectStoredMigration()
+
+        Dim bal As New CLS_ReciboNomina_BAL
+        bal.GetRecibosFecha(NewCallBack(), 2024, 1, 0, "EMP010101AAA", False, 0)
+        Dim receipts As DataTable = Steps.Last(Function(s) s.StepCustom = "FINISHED").TableValue
+        Assert.Contains(receipts.Rows.Cast(Of DataRow), Function(r) CStr(r("UUID")) = uuid AndAlso CStr(r("NumEmpleado")) = "E001")
+        bal.GetRecibosFecha(NewCallBack(), 2024, 2, 0, "EMP010101AAA", False, 0)
+        Assert.Equal(0, Steps.Last(Function(s) s.StepCustom = "FINISHED").TableValue.Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub GroupsComeFromTheCatalogLeavingOutIdZero()
+        SqlHelper.ExecuteNonQuery("DELETE FROM dbCAT_GRUPOS", CONFIG.SystemConnectionString)
+        SqlHelper.ExecuteNonQuery("INSERT INTO dbCAT_GRUPOS (id, Clave, Nombre) VALUES (0, 'XML000', 'SIN GRUPO'), (1, 'XML001', 'GRUPO UNICO')", CONFIG.SystemConnectionString)
+
+        Dim groups As DataTable = New CLS_GrupoBAL().GetGrupo()
+        Assert.Equal("XML001", groups.Rows.Cast(Of DataRow).Single()("Clave"))
+    End Sub
+
+    <Fact>
+    Public Sub TheMasterLedgerIsCountedPerPaymentDateAndReadByDate()
+        SqlHelper.ExecuteNonQuery("DELETE FROM GMAESTRASAT", CONFIG.SystemConnectionString)
+        SqlHelper.ExecuteNonQuery("INSERT INTO GMAESTRASAT (NUM_DOC, UUIDSAT, XMLSAT, ORIGENSAT, FECHAPAGOSAT, VERSIONSAT, CANCELADOSAT) VALUES " &
+                                  "(1, 'A', '<a/>', 'Recibos de Nómina', '2024-01-15 00:00:00', '4.0', 0), (2, 'B', '<b/>', 'Recibos de Nómina', '2024-01-15 00:00:00', '4.0', 0), " &
+                                  "(3, 'C', '<c/>', 'Recibos de Nómina', '2024-01-31 00:00:00', '4.0', 0), (4, 'D', '<d/>', 'Facturas', '2024-01-15 00:00:00', '4.0', 0)", CONFIG.SystemConnectionString)
+        Dim dal As New CLS_gMaestra_DAL
+
+        Dim count As DataTable = dal.GetCountNominaPerDiaByModulo(2024, "1", "Todos", "Todos", "AUDITANET", CONFIG.SystemConnectionString)
+        Assert.Equal({2, 1}, count.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("FILAS"))).ToArray)
+        Dim page As DataTable = dal.GetNominaAltoVolumenByModulo(0, 100, #1/15/2024#, Nothing, "AUDITANET", CONFIG.SystemConnectionString)
+        Assert.Equal({"A", "B"}, page.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("NAME"))).ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub TheBookStructureCheckInstallsTheBooksReportsAndMenu()
+        Dim chk As New CLS_CHKInvertNominaBAL
+        Dim percents As New List(Of Short)
+        AddHandler chk.ProgressPercent, Sub(p) percents.Add(p)
+
+        Assert.Equal(2, chk.ExecuteAssemblyBookStructure())
+        Assert.Equal(100S, percents.Last)
+        Assert.Equal("ReciboNomina_INV", Scalar("SELECT HeaderTableName FROM dbBOOKS WHERE Name = 'ReciboNomina_INV'"))
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM dbREPORTS WHERE Name = 'NOMIEXCELRECIBO'")))
+        Dim options As Integer = CInt(Scalar("SELECT COUNT(*) FROM dbMENU WHERE ProgramCode = 'InvertNomina'"))
+        Assert.Equal(135, options)
+        Assert.Equal("&USR &PASS CHK_INVERT", Scalar("SELECT Arguments FROM dbMENU WHERE Code = '2802010002'"))
+
+        chk.ExecuteAssemblyBookStructure()
+        Assert.Equal(options, CInt(Scalar("SELECT COUNT(*) FROM dbMENU WHERE ProgramCode = 'InvertNomina'")))
+    End Sub
+End Class
