@@ -103,6 +103,13 @@ CREATE TABLE dbMOVIMIENTOS (CLAVE_TRABAJADOR VARCHAR(10), FECHA DATETIME, MOV_TI
 -- Salaries in force for a worker's pay (CLS_TRABAJADOR.GetVigenciasSueldoDiario): salary, integrated, seventh day, averages.
 CREATE TABLE dbVIGENCIAS_SUELDO (CLAVE_TRABAJADOR VARCHAR(10), CLAVE_EMPRESA VARCHAR(10), TIPO_NOMINA VARCHAR(10), SUELDO_D DECIMAL(18,2), SUELDO_I DECIMAL(18,2),
   SEP_DIA DECIMAL(18,2), SD_PROM DECIMAL(18,2), SI_PROM DECIMAL(18,2));
+-- The calculated state of a worker in a period (sp_GRL_ActualizaEstadoCalculado_).
+CREATE TABLE dbESTADO_CALCULO (CLAVE_TRABAJADOR VARCHAR(10), CLAVE_PERIODO VARCHAR(10), CLAVE_EMPRESA VARCHAR(10), ESTADO VARCHAR(2));
+-- The copy of a period's results taken after each calculation (sp_PRO_CierrePaso1RespaldosPeriodo_).
+CREATE TABLE dbTRABNOMI_RESPALDO (CLAVE_TRABAJADOR VARCHAR(10), CLAVE_CONCEPTO VARCHAR(10), CLAVE_PERIODO VARCHAR(10), CLAVE_EMPRESA VARCHAR(10),
+  CAP1 DECIMAL(18,4), CAP2 DECIMAL(18,4), CAP3 DECIMAL(18,4), TOTAL DECIMAL(18,2), EXENTO DECIMAL(18,2), SALDO DECIMAL(18,2), USUARIO VARCHAR(10));
+-- The summary of a period, a row a concept (sp_CAL_CreaResumenGeneralByPeriodo_).
+CREATE TABLE dbRESUMEN_GENERAL (CLAVE_EMPRESA VARCHAR(10), CLAVE_PERIODO VARCHAR(10), CLAVE_CONCEPTO VARCHAR(10), TOTAL DECIMAL(18,2), TRABAJADORES INT);
 -- The engine's table loads (MOD_TABLAS).
 -- Absences, one row a day: cve146 worker, fha194 day, tipo (F, O, P, R, S absences without pay; C with
 -- pay; D rest day; I sick leave, with clasificacion and duracion; V vacations), ANTICIPADA for days

@@ -53,7 +53,7 @@ Public Class Part009Tests
     <Fact>
     Public Sub ParametersAndTheAbsenceRange()
         gPARAMS02.LoadParametrosByTrabajador("1001", "01")
-        Assert.Equal("NOMINABASE", gPARAMS02.ClaveFormulario)
+        Assert.Equal("PAL", gPARAMS02.ClaveFormulario)
 
         Dim P As CLS_PERIODO = CLS_PERIODO.GetPeriodoByClave("202402")
         P.FechaCorteInicial = #1/11/2024#

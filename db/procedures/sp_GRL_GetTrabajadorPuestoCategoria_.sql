@@ -1,0 +1,4 @@
+-- sp_GRL_GetTrabajadorPuestoCategoria_ @CLAVE_PUESTO, @CLAVE_EMPRESA, @CLAVE_DEPTO (CLS_TRABAJADORc.LoadCategoriaPuesto):
+-- the category (C trust, S union) of the position's department.
+SELECT D.CVE_CATEGORIA AS categoria FROM dbENC5 P INNER JOIN dbENC2 D ON D.cve3 = P.CLAVE_DEPTO AND D.CLAVE_EMPRESA = P.CLAVE_EMPRESA
+WHERE P.cve10 = @CLAVE_PUESTO AND P.CLAVE_EMPRESA = @CLAVE_EMPRESA AND P.CLAVE_DEPTO = @CLAVE_DEPTO;
