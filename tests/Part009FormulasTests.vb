@@ -1,0 +1,61 @@
+Imports LORVAVEX.ESPIRIT
+Imports LORVAVEX.ESPIRIT.CALCULO
+Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS
+Imports LORVAVEX.ESPIRIT.REPRH
+Imports Xunit
+
+''' <summary>
+''' Part 009, the formula classes: each runs its ProcesarCalculoNomina on a worker, a period and
+''' concepts made here, and the totals are the ones its own rules give.
+''' </summary>
+<Collection("SqlServer")>
+Public Class Part009FormulasTests
+
+    ''' <summary>The concepts by key, all of kind "C" unless named in Percepciones or Deducciones.</summary>
+    Private Shared Function Conceptos(ByVal Claves As String, ByVal Percepciones As String, ByVal Deducciones As String) As CLS_COLLECTION_CONCEPTOS
+        Dim C As New CLS_COLLECTION_CONCEPTOS
+        For Each clave As String In Claves.Split(" "c)
+            Dim tipo As String = If((" " & Percepciones & " ").Contains(" " & clave & " "), "P", If((" " & Deducciones & " ").Contains(" " & clave & " "), "D", "C"))
+            C.Add(New CLS_CONCEPTO With {.Clave = clave, .IsVigente = True, .TipoConcepto = tipo, .Totaliza = tipo <> "C"})
+        Next
+        Return C
+    End Function
+
+    ''' <summary>
+    ''' ALDEVIA (#8): the salary is the daily wage by the days worked, the administrative cost a
+    ''' percentage of it, the insurance a fixed amount by plan and size, and the card takes the
+    ''' net pay. Captured absence counts keep the day counts off the absence tables.
+    ''' </summary>
+    <Fact>
+    Public Sub AldeviaPaysSalaryCostAndInsurance()
+        gPARAMS02.Modo_Operacion = ""
+        gPARAMS02.SocioActivo = "SI"
+        gPARAMS02.SocioPorcentaje = 10
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .CalcularNomina = True, .SueldoDiario = 500, .DiasTrabajados = 15,
+                                           .ClaveSucursal = "01", .TipoPago = "TARJETA", .ClaveTipoNomina = "2"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DIASF DPXP RETA DVAC DVIG DAUS DDESC DINCAP 01 GADM SEGU SUBT IVA TFAC PERC DEDU CHEQ TOTA TARJ", "01", "SEGU")
+        For Each clave As String In {"DIASF", "DPXP", "RETA"}
+            C.Item(clave).Capturado = True
+        Next
+        C.Item("DINCAP").Capturado = True
+        C.Item("DINCAP").Cap1 = 1
+        C.Item("SEGU").Capturado = True
+        C.Item("SEGU").Cap1 = 1
+        C.Item("SEGU").Cap2 = 2
+
+        Dim F As I_FORMULARIO = New CLS_ALDEVIA
+        F.ProcesarCalculoNomina(T, New CLS_PERIODO, C, New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION, Conceptos("01", "", ""))
+
+        ' 15 days less 1 of captured incapacity, at 500 a day; 10% cost; plan 1 for 2 people is 130.
+        Assert.Equal(14.0, C.Item("DVIG").Total)
+        Assert.Equal(7000.0, C.Item("01").Total)
+        Assert.Equal(700.0, C.Item("GADM").Total)
+        Assert.Equal(130.0, C.Item("SEGU").Total)
+        Assert.Equal(7700.0, C.Item("TFAC").Total)
+        Assert.Equal(7000.0, C.Item("PERC").Total)
+        Assert.Equal(130.0, C.Item("DEDU").Total)
+        Assert.Equal(6870.0, C.Item("TARJ").Total)
+        Assert.Equal(0.0, C.Item("CHEQ").Total)
+    End Sub
+
+End Class
