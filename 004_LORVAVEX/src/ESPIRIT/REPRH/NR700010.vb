@@ -4,8 +4,12 @@ Namespace ESPIRIT.REPRH
 Partial Public Class NR700010
     Inherits System.Windows.Forms.Form
 
-    Private dt As DataTable
-    Private TableStyle1 As DataGridTableStyle
+    Private dt As DataTable = New DataTable("Resultado")
+    Private TableStyle1 As DataGridTableStyle = New DataGridTableStyle
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
 
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents txtarchivo As System.Windows.Forms.TextBox

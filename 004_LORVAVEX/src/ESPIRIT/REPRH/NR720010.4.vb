@@ -150,5 +150,86 @@ Partial Public Class NR720010
 
     End Sub
 
+    ''' <summary>The user's companies as origin, the others as destination; the first catalog.</summary>
+    Private Sub NR720010_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        dtEMPRESAORI = CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim)
+        cmbEmpresaOri.DataSource = dtEMPRESAORI
+        cmbEmpresaOri.DisplayMember = "nombre_compania"
+        cmbEmpresaOri.ValueMember = "CLAVE_COMPANIA"
+        TomaCatalogoDes()
+        cmbPersonal.SelectedIndex = 0
+        cmbCatalogo.SelectedIndex = 0
+        lcontinua = True
+    End Sub
+
+    ''' <summary>The destination companies: the user's companies but the origin.</summary>
+    Private Sub TomaCatalogoDes()
+        dtEMPRESADES = dtEMPRESAORI.Clone()
+        For Each r As DataRow In dtEMPRESAORI.Rows
+            If Not r("CLAVE_COMPANIA").Equals(cmbEmpresaOri.SelectedValue) Then dtEMPRESADES.ImportRow(r)
+        Next
+        cmbEmpresaDes.DataSource = dtEMPRESADES
+        cmbEmpresaDes.DisplayMember = "nombre_compania"
+        cmbEmpresaDes.ValueMember = "CLAVE_COMPANIA"
+    End Sub
+
+    ''' <summary>
+    ''' Shapes the grid for the catalog chosen and names the workbook its rows are written to, the one
+    ''' the catalog import (NR700010) reads.
+    ''' </summary>
+    Private Sub cmbCatalogo_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbCatalogo.SelectedIndexChanged
+        DataGrid1.DataSource = Nothing
+        Label3.Text = "Registros : 0"
+        Select Case cmbCatalogo.SelectedIndex
+            Case 0 : CatFrecuenciasPago() : path = "Cat_Periodos.xls"
+            Case 1 : CatSucursales() : path = "Cat_Sucursales.xls"
+            Case 2 : CatCenCostos() : path = "Cat_Cencos.xls"
+            Case 3 : CatDivisiones() : path = "Cat_Divisiones.xls"
+            Case 4 : CatDeptos() : path = "Cat_Deptos.xls"
+            Case 5 : CatFactores() : path = "Cat_Factores.xls"
+            Case 6 : CatPuestos() : path = "Cat_Puestos.xls"
+            Case 7 : path = "Cat_Turnos.xls"
+            Case 8 : CatTrabajadores() : path = "Tra_Trabajadores.xls"
+            Case 9 : Movimientos_Afiliatorios() : path = "Tra_Afiliatorios.xls"
+            Case 10 : HistorialesSDP() : path = "Tra_HistorialesSDP.xls"
+            Case 11 : RegistroAusentismos() : path = "Hist_Ausentismos.xls"
+            Case 12 : RegistroIncapacidades() : path = "Hist_Incapacidades.xls"
+            Case 13 : RegistroVacaciones() : path = "Hist_Vacaciones.xls"
+            Case 14 : RegistroHistInfonavit() : path = "Hist_Infonavit.xls"
+            Case 15 : RegistroSaldos() : path = "Hist_Saldos.xls"
+            Case 16 : RegistroAcumulados() : path = "Hist_Acumulados.xls"
+        End Select
+        txtarchivo.Text = Application.StartupPath & "\exportar\" & path
+    End Sub
+
+    ''' <summary>Transfers the catalog chosen from the origin company to the destination, or to the origin itself.</summary>
+    Private Sub btnexportar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnexportar.Click
+        CveEmpresaOri = cmbEmpresaOri.SelectedValue
+        CveEmpresaDes = If(chkMismaEmp.Checked, cmbEmpresaOri.SelectedValue, cmbEmpresaDes.SelectedValue)
+        Select Case cmbCatalogo.SelectedIndex
+            Case 0 : Exportar_FrecuenciaPago()
+            Case 1 : Exportar_Sucursales()
+            Case 2 : Exportar_CenCostos()
+            Case 3 : Exportar_Divisiones()
+            Case 4 : Exportar_Deptos()
+            Case 5 : Exportar_Factores()
+            Case 6 : Exportar_Puestos()
+            Case 7 : Exportar_Turnos()
+            Case 8 : Exportar_Trabajadores()
+            Case 9 : Exportar_Movimientos_Afiliatorios()
+            Case 10 : Exportar_HistorialesSDP()
+            Case 11 : Exportar_RegistroAusentismos()
+            Case 12 : Exportar_RegistroIncapacidades()
+            Case 13 : Exportar_RegistroVacaciones()
+            Case 14 : Exportar_HistInfonavit()
+            Case 15 : Exportar_Saldos()
+            Case 16 : Exportar_Acumulados()
+        End Select
+    End Sub
+
+    Private Sub btnSalir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSalir.Click
+        Dispose()
+    End Sub
+
 End Class
 End Namespace

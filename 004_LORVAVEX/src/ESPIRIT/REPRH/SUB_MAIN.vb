@@ -56,7 +56,8 @@ Public Module SUB_MAIN
             Case "30" : Return New NR300010
             Case "70" : Return New NR700010
             Case "71" : Return New NR710010
-            ' TODO #13: "72" (NR720010) once it compiles; "20" (010's NR200010) once 010 builds it.
+            Case "72" : Return New NR720010
+            ' TODO #13: "20" (010's NR200010) once 010 builds it.
         End Select
     End Function
 
