@@ -245,8 +245,8 @@ Public Class CTRL_PREFILTRO2EMP_TN2
         cmbOperacion.SelectedIndex = 0
         cmbFormaPago.SelectedIndex = 0
         cmbOrden.SelectedIndex = 0
-        dtBANCO = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoBancosSAT
-        dtCOMPANIAS2 = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim)
+        dtBANCO = CLS_CATALOGOS.GetCatalogoBancosSAT
+        dtCOMPANIAS2 = CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim)
         ' A user with no companies gets every input disabled and no catalogues loaded.
         If Not dtCOMPANIAS2 Is Nothing AndAlso dtCOMPANIAS2.Rows.Count > 0 Then
             cmbEmpresa.Enabled = True
@@ -636,7 +636,7 @@ Public Class CTRL_PREFILTRO2EMP_TN2
         ' through campoCveEmpresa.
         FiltroEmpresa = cmbEmpresa.SelectedValue
 
-        dtTIPONOMINA = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoTiposNominaPfl(gUSUARIO.Login.Trim, FiltroEmpresa.Trim)
+        dtTIPONOMINA = CLS_CATALOGOS.GetCatalogoTiposNominaPfl(gUSUARIO.Login.Trim, FiltroEmpresa.Trim)
         cmbTipoNomina.DataSource = dtTIPONOMINA
         cmbTipoNomina.DisplayMember = "descripcion"
         cmbTipoNomina.ValueMember = "CLAVE_NOMINA"
@@ -650,18 +650,18 @@ Public Class CTRL_PREFILTRO2EMP_TN2
         infoLstconceptos(chklCompanias, dtCOMPANIAS, "txt204", "cve153")
 
 
-        dtSUCURSALES = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoSucursalesPfl(gUSUARIO.Login, FiltroEmpresa.Trim)
+        dtSUCURSALES = CLS_CATALOGOS.GetCatalogoSucursalesPfl(gUSUARIO.Login, FiltroEmpresa.Trim)
         infoLstconceptos(chklSucursales, dtSUCURSALES, "nombre_sucursal", "CLAVE_SUCURSAL")
 
-        dtTIPOTRABAJADOR = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoTiposFactoresPfl(gUSUARIO.Login, FiltroEmpresa.Trim)
+        dtTIPOTRABAJADOR = CLS_CATALOGOS.GetCatalogoTiposFactoresPfl(gUSUARIO.Login, FiltroEmpresa.Trim)
         infoLstconceptos(chklTrabajadores, dtTIPOTRABAJADOR, "nombre_factor", "CLAVE_FACTOR")
         dtDEPARTAMENTOS = Nothing
         dtCENTROCOSTO = Nothing
         dtPUESTO = Nothing
-        dtDEPARTAMENTOS = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoDepartamentosPfl(gUSUARIO.Login, FiltroEmpresa.Trim)
+        dtDEPARTAMENTOS = CLS_CATALOGOS.GetCatalogoDepartamentosPfl(gUSUARIO.Login, FiltroEmpresa.Trim)
 
         dtCENTROCOSTO = CLS_CATALOGOS.GetCatCentroCosto(FiltroEmpresa.Trim, "")
-        dtPUESTO = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoPuestosPfl(gUSUARIO.Login, FiltroEmpresa.Trim)
+        dtPUESTO = CLS_CATALOGOS.GetCatalogoPuestosPfl(gUSUARIO.Login, FiltroEmpresa.Trim)
 
         ' Same rebinding as cmbAgrupacion_SelectedIndexChanged, so the options list shows the new
         ' company's catalogue. Both blocks must keep the same texts and columns.

@@ -36,7 +36,7 @@ Public Class NR710010
 
         ' Only the companies returned for the logged-in user's login are offered. With none, or
         ' Nothing, the form stays disabled.
-        dtCOMPANIAS = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim)
+        dtCOMPANIAS = CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim)
         If dtCOMPANIAS IsNot Nothing Then
             If dtCOMPANIAS.Rows.Count > 0 Then
                 cmbEmpresa.Enabled = True

@@ -65,7 +65,7 @@ Public Class NR850016
         cmbMostrarDatos.SelectedIndex = 0
         cmbInformacion.SelectedIndex = 0
 
-        dtCATRECIBOS = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoRecibos("*")
+        dtCATRECIBOS = CLS_CATALOGOS.GetCatalogoRecibos("*")
         If Not dtCATRECIBOS Is Nothing Then
             If dtCATRECIBOS.Rows.Count > 0 Then
                 cmbCatRecibos.DataSource = dtCATRECIBOS
@@ -75,7 +75,7 @@ Public Class NR850016
             End If
         End If
 
-        dtCOMPANIAS2 = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim)
+        dtCOMPANIAS2 = CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim)
         If Not dtCOMPANIAS2 Is Nothing Then
             If dtCOMPANIAS2.Rows.Count > 0 Then
                 cmbEmpresa.Enabled = True
@@ -856,7 +856,7 @@ Public Class NR850016
         End If
     End Sub
     Private Sub TomaValoresCatalogoRecibos()
-        DTRecibos = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoRecibos(cmbCatRecibos.SelectedValue)
+        DTRecibos = CLS_CATALOGOS.GetCatalogoRecibos(cmbCatRecibos.SelectedValue)
         rows = DTRecibos.Select("txt30 <> ''")
         If rows.Length > 0 Then
             _RECIBO_ORIGINAL = Trim(rows(0)("txt30"))
@@ -875,14 +875,14 @@ Public Class NR850016
     Private Sub FiltraPorEmpresa()
         FiltroEmpresa = cmbEmpresa.SelectedValue
         dtCOMPANIAS = CLS_CATALOGOS.GetCatEmpresas(FiltroEmpresa.Trim)
-        dtSUCURSALES = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoSucursalesPfl(gUSUARIO.Login, FiltroEmpresa)
-        dtDEPARTAMENTOS = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoDepartamentosPfl(gUSUARIO.Login, FiltroEmpresa)
+        dtSUCURSALES = CLS_CATALOGOS.GetCatalogoSucursalesPfl(gUSUARIO.Login, FiltroEmpresa)
+        dtDEPARTAMENTOS = CLS_CATALOGOS.GetCatalogoDepartamentosPfl(gUSUARIO.Login, FiltroEmpresa)
         dtCENTROCOSTO = CLS_CATALOGOS.GetCatCentroCosto(FiltroEmpresa.Trim, "")
-        dtPUESTO = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoPuestosPfl(gUSUARIO.Login, FiltroEmpresa)
-        dtTIPOTRABAJADOR = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoTiposFactoresPfl(gUSUARIO.Login, FiltroEmpresa)
+        dtPUESTO = CLS_CATALOGOS.GetCatalogoPuestosPfl(gUSUARIO.Login, FiltroEmpresa)
+        dtTIPOTRABAJADOR = CLS_CATALOGOS.GetCatalogoTiposFactoresPfl(gUSUARIO.Login, FiltroEmpresa)
         dtDIVISIONES = CLS_CATALOGOS.GetCatDivisiones(FiltroEmpresa.Trim, "")
 
-        cmbNomina.DataSource = LORVAVEX.ESPIRIT.CLS_CATALOGOS.GetCatalogoTiposNominaPfl(gUSUARIO.Login, FiltroEmpresa)
+        cmbNomina.DataSource = CLS_CATALOGOS.GetCatalogoTiposNominaPfl(gUSUARIO.Login, FiltroEmpresa)
         cmbNomina.DisplayMember = "descripcion"
         cmbNomina.ValueMember = "CLAVE_NOMINA"
         ' FiltraPeriodos reads SelectedValue, so an item must be selected first; this raises on an

@@ -1033,7 +1033,7 @@ Public Class NR850019
         ' Barra de Progreso
         Dim conta As Integer = 0
 
-        Dim p As LORVAVEX.ESPIRIT.CLS_PERIODO
+        Dim p As CLS_PERIODO
         Dim lContinue As Boolean = True
         Try
             If validaCampos_(0) = True Then
@@ -1044,8 +1044,8 @@ Public Class NR850019
                 ' last worker.
                 pbarPDF.Maximum = ds_trabajador.Rows.Count
 
-                p = New LORVAVEX.ESPIRIT.CLS_PERIODO
-                p = LORVAVEX.ESPIRIT.CLS_PERIODO.GetPeriodoByClaveEmpresa(cmbPeriodos.Text.Trim, FiltroEmpresa.Trim)
+                p = New CLS_PERIODO
+                p = CLS_PERIODO.GetPeriodoByClaveEmpresa(cmbPeriodos.Text.Trim, FiltroEmpresa.Trim)
 
                 If cmbModo.SelectedIndex = 2 Then
                     ' Mail settings are loaded only for mode 2 ("Enviar PDF a Correo"); a False

@@ -3,8 +3,8 @@ Imports LORVAVEX.PROCNASA.VB
 Imports System
 Imports System.Data
 Imports System.Data.SqlClient
-Imports LORVAVEX.ESPIRIT.CLS_CATALOGOS
-Imports LORVAVEX.ESPIRIT.CLS_PERIODO
+Imports LORVAVEX.ZALBENO.REPNOM.CLS_CATALOGOS
+Imports LORVAVEX.ESPIRIT.REPRH.CLS_PERIODO
 Imports LORVAVEX.ESPIRIT
 Imports DevExpress.XtraEditors
 Imports DevExpress.XtraEditors.Controls
