@@ -5,6 +5,8 @@ Imports LORVAVEX.PROCNASA
 Imports LORVAVEX.PROCNASA.BackgroundTask
 Imports LORVAVEX.PROCNASA.Classes
 Imports LORVAVEX.PROCNASA.DataAccess
+Imports LORVAVEX.CONSOFT.CoreFoundation.Chk_Net.BusinessLayer
+Imports LORVAVEX.CONSOFT.CoreFoundation.CHK_NET.EntityObjects
 Imports Xunit
 
 ''' <summary>
@@ -117,17 +119,38 @@ Public Class Part007Tests
     End Sub
 
     <Fact>
-    Public Sub TheMasterLedgerIsCountedPerPaymentDateAndReadByDate()
-        SqlHelper.ExecuteNonQuery("DELETE FROM GMAESTRASAT", CONFIG.SystemConnectionString)
-        SqlHelper.ExecuteNonQuery("INSERT INTO GMAESTRASAT (NUM_DOC, UUIDSAT, XMLSAT, ORIGENSAT, FECHAPAGOSAT, VERSIONSAT, CANCELADOSAT) VALUES " &
-                                  "(1, 'A', '<a/>', 'Recibos de Nómina', '2024-01-15 00:00:00', '4.0', 0), (2, 'B', '<b/>', 'Recibos de Nómina', '2024-01-15 00:00:00', '4.0', 0), " &
-                                  "(3, 'C', '<c/>', 'Recibos de Nómina', '2024-01-31 00:00:00', '4.0', 0), (4, 'D', '<d/>', 'Facturas', '2024-01-15 00:00:00', '4.0', 0)", CONFIG.SystemConnectionString)
-        Dim dal As New CLS_gMaestra_DAL
+    Public Sub TheMasterLedgerReceiptsOfAMonthAreImportedDateByDate()
+        Dim uuids As String() = {Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper}
+        Using cn As New SqlClient.SqlConnection(CONFIG.SystemConnectionString)
+            cn.Open()
+            Dim cm As New SqlClient.SqlCommand("DELETE FROM GMAESTRASAT; DELETE FROM dbINVERTCONFIG; INSERT INTO dbINVERTCONFIG (IdProject, Origin, ProcessAutomatic) VALUES (1, 'AUDITANET', 0)", cn)
+            cm.ExecuteNonQuery()
+            cm.CommandText = "INSERT INTO GMAESTRASAT (NUM_DOC, UUIDSAT, XMLSAT, ORIGENSAT, FECHAPAGOSAT, VERSIONSAT, CANCELADOSAT, CLAVEENTFEDSAT) VALUES (@N, @U, @X, @O, @F, '4.0', 0, 'CMX')"
+            For Each row In {({1, uuids(0), "Recibos de Nómina", "2024-01-15 00:00:00"}), ({2, uuids(1), "Recibos de Nómina", "2024-01-31 00:00:00"}), ({3, uuids(2), "Facturas", "2024-01-15 00:00:00"})}
+                cm.Parameters.Clear()
+                cm.Parameters.AddWithValue("@N", row(0)) : cm.Parameters.AddWithValue("@U", row(1)) : cm.Parameters.AddWithValue("@X", Receipt(CStr(row(1))))
+                cm.Parameters.AddWithValue("@O", row(2)) : cm.Parameters.AddWithValue("@F", row(3))
+                cm.ExecuteNonQuery()
+            Next
+        End Using
+        Dim server As String = CONFIG.Server
+        CLS_Project.FileName = Path.Combine(Path.GetTempPath(), "Projects-" & Guid.NewGuid.ToString("N") & ".sys")
+        Using fs As FileStream = File.Create(CLS_Project.FileName)
+            Dim project As New CLS_ProjectInfo With {.Id = 1, .EbookServer = server, .EbookDatabase = CONFIG.DbSystem, .EbookUser = CONFIG.Username, .EbookPassword = CONFIG.Password}
+            Call New Xml.Serialization.XmlSerializer(GetType(List(Of CLS_ProjectInfo))).Serialize(fs, New List(Of CLS_ProjectInfo) From {project})
+        End Using
+        Try
+            Dim bal As New CLS_gMaestra_BAL With {.CallBack = NewCallBack()}
+            bal.InitGetReceipt(2024, "1", "Todos", "Todos", 100)
 
-        Dim count As DataTable = dal.GetCountNominaPerDiaByModulo(2024, "1", "Todos", "Todos", "AUDITANET", CONFIG.SystemConnectionString)
-        Assert.Equal({2, 1}, count.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("FILAS"))).ToArray)
-        Dim page As DataTable = dal.GetNominaAltoVolumenByModulo(0, 100, #1/15/2024#, Nothing, "AUDITANET", CONFIG.SystemConnectionString)
-        Assert.Equal({"A", "B"}, page.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("NAME"))).ToArray)
+            Assert.Equal("", String.Join(" | ", Steps.Where(Function(s) s.StepCustom = "ERROR").Select(Function(s) s.MssgError)))
+            Assert.Contains(Steps, Function(s) s.StepCustom = "FIN")
+            Assert.Equal(2, CInt(Scalar(String.Format("SELECT COUNT(*) FROM ReciboNomina_INV WHERE UUID IN ('{0}', '{1}', '{2}')", uuids(0), uuids(1), uuids(2)))))
+            Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM ReciboNomina")))
+        Finally
+            File.Delete(CLS_Project.FileName)
+            SqlHelper.ExecuteNonQuery("DELETE FROM dbINVERTCONFIG", CONFIG.SystemConnectionString)
+        End Try
     End Sub
 
     <Fact>
