@@ -31,9 +31,9 @@ Public Class Part007Tests
         Return SqlHelper.ExecuteScalar(Sql, CONFIG.SystemConnectionString)
     End Function
 
-    ''' <summary>A stamped payroll receipt (CFDI 4.0, nomina12) of worker E001 paid on 2024-01-15.</summary>
-    Private Shared Function Receipt(ByVal UUID As String, Optional ByVal Type As String = "N") As String
-        Return <?xml version="1.0" encoding="utf-8"?>
+    ''' <summary>A stamped payroll receipt (CFDI 4.0, or 3.3, with nomina12) of worker E001 paid on 2024-01-15.</summary>
+    Private Shared Function Receipt(ByVal UUID As String, Optional ByVal Type As String = "N", Optional ByVal Version As String = "4.0") As String
+        Dim xml As String = <?xml version="1.0" encoding="utf-8"?>
                <cfdi:Comprobante xmlns:cfdi="http://www.sat.gob.mx/cfd/4" xmlns:nomina12="http://www.sat.gob.mx/nomina12" xmlns:tfd="http://www.sat.gob.mx/TimbreFiscalDigital"
                    Version="4.0" Serie="N" Folio="101" Fecha="2024-01-15T10:00:00" NoCertificado="00001000000500000001" SubTotal="10000.00" Descuento="1500.00"
                    Moneda="MXN" Total="8500.00" TipoDeComprobante=<%= Type %> Exportacion="01" MetodoPago="PUE" LugarExpedicion="06600">
@@ -57,6 +57,7 @@ Public Class Part007Tests
                        <tfd:TimbreFiscalDigital Version="1.1" UUID=<%= UUID %> FechaTimbrado="2024-01-15T10:05:00" RfcProvCertif="SAT970701NN3" SelloCFD="AAAA" NoCertificadoSAT="00001000000504465028" SelloSAT="BBBB"/>
                    </cfdi:Complemento>
                </cfdi:Comprobante>.ToString()
+        Return If(Version = "3.3", xml.Replace("http://www.sat.gob.mx/cfd/4", "http://www.sat.gob.mx/cfd/3").Replace("Version=""4.0""", "Version=""3.3"""), xml)
     End Function
 
     ''' <summary>Imports the receipts as files of a folder, the way the import screen does, and migrates them.</summary>
@@ -83,6 +84,15 @@ Public Class Part007Tests
         Assert.Equal(10000D, CDec(Scalar("SELECT SUM(ImporteGravado) FROM PercepcionesNomina_INV WHERE IdComplementoNomina IN (" & complement & ")")))
         Assert.Equal(1500D, CDec(Scalar("SELECT SUM(Importe) FROM DeduccionesNomina_INV WHERE TipoDeduccion = '002' AND IdComplementoNomina IN (" & complement & ")")))
         Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM ReciboNomina")))
+    End Sub
+
+    <Fact>
+    Public Sub AVersion33ReceiptIsImportedWithItsPayrollComplement()
+        Dim uuid As String = Guid.NewGuid.ToString.ToUpper
+        Import(Receipt(uuid, Version:="3.3")).ExectStoredMigration()
+
+        Dim complement As String = String.Format("SELECT C.NUM_DOC FROM ComplementoNomina_INV C INNER JOIN ReciboNomina_INV R ON C.IdReciboNomina = R.NUM_DOC WHERE R.UUID = '{0}' AND R.Version = '3.3' AND C.NumEmpleado = 'E001' AND C.FechaInicioRelLaboral = '2020-01-01'", uuid)
+        Assert.Equal(10000D, CDec(Scalar("SELECT SUM(ImporteGravado) FROM PercepcionesNomina_INV WHERE TipoPercepcion = '001' AND IdComplementoNomina IN (" & complement & ")")))
     End Sub
 
     <Fact>
