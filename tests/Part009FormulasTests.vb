@@ -58,4 +58,32 @@ Public Class Part009FormulasTests
         Assert.Equal(0.0, C.Item("CHEQ").Total)
     End Sub
 
+    ''' <summary>
+    ''' A worker whose payroll is not calculated (on incapacity) gets only the day counts: CRYSTAL_INS
+    ''' (#7) and REEF28 (#9) write his incapacity and absence days (REEF28 his vacation days too) and
+    ''' clear the pay of his payment kind, card or cheque in CHEQ, cash in TOTA.
+    ''' </summary>
+    <Fact>
+    Public Sub IncapacitatedWorkerGetsOnlyTheDayCounts()
+        For Each F As I_FORMULARIO In New I_FORMULARIO() {New CLS_CRYSTAL_INS, New CLS_REEF28}
+            For Each pago As String In {"TARJETA", "EFECTIVO"}
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .CalcularNomina = False, .DiasIncapacidad = 15, .DiasAusentismo = 2,
+                                                   .DiasVacaciones = 3, .TipoPago = pago}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DINCAP DAUS DVAC 01 CHEQ TOTA", "01", "")
+                C.Item("01").Total = 100
+                C.Item("CHEQ").Total = 500
+                C.Item("TOTA").Total = 500
+
+                F.ProcesarCalculoNomina(T, New CLS_PERIODO, C, New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION, Conceptos("01", "", ""))
+
+                Assert.Equal(15.0, C.Item("DINCAP").Total)
+                Assert.Equal(2.0, C.Item("DAUS").Total)
+                Assert.Equal(If(TypeOf F Is CLS_REEF28, 3.0, 0.0), C.Item("DVAC").Total)
+                Assert.Equal(100.0, C.Item("01").Total)
+                Assert.Equal(If(pago = "TARJETA", 0.0, 500.0), C.Item("CHEQ").Total)
+                Assert.Equal(If(pago = "TARJETA", 500.0, 0.0), C.Item("TOTA").Total)
+            Next
+        Next
+    End Sub
+
 End Class
