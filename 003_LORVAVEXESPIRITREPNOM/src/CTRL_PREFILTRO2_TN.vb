@@ -586,7 +586,7 @@ Public Class CTRL_PREFILTRO2_TN
     Private Sub FiltraPeriodos()
         'Actualiza Catalogo de Periodos cada que el usuario
         'cambie el tipo de nómina.
-        dtPERIODOS = Procnasa.Logica.CLS_CATALOGOS.GetPeriodosByTipoNomina(cmbTipoNomina.SelectedValue)
+        dtPERIODOS = CLS_CATALOGOS.GetPeriodosByTipoNomina(cmbTipoNomina.SelectedValue)
         cmbPeriodos.DataSource = dtPERIODOS
         cmbPeriodos.DisplayMember() = "CLAVE_PERIODO"
         ' Needs at least one period for the payroll type. Selecting it fills Clave_Periodo through
@@ -609,7 +609,7 @@ Public Class CTRL_PREFILTRO2_TN
 
     Private Sub ValidaCalculo()
         'Validar si es que tiene conceptos por calcular
-        If Not Procnasa.Logica.CLS_CATALOGOS.GetCalculoPendienteByPeriodo(cmbTipoNomina.SelectedValue, Clave_Periodo.Trim(), "") Then
+        If Not CLS_CATALOGOS.GetCalculoPendienteByPeriodo(cmbTipoNomina.SelectedValue, Clave_Periodo.Trim(), "") Then
             MessageBox.Show("En este periodo existen conceptos sin calcular" & vbNewLine & "debe realizar un calculo general o individual", "Proceso Abortado", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
     End Sub

@@ -51,7 +51,9 @@ Public Module SUB_MAIN
     ''' </summary>
     Public Function GetForma(ByVal Forma As String) As Form
         Select Case Forma.ToUpper.Trim
-            ' TODO #12: the screens, once they compile.
+            Case "71" : Return New NR710010
+            Case "72" : Return New NR720010
+            ' TODO #12: 873 and 874 (NR87A013), 86B (NR850019), 995 (NR990015), 73 (NR730011), 850015, 850016 and 850018, once they compile.
         End Select
     End Function
 

@@ -1,0 +1,46 @@
+Imports System.IO
+Imports CrystalDecisions.CrystalReports.Engine
+Imports LORVAVEX.PROCNASA
+Imports LORVAVEX.PROCNASA.Classes
+Imports Xunit
+
+''' <summary>003 RepNom_INVERT: the start opens the screen for the menu's code; the control figures on the stand-in.</summary>
+<Collection("SqlServer")>
+Public Class Part003Tests
+    Implements IClassFixture(Of DisplayFixture)
+
+    ''' <summary>
+    ''' The control figures' Aceptar takes the payroll type's current period and the one before it and
+    ''' shows NR710011_R in the viewer, whose report is exported here: each concept's totals of both
+    ''' periods and their difference.
+    ''' </summary>
+    <Fact>
+    Public Sub TheControlFiguresCompareTheCurrentPeriodWithThePreviousOne()
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbTRABNOMI_ACT (CLAVE_TRABAJADOR, CLAVE_CONCEPTO, CLAVE_PERIODO, CLAVE_EMPRESA, TOTAL) " &
+            "VALUES ('1001', '1', '202402', '01', 6400.00)", gCONFIG.SystemConnectionString)
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        Dim archivo As String = Path.GetTempFileName()
+        Try
+            Using F As Form = LORVAVEX.ESPIRIT.REPNOM.SUB_MAIN.GetForma("71"), visor As New Timer With {.Interval = 200}
+                AddHandler visor.Tick, Sub()
+                                           For Each otra As LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR In Application.OpenForms.OfType(Of LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR).ToList()
+                                               CType(otra.crvVisor.ReportSource, ReportDocument).ExportToDisk(Nothing, archivo)
+                                               otra.Close()
+                                           Next
+                                       End Sub
+                F.Show()
+                visor.Start()
+                F.Controls.Find("btnAceptar", True).OfType(Of Button).Single().PerformClick()
+            End Using
+            Dim reporte As String = File.ReadAllText(archivo)
+
+            Assert.Contains("@PERIODO_ANTERIOR = 202401", reporte)
+            Assert.Contains(String.Join(vbTab, "P", "1", "SUELDO", "3", "18750", "1", "6400", "-12350"), reporte)
+            Assert.Contains(String.Join(vbTab, "D", "51", "ISR", "3", "1644.22", "0", "0", "-1644.22"), reporte)
+            Assert.DoesNotContain("DIAS", reporte)
+        Finally
+            File.Delete(archivo)
+            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbTRABNOMI_ACT WHERE CLAVE_PERIODO = '202402'", gCONFIG.SystemConnectionString)
+        End Try
+    End Sub
+End Class
