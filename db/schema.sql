@@ -110,6 +110,9 @@ CREATE TABLE dbTRABNOMI_RESPALDO (CLAVE_TRABAJADOR VARCHAR(10), CLAVE_CONCEPTO V
   CAP1 DECIMAL(18,4), CAP2 DECIMAL(18,4), CAP3 DECIMAL(18,4), TOTAL DECIMAL(18,2), EXENTO DECIMAL(18,2), SALDO DECIMAL(18,2), USUARIO VARCHAR(10));
 -- The summary of a period, a row a concept (sp_CAL_CreaResumenGeneralByPeriodo_).
 CREATE TABLE dbRESUMEN_GENERAL (CLAVE_EMPRESA VARCHAR(10), CLAVE_PERIODO VARCHAR(10), CLAVE_CONCEPTO VARCHAR(10), TOTAL DECIMAL(18,2), TRABAJADORES INT);
+-- Extra rooms a worker made a day, and a worker's remainder of extras (CLS_CALCULO.CalculoCuartosExtras, AfectaRemanenteExtras).
+CREATE TABLE dbCUARTOSEXTRAS (CLAVE_EMPRESA VARCHAR(10), CLAVE_TRABAJADOR VARCHAR(10), FECHA DATETIME, CUARTOS INT);
+CREATE TABLE dbREMANENTE_EXTRAS (CLAVE_EMPRESA VARCHAR(10), CLAVE_TRABAJADOR VARCHAR(10), REMANENTE DECIMAL(18,2));
 -- The engine's table loads (MOD_TABLAS).
 -- Absences, one row a day: cve146 worker, fha194 day, tipo (F, O, P, R, S absences without pay; C with
 -- pay; D rest day; I sick leave, with clasificacion and duracion; V vacations), ANTICIPADA for days

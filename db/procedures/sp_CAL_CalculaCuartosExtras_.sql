@@ -1,0 +1,4 @@
+-- sp_CAL_CalculaCuartosExtras_ @CVEEMP, @CVETRA, @FECINI, @FECFIN, @COSTO, @FORMULARIO (CLS_CALCULO.CalculoCuartosExtras): the extra
+-- rooms the worker made between the dates and what they are worth at the cost of a room.
+SELECT IFNULL(SUM(CUARTOS), 0) AS TOTAL_CUARTOS, IFNULL(SUM(CUARTOS), 0) * @COSTO AS COSTO_TOTAL
+FROM dbCUARTOSEXTRAS WHERE CLAVE_EMPRESA = @CVEEMP AND CLAVE_TRABAJADOR = @CVETRA AND FECHA BETWEEN @FECINI AND @FECFIN;
