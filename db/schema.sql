@@ -82,7 +82,8 @@ CREATE TABLE dbGRUPOSCOMPROBANTES (ID INT, IDGUARDATAPROJECT INT, NOMBRE VARCHAR
 CREATE TABLE dbGRUPOSCOMPROBANTESDET (UUIDGRUPO VARCHAR(40), UUID VARCHAR(40));
 
 -- The payroll calculation (part 009).
--- A period as CLS_PERIODO reads it: its payroll type (cve63, CATEGORIA) and period-type flags.
+-- A period as CLS_PERIODO reads it: its payroll type (cve63, CATEGORIA), period-type flags, the days of its month and bimester
+-- and its sequence among the type's periods that end in the same month.
 CREATE VIEW vwCLS_PERIODO AS
 SELECT D.cve64 AS Clave, D.fha64 AS FechaInicial, D.fha65 AS FechaFinal, D.num48 AS Dias, D.fha538 AS FechaCorteInicial, D.fha539 AS FechaCorteFinal,
   CASE WHEN P.cve65 = 'SI' THEN 1 ELSE 0 END AS MesInicio, CASE WHEN P.cve66 = 'SI' THEN 1 ELSE 0 END AS MesFin,
@@ -91,7 +92,13 @@ SELECT D.cve64 AS Clave, D.fha64 AS FechaInicial, D.fha65 AS FechaFinal, D.num48
   CASE WHEN P.cve71 = 'SI' THEN 1 ELSE 0 END AS Especial, CASE WHEN P.cve71 = 'SI' THEN 'ESPECIAL' WHEN P.cve72 = 'SI' THEN 'ESPECIAL 2' ELSE 'NOMINA' END AS Tipo_Periodo,
   P.cve73 AS MesAcumula, E.cve63 AS TipoNomina, E.CATEGORIA AS Categoria, D.EJERCICIO AS Ejercicio,
   (CAST(strftime('%m', D.fha65) AS INT) + 1) / 2 AS Bimestre,
-  CASE E.CATEGORIA WHEN 'SEMANAL' THEN '22' WHEN 'DECENAL' THEN '33' WHEN 'CATORCENAL' THEN '44' WHEN 'QUINCENAL' THEN '55' WHEN 'MENSUAL' THEN '66' END AS Tabla_Ispt
+  CASE E.CATEGORIA WHEN 'SEMANAL' THEN '22' WHEN 'DECENAL' THEN '33' WHEN 'CATORCENAL' THEN '44' WHEN 'QUINCENAL' THEN '55' WHEN 'MENSUAL' THEN '66' END AS Tabla_Ispt,
+  CASE WHEN (D.EJERCICIO % 4 = 0 AND D.EJERCICIO % 100 <> 0) OR D.EJERCICIO % 400 = 0 THEN 1 ELSE 0 END AS IsBisiesto,
+  CAST(strftime('%d', D.fha65, 'start of month', '+1 month', '-1 day') AS INT) AS Dias_Mes,
+  CAST(julianday(D.fha65, 'start of month', (CAST(strftime('%m', D.fha65) AS INT) % 2 - 1) || ' months', '+2 months')
+    - julianday(D.fha65, 'start of month', (CAST(strftime('%m', D.fha65) AS INT) % 2 - 1) || ' months') AS INT) AS Dias_Bim,
+  (SELECT COUNT(*) FROM dbDET46 X WHERE X.NUM_DOC = D.NUM_DOC AND strftime('%Y-%m', X.fha65) = strftime('%Y-%m', D.fha65)) AS SecuenciasMes,
+  (SELECT COUNT(*) FROM dbDET46 X WHERE X.NUM_DOC = D.NUM_DOC AND strftime('%Y-%m', X.fha65) = strftime('%Y-%m', D.fha65) AND X.fha65 <= D.fha65) AS SecuenciaActual
 FROM dbDET46 D INNER JOIN dbENC46 E ON D.NUM_DOC = E.NUM_DOC INNER JOIN dbENC45 P ON D.num49 = P.NUM_DOC;
 -- Calculation parameters (CLS_PARAMS02), a row a parameter, by company and fiscal year (company NULL: the system's).
 CREATE TABLE dbPARAMETROS02 (CLAVE_EMPRESA VARCHAR(10), EJERCICIO INT, PARAMETRO VARCHAR(50), VALOR VARCHAR(200));
