@@ -75,5 +75,9 @@ Namespace LORVAVEX.PROCNASA
                 cm.ExecuteNonQuery()
             End Using
         End Sub
+        ''' <summary>The folder's path as the screens join a file name to it (Ruta + "\" + name): without a closing separator.</summary>
+        Public Function mod_path_(ByVal Ruta As String) As String
+            Return Ruta.TrimEnd("\"c, "/"c)
+        End Function
     End Module
 End Namespace

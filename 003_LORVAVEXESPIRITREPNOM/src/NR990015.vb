@@ -397,14 +397,14 @@ Public Class NR990015
     Public Function GetUUIDRecibos(ByVal Tipo As String, ByVal Empresa As String, ByVal Suc As String, ByVal TipoNom As String, ByVal Periodo As String,
                                    ByVal fi As String, ByVal ff As String, ByVal IDProyecto As Integer, ByVal UUIDOrigen As String) As DataTable
 
-        Dim objControlador As New MINETRA.CoreFoundation.Chk_Net.BusinessLayer.CLS_Project()
-        Dim objProyect As List(Of MINETRA.CoreFoundation.CHK_NET.EntityObjects.CLS_ProjectInfo) = objControlador.DeserializeProjects()
+        Dim objControlador As New CONSOFT.CoreFoundation.Chk_Net.BusinessLayer.CLS_Project()
+        Dim objProyect As List(Of CONSOFT.CoreFoundation.CHK_NET.EntityObjects.CLS_ProjectInfo) = objControlador.DeserializeProjects()
 
-        Dim objConection As PROCNASA.BusinessLayer.CLS_Config99 = Nothing
+        Dim objConection As PROCNASA.Classes.CLS_Config99 = Nothing
         Dim Existe As Boolean = False
         ' The first project whose Id matches wins. If reading its connection strings fails, Existe
         ' stays False, so the "no Existe" message also appears and Nothing is returned.
-        For Each objSistema As MINETRA.CoreFoundation.CHK_NET.EntityObjects.CLS_ProjectInfo In objProyect
+        For Each objSistema As CONSOFT.CoreFoundation.CHK_NET.EntityObjects.CLS_ProjectInfo In objProyect
             If objSistema.Id = IDProyecto Then
                 Try
                     objConection = objControlador.GetConnectionStringsObject(objSistema)

@@ -51,9 +51,16 @@ Public Module SUB_MAIN
     ''' </summary>
     Public Function GetForma(ByVal Forma As String) As Form
         Select Case Forma.ToUpper.Trim
+            Case "873" : Return New NR87A013 With {.Operacion_Origen = "N"}
+            Case "874" : Return New NR87A013 With {.Operacion_Origen = "F"}
+            Case "86B" : Return New NR850019 With {.Operacion_Origen = "N"}
+            Case "995" : Return New NR990015
             Case "71" : Return New NR710010
             Case "72" : Return New NR720010
-            ' TODO #12: 873 and 874 (NR87A013), 86B (NR850019), 995 (NR990015), 73 (NR730011), 850015, 850016 and 850018, once they compile.
+            Case "850015" : Return New NR850015
+            Case "850016" : Return New NR850016 With {.Operacion_Origen = "N"}
+            Case "850018" : Return New NR850018 With {.Operacion_Origen = "N"}
+            ' TODO #12: 73 (NR730011), once it compiles.
         End Select
     End Function
 

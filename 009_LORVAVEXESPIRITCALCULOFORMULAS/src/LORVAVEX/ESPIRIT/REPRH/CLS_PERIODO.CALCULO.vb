@@ -92,6 +92,11 @@ Partial Public Class CLS_PERIODO
     Return GetPeriodo("sp_CLS_PERIODO_GetPeriodoByClave_", New SqlParameter("@CLAVE_PERIODO", ClavePeriodo.Trim))
   End Function
 
+  ''' <summary>The period with this key in a company, or Nothing when none has it.</summary>
+  Public Shared Function GetPeriodoByClaveEmpresa(ClavePeriodo As String, CveEmpresa As String) As CLS_PERIODO
+    Return GetPeriodo("sp_CLS_PERIODO_GetPeriodoByClaveEmpresa_", New SqlParameter("@CLAVE_PERIODO", ClavePeriodo.Trim), New SqlParameter("@CVEEMPRESA", CveEmpresa.Trim))
+  End Function
+
   ''' <summary>The open period of a payroll type in a company.</summary>
   Public Shared Function GetPeriodoByTipoNominaByCveEmpresa(TipoNomina As String, CveEmpresa As String) As CLS_PERIODO
     Return GetPeriodo("sp_CLS_PERIODO_GetPeriodoByTipoNominaByCveEmpresa_", New SqlParameter("@TIPONOMINA", TipoNomina.Trim), New SqlParameter("@CVEEMPRESA", CveEmpresa.Trim))

@@ -1,0 +1,2 @@
+-- sp_CLS_PERIODO_GetPeriodoByClaveEmpresa_ @CLAVE_PERIODO, @CVEEMPRESA (CLS_PERIODO.GetPeriodoByClaveEmpresa): the company's period.
+SELECT V.* FROM vwCLS_PERIODO V INNER JOIN dbENC46 E ON E.cve63 = V.TipoNomina WHERE V.Clave = @CLAVE_PERIODO AND E.CLAVE_EMPRESA = @CVEEMPRESA;
