@@ -2,6 +2,9 @@ Imports System.IO
 Imports InvertNomina.Classes
 Imports InvertNominaCore.BusinessLayer
 Imports LORVAVEX.ESPIRIT.BusinessLayer
+Imports LORVAVEX.PROCNASA
+Imports LORVAVEX.PROCNASA.BackgroundTask
+Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.PROCNASA.Classes
 Imports Xunit
 
@@ -48,5 +51,37 @@ Public Class Part012Tests
         Assert.Equal("ISR", CStr(isr("txt79")))
         Assert.Equal(512.4D, CDec(isr("Enero")))
         Assert.Empty(New CLS_AcumuladosMensualBAL().GetAcum("1001", "01", "2023", "INVERT").Rows)
+    End Sub
+
+    ''' <summary>
+    ''' The monthly summary (AAN, xINC220010): the company's imported receipts of the year by month,
+    ''' under the year's rules (7 the perceptions, 8 the deductions, by regime); a cancelled receipt
+    ''' and another company's stay out.
+    ''' </summary>
+    <Fact>
+    Public Sub TheMonthlySummaryTotalsTheImportedReceiptsByMonth()
+        Dim cn As String = [GLOBAL].CONFIG.SystemConnectionString
+        SqlHelper.ExecuteNonQuery("INSERT INTO ReglasConceptosVisor (CLAVE, CONDICION, Periodo, TipoRegimen) VALUES ('7', '001,005', 2025, '02'), ('8', '002', 2025, '02'); " &
+                                  "INSERT INTO dbPERCDEDUSAT VALUES ('001', 'P', 'Sueldos'), ('005', 'P', 'Fondo de ahorro'), ('002', 'D', 'ISR'); " &
+                                  "INSERT INTO ReciboNomina_INV (NUM_DOC, EmisorRFC, Cancelado) VALUES (9101, 'RFC012', 0), (9102, 'RFC012', 0), (9103, 'RFC012', 1), (9104, 'OTRO', 0); " &
+                                  "INSERT INTO ComplementoNomina_INV (NUM_DOC, IdReciboNomina, FechaPago, TipoRegimen) VALUES " &
+                                  "(9201, 9101, '2025-01-15', '02'), (9202, 9102, '2025-02-15', '02'), (9203, 9103, '2025-01-31', '02'), (9204, 9104, '2025-01-15', '02'); " &
+                                  "INSERT INTO PercepcionesNomina_INV (NUM_DOC, IdComplementoNomina, TipoPercepcion, ImporteGravado, ImporteExento) VALUES " &
+                                  "(9301, 9201, '001', 1000, 0), (9302, 9201, '005', 0, 100), (9303, 9202, '001', 2000, 0), (9304, 9203, '001', 5000, 0), (9305, 9204, '001', 7000, 0); " &
+                                  "INSERT INTO DeduccionesNomina_INV (NUM_DOC, IdComplementoNomina, TipoDeduccion, Importe) VALUES (9401, 9201, '002', 150), (9402, 9202, '002', 300)", cn)
+        Dim callBack As New CLS_BackgroundCallBack
+        Dim steps As New List(Of String)
+        Dim meses As DataTable = Nothing
+        AddHandler callBack.GralCallBack, Sub(sender, e)
+                                              steps.Add(e.Response.StepCustom & e.Response.MssgError)
+                                              If e.Response.StepCustom = "LOADDATA" Then meses = CType(e.Response.Obj, DataTable)
+                                          End Sub
+
+        Call New CLS_VisorSatNomina_BAL().GetTotalNominaMesual(callBack, "RFC012", 2025)
+
+        Assert.Equal("INIT|LOADDATA|FINISHED", String.Join("|", steps))
+        Assert.Equal({1, 2}, meses.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("IdMes"))).ToArray())
+        Assert.Equal({1100D, 100D, 150D}, {CDec(meses.Rows(0)("TotalNomina")), CDec(meses.Rows(0)("TotalExento")), CDec(meses.Rows(0)("TotalISR"))})
+        Assert.Equal(2000D, CDec(meses.Rows(1)("TotalNomina")))
     End Sub
 End Class

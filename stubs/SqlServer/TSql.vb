@@ -4,8 +4,8 @@
 ' 'MM/dd/yyyy' date strings, and @names in one case; @@IDENTITY, @@ROWCOUNT, 'True'/'False' as bits,
 ' text CONVERTs compared as text, the IDENTITY, PRIMARY KEY CLUSTERED … ON [PRIMARY] and
 ' DEFAULT getdate() of CREATE and ALTER TABLE, #temporary tables, INFORMATION_SCHEMA.TABLES and
-' COLUMNS, @@TRANCOUNT; and it puts a semicolon between the statements of a batch. The functions
-' SQLite lacks are in SqlFunctions.
+' COLUMNS, @@TRANCOUNT, a number with a word right after it; and it puts a semicolon between the
+' statements of a batch. The functions SQLite lacks are in SqlFunctions.
 Imports System.Globalization
 Imports System.Text
 Imports System.Text.RegularExpressions
@@ -51,6 +51,8 @@ Public Module TSql
             If k + 1 < parts.Count Then s = Regex.Replace(s, "(?<![\w@#$])N$", "")
             If k + 1 < parts.Count Then s = Regex.Replace(s, "\+\s*$", "||")
             If k > 0 Then s = Regex.Replace(s, "^\s*\+", "||")
+            ' A number and the word written right after it are two tokens, as T-SQL reads IF 1 >= 2024BEGIN.
+            s = Regex.Replace(s, "(?<![\w@#$.])(\d+)(?=[A-DF-WYZa-df-wyz_])", "$1 ")
             s = Regex.Replace(s, "\[?\bdbo\]?\.", "", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bINFORMATION_SCHEMA\.(TABLES|COLUMNS)\b", "INFORMATION_SCHEMA_$1", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\[([^\]]*)\]", """$1""")
