@@ -77,7 +77,12 @@ Public Class Part012Tests
                                               If e.Response.StepCustom = "LOADDATA" Then meses = CType(e.Response.Obj, DataTable)
                                           End Sub
 
-        Call New CLS_VisorSatNomina_BAL().GetTotalNominaMesual(callBack, "RFC012", 2025)
+        Try
+            Call New CLS_VisorSatNomina_BAL().GetTotalNominaMesual(callBack, "RFC012", 2025)
+        Finally
+            SqlHelper.ExecuteNonQuery("DELETE FROM ReglasConceptosVisor; DELETE FROM dbPERCDEDUSAT; DELETE FROM ReciboNomina_INV WHERE NUM_DOC BETWEEN 9101 AND 9104; DELETE FROM ComplementoNomina_INV WHERE NUM_DOC BETWEEN 9201 AND 9204; " &
+                                      "DELETE FROM PercepcionesNomina_INV WHERE NUM_DOC BETWEEN 9301 AND 9305; DELETE FROM DeduccionesNomina_INV WHERE NUM_DOC BETWEEN 9401 AND 9402", cn)
+        End Try
 
         Assert.Equal("INIT|LOADDATA|FINISHED", String.Join("|", steps))
         Assert.Equal({1, 2}, meses.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("IdMes"))).ToArray())
