@@ -84,4 +84,26 @@ Public Class SqlServerTests
         Dim isr As DataRow = dt.Select("CLAVE_TRABAJADOR = '1002' AND CLAVE_CONCEPTO = '51'").Single()
         Assert.Equal(830.15D, CDec(isr("total")))
     End Sub
+
+    ''' <summary>
+    ''' The engine's table loads for a payroll (what MOD_TABLAS.SetTablasCalculoGeneral calls for an
+    ''' ordinary period of type 1, company 01, period 202402) each fill their table from the stand-in.
+    ''' </summary>
+    <Fact>
+    Public Sub EngineTableLoadsFillFromTheProcedures()
+        Dim tablas As Type = GetType(LORVAVEX.ESPIRIT.MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim I As Date = #1/16/2024#, F As Date = #1/31/2024#
+        For Each c As Object() In {New Object() {"SetTRABAJADORES", "1", "user", "01", "NO"}, New Object() {"SetDATOsNOMINA", "1", "01"},
+                                   New Object() {"SetNOMINA", "1", "01"}, New Object() {"SetACUMULADOS2", "202402", "1", "01"},
+                                   New Object() {"SetSALDOS", "1", "01"}, New Object() {"SetMOVIMIENTOS", I, F, "1", "01"},
+                                   New Object() {"SetAUSENTISMOSs", I, F, "1", "01"}, New Object() {"SetINCAPACIDADES", I, F, "1", "01"},
+                                   New Object() {"SetSALARIOsMINIMOSBYCLASE", "1", "01"}, New Object() {"SetTIPOsINTEGRACION", "01"},
+                                   New Object() {"SetPERcNOMINaANTERIOR", "1", I, "01"}, New Object() {"SetFESTIVOS", "01"}}
+            tablas.GetMethod(CStr(c(0))).Invoke(Nothing, c.Skip(1).ToArray())
+        Next
+        Dim rows As Func(Of String, Integer) = Function(name) DirectCast(tablas.GetField(name).GetValue(Nothing), DataTable).Rows.Count
+        Assert.Equal({3, 3, 3, 6, 1, 3, 1, 2, 1, 5, 3, 7}, {rows("gdtTRABAJADORES"), rows("gdtDATOsNOMINA"), rows("gdtPERcDEDUC"), rows("gdtACUMULADOS"),
+                     rows("gdtSALDOS"), rows("gdtMOVIMIENTOS"), rows("gdtFALTAS"), rows("gdtINCAPACIDADES"), rows("dbMINIMOS"),
+                     rows("dbTIPOSINTEGRACION"), rows("gdtPERcNOMINaANTERIOR"), rows("gdtFESTIVOS")})
+    End Sub
 End Class
