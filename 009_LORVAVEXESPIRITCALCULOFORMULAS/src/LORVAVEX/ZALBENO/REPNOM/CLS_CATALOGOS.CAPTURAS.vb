@@ -60,5 +60,21 @@ Partial Public Class CLS_CATALOGOS
     Public Shared Function GetGrupoPuestos(ByVal Empresa As String, ByVal ClaveGrupo As String) As DataTable
         Return Catalogo("sp_CLS_CATALOGOS_GetGrupoPuestos_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_GRUPO", ClaveGrupo))
     End Function
+
+    ''' <summary>The satellites of the product (R recibos, A auditoría, G resguardo) (ID, REFERENCIA); with an id, that one only.</summary>
+    Public Shared Function GetSatelitesByProductoId(ByVal Producto As String, ByVal Id As Integer) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetSatelitesByProductoId_", New SqlParameter("@PRODUCTO", Producto), New SqlParameter("@ID", Id))
+    End Function
+
+    ''' <summary>The company's branches, as GetCatalogoSucursalesPfl; Opcional S or N is handed on.</summary>
+    Public Shared Function GetCatalogoSucursalesOpcionalByGrupoPfl(ByVal Login As String, ByVal Empresa As String, ByVal Opcional As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoSucursalesPfl_", New SqlParameter("@LOGIN", Login), New SqlParameter("@CLAVE_EMPRESA", Empresa))
+    End Function
+
+
+    ''' <summary>The IMSS causes of a leave (CLAVE, DESCRIPCION).</summary>
+    Public Shared Function GetCausaIMSS() As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCausaIMSS_")
+    End Function
 End Class
 End Namespace
