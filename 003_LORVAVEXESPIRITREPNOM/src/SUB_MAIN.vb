@@ -60,7 +60,7 @@ Public Module SUB_MAIN
             Case "850015" : Return New NR850015
             Case "850016" : Return New NR850016 With {.Operacion_Origen = "N"}
             Case "850018" : Return New NR850018 With {.Operacion_Origen = "N"}
-            ' TODO #12: 73 (NR730011), once it compiles.
+            Case "73" : Return New LORVAVEX.NR730011
         End Select
     End Function
 

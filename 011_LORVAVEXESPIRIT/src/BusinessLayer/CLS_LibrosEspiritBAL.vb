@@ -64,6 +64,11 @@ Namespace BusinessLayer
         Public Sub New()
             MyBase.New("Conceptos", "49", "cve93 cve94 cve95 txt79 txt80 txt81 txt82 num340 cve99 cve98 cve350 cve344 cve345")
         End Sub
+
+        ''' <summary>The concepts of a type, P perceptions or D deductions (CLAVE_CONCEPTO, clave_nombre).</summary>
+        Public Function GetConceptosByTipo(ByVal Tipo As String) As DataTable
+            Return Execute(String.Format("SELECT cve93 AS CLAVE_CONCEPTO, cve93 + ' ' + txt79 AS clave_nombre FROM {0} WHERE cve94 = @p0 ORDER BY cve93", HeaderTableName), Tipo)
+        End Function
     End Class
 
     Public Class CLS_Departamentos_BAL
@@ -239,6 +244,14 @@ Namespace BusinessLayer
         Public Sub New()
             MyBase.New("sucursal", "7", "cve16 cve349 txt12 txt163")
         End Sub
+
+        ''' <summary>
+        ''' The company's branches, or with "*" every company's, each keyed company|branch (CLAVE_SUCURSAL,
+        ''' CLAVE_NOMBRE).
+        ''' </summary>
+        Public Function GetCatalogoSucursalTodoByEmpresa(ByVal Empresa As String) As DataTable
+            Return Execute(String.Format("SELECT cve349 + '|' + cve16 AS CLAVE_SUCURSAL, cve349 + ' ' + cve16 + ' ' + txt12 AS CLAVE_NOMBRE FROM {0} WHERE @p0 = '*' OR cve349 = @p0 ORDER BY cve349, cve16", HeaderTableName), Empresa)
+        End Function
     End Class
 
     Public Class CLS_TiposBajasBAL
@@ -356,6 +369,17 @@ Namespace BusinessLayer
         Public Sub New()
             MyBase.New("Periodos", "dbPERIODOS", "CLAVE_PERIODO TIPO_NOMINA FECHA_INICIAL FECHA_FINAL")
         End Sub
+
+        ''' <summary>Whether the period's payroll has been calculated, its kardex (EXISTE).</summary>
+        Public Function VerificaExistePeriodo(ByVal Periodo As String) As DataTable
+            Return Execute("SELECT CASE WHEN EXISTS (SELECT 1 FROM dbTRABNOMI_ACT WHERE CLAVE_PERIODO = @p0) THEN 1 ELSE 0 END AS EXISTE", Periodo)
+        End Function
+
+        ''' <summary>The payroll type's periods in the company, or with "*" in the group's companies (CLAVE_PERIODO).</summary>
+        Public Function GetPeriodo(ByVal TipoNomina As String, ByVal Empresa As String, ByVal Grupo As String) As DataTable
+            Return Execute("SELECT DISTINCT D.cve64 AS CLAVE_PERIODO FROM dbENC46 E INNER JOIN dbDET46 D ON D.NUM_DOC = E.NUM_DOC INNER JOIN dbENC102 C ON C.cve153 = E.CLAVE_EMPRESA " &
+                           "WHERE E.cve63 = @p0 AND (E.CLAVE_EMPRESA = @p1 OR (@p1 = '*' AND C.CLAVE_GRUPO = @p2)) ORDER BY D.cve64 DESC", TipoNomina, Empresa, Grupo)
+        End Function
     End Class
 
     Public Class CLS_HistTrabPuestosBAL
