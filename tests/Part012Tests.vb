@@ -54,6 +54,27 @@ Public Class Part012Tests
     End Sub
 
     ''' <summary>
+    ''' The accumulations screen's reconciliation: the month's accumulated amount of each concept
+    ''' against the company's imported receipts of the worker, a cancelled one left out.
+    ''' </summary>
+    <Fact>
+    Public Sub TheReconciliationChecksTheAccumulatedAmountsAgainstTheImportedReceipts()
+        Dim cn As String = [GLOBAL].CONFIG.SystemConnectionString
+        SqlHelper.ExecuteNonQuery("INSERT INTO ReciboNomina_INV (NUM_DOC, EmisorRFC, Cancelado) VALUES (9111, 'EDE010101AAA', 0), (9112, 'EDE010101AAA', 1); " &
+                                  "INSERT INTO ComplementoNomina_INV (NUM_DOC, IdReciboNomina, FechaPago, NumEmpleado) VALUES (9211, 9111, '2024-01-15', '1001'), (9212, 9112, '2024-01-31', '1001'); " &
+                                  "INSERT INTO DeduccionesNomina_INV (NUM_DOC, IdComplementoNomina, Clave, Importe) VALUES (9411, 9211, '51', 512.40), (9412, 9212, '51', 99)", cn)
+        Try
+            Dim enero As DataTable = New CLS_AcumuladosMensualBAL().GetAcumConciliacion("1001", "2024", "Enero", "INVERT", "01")
+            Dim isr As DataRow = enero.Select("CLAVE_CONCEPTO = '51'").Single()
+            Assert.Equal({512.4D, 512.4D, 1D}, {CDec(isr("ImportePagado")), CDec(isr("Comprobacion")), CDec(isr("verificacion"))})
+            Assert.Equal(0, CInt(enero.Select("CLAVE_CONCEPTO = 'DIAS'").Single()("verificacion")))
+        Finally
+            SqlHelper.ExecuteNonQuery("DELETE FROM ReciboNomina_INV WHERE NUM_DOC IN (9111, 9112); DELETE FROM ComplementoNomina_INV WHERE NUM_DOC IN (9211, 9212); " &
+                                      "DELETE FROM DeduccionesNomina_INV WHERE NUM_DOC IN (9411, 9412)", cn)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The monthly summary (AAN, xINC220010): the company's imported receipts of the year by month,
     ''' under the year's rules (7 the perceptions, 8 the deductions, by regime); a cancelled receipt
     ''' and another company's stay out.
