@@ -54,6 +54,69 @@ Public Class Part004Tests
         Assert.DoesNotContain("1003", reporte)
     End Sub
 
+    ''' <summary>
+    ''' The catalog import of departments, as a complement: the sheet is opened, reviewed and imported
+    ''' into the company's departments.
+    ''' </summary>
+    <Fact>
+    Public Sub DepartmentsOfTheSheetAreReviewedAndImported()
+        Dim vistas As List(Of String) = Importa({"01", "72", "VENTAS", "0", "01", ""})
+        Assert.DoesNotContain(vistas, Function(v) v.StartsWith("NR700011"))
+        Assert.Equal("VENTAS", CStr(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT txt2 FROM dbENC2 WHERE cve3 = '72' AND CLAVE_EMPRESA = '01'", gCONFIG.SystemConnectionString)))
+    End Sub
+
+    ''' <summary>A department of a cost center the company lacks is shown among the errors and not imported.</summary>
+    <Fact>
+    Public Sub ReviewShowsTheRowsInError()
+        Dim vistas As List(Of String) = Importa({"01", "73", "COMPRAS", "0", "99", ""})
+        Assert.Contains("NR700011: Linea 1: el centro de costos 99 no existe", vistas)
+        Assert.Equal(0, CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM dbENC2 WHERE cve3 = '73'", gCONFIG.SystemConnectionString)))
+    End Sub
+
+    ''' <summary>
+    ''' Runs the import screen's Abrir, Revisar and Importar, where enabled, on the departments' sheet (in the
+    ''' program's exportar folder) with the row given, as a complement; the windows it opened meanwhile, closed: the errors screen with its rows.
+    ''' </summary>
+    Private Shared Function Importa(ByVal fila() As String) As List(Of String)
+        Dim hoja As New DataTable
+        For Each c In {"empresa", "clave", "nombre", "cta_contable", "cve_centro", "cve_division"}
+            hoja.Columns.Add(c)
+        Next
+        hoja.Rows.Add(fila)
+        Dim archivo As String = Path.Combine(Application.StartupPath, "exportar", "Cat_Deptos.xls")
+        Directory.CreateDirectory(Path.GetDirectoryName(archivo))
+        Using libro As New DevExpress.Spreadsheet.Workbook
+            libro.Worksheets(0).Import(hoja, True, 0, 0)
+            libro.SaveDocument(archivo, DevExpress.Spreadsheet.DocumentFormat.Xlsx)
+        End Using
+        Dim vistas As New List(Of String)
+        Using F As New NR700010, cierra As New Timer With {.Interval = 200}
+            AddHandler cierra.Tick, Sub()
+                                        For Each otra As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot F).ToList()
+                                            Try
+                                                If TypeOf otra Is NR700011 Then
+                                                    vistas.AddRange(DirectCast(Control(Of DataGrid)(otra, "DataGrid1").DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) "NR700011: " & CStr(r("ERROR"))))
+                                                Else
+                                                    vistas.Add(otra.Text)
+                                                End If
+                                            Catch ex As Exception
+                                                vistas.Add(otra.Text & ": " & ex.Message)
+                                            Finally
+                                                otra.Close()
+                                            End Try
+                                        Next
+                                    End Sub
+            cierra.Start()
+            Control(Of ComboBox)(F, "cmbCatalogo").SelectedIndex = 7
+            Control(Of ComboBox)(F, "cmbOperacion").SelectedIndex = 1
+            For Each boton In {"btnAceptar", "btnRevisar", "btnexportar"}
+                If Control(Of Button)(F, boton).Enabled Then GetType(NR700010).GetMethod(boton & "_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(F, {Nothing, EventArgs.Empty})
+            Next
+        End Using
+        File.Delete(archivo)
+        Return vistas
+    End Function
+
     Private Shared Function Control(Of T)(ByVal F As Form, ByVal Nombre As String) As T
         Return DirectCast(F.GetType().GetProperty(Nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F), T)
     End Function
