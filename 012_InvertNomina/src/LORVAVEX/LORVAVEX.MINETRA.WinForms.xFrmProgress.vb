@@ -12,7 +12,11 @@ Namespace LORVAVEX.MINETRA.WinForms
             StartPosition = FormStartPosition.CenterScreen
             m_Grid.DataSource = ProgressTable
             Controls.Add(m_Grid)
-            AddHandler ProgressTable.RowChanged, Sub() Application.DoEvents()
+            ' The check gives the table its columns when it starts: the grid takes them with the first row.
+            AddHandler ProgressTable.RowChanged, Sub()
+                                                     If m_Grid.ColumnCount = 0 Then m_Grid.DataSource = Nothing : m_Grid.DataSource = ProgressTable
+                                                     Application.DoEvents()
+                                                 End Sub
         End Sub
     End Class
 End Namespace
