@@ -154,7 +154,7 @@ Public Class NR700011
             ' Only the COM reference is released; the workbook is not closed here, so the user
             ' keeps it.
             If xlApp IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
+                If System.Runtime.InteropServices.Marshal.IsComObject(xlApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
             End If
         End Try
 

@@ -120,7 +120,7 @@ Partial Public Class NR720010
             Label5.Visible = False
             ' This releases only this reference to Excel. The Excel window and its workbook remain
             ' open.
-            If xlsApp IsNot Nothing Then Marshal.ReleaseComObject(xlsApp)
+            If xlsApp IsNot Nothing AndAlso Marshal.IsComObject(xlsApp) Then Marshal.ReleaseComObject(xlsApp)
         End Try
     End Sub
 
