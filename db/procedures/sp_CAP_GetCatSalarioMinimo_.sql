@@ -1,0 +1,3 @@
+-- sp_CAP_GetCatSalarioMinimo_ @REGID (CLS_GENERAL.GetCatSalarioMinimo): the minimum wages by date and zone (A, B, C); 0 gives them all.
+SELECT rowid AS CVE_ENC, FECHA, MINIMO_A AS SALARIO_A, MINIMO_B AS SALARIO_B, MINIMO_C AS SALARIO_C, NULL AS SALARIO_TOPE, NULL AS ZONAF
+FROM dbSALARIOSMINIMOS WHERE @REGID = 0 OR rowid = @REGID ORDER BY FECHA DESC;
