@@ -74,8 +74,8 @@ Public Class Part004Tests
     End Sub
 
     ''' <summary>
-    ''' Runs the import screen's Abrir, Revisar and Importar, where enabled, on the departments' sheet (in the
-    ''' program's exportar folder) with the row given, as a complement; the windows it opened meanwhile, closed: the errors screen with its rows.
+    ''' Runs the import screen's Abrir, Revisar and Importar, where enabled, on the departments' sheet (where the
+    ''' program looks for it, with or without MONO_IOMAP) with the row given, as a complement; the windows it opened meanwhile, closed: the errors screen with its rows.
     ''' </summary>
     Private Shared Function Importa(ByVal fila() As String) As List(Of String)
         Dim hoja As New DataTable
@@ -83,8 +83,9 @@ Public Class Part004Tests
             hoja.Columns.Add(c)
         Next
         hoja.Rows.Add(fila)
-        Dim archivo As String = Path.Combine(Application.StartupPath, "exportar", "Cat_Deptos.xls")
-        Directory.CreateDirectory(Path.GetDirectoryName(archivo))
+        Dim carpeta As String = Path.Combine(Application.StartupPath, "exportar")
+        Directory.CreateDirectory(carpeta)
+        Dim archivo As String = Application.StartupPath & "\exportar\Cat_Deptos.xls"
         Using libro As New DevExpress.Spreadsheet.Workbook
             libro.Worksheets(0).Import(hoja, True, 0, 0)
             libro.SaveDocument(archivo, DevExpress.Spreadsheet.DocumentFormat.Xlsx)
@@ -114,6 +115,7 @@ Public Class Part004Tests
             Next
         End Using
         File.Delete(archivo)
+        If Not Directory.EnumerateFileSystemEntries(carpeta).Any() Then Directory.Delete(carpeta)
         Return vistas
     End Function
 
