@@ -21,5 +21,12 @@ Namespace BusinessLayer
             info.ClavesAT = Not IsDBNull(r("ClavesAT")) AndAlso Convert.ToBoolean(r("ClavesAT"))
             Return info
         End Function
+
+        ''' <summary>Saves the settings as the only row of dbINVERTCONFIG (the configuration screens AAA and AAF).</summary>
+        Public Sub SaveConfig(ByVal Info As CLS_InvertConfig_INFO)
+            DataLayer.CLS_Consulta.Execute("DELETE FROM dbINVERTCONFIG; INSERT INTO dbINVERTCONFIG (IdProject, Origin, TypeImport, InputPath, OutputPath, MoveFile, ProcessAutomatic, ProcessYear, ProcessMonth, ClavesAT) " &
+                                           "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9)", Info.IdProject, Info.Origin, Info.TypeImport, Info.InputPath, Info.OutputPath,
+                                           If(Info.MoveFile, 1, 0), If(Info.ProcessAutomatic, 1, 0), Info.ProcessYear, Info.processMonth, If(Info.ClavesAT, 1, 0))
+        End Sub
     End Class
 End Namespace

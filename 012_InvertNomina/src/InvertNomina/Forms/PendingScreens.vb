@@ -3,32 +3,6 @@
 ' empty screen. Issue 16 writes each screen in its own file and takes its shell out of here.
 
 Namespace InvertNomina.Forms
-    ''' <summary>Key AAA.</summary>
-    Public Class xINC100010
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-    End Class
-
-    ''' <summary>Key AAF.</summary>
-    Public Class xINC100011
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-    End Class
-
-    ''' <summary>Key AAB, AABAV.</summary>
-    Public Class xINC120010
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-        Public Property RowsPerPage As Integer
-    End Class
-
-    ''' <summary>Key AABTEST.</summary>
-    Public Class xINC120010back
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-    End Class
-
-    ''' <summary>Key AABAV.</summary>
-    Public Class xINC300011
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-    End Class
-
     ''' <summary>Key AAE.</summary>
     Public Class xINC140010
         Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
@@ -52,12 +26,6 @@ Namespace InvertNomina.Forms
         Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
     End Class
 
-    ''' <summary>Key AAI.</summary>
-    Public Class xINC170010
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-        Public Property Origen As Integer
-    End Class
-
     ''' <summary>Key AAJ.</summary>
     Public Class xINC180010
         Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
@@ -78,11 +46,6 @@ Namespace InvertNomina.Forms
         Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
     End Class
 
-    ''' <summary>Key AAO.</summary>
-    Public Class xINC230010
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-    End Class
-
     ''' <summary>Key xINC220010's Ver Detalle SAT.</summary>
     Public Class xINC240010
         Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
@@ -91,28 +54,8 @@ Namespace InvertNomina.Forms
         Public Property Clave As String
     End Class
 
-    ''' <summary>Key AAP.</summary>
-    Public Class xINC250010
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-    End Class
-
     ''' <summary>Key AAR.</summary>
     Public Class xINC260010
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-    End Class
-
-    ''' <summary>Key AAQ.</summary>
-    Public Class xINC270010
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-    End Class
-
-    ''' <summary>Key AAS.</summary>
-    Public Class xINC290010
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-    End Class
-
-    ''' <summary>Key AAU.</summary>
-    Public Class xINC310010
         Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
     End Class
 
@@ -121,23 +64,8 @@ Namespace InvertNomina.Forms
         Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
     End Class
 
-    ''' <summary>Key AEB.</summary>
-    Public Class xINC340010
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-    End Class
-
-    ''' <summary>Key AED.</summary>
-    Public Class xINC350010
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-    End Class
-
     ''' <summary>Key AEE.</summary>
     Public Class xINC360010
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-    End Class
-
-    ''' <summary>Key AAX.</summary>
-    Public Class NC610010
         Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
     End Class
 
@@ -145,14 +73,4 @@ End Namespace
 
 ' CLS_MenuOption names these two without .Forms, so they stand in the namespace InvertNomina.
 Namespace InvertNomina
-    ''' <summary>Key AAV.</summary>
-    Public Class xINC370010
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-    End Class
-
-    ''' <summary>Key AAW.</summary>
-    Public Class xINC380011
-        Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
-    End Class
-
 End Namespace
