@@ -76,5 +76,43 @@ Partial Public Class CLS_CATALOGOS
     Public Shared Function GetCausaIMSS() As DataTable
         Return Catalogo("sp_CLS_CATALOGOS_GetCausaIMSS_")
     End Function
+
+    ''' <summary>The SAT's contract types (CLAVE, DESCRIPCION).</summary>
+    Public Shared Function GetTiposContratosSAT() As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetTiposContratosSAT_")
+    End Function
+
+    ''' <summary>The company's contract types: their file, witnesses, SAT type and printing.</summary>
+    Public Shared Function GetTiposContratosByEmpresa(ByVal Empresa As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetTiposContratosByEmpresa_", New SqlParameter("@CLAVE_EMPRESA", Empresa))
+    End Function
+
+    ''' <summary>Adds the company's contract type, or changes it where the key stands.</summary>
+    Public Shared Sub ActualizaTiposContratos(ByVal Clave As String, ByVal Descripcion As String, ByVal Ruta As String, ByVal Categoria As Integer, ByVal Usuario As String,
+                                              ByVal Testigo1 As String, ByVal Direccion1 As String, ByVal Testigo2 As String, ByVal Direccion2 As String, ByVal Informacion As Integer,
+                                              ByVal ContratoSAT As String, ByVal ImpDefault As String, ByVal ImpRuta As String, ByVal Empresa As String, ByVal Aplica As Integer)
+        Catalogo("sp_CLS_CATALOGOS_ActualizaTiposContratos_", New SqlParameter("@CLAVE", Clave), New SqlParameter("@DESCRIPCION", Descripcion), New SqlParameter("@RUTA", Ruta),
+                 New SqlParameter("@CATEGORIA", Categoria), New SqlParameter("@USUARIO", Usuario), New SqlParameter("@TESTIGO1", Testigo1), New SqlParameter("@DIRECCION1", Direccion1),
+                 New SqlParameter("@TESTIGO2", Testigo2), New SqlParameter("@DIRECCION2", Direccion2), New SqlParameter("@INFORMACION", Informacion),
+                 New SqlParameter("@CONTRATO_SAT", If(ContratoSAT, "")), New SqlParameter("@IMP_DEFAULT", ImpDefault), New SqlParameter("@IMP_RUTA", ImpRuta),
+                 New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@APLICA", Aplica))
+    End Sub
+
+    ''' <summary>The STPS occupations (CLAVE, CLAVE_DESCRIPCION).</summary>
+    Public Shared Function GetCatalogoSTPSOcupaciones() As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoSTPSOcupaciones_")
+    End Function
+
+    ''' <summary>The general minimum wage in force today, the least a position may pay (0 when none is set).</summary>
+    Public Shared Function GetSalarioMinimoPuestos() As Double
+        Dim dt As DataTable = Catalogo("sp_CLS_CATALOGOS_GetSalarioMinimoPuestos_", New SqlParameter("@FECHA", Date.Today))
+        If dt.Rows.Count = 0 OrElse IsDBNull(dt.Rows(0)(0)) Then Return 0
+        Return CDbl(dt.Rows(0)(0))
+    End Function
+
+    ''' <summary>The company's positions a position may report to (CLAVE, DES_PUESTO), the position itself left out.</summary>
+    Public Shared Function GetCatPuestosJerarquicos(ByVal Empresa As String, ByVal Depto As String, ByVal Puesto As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatPuestosJerarquicos_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_DEPTO", Depto), New SqlParameter("@CLAVE_PUESTO", Puesto))
+    End Function
 End Class
 End Namespace
