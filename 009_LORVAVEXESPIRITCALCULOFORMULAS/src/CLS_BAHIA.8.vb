@@ -309,7 +309,7 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
             ' DateDiff by year counts calendar-year boundaries crossed, not full anniversaries.
             ' The + 1 makes the first year 1. Someone hired in December whose period ends the next
             ' January is looked up as year 2.
-            ANTIERiOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, 1, 1) + 1
+            ANTIERiOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
 
             Dim PROVABONOAG As Double
             ' The years are matched as a quoted value against the antiguedad column. If no row
@@ -340,7 +340,7 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
             Dim oCONCEPTOS = mCONCEPTOS
 
             Dim ANTIERiOR As Integer
-            ANTIERiOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, 1, 1) + 1
+            ANTIERiOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
 
             Dim PROVABONOAG As Double
             Dim strWhere As String = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANTIERiOR & "'"
@@ -367,7 +367,7 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
         Try
             Dim oCONCEPTOS = mCONCEPTOS
             Dim ANTIERiOR As Integer
-            ANTIERiOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, 1, 1) + 1
+            ANTIERiOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
 
             Dim PROVVACACIONES As Double
             Dim strWhere As String = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANTIERiOR & "'"
@@ -395,7 +395,7 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
         Try
             Dim oCONCEPTOS = mCONCEPTOS
             Dim ANTIERiOR As Integer
-            ANTIERiOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, 1, 1) + 1
+            ANTIERiOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
 
             Dim PROVPRIMAVACACIONES As Double
             Dim strWhere As String = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANTIERiOR & "'"

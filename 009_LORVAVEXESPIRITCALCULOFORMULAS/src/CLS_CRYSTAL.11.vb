@@ -347,7 +347,7 @@ Partial Public Class CLS_CRYSTAL
                 ' Cap1 is loaded again on every run, whether or not the concept is marked as
                 ' captured. A value typed into Cap1 by hand is replaced by the stored overdraft
                 ' for this worker, sequence and period.
-                mCONCEPTO.Cap1 = Global.ConsoftLogic.CLS_CONCEPTO.GetSobreGiro(mTRABAJADOR.Clave.Trim, mPERIODO.SecuenciaActual, mPERIODO.Clave)
+                mCONCEPTO.Cap1 = CLS_CONCEPTO.GetSobreGiro(mTRABAJADOR.Clave.Trim, mPERIODO.SecuenciaActual, mPERIODO.Clave)
                 mCONCEPTO.Total = mCONCEPTO.Cap1
             End With
 

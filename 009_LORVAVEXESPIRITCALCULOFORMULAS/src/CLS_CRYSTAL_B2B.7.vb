@@ -356,7 +356,7 @@ Partial Public Class CLS_CRYSTAL_B2B
 
             ' Tax on salary alone is computed once and reused for every difference below. It runs
             ' even when 51B is captured.
-            oTablaImp.CalculoReglamento113SinSubsEmp_(BaseMensual:=SueldoMensual)
+            oTablaImp.CalculoReglamento113SinSubsEmp_(SueldoMensual)
 
 
             '' ISR PTU

@@ -251,7 +251,6 @@ Partial Public Class CLS_CRYSTAL_CUN
             Dim PAGA_SN As Boolean = False
 
             With mPERIODO
-                .Dias()
 
             End With
 

@@ -1,3 +1,4 @@
+Imports Microsoft.VisualBasic
 Imports LORVAVEX.ESPIRIT
 Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 

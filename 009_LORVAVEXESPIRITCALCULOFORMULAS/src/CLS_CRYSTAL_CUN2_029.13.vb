@@ -536,14 +536,14 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
     ''' </summary>
     Public Function fnUltimoAniversario(ByVal FechaIngreso As DateTime) As DateTime
         Dim Aniversario As String
-        If Month(FechaIngreso) = 2 And Day(FechaIngreso) = 29 Then
+        If Month(FechaIngreso) = 2 And DateAndTime.Day(FechaIngreso) = 29 Then
             If Not Date.IsLeapYear(Date.Now.Year) Then
-                Aniversario = CStr(Day(FechaIngreso) - 1) + "/" + Month(FechaIngreso).ToString + "/" + Date.Now.Year.ToString
+                Aniversario = CStr(DateAndTime.Day(FechaIngreso) - 1) + "/" + Month(FechaIngreso).ToString + "/" + Date.Now.Year.ToString
             Else
-                Aniversario = Day(FechaIngreso).ToString + "/" + Month(FechaIngreso).ToString + "/" + Date.Now.Year.ToString
+                Aniversario = DateAndTime.Day(FechaIngreso).ToString + "/" + Month(FechaIngreso).ToString + "/" + Date.Now.Year.ToString
             End If
         Else
-            Aniversario = Day(FechaIngreso).ToString + "/" + Month(FechaIngreso).ToString + "/" + Date.Now.Year.ToString
+            Aniversario = DateAndTime.Day(FechaIngreso).ToString + "/" + Month(FechaIngreso).ToString + "/" + Date.Now.Year.ToString
         End If
 
 
@@ -556,14 +556,14 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
         If DateDiff(DateInterval.Day, AniversarioDate, Date.Now) > 0 Then
             Return AniversarioDate
         Else
-            If Month(FechaIngreso) = 2 And Day(FechaIngreso) = 29 Then
+            If Month(FechaIngreso) = 2 And DateAndTime.Day(FechaIngreso) = 29 Then
                 If Not Date.IsLeapYear((Date.Now.Year - 1)) Then
-                    Aniversario = CStr(Day(FechaIngreso) - 1) + "/" + Month(FechaIngreso).ToString + "/" + CStr(Date.Now.Year - 1)
+                    Aniversario = CStr(DateAndTime.Day(FechaIngreso) - 1) + "/" + Month(FechaIngreso).ToString + "/" + CStr(Date.Now.Year - 1)
                 Else
-                    Aniversario = Day(FechaIngreso).ToString + "/" + Month(FechaIngreso).ToString + "/" + CStr(Date.Now.Year - 1)
+                    Aniversario = DateAndTime.Day(FechaIngreso).ToString + "/" + Month(FechaIngreso).ToString + "/" + CStr(Date.Now.Year - 1)
                 End If
             Else
-                Aniversario = Day(FechaIngreso).ToString + "/" + Month(FechaIngreso).ToString + "/" + CStr(Date.Now.Year - 1)
+                Aniversario = DateAndTime.Day(FechaIngreso).ToString + "/" + Month(FechaIngreso).ToString + "/" + CStr(Date.Now.Year - 1)
             End If
             Return Convert.ToDateTime(Aniversario)
         End If

@@ -474,7 +474,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                                          , ByVal mSALDOS As CLS_SALDOS_COLLECTION _
                                          , ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Dim mc44 As CLS_CONCEPTO
-        Dim mc54 As CLS_SALDO
+        Dim mc54 As CLS_SALDOS
         Try
             mc44 = mCONCEPTOS.Item("44")
             If mc44.Capturado = True Then
@@ -513,7 +513,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                                          , ByVal mSALDOS As CLS_SALDOS_COLLECTION _
                                          , ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Dim mc44A As CLS_CONCEPTO
-        Dim mc54A As CLS_SALDO
+        Dim mc54A As CLS_SALDOS
 
         Try
             mc44A = mCONCEPTOS.Item("44A")

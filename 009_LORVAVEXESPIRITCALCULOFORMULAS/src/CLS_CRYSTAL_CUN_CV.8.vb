@@ -23,7 +23,6 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
         Try
             Dim CONCEPTOS = mCONCEPTOS
             Dim Trabajador = mTRABAJADOR
-            Dim Manuales = mANUALES
             Dim SMD, UMA As Double
             '--OBTENER LA UMA O EL SALARIO SEGUN LA PARAMETRIZACION DEL CONCEPTO--
             SMD = IIf(CONCEPTOS.Item("52").AplicaUma = "SI", gParams02.UMA_Diario, gParams02.SalarioMinimoDf)

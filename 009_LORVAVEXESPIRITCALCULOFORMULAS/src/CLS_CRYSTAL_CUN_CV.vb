@@ -21,31 +21,31 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
-                    If .Item(CONCEPTO._01).Capturado Then
+                    If .Item("01").Capturado Then
                         ' Cap1 is a day count priced at SueldoDiario and also sets DNOM. Cap2 is
                         ' an amount used as entered. Cap1 is checked first.
-                        If .Item(CONCEPTO._01).Cap1 <> Nothing Then
+                        If .Item("01").Cap1 <> Nothing Then
                             ' This overwrites DNOM, while p_02_SeptimoDia adds its days to DNOM
                             ' with +=, so this routine has to run before that one or the
                             ' seventh-day days are lost.
-                            .Item(CONCEPTO._DNOM).Total = .Item(CONCEPTO._01).Cap1
-                            .Item(CONCEPTO._01).Total = mTRABAJADOR.SueldoDiario * .Item(CONCEPTO._01).Cap1
-                        ElseIf .Item(CONCEPTO._01).Cap2 <> Nothing Then
-                            .Item(CONCEPTO._01).Total = .Item(CONCEPTO._01).Cap2
+                            .Item("DNOM").Total = .Item("01").Cap1
+                            .Item("01").Total = mTRABAJADOR.SueldoDiario * .Item("01").Cap1
+                        ElseIf .Item("01").Cap2 <> Nothing Then
+                            .Item("01").Total = .Item("01").Cap2
                         Else
-                            .Item(CONCEPTO._01).Total = 0
+                            .Item("01").Total = 0
                         End If
                     ' Days captured in DVIG take priority over the automatic kardex path below.
-                    ElseIf .Item(CONCEPTO._DVIG).Capturado Then
+                    ElseIf .Item("DVIG").Capturado Then
 
-                        .Item(CONCEPTO._01).Cap1 = .Item(CONCEPTO._DVIG).Total
-                        .Item(CONCEPTO._01).Total = mTRABAJADOR.SueldoDiario * .Item(CONCEPTO._01).Cap1
+                        .Item("01").Cap1 = .Item("DVIG").Total
+                        .Item("01").Total = mTRABAJADOR.SueldoDiario * .Item("01").Cap1
 
                     Else
                         ' When nothing was captured the days come from DVIG. Cap1 is filled first
                         ' so the plain branch below can multiply it, e.g. 15 days × 300.00 =
                         ' 4500.00.
-                        .Item(CONCEPTO._01).Cap1 = .Item(CONCEPTO._DVIG).Total
+                        .Item("01").Cap1 = .Item("DVIG").Total
 
                         ' The kardex is loaded before the check because the validation that
                         ' follows is made on the worker's movements.
@@ -55,9 +55,9 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         ' multiplication by Cap1.
                         If mTRABAJADOR.GetValidaSueldosVigenciaMovimiento(mTRABAJADOR.ClaveCompania.Trim, mPERIODO.tipoNomina.ToString.Trim) And modo = "N" Then
                             mTRABAJADOR.MovimientoEnPeriodoActualVigenciasSueldoDiario(mTRABAJADOR, mPERIODO.tipoNomina.ToString.Trim)
-                            .Item(CONCEPTO._01).Total = mTRABAJADOR.vig_sueldo_diario
+                            .Item("01").Total = mTRABAJADOR.vig_sueldo_diario
                         Else
-                            .Item(CONCEPTO._01).Total = mTRABAJADOR.SueldoDiario * .Item(CONCEPTO._01).Cap1
+                            .Item("01").Total = mTRABAJADOR.SueldoDiario * .Item("01").Cap1
                         End If
 
 
@@ -65,12 +65,12 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
                     ' Exento has to be set before Gravado is derived from it. With Exento at 0 the
                     ' whole Total is taxable.
-                    .Item(CONCEPTO._01).Exento = 0
-                    .Item(CONCEPTO._01).Gravado = .Item(CONCEPTO._01).Total - .Item(CONCEPTO._01).Exento
+                    .Item("01").Exento = 0
+                    .Item("01").Gravado = .Item("01").Total - .Item("01").Exento
 
                     ' PGR1 is a running sum that this routine adds to and never resets, so running
                     ' it twice in one pass counts the salary twice.
-                    .Item(CONCEPTO._PGR1).Total += .Item(CONCEPTO._01).Total
+                    .Item("PGR1").Total += .Item("01").Total
                 End With
             End With
         Catch ex As Exception
@@ -85,15 +85,15 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
     Function p_01A_Honorarios(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mCONCEPTOS
-                If .Item(CONCEPTO._01A).Capturado Then
-                    .Item(CONCEPTO._01A).Total = .Item(CONCEPTO._01A).Cap1
+                If .Item("01A").Capturado Then
+                    .Item("01A").Total = .Item("01A").Cap1
                 Else
-                    .Item(CONCEPTO._01A).Total = mTRABAJADOR.SueldoMensual
+                    .Item("01A").Total = mTRABAJADOR.SueldoMensual
                 End If
                 ' PGR1 is added to before Exento and Gravado are set. Only Total feeds the sum.
-                .Item(CONCEPTO._PGR1).Total += .Item(CONCEPTO._01A).Total
-                .Item(CONCEPTO._01A).Exento = 0
-                .Item(CONCEPTO._01A).Gravado = .Item(CONCEPTO._01A).Total - .Item(CONCEPTO._01A).Exento
+                .Item("PGR1").Total += .Item("01A").Total
+                .Item("01A").Exento = 0
+                .Item("01A").Gravado = .Item("01A").Total - .Item("01A").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_01A_Honorarios : " & ex.Message)
@@ -107,13 +107,13 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
     Function p_01B_HonorariosAsimilables(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
             With mCONCEPTOS
-                If .Item(CONCEPTO._01B).Capturado Then
-                    .Item(CONCEPTO._01B).Total = .Item(CONCEPTO._01B).Cap1
+                If .Item("01B").Capturado Then
+                    .Item("01B").Total = .Item("01B").Cap1
 
                 End If
-                .Item(CONCEPTO._01B).Exento = 0
+                .Item("01B").Exento = 0
 
-                .Item(CONCEPTO._01B).Gravado = .Item(CONCEPTO._01B).Total - .Item(CONCEPTO._01B).Exento
+                .Item("01B").Gravado = .Item("01B").Total - .Item("01B").Exento
 
             End With
         Catch ex As Exception
@@ -128,14 +128,14 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
     ''' </summary>
     Function p_02_SeptimoDia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            With mCONCEPTOS(CONCEPTO._02)
+            With mCONCEPTOS("02")
                 If .Capturado Then
                     If .Cap1 <> Nothing Then
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                         ' Days captured here are added to DNOM and also written to SEPD.Total, so
                         ' later readers of SEPD see the captured count.
-                        mCONCEPTOS(CONCEPTO._DNOM).Total += .Cap1
-                        mCONCEPTOS(CONCEPTO._SEPD).Total = .Cap1
+                        mCONCEPTOS("DNOM").Total += .Cap1
+                        mCONCEPTOS("SEPD").Total = .Cap1
                     ElseIf .Cap2 <> Nothing Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> Nothing Then
@@ -147,16 +147,16 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                     ' The test is an exact match on "NO". It picks the SEPD captured days (Cap1)
                     ' over the SEPD total (Total).
                     If MOD_GLOBAL.gPARAMS02.PagoVigencia = "NO" Then
-                        .Cap1 = mCONCEPTOS(CONCEPTO._SEPD).Cap1
+                        .Cap1 = mCONCEPTOS("SEPD").Cap1
                     Else
-                        .Cap1 = mCONCEPTOS(CONCEPTO._SEPD).Total
+                        .Cap1 = mCONCEPTOS("SEPD").Total
                     End If
 
                     ' For example, 1 day × 300.00 = 300.00. If SEPD has no days, Total becomes 0.
                     .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                 End If
-                mCONCEPTOS(CONCEPTO._02).Exento = 0
-                mCONCEPTOS(CONCEPTO._02).Gravado = mCONCEPTOS(CONCEPTO._02).Total - mCONCEPTOS(CONCEPTO._02).Exento
+                mCONCEPTOS("02").Exento = 0
+                mCONCEPTOS("02").Gravado = mCONCEPTOS("02").Total - mCONCEPTOS("02").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_02_SeptimoDia : " & ex.Message)
@@ -167,10 +167,10 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
     Function p_02A_FaltaInjust(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            With mCONCEPTOS(CONCEPTO._02A)
+            With mCONCEPTOS("02A")
                 If .Capturado Then
                     If .Cap1 <> Nothing Then
-                        mCONCEPTOS(CONCEPTO._DIASF).Total = .Cap1
+                        mCONCEPTOS("DIASF").Total = .Cap1
                         ' A captured day count is written back to DIASF and turned into a negative
                         ' deduction, e.g. 2 × 300.00 × -1 = -600.00. Cap2 and Cap3 amounts keep
                         ' the sign they were entered with.
@@ -186,11 +186,11 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                     ' When nothing was captured, the days come from DIASF. This pairing of a
                     ' concept with a day counter is repeated in each of the absence routines
                     ' below.
-                    .Cap1 = mCONCEPTOS(CONCEPTO._DIASF).Total
-                    If mCONCEPTOS(CONCEPTO._DIASF).Total >= 15 Then
-                        .Total = (mCONCEPTOS(CONCEPTO._DIASF).Total * mTRABAJADOR.SueldoDiario) * -1
+                    .Cap1 = mCONCEPTOS("DIASF").Total
+                    If mCONCEPTOS("DIASF").Total >= 15 Then
+                        .Total = (mCONCEPTOS("DIASF").Total * mTRABAJADOR.SueldoDiario) * -1
                     Else
-                        .Total = (mCONCEPTOS(CONCEPTO._DIASF).Total * mTRABAJADOR.SueldoDiario) * -1
+                        .Total = (mCONCEPTOS("DIASF").Total * mTRABAJADOR.SueldoDiario) * -1
                     End If
                 End If
                 .Exento = 0
@@ -203,10 +203,10 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
     Function p_02B_IncapEG(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            With mCONCEPTOS(CONCEPTO._02B)
+            With mCONCEPTOS("02B")
                 If .Capturado Then
                     If .Cap1 <> Nothing Then
-                        mCONCEPTOS(CONCEPTO._DINCAP).Total = .Cap1
+                        mCONCEPTOS("DINCAP").Total = .Cap1
                         ' The same pattern with the DINCAP counter: captured days go to the
                         ' counter, and the computed amount is negative.
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
@@ -218,8 +218,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS(CONCEPTO._DINCAP).Total
-                    .Total = (mCONCEPTOS(CONCEPTO._DINCAP).Total * mTRABAJADOR.SueldoDiario) * -1
+                    .Cap1 = mCONCEPTOS("DINCAP").Total
+                    .Total = (mCONCEPTOS("DINCAP").Total * mTRABAJADOR.SueldoDiario) * -1
                 End If
                 .Exento = 0
                 .Gravado = .Total - .Exento
@@ -231,11 +231,11 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
     Function p_02C_IncapMaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            With mCONCEPTOS(CONCEPTO._02C)
+            With mCONCEPTOS("02C")
                 If .Capturado Then
                     If .Cap1 <> Nothing Then
                         ' The same pattern with the DIASM counter.
-                        mCONCEPTOS(CONCEPTO._DIASM).Total = .Cap1
+                        mCONCEPTOS("DIASM").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> Nothing Then
                         .Total = .Cap2
@@ -245,8 +245,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS(CONCEPTO._DIASM).Total
-                    .Total = (mCONCEPTOS(CONCEPTO._DIASM).Total * mTRABAJADOR.SueldoDiario) * -1
+                    .Cap1 = mCONCEPTOS("DIASM").Total
+                    .Total = (mCONCEPTOS("DIASM").Total * mTRABAJADOR.SueldoDiario) * -1
                 End If
                 .Exento = 0
                 .Gravado = .Total - .Exento
@@ -258,11 +258,11 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
     Function p_02D_IncapRT(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            With mCONCEPTOS(CONCEPTO._02D)
+            With mCONCEPTOS("02D")
                 If .Capturado Then
                     If .Cap1 <> Nothing Then
                         ' The same pattern with the DIAST counter.
-                        mCONCEPTOS(CONCEPTO._DIAST).Total = .Cap1
+                        mCONCEPTOS("DIAST").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> Nothing Then
                         .Total = .Cap2
@@ -272,8 +272,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS(CONCEPTO._DIAST).Total
-                    .Total = (mCONCEPTOS(CONCEPTO._DIAST).Total * mTRABAJADOR.SueldoDiario) * -1
+                    .Cap1 = mCONCEPTOS("DIAST").Total
+                    .Total = (mCONCEPTOS("DIAST").Total * mTRABAJADOR.SueldoDiario) * -1
                 End If
                 .Exento = 0
                 .Gravado = .Total - .Exento
@@ -285,11 +285,11 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
     Function p_02E_PermisoSolidario(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            With mCONCEPTOS(CONCEPTO._02E)
+            With mCONCEPTOS("02E")
                 If .Capturado Then
                     If .Cap1 <> Nothing Then
                         ' The same pattern with the DIASO counter.
-                        mCONCEPTOS(CONCEPTO._DIASO).Total = .Cap1
+                        mCONCEPTOS("DIASO").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> Nothing Then
                         .Total = .Cap2
@@ -299,8 +299,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS(CONCEPTO._DIASO).Total
-                    .Total = (mCONCEPTOS(CONCEPTO._DIASO).Total * mTRABAJADOR.SueldoDiario) * -1
+                    .Cap1 = mCONCEPTOS("DIASO").Total
+                    .Total = (mCONCEPTOS("DIASO").Total * mTRABAJADOR.SueldoDiario) * -1
                 End If
                 .Exento = 0
                 .Gravado = .Total - .Exento
@@ -313,11 +313,11 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
     Function p_02F_PermisoSSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            With mCONCEPTOS(CONCEPTO._02F)
+            With mCONCEPTOS("02F")
                 If .Capturado Then
                     If .Cap1 <> Nothing Then
                         ' The same pattern with the DIASP counter.
-                        mCONCEPTOS(CONCEPTO._DIASP).Total = .Cap1
+                        mCONCEPTOS("DIASP").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> Nothing Then
                         .Total = .Cap2
@@ -327,8 +327,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS(CONCEPTO._DIASP).Total
-                    .Total = (mCONCEPTOS(CONCEPTO._DIASP).Total * mTRABAJADOR.SueldoDiario) * -1
+                    .Cap1 = mCONCEPTOS("DIASP").Total
+                    .Total = (mCONCEPTOS("DIASP").Total * mTRABAJADOR.SueldoDiario) * -1
                 End If
                 .Exento = 0
                 .Gravado = .Total - .Exento
@@ -341,12 +341,12 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
     Function p_02G_Retardos(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            With mCONCEPTOS(CONCEPTO._02G)
+            With mCONCEPTOS("02G")
                 If .Capturado Then
                     If .Cap1 <> Nothing Then
                         ' The same pattern with the DIASR counter. Each day is priced at
                         ' SueldoDiario.
-                        mCONCEPTOS(CONCEPTO._DIASR).Total = .Cap1
+                        mCONCEPTOS("DIASR").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> Nothing Then
                         .Total = .Cap2
@@ -356,8 +356,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS(CONCEPTO._DIASR).Total
-                    .Total = (mCONCEPTOS(CONCEPTO._DIASR).Total * mTRABAJADOR.SueldoDiario) * -1
+                    .Cap1 = mCONCEPTOS("DIASR").Total
+                    .Total = (mCONCEPTOS("DIASR").Total * mTRABAJADOR.SueldoDiario) * -1
                 End If
                 .Exento = 0
                 .Gravado = .Total - .Exento
@@ -369,11 +369,11 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
     Function p_02H_Suspendido(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            With mCONCEPTOS(CONCEPTO._02H)
+            With mCONCEPTOS("02H")
                 If .Capturado Then
                     If .Cap1 <> Nothing Then
                         ' The same pattern with the DIASS counter.
-                        mCONCEPTOS(CONCEPTO._DIASS).Total = .Cap1
+                        mCONCEPTOS("DIASS").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> Nothing Then
                         .Total = .Cap2
@@ -383,8 +383,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS(CONCEPTO._DIASS).Total
-                    .Total = (mCONCEPTOS(CONCEPTO._DIASS).Total * mTRABAJADOR.SueldoDiario) * -1
+                    .Cap1 = mCONCEPTOS("DIASS").Total
+                    .Total = (mCONCEPTOS("DIASS").Total * mTRABAJADOR.SueldoDiario) * -1
                 End If
                 .Exento = 0
                 .Gravado = .Total - .Exento
@@ -396,11 +396,11 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
     Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            With mCONCEPTOS(CONCEPTO._02I)
+            With mCONCEPTOS("02I")
                 If .Capturado Then
                     If .Cap1 <> Nothing Then
                         ' Captured days go to DIASC and are made negative here.
-                        mCONCEPTOS(CONCEPTO._DIASC).Total = .Cap1
+                        mCONCEPTOS("DIASC").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> Nothing Then
                         .Total = .Cap2
@@ -410,10 +410,10 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS(CONCEPTO._DIASC).Total
+                    .Cap1 = mCONCEPTOS("DIASC").Total
                     ' The computed branch has no -1 factor, so DIASC days give a positive amount,
                     ' e.g. 2 × 300.00 = 600.00.
-                    .Total = (mCONCEPTOS(CONCEPTO._DIASC).Total * mTRABAJADOR.SueldoDiario)
+                    .Total = (mCONCEPTOS("DIASC").Total * mTRABAJADOR.SueldoDiario)
                 End If
                 .Exento = 0
                 .Gravado = .Total - .Exento
@@ -426,7 +426,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
     Function p_02P_PermisoPaternidad(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
-            With mCONCEPTOS(CONCEPTO._02P)
+            With mCONCEPTOS("02P")
                 If .Capturado Then
                     ' Here Cap1 is an amount used as entered, not a day count. There are no Cap2
                     ' or Cap3 alternatives.
@@ -436,10 +436,10 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS(CONCEPTO._DPXP).Total
+                    .Cap1 = mCONCEPTOS("DPXP").Total
                     ' The computed branch prices the DPXP days positively, e.g. 5 × 300.00 =
                     ' 1500.00.
-                    .Total = (mCONCEPTOS(CONCEPTO._DPXP).Total * mTRABAJADOR.SueldoDiario)
+                    .Total = (mCONCEPTOS("DPXP").Total * mTRABAJADOR.SueldoDiario)
                 End If
                 .Exento = 0
                 .Gravado = .Total - .Exento
@@ -453,11 +453,11 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
     Function p_02J_DescansoXVac(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
-            With mCONCEPTOS(CONCEPTO._02J)
+            With mCONCEPTOS("02J")
                 If .Capturado Then
                     If .Cap1 <> Nothing Then
                         ' The same pattern with the DIASX counter.
-                        mCONCEPTOS(CONCEPTO._DIASX).Total = .Cap1
+                        mCONCEPTOS("DIASX").Total = .Cap1
                         .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> Nothing Then
                         .Total = .Cap2
@@ -467,8 +467,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         .Total = 0
                     End If
                 Else
-                    .Cap1 = mCONCEPTOS(CONCEPTO._DIASX).Total
-                    .Total = (mCONCEPTOS(CONCEPTO._DIASX).Total * mTRABAJADOR.SueldoDiario) * -1
+                    .Cap1 = mCONCEPTOS("DIASX").Total
+                    .Total = (mCONCEPTOS("DIASX").Total * mTRABAJADOR.SueldoDiario) * -1
                 End If
                 .Exento = 0
                 .Gravado = .Total - .Exento
@@ -486,16 +486,16 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
                 ' Capturado is not checked. When none of Cap1, Cap2 or Cap3 is set, Total keeps
                 ' its prior value and that value is still added to PGR1.
-                If .Item(CONCEPTO._03).Cap1 <> Nothing Then
-                    .Item(CONCEPTO._03).Total = .Item(CONCEPTO._03).Cap1
-                ElseIf .Item(CONCEPTO._03).Cap2 <> Nothing Then
-                    .Item(CONCEPTO._03).Total = .Item(CONCEPTO._03).Cap2
-                ElseIf .Item(CONCEPTO._03).Cap3 <> Nothing Then
-                    .Item(CONCEPTO._03).Total = .Item(CONCEPTO._03).Cap3
+                If .Item("03").Cap1 <> Nothing Then
+                    .Item("03").Total = .Item("03").Cap1
+                ElseIf .Item("03").Cap2 <> Nothing Then
+                    .Item("03").Total = .Item("03").Cap2
+                ElseIf .Item("03").Cap3 <> Nothing Then
+                    .Item("03").Total = .Item("03").Cap3
                 End If
-                .Item(CONCEPTO._PGR1).Total += .Item(CONCEPTO._03).Total
-                .Item(CONCEPTO._03).Exento = 0
-                .Item(CONCEPTO._03).Gravado = .Item(CONCEPTO._03).Total - .Item(CONCEPTO._03).Exento
+                .Item("PGR1").Total += .Item("03").Total
+                .Item("03").Exento = 0
+                .Item("03").Gravado = .Item("03").Total - .Item("03").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_03_COMISIONES_() : " & ex.Message)
@@ -518,12 +518,12 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         Dim cuartos As Integer = 0
                         ' Total is zeroed first so that the += below, and the paths that leave
                         ' Total untouched, start from 0.
-                        mCONCEPTOS(CONCEPTO._04).Total = 0
-                        If mCONCEPTOS(CONCEPTO._04).Capturado Then
+                        mCONCEPTOS("04").Total = 0
+                        If mCONCEPTOS("04").Capturado Then
                             ' Captured: rooms × the CuartosExtras rate plus the Cap2 amount, e.g.
                             ' 2 × 150.00 + 50.00 = 350.00.
-                            mCONCEPTOS(CONCEPTO._04).Total = mCONCEPTOS(CONCEPTO._04).Cap1 * MOD_GLOBAL.gPARAMS02.CuartosExtras
-                            mCONCEPTOS(CONCEPTO._04).Total += mCONCEPTOS(CONCEPTO._04).Cap2
+                            mCONCEPTOS("04").Total = mCONCEPTOS("04").Cap1 * MOD_GLOBAL.gPARAMS02.CuartosExtras
+                            mCONCEPTOS("04").Total += mCONCEPTOS("04").Cap2
                         Else
                             ' Otherwise the rooms and cost for the period's dates come from
                             ' CalculoCuartosExtras. The form key is passed upper-cased and
@@ -540,14 +540,14 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                                 End If
                                 ' An empty result sets Cap1 and Total to 0. A Nothing table leaves
                                 ' Cap1 as it was and Total at 0.
-                                mCONCEPTOS(CONCEPTO._04).Cap1 = cuartos
-                                mCONCEPTOS(CONCEPTO._04).Total = costo
+                                mCONCEPTOS("04").Cap1 = cuartos
+                                mCONCEPTOS("04").Total = costo
                             End If
                         End If
 
-                        mCONCEPTOS(CONCEPTO._PGR1).Total += mCONCEPTOS(CONCEPTO._04).Total
-                        mCONCEPTOS(CONCEPTO._04).Exento = 0
-                        mCONCEPTOS(CONCEPTO._04).Gravado = mCONCEPTOS(CONCEPTO._04).Total - mCONCEPTOS(CONCEPTO._04).Exento
+                        mCONCEPTOS("PGR1").Total += mCONCEPTOS("04").Total
+                        mCONCEPTOS("04").Exento = 0
+                        mCONCEPTOS("04").Gravado = mCONCEPTOS("04").Total - mCONCEPTOS("04").Exento
 
                     End With
                 End With

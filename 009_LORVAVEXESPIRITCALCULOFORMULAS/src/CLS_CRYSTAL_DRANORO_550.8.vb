@@ -28,7 +28,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550 : Implements I_FORMULARIO
             Dim salminimo As Double = IIf(lc("52").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             Dim salminimobim As Double = IIf(lc("52").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             ''Dias del mes
-            Dim diasMes As Integer = DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
+            Dim diasMes As Integer = Date.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
             'dias de descuento imss
             Dim diasdescuentoAus As Integer = lanuales("DAUS").AcumuladoMensual
             ' Disability days are taken out of the month's accumulated absences so they are not
@@ -346,7 +346,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550 : Implements I_FORMULARIO
                         Dim PERC_Value As Double = .Item("51").Total + .Item("51B").Total + .Item("51C").Total
                         ' Loads the worker's basic kardex before the pension calculation runs.
                         mTRABAJADOR.LoadKardexBasico()
-                        .Item("55").Total = UTILERIAS.CLS_CONCEPTO.CalculaPensionAlimenticia(mTRABAJADOR.ClaveCompania, mTRABAJADOR.Clave, lperiodo.TipoNomina, lperiodo.Clave, .Item("PERC").Total, PERC_Value, .Item("51A").Total, .Item("52").Total, 0, 0, 0, 0, 0, 0, .Item("NOGR").Total)
+                        .Item("55").Total = CLS_CONCEPTO.CalculaPensionAlimenticia(mTRABAJADOR.ClaveCompania, mTRABAJADOR.Clave, lperiodo.TipoNomina, lperiodo.Clave, .Item("PERC").Total, PERC_Value, .Item("51A").Total, .Item("52").Total, 0, 0, 0, 0, 0, 0, .Item("NOGR").Total)
                     End If
                 End With
             End With
@@ -367,7 +367,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550 : Implements I_FORMULARIO
             Dim lt As CLS_TRABAJADORc = mTRABAJADOR
             ' Category "C" always uses a 30-day month. Other categories use the calendar days of
             ' the month containing the period start.
-            Dim diasMes As Double = IIf(lt.CategoriaFactor.Trim = "C", 30, DaysInMonth(lp.FechaInicial.Year, lp.FechaInicial.Month))
+            Dim diasMes As Double = IIf(lt.CategoriaFactor.Trim = "C", 30, Date.DaysInMonth(lp.FechaInicial.Year, lp.FechaInicial.Month))
 
 
             'valida que sean dos quincenas completas 31 dias 

@@ -2,7 +2,6 @@ Imports Espirit
 Imports System.Math
 Imports System.IO.FileStream
 Imports System.Double
-Imports System.DateTime
 
 
 Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
@@ -32,7 +31,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
             Dim ValorUMAGdl As Double = IIf(_mCONCEPTOS.Item("52").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             Dim mDiasMeses As Integer
             '-------------------------------------------------------------------
-            mDiasMeses = DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
+            mDiasMeses = Date.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
 
             Dim DiasAus As Integer
             Dim DiasIncap As Integer
@@ -217,7 +216,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
             Dim ValorUMAGdl As Double = IIf(_mCONCEPTOS.Item("52").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             Dim mDiasMeses As Integer
 
-            mDiasMeses = DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
+            mDiasMeses = Date.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
 
             Dim DiasAus As Integer
             Dim DiasIncap As Integer

@@ -333,7 +333,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR : Implements I_FORMULARIO
                     ' zero.
                     oCpto_54.Total = .Item("42").Total
                     .Item("54A").Total = .Item("42").Total
-                    If mPERIODO.TipoNomina = CLS_PERIODO.enumTipoNomina.Aguinaldo Then
+                    If mPERIODO.TipoNomina = 6 Then
 
                         oCpto_54.Total = 0
                         .Item("54A").Total = 0

@@ -15,7 +15,6 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
             mTRABAJADORc = mTRABAJADOR
             Dim CONCEPTOS = mCONCEPTOS
             Dim PERIODO = mPERIODO
-            Dim MANUALES = mANUALES
             Dim Limite_Inferior As Double, Cuota_Fija As Double, Excedente As Double, Sub_Total As Double, Total As Double, PGR1 As Double
             Dim Tabla_Impuestos_113 As CLS_TABLAS_IMPUESTOS, Tabla_Impuestos_114 As CLS_TABLAS_IMPUESTOS, Tabla_Impuestos_115 As CLS_TABLAS_IMPUESTOS
             Dim lngQuincenas As Integer

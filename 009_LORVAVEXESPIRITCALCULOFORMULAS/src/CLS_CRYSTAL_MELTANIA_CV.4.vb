@@ -284,7 +284,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
                         'solo para la compañía 009
                         If mTRABAJADOR.ClaveCompania.Trim = "009" Then
                             .Item("21").Cap3 = .Item("21").Total / 365
-                            Dim diasPV As Integer = DateDiff(DateInterval.Day, "16/01/2014", CDate(FechaIngreso.Day.ToString & "/" & FechaIngreso.Month.ToString & "/" & DateTime.Now.Year)) And (mPERIODO.FechaFinal >= CDate(FechaIngreso.Day.ToString & "/" & FechaIngreso.Month.ToString & "/" & DateTime.Now.Year))
+                            Dim diasPV As Integer = DateDiff("d", "16/01/2014", CDate(FechaIngreso.Day.ToString & "/" & FechaIngreso.Month.ToString & "/" & DateTime.Now.Year)) And (mPERIODO.FechaFinal >= CDate(FechaIngreso.Day.ToString & "/" & FechaIngreso.Month.ToString & "/" & DateTime.Now.Year))
 
                             .Item("21").Total = .Item("21").Cap3 * diasPV
                         End If

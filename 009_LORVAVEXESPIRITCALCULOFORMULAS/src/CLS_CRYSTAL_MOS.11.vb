@@ -274,7 +274,7 @@ Partial Public Class CLS_CRYSTAL_MOS
                     With mPERIODO
                         ' Cap1 is refilled from GetSobreGiro on every run, so a manually captured
                         ' value for "99" is always overwritten.
-                        mCONCEPTOS.Item("99").Cap1 = GetSobreGiro(mTRABAJADOR.Clave.Trim, mPERIODO.SecuenciaActual, mPERIODO.Clave)
+                        mCONCEPTOS.Item("99").Cap1 = CLS_CONCEPTO.GetSobreGiro(mTRABAJADOR.Clave.Trim, mPERIODO.SecuenciaActual, mPERIODO.Clave)
 
                         mCONCEPTOS.Item("99").Total = mCONCEPTOS.Item("99").Cap1
                     End With

@@ -510,9 +510,9 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                     mCONCEPTOS_("PGR1").Total = mCONCEPTOS_("PGR1").Cap3
                     mTOTPERC = mCONCEPTOS_("PGR1").Total
                 End If
-                mTablaIsrQuincenal = GetTablaImpuestos113(mTOTPERC)
-                GetTablaImpuestos114(mTOTPERC)
-                mTablaSubsidio = GetTablaImpuestos115(mTOTPERC)
+                mTablaIsrQuincenal = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mTOTPERC)
+                CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(mTOTPERC)
+                mTablaSubsidio = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(mTOTPERC)
 
                 mLimInf = mTablaIsrQuincenal.LimiteInferior
                 mCouFija = mTablaIsrQuincenal.CuotaFija
@@ -642,9 +642,9 @@ Partial Public Class CLS_CRYSTAL_PELTENO
 
             '** REALIZA EL CALCULO DE IMPUESTOS.
             If mCONCEPTOS_("PGR1").Total > 0 Then
-                mTablaIsrQuincenal = GetTablaImpuestos113(mTOTPERC)
-                GetTablaImpuestos114(mTOTPERC)
-                mTablaSubsidio = GetTablaImpuestos115(mTOTPERC)
+                mTablaIsrQuincenal = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mTOTPERC)
+                CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(mTOTPERC)
+                mTablaSubsidio = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(mTOTPERC)
 
                 If mCONCEPTOS_("IMP1").Capturado Then
                     mCONCEPTOS_("IMP1").Total = mCONCEPTOS_("IMP1").Cap1

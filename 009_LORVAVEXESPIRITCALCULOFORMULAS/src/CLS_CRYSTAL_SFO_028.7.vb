@@ -449,7 +449,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                             Dim lTablaCredSalario As CLS_TABLAS_IMPUESTOS
                             Dim lIsr As Double, lSub As Double, lCred As Double
                             Dim lBaseGrav As Double
-                            Dim lTabla() As Double
+                            Dim lTabla As CLS_TABLAS_IMPUESTOS
 
                             ' ISR days include DIASC and leave out DIASO, unlike the voucher day
                             ' count.
@@ -630,7 +630,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                             Dim lTablaIsr As CLS_TABLAS_IMPUESTOS
                             Dim lIsr As Double, lSub As Double, lCred As Double
                             Dim lBaseGrav As Double
-                            Dim lTabla() As Double
+                            Dim lTabla As CLS_TABLAS_IMPUESTOS
 
                             ' Periods left in the month, counting the current one, with at least
                             ' 1. Example: 4 periods with the current being 2 gives 3.

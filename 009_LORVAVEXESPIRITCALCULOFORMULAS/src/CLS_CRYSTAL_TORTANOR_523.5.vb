@@ -721,7 +721,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
       Dim VCONCEPTOS As CLS_COLLECTION_CONCEPTOS
       Dim VSALDOS As CLS_SALDOS_COLLECTION
       Dim VANUALES As CLS_COLLECTION_CONCEPTOS
-      Dim SaldoFondo54, SaldoFonda54, SaldoFondo69 As CLS_SALDO
+      Dim SaldoFondo54, SaldoFonda54, SaldoFondo69 As CLS_SALDOS
       Dim DiaAplicaCargo As Integer
       Dim MesAplicaCargo As Integer
       Dim AnioAplicaCargo As Integer

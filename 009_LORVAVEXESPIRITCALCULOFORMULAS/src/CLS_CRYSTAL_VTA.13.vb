@@ -137,7 +137,6 @@ Partial Public Class CLS_CRYSTAL_VTA
         Try
 
             Dim trabajador = mTRABAJADOR
-            Dim mconceptos = mCONCEPTOS
 
             ' A nonzero Cap1 counts as captured even when Capturado is false. Capturado true with
             ' Cap1 0 forces 0.
@@ -211,7 +210,6 @@ ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
     ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
 
-            Dim mconceptos = mCONCEPTOS
 
             ' Same capture rule as DAUS: a nonzero Cap1 or a Capturado flag overrides the worker's
             ' incapacity days.
@@ -252,10 +250,8 @@ ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
             Dim faltas2 As Integer
             Dim prestaciones As CLS_CONCEPTO
             Dim conceptos As CLS_COLLECTION_CONCEPTOS
-            Dim faltas_dobles As CLS_TRABAJADOR_AUSENTISMO
             Dim sueldo As Double
             Dim Prima_Riesgo As Double
-            Dim empresa As CLS_REGPATRONAL
             Dim periodo As CLS_PERIODO
             Dim trabajador As CLS_TRABAJADORc
 

@@ -12,6 +12,7 @@ Imports LORVAVEX.ESPIRIT.DB_INTERFAZ
 Imports LORVAVEX.ESPIRIT.SP_PARAMETROS
 
 Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
+    Private Const SUELDO_CERO As Double = 0
 #Region "dclaraciones privadas"
     Public Function p_27B_AYUDA_GASOLINA_(mTRABAJADOR As CLS_TRABAJADORc,
                                           mPERIODO As CLS_PERIODO,

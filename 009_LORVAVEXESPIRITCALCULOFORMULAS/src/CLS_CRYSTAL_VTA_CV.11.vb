@@ -317,7 +317,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                         ' Cap1 is reloaded from GetSobreGiro on every run, so any value captured
                         ' by hand is replaced. The lookup uses the trimmed worker key, the
                         ' period's current sequence and the period key.
-                        mCONCEPTOS.Item("99").Cap1 = MODELO.CLS_CONCEPTO.GetSobreGiro(mTRABAJADOR.Clave.Trim, mPERIODO.SecuenciaActual, mPERIODO.Clave)
+                        mCONCEPTOS.Item("99").Cap1 = CLS_CONCEPTO.GetSobreGiro(mTRABAJADOR.Clave.Trim, mPERIODO.SecuenciaActual, mPERIODO.Clave)
                         mCONCEPTOS.Item("99").Total = mCONCEPTOS.Item("99").Cap1
                     End With
                 End With

@@ -522,7 +522,7 @@ Partial Public Class CLS_DRATEREL
     Function c_CHEQ_NOMINA_ELECTRONICA2_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Dim NETO As Double
-        Dim Sobregiro As CLS_CONCEPTO
+        Dim Sobregiro As Integer
         Dim Sobreg As Double
         Try
 

@@ -274,11 +274,11 @@ Partial Public Class CLS_DRATEREL
             ' The taxable part is added to one of three buckets, and other regulation types add
             ' nothing. Because it adds, the caller must zero the buckets first.
             Select Case mCONCEPTO.Reglamento
-                Case CLS_CONCEPTO.TipoReg._80
+                Case 80
                     mCONCEPTOS.Item("PGR1").Total += mCONCEPTO.Total - mCONCEPTO.Exento
-                Case CLS_CONCEPTO.TipoReg._86
+                Case 86
                     mCONCEPTOS.Item("PGR2").Total += mCONCEPTO.Total - mCONCEPTO.Exento
-                Case CLS_CONCEPTO.TipoReg._79
+                Case 79
                     mCONCEPTOS.Item("PGR3").Total += mCONCEPTO.Total - mCONCEPTO.Exento
             End Select
         Catch ex As Exception

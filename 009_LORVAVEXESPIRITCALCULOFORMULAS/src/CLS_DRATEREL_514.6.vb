@@ -173,10 +173,8 @@ Partial Public Class CLS_DRATEREL_514
         Dim mSaldosDiasAus As Double = 0
         Try
             '----------------------------
-            Dim mPeriodo As CLS_PERIODO = mPERIODO
             Dim mTrab As CLS_TRABAJADORc = mTRABAJADOR
             Dim mConc As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mAnuales As CLS_COLLECTION_CONCEPTOS = mANUALES
 
             ' The two settings are read differently. AplicaUma is compared to the text "SI",
             ' while Exento_UMA is used as a boolean. IIf evaluates both parameters before

@@ -239,11 +239,11 @@ Partial Public Class CLS_FLAMENCO
     Protected Sub fnREGLAMENTO_IMPUESTOS(ByVal mCONCEPTO As CLS_CONCEPTO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Select Case mCONCEPTO.Reglamento
-                Case ENUM_REGLAMENTO.SUELDOS
+                Case 80
                     mCONCEPTOS.Item("PGR1").Total += mCONCEPTO.Total - mCONCEPTO.Exento
-                Case ENUM_REGLAMENTO.REGALIAS
+                Case 86
                     mCONCEPTOS.Item("PGR2").Total += mCONCEPTO.Total - mCONCEPTO.Exento
-                Case ENUM_REGLAMENTO.PROMOCION
+                Case 79
                     mCONCEPTOS.Item("PGR3").Total += mCONCEPTO.Total - mCONCEPTO.Exento
             End Select
         Catch ex As Exception

@@ -217,7 +217,7 @@ Partial Public Class CLS_GARDARIO
 
                 Impuesto_Sin_Subsidio.CalculoReglamento113SinSubsEmp_(DBM)
 
-                If .ITEM("31").Reglamento = clsConsoft.ef_formulas.REGLAMENTO_86 Then
+                If .ITEM("31").Reglamento = 86 Then
 
 
                     DPTU = .ITEM("31").Total - .ITEM("EX31").Total
@@ -514,7 +514,7 @@ Partial Public Class CLS_GARDARIO
                 SD = mTRABAJADOR.SueldoDiario * DIAS_MES
                 Impuesto_Sin_Subsidio.CalculoReglamento113SinSubsEmp_(SD)
 
-                If .ITEM("30").Reglamento = clsConsoft.ef_formulas.REGLAMENTO_86 Then
+                If .ITEM("30").Reglamento = 86 Then
 
 
                     ' A captured 51B, or failing that a captured 51D, supplies the PTU part
@@ -551,7 +551,7 @@ Partial Public Class CLS_GARDARIO
                 '*************************************************************************
                 'AGUINALDO
 
-                If .ITEM("21").Reglamento = clsConsoft.ef_formulas.REGLAMENTO_86 Then
+                If .ITEM("21").Reglamento = 86 Then
 
 
                     DI = .ITEM("21").Total - .ITEM("EX21").Total

@@ -54,7 +54,7 @@ Partial Public Class CLS_GARDAZO : Implements I_FORMULARIO
                     If UCase(mTRABAJADOR.TipoPago.Trim) = "TARJETA" Or UCase(mTRABAJADOR.TipoPago.Trim) = "CHEQUE" Then
                         If mPERIODO.IsPtu Then
                             sql = "SELECT RTRIM(T.cve343) FROM dbENC77 T WHERE(T.cve107 = @clave) and (T.cve343 = 'NO')"
-                            conn = New SqlClient.SqlConnection(LORVAVEX.ESPIRIT.MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+                            conn = New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
                             conn.Open()
                             cmd = New SqlClient.SqlCommand
                             cmd.Connection = conn
@@ -388,7 +388,7 @@ Partial Public Class CLS_GARDAZO : Implements I_FORMULARIO
         Dim dt As New DataTable
         Dim Prestamo_socios As Double
         Try
-            Dim conn As New SqlClient.SqlConnection(LORVAVEX.ESPIRIT.MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            Dim conn As New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
             conn.Open()
             Dim cmd As New SqlClient.SqlCommand
             cmd.Connection = conn

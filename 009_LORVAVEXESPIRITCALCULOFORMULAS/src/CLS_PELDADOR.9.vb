@@ -43,8 +43,8 @@ Partial Public Class CLS_PELDADOR
                         ' Only absence rows of type F or R count, one row per day. Dates are
                         ' written as dd/MM/yyyy inside the filter text.
                         lsFiltro = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and " & _
-                                        "(fha194>='" & Format(vnFechaIni, "dd/MM/yyyy") & "' " & _
-                                          "and fha194<='" & Format(mPERIODO.FechaCorteFinal, "dd/MM/yyyy") & "') and " & _
+                                        "(fha194>='" & Strings.Format(vnFechaIni, "dd/MM/yyyy") & "' " & _
+                                          "and fha194<='" & Strings.Format(mPERIODO.FechaCorteFinal, "dd/MM/yyyy") & "') and " & _
                                         "(tipo in ('F','R'))"
 
 
@@ -112,8 +112,8 @@ Partial Public Class CLS_PELDADOR
                             ' Unpaid permission counts rows of type P or O over the same date
                             ' range as absences.
                             lsFiltro = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and " & _
-                                            "(fha194>='" & Format(vnFechaIni, "dd/MM/yyyy") & "' " & _
-                                              "and fha194<='" & Format(mPERIODO.FechaCorteFinal, "dd/MM/yyyy") & "') and " & _
+                                            "(fha194>='" & Strings.Format(vnFechaIni, "dd/MM/yyyy") & "' " & _
+                                              "and fha194<='" & Strings.Format(mPERIODO.FechaCorteFinal, "dd/MM/yyyy") & "') and " & _
                                             "(tipo in ('P','O'))"
 
                             vnTotal = gdtFALTAS.Select(lsFiltro).Length
@@ -153,8 +153,8 @@ Partial Public Class CLS_PELDADOR
                         ' Paid permission is read from gdtAUSENTISMOSc, not gdtFALTAS, and counts
                         ' only type C.
                         lsFiltro = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and " & _
-                                        "(fha194>='" & Format(vnFechaIni, "dd/MM/yyyy") & "' " & _
-                                          "and fha194<='" & Format(mPERIODO.FechaCorteFinal, "dd/MM/yyyy") & "') and " & _
+                                        "(fha194>='" & Strings.Format(vnFechaIni, "dd/MM/yyyy") & "' " & _
+                                          "and fha194<='" & Strings.Format(mPERIODO.FechaCorteFinal, "dd/MM/yyyy") & "') and " & _
                                         "(tipo ='C')"
                         vnTotal = gdtAUSENTISMOSc.Select(lsFiltro).Length
                         mCONCEPTOS("DICG").Total = vnTotal
@@ -235,8 +235,8 @@ Partial Public Class CLS_PELDADOR
                 ' General disability counts rows classified E within the global disability date
                 ' range from gPARAMS02, not the payroll period.
                 lsFiltro = "(CLAVE_TRABAJADOR = '" & lcTrabajador.Clave & "') " & _
-                           "and (fecha>='" & Format(gPARAMS02.FechaIncapacidadInicial, "dd/MM/yyyy") & "' " & _
-                           "and fecha<='" & Format(gPARAMS02.FechaIncapacidadFinal, "dd/MM/yyyy") & "') " & _
+                           "and (fecha>='" & Strings.Format(gPARAMS02.FechaIncapacidadInicial, "dd/MM/yyyy") & "' " & _
+                           "and fecha<='" & Strings.Format(gPARAMS02.FechaIncapacidadFinal, "dd/MM/yyyy") & "') " & _
                            "and (tipo = 'I') and (clasificacion = 'E')"
 
 
@@ -287,8 +287,8 @@ Partial Public Class CLS_PELDADOR
         Else
             ' Maternity counts rows classified M within the same global disability range.
             lsFiltro = "(CLAVE_TRABAJADOR = '" & lcTrabajador.Clave & "') " & _
-                       "and (fecha>='" & Format(gPARAMS02.FechaIncapacidadInicial, "dd/MM/yyyy") & "' " & _
-                       "and fecha<='" & Format(gPARAMS02.FechaIncapacidadFinal, "dd/MM/yyyy") & "') " & _
+                       "and (fecha>='" & Strings.Format(gPARAMS02.FechaIncapacidadInicial, "dd/MM/yyyy") & "' " & _
+                       "and fecha<='" & Strings.Format(gPARAMS02.FechaIncapacidadFinal, "dd/MM/yyyy") & "') " & _
                        "and (tipo = 'I') and (clasificacion = 'M')"
             ldrRows = gdtINCAPACIDADES.Select(lsFiltro)
             If Not ldrRows Is Nothing Then
@@ -371,8 +371,8 @@ Partial Public Class CLS_PELDADOR
                     ' Suspension days use the period cut-off range directly. There is no
                     ' last-movement start date here.
                     lsFiltro = "(cve146='" & lcTrabajador.Clave.Trim & "') and " & _
-                                    "(fha194>='" & Format(.FechaCorteInicial, "dd/MM/yyyy") & "' " & _
-                                      "and fha194<='" & Format(.FechaCorteFinal, "dd/MM/yyyy") & "') and " & _
+                                    "(fha194>='" & Strings.Format(.FechaCorteInicial, "dd/MM/yyyy") & "' " & _
+                                      "and fha194<='" & Strings.Format(.FechaCorteFinal, "dd/MM/yyyy") & "') and " & _
                                     "(tipo IN ('S'))"
                     vdrRows = gdtFALTAS.Select(lsFiltro)
                     If Not vdrRows Is Nothing Then

@@ -345,7 +345,7 @@ Partial Public Class CLS_PELRELIA
 
             ' PSGR was already increased above and is not reduced when this payroll type zeroes
             ' 42.
-            If mPERIODO_X.TipoNomina = [ENUM_T_NOMINAS].FINIQUITO Then
+            If mPERIODO_X.TipoNomina = 6 Then
                 mCONCEPTOS_X.Item("42").Total = 0
                 mCONCEPTOS_X.Item("EX42").Total = 0
                 mCONCEPTOS_X.Item("42").Exento = 0

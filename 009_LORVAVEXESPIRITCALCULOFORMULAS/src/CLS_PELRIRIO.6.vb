@@ -533,13 +533,13 @@ Partial Public Class CLS_PELRIRIO
                 ' Type is not checked here, so every concept's Gravado counts. Concepts under any
                 ' other regulation add to none of the three groups.
                 Select Case Concepto_Percepcion.Reglamento
-                    Case Parametros.Reglamento.LFT
+                    Case 80
                         Gpo_Grav_P1 += Concepto_Percepcion.Gravado
 
-                    Case Parametros.Reglamento.LISR
+                    Case 86
                         Gpo_Grav_P2 += Concepto_Percepcion.Gravado
 
-                    Case Parametros.Reglamento.ART110
+                    Case 79
                         Gpo_Grav_P3 += Concepto_Percepcion.Gravado
 
                 End Select

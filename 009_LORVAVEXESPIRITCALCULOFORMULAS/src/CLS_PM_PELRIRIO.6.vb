@@ -223,7 +223,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
                             ' The basic kardex is loaded before the pension calculation is
                             ' called.
                             mTRABAJADOR.LoadKardexBasico()
-                            mCONCEPTOS("55").Total = MINETRA.ESPIRIT.CLS_CONCEPTO.CalculaPensionAlimenticia(
+                            mCONCEPTOS("55").Total = CLS_CONCEPTO.CalculaPensionAlimenticia(
                      mTRABAJADOR.ClaveCompania,
                      mTRABAJADOR.Clave,
                      mPERIODO.TipoNomina, mPERIODO.Clave,

@@ -65,7 +65,7 @@ Partial Public Class CLS_RENBERO
                 ' The overdraft is recorded only when DEDU is nonzero. When DEDU is 0, SGIRO
                 ' keeps whatever value it had.
                 If .item("DEDU").Total <> 0 Then
-                    MINETRA_NOMINA.CLS_CONCEPTO.CreaSobreGiro(mTRABAJADOR.Clave.Trim, mPERIODO.SecuenciaActual, mTOTAL, mPERIODO.Clave.Trim)
+                    CLS_CONCEPTO.CreaSobreGiro(mTRABAJADOR.Clave.Trim, mPERIODO.SecuenciaActual, mTOTAL, mPERIODO.Clave.Trim)
                     ' For example, with PERC 1,000 and DEDU 1,200, mTOTAL is -200 and SGIRO
                     ' becomes 200. The payment concept below still receives -200.
                     If mTOTAL < 0 Then

@@ -324,7 +324,7 @@ Partial Public Class CLS_RENBERO : Implements I_FORMULARIO
                                 If mTRABAJADOR.ClaveCompania.Trim = "009" Then
                                     .Item("21").Cap3 = .Item("21").Total / 365
                                     'CALCULA LA VACACION DIARIA
-                                    wFIngreAniv = DateDiff(DateInterval.Day, "16/01/2014", wFechaInicio.Day.ToString & "/" & wFechaInicio.Month.ToString & "/" & CDate(Date.Now).Year) And (mPERIODO.FechaFinal >= wFechaInicio.Day.ToString & "/" & wFechaInicio.Month.ToString & "/" & CDate(Date.Now).Year)
+                                    wFIngreAniv = DateDiff("d", "16/01/2014", wFechaInicio.Day.ToString & "/" & wFechaInicio.Month.ToString & "/" & CDate(Date.Now).Year) And (mPERIODO.FechaFinal >= wFechaInicio.Day.ToString & "/" & wFechaInicio.Month.ToString & "/" & CDate(Date.Now).Year)
                                     .Item("21").Total = .Item("21").Cap3 * wFIngreAniv
 
                                 End If

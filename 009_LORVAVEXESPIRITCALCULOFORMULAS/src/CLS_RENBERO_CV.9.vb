@@ -9,6 +9,7 @@ Imports LORVAVEX.ESPIRIT.CALCULO.RECIBO_ELECTRONICO
 
 Partial Public Class CLS_RENBERO_CV
     Implements I_FORMULARIO
+    Private Const vNumCERO As Double = 0
 
 
 #Region "DEDUCCIONES"

@@ -480,7 +480,7 @@ Partial Public Class CLS_RENVOTIX
                         ' Always loads the carry-over for this employee, the current sequence
                         ' and the period, whether or not 99 was captured. Inside the With
                         ' blocks, SecuenciaActual and Clave belong to the period.
-                        mCONCEPTOS.Item("99").Cap1 = LORVAVEX.ESPIRIT.NOM.DATOS.CLS_CONCEPTO.GetSobreGiro(mTRABAJADOR.Clave.Trim, .SecuenciaActual, .Clave)
+                        mCONCEPTOS.Item("99").Cap1 = CLS_CONCEPTO.GetSobreGiro(mTRABAJADOR.Clave.Trim, .SecuenciaActual, .Clave)
                         mCONCEPTOS.Item("99").Total = mCONCEPTOS.Item("99").Cap1
                     End With
                 End With

@@ -258,7 +258,7 @@ Partial Public Class CLS_RENVOTIX
                 Dim vExento As Double = IIf(mCONCEPTOS.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30
 
                 ' The month of the period's start date decides whether the extra 31st day applies.
-                Dim vDiasMes As Integer = DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
+                Dim vDiasMes As Integer = Date.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
                 'si la variable es mayor que cero se tomará la capturada 
                 If .Item("30").Capturado Then
                     .Item("30").Total = .Item("30").Cap1

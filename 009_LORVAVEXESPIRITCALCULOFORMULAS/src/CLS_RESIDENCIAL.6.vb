@@ -409,7 +409,7 @@ Partial Public Class CLS_RESIDENCIAL
                     ' The kardex must be loaded before this call. The calculation reads the
                     ' totals of PERC, 51, 51A, 52 and NOGR, so those concepts must already be
                     ' computed when this runs.
-                    .Item("55").Total = Procnasa.v5._2._5._2.CLS_CONCEPTO.CalculaPensionAlimenticia(mTRABAJADOR.ClaveCompania, mTRABAJADOR.Clave, mPERIODO.TipoNomina, mPERIODO.Clave, _
+                    .Item("55").Total = CLS_CONCEPTO.CalculaPensionAlimenticia(mTRABAJADOR.ClaveCompania, mTRABAJADOR.Clave, mPERIODO.TipoNomina, mPERIODO.Clave, _
                             .Item("PERC").Total, .Item("51").Total, .Item("51A").Total, .Item("52").Total, _
                             0, 0, 0, 0, 0, 0, _
                             .Item("NOGR").Total)

@@ -27,10 +27,10 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
 
                 ' For example, 12 vacation days, 15 counted days, a daily wage of 400 and 25% give
                 ' (12/365)*15*400*0.25 = 49.32.
-                _res = ((lDias_vacaciones / 365) * (l_CONCEPTOS.Key("DVIG").Total + l_CONCEPTOS.Key("DVAC").Total + l_CONCEPTOS.Key("DPEND").Total)) * mTRABAJADOR.SueldoDiario * (lPorcentaje_primas / 100)
+                _res = ((lDias_vacaciones / 365) * (l_CONCEPTOS.Item("DVIG").Total + l_CONCEPTOS.Item("DVAC").Total + l_CONCEPTOS.Item("DPEND").Total)) * mTRABAJADOR.SueldoDiario * (lPorcentaje_primas / 100)
             End If
 
-            l_CONCEPTOS.Key("PROPV").Total = _res
+            l_CONCEPTOS.Item("PROPV").Total = _res
 
         Catch ex As Exception
             MessageBox.Show("c_PROPV_PROVISION_PRIMA_VACACIONES_ : " + ex.Message)
@@ -46,13 +46,13 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
 
             ' DAUS must already hold this period's absences; c_NO_CALCULADO_INCAPACITADO sets it
             ' from the worker. CInt rounds half to even.
-            Dim lDias_Ausentismos As Integer = CInt(l_CONCEPTOS.Key("DAUS").Total)        '28711.- operamos con el DAUS de autogenerados.
+            Dim lDias_Ausentismos As Integer = CInt(l_CONCEPTOS.Item("DAUS").Total)        '28711.- operamos con el DAUS de autogenerados.
             Dim _res As Double
             ' For example, an integrated wage of 500, 15 period days and 2 absences give
             ' 500*13*0.02 = 130. Absences above the period days give a negative value.
             _res = (mTRABAJADOR.SueldoIntegrado * (mPERIODO.Dias - lDias_Ausentismos)) * 0.02
 
-            l_CONCEPTOS.Key("SAR").Total = _res
+            l_CONCEPTOS.Item("SAR").Total = _res
 
         Catch ex As Exception
             MessageBox.Show("c_SAR_PROVISION_SAR_ : " + ex.Message)

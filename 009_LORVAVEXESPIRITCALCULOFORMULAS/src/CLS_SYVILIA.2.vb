@@ -26,7 +26,7 @@ Partial Public Class CLS_SYVILIA
                     'Exentos = 1 al doble y primera parte doble + después
                     If Dias > 0.0# Then
 
-                        salmindf = MinetraLogic.MOD_FUNCIONES.GetSalarioMinimo_(mTRABAJADOR, mPERIODO)
+                        salmindf = MOD_FUNCIONES.GetSalarioMinimo_(mTRABAJADOR, mPERIODO)
 
 
                         ' Partial days round up for the exempt cap: Dias 2.5 gives nExentos 3,

@@ -216,11 +216,11 @@ Partial Public Class CLS_SYVILIA
             Dim spr As Double = 0.0#
             For Each cCONCEPTO In mCONCEPTOS
                 Select Case cCONCEPTO.Reglamento
-                    Case eTIPODEPAGO.IMSS
+                    Case 80
                         sim += cCONCEPTO.Gravado
-                    Case eTIPODEPAGO.SAR
+                    Case 86
                         sai += cCONCEPTO.Gravado
-                    Case eTIPODEPAGO.INFO
+                    Case 79
                         spr += cCONCEPTO.Gravado
                 End Select
             Next
@@ -345,13 +345,13 @@ Partial Public Class CLS_SYVILIA
     Protected Sub fnREGLAMENTO_IMPUESTOS(ByVal mCONCEPTO As CLS_CONCEPTO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Select Case mCONCEPTO.Reglamento
-                Case eTIPODEPAGO.IMSS
+                Case 80
                     ' Only the taxed part, Total minus Exento, is added to the group named by
                     ' Reglamento.
                     mCONCEPTOS.Item("PGR1").Total += mCONCEPTO.Total - mCONCEPTO.Exento
-                Case eTIPODEPAGO.SAR
+                Case 86
                     mCONCEPTOS.Item("PGR2").Total += mCONCEPTO.Total - mCONCEPTO.Exento
-                Case eTIPODEPAGO.INFO
+                Case 79
                     mCONCEPTOS.Item("PGR3").Total += mCONCEPTO.Total - mCONCEPTO.Exento
             End Select
         Catch ex As Exception

@@ -180,8 +180,8 @@ Partial Public Class CLS_TELVEDEX
             If Not (dtAusentismos Is Nothing) Then
                 ' DataTable filter dates go between # signs in month/day/year order. Both bounds
                 ' are inclusive, and the upper bound is midnight of the final day.
-                tExpresion = "(fecha_ausentismo>=#" & Format(tPeriodo.FechaInicial, "MM/dd/yyyy") & "#) AND (fecha_ausentismo<=#" _
-                & Format(tPeriodo.FechaFinal, "MM/dd/yyyy") & "#) AND (tipo_ausentismo IN ('PE'))"
+                tExpresion = "(fecha_ausentismo>=#" & Strings.Format(tPeriodo.FechaInicial, "MM/dd/yyyy") & "#) AND (fecha_ausentismo<=#" _
+                & Strings.Format(tPeriodo.FechaFinal, "MM/dd/yyyy") & "#) AND (tipo_ausentismo IN ('PE'))"
                 Dim tFilas() As DataRow
                 tFilas = dtAusentismos.Select(tExpresion)
                 ' Each matching 'PE' row counts as one day. A missing table leaves the count at 0.

@@ -1,6 +1,5 @@
 Option Explicit On
 Imports System.Data
-Imports Microsoft.VisualBasic.DateInterval
 Imports Microsoft.VisualBasic.FirstDayOfWeek
 Imports Microsoft.VisualBasic.FirstWeekOfYear
 Imports System.Math

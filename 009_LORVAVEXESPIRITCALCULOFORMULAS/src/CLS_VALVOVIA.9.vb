@@ -3,7 +3,6 @@ Imports Procnasa.Sistema.Extensions
 Imports System.Math
 Imports System.Data
 Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
-Imports Microsoft.VisualBasic.DateInterval
 
 Partial Public Class CLS_VALVOVIA
     Implements I_FORMULARIO

@@ -412,7 +412,7 @@ Partial Public Class CLS_WELDETEC_CV
                     ' dbENC77 gets the net in TOTA instead of CHEQ. Zero rows or several rows send
                     ' it to CHEQ.
                     strSQL = "SELECT RTRIM(T.cve343) FROM dbENC77 T WHERE(T.cve107 = @CLAVE) and (T.cve343 = 'NO')"
-                    cnn = New SqlConnection(LORVAVEX.ESPIRIT.MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+                    cnn = New SqlConnection(gCONFIG.CONN_STRING_SIST)
                     cnn.Open()
                     cmd = New SqlCommand()
                     cmd.Connection = cnn

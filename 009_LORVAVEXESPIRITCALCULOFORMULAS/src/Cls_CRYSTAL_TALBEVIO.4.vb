@@ -404,7 +404,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                                 If mTRABAJADOR.ClaveCompania.Trim = "009" Then
                                     'Calculo de prima Vacional sobre meses trabajados
                                     .Item("21").Cap3 = .Item("21").Total / 365
-                                    ExentoPrimVac = DateDiff(DateInterval.Day, CDate("16/01/2014"), (CDate(FechaCalculo).Day.ToString & "/" & CDate(FechaCalculo).Month.ToString & "/" & DateTime.Now.Year.ToString)) And (mPERIODO.FechaFinal >= (CDate(FechaCalculo).Day.ToString & "/" & CDate(FechaCalculo).Month.ToString & "/" & DateTime.Now.Year.ToString))
+                                    ExentoPrimVac = DateDiff("d", CDate("16/01/2014"), (CDate(FechaCalculo).Day.ToString & "/" & CDate(FechaCalculo).Month.ToString & "/" & DateTime.Now.Year.ToString)) And (mPERIODO.FechaFinal >= (CDate(FechaCalculo).Day.ToString & "/" & CDate(FechaCalculo).Month.ToString & "/" & DateTime.Now.Year.ToString))
                                     .Item("21").Total = .Item("21").Cap3 * ExentoPrimVac
                                 End If
 

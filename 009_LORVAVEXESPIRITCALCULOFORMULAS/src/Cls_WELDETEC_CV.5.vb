@@ -332,7 +332,7 @@ Partial Public Class CLS_WELDETEC_CV
             Dim mCONCEPTOStemp = mCONCEPTOS
             Dim mTrabtemp = mTRABAJADOR
 
-            Dim dblFaltas As Double = LORVAVEX.ESPIRIT.CALCULO.FORMULAS.fnGetFaltasPremioPuntualidadAsistencia_WELDETEC(mTRABAJADOR.Clave, mPERIODO.FechaCorteInicial, mPERIODO.FechaCorteFinal)
+            Dim dblFaltas As Double = fnGetFaltasPremioPuntualidadAsistencia_WELDETEC(mTRABAJADOR.Clave, mPERIODO.FechaCorteInicial, mPERIODO.FechaCorteFinal)
             Dim proVSM, ValorDescoMedico, ValorDsctoMedico As Double
             proVSM = CDbl(IIf(mCONCEPTOS("59").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf))
             Dim ValorVSM As Double = 0

@@ -207,7 +207,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                     If TRABAJADOR.ClaveCompania.Trim = "009" Then
                         'cAUT - FORMULA DE LA 3
                         CONCEPTOS.Item("21").Cap3 = CONCEPTOS.Item("21").Total / 365
-                        Dim AUT As Integer = DateDiff(DateInterval.Day, "16/01/2014", FechaAlta.Day.ToString & "/" & FechaAlta.Month.ToString & "/" & DateTime.Now.Year) And (PERIODO.FechaFinal >= FechaAlta.Day.ToString & "/" & FechaAlta.Month.ToString & "/" & DateTime.Now.Year)
+                        Dim AUT As Integer = DateDiff("d", "16/01/2014", FechaAlta.Day.ToString & "/" & FechaAlta.Month.ToString & "/" & DateTime.Now.Year) And (PERIODO.FechaFinal >= FechaAlta.Day.ToString & "/" & FechaAlta.Month.ToString & "/" & DateTime.Now.Year)
                         CONCEPTOS.Item("21").Total = CONCEPTOS.Item("21").Cap3 * AUT
                     End If
 

@@ -20,7 +20,6 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
 
                 Dim Trabajador = mTRABAJADOR
                 With Trabajador
-                    Dim Manuales = mANUALES
                     Dim SBC As Double
                     ' SBC is the daily base unit: the UMA when concept 52 is flagged "SI",
                     ' otherwise the minimum wage. It is the multiplier for both the excess
@@ -351,7 +350,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                         concepto.Total = 0
                     End If
                 ElseIf mTRABAJADOR.Tipo_mov_infonavit <> 1 Then
-                    If mTRABAJADOR.TipoCredito = IInfonavitMod.ModoTipoCredito.Aumento Or mTRABAJADOR.TipoCredito = IInfonavitMod.ModoTipoCredito.TasaVariable Or mTRABAJADOR.TipoCredito = IInfonavitMod.ModoTipoCredito.TasaVariable2 Or mTRABAJADOR.TipoCredito = IInfonavitMod.ModoTipoCredito.PagoFijo Then
+                    If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 4 Or mTRABAJADOR.TipoCredito = 3 Or mTRABAJADOR.TipoCredito = 2 Then
                         If mTRABAJADOR.InfonavitProporcional Then
                             ' The proportional mode starts from DiasCalculoInfonavit. It subtracts
                             ' one day per absence row (F, O, P, R, S) and per incapacity row (I,
@@ -370,7 +369,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                             DiasLaborados = mCONCEPTOS("DNOM").Total + mCONCEPTOS("DVAC").Total + mCONCEPTOS("DIASC").Total + mCONCEPTOS("DPEND").Total + mCONCEPTOS("SEPD").Total
                             DiasLaborados = DiasLaborados + DomingoDia
                         End If
-                        If mTRABAJADOR.TipoCredito = IInfonavitMod.ModoTipoCredito.Aumento Or mTRABAJADOR.TipoCredito = IInfonavitMod.ModoTipoCredito.TasaVariable Then
+                        If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 4 Then
                             ' Credits granted up to this date with a value of 20, 25 or 30 look up
                             ' their factor by multiples of the base unit. The lower bound is
                             ' exclusive and the upper bound inclusive. Other values are used
@@ -400,12 +399,12 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                             concepto.Total = (FactorDescuento * (mTRABAJADOR.SueldoIntegrado * DiasLaborados)) / 100
                             CuotaInfonavit = (mTRABAJADOR.SueldoIntegrado)
                             ValorCreditoInfonavit = (FactorDescuento) / 100
-                        ElseIf mTRABAJADOR.TipoCredito = IInfonavitMod.ModoTipoCredito.PagoFijo Then
+                        ElseIf mTRABAJADOR.TipoCredito = 2 Then
                             ' Example: a fixed 3000 in a 31-day month for a non-"C" worker, over
                             ' 15 days, gives 3000/31*15 ≈ 1451.61.
                             concepto.Total = (mTRABAJADOR.ValorCredito / SalarioMinimoDiario) * DiasLaborados
                             ValorCreditoInfonavit = (mTRABAJADOR.ValorCredito / 30)
-                        ElseIf mTRABAJADOR.TipoCredito = IInfonavitMod.ModoTipoCredito.TasaVariable2 Then
+                        ElseIf mTRABAJADOR.TipoCredito = 3 Then
                             If gPARAMS02.FactorSubcidio > 0 Then
                                 Dim Operador = gPARAMS02.FactorSubcidio
                                 ' The bimonthly amount is twice the monthly base times
