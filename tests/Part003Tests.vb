@@ -40,7 +40,7 @@ Public Class Part003Tests
             Assert.DoesNotContain("DIAS", reporte)
         Finally
             File.Delete(archivo)
-            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbTRABNOMI_ACT WHERE CLAVE_PERIODO = '202402'", gCONFIG.SystemConnectionString)
+            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbTRABNOMI_ACT WHERE CLAVE_PERIODO = '202402' AND CLAVE_CONCEPTO = '1'", gCONFIG.SystemConnectionString)
         End Try
     End Sub
 End Class
