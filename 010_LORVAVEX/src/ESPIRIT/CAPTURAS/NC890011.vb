@@ -350,7 +350,7 @@ Public Class NC890011
         Dim _Ejecuta As String
 
         Try
-            Dim oP As New PARAMETROS.CLS_PARAMETROS
+            Dim oP As New CLS_PARAMETROS
             ' Mid is 1-based, so this keeps at most the first 2000 characters of the description.
             _descripcionBITA = Mid(_descripcionBITA, 1, 2000)
             oP.Bita_Fecha = Now.Date

@@ -114,5 +114,41 @@ Partial Public Class CLS_CATALOGOS
     Public Shared Function GetCatPuestosJerarquicos(ByVal Empresa As String, ByVal Depto As String, ByVal Puesto As String) As DataTable
         Return Catalogo("sp_CLS_CATALOGOS_GetCatPuestosJerarquicos_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_DEPTO", Depto), New SqlParameter("@CLAVE_PUESTO", Puesto))
     End Function
+
+    ''' <summary>The department categories that positions are replicated to (CLAVE_CAT, DESCRIPCION).</summary>
+    Public Shared Function GetCategoriaDeptosByReplica() As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCategoriaDeptosByReplica_")
+    End Function
+
+    ''' <summary>The company's positions, each once, that a position may report to (CLAVE, DES_PUESTO), the position itself left out.</summary>
+    Public Shared Function GetCatPuestosUnicoJerarquicos(ByVal Empresa As String, ByVal Puesto As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatPuestosUnicoJerarquicos_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_PUESTO", Puesto))
+    End Function
+
+    ''' <summary>The company's departments whose positions can join a group (CLAVE_DEPTO, DES_DEPTO).</summary>
+    Public Shared Function GetDepartamentoByGrupoPuestos(ByVal Empresa As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetDepartamentoByGrupoPuestos_", New SqlParameter("@CLAVE_EMPRESA", Empresa))
+    End Function
+
+    ''' <summary>The department's positions in no group yet (CLAVE_DEPTO, CLAVE_PUESTO, DES_PUESTO); the group's id is handed on.</summary>
+    Public Shared Function GetPuestosByGrupoPuestos(ByVal Empresa As String, ByVal Depto As String, ByVal IdGrupo As Integer) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetPuestosByGrupoPuestos_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_DEPTO", Depto), New SqlParameter("@ID_GRUPO", IdGrupo))
+    End Function
+
+    ''' <summary>Puts the department's position in the group.</summary>
+    Public Shared Sub IntegraPuestoByGrupo(ByVal Empresa As String, ByVal Grupo As String, ByVal Depto As String, ByVal Puesto As String)
+        Catalogo("sp_CLS_CATALOGOS_IntegraPuestoByGrupo_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_GRUPO", Grupo),
+                 New SqlParameter("@CLAVE_DEPTO", Depto), New SqlParameter("@CLAVE_PUESTO", Puesto))
+    End Sub
+
+    ''' <summary>The positions in the group (ID, ID_GRUPO, CLAVE_GRUPO, CLAVE_DEPTO, DES_DEPTO, CLAVE_PUESTO, DES_PUESTO).</summary>
+    Public Shared Function GetDetalleByGrupoPuestos(ByVal Empresa As String, ByVal Grupo As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetDetalleByGrupoPuestos_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_GRUPO", Grupo))
+    End Function
+
+    ''' <summary>Takes out of its group one position (I, by its row id) or all of a department's (G, by the group's id).</summary>
+    Public Shared Sub QuitaPuestoByGrupo(ByVal Id As Integer, ByVal Tipo As String, ByVal Depto As String)
+        Catalogo("sp_CLS_CATALOGOS_QuitaPuestoByGrupo_", New SqlParameter("@ID", Id), New SqlParameter("@TIPO", Tipo), New SqlParameter("@CLAVE_DEPTO", Depto))
+    End Sub
 End Class
 End Namespace
