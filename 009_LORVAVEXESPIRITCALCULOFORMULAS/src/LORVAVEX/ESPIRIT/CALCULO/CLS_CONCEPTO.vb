@@ -725,7 +725,7 @@ Public Class CLS_CONCEPTO
     ''' Alimony is computed by the procedure from the concept amounts passed in. The result is the
     ''' PENSION column of the first row, or 0 when no row comes back or the call fails.
     ''' </summary>
-    Public Shared Function CalculaPensionAlimenticia(ByVal CveEmp As String, ByVal CveTra As String, ByVal CveNom As String, ByVal CvePer As String, ByVal Perc As Double, ByVal Con51 As Double, ByVal Con51A As Double, ByVal Con52 As Double, ByVal Con45 As Double, ByVal Con42 As Double, ByVal Con53A As Double, ByVal Con59 As Double, ByVal Con51B As Double, ByVal Con51D As Double, ByVal NOGR As Double) As Double
+    Public Shared Function CalculaPensionAlimenticia(ByVal CveEmp As String, ByVal CveTra As String, ByVal CveNom As String, ByVal CvePer As String, ByVal Perc As Double, ByVal Con51 As Double, ByVal Con51A As Double, ByVal Con52 As Double, Optional ByVal Con45 As Double = 0, Optional ByVal Con42 As Double = 0, Optional ByVal Con53A As Double = 0, Optional ByVal Con59 As Double = 0, Optional ByVal Con51B As Double = 0, Optional ByVal Con51D As Double = 0, Optional ByVal NOGR As Double = 0) As Double
 
         Dim dba As SqlConnection
         Dim cmd As SqlCommand

@@ -26,6 +26,19 @@ Public Class CLS_TABLAS_IMPUESTOS
         Return GetRenglon("115", Base)
     End Function
 
+    ''' <summary>The same tables for a fortnight (the period's Tabla_Ispt "55"); the subsidy table has one form only.</summary>
+    Public Shared Function GetTablaImpuestos113Q(ByVal Base As Double) As CLS_TABLAS_IMPUESTOS
+        Return GetRenglon("113-55", Base)
+    End Function
+
+    Public Shared Function GetTablaImpuestos114Q(ByVal Base As Double) As CLS_TABLAS_IMPUESTOS
+        Return GetRenglon("114", Base)
+    End Function
+
+    Public Shared Function GetTablaImpuestos115Q(ByVal Base As Double) As CLS_TABLAS_IMPUESTOS
+        Return GetRenglon("115-55", Base)
+    End Function
+
     ''' <summary>The highest employment credit of the monthly table ("115").</summary>
     Public Shared Function GetTopeCRED() As Double
         Dim dt As DataTable = Consulta("SELECT MAX(CUOTA_FIJA) AS TOPE FROM TABLAS_IMPUESTOS WHERE TABLA = @TABLA", New SqlParameter("@TABLA", "115"))
