@@ -321,11 +321,11 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
             ' Adds the taxable part to PGR1, PGR2 or PGR3 and never resets them. Other Reglamento
             ' values add nothing.
             Select Case mCONCEPTO.Reglamento
-                Case ESPIRIT.ENUMS.eReglamentoImpuestos.sdieDevGravados
+                Case 80
                     mCONCEPTOS.Item("PGR1").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
-                Case ESPIRIT.ENUMS.eReglamentoImpuestos.sdieIncFalt
+                Case 86
                     mCONCEPTOS.Item("PGR2").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
-                Case ESPIRIT.ENUMS.eReglamentoImpuestos.sdieGravClientes
+                Case 79
                     mCONCEPTOS.Item("PGR3").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
             End Select
         Catch ex As Exception

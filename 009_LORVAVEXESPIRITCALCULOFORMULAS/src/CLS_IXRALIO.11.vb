@@ -10,7 +10,7 @@ Partial Public Class CLS_IXRALIO
 
     Public Sub ProcesarCalculoEspecial2(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoEspecial2
         Try
-            Dim NOMINA As CLS_NOMINA_COMUN = mTRABAJADOR.CalcularNomina
+            Dim NOMINA As Boolean = mTRABAJADOR.CalcularNomina
 
         Catch ex As Exception
             ' Errors never reach the caller: the message is shown in a modal box, blocking until

@@ -1961,7 +1961,7 @@ Public Class CLS_PALLADIUM
                     CONCEPTOS("65").Total = TRABAJADOR.ValorCredito * (TRABAJADOR.SueldoIntegrado * (CONCEPTOS("DVIG").Total + CONCEPTOS("DPEND").Total + CONCEPTOS("DIAS").Total)) / 100
                 ElseIf TRABAJADOR.TipoCredito = 2 Then
                     Dim dia As Integer
-                    Dim Nueva_Fecha As DateTime
+                    Dim Nueva_Fecha As Integer
                     dia = System.DateTime.DaysInMonth(PERIODO.FechaInicial.Year, PERIODO.FechaInicial.Month)
                     Nueva_Fecha = DiasBimestre_(PERIODO.FechaInicial)
                     ' Type 2 is a monthly ValorCredito prorated by the calendar days of the month
@@ -1971,7 +1971,7 @@ Public Class CLS_PALLADIUM
                 ElseIf TRABAJADOR.TipoCredito = 3 Then
                     Dim dia As Integer
                     Dim Salario_Minimo As Double
-                    Dim Nueva_Fecha As DateTime
+                    Dim Nueva_Fecha As Integer
                     dia = System.DateTime.DaysInMonth(PERIODO.FechaInicial.Year, PERIODO.FechaInicial.Month)
                     Nueva_Fecha = DiasBimestre_(PERIODO.FechaInicial)
                     Salario_Minimo = gPARAMS02.SalarioMinimoDf
