@@ -46,7 +46,7 @@ Namespace InvertNomina.Forms
                 Panel.Controls.Add(row)
             End If
             row.Controls.Add(New LabelControl With {.Text = Caption, .AutoSize = True, .Margin = New Padding(8, 7, 0, 0)})
-            If TypeOf Field Is CheckEdit Then Field.Width = 20 Else If Field.Width < 140 Then Field.Width = 140
+            If TypeOf Field Is CheckEdit Then Field.Width = 20
             row.Controls.Add(Field)
             Return Field
         End Function
