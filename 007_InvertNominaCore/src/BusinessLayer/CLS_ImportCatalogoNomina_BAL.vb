@@ -375,6 +375,7 @@ Namespace BusinessLayer
                         End If
                         index += 1
                     End While
+                    reader.Close()
                     Return dtt
                 End If
             Catch ex As Exception
