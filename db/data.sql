@@ -145,5 +145,6 @@ INSERT INTO dbENC49 VALUES
   (273, 'SUBS', 'C', NULL, 'SUBS', NULL, NULL, NULL), (274, 'TOTA', 'C', NULL, 'TOTA', NULL, NULL, NULL);
 -- Part 003: the company's group.
 INSERT INTO dbCAT_GRUPOS (Clave, Nombre) VALUES ('01', 'GRUPO DEMO');
--- Part 003: the payroll receipt's format, its report beside the program.
-INSERT INTO dbENC23 VALUES (1, '1', 'RECIBO DE NOMINA', 'Recibos/Recibo.rpt', '0', '01', 1);
+-- Part 003: the payroll receipt's format and the receipts' files, their report beside the program.
+INSERT INTO dbENC23 VALUES (1, '1', 'RECIBO DE NOMINA', 'Recibos/ReciboUsuario.rpt', '0', '01', 1);
+INSERT INTO dbRECIBOS_CONFIG VALUES ('Recibos/Recibo.rpt', 'Recibos/Recibo.rpt', 'Recibos/Recibo.rpt', 'Recibos/Recibo.rpt');
