@@ -145,6 +145,7 @@ INSERT INTO dbENC49 VALUES
   (273, 'SUBS', 'C', NULL, 'SUBS', NULL, NULL, NULL), (274, 'TOTA', 'C', NULL, 'TOTA', NULL, NULL, NULL);
 -- Part 003: the company's group.
 INSERT INTO dbCAT_GRUPOS (Clave, Nombre) VALUES ('01', 'GRUPO DEMO');
--- Part 003: the payroll receipt's format and the receipts' files, their report beside the program.
+-- Part 003: the payroll receipt's format and the receipts' files, their report beside the program; the branch's ReciboNet project (Projects.sys).
 INSERT INTO dbENC23 VALUES (1, '1', 'RECIBO DE NOMINA', 'Recibos/ReciboUsuario.rpt', '0', '01', 1);
 INSERT INTO dbRECIBOS_CONFIG VALUES ('Recibos/Recibo.rpt', 'Recibos/Recibo.rpt', 'Recibos/Recibo.rpt', 'Recibos/Recibo.rpt');
+INSERT INTO dbRECIBONET_SUCURSAL VALUES ('01', '01', 1);
