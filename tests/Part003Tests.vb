@@ -43,4 +43,38 @@ Public Class Part003Tests
             LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbTRABNOMI_ACT WHERE CLAVE_PERIODO = '202402' AND CLAVE_CONCEPTO = '1'", gCONFIG.SystemConnectionString)
         End Try
     End Sub
+    ''' <summary>
+    ''' The manifest's Generar on the closed period: a column a chosen concept, each worker's net (perceptions less
+    ''' deductions), a totals row, and the concepts in zero left out; its summary by concept.
+    ''' </summary>
+    <Fact>
+    Public Sub TheManifestGivesEachWorkersConceptsAndNet()
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        Using F As Form = LORVAVEX.ESPIRIT.REPNOM.SUB_MAIN.GetForma("73"), mensajes As New Timer With {.Interval = 500}
+            AddHandler mensajes.Tick, Sub()
+                                          For Each otra As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot F AndAlso x.Modal).ToList()
+                                              otra.Close()
+                                          Next
+                                      End Sub
+            mensajes.Start()
+            F.Show()
+            Control(Of DevExpress.XtraEditors.LookUpEdit)(F, "LookUpEditPeriodo").EditValue = "202401"
+            Control(Of DevExpress.XtraBars.BarButtonItem)(F, "btnGenerar").PerformClick()
+            Dim detalle As DataTable = CType(Control(Of DevExpress.XtraGrid.GridControl)(F, "GridDetalle").DataSource, DataTable)
+            Dim resumen As DataTable = CType(Control(Of DevExpress.XtraGrid.GridControl)(F, "GridResumen").DataSource, DataTable)
+
+            Dim juan As DataRow = detalle.Select("CLAVE = '1001'").Single()
+            Assert.Equal(6000D, CDec(juan("1SUELDO")))
+            Assert.Equal(512.4D, CDec(juan("51ISR")))
+            Assert.Equal(5487.6D, CDec(juan("NETO")))
+            Assert.Equal(17105.78D, CDec(detalle.Select("[NOMBRE DEL TRABAJADOR] = 'TOTAL'").Single()("NETO")))
+            Assert.Equal(4, detalle.Rows.Count)
+            Assert.Equal(12 + 1, detalle.Columns.Count)
+            Assert.Equal("1644.22", resumen.Select("DESCRIPCION = '51ISR'").Single()(1).ToString)
+        End Using
+    End Sub
+
+    Private Shared Function Control(Of T)(ByVal F As Form, ByVal Nombre As String) As T
+        Return DirectCast(F.GetType().GetProperty(Nombre, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F), T)
+    End Function
 End Class
