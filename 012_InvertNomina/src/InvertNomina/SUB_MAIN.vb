@@ -11,16 +11,8 @@ Module SUB_MAIN
     ''' </summary>
     Public Sub Main(ByVal aArrgs() As String)
         Try
-            gCONFIG = New CLS_Config99("Lorvavex")
-            gCONFIG.Read()
-            If gCONFIG.Server = String.Empty Then
-                gCONFIG = New CLS_Config99("Espirit")
-                gCONFIG.Read()
-            End If
+            CLS_INICIO.GetConfiguracionGeneral()
             gCONFIG.CONN_STRING_SIST = gCONFIG.SystemConnectionString
-            gCONFIG.CONN_STRING_PASS = gCONFIG.PassConnectionString
-            gCONFIG.CONN_STRING_BOOK = gCONFIG.SystemConnectionString
-            CONFIG = gCONFIG
 
             Application.EnableVisualStyles()
             Dim Login As String = String.Empty

@@ -6,67 +6,15 @@ Public Module SUB_MAIN
     ''' declaration's lines (ND920010), 93 its configuration (ND930010).
     ''' </summary>
     Public Sub Main(ByVal aArrgs() As String)
-
-        Dim F As Form
-        Dim Forma As String = String.Empty
-
-        Try
-
-            If Not GetConfiguracionGeneral() Then End
-
-            System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("es-MX")
-
-            If aArrgs.Length > 1 Then
-                Dim Login As String = aArrgs(0)
-                Dim Pass As String = aArrgs(1)
-                If aArrgs.Length > 2 Then
-                    Forma = aArrgs(2)
-                End If
-
-                If CLS_USUARIO.ExistUsuario_(Login, Pass) Then
-                    gUSUARIO = CLS_USUARIO.GetUsuaurioByLogin_(Login)
-                    CONFIG.CONN_STRING_SIST = CONFIG.SystemConnectionString
-                    gCONFIG = CONFIG
-                Else
-                    MessageBox.Show("Usuario NO registrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    End
-                End If
-            Else
-                MessageBox.Show("Argumentos invalidos", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                End
-            End If
-
-            Select Case Forma.ToUpper.Trim
-                Case "93" : F = New ND930010
-                Case Else
-                    F = New ND920010
-            End Select
-
-            F.ShowDialog()
-
-        Catch ex As Exception
-            MessageBox.Show("Main : " & ex.Message)
-        Finally
-            If Not F Is Nothing Then F.Dispose()
-        End Try
+        CLS_INICIO.Run(aArrgs, AddressOf GetForma)
     End Sub
 
-    ''' <summary>
-    ''' Loads the "Lorvavex" configuration and falls back to "Espirit" when no server is set, as
-    ''' the settlement program's start does. Returns False when no server is set.
-    ''' </summary>
-    Private Function GetConfiguracionGeneral() As Boolean
-        gCONFIG = New CLS_Config99("Lorvavex")
-        gCONFIG.Read()
-        If gCONFIG.Server = String.Empty Then
-            gCONFIG = New CLS_Config99("Espirit")
-            gCONFIG.Read()
-        End If
-        gCONFIG.CONN_STRING_SIST = gCONFIG.EstuderConnectionString
-        gCONFIG.CONN_STRING_PASS = gCONFIG.PassConnectionString
-        gCONFIG.CONN_STRING_BOOK = gCONFIG.SystemConnectionString
-        CONFIG = gCONFIG
-        Return gCONFIG.Server <> String.Empty
+    ''' <summary>The screen for the menu's code: 93 the configuration, any other the lines.</summary>
+    Public Function GetForma(ByVal Forma As String) As Form
+        Select Case Forma.ToUpper.Trim
+            Case "93" : Return New ND930010
+            Case Else : Return New ND920010
+        End Select
     End Function
 End Module
 End Namespace

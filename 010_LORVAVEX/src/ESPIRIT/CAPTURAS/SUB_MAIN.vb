@@ -7,44 +7,7 @@ Public Module SUB_MAIN
     ''' opened by its own number. With no code, the employee capture NC100010 opens.
     ''' </summary>
     Public Sub Main(ByVal aArrgs() As String)
-
-        Dim F As Form
-        Dim Forma As String = String.Empty
-
-        Try
-
-            If Not GetConfiguracionGeneral() Then End
-
-            System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("es-MX")
-
-            If aArrgs.Length > 1 Then
-                Dim Login As String = aArrgs(0)
-                Dim Pass As String = aArrgs(1)
-                If aArrgs.Length > 2 Then
-                    Forma = aArrgs(2)
-                End If
-
-                If CLS_USUARIO.ExistUsuario_(Login, Pass) Then
-                    gUSUARIO = CLS_USUARIO.GetUsuaurioByLogin_(Login)
-                    CONFIG.CONN_STRING_SIST = CONFIG.SystemConnectionString
-                    gCONFIG = CONFIG
-                Else
-                    MessageBox.Show("Usuario NO registrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    End
-                End If
-            Else
-                MessageBox.Show("Argumentos invalidos", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                End
-            End If
-
-            F = GetForma(Forma)
-            F.ShowDialog()
-
-        Catch ex As Exception
-            MessageBox.Show("Main : " & ex.Message)
-        Finally
-            If Not F Is Nothing Then F.Dispose()
-        End Try
+        CLS_INICIO.Run(aArrgs, AddressOf GetForma)
     End Sub
 
     ''' <summary>The screen for the menu's code; an empty or unknown code gives NC100010.</summary>
@@ -92,24 +55,6 @@ Public Module SUB_MAIN
             Case "RRRELOJ" : Return New RRReloj
             ' TODO #10: NC110010, NC120010, NC210010, NC250010, NC260010, NC290010, NC310010, NC320010, NC330010, NC380010, NC390010, NC420010, NC430010, NC450010, NC470010, NC480010, NC500010, NC510010, NC520010, NC530010, NC560010, NC590010, NC670010, NC750010, NC770010, NC800010, NC810010, NC820010, NC850010, NC900010, NC910010, NP220010, NP230010, NR200010, NR340010, NC300011, NC330011, NC340011, NC340012, NC650011, NP200011, NC100010 (no code), once they compile.
         End Select
-    End Function
-
-    ''' <summary>
-    ''' Loads the "Lorvavex" configuration and falls back to "Espirit" when no server is set, as
-    ''' the settlement program's start does. Returns False when no server is set.
-    ''' </summary>
-    Private Function GetConfiguracionGeneral() As Boolean
-        gCONFIG = New CLS_Config99("Lorvavex")
-        gCONFIG.Read()
-        If gCONFIG.Server = String.Empty Then
-            gCONFIG = New CLS_Config99("Espirit")
-            gCONFIG.Read()
-        End If
-        gCONFIG.CONN_STRING_SIST = gCONFIG.EstuderConnectionString
-        gCONFIG.CONN_STRING_PASS = gCONFIG.PassConnectionString
-        gCONFIG.CONN_STRING_BOOK = gCONFIG.SystemConnectionString
-        CONFIG = gCONFIG
-        Return gCONFIG.Server <> String.Empty
     End Function
 End Module
 End Namespace
