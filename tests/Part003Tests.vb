@@ -49,6 +49,7 @@ Public Class Part003Tests
     ''' </summary>
     <Fact>
     Public Sub TheManifestGivesEachWorkersConceptsAndNet()
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbCAT_GRUPOS (Clave, Nombre) SELECT '01', 'GRUPO DEMO' WHERE NOT EXISTS (SELECT 1 FROM dbCAT_GRUPOS WHERE Clave = '01')", gCONFIG.SystemConnectionString)
         gUSUARIO = New CLS_USUARIO With {.Login = "user"}
         Using F As Form = LORVAVEX.ESPIRIT.REPNOM.SUB_MAIN.GetForma("73"), mensajes As New Timer With {.Interval = 500}
             AddHandler mensajes.Tick, Sub()
@@ -58,6 +59,7 @@ Public Class Part003Tests
                                       End Sub
             mensajes.Start()
             F.Show()
+            Control(Of DevExpress.XtraEditors.LookUpEdit)(F, "LookUpEditGrupo").EditValue = "01"
             Control(Of DevExpress.XtraEditors.LookUpEdit)(F, "LookUpEditPeriodo").EditValue = "202401"
             Control(Of DevExpress.XtraBars.BarButtonItem)(F, "btnGenerar").PerformClick()
             Dim detalle As DataTable = CType(Control(Of DevExpress.XtraGrid.GridControl)(F, "GridDetalle").DataSource, DataTable)
