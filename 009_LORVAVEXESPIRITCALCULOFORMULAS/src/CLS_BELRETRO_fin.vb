@@ -2218,11 +2218,11 @@ Partial Public Class CLS_BELRETRO_fin
             Select Case gPARAMS02.ISPTProyectaPeriodo
                 ' SI and NOMasSaldoLANRANIASubsidio both use the monthly projection in this class,
                 ' while NO uses d_51_ISPT_Proyecta.
-                Case ProyectaPeriodo.SI
+                Case 1
                     d_51_ISPT_ProyectaSUBSMen_FIN(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                Case ProyectaPeriodo.NO
+                Case 2
                     d_51_ISPT_Proyecta(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                Case ProyectaPeriodo.NOMasSaldoLANRANIASubsidio
+                Case 3
                     d_51_ISPT_ProyectaSUBSMen_FIN(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
             End Select
 

@@ -949,11 +949,11 @@ Salir:
             Dim Tasa As Double
 
             Dim dtMesAnt As DataTable
-            Dim TrabajadorMesAnt As CLS_TRABAJADOR
+            Dim TrabajadorMesAnt As Double
             TrabajadorMesAnt = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(mTRABAJADOR_.Clave.Trim, mPERIODO_.Ejercicio, mPERIODO_.MesAcumula)
 
             Dim dtMes As DataTable
-            Dim TrabajadorMes As CLS_TRABAJADOR
+            Dim TrabajadorMes As Double
             TrabajadorMes = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(mTRABAJADOR_.Clave.Trim, mPERIODO_.Ejercicio, mPERIODO_.MesAcumula)
 
             ' DNOM takes precedence whenever it is nonzero; DVIG is used only when DNOM is zero.

@@ -1059,7 +1059,7 @@ Salir:
 
             mCtos = mCONCEPTOS
 
-            Dim dtTrabajador As Data.DataTable
+            Dim dtTrabajador As Double
 
             dtTrabajador = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(mTrab.Clave.Trim, _
                                                                            mPer.Ejercicio, _

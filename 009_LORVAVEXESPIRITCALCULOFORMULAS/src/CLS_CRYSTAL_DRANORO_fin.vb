@@ -833,8 +833,8 @@ Public Class CLS_CRYSTAL_DRANORO_fin
             With mCONCEPTOS
                 With mPERIODO
                     With mTRABAJADOR
-                        Dim tra As CLS_TRABAJADORc = mTRABAJADOR.GetTrabajadorVigenteMesAnterior(.Clave.Trim, mPERIODO.Ejercicio, mPERIODO.MesAcumula)
-                        Dim trabact As CLS_TRABAJADORc = mTRABAJADOR.GetTrabajadorVigenteMesActual(.Clave.Trim, mPERIODO.Ejercicio, mPERIODO.MesAcumula)
+                        Dim tra As Double = mTRABAJADOR.GetTrabajadorVigenteMesAnterior(.Clave.Trim, mPERIODO.Ejercicio, mPERIODO.MesAcumula)
+                        Dim trabact As Double = mTRABAJADOR.GetTrabajadorVigenteMesActual(.Clave.Trim, mPERIODO.Ejercicio, mPERIODO.MesAcumula)
 
                         ' DNOM wins whenever it is nonzero. With both zero, only SEPD and DPEND
                         ' count.

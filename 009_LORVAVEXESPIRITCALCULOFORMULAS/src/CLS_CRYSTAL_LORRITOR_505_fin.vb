@@ -1020,8 +1020,8 @@ mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
             Dim mT As CLS_TRABAJADORc = mTRABAJADOR
             Dim cC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
-            Dim vT As CLS_TRABAJADORc = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(mT.Clave.Trim, mCP.Ejercicio, mCP.MesAcumula)
-            Dim vA As CLS_TRABAJADORc = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(mT.Clave.Trim, mCP.Ejercicio, mCP.MesAcumula)
+            Dim vT As Double = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(mT.Clave.Trim, mCP.Ejercicio, mCP.MesAcumula)
+            Dim vA As Double = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(mT.Clave.Trim, mCP.Ejercicio, mCP.MesAcumula)
 
             Dim nDiasVigente As Integer
             Dim jDiasAuxiliares As Double

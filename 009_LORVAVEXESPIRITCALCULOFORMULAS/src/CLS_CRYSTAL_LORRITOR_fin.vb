@@ -1007,8 +1007,8 @@ Public Class CLS_CRYSTAL_LORRITOR_fin
                 With mTRABAJADOR
                     With mCONCEPTOS
 
-                        Dim TrabVigenteMesAnterior As CLS_TRABAJADORc
-                        Dim TrabVigenteMesActual As CLS_TRABAJADORc
+                        Dim TrabVigenteMesAnterior As Double
+                        Dim TrabVigenteMesActual As Double
                         Dim DiasComprobables As Integer
 
                         TrabVigenteMesAnterior = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(mTRABAJADOR.Clave.Trim, _

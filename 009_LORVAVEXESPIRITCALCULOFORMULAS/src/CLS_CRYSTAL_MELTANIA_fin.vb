@@ -905,10 +905,10 @@ salir:
             Dim mTRABAJADORLocal As CLS_TRABAJADORc = mTRABAJADOR
             Dim mCONCEPTOSLocal As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
-            Dim mCLS_TRABAJADOR_SIGUIENTE As CLS_TRABAJADORc
+            Dim mCLS_TRABAJADOR_SIGUIENTE As Double
             mCLS_TRABAJADOR_SIGUIENTE = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(mTRABAJADORLocal.Clave.Trim, mPERIODOLocal.Ejercicio, mPERIODOLocal.MesAcumula)
 
-            Dim mCLS_TRABAJADOR_SIGUIENTEACTUAL As CLS_TRABAJADORc
+            Dim mCLS_TRABAJADOR_SIGUIENTEACTUAL As Double
             mCLS_TRABAJADOR_SIGUIENTEACTUAL = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(mTRABAJADORLocal.Clave.Trim, mPERIODOLocal.Ejercicio, mPERIODOLocal.MesAcumula)
 
             Dim DiasVales As Integer

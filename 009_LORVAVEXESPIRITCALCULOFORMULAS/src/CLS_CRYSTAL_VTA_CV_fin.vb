@@ -838,8 +838,8 @@ Public Class CLS_CRYSTAL_VTA_CV_fin
             Dim oPeriodo As CLS_PERIODO = mPERIODO
             Dim oTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
             Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim oTraba As CLS_TRABAJADOR = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(oTRABAJADOR.Clave.Trim, oPeriodo.Ejercicio, oPeriodo.MesAcumula)
-            Dim oTrabaMesActual As CLS_TRABAJADOR = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(oTRABAJADOR.Clave.Trim, oPeriodo.Ejercicio, oPeriodo.MesAcumula)
+            Dim oTraba As Double = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(oTRABAJADOR.Clave.Trim, oPeriodo.Ejercicio, oPeriodo.MesAcumula)
+            Dim oTrabaMesActual As Double = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(oTRABAJADOR.Clave.Trim, oPeriodo.Ejercicio, oPeriodo.MesAcumula)
             ''calcula los días laborados del período anterior si trae vigencia
             Dim iDiasVig As Integer
             ' DNOM is used when it is nonzero, otherwise DVIG. With both zero the base is 0; SEPD

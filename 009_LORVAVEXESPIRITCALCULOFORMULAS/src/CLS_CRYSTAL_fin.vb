@@ -800,9 +800,9 @@ Public Class CLS_CRYSTAL_fin
             Dim c As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim a As CLS_COLLECTION_CONCEPTOS = mANUALES
 
-            Dim TpAnt As CLS_TRABAJADOR = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior( _
+            Dim TpAnt As Double = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior( _
                                             Tp.Clave.Trim, Pr.Ejercicio, Pr.MesAcumula)
-            Dim TpAct As CLS_TRABAJADOR = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual( _
+            Dim TpAct As Double = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual( _
                                             Tp.Clave.Trim, Pr.Ejercicio, Pr.MesAcumula)
 
             ''''<DIAS TRABAAJADOS VIG o NON

@@ -1025,7 +1025,7 @@ Public Class CLS_DRATAVO_518_fin
                 With mTRABAJADOR
                     With mCONCEPTOS
 
-                        Dim rTRABAJADOR As DataRow
+                        Dim rTRABAJADOR As Double
                         rTRABAJADOR = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(mTRABAJADOR.Clave.Trim, mPERIODO.Ejercicio, mPERIODO.MesAcumula)
                         rTRABAJADOR = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(mTRABAJADOR.Clave.Trim, mPERIODO.Ejercicio, mPERIODO.MesAcumula)
 

@@ -940,8 +940,8 @@ Public Class CLS_LORROREN_fin
             Dim PERIODO As CLS_PERIODO = mPERIODO
             Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim dtTrab As DataTable = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(TRABAJADOR.Clave.Trim, PERIODO.Ejercicio, PERIODO.MesAcumula)
-            Dim dtvigentemesactual As DataTable = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(TRABAJADOR.Clave.Trim, PERIODO.Ejercicio, PERIODO.MesAcumula)
+            Dim dtTrab As Double = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(TRABAJADOR.Clave.Trim, PERIODO.Ejercicio, PERIODO.MesAcumula)
+            Dim dtvigentemesactual As Double = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(TRABAJADOR.Clave.Trim, PERIODO.Ejercicio, PERIODO.MesAcumula)
             ' Integer: the Double day totals are rounded when assigned.
             Dim DiasTrabajados As Integer
             Dim BaseExento As Double
