@@ -90,7 +90,7 @@ Public Class NC300011
 
     Private Sub btnAceptar_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAceptar.Click
         Dim FilAdcTrab As String
-        Dim rptACUMTrab As NC300011_R
+        Dim rptACUMTrab As NC300011_R2
         Dim objReporte As CR_VISOR
         Try
             btnAceptar.Enabled = False
@@ -119,7 +119,7 @@ Public Class NC300011
             ' (CLAVE_TRABAJADOR IN ('O''A')).
             FilAdcTrab = "(CLAVE_TRABAJADOR IN ('" & _claveTrab.Trim.Replace("'", "''") & "'))"
 
-            rptACUMTrab = New NC300011_R
+            rptACUMTrab = New NC300011_R2
 
             rptACUMTrab.SetParameterValue("@CLAVE_EMPRESA", FiltroEmpresa.Trim)
             ' If the company has no years, the text is empty, CInt throws, and the Catch shows the

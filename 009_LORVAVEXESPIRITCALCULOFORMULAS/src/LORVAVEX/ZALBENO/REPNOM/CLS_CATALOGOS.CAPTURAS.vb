@@ -150,5 +150,37 @@ Partial Public Class CLS_CATALOGOS
     Public Shared Sub QuitaPuestoByGrupo(ByVal Id As Integer, ByVal Tipo As String, ByVal Depto As String)
         Catalogo("sp_CLS_CATALOGOS_QuitaPuestoByGrupo_", New SqlParameter("@ID", Id), New SqlParameter("@TIPO", Tipo), New SqlParameter("@CLAVE_DEPTO", Depto))
     End Sub
+
+    ''' <summary>The satellites with their server and databases (ID, PRODUCTO, REFERENCIA, DB_SQLSERVER, USR_LOGIN, USR_PASSWORD, DB_SISTEMA, DB_ESTUDER, DB_PASSWORD); 0 gives them all.</summary>
+    Public Shared Function GetCatalogoSatelites(ByVal Id As Integer) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoSatelites_", New SqlParameter("@ID", Id))
+    End Function
+
+    ''' <summary>Adds the satellite (id 0) or changes it.</summary>
+    Public Shared Sub ActualizaSatelites(ByVal Id As Integer, ByVal Producto As String, ByVal Referencia As String, ByVal Instancia As String, ByVal Usuario As String,
+                                         ByVal Password As String, ByVal DbEbook As String, ByVal DbEstuder As String, ByVal DbPassword As String)
+        Catalogo("sp_CLS_CATALOGOS_ActualizaSatelites_", New SqlParameter("@ID", Id), New SqlParameter("@PRODUCTO", Producto), New SqlParameter("@REFERENCIA", Referencia),
+                 New SqlParameter("@DB_SQLSERVER", Instancia), New SqlParameter("@USR_LOGIN", Usuario), New SqlParameter("@USR_PASSWORD", Password),
+                 New SqlParameter("@DB_SISTEMA", DbEbook), New SqlParameter("@DB_ESTUDER", DbEstuder), New SqlParameter("@DB_PASSWORD", DbPassword))
+    End Sub
+
+    ''' <summary>The screens the company locks against capture (CLAVE_PANTALLA, BLOQUEO).</summary>
+    Public Shared Function GetBloqueoPantalla(ByVal Empresa As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetBloqueoPantalla_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_PANTALLA", ""))
+    End Function
+
+    ''' <summary>The lock of one screen in the company, as GetBloqueoPantalla.</summary>
+    Public Shared Function GetBloqueoByPantalla(ByVal Empresa As String, ByVal Pantalla As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetBloqueoPantalla_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_PANTALLA", Pantalla))
+    End Function
+
+    ''' <summary>The companies but the one given, as GetCatalogoCompaniasPfl.</summary>
+    Public Shared Function GetCatalogoSinCompaniasPfl(ByVal Login As String, ByVal Empresa As String) As DataTable
+        Dim dt As DataTable = GetCatalogoCompaniasPfl(Login)
+        For Each r As DataRow In dt.Select("CLAVE_COMPANIA = '" & Empresa.Replace("'", "''") & "'")
+            dt.Rows.Remove(r)
+        Next
+        Return dt
+    End Function
 End Class
 End Namespace

@@ -1,0 +1,2 @@
+-- sp_CLS_CATALOGOS_GetCatalogoSatelites_ @ID (CLS_CATALOGOS.GetCatalogoSatelites): the satellites and their databases; 0 gives them all.
+SELECT ID, PRODUCTO, REFERENCIA, DB_SQLSERVER, USR_LOGIN, USR_PASSWORD, DB_SISTEMA, DB_ESTUDER, DB_PASSWORD FROM dbSATELITES WHERE @ID = 0 OR ID = @ID ORDER BY ID;
