@@ -259,14 +259,14 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
             If mTRABAJADOR.SueldoIntegrado >= SBColumnaB Then
                 pRecargoPositivo = UMA * PORCIMSS_IVST * (oPERIODO.Dias - (DINCAP + DAUS)) * (PORCIMSS_CVP / 100)
 
-                pRecargoNegativo = oCONCEPTOS("DNOM").Total - oCONCEPTOS("DNOM").Total * (mTRABAJADOR.DiasMes - oCONCEPTOS("DPEND").Total)
-                pAportacionEmp = oCONCEPTOS("DNOM").Total - oCONCEPTOS("DNOM").Total * (mTRABAJADOR.DiasMes - oCONCEPTOS("DPEND").Total)
+                pRecargoNegativo = oCONCEPTOS("DNOM").Total - oCONCEPTOS("DNOM").Total * (oPERIODO.Dias_Mes - oCONCEPTOS("DPEND").Total)
+                pAportacionEmp = oCONCEPTOS("DNOM").Total - oCONCEPTOS("DNOM").Total * (oPERIODO.Dias_Mes - oCONCEPTOS("DPEND").Total)
                 pAportacionPer = oCONCEPTOS("DNOM").Total * (PORCIMSS_APINF / 100)
             Else
                 pRecargoPositivo = mTRABAJADOR.SueldoIntegrado * (oPERIODO.Dias - (DINCAP + DAUS)) * (PORCIMSS_CVP / 100)
 
-                pRecargoNegativo = mTRABAJADOR.SueldoIntegrado * mTRABAJADOR.DiasMes - mTRABAJADOR.SueldoIntegrado * (mTRABAJADOR.DiasMes - oCONCEPTOS("DNOM").Total - oCONCEPTOS("DPEND").Total)
-                pAportacionEmp = mTRABAJADOR.SueldoIntegrado - mTRABAJADOR.SueldoIntegrado * (mTRABAJADOR.DiasMes - oCONCEPTOS("DNOM").Total - oCONCEPTOS("DPEND").Total)
+                pRecargoNegativo = mTRABAJADOR.SueldoIntegrado * oPERIODO.Dias_Mes - mTRABAJADOR.SueldoIntegrado * (oPERIODO.Dias_Mes - oCONCEPTOS("DNOM").Total - oCONCEPTOS("DPEND").Total)
+                pAportacionEmp = mTRABAJADOR.SueldoIntegrado - mTRABAJADOR.SueldoIntegrado * (oPERIODO.Dias_Mes - oCONCEPTOS("DNOM").Total - oCONCEPTOS("DPEND").Total)
                 pAportacionPer = mTRABAJADOR.SueldoIntegrado * (PORCIMSS_APINF / 100)
             End If
 

@@ -164,7 +164,7 @@ Partial Public Class CLS_RENBERO_031
         Try
             With mCONCEPTOS
                 .Item("45A").Total = 0
-                Dim mSa As CLS_TRABAJADORc = mTRABAJADOR.LoadKardexBasico
+                Dim mSa As CLS_TRABAJADORc = mTRABAJADOR : mSa.LoadKardexBasico()
                 Dim DiasMes As Double
                 Dim valorMesInicial As Double
                 Dim mAver_02 As Double
