@@ -1,0 +1,8 @@
+-- sp_CLS_TRABAJADOR_GetTrabajadoresDesbloqueo_ @CLAVE_EMPRESA, @ORIGEN (CLS_TRABAJADOR.GetTrabajadoresDesbloqueo): the company's workers
+-- held by a user in the worker captures (A) or in the settlements (F).
+SELECT L.CLAVE_TRABAJADOR, T.txt91 || ' ' || T.txt92 || ' ' || T.txt93 AS nombre_completo, L.LOGIN AS USUARIO, L.OPERACION AS OPCION
+FROM dbTRABENLINEA L LEFT JOIN dbENC77 T ON T.cve107 = L.CLAVE_TRABAJADOR AND T.cve340 = L.CLAVE_EMPRESA WHERE @ORIGEN = 'A' AND L.CLAVE_EMPRESA = @CLAVE_EMPRESA
+UNION ALL
+SELECT F.CLAVE_TRABAJADOR, T.txt91 || ' ' || T.txt92 || ' ' || T.txt93, F.LOGIN, F.OPERACION
+FROM dbFINIENLINEA F INNER JOIN dbENC77 T ON T.cve107 = F.CLAVE_TRABAJADOR AND T.cve340 = @CLAVE_EMPRESA WHERE @ORIGEN = 'F'
+ORDER BY 1;
