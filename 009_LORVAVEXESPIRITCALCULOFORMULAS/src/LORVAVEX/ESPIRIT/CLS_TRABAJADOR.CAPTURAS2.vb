@@ -34,5 +34,10 @@ Namespace Global.LORVAVEX.ESPIRIT
         Public Sub BorraDocumentoRequisitos(ByVal NumCampo As Integer, ByVal ClaveTrabajador As String, ByVal Empresa As String)
             Consulta("sp_CLS_TRABAJADOR_BorraDocumentoRequisitos_", New SqlParameter("@NUM_CAMPO", NumCampo), New SqlParameter("@CLAVE_TRABAJADOR", ClaveTrabajador), New SqlParameter("@CLAVE_EMPRESA", Empresa))
         End Sub
+
+        ''' <summary>The entity (abreviacion) and municipality (desmun) of the postal code.</summary>
+        Public Function GetCodigosPostales(ByVal CodigoPostal As String) As DataTable
+            Return Consulta("sp_CLS_TRABAJADOR_GetCodigosPostales_", New SqlParameter("@CODIGO_POSTAL", CodigoPostal))
+        End Function
     End Class
 End Namespace

@@ -1,5 +1,5 @@
-Imports LORVAVEX.ZALBENO.Layers.Business
-Imports LORVAVEX.ZALBENO.Layers.Entity
+Imports LORVAVEX.ESPIRIT.Layers.Business
+Imports LORVAVEX.ESPIRIT.Layers.Entity
 
 Namespace ZALBENO.CAPTURAS
 Public Class NC820010

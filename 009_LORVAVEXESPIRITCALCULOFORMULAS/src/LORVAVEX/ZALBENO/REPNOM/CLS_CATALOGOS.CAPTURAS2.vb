@@ -43,5 +43,15 @@ Partial Public Class CLS_CATALOGOS
         Return Catalogo("sp_CLS_CATALOGOS_ActualizaPorcConfigTrabajadoresProrrateo_", New SqlParameter("@CLAVE_TRABAJADOR", Trabajador), New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_SUCURSAL", Sucursal),
                         New SqlParameter("@PORC_PRORRATEO", Porcentaje), New SqlParameter("@ID", Id))
     End Function
+
+    ''' <summary>The company's branches (NUM_DOC, CLAVE_SUCURSAL, nombre_sucursal).</summary>
+    Public Shared Function GetCatalogoSucursalesByEmpresa(ByVal Empresa As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoSucursalesByEmpresa_", New SqlParameter("@CLAVE_EMPRESA", Empresa))
+    End Function
+
+    ''' <summary>The federal entities (abreviacion, descripcion).</summary>
+    Public Shared Function GetCatalogoEstados2() As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoEstados2_")
+    End Function
 End Class
 End Namespace
