@@ -19,7 +19,7 @@ Namespace ESPIRIT.CALCULO.FINIQUITOS
         ' ---------------------------------------
         Private Sub NC620010_01_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
             Try
-                Dim s As String = My.Application.Info.Copyright.ToString.Trim
+                Dim s As String = Global.LORVAVEX.My.Application.Info.Copyright.ToString.Trim
                 Dim v As String = "21.3.4.1030"
                 sbpMensaje.Text = v.Trim
                 ' Label26 stays hidden until a concept is added or deleted.
@@ -32,7 +32,7 @@ Namespace ESPIRIT.CALCULO.FINIQUITOS
                 cmbEstadoCalculo.SelectedIndex = 1
                 pnlExcel.Visible = False
 
-                mTRABAJADOR = New CLS_TRABAJADOR
+                mTRABAJADOR = New CLS_TRABAJADORc
                 LimpiaCampos_()
 
                 SetCatalogosGenerales_()

@@ -113,15 +113,15 @@ Partial Public Class NC620010_01
         Try
             ' The company name is looked up by company key alone. The department lookup adds the
             ' company, and the position lookup adds both company and department.
-            tbl = EjecutaConsulta_("SELECT txt204 AS empresa FROM dbo.dbENC102 WHERE (NUM_DOC>0) AND (cve153 = @p0)", MOD_GLOBAL.gCONFIG.CONN_STRING_BOOK, Me.lblClaveCompania.Text.Trim())
+            tbl = EjecutaConsulta_("SELECT txt204 AS empresa FROM dbo.dbENC102 WHERE (NUM_DOC>0) AND (cve153 = @p0)", gCONFIG.CONN_STRING_BOOK, Me.lblClaveCompania.Text.Trim())
             If tbl.Rows.Count > 0 Then
                 _empresa = tbl.Rows(0)("empresa")
             End If
-            tbl = EjecutaConsulta_("SELECT txt2 AS depto FROM dbo.dbENC2 WHERE (cve3 = @p0) AND (NUM_DOC > 0) AND (clave_empresa = @p1)", MOD_GLOBAL.gCONFIG.CONN_STRING_BOOK, Me.lblClaveDepto.Text.Trim(), Me.lblClaveCompania.Text.Trim())
+            tbl = EjecutaConsulta_("SELECT txt2 AS depto FROM dbo.dbENC2 WHERE (cve3 = @p0) AND (NUM_DOC > 0) AND (clave_empresa = @p1)", gCONFIG.CONN_STRING_BOOK, Me.lblClaveDepto.Text.Trim(), Me.lblClaveCompania.Text.Trim())
             If tbl.Rows.Count > 0 Then
                 _depto = tbl.Rows(0)("depto")
             End If
-            tbl = EjecutaConsulta_("SELECT txt6 AS puesto FROM dbo.dbENC5 WHERE (cve10 = @p0) AND (NUM_DOC > 0) AND (clave_empresa = @p1) AND (CLAVE_DEPTO = @p2)", MOD_GLOBAL.gCONFIG.CONN_STRING_BOOK, Me.lblClavePuesto.Text.Trim(), Me.lblClaveCompania.Text.Trim(), Me.lblClaveDepto.Text.Trim())
+            tbl = EjecutaConsulta_("SELECT txt6 AS puesto FROM dbo.dbENC5 WHERE (cve10 = @p0) AND (NUM_DOC > 0) AND (clave_empresa = @p1) AND (CLAVE_DEPTO = @p2)", gCONFIG.CONN_STRING_BOOK, Me.lblClavePuesto.Text.Trim(), Me.lblClaveCompania.Text.Trim(), Me.lblClaveDepto.Text.Trim())
             If tbl.Rows.Count > 0 Then
                 _puesto = tbl.Rows(0)("puesto")
             End If
@@ -165,7 +165,7 @@ Partial Public Class NC620010_01
             tbl = EjecutaConsulta_("SELECT FIE.cve6 AS CLAVE_FACTOR, FIE.txt4 AS descripcion, FID.cve9 AS antiguedad, FID.num2 AS dias_aguinaldo, FID.num3 AS dias_vacaciones, FID.num4 AS porcentaje_prima FROM dbo.dbENC4 FIE INNER JOIN dbo.dbDET4 FID ON FIE.NUM_DOC = FID.NUM_DOC WHERE (FIE.cve6 = @p0) AND " + _
                                              "      (FIE.clave_empresa = @p1) AND " + _
                                              "      (CONVERT (int,FID.cve9) > @p2)" + _
-                                             "ORDER BY FIE.cve6, FIE.clave_empresa, CONVERT (int,FID.cve9)", MOD_GLOBAL.gCONFIG.CONN_STRING_BOOK, Me.lblClaveIntegracion.Text.Trim(), Me.lblClaveCompania.Text.Trim(), antdiga)
+                                             "ORDER BY FIE.cve6, FIE.clave_empresa, CONVERT (int,FID.cve9)", gCONFIG.CONN_STRING_BOOK, Me.lblClaveIntegracion.Text.Trim(), Me.lblClaveCompania.Text.Trim(), antdiga)
             ' When no bracket lies above the current years, the benefit labels keep whatever they
             ' showed before.
             If tbl.Rows.Count > 0 Then
@@ -260,7 +260,7 @@ Partial Public Class NC620010_01
 
         Try
 
-            Dim conn As SqlConnection = New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+            Dim conn As SqlConnection = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             conn.Open()
             Dim cmd As SqlCommand = New SqlCommand With {
                 .Connection = conn,

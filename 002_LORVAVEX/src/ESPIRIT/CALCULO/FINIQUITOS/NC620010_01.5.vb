@@ -29,8 +29,8 @@ Partial Public Class NC620010_01
         Dim rows() As DataRow
         Dim dbl As Double
         Dim Val_1 As String
-        Dim per_act As LORVAVEX.ESPIRIT.CLS_PERIODO
-        Dim per_nom As LORVAVEX.ESPIRIT.CLS_PERIODO
+        Dim per_act As LORVAVEX.ESPIRIT.REPRH.CLS_PERIODO
+        Dim per_nom As LORVAVEX.ESPIRIT.REPRH.CLS_PERIODO
         Dim paso As String
 
         Try
@@ -58,10 +58,10 @@ Partial Public Class NC620010_01
                 paso = "3"
                 ' per_act comes from the payroll type and company alone, while per_nom is the
                 ' period that contains Fecha. Both must be found or neither block runs.
-                per_act = LORVAVEX.ESPIRIT.CLS_PERIODO.GetPeriodoByTipoNominaByCveEmpresa(Val_1.Trim, cveCompania.Trim)
+                per_act = LORVAVEX.ESPIRIT.REPRH.CLS_PERIODO.GetPeriodoByTipoNominaByCveEmpresa(Val_1.Trim, cveCompania.Trim)
 
                 paso = "4"
-                per_nom = LORVAVEX.ESPIRIT.CLS_PERIODO.GetPeriodoByFechaEmpresa(Val_1.Trim, Fecha, cveCompania.Trim)
+                per_nom = LORVAVEX.ESPIRIT.REPRH.CLS_PERIODO.GetPeriodoByFechaEmpresa(Val_1.Trim, Fecha, cveCompania.Trim)
 
                 paso = "5"
                 If Not per_act Is Nothing AndAlso Not per_nom Is Nothing Then
@@ -601,7 +601,7 @@ Partial Public Class NC620010_01
             Else
                 sql = "SELECT foto FROM dbENC77 WHERE cve107=@cve107;"
                 tbl = New DataTable
-                Using cn As New SqlConnection(MOD_GLOBAL.gCONFIG.CONN_STRING_SIST)
+                Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
                     Using cmd As New SqlCommand(sql, cn)
                         cmd.Parameters.AddWithValue("@cve107", ClaveTrabajador.Trim)
                         Using da As New SqlDataAdapter(cmd)

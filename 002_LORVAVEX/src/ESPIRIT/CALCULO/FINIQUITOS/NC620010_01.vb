@@ -4,7 +4,7 @@ Partial Public Class NC620010_01
 
     '01.        CONTROLES DEL COMPONENTE GENÉRICO PARA EXTRAER INFORMACIÓN DEL TRABAJADOR
     '-------------------------------------------------------------------------------------
-    Private mTRABAJADOR As LORVAVEX.ESPIRIT.CLS_TRABAJADOR
+    Private mTRABAJADOR As LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc
     'Para control del Finiquito
     Private mFINIQUITO As CLS_FINIQUITO
     ''' <summary>
@@ -24,9 +24,7 @@ Partial Public Class NC620010_01
     Private WithEvents usrAFILIATORIOS As CTRL_AFILIATORIOS
     Private WithEvents usrAUSENTISMOS As CTRL_AUSENTISMOS
 
-    Private _ClaveEmpresa As String
 
-    Private _Modo As String
     'Indica si el form se abre nuevo (T) o se va actualizar (F)
     Public Operacion As String
 

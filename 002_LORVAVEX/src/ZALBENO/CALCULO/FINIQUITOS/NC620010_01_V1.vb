@@ -3,52 +3,10 @@ Imports LORVAVEX.ZALBENO.FUNCIONES
 Imports LORVAVEX.ZALBENO.CLS_FORMAS
 Imports System.Data.sqlclient
 
-Namespace ZALBENO.CALCULO.FINIQUITOS
+Namespace ESPIRIT.CALCULO.FINIQUITOS
 Partial Public Class NC620010_01
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
-
-    Private WithEvents usrAFILIATORIOS As CTRL_AFILIATORIOS
-    Private WithEvents usrAUSENTISMOS As CTRL_AUSENTISMOS
-
-    Friend WithEvents cmbEstadoCalculo As System.Windows.Forms.ComboBox
-    Friend WithEvents lblClaveSucursal As System.Windows.Forms.Label
-    Friend WithEvents dgSaldos As System.Windows.Forms.DataGrid
-    Friend WithEvents dtpFechaBaja As System.Windows.Forms.DateTimePicker
-    Friend WithEvents txtClaveTrabajador As System.Windows.Forms.TextBox
-    Friend WithEvents txtClaveFiniquito As System.Windows.Forms.TextBox
-    Friend WithEvents txtClaveCausa As System.Windows.Forms.TextBox
-    Friend WithEvents chkConsideraNomina As System.Windows.Forms.CheckBox
-    Friend WithEvents txtCheque As System.Windows.Forms.TextBox
-    Friend WithEvents dtpFiniquito As System.Windows.Forms.DateTimePicker
-    Friend WithEvents lblSueldoDiario As System.Windows.Forms.Label
-    Friend WithEvents lblClaveDepto As System.Windows.Forms.Label
-    Friend WithEvents lblClavePuesto As System.Windows.Forms.Label
-    Friend WithEvents dgDatos As System.Windows.Forms.DataGrid
-    Friend WithEvents btnEliminarConcepto As System.Windows.Forms.Button
-    Friend WithEvents btnAgregarConcepto As System.Windows.Forms.Button
-    Friend WithEvents btnCalcularFiniquito As System.Windows.Forms.Button
-    Friend WithEvents lblClaveIntegracion As System.Windows.Forms.Label
-    Friend WithEvents btnCerrarFiniquito As System.Windows.Forms.Button
-    Friend WithEvents lblFactor As System.Windows.Forms.Label
-    Friend WithEvents dtpFechaIngreso As System.Windows.Forms.DateTimePicker
-    Friend WithEvents tpMovimientos As System.Windows.Forms.TabPage
-    Friend WithEvents tpAusentismos As System.Windows.Forms.TabPage
-    Friend WithEvents lblClaveCompania As System.Windows.Forms.Label
-    Friend WithEvents Panel5 As System.Windows.Forms.Panel
-    Friend WithEvents txtContinua As System.Windows.Forms.TextBox
-
-    Private mTRABAJADOR As CLS_TRABAJADOR
-    Private mFINIQUITO As CLS_FINIQUITO
-
-    Private dtSALDOS As DataTable
-    Private _ID_FINIQUITO As Integer
-    Public Operacion As String
-
-#End Region
-
-    Private _descripcion As String
 
     ''' <summary>
     ''' Closes the settlement in a fixed order. Any integrity error shows the error list in NC560012
@@ -198,9 +156,9 @@ Partial Public Class NC620010_01
 
     Private Sub CreaBitacora()
         Try
-            Dim clsParam As LORVAVEX.ZALBENO.CLS_PARAMETROS
+            Dim clsParam As LORVAVEX.ESPIRIT.CAPTURAS.CLS_PARAMETROS
             'Inserta Bitacora
-            clsParam = New LORVAVEX.ZALBENO.CLS_PARAMETROS
+            clsParam = New LORVAVEX.ESPIRIT.CAPTURAS.CLS_PARAMETROS
             ' Mid is 1-based, so this keeps at most the first 4000 characters.
             _descripcion = Mid(_descripcion, 1, 4000)
             clsParam.Bita_Fecha = Now.Date
@@ -238,7 +196,6 @@ Partial Public Class NC620010_01
 
     End Sub
 
-    Private NomArchivoXLS As String
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click, btnExcel.Click
         NomArchivoXLS = "Finiquito_" & Me.txtClaveTrabajador.Text.Trim
         ExportaDataGridToExcel(dgDatos)

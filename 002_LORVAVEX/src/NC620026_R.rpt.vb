@@ -1,0 +1,22 @@
+Imports CrystalDecisions.CrystalReports.Engine
+
+''' <summary>Typed report over the embedded definition NC620026_R.rpt.</summary>
+Public Class NC620026_R
+    Inherits ReportClass
+
+    Public Overrides Property ResourceName() As String
+        Get
+            Return "NC620026_R.rpt"
+        End Get
+        Set
+        End Set
+    End Property
+
+    Public Overrides Property FullResourceName() As String
+        Get
+            Return "LORVAVEX.NC620026_R.rpt"
+        End Get
+        Set
+        End Set
+    End Property
+End Class

@@ -1,0 +1,22 @@
+Imports CrystalDecisions.CrystalReports.Engine
+
+''' <summary>Typed report over the embedded definition NC620034_R.rpt.</summary>
+Public Class NC620034_R
+    Inherits ReportClass
+
+    Public Overrides Property ResourceName() As String
+        Get
+            Return "NC620034_R.rpt"
+        End Get
+        Set
+        End Set
+    End Property
+
+    Public Overrides Property FullResourceName() As String
+        Get
+            Return "LORVAVEX.NC620034_R.rpt"
+        End Get
+        Set
+        End Set
+    End Property
+End Class
