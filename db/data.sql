@@ -65,8 +65,6 @@ INSERT INTO TABLAS_IMPUESTOS VALUES
   ('115-55', 3071.41, 3510.15, 125.10, 0), ('115-55', 3510.16, 3642.60, 107.40, 0), ('115-55', 3642.61, 999999999, 0, 0);
 INSERT INTO dbMOVIMIENTOS (CLAVE_TRABAJADOR, FECHA, MOV_TIPO, SALARIO_DIARIO, SALARIO_INTEGRADO, SALARIO_VARIABLE) VALUES ('1001', '2020-03-01 00:00:00', 'A', 400.00, 420.28, 0), ('1002', '2022-06-16 00:00:00', 'A', 550.00, 577.50, 0),
   ('1003', '2023-11-01 00:00:00', 'A', 300.00, 314.79, 0);
--- Part 003: the payroll receipt's format, its report beside the program.
-INSERT INTO dbENC23 VALUES (1, '1', 'RECIBO DE NOMINA', 'Recibos/Recibo.rpt', '0', '01', 1);
 -- Settlements: a plain resignation (no indemnity) and a dismissal (3 months and 20 days a year), and the causes.
 INSERT INTO dbLIQUIDACIONES VALUES ('01', 'RENUNCIA VOLUNTARIA', 0, 0, 0, 0, 0, 0, 0), ('02', 'DESPIDO', 0, 3, 0, 20, 0, 0, 12);
 INSERT INTO dbCAUSASRENUNCIA VALUES ('01', 'RENUNCIA'), ('02', 'TERMINO DE CONTRATO');
