@@ -46,7 +46,7 @@ Partial Public Class CLS_JALDETRO
             ' The overdraft is recorded only when there are deductions, and CreaSobreGiro is
             ' called even for a positive net.
             If mCONCEPTOS1.Item("DEDU").Total <> 0 Then
-                LORVAVEX.ESPIRIT.CLS_CONCEPTO.CreaSobreGiro(mTRABAJADOR1.Clave.Trim, mPERIODO1.SecuenciaActual, Total, mPERIODO1.Clave.Trim)
+                CLS_CONCEPTO.CreaSobreGiro(mTRABAJADOR1.Clave.Trim, mPERIODO1.SecuenciaActual, Total, mPERIODO1.Clave.Trim)
                 ' SGIRO holds the shortfall as a positive amount. For example, PERC 800 and DEDU
                 ' 1000 give a net of -200 and SGIRO 200.
                 If Total < 0 Then

@@ -33,7 +33,7 @@ Partial Public Class CLS_NOMINA_BASE
                         ' Non-captured concepts change only when balances are applied and the
                         ' concept carries a balance. Otherwise their Total is left as it was.
                         If oCONCEPTO.IsManejaSaldo Then
-                            FORMULAS.MOD_FUNCIONES.fnCALCULaSALDoCONCEPTo(oCONCEPTO, mSALDOS, Operacion)
+                            MOD_FUNCIONES.fnCALCULaSALDoCONCEPTo(oCONCEPTO, mSALDOS, Operacion)
                         End If
                     End If
                     ' Every deduction has its exempt and taxable parts cleared, whether or not its
