@@ -13,7 +13,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
     ''' AcumEx. With Dias zero or negative all slots stay zero. On an error it returns Nothing, so
     ''' callers must check before indexing.
     ''' </summary>
-    Private Function SUB_DESCANSO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal Dias As Double, _
+    Friend Function SUB_DESCANSO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal Dias As Double, _
                                 ByVal MontoAnterior As Double, ByVal nExentos As Double, ByVal AcumEx As Double, ByVal ExentoUMA As Boolean) As Double()
         Try
 
@@ -55,7 +55,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
         Return Nothing
     End Function
 
-    Private Function SUB_FESTIVO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal Dias As Double, _
+    Friend Function SUB_FESTIVO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal Dias As Double, _
                                 ByVal MontoAnterior As Double, ByVal nExentos As Double, ByVal AcumEx As Double, ByVal ExentoUMA As Boolean) As Double()
         Try
             Dim T As CLS_TRABAJADORc = mTRABAJADOR
