@@ -1,0 +1,26 @@
+Imports System.Data.SqlClient
+
+Namespace Global.LORVAVEX.ZALBENO.REPNOM
+''' <summary>The catalogs that the worker's tabs and the termination screens of CAPTURAS_INVERT offer.</summary>
+Partial Public Class CLS_CATALOGOS
+
+    ''' <summary>The positions of the department in the company (CLAVE_PUESTO, clave_depto, nombre_puesto), as GetCatalogoPuestosPfl.</summary>
+    Public Shared Function GetCatalogoPuestosDeptoPfl(ByVal Login As String, ByVal Empresa As String, ByVal Depto As String) As DataTable
+        Dim dt As DataTable = GetCatalogoPuestosPfl(Login, Empresa)
+        For Each r As DataRow In dt.Select("clave_depto <> '" & Depto.Replace("'", "''") & "'")
+            dt.Rows.Remove(r)
+        Next
+        Return dt
+    End Function
+
+    ''' <summary>The company's termination reasons (clave, descripcion).</summary>
+    Public Shared Function GetCatalogoMotivoBaja2(ByVal Empresa As String) As DataTable
+        Return Catalogo("sp_CAT_GetTiposBaja_", New SqlParameter("@CLAVE_COMPANIA", Empresa), New SqlParameter("@CLAVE_TIPO", ""))
+    End Function
+
+    ''' <summary>The classifications of the termination reason in the company (clave, descripcion).</summary>
+    Public Shared Function GetCatalogoClasificacionBaja2(ByVal Empresa As String, ByVal TipoBaja As String) As DataTable
+        Return Catalogo("sp_CAT_GetClasificacionBajas_", New SqlParameter("@CLAVE_TIPO", TipoBaja), New SqlParameter("@CLAVE_CLASIFICACION", ""), New SqlParameter("@CVEEMPRESA", Empresa))
+    End Function
+End Class
+End Namespace

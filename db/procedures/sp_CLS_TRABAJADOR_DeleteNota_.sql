@@ -1,0 +1,2 @@
+-- sp_CLS_TRABAJADOR_DeleteNota_ @ID (CLS_TRABAJADOR.DeleteNota).
+DELETE FROM dbNOTAS WHERE ID = @ID;

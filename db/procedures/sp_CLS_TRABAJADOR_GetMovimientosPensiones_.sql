@@ -1,0 +1,5 @@
+-- sp_CLS_TRABAJADOR_GetMovimientosPensiones_ @CLAVE_TRABAJADOR (CLS_TRABAJADOR.GetMovimientosPensiones): the worker's alimony
+-- orders, type and treatment as CTRL_PENSIONES's combos show them.
+SELECT ID, OFICIO, F_OTORGAMIENTO, F_INICIO, CASE TIPO WHEN 1 THEN 'Porcentaje' WHEN 2 THEN 'Cuota Fija' ELSE 'Ninguno' END AS TIPO,
+  CASE TRATAMIENTO WHEN 1 THEN 'Despues de Impuestos' ELSE 'Antes de Impuestos' END AS TRATAMIENTO, VALOR, BENEFICIARIO
+FROM dbPENSIONES WHERE CLAVE_TRABAJADOR = @CLAVE_TRABAJADOR ORDER BY F_INICIO;
