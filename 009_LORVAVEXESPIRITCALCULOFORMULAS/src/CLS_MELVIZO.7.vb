@@ -139,7 +139,7 @@ Partial Public Class CLS_MELVIZO
                         ' it and the concept carries a balance.
                         If AplicaSaldos Then
                             If mConcepto.IsManejaSaldo Then
-                                CALCULO.FORMULAS.MOD_FUNCIONES.fnCALCULaSALDoCONCEPTo(mConcepto, mSALDOS, Operacion)
+                                MOD_FUNCIONES.fnCALCULaSALDoCONCEPTo(mConcepto, mSALDOS, Operacion)
                             End If
                         End If
                     End If
@@ -232,11 +232,11 @@ Partial Public Class CLS_MELVIZO
                 ' none of the three cases leaves d_51 uncalculated for this period.
                 If mPERIODO.Tabla_Ispt.Trim = "99" Then
                     Select Case gPARAMS02.ISPTProyectaPeriodo
-                        Case AritmeticOperations.Types.ISPT.fnProyectaPeriodoEntero
+                        Case 1
                             d_51_ISPT_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                        Case AritmeticOperations.Types.ISPT.fnProyecta
+                        Case 2
                             d_51_ISPT_Proyecta(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                        Case AritmeticOperations.Types.ISPT.fnProyectaSUBSMen
+                        Case 3
                             d_51_ISPT_ProyectaSUBSMen(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, "N")
 
                     End Select
