@@ -8,6 +8,13 @@ Namespace Global.LORVAVEX.ESPIRIT
     ''' </summary>
     Partial Public Class CLS_TRABAJADOR
 
+        ''' <summary>The worker with the key, the kardex loaded (LoadKardexBasico).</summary>
+        Public Shared Function GetTrabajadorKardexBasico(ByVal ClaveTrabajador As String) As CLS_TRABAJADOR
+            Dim t As New CLS_TRABAJADOR With {.Clave = ClaveTrabajador}
+            t.LoadKardexBasico()
+            Return t
+        End Function
+
         ''' <summary>The worker's notes in the company (ID, CLAVE_TRABAJADOR, fecha, nota, NIVEL).</summary>
         Public Function GetNotas(ByVal Empresa As String) As DataTable
             Return Consulta("sp_CLS_TRABAJADOR_GetNotas_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim), New SqlParameter("@CLAVE_EMPRESA", Empresa))
