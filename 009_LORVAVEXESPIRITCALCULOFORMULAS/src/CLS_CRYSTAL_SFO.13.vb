@@ -74,7 +74,7 @@ Partial Public Class CLS_CRYSTAL_SFO
                 ' The withholding rule comes from concept "29" alone. Rule 80 uses a tax table,
                 ' rule 86 uses its own calculation, and any other rule adds no income-tax
                 ' withholding. Item("29") must exist in every collection passed to this run.
-                If mCONCEPTOS.Item("29").Reglamento = CType("80", TIPO_REGLAMENTO) Then
+                If mCONCEPTOS.Item("29").Reglamento = 80 Then
                     ' The table code is trimmed, so a padded "99" still selects the configured
                     ' method.
                     If mPERIODO.Tabla_Ispt.Trim = "99" Then
@@ -91,7 +91,7 @@ Partial Public Class CLS_CRYSTAL_SFO
                     Else
                         d_51_ISPT_SegunTabla(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                     End If
-                ElseIf mCONCEPTOS.Item("29").Reglamento = CType("86", TIPO_REGLAMENTO) Then
+                ElseIf mCONCEPTOS.Item("29").Reglamento = 86 Then
                     d_51x_REGLAMENTO_86_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 End If
 

@@ -263,13 +263,13 @@ Partial Public Class CLS_SOLRADOR
 
                     If gPARAMS02.DescuentoComedor And .Item("PERC").Total > 0 And Mid(TieneDerechoC.Trim.ToUpper, 1, 1) <> "N" Then
                         ' Days paid minus absences are floored at zero. Then one day comes off for
-                        ' TradionalC and two for CatorcenalV. Example: 14 days, catorcenal, no
+                        ' payroll type 1 and two for type 2. Example: 14 days, catorcenal, no
                         ' absences gives 12 × Alimentos.
                         DiasPago = .Item("DVIG").Total + .Item("DPEND").Total + .Item("SEPD").Total
                         DiasPago = DiasPago - .Item("DAUS").Total
                         DiasPago = IIf(DiasPago < 0, 0, DiasPago)
-                        If mPERIODO.TipoNomina = enuTipoNomina.TradionalC Then DiasPago = DiasPago - 1
-                        If mPERIODO.TipoNomina = enuTipoNomina.CatorcenalV Then DiasPago = DiasPago - 2
+                        If mPERIODO.TipoNomina = 1 Then DiasPago = DiasPago - 1
+                        If mPERIODO.TipoNomina = 2 Then DiasPago = DiasPago - 2
 
                         ' After the payroll-type subtraction the days can be negative again, so
                         ' this charges nothing in that case.
