@@ -15,6 +15,38 @@ Namespace Global.LORVAVEX.ESPIRIT
             Return t
         End Function
 
+        ''' <summary>
+        ''' Holds the worker for the user's operation, unless another user holds it already: the holder
+        ''' (CLAVE_EMPRESA, CLAVE_TRABAJADOR, USUARIO, OPCION) and ENLINEA, 1 when that is another user.
+        ''' </summary>
+        Public Shared Function GetTrabajadorenLinea(ByVal Empresa As String, ByVal ClaveTrabajador As String, ByVal Login As String, ByVal Operacion As String) As DataTable
+            Return Consulta("sp_CLS_TRABAJADOR_GetTrabajadorenLinea_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_TRABAJADOR", ClaveTrabajador),
+                            New SqlParameter("@LOGIN", Login), New SqlParameter("@OPERACION", Operacion))
+        End Function
+
+        ''' <summary>The company's active workers (CLAVE_TRABAJADOR, nombre_completo).</summary>
+        Public Shared Function GetTrabajadoresActivosPorEmpresa(ByVal Login As String, ByVal Empresa As String) As DataTable
+            Return Consulta("sp_CLS_TRABAJADOR_GetTrabajadoresActivosPorEmpresa_", New SqlParameter("@LOGIN", Login), New SqlParameter("@CLAVE_EMPRESA", Empresa))
+        End Function
+
+        ''' <summary>The company's workers that supervise active workers (CLAVE_TRABAJADOR, nombre_completo).</summary>
+        Public Shared Function GetSupervisoresByEmpresa(ByVal Empresa As String) As DataTable
+            Return Consulta("sp_CLS_TRABAJADOR_GetSupervisoresByEmpresa_", New SqlParameter("@CLAVE_EMPRESA", Empresa))
+        End Function
+
+        ''' <summary>The worker's open settlement takes the termination date and reason.</summary>
+        Public Sub FiniquitoBaja()
+            Consulta("sp_CLS_TRABAJADOR_FiniquitoBaja_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim), New SqlParameter("@FECHA_BAJA", FechaBaja),
+                     New SqlParameter("@MOTIVO", MotivoBaja))
+        End Sub
+
+        ''' <summary>Terminates the worker: inactive, a "B" movement on the date (FechaBaja, FechaImss), and the reason and classification.</summary>
+        Public Sub Baja()
+            Consulta("sp_CLS_TRABAJADOR_Baja_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim), New SqlParameter("@CLAVE_EMPRESA", ClaveCompania.Trim),
+                     New SqlParameter("@FECHA_BAJA", FechaBaja), New SqlParameter("@FECHA_IMSS", FechaImss), New SqlParameter("@MOTIVO", MotivoBaja),
+                     New SqlParameter("@CLASIFICACION", ClasificacionBaja))
+        End Sub
+
         ''' <summary>The worker's notes in the company (ID, CLAVE_TRABAJADOR, fecha, nota, NIVEL).</summary>
         Public Function GetNotas(ByVal Empresa As String) As DataTable
             Return Consulta("sp_CLS_TRABAJADOR_GetNotas_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim), New SqlParameter("@CLAVE_EMPRESA", Empresa))

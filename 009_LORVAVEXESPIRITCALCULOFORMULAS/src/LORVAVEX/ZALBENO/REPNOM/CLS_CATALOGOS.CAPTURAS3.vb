@@ -4,6 +4,19 @@ Namespace Global.LORVAVEX.ZALBENO.REPNOM
 ''' <summary>The catalogs that the worker's tabs and the termination screens of CAPTURAS_INVERT offer.</summary>
 Partial Public Class CLS_CATALOGOS
 
+    ''' <summary>Whether the user's profile sees the requisition workers ("SI"), read by GetPropiedadesPerfilUsuario.</summary>
+    Public Property Perfil_ReqAcceso As String = "NO"
+    ''' <summary>Whether the user's profile may change the requisition workers ("SI").</summary>
+    Public Property Perfil_ReqModifica As String = "NO"
+
+    ''' <summary>Reads the properties of the user's profile (Perfil_ReqAcceso, Perfil_ReqModifica); "NO" when the user has none.</summary>
+    Public Sub GetPropiedadesPerfilUsuario(ByVal Login As String)
+        Dim dt As DataTable = Catalogo("sp_CLS_CATALOGOS_GetPropiedadesPerfilUsuario_", New SqlParameter("@LOGIN", Login))
+        If dt.Rows.Count = 0 Then Return
+        Perfil_ReqAcceso = Convert.ToString(dt.Rows(0)("REQ_ACCESO"))
+        Perfil_ReqModifica = Convert.ToString(dt.Rows(0)("REQ_MODIFICAR"))
+    End Sub
+
     ''' <summary>The positions of the department in the company (CLAVE_PUESTO, clave_depto, nombre_puesto), as GetCatalogoPuestosPfl.</summary>
     Public Shared Function GetCatalogoPuestosDeptoPfl(ByVal Login As String, ByVal Empresa As String, ByVal Depto As String) As DataTable
         Dim dt As DataTable = GetCatalogoPuestosPfl(Login, Empresa)

@@ -1,0 +1,3 @@
+-- sp_CLS_TRABAJADOR_FiniquitoBaja_ @CLAVE_TRABAJADOR, @FECHA_BAJA, @MOTIVO (CLS_TRABAJADOR.FiniquitoBaja): the worker's open settlement takes
+-- the termination date and reason.
+UPDATE dbFINIQUITOS SET FECHA_BAJA = @FECHA_BAJA, CLAVE_CAUSA = @MOTIVO WHERE CLAVE_TRABAJADOR = @CLAVE_TRABAJADOR AND COALESCE(CERRADO, '') <> 'SI';
