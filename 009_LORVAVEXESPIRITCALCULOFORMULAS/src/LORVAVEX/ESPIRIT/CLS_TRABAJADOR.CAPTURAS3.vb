@@ -47,6 +47,30 @@ Namespace Global.LORVAVEX.ESPIRIT
                      New SqlParameter("@CLASIFICACION", ClasificacionBaja))
         End Sub
 
+        ''' <summary>Records an absence of the type on the date for the worker (Clave) in the company; gives its ID.</summary>
+        Public Function InsertAusentismo(ByVal Fecha As Date, ByVal Tipo As String, ByVal Empresa As String) As Integer
+            Return CInt(Consulta("sp_CLS_TRABAJADOR_InsertAusentismo_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim), New SqlParameter("@FECHA", Fecha),
+                                 New SqlParameter("@TIPO", Tipo), New SqlParameter("@CLAVE_EMPRESA", Empresa)).Rows(0)("ID"))
+        End Function
+
+        Public Sub DeleteAusentismo(ByVal Id As Integer)
+            Consulta("sp_CLS_TRABAJADOR_DeleteAusentismo_", New SqlParameter("@ID", Id))
+        End Sub
+
+        ''' <summary>The days (fecha) of the closed periods of the worker's payroll type, where no capture is taken.</summary>
+        Public Function GetFechasBloqueoCalendario() As DataTable
+            Dim dt As New DataTable
+            dt.Columns.Add("fecha", GetType(Date))
+            For Each r As DataRow In Consulta("sp_CLS_TRABAJADOR_GetPeriodosCerrados_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim)).Rows
+                Dim d As Date = CDate(r("fecha_inicial")).Date
+                Do While d <= CDate(r("fecha_final")).Date
+                    dt.Rows.Add(d)
+                    d = d.AddDays(1)
+                Loop
+            Next
+            Return dt
+        End Function
+
         ''' <summary>The worker's notes in the company (ID, CLAVE_TRABAJADOR, fecha, nota, NIVEL).</summary>
         Public Function GetNotas(ByVal Empresa As String) As DataTable
             Return Consulta("sp_CLS_TRABAJADOR_GetNotas_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim), New SqlParameter("@CLAVE_EMPRESA", Empresa))

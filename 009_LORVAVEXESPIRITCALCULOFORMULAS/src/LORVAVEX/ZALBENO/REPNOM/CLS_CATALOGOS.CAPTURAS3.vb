@@ -17,6 +17,11 @@ Partial Public Class CLS_CATALOGOS
         Perfil_ReqModifica = Convert.ToString(dt.Rows(0)("REQ_MODIFICAR"))
     End Sub
 
+    ''' <summary>The company's absence types (CLAVE_AUSENTISMO, descripcion).</summary>
+    Public Shared Function GetCatalogoTipoAusentismosEmpresa(ByVal Empresa As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoTipoAusentismosEmpresa_", New SqlParameter("@CLAVE_EMPRESA", Empresa))
+    End Function
+
     ''' <summary>The positions of the department in the company (CLAVE_PUESTO, clave_depto, nombre_puesto), as GetCatalogoPuestosPfl.</summary>
     Public Shared Function GetCatalogoPuestosDeptoPfl(ByVal Login As String, ByVal Empresa As String, ByVal Depto As String) As DataTable
         Dim dt As DataTable = GetCatalogoPuestosPfl(Login, Empresa)

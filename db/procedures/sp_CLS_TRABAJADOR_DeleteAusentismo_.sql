@@ -1,0 +1,2 @@
+-- sp_CLS_TRABAJADOR_DeleteAusentismo_ @ID (CLS_TRABAJADOR.DeleteAusentismo).
+DELETE FROM dbAUSENTISMOS WHERE ID = @ID;
