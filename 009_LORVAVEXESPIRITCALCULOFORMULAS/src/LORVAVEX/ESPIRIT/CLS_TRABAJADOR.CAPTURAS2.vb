@@ -4,7 +4,8 @@ Namespace Global.LORVAVEX.ESPIRIT
     ''' <summary>
     ''' More of what the capture screens (CAPTURAS_INVERT) read and write of workers: the records
     ''' that a user holds while editing them, and their release (NP220010); the documents that the
-    ''' worker's hiring requires (NC770010).
+    ''' worker's hiring requires (NC770010); the worker's Infonavit credit movements (CTRL_INFONAVIT) and
+    ''' the materials in the worker's custody (CTRL_RESGUARDOS).
     ''' </summary>
     Partial Public Class CLS_TRABAJADOR
 
@@ -39,5 +40,40 @@ Namespace Global.LORVAVEX.ESPIRIT
         Public Function GetCodigosPostales(ByVal CodigoPostal As String) As DataTable
             Return Consulta("sp_CLS_TRABAJADOR_GetCodigosPostales_", New SqlParameter("@CODIGO_POSTAL", CodigoPostal))
         End Function
+
+        ''' <summary>The worker's Infonavit credit movements (ID, NUM_CREDITO, FECHA_MOV, DES_TIPO, DES_MOV, VALOR, FECHA_OTOR,
+        ''' FECHA_INICIO, TIPO_CRED, TIPO_MOV, ACTIVO NO once the credit's last movement suspends it).</summary>
+        Public Function GetMovimientosInfonavit() As DataTable
+            Return Consulta("sp_CLS_TRABAJADOR_GetMovimientosInfonavit_", New SqlParameter("@CLAVE_EMPRESA", ClaveCompania.Trim), New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim))
+        End Function
+
+        ''' <summary>The worker's last Infonavit movement (CLAVE_TRABAJADOR, NUM_CRED, FEC_OTOR, FEC_INICIO, TIP_CRED, VALOR).</summary>
+        Public Function GetMovimientoActualInfonavit() As DataTable
+            Return Consulta("sp_CLS_TRABAJADOR_GetMovimientoActualInfonavit_", New SqlParameter("@CLAVE_EMPRESA", ClaveCompania.Trim), New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim))
+        End Function
+
+        ''' <summary>Adds (Operacion N, A), changes (E) or deletes (B) the worker's Infonavit movement Id.</summary>
+        Public Sub ActualizaMovimientoInfonavit(ByVal Operacion As String, ByVal Id As Integer, ByVal NumCredito As String, ByVal FechaOtorga As Date, ByVal FechaInicio As Date,
+                                                ByVal TipoCredito As Integer, ByVal FechaMovimiento As Date, ByVal TipoMovimiento As Integer, ByVal Valor As Double)
+            Consulta("sp_CLS_TRABAJADOR_ActualizaMovimientoInfonavit_", New SqlParameter("@OPERACION", Operacion), New SqlParameter("@ID", Id), New SqlParameter("@CLAVE_EMPRESA", ClaveCompania.Trim),
+                     New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim), New SqlParameter("@NUM_CREDITO", NumCredito), New SqlParameter("@FECHA_OTOR", FechaOtorga), New SqlParameter("@FECHA_INICIO", FechaInicio),
+                     New SqlParameter("@TIPO_CRED", TipoCredito), New SqlParameter("@FECHA_MOV", FechaMovimiento), New SqlParameter("@TIPO_MOV", TipoMovimiento), New SqlParameter("@VALOR", Valor))
+        End Sub
+
+        ''' <summary>The materials in the worker's custody (id, fecha, clave, descripcion, costo, unidades, importe, suma of all importes).</summary>
+        Public Function GetMaterialResguardo(ByVal Empresa As String) As DataTable
+            Return Consulta("sp_CLS_TRABAJADOR_GetMaterialResguardo_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim))
+        End Function
+
+        ''' <summary>The company's materials (clave, nombre): to add (Operacion A), those not yet in the worker's custody.</summary>
+        Public Function GetCatalogoMaterialTrabajador(ByVal Operacion As String, ByVal Empresa As String) As DataTable
+            Return Consulta("sp_CLS_TRABAJADOR_GetCatalogoMaterialTrabajador_", New SqlParameter("@OPERACION", Operacion), New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim))
+        End Function
+
+        ''' <summary>Adds (Operacion A), changes (E) or deletes (B) the material Id in the worker's custody.</summary>
+        Public Sub ActualizaMovimientoMateriales(ByVal Operacion As String, ByVal Id As Integer, ByVal Material As String, ByVal Fecha As Date, ByVal Unidades As Decimal, ByVal Empresa As String)
+            Consulta("sp_CLS_TRABAJADOR_ActualizaMovimientoMateriales_", New SqlParameter("@OPERACION", Operacion), New SqlParameter("@ID", Id), New SqlParameter("@CLAVE", Material), New SqlParameter("@FECHA", Fecha),
+                     New SqlParameter("@UNIDADES", Unidades), New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim))
+        End Sub
     End Class
 End Namespace

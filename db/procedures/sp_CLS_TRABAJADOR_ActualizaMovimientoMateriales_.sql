@@ -1,0 +1,5 @@
+-- sp_CLS_TRABAJADOR_ActualizaMovimientoMateriales_ @OPERACION, @ID, @CLAVE, @FECHA, @UNIDADES, @CLAVE_EMPRESA, @CLAVE_TRABAJADOR
+-- (CLS_TRABAJADOR.ActualizaMovimientoMateriales): a material given into the worker's custody (A), changed (E) or returned (B).
+INSERT INTO dbTRABMATERIALES (CLAVE_COMPANIA, CLAVE_TRABAJADOR, clave, fecha, unidades) SELECT @CLAVE_EMPRESA, @CLAVE_TRABAJADOR, @CLAVE, @FECHA, @UNIDADES WHERE @OPERACION = 'A';
+UPDATE dbTRABMATERIALES SET clave = @CLAVE, fecha = @FECHA, unidades = @UNIDADES WHERE @OPERACION = 'E' AND id = @ID;
+DELETE FROM dbTRABMATERIALES WHERE @OPERACION = 'B' AND id = @ID;
