@@ -22,6 +22,11 @@ Partial Public Class CLS_CATALOGOS
         Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoTipoAusentismosEmpresa_", New SqlParameter("@CLAVE_EMPRESA", Empresa))
     End Function
 
+    ''' <summary>The employer registrations of the company's branches (registro_patronal, descripcion_registro).</summary>
+    Public Shared Function GetCatalogoRegistrosPatronalesPfl(ByVal Login As String, ByVal Empresa As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoRegistrosPatronalesPfl_", New SqlParameter("@LOGIN", Login), New SqlParameter("@CLAVE_EMPRESA", Empresa))
+    End Function
+
     ''' <summary>The positions of the department in the company (CLAVE_PUESTO, clave_depto, nombre_puesto), as GetCatalogoPuestosPfl.</summary>
     Public Shared Function GetCatalogoPuestosDeptoPfl(ByVal Login As String, ByVal Empresa As String, ByVal Depto As String) As DataTable
         Dim dt As DataTable = GetCatalogoPuestosPfl(Login, Empresa)
