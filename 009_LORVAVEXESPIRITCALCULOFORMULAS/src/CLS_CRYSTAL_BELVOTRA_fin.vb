@@ -871,8 +871,8 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
             lTrabajador = mTRABAJADOR
             _mCONCEPTOS = mCONCEPTOS
             Dim mValesDespensaDiarios As Integer
-            Dim mtrabajadorAsist = TRABAJADORES.CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(lTrabajador.Clave.Trim, mrPERIODO.Ejercicio, mrPERIODO.MesAcumula)
-            Dim mtrabajadorAsist2 = TRABAJADORES.CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(lTrabajador.Clave.Trim, mrPERIODO.Ejercicio, mrPERIODO.MesAcumula)
+            Dim mtrabajadorAsist = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(lTrabajador.Clave.Trim, mrPERIODO.Ejercicio, mrPERIODO.MesAcumula)
+            Dim mtrabajadorAsist2 = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(lTrabajador.Clave.Trim, mrPERIODO.Ejercicio, mrPERIODO.MesAcumula)
             With _mCONCEPTOS
                 ' DNOM takes precedence whenever it is nonzero; DVIG is used only when DNOM is
                 ' zero. Both zero gives zero days.

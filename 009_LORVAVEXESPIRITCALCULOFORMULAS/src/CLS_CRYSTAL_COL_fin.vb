@@ -919,8 +919,8 @@ Partial Public Class CLS_CRYSTAL_COL_fin
             PERIODO = mPERIODO
             TRABAJADOR = mTRABAJADOR
             CONCEPTOS = mCONCEPTOS
-            Dim dFechaVigente As Date = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(TRABAJADOR.Clave.Trim, PERIODO.Ejercicio, PERIODO.MesAcumula)
-            Dim dFechaVigenteAct As Date = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(TRABAJADOR.Clave.Trim, PERIODO.Ejercicio, PERIODO.MesAcumula)
+            Dim dFechaVigente As Double = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(TRABAJADOR.Clave.Trim, PERIODO.Ejercicio, PERIODO.MesAcumula)
+            Dim dFechaVigenteAct As Double = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(TRABAJADOR.Clave.Trim, PERIODO.Ejercicio, PERIODO.MesAcumula)
             Dim eEXENTO As Double = 0
 
             Dim TotalDiasVale As Integer

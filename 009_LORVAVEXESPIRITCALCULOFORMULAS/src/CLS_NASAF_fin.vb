@@ -926,8 +926,8 @@ Public Class CLS_NASAF_fin
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim ANUALES As CLS_COLLECTION_CONCEPTOS = mANUALES
 
-            Dim mTRABAJADORVigenteMesAnterior As CLS_TRABAJADORc = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(TRABAJADOR.Clave.Trim, PERIODO.Ejercicio, PERIODO.MesAcumula)
-            Dim mTRABAJADORVigente As CLS_TRABAJADORc = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(TRABAJADOR.Clave.Trim, PERIODO.Ejercicio, PERIODO.MesAcumula)
+            Dim mTRABAJADORVigenteMesAnterior As Double = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(TRABAJADOR.Clave.Trim, PERIODO.Ejercicio, PERIODO.MesAcumula)
+            Dim mTRABAJADORVigente As Double = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(TRABAJADOR.Clave.Trim, PERIODO.Ejercicio, PERIODO.MesAcumula)
 
             Dim mDiasPagar45 As Integer
             ' DNOM wins when nonzero, and DVIG is used only when DNOM is 0. With both at 0 the

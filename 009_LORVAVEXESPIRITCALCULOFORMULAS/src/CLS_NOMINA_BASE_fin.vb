@@ -678,8 +678,8 @@ Public Class CLS_NOMINA_BASE_fin
                 Dim trab As CLS_TRABAJADORc = mTRABAJADOR
                 Dim cons As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
                 Dim anua As CLS_COLLECTION_CONCEPTOS = mANUALES
-                Dim fecha2 As Date = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(trab.Clave.Trim, .Ejercicio, .MesAcumula)
-                Dim fecha3 As Date = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(trab.Clave.Trim, .Ejercicio, .MesAcumula)
+                Dim fecha2 As Double = CLS_TRABAJADORc.GetTrabajadorVigenteMesAnterior(trab.Clave.Trim, .Ejercicio, .MesAcumula)
+                Dim fecha3 As Double = CLS_TRABAJADORc.GetTrabajadorVigenteMesActual(trab.Clave.Trim, .Ejercicio, .MesAcumula)
                 Dim dias As Integer
                 Dim tope_uma As Double
                 ' Days come from DNOM when it is non-zero, and otherwise from DVIG. When both are

@@ -829,7 +829,7 @@ Public Class CLS_PELRIRIO_fin
                 Dim ANUALES As CLS_COLLECTION_CONCEPTOS = mANUALES
                 Dim PERIODO As CLS_PERIODO = mPERIODO
                 .Item("45A").Total = 0
-                Dim mTrabajadorReadOnly As Boolean = TRABAJADOR.LoadKardexBasico()
+                TRABAJADOR.LoadKardexBasico()
                 Dim mDiasMes As Double = Date.DaysInMonth(Year(PERIODO.FechaInicial), Month(PERIODO.FechaInicial))
                 Dim mDiasActuales As Double
                 mDiasActuales = CONCEPTOS.Item("DVIG").Total + CONCEPTOS.Item("DVAC").Total + CONCEPTOS.Item("SEPD").Total + CONCEPTOS.Item("DPEND").Total

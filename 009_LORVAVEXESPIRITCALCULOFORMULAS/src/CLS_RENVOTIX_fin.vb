@@ -958,7 +958,7 @@ Public Class CLS_RENVOTIX_fin
                             mCONCEPTOS("45A").Total = 0
                             Dim lnDiastrabajados As Double = 0
 
-                            Dim ltIngresoMA As Boolean = mTRABAJADOR.LoadKardexBasico()
+                            mTRABAJADOR.LoadKardexBasico()
 
                             Dim lnDiasMes As Double = DateTime.DaysInMonth(.FechaInicial.Year, .FechaInicial.Month)
 
