@@ -1,7 +1,7 @@
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.ComponentModel
-Imports LORVAVEX.EVRERA.Funciones
+Imports LORVAVEX.PROCNASA.Funciones
 
 Namespace ESPIRIT.CAPTURAS
 ''' <summary>

@@ -1,0 +1,2 @@
+-- sp_CLS_STAFFING_DeleteRegistro_ @ID (CLS_STAFFING.DeleteRegistro).
+DELETE FROM dbSTAFFING WHERE ID = @ID;
