@@ -1,0 +1,12 @@
+Imports System.Data.SqlClient
+
+Namespace Global.LORVAVEX.ZALBENO.REPNOM
+''' <summary>The catalogs that the concept, company and employee captures of CAPTURAS_INVERT offer (NC510011, NC560011, NC100010).</summary>
+Partial Public Class CLS_CATALOGOS
+
+    ''' <summary>The adjustment concepts of the type (CVE_CON, CVE_DES) that a deduction may name as its negative reference, after the blank key.</summary>
+    Public Shared Function GetConceptosAjustes(ByVal Tipo As String) As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetConceptosAjustes_", New SqlParameter("@TIPO", Tipo))
+    End Function
+End Class
+End Namespace

@@ -1,0 +1,4 @@
+-- sp_CLS_CONCEPTO_ActualizaReferenciaDEM_ (CLS_CONCEPTO.ActualizaReferenciaDEM_, NC510010): the declaration lines (dbDEMCONFIG) of the
+-- concepts captured in NC510011 follow the line (RENGLONDEM, 0 none) and the taxed or exempt part (RUBRODEM) each names.
+DELETE FROM dbDEMCONFIG WHERE CLAVE_CONCEPTO IN (SELECT CLAVE_CONCEPTO FROM dbCONCEPTOS_CONFIG);
+INSERT INTO dbDEMCONFIG (renglon, CLAVE_CONCEPTO, gravado_exento) SELECT RENGLONDEM, CLAVE_CONCEPTO, RUBRODEM FROM dbCONCEPTOS_CONFIG WHERE RENGLONDEM > 0;

@@ -1,0 +1,9 @@
+-- sp_CLS_CONCEPTO_GetCatalogoConceptosTodos_ (CLS_CONCEPTO.GetCatalogoConceptosTodos, NC510010): the whole catalog with the columns its grid shows.
+SELECT E.cve93 AS CLAVE_CONCEPTO, E.txt79 AS DESCRIPCION, COALESCE(C.CATEGORIA, 'GENERAL') AS CATEGORIA, E.cve94 AS CONCEPTO_PDC,
+  COALESCE(C.cta_cargo, '') AS CTA_CARGO, COALESCE(C.cta_abono, '') AS CTA_CREDITO, COALESCE(C.frecuencia, 'A') AS FRECUENCIA, COALESCE(C.reglamento, 0) AS reglamento,
+  COALESCE(C.finiquito, 'SI') AS FINIQUITOS, COALESCE(C.variabilidad, 'SI') AS VARIABILIDAD, COALESCE(C.saldos, 'NO') AS maneja_saldo, COALESCE(C.resta, 'NO') AS resta_saldo,
+  COALESCE(C.impresion, 'SI') AS impresion, COALESCE(C.totaliza, 'SI') AS totaliza, COALESCE(C.orden, E.NUM_DOC) AS ordeninsert,
+  COALESCE(C.RENGLONDEM, 0) AS dem, COALESCE(C.EGPGrupo, 0) AS gastosp, COALESCE(C.GTOAUSE, 'NO') AS gtoause, COALESCE(C.APLICA_PSN, 'NO') AS aplica_psn,
+  COALESCE(C.APLICA_IETU, 'NO') AS aplica_ietu, COALESCE(C.REF_CRUZADA, '') AS ref_cruzada, COALESCE(C.CAPTURAS_CEROS, 'NO') AS CAPTURAS_CEROS,
+  COALESCE(C.REFERENCIA_SAT, '') AS REFERENCIA_SAT, COALESCE(C.APLICA_UMA, 'NO') AS APLICA_UMA, COALESCE(C.EXENTO_UMA, 'NO') AS EXENTO_UMA, COALESCE(C.CLASE, 'NORMAL') AS clase
+FROM dbENC49 E LEFT JOIN dbCONCEPTOS_CONFIG C ON C.CLAVE_CONCEPTO = E.cve93 ORDER BY ordeninsert;
