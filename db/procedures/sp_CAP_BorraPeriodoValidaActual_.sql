@@ -1,0 +1,2 @@
+-- sp_CAP_BorraPeriodoValidaActual_ @CVEEMP, @CVENOM, @CVEPER (NC470010): ESACTUAL SI when the period is the payroll type's current one (txt61).
+SELECT CASE WHEN EXISTS (SELECT 1 FROM dbENC46 WHERE CLAVE_EMPRESA = @CVEEMP AND cve63 = @CVENOM AND txt61 = @CVEPER) THEN 'SI' ELSE 'NO' END AS ESACTUAL;

@@ -1,0 +1,2 @@
+-- sp_CLS_DATOsEXTRAS_LoadDatosExtras_ @CLAVE_TRABAJADOR, @CLAVE_EMPRESA (CLS_DATOsEXTRAS.LoadDatosExtras): the worker's extra data, a column a field.
+SELECT * FROM dbDATOSEXTRAS WHERE CLAVE_TRABAJADOR = @CLAVE_TRABAJADOR AND clave_empresa = @CLAVE_EMPRESA;
