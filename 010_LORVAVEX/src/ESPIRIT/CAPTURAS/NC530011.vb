@@ -100,8 +100,8 @@ Public Class NC530011
         ' cleared.
         txtClave.Enabled = False
 
-        Dim dtFACTOR_det As DataTable = MinetraPresentation.CLS_CATALOGOS.GetFactoresIntegracionDetalle(_ClaveFactor.ToUpper.Trim)
-        dtFACTORES = MinetraPresentation.CLS_CATALOGOS.GetFactoresIntegracion(_ClaveEmpresa.Trim, _ClaveFactor.ToUpper.Trim)
+        Dim dtFACTOR_det As DataTable = CLS_CATALOGOS.GetFactoresIntegracionDetalle(_ClaveFactor.ToUpper.Trim)
+        dtFACTORES = CLS_CATALOGOS.GetFactoresIntegracion(_ClaveEmpresa.Trim, _ClaveFactor.ToUpper.Trim)
 
 
         ' Index 0 of an empty Select result throws, so an unknown ClaveFactor ends loading here
@@ -153,7 +153,7 @@ Public Class NC530011
 
             Try
                 ' The same call saves both new and edited records.
-                MinetraPresentation.CLS_CATALOGOS.ActualizaFactoresIntegracion(ClaveEmpresa.Trim _
+                CLS_CATALOGOS.ActualizaFactoresIntegracion(ClaveEmpresa.Trim _
                                                                                , txtClave.Text.Trim _
                                                                                , txtDescripcion.Text.Trim _
                                                                                , cmbCategoria.Text.Trim _
@@ -190,7 +190,7 @@ Public Class NC530011
 
     Private Sub ValidaExiste()
 
-        dtFACTORES2 = MinetraPresentation.CLS_CATALOGOS.GetFactoresIntegracion(_ClaveEmpresa.Trim, txtClave.Text.Trim)
+        dtFACTORES2 = CLS_CATALOGOS.GetFactoresIntegracion(_ClaveEmpresa.Trim, txtClave.Text.Trim)
         ' A match clears the key and sends focus back, so an existing code cannot stay in the box.
         If dtFACTORES2.Select("CLAVE='" & txtClave.Text.Trim.Replace("'", "''") & "'").Length > 0 Then
 

@@ -73,7 +73,14 @@ Public Module SUB_MAIN
             Case "45" : Return New NC450010
             Case "50" : Return New NC500010
             Case "52" : Return New NC520010
-            ' TODO #10: NC210010, NC250010, NC260010, NC290010, NC310010, NC330010, NC380010, NC420010, NC430010, NC530010, NC560010, NC590010, NC670010, NC750010, NC850010, NC910010, NC330011, NC100010 (no code), once they compile.
+            Case "38" : Return New NC380010
+            Case "42" : Return New NC420010
+            Case "53" : Return New NC530010
+            Case "67" : Return New NC670010
+            Case "75" : Return New NC750010
+            Case "85" : Return New NC850010
+            Case "91" : Return New NC910010
+            ' TODO #10: NC210010, NC250010, NC260010, NC290010, NC310010, NC330010, NC430010, NC560010, NC590010, NC330011, NC100010 (no code), once they compile.
         End Select
     End Function
 End Module

@@ -10,7 +10,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO
 ''' and shows any exception in a message box instead of rethrowing. It then returns the type's
 ''' default (0 or Nothing), so a zero or Nothing result may also mean the call failed.
 ''' </summary>
-Public Class CLS_CONCEPTO
+Partial Public Class CLS_CONCEPTO
     Protected _ID As Integer
     Protected _CLAVE_CONCEPTO As String
     Protected _descripcion As String

@@ -1601,7 +1601,7 @@ Public NotInheritable Class CLS_TRABAJADORc
     ''' The payroll, Infonavit and extra data of this worker alone (a settlement), loaded for the
     ''' worker and read by the same readers as the calculation.
     ''' </summary>
-    Public Sub GetTrabajadorDatosNomina()
+    Public Overrides Sub GetTrabajadorDatosNomina()
         gdtDATOsNOMINA = Consulta("sp_CLS_TRABAJADOR_GetDatosNomina_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim))
         GetDatosNominaCalculo(Me)
     End Sub

@@ -1,0 +1,5 @@
+-- sp_CAT_ActualizaMotivosCambio_ @CLAVE_COMPANIA, @CLAVE_MOTIVO, @DESCRIPCION, @USUARIO (CLS_GENERAL.ActualizaMotivosCambio): changes the
+-- company's change reason, or adds it.
+UPDATE dbENC105 SET descripcion = @DESCRIPCION, USUARIO = @USUARIO WHERE cve_empresa = @CLAVE_COMPANIA AND cve154 = @CLAVE_MOTIVO;
+INSERT INTO dbENC105 (cve154, cve_empresa, descripcion, USUARIO) SELECT @CLAVE_MOTIVO, @CLAVE_COMPANIA, @DESCRIPCION, @USUARIO
+WHERE NOT EXISTS (SELECT 1 FROM dbENC105 WHERE cve_empresa = @CLAVE_COMPANIA AND cve154 = @CLAVE_MOTIVO);

@@ -1,0 +1,2 @@
+-- sp_CLS_TRABAJADOR_DeleteTiempoExtra_ @ID (CLS_TRABAJADOR.DeleteTiempoExtra).
+DELETE FROM dbHORASEXTRA WHERE ID = @ID;
