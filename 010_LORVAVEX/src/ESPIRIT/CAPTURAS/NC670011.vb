@@ -22,8 +22,8 @@ Public Class NC670011
         Name = "NC670011"
         ClientSize = New Size(420, 125)
         FormBorderStyle = FormBorderStyle.FixedDialog
-        Controls.AddRange({New Label With {.Text = "Clave", .Location = New Point(15, 18)}, txtClave,
-                           New Label With {.Text = "Descripcion", .Location = New Point(15, 48)}, txtDescripcion, btnAceptar, btnCerrar})
+        Controls.AddRange({New Label With {.Text = "Clave", .Location = New Point(15, 18), .AutoSize = True}, txtClave,
+                           New Label With {.Text = "Descripcion", .Location = New Point(15, 48), .AutoSize = True}, txtDescripcion, btnAceptar, btnCerrar})
     End Sub
 
     Private Sub NC670011_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load

@@ -24,9 +24,9 @@ Public Class NC750011
         FormBorderStyle = FormBorderStyle.FixedDialog
         cmbTipo.Items.AddRange({"PUBLICA", "PRIVADA"})
         cmbTipo.SelectedIndex = 0
-        Controls.AddRange({New Label With {.Text = "Clave", .Location = New Point(15, 18)}, txtClave,
-                           New Label With {.Text = "Nombre", .Location = New Point(15, 48)}, txtNombre,
-                           New Label With {.Text = "Tipo", .Location = New Point(15, 78)}, cmbTipo, btnAceptar, btnCerrar})
+        Controls.AddRange({New Label With {.Text = "Clave", .Location = New Point(15, 18), .AutoSize = True}, txtClave,
+                           New Label With {.Text = "Nombre", .Location = New Point(15, 48), .AutoSize = True}, txtNombre,
+                           New Label With {.Text = "Tipo", .Location = New Point(15, 78), .AutoSize = True}, cmbTipo, btnAceptar, btnCerrar})
     End Sub
 
     Private Sub NC750011_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
