@@ -326,7 +326,7 @@ CREATE TABLE dbCONCEPTOS_CONFIG (CLAVE_CONCEPTO VARCHAR(10) PRIMARY KEY, orden I
 -- 010 calendars (NC520010 payroll types, NC470010 periods, NC460011 generated calendars): a payroll type's ISR table
 -- (TABLA_ISPT, '99' the monthly table), its calendar locks and absence notice; a period's sequence in its month, accounting
 -- month, whether it takes terminations and hires, and the periods it refers to. The worker's extra data (NC120010, one
--- row a worker; each column a field) and the family's sex and birth date (NC480010).
+-- row a worker; each column a field, its default what a new worker shows) and the family's sex and birth date (NC480010).
 ALTER TABLE dbENC46 ADD COLUMN TABLA_ISPT VARCHAR(10);
 ALTER TABLE dbENC46 ADD COLUMN BLOQUEACAL VARCHAR(2) DEFAULT 'NO';
 ALTER TABLE dbENC46 ADD COLUMN BLOQUEATIPO VARCHAR(2) DEFAULT 'P';
@@ -350,7 +350,8 @@ ALTER TABLE dbTRABFAMI ADD COLUMN CLAVE_EMPRESA VARCHAR(10);
 ALTER TABLE dbTRABFAMI ADD COLUMN nombre_familiar VARCHAR(60);
 ALTER TABLE dbTRABFAMI ADD COLUMN sexo VARCHAR(10);
 ALTER TABLE dbTRABFAMI ADD COLUMN fecha_nacimiento DATETIME;
-CREATE TABLE dbDATOSEXTRAS (ID INTEGER PRIMARY KEY, CLAVE_TRABAJADOR VARCHAR(10), clave_empresa VARCHAR(10), TALLA VARCHAR(10), CALZADO DECIMAL(18,2), LICENCIA_MANEJO BIT DEFAULT 0, FECHA_EXAMEN_MEDICO DATETIME);
+CREATE TABLE dbDATOSEXTRAS (ID INTEGER PRIMARY KEY, CLAVE_TRABAJADOR VARCHAR(10), clave_empresa VARCHAR(10), TALLA VARCHAR(10) DEFAULT '', CALZADO DECIMAL(18,2) DEFAULT 0,
+  LICENCIA_MANEJO BIT DEFAULT 0, FECHA_EXAMEN_MEDICO DATETIME DEFAULT CURRENT_TIMESTAMP);
 -- A period's calendar as NC470010 lists it: its payroll type, dates, flags (dbENC45) and the month of accumulation by name.
 CREATE VIEW vwCALENDARIOS AS
 SELECT E.CLAVE_EMPRESA, E.cve63 AS CVE_TIPONOMINA, E.txt60 AS DESCRIPCION, D.cve64 AS NAPP, D.fha64 AS FI_PERIODONOMINA, D.fha65 AS FF_PERIODONOMINA, D.FECHA_PAGO,
