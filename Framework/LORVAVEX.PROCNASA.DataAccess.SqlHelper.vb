@@ -66,6 +66,28 @@ Namespace LORVAVEX.PROCNASA.DataAccess
             Return dt
         End Function
 
+        ''' <summary>
+        ''' Calls a stored procedure with the parameters in ParameterValues and the output parameters
+        ''' in ReturnValues (keys are the names with "@"; each goes in with its value, as a float),
+        ''' and puts the values the procedure returns in ReturnValues. CommandTimeout 0 waits for ever.
+        ''' </summary>
+        Public Shared Sub ExecuteStoredProcedure(ByVal StoredProcedure As String, ByVal ParameterValues As Hashtable, ByVal ReturnValues As Hashtable, ByVal ConnectionString As String, Optional ByVal CommandTimeout As Integer = 30)
+            Using cn As New SqlConnection(ConnectionString)
+                Dim cm As New SqlCommand(StoredProcedure, cn) With {.CommandType = CommandType.StoredProcedure, .CommandTimeout = CommandTimeout}
+                For Each key As String In ParameterValues.Keys
+                    cm.Parameters.AddWithValue(key, If(ParameterValues(key), DBNull.Value))
+                Next
+                For Each key As String In ReturnValues.Keys
+                    cm.Parameters.Add(New SqlParameter(key, SqlDbType.Float) With {.Direction = ParameterDirection.InputOutput, .Value = If(ReturnValues(key), DBNull.Value)})
+                Next
+                cn.Open()
+                cm.ExecuteNonQuery()
+                For Each key As String In New ArrayList(ReturnValues.Keys)
+                    ReturnValues(key) = cm.Parameters(key).Value
+                Next
+            End Using
+        End Sub
+
         ''' <summary>True when a connection can be opened with ConnectionString.</summary>
         Public Shared Function VerifyDatabaseConnection(ByVal ConnectionString As String) As Boolean
             Try

@@ -86,4 +86,35 @@ Public Class Part009FormulasTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' NOMINA_BASE_SQL (#9) keeps the worker in dbTRABAJADORESCALCULO (with PagoVigencia SI his absence
+    ''' counts stay as his row held them), then runs each concept of the payroll's list by its
+    ''' registered procedure, keeping each result before the next: the salary (usp_SUELDO) pays the
+    ''' days less the unjustified absences, and the perceptions (usp_PERCEPCIONES) add up what the
+    ''' salary kept.
+    ''' </summary>
+    <Fact>
+    Public Sub NominaBaseSqlRunsEachConceptProcedureOnTheWorkersRow()
+        gPARAMS02.PagoVigencia = "SI"
+        Dim BAL As New LORVAVEX.ESPIRIT.BusinessLayer.CLS_TrabajadoresCalculoBAL
+        BAL.Save(New LORVAVEX.ESPIRIT.EntityObjects.CLS_TrabajadoresCalculoInfo With {.Clave = "9001", .DIASF = 2})
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9001"}
+        T.LoadKardexBasico()
+        With T
+            .ClaveCompania = "01" : .ClaveSucursal = "01" : .ClaveTipoNomina = "1" : .ClaveDepartamento = "" : .ClavePuesto = ""
+            .Descanso1 = "" : .TipoFactor = "" : .TipoTrabajador = "" : .CategoriaFactor = "" : .Aplica_Uma = "NO" : .SueldoDiario = 400 : .DiasTrabajados = 15
+        End With
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("1 PERC", "1", "")
+
+        Dim F As I_FORMULARIO = New CLS_NOMINA_BASE_SQL
+        F.ProcesarCalculoNomina(T, CLS_PERIODO.GetPeriodoByClave("202402"), C, New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION, Conceptos("1", "", ""))
+
+        ' 15 days less 2 absences, at 400 a day.
+        Assert.Equal(13.0, C.Item("1").Cap1)
+        Assert.Equal(5200.0, C.Item("1").Total)
+        Assert.Equal(5200.0, C.Item("1").Gravado)
+        Assert.Equal(5200.0, C.Item("PERC").Total)
+        Assert.Equal("01", BAL.GetEntityObject("9001").ClaveCompania)
+    End Sub
+
 End Class

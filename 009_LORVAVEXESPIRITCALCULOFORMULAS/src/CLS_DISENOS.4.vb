@@ -399,8 +399,8 @@ Partial Public Class CLS_DISENOS
                     End If
                 Else
                     ' AQUI TOMAR EL TOTAL - ACUMULADO...YA SE CALCULA EN LA SECCION DE SALDOS
-                    If mSALDOS.Concepto("54") IsNot Nothing Then
-                        .Total = mSALDOS.Concepto("54").Saldo
+                    If mSALDOS.Item("54") IsNot Nothing Then
+                        .Total = mSALDOS.Item("54").Saldo
                     End If
                 End If
                 .Exento = 0.0
@@ -425,8 +425,8 @@ Partial Public Class CLS_DISENOS
                     End If
                 Else
                     ' AQUI TOMAR EL TOTAL - ACUMULADO...YA SE CALCULA EN LA SECCION DE SALDOS
-                    If mSALDOS.Concepto("54A") IsNot Nothing Then
-                        .Total = mSALDOS.Concepto("54A").Saldo
+                    If mSALDOS.Item("54A") IsNot Nothing Then
+                        .Total = mSALDOS.Item("54A").Saldo
                     End If
                 End If
                 .Exento = 0.0

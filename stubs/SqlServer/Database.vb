@@ -125,6 +125,12 @@ Public Class Database
         Do While i < statements.Count
             RunStatement(statements, i, vars, items, False)
         Loop
+        ' The parameters end with the values the batch left them (output parameters).
+        If params IsNot Nothing Then
+            For Each key As String In params.Keys.ToList()
+                params(key) = vars(If(key.StartsWith("@"), key, "@" & key))
+            Next
+        End If
         Return items
     End Function
 

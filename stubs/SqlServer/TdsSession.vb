@@ -202,10 +202,11 @@ Public Class TdsSession
         r.Word() ' option flags
         Dim names As New List(Of String)
         Dim values As New List(Of Object)
+        Dim outputs As New List(Of Integer)
         Try
             Do While r.Position < msg.Length AndAlso msg(r.Position) <> &H80 AndAlso msg(r.Position) <> &HFF
                 names.Add(r.Chars(r.Byte()))
-                r.Byte() ' status flags
+                If (r.Byte() And 1) <> 0 Then outputs.Add(names.Count - 1) ' status flags: by reference (output)
                 values.Add(r.TypedValue())
             Loop
             Dim params As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
@@ -222,7 +223,21 @@ Public Class TdsSession
                 Next
                 items = _db.CallProcedure(name, params)
             End If
-            Return Results(items, True)
+            ' RETURNVALUE: each output parameter with the value the call left it, typed by that value.
+            Dim returns As New TokenWriter
+            For Each i As Integer In outputs
+                Dim v As Object = params(names(i))
+                Dim c As New Column With {.Name = names(i), .Kind = ColumnKind.Long}
+                If TypeOf v Is Double OrElse TypeOf v Is Decimal OrElse TypeOf v Is Single Then c.Kind = ColumnKind.Float
+                If TypeOf v Is String Then c.Kind = ColumnKind.String
+                If TypeOf v Is Date Then c.Kind = ColumnKind.DateTime
+                If TypeOf v Is Boolean Then c.Kind = ColumnKind.Bit
+                If TypeOf v Is Byte() Then c.Kind = ColumnKind.Binary
+                returns.Bytes(&HAC) : returns.Word(i) : returns.BVarChar(names(i)) : returns.Bytes(1) : returns.Int(0) : returns.Word(1)
+                WriteTypeInfo(returns, c)
+                WriteValue(returns, c, v)
+            Next
+            Return Results(items, True, returns.ToArray())
         Catch ex As Exception
             Return ErrorTokens(ex.Message, &HFE)
         End Try
@@ -257,7 +272,7 @@ Public Class TdsSession
 
 #Region "Responses"
     ''' <summary>Result sets and row counts, each closed by DONE (batch) or DONEINPROC (RPC).</summary>
-    Private Function Results(ByVal items As List(Of Object), ByVal inProc As Boolean) As Byte()
+    Private Function Results(ByVal items As List(Of Object), ByVal inProc As Boolean, Optional ByVal returnValues As Byte() = Nothing) As Byte()
         Dim w As New TokenWriter
         For i As Integer = 0 To items.Count - 1
             Dim more As Integer = If(inProc OrElse i < items.Count - 1, 1, 0)
@@ -272,6 +287,7 @@ Public Class TdsSession
         Next
         If inProc Then
             w.Bytes(&H79) : w.Int(0)
+            If returnValues IsNot Nothing Then w.Bytes(returnValues)
             w.Bytes(Done(&HFE, 0, &HE0, 0))
         ElseIf items.Count = 0 Then
             w.Bytes(Done(&HFD, 0, 0, 0))
@@ -300,18 +316,7 @@ Public Class TdsSession
         w.Bytes(&H81) : w.Word(rs.Columns.Count)
         For Each c As Column In rs.Columns
             w.Int(0) : w.Word(If(rs.Columns.Any(Function(b) b.BaseTable IsNot Nothing) AndAlso c.BaseTable Is Nothing, 1, 9)) ' user type, flags: nullable, updatable unknown (not an expression)
-            Select Case c.Kind
-                Case ColumnKind.Byte : w.Bytes(&H26, 1)
-                Case ColumnKind.Short : w.Bytes(&H26, 2)
-                Case ColumnKind.Int : w.Bytes(&H26, 4)
-                Case ColumnKind.Long : w.Bytes(&H26, 8)
-                Case ColumnKind.Bit : w.Bytes(&H68, 1)
-                Case ColumnKind.Float : w.Bytes(&H6D, 8)
-                Case ColumnKind.Decimal : w.Bytes(&H6A, 17, 38, CByte(c.Scale))
-                Case ColumnKind.DateTime : w.Bytes(&H6F, 8)
-                Case ColumnKind.Binary : w.Bytes(&HA5) : w.Word(If(c.Long, &HFFFF, 8000))
-                Case Else : w.Bytes(&HE7) : w.Word(If(c.Long, &HFFFF, 8000)) : w.Bytes(Collation)
-            End Select
+            WriteTypeInfo(w, c)
             w.BVarChar(c.Name)
         Next
         If rs.Columns.Any(Function(c) c.BaseTable IsNot Nothing) Then
@@ -338,6 +343,21 @@ Public Class TdsSession
                 WriteValue(w, rs.Columns(i), row(i))
             Next
         Next
+    End Sub
+
+    Private Shared Sub WriteTypeInfo(ByVal w As TokenWriter, ByVal c As Column)
+        Select Case c.Kind
+            Case ColumnKind.Byte : w.Bytes(&H26, 1)
+            Case ColumnKind.Short : w.Bytes(&H26, 2)
+            Case ColumnKind.Int : w.Bytes(&H26, 4)
+            Case ColumnKind.Long : w.Bytes(&H26, 8)
+            Case ColumnKind.Bit : w.Bytes(&H68, 1)
+            Case ColumnKind.Float : w.Bytes(&H6D, 8)
+            Case ColumnKind.Decimal : w.Bytes(&H6A, 17, 38, CByte(c.Scale))
+            Case ColumnKind.DateTime : w.Bytes(&H6F, 8)
+            Case ColumnKind.Binary : w.Bytes(&HA5) : w.Word(If(c.Long, &HFFFF, 8000))
+            Case Else : w.Bytes(&HE7) : w.Word(If(c.Long, &HFFFF, 8000)) : w.Bytes(Collation)
+        End Select
     End Sub
 
     Private Shared Sub WriteValue(ByVal w As TokenWriter, ByVal c As Column, ByVal v As Object)

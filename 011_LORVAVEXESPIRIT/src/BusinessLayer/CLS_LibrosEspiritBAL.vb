@@ -1,3 +1,4 @@
+Imports LORVAVEX.ESPIRIT.EntityObjects
 Namespace BusinessLayer
 
     ' The books of Espirit that the installer (CLS_CHKEspiritBAL.GetDefaultBookStruct) declares:
@@ -43,12 +44,70 @@ Namespace BusinessLayer
                 Throw New Exception(String.Format("CLS_ConceptosCalculoBAL.SetHelpDefault: {0}", ex.Message), ex)
             End Try
         End Sub
+
+        ''' <summary>
+        ''' The concepts of a calculation (TIPO_CALCULO: 1 payroll, 2 Christmas bonus, 3 savings fund,
+        ''' 4 special period, 5 settlement, 6 profit sharing) in the order they are calculated.
+        ''' </summary>
+        Public Function GetConceptosCalculo(ByVal TipoCalculo As Integer) As List(Of CLS_ConceptosCalculoInfo)
+            Dim Lista As New List(Of CLS_ConceptosCalculoInfo)
+            For Each r As DataRow In Execute(String.Format("SELECT NUM_DOC, CLAVE, ID_PROCEDIMIENTO, CAP1, CAP2, CAP3, TOTAL FROM {0} WHERE TIPO_CALCULO = @p0 ORDER BY ORDEN, NUM_DOC", HeaderTableName), TipoCalculo).Rows
+                Lista.Add(New CLS_ConceptosCalculoInfo With {.Id = CInt(r("NUM_DOC")), .Clave = Convert.ToString(r("CLAVE")).Trim, .IdProcedimiento = CInt(r("ID_PROCEDIMIENTO")),
+                          .Cap1 = Val(r("CAP1").ToString), .Cap2 = Val(r("CAP2").ToString), .Cap3 = Val(r("CAP3").ToString), .Total = Val(r("TOTAL").ToString)})
+            Next
+            Return Lista
+        End Function
+
+        ''' <summary>Clears the values of the last calculation from every concept.</summary>
+        Public Sub ResetCalculo()
+            Execute(String.Format("UPDATE {0} SET CAP1 = 0, CAP2 = 0, CAP3 = 0, TOTAL = 0", HeaderTableName))
+        End Sub
+
+        ''' <summary>Keeps the concept's calculated values in its row, where the next concepts' procedures read them.</summary>
+        Public Sub Save(ByVal EntityObject As CLS_ConceptosCalculoInfo)
+            With EntityObject
+                Execute(String.Format("UPDATE {0} SET CAP1 = @p1, CAP2 = @p2, CAP3 = @p3, TOTAL = @p4 WHERE NUM_DOC = @p0", HeaderTableName), .Id, .Cap1, .Cap2, .Cap3, .Total)
+            End With
+        End Sub
     End Class
 
     Public Class CLS_TrabajadoresCalculoBAL
         Inherits CLS_LibroEspiritBAL
         Public Sub New()
             MyBase.New("Trabajadores de Calculo", "dbTRABAJADORESCALCULO", "CLAVE_TRABAJADOR CLAVE_EMPRESA")
+        End Sub
+
+        ''' <summary>The table's column of a property: Clave and ClaveCompania are the book's keys, the others their own names.</summary>
+        Private Shared Function Columna(ByVal Propiedad As Reflection.PropertyInfo) As String
+            Return If(Propiedad.Name = "Clave", "CLAVE_TRABAJADOR", If(Propiedad.Name = "ClaveCompania", "CLAVE_EMPRESA", Propiedad.Name.ToUpperInvariant))
+        End Function
+
+        ''' <summary>The worker's row as it was last saved (an empty one when there is none).</summary>
+        Public Function GetEntityObject(ByVal Clave As String) As CLS_TrabajadoresCalculoInfo
+            Dim EntityObject As New CLS_TrabajadoresCalculoInfo With {.Clave = Clave}
+            Dim dt As DataTable = Execute(String.Format("SELECT * FROM {0} WHERE CLAVE_TRABAJADOR = @p0", HeaderTableName), Clave)
+            If dt.Rows.Count > 0 Then
+                For Each p As Reflection.PropertyInfo In GetType(CLS_TrabajadoresCalculoInfo).GetProperties()
+                    Dim v As Object = dt.Rows(0)(Columna(p))
+                    If Not IsDBNull(v) Then p.SetValue(EntityObject, Convert.ChangeType(v, p.PropertyType))
+                Next
+            End If
+            Return EntityObject
+        End Function
+
+        ''' <summary>Writes the worker's row, added the first time; a date not set is stored as none.</summary>
+        Public Sub Save(ByVal EntityObject As CLS_TrabajadoresCalculoInfo)
+            Dim Propiedades As Reflection.PropertyInfo() = GetType(CLS_TrabajadoresCalculoInfo).GetProperties()
+            Dim Valores As Object() = Propiedades.Select(Function(p) p.GetValue(EntityObject)).Select(Function(v) If(Date.MinValue.Equals(v), Nothing, v)).ToArray()
+            Dim Columnas As String() = Propiedades.Select(Function(p) Columna(p)).ToArray()
+            If Execute(String.Format("SELECT NUM_DOC FROM {0} WHERE CLAVE_TRABAJADOR = @p0", HeaderTableName), EntityObject.Clave).Rows.Count > 0 Then
+                Execute(String.Format("UPDATE {0} SET {1} WHERE CLAVE_TRABAJADOR = @p{2}", HeaderTableName,
+                                      String.Join(", ", Columnas.Select(Function(c, i) c & " = @p" & i)), Array.IndexOf(Columnas, "CLAVE_TRABAJADOR")), Valores)
+            Else
+                Dim last As Object = Execute(String.Format("SELECT MAX(NUM_DOC) FROM {0}", HeaderTableName)).Rows(0)(0)
+                Execute(String.Format("INSERT INTO {0} (NUM_DOC, {1}) VALUES ({2}, {3})", HeaderTableName, String.Join(", ", Columnas),
+                                      If(IsDBNull(last), 0, CInt(last)) + 1, String.Join(", ", Columnas.Select(Function(c, i) "@p" & i))), Valores)
+            End If
         End Sub
     End Class
 
