@@ -80,7 +80,8 @@ Public Module SUB_MAIN
             Case "75" : Return New NC750010
             Case "85" : Return New NC850010
             Case "91" : Return New NC910010
-            ' TODO #10: NC210010, NC250010, NC260010, NC290010, NC310010, NC330010, NC430010, NC560010, NC590010, NC330011, NC100010 (no code), once they compile.
+            Case "29" : Return New NC290010
+            ' TODO #10: NC210010, NC250010, NC260010, NC310010, NC330010, NC430010, NC560010, NC590010, NC330011, NC100010 (no code), once they compile.
         End Select
     End Function
 End Module

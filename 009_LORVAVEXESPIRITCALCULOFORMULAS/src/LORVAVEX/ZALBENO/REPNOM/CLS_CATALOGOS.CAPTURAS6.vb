@@ -14,5 +14,20 @@ Partial Public Class CLS_CATALOGOS
         Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoDepartamentosByCentroCostoPfl_", New SqlParameter("@LOGIN", Login), New SqlParameter("@CLAVE_EMPRESA", Empresa),
                         New SqlParameter("@CLAVE_CENTRO", Centro))
     End Function
+
+    ''' <summary>The IMSS insurance branches of an incapacity (CLAVE_RAMA, descripcion).</summary>
+    Public Shared Function GetCatalogoRamaImss() As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoRamaImss_")
+    End Function
+
+    ''' <summary>The work risks, by branch (CLAVE_RAMA, CLAVE_RIESGO, descripcion).</summary>
+    Public Shared Function GetCatalogoRiesgosTrabajo() As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoRiesgosTrabajo_")
+    End Function
+
+    ''' <summary>The sequels of an incapacity, by branch (CLAVE_RAMA, CLAVE_SECUELA, descripcion).</summary>
+    Public Shared Function GetCatalogoSecuelasIncapacidad() As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoSecuelasIncapacidad_")
+    End Function
 End Class
 End Namespace
