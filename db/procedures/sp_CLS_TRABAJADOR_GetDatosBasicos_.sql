@@ -1,4 +1,6 @@
--- sp_CLS_TRABAJADOR_GetDatosBasicos_ @CLAVE_TRABAJADOR (CLS_TRABAJADOR.LoadKardexBasico): the worker's names, dates, places, status and photo.
+-- sp_CLS_TRABAJADOR_GetDatosBasicos_ @CLAVE_TRABAJADOR (CLS_TRABAJADOR.LoadKardexBasico): the worker's names, dates, places, status,
+-- photo and integration factor.
 SELECT txt91 AS paterno, txt92 AS materno, txt93 AS nombre, fha90 AS fecha_ingreso, fha569 AS fecha_alta, cve340 AS clave_compania,
-  cve111 AS clave_sucursal, cve109 AS clave_depto, cve110 AS clave_puesto, cve343 AS activo, FOTO AS foto
+  cve111 AS clave_sucursal, cve109 AS clave_depto, cve110 AS clave_puesto, cve343 AS activo, FOTO AS foto,
+  cve329 AS tipo_factor, num316 AS factor_integracion
 FROM dbENC77 WHERE cve107 = @CLAVE_TRABAJADOR;

@@ -2,7 +2,7 @@
 ' [brackets], dbo., N'', ISNULL, TOP n, + beside a string, DATEADD/DATEDIFF/DATEPART units,
 ' CONVERT(type, …), COLLATE, WITH (NOLOCK), SET NOCOUNT, IF OBJECT_ID(…) IS [NOT] NULL BEGIN … END, UTILFN_SPLIT,
 ' 'MM/dd/yyyy' date strings, and @names in one case; @@IDENTITY, @@ROWCOUNT, 'True'/'False' as bits,
-' text CONVERTs compared as text, the IDENTITY, PRIMARY KEY CLUSTERED … ON [PRIMARY] and
+' text CONVERTs compared as text and integer ones as numbers, the IDENTITY, PRIMARY KEY CLUSTERED … ON [PRIMARY] and
 ' DEFAULT getdate() of CREATE and ALTER TABLE, #temporary tables, INFORMATION_SCHEMA.TABLES and
 ' COLUMNS, @@TRANCOUNT, a number with a word right after it; and it puts a semicolon between the
 ' statements of a batch. The functions SQLite lacks are in SqlFunctions.
@@ -96,7 +96,7 @@ Public Module TSql
             Dim semi As Integer = parts(k).IndexOf(";"c)
             parts(k) = If(semi < 0, parts(k).TrimEnd & " LIMIT " & limit, parts(k).Substring(0, semi) & " LIMIT " & limit & parts(k).Substring(semi))
         End If
-        Return CharConvertsAsText(String.Concat(parts))
+        Return ConvertsAs(ConvertsAs(String.Concat(parts), "n?(var)?char", "TEXT"), "(big|small|tiny)?int", "INTEGER")
     End Function
 
     ''' <summary>The statements of translated text: its parts between semicolons outside quotes.</summary>
@@ -173,12 +173,13 @@ Public Module TSql
 
     ''' <summary>
     ''' CONVERT to a text type as CAST(… AS TEXT), which compares as text: a number beside it is then
-    ''' read as text, as SQL Server reads the two.
+    ''' read as text, as SQL Server reads the two; to an integer type as CAST(… AS INTEGER), which reads a
+    ''' text beside it as a number.
     ''' </summary>
-    Private Function CharConvertsAsText(ByVal sql As String) As String
+    Private Function ConvertsAs(ByVal sql As String, ByVal types As String, ByVal affinity As String) As String
         Dim start As Integer = 0
         Do
-            Dim m As Match = Regex.Match(sql.Substring(start), "\bCONVERT\('n?(var)?char',", RegexOptions.IgnoreCase)
+            Dim m As Match = Regex.Match(sql.Substring(start), "\bCONVERT\('" & types & "',", RegexOptions.IgnoreCase)
             If Not m.Success Then Return sql
             Dim at As Integer = start + m.Index, j As Integer = at + "CONVERT".Length, depth As Integer = 0, quoted As Boolean = False
             Do While j < sql.Length
@@ -189,7 +190,7 @@ Public Module TSql
                 j += 1
             Loop
             If j >= sql.Length Then Return sql
-            sql = sql.Substring(0, at) & "CAST(" & sql.Substring(at, j + 1 - at) & " AS TEXT)" & sql.Substring(j + 1)
+            sql = sql.Substring(0, at) & "CAST(" & sql.Substring(at, j + 1 - at) & " AS " & affinity & ")" & sql.Substring(j + 1)
             start = at + "CAST(CONVERT".Length
         Loop
     End Function

@@ -23,6 +23,8 @@ Namespace Global.LORVAVEX.ESPIRIT
             ClavePuesto = Convert.ToString(r("clave_puesto"))
             Activo = Convert.ToString(r("activo")).Trim = "SI"
             Imagen = If(IsDBNull(r("foto")), Nothing, CType(r("foto"), Byte()))
+            TipoFactor = Convert.ToString(r("tipo_factor"))
+            FactorIntegracion = If(IsDBNull(r("factor_integracion")), 0, CDbl(r("factor_integracion")))
         End Sub
 
         ''' <summary>The worker's photo, or Nothing when the record holds none.</summary>

@@ -83,6 +83,11 @@ Namespace Global.LORVAVEX.ESPIRIT
         Public Sub LoadKardexBasicoByFecha(ByVal Fecha As Date)
             LoadDatosBasicos()
             _kardex = Consulta("sp_CLS_TRABAJADOR_GetKardexBasico_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim), New SqlParameter("@FECHA", Fecha))
+            ' The salaries in force on the date: those of the last movement up to it.
+            For Each row As DataRow In _kardex.Select("", "fecha_movimiento DESC").Take(1)
+                SueldoDiario = CDbl(row("salario_diario"))
+                SueldoIntegrado = CDbl(row("salario_integrado"))
+            Next
         End Sub
 
         ''' <summary>

@@ -43,12 +43,12 @@ Public Class NC620010
     End Sub
 
     Private Sub btnNuevo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNuevo.Click
-        AbreFiniquito(New NC620010_01 With {.ModoOperacion = "ALTAS"})
+        AbreFiniquito(New NC620010_01 With {.ModoOperacion = "ALTAS", .Operacion = "T"})
     End Sub
 
     Private Sub btnEditar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnEditar.Click
         If dgDatos.CurrentRow Is Nothing Then Return
-        AbreFiniquito(New NC620010_01(CInt(dgDatos.CurrentRow.Cells("ID").Value)) With {.ModoOperacion = "CAMBIOS"})
+        AbreFiniquito(New NC620010_01(CInt(dgDatos.CurrentRow.Cells("ID").Value)) With {.ModoOperacion = "CAMBIOS", .Operacion = "F"})
     End Sub
 
     Private Sub AbreFiniquito(ByVal F As NC620010_01)

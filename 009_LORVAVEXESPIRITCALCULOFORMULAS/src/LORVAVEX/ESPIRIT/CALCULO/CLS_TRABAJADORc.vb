@@ -1612,7 +1612,7 @@ Public NotInheritable Class CLS_TRABAJADORc
     End Sub
 
     Public Sub GetTrabajadorDatosExtras()
-        gdtDATOsEXTRAS = Consulta("sp_CLS_TRABAJADOR_GetDatosExtras_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim))
+        gdtDATOsEXTRAS = Consulta("sp_CLS_CALCULO_GetTrabajadoresDatosExtrasByTrabajador_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim))
         GetDatosExtrasCalculo(Me)
     End Sub
 

@@ -5,6 +5,7 @@ Partial Public Class CLS_FINIQUITO
     ''' Creates the settlement formulario of the worker's parameters (ClaveFormulario, the same keys
     ''' as the payroll's) by its class name, and runs it on the settlement's concepts with the
     ''' worker's balances, overtime and yearly totals of the tables SetTablasCalculoFiniquito loaded.
+    ''' The concepts worked out are stored as the settlement's lines, which CalculoFiniquito reads back.
     ''' An unknown key shows a message and leaves the concepts as they are.
     ''' </summary>
     Private Sub ProcesoCalculoFiniquito(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal LiqPrestamos As Boolean)
@@ -256,6 +257,7 @@ Partial Public Class CLS_FINIQUITO
         F.ProcesarCalculoFiniquito(mTRABAJADOR, mPERIODO, mCONCEPTOS, CLS_SALDOS.GetTrabajadorSaldosToCalculo(mTRABAJADOR.Clave),
                                    CLS_TIEMPoEXTRA.GetTrabajadorTiempoExtraToCalculo(mTRABAJADOR.Clave),
                                    CLS_CONCEPTO.GetTrabajadorAnualesToCalculo(mTRABAJADOR.Clave), Me, LiqPrestamos)
+        UpdateFiniquitoDetalle()
     End Sub
 
 End Class

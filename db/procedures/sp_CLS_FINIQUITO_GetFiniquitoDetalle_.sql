@@ -1,0 +1,5 @@
+-- sp_CLS_FINIQUITO_GetFiniquitoDetalle_ @ID_FINIQUITO (CLS_FINIQUITO.GetFiniquitoDetalle2): the settlement's concept lines; captura SI
+-- for those captured.
+SELECT ID, CLAVE_CONCEPTO, IFNULL(ID_PRESTAMO, 0) AS ID_PRESTAMO, CAP1 AS cap1, CAP2 AS cap2, CAP3 AS cap3, TOTAL AS total, EXENTO AS exento,
+  GRAVADO AS Gravado, CAPTURADO AS capturado, CASE WHEN CAPTURADO = 1 THEN 'SI' ELSE 'NO' END AS captura
+FROM dbFINIQUITOSDET WHERE ID_FINIQUITO = @ID_FINIQUITO ORDER BY ID;

@@ -1,0 +1,4 @@
+-- sp_FIN_ValidanetoPagar_ @ID_FINIQUITO (CLS_FINIQUITO.ValidaNetoPagar): EXISTE SI when the settlement has its net to pay, by transfer
+-- (CHEQ) or in cash (TOTA).
+SELECT CASE WHEN EXISTS (SELECT 1 FROM dbFINIQUITOSDET WHERE ID_FINIQUITO = @ID_FINIQUITO AND CLAVE_CONCEPTO IN ('CHEQ', 'TOTA'))
+  THEN 'SI' ELSE 'NO' END AS EXISTE;

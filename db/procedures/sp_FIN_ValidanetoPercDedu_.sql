@@ -1,0 +1,4 @@
+-- sp_FIN_ValidanetoPercDedu_ @ID_FINIQUITO (CLS_FINIQUITO.ValidaNetoPercDedu): EXISTE SI when the settlement has its perceptions and
+-- deductions totals (PERC, DEDU).
+SELECT CASE WHEN EXISTS (SELECT 1 FROM dbFINIQUITOSDET WHERE ID_FINIQUITO = @ID_FINIQUITO AND CLAVE_CONCEPTO IN ('PERC', 'DEDU'))
+  THEN 'SI' ELSE 'NO' END AS EXISTE;
