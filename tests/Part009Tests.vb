@@ -68,4 +68,39 @@ Public Class Part009Tests
         Assert.Equal(#1/25/2024#, gPARAMS02.FechaFaltaFinal)
     End Sub
 
+    ''' <summary>
+    ''' Overtime as NC380010 records it (CLS_TRABAJADOR.InsertTiempoExtraEmpresa, a row a day) reaches the engine
+    ''' (MOD_TABLAS.SetHORAsEXTRA, a Friend module called by name, then CLS_TIEMPoEXTRA.GetTrabajadorTiempoExtraToCalculo)
+    ''' a week an entry: the period's hours, holidays, rest days and fixed extras, and the week's hours of the period before.
+    ''' </summary>
+    <Fact>
+    Public Sub CapturedOvertimeReachesTheEnginesWeeks()
+        Dim T As New CLS_TRABAJADOR With {.Clave = "1001"}
+        T.InsertTiempoExtraEmpresa("202401", #1/15/2024#, 3, 4, 0, 0, 0, 0, "01")
+        T.InsertTiempoExtraEmpresa("202402", #1/16/2024#, 3, 6, 0, 1, 0, 0, "01")
+        T.InsertTiempoExtraEmpresa("202402", #1/17/2024#, 3, 5, 1, 0, 1.5, 0, "01")
+        T.InsertTiempoExtraEmpresa("202402", #1/22/2024#, 4, 2, 0, 0, 0, 0, "01")
+        ' A load that fails shows its message modally: closed, so that the test fails rather than waits.
+        Dim mensajes As New Timer With {.Interval = 500}
+        AddHandler mensajes.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList().ForEach(Sub(x) x.Close())
+        Try
+            mensajes.Start()
+            Dim tablas As Type = GetType(LORVAVEX.ESPIRIT.MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+            tablas.GetMethod("SetHORAsEXTRA").Invoke(Nothing, New Object() {"202402", "1", "01"})
+            Dim semanas As CLS_TIEMPoEXTRA() = CLS_TIEMPoEXTRA.GetTrabajadorTiempoExtraToCalculo("1001").Cast(Of CLS_TIEMPoEXTRA).OrderBy(Function(x) x.Semana).ToArray()
+            Assert.Equal({3, 4}, semanas.Select(Function(x) x.Semana))
+            With semanas(0)
+                Assert.Equal({11.0, 4.0, 15.0, 1.0, 1.0, 1.5}, {.HorasExtraActuales, .HorasExtraAnteriores, .HorasExtraTotales, .FestivoActual, .DescansoActuales, .HorasExtra_fijas})
+                Assert.Equal("202402", .ClavePeriodo)
+                Assert.False(.IsSemanaTrunca)
+            End With
+            Assert.Equal({2.0, 0.0}, {semanas(1).HorasExtraActuales, semanas(1).HorasExtraAnteriores})
+        Finally
+            mensajes.Dispose()
+            For Each r As DataRow In T.GetTiempoExtraByEjercicio(2024).Rows
+                T.DeleteTiempoExtra(CDbl(r("ID")))
+            Next
+        End Try
+    End Sub
+
 End Class
