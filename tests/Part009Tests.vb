@@ -68,23 +68,29 @@ Public Class Part009Tests
         Assert.Equal(#1/25/2024#, gPARAMS02.FechaFaltaFinal)
     End Sub
 
+    ''' <summary>A load that fails shows its message modally: closed, so that the test fails rather than waits.</summary>
+    Private Shared Function CierraMensajes() As Timer
+        Dim mensajes As New Timer With {.Interval = 500}
+        AddHandler mensajes.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList().ForEach(Sub(x) x.Close())
+        mensajes.Start()
+        Return mensajes
+    End Function
+
     ''' <summary>
     ''' Overtime as NC380010 records it (CLS_TRABAJADOR.InsertTiempoExtraEmpresa, a row a day) reaches the engine
     ''' (MOD_TABLAS.SetHORAsEXTRA, a Friend module called by name, then CLS_TIEMPoEXTRA.GetTrabajadorTiempoExtraToCalculo)
-    ''' a week an entry: the period's hours, holidays, rest days and fixed extras, and the week's hours of the period before.
+    ''' a week an entry: the period's hours, holidays, rest days and fixed extras, and the week's hours of the period before;
+    ''' its extra cuartos reach CLS_CALCULO.CalculoCuartosExtras.
     ''' </summary>
     <Fact>
     Public Sub CapturedOvertimeReachesTheEnginesWeeks()
         Dim T As New CLS_TRABAJADOR With {.Clave = "1001"}
         T.InsertTiempoExtraEmpresa("202401", #1/15/2024#, 3, 4, 0, 0, 0, 0, "01")
         T.InsertTiempoExtraEmpresa("202402", #1/16/2024#, 3, 6, 0, 1, 0, 0, "01")
-        T.InsertTiempoExtraEmpresa("202402", #1/17/2024#, 3, 5, 1, 0, 1.5, 0, "01")
+        T.InsertTiempoExtraEmpresa("202402", #1/17/2024#, 3, 5, 1, 0, 1.5, 2, "01")
         T.InsertTiempoExtraEmpresa("202402", #1/22/2024#, 4, 2, 0, 0, 0, 0, "01")
-        ' A load that fails shows its message modally: closed, so that the test fails rather than waits.
-        Dim mensajes As New Timer With {.Interval = 500}
-        AddHandler mensajes.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList().ForEach(Sub(x) x.Close())
+        Dim mensajes As Timer = CierraMensajes()
         Try
-            mensajes.Start()
             Dim tablas As Type = GetType(LORVAVEX.ESPIRIT.MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
             tablas.GetMethod("SetHORAsEXTRA").Invoke(Nothing, New Object() {"202402", "1", "01"})
             Dim semanas As CLS_TIEMPoEXTRA() = CLS_TIEMPoEXTRA.GetTrabajadorTiempoExtraToCalculo("1001").Cast(Of CLS_TIEMPoEXTRA).OrderBy(Function(x) x.Semana).ToArray()
@@ -95,12 +101,34 @@ Public Class Part009Tests
                 Assert.False(.IsSemanaTrunca)
             End With
             Assert.Equal({2.0, 0.0}, {semanas(1).HorasExtraActuales, semanas(1).HorasExtraAnteriores})
+            ' The extra cuartos of the period's days, at a cost of 50 each.
+            Dim cuartos As DataRow = CLS_CALCULO.CalculoCuartosExtras("01", "1001", #1/16/2024#, #1/31/2024#, 50, "").Rows(0)
+            Assert.Equal({2.0, 100.0}, {CDbl(cuartos("TOTAL_CUARTOS")), CDbl(cuartos("COSTO_TOTAL"))})
         Finally
             mensajes.Dispose()
             For Each r As DataRow In T.GetTiempoExtraByEjercicio(2024).Rows
                 T.DeleteTiempoExtra(CDbl(r("ID")))
             Next
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' A teacher's class hours as NC850011 keeps them (CLS_GENERAL.ActualizaCapturasMaestros) are the engine's teachers'
+    ''' hours of the period (MOD_TABLAS.SetMAESTROSHRS), one row a worker with the total of the classes.
+    ''' </summary>
+    <Fact>
+    Public Sub TeachersClassHoursAreTheEnginesTeachersHours()
+        LORVAVEX.ESPIRIT.CAPTURAS.CLS_GENERAL.ActualizaCapturasMaestros("01", "1002", "202402", "MAT1", 10, 150, 1500)
+        LORVAVEX.ESPIRIT.CAPTURAS.CLS_GENERAL.ActualizaCapturasMaestros("01", "1002", "202402", "FIS1", 2, 180, 360)
+        Dim tablas As Type = GetType(LORVAVEX.ESPIRIT.MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Using CierraMensajes()
+            tablas.GetMethod("SetMAESTROSHRS").Invoke(Nothing, New Object() {"1", "01", "202402", "*"})
+        End Using
+        Dim maestro As DataRow = DirectCast(tablas.GetField("gdtMAESTROSHRS").GetValue(Nothing), DataTable).Select("CLAVE_TRABAJADOR = '1002'").Single()
+        Assert.Equal(1860.0, CDbl(maestro("TOTAL")))
+        For Each r As DataRow In LORVAVEX.ESPIRIT.CAPTURAS.CLS_GENERAL.GetCapturasMaestros("01", "202402", "1002").Rows
+            LORVAVEX.ESPIRIT.CAPTURAS.CLS_GENERAL.BorrarCapturasMaestros(CInt(r("ID")))
+        Next
     End Sub
 
 End Class
