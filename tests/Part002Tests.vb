@@ -69,7 +69,7 @@ Public Class Part002Tests
             mensajes.Start()
             F.Show()
             Captura(Ctl(Of TextBox)(F, "txtClaveTrabajador"), Trabajador)
-            Ctl(Of DateTimePicker)(F, "dtpFechaBaja").Value = #1/31/2024#
+            Ctl(Of DateTimePicker)(F, "dtpFechaBaja").Value = #1/31/2024#.Add(Date.Now.TimeOfDay) ' the picker keeps the time of day
             Captura(Ctl(Of DateTimePicker)(F, "dtpFechaBaja"), Nothing)
             Captura(Ctl(Of TextBox)(F, "txtClaveFiniquito"), "01")
             Captura(Ctl(Of TextBox)(F, "txtClaveCausa"), "01")
