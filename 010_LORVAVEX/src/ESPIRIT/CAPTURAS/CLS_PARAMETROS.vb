@@ -37,5 +37,15 @@ Public Class CLS_PARAMETROS
             Return CBool(cm.ExecuteScalar())
         End Using
     End Function
+
+    ''' <summary>The key of the user's profile, "" when the user has none.</summary>
+    Public Shared Function GetClavePerfilUsuario(ByVal Login As String) As String
+        Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Dim cm As New SqlCommand("sp_CLS_PARAMETROS_GetClavePerfilUsuario_", cn) With {.CommandType = CommandType.StoredProcedure}
+            cm.Parameters.AddWithValue("@LOGIN", Login)
+            cn.Open()
+            Return Convert.ToString(cm.ExecuteScalar())
+        End Using
+    End Function
 End Class
 End Namespace

@@ -11,7 +11,7 @@ Namespace ZALBENO.CAPTURAS
 Public Class NC390011
 
 #Region "variables generales"
-    Private mTRABAJADOR As CLS_TRABAJADOR
+    Private mTRABAJADOR As CLS_TRABAJADORc
     Private mPRESTAMOS As CLS_PRESTAMOS
 
     Private dtTRABAJADORES As DataTable
@@ -50,7 +50,7 @@ Public Class NC390011
     ''' same reason.
     ''' </summary>
     Private Sub NC390010_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        mTRABAJADOR = New CLS_TRABAJADOR
+        mTRABAJADOR = New CLS_TRABAJADORc
         mPRESTAMOS = New CLS_PRESTAMOS
 
         Me.dgDatos.Height = 296

@@ -169,9 +169,9 @@ Partial Public Class CLS_CATALOGOS
         Return Catalogo("sp_CLS_CATALOGOS_GetBloqueoPantalla_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_PANTALLA", ""))
     End Function
 
-    ''' <summary>The lock of one screen in the company, as GetBloqueoPantalla.</summary>
-    Public Shared Function GetBloqueoByPantalla(ByVal Empresa As String, ByVal Pantalla As String) As DataTable
-        Return Catalogo("sp_CLS_CATALOGOS_GetBloqueoPantalla_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_PANTALLA", Pantalla))
+    ''' <summary>True when the company locks the screen against capture (its BLOQUEO SI).</summary>
+    Public Shared Function GetBloqueoByPantalla(ByVal Empresa As String, ByVal Pantalla As String) As Boolean
+        Return Catalogo("sp_CLS_CATALOGOS_GetBloqueoPantalla_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_PANTALLA", Pantalla)).Select("BLOQUEO = 'SI'").Length > 0
     End Function
 
     ''' <summary>The companies but the one given, as GetCatalogoCompaniasPfl.</summary>
