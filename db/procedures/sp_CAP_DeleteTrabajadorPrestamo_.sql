@@ -1,0 +1,3 @@
+-- sp_CAP_DeleteTrabajadorPrestamo_ @ID_PRESTAMO (CLS_PRESTAMOS.DeleteTrabajadorPrestamo): the loan and its payments.
+DELETE FROM dbTRABPRESTAMO_ABONO WHERE ID_PRESTAMO = @ID_PRESTAMO;
+DELETE FROM dbTRABPRESTAMO WHERE ID = @ID_PRESTAMO;
