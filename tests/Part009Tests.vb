@@ -1,6 +1,8 @@
 Imports LORVAVEX.ESPIRIT
 Imports LORVAVEX.ESPIRIT.CALCULO
 Imports LORVAVEX.ESPIRIT.REPRH
+Imports LORVAVEX.PROCNASA.DataAccess
+Imports LORVAVEX.PROCNASA.GLOBAL
 Imports Xunit
 
 ''' <summary>
@@ -9,6 +11,7 @@ Imports Xunit
 ''' </summary>
 <Collection("SqlServer")>
 Public Class Part009Tests
+    Implements IClassFixture(Of DisplayFixture)
 
     Private Shared Function Conceptos(ByVal ParamArray Valores() As Object) As CLS_COLLECTION_CONCEPTOS
         Dim C As New CLS_COLLECTION_CONCEPTOS
@@ -129,6 +132,44 @@ Public Class Part009Tests
         For Each r As DataRow In LORVAVEX.ESPIRIT.CAPTURAS.CLS_GENERAL.GetCapturasMaestros("01", "202402", "1002").Rows
             LORVAVEX.ESPIRIT.CAPTURAS.CLS_GENERAL.BorrarCapturasMaestros(CInt(r("ID")))
         Next
+    End Sub
+
+    ''' <summary>
+    ''' One worker's payroll through the formulario his parameters name (PAL): the engine loads the
+    ''' period's tables, runs the formula class and keeps the concepts in the period's results.
+    ''' </summary>
+    <Fact>
+    Public Sub CalculoIndividualRunsTheWorkersFormulario()
+        ' What the calculation's caller sets first: the user, the current period and its date ranges,
+        ' which the engine's table loads read.
+        Dim P As CLS_PERIODO = CLS_PERIODO.GetPeriodoByClave("202402")
+        g_PERIODO_ACTUAL = P.Clave
+        gUSUARIO = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("user")
+        gPARAMS02.LoadParametrosByTrabajador("1001", "01")
+        SetVariablesDeEntorno(P)
+        Dim dt As New DataTable
+        dt.Columns.Add("CLAVE_TRABAJADOR")
+        dt.Rows.Add("1001")
+        Dim vistos As New List(Of String)
+        Using mensajes As New Timer With {.Interval = 500}, L As New Label, B As New ProgressBar
+            AddHandler mensajes.Tick, Sub()
+                                          For Each F As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList()
+                                              Dim fi = F.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                              vistos.Add(If(fi Is Nothing, F.Text, CStr(fi.GetValue(F))))
+                                              F.Close()
+                                          Next
+                                      End Sub
+            mensajes.Start()
+            CLS_CALCULO.CalculoIndividual(dt, P, L, B, "user", "01")
+            mensajes.Stop()
+        End Using
+        Dim Total = Function(clave As String) CDbl(SqlHelper.ExecuteScalar("SELECT TOTAL FROM dbTRABNOMI_ACT WHERE CLAVE_TRABAJADOR = '1001' AND CLAVE_PERIODO = '202402' AND CLAVE_CONCEPTO = '" & clave & "'", gCONFIG.SystemConnectionString))
+        Assert.Empty(vistos)
+        ' PAL: the 16 vacation days captured (DIAS) leave no days worked of the 16; vacations 16 x 400,
+        ' their premium 25% of them, exempt below 15 minimum wages; the perceptions add both.
+        Assert.Equal(6400.0, Total("20"))
+        Assert.Equal(1600.0, Total("21"))
+        Assert.Equal(8000.0, Total("PERC"))
     End Sub
 
 End Class
