@@ -122,6 +122,10 @@ Public Class CLS_NOMINA_BASE_SQL
             MessageBox.Show("CLS_NOMINA_BASE_SQL.ProcesarCalculoNomina : " & ex.Message)
         End Try
     End Sub
+    ''' <summary>A worker whose payroll is not calculated gets no pay (the engine calls this), as in CLS_NOMINA_BASE.</summary>
+    Public Function c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
+        Return New CLS_NOMINA_BASE().c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
+    End Function
     Public Sub ProcesarCalculoAguinaldo(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
         Try
             Dim ConceptosCalculoBusinessLayer As New CLS_ConceptosCalculoBAL
