@@ -172,3 +172,8 @@ INSERT INTO dbSECUELASINCAP VALUES ('1', '0', 'NINGUNA'), ('1', '1', 'INCAPACIDA
 -- Part 002: the workers are no paying company's (ESPAGADORA, which the settlement reads).
 UPDATE dbENC73 SET ESPAGADORA = '0';
 INSERT INTO dbENC49 VALUES (620076, '76', 'D', NULL, 'AGUINALDO ANTICIPADO', NULL, NULL, NULL);
+-- 010 (NC560011): the SAT's tax regimes and origins of resources a company picks from, and the default profile (999) and bank of the capture.
+INSERT INTO dbREGIMENFISCALSAT (CLAVE, DESCRIPCION) VALUES ('601', 'GENERAL DE LEY PERSONAS MORALES'), ('603', 'PERSONAS MORALES CON FINES NO LUCRATIVOS');
+INSERT INTO dbORIGENRECURSOS (CLAVE, DESCRIPCION) VALUES ('IP', 'INGRESOS PROPIOS'), ('IF', 'INGRESOS FEDERALES'), ('IM', 'INGRESOS MIXTOS');
+INSERT INTO dbPERFILES (clave, descripcion) VALUES ('999', 'TODOS');
+INSERT INTO dbBANCOS (clave, nombre, clave_banco) VALUES ('01', 'BANCO DEMO', '002');

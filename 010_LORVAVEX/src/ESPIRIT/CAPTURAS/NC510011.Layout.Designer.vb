@@ -175,8 +175,7 @@ Partial Class NC510011
         pnlLayoutButtons.Controls.Add(btnAceptar)
         btnCerrar.Text = "Cerrar"
         btnCerrar.AutoSize = True
-        TabPage3.Controls.Add(btnCerrar)
-        btnCerrar.Location = New System.Drawing.Point(10, 500)
+        pnlLayoutButtons.Controls.Add(btnCerrar)
         tcConceptos.Dock = System.Windows.Forms.DockStyle.Fill
         TabPage1.Text = "General"
         TabPage1.AutoScroll = True

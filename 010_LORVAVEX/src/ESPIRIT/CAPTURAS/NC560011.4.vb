@@ -298,7 +298,7 @@ Partial Public Class NC560011
     ''' </summary>
     Private Sub CreaBitacora()
         Try
-            Dim _Empresa As New ESPIRIT.DATOS.CLS_PARAMETROS
+            Dim _Empresa As New CLS_PARAMETROS
             ' Mid is 1-based, so this keeps the first 2000 characters. A 2500-character
             ' description is logged without its last 500.
             _descripcionBITA = Mid(_descripcionBITA, 1, 2000)
@@ -306,7 +306,7 @@ Partial Public Class NC560011
             ' example "09:05:00".
             _Empresa.Bita_Fecha = Now.Date
             _Empresa.Bita_Hora = Format(DateTime.Now, "HH:mm:ss")
-            _Empresa.Bita_Usuario = LORVAVEX.MODCIERREMES.gUSUARIO.Login.Trim
+            _Empresa.Bita_Usuario = gUSUARIO.Login.Trim
             _Empresa.Bita_Ejecuta = System.Windows.Forms.Application.ExecutablePath & "   forma : " & Me.Name
             _Empresa.Bita_Descripcion = _descripcionBITA
             _Empresa.Bita_NombrePc = Environ("COMPUTERNAME")

@@ -84,7 +84,8 @@ Public Module SUB_MAIN
             Case "25" : Return New NC250010
             Case "26" : Return New NC260010
             Case "390011" : Return New NC390011
-            ' TODO #10: NC210010, NC310010, NC330010, NC430010, NC560010, NC590010, NC330011, NC100010 (no code), once they compile.
+            Case "56" : Return New NC560010
+            ' TODO #10: NC210010, NC310010, NC330010, NC430010, NC590010, NC330011, NC100010 (no code), once they compile.
         End Select
     End Function
 End Module

@@ -8,5 +8,15 @@ Partial Public Class CLS_CATALOGOS
     Public Shared Function GetConceptosAjustes(ByVal Tipo As String) As DataTable
         Return Catalogo("sp_CLS_CATALOGOS_GetConceptosAjustes_", New SqlParameter("@TIPO", Tipo))
     End Function
+
+    ''' <summary>The SAT's tax regimes (CLAVE, DESCRIPCION).</summary>
+    Public Shared Function GetRegimenFiscalSAT() As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetRegimenFiscalSAT_")
+    End Function
+
+    ''' <summary>The banks the payroll is paid through (clave, nombre).</summary>
+    Public Shared Function GetCatalogoBancos() As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoBancos_")
+    End Function
 End Class
 End Namespace
