@@ -10,6 +10,7 @@ Imports Xunit
 ''' </summary>
 <Collection("SqlServer")>
 Public Class Part009FormulasTests
+    Implements IClassFixture(Of DisplayFixture)
 
     ''' <summary>The concepts by key, all of kind "C" unless named in Percepciones or Deducciones.</summary>
     Private Shared Function Conceptos(ByVal Claves As String, ByVal Percepciones As String, ByVal Deducciones As String) As CLS_COLLECTION_CONCEPTOS
@@ -115,6 +116,45 @@ Public Class Part009FormulasTests
         Assert.Equal(5200.0, C.Item("1").Gravado)
         Assert.Equal(5200.0, C.Item("PERC").Total)
         Assert.Equal("01", BAL.GetEntityObject("9001").ClaveCompania)
+    End Sub
+
+    ''' <summary>
+    ''' SYVILIA (#9) in the full mode "A", on the worker and the period's tables as the engine loads them
+    ''' (MOD_TABLAS, a Friend module called by name) and the company's concept catalog: the salary is the
+    ''' days in force by the daily wage, the seventh day a sixth of them (days kept to two decimals) by
+    ''' the same wage, and both count in the days in force and the perceptions.
+    ''' </summary>
+    <Fact>
+    Public Sub SyviliaPaysTheDaysInForceAndTheSeventhDay()
+        Dim P As CLS_PERIODO = CLS_PERIODO.GetPeriodoByClave("202402")
+        g_PERIODO_ACTUAL = P.Clave
+        LORVAVEX.PROCNASA.GLOBAL.gUSUARIO = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("user")
+        gPARAMS02.LoadParametrosByTrabajador("1001", "01")
+        SetVariablesDeEntorno(P)
+        Dim vistos As New List(Of String)
+        Using mensajes As New Timer With {.Interval = 200}, L As New Label
+            AddHandler mensajes.Tick, Sub()
+                                          For Each M As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList()
+                                              vistos.Add(M.Text)
+                                              M.Close()
+                                          Next
+                                      End Sub
+            mensajes.Start()
+            GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetMethod("SetTablasCalculoGeneral").Invoke(Nothing, New Object() {"", "", "", L, "user", "01", "NO", P})
+            Dim T As CLS_TRABAJADORc = CLS_TRABAJADORc.GetTrabajadorToCalculo("1001", "01", P)
+            gPARAMS02.Modo_Operacion = "A"
+            Dim C As CLS_COLLECTION_CONCEPTOS = CLS_CONCEPTO.GetCatalogoConceptosToCalculo2("1001")
+            Dim F As I_FORMULARIO = New CLS_SYVILIA
+            F.ProcesarCalculoNomina(T, P, C, New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION, CLS_CONCEPTO.GetCatalogoConceptosToCalculo2("1001"))
+            mensajes.Stop()
+
+            Assert.Empty(vistos)
+            ' 16 days at 400; 16 / 6 = 2.67 days of seventh day at 400.
+            Assert.Equal(6400.0, C.Item("01").Total)
+            Assert.Equal(1068.0, C.Item("02").Total)
+            Assert.Equal(18.67, C.Item("DVIG").Total, 2)
+            Assert.Equal(7468.0, C.Item("PERC").Total)
+        End Using
     End Sub
 
 End Class
