@@ -19,5 +19,22 @@ Namespace Global.LORVAVEX.ESPIRIT
             Return Consulta("sp_CLS_TRABAJADOR_GetTrabajadoresActivosPorEmpresaVacaciones_", New SqlParameter("@LOGIN", Login), New SqlParameter("@CLAVE_EMPRESA", Empresa),
                             New SqlParameter("@CLAVE_TRABAJADOR", ClaveTrabajador), New SqlParameter("@TIPO_NOMINA", If(CObj(TipoNomina), DBNull.Value)))
         End Function
+
+        ''' <summary>Reads the worker's address (Calle, Numero, Colonia, Poblacion, Estado, CP) for the contracts; empty where the worker has none.</summary>
+        Public Sub GetTrabajadorDatosRh()
+            Dim dt As DataTable = Consulta("sp_CLS_TRABAJADOR_GetDatosRh_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim))
+            Dim r As DataRow = If(dt.Rows.Count > 0, dt.Rows(0), dt.NewRow())
+            Calle = Convert.ToString(r("CALLE"))
+            Numero = Convert.ToString(r("NUMERO"))
+            Colonia = Convert.ToString(r("COLONIA"))
+            Poblacion = Convert.ToString(r("POBLACION"))
+            Estado = Convert.ToString(r("ESTADO"))
+            CP = If(IsDBNull(r("CP")), 0, CDbl(r("CP")))
+        End Sub
+
+        ''' <summary>The company's worker with the key (CLAVE_TRABAJADOR, nombre_completo, activo), none when the key is not the company's.</summary>
+        Public Shared Function GetTrabajadorContEmpresaPfl(ByVal Empresa As String, ByVal ClaveTrabajador As String) As DataTable
+            Return Consulta("sp_CLS_TRABAJADOR_GetTrabajadorContEmpresaPfl_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_TRABAJADOR", ClaveTrabajador))
+        End Function
     End Class
 End Namespace

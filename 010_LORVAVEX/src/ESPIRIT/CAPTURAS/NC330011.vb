@@ -270,7 +270,7 @@ Public Class NC330011
         dtPUESTOS = CLS_CATALOGOS.GetCatalogoPuestos()
         dtCENTROS = CLS_CATALOGOS.GetCatalogoCentrosCosto()
 
-        dtDOCUMENTOS = CLS_CATALOGOS.GetCatalogoContratos()
+        dtDOCUMENTOS = CLS_CATALOGOS.GetCatalogoTipoDocumentos()
         ' Document types bound by CLAVE_TIPO, defaulting to "01".
         cmbTipoDoc.DataSource = dtDOCUMENTOS
         cmbTipoDoc.DisplayMember = "descripcion"

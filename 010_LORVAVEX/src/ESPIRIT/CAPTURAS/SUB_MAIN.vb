@@ -85,7 +85,11 @@ Public Module SUB_MAIN
             Case "26" : Return New NC260010
             Case "390011" : Return New NC390011
             Case "56" : Return New NC560010
-            ' TODO #10: NC210010, NC310010, NC330010, NC430010, NC590010, NC330011, NC100010 (no code), once they compile.
+            Case "33" : Return New NC330010
+            Case "330011" : Return New NC330011
+            Case "330012" : Return New NC330012
+            Case "43" : Return New NC430010
+            ' TODO #10: NC210010, NC310010, NC590010, NC100010 (no code), once they compile.
         End Select
     End Function
 End Module

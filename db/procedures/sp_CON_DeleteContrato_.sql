@@ -1,0 +1,2 @@
+-- sp_CON_DeleteContrato_ @ID_CONTRATO (CLS_CONTRATOS.Delete): the contract.
+DELETE FROM dbTRAHISCO WHERE ID = @ID_CONTRATO;
