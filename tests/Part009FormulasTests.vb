@@ -119,13 +119,11 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' SYVILIA (#9) in the full mode "A", on the worker and the period's tables as the engine loads them
-    ''' (MOD_TABLAS, a Friend module called by name) and the company's concept catalog: the salary is the
-    ''' days in force by the daily wage, the seventh day a sixth of them (days kept to two decimals) by
-    ''' the same wage, and both count in the days in force and the perceptions.
+    ''' Runs the formula class in the full mode "A" on worker 1001 and period 202402 as the engine loads them (the
+    ''' period's tables through MOD_TABLAS, a Friend module called by name) and the company's concept catalog; the run
+    ''' shows no message.
     ''' </summary>
-    <Fact>
-    Public Sub SyviliaPaysTheDaysInForceAndTheSeventhDay()
+    Private Shared Function CalculaEnModoA(ByVal F As I_FORMULARIO) As CLS_COLLECTION_CONCEPTOS
         Dim P As CLS_PERIODO = CLS_PERIODO.GetPeriodoByClave("202402")
         g_PERIODO_ACTUAL = P.Clave
         LORVAVEX.PROCNASA.GLOBAL.gUSUARIO = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("user")
@@ -135,7 +133,8 @@ Public Class Part009FormulasTests
         Using mensajes As New Timer With {.Interval = 200}, L As New Label
             AddHandler mensajes.Tick, Sub()
                                           For Each M As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList()
-                                              vistos.Add(M.Text)
+                                              Dim texto = M.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                              vistos.Add(If(texto Is Nothing, M.Text, CStr(texto.GetValue(M))))
                                               M.Close()
                                           Next
                                       End Sub
@@ -144,17 +143,39 @@ Public Class Part009FormulasTests
             Dim T As CLS_TRABAJADORc = CLS_TRABAJADORc.GetTrabajadorToCalculo("1001", "01", P)
             gPARAMS02.Modo_Operacion = "A"
             Dim C As CLS_COLLECTION_CONCEPTOS = CLS_CONCEPTO.GetCatalogoConceptosToCalculo2("1001")
-            Dim F As I_FORMULARIO = New CLS_SYVILIA
             F.ProcesarCalculoNomina(T, P, C, New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION, CLS_CONCEPTO.GetCatalogoConceptosToCalculo2("1001"))
             mensajes.Stop()
-
             Assert.Empty(vistos)
-            ' 16 days at 400; 16 / 6 = 2.67 days of seventh day at 400.
-            Assert.Equal(6400.0, C.Item("01").Total)
-            Assert.Equal(1068.0, C.Item("02").Total)
-            Assert.Equal(18.67, C.Item("DVIG").Total, 2)
-            Assert.Equal(7468.0, C.Item("PERC").Total)
+            Return C
         End Using
+    End Function
+
+    ''' <summary>
+    ''' SYVILIA (#9): the salary is the days in force (16) by the daily wage (400), the seventh day a sixth of them (days
+    ''' kept to two decimals) by the same wage, and both count in the days in force and the perceptions.
+    ''' </summary>
+    <Fact>
+    Public Sub SyviliaPaysTheDaysInForceAndTheSeventhDay()
+        Dim C As CLS_COLLECTION_CONCEPTOS = CalculaEnModoA(New CLS_SYVILIA)
+        Assert.Equal(6400.0, C.Item("01").Total)
+        Assert.Equal(1068.0, C.Item("02").Total)
+        Assert.Equal(18.67, C.Item("DVIG").Total, 2)
+        Assert.Equal(7468.0, C.Item("PERC").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_INS (#7): the salary is the days in force by the daily wage, the fees the monthly wage whatever the days;
+    ''' the social security quota is the one deduction, and the net, kept as the period's, leaves no overdraft.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalInsPaysSalaryFeesAndTheNetOnTheCard()
+        Dim C As CLS_COLLECTION_CONCEPTOS = CalculaEnModoA(New CLS_CRYSTAL_INS)
+        Assert.Equal(6400.0, C.Item("01").Total)
+        Assert.Equal(12160.0, C.Item("01A").Total)
+        Assert.Equal(18560.0, C.Item("PERC").Total)
+        Assert.True(C.Item("52").Total > 0)
+        Assert.Equal(C.Item("52").Total, C.Item("DEDU").Total)
+        Assert.Equal(0.0, C.Item("SGIRO").Total)
     End Sub
 
 End Class
