@@ -439,3 +439,8 @@ CREATE TABLE dbDOMICILIOS (CLAVE_TRABAJADOR VARCHAR(10), CALLE VARCHAR(100), NUM
 -- Part 009: a worker's net pay as the formularios leave it, one row a period (CLS_CONCEPTO.CreaSobreGiro); a negative one is
 -- the overdraft his next period deducts (CLS_CONCEPTO.GetSobreGiro, concept 99).
 CREATE TABLE dbSOBREGIROS (CLAVE_TRABAJADOR VARCHAR(10), CLAVE_PERIODO VARCHAR(10), SECUENCIA INT, IMPORTE DECIMAL(18,2));
+-- The worker's vacations (CLS_TRABAJADOR.InsertVacaciones, NC310010): from fecha_inicial, duracion days but the rest days D1 and D2
+-- (1 Sunday … 7 Saturday, 0 none), in the year of service anio since fecha_alta_ingreso, paid as Vacaciones or Prima (PAGODE); the
+-- balance left (saldo_dias); anticipadas SI when paid ahead in the period aplicaEn. Each day also stands in dbAUSENTISMOS as tipo V.
+CREATE TABLE dbVACACIONES (ID INTEGER PRIMARY KEY, CLAVE_EMPRESA VARCHAR(10), CLAVE_TRABAJADOR VARCHAR(10), fecha_inicial DATETIME, fecha_final DATETIME, duracion INT,
+  D1 INT, D2 INT, anio INT, fecha_alta_ingreso DATETIME, anticipadas VARCHAR(2), aplicaEn VARCHAR(10), saldo_dias DECIMAL(18,2), cancela_dias VARCHAR(2), PAGODE VARCHAR(20));

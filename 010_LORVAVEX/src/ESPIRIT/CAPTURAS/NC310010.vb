@@ -6,7 +6,7 @@ Namespace ESPIRIT.CAPTURAS
 Public Class NC310010
 
 #Region "DATOS LOCALES"
-    Private mTRABAJADOR As CLS_TRABAJADOR
+    Private mTRABAJADOR As CLS_TRABAJADORc
     Private dtTRABAJADORES As DataTable
     Private dtSUCURSALES As DataTable
     Private dtDEPTOS As DataTable
@@ -44,7 +44,7 @@ Public Class NC310010
         Try
             LimpiaCampos_()
             SetCatalogosGenerales()
-            mTRABAJADOR = New CLS_TRABAJADOR
+            mTRABAJADOR = New CLS_TRABAJADORc
             dtVACACIONES = New DataTable
             dtVACACIONES2 = New DataTable
             dtpFechaCalculo.Value = Date.Now.Date

@@ -89,7 +89,8 @@ Public Module SUB_MAIN
             Case "330011" : Return New NC330011
             Case "330012" : Return New NC330012
             Case "43" : Return New NC430010
-            ' TODO #10: NC210010, NC310010, NC590010, NC100010 (no code), once they compile.
+            Case "31" : Return New NC310010
+            ' TODO #10: NC210010, NC590010, NC100010 (no code), once they compile.
         End Select
     End Function
 End Module
