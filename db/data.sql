@@ -189,13 +189,14 @@ INSERT INTO dbENC49 VALUES
   (9043, '78A', 'D', NULL, '78A', NULL, NULL, NULL), (9044, '79', 'D', NULL, '79', NULL, NULL, NULL), (9045, '80', 'D', NULL, '80', NULL, NULL, NULL), (9046, '81', 'D', NULL, '81', NULL, NULL, NULL), (9047, '82', 'D', NULL, '82', NULL, NULL, NULL), (9048, '83', 'D', NULL, '83', NULL, NULL, NULL),
   (9049, '84A', 'D', NULL, '84A', NULL, NULL, NULL), (9050, '87', 'D', NULL, '87', NULL, NULL, NULL), (9051, '90', 'D', NULL, '90', NULL, NULL, NULL), (9052, '91', 'D', NULL, '91', NULL, NULL, NULL), (9053, 'B2%N', 'C', NULL, 'B2%N', NULL, NULL, NULL), (9054, 'SGIRO', 'C', NULL, 'SGIRO', NULL, NULL, NULL),
   (9055, 'TARJ', 'C', NULL, 'TARJ', NULL, NULL, NULL), (9056, '2%SN', 'C', NULL, '2%SN', NULL, NULL, NULL), (9057, 'BIETU', 'C', NULL, 'BIETU', NULL, NULL, NULL);
--- The contract documents (dbENC23: 01 for a set term, 07 for an indefinite one, planta) and the document types; the first worker's address.
-INSERT INTO dbENC23 VALUES (201, '01', 'CONTRATO POR TIEMPO DETERMINADO', 'contratos/01.rpt', '0', '01', 1), (207, '07', 'CONTRATO POR TIEMPO INDETERMINADO', 'contratos/07.rpt', '0', '01', 1);
+-- The contract documents (dbENC23: 01 for a set term, 07 for an indefinite one, planta; each printed by contratos/Contrato.rpt) and the
+-- document types; the first worker's address.
+INSERT INTO dbENC23 VALUES (201, '01', 'CONTRATO POR TIEMPO DETERMINADO', 'contratos/Contrato.rpt', '0', '01', 1), (207, '07', 'CONTRATO POR TIEMPO INDETERMINADO', 'contratos/Contrato.rpt', '0', '01', 1);
 INSERT INTO dbTIPODOCUMENTO VALUES ('01', 'ALTA'), ('02', 'REINGRESO'), ('03', 'PLANTA');
 INSERT INTO dbDOMICILIOS VALUES ('1001', 'REFORMA', '10', 'CENTRO', 'CUAUHTEMOC', 'CIUDAD DE MEXICO', 6000);
 INSERT INTO dbDOCUMENTOSVARIOS VALUES ('CT', '01', 'CONTRATO POR TIEMPO DETERMINADO'), ('CT', '07', 'CONTRATO POR TIEMPO INDETERMINADO');
 -- The renewal contract that mass contracts propose (02) and the company's contract types with their file and category (0 eventual, 1 planta).
-INSERT INTO dbENC23 VALUES (202, '02', 'CONTRATO DE RENOVACION', 'contratos/02.rpt', '0', '01', 1);
+INSERT INTO dbENC23 VALUES (202, '02', 'CONTRATO DE RENOVACION', 'contratos/Contrato.rpt', '0', '01', 1);
 INSERT INTO dbDOCUMENTOSVARIOS VALUES ('CT', '02', 'CONTRATO DE RENOVACION');
-INSERT INTO dbTIPOSCONTRATOS (CLAVE_COMPANIA, CLAVE, DESCRIPCION, ruta, categoria) VALUES ('01', '01', 'CONTRATO POR TIEMPO DETERMINADO', 'contratos/01.rpt', 0),
-  ('01', '02', 'CONTRATO DE RENOVACION', 'contratos/02.rpt', 0), ('01', '07', 'CONTRATO POR TIEMPO INDETERMINADO', 'contratos/07.rpt', 1);
+INSERT INTO dbTIPOSCONTRATOS (CLAVE_COMPANIA, CLAVE, DESCRIPCION, ruta, categoria) VALUES ('01', '01', 'CONTRATO POR TIEMPO DETERMINADO', 'contratos/Contrato.rpt', 0),
+  ('01', '02', 'CONTRATO DE RENOVACION', 'contratos/Contrato.rpt', 0), ('01', '07', 'CONTRATO POR TIEMPO INDETERMINADO', 'contratos/Contrato.rpt', 1);

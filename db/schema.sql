@@ -444,3 +444,5 @@ CREATE TABLE dbSOBREGIROS (CLAVE_TRABAJADOR VARCHAR(10), CLAVE_PERIODO VARCHAR(1
 -- balance left (saldo_dias); anticipadas SI when paid ahead in the period aplicaEn. Each day also stands in dbAUSENTISMOS as tipo V.
 CREATE TABLE dbVACACIONES (ID INTEGER PRIMARY KEY, CLAVE_EMPRESA VARCHAR(10), CLAVE_TRABAJADOR VARCHAR(10), fecha_inicial DATETIME, fecha_final DATETIME, duracion INT,
   D1 INT, D2 INT, anio INT, fecha_alta_ingreso DATETIME, anticipadas VARCHAR(2), aplicaEn VARCHAR(10), saldo_dias DECIMAL(18,2), cancela_dias VARCHAR(2), PAGODE VARCHAR(20));
+-- The contracts chosen to print (CLS_CONTRATOS.CargaTrabajadoresContrato): what a contract document (contratos/*.rpt) prints.
+CREATE TABLE rptCONTRATOS (CLAVE_TRABAJADOR VARCHAR(10), ID_CONTRATO INT, CLAVE_CONTRATO VARCHAR(10));
