@@ -446,3 +446,8 @@ CREATE TABLE dbVACACIONES (ID INTEGER PRIMARY KEY, CLAVE_EMPRESA VARCHAR(10), CL
   D1 INT, D2 INT, anio INT, fecha_alta_ingreso DATETIME, anticipadas VARCHAR(2), aplicaEn VARCHAR(10), saldo_dias DECIMAL(18,2), cancela_dias VARCHAR(2), PAGODE VARCHAR(20));
 -- The contracts chosen to print (CLS_CONTRATOS.CargaTrabajadoresContrato): what a contract document (contratos/*.rpt) prints.
 CREATE TABLE rptCONTRATOS (CLAVE_TRABAJADOR VARCHAR(10), ID_CONTRATO INT, CLAVE_CONTRATO VARCHAR(10));
+-- Mass contracts (NC430010): the contracts in force that end between two dates, each with the contract proposed to follow it (generar SI
+-- to make it); a contract made so has ORIGEN M.
+ALTER TABLE dbTRAHISCO ADD COLUMN ORIGEN VARCHAR(2);
+CREATE TABLE dbVENCIMIENTOSCONTRATOS (ID INTEGER PRIMARY KEY, ID_CONTRATO INT, CLAVE_TRABAJADOR VARCHAR(10), fecha_inicio DATETIME, duracion INT, fecha_final DATETIME,
+  generar VARCHAR(2), imprimir VARCHAR(2));

@@ -1,0 +1,10 @@
+-- sp_CON_InsertContratosMasivos_ @CLAVE_CONTRATO, @CLAVE_TIPO (CLS_CONTRATOS.InsertContratosMasivos): each proposed contract to make becomes the
+-- worker's contract in force with the document (ORIGEN M), chosen to print (rptCONTRATOS) where it prints; the proposals go.
+UPDATE dbTRAHISCO SET estatus = 0 WHERE CLAVE_TRABAJADOR IN (SELECT CLAVE_TRABAJADOR FROM dbVENCIMIENTOSCONTRATOS WHERE generar = 'SI');
+INSERT INTO dbTRAHISCO (CLAVE_TRABAJADOR, CLAVE_CONTRATO, CLAVE_TIPO, fecha_inicial, fecha_final, duracion, tipo_contrato, estatus, ORIGEN)
+SELECT CLAVE_TRABAJADOR, @CLAVE_CONTRATO, @CLAVE_TIPO, fecha_inicio, fecha_final, duracion, 'DETERMINADO', 1, 'M' FROM dbVENCIMIENTOSCONTRATOS WHERE generar = 'SI';
+DELETE FROM rptCONTRATOS;
+INSERT INTO rptCONTRATOS (CLAVE_TRABAJADOR, ID_CONTRATO, CLAVE_CONTRATO)
+SELECT H.CLAVE_TRABAJADOR, H.ID, H.CLAVE_CONTRATO FROM dbTRAHISCO H JOIN dbVENCIMIENTOSCONTRATOS V ON V.CLAVE_TRABAJADOR = H.CLAVE_TRABAJADOR
+  AND H.fecha_inicial = V.fecha_inicio AND H.ORIGEN = 'M' WHERE V.generar = 'SI' AND COALESCE(V.imprimir, 'SI') = 'SI';
+DELETE FROM dbVENCIMIENTOSCONTRATOS WHERE generar = 'SI';
