@@ -2,12 +2,14 @@
 ' stand-in, not the product and no renderer. A report keeps the parameter values and data source it
 ' is given; its definition (the file Load names, or a ReportClass's embedded resource) is read as
 ' plain text: the SQL that returns its rows, run with its @parameters on the logon that
-' ApplyLogOnInfo gave. Exporting writes the report's name, parameters and rows as text.
+' ApplyLogOnInfo gave, and those its RecordSelectionFormula selects. Exporting writes the report's
+' name, parameters and rows as text.
 
 Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.IO
 Imports System.Text
+Imports System.Text.RegularExpressions
 Imports CrystalDecisions.[Shared]
 
 Namespace CrystalDecisions.CrystalReports.Engine
@@ -25,7 +27,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
         Public ReadOnly Property ReportDefinition As New ReportDefinition
         Public ReadOnly Property DataDefinition As New DataDefinition(mParameters)
         Public ReadOnly Property PrintOptions As New PrintOptions
-        ''' <summary>Kept and written with the parameters; the stand-in filters no rows by it.</summary>
+        ''' <summary>Selects the rows (fields {TABLE.FIELD}, and, or, not, =, &lt;&gt;, literals); written with the parameters.</summary>
         Public Property RecordSelectionFormula As String = ""
 
         ''' <summary>Reads the definition in the file.</summary>
@@ -66,10 +68,13 @@ Namespace CrystalDecisions.CrystalReports.Engine
             mRows = Nothing
         End Sub
 
-        ''' <summary>The data source given, else the rows the definition's SQL returns.</summary>
+        ''' <summary>The data source given, else the rows the definition's SQL returns; those the selection formula selects.</summary>
         Friend Function GetRows() As DataTable
             If mRows Is Nothing Then mRows = If(mDataSource, Query())
-            Return mRows
+            If RecordSelectionFormula = "" Then Return mRows
+            ' The formula as a DataView filter: {TABLE.FIELD} is the row's column; one that nothing compares is a boolean.
+            Dim filtro = Regex.Replace(RecordSelectionFormula, "(?<![=<>]\s*)\{(?:[^}.]*\.)?([^}.]+)\}(?!\s*[=<>])", "Convert([$1], 'System.Boolean')")
+            Return New DataView(mRows, Regex.Replace(filtro, "\{(?:[^}.]*\.)?([^}.]+)\}", "[$1]"), "", DataViewRowState.CurrentRows).ToTable()
         End Function
 
         Private Function Query() As DataTable
