@@ -1,3 +1,5 @@
--- sp_CAT_GetFideicomisos_ @CLAVE_EMPRESA, @CLAVE, @OPCIONAL (CLS_GENERAL.GetCatFideicomisos): the company's trusts; * gives them all.
-SELECT F.CLAVE_COMPANIA, C.txt204 AS nombre_compania, F.CLAVE, F.DESCRIPCION FROM dbFIDEICOMISOS F LEFT JOIN dbENC102 C ON C.cve153 = F.CLAVE_COMPANIA
+-- sp_CAT_GetFideicomisos_ @CLAVE_EMPRESA, @CLAVE, @OPCIONAL (CLS_GENERAL.GetCatFideicomisos): the company's trusts; * gives them all; DESCRIPCION2, key and
+-- name, is what NC600011's combo shows.
+SELECT F.CLAVE_COMPANIA, C.txt204 AS nombre_compania, F.CLAVE, F.DESCRIPCION,
+  F.CLAVE || ' ' || F.DESCRIPCION AS DESCRIPCION2 FROM dbFIDEICOMISOS F LEFT JOIN dbENC102 C ON C.cve153 = F.CLAVE_COMPANIA
 WHERE F.CLAVE_COMPANIA = @CLAVE_EMPRESA AND (@CLAVE IN ('', '*') OR F.CLAVE = @CLAVE) ORDER BY F.CLAVE;

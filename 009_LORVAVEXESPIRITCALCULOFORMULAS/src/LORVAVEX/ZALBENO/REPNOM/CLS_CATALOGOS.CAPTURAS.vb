@@ -46,9 +46,9 @@ Partial Public Class CLS_CATALOGOS
         Return dt
     End Function
 
-    ''' <summary>All companies (CLAVE_COMPANIA, nombre_compania).</summary>
+    ''' <summary>All companies (ID, CLAVE_COMPANIA, nombre_compania), as GetCatologoCompanias.</summary>
     Public Shared Function GetCatalogoCompanias() As DataTable
-        Return GetCatalogoCompaniasPfl("")
+        Return GetCatologoCompanias()
     End Function
 
     ''' <summary>The company's integration factor types (CLAVE_FACTOR, Descripcion, tipo_trabajador, INTEGRA).</summary>
