@@ -200,3 +200,6 @@ INSERT INTO dbENC23 VALUES (202, '02', 'CONTRATO DE RENOVACION', 'contratos/Cont
 INSERT INTO dbDOCUMENTOSVARIOS VALUES ('CT', '02', 'CONTRATO DE RENOVACION');
 INSERT INTO dbTIPOSCONTRATOS (CLAVE_COMPANIA, CLAVE, DESCRIPCION, ruta, categoria) VALUES ('01', '01', 'CONTRATO POR TIEMPO DETERMINADO', 'contratos/Contrato.rpt', 0),
   ('01', '02', 'CONTRATO DE RENOVACION', 'contratos/Contrato.rpt', 0), ('01', '07', 'CONTRATO POR TIEMPO INDETERMINADO', 'contratos/Contrato.rpt', 1);
+-- 010 (NC410012): how a period's ISR is projected, and the company's modes (the parameter keeps the mode's letter).
+INSERT INTO dbCRITERIOSISR VALUES (0, 'NO PROYECTA'), (1, 'PROYECTA EL PERIODO');
+INSERT INTO dbMODOOPERACION VALUES ('A', 'A'), ('B', 'B'), ('C', 'C');

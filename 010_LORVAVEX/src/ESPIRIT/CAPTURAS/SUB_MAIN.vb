@@ -90,7 +90,8 @@ Public Module SUB_MAIN
             Case "330012" : Return New NC330012
             Case "43" : Return New NC430010
             Case "31" : Return New NC310010
-            ' TODO #10: NC210010, NC590010, NC100010 (no code), once they compile.
+            Case "59" : Return New NC590010
+            ' TODO #10: NC210010, NC100010 (no code), once they compile.
         End Select
     End Function
 End Module

@@ -18,5 +18,15 @@ Partial Public Class CLS_CATALOGOS
     Public Shared Function GetCatalogoBancos() As DataTable
         Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoBancos_")
     End Function
+
+    ''' <summary>How a period's ISR is projected (CLAVE, DESCRIPCION).</summary>
+    Public Shared Function GetCatalogoCriteriosISR() As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoCriteriosISR_")
+    End Function
+
+    ''' <summary>The ways a company operates (CLAVE, DESCRIPCION).</summary>
+    Public Shared Function GetCatalogoModoOperacion() As DataTable
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoModoOperacion_")
+    End Function
 End Class
 End Namespace
