@@ -203,3 +203,18 @@ INSERT INTO dbTIPOSCONTRATOS (CLAVE_COMPANIA, CLAVE, DESCRIPCION, ruta, categori
 -- 010 (NC410012): how a period's ISR is projected, and the company's modes (the parameter keeps the mode's letter).
 INSERT INTO dbCRITERIOSISR VALUES (0, 'NO PROYECTA'), (1, 'PROYECTA EL PERIODO');
 INSERT INTO dbMODOOPERACION VALUES ('A', 'A'), ('B', 'B'), ('C', 'C');
+-- 010 (NC100010): the SAT's kinds of working day and hiring regimes, the documents that prove studies, the ways of paying and the
+-- company's shift 01 (the workers' cve117).
+INSERT INTO dbTIPOSJORNADA VALUES ('01', 'DIURNA'), ('02', 'NOCTURNA'), ('03', 'MIXTA'), ('04', 'POR HORA'), ('05', 'REDUCIDA');
+INSERT INTO dbREGIMENCONTRATACION VALUES ('02', 'SUELDOS'), ('03', 'JUBILADOS'), ('04', 'PENSIONADOS'), ('09', 'ASIMILADOS HONORARIOS');
+INSERT INTO dbSTPSPROBATORIOS VALUES ('1', 'TITULO'), ('2', 'CERTIFICADO'), ('3', 'DIPLOMA'), ('4', 'CONSTANCIA');
+INSERT INTO dbTIPOSPAGO VALUES ('CHEQUE'), ('DEPOSITO'), ('EFECTIVO');
+INSERT INTO dbHORARIOS VALUES ('01', '01', 'MATUTINO');
+INSERT INTO dbNIVELACADEMICO VALUES ('01', 'PRIMARIA'), ('02', 'SECUNDARIA'), ('03', 'PREPARATORIA'), ('04', 'LICENCIATURA');
+INSERT INTO dbGRADOACADEMICO VALUES ('04', '01', 'CONTADURIA'), ('04', '02', 'ADMINISTRACION');
+INSERT INTO dbPUESTOS_SUELDO VALUES ('01', '01', 1000.00);
+INSERT INTO dbTRABAJADOR_CAPTURA (CLAVE_TRABAJADOR, PROPIEDAD, VALOR) VALUES ('1001', 'Escolaridad', '04'), ('1001', 'Carrera', '01'), ('1002', 'Escolaridad', '04'),
+  ('1002', 'Carrera', '02'), ('1003', 'Escolaridad', '03'), ('1001', 'Curp', 'PELJ800101HDFRPN01'), ('1002', 'Curp', 'GOMM850505MDFMRR02'),
+  ('1003', 'Curp', 'RULL900909HDFZRS03'), ('1001', 'TurnoActual', '01'), ('1002', 'TurnoActual', '01'), ('1003', 'TurnoActual', '01'),
+  ('1001', 'CuentaBancaria', '1234567890'), ('1002', 'CuentaBancaria', '1234567891'),
+  ('1001', 'EstadoCivil', 'CASADO'), ('1002', 'EstadoCivil', 'SOLTERO'), ('1003', 'EstadoCivil', 'SOLTERO');

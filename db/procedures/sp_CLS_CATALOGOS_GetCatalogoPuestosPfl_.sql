@@ -1,2 +1,4 @@
--- sp_CLS_CATALOGOS_GetCatalogoPuestosPfl_ @LOGIN, @CLAVE_EMPRESA (CLS_CATALOGOS.GetCatalogoPuestosPfl): the company's positions by department.
-SELECT cve10 AS CLAVE_PUESTO, CLAVE_DEPTO AS clave_depto, txt6 AS nombre_puesto, cve10 || ' ' || txt6 AS clave_nombre FROM dbENC5 WHERE CLAVE_EMPRESA = @CLAVE_EMPRESA ORDER BY cve10;
+-- sp_CLS_CATALOGOS_GetCatalogoPuestosPfl_ @LOGIN, @CLAVE_EMPRESA (CLS_CATALOGOS.GetCatalogoPuestosPfl): the company's positions by department,
+-- with the base salary that a worker's daily salary may not exceed (dbPUESTOS_SUELDO, NC100010).
+SELECT P.cve10 AS CLAVE_PUESTO, P.CLAVE_DEPTO AS clave_depto, P.txt6 AS nombre_puesto, P.cve10 || ' ' || P.txt6 AS clave_nombre, COALESCE(S.SUELDO_BASE, 0) AS sueldo_base
+FROM dbENC5 P LEFT JOIN dbPUESTOS_SUELDO S ON S.CLAVE_EMPRESA = P.CLAVE_EMPRESA AND S.CLAVE_PUESTO = P.cve10 WHERE P.CLAVE_EMPRESA = @CLAVE_EMPRESA ORDER BY P.cve10;

@@ -7,12 +7,16 @@ Namespace Global.LORVAVEX.ESPIRIT
     ''' </summary>
     Partial Public Class CLS_TRABAJADOR
 
-        ''' <summary>The date seniority counts from: the hire date.</summary>
-        Public ReadOnly Property FechaAntiguedad As Date
+        ''' <summary>The date seniority counts from: the one the employee capture sets (a seniority kept from before), else the hire date.</summary>
+        Public Property FechaAntiguedad As Date
             Get
-                Return FechaIngreso
+                Return If(_FechaAntiguedad = Nothing, FechaIngreso, _FechaAntiguedad)
             End Get
+            Set(ByVal value As Date)
+                _FechaAntiguedad = value
+            End Set
         End Property
+        Private _FechaAntiguedad As Date
 
         ''' <summary>Whether the employment subsidy is paid to the worker (the payroll data's APLICA_PAGO_SUBS).</summary>
         Public ReadOnly Property AplicaPagoSubs As Boolean

@@ -130,7 +130,7 @@ Partial Public Class NC100010
 
                             If dPlazas <= 0 Then
                                 IngresaPuesto = False
-                                If MessageBox.Show("El puesto " & Trim(dr(0)("CLAVE_PUESTO")) & " - " & Trim(dr(0)("nombre_puesto")) & " no tiene plazas disponibles." & Chr(13) & Chr(10) & " " & Chr(13) & Chr(10) & "¿ Desea Capturar Plazas al Puesto ? ", "Presione el botón para continuar", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.Yes Then
+                                If MessageBox.Show("El puesto " & Trim(dr(0)("CLAVE_PUESTO")) & " - " & Trim(dr(0)("nombre_puesto")) & " no tiene plazas disponibles." & Chr(13) & Chr(10) & " " & Chr(13) & Chr(10) & "¿ Desea Capturar Plazas al Puesto ? ", "Presione el botón para continuar", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1) = DialogResult.Yes Then
                                     CapturaPlazas = True
                                 End If
                             End If
@@ -144,7 +144,7 @@ Partial Public Class NC100010
 
                                 If dPlazas <= 0 Then
                                     IngresaPuesto = False
-                                    If MessageBox.Show("El puesto " & Trim(dr(0)("CLAVE_PUESTO")) & " - " & Trim(dr(0)("nombre_puesto")) & " no tiene plazas disponibles." & Chr(13) & Chr(10) & " " & Chr(13) & Chr(10) & "¿ Desea Capturar Plazas al Puesto ? ", "Presione el botón para continuar", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.Yes Then
+                                    If MessageBox.Show("El puesto " & Trim(dr(0)("CLAVE_PUESTO")) & " - " & Trim(dr(0)("nombre_puesto")) & " no tiene plazas disponibles." & Chr(13) & Chr(10) & " " & Chr(13) & Chr(10) & "¿ Desea Capturar Plazas al Puesto ? ", "Presione el botón para continuar", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1) = DialogResult.Yes Then
                                         CapturaPlazas = True
                                     End If
                                 End If
@@ -162,7 +162,7 @@ Partial Public Class NC100010
 
                                 ' The default button is No, so pressing Enter keeps the current
                                 ' salary.
-                                If MessageBox.Show("¿Desea modificar Salario Base del Trabajador? ", "Seleccione una opción", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
+                                If MessageBox.Show("¿Desea modificar Salario Base del Trabajador? ", "Seleccione una opción", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
                                     Me.txtSueldoDiario.Text = IIf(Not IsDBNull(dr(0)("sueldo_base")), dr(0)("sueldo_base"), "0.00")
                                 End If
 

@@ -337,16 +337,16 @@ Partial Public Class NC100010
         mTRABAJADOR.Materno = txtMaterno.Text.Trim()
         '' Muestra la pantalla para colectar la informacion de los datos complementarios
         ''----------------------------------------------------------------------------
-        Dim fDatosComp As LORVAVEX.ESPIRIT.CAPTURAS.NC120010
+        Dim fDatosComp As LORVAVEX.ZALBENO.CAPTURAS.NC120010
         fDatosComp = New NC120010(mTRABAJADOR)
         fDatosComp.ShowDialog(Me)
     End Sub
 
     Private Sub btnInventarioRh_Click(sender As Object, e As EventArgs) Handles btnInventarioRh.Click
-        Dim frmInventarioRh As LORVAVEX.ESPIRIT.CAPTURAS.NC480010
+        Dim frmInventarioRh As LORVAVEX.ZALBENO.CAPTURAS.NC480010
         Try
             Cursor.Current = Cursors.WaitCursor
-            frmInventarioRh = New LORVAVEX.ESPIRIT.CAPTURAS.NC480010(mTRABAJADOR.Clave)
+            frmInventarioRh = New LORVAVEX.ZALBENO.CAPTURAS.NC480010(mTRABAJADOR.Clave)
             frmInventarioRh.ClaveEmpresa = txtCompania.Text.Trim
             frmInventarioRh.ShowDialog()
         Catch ex As Exception

@@ -91,7 +91,8 @@ Public Module SUB_MAIN
             Case "43" : Return New NC430010
             Case "31" : Return New NC310010
             Case "59" : Return New NC590010
-            ' TODO #10: NC210010, NC100010 (no code), once they compile.
+            Case "21" : Return New NC210010
+            Case "" : Return New NC100010
         End Select
     End Function
 End Module

@@ -1,0 +1,2 @@
+-- sp_CLS_CATALOGOS_GetCatalogoRegimenContratacion_ (CLS_CATALOGOS.GetCatalogoRegimenContratacion, NC100010): the SAT's hiring regimes (CLAVE, DESCRIPCION).
+SELECT CLAVE, DESCRIPCION FROM dbREGIMENCONTRATACION ORDER BY CLAVE;

@@ -1,0 +1,5 @@
+-- sp_CLS_CATALOGOS_GetRelojKardexByTrabajadorABC_ @CLAVE_TRABAJADOR, @CLAVE_EMPRESA (CLS_CATALOGOS.GetRelojKardexByTrabajadorABC_, NC100010): the worker's
+-- clock settings as CLS_GENERAL.UpdateRelojKardexTrabajadorABC keeps them (dbENC73).
+SELECT E.cve107 AS CLAVE_TRABAJADOR, N.REL_CLAVE_SUPERVISOR AS CLAVE_JEFE, N.REL_PERMITIR_CHECAR AS permitir_checar, N.REQUIERE_CHECAR AS requiere_checar,
+  N.REL_HORAS_EXTRAS AS horas_extras, N.REL_HORARIO_FLEXIBLE AS horario_flexible, N.REL_PRIMA_DOMINICAL AS prima_dominical, N.REL_FESTIVOS_TRABAJADOS AS festivos_trabajados
+FROM dbENC77 E INNER JOIN dbENC73 N ON N.NUM_DOC = E.num75 WHERE E.cve107 = @CLAVE_TRABAJADOR AND E.cve340 = @CLAVE_EMPRESA;

@@ -1,0 +1,2 @@
+-- sp_CLS_TRABAJADOR_InsertFotografia_ @CLAVE_TRABAJADOR, @FOTO (CLS_TRABAJADOR.InsertFotografia, NC100010): the worker's photo.
+UPDATE dbENC77 SET FOTO = @FOTO WHERE cve107 = @CLAVE_TRABAJADOR;
