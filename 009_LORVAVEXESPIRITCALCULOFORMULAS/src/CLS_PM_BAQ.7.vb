@@ -83,9 +83,9 @@ Partial Public Class CLS_PM_BAQ
                     Dim cadSelect As String
                     ' The # date literals in DataTable.Select are read as month/day/year whatever
                     ' the current culture, so this format must stay MM/dd/yyyy. Both ends of the
-                    ' range are inclusive.
-                    cadSelect = "(fecha_ausentismo>=#" & Format(_periodo.FechaInicial, "MM/dd/yyyy") &
-                        "#) AND (fecha_ausentismo<=#" & Format(_periodo.FechaFinal, "MM/dd/yyyy") &
+                    ' range are inclusive. Strings.Format: the file imports System.String, whose Format gives the date in the culture.
+                    cadSelect = "(fecha_ausentismo>=#" & Strings.Format(_periodo.FechaInicial, "MM/dd/yyyy") &
+                        "#) AND (fecha_ausentismo<=#" & Strings.Format(_periodo.FechaFinal, "MM/dd/yyyy") &
                         "#) AND (tipo_ausentismo IN ('PE'))"
                     ' Each matching row counts as one day. This window ignores the cut-off setting
                     ' and the last-movement date.
