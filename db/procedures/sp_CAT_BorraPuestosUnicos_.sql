@@ -1,0 +1,6 @@
+-- sp_CAT_BorraPuestosUnicos_ @CLAVE_COMPANIA, @CLAVE_PUESTO (CLS_GENERAL.BorraPuestosUnico, NC890010): EXISTE_REGISTRO SI, and nothing deleted,
+-- when a worker of the company holds the position; else (NO) the position is deleted from every department.
+DECLARE @EXISTE VARCHAR(2);
+SET @EXISTE = CASE WHEN EXISTS (SELECT 1 FROM dbENC77 WHERE cve340 = @CLAVE_COMPANIA AND cve110 = @CLAVE_PUESTO) THEN 'SI' ELSE 'NO' END;
+DELETE FROM dbENC5 WHERE CLAVE_EMPRESA = @CLAVE_COMPANIA AND cve10 = @CLAVE_PUESTO AND @EXISTE = 'NO';
+SELECT @EXISTE AS EXISTE_REGISTRO;

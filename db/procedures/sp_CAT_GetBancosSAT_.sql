@@ -1,0 +1,2 @@
+-- sp_CAT_GetBancosSAT_ (CLS_GENERAL.GetReferenciaBancosSAT, NC700011): the SAT's banks a bank refers to.
+SELECT CLAVE, CLAVE || ' - ' || DESCRIPCION AS DESCRIPCION FROM dbCAT_BANCOS_SAT ORDER BY CLAVE;
