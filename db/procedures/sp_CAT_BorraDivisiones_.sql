@@ -1,0 +1,4 @@
+-- sp_CAT_BorraDivisiones_ @CLAVE_COMPANIA, @CLAVE_DIVISION (CLS_GENERAL.BorraDivisiones, NC780010): the company's division; nothing refers to a
+-- division here, so EXISTE_REGISTRO is NO.
+DELETE FROM dbDIVISIONES WHERE CLAVE_EMPRESA = @CLAVE_COMPANIA AND CLAVE = @CLAVE_DIVISION;
+SELECT 'NO' AS EXISTE_REGISTRO;
