@@ -27,26 +27,8 @@ Public Class Part004Tests
     Public Sub ContractsThatEndBetweenTheDatesComeInTheReport()
         LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbTRAHISCO (CLAVE_TRABAJADOR, fecha_inicial, fecha_final, tipo_contrato) " &
             "VALUES ('1002', '2026-09-16 00:00:00', '2027-03-15 00:00:00', 'TEMPORAL')", gCONFIG.SystemConnectionString)
-        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
-        Dim archivo As String = Path.GetTempFileName()
         Dim textos As New List(Of String)
-        Using F As New NR300010, visor As New Timer With {.Interval = 200}
-            AddHandler visor.Tick, Sub()
-                                       For Each otra As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot F).ToList()
-                                           If TypeOf otra Is LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR Then CType(CType(otra, LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR).crvVisor.ReportSource, ReportDocument).ExportToDisk(Nothing, archivo)
-                                           textos.Add(otra.Text)
-                                           otra.Close()
-                                       Next
-                                   End Sub
-            F.Show()
-            Control(Of DateTimePicker)(F, "dtpInicio").Value = #3/1/2027#
-            Control(Of DateTimePicker)(F, "dtpFinal").Value = #3/31/2027#
-            Control(Of ComboBox)(F, "cmbVencimiento").SelectedIndex = 2
-            visor.Start()
-            Control(Of Button)(F, "btnAceptar").PerformClick()
-        End Using
-        Dim reporte As String = File.ReadAllText(archivo)
-        File.Delete(archivo)
+        Dim reporte As String = Vencimientos(2, #3/1/2027#, #3/31/2027#, textos)
 
         Assert.Equal({"CR_VISOR"}, textos.ToArray())
         Assert.Contains("@CampoAgrupacion = Departamento", reporte)
@@ -118,6 +100,51 @@ Public Class Part004Tests
         If Not Directory.EnumerateFileSystemEntries(carpeta).Any() Then Directory.Delete(carpeta)
         Return vistas
     End Function
+
+    ''' <summary>
+    ''' The expiry screen's Aceptar for the kind (cmbVencimiento's index) and dates: the report shown in the viewer,
+    ''' exported; the windows it opened meanwhile, closed, in textos.
+    ''' </summary>
+    Private Shared Function Vencimientos(ByVal tipo As Integer, ByVal inicio As Date, ByVal final As Date, ByVal textos As List(Of String)) As String
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        Dim archivo As String = Path.GetTempFileName()
+        Using F As New NR300010, visor As New Timer With {.Interval = 200}
+            AddHandler visor.Tick, Sub()
+                                       For Each otra As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot F).ToList()
+                                           If TypeOf otra Is LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR Then CType(CType(otra, LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR).crvVisor.ReportSource, ReportDocument).ExportToDisk(Nothing, archivo)
+                                           textos.Add(otra.Text)
+                                           otra.Close()
+                                       Next
+                                   End Sub
+            F.Show()
+            Control(Of DateTimePicker)(F, "dtpInicio").Value = inicio
+            Control(Of DateTimePicker)(F, "dtpFinal").Value = final
+            Control(Of ComboBox)(F, "cmbVencimiento").SelectedIndex = tipo
+            visor.Start()
+            Control(Of Button)(F, "btnAceptar").PerformClick()
+        End Using
+        Dim reporte As String = File.ReadAllText(archivo)
+        File.Delete(archivo)
+        Return reporte
+    End Function
+
+    ''' <summary>
+    ''' FM3 (0) and Tarjeta de Salud (1) run their procedure for the dates and show their report
+    ''' (NR300010_R, NR300011_R): the worker whose document expires between the dates, not the others.
+    ''' </summary>
+    <Theory>
+    <InlineData(0, "VencimientoFM3")>
+    <InlineData(1, "TarjetaSalud")>
+    Public Sub DocumentsThatExpireBetweenTheDatesComeInTheReport(ByVal tipo As Integer, ByVal propiedad As String)
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbTRABAJADOR_CAPTURA (CLAVE_TRABAJADOR, PROPIEDAD, VALOR) VALUES ('1001', '" & propiedad & "', '2027-05-10 00:00:00'), " &
+            "('1003', '" & propiedad & "', '2027-08-10 00:00:00')", gCONFIG.SystemConnectionString)
+        Dim textos As New List(Of String)
+        Dim reporte As String = Vencimientos(tipo, #5/1/2027#, #5/31/2027#, textos)
+
+        Assert.Equal({"CR_VISOR"}, textos.ToArray())
+        Assert.Contains(String.Join(vbTab, "01", "1001", "JUAN PEREZ LOPEZ"), reporte)
+        Assert.DoesNotContain("1003", reporte)
+    End Sub
 
     Private Shared Function Control(Of T)(ByVal F As Form, ByVal Nombre As String) As T
         Return DirectCast(F.GetType().GetProperty(Nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F), T)
