@@ -1,0 +1,5 @@
+-- sp_CLS_TRABAJADORES_MarcaTrabajadorCalculo_ @CVETRABAJADOR, @CVEEMPRESA (CLS_GENERAL.MarcaTrabajadorCalculo, NC100010 after a salary
+-- change): the worker's current period, that of his payroll type, is no longer calculated.
+UPDATE dbESTADO_CALCULO SET ESTADO = 'NO' WHERE CLAVE_TRABAJADOR = @CVETRABAJADOR AND CLAVE_EMPRESA = @CVEEMPRESA
+  AND CLAVE_PERIODO IN (SELECT E.txt61 FROM dbENC46 E INNER JOIN dbENC73 N ON N.cve116 = E.cve63 INNER JOIN dbENC77 T ON T.num75 = N.NUM_DOC AND T.cve340 = E.CLAVE_EMPRESA
+    WHERE T.cve107 = @CVETRABAJADOR AND T.cve340 = @CVEEMPRESA);
