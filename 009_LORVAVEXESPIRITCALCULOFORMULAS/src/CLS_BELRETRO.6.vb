@@ -132,7 +132,7 @@ Partial Public Class CLS_BELRETRO : Implements I_FORMULARIO
 
 
             ' Payrolls of type F end with 42 and EX42 at zero, whatever was computed above.
-            If mESPERIODO.TipoNomina = 6 Then
+            If mESPERIODO.TipoNomina = eTipoNomina.F Then
                 cCONCEPTOS.Item("42").Total = 0
                 cCONCEPTOS.Item("EX42").Total = 0
                 cCONCEPTOS.Item("42").Exento = 0

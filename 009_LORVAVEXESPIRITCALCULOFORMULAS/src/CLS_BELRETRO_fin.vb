@@ -2218,11 +2218,11 @@ Partial Public Class CLS_BELRETRO_fin
             Select Case gPARAMS02.ISPTProyectaPeriodo
                 ' SI and NOMasSaldoLANRANIASubsidio both use the monthly projection in this class,
                 ' while NO uses d_51_ISPT_Proyecta.
-                Case 1
+                Case ProyectaPeriodo.SI
                     d_51_ISPT_ProyectaSUBSMen_FIN(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                Case 2
+                Case ProyectaPeriodo.NO
                     d_51_ISPT_Proyecta(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                Case 3
+                Case ProyectaPeriodo.NOMasSaldoLANRANIASubsidio
                     d_51_ISPT_ProyectaSUBSMen_FIN(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
             End Select
 

@@ -422,7 +422,7 @@ Partial Public Class CLS_CRYSTAL
 
             cls_ISR_1.CalculoReglamento113_(SueldoDiarioIntegrado)
 
-            If conceptos("30").Reglamento = 86 Then
+            If conceptos("30").Reglamento = enumReglamentoISPT.Reglamento86 Then
                 ' A captured 51B sets the concept 30 part directly. A captured 51D supplies its
                 ' Cap1 only when Cap3 is 1, and leaves 0 otherwise.
                 If conceptos("51B").Capturado = True Then
@@ -453,7 +453,7 @@ Partial Public Class CLS_CRYSTAL
             Else
                 impuestos51F = 0
             End If
-            If conceptos("21").Reglamento = 86 Then
+            If conceptos("21").Reglamento = enumReglamentoISPT.Reglamento86 Then
                 GravadoActualMensual = conceptos("21").Total - conceptos("EX21").Total
                 GravadoElegible = GravadoActualMensual / 365 * Dias_Unidad_Tiempo
                 ISRFactorMensualPGR1 = SueldoDiarioIntegrado + GravadoElegible

@@ -327,7 +327,7 @@ Partial Public Class CLS_CRYSTAL_CUN2
             '*************************PLANTA********************************************
 
 
-            If mPer.TipoNomina = 6 Then
+            If mPer.TipoNomina = TIPO_NOMINA.nFINIQUITO Then
                 mCo.Item("42").Total = 0
                 mCo.Item("EX42").Total = 0
                 mCo.Item("42").Exento = 0

@@ -419,7 +419,7 @@ salir:
                     Exit Function
                 End If
 
-                If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 2 Or mTRABAJADOR.TipoCredito = 3 Or mTRABAJADOR.TipoCredito = 4 Then
+                If mTRABAJADOR.TipoCredito = clsCreditInfonavit.Porcentaje_DescuentoInfo Or mTRABAJADOR.TipoCredito = clsCreditInfonavit.Cuota_Fija Or mTRABAJADOR.TipoCredito = clsCreditInfonavit.VSM Or mTRABAJADOR.TipoCredito = clsCreditInfonavit.UMA Then
                     If mTRABAJADOR.InfonavitProporcional = True Then
                         ' With proportional credits, each absence row (F,O,P,R,S) and each
                         ' incapacity row (I,M,T) removes one day. Rows are counted from the credit
@@ -445,7 +445,7 @@ salir:
                         l_DIAS += quincenaEspecial
                     End If
 
-                    If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 4 Then
+                    If mTRABAJADOR.TipoCredito = clsCreditInfonavit.Porcentaje_DescuentoInfo Or mTRABAJADOR.TipoCredito = clsCreditInfonavit.UMA Then
                         ' For percentage and UMA credits granted on or before 30/1/1998, the
                         ' percentage comes from the discount table. The row is the one whose range
                         ' holds SDI divided by the daily UMA or minimum wage. Example: SDI 450
@@ -480,14 +480,14 @@ salir:
                         Dim pb = mTRABAJADOR.SueldoIntegrado
                         Dim v1 = l_PORCENTAJE / 100
                     Else
-                        If mTRABAJADOR.TipoCredito = 2 Then
+                        If mTRABAJADOR.TipoCredito = clsCreditInfonavit.Cuota_Fija Then
                             ' A fixed monthly amount is prorated over the month's days. Example:
                             ' 1500/30*15 = 750.
                             l_CONCEPTO.Total = ((mTRABAJADOR.ValorCredito / l_DIAS_MES) * l_DIAS)
                             Dim v1 = mTRABAJADOR.ValorCredito / 30
                             Dim v2 = l_DIAS
                         Else
-                            If mTRABAJADOR.TipoCredito = 3 Then
+                            If mTRABAJADOR.TipoCredito = clsCreditInfonavit.VSM Then
                                 Dim l_subsidio As Double
                                 ' A positive FactorSubcidio replaces the UMA or minimum wage as
                                 ' the daily base.

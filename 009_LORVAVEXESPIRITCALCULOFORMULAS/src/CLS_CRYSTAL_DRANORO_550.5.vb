@@ -304,7 +304,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                         .Item("PSGR").Total += (mCONCEPTOS("42").Total - mCONCEPTOS("EX42").Total)
 
                         'Si es Finiquito anula lo anterior
-                        If mPERIODO.TipoNomina = 6 Then
+                        If mPERIODO.TipoNomina = eTipoPeriodo.Finiquito Then
                             ' PSGR was already increased above and is not reduced here. Only the
                             ' 42 and EX42 figures are cleared.
                             mCONCEPTOS("42").Total = 0

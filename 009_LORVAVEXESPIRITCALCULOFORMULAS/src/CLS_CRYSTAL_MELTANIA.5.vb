@@ -270,7 +270,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
             ' so in a finiquito payroll PSGR keeps it while 42 and EX42 end at zero.
             mCONCEPTOS.Item("PSGR").Total += mCONCEPTOS.Item("42").Total - mCONCEPTOS.Item("EX42").Total
 
-            If mPERIODO.TipoNomina = 6 Then
+            If mPERIODO.TipoNomina = enuTipoNomina.Finiquito Then
                 mCONCEPTOS.Item("42").Total = 0
                 mCONCEPTOS.Item("EX42").Total = 0
                 mCONCEPTOS.Item("42").Exento = 0

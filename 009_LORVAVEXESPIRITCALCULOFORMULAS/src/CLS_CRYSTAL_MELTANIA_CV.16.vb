@@ -79,7 +79,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
             Call c_PGR1_PERCEPCION_GRAVADA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             ' Concept "29" is looked up by key, so the concept collection needs an entry under
             ' that key. d_51x_REGLAMENTO_86_ runs only when its Reglamento is enumSi86.
-            If mCONCEPTOS.Item("29").Reglamento = 86 Then
+            If mCONCEPTOS.Item("29").Reglamento = enumReglamentoCalculo.enumSi86 Then
                 Call d_51x_REGLAMENTO_86_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
             ' Table "99" selects tax by projection, and the mode comes from ISPTProyectaPeriodo.

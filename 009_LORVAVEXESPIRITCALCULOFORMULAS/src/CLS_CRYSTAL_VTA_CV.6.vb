@@ -319,7 +319,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
 
                             ' This zeroing runs after PSGR has already received the taxable part,
                             ' so PSGR keeps that amount even on a finiquito payroll.
-                            If mPERIODO.TipoNomina = 6 Then
+                            If mPERIODO.TipoNomina = TIPOS_PERIODO.Finiquito Then
                                 mCONCEPTOS.Item("42").Total = 0
                                 mCONCEPTOS.Item("EX42").Total = 0
                                 mCONCEPTOS.Item("42").Exento = 0

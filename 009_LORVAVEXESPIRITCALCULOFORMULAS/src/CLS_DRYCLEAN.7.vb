@@ -383,17 +383,17 @@ Partial Public Class CLS_DRYCLEAN
                 Else
                     ' Workers flagged PERCIBE_MOVIMIENTO get no withholding and nothing else is
                     ' computed.
-                    If mTRABAJADOR.Tipo_mov_infonavit = 1 Then
+                    If mTRABAJADOR.Tipo_mov_infonavit = TIPO_ACCION_INFONAVIT.PERCIBE_MOVIMIENTO Then
                         lconcepto.Total = 0
                         Return Nothing
                     End If
 
                     ' Only these four credit types compute an amount. Any other type leaves Total
                     ' as it was.
-                    If mTRABAJADOR.TipoCredito = 1 Or _
-                       mTRABAJADOR.TipoCredito = 2 Or _
-                       mTRABAJADOR.TipoCredito = 3 Or _
-                       mTRABAJADOR.TipoCredito = 4 Then
+                    If mTRABAJADOR.TipoCredito = TIPO_CREDITO_INFONAVIT.VSM_PORCENTAJE_MAS_4_BIMESTRES_ATRASO Or _
+                       mTRABAJADOR.TipoCredito = TIPO_CREDITO_INFONAVIT.CUOTA_FIJA_PESOS Or _
+                       mTRABAJADOR.TipoCredito = TIPO_CREDITO_INFONAVIT.VSM_MAS_MONTO_CREDITO_DECIMAL Or _
+                       mTRABAJADOR.TipoCredito = TIPO_CREDITO_INFONAVIT.VSM_MAS_MONTO_CREDITO_MAS_4_BIMESTRES_ATRASO Then
 
                         If mTRABAJADOR.InfonavitProporcional Then
                             ' Proportional mode starts from the worker's calculation days and
@@ -418,8 +418,8 @@ Partial Public Class CLS_DRYCLEAN
 
                         lCONCEPTO_DIAS_INFO = mTRABAJADOR.DiasTopeInfonavit
 
-                        If mTRABAJADOR.TipoCredito = 1 Or _
-                           mTRABAJADOR.TipoCredito = 4 Then
+                        If mTRABAJADOR.TipoCredito = TIPO_CREDITO_INFONAVIT.VSM_PORCENTAJE_MAS_4_BIMESTRES_ATRASO Or _
+                           mTRABAJADOR.TipoCredito = TIPO_CREDITO_INFONAVIT.VSM_MAS_MONTO_CREDITO_MAS_4_BIMESTRES_ATRASO Then
 
                             ' Only credits granted on or before this cutoff use the banded table;
                             ' later ones use ValorCredito as the percentage.
@@ -451,7 +451,7 @@ Partial Public Class CLS_DRYCLEAN
                             ' DiasTopeInfonavit days, used as the ceiling in the month-end top-up.
                             lDIAS_COTIZADOS_INFONAVIT = mTRABAJADOR.SueldoIntegrado * lCONCEPTO_DIAS_INFO * (lCONCEPTO_MONTO_CREDITO_INFO / 100)
 
-                        ElseIf mTRABAJADOR.TipoCredito = 2 Then
+                        ElseIf mTRABAJADOR.TipoCredito = TIPO_CREDITO_INFONAVIT.CUOTA_FIJA_PESOS Then
 
                             ' A fixed amount is withheld each period regardless of days worked;
                             ' only the ceiling is prorated by 30.
@@ -459,7 +459,7 @@ Partial Public Class CLS_DRYCLEAN
                             lDIAS_COTIZADOS_INFONAVIT = mTRABAJADOR.ValorCredito
                             lDIAS_COTIZADOS_INFONAVIT = lDIAS_COTIZADOS_INFONAVIT / 30 * lCONCEPTO_DIAS_INFO
 
-                        ElseIf mTRABAJADOR.TipoCredito = 3 Then
+                        ElseIf mTRABAJADOR.TipoCredito = TIPO_CREDITO_INFONAVIT.VSM_MAS_MONTO_CREDITO_DECIMAL Then
                             lSueldoMinimo_Sm = gPARAMS02.SalarioMinimoDf
 
                             If Mid(mTRABAJADOR.CategoriaFactor, 1, 1) = "C" Then

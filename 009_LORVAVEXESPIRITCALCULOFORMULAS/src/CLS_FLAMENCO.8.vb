@@ -239,11 +239,11 @@ Partial Public Class CLS_FLAMENCO
     Protected Sub fnREGLAMENTO_IMPUESTOS(ByVal mCONCEPTO As CLS_CONCEPTO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Select Case mCONCEPTO.Reglamento
-                Case 80
+                Case ENUM_REGLAMENTO.SUELDOS
                     mCONCEPTOS.Item("PGR1").Total += mCONCEPTO.Total - mCONCEPTO.Exento
-                Case 86
+                Case ENUM_REGLAMENTO.REGALIAS
                     mCONCEPTOS.Item("PGR2").Total += mCONCEPTO.Total - mCONCEPTO.Exento
-                Case 79
+                Case ENUM_REGLAMENTO.PROMOCION
                     mCONCEPTOS.Item("PGR3").Total += mCONCEPTO.Total - mCONCEPTO.Exento
             End Select
         Catch ex As Exception

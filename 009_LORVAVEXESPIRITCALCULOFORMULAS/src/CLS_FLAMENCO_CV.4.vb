@@ -444,7 +444,7 @@ Partial Public Class CLS_FLAMENCO_CV
             With mCONCEPTOS
                 With mTRABAJADOR
                     ' With no subsidy type configured, concept 46 is left untouched.
-                    If gPARAMS02.Subsidio_Incap <> 0 Then
+                    If gPARAMS02.Subsidio_Incap <> eIncapacidadType.Ninguna Then
                         If mCONCEPTOS.Item("46").Cap1 <> 0 Then
                             ' Cap1 is days paid at 40% of daily salary, e.g. 300 * 0.4 * 3 = 360;
                             ' Cap2 is days at full salary and Cap3 a fixed amount.
@@ -457,12 +457,12 @@ Partial Public Class CLS_FLAMENCO_CV
 
                         ' Employer-paid subsidy is fully taxable, IMSS-paid is fully exempt; any
                         ' other type leaves Exento and Gravado as they were.
-                        If gPARAMS02.Subsidio_Incap = 1 Then
+                        If gPARAMS02.Subsidio_Incap = eIncapacidadType.Patron Then
                             mCONCEPTOS.Item("46").Exento = 0
                             mCONCEPTOS.Item("46").Gravado = mCONCEPTOS.Item("46").Total
                         End If
 
-                        If gPARAMS02.Subsidio_Incap = 2 Then
+                        If gPARAMS02.Subsidio_Incap = eIncapacidadType.IMSS Then
                             mCONCEPTOS.Item("46").Exento = mCONCEPTOS.Item("46").Total
                             mCONCEPTOS.Item("46").Gravado = 0
                         End If

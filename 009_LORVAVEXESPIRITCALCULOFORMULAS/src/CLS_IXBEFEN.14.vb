@@ -160,19 +160,19 @@ Partial Public Class CLS_IXBEFEN : Implements I_FORMULARIO
                         ' run is taxed the same way.
                         Select Case MOD_GLOBAL.gPARAMS02.ISPTProyectaPeriodo
 
-                            Case 1 'ISPT POR TABLAS ACTUAL
+                            Case CtesIspt.PorTablasIspt 'ISPT POR TABLAS ACTUAL
                                 d_51_ISPT_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
 
-                            Case 2 'PROYECTA ISPT A UN MES
+                            Case CtesIspt.ProyectaIspt 'PROYECTA ISPT A UN MES
                                 d_51_ISPT_Proyecta(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
 
-                            Case 3 'PROYECTA ISPT SEGUN VIGENCIA
+                            Case CtesIspt.ProyectaIsptSumaSubsiR8613Men 'PROYECTA ISPT SEGUN VIGENCIA
                                 d_51_ISPT_ProyectaSUBSMen(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, "N")
 
-                            Case 4 'PROYECTA ISPT A 30 díaS
+                            Case CtesIspt.ProyectaIsptX30Dias 'PROYECTA ISPT A 30 díaS
                                 d_51_ISPT_ProyectaDiasFijos(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
 
-                            Case 5 '2019-09-03
+                            Case CtesIspt.ISPTenPorcentaje '2019-09-03
                                 d_51_ISPT_ProporcionInversa(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
 
                             Case Else 'ISPT PROYECTADO POR IMPORTE
@@ -277,19 +277,19 @@ Partial Public Class CLS_IXBEFEN : Implements I_FORMULARIO
                 If mCONCEPTOS.Item("30").Reglamento = 80 Then
                     Select Case MOD_GLOBAL.gPARAMS02.ISPTProyectaPeriodo
 
-                        Case 1 'ISPT POR TABLAS ACTUAL
+                        Case CtesIspt.PorTablasIspt 'ISPT POR TABLAS ACTUAL
                             d_51_ISPT_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
 
-                        Case 2 'PROYECTA ISPT A UN MES
+                        Case CtesIspt.ProyectaIspt 'PROYECTA ISPT A UN MES
                             d_51_ISPT_Proyecta(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
 
-                        Case 3  'PROYECTA ISPT SEGUN VIGENCIA
+                        Case CtesIspt.ProyectaIsptSumaSubsiR8613Men  'PROYECTA ISPT SEGUN VIGENCIA
                             d_51_ISPT_ProyectaSUBSMen(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, "N")
 
-                        Case 4 'PROYECTA ISPT A 30 díaS
+                        Case CtesIspt.ProyectaIsptX30Dias 'PROYECTA ISPT A 30 díaS
                             d_51_ISPT_ProyectaDiasFijos(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
 
-                        Case 5 'PROYECTA ISPT EN PORCENTAJE
+                        Case CtesIspt.ISPTenPorcentaje 'PROYECTA ISPT EN PORCENTAJE
                             d_51_ISPT_ProporcionInversa(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
 
                         Case Else

@@ -471,9 +471,9 @@ Partial Public Class CLS_IXLEDOR
             Else
                 ' A suspended credit deducts 0. Credit types outside the four listed below leave
                 ' the total unchanged.
-                If Not mTRABAJADOR.Tipo_mov_infonavit = 1 Then
+                If Not mTRABAJADOR.Tipo_mov_infonavit = TipoMovInfonavit.Suspendido Then
 
-                    If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 2 Or mTRABAJADOR.TipoCredito = 3 Or mTRABAJADOR.TipoCredito = 4 Then
+                    If mTRABAJADOR.TipoCredito = TipoCreditoInfonavit.Monto_Fijo_Cuota Or mTRABAJADOR.TipoCredito = TipoCreditoInfonavit.CuotaFija Or mTRABAJADOR.TipoCredito = TipoCreditoInfonavit.PorcentajeDescuento Or mTRABAJADOR.TipoCredito = TipoCreditoInfonavit.VSM Then
                         ' Proportional mode starts from DiasCalculoInfonavit and subtracts one day
                         ' per absence row (types F, O, P, R, S) and per incapacity row (types I,
                         ' M, T), from the credit start to the period end. It never goes below 0.
@@ -497,7 +497,7 @@ Partial Public Class CLS_IXLEDOR
                             dias = mCONCEPTOS("DNOM").Total + mCONCEPTOS("DVAC").Total + mCONCEPTOS("DIASC").Total + mCONCEPTOS("DPEND").Total + mCONCEPTOS("SEPD").Total
                             dias += bandera666
                         End If
-                        If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 3 Then
+                        If mTRABAJADOR.TipoCredito = TipoCreditoInfonavit.Monto_Fijo_Cuota Or mTRABAJADOR.TipoCredito = TipoCreditoInfonavit.PorcentajeDescuento Then
 
                             ' Older credits take their percentage from the gdtDESCUENTOsINFONAVIT
                             ' table. Newer ones use ValorCredito directly.
@@ -535,14 +535,14 @@ Partial Public Class CLS_IXLEDOR
 
                             importe = (trabajador.SueldoIntegrado * (PctInfonavit / 100))
 
-                        ElseIf trabajador.TipoCredito = 2 Then
+                        ElseIf trabajador.TipoCredito = TipoCreditoInfonavit.CuotaFija Then
 
                             ' ValorCredito is a monthly amount prorated by day. Example: 3000 / 30
                             ' × 15 = 1500.
                             concepto.Total = (trabajador.ValorCredito / diasMes) * dias
                             importe = (trabajador.ValorCredito / 30.0)
 
-                        ElseIf trabajador.TipoCredito = 4 Then
+                        ElseIf trabajador.TipoCredito = TipoCreditoInfonavit.VSM Then
 
                             ' When FactorSubcidio is not positive, UMA or the DF minimum wage
                             ' takes its place, chosen by AplicaUma.

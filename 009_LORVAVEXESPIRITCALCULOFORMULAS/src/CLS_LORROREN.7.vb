@@ -537,7 +537,7 @@ Partial Public Class CLS_LORROREN : Implements I_FORMULARIO
                     .Item("54").Total = .Item("42").Total
                     .Item("54A").Total = .Item("42").Total
 
-                    If mPERIODO.TipoNomina = 6 Then    'ANUAL
+                    If mPERIODO.TipoNomina = eTipoNomina.ComisionesFondoPromocion Then    'ANUAL
                         .Item("54").Total = 0
                         .Item("54A").Total = 0
                     End If

@@ -1254,10 +1254,10 @@ Public Class CLS_OBMEVAN_fin
                 End If
             Else
                 If mTRABAJADOR.Tipo_mov_infonavit <> 1 Then
-                    If (mTRABAJADOR.TipoCredito = 1 Or
-                        mTRABAJADOR.TipoCredito = 2 Or
-                        mTRABAJADOR.TipoCredito = 3 Or
-                        mTRABAJADOR.TipoCredito = 4) Then
+                    If (mTRABAJADOR.TipoCredito = gTipoCreditoInfonavit.PorcentajeSueldoIntegrado Or
+                        mTRABAJADOR.TipoCredito = gTipoCreditoInfonavit.VsmPorSueldoIntegrado Or
+                        mTRABAJADOR.TipoCredito = gTipoCreditoInfonavit.DsPorSueldoIntegrado Or
+                        mTRABAJADOR.TipoCredito = gTipoCreditoInfonavit.PorcentajeSueldoIntegrado13) Then
 
                         ' Proportional credits start from DiasCalculoInfonavit and subtract each
                         ' absence (F, O, P, R, S) and disability (I, M, T) row since the credit
@@ -1284,7 +1284,7 @@ Public Class CLS_OBMEVAN_fin
                             dias = (mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("DVAC").Total + mCONCEPTOS.Item("DIASC").Total + mCONCEPTOS.Item("DPEND").Total + mCONCEPTOS.Item("SEPD").Total)
                         End If
 
-                        If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 4 Then
+                        If mTRABAJADOR.TipoCredito = gTipoCreditoInfonavit.PorcentajeSueldoIntegrado Or mTRABAJADOR.TipoCredito = gTipoCreditoInfonavit.PorcentajeSueldoIntegrado13 Then
                             ' Credits granted on or before this cut-off take their percentage from
                             ' the discount table by salary band. Only values 20, 25 and 30 are
                             ' looked up; any other value is used as given.
@@ -1312,12 +1312,12 @@ Public Class CLS_OBMEVAN_fin
                             concepto.Total = ((factor * (mTRABAJADOR.SueldoIntegrado * dias)) / 100)
                             Dim SD = mTRABAJADOR.SueldoIntegrado
                             Dim X = factor / 100
-                        ElseIf mTRABAJADOR.TipoCredito = 2 Then
+                        ElseIf mTRABAJADOR.TipoCredito = gTipoCreditoInfonavit.VsmPorSueldoIntegrado Then
                             ' ValorCredito is a monthly amount prorated by calendar days. Example:
                             ' 1500 / 30 * 15 = 750.
                             concepto.Total = ((mTRABAJADOR.ValorCredito / diasdelmes) * dias)
                             Dim SD = mTRABAJADOR.ValorCredito / 30
-                        ElseIf mTRABAJADOR.TipoCredito = 3 Then
+                        ElseIf mTRABAJADOR.TipoCredito = gTipoCreditoInfonavit.DsPorSueldoIntegrado Then
                             Dim umi As Double = (IIf(mCONCEPTOS.Item("56").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf))
                             ' ValorCredito counts base days per month, doubled for the two-month
                             ' period and then prorated over its days, absences included. Example:

@@ -346,9 +346,9 @@ Partial Public Class CLS_PELBENEX : Implements I_FORMULARIO
       Select Case mCONCEPTO.Reglamento
         ' Only the taxable part goes to PGR1, PGR2 or PGR3. Other rules add nothing. These totals
         ' are not reset here.
-        Case 80 : mCONCEPTOS("PGR1").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
-        Case 86 : mCONCEPTOS("PGR2").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
-        Case 79 : mCONCEPTOS("PGR3").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
+        Case ENUM_REGLAMENTO_ISPT.ART_80 : mCONCEPTOS("PGR1").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
+        Case ENUM_REGLAMENTO_ISPT.ART_86 : mCONCEPTOS("PGR2").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
+        Case ENUM_REGLAMENTO_ISPT.ART_79A : mCONCEPTOS("PGR3").Total += (mCONCEPTO.Total - mCONCEPTO.Exento)
         Case Else
       End Select
     Catch EX As Exception : MessageBox.Show("f_REGLAMENTO_IMPUESTOS : " + EX.Message) : End Try

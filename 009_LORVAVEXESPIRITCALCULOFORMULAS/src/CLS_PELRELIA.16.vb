@@ -92,7 +92,7 @@ Partial Public Class CLS_PELRELIA
                 ' The tax step depends on how concept "29" is set up. Reglamento 80 uses the
                 ' regular tax calculation and Reglamento 86 uses its own. With any other
                 ' setting no income tax is computed for this run.
-                If mCONCEPTOS.Item("29").Reglamento = 80 Then
+                If mCONCEPTOS.Item("29").Reglamento = enumReglamento.Reglamento_80 Then
                     ' The period's tax table is trimmed before it is compared, so "99" with
                     ' padding still counts. Only this table value picks the method from the
                     ' global setting below. Any other table is taxed by that table.
@@ -110,7 +110,7 @@ Partial Public Class CLS_PELRELIA
                     Else
                         d_51_ISPT_SegunTabla(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                     End If
-                ElseIf mCONCEPTOS.Item("29").Reglamento = 86 Then
+                ElseIf mCONCEPTOS.Item("29").Reglamento = enumReglamento.Reglamento_86 Then
                     d_51x_REGLAMENTO_86_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 End If
                 ' Alimony comes after income tax and before the deductions total, so it is

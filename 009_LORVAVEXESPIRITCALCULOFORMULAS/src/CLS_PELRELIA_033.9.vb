@@ -385,7 +385,7 @@ Partial Public Class CLS_PELRELIA_033
                 ' 54 and 54A mirror 42. A ViaticosNacionales payroll forces both to 0.
                 conceptos("54").Total = conceptos("42").Total
                 conceptos("54A").Total = conceptos("42").Total
-                If per.TipoNomina = 6 Then
+                If per.TipoNomina = eTipoNomina.ViaticosNacionales Then
                     conceptos("54").Total = 0
                     conceptos("54A").Total = 0
                 End If
@@ -483,11 +483,11 @@ Partial Public Class CLS_PELRELIA_033
             Else
                 ' SuperaVidaTotal forces 0. Other movement types with a credit type not in
                 ' this list leave the total unchanged.
-                If mTRABAJADOR.Tipo_mov_infonavit <> 1 Then
-                    If mTRABAJADOR.TipoCredito = 1 _
-                    Or mTRABAJADOR.TipoCredito = 2 _
-                    Or mTRABAJADOR.TipoCredito = 3 _
-                    Or mTRABAJADOR.TipoCredito = 4 Then
+                If mTRABAJADOR.Tipo_mov_infonavit <> eTipoMovInfonavit.SuperaVidaTotal Then
+                    If mTRABAJADOR.TipoCredito = eTipoCreditoInfonavit.VSM _
+                    Or mTRABAJADOR.TipoCredito = eTipoCreditoFOVISSSTE.VQNA _
+                    Or mTRABAJADOR.TipoCredito = eTipoCreditoINFONACOT.VSM _
+                    Or mTRABAJADOR.TipoCredito = eTipoCreditoInfonavit.PSS_VSMM Then
                         If mTRABAJADOR.InfonavitProporcional Then
                             dias = mTRABAJADOR.DiasCalculoInfonavit
                             Dim sWhere As String
@@ -513,8 +513,8 @@ Partial Public Class CLS_PELRELIA_033
                             dias = dias + aplicaCI
                         End If
 
-                        If mTRABAJADOR.TipoCredito = 1 _
-                        Or mTRABAJADOR.TipoCredito = 4 Then
+                        If mTRABAJADOR.TipoCredito = eTipoCreditoInfonavit.VSM _
+                        Or mTRABAJADOR.TipoCredito = eTipoCreditoInfonavit.PSS_VSMM Then
                             Dim sueldo As Date
                             sueldo = trabajador.FechaOtorgamiento
                             ' Credits granted on or before 30/1/1998 take their percentage
@@ -545,12 +545,12 @@ Partial Public Class CLS_PELRELIA_033
                             cInfo.Total = pconcat * (mTRABAJADOR.SueldoIntegrado * dias) / 100
                             sBase = mTRABAJADOR.SueldoIntegrado
                             SDI = pconcat / 100
-                        ElseIf mTRABAJADOR.TipoCredito = 2 Then
+                        ElseIf mTRABAJADOR.TipoCredito = eTipoCreditoFOVISSSTE.VQNA Then
                             ' The monthly amount is spread over diasMes. For example, 3000 /
                             ' 30 × 15 = 1500.
                             cInfo.Total = (mTRABAJADOR.ValorCredito / diasMes) * dias
                             SDA = mTRABAJADOR.ValorCredito / 30
-                        ElseIf mTRABAJADOR.TipoCredito = 3 Then
+                        ElseIf mTRABAJADOR.TipoCredito = eTipoCreditoINFONACOT.VSM Then
 
                             ' The bimonthly amount is prorated over Dias_Bim days. For
                             ' example, factor 100, value 3 over 61 days for 15 days gives 600

@@ -66,7 +66,7 @@ Partial Public Class CLS_ROYAL
                         sfafta = (mTRABAJADOR.UltimoMovimiento = "A" Or mTRABAJADOR.UltimoMovimiento = "R") And (mTRABAJADOR.FechaUltimoMov >= mPERIODO.FechaInicial And mTRABAJADOR.FechaUltimoMov <= mPERIODO.FechaFinal)
 
 
-                        If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 4 Then   'porcentaje 1-> SMDF 4->UDI
+                        If mTRABAJADOR.TipoCredito = eTipoCredito.SMDF Or mTRABAJADOR.TipoCredito = eTipoCredito.Udi Then   'porcentaje 1-> SMDF 4->UDI
 
                             ' Credits granted on or before this date take their percentage from
                             ' the range table. Later ones use ValorCredito itself as the
@@ -101,7 +101,7 @@ Partial Public Class CLS_ROYAL
                             Else
                                 .Item("56").Total = mTRABAJADOR.ValorCredito * (mTRABAJADOR.SueldoIntegrado * (mDV + .Item("DPEND").Total + .Item("DVAC").Total + .Item("DPXP").Total)) / 100
                             End If
-                        ElseIf mTRABAJADOR.TipoCredito = 2 Then
+                        ElseIf mTRABAJADOR.TipoCredito = eTipoCredito.FactorVSM Then
                             If mTRABAJADOR.FechaOtorgamiento < mPERIODO.FechaInicial Then
 
                                 ' The credit value is doubled and spread over the bimester's days
@@ -130,7 +130,7 @@ Partial Public Class CLS_ROYAL
 
                                 .Item("56").Total = mValorCredito * (mDAPLIC + .Item("DPEND").Total + .Item("DVAC").Total)
                             End If
-                        ElseIf mTRABAJADOR.TipoCredito = 3 Then
+                        ElseIf mTRABAJADOR.TipoCredito = eTipoCredito.FactorSM Then
 
                             'Factura 21/12/2017
                             If gPARAMS02.FactorSubcidio > 0 Then

@@ -390,11 +390,11 @@ Partial Public Class CLS_RSA
                 ' cases runs no tax step here.
                 If mPERIODO.Tabla_Ispt.Trim = "99" Then
                     Select Case gPARAMS02.ISPTProyectaPeriodo
-                        Case 1 'Caso Normal ISPT x Periodo
+                        Case enISPTx.Normal 'Caso Normal ISPT x Periodo
                             d_51_ISPT_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                        Case 2 'Caso Proyectado ISPT x Periodo
+                        Case enISPTx.Proyectado 'Caso Proyectado ISPT x Periodo
                             d_51_ISPT_Proyecta(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                        Case 3
+                        Case enISPTx.ProyectadoSubsidioMensual
                             d_51_ISPT_ProyectaSUBSMen(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
                     End Select
 

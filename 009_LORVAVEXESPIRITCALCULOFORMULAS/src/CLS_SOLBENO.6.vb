@@ -72,15 +72,15 @@ Partial Public Class CLS_SOLBENO
                             ' NoAplica check.
                             GoTo Siguiente
                         End If
-                        If mTRABAJADOR.Tipo_mov_infonavit = 1 Then
+                        If mTRABAJADOR.Tipo_mov_infonavit = SolicitudINFONAVIT.NoAplica Then
                             .Total = 0
                             GoTo Siguiente
                         End If
 
                         Dim SBase As Double
                         Dim DiasCalculo As Double
-                        If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 2 Or
-                           mTRABAJADOR.TipoCredito = 4 Or mTRABAJADOR.TipoCredito = 3 Then
+                        If mTRABAJADOR.TipoCredito = TipoCredito.Aportacion_VSM Or mTRABAJADOR.TipoCredito = TipoCredito.Aportacion_Cuota_Fija Or
+                           mTRABAJADOR.TipoCredito = TipoCredito.Aportacion_Porcentaje Or mTRABAJADOR.TipoCredito = TipoCredito.Aportacion_Pensionados Then
 
                             ' Proportional mode starts from DiasCalculoInfonavit. It subtracts one
                             ' day per absence row (types F, O, P, R, S) and per incapacity row
@@ -109,7 +109,7 @@ Partial Public Class CLS_SOLBENO
                             End If
 
 
-                            If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 4 Then
+                            If mTRABAJADOR.TipoCredito = TipoCredito.Aportacion_VSM Or mTRABAJADOR.TipoCredito = TipoCredito.Aportacion_Porcentaje Then
                                 If mTRABAJADOR.FechaOtorgamiento <= "30/1/1998" Then
 
                                     ' The base is the daily UMA when the concept's AplicaUma is
@@ -149,7 +149,7 @@ Partial Public Class CLS_SOLBENO
                                 SBase = mTRABAJADOR.SueldoIntegrado
                                 Dim nfactor As Double = retval / 100
 
-                            ElseIf mTRABAJADOR.TipoCredito = 2 Then '300.8 x 60 dias /30 = 601.60
+                            ElseIf mTRABAJADOR.TipoCredito = TipoCredito.Aportacion_Cuota_Fija Then '300.8 x 60 dias /30 = 601.60
                                 ' The fixed quota is taken as a 30-day amount. With 15 days, 300.8
                                 ' / 30 × 15 = 150.40.
                                 .Total = mTRABAJADOR.ValorCredito / 30 * DiasCalculo
@@ -157,7 +157,7 @@ Partial Public Class CLS_SOLBENO
                                 Dim s30 As Double = mTRABAJADOR.ValorCredito / 30
                                 Dim FormulaC4 As Double = s30
 
-                            ElseIf mTRABAJADOR.TipoCredito = 3 Then        '1%
+                            ElseIf mTRABAJADOR.TipoCredito = TipoCredito.Aportacion_Pensionados Then        '1%
                                 Dim s30 As Double
                                 Dim facS As Double
                                 Dim usavsm As Double
@@ -487,7 +487,7 @@ Siguiente:
                     .Item("51B").Total = .Item("51B").Cap1
                 Else
 
-                    If .Item("08A").Reglamento = 86 Then
+                    If .Item("08A").Reglamento = TipoReglamento.civil1986 Then
                         '************************************************************************************************
                         '2. Se calcula los meses equivalentes del aguinaldo, ya que como fue complemento que no coincidió
                         '   con los pagos de nomina, se busca calcularlo como si fuera mensual.
@@ -523,7 +523,7 @@ Siguiente:
                         dif_cc79 = 0
                     End If
 
-                    If .Item("31").Reglamento = 86 Then
+                    If .Item("31").Reglamento = TipoReglamento.civil1986 Then
 
                         '   ******************************** REPARTO NUEVO 07-FEBRERO-2008
                         '************************************************************************************************
@@ -555,7 +555,7 @@ Siguiente:
                     End If
                     '   ******************************** REPARTO NUEVO 07-FEBRERO-2008
 
-                    If .Item("31A").Reglamento = 86 Then
+                    If .Item("31A").Reglamento = TipoReglamento.civil1986 Then
 
                         '   ******************************** REPARTO NUEVO 07-FEBRERO-2008
                         '************************************************************************************************

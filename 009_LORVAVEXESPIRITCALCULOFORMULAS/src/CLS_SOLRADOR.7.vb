@@ -268,8 +268,8 @@ Partial Public Class CLS_SOLRADOR
                         DiasPago = .Item("DVIG").Total + .Item("DPEND").Total + .Item("SEPD").Total
                         DiasPago = DiasPago - .Item("DAUS").Total
                         DiasPago = IIf(DiasPago < 0, 0, DiasPago)
-                        If mPERIODO.TipoNomina = 1 Then DiasPago = DiasPago - 1
-                        If mPERIODO.TipoNomina = 2 Then DiasPago = DiasPago - 2
+                        If mPERIODO.TipoNomina = enuTipoNomina.TradionalC Then DiasPago = DiasPago - 1
+                        If mPERIODO.TipoNomina = enuTipoNomina.CatorcenalV Then DiasPago = DiasPago - 2
 
                         ' After the payroll-type subtraction the days can be negative again, so
                         ' this charges nothing in that case.

@@ -141,11 +141,11 @@ Partial Public Class CLS_SYTETIX
                     ' the parameter matches none of the three cases, no tax step runs here.
                     ' Any other table value always uses d_51_ISPT_SegunTabla.
                     Select Case MOD_GLOBAL.gPARAMS02.ISPTProyectaPeriodo
-                        Case 1
+                        Case NOMINA_PROYECTAR_PERIODO.PERIODO_ANUALIZA
                             d_51_ISPT_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                        Case 2
+                        Case NOMINA_PROYECTAR_PERIODO.PERIODO_REAL
                             d_51_ISPT_Proyecta(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                        Case 3
+                        Case NOMINA_PROYECTAR_PERIODO.PERIODO_SUBSIDIO
                             d_51_ISPT_ProyectaSUBSMen(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, "N")
                     End Select
                 Else
@@ -277,11 +277,11 @@ Partial Public Class CLS_SYTETIX
                         '''AQUI SE CALCULA EL ISPT POR QUE YA TENEMOS EL OTROS PERCEPCIONES SUMADO
                         If mPERIODO.Tabla_Ispt.Trim() = "99" Then
                             Select Case MOD_GLOBAL.gPARAMS02.ISPTProyectaPeriodo
-                                Case 1
+                                Case NOMINA_PROYECTAR_PERIODO.PERIODO_ANUALIZA
                                     d_51_ISPT_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                                Case 2
+                                Case NOMINA_PROYECTAR_PERIODO.PERIODO_REAL
                                     d_51_ISPT_Proyecta(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                                Case 3
+                                Case NOMINA_PROYECTAR_PERIODO.PERIODO_SUBSIDIO
                                     d_51_ISPT_ProyectaSUBSMen(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, "N")
                             End Select
                         Else
@@ -359,11 +359,11 @@ Partial Public Class CLS_SYTETIX
                     '''AQUI SE CALCULA EL ISPT POR QUE YA TENEMOS EL OTROS PERCEPCIONES SUMADO
                     If mPERIODO.Tabla_Ispt.Trim() = "99" Then
                         Select Case MOD_GLOBAL.gPARAMS02.ISPTProyectaPeriodo
-                            Case 1
+                            Case NOMINA_PROYECTAR_PERIODO.PERIODO_ANUALIZA
                                 d_51_ISPT_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                            Case 2
+                            Case NOMINA_PROYECTAR_PERIODO.PERIODO_REAL
                                 d_51_ISPT_Proyecta(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                            Case 3
+                            Case NOMINA_PROYECTAR_PERIODO.PERIODO_SUBSIDIO
                                 d_51_ISPT_ProyectaSUBSMen(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, "N")
                         End Select
                     Else
@@ -429,11 +429,11 @@ Partial Public Class CLS_SYTETIX
                     '''AQUI SE CALCULA EL ISPT POR QUE YA TENEMOS EL OTROS PERCEPCIONES SUMADO
                     If mPERIODO.Tabla_Ispt.Trim() = "99" Then
                         Select Case MOD_GLOBAL.gPARAMS02.ISPTProyectaPeriodo
-                            Case 1
+                            Case NOMINA_PROYECTAR_PERIODO.PERIODO_ANUALIZA
                                 d_51_ISPT_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                            Case 2
+                            Case NOMINA_PROYECTAR_PERIODO.PERIODO_REAL
                                 d_51_ISPT_Proyecta(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                            Case 3
+                            Case NOMINA_PROYECTAR_PERIODO.PERIODO_SUBSIDIO
                                 d_51_ISPT_ProyectaSUBSMen(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, "N")
                         End Select
                     Else
@@ -482,11 +482,11 @@ Partial Public Class CLS_SYTETIX
                     '''AQUI SE CALCULA EL ISPT POR QUE YA TENEMOS EL OTROS PERCEPCIONES SUMADO
                     If mPERIODO.Tabla_Ispt.Trim() = "99" Then
                         Select Case MOD_GLOBAL.gPARAMS02.ISPTProyectaPeriodo
-                            Case 1
+                            Case NOMINA_PROYECTAR_PERIODO.PERIODO_ANUALIZA
                                 d_51_ISPT_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                            Case 2
+                            Case NOMINA_PROYECTAR_PERIODO.PERIODO_REAL
                                 d_51_ISPT_Proyecta(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
-                            Case 3
+                            Case NOMINA_PROYECTAR_PERIODO.PERIODO_SUBSIDIO
                                 d_51_ISPT_ProyectaSUBSMen(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, "N")
                         End Select
                     Else

@@ -216,11 +216,11 @@ Partial Public Class CLS_SYVILIA
             Dim spr As Double = 0.0#
             For Each cCONCEPTO In mCONCEPTOS
                 Select Case cCONCEPTO.Reglamento
-                    Case 80
+                    Case eTIPODEPAGO.IMSS
                         sim += cCONCEPTO.Gravado
-                    Case 86
+                    Case eTIPODEPAGO.SAR
                         sai += cCONCEPTO.Gravado
-                    Case 79
+                    Case eTIPODEPAGO.INFO
                         spr += cCONCEPTO.Gravado
                 End Select
             Next
@@ -345,13 +345,13 @@ Partial Public Class CLS_SYVILIA
     Protected Sub fnREGLAMENTO_IMPUESTOS(ByVal mCONCEPTO As CLS_CONCEPTO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Select Case mCONCEPTO.Reglamento
-                Case 80
+                Case eTIPODEPAGO.IMSS
                     ' Only the taxed part, Total minus Exento, is added to the group named by
                     ' Reglamento.
                     mCONCEPTOS.Item("PGR1").Total += mCONCEPTO.Total - mCONCEPTO.Exento
-                Case 86
+                Case eTIPODEPAGO.SAR
                     mCONCEPTOS.Item("PGR2").Total += mCONCEPTO.Total - mCONCEPTO.Exento
-                Case 79
+                Case eTIPODEPAGO.INFO
                     mCONCEPTOS.Item("PGR3").Total += mCONCEPTO.Total - mCONCEPTO.Exento
             End Select
         Catch ex As Exception

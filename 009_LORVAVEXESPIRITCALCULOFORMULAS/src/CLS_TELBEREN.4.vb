@@ -266,11 +266,11 @@ Partial Public Class CLS_TELBEREN
                         Else
                             mC_Info.Total = 0
                         End If
-                    ElseIf mTRABAJADOR.Tipo_mov_infonavit <> 1 Then
+                    ElseIf mTRABAJADOR.Tipo_mov_infonavit <> ATRIBUTO_TRABAJADOR_INFONAVIT.BAJA_ENTRE_CORTES Then
 
                         ' Only these four credit types produce an amount. Any other type
                         ' leaves the concept's Total unchanged.
-                        If (mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 2 Or mTRABAJADOR.TipoCredito = 3 Or mTRABAJADOR.TipoCredito = 4) Then
+                        If (mTRABAJADOR.TipoCredito = ATRIBUTO_TRABAJADOR_TIPO_CREDITO.PORCENTAJE_DE_SBC Or mTRABAJADOR.TipoCredito = ATRIBUTO_TRABAJADOR_TIPO_CREDITO.CUOTA_FIJA_PESOS Or mTRABAJADOR.TipoCredito = ATRIBUTO_TRABAJADOR_TIPO_CREDITO.CUOTA_FIJA_VSMG Or mTRABAJADOR.TipoCredito = ATRIBUTO_TRABAJADOR_TIPO_CREDITO.VSMGDF) Then
 
                             If mTRABAJADOR.InfonavitProporcional Then
                                 Dim _SQL_ As String
@@ -306,7 +306,7 @@ Partial Public Class CLS_TELBEREN
 
                             fecha_final_per = mTRABAJADOR.DiasTopeInfonavit
 
-                            If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 4 Then
+                            If mTRABAJADOR.TipoCredito = ATRIBUTO_TRABAJADOR_TIPO_CREDITO.PORCENTAJE_DE_SBC Or mTRABAJADOR.TipoCredito = ATRIBUTO_TRABAJADOR_TIPO_CREDITO.VSMGDF Then
 
 
                                 ' Credits granted on or before this date take their percentage
@@ -353,14 +353,14 @@ Partial Public Class CLS_TELBEREN
                                 mSDI_VSM_Tot = mTRABAJADOR.SueldoIntegrado
                                 Credito_Cof_Total = mPorcentaje_Des / 100
 
-                            ElseIf (mTRABAJADOR.TipoCredito = 2) Then
+                            ElseIf (mTRABAJADOR.TipoCredito = ATRIBUTO_TRABAJADOR_TIPO_CREDITO.CUOTA_FIJA_PESOS) Then
 
                                 ' ValorCredito here is treated as a monthly amount over a
                                 ' 30-day month. Example: 900 / 30 × 15 days = 450.
                                 mC_Info.Total = (((mTRABAJADOR.ValorCredito / 30) * dias_pen))
 
                                 Credito_Cof_Real = (mTRABAJADOR.ValorCredito) / 30
-                            ElseIf mTRABAJADOR.TipoCredito = 3 Then
+                            ElseIf mTRABAJADOR.TipoCredito = ATRIBUTO_TRABAJADOR_TIPO_CREDITO.CUOTA_FIJA_VSMG Then
 
                                 mSMG = gPARAMS02.SalarioMinimoDf
 
@@ -426,7 +426,7 @@ Partial Public Class CLS_TELBEREN
                         Else
                             .Total = 0
                         End If
-                    ElseIf mTRABAJADOR.Tipo_mov_infonavit <> 1 Then
+                    ElseIf mTRABAJADOR.Tipo_mov_infonavit <> ATRIBUTO_TRABAJADOR_INFONAVIT.BAJA_ENTRE_CORTES Then
 
                         If (mTRABAJADOR.AplicaInfonavit) Then
 
@@ -466,7 +466,7 @@ Partial Public Class CLS_TELBEREN
                                 End If
                             End If
 
-                            If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 4 Then
+                            If mTRABAJADOR.TipoCredito = ATRIBUTO_TRABAJADOR_TIPO_CREDITO.PORCENTAJE_DE_SBC Or mTRABAJADOR.TipoCredito = ATRIBUTO_TRABAJADOR_TIPO_CREDITO.VSMGDF Then
 
 
                                 If (mTRABAJADOR.FechaOtorgamiento <= CDate("30/1/1998")) Then
@@ -503,12 +503,12 @@ Partial Public Class CLS_TELBEREN
                                 mSDI_VSM_Tot = mTRABAJADOR.SueldoIntegrado
                                 Credito_Cof_Total = mPorcentaje_Des / 100
 
-                            ElseIf (mTRABAJADOR.TipoCredito = 2) Then
+                            ElseIf (mTRABAJADOR.TipoCredito = ATRIBUTO_TRABAJADOR_TIPO_CREDITO.CUOTA_FIJA_PESOS) Then
 
                                 .Total = (((mTRABAJADOR.ValorCredito / 30) * dias_pen))
 
                                 Credito_Cof_Real = (mTRABAJADOR.ValorCredito) / 30
-                            ElseIf mTRABAJADOR.TipoCredito = 3 Then
+                            ElseIf mTRABAJADOR.TipoCredito = ATRIBUTO_TRABAJADOR_TIPO_CREDITO.CUOTA_FIJA_VSMG Then
 
                                 mSMG = gPARAMS02.SalarioMinimoDf
 

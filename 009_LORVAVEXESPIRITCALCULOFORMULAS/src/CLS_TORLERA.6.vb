@@ -241,7 +241,7 @@ Partial Public Class CLS_TORLERA
                             ' This reset runs after PSGR has already been increased. On a
                             ' Finiquitos payroll the taxable part stays in PSGR even though 42
                             ' and EX42 end at zero.
-                            If mPERIODO.TipoNomina = 6 Then
+                            If mPERIODO.TipoNomina = enuTipoNomina.Finiquitos Then
                                 .Item("42").Total = 0
                                 .Item("EX42").Total = 0
                                 .Item("42").Exento = 0

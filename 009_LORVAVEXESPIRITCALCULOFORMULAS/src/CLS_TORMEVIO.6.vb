@@ -341,7 +341,7 @@ Partial Public Class CLS_TORMEVIO
                             ' Settlement payrolls zero the fund only after PSGR has received its
                             ' taxable part and after concept 13 was computed from the fund amount.
                             ' Moving this block changes those results.
-                            If mPERIODO.TipoNomina = 6 Then
+                            If mPERIODO.TipoNomina = eTipoPeriodo.F_Finiquito Then
                                 .Item("42").Total = 0
                                 .Item("EX42").Total = 0
                                 .Item("42").Exento = 0

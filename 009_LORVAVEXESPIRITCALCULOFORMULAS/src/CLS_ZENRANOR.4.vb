@@ -673,7 +673,7 @@ mSALDOS As CLS_SALDOS_COLLECTION, mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
                             ' Only the first sequence of a CATORCENAL period outside MAGISTERIO
                             ' gets a base. Otherwise the base stays 0, and EX49, EXEN and PGR1 are
                             ' still updated, with 0.
-                            If mPERIODO.Categoria = "CATORCENAL" And mPERIODO.SecuenciaActual = 1 And Not mPERIODO.TipoNomina = 3 Then
+                            If mPERIODO.Categoria = "CATORCENAL" And mPERIODO.SecuenciaActual = 1 And Not mPERIODO.TipoNomina = TIPOS_NOMINAS.MAGISTERIO Then
 
                                 If .Item("45").Capturado Then
                                     mBaseCalculoValesDespensa = .Item("45").Cap1

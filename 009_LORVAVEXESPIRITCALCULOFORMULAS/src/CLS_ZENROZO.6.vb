@@ -329,7 +329,7 @@ Partial Public Class CLS_ZENROZO
                 CR.Total = 0
             Else
 
-                If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 2 Or mTRABAJADOR.TipoCredito = 3 Or mTRABAJADOR.TipoCredito = 4 Then
+                If mTRABAJADOR.TipoCredito = enumTipoCreditoInfonavit.PorcentajeSBC Or mTRABAJADOR.TipoCredito = enumTipoCreditoInfonavit.VSMensuales Or mTRABAJADOR.TipoCredito = enumTipoCreditoInfonavit.VSCuotaFija Or mTRABAJADOR.TipoCredito = enumTipoCreditoInfonavit.FactorDescuento Then
                     If mTRABAJADOR.InfonavitProporcional = True Then
 
                         ' Proportional mode starts from DiasCalculoInfonavit. Each matching
@@ -361,7 +361,7 @@ Partial Public Class CLS_ZENROZO
                         TOTAL_DIAS_BIMESTRE = TOTAL_DIAS_BIMESTRE + factor
 
                     End If
-                    If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 4 Then
+                    If mTRABAJADOR.TipoCredito = enumTipoCreditoInfonavit.PorcentajeSBC Or mTRABAJADOR.TipoCredito = enumTipoCreditoInfonavit.FactorDescuento Then
                         ' For credits granted on or before this date, the percentage comes
                         ' from gdtDESCUENTOsINFONAVIT, using SueldoIntegrado divided by the
                         ' reference amount. A ValorCredito of 20, 25 or 30 picks the matching
@@ -395,14 +395,14 @@ Partial Public Class CLS_ZENROZO
                         SBC = mTRABAJADOR.SueldoIntegrado
                         Dim Monto As Double
                         Monto = descuentoinfonavit / 100
-                    ElseIf mTRABAJADOR.TipoCredito = 2 Then
+                    ElseIf mTRABAJADOR.TipoCredito = enumTipoCreditoInfonavit.VSMensuales Then
                         ' The monthly amount is spread over the calendar days of the period's
                         ' month. Example: 1550 / 31 * 15 = 750.
                         CR.Total = mTRABAJADOR.ValorCredito / IntDiasDelMes * TOTAL_DIAS_BIMESTRE
                         Dim Monto As Double = 0
                         Monto = mTRABAJADOR.ValorCredito / 30
 
-                    ElseIf mTRABAJADOR.TipoCredito = 3 Then
+                    ElseIf mTRABAJADOR.TipoCredito = enumTipoCreditoInfonavit.VSCuotaFija Then
                         If gPARAMS02.FactorSubcidio > 0 Then
                             Dim FactorSub As Double = gPARAMS02.FactorSubcidio
                             ' The amount is doubled and prorated over Dias_Bim. Example:

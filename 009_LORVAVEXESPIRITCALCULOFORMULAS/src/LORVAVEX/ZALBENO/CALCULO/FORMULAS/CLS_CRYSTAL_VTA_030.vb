@@ -329,7 +329,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                         ' to 0.
                         .Item("54").Total = .Item("42").Total
                         .Item("54A").Total = .Item("42").Total
-                        If mPERIODO.TipoNomina = 6 Then
+                        If mPERIODO.TipoNomina = TiposdeNomina.NA Then
                             .Item("54").Total = 0
                             .Item("54A").Total = 0
                         End If
