@@ -1,2 +1,2 @@
 -- sp_CAT_GetNivelAcademico_ @CVE_ESC, @FILTRO (CLS_GENERAL.GetCatNivelAcademico): the schooling levels, or one.
-SELECT clave, descripcion FROM dbNIVELACADEMICO WHERE @CVE_ESC = '' OR clave = @CVE_ESC ORDER BY clave;
+SELECT CLAVE_ESCOLARIDAD AS clave, DESCRIPCION AS descripcion FROM dtENC_ESCOLARIDAD WHERE @CVE_ESC = '' OR CLAVE_ESCOLARIDAD = @CVE_ESC ORDER BY CLAVE_ESCOLARIDAD;

@@ -1,2 +1,2 @@
--- sp_GRL_CatalogoContratosByEmpresa_ @CVEEMP (CLS_CONTRATOS.GetCatalogoDeContratosByEmpresa): the contract documents of the company, or for all.
-SELECT cve40 AS CLAVE_CONTRATO, txt29 AS descripcion, txt30 AS archivo FROM dbENC23 WHERE txt30 LIKE 'contratos/%' AND (CLAVE_EMPRESA = @CVEEMP OR APLICA = 1) ORDER BY cve40;
+-- sp_GRL_CatalogoContratosByEmpresa_ @CVEEMP (CLS_CONTRATOS.GetCatalogoDeContratosByEmpresa): the contract documents (their type's category EVENTUAL or PLANTA) of the company, or for all.
+SELECT cve40 AS CLAVE_CONTRATO, txt29 AS descripcion, txt30 AS archivo FROM dbENC23 WHERE EXISTS (SELECT 1 FROM dbTIPOSCONTRATOS T WHERE T.CLAVE = cve40 AND T.CLAVE_COMPANIA = dbENC23.CLAVE_EMPRESA AND T.categoria IN (0, 1)) AND (CLAVE_EMPRESA = @CVEEMP OR APLICA = 1) ORDER BY cve40;

@@ -175,7 +175,11 @@ Partial Public Class NC410012
     Private Sub txtTipoTrabajador_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtTipoTrabajador.LostFocus
         ValidaValores()
     End Sub
+    ' Set while a check shows its message: under Mono, closing the box raises LostFocus again.
+    Private lValidando As Boolean
     Private Sub ValidaValores()
+        If lValidando Then Exit Sub
+        lValidando = True
         ' Val reads non-numeric or empty text as 0, so such text resets the field to "0" and
         ' clears the worker type. The two fields are kept consistent that way.
         If txtDiasAplicar.Text = "" Or Val(txtDiasAplicar.Text) = 0 Then
@@ -194,6 +198,7 @@ Partial Public Class NC410012
             txtDiasAplicar.Text = "0"
             txtDiasAplicar.Focus()
         End If
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
     Private Sub CreaBitacora()

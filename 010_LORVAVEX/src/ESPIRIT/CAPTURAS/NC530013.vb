@@ -528,11 +528,15 @@ Public Class NC530013
             MessageBox.Show("ValidaNumerosEnteros : " & ex.Message)
         End Try
     End Sub
+    ' Set while a check shows its message: under Mono, closing the box raises LostFocus again.
+    Private lValidando As Boolean
     ''' <summary>
     ''' One handler serves six boxes, so the year lookup runs whenever any of them loses focus, but
     ''' only for a new row. The factor is recalculated on every call.
     ''' </summary>
     Private Sub txtAnio_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtAnio.LostFocus, txtAguinaldo.LostFocus, txtPrimaVac.LostFocus, txtVacaciones.LostFocus, txtExtra.LostFocus, txtExtraDia.LostFocus
+        If lValidando Then Exit Sub
+        lValidando = True
 
         If _Operacion = "" Then
 
@@ -571,6 +575,7 @@ Public Class NC530013
             End Try
 
         End If
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
         CalculaIntegrado()
 
     End Sub

@@ -485,7 +485,11 @@ Public Class NC540010
         End If
     End Sub
 
+    ' Set while a check shows its message: under Mono, closing the box raises LostFocus again.
+    Private lValidando As Boolean
     Private Sub txtClave_LostFocus1(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtClave.LostFocus
+        If lValidando Then Exit Sub
+        lValidando = True
         ' A key counts as taken if it exists for this company or in any entry with aplica = 1.
         ' ExecuteScalar returns Nothing when no row matches, and CStr turns that into "", which
         ' lets the key through.
@@ -514,6 +518,7 @@ Public Class NC540010
                 MessageBox.Show("txtClave_LostFocus : " + ex.Message)
             End Try
         End If
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
     Private Sub cmbCategoria_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbCategoria.SelectedIndexChanged
