@@ -17,7 +17,7 @@ Public Class Part002Tests
     ''' </summary>
     <Fact>
     Public Sub ASettlementIsCalculatedForAWorker()
-        Using F As NC620010_01 = Calcula("1003", Nothing)
+        Using F As NC620010_01 = Calcula("1003", Nothing, #1/31/2024#)
             Dim conceptos As DataTable = CType(Ctl(Of DataGrid)(F, "dgDatos").DataSource, DataTable)
             Assert.Equal(16D, CDec(conceptos.Select("CLAVE_CONCEPTO = 'DVIG'").Single()("total")))
             Assert.Equal(4800D, CDec(conceptos.Select("CLAVE_CONCEPTO = '01'").Single()("total")))
@@ -34,7 +34,7 @@ Public Class Part002Tests
     Public Sub TheSettlementsReceiptIsPrinted()
         Dim archivo As String = Path.GetTempFileName()
         Try
-            Calcula("1001", archivo).Dispose()
+            Calcula("1001", archivo, #1/31/2024#).Dispose()
             Dim recibo As String = File.ReadAllText(archivo)
             Assert.StartsWith("NC620010_R_PALLADIUM.rpt", recibo)
             Assert.Contains("@CLAVE_TRABAJADOR = 1001", recibo)
@@ -45,6 +45,62 @@ Public Class Part002Tests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Cierre of code 02 on a settlement calculated with a termination today (the formulario counts the
+    ''' bonus and vacations to today, so the period around today is added): the cheque, Acumular, S; then
+    ''' DESAFINIQUITOS takes it out of the totals and it is open again.
+    ''' </summary>
+    <Fact>
+    Public Sub ASettlementIsClosedThenReopened()
+        Dim inicio As Date = Date.Today.AddDays(If(Date.Today.Day > 15, 16, 1) - Date.Today.Day)
+        Dim fin As String = Format(If(inicio.Day = 1, inicio.AddDays(14), inicio.AddMonths(1).AddDays(-16)), "yyyy-MM-dd")
+        DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbDET46 (NUM_DOC, cve64, num49, fha64, fha65, num48, fha538, fha539, txt388, FECHA_PAGO, EJERCICIO) VALUES " &
+            String.Format("(1, 'HOY', 1, '{0}', '{1}', 15, '{0}', '{1}', 'ABIERTO', '{1}', {2})", Format(inicio, "yyyy-MM-dd"), fin, inicio.Year), gCONFIG.SystemConnectionString)
+        Try
+            Calcula("1003", Nothing, Date.Today).Dispose()
+            Dim id As Integer = CInt(DataAccess.SqlHelper.ExecuteScalar("SELECT ID FROM dbFINIQUITOS WHERE CLAVE_TRABAJADOR = '1003'", gCONFIG.SystemConnectionString))
+            Dim F As New NC620010_01(id) With {.ModoOperacion = "CIERRE", .Operacion = "F", .ClaveEmpresa = "01"}
+            Responde(F, Nothing, Sub()
+                                     F.Show()
+                                     Ctl(Of TextBox)(F, "txtCheque").Text = "123"
+                                     Ctl(Of Button)(F, "btnCerrarFiniquito").PerformClick()
+                                     Ctl(Of TextBox)(F, "txtContinua").Text = "S"
+                                 End Sub)
+            Assert.Equal("SI", CerradoDe(id))
+            Using D As New DESACUMULA_FINIQUITO
+                D.Show()
+                Dim cerrados As DataGridView = DirectCast(D.Controls(0), DataGridView)
+                cerrados.CurrentCell = cerrados.Rows.Cast(Of DataGridViewRow).Single(Function(r) CInt(r.Cells("ID").Value) = id).Cells(0)
+                Ctl(Of Button)(D, "btnDesacumular").PerformClick()
+            End Using
+            Assert.Equal("NO", CerradoDe(id))
+        Finally
+            DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbDET46 WHERE cve64 = 'HOY'", gCONFIG.SystemConnectionString)
+            Borra("1003")
+        End Try
+    End Sub
+
+    ''' <summary>Finiquitos Masivos (code 65): the company's payroll types are listed, and Generar makes a settlement for each of its workers.</summary>
+    <Fact>
+    Public Sub MassSettlementsAreMadeForThePayrollType()
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        Using F As New NC650010
+            Responde(F, Nothing, Sub()
+                                     F.Show()
+                                     Ctl(Of Button)(F, "btnGenerar").PerformClick()
+                                 End Sub)
+        End Using
+        Dim masivos As DataTable = DataAccess.SqlHelper.ExecuteDatatable("SELECT CLAVE_TRABAJADOR FROM dbFINIQUITOS WHERE MODO = 'MASIVO' ORDER BY CLAVE_TRABAJADOR", gCONFIG.SystemConnectionString)
+        For Each Trabajador As String In {"1001", "1002", "1003"}
+            Borra(Trabajador)
+        Next
+        Assert.Equal({"1001", "1002", "1003"}, masivos.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+    End Sub
+
+    Private Shared Function CerradoDe(ByVal Id As Integer) As String
+        Return CStr(DataAccess.SqlHelper.ExecuteScalar("SELECT CERRADO FROM dbFINIQUITOS WHERE ID = " & Id, gCONFIG.SystemConnectionString))
+    End Function
+
     Private Shared Sub Borra(ByVal Trabajador As String)
         DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbFINIQUITOSDET WHERE ID_FINIQUITO IN (SELECT ID FROM dbFINIQUITOS WHERE CLAVE_TRABAJADOR = '" & Trabajador & "')", gCONFIG.SystemConnectionString)
         DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbFINIQUITOS WHERE CLAVE_TRABAJADOR = '" & Trabajador & "'", gCONFIG.SystemConnectionString)
@@ -52,11 +108,28 @@ Public Class Part002Tests
 
     ''' <summary>
     ''' The settlement screen as Nuevo opens it, through Calcular (and Imprimir, when Recibo names the
-    ''' file the receipt is exported to); its messages are closed as they come.
+    ''' file the receipt is exported to), the worker terminated on Baja.
     ''' </summary>
-    Private Shared Function Calcula(ByVal Trabajador As String, ByVal Recibo As String) As NC620010_01
+    Private Shared Function Calcula(ByVal Trabajador As String, ByVal Recibo As String, ByVal Baja As Date) As NC620010_01
         gUSUARIO = New CLS_USUARIO With {.Login = "user"}
         Dim F As New NC620010_01 With {.ModoOperacion = "ALTAS", .Operacion = "T", .ClaveEmpresa = "01"}
+        Responde(F, Recibo, Sub()
+                                F.Show()
+                                Captura(Ctl(Of TextBox)(F, "txtClaveTrabajador"), Trabajador)
+                                Ctl(Of DateTimePicker)(F, "dtpFechaBaja").Value = Baja.Add(Date.Now.TimeOfDay) ' the picker keeps the time of day
+                                Captura(Ctl(Of DateTimePicker)(F, "dtpFechaBaja"), Nothing)
+                                Captura(Ctl(Of TextBox)(F, "txtClaveFiniquito"), "01")
+                                Captura(Ctl(Of TextBox)(F, "txtClaveCausa"), "01")
+                                Ctl(Of CheckBox)(F, "chkConsideraNomina").Checked = True
+                                Ctl(Of Button)(F, "btnGrabar").PerformClick()
+                                Ctl(Of Button)(F, "btnCalcularFiniquito").PerformClick()
+                                If Recibo IsNot Nothing Then Ctl(Of Button)(F, "btnImprimir1").PerformClick()
+                            End Sub)
+        Return F
+    End Function
+
+    ''' <summary>Runs the steps on screen F with its messages closed as they come; a receipt shown is exported to Recibo.</summary>
+    Private Shared Sub Responde(ByVal F As Form, ByVal Recibo As String, ByVal Pasos As Action)
         Using mensajes As New Timer With {.Interval = 300}
             AddHandler mensajes.Tick, Sub()
                                           For Each otra As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot F AndAlso x.Modal).ToList()
@@ -67,24 +140,15 @@ Public Class Part002Tests
                                           Next
                                       End Sub
             mensajes.Start()
-            F.Show()
-            Captura(Ctl(Of TextBox)(F, "txtClaveTrabajador"), Trabajador)
-            Ctl(Of DateTimePicker)(F, "dtpFechaBaja").Value = #1/31/2024#.Add(Date.Now.TimeOfDay) ' the picker keeps the time of day
-            Captura(Ctl(Of DateTimePicker)(F, "dtpFechaBaja"), Nothing)
-            Captura(Ctl(Of TextBox)(F, "txtClaveFiniquito"), "01")
-            Captura(Ctl(Of TextBox)(F, "txtClaveCausa"), "01")
-            Ctl(Of CheckBox)(F, "chkConsideraNomina").Checked = True
-            Ctl(Of Button)(F, "btnGrabar").PerformClick()
-            Ctl(Of Button)(F, "btnCalcularFiniquito").PerformClick()
-            If Recibo IsNot Nothing Then Ctl(Of Button)(F, "btnImprimir1").PerformClick()
+            Pasos()
         End Using
-        Return F
-    End Function
+    End Sub
 
-    ''' <summary>Types the text (unless Nothing) and leaves the control, as the screen checks a field when it is left.</summary>
+    ''' <summary>Types the text (unless Nothing) in the control and leaves it for the next one, as the screen checks a field when it is left.</summary>
     Private Shared Sub Captura(ByVal C As Control, ByVal Texto As String)
+        C.Focus()
         If Texto IsNot Nothing Then C.Text = Texto
-        GetType(Control).GetMethod("OnLostFocus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(C, {EventArgs.Empty})
+        C.FindForm().SelectNextControl(C, True, True, True, True)
     End Sub
 
     Private Shared Function Ctl(Of T As Control)(ByVal F As Form, ByVal Nombre As String) As T

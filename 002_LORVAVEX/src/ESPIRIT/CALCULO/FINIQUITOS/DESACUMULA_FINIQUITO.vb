@@ -8,7 +8,7 @@ Public Class DESACUMULA_FINIQUITO
     Inherits System.Windows.Forms.Form
 
     Private ReadOnly dgDatos As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .SelectionMode = DataGridViewSelectionMode.FullRowSelect}
-    Private WithEvents btnDesacumular As New Button With {.Text = "Desacumular"}
+    Private WithEvents btnDesacumular As New Button With {.Text = "Desacumular", .AutoSize = True}
     Private WithEvents btnCerrar As New Button With {.Text = "Cerrar"}
 
     Public Sub New()

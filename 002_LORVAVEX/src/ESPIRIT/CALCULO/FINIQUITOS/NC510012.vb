@@ -23,9 +23,9 @@ Public Class NC510012
 
     Private Sub NC510012_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            cmbEmpresa.DataSource = CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim)
             cmbEmpresa.DisplayMember = "nombre_compania"
             cmbEmpresa.ValueMember = "CLAVE_COMPANIA"
+            cmbEmpresa.DataSource = CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim)
         Catch ex As Exception
             MessageBox.Show("NC510012_Load : " & ex.Message)
         End Try

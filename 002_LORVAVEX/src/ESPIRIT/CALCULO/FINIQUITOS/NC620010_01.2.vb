@@ -48,7 +48,6 @@ Namespace ESPIRIT.CALCULO.FINIQUITOS
                     CargaSaldos()
                 Else
                     btnCalcularFiniquito.Enabled = False
-                    txtClaveTrabajador.Focus()
                 End If
 
 
@@ -110,7 +109,8 @@ Namespace ESPIRIT.CALCULO.FINIQUITOS
                 ' System parameters are loaded after the mode setup. The concept deletion later
                 ' reads ClaveFormulario from them.
                 gPARAMS02.LoadParametrosSistema()
-                ' Two tab moves take focus past the first controls in tab order.
+                ' Nothing has focus before the form is shown: two tab moves take focus past the first
+                ' controls in tab order, to the worker key of a new settlement.
                 ProcessTabKey(True)
                 ProcessTabKey(True)
 

@@ -32,9 +32,9 @@ Public Class NC650010
             cmbCausa.DataSource = CLS_CATALOGOS.GetCatalogoCausasRenuncia()
             cmbCausa.DisplayMember = "descripcion"
             cmbCausa.ValueMember = "CLAVE_CAUSA"
-            cmbEmpresa.DataSource = CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim)
             cmbEmpresa.DisplayMember = "nombre_compania"
             cmbEmpresa.ValueMember = "CLAVE_COMPANIA"
+            cmbEmpresa.DataSource = CLS_CATALOGOS.GetCatalogoCompaniasPfl(gUSUARIO.Login.Trim)
         Catch ex As Exception
             MessageBox.Show("NC650010_Load : " & ex.Message)
         End Try
