@@ -178,6 +178,9 @@ INSERT INTO dbENC49 VALUES (620076, '76', 'D', NULL, 'AGUINALDO ANTICIPADO', NUL
 -- 010 (NC560011): the SAT's tax regimes and origins of resources a company picks from, and the default profile (999) and bank of the capture.
 INSERT INTO dbREGIMENFISCALSAT (CLAVE, DESCRIPCION) VALUES ('601', 'GENERAL DE LEY PERSONAS MORALES'), ('603', 'PERSONAS MORALES CON FINES NO LUCRATIVOS');
 INSERT INTO dbORIGENRECURSOS (CLAVE, DESCRIPCION) VALUES ('IP', 'INGRESOS PROPIOS'), ('IF', 'INGRESOS FEDERALES'), ('IM', 'INGRESOS MIXTOS');
+-- 012 (AAN, xINC240010): the SAT's perception (P) and deduction (D) types that the viewer's monthly detail names.
+INSERT INTO dbPERCDEDUSAT (CLAVE, TIPO, DESCRIPCION) VALUES ('001', 'P', 'Sueldos, Salarios  Rayas y Jornales'), ('002', 'P', 'Gratificación Anual (Aguinaldo)'), ('005', 'P', 'Fondo de Ahorro'),
+  ('019', 'P', 'Horas extra'), ('021', 'P', 'Prima vacacional'), ('001', 'D', 'Seguridad social'), ('002', 'D', 'ISR'), ('004', 'D', 'Otros');
 INSERT INTO dbPERFILES (clave, descripcion) VALUES ('999', 'TODOS');
 INSERT INTO dbCAT_BANCOS (clave, nombre, clave_banco, CLAVE_SAT) VALUES ('01', 'BANCO DEMO', '002', '002');
 -- The SAT's banks a bank refers to (NC700011).

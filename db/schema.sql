@@ -254,7 +254,7 @@ CREATE TABLE DetalleVisorNomina (NUM_DOC INTEGER PRIMARY KEY, RFC TEXT, Periodo 
 CREATE TABLE DetalleVisorSATNomina (NUM_DOC INTEGER PRIMARY KEY, Bitacora INTEGER, RFC TEXT, Periodo INTEGER, Clave INTEGER, Concepto TEXT, Total NUMERIC, Enero NUMERIC, Febrero NUMERIC, Marzo NUMERIC, Abril NUMERIC, Mayo NUMERIC, Junio NUMERIC, Julio NUMERIC, Agosto NUMERIC, Septiembre NUMERIC, Octubre NUMERIC, Noviembre NUMERIC, Diciembre NUMERIC);
 -- The SAT viewer's rules (ReglasConceptosVisor_BAL: the SAT codes of each rule, CONDICION, by year) and the SAT
 -- perception (P) and deduction (D) codes with their descriptions.
-CREATE TABLE ReglasConceptosVisor (CLAVE TEXT, CONDICION TEXT, Periodo INTEGER, TipoRegimen TEXT, PADRE TEXT, Concepto TEXT);
+CREATE TABLE ReglasConceptosVisor (CLAVE INTEGER, CONDICION TEXT, Periodo INTEGER, TipoRegimen TEXT, PADRE INTEGER, Concepto TEXT);
 CREATE TABLE dbPERCDEDUSAT (CLAVE TEXT, TIPO TEXT, DESCRIPCION TEXT);
 -- The master ledger of stamped receipts (AUDITANET origin) and the payroll groups catalog (CLS_GrupoBAL).
 CREATE TABLE GMAESTRASAT (NUM_DOC INTEGER PRIMARY KEY, UUIDSAT TEXT, XMLSAT TEXT, ORIGENSAT TEXT, FECHAPAGOSAT TEXT, VERSIONSAT TEXT, CANCELADOSAT INTEGER, FECHACANCELACIONSAT TEXT, CLAVEENTFEDSAT TEXT);

@@ -83,7 +83,6 @@ Public Class Part012Tests
     Public Sub TheMonthlySummaryTotalsTheImportedReceiptsByMonth()
         Dim cn As String = [GLOBAL].CONFIG.SystemConnectionString
         SqlHelper.ExecuteNonQuery("INSERT INTO ReglasConceptosVisor (CLAVE, CONDICION, Periodo, TipoRegimen) VALUES ('7', '001,005', 2025, '02'), ('8', '002', 2025, '02'); " &
-                                  "INSERT INTO dbPERCDEDUSAT VALUES ('001', 'P', 'Sueldos'), ('005', 'P', 'Fondo de ahorro'), ('002', 'D', 'ISR'); " &
                                   "INSERT INTO ReciboNomina_INV (NUM_DOC, EmisorRFC, Cancelado) VALUES (9101, 'RFC012', 0), (9102, 'RFC012', 0), (9103, 'RFC012', 1), (9104, 'OTRO', 0); " &
                                   "INSERT INTO ComplementoNomina_INV (NUM_DOC, IdReciboNomina, FechaPago, TipoRegimen) VALUES " &
                                   "(9201, 9101, '2025-01-15', '02'), (9202, 9102, '2025-02-15', '02'), (9203, 9103, '2025-01-31', '02'), (9204, 9104, '2025-01-15', '02'); " &
@@ -101,7 +100,7 @@ Public Class Part012Tests
         Try
             Call New CLS_VisorSatNomina_BAL().GetTotalNominaMesual(callBack, "RFC012", 2025)
         Finally
-            SqlHelper.ExecuteNonQuery("DELETE FROM ReglasConceptosVisor; DELETE FROM dbPERCDEDUSAT; DELETE FROM ReciboNomina_INV WHERE NUM_DOC BETWEEN 9101 AND 9104; DELETE FROM ComplementoNomina_INV WHERE NUM_DOC BETWEEN 9201 AND 9204; " &
+            SqlHelper.ExecuteNonQuery("DELETE FROM ReglasConceptosVisor; DELETE FROM ReciboNomina_INV WHERE NUM_DOC BETWEEN 9101 AND 9104; DELETE FROM ComplementoNomina_INV WHERE NUM_DOC BETWEEN 9201 AND 9204; " &
                                       "DELETE FROM PercepcionesNomina_INV WHERE NUM_DOC BETWEEN 9301 AND 9305; DELETE FROM DeduccionesNomina_INV WHERE NUM_DOC BETWEEN 9401 AND 9402", cn)
         End Try
 

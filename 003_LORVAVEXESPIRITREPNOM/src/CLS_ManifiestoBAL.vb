@@ -71,6 +71,7 @@ Public Class CLS_ManifiestoBAL
                 encabezado.Rows.Add("TIPO DE NOMINA " & TipoNomina & " PERIODO " & Periodo)
                 Return encabezado
         End Select
+        If dt.Rows.Count = 0 Then Return dt
         Dim total As DataRow = dt.Rows.Add("", "TOTAL")
         For Each c As String In nombres.Concat({"NETO"})
             total(c) = dt.Rows.Cast(Of DataRow).Where(Function(f) f IsNot total).Sum(Function(f) CDec(f(c)))

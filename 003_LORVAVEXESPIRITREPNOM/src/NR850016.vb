@@ -849,7 +849,7 @@ Public Class NR850016
                 btnAceptar.Enabled = False
                 Exit Sub
             End If
-            btnAceptar.Enabled = True
+            btnAceptar.Enabled = Operacion_Origen <> "N" OrElse CLS_CATALOGOS.GetCalculoPendienteByPeriodo(cmbNomina.SelectedValue, cmbPeriodos.Text.Trim, FiltroEmpresa.Trim)
         Else
             MessageBox.Show("No existen recibos configurados", "Recibos", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             btnAceptar.Enabled = False

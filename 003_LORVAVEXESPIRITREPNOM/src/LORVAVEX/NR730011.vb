@@ -370,7 +370,6 @@ Public Class NR730011
                     If InStr(ClavesEmpresas, Empresas) = 0 Then ClavesEmpresas = ClavesEmpresas & Empresas & ","
                     If InStr(ClavesSucursales, Sucursales) = 0 Then ClavesSucursales = ClavesSucursales & Sucursales & ","
 
-                    Continua = True
                 End If
             Next
 

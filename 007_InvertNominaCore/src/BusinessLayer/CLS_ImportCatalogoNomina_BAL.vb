@@ -477,7 +477,7 @@ Namespace BusinessLayer
                     Else
                         columnsREquired = {"CLAVE_TRABAJADOR", "RFC_TRABAJADOR", "EMPRESA", "ANIO", "CLAVE_CONCEPTO", "TIPO", "ENERO", "FEBRERO", "MARZO", "ABRIL", "MAYO", "JUNIO", "JULIO", "AGOSTO", "SEPTIEMBRE", "OCTUBRE", "NOVIEMBRE", "DICIEMBRE"}
 
-                        If Data.Columns.Count <> 18 Then
+                        If Data.Columns.Count <> 19 Then
                             Throw New Exception("La estructura de la hoja no es correcta")
                         End If
                     End If

@@ -41,6 +41,35 @@ Namespace BusinessLayer
             End Try
         End Sub
 
+        ''' <summary>
+        ''' Calcular Visor SAT (AAK): the company's (RFC) results of the year under the viewer's rules
+        ''' (GetConceptos); the totals of the rules they name (4 the perceptions, 7 the exempt ones, 8 the
+        ''' deductions), a row a rule with its months and year, take the place of the year's payroll side
+        ''' of the viewer (DetalleVisorNomina), which the general report (AAL, GetData) sets beside the SAT's.
+        ''' </summary>
+        Public Function CalculaVisor(ByVal RFC As String, ByVal Periodo As Integer) As DataSet
+            Dim dal As New DataLayer.CLS_VisorSatNomina_DAL
+            Dim totales As DataSet = CType(dal.GetConceptos(RFC, Periodo), DataSet)
+            Dim reglas As DataTable = dal.GetConceptosCat(Periodo)
+            Dim book As New CLS_StructureBook_BAL(DataLayer.CLS_VisorSatNomina_DAL.BooKNameNomina, 1)
+            For Each regla In {Tuple.Create(0, 4, {"ImporteExento", "ImporteGravado"}), Tuple.Create(3, 7, {"ImporteExento"}), Tuple.Create(4, 8, {"Importe"})}
+                Dim tabla As DataTable = totales.Tables(regla.Item1)
+                Dim row As DataRow = book.Data.NewRow()
+                row("RFC") = RFC
+                row("Periodo") = Periodo
+                row("Clave") = regla.Item2
+                row("Concepto") = reglas.Select("Clave = " & regla.Item2).Select(Function(r) r("Concepto")).FirstOrDefault()
+                For mes As Integer = 1 To 12
+                    row(CultureInfo.GetCultureInfo("es-MX").DateTimeFormat.GetMonthName(mes)) = regla.Item3.Sum(Function(c) Suma(tabla, c, "FechaPago = " & mes))
+                Next
+                row("Total") = regla.Item3.Sum(Function(c) Suma(tabla, c, ""))
+                book.AddRow(row)
+            Next
+            DataLayer.CLS_Consulta.Execute("DELETE FROM DetalleVisorNomina WHERE RFC = @p0 AND Periodo = @p1", RFC, Periodo)
+            book.InsertBook(New List(Of CLS_StructureBook_BAL) From {book})
+            Return totales
+        End Function
+
         Private Shared Function Suma(ByVal Tabla As DataTable, ByVal Columna As String, ByVal Filtro As String) As Decimal
             Dim valor As Object = Tabla.Compute($"SUM({Columna})", Filtro)
             Return If(IsDBNull(valor), 0D, Convert.ToDecimal(valor))

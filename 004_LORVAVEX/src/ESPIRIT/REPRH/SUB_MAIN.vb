@@ -20,7 +20,7 @@ Public Module SUB_MAIN
             Case "70" : Return New NR700010
             Case "71" : Return New NR710010
             Case "72" : Return New NR720010
-            ' TODO #13: "20" (010's NR200010) once 010 builds it.
+            Case "20" : Return New CAPTURAS.NR200010
         End Select
     End Function
 End Module

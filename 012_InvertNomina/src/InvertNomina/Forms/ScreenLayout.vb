@@ -62,8 +62,8 @@ Namespace InvertNomina.Forms
 
         ''' <summary>Binds a table to the grid, with a column for each of its fields.</summary>
         Sub Bind(ByVal Grid As GridControl, ByVal Table As DataTable)
-            Grid.MainView = New GridView
             Grid.DataSource = Table
+            Grid.MainView = New GridView
         End Sub
 
         ''' <summary>Shows a step's table (TableValue, or a table in Obj) in the grid, and an error step's message.</summary>

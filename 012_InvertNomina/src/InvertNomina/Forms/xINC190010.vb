@@ -1,12 +1,13 @@
 Imports DevExpress.XtraEditors
 Imports DevExpress.XtraGrid
-Imports InvertNominaCore.DataLayer
+Imports InvertNominaCore.BusinessLayer
 
 Namespace InvertNomina.Forms
     ''' <summary>
     ''' Key AAK, Calcular Visor SAT: a company's payroll of the year under the viewer's rules, month
     ''' by month: perceptions, deductions, other payments, exempt perceptions and deductions of rule
-    ''' 8 (CLS_VisorSatNomina_DAL.GetConceptos), one result at a time.
+    ''' 8 (CLS_VisorSatNomina_DAL.GetConceptos), one result at a time; the ruled totals are kept as
+    ''' the payroll side of the viewer (CLS_VisorSatNomina_BAL.CalculaVisor).
     ''' </summary>
     Public Class xINC190010
         Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
@@ -26,7 +27,7 @@ Namespace InvertNomina.Forms
             Result.Properties.Items.AddRange(Results)
             Grid = AddGrid(ClientPanel)
             AddButton(RibbonControl, "Calcular", Sub()
-                                                     Totals = CType(New CLS_VisorSatNomina_DAL().GetConceptos(RFCOf(Business), CInt(Year.Text)), DataSet)
+                                                     Totals = New CLS_VisorSatNomina_BAL().CalculaVisor(RFCOf(Business), CInt(Year.Text))
                                                      Result.SelectedIndex = -1
                                                      Result.SelectedIndex = 0
                                                  End Sub)

@@ -348,6 +348,7 @@ Public Class xINC300010
 
                     CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "UPDATEROW", .MssgGral = "Consultando Recibos."})
                     ImportNominaBAL.ImportXMl()
+                    EstatusRecibos = "1"
 
                 End If
 
