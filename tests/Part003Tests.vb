@@ -76,6 +76,28 @@ Public Class Part003Tests
         End Using
     End Sub
 
+    ''' <summary>The manifest's Generar with every branch but no concept ticked gives its own message, that no concept was chosen.</summary>
+    <Fact>
+    Public Sub TheManifestAsksForAConceptWhenNoneIsTicked()
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbCAT_GRUPOS (Clave, Nombre) SELECT '01', 'GRUPO DEMO' WHERE NOT EXISTS (SELECT 1 FROM dbCAT_GRUPOS WHERE Clave = '01')", gCONFIG.SystemConnectionString)
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        Using F As Form = LORVAVEX.ESPIRIT.REPNOM.SUB_MAIN.GetForma("73")
+            Dim mensajes As List(Of String) = Part010ReportTests.Mensajes(Sub()
+                                                                        F.Show()
+                                                                        Control(Of DevExpress.XtraEditors.LookUpEdit)(F, "LookUpEditGrupo").EditValue = "01"
+                                                                        For Each lista As String In {"ChkListBoxPercepciones", "ChkListBoxDeducciones"}
+                                                                            Dim conceptos = Control(Of DevExpress.XtraEditors.CheckedListBoxControl)(F, lista)
+                                                                            For i As Integer = 0 To conceptos.ItemCount - 1
+                                                                                conceptos.SetItemChecked(i, False)
+                                                                            Next
+                                                                        Next
+                                                                        Control(Of DevExpress.XtraBars.BarButtonItem)(F, "btnGenerar").PerformClick()
+                                                                    End Sub, Pantalla:=F)
+            Assert.True(Control(Of DevExpress.XtraEditors.CheckedListBoxControl)(F, "ChkListBoxSucursales").CheckedItems.Count > 0)
+            Assert.Equal("Manifiesto: No selecciono ningun concepto", mensajes.Last())
+        End Using
+    End Sub
+
     Private Shared Function Control(Of T)(ByVal F As Form, ByVal Nombre As String) As T
         Return DirectCast(F.GetType().GetProperty(Nombre, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F), T)
     End Function

@@ -32,7 +32,7 @@ Public Class Part007Tests
     End Function
 
     ''' <summary>A stamped payroll receipt (CFDI 4.0, or 3.3, with nomina12) of worker E001 paid on 2024-01-15.</summary>
-    Private Shared Function Receipt(ByVal UUID As String, Optional ByVal Type As String = "N", Optional ByVal Version As String = "4.0") As String
+    Friend Shared Function Receipt(ByVal UUID As String, Optional ByVal Type As String = "N", Optional ByVal Version As String = "4.0") As String
         Dim xml As String = <?xml version="1.0" encoding="utf-8"?>
                <cfdi:Comprobante xmlns:cfdi="http://www.sat.gob.mx/cfd/4" xmlns:nomina12="http://www.sat.gob.mx/nomina12" xmlns:tfd="http://www.sat.gob.mx/TimbreFiscalDigital"
                    Version="4.0" Serie="N" Folio="101" Fecha="2024-01-15T10:00:00" NoCertificado="00001000000500000001" SubTotal="10000.00" Descuento="1500.00"

@@ -6,11 +6,17 @@ Imports LORVAVEX.PROCNASA
 Imports LORVAVEX.PROCNASA.BackgroundTask
 Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.PROCNASA.Classes
+Imports DevExpress.XtraBars
+Imports DevExpress.XtraEditors
+Imports DevExpress.XtraGrid
+Imports DevExpress.XtraGrid.Views.Grid
 Imports Xunit
 
 ''' <summary>012 InvertNomina: the menu's options and what its screens show, on the SQL Server stand-in.</summary>
 <Collection("SqlServer")>
 Public Class Part012Tests
+    Implements IClassFixture(Of DisplayFixture)
+
     ''' <summary>
     ''' Key 60 starts the capture program from the working folder with the user, the password and
     ''' the code (here a script of that name that writes down its arguments).
@@ -108,5 +114,96 @@ Public Class Part012Tests
         Assert.Equal({1, 2}, meses.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("IdMes"))).ToArray())
         Assert.Equal({1100D, 100D, 150D}, {CDec(meses.Rows(0)("TotalNomina")), CDec(meses.Rows(0)("TotalExento")), CDec(meses.Rows(0)("TotalISR"))})
         Assert.Equal(2000D, CDec(meses.Rows(1)("TotalNomina")))
+    End Sub
+    ''' <summary>The viewer's rules 4 and 8 of 2025 and the company's receipts of January and February 2025.</summary>
+    Private Shared Sub RecibosDelVisor(ByVal cn As String)
+        SqlHelper.ExecuteNonQuery("INSERT INTO ReglasConceptosVisor (CLAVE, CONDICION, Periodo, TipoRegimen, Concepto) VALUES (4, '001', 2025, '02', 'Percepciones'), (8, '002', 2025, '02', 'ISR'); " &
+                                  "INSERT INTO ReciboNomina_INV (NUM_DOC, EmisorRFC, Cancelado) VALUES (9501, 'EDE010101AAA', 0), (9502, 'EDE010101AAA', 0); " &
+                                  "INSERT INTO ComplementoNomina_INV (NUM_DOC, IdReciboNomina, FechaPago, TipoRegimen) VALUES (9601, 9501, '2025-01-15', '02'), (9602, 9502, '2025-02-15', '02'); " &
+                                  "INSERT INTO PercepcionesNomina_INV (NUM_DOC, IdComplementoNomina, TipoPercepcion, ImporteGravado, ImporteExento) VALUES (9701, 9601, '001', 1000, 100), (9702, 9602, '001', 500, 0); " &
+                                  "INSERT INTO DeduccionesNomina_INV (NUM_DOC, IdComplementoNomina, TipoDeduccion, Clave, Concepto, Importe) VALUES (9801, 9601, '002', 'D001', 'ISR', 150)", cn)
+    End Sub
+
+    Private Shared Sub BorraRecibosDelVisor(ByVal cn As String)
+        SqlHelper.ExecuteNonQuery("DELETE FROM ReglasConceptosVisor; DELETE FROM DetalleVisorNomina WHERE Periodo = 2025; DELETE FROM ReciboNomina_INV WHERE NUM_DOC IN (9501, 9502); " &
+                                  "DELETE FROM ComplementoNomina_INV WHERE NUM_DOC IN (9601, 9602); DELETE FROM PercepcionesNomina_INV WHERE NUM_DOC IN (9701, 9702); DELETE FROM DeduccionesNomina_INV WHERE NUM_DOC = 9801", cn)
+    End Sub
+
+    ''' <summary>
+    ''' Two queries in a row on one screen (AAK: Calcular shows the perceptions, then the deductions are
+    ''' chosen): the second shows under its own columns, not under the first one's.
+    ''' </summary>
+    <Fact>
+    Public Sub ASecondQueryShowsUnderItsOwnColumns()
+        Dim cn As String = [GLOBAL].CONFIG.SystemConnectionString
+        Dim campo As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        LORVAVEX.PROCNASA.GLOBAL.gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        RecibosDelVisor(cn)
+        Try
+            Using F As New InvertNomina.Forms.xINC190010
+                Dim columnas = Function() String.Join(",", CType(CType(F.GetType().GetField("Grid", campo).GetValue(F), GridControl).MainView, GridView).Columns.Select(Function(c) c.FieldName))
+                Part010ReportTests.Mensajes(Sub()
+                                          F.Show()
+                                          CType(F.GetType().GetField("Year", campo).GetValue(F), TextEdit).Text = "2025"
+                                          CType(F.GetType().GetProperty("RibbonControl", campo).GetValue(F), DevExpress.XtraBars.Ribbon.RibbonControl).Items.OfType(Of BarButtonItem).Single(Function(b) b.Caption = "Calcular").PerformClick()
+                                      End Sub, Pantalla:=F)
+                Assert.Equal("FechaPago,TipoRegimen,ImporteExento,ImporteGravado", columnas())
+                CType(F.GetType().GetProperty("Result", campo).GetValue(F), ComboBoxEdit).SelectedIndex = 1
+                Assert.Equal("FechaPago,TipoRegimen,Clave,TipoDeduccion,Importe,Concepto", columnas())
+            End Using
+        Finally
+            BorraRecibosDelVisor(cn)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Calcular Visor SAT (AAK) keeps the company's ruled totals of the year, once however often it
+    ''' runs, as the payroll side that the viewer's general report (AAL) shows.
+    ''' </summary>
+    <Fact>
+    Public Sub TheViewersGeneralReportShowsItsCalculation()
+        Dim cn As String = [GLOBAL].CONFIG.SystemConnectionString
+        RecibosDelVisor(cn)
+        Try
+            Call New CLS_VisorSatNomina_BAL().CalculaVisor("EDE010101AAA", 2025)
+            Call New CLS_VisorSatNomina_BAL().CalculaVisor("EDE010101AAA", 2025)
+            Dim reporte As DataTable = New InvertNominaCore.DataLayer.CLS_VisorSatNomina_DAL().GetData("EDE010101AAA", 2025)
+            Assert.Equal({"4:Percepciones:1600:1100:500", "8:ISR:150:150:0"},
+                         reporte.Rows.Cast(Of DataRow).Select(Function(r) String.Format("{0}:{1}:{2:0.##}:{3:0.##}:{4:0.##}", r("Clave"), r("Concepto"), r("Total"), r("Enero"), r("Febrero"))).OrderBy(Function(x) x).ToArray())
+        Finally
+            BorraRecibosDelVisor(cn)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The import monitor (AAB 1, xINC300010) with the XML origin: a run stages the folder's receipts and
+    ''' logs itself done.
+    ''' </summary>
+    <Fact>
+    Public Sub AnXMLImportRunIsLoggedDone()
+        Dim cn As String = [GLOBAL].CONFIG.SystemConnectionString
+        Dim entrada As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "xml-" & Guid.NewGuid().ToString("N"))).FullName
+        Dim salida As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "lotes-" & Guid.NewGuid().ToString("N"))).FullName
+        Dim uuid As String = Guid.NewGuid().ToString().ToUpper()
+        File.WriteAllText(Path.Combine(entrada, "recibo.xml"), Part007Tests.Receipt(uuid))
+        LORVAVEX.PROCNASA.GLOBAL.gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        Call New CLS_InvertConfig_BAL().SaveConfig(New InvertNominaCore.EntityObjects.CLS_InvertConfig_INFO With {.Origin = "XML", .ProcessAutomatic = True, .InputPath = entrada, .OutputPath = salida})
+        Try
+            Using F As New InvertNomina.Forms.xINC300010
+                Part010ReportTests.Mensajes(Sub()
+                                          F.Show()
+                                          F.InitData()
+                                      End Sub, Pantalla:=F)
+            End Using
+            Assert.Equal(1, CInt(SqlHelper.ExecuteScalar(String.Format("SELECT COUNT(*) FROM ReciboNomina WHERE UUID = '{0}'", uuid), cn)))
+            Assert.Equal("OK", CStr(SqlHelper.ExecuteScalar("SELECT Estatus FROM BitacoraImportacion WHERE NUM_DOC = (SELECT MAX(NUM_DOC) FROM BitacoraImportacion)", cn)))
+        Finally
+            Dim dal As New InvertNominaCore.DataLayer.CLS_ImportINomina_DAL
+            dal.TrucateBooks()
+            dal.ReiniciarMonitor()
+            SqlHelper.ExecuteNonQuery("DELETE FROM dbINVERTCONFIG", cn)
+            Directory.Delete(entrada, True)
+            Directory.Delete(salida, True)
+        End Try
     End Sub
 End Class
