@@ -115,10 +115,22 @@ Public Class Part012Tests
         Assert.Equal({1100D, 100D, 150D}, {CDec(meses.Rows(0)("TotalNomina")), CDec(meses.Rows(0)("TotalExento")), CDec(meses.Rows(0)("TotalISR"))})
         Assert.Equal(2000D, CDec(meses.Rows(1)("TotalNomina")))
     End Sub
-    ''' <summary>The viewer's rules 4 and 8 of 2025 and the company's receipts of January and February 2025.</summary>
+    ''' <summary>
+    ''' The viewer's rules 4 and 8 of 2025, their keys numbers as a sheet's cells give them (AEC), and the
+    ''' company's receipts of January and February 2025.
+    ''' </summary>
     Private Shared Sub RecibosDelVisor(ByVal cn As String)
-        SqlHelper.ExecuteNonQuery("INSERT INTO ReglasConceptosVisor (CLAVE, CONDICION, Periodo, TipoRegimen, Concepto) VALUES (4, '001', 2025, '02', 'Percepciones'), (8, '002', 2025, '02', 'ISR'); " &
-                                  "INSERT INTO ReciboNomina_INV (NUM_DOC, EmisorRFC, Cancelado) VALUES (9501, 'EDE010101AAA', 0), (9502, 'EDE010101AAA', 0); " &
+        Using conexion As New SqlClient.SqlConnection(cn)
+            conexion.Open()
+            For Each regla In {Tuple.Create(4.0R, "001", "Percepciones"), Tuple.Create(8.0R, "002", "ISR")}
+                Dim cm As New SqlClient.SqlCommand("INSERT INTO ReglasConceptosVisor (CLAVE, CONDICION, Periodo, TipoRegimen, Concepto) VALUES (@CLAVE, @CONDICION, 2025, '02', @CONCEPTO)", conexion)
+                cm.Parameters.AddWithValue("@CLAVE", regla.Item1)
+                cm.Parameters.AddWithValue("@CONDICION", regla.Item2)
+                cm.Parameters.AddWithValue("@CONCEPTO", regla.Item3)
+                cm.ExecuteNonQuery()
+            Next
+        End Using
+        SqlHelper.ExecuteNonQuery("INSERT INTO ReciboNomina_INV (NUM_DOC, EmisorRFC, Cancelado) VALUES (9501, 'EDE010101AAA', 0), (9502, 'EDE010101AAA', 0); " &
                                   "INSERT INTO ComplementoNomina_INV (NUM_DOC, IdReciboNomina, FechaPago, TipoRegimen) VALUES (9601, 9501, '2025-01-15', '02'), (9602, 9502, '2025-02-15', '02'); " &
                                   "INSERT INTO PercepcionesNomina_INV (NUM_DOC, IdComplementoNomina, TipoPercepcion, ImporteGravado, ImporteExento) VALUES (9701, 9601, '001', 1000, 100), (9702, 9602, '001', 500, 0); " &
                                   "INSERT INTO DeduccionesNomina_INV (NUM_DOC, IdComplementoNomina, TipoDeduccion, Clave, Concepto, Importe) VALUES (9801, 9601, '002', 'D001', 'ISR', 150)", cn)
