@@ -35,7 +35,11 @@ Namespace LORVAVEX.MINETRA.WinForms.Common.Classes
         Private Shared Sub ExportAndOpen_(ByVal Reporte As ReportDocument, ByVal Formato As ExportFormatType, ByVal Extension As String)
             Dim Archivo = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & Extension)
             Reporte.ExportToDisk(Formato, Archivo)
-            Process.Start(Archivo)
+            Try
+                Process.Start(Archivo)
+            Catch ex As System.ComponentModel.Win32Exception
+                ' No program here opens the file: the file written is the export.
+            End Try
         End Sub
     End Class
 End Namespace

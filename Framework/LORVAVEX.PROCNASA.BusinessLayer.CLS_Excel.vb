@@ -2,12 +2,22 @@ Imports System.IO
 Imports ExcelDataReader
 
 Namespace LORVAVEX.PROCNASA.BusinessLayer
-    ''' <summary>Excel workbooks read with ExcelDataReader: one table per sheet, the first row the column names.</summary>
+    ''' <summary>
+    ''' Excel workbooks read with ExcelDataReader: one table per sheet, the first row the column names. A file
+    ''' that is no workbook is read as CSV, what the Excel stand-in (stubs/Excel) saves.
+    ''' </summary>
     Public Class CLS_Excel
         ''' <summary>The sheets of an .xls or .xlsx workbook.</summary>
         Public Shared Function GetExcelData(ByVal FileName As String) As DataSet
             Using stream As FileStream = File.Open(FileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-                Using reader As IExcelDataReader = ExcelReaderFactory.CreateReader(stream)
+                Dim reader As IExcelDataReader
+                Try
+                    reader = ExcelReaderFactory.CreateReader(stream)
+                Catch ex As ExcelDataReader.Exceptions.HeaderException
+                    stream.Position = 0
+                    reader = ExcelReaderFactory.CreateCsvReader(stream)
+                End Try
+                Using reader
                     Dim ds As New DataSet
                     Do
                         Dim dt As New DataTable(reader.Name)
@@ -57,7 +67,11 @@ Namespace LORVAVEX.PROCNASA.BusinessLayer
             Dim fileName As String = AskForExcelFileNameToSave2()
             If fileName = String.Empty Then Return
             Grid.ExportToXlsx(fileName)
-            Process.Start(fileName)
+            Try
+                Process.Start(fileName)
+            Catch ex As System.ComponentModel.Win32Exception
+                ' No program here opens the file: the file written is the export.
+            End Try
         End Sub
     End Class
 End Namespace

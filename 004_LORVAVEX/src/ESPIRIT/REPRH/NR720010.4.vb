@@ -132,7 +132,7 @@ Partial Public Class NR720010
         DataGrid1.TableStyles.Clear()
         tableStyle.MappingName = dt.TableName
         For I As Integer = 0 To dt.Columns.Count - 1
-
+            AddCol = New DataGridTextBoxColumn
             AddCol.Width = 50
 
             AddCol.MappingName = dt.Columns(I).ColumnName

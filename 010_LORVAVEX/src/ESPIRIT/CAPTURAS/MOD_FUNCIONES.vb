@@ -80,7 +80,7 @@ Module MOD_FUNCIONES
             End With
 
             'dispose excel
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
+            If System.Runtime.InteropServices.Marshal.IsComObject(oExcel) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
 
         Catch ex As Exception
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
@@ -156,7 +156,7 @@ Module MOD_FUNCIONES
             End With
 
             'dispose excel
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
+            If System.Runtime.InteropServices.Marshal.IsComObject(oExcel) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
 
         Catch ex As Exception
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)

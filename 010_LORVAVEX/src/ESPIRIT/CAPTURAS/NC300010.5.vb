@@ -314,7 +314,7 @@ Namespace ESPIRIT.CAPTURAS
 
 				' This only drops the .NET reference. Excel stays open and visible with the
 				' workbook for the user.
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oApp)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oApp)
 
 			Catch ex As Exception
 				MessageBox.Show("ExportaDataGridToExcel : " + ex.Message)

@@ -159,7 +159,7 @@ Partial Public Class NC300010
             End With
 
             ' This drops only the .NET reference; the visible Excel process keeps running.
-            Marshal.ReleaseComObject(xlApp)
+            If Marshal.IsComObject(xlApp) Then Marshal.ReleaseComObject(xlApp)
         Catch ex As Exception
             MessageBox.Show("ExportaAcumuladosToExcel : " & ex.Message)
         End Try

@@ -656,7 +656,7 @@ Public Class NC420010
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
         Finally
             If oExcel IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
+                If System.Runtime.InteropServices.Marshal.IsComObject(oExcel) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
             End If
         End Try
     End Sub

@@ -536,7 +536,7 @@ Public Class NC510010
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
         Finally
             If appExcel IsNot Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(appExcel)
+                If Runtime.InteropServices.Marshal.IsComObject(appExcel) Then Runtime.InteropServices.Marshal.ReleaseComObject(appExcel)
             End If
         End Try
     End Sub

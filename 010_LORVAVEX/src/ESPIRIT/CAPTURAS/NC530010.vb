@@ -352,7 +352,7 @@ Public Class NC530010
         Finally
             If Not oExcel Is Nothing Then
                 ' Also runs after an error, releasing this form's COM reference to Excel.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
+                If System.Runtime.InteropServices.Marshal.IsComObject(oExcel) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
             End If
         End Try
     End Sub

@@ -359,7 +359,7 @@ Public Class NC560010
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
         Finally
             If Excel IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Excel)
+                If System.Runtime.InteropServices.Marshal.IsComObject(Excel) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(Excel)
             End If
         End Try
     End Sub

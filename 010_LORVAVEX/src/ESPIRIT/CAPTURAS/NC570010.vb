@@ -373,7 +373,7 @@ Public Class NC570010
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
         Finally
             If App IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(App)
+                If System.Runtime.InteropServices.Marshal.IsComObject(App) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(App)
             End If
         End Try
     End Sub

@@ -280,7 +280,7 @@ Public Class NC580010
             If ExcelApp IsNot Nothing Then
                 ' Releases only this process's COM reference; the visible Excel instance stays
                 ' open for the user.
-                Runtime.InteropServices.Marshal.ReleaseComObject(ExcelApp)
+                If Runtime.InteropServices.Marshal.IsComObject(ExcelApp) Then Runtime.InteropServices.Marshal.ReleaseComObject(ExcelApp)
             End If
         End Try
     End Sub

@@ -311,7 +311,7 @@ Public Class NC590010
             If rngActual IsNot Nothing Then
                 ' Releases only this reference; the workbook stays open in the visible Excel
                 ' instance for the user.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(rngActual)
+                If System.Runtime.InteropServices.Marshal.IsComObject(rngActual) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(rngActual)
             End If
         End Try
     End Sub

@@ -316,7 +316,7 @@ Public Class NC600010
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
         Finally
             If exc IsNot Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(exc)
+                If Runtime.InteropServices.Marshal.IsComObject(exc) Then Runtime.InteropServices.Marshal.ReleaseComObject(exc)
             End If
         End Try
     End Sub

@@ -343,7 +343,7 @@ Partial Public Class NC640010
 
         Finally
             If Not x Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(x)
+                If System.Runtime.InteropServices.Marshal.IsComObject(x) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(x)
             End If
 
         End Try

@@ -405,7 +405,7 @@ Namespace ESPIRIT.CAPTURAS
                 MessageBox.Show("ExportaDataGridToExcel : " + ex.Message)
             Finally
                 If Not xlBk Is Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(xlBk)
+                    If System.Runtime.InteropServices.Marshal.IsComObject(xlBk) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(xlBk)
                 End If
             End Try
 

@@ -350,7 +350,7 @@ Public Class NC670010
             MessageBox.Show("ExportaDataGridToExcel : " & oExcep.Message)
         Finally
             If oXLApp IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oXLApp)
+                If System.Runtime.InteropServices.Marshal.IsComObject(oXLApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXLApp)
             End If
         End Try
     End Sub

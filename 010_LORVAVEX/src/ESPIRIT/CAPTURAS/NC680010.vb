@@ -382,7 +382,7 @@ Public Class NC680010
             If exApp IsNot Nothing Then
                 ' Only this reference is released. The visible Excel instance stays open for the
                 ' user.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(exApp)
+                If System.Runtime.InteropServices.Marshal.IsComObject(exApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(exApp)
             End If
         End Try
     End Sub

@@ -380,7 +380,7 @@ Partial Public Class NC690010
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
         Finally
             If Not oExcel Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
+                If System.Runtime.InteropServices.Marshal.IsComObject(oExcel) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
             End If
         End Try
     End Sub

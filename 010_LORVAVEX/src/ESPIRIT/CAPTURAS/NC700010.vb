@@ -431,7 +431,7 @@ Public Class NC700010
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
         Finally
             If objApp IsNot Nothing Then
-                Marshal.ReleaseComObject(objApp)
+                If Marshal.IsComObject(objApp) Then Marshal.ReleaseComObject(objApp)
             End If
         End Try
     End Sub

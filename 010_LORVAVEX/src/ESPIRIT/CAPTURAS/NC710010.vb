@@ -367,7 +367,7 @@ Public Class NC710010
             If misDatos IsNot Nothing Then
                 ' Only this form's COM reference is released, and the workbook is left open for
                 ' the user.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(misDatos)
+                If System.Runtime.InteropServices.Marshal.IsComObject(misDatos) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(misDatos)
             End If
         End Try
     End Sub

@@ -334,7 +334,7 @@ Partial Public Class NC720010
         Finally
             ' This releases only this process's COM reference. The visible workbook stays open for
             ' the user.
-            If oExcel IsNot Nothing Then Marshal.ReleaseComObject(oExcel)
+            If oExcel IsNot Nothing AndAlso Marshal.IsComObject(oExcel) Then Marshal.ReleaseComObject(oExcel)
         End Try
     End Sub
 

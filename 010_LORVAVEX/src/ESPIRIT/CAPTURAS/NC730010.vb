@@ -313,7 +313,7 @@ Partial Public Class NC730010
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
         Finally
             If xlApp IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
+                If System.Runtime.InteropServices.Marshal.IsComObject(xlApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
             End If
         End Try
     End Sub

@@ -349,7 +349,7 @@ Public Class NC750010
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
         Finally
             If libro IsNot Nothing Then
-                Marshal.ReleaseComObject(libro)
+                If Marshal.IsComObject(libro) Then Marshal.ReleaseComObject(libro)
             End If
         End Try
     End Sub

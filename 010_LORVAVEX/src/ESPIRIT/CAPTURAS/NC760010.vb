@@ -400,7 +400,7 @@ Public Class NC760010
             MessageBox.Show("ExportaDataGridToExcel : " + ex.Message)
         Finally
             If xlExcel IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(xlExcel)
+                If System.Runtime.InteropServices.Marshal.IsComObject(xlExcel) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(xlExcel)
             End If
         End Try
 

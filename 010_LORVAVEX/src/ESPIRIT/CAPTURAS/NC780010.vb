@@ -417,7 +417,7 @@ Public Class NC780010
             If oExcel IsNot Nothing Then
                 ' This releases only this process's reference. The workbook stays open in the
                 ' visible Excel window.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
+                If System.Runtime.InteropServices.Marshal.IsComObject(oExcel) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
             End If
 
         End Try

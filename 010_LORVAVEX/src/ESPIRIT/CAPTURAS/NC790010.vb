@@ -342,7 +342,7 @@ Public Class NC790010
             If oExcel IsNot Nothing Then
                 ' This only releases the COM reference; Excel stays open because it was made
                 ' visible.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
+                If System.Runtime.InteropServices.Marshal.IsComObject(oExcel) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
             End If
         End Try
     End Sub

@@ -312,7 +312,7 @@ Partial Public Class NC860010
 		Finally
 			If xlApp IsNot Nothing Then
 				' Only this reference is released. Excel stays open and visible for the user.
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
+				If System.Runtime.InteropServices.Marshal.IsComObject(xlApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
 			End If
 		End Try
 	End Sub

@@ -363,7 +363,7 @@ Public Class NC870010
             MessageBox.Show("ExportaDataGridToExcel : " + ex.Message)
         Finally
             If appxls IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(appxls)
+                If System.Runtime.InteropServices.Marshal.IsComObject(appxls) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(appxls)
             End If
         End Try
 

@@ -323,7 +323,7 @@ Public Class NC880010
             MessageBox.Show("ExportaDataGridToExcel : " + ex.Message)
         Finally
             If aplicacion IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(aplicacion)
+                If System.Runtime.InteropServices.Marshal.IsComObject(aplicacion) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(aplicacion)
             End If
         End Try
     End Sub

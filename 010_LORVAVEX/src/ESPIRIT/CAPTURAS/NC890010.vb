@@ -372,7 +372,7 @@ Public Class NC890010
             If exApp IsNot Nothing Then
                 ' This drops the reference held by this form. It does not close the Excel window
                 ' the user now sees.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(exApp)
+                If System.Runtime.InteropServices.Marshal.IsComObject(exApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(exApp)
             End If
         End Try
     End Sub

@@ -381,7 +381,7 @@ Public Class NC900010
             MessageBox.Show("ExportaDataGridToExcel : " & exc.Message)
         Finally
             If objApp_Late IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objApp_Late)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objApp_Late) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objApp_Late)
             End If
         End Try
     End Sub

@@ -248,7 +248,7 @@ Public Class NC910010
             If objExcel IsNot Nothing Then
                 ' Quit is never called, so Excel stays open for the user. Only this form's COM
                 ' reference is released, including after an error.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objExcel)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objExcel) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objExcel)
             End If
         End Try
     End Sub

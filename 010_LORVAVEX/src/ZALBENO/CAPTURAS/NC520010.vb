@@ -406,7 +406,7 @@ Public Class NC520010
             If Not xlApp Is Nothing Then
                 ' Releases only this process's COM reference. Quit is not called, so the workbook
                 ' stays open in Excel for the user.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
+                If System.Runtime.InteropServices.Marshal.IsComObject(xlApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
             End If
         End Try
     End Sub

@@ -427,7 +427,7 @@ Public Class NC610010
         Finally
 
             If xlApp IsNot Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
+                If Runtime.InteropServices.Marshal.IsComObject(xlApp) Then Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
             End If
 
         End Try

@@ -414,7 +414,7 @@ Partial Public Class NC620010
             If objApp IsNot Nothing Then
                 ' Releases this process's reference to Excel. The visible Excel window stays open
                 ' for the user.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objApp)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objApp)
             End If
         End Try
     End Sub

@@ -371,7 +371,7 @@ Partial Public Class NC630010
             ' This releases only this process's reference; the visible Excel window stays open for
             ' the user.
             If ExApp IsNot Nothing Then
-                Marshal.ReleaseComObject(ExApp)
+                If Marshal.IsComObject(ExApp) Then Marshal.ReleaseComObject(ExApp)
             End If
         End Try
 

@@ -333,7 +333,7 @@ Public Class NC840010
             If Not xlApp Is Nothing Then
                 ' Only this reference is released. The Excel window shown to the user is left
                 ' open.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
+                If System.Runtime.InteropServices.Marshal.IsComObject(xlApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
             End If
         End Try
     End Sub

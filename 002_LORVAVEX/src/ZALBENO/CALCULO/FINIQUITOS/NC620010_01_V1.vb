@@ -290,7 +290,7 @@ Partial Public Class NC620010_01
             oApplication.Visible = True
 
             xPersonalCode = Nothing
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oApplication)
+            If System.Runtime.InteropServices.Marshal.IsComObject(oApplication) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oApplication)
 
 
         Catch ex As Exception

@@ -1,0 +1,2 @@
+-- sp_CLS_CATALOGOS_ExportaCatDivisiones_ @CveEmpresaOri, @CveEmpresaDes (CLS_CATALOGOS.ExportaCatDivisiones, NR720010): the origin company's divisions, keyed for the destination, in the columns the catalog import (NR700010) reads.
+SELECT @CveEmpresaDes AS cve_empresa, CLAVE AS cve_division, DESCRIPCION AS nombre, CUENTA AS cta_contable FROM dbDIVISIONES WHERE CLAVE_EMPRESA = @CveEmpresaOri ORDER BY CLAVE;
