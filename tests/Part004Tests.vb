@@ -56,22 +56,56 @@ Public Class Part004Tests
     End Sub
 
     ''' <summary>
+    ''' 72 transfers company 01's departments to a second company: Exportar lists them keyed for it, Excel writes
+    ''' them where 70 reads them, and 70 imports them into that company.
+    ''' </summary>
+    <Fact>
+    Public Sub DepartmentsOfACompanyGoThrough72And70IntoAnother()
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbENC102 (NUM_DOC, cve153, txt204) VALUES (72, '72', 'DESTINO'); " &
+            "INSERT INTO dbENC1 VALUES (72, '01', 'OFICINAS', '72')", gCONFIG.SystemConnectionString)
+        Directory.CreateDirectory(Path.Combine(Application.StartupPath, "exportar"))
+        Using F As New NR720010, mensajes As New Timer With {.Interval = 200}
+            AddHandler mensajes.Tick, Sub()
+                                          For Each otra As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot F AndAlso x.Modal).ToList()
+                                              otra.Close()
+                                          Next
+                                      End Sub
+            mensajes.Start()
+            F.Show()
+            Control(Of ComboBox)(F, "cmbCatalogo").SelectedIndex = 4
+            Control(Of ComboBox)(F, "cmbEmpresaDes").SelectedValue = "72"
+            Control(Of Button)(F, "btnexportar").PerformClick()
+            Assert.Equal("Registros : " & CType(Control(Of DataGrid)(F, "DataGrid1").DataSource, DataTable).Rows.Count, Control(Of Label)(F, "Label3").Text)
+            Control(Of Button)(F, "btnExcel").PerformClick()
+        End Using
+        Dim vistas As List(Of String) = Importa(Nothing)
+        Dim departamento As Object = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT txt2 FROM dbENC2 WHERE cve3 = '01' AND CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbENC102 WHERE cve153 = '72'; DELETE FROM dbENC1 WHERE CLAVE_EMPRESA = '72'; " &
+            "DELETE FROM dbENC2 WHERE CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
+        Assert.DoesNotContain(vistas, Function(v) v.StartsWith("NR700011"))
+        Assert.Equal("ADMINISTRACION", CStr(departamento))
+    End Sub
+
+    ''' <summary>
     ''' Runs the import screen's Abrir, Revisar and Importar, where enabled, on the departments' sheet (where the
-    ''' program looks for it, with or without MONO_IOMAP) with the row given, as a complement; the windows it opened meanwhile, closed: the errors screen with its rows.
+    ''' program looks for it, with or without MONO_IOMAP) with the row given, or as it is where none is given, as a complement; the windows it opened meanwhile, closed: the errors screen with its rows.
     ''' </summary>
     Private Shared Function Importa(ByVal fila() As String) As List(Of String)
-        Dim hoja As New DataTable
-        For Each c In {"empresa", "clave", "nombre", "cta_contable", "cve_centro", "cve_division"}
-            hoja.Columns.Add(c)
-        Next
-        hoja.Rows.Add(fila)
         Dim carpeta As String = Path.Combine(Application.StartupPath, "exportar")
         Directory.CreateDirectory(carpeta)
         Dim archivo As String = Application.StartupPath & "\exportar\Cat_Deptos.xls"
-        Using libro As New DevExpress.Spreadsheet.Workbook
-            libro.Worksheets(0).Import(hoja, True, 0, 0)
-            libro.SaveDocument(archivo, DevExpress.Spreadsheet.DocumentFormat.Xlsx)
-        End Using
+        If fila IsNot Nothing Then
+            Dim hoja As New DataTable
+            For Each c In {"empresa", "clave", "nombre", "cta_contable", "cve_centro", "cve_division"}
+                hoja.Columns.Add(c)
+            Next
+            hoja.Rows.Add(fila)
+            Using libro As New DevExpress.Spreadsheet.Workbook
+                libro.Worksheets(0).Import(hoja, True, 0, 0)
+                libro.SaveDocument(archivo, DevExpress.Spreadsheet.DocumentFormat.Xlsx)
+            End Using
+        End If
         Dim vistas As New List(Of String)
         Using F As New NR700010, cierra As New Timer With {.Interval = 200}
             AddHandler cierra.Tick, Sub()
