@@ -61,9 +61,10 @@ CREATE TABLE dbENC49 (NUM_DOC INT PRIMARY KEY, cve93 VARCHAR(10), cve94 VARCHAR(
 -- Part 001: the declaration's lines and the concepts each line adds up as gravado (G) or exento (E).
 CREATE TABLE dbDEMRENGLON (ID INTEGER PRIMARY KEY, renglon INT, descripcion VARCHAR(100));
 CREATE TABLE dbDEMCONFIG (ID INTEGER PRIMARY KEY, renglon INT, CLAVE_CONCEPTO VARCHAR(10), gravado_exento VARCHAR(1));
--- Payroll per period, worker and concept: captures and results.
+-- Payroll per period, worker and concept: captures and results. CAPTURADO is what the engine says of its line (a line written
+-- by a capture is captured).
 CREATE TABLE dbTRABNOMI_ACT (ID INTEGER PRIMARY KEY, CLAVE_TRABAJADOR VARCHAR(10), CLAVE_CONCEPTO VARCHAR(10), CLAVE_PERIODO VARCHAR(10), CLAVE_EMPRESA VARCHAR(10),
-  CAP1 DECIMAL(18,4), CAP2 DECIMAL(18,4), CAP3 DECIMAL(18,4), TOTAL DECIMAL(18,2), EXENTO DECIMAL(18,2), SALDO DECIMAL(18,2));
+  CAP1 DECIMAL(18,4), CAP2 DECIMAL(18,4), CAP3 DECIMAL(18,4), TOTAL DECIMAL(18,2), EXENTO DECIMAL(18,2), SALDO DECIMAL(18,2), CAPTURADO BIT DEFAULT 1);
 -- Accumulated totals per worker, concept and year: by month, by bimester, by year.
 CREATE TABLE dbTRABACUM_M (CLAVE_TRABAJADOR VARCHAR(10), CLAVE_CONCEPTO VARCHAR(10), CLAVE_EMPRESA VARCHAR(10), ANIO INT,
   enero DECIMAL(18,2), febrero DECIMAL(18,2), marzo DECIMAL(18,2), abril DECIMAL(18,2), mayo DECIMAL(18,2), junio DECIMAL(18,2), julio DECIMAL(18,2),

@@ -153,20 +153,11 @@ Public Class Part009FormulasTests
     ''' <summary>
     ''' SYVILIA (#9): the salary is the days in force (16) by the daily wage (400), the seventh day a sixth of them (days
     ''' kept to two decimals) by the same wage, and both count in the days in force and the perceptions; taxed as ordinary
-    ''' pay (rule 80, as the concept capture keeps it), the fortnight's table gives the income tax.
+    ''' pay (rule 80, as the sample's concept capture keeps it), the fortnight's table gives the income tax.
     ''' </summary>
     <Fact>
     Public Sub SyviliaPaysTheDaysInForceAndTheSeventhDay()
-        For Each clave As String In {"01", "02"}
-            Dim K As New CLS_CONCEPTO With {.Clave = clave, .Descripcion = clave, .TipoConcepto = "P", .Reglamento = 80}
-            K.InsertCatalogoConceptosByConcepto()
-        Next
-        Dim C As CLS_COLLECTION_CONCEPTOS
-        Try
-            C = CalculaEnModoA(New CLS_SYVILIA)
-        Finally
-            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbCONCEPTOS_CONFIG WHERE CLAVE_CONCEPTO IN ('01', '02')", LORVAVEX.PROCNASA.GLOBAL.gCONFIG.SystemConnectionString)
-        End Try
+        Dim C As CLS_COLLECTION_CONCEPTOS = CalculaEnModoA(New CLS_SYVILIA)
         Assert.Equal(6400.0, C.Item("01").Total)
         Assert.Equal(1068.0, C.Item("02").Total)
         Assert.Equal(18.67, C.Item("DVIG").Total, 2)

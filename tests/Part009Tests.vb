@@ -11,7 +11,12 @@ Imports Xunit
 ''' </summary>
 <Collection("SqlServer")>
 Public Class Part009Tests
-    Implements IClassFixture(Of DisplayFixture)
+    Implements IClassFixture(Of DisplayFixture), IDisposable
+
+    ''' <summary>The engine's lines of period 202402 go after each test, so that the period holds the sample's captures alone.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        SqlHelper.ExecuteNonQuery("DELETE FROM dbTRABNOMI_ACT WHERE CLAVE_PERIODO = '202402' AND CAPTURADO = 0", gCONFIG.SystemConnectionString)
+    End Sub
 
     Private Shared Function Conceptos(ByVal ParamArray Valores() As Object) As CLS_COLLECTION_CONCEPTOS
         Dim C As New CLS_COLLECTION_CONCEPTOS
@@ -135,21 +140,20 @@ Public Class Part009Tests
     End Sub
 
     ''' <summary>
-    ''' One worker's payroll through the formulario his parameters name (PAL): the engine loads the
-    ''' period's tables, runs the formula class and keeps the concepts in the period's results.
+    ''' Runs CLS_CALCULO.CalculoIndividual on the workers in period 202402 as its caller does: the user, the current period
+    ''' and its date ranges, which the engine's table loads read, are set first; the run shows no message.
     ''' </summary>
-    <Fact>
-    Public Sub CalculoIndividualRunsTheWorkersFormulario()
-        ' What the calculation's caller sets first: the user, the current period and its date ranges,
-        ' which the engine's table loads read.
+    Private Shared Sub CalculaIndividual(ByVal ParamArray Claves() As String)
         Dim P As CLS_PERIODO = CLS_PERIODO.GetPeriodoByClave("202402")
         g_PERIODO_ACTUAL = P.Clave
         gUSUARIO = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("user")
-        gPARAMS02.LoadParametrosByTrabajador("1001", "01")
+        gPARAMS02.LoadParametrosByTrabajador(Claves(0), "01")
         SetVariablesDeEntorno(P)
         Dim dt As New DataTable
         dt.Columns.Add("CLAVE_TRABAJADOR")
-        dt.Rows.Add("1001")
+        For Each clave As String In Claves
+            dt.Rows.Add(clave)
+        Next
         Dim vistos As New List(Of String)
         Using mensajes As New Timer With {.Interval = 500}, L As New Label, B As New ProgressBar
             AddHandler mensajes.Tick, Sub()
@@ -163,13 +167,54 @@ Public Class Part009Tests
             CLS_CALCULO.CalculoIndividual(dt, P, L, B, "user", "01")
             mensajes.Stop()
         End Using
-        Dim Total = Function(clave As String) CDbl(SqlHelper.ExecuteScalar("SELECT TOTAL FROM dbTRABNOMI_ACT WHERE CLAVE_TRABAJADOR = '1001' AND CLAVE_PERIODO = '202402' AND CLAVE_CONCEPTO = '" & clave & "'", gCONFIG.SystemConnectionString))
         Assert.Empty(vistos)
+    End Sub
+
+    ''' <summary>The worker's lines in period 202402 (concept, CAP1, TOTAL, EXENTO, CAPTURADO), by concept.</summary>
+    Private Shared Function Lineas(ByVal Trabajador As String) As Dictionary(Of String, DataRow)
+        Return SqlHelper.ExecuteDatatable("SELECT CLAVE_CONCEPTO, CAP1, TOTAL, EXENTO, CAPTURADO FROM dbTRABNOMI_ACT WHERE CLAVE_TRABAJADOR = '" & Trabajador &
+            "' AND CLAVE_PERIODO = '202402'", gCONFIG.SystemConnectionString).Rows.Cast(Of DataRow).ToDictionary(Function(r) CStr(r("CLAVE_CONCEPTO")))
+    End Function
+
+    ''' <summary>
+    ''' One worker's payroll through the formulario his parameters name (PAL): the engine loads the
+    ''' period's tables, runs the formula class and keeps the concepts in the period's results, his
+    ''' income tax and his net on the card he is paid by.
+    ''' </summary>
+    <Fact>
+    Public Sub CalculoIndividualRunsTheWorkersFormulario()
+        CalculaIndividual("1001")
+        Dim L As Dictionary(Of String, DataRow) = Lineas("1001")
         ' PAL: the 16 vacation days captured (DIAS) leave no days worked of the 16; vacations 16 x 400,
-        ' their premium 25% of them, exempt below 15 minimum wages; the perceptions add both.
-        Assert.Equal(6400.0, Total("20"))
-        Assert.Equal(1600.0, Total("21"))
-        Assert.Equal(8000.0, Total("PERC"))
+        ' their premium 25% of them, exempt below 15 minimum wages of the branch's zone (A, 248.93);
+        ' the perceptions add both.
+        Assert.Equal(6400.0, CDbl(L("20")("TOTAL")))
+        Assert.Equal({1600.0, 1600.0}, {CDbl(L("21")("TOTAL")), CDbl(L("21")("EXENTO"))})
+        Assert.Equal(8000.0, CDbl(L("PERC")("TOTAL")))
+        ' Only the vacations are taxed (rule 80): (6400 - 6382.81) x 17.92% + 583.65.
+        Assert.Equal(586.73, CDbl(L("51")("TOTAL")))
+        ' The net, rounded to whole pesos, goes to the card (CHEQ).
+        Assert.Equal(629.0, CDbl(L("DEDU")("TOTAL")))
+        Assert.Equal(7371.0, CDbl(L("CHEQ")("TOTAL")))
+    End Sub
+
+    ''' <summary>
+    ''' A second run on the same period gives the same lines: the engine's own lines are kept as not captured, so they
+    ''' are calculated again rather than read back as captures, and the captures (DIAS) stay captured.
+    ''' </summary>
+    <Fact>
+    Public Sub RecalculationGivesTheSameLinesAndKeepsTheCaptures()
+        Dim Texto = Function(clave As String) String.Join("; ", Lineas(clave).Values.Select(Function(r) String.Join(" ", r.ItemArray)).OrderBy(Function(x) x))
+        CalculaIndividual("1001", "1002")
+        Dim primera As String() = {Texto("1001"), Texto("1002")}
+        CalculaIndividual("1001", "1002")
+        Assert.Equal(primera, {Texto("1001"), Texto("1002")})
+        Dim L As Dictionary(Of String, DataRow) = Lineas("1001")
+        Assert.Equal(1600.0, CDbl(L("21")("TOTAL")))
+        Assert.Equal(16.0, CDbl(L("DIAS")("CAP1")))
+        Assert.True(CBool(L("DIAS")("CAPTURADO")))
+        Assert.False(CBool(L("20")("CAPTURADO")))
+        Assert.Equal(10862.5, CDbl(Lineas("1002")("PERC")("TOTAL")))
     End Sub
 
 End Class

@@ -1,8 +1,9 @@
 -- sp_CLS_CONCEPTO_GetCapturasNomina_ @CLAVE_EMPRESA, @CLAVE_CONCEPTO, @CLAVE_PERIODO, @CLAVE_TRABAJADOR (CLS_CONCEPTO.GetCapturasNomina,
--- GetCapturasNominaByTrabajador): the captures in the company's period, of the concept or of the worker ('' for any).
+-- GetCapturasNominaByTrabajador): the captures in the company's period, of the concept or of the worker ('' for any); the engine's own
+-- lines are no captures.
 SELECT N.ID, N.CLAVE_TRABAJADOR, E.txt91 || ' ' || E.txt92 || ' ' || E.txt93 AS nombre_completo, N.CLAVE_CONCEPTO, C.txt79 AS descripcion,
   N.CAP1 AS cap1, N.CAP2 AS cap2, N.CAP3 AS cap3, N.TOTAL AS total
 FROM dbTRABNOMI_ACT N JOIN dbENC77 E ON E.cve107 = N.CLAVE_TRABAJADOR LEFT JOIN dbENC49 C ON C.cve93 = N.CLAVE_CONCEPTO
-WHERE N.CLAVE_EMPRESA = @CLAVE_EMPRESA AND N.CLAVE_PERIODO = @CLAVE_PERIODO AND (@CLAVE_CONCEPTO = '' OR N.CLAVE_CONCEPTO = @CLAVE_CONCEPTO)
+WHERE N.CLAVE_EMPRESA = @CLAVE_EMPRESA AND N.CLAVE_PERIODO = @CLAVE_PERIODO AND N.CAPTURADO = 1 AND (@CLAVE_CONCEPTO = '' OR N.CLAVE_CONCEPTO = @CLAVE_CONCEPTO)
   AND (@CLAVE_TRABAJADOR = '' OR N.CLAVE_TRABAJADOR = @CLAVE_TRABAJADOR)
 ORDER BY N.CLAVE_TRABAJADOR, N.CLAVE_CONCEPTO;
