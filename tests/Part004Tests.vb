@@ -180,6 +180,27 @@ Public Class Part004Tests
         Assert.DoesNotContain("1003", reporte)
     End Sub
 
+    ''' <summary>
+    ''' The viewer's own Cerrar closes it and gives the expiry screen that opened it back its input, so
+    ''' that a second report can be asked for (under Mono a modal form disposed before it is closed does not).
+    ''' </summary>
+    <Fact>
+    Public Sub TheViewersCerrarGivesTheScreenBack()
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        Using F As New NR300010, visor As New Timer With {.Interval = 200}
+            AddHandler visor.Tick, Sub()
+                                       For Each otra In Application.OpenForms.OfType(Of LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR).ToList()
+                                           Control(Of Button)(otra, "btnCerrar").PerformClick()
+                                       Next
+                                   End Sub
+            F.Show()
+            visor.Start()
+            Control(Of Button)(F, "btnAceptar").PerformClick()
+            visor.Stop()
+            Assert.True(F.Enabled)
+        End Using
+    End Sub
+
     Private Shared Function Control(Of T)(ByVal F As Form, ByVal Nombre As String) As T
         Return DirectCast(F.GetType().GetProperty(Nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F), T)
     End Function

@@ -27,8 +27,8 @@ Public Class CR_VISOR
     End Sub
 
     Private Sub btnCerrar_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
-        Me.Dispose(True)
         Me.Close()
+        Me.Dispose(True)
     End Sub
 
     Private Sub HideCrStatusBar_()

@@ -455,6 +455,7 @@ Partial Public Class NC100010
 
                 ' Closes the form after any branch that reached its end, including a mode letter
                 ' that matched no branch.
+                Close()
                 Dispose(True)
 
             End If
@@ -467,6 +468,7 @@ Partial Public Class NC100010
         ' Cancel runs the same saved-record check as closing before it disposes the form.
         ValidaRegistroGrabado()
         lContinua = False
+        Close()
         Dispose(True)
     End Sub
     ''' <summary>

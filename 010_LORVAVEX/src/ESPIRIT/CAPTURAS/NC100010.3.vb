@@ -217,6 +217,7 @@ Partial Public Class NC100010
                                 ' Declining to add openings closes the whole screen. lContinua is
                                 ' cleared first so focus events fired during teardown skip
                                 ' validation.
+                                Me.Close()
                                 Me.Dispose(True)
 
                             End If

@@ -63,6 +63,7 @@ Public Class NC110010
         If mTRABAJADOR IsNot Nothing Then
             CLS_TRABAJADOR.ExitTrabajadorenLinea(mTRABAJADOR.ClaveCompania.Trim, _CLAVE_TRABAJADOR, gUSUARIO.Login.Trim, "CONSULTA")
         End If
+        Me.Close()
         Me.Dispose(True)
     End Sub
 

@@ -141,6 +141,7 @@ Public Class NC360011
 
     Private Sub btnCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar.Click
         'Permitir salir
+        Me.Close()
         Me.Dispose(True)
     End Sub
 

@@ -209,8 +209,9 @@ Partial Public Class NC390012
     End Sub
 
     Private Sub btnSalir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSalir.Click
-        ' Disposing closes the form. btnSalir is also the CancelButton, so Esc reaches this
+        ' Closes the form. btnSalir is also the CancelButton, so Esc reaches this
         ' handler.
+        Close()
         Dispose(True)
     End Sub
 

@@ -140,6 +140,7 @@ Public Class NC440011
         End If
     End Sub
     Private Sub btnCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar.Click
+        Me.Close()
         Me.Dispose(False)
     End Sub
     Private Sub ayudaLogo()

@@ -128,7 +128,7 @@ Public Class NC450011
         End If
     End Sub
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
-        ' Dispose closes the dialog without setting a DialogResult.
+        Me.Close()
         Me.Dispose(True)
     End Sub
     Private Function validaDatos() As Boolean

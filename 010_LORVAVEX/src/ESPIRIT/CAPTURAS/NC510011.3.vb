@@ -44,7 +44,7 @@ Partial Public Class NC510011
     End Sub
 
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
-        ' Disposing the form also closes its window.
+        Me.Close()
         Me.Dispose(True)
     End Sub
 

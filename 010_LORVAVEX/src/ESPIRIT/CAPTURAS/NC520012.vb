@@ -82,6 +82,7 @@ Public Class NC520012
 
     Private Sub btnCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar.Click
         ' Closes without saving, dropping any paths picked since the last Aceptar.
+        Me.Close()
         Me.Dispose(True)
     End Sub
 

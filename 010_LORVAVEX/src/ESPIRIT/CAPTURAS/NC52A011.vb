@@ -89,6 +89,7 @@ Public Class NC52A011
             ' Caps the audit text at 4000 characters.
             _descripcion = Mid(_descripcion, 1, 4000)
             CreaBitacora()
+            Close()
             Dispose(True)
         Catch ex As Exception
             MessageBox.Show("Registro Actualizado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -77,6 +77,7 @@ Public Class NC530011
 
 
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
+        Close()
         Dispose(True)
     End Sub
 

@@ -45,9 +45,10 @@ Public Class NC580011
 
 
     ''' <summary>
-    ''' Dispose closes the form without saving anything captured.
+    ''' Closes the form without saving anything captured.
     ''' </summary>
     Private Sub btnCerrar_Click(sender As Object, e As EventArgs) Handles btnCerrar.Click
+        Me.Close()
         Me.Dispose(True)
     End Sub
 

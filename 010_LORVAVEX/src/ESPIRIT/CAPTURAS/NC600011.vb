@@ -70,7 +70,7 @@ Public Class NC600011
     End Sub
 
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
-        ' Disposing the form closes it without raising FormClosing.
+        Me.Close()
         Me.Dispose(True)
     End Sub
 

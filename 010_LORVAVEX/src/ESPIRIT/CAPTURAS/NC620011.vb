@@ -87,7 +87,7 @@ Public Class NC620011
     End Sub
 
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
-        ' Disposing closes the form without raising the Closing events.
+        Me.Close()
         Me.Dispose(True)
     End Sub
 

@@ -68,6 +68,7 @@ Public Class NC690011
         End Try
     End Sub
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
+        Me.Close()
         Me.Dispose(True)
     End Sub
     Private Sub SetCatalogosGenerales()

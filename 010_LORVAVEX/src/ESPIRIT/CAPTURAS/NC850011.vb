@@ -73,6 +73,7 @@ Public Class NC850011
     End Sub
 
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
+        Me.Close()
         Me.Dispose(True)
     End Sub
 
@@ -146,6 +147,7 @@ Public Class NC850011
             MessageBox.Show("Registro Actualizado", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
             ' Closes the form only after the save and the audit entry succeed. On an exception the
             ' form stays open.
+            Me.Close()
             Me.Dispose(True)
         Catch ex As Exception
             MessageBox.Show("btnAceptar_Click : " & ex.Message)

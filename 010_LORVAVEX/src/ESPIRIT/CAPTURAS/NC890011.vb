@@ -79,7 +79,7 @@ Public Class NC890011
     End Sub
 
     Private Sub btnCerrar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
-        ' Disposing the form closes it.
+        Me.Close()
         Me.Dispose(True)
     End Sub
     Dim _SALARIO_MINIMO As Double

@@ -107,6 +107,7 @@ Public Class NC120010
             ' The dialog closes only if the save throws nothing; on error the message shows and
             ' the dialog stays open.
             mEXTRAS.SaveDatosExtras()
+            Me.Close()
             Me.Dispose(True)
         Catch ex As Exception
             MessageBox.Show("Button1_Click : " & ex.Message)
@@ -203,6 +204,7 @@ Public Class NC120010
     End Sub
 
 	Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+		Me.Close()
 		Me.Dispose(True)
 	End Sub
 

@@ -104,6 +104,7 @@ Public Class NC480010
     End Sub
 
     Private Sub btnCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar.Click
+        Me.Close()
         Me.Dispose(True)
     End Sub
 

@@ -51,6 +51,7 @@ Public Class NC730011
 
 
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
+        Me.Close()
         Me.Dispose(True)
     End Sub
     Private Sub SetCatalogosGenerales()

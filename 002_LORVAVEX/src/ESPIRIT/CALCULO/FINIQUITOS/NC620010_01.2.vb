@@ -324,6 +324,7 @@ Namespace ESPIRIT.CALCULO.FINIQUITOS
             End If
 
             ' The lock is released before the form is disposed.
+            Me.Close()
             Me.Dispose()
         End Sub
 

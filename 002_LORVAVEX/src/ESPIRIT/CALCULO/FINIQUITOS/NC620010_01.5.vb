@@ -637,6 +637,7 @@ Partial Public Class NC620010_01
     End Sub
 
     Private Sub btnCancelar2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar2.Click
+        Me.Close()
         Me.Dispose(True)
     End Sub
 

@@ -87,11 +87,13 @@ Partial Public Class NC620010_01
         End If
         ' Runs on every path, including cancellations and integrity errors, so the form is gone
         ' after any close attempt.
+        Me.Close()
         Me.Dispose(True)
 
     End Sub
 
     Private Sub btnCancelar3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar3.Click
+        Me.Close()
         Me.Dispose(True)
     End Sub
 
