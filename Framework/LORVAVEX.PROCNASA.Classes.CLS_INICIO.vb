@@ -29,6 +29,7 @@ Namespace LORVAVEX.PROCNASA.Classes
         ''' fails, fewer than two arguments are given or the user is not registered.
         ''' </summary>
         Public Shared Function Start(ByVal aArrgs() As String) As String
+            AddHandler Application.ThreadException, Sub(sender, e) If New ThreadExceptionDialog(e.Exception).ShowDialog() = DialogResult.Abort Then Application.Exit()
             If Not GetConfiguracionGeneral() Then Environment.Exit(0)
 
             ' es-MX sets the day/month order used when date strings are parsed.

@@ -10,6 +10,7 @@ Module SUB_MAIN
     ''' program's menu opens. The process ends if the user is not registered.
     ''' </summary>
     Public Sub Main(ByVal aArrgs() As String)
+        AddHandler Application.ThreadException, Sub(sender, e) If New ThreadExceptionDialog(e.Exception).ShowDialog() = DialogResult.Abort Then Application.Exit()
         Try
             CLS_INICIO.GetConfiguracionGeneral()
             gCONFIG.CONN_STRING_SIST = gCONFIG.SystemConnectionString

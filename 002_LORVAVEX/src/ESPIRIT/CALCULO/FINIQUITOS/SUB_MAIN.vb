@@ -11,6 +11,7 @@ Module SUB_MAIN
     ''' configuration fails, no arguments are given or the user is not registered.
     ''' </summary>
     Public Sub Main(ByVal aArrgs() As String)
+        AddHandler Application.ThreadException, Sub(sender, e) If New ThreadExceptionDialog(e.Exception).ShowDialog() = DialogResult.Abort Then Application.Exit()
 
         Dim F As Form
         Dim Forma As String = String.Empty
