@@ -90,6 +90,7 @@ Public Class NC680010
             dtTIPOSDEBAJA = CLS_GENERAL.GetCatTiposBaja(CveEmpresa.Trim, "")
 
             If dtTIPOSDEBAJA IsNot Nothing AndAlso dtTIPOSDEBAJA.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtTIPOSDEBAJA
                 ' The first row is highlighted so TomaValor has a current row.
                 dgDatos.Select(0)
@@ -97,6 +98,7 @@ Public Class NC680010
                 btnBorrar.Enabled = True
                 btnExcel.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

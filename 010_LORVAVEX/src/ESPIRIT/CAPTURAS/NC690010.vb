@@ -409,6 +409,7 @@ Partial Public Class NC690010
         Try
             dtCLASIFICACIONBAJA = CLS_GENERAL.GetCatClasificacionBaja(CveEmpresa.Trim, CveTipoBaja.Trim, "")
             If Not dtCLASIFICACIONBAJA Is Nothing AndAlso dtCLASIFICACIONBAJA.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtCLASIFICACIONBAJA
                 dgDatos.Select(0)
                 btnEditar.Enabled = True
@@ -417,6 +418,7 @@ Partial Public Class NC690010
             Else
                 ' Edit, delete and export need a selected row, so they are disabled when no
                 ' reasons exist. Nuevo stays enabled.
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

@@ -93,12 +93,14 @@ Public Class NC710010
         Try
             dtMATERIALES = CLS_GENERAL.GetCatMateriales(CveEmpresa.Trim, "")
             If Not dtMATERIALES Is Nothing AndAlso dtMATERIALES.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtMATERIALES
                 dgDatos.Select(0)
                 btnEditar.Enabled = True
                 btnBorrar.Enabled = True
                 btnExcel.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

@@ -135,6 +135,7 @@ Public Class NC780010
 
             If (dtDIVISIONES IsNot Nothing AndAlso dtDIVISIONES.Rows.Count > 0) Then
 
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtDIVISIONES
                 dgDatos.Select(0)
 
@@ -144,6 +145,7 @@ Public Class NC780010
 
             Else
 
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
 
                 btnEditar.Enabled = False

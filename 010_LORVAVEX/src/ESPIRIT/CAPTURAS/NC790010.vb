@@ -70,6 +70,7 @@ Public Class NC790010
             dtFIDEICOMISOS = CLS_GENERAL.GetCatFideicomisos(CveEmpresa.Trim, "*", "C")
 
             If Not dtFIDEICOMISOS Is Nothing AndAlso dtFIDEICOMISOS.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtFIDEICOMISOS
                 dgDatos.Select(0)
                 btnEditar.Enabled = True
@@ -77,6 +78,7 @@ Public Class NC790010
                 btnExcel.Enabled = True
             Else
                 ' A null DataSource is what the export later treats as having no data.
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

@@ -99,6 +99,7 @@ Public Class NC870010
             ' An empty result unbinds the grid, which is what makes ExportaDataGridToExcel refuse
             ' to run.
             If dtGPOPUESTOS IsNot Nothing AndAlso dtGPOPUESTOS.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtGPOPUESTOS
 
                 dgDatos.Select(0)
@@ -108,6 +109,7 @@ Public Class NC870010
                 btnExcel.Enabled = True
 
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

@@ -58,12 +58,14 @@ Public Class NC880010
             ' With no rows, the edit, delete and export buttons are disabled so they cannot act on
             ' an empty grid.
             If Not dtCATDEPTOS Is Nothing AndAlso dtCATDEPTOS.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtCATDEPTOS
                 dgDatos.Select(0)
                 btnEditar.Enabled = True
                 btnBorrar.Enabled = True
                 btnExcel.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

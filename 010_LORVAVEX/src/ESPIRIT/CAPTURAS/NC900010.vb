@@ -73,12 +73,14 @@ Public Class NC900010
             ' With a null or empty table, the grid is cleared and the actions that need a selected
             ' row are disabled.
             If Not dtSATELITES Is Nothing AndAlso dtSATELITES.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtSATELITES
                 dgDatos.Select(0)
                 btnEditar.Enabled = True
                 btnBorrar.Enabled = True
                 btnExcel.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

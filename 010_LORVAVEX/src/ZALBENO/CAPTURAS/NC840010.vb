@@ -36,10 +36,12 @@ Public Class NC840010
         Try
             dtUMA = CLS_GENERAL.GetCatUMA(0)
             If dtUMA IsNot Nothing AndAlso dtUMA.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtUMA
                 ' Highlights the first row after each load.
                 dgDatos.Select(0)
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
             End If
             btnEditar.Enabled = IIf(dtUMA IsNot Nothing AndAlso dtUMA.Rows.Count > 0, True, False)
