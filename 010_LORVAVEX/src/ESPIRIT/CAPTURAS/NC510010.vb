@@ -28,9 +28,11 @@ Public Class NC510010
             SetTableStyle_()
             SetCatalogosGenerales()
             mCONCEPTO = New CLS_CONCEPTO
-            ' Setting these indexes raises SelectedIndexChanged, which runs FiltraConceptos on the
-            ' grid's table. The catalog must therefore be loaded before these two lines.
+            ' Setting Clase raises SelectedIndexChanged, which runs FiltraConceptos on the grid's
+            ' table once both lists are set. The catalog must therefore be loaded before these lines.
+            bContinua = False
             cmbTipo.SelectedIndex = 0
+            bContinua = True
             cmbClase.SelectedIndex = 0
 
 
@@ -577,6 +579,7 @@ Public Class NC510010
         Try
             Dim dtTabla As DataTable
             dtTabla = dgDatos.DataSource
+            dgDatos.DataSource = Nothing
             ' Tipo is matched by its first letter only ("Percepcion" gives P, "Deduccion" D,
             ' "Concepto" C) against CONCEPTO_PDC, while Clase is matched by its full text. Quotes
             ' in the search text are doubled so they stay inside the LIKE literal.
@@ -585,6 +588,7 @@ Public Class NC510010
                     " or (CLAVE_CONCEPTO like '%" & txtBuscar.Text.Trim.Replace("'", "''") & "%'))" & _
                     " and (concepto_pdc = '" & Mid(cmbTipo.Text.Trim, 1, 1) & "')" & _
                     " and (clase = '" & cmbClase.Text.Trim & "')"
+            dgDatos.DataSource = dtTabla
             ' An empty result disables Editar and Borrar, because TomaValor would otherwise leave
             ' the previous key in place.
             If dtTabla.DefaultView.Count > 0 Then
@@ -604,7 +608,7 @@ Public Class NC510010
 
     Private Sub cmbClase_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbClase.SelectedIndexChanged, _
         cmbTipo.SelectedIndexChanged
-        FiltraConceptos()
+        If bContinua Then FiltraConceptos()
     End Sub
 End Class
 End Namespace
