@@ -203,6 +203,7 @@ Public Class NC580010
                 _descripcionBITA &= ", Sucursal: " & CveSucursal.Trim & "-" & _desSucursal.Trim
                 CreaBitacora()
                 MessageBox.Show("Sucursal Borrada", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
             End If
         Catch ex As Exception
