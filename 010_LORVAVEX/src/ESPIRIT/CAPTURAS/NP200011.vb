@@ -192,6 +192,9 @@ Public Class NP200011
                 ' Current is the row under the cursor in the filtered view, so it follows the
                 ' search text.
                 Reg = CType(CType(dgTrabajadores1.BindingContext(dgTrabajadores1.DataSource, dgTrabajadores1.DataMember), CurrencyManager).Current, DataRowView).Row
+                Me.dgTrabajadores1.UnSelect(Me.dgTrabajadores1.CurrentRowIndex)
+                Me.dgTrabajadores1.DataSource = Nothing
+                Me.dgTrabajadores2.DataSource = Nothing
                 ' Active employees ("SI") need a second confirmation that defaults to No.
                 If Reg.Item("vigente").ToString.Trim = "SI" Then
                     If MessageBox.Show("El Empleado Seleccionado es VIGENTE, desea continuar?", "Seleccione una opción", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
@@ -205,6 +208,8 @@ Public Class NP200011
                     dt1.Rows.Remove(Reg)
                     dt1.DefaultView.RowFilter = ""
                 End If
+                Me.dgTrabajadores1.DataSource = dt1
+                Me.dgTrabajadores2.DataSource = dt2
                 Me.ValidaReg()
                 ' Clearing the search fires TextChanged, which resets the filter to '%%' and
                 ' selects the first row.
@@ -225,8 +230,13 @@ Public Class NP200011
                 ' Both grids sit directly on the form and share its BindingContext, so this
                 ' returns grid 2's current row.
                 Reg = CType(CType(dgTrabajadores1.BindingContext(dgTrabajadores2.DataSource, dgTrabajadores2.DataMember), CurrencyManager).Current, DataRowView).Row
+                Me.dgTrabajadores2.UnSelect(Me.dgTrabajadores2.CurrentRowIndex)
+                Me.dgTrabajadores1.DataSource = Nothing
+                Me.dgTrabajadores2.DataSource = Nothing
                 dt1.ImportRow(Reg)
                 dt2.Rows.Remove(Reg)
+                Me.dgTrabajadores1.DataSource = dt1
+                Me.dgTrabajadores2.DataSource = dt2
                 Me.ValidaReg()
                 Me.txtBuscar.Text = ""
 
@@ -306,9 +316,11 @@ Public Class NP200011
     Private Sub txtBuscar_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtBuscar.TextChanged
         Try
             Dim dt As DataTable = dgTrabajadores1.DataSource
+            Me.dgTrabajadores1.DataSource = Nothing
             ' Quotes are doubled for the filter literal, e.g. O'Brien becomes O''Brien; matches on
             ' key or name anywhere in the text.
             dt.DefaultView.RowFilter = "(CLAVE_TRABAJADOR like '%" & Me.txtBuscar.Text.Trim.Replace("'", "''") & "%') or (nombre_completo like '%" & Me.txtBuscar.Text.Trim.Replace("'", "''") & "%')"
+            Me.dgTrabajadores1.DataSource = dt
             ' Select(0) is only attempted when the filtered view has rows.
             If dt.DefaultView.Count > 0 Then
                 Me.dgTrabajadores1.Select(0)
