@@ -207,14 +207,17 @@ Partial Public Class NR700010
         If Not DataT Is Nothing Then
 
             If DataT.Rows.Count > 0 Then
+                Me.DataGrid1.Enabled = True
                 Me.DataGrid1.DataSource = DataT
                 Label4.Text = "Registros leidos : " & Format(DataT.Rows.Count, "#,##0")
             Else
+                Me.DataGrid1.Enabled = False
                 Me.DataGrid1.DataSource = Nothing
                 Label4.Text = "Registros leidos : 0"
             End If
 
         Else
+            Me.DataGrid1.Enabled = False
             Me.DataGrid1.DataSource = Nothing
             Label4.Text = "Registros leidos : 0"
 

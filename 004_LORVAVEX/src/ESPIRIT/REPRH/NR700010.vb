@@ -101,6 +101,7 @@ Partial Public Class NR700010
         Me.DataGrid1.CaptionText = "Percepciones y Deducciones"
         Me.DataGrid1.CaptionVisible = False
         Me.DataGrid1.DataMember = ""
+        Me.DataGrid1.Enabled = False
         Me.DataGrid1.FlatMode = True
         Me.DataGrid1.Font = New System.Drawing.Font("Tahoma", 8.0!)
         Me.DataGrid1.ForeColor = System.Drawing.Color.MidnightBlue
@@ -489,6 +490,7 @@ Partial Public Class NR700010
 
         ' The grid is unbound before the table loses its rows and columns. The next catalogue has
         ' a different column layout, and clearing the column styles lets it build its own.
+        DataGrid1.Enabled = False
         DataGrid1.DataSource = Nothing
 
         ' After an import the loaded data is discarded, so importing again requires reopening the

@@ -93,6 +93,7 @@ Partial Class NR710010
         Me.DataGrid1.CaptionText = "Percepciones y Deducciones"
         Me.DataGrid1.CaptionVisible = False
         Me.DataGrid1.DataMember = ""
+        Me.DataGrid1.Enabled = False
         Me.DataGrid1.FlatMode = True
         Me.DataGrid1.Font = New System.Drawing.Font("Tahoma", 8.0!)
         Me.DataGrid1.ForeColor = System.Drawing.Color.MidnightBlue

@@ -191,6 +191,7 @@ Public Class NR710010
             End If
 
             lblcargando.Visible = False
+            DataGrid1.Enabled = dt.Rows.Count > 0
             DataGrid1.DataSource = dt
             pbar.Value = 0
 
