@@ -108,11 +108,13 @@ Partial Public Class ND920010
         ' With no rows the grid is unbound and Borrar is disabled, so a delete never reads a row
         ' that is not there.
         If dtRENGLONES.Rows.Count > 0 Then
+            Me.dgDatos.Enabled = True
             Me.dgDatos.DataSource = dtRENGLONES
             Me.btnBorrar.Enabled = True
             Me.dgDatos.Select(0)
         Else
             Me.btnBorrar.Enabled = False
+            Me.dgDatos.Enabled = False
             Me.dgDatos.DataSource = Nothing
         End If
 

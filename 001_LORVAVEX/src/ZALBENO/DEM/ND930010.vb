@@ -199,11 +199,13 @@ Public Class ND930010
         dtRENGLONES = CLS_DECLARACION.GetCatalogoDeclaracionRenglones
         dtCONCEPTOS = CLS_CONCEPTO.GetCatalogoConceptosTabla
         If dtCONFIGURACION.Rows.Count > 0 Then
+            dgDatos.Enabled = True
             dgDatos.DataSource = dtCONFIGURACION
             btnBorrar.Enabled = True
             dgDatos.Select(0)
         Else
             btnBorrar.Enabled = False
+            dgDatos.Enabled = False
             dgDatos.DataSource = Nothing
         End If
     End Sub
