@@ -80,6 +80,7 @@ Namespace Global.LORVAVEX.ESPIRIT
                 Next
                 t.Activo = CStr(dt.Rows(0)("Activo")).Trim = "SI"
             End If
+            t._kardex = Consulta("sp_CLS_TRABAJADOR_GetKardexBasico_", New SqlParameter("@CLAVE_TRABAJADOR", ClaveTrabajador), New SqlParameter("@FECHA", New Date(9999, 12, 31)))
             Return t
         End Function
 

@@ -91,12 +91,12 @@ Namespace Global.LORVAVEX.ESPIRIT
         End Sub
 
         ''' <summary>
-        ''' The latest movement of the type ("A" alta, "R" reingreso, "M" salary change) up to the
-        ''' date, or Nothing; the kardex must have been loaded.
+        ''' The latest movement of the type ("A" alta, "R" reingreso, "M" salary change; "" any type) up to
+        ''' the date, or Nothing; the kardex must have been loaded.
         ''' </summary>
         Public Function GetUltimoMovimiento(ByVal Fecha As Date, ByVal Tipo As String) As DataRow
             For Each row As DataRow In _kardex.Select("", "fecha_movimiento DESC")
-                If CStr(row("tipo_movimiento")).Trim = Tipo AndAlso CDate(row("fecha_movimiento")) <= Fecha Then Return row
+                If (Tipo = "" OrElse CStr(row("tipo_movimiento")).Trim = Tipo) AndAlso CDate(row("fecha_movimiento")) <= Fecha Then Return row
             Next
             Return Nothing
         End Function

@@ -755,9 +755,9 @@ Public Class CTRL_TRABAJADORES
             dtSUCURSALES = CLS_CATALOGOS.GetCatalogoSucursalesOpcionalByGrupoPfl(gUSUARIO.Login, FiltroEmpresa.Trim, "S")
             If Not dtSUCURSALES Is Nothing AndAlso dtSUCURSALES.Rows.Count > 0 Then
                 cmbSucursales.Enabled = True
-                cmbSucursales.DataSource = dtSUCURSALES
                 cmbSucursales.DisplayMember = "nombre_sucursal"
                 cmbSucursales.ValueMember = "CLAVE_SUCURSAL"
+                cmbSucursales.DataSource = dtSUCURSALES
                 ' Once lContinua2 is True, this assignment raises
                 ' cmbSucursales_SelectedIndexChanged, which reloads the employees. On the first
                 ' load the reload comes from the explicit call in FiltraPorGrupo instead.

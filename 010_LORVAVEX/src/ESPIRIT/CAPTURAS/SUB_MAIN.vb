@@ -92,7 +92,7 @@ Public Module SUB_MAIN
             Case "31" : Return New NC310010
             Case "59" : Return New NC590010
             Case "21" : Return New NC210010
-            Case "" : Return New NC100010
+            Case Else : Return New NC100010
         End Select
     End Function
 End Module

@@ -66,9 +66,9 @@ Partial Public Class CLS_CATALOGOS
         Return Catalogo("sp_CLS_CATALOGOS_GetSatelitesByProductoId_", New SqlParameter("@PRODUCTO", Producto), New SqlParameter("@ID", Id))
     End Function
 
-    ''' <summary>The company's branches, as GetCatalogoSucursalesPfl; Opcional S or N is handed on.</summary>
+    ''' <summary>The company's branches, as GetCatalogoSucursalesPfl; with Opcional S, first the row * TODAS (all of them).</summary>
     Public Shared Function GetCatalogoSucursalesOpcionalByGrupoPfl(ByVal Login As String, ByVal Empresa As String, ByVal Opcional As String) As DataTable
-        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoSucursalesPfl_", New SqlParameter("@LOGIN", Login), New SqlParameter("@CLAVE_EMPRESA", Empresa))
+        Return Catalogo("sp_CLS_CATALOGOS_GetCatalogoSucursalesPfl_", New SqlParameter("@LOGIN", Login), New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@OPCIONAL", Opcional))
     End Function
 
 
