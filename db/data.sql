@@ -80,8 +80,9 @@ INSERT INTO dbFESTIVOS (CLAVE_EMPRESA, DIA, MES, DESCRIPCION) VALUES ('01', 1, 1
   ('01', 16, 9, 'INDEPENDENCIA'), ('01', 18, 11, 'REVOLUCION'), ('01', 25, 12, 'NAVIDAD');
 INSERT INTO dbSALARIOSMINIMOS (FECHA, MINIMO_A, MINIMO_B, MINIMO_C) VALUES ('2024-01-01 00:00:00', 248.93, 248.93, 374.89);
 INSERT INTO dbTRABNOMI_ACT (CLAVE_TRABAJADOR, CLAVE_CONCEPTO, CLAVE_PERIODO, CLAVE_EMPRESA, CAP1) VALUES ('1001', 'DIAS', '202402', '01', 16), ('1002', 'DIAS', '202402', '01', 15), ('1003', 'DIAS', '202402', '01', 16);
--- 010: the system's settings and the workers' yearly and bimonthly totals of 2024.
+-- 010: the system's settings, the payroll's general parameters (NC270010) and the workers' yearly and bimonthly totals of 2024.
 INSERT INTO dbSISTEMA VALUES ('ES_INVERT', 'SI');
+INSERT INTO dbPARAMS01 (ID, prima_dominical, dias_acum_ispt) VALUES (1, 25.00, 30);
 INSERT INTO dbTRABACUM_A (CLAVE_TRABAJADOR, CLAVE_CONCEPTO, CLAVE_EMPRESA, ANIO, ANUAL) VALUES
   ('1001', '51', '01', 2024, 512.40), ('1001', 'DIAS', '01', 2024, 15), ('1002', '51', '01', 2024, 830.15), ('1002', 'DIAS', '01', 2024, 15), ('1003', '51', '01', 2024, 301.67), ('1003', 'DIAS', '01', 2024, 15);
 INSERT INTO dbTRABACUM_B (CLAVE_TRABAJADOR, CLAVE_CONCEPTO, CLAVE_EMPRESA, ANIO, bimestre_1) VALUES
@@ -172,6 +173,16 @@ INSERT INTO dbRAMASIMSS VALUES ('1', 'RIESGO DE TRABAJO'), ('2', 'ENFERMEDAD GEN
 INSERT INTO dbRIESGOSTRABAJO VALUES ('1', '1', 'ACCIDENTE DE TRABAJO'), ('1', '2', 'ACCIDENTE EN TRAYECTO'), ('1', '3', 'ENFERMEDAD DE TRABAJO'), ('2', '0', 'NINGUNO'), ('3', '0', 'NINGUNO');
 INSERT INTO dbSECUELASINCAP VALUES ('1', '0', 'NINGUNA'), ('1', '1', 'INCAPACIDAD TEMPORAL'), ('1', '2', 'INCAPACIDAD PERMANENTE PARCIAL'), ('1', '3', 'INCAPACIDAD PERMANENTE TOTAL'),
   ('1', '4', 'DEFUNCION'), ('2', '0', 'NINGUNA'), ('3', '0', 'NINGUNA');
+-- The IMSS causes of a termination, the company's termination types with their cause and classifications, its absence types
+-- (the engine's letters: F, P without pay, C with pay, I sick leave, V vacations; rubroest the statistic, as NC660011 lists them)
+-- and the STPS occupations.
+INSERT INTO dtCAUSAIMSS VALUES ('1', 'TERMINO DE CONTRATO'), ('2', 'SEPARACION VOLUNTARIA'), ('3', 'ABANDONO DE EMPLEO'), ('4', 'DEFUNCION'), ('8', 'RESCISION DE CONTRATO');
+INSERT INTO dbTIPOSBAJA VALUES ('01', '01', 'RENUNCIA VOLUNTARIA', '2'), ('01', '02', 'TERMINO DE CONTRATO', '1'), ('01', '03', 'RESCISION', '8');
+INSERT INTO dbCLASIFBAJAS VALUES ('01', '01', '01', 'MEJOR OFERTA'), ('01', '01', '02', 'MOTIVOS PERSONALES'), ('01', '02', '01', 'FIN DE OBRA'), ('01', '03', '01', 'FALTAS');
+INSERT INTO dbTIPOSAUSENTISMO VALUES ('01', 'C', 'PERMISO CON GOCE', 'SI', 'NO', 0, 'NO', 'SI'), ('01', 'F', 'FALTA', 'NO', 'NO', 1, 'NO', 'NO'),
+  ('01', 'I', 'INCAPACIDAD', 'NO', 'NO', 4, 'NO', 'NO'), ('01', 'P', 'PERMISO SIN GOCE', 'NO', 'NO', 2, 'NO', 'NO'), ('01', 'V', 'VACACIONES', 'SI', 'NO', 0, 'NO', 'SI');
+INSERT INTO dbSTPSOcupaciones (CLAVE, DESCRIPCION) VALUES ('01', 'CULTIVO, CRIANZA Y APROVECHAMIENTO'), ('05', 'PROCESAMIENTO Y FABRICACION'),
+  ('08', 'GESTION Y SOPORTE ADMINISTRATIVO');
 -- Part 002: the workers are no paying company's (ESPAGADORA, which the settlement reads).
 UPDATE dbENC73 SET ESPAGADORA = '0';
 INSERT INTO dbENC49 VALUES (620076, '76', 'D', NULL, 'AGUINALDO ANTICIPADO', NULL, NULL, NULL);

@@ -166,6 +166,19 @@ CREATE TABLE CHECADAS_HC (ID INT, CLAVE_TRABAJADOR VARCHAR(10), FECHA DATETIME, 
 CREATE TABLE BITACORA_USUARIOS (ID INTEGER PRIMARY KEY, FECHA DATETIME, HORA VARCHAR(8), USUARIO VARCHAR(20), EJECUTA VARCHAR(500), DESCRIPCION VARCHAR(2000), NOMBRE_PC VARCHAR(60));
 -- The system's settings by name (ES_INVERT: SI lets the capture screens choose the operation).
 CREATE TABLE dbSISTEMA (PARAMETRO VARCHAR(50) PRIMARY KEY, VALOR VARCHAR(200));
+-- The payroll's general parameters (NC270010), one row, ID 1: amounts and percentages, counts of days, SI/NO flags.
+CREATE TABLE dbPARAMS01 (ID INT PRIMARY KEY, ajuste_neto DECIMAL(18,2) DEFAULT 0, pago_vales INT DEFAULT 0, vales_efectivo BIT DEFAULT 0,
+  vales_finiquito INT DEFAULT 0, vales_confianza DECIMAL(18,2) DEFAULT 0, pvales_confianza DECIMAL(18,2) DEFAULT 0,
+  vales_sindicalizado DECIMAL(18,2) DEFAULT 0, pvales_sindicalizado DECIMAL(18,2) DEFAULT 0, descuenta_comendor BIT DEFAULT 0, n2pns BIT DEFAULT 0,
+  pago_fondo INT DEFAULT 0, pfondo_confianza DECIMAL(18,2) DEFAULT 0, pfondo_sindicalizado DECIMAL(18,2) DEFAULT 0, fondo_finiquito BIT DEFAULT 0,
+  cuota_sindical DECIMAL(18,2) DEFAULT 0, pcuota_sindical DECIMAL(18,2) DEFAULT 0, prima_dominical DECIMAL(18,2) DEFAULT 0,
+  premio_puntualidad DECIMAL(18,2) DEFAULT 0, premio_asistencia DECIMAL(18,2) DEFAULT 0, faltas_premio INT DEFAULT 0, exento_festivo BIT DEFAULT 0,
+  ajuste_mensual BIT DEFAULT 0, cas_finmes BIT DEFAULT 0, ajuste_anual BIT DEFAULT 0, ajuste_ispt_aguin BIT DEFAULT 0, dias_acum_ispt INT DEFAULT 0,
+  tipo_faltas_ano INT DEFAULT 0, incapac_aguin BIT DEFAULT 0, desglosar_imss BIT DEFAULT 0, recorrer_faltas1 INT DEFAULT 0,
+  recorrer_faltas2 INT DEFAULT 0, recorrer_faltas3 INT DEFAULT 0, recorrer_faltas4 INT DEFAULT 0, desc_7_conf BIT DEFAULT 0, desc_7_sind BIT DEFAULT 0,
+  pago_confianza BIT DEFAULT 0, pago_vac BIT DEFAULT 0, vac_cheque BIT DEFAULT 0, pago_prima_vac BIT DEFAULT 0, pago_bajas BIT DEFAULT 0,
+  pago_reingresos BIT DEFAULT 0, imp_renuncia BIT DEFAULT 0, imp_cartafondo BIT DEFAULT 0, ret_imss_minimos BIT DEFAULT 0,
+  prom_comisiones BIT DEFAULT 0, aguinaldo_anual BIT DEFAULT 0, pago_vcac_periodo BIT DEFAULT 0, bisiesto BIT DEFAULT 0);
 -- The help videos of the screens, by program, screen and sequence.
 CREATE TABLE dbVIDEOS (APLICACION VARCHAR(60), PANTALLA VARCHAR(20), SECUENCIA INT, URL VARCHAR(300));
 -- The workers being edited, by company, user and operation (released by ExitTrabajadorenLinea).
@@ -195,13 +208,13 @@ CREATE TABLE dbBLOQUEOPANTALLA (CLAVE_EMPRESA VARCHAR(10), CLAVE_PANTALLA VARCHA
 -- The IMSS causes of a leave.
 CREATE TABLE dtCAUSAIMSS (CLAVE VARCHAR(10), DESCRIPCION VARCHAR(100));
 -- The capture catalogs (CLS_GENERAL.GetCat…): documents of the two kinds (DF, DV), profiles, absence types, termination types
--- and their classifications, banks, materials on loan, federal entities with their payroll tax, schooling levels and grades,
+-- (with their IMSS cause) and their classifications, banks, materials on loan, federal entities with their payroll tax, schooling levels and grades,
 -- trusts, UMA values by date, department categories.
 CREATE TABLE dbDOCUMENTOSVARIOS (TIPO VARCHAR(2), clave VARCHAR(10), descripcion VARCHAR(100));
 CREATE TABLE dbPERFILES (id INTEGER PRIMARY KEY, clave VARCHAR(10), descripcion VARCHAR(100));
 CREATE TABLE dbTIPOSAUSENTISMO (CLAVE_COMPANIA VARCHAR(10), clave VARCHAR(10), descripcion VARCHAR(100), goce VARCHAR(2), modificasup VARCHAR(2),
-  rubrodesc VARCHAR(60), APLICA_VARIABLE VARCHAR(2));
-CREATE TABLE dbTIPOSBAJA (CLAVE_COMPANIA VARCHAR(10), clave VARCHAR(10), descripcion VARCHAR(100));
+  rubroest INT DEFAULT 0, APLICA_VARIABLE VARCHAR(2), APLICA_PTU VARCHAR(2));
+CREATE TABLE dbTIPOSBAJA (CLAVE_COMPANIA VARCHAR(10), clave VARCHAR(10), descripcion VARCHAR(100), CAUSA_IMSS VARCHAR(10));
 CREATE TABLE dbCLASIFBAJAS (CLAVE_COMPANIA VARCHAR(10), CLAVE_TIPO VARCHAR(10), clave VARCHAR(10), descripcion VARCHAR(100));
 CREATE TABLE dbCAT_BANCOS (id INTEGER PRIMARY KEY, clave VARCHAR(10), nombre VARCHAR(100), clave_banco VARCHAR(10), clave_gestora VARCHAR(10),
   clave_prod_nomina VARCHAR(10), clave_prod_vales VARCHAR(10), clave_sucursal VARCHAR(10), cuenta_cargo VARCHAR(30), numero_cliente VARCHAR(30),

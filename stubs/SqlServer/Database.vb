@@ -210,7 +210,7 @@ Public Class Database
 
     ''' <summary>db/procedures/NAME.sql for "NAME", "dbo.NAME" or "[dbo].[NAME]", whatever the case.</summary>
     Private Shared Function ProcedureFile(ByVal name As String) As String
-        name = name.Replace("[", "").Replace("]", "")
+        name = name.Replace("[", "").Replace("]", "").Trim()
         name = name.Substring(name.LastIndexOf("."c) + 1)
         Dim folder As String = Path.Combine(DbFolder, "procedures")
         If Not Directory.Exists(folder) Then Return Nothing
@@ -220,7 +220,7 @@ Public Class Database
     ''' <summary>OBJECT_ID(name) IS NOT NULL: a procedure file, a table or a view of that name.</summary>
     Private Function Exists(ByVal name As String) As Boolean
         If ProcedureFile(name) IsNot Nothing Then Return True
-        name = name.Replace("[", "").Replace("]", "")
+        name = name.Replace("[", "").Replace("]", "").Trim()
         Dim p As New Dictionary(Of String, Object) From {{"@N", name.Substring(name.LastIndexOf("."c) + 1)}}
         Dim rs As ResultSet = DirectCast(Run("SELECT COUNT(*) FROM sqlite_master WHERE name = @N COLLATE NOCASE", p)(0), ResultSet)
         Return CInt(rs.Rows(0)(0)) > 0

@@ -57,14 +57,15 @@ Namespace Global.LORVAVEX.ESPIRIT
             Consulta("sp_CLS_TRABAJADOR_DeleteAusentismo_", New SqlParameter("@ID", Id))
         End Sub
 
-        ''' <summary>The days (fecha) of the closed periods of the worker's payroll type, where no capture is taken.</summary>
+        ''' <summary>The days (fecha) of the closed periods (periodo) of the worker's payroll type, where no capture is taken.</summary>
         Public Function GetFechasBloqueoCalendario() As DataTable
             Dim dt As New DataTable
             dt.Columns.Add("fecha", GetType(Date))
+            dt.Columns.Add("periodo", GetType(String))
             For Each r As DataRow In Consulta("sp_CLS_TRABAJADOR_GetPeriodosCerrados_", New SqlParameter("@CLAVE_TRABAJADOR", Clave.Trim)).Rows
                 Dim d As Date = CDate(r("fecha_inicial")).Date
                 Do While d <= CDate(r("fecha_final")).Date
-                    dt.Rows.Add(d)
+                    dt.Rows.Add(d, r("CLAVE_PERIODO").ToString.Trim)
                     d = d.AddDays(1)
                 Loop
             Next
