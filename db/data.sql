@@ -156,6 +156,9 @@ INSERT INTO dbCAT_GRUPOS (Clave, Nombre) VALUES ('01', 'GRUPO DEMO');
 INSERT INTO dbENC23 VALUES (1, '1', 'RECIBO DE NOMINA', 'Recibos/ReciboUsuario.rpt', '0', '01', 1);
 INSERT INTO dbRECIBOS_CONFIG VALUES ('Recibos/Recibo.rpt', 'Recibos/Recibo.rpt', 'Recibos/Recibo.rpt', 'Recibos/Recibo.rpt');
 INSERT INTO dbRECIBONET_SUCURSAL VALUES ('01', '01', 1);
+-- The receipts of 202401 that ReciboNet stamped (NR990015 synchronizes them), 1003's still pending.
+INSERT INTO RECIBOSTIMBRADOS VALUES ('01', '01', '1', '202401', '1001', 'A1B2C3D4-0001-4000-8000-000000001001', 5487.60, '2024-01-15 00:00:00', '2024-01-16 10:00:00', NULL),
+  ('01', '01', '1', '202401', '1002', 'A1B2C3D4-0002-4000-8000-000000001002', 7419.85, '2024-01-15 00:00:00', '2024-01-16 10:05:00', NULL);
 -- 010 calendars: two federal entities and their payroll tax (NC500010); the ISR table and settings of payroll type 1 (NC520010).
 INSERT INTO dbENTIDADESFED (clave, descripcion, abreviacion, porcentaje) VALUES ('09', 'CIUDAD DE MEXICO', 'CDMX', 3.00), ('15', 'ESTADO DE MEXICO', 'MEX', 3.00);
 UPDATE dbENC46 SET TABLA_ISPT = '55' WHERE NUM_DOC = 1;

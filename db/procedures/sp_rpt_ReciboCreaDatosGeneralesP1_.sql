@@ -1,9 +1,19 @@
--- sp_rpt_ReciboCreaDatosGeneralesP1_ @periodo, @FECHAPAGO, @NOMINACAN, @AGRUPACION, @USUARIO, … (the receipt screens): the lines of
--- the period (perceptions and deductions) of the user's chosen workers, grouped by the screen's grouping, for the receipt reports.
+-- sp_rpt_ReciboCreaDatosGeneralesP1_ @periodo, @FECHAPAGO, @NOMINACAN, @AGRUPACION, @USUARIO, @OPERACION_ORIGEN, @FIN_ACTIVO, @FECHA_I, @FECHA_F, …
+-- (the receipt screens): the lines of the period (perceptions and deductions) of the user's chosen workers, grouped by the screen's
+-- grouping, for the receipt reports; with origin F the lines of their settlements, closed (@FIN_ACTIVO 0) or not (1), terminated
+-- or applied between @FECHA_I and @FECHA_F.
 DELETE FROM rptRECIBO_DATOS WHERE COALESCE(USUARIO, '') = COALESCE(@USUARIO, '');
 INSERT INTO rptRECIBO_DATOS
 SELECT @USUARIO, CASE @AGRUPACION WHEN 'Sucursal' THEN T.cve111 WHEN 'Departamento' THEN T.cve109 WHEN 'Puesto' THEN T.cve110 WHEN 'Tipo Trabajador' THEN T.cve329 ELSE T.cve340 END,
   N.CLAVE_EMPRESA, N.CLAVE_PERIODO, @FECHAPAGO, @NOMINACAN, N.CLAVE_TRABAJADOR, T.txt93 || ' ' || T.txt91 || ' ' || T.txt92, C.cve94, N.CLAVE_CONCEPTO, C.txt79, N.TOTAL
 FROM rptRECIBO_TRABAJADORES R INNER JOIN dbTRABNOMI_ACT N ON N.CLAVE_TRABAJADOR = R.CLAVE_TRABAJADOR INNER JOIN dbENC77 T ON T.cve107 = N.CLAVE_TRABAJADOR
   INNER JOIN dbENC49 C ON C.cve93 = N.CLAVE_CONCEPTO
-WHERE COALESCE(R.USUARIO, '') = COALESCE(@USUARIO, '') AND N.CLAVE_PERIODO = @periodo AND C.cve94 IN ('P', 'D');
+WHERE COALESCE(@OPERACION_ORIGEN, 'N') <> 'F' AND COALESCE(R.USUARIO, '') = COALESCE(@USUARIO, '') AND N.CLAVE_PERIODO = @periodo AND C.cve94 IN ('P', 'D')
+UNION ALL
+SELECT @USUARIO, CASE @AGRUPACION WHEN 'Sucursal' THEN F.CLAVE_SUCURSAL WHEN 'Departamento' THEN F.CLAVE_DEPTO WHEN 'Puesto' THEN F.CLAVE_PUESTO WHEN 'Tipo Trabajador' THEN F.TIPO_FACTOR ELSE F.CLAVE_COMPANIA END,
+  F.CLAVE_COMPANIA, @periodo, @FECHAPAGO, @NOMINACAN, F.CLAVE_TRABAJADOR, T.txt93 || ' ' || T.txt91 || ' ' || T.txt92, C.cve94, D.CLAVE_CONCEPTO, C.txt79, D.TOTAL
+FROM rptRECIBO_TRABAJADORES R INNER JOIN dbFINIQUITOS F ON F.CLAVE_TRABAJADOR = R.CLAVE_TRABAJADOR INNER JOIN dbFINIQUITOSDET D ON D.ID_FINIQUITO = F.ID
+  INNER JOIN dbENC77 T ON T.cve107 = F.CLAVE_TRABAJADOR INNER JOIN dbENC49 C ON C.cve93 = D.CLAVE_CONCEPTO
+WHERE @OPERACION_ORIGEN = 'F' AND COALESCE(R.USUARIO, '') = COALESCE(@USUARIO, '') AND C.cve94 IN ('P', 'D')
+  AND F.CERRADO = CASE @FIN_ACTIVO WHEN 0 THEN 'SI' ELSE 'NO' END
+  AND (date(F.FECHA_BAJA) BETWEEN date(@FECHA_I) AND date(@FECHA_F) OR date(F.FECHA_APLICACION) BETWEEN date(@FECHA_I) AND date(@FECHA_F));
