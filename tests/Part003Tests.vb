@@ -98,6 +98,49 @@ Public Class Part003Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The settlement detail (874) lists the workers with a settlement terminated in the dates, and its Aceptar
+    ''' shows the settlement's lines, not the payroll's.
+    ''' </summary>
+    <Fact>
+    Public Sub TheSettlementDetailShowsTheSettlementsLines()
+        Dim sql As String = gCONFIG.SystemConnectionString
+        Dim hoy As String = Now.ToString("yyyy-MM-dd") & " 00:00:00"
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbFINIQUITOS (ID, CLAVE_TRABAJADOR, CLAVE_COMPANIA, CLAVE_SUCURSAL, TIPO_FACTOR, FECHA_BAJA, FECHA_APLICACION, CERRADO) " &
+            "VALUES (8741, '1002', '01', '01', 'F1', '" & hoy & "', '" & hoy & "', 'NO'); " &
+            "INSERT INTO dbFINIQUITOSDET (ID_FINIQUITO, CLAVE_CONCEPTO, TOTAL) VALUES (8741, '1', 550.00), (8741, '51', 44.10)", sql)
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        Dim archivo As String = Path.GetTempFileName()
+        Try
+            Using F As Form = LORVAVEX.ESPIRIT.REPNOM.SUB_MAIN.GetForma("874")
+                F.Show()
+                Assert.Equal({"1002"}, CType(Control(Of DataGrid)(F, "dtgTrab2").DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("CLAVE_TRABAJADOR"))).ToArray())
+                Part010ReportTests.Mensajes(Sub() Control(Of Button)(F, "btnAceptar").PerformClick(), archivo, F)
+            End Using
+            Dim reporte As String = File.ReadAllText(archivo)
+            Assert.Contains(String.Join(vbTab, "1002", "MARIA GOMEZ MARTINEZ", "P", "1", "SUELDO", "550"), reporte)
+            Assert.Contains(String.Join(vbTab, "D", "51", "ISR", "44.1"), reporte)
+            Assert.DoesNotContain("8250", reporte)
+        Finally
+            File.Delete(archivo)
+            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbFINIQUITOSDET WHERE ID_FINIQUITO = 8741; DELETE FROM dbFINIQUITOS WHERE ID = 8741", sql)
+        End Try
+    End Sub
+
+    ''' <summary>The receipt screens (86B, 850016, 850018) offer the receipt formats alone, not the contract documents beside them.</summary>
+    <Fact>
+    Public Sub TheReceiptFormatsLeaveTheContractsOut()
+        Assert.Equal({"1"}, LORVAVEX.ZALBENO.REPNOM.CLS_CATALOGOS.GetCatalogoRecibos("*").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("cve40"))).ToArray())
+    End Sub
+
+    ''' <summary>995 synchronizes a payroll's stamped receipts by its period, whatever the dates; a settlement's by the dates.</summary>
+    <Fact>
+    Public Sub PayrollReceiptsAreStampedByPeriod()
+        Dim recibos As New LORVAVEX.ESPIRIT.BusinessLayer.CLS_ReciboBAL
+        Assert.Equal(2, recibos.GetRecibosTimbrados("N", "01", "01", "1", "202401", "2026-12-14", "2026-12-14", "TIMBRADOS").Rows.Count)
+        Assert.Empty(recibos.GetRecibosTimbrados("F", "01", "01", "1", "202401", "2026-12-14", "2026-12-14", "TIMBRADOS").Rows)
+    End Sub
+
     Private Shared Function Control(Of T)(ByVal F As Form, ByVal Nombre As String) As T
         Return DirectCast(F.GetType().GetProperty(Nombre, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F), T)
     End Function
