@@ -106,6 +106,7 @@ Public Class Part003Tests
     Public Sub TheSettlementDetailShowsTheSettlementsLines()
         Dim sql As String = gCONFIG.SystemConnectionString
         Dim hoy As String = Now.ToString("yyyy-MM-dd") & " 00:00:00"
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbCAT_GRUPOS (Clave, Nombre) SELECT '01', 'GRUPO DEMO' WHERE NOT EXISTS (SELECT 1 FROM dbCAT_GRUPOS WHERE Clave = '01')", sql)
         LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbFINIQUITOS (ID, CLAVE_TRABAJADOR, CLAVE_COMPANIA, CLAVE_SUCURSAL, TIPO_FACTOR, FECHA_BAJA, FECHA_APLICACION, CERRADO) " &
             "VALUES (8741, '1002', '01', '01', 'F1', '" & hoy & "', '" & hoy & "', 'NO'); " &
             "INSERT INTO dbFINIQUITOSDET (ID_FINIQUITO, CLAVE_CONCEPTO, TOTAL) VALUES (8741, '1', 550.00), (8741, '51', 44.10)", sql)
