@@ -1,4 +1,5 @@
 Namespace ESPIRIT.CAPTURAS
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class NC760011
     Inherits System.Windows.Forms.Form
 

@@ -51,7 +51,6 @@ Public Module SUB_MAIN
             Case "R20" : Return New NR200010
             Case "80" : Return New NC800010
             Case "P200011" : Return New NP200011
-            Case "77" : Return New NC770010
             Case "P22" : Return New NP220010
             Case "82" : Return New NC820010
             Case "ESC" : Return New NCESC0010
