@@ -32,6 +32,9 @@ INSERT INTO dbENC14 VALUES (1, '2024-01-01 00:00:00', 20.40, 1.10, 0.40, 0.70, 0
 INSERT INTO dbENC49 VALUES (1, '1', 'P', NULL, 'SUELDO', 'DIAS', NULL, NULL), (2, '51', 'D', NULL, 'ISR', NULL, NULL, NULL), (3, 'DIAS', 'C', NULL, 'DIAS TRABAJADOS', NULL, NULL, NULL);
 -- Part 008: the worker 1001 supervises 1002 and 1003.
 UPDATE dbENC73 SET REL_CLAVE_SUPERVISOR = '1001' WHERE NUM_DOC IN (2, 3);
+-- 1001's supervisor is 9, sales, the supervisor the employee capture (NC100010) proposes to a new worker; no longer active himself.
+INSERT INTO dbENC77 (NUM_DOC, cve107, txt91, txt93, cve340, cve111, cve343) VALUES (9, '9', 'VENTAS', 'SUPERVISOR', '01', '01', 'NO');
+UPDATE dbENC73 SET REL_CLAVE_SUPERVISOR = '9' WHERE NUM_DOC = 1;
 -- Part 001: a declaration line and its concept.
 INSERT INTO dbDEMRENGLON (renglon, descripcion) VALUES (1, 'SUELDOS, SALARIOS Y CONCEPTOS ASIMILADOS');
 INSERT INTO dbDEMCONFIG (renglon, CLAVE_CONCEPTO, gravado_exento) VALUES (1, '1', 'G');
