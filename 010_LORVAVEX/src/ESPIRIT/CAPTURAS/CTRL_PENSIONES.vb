@@ -187,10 +187,12 @@ Public Class CTRL_PENSIONES
 
             ' With no rows the grid is unbound rather than showing an empty table.
             If dtMOVIMIENTOS.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtMOVIMIENTOS
                 dgDatos.SendToRow(0)
                 dgDatos.Select(0)
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
             End If
         Catch ex As Exception

@@ -346,9 +346,11 @@ Public Class NC290010
             ' With no leaves, the grid is unbound, so CambiaEstadoBotones disables Borrar,
             ' Imprimir and Editar.
             If dtINCAPACIDADES.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtINCAPACIDADES
                 dgDatos.Select(0)
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
             End If
             Call CambiaEstadoBotones()
@@ -415,6 +417,7 @@ Public Class NC290010
                 cmbSecuela.ValueMember = "RAMAS.RAMA_SECUELA.CLAVE_SECUELA"
                 '.............................................
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 txtClave.Enabled = False
                 Me.cmbEmpresa.Enabled = False

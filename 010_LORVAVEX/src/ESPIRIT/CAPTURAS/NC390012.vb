@@ -375,6 +375,7 @@ Partial Public Class NC390012
         ' shows that view, so only this loan's payments are listed.
         dtABONOS.DefaultView.RowFilter = "ID_PRESTAMO = '" & _id_prestamo & "'"
         If (dtABONOS.DefaultView.Count > 0) Then
+            dgDatos.Enabled = True
             dgDatos.DataSource = dtABONOS
 
             '-------Totaliza los abonos realizados a cada prestamo-------' 
@@ -400,6 +401,7 @@ Partial Public Class NC390012
         Else
             btnEditar.Enabled = False
             btnBorrar.Enabled = False
+            dgDatos.Enabled = False
             dgDatos.DataSource = Nothing
         End If
     End Sub

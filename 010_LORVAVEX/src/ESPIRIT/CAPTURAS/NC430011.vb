@@ -273,6 +273,7 @@ Public Class NC430011
         ' With no rows the action buttons are disabled, since btnEditar_Click reads the current
         ' row and would fail on an unbound grid.
         If (dtVENCIMIENTOS.DefaultView.Count > 0) Then
+            dgContratos.Enabled = True
             dgContratos.DataSource = dtVENCIMIENTOS
             btnEditar.Enabled = True
             btnContratos.Enabled = True
@@ -284,6 +285,7 @@ Public Class NC430011
             btnContratos.Enabled = False
             btnDesacumular.Enabled = False
             btnBorrar.Enabled = False
+            dgContratos.Enabled = False
             dgContratos.DataSource = Nothing
         End If
     End Sub
@@ -292,9 +294,11 @@ Public Class NC430011
         dtHISTORICO = CLS_CONTRATOS.GetHistoricoVencimientos2(dtpFechaInicial.Value, dtpFechaFinal.Value)
         Label11.Text = "Empleados : " & dtHISTORICO.Rows.Count
         If (dtHISTORICO.DefaultView.Count > 0) Then
+            dgHistoricos.Enabled = True
             dgHistoricos.DataSource = dtHISTORICO
             dgHistoricos.Select(0)
         Else
+            dgHistoricos.Enabled = False
             dgHistoricos.DataSource = Nothing
         End If
 

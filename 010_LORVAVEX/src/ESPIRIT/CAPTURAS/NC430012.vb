@@ -214,6 +214,7 @@ Public Class NC430012
         '   CARGA DATAGRID
         '
         If dtVENCIMIENTOS.DefaultView.Count > 0 Then
+            dgContratos.Enabled = True
             dgContratos.DataSource = dtVENCIMIENTOS
             ' Edit, generate, delete and undo are enabled only while expiring rows exist.
             ' btnDesacumular on the history tab follows this count, not the history count.
@@ -227,6 +228,7 @@ Public Class NC430012
             btnContratos.Enabled = False
             btnDesacumular.Enabled = False
             btnBorrar.Enabled = False
+            dgContratos.Enabled = False
             dgContratos.DataSource = Nothing
         End If
 
@@ -240,9 +242,11 @@ Public Class NC430012
         '   CARGA DATAGRID
         '
         If dtHISTORICO.DefaultView.Count > 0 Then
+            dgHistoricos.Enabled = True
             dgHistoricos.DataSource = dtHISTORICO
             dgHistoricos.Select(0)
         Else
+            dgHistoricos.Enabled = False
             dgHistoricos.DataSource = Nothing
         End If
 

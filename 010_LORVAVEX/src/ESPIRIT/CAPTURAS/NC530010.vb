@@ -398,6 +398,7 @@ Public Class NC530010
         Try
             dtFACTORES = CLS_CATALOGOS.GetCatalogoTiposFactoresPfl(gUSUARIO.Login.Trim, CveEmpresa.Trim)
             If Not dtFACTORES Is Nothing AndAlso dtFACTORES.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtFACTORES
                 dgDatos.Select(0)
                 btnEditar.Enabled = True
@@ -405,6 +406,7 @@ Public Class NC530010
                 btnExcel.Enabled = True
                 btnCalendario.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

@@ -77,12 +77,14 @@ Public Class NC540010
             ' points at a real record.
             dtCONTRATOS.DefaultView.AllowNew = False
             If Not dtCONTRATOS Is Nothing AndAlso dtCONTRATOS.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtCONTRATOS
                 dgDatos.Select(0)
                 Editar.Enabled = True
                 btnBorrar.Enabled = True
                 btnExportar.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 Editar.Enabled = False
                 btnBorrar.Enabled = False

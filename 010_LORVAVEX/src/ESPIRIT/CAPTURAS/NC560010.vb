@@ -100,6 +100,7 @@ Public Class NC560010
             ' An empty group clears the grid but leaves Nuevo enabled, so a first company can
             ' still be added to it.
             If dtEMPRESAS IsNot Nothing AndAlso dtEMPRESAS.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtEMPRESAS
                 ' Selects the first row so TomaValor has a current row right after a reload.
                 dgDatos.Select(0)
@@ -107,6 +108,7 @@ Public Class NC560010
                 btnBorrar.Enabled = True
                 btnExcel.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

@@ -57,6 +57,7 @@ Public Class NC570010
             ' With no rows, Edit, Delete and Excel are disabled so none can act on an empty
             ' selection.
             If (dtREGPATRONAL IsNot Nothing) AndAlso (dtREGPATRONAL.Rows.Count() > 0) Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtREGPATRONAL
                 ' After rebinding, the binding position is 0; selecting row 0 keeps the highlight
                 ' in step with it.
@@ -65,6 +66,7 @@ Public Class NC570010
                 btnBorrar.Enabled = True
                 btnExcel.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

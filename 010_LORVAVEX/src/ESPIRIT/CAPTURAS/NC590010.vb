@@ -73,12 +73,14 @@ Public Class NC590010
         Try
             dtSUCURSALES = CLS_GENERAL.GetCatParametrosSuc(CveEmpresa.Trim)
             If (dtSUCURSALES IsNot Nothing) AndAlso (dtSUCURSALES.Rows.Count > 0) Then
+                Me.dgDatos.Enabled = True
                 Me.dgDatos.DataSource = dtSUCURSALES
                 ' Highlights the first row so Edit and Delete have a current row to act on.
                 Me.dgDatos.Select(0)
                 Me.btnEditar.Enabled = True
                 Me.btnBorrar.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 Me.btnEditar.Enabled = False
                 Me.btnBorrar.Enabled = False

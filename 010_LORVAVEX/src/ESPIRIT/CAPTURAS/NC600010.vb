@@ -81,6 +81,7 @@ Public Class NC600010
         Try
             dtCENTROCOSTO = CLS_GENERAL.GetCatCentroCosto(CveEmpresa.Trim, "")
             If dtCENTROCOSTO IsNot Nothing AndAlso dtCENTROCOSTO.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtCENTROCOSTO
                 ' Highlights the first row so that the row Edit and Delete act on is visible.
                 dgDatos.Select(0)
@@ -88,6 +89,7 @@ Public Class NC600010
                 btnBorrar.Enabled = True
                 btnExcel.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

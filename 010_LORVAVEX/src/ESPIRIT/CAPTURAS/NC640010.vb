@@ -58,6 +58,7 @@ Partial Public Class NC640010
 
             If Not dtPERFILES Is Nothing AndAlso dtPERFILES.Rows.Count > 0 Then
 
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtPERFILES
 
                 ' The first row is selected so Editar and Borrar have a current row.
@@ -67,6 +68,7 @@ Partial Public Class NC640010
                 btnBorrar.Enabled = True
                 btnExcel.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
 
                 btnEditar.Enabled = False

@@ -209,6 +209,7 @@ Public Class NC650011
             chkAplica.Enabled = False
 
             If Not dtPERSONAL Is Nothing AndAlso dtPERSONAL.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtPERSONAL
                 ' For example 1234 rows show as "1,234" with the default group separator.
                 Label9.Text = "Empleados : " & Format(dtPERSONAL.Rows.Count, "##,##0")
@@ -221,6 +222,7 @@ Public Class NC650011
                 chkAplica.Checked = True
             Else
                 Label9.Text = "Empleados : 0"
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnAfectar.Enabled = False
             End If

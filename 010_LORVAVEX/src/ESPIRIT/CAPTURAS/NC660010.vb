@@ -97,6 +97,7 @@ Namespace ESPIRIT.CAPTURAS
             Try
                 dtTIPOSAUSENTISMOS = CLS_GENERAL.GetCatTiposAusen(CveEmpresa.Trim, "")
                 If Not dtTIPOSAUSENTISMOS Is Nothing AndAlso dtTIPOSAUSENTISMOS.Rows.Count > 0 Then
+                    dgDatos.Enabled = True
                     dgDatos.DataSource = dtTIPOSAUSENTISMOS
                     dgDatos.Select(0)
                     btnEditar.Enabled = True
@@ -105,6 +106,7 @@ Namespace ESPIRIT.CAPTURAS
                 Else
                     ' With no absence types, the grid is cleared and Edit, Delete and Excel are
                     ' turned off.
+                    dgDatos.Enabled = False
                     dgDatos.DataSource = Nothing
                     btnEditar.Enabled = False
                     btnBorrar.Enabled = False

@@ -76,12 +76,14 @@ Public Class NC670010
         Try
             dtMOTIVOSCAMBIOS = CLS_GENERAL.GetCatMotivosCambio(CveEmpresa.Trim, "")
             If dtMOTIVOSCAMBIOS IsNot Nothing AndAlso dtMOTIVOSCAMBIOS.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtMOTIVOSCAMBIOS
                 dgDatos.Select(0)
                 btnEditar.Enabled = True
                 btnBorrar.Enabled = True
                 btnExcel.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

@@ -70,12 +70,14 @@ Public Class NC700010
             ' These Enabled flags are the only thing keeping Editar, Borrar and Excel from running
             ' against an empty grid.
             If Not dtBANCOS Is Nothing AndAlso dtBANCOS.Rows.Count > 0 Then
+                Me.dgDatos.Enabled = True
                 Me.dgDatos.DataSource = dtBANCOS
                 Me.dgDatos.Select(0)
                 Me.btnEditar.Enabled = True
                 Me.btnBorrar.Enabled = True
                 Me.btnExcel.Enabled = True
             Else
+                Me.dgDatos.Enabled = False
                 Me.dgDatos.DataSource = Nothing
                 Me.btnEditar.Enabled = False
                 Me.btnBorrar.Enabled = False

@@ -52,6 +52,7 @@ Partial Public Class NC720010
             ' With Nothing or zero rows the grid is unbound and edit, delete and export are
             ' disabled. Nuevo stays enabled.
             If Not dtENTIDADES Is Nothing AndAlso dtENTIDADES.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtENTIDADES
                 ' Safe only because at least one row exists here.
                 dgDatos.Select(0)
@@ -59,6 +60,7 @@ Partial Public Class NC720010
                 btnBorrar.Enabled = True
                 btnExcel.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

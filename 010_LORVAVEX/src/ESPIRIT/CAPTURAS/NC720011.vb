@@ -73,9 +73,11 @@ Partial Public Class NC720011
 
         ' The grid is bound only when municipalities exist, because Select(0) needs a first row.
         If Not dtMUNICIPIOS Is Nothing AndAlso dtMUNICIPIOS.Rows.Count > 0 Then
+            Me.dgDatos.Enabled = True
             Me.dgDatos.DataSource = dtMUNICIPIOS
             dgDatos.Select(0)
         Else
+            Me.dgDatos.Enabled = False
             Me.dgDatos.DataSource = Nothing
         End If
 

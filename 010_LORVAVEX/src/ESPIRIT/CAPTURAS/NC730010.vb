@@ -66,12 +66,14 @@ Partial Public Class NC730010
             ' A missing or empty result disables Edit, Delete and Excel, so TomaValor and the
             ' export never run against an empty grid.
             If Not dtNIVELES Is Nothing AndAlso dtNIVELES.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtNIVELES
                 dgDatos.Select(0)
                 btnEditar.Enabled = True
                 btnBorrar.Enabled = True
                 btnExcel.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

@@ -69,6 +69,7 @@ Public Class NC750010
         Try
             dtINSTITUTOS = CLS_GENERAL.GetCatInstituciones("", "S")
             If dtINSTITUTOS IsNot Nothing AndAlso dtINSTITUTOS.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtINSTITUTOS
 
                 ' Highlights the first row so a record is already current for Edit and Delete.
@@ -78,6 +79,7 @@ Public Class NC750010
                 btnBorrar.Enabled = True
                 btnExcel.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

@@ -71,6 +71,7 @@ Public Class NC760010
             ' data source, the export reports that there is nothing to send.
             If Not dtGRUPOS Is Nothing AndAlso dtGRUPOS.Rows.Count > 0 Then
 
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtGRUPOS
                 ' Selecting the first row gives edit and delete a current record right after
                 ' loading.
@@ -81,6 +82,7 @@ Public Class NC760010
 
             Else
 
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

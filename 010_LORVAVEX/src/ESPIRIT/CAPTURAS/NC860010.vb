@@ -49,10 +49,12 @@ Partial Public Class NC860010
 		Try
 			Me.dtSALMIN = CLS_GENERAL.GetCatSalarioMinimo(0)
 			If Not dtSALMIN Is Nothing AndAlso dtSALMIN.Rows.Count > 0 Then
+				dgDatos.Enabled = True
 				dgDatos.DataSource = dtSALMIN
 				' After each reload the first row is selected.
 				dgDatos.Select(0)
 			Else
+				dgDatos.Enabled = False
 				dgDatos.DataSource = Nothing
 			End If
 			' Edit, Delete and Excel are enabled only when the catalogue returned at least one

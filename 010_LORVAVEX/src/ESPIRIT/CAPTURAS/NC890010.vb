@@ -100,6 +100,7 @@ Public Class NC890010
             dtPUESTOS = CLS_GENERAL.GetCatPuestosUnico(CveEmpresa.Trim, "")
 
             If Not dtPUESTOS Is Nothing AndAlso dtPUESTOS.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtPUESTOS
                 ' Selecting the first row gives TomaValor a current row to read.
                 dgDatos.Select(0)
@@ -109,6 +110,7 @@ Public Class NC890010
             Else
                 ' Clearing the grid keeps the previous company's positions from showing. Edit,
                 ' delete and export are disabled because there is no row.
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

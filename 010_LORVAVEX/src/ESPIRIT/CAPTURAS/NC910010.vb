@@ -280,9 +280,11 @@ Public Class NC910010
             ' An empty or missing result clears the grid, so Excel then reports that there is
             ' nothing to export.
             If Not ds Is Nothing AndAlso ds.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = ds
                 dgDatos.Select(0)
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
             End If
 

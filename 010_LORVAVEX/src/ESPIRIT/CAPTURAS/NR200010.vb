@@ -218,12 +218,14 @@ Public Class NR200010
             ' query can be exported.
             If Not oDtsDatos Is Nothing AndAlso oDtsDatos.Rows.Count > 0 Then
                 _ProcedeConsulta = True
+                dgDatos.Enabled = True
                 dgDatos.DataSource = oDtsDatos
                 Me.SetTableStyle_()
                 Habilita(True)
             Else
                 _ProcedeConsulta = False
                 MessageBox.Show("No Existe Informacion a Mostrar", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 Habilita(False)
             End If

@@ -257,6 +257,7 @@ Public Class CTRL_INFONAVIT
             ' With no movements, add, edit and delete are disabled, so only the new-credit button
             ' stays usable. This overrides whatever EnableControles last set.
             If dtMOVIMIENTOS.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtMOVIMIENTOS
                 dgDatos.SendToRow(0)
                 dgDatos.Select(0)
@@ -265,6 +266,7 @@ Public Class CTRL_INFONAVIT
                 btnEditar.Enabled = True
                 btnBorrar.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
 
                 btnAgregar.Enabled = False

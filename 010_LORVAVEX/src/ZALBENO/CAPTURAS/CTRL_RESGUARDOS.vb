@@ -157,6 +157,7 @@ Public Class CTRL_RESGUARDOS
 
             If dtMATERIALES.Rows.Count > 0 Then
 
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtMATERIALES
                 ' After each reload the position returns to the first row, so the total and any
                 ' edit start there.
@@ -171,6 +172,7 @@ Public Class CTRL_RESGUARDOS
             Else
 
                 ' With no rows Editar and Borrar are disabled, but lblTotal keeps its last text.
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

@@ -618,6 +618,7 @@ Public Class NC390011
         dtTRABAJADOR_CONCEPTOS.DefaultView.RowFilter = "CLAVE_TRABAJADOR = '" & mPRESTAMOS.ClaveTrabajador & "'"
 
         If dtTRABAJADOR_CONCEPTOS.DefaultView.Count > 0 Then
+            dgDatos.Enabled = True
             dgDatos.DataSource = dtTRABAJADOR_CONCEPTOS
             HabilitaDesa2(True)
             dgDatos.Select(0)
@@ -635,6 +636,7 @@ Public Class NC390011
         Else
             ' With no rows the grid is cleared and row actions are disabled.
             HabilitaDesa2(False)
+            dgDatos.Enabled = False
             dgDatos.DataSource = Nothing
         End If
     End Sub

@@ -365,6 +365,7 @@ Public Class NC390013
                         SetConceptosTrabajador()
 
                     Else
+                        dgDatos.Enabled = False
                         dgDatos.DataSource = Nothing
                         MessageBox.Show("Clave del Trabajador no existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
@@ -387,6 +388,7 @@ Public Class NC390013
         dtTRABAJADOR_CONCEPTOS.DefaultView.RowFilter = "CLAVE_TRABAJADOR = '" & mPRESTAMOS.ClaveTrabajador & "'"
 
         If dtTRABAJADOR_CONCEPTOS.DefaultView.Count > 0 Then
+            dgDatos.Enabled = True
             dgDatos.DataSource = dtTRABAJADOR_CONCEPTOS
 
             dgDatos.Select(0)
@@ -396,6 +398,7 @@ Public Class NC390013
 
         Else
             btnTransferir.Enabled = False
+            dgDatos.Enabled = False
             dgDatos.DataSource = Nothing
         End If
 

@@ -391,6 +391,7 @@ Public Class NC430010
         ' 9999 or 0.
         dtVENCIMIENTOS = CLS_CONTRATOS.GetVencimientosContratos(Me.dtpFechaInicial.Value, Me.dtpFechaFinal.Value, CInt(Me.txtDuracion.Text.Trim))
         If dtVENCIMIENTOS.DefaultView.Count > 0 Then
+            Me.dgContratos.Enabled = True
             Me.dgContratos.DataSource = dtVENCIMIENTOS
             Me.btnEditar.Enabled = True
             Me.btnContratos.Enabled = True
@@ -398,6 +399,7 @@ Public Class NC430010
         Else
             Me.btnEditar.Enabled = False
             Me.btnContratos.Enabled = False
+            Me.dgContratos.Enabled = False
             Me.dgContratos.DataSource = Nothing
         End If
     End Sub
@@ -405,6 +407,7 @@ Public Class NC430010
     Public Sub GetCatalogoHistorico()
         dtHISTORICO = CLS_CONTRATOS.GetHistoricoVencimientos(Me.dtpFechaInicial.Value, Me.dtpFechaFinal.Value)
         If dtHISTORICO.DefaultView.Count > 0 Then
+            Me.dgHistoricos.Enabled = True
             Me.dgHistoricos.DataSource = dtHISTORICO
             Me.btnDesacumular.Enabled = True
             Me.btnReporte.Enabled = True
@@ -412,6 +415,7 @@ Public Class NC430010
         Else
             Me.btnDesacumular.Enabled = False
             Me.btnReporte.Enabled = False
+            Me.dgHistoricos.Enabled = False
             Me.dgHistoricos.DataSource = Nothing
         End If
     End Sub

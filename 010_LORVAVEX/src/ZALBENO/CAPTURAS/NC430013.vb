@@ -123,9 +123,11 @@ Public Class NC430013
         Me.Label11.Text = "Empleados : " & dtHISTORICO.Rows.Count
 
         If dtHISTORICO.DefaultView.Count > 0 Then
+            dgHistoricos.Enabled = True
             dgHistoricos.DataSource = dtHISTORICO
             dgHistoricos.Select(0)
         Else
+            dgHistoricos.Enabled = False
             dgHistoricos.DataSource = Nothing
         End If
 

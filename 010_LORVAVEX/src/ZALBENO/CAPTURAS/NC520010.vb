@@ -449,6 +449,7 @@ Public Class NC520010
             ' allows.
             dtFRECUENCIAS = CLS_PERIODO.GetFrecuenciasPagoPfl(CveEmpresa.Trim, gUSUARIO.Login.Trim)
             If Not dtFRECUENCIAS Is Nothing AndAlso dtFRECUENCIAS.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtFRECUENCIAS
                 dgDatos.Select(0)
                 btnEditar.Enabled = True
@@ -456,6 +457,7 @@ Public Class NC520010
                 btnExcel.Enabled = True
                 btnCalendario.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

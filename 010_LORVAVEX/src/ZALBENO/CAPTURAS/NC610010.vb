@@ -114,6 +114,7 @@ Public Class NC610010
             ' With no departments the grid is unbound and Editar, Borrar and Excel are disabled.
             ' Nuevo stays enabled so one can be added.
             If Not dtDEPARTAMENTOS Is Nothing AndAlso dtDEPARTAMENTOS.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtDEPARTAMENTOS
                 dgDatos.Select(0)
 
@@ -122,6 +123,7 @@ Public Class NC610010
                 btnExcel.Enabled = True
 
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

@@ -112,6 +112,7 @@ Partial Public Class NC620010
             Else
                 cmbDepartamentos.Enabled = False
                 cmbDepartamentos.DataSource = Nothing
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnNuevo.Enabled = False
                 btnEditar.Enabled = False
@@ -132,6 +133,7 @@ Partial Public Class NC620010
             _desDepto = cmbDepartamentos.Text.Trim
             dtPUESTOS = CLS_GENERAL.GetCatPuestos(CveEmpresa.Trim, CveDepto.Trim, "")
             If dtPUESTOS IsNot Nothing AndAlso dtPUESTOS.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtPUESTOS
                 ' Selects the first row so Editar and Borrar act on a row.
                 dgDatos.Select(0)
@@ -140,6 +142,7 @@ Partial Public Class NC620010
                 btnExcel.Enabled = True
 
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False

@@ -70,12 +70,14 @@ Partial Public Class NC630010
             ' When the result is Nothing or has no rows, the grid is unbound and edit, delete and
             ' export are disabled.
             If dtPERFILES IsNot Nothing AndAlso dtPERFILES.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtPERFILES
                 dgDatos.Select(0)
                 btnEditar.Enabled = True
                 btnBorrar.Enabled = True
                 btnExcel.Enabled = True
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnEditar.Enabled = False
                 btnBorrar.Enabled = False
