@@ -664,7 +664,9 @@ Public Class NR87A013
 
         ' Grids and the count are cleared first, so an empty result leaves no earlier selection
         ' behind.
+        dtgTrab1.Enabled = False
         dtgTrab1.DataSource = Nothing
+        dtgTrab2.Enabled = False
         dtgTrab2.DataSource = Nothing
         Label11.Text = "Empleados: 0"
         '*********** TERMINO DE FILTROS ORIGINALES;
@@ -693,7 +695,9 @@ Public Class NR87A013
             dtTrabajadoresFiltrados.DefaultView.Sort = "CLAVE_TRABAJADOR"
             dtTrabajadoresFiltrados.DefaultView.AllowNew = False
 
+            dtgTrab1.Enabled = True
             dtgTrab1.DataSource = dtTrabajadoresFiltrados
+            dtgTrab2.Enabled = True
             dtgTrab2.DataSource = dtTRABAJADORES
 
             Label11.Text = "Empleados: " & dtTRABAJADORES.Rows.Count

@@ -75,6 +75,7 @@ Partial Public Class NR720010
         Try
             ' The grid is detached before dt is replaced. If the export fails, the grid is left
             ' blank rather than showing the previous catalog's rows next to a failure message.
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
 
             With sp
@@ -193,6 +194,7 @@ Partial Public Class NR720010
         Dim sp As New CLS_CATALOGOS
 
         Try
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
 
             With sp
@@ -358,6 +360,7 @@ Partial Public Class NR720010
         Dim sp As New CLS_CATALOGOS
 
         Try
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
 
             With sp
@@ -505,6 +508,7 @@ Partial Public Class NR720010
         Dim sp As New CLS_CATALOGOS
 
         Try
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
 
             With sp
@@ -536,6 +540,7 @@ Partial Public Class NR720010
         Dim sp As New CLS_CATALOGOS
 
         Try
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
 
             With sp

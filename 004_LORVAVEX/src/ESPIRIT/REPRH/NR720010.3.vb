@@ -545,6 +545,7 @@ Partial Public Class NR720010
         Try
             ' The grid is unbound before anything else runs, so if a later step throws it stays
             ' empty instead of showing the previous result.
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
 
             ' The combo index picks the filter flag: 0 gives "SI", 1 gives "NO", 2 gives "*". Any

@@ -128,6 +128,7 @@ Partial Public Class NR720010
         Dim AddCol As Object = New DataGridTextBoxColumn
         Dim tableStyle As Object = New DataGridTableStyle
         ' Binds the grid and drops any earlier table styles before new column styles are built.
+        DataGrid1.Enabled = dt.Rows.Count > 0
         DataGrid1.DataSource = dt
         DataGrid1.TableStyles.Clear()
         tableStyle.MappingName = dt.TableName
@@ -178,6 +179,7 @@ Partial Public Class NR720010
     ''' the catalog import (NR700010) reads.
     ''' </summary>
     Private Sub cmbCatalogo_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbCatalogo.SelectedIndexChanged
+        DataGrid1.Enabled = False
         DataGrid1.DataSource = Nothing
         Label3.Text = "Registros : 0"
         Select Case cmbCatalogo.SelectedIndex

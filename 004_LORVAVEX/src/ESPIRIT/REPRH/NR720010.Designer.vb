@@ -93,6 +93,7 @@ Partial Public Class NR720010
         Me.Panel4.Location = New System.Drawing.Point(8, 186)
         Me.Panel4.Size = New System.Drawing.Size(584, 256)
         Me.DataGrid1.DataMember = ""
+        Me.DataGrid1.Enabled = False
         Me.DataGrid1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.DataGrid1.HeaderForeColor = System.Drawing.SystemColors.ControlText
         Me.DataGrid1.TableStyles.Add(Me.DataGridTableStyle1)

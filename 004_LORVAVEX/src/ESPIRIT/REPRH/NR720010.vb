@@ -292,6 +292,7 @@ Partial Public Class NR720010
 
             ' The grid is detached before Me.dt is replaced. If the export call throws, the grid
             ' is left with no data source instead of showing the previous catalog's rows.
+            Me.DataGrid1.Enabled = False
             Me.DataGrid1.DataSource = Nothing
 
             With oDatos
@@ -573,6 +574,7 @@ Partial Public Class NR720010
 
             ' Detached first so a failed export leaves the grid unbound rather than showing stale
             ' rows.
+            Me.DataGrid1.Enabled = False
             Me.DataGrid1.DataSource = Nothing
 
             With oDatos
@@ -666,6 +668,7 @@ Partial Public Class NR720010
 
             ' Detached first so a failed export leaves the grid unbound rather than showing stale
             ' rows.
+            Me.DataGrid1.Enabled = False
             Me.DataGrid1.DataSource = Nothing
 
             With oDatos

@@ -145,6 +145,7 @@ Partial Public Class NR720010
         Try
             ' The grid is unbound first, so after a failure it stays empty instead of showing the
             ' previous export.
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
             ' Maps the combo position to the activo filter: 0 gives "SI", 1 gives "NO" and 2 gives
             ' "*". The order of the combo's items must stay in step with this mapping.
@@ -252,6 +253,7 @@ Partial Public Class NR720010
         Dim N As New CLS_CATALOGOS
         Dim msj As String
         Try
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
             If cmbPersonal.SelectedIndex = 0 Then
                 msj = "SI"
@@ -341,6 +343,7 @@ Partial Public Class NR720010
         Dim N As New CLS_CATALOGOS
         Dim msj As String
         Try
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
             If cmbPersonal.SelectedIndex = 0 Then
                 msj = "SI"
@@ -476,6 +479,7 @@ Partial Public Class NR720010
         Dim N As New CLS_CATALOGOS
         Dim msj As String
         Try
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
             If cmbPersonal.SelectedIndex = 0 Then
                 msj = "SI"
@@ -614,6 +618,7 @@ Partial Public Class NR720010
         Dim N As New CLS_CATALOGOS
         Dim msj As String
         Try
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
             If cmbPersonal.SelectedIndex = 0 Then
                 msj = "SI"

@@ -136,6 +136,7 @@ Partial Public Class NR720010
 
             ' The grid is unbound before the fetch. A failed run then leaves it empty, so it
             ' cannot keep showing, or exporting, the previous result.
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
 
             ' The three options map to "SI", "NO" and "*" by position, so reordering the items in
@@ -324,6 +325,7 @@ Partial Public Class NR720010
 
         Try
 
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
 
             ' Same index mapping as in the other two export routines. A change to the list order
@@ -536,6 +538,7 @@ Partial Public Class NR720010
 
         Try
 
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
 
             ' Same mapping again. Index -1 leaves Activos as Nothing, and the Trim below sends
@@ -608,6 +611,7 @@ Partial Public Class NR720010
 
             ' The grid is unbound only after a successful export. On failure the rows stay bound
             ' and can be exported again.
+            DataGrid1.Enabled = False
             DataGrid1.DataSource = Nothing
 
         Catch ex As Exception

@@ -183,6 +183,7 @@ Public Class CTRL_TRABAJADORES
             Label5.Enabled = False
             txtClave.Enabled = False
             btnAceptar.Enabled = False
+            Me.dgDatos.Enabled = False
             Me.dgDatos.DataSource = Nothing
             lblTotal.Text = "Empleados : " &
                                   "0"
@@ -336,6 +337,7 @@ Public Class CTRL_TRABAJADORES
             If Not dtTRABAJADORES Is Nothing AndAlso dtTRABAJADORES.Rows.Count > 0 Then
                 ' Without this the DataGrid would show an empty new-row line at the bottom.
                 dtTRABAJADORES.DefaultView.AllowNew = False
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtTRABAJADORES
                 dgDatos.Select(0)
 
@@ -379,6 +381,7 @@ Public Class CTRL_TRABAJADORES
                 FiltroMuestra()
 
             Else
+                dgDatos.Enabled = False
                 dgDatos.DataSource = Nothing
                 btnAceptar.Enabled = False
                 txtClave.Enabled = False

@@ -674,6 +674,7 @@ Public Class NC290010
     Private Sub btnOtraCon_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOtraCon.Click
         ' Unbinding the grid and clearing the key returns the screen to its starting state, ready
         ' for another employee.
+        dgDatos.Enabled = False
         dgDatos.DataSource = Nothing
         txtClave.Text = ""
         lblNombre.Text = ""

@@ -493,6 +493,7 @@ Public Class NC310010
         lblFechaIngreso.Text = ""
         picFoto.Image = Nothing
         dtINTEGRACION = Nothing
+        dgDatos.Enabled = False
         dgDatos.DataSource = Nothing
         picEmpActivo.Visible = False
         picEmpBaja.Visible = False
@@ -519,6 +520,7 @@ Public Class NC310010
             ' start date.
             dt = mTRABAJADOR.GetVacacionesByPagoDe("T")
             If dt.Rows.Count > 0 Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dt
                 btnBorrar.Enabled = True
                 dtVACACIONES = dt

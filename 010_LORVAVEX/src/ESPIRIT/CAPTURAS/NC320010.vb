@@ -228,6 +228,7 @@ Public Class NC320010
             ' worker is loaded.
             _Cargado = False
             MessageBox.Show("Información actualizada", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            dgDatos.Enabled = False
             dgDatos.DataSource = Nothing 'limpia el data
             ' Focusing cmbTipo means its next LostFocus reloads the grid through SetAusentismo.
             cmbTipo.Focus()
@@ -297,6 +298,7 @@ Public Class NC320010
         ' Stops the grid from showing an empty row for new entries; rows are only added through
         ' btnAceptar.
         dtAUSENTISMOS.DefaultView.AllowNew = False
+        dgDatos.Enabled = True
         dgDatos.DataSource = dtAUSENTISMOS
         If dtAUSENTISMOS.Rows.Count > 0 Then
             dgDatos.Select(dtAUSENTISMOS.Rows.Count - 1)

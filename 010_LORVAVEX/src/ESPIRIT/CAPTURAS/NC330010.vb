@@ -316,6 +316,7 @@ Public Class NC330010
         dtpFechaInicial.Value = Date.Now
         txtDuracion.Text = "1"
 
+        dgContratos.Enabled = False
         dgContratos.DataSource = Nothing
     End Sub
 
@@ -360,6 +361,7 @@ Public Class NC330010
         ' AllowNew False keeps the grid from offering an empty insert row.
         dt_contratos.DefaultView.AllowNew = False
 
+        Me.dgContratos.Enabled = True
         Me.dgContratos.DataSource = dt_contratos
 
         With mTRABAJADOR
@@ -741,6 +743,7 @@ Public Class NC330010
             dtContratos.DefaultView.AllowNew = False
         End If
 
+        Me.dgContratos.Enabled = True
         Me.dgContratos.DataSource = dtContratos
 
         If dtContratos.Rows.Count > 0 Then

@@ -335,6 +335,7 @@ Public Class NC330011
         lblDocumento.Text = ""
         dtpFechaInicial.Value = DateTime.Now
         txtDuracion.Text = "1"
+        dgContratos.Enabled = False
         dgContratos.DataSource = Nothing
 
     End Sub
@@ -387,6 +388,7 @@ Public Class NC330011
 
         ' Keeps the grid from offering an empty row for new entries.
         dtCONTRATOS.DefaultView.AllowNew = False
+        dgContratos.Enabled = True
         dgContratos.DataSource = dtCONTRATOS
 
         With mTRABAJADOR
@@ -785,6 +787,7 @@ Public Class NC330011
             dtCONTRATOS.DefaultView.AllowNew = False
         End If
 
+        dgContratos.Enabled = True
         dgContratos.DataSource = dtCONTRATOS
 
         If dtCONTRATOS.Rows.Count > 0 Then

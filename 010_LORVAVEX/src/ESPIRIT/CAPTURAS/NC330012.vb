@@ -425,6 +425,7 @@ Public Class NC330012
         picFoto.Image = Nothing
         dtpFechaInicial.Value = DateTime.Now
         txtDuracion.Text = "1"
+        dgContratos.Enabled = False
         dgContratos.DataSource = Nothing
     End Sub
 
@@ -472,6 +473,7 @@ Public Class NC330012
 
             ' AllowNew off keeps the grid from showing an empty new-row line.
             dt.DefaultView.AllowNew = False
+            dgContratos.Enabled = True
             dgContratos.DataSource = dt
 
             With mTRABAJADOR
@@ -775,6 +777,7 @@ Public Class NC330012
         Dim dt As DataTable = CLS_CONTRATOS.GetContratosByTrabajadorByEmpresa(txtClave.Text.Trim, chkDetalle.Checked, FiltroEmpresa.Trim)
 
         dt.DefaultView.AllowNew = False
+        dgContratos.Enabled = True
         dgContratos.DataSource = dt
 
         If dt.Rows.Count > 0 Then

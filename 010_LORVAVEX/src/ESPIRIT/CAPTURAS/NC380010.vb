@@ -331,6 +331,7 @@ Public Class NC380010
         picFoto.Image = Nothing
         picEstatusActivo.Visible = False
         picEstatusInactivo.Visible = False
+        dgDatos.Enabled = False
         dgDatos.DataSource = Nothing
         ' CalcSemana is also called directly because ValueChanged fires only when the value
         ' actually changes.
@@ -720,6 +721,7 @@ Public Class NC380010
                 Me.dtEXTRA = Me.mTRABAJADOR.GetTiempoExtraByEjercicio(CInt(Me.cmbEjercicio.Text.Trim()))
                 ' Stops the grid from showing a blank row for new entries.
                 Me.dtEXTRA.DefaultView.AllowNew = False
+                Me.dgDatos.Enabled = True
                 Me.dgDatos.DataSource = Me.dtEXTRA
             End If
 

@@ -208,6 +208,7 @@ Public Class NC420010
             drCol.DataType = GetType(Double)
             dtConceptos.Columns.Add(drCol)
 
+            dgDatos.Enabled = True
             dgDatos.DataSource = dtConceptos
 
         Catch ex As Exception
@@ -389,6 +390,7 @@ Public Class NC420010
 
             dtTEMP = CLS_CONCEPTO.GetNominaByTrabajador3(FiltroEmpresa.Trim, FiltroNomina.Trim, ClaveTrabajador.Trim)
             If Not dtTEMP Is Nothing Then
+                dgDatos.Enabled = True
                 dgDatos.DataSource = dtTEMP
                 ' Highlights the first row.
                 dgDatos.Select(0)
@@ -443,6 +445,7 @@ Public Class NC420010
         btnExcel.Enabled = False
         picFoto.Image = Nothing
 
+        dgDatos.Enabled = False
         dgDatos.DataSource = Nothing
 
     End Sub

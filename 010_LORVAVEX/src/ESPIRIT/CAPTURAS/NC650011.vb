@@ -338,6 +338,7 @@ Public Class NC650011
         CLS_GENERAL.ActualizaTrabajadoresMovsMasivos("A", "", _TipoBaja.Trim, _ClasificacionBaja.Trim)
         CreaBitacora()
         ' Clearing the grid and disabling the button keeps the same batch from being sent twice.
+        dgDatos.Enabled = False
         dgDatos.DataSource = Nothing
         btnAfectar.Enabled = False
 

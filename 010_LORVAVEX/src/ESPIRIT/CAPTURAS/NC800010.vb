@@ -144,12 +144,14 @@ Public Class NC800010
         ' whichever of the two grids was refreshed last.
         dtTRABAJADORES = CLS_CATALOGOS.GetTrabajadoresTodosEmpresaSucursalByGrupoPfl(FiltroEmpresa.Trim, FiltroSucursal.Trim)
         If Not (dtTRABAJADORES Is Nothing) AndAlso dtTRABAJADORES.Rows.Count > 0 Then
+            dgDatos.Enabled = True
             dgDatos.DataSource = dtTRABAJADORES
             dgDatos.Select(0)
             btnEditar.Enabled = True
             btnBorrar.Enabled = True
             btnExcel.Enabled = True
         Else
+            dgDatos.Enabled = False
             dgDatos.DataSource = Nothing
             btnEditar.Enabled = False
             btnBorrar.Enabled = False
@@ -163,12 +165,14 @@ Public Class NC800010
         ' and after an accepted percentage.
         dtTRABAJADORESPRO = CLS_CATALOGOS.GetConfigTrabajadoresProrrateo(FiltroEmpresaPRO.Trim, FiltroSucursalPRO.Trim)
         If Not (dtTRABAJADORESPRO Is Nothing) AndAlso dtTRABAJADORESPRO.Rows.Count > 0 Then
+            dgProrrateo.Enabled = True
             dgProrrateo.DataSource = dtTRABAJADORESPRO
             dgProrrateo.Select(0)
             btnEditar.Enabled = True
             btnBorrar.Enabled = True
             btnExcel.Enabled = True
         Else
+            dgProrrateo.Enabled = False
             dgProrrateo.DataSource = Nothing
             btnEditar.Enabled = False
             btnBorrar.Enabled = False

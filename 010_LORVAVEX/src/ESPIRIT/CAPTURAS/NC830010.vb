@@ -70,6 +70,7 @@ Public Class NC830010
     End Sub
 
     Private Sub btnConsultar_Click(sender As Object, e As EventArgs) Handles btnConsultar.Click
+        dgDatos.Enabled = False
         dgDatos.DataSource = Nothing
         ' The date filter is passed as "SI"/"NO" text. Both dates are always sent, even when the
         ' range is not applied. The criteria are trimmed, so an all-blank field arrives as an
@@ -80,6 +81,7 @@ Public Class NC830010
         ' The audit record is written only when the search returns rows. A search with no results
         ' leaves no audit entry.
         If (dtBITACORA IsNot Nothing) AndAlso (dtBITACORA.Rows.Count > 0) Then
+            dgDatos.Enabled = True
             dgDatos.DataSource = dtBITACORA
             CreaBitacora()
         End If
@@ -165,6 +167,7 @@ Public Class NC830010
     ''' </summary>
     Private Sub btnGrabar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGrabar.Click
         txtClave.Enabled = True
+        dgDatos.Enabled = False
         dgDatos.DataSource = Nothing
         dtpDel.Value = Now.Date()
         dtpAl.Value = Now.Date()

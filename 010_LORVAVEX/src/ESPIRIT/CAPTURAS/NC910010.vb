@@ -299,6 +299,7 @@ Public Class NC910010
     ''' Clearing the data keeps the grid and the export from showing rows under a mismatched column.
     ''' </summary>
     Private Sub cmbBuscar_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbBuscar.SelectedIndexChanged
+        dgDatos.Enabled = False
         dgDatos.DataSource = Nothing
         txtBuscar.Text = ""
     End Sub

@@ -394,6 +394,7 @@ Public Class NR200010
         Try
 
             ' Cleared first so a failed query leaves no stale result on screen.
+            dgDatos.Enabled = False
             dgDatos.DataSource = Nothing
 
             Dim items As CheckedListBox.CheckedItemCollection
@@ -450,6 +451,7 @@ Public Class NR200010
 
     Private Sub btnRefresacar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRefresacar.Click
         '*********************************************************************************
+        dgDatos.Enabled = False
         dgDatos.DataSource = Nothing
         Habilita(False)
         '*********************************************************************************
@@ -562,6 +564,7 @@ Public Class NR200010
     Private Sub tcOperacion_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tcOperacion.SelectedIndexChanged
         ValidaOperacion()
         ' A result belongs to one operation mode, so changing tab discards it and disables export.
+        dgDatos.Enabled = False
         dgDatos.DataSource = Nothing
         Habilita(False)
     End Sub

@@ -903,6 +903,7 @@ Public Class NC390011
         lblFechaIngreso.Text = ""
         lblTipoFactor.Text = ""
         picFoto.Image = Nothing
+        dgDatos.Enabled = False
         dgDatos.DataSource = Nothing
         LimpiaCamposConceptos_()
 

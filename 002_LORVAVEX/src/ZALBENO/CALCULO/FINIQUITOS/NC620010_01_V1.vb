@@ -321,9 +321,11 @@ Partial Public Class NC620010_01
             ' A null table and an empty table both clear the grid. Otherwise the first row is
             ' selected.
             If Not dtSALDOS Is Nothing AndAlso dtSALDOS.Rows.Count > 0 Then
+                dgSaldos.Enabled = True
                 dgSaldos.DataSource = dtSALDOS
                 dgSaldos.Select(0)
             Else
+                dgSaldos.Enabled = False
                 dgSaldos.DataSource = Nothing
             End If
         Catch ex As Exception
