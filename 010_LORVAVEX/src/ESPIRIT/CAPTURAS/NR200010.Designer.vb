@@ -139,6 +139,7 @@ Partial Class NR200010
         '
         Me.dgDatos.CaptionVisible = False
         Me.dgDatos.DataMember = ""
+        Me.dgDatos.Enabled = False
         Me.dgDatos.HeaderForeColor = System.Drawing.SystemColors.ControlText
         Me.dgDatos.Location = New System.Drawing.Point(337, 157)
         Me.dgDatos.Name = "dgDatos"
