@@ -403,18 +403,16 @@ Public Class NC290010
                 ' every child key must exist there, or Add throws.
                 Ds.Relations.Add("RAMA_RIESGO", Ds.Tables("RAMAS").Columns("CLAVE_RAMA"), Ds.Tables("RIESGOS").Columns("CLAVE_RAMA"))
                 Ds.Relations.Add("RAMA_SECUELA", Ds.Tables("RAMAS").Columns("CLAVE_RAMA"), Ds.Tables("SECUELAS").Columns("CLAVE_RAMA"))
-                cmbRama.DataSource = Ds
-                cmbRama.DisplayMember = "RAMAS.descripcion"
-                cmbRama.ValueMember = "RAMAS.CLAVE_RAMA"
-                ' All three combos share the same DataSet, so they share one binding position.
-                ' Binding through the relation paths means riesgo and secuela only list rows
-                ' belonging to the rama currently selected in cmbRama.
-                cmbRiesgo.DataSource = Ds
-                cmbRiesgo.DisplayMember = "RAMAS.RAMA_RIESGO.descripcion"
-                cmbRiesgo.ValueMember = "RAMAS.RAMA_RIESGO.CLAVE_RIESGO"
-                cmbSecuela.DataSource = Ds
-                cmbSecuela.DisplayMember = "RAMAS.RAMA_SECUELA.descripcion"
-                cmbSecuela.ValueMember = "RAMAS.RAMA_SECUELA.CLAVE_SECUELA"
+                cmbRama.DisplayMember = "descripcion"
+                cmbRama.ValueMember = "CLAVE_RAMA"
+                cmbRama.DataSource = Ds.Tables("RAMAS")
+                ' Riesgo and secuela only list the rows of the rama selected in cmbRama, through the
+                ' relations (cmbRama_SelectedIndexChanged; Mono's combos follow no relation path).
+                cmbRiesgo.DisplayMember = "descripcion"
+                cmbRiesgo.ValueMember = "CLAVE_RIESGO"
+                cmbSecuela.DisplayMember = "descripcion"
+                cmbSecuela.ValueMember = "CLAVE_SECUELA"
+                cmbRama_SelectedIndexChanged(cmbRama, EventArgs.Empty)
                 '.............................................
             Else
                 dgDatos.Enabled = False
@@ -430,6 +428,11 @@ Public Class NC290010
         End Try
     End Function
     '------------------------------------------------------------------------------------------------------------------
+    Private Sub cmbRama_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbRama.SelectedIndexChanged
+        If TypeOf cmbRama.SelectedItem IsNot DataRowView Then Exit Sub
+        cmbRiesgo.DataSource = CType(cmbRama.SelectedItem, DataRowView).CreateChildView("RAMA_RIESGO")
+        cmbSecuela.DataSource = CType(cmbRama.SelectedItem, DataRowView).CreateChildView("RAMA_SECUELA")
+    End Sub
     Private Sub CambiaEstadoBotones()
         btnNuevo.Enabled = True
         ' Borrar, Imprimir and Editar are enabled only while the grid has a data source.
