@@ -180,6 +180,7 @@ Public Class NC380010
 
                 If Not mTRABAJADOR Is Nothing Then mTRABAJADOR.DeleteTiempoExtra(lngID)
 
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 FiltraMovimientos()
                 Me.dtpFecha.Focus()
             End If

@@ -429,6 +429,7 @@ Public Class NC510010
                 ' Clearing the search box then reapplies the filter through TextChanged when the
                 ' box held text.
                 CLS_CONCEPTO.ActualizaReferenciaDEM_()
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
                 txtBuscar.Text = ""
             End If

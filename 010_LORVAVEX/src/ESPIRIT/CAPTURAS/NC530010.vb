@@ -237,6 +237,7 @@ Public Class NC530010
 
                 MessageBox.Show("Factor de Integracion sea borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
 
             End If

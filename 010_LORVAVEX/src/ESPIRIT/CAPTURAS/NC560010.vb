@@ -265,6 +265,7 @@ Public Class NC560010
                 ' confirmation.
                 Call Me.CreaBitacora()
                 MessageBox.Show("Empresa Borrada", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 Call Me.TomaCatalogo()
             End If
         Catch ex As Exception

@@ -270,6 +270,7 @@ Public Class NC570010
             MessageBox.Show("Registro Patronal Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
             'SE ACTUALIZA CATALOGO
+            dgDatos.UnSelect(dgDatos.CurrentRowIndex)
             TomaCatalogo()
 
 

@@ -229,6 +229,7 @@ Public Class NC590010
                 Me._descripcionBITA += ", Sucursal: " & CveSucursal.Trim & "-" & _desSucursal.Trim
                 Me.CreaBitacora()
                 MessageBox.Show("Parametros Borrados", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
             End If
         Catch ex As Exception

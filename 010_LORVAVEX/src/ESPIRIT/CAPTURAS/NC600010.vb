@@ -226,6 +226,7 @@ Public Class NC600010
                 _descripcionBITA += ", Centro de Costo: " & CveCCosto.Trim & "-" & _desCCosto.Trim
                 CreaBitacora()
                 MessageBox.Show("Centro de Costo Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
 
 

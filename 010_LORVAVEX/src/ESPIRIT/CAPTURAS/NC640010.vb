@@ -245,6 +245,7 @@ Partial Public Class NC640010
             Call CreaBitacora()
 
             MessageBox.Show("Registro borrado")
+            dgDatos.UnSelect(dgDatos.CurrentRowIndex)
             TomaCatalogo()
             Exit Sub
 

@@ -300,6 +300,7 @@ Namespace ESPIRIT.CAPTURAS
                     CreaBitacora()
 
                     MessageBox.Show("Tipo de Ausentismo Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                     TomaCatalogo()
                 End If
             Catch ex As Exception

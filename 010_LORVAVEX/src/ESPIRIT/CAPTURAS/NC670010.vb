@@ -254,6 +254,7 @@ Public Class NC670010
                 ' control goes to Catch and nothing is logged.
                 CreaBitacora()
                 MessageBox.Show("Motivo de Cambio borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 Call TomaCatalogo()
             End If
 

@@ -287,6 +287,7 @@ Public Class NC680010
                 _descripcionBITA &= ", Tipo de Baja: " & CveTipoBaja.Trim & "-" & _desTipoBaja.Trim
                 CreaBitacora()
                 MessageBox.Show("Tipo de Baja borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 Call TomaCatalogo()
             End If
 

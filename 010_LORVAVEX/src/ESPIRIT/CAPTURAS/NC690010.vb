@@ -277,6 +277,7 @@ Partial Public Class NC690010
                 CreaBitacora()
                 MessageBox.Show("Clasificacion Baja borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
             End If
 

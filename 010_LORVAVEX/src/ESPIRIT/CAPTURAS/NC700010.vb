@@ -339,6 +339,7 @@ Public Class NC700010
                 conn.Dispose()
 
                 MessageBox.Show("Banco Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
             End If
         Catch ex As Exception

@@ -274,6 +274,7 @@ Public Class NC710010
                 CreaBitacora()
                 MessageBox.Show("Material Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 '-- Actualizamos los datos
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
             End If
         Catch ex As Exception

@@ -237,6 +237,7 @@ Partial Public Class NC720010
                 _descripcionBITA = "CATALOGO ENTIDADES, Operacion: BORRAR"
                 _descripcionBITA &= ", Entidad : " & CveEntidad.Trim & "-" & _desEntidad.Trim
                 CreaBitacora()
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
             End If
             ' Exit Sub inside Try still runs the Finally block, on both the success and the error

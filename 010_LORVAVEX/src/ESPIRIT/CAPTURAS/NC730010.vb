@@ -226,6 +226,7 @@ Partial Public Class NC730010
                 CreaBitacora()
                 ' Mensaje de Referencia
                 MessageBox.Show("Nivel academico Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
             End If
         Catch ex As Exception

@@ -240,6 +240,7 @@ Public Class NC740010
                 CreaBitacora()
 
                 MessageBox.Show("Grado academico Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
             End If
         Catch ex As Exception

@@ -244,6 +244,7 @@ Public Class NC750010
 
                 MessageBox.Show("Instituto Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
             End If
         Catch ex As Exception

@@ -299,6 +299,7 @@ Public Class NC760010
 
                 MessageBox.Show("Grupo Empresarial Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
 
             End If

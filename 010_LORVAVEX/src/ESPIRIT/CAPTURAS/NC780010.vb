@@ -310,6 +310,7 @@ Public Class NC780010
 
                 MessageBox.Show("Division Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 Call TomaCatalogo()
 
             End If

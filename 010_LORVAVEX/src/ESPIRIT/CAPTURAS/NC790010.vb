@@ -256,6 +256,7 @@ Public Class NC790010
                 CreaBitacora()
                 MessageBox.Show("Fideicomiso Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
             End If
 

@@ -167,6 +167,7 @@ Namespace ESPIRIT.CAPTURAS
                         ' entry leaves the delete done and the grid still reloads.
                         CreaBitacora()
 
+                        dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                         FiltraMovimientos()
                     End If
                 End If

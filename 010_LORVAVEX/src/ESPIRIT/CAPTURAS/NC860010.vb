@@ -204,6 +204,7 @@ Partial Public Class NC860010
 			End If
 			' The catalogue is reloaded even when the user answers No. The reload moves the
 			' selection back to the first row.
+			dgDatos.UnSelect(dgDatos.CurrentRowIndex)
 			TomaCatalogo()
 		Catch ex As Exception
 			MessageBox.Show("btnBorrar_Click  : " + ex.Message)

@@ -267,6 +267,7 @@ Public Class NC870010
 
             MessageBox.Show("Grupo de Puesto Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
+            dgDatos.UnSelect(dgDatos.CurrentRowIndex)
             TomaCatalogo()
 
         Catch ex As Exception

@@ -225,6 +225,7 @@ Public Class NC880010
                 CreaBitacora()
                 'BITACORA
                 MessageBox.Show("Categoria Departamento Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
 
             End If

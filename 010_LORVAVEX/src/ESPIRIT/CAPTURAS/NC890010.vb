@@ -282,6 +282,7 @@ Public Class NC890010
                 _descripcionBITA &= ", Puesto : " & CvePuesto.Trim & "-" & _desPuesto.Trim
                 CreaBitacora()
                 MessageBox.Show("Puesto Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
             End If
 

@@ -272,6 +272,7 @@ Public Class NC900010
                 MessageBoxIcon.Information)
             End If
             ' Reloads whether or not the user confirmed the delete.
+            dgDatos.UnSelect(dgDatos.CurrentRowIndex)
             TomaCatalogo()
 
         Catch exc As Exception

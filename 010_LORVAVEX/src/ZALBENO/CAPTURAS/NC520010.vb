@@ -298,6 +298,7 @@ Public Class NC520010
                 _descripcionBITA &= ", Tipo Nomina: " & TipoNom.Trim & "-" & _desTipoNom.Trim
                 CreaBitacora()
                 MessageBox.Show("La Frecuencia de Pago sea Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
             End If
 

@@ -315,6 +315,7 @@ Public Class NC610010
                 MessageBox.Show("Departamento Borrado", _
                                 "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
 
             End If

@@ -316,6 +316,7 @@ Partial Public Class NC620010
                 _descripcionBITA &= ", Puesto : " & CvePuesto.Trim & "-" & _desPuesto.Trim
                 CreaBitacora()
                 MessageBox.Show("Puesto Borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
             End If
         Catch ex As Exception

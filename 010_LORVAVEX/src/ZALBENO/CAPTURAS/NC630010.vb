@@ -265,6 +265,7 @@ Partial Public Class NC630010
 
                 MessageBox.Show("Perfil Borrado", "Presione el botón para continuar", _
                    MessageBoxButtons.OK, MessageBoxIcon.Information)
+                dgDatos.UnSelect(dgDatos.CurrentRowIndex)
                 TomaCatalogo()
             End If
 

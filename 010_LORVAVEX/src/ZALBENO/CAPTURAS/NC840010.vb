@@ -190,6 +190,7 @@ Public Class NC840010
                 CreaBitacora()
             End If
             ' The list is reloaded whether or not the user confirmed the delete.
+            dgDatos.UnSelect(dgDatos.CurrentRowIndex)
             TomaCatalogo()
         Catch ex As Exception
             MessageBox.Show("btnBorrar_Click  : " & ex.Message)
