@@ -63,7 +63,7 @@ Public Class Part004Tests
     Public Sub DepartmentsOfACompanyGoThrough72And70IntoAnother()
         gUSUARIO = New CLS_USUARIO With {.Login = "user"}
         LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbENC102 (NUM_DOC, cve153, txt204) VALUES (72, '72', 'DESTINO'); " &
-            "INSERT INTO dbENC1 VALUES (72, '01', 'OFICINAS', '72')", gCONFIG.SystemConnectionString)
+            "INSERT INTO dbENC1 (NUM_DOC, cve1, txt1, CLAVE_EMPRESA) VALUES (72, '01', 'OFICINAS', '72')", gCONFIG.SystemConnectionString)
         Directory.CreateDirectory(Path.Combine(Application.StartupPath, "exportar"))
         Using F As New NR720010, mensajes As New Timer With {.Interval = 200}
             AddHandler mensajes.Tick, Sub()

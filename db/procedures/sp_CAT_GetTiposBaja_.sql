@@ -1,3 +1,3 @@
 -- sp_CAT_GetTiposBaja_ @CLAVE_COMPANIA, @CLAVE_TIPO (CLS_GENERAL.GetCatTiposBaja): the company's termination types, or one, with the IMSS cause.
-SELECT B.CLAVE_COMPANIA, C.txt204 AS nombre_compania, B.clave, B.descripcion, B.CAUSA_IMSS FROM dbTIPOSBAJA B LEFT JOIN dbENC102 C ON C.cve153 = B.CLAVE_COMPANIA
+SELECT B.CLAVE_COMPANIA, C.txt204 AS nombre_compania, B.clave, B.descripcion, B.CAUSA_IMSS FROM dbENC10 B LEFT JOIN dbENC102 C ON C.cve153 = B.CLAVE_COMPANIA
 WHERE B.CLAVE_COMPANIA = @CLAVE_COMPANIA AND (@CLAVE_TIPO = '' OR B.clave = @CLAVE_TIPO) ORDER BY B.clave;

@@ -1,2 +1,2 @@
 -- sp_CLS_CALENDARIOS_InsertEntidad_ @CLAVE_ENTIDAD, @ABREVIACION, @NOMBRE, @IMPUESTO (CLS_CALENDARIOS.InsertEntidad).
-INSERT INTO dbENTIDADESFED (clave, descripcion, abreviacion, porcentaje) VALUES (@CLAVE_ENTIDAD, @NOMBRE, @ABREVIACION, @IMPUESTO);
+INSERT INTO dbENC194 (clave, descripcion, abreviacion, porcentaje) VALUES (@CLAVE_ENTIDAD, @NOMBRE, @ABREVIACION, @IMPUESTO);

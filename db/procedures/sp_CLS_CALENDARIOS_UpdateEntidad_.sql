@@ -1,2 +1,2 @@
 -- sp_CLS_CALENDARIOS_UpdateEntidad_ @CLAVE_ENTIDAD, @IMPUESTO (CLS_CALENDARIOS.UpdateEntidad): the entity's payroll tax.
-UPDATE dbENTIDADESFED SET porcentaje = @IMPUESTO WHERE clave = @CLAVE_ENTIDAD;
+UPDATE dbENC194 SET porcentaje = @IMPUESTO WHERE clave = @CLAVE_ENTIDAD;
