@@ -7,8 +7,24 @@ Public Module SUB_MAIN
     ''' opened by its own number. With no code, the employee capture NC100010 opens.
     ''' </summary>
     Public Sub Main(ByVal aArrgs() As String)
+        Argumentos = aArrgs
         CLS_INICIO.Run(aArrgs, AddressOf GetForma)
     End Sub
+
+    ''' <summary>The arguments of the start; 300011 reads the worker, company and year after its code.</summary>
+    Public Argumentos() As String = {}
+
+    ''' <summary>
+    ''' NC300011 prints the totals of the worker, company and year that its caller gives it, here the
+    ''' arguments after the code (e.g. 300011 1001 01 2024); without them, nothing opens.
+    ''' </summary>
+    Private Function GetNC300011() As Form
+        If Argumentos.Length < 6 Then
+            MessageBox.Show("Argumentos invalidos", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return Nothing
+        End If
+        Return New NC300011 With {.ClaveTrab = Argumentos(3), .ClaveEmp = Argumentos(4), .Anio = CInt(Argumentos(5))}
+    End Function
 
     ''' <summary>The screen for the menu's code; an empty or unknown code gives NC100010.</summary>
     Public Function GetForma(ByVal Forma As String) As Form
@@ -54,7 +70,7 @@ Public Module SUB_MAIN
             Case "P22" : Return New NP220010
             Case "82" : Return New NC820010
             Case "ESC" : Return New NCESC0010
-            Case "300011" : Return New NC300011
+            Case "300011" : Return GetNC300011()
             Case "430011" : Return New NC430011
             Case "430012" : Return New NC430012
             Case "430013" : Return New NC430013
