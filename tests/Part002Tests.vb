@@ -97,6 +97,23 @@ Public Class Part002Tests
         Assert.Equal({"1001", "1002", "1003"}, masivos.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
     End Sub
 
+    ''' <summary>
+    ''' Calcular's deletion of the worker's payroll in the open periods, after its two Yes (CLS_TRABAJADORc.FiniquitoBorraCalculoNomina):
+    ''' the engine's lines (CAPTURADO 0) go, also one holding a CAP1 (the salary's days), and his capture (DIAS) stays.
+    ''' </summary>
+    <Fact>
+    Public Sub TheWorkersPayrollIsDeletedButHisCaptures()
+        Dim Lineas As String = "FROM dbTRABNOMI_ACT WHERE CLAVE_TRABAJADOR = '1002' AND CLAVE_PERIODO = '202402'"
+        DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbTRABNOMI_ACT (CLAVE_TRABAJADOR, CLAVE_CONCEPTO, CLAVE_PERIODO, CLAVE_EMPRESA, CAP1, TOTAL, CAPTURADO) VALUES " &
+            "('1002', '01', '202402', '01', 1, 550, 0), ('1002', '51', '202402', '01', 0, 61.36, 0)", gCONFIG.SystemConnectionString)
+        Try
+            LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc.FiniquitoBorraCalculoNomina("1002")
+            Assert.Equal({"DIAS"}, DataAccess.SqlHelper.ExecuteDatatable("SELECT CLAVE_CONCEPTO " & Lineas, gCONFIG.SystemConnectionString).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+        Finally
+            DataAccess.SqlHelper.ExecuteNonQuery("DELETE " & Lineas & " AND CAPTURADO = 0", gCONFIG.SystemConnectionString)
+        End Try
+    End Sub
+
     Private Shared Function CerradoDe(ByVal Id As Integer) As String
         Return CStr(DataAccess.SqlHelper.ExecuteScalar("SELECT CERRADO FROM dbFINIQUITOS WHERE ID = " & Id, gCONFIG.SystemConnectionString))
     End Function

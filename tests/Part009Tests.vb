@@ -217,4 +217,22 @@ Public Class Part009Tests
         Assert.Equal(10862.5, CDbl(Lineas("1002")("PERC")("TOTAL")))
     End Sub
 
+    ''' <summary>
+    ''' A recalculation drops the engine's lines it no longer gives, also one holding a CAP1: worker 1002's salary (01, the day
+    ''' he worked) goes once his vacations (DIAS) take the whole period.
+    ''' </summary>
+    <Fact>
+    Public Sub RecalculationDropsTheLinesItNoLongerGives()
+        Dim Dias = Sub(n As Integer) SqlHelper.ExecuteNonQuery("UPDATE dbTRABNOMI_ACT SET CAP1 = " & n & " WHERE CLAVE_TRABAJADOR = '1002' AND CLAVE_CONCEPTO = 'DIAS' AND CLAVE_PERIODO = '202402'", gCONFIG.SystemConnectionString)
+        CalculaIndividual("1002")
+        Assert.Equal(1.0, CDbl(Lineas("1002")("01")("CAP1")))
+        Try
+            Dias(16)
+            CalculaIndividual("1002")
+            Assert.False(Lineas("1002").ContainsKey("01"))
+        Finally
+            Dias(15)
+        End Try
+    End Sub
+
 End Class

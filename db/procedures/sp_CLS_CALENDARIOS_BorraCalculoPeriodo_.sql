@@ -1,6 +1,6 @@
 -- sp_CLS_CALENDARIOS_BorraCalculoPeriodo_ @CLAVE_EMPRESA, @TIPO_NOMINA, @PERIODO (CLS_CALENDARIOS.BorraCalculoPeriodo): for the company's workers
--- of the payroll type, the period's calculated lines (no capture) go, the captured ones lose their totals, and the calculated state goes.
-DELETE FROM dbTRABNOMI_ACT WHERE CLAVE_PERIODO = @PERIODO AND CLAVE_EMPRESA = @CLAVE_EMPRESA AND COALESCE(CAP1, 0) = 0 AND COALESCE(CAP2, 0) = 0 AND COALESCE(CAP3, 0) = 0
+-- of the payroll type, the period's calculated lines (CAPTURADO 0, the engine's own, whatever their CAP1-CAP3) go, the captured ones lose their totals, and the calculated state goes.
+DELETE FROM dbTRABNOMI_ACT WHERE CLAVE_PERIODO = @PERIODO AND CLAVE_EMPRESA = @CLAVE_EMPRESA AND CAPTURADO = 0
   AND CLAVE_TRABAJADOR IN (SELECT T.cve107 FROM dbENC77 T INNER JOIN dbENC73 M ON M.NUM_DOC = T.NUM_DOC WHERE M.cve116 = @TIPO_NOMINA);
 UPDATE dbTRABNOMI_ACT SET TOTAL = NULL, EXENTO = NULL WHERE CLAVE_PERIODO = @PERIODO AND CLAVE_EMPRESA = @CLAVE_EMPRESA
   AND CLAVE_TRABAJADOR IN (SELECT T.cve107 FROM dbENC77 T INNER JOIN dbENC73 M ON M.NUM_DOC = T.NUM_DOC WHERE M.cve116 = @TIPO_NOMINA);

@@ -1,4 +1,4 @@
 -- sp_CLS_CONCEPTOS_NetosCeros_ @CLAVE_TRABAJADOR, @CLAVE_PERIODO, @CVEEMPRESA, @TIPONOMINA (CLS_CONCEPTO.NetosEnCeros): the worker's
--- lines of the period that came to nothing (no result and no capture) are dropped.
+-- lines of the period that came to nothing (no result, no balance, not captured: CAPTURADO 0) are dropped.
 DELETE FROM dbTRABNOMI_ACT WHERE CLAVE_TRABAJADOR = @CLAVE_TRABAJADOR AND CLAVE_PERIODO = @CLAVE_PERIODO AND CLAVE_EMPRESA = @CVEEMPRESA
-  AND IFNULL(TOTAL, 0) = 0 AND IFNULL(CAP1, 0) = 0 AND IFNULL(CAP2, 0) = 0 AND IFNULL(CAP3, 0) = 0 AND IFNULL(SALDO, 0) = 0;
+  AND IFNULL(TOTAL, 0) = 0 AND CAPTURADO = 0 AND IFNULL(SALDO, 0) = 0;

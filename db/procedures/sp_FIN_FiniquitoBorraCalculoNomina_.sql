@@ -1,5 +1,5 @@
 -- sp_FIN_FiniquitoBorraCalculoNomina_ @CLAVE_TRABAJADOR (CLS_TRABAJADORc.FiniquitoBorraCalculoNomina): the worker's results of the
--- periods still open are deleted; the captures stay.
-DELETE FROM dbTRABNOMI_ACT WHERE CLAVE_TRABAJADOR = @CLAVE_TRABAJADOR AND IFNULL(CAP1, 0) = 0 AND IFNULL(CAP2, 0) = 0 AND IFNULL(CAP3, 0) = 0
+-- periods still open are deleted (CAPTURADO 0, the engine's own lines, whatever their CAP1-CAP3); the captures stay.
+DELETE FROM dbTRABNOMI_ACT WHERE CLAVE_TRABAJADOR = @CLAVE_TRABAJADOR AND CAPTURADO = 0
   AND CLAVE_PERIODO IN (SELECT cve64 FROM dbDET46 WHERE txt388 = 'ABIERTO');
 UPDATE dbTRABNOMI_ACT SET TOTAL = 0, EXENTO = 0 WHERE CLAVE_TRABAJADOR = @CLAVE_TRABAJADOR AND CLAVE_PERIODO IN (SELECT cve64 FROM dbDET46 WHERE txt388 = 'ABIERTO');
