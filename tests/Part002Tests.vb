@@ -29,6 +29,17 @@ Public Class Part002Tests
         Borra("1003")
     End Sub
 
+    ''' <summary>Calcular with F. Baja in no payroll period (the sample's hold 1–31/01/2024) aborts with the screen's message and keeps no line.</summary>
+    <Fact>
+    Public Sub ATerminationOutsideEveryPeriodIsNotCalculated()
+        Dim titulos As New List(Of String)
+        Calcula("1002", Nothing, #2/15/2024#, titulos).Dispose()
+        Dim lineas As Object = DataAccess.SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM dbFINIQUITOSDET D JOIN dbFINIQUITOS F ON D.ID_FINIQUITO = F.ID WHERE F.CLAVE_TRABAJADOR = '1002'", gCONFIG.SystemConnectionString)
+        Borra("1002")
+        Assert.Contains("Calculo de Finiquito Abortado.", titulos)
+        Assert.Equal(0, CInt(lineas))
+    End Sub
+
     ''' <summary>Imprimir after the calculation shows the company's receipt (NC620010_R_PALLADIUM for PAL), exported here.</summary>
     <Fact>
     Public Sub TheSettlementsReceiptIsPrinted()
@@ -125,9 +136,9 @@ Public Class Part002Tests
 
     ''' <summary>
     ''' The settlement screen as Nuevo opens it, through Calcular (and Imprimir, when Recibo names the
-    ''' file the receipt is exported to), the worker terminated on Baja.
+    ''' file the receipt is exported to), the worker terminated on Baja; the titles of the messages shown go to Titulos.
     ''' </summary>
-    Private Shared Function Calcula(ByVal Trabajador As String, ByVal Recibo As String, ByVal Baja As Date) As NC620010_01
+    Private Shared Function Calcula(ByVal Trabajador As String, ByVal Recibo As String, ByVal Baja As Date, Optional ByVal Titulos As List(Of String) = Nothing) As NC620010_01
         gUSUARIO = New CLS_USUARIO With {.Login = "user"}
         Dim F As New NC620010_01 With {.ModoOperacion = "ALTAS", .Operacion = "T", .ClaveEmpresa = "01"}
         Responde(F, Recibo, Sub()
@@ -141,18 +152,19 @@ Public Class Part002Tests
                                 Ctl(Of Button)(F, "btnGrabar").PerformClick()
                                 Ctl(Of Button)(F, "btnCalcularFiniquito").PerformClick()
                                 If Recibo IsNot Nothing Then Ctl(Of Button)(F, "btnImprimir1").PerformClick()
-                            End Sub)
+                            End Sub, Titulos)
         Return F
     End Function
 
-    ''' <summary>Runs the steps on screen F with its messages closed as they come; a receipt shown is exported to Recibo.</summary>
-    Private Shared Sub Responde(ByVal F As Form, ByVal Recibo As String, ByVal Pasos As Action)
+    ''' <summary>Runs the steps on screen F with its messages closed as they come (their titles kept in Titulos); a receipt shown is exported to Recibo.</summary>
+    Private Shared Sub Responde(ByVal F As Form, ByVal Recibo As String, ByVal Pasos As Action, Optional ByVal Titulos As List(Of String) = Nothing)
         Using mensajes As New Timer With {.Interval = 300}
             AddHandler mensajes.Tick, Sub()
                                           For Each otra As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot F AndAlso x.Modal).ToList()
                                               If TypeOf otra Is LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR Then
                                                   CType(CType(otra, LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR).crvVisor.ReportSource, ReportDocument).ExportToDisk(Nothing, Recibo)
                                               End If
+                                              If Titulos IsNot Nothing Then Titulos.Add(otra.Text)
                                               otra.Close()
                                           Next
                                       End Sub

@@ -102,14 +102,19 @@ Partial Public Class CLS_PERIODO
     Return GetPeriodo("sp_CLS_PERIODO_GetPeriodoByTipoNominaByCveEmpresa_", New SqlParameter("@TIPONOMINA", TipoNomina.Trim), New SqlParameter("@CVEEMPRESA", CveEmpresa.Trim))
   End Function
 
-  ''' <summary>The period of a payroll type in a company that holds the date.</summary>
   ''' <summary>The period of the payroll type that holds the date, in the company of the worker in calculation.</summary>
   Public Shared Function GetPeriodoByFecha(TipoNomina As String, Fecha As Date) As CLS_PERIODO
     Return GetPeriodoByFechaEmpresa(TipoNomina, Fecha, gPARAMS02.ClaveCompania)
   End Function
 
+  ''' <summary>
+  ''' The period of a payroll type in a company that holds the date. When none holds it, a period with
+  ''' no key, as CLS_FINIQUITO.CalculoFiniquito checks before it aborts, and no accumulation month, so
+  ''' that NC620010_01's monthly totals stay at zero.
+  ''' </summary>
   Public Shared Function GetPeriodoByFechaEmpresa(TipoNomina As String, Fecha As Date, CveEmpresa As String) As CLS_PERIODO
-    Return GetPeriodo("sp_CLS_PERIODO_GetPeriodoByFechaEmpresa_", New SqlParameter("@TIPONOMINA", TipoNomina.Trim), New SqlParameter("@FECHA", Fecha), New SqlParameter("@CVEEMPRESA", CveEmpresa.Trim))
+    Return If(GetPeriodo("sp_CLS_PERIODO_GetPeriodoByFechaEmpresa_", New SqlParameter("@TIPONOMINA", TipoNomina.Trim), New SqlParameter("@FECHA", Fecha), New SqlParameter("@CVEEMPRESA", CveEmpresa.Trim)),
+              New CLS_PERIODO With {.MesAcumula = 0})
   End Function
 
   ''' <summary>
