@@ -48,14 +48,14 @@ INSERT INTO dbTRABACUM_M (CLAVE_TRABAJADOR, CLAVE_CONCEPTO, CLAVE_EMPRESA, ANIO,
 INSERT INTO dbBOOKS (Id, Name, Description, ModuleName, HeaderTableName, DetailTableName, Version) VALUES (164, 'Acumulados Anual', 'Acumulados Anual', 'Espirit', 'dbENC164', 'dbDET164', '1');
 INSERT INTO dbREPORTS (Id, Name, Description, ReportType, SQLStatement, ActualizarPorChk) VALUES (1, 'GetRecibosTimbrados', 'Recibos timbrados', 1, 'usp_GetRecibosTimbrados', 0);
 
--- The payroll calculation (part 009): the company's parameters for 2024 (formulario PAL, the period's own
+-- The payroll calculation (part 009): the parameters of the company's branch 01 for 2024 (formulario PAL, the period's own
 -- dates for absences, vacations and incapacities), the 2024 income tax and 2023 employment credit tables, monthly
 -- and fortnightly, and the workers' altas.
-INSERT INTO dbPARAMETROS02 VALUES ('01', 2024, 'ClaveCompania', '01'), ('01', 2024, 'ClaveFormulario', 'PAL'),
-  ('01', 2024, 'TipoCorteAusentismo', 'P'), ('01', 2024, 'TipoCorteVacaciones', 'P'), ('01', 2024, 'TipoCorteIncapacidades', 'P'),
-  ('01', 2024, 'PagoVigencia', 'NO'), ('01', 2024, 'PagoConfianza', 'False'), ('01', 2024, 'SalarioMinimoDf', '248.93'),
-  ('01', 2024, 'UMA_Diario', '108.57'), ('01', 2024, 'DiasProyecta', '30.4'), ('01', 2024, 'ISPTProyectaPeriodo', '1'),
-  ('01', 2024, 'TipoPrimaVacacional', 'A'), ('01', 2024, 'Frecuencia_PrimaVac', 'PA'), ('01', 2024, 'Modo_Operacion', 'C');
+INSERT INTO dbPARAMS02 VALUES ('01', '01', 2024, 'ClaveCompania', '01'), ('01', '01', 2024, 'ClaveFormulario', 'PAL'),
+  ('01', '01', 2024, 'TipoCorteAusentismo', 'P'), ('01', '01', 2024, 'TipoCorteVacaciones', 'P'), ('01', '01', 2024, 'TipoCorteIncapacidades', 'P'),
+  ('01', '01', 2024, 'PagoVigencia', 'NO'), ('01', '01', 2024, 'PagoConfianza', 'False'), ('01', '01', 2024, 'SalarioMinimoDf', '248.93'),
+  ('01', '01', 2024, 'UMA_Diario', '108.57'), ('01', '01', 2024, 'DiasProyecta', '30.4'), ('01', '01', 2024, 'ISPTProyectaPeriodo', '1'),
+  ('01', '01', 2024, 'TipoPrimaVacacional', 'A'), ('01', '01', 2024, 'Frecuencia_PrimaVac', 'PA'), ('01', '01', 2024, 'Modo_Operacion', 'C');
 INSERT INTO TABLAS_IMPUESTOS VALUES
   ('113', 0.01, 746.04, 0, 1.92), ('113', 746.05, 6332.05, 14.32, 6.40), ('113', 6332.06, 11128.01, 371.83, 10.88), ('113', 11128.02, 12935.82, 893.63, 16.00),
   ('113', 12935.83, 15487.71, 1182.88, 17.92), ('113', 15487.72, 31236.49, 1640.18, 21.36), ('113', 31236.50, 49233.00, 5004.12, 23.52), ('113', 49233.01, 93993.90, 9236.89, 30.00),

@@ -106,8 +106,9 @@ SELECT D.cve64 AS Clave, D.fha64 AS FechaInicial, D.fha65 AS FechaFinal, D.num48
   (SELECT COUNT(*) FROM dbDET46 X WHERE X.NUM_DOC = D.NUM_DOC AND strftime('%Y-%m', X.fha65) = strftime('%Y-%m', D.fha65)) AS SecuenciasMes,
   (SELECT COUNT(*) FROM dbDET46 X WHERE X.NUM_DOC = D.NUM_DOC AND strftime('%Y-%m', X.fha65) = strftime('%Y-%m', D.fha65) AND X.fha65 <= D.fha65) AS SecuenciaActual
 FROM dbDET46 D INNER JOIN dbENC46 E ON D.NUM_DOC = E.NUM_DOC INNER JOIN dbENC45 P ON D.num49 = P.NUM_DOC;
--- Calculation parameters (CLS_PARAMS02), a row a parameter, by company and fiscal year (company NULL: the system's).
-CREATE TABLE dbPARAMETROS02 (CLAVE_EMPRESA VARCHAR(10), EJERCICIO INT, PARAMETRO VARCHAR(50), VALOR VARCHAR(200));
+-- Calculation parameters (CLS_PARAMS02), a row a parameter, by company, branch and fiscal year (company NULL: the system's); 59 (NC590010)
+-- lists a company's branches that have them and deletes a branch's.
+CREATE TABLE dbPARAMS02 (CLAVE_COMPANIA VARCHAR(10), CLAVE_SUCURSAL VARCHAR(10), EJERCICIO INT, PARAMETRO VARCHAR(50), VALOR VARCHAR(200));
 -- Tax brackets (CLS_TABLAS_IMPUESTOS): TABLA 113 monthly income tax, 114 subsidy, 115 employment credit;
 -- 113-NN and 115-NN those of the period length NN (the period's Tabla_Ispt). EXCEDENTE in percent.
 CREATE TABLE TABLAS_IMPUESTOS (TABLA VARCHAR(10), LIMITE_INFERIOR DECIMAL(18,2), LIMITE_SUPERIOR DECIMAL(18,2), CUOTA_FIJA DECIMAL(18,2), EXCEDENTE DECIMAL(18,4));
@@ -477,11 +478,11 @@ ALTER TABLE dbTRAHISCO ADD COLUMN ORIGEN VARCHAR(2);
 ALTER TABLE dbTRAHISCO ADD COLUMN CLAVE_COMPANIA VARCHAR(10);
 CREATE TABLE dbVENCIMIENTOSCONTRATOS (ID INTEGER PRIMARY KEY, ID_CONTRATO INT, CLAVE_TRABAJADOR VARCHAR(10), fecha_inicio DATETIME, duracion INT, fecha_final DATETIME,
   generar VARCHAR(2), imprimir VARCHAR(2));
--- 010 (NC410012): the parameters of a company's fiscal-year projection and those the engine does not read (PARAMETRO / VALOR, as
--- dbPARAMETROS02), and the values the
+-- 010 (NC410012): the parameters of a company's fiscal-year projection and those the engine does not read, by branch (PARAMETRO / VALOR, as
+-- dbPARAMS02), and the values the
 -- parameters ISPTProyectaPeriodo (how a period's ISR is projected) and Modo_Operacion (its first letter the company's mode) take.
 CREATE TABLE dbPARAMETROS_PROY (CLAVE_EMPRESA VARCHAR(10), EJERCICIO INT, PARAMETRO VARCHAR(50), VALOR VARCHAR(200));
-CREATE TABLE dbPARAMETROS_CAPTURA (CLAVE_EMPRESA VARCHAR(10), PARAMETRO VARCHAR(50), VALOR VARCHAR(200));
+CREATE TABLE dbPARAMETROS_CAPTURA (CLAVE_EMPRESA VARCHAR(10), CLAVE_SUCURSAL VARCHAR(10), PARAMETRO VARCHAR(50), VALOR VARCHAR(200));
 CREATE TABLE dbCRITERIOSISR (CLAVE INT, DESCRIPCION VARCHAR(60));
 CREATE TABLE dbMODOOPERACION (CLAVE VARCHAR(2), DESCRIPCION VARCHAR(60));
 -- 010 (NC100010): what the employee capture keeps of a worker besides the worker tables, a value of the capture a row; the base

@@ -1,3 +1,4 @@
--- sp_CLS_PARAMS02_GetParametrosByTrabajadorByEjercicio_ @CLAVE_TRABAJADOR, @EJERCICIO (CLS_PARAMS02): the parameters of the worker's company for the year.
-SELECT P.PARAMETRO, P.VALOR FROM dbPARAMETROS02 P INNER JOIN dbENC77 T ON P.CLAVE_EMPRESA = T.cve340
+-- sp_CLS_PARAMS02_GetParametrosByTrabajadorByEjercicio_ @CLAVE_TRABAJADOR, @EJERCICIO (CLS_PARAMS02): the parameters of the worker's company and
+-- branch for the year.
+SELECT P.PARAMETRO, P.VALOR FROM dbPARAMS02 P INNER JOIN dbENC77 T ON P.CLAVE_COMPANIA = T.cve340 AND P.CLAVE_SUCURSAL = T.cve111
 WHERE T.cve107 = @CLAVE_TRABAJADOR AND P.EJERCICIO = @EJERCICIO;

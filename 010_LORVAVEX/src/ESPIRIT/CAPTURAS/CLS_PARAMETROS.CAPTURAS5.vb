@@ -2,9 +2,9 @@ Imports System.Data.SqlClient
 
 Namespace ESPIRIT.CAPTURAS
 ''' <summary>
-''' The company's calculation parameters as the parameters capture (NC410012) and the employee capture
+''' A branch's calculation parameters as the parameters capture (NC410012) and the employee capture
 ''' (NC100010) read and keep them: the parameters the engine reads (CLS_PARAMS02, a row PARAMETRO / VALOR
-''' each in dbPARAMETROS02) and those of a fiscal year's projection (dbPARAMETROS_PROY).
+''' each in dbPARAMS02, by company and branch) and those of a fiscal year's projection (dbPARAMETROS_PROY).
 ''' </summary>
 Partial Public Class CLS_PARAMETROS
     Inherits LORVAVEX.ESPIRIT.CLS_PARAMS02
@@ -30,9 +30,9 @@ Partial Public Class CLS_PARAMETROS
     Public Property AumentoUMA As Double
     Public Property FiniBaja As String = "NO"
 
-    ''' <summary>The parameters of the company (ClaveCompania) that the engine reads.</summary>
+    ''' <summary>The parameters of the company's branch (ClaveCompania, ClaveSucursal) that the engine reads.</summary>
     Public Sub LoadParametrosSistema2()
-        Carga("sp_CLS_PARAMETROS_GetParametros_", New SqlParameter("@CLAVE_EMPRESA", ClaveCompania.Trim))
+        Carga("sp_CLS_PARAMETROS_GetParametros_", New SqlParameter("@CLAVE_EMPRESA", ClaveCompania.Trim), New SqlParameter("@CLAVE_SUCURSAL", Convert.ToString(ClaveSucursal).Trim))
     End Sub
 
     ''' <summary>The parameters of the company's projection for the fiscal year (Ejercicio).</summary>
@@ -45,7 +45,7 @@ Partial Public Class CLS_PARAMETROS
         LoadParametrosByTrabajadorByEjercicio(ClaveTrabajador, Fecha.Year)
     End Sub
 
-    ''' <summary>Keeps every parameter: those the engine reads (CLS_PARAMS02's) in the company's latest year, the capture's own beside them.</summary>
+    ''' <summary>Keeps every parameter of the branch: those the engine reads (CLS_PARAMS02's) in its latest year, the capture's own beside them.</summary>
     Public Sub InsertParamtros2()
         Guarda("sp_CLS_PARAMETROS_InsertParametro_", "sp_CLS_PARAMETROS_InsertParametroCaptura_")
     End Sub
@@ -87,7 +87,7 @@ Partial Public Class CLS_PARAMETROS
         Next
     End Sub
 
-    ''' <summary>Sends each parameter (a text, number or flag property; the log's and the keys aside) as a row PARAMETRO / VALOR of the company: CLS_PARAMS02's through the first procedure, the capture's own through the second.</summary>
+    ''' <summary>Sends each parameter (a text, number or flag property; the log's and the keys aside) as a row PARAMETRO / VALOR of the company and branch: CLS_PARAMS02's through the first procedure, the capture's own through the second.</summary>
     Private Sub Guarda(ByVal Procedimiento As String, ByVal ProcedimientoPropios As String)
         Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
             cn.Open()
@@ -95,6 +95,7 @@ Partial Public Class CLS_PARAMETROS
                 If p.Name.StartsWith("Bita_") OrElse Not p.CanWrite OrElse p.PropertyType Is GetType(Date) OrElse {"ClaveSucursal", "TipoContrato", "Ejercicio"}.Contains(p.Name) Then Continue For
                 Dim cmd As New SqlCommand(If(p.DeclaringType Is GetType(CLS_PARAMETROS), ProcedimientoPropios, Procedimiento), cn) With {.CommandType = CommandType.StoredProcedure}
                 cmd.Parameters.AddWithValue("@CLAVE_EMPRESA", ClaveCompania.Trim)
+                cmd.Parameters.AddWithValue("@CLAVE_SUCURSAL", Convert.ToString(ClaveSucursal).Trim)
                 cmd.Parameters.AddWithValue("@EJERCICIO", Ejercicio)
                 cmd.Parameters.AddWithValue("@PARAMETRO", p.Name)
                 cmd.Parameters.AddWithValue("@VALOR", Convert.ToString(p.GetValue(Me), Globalization.CultureInfo.InvariantCulture))
