@@ -111,13 +111,17 @@ Public Class Part002Tests
     ''' <summary>
     ''' Calcular's deletion of the worker's payroll in the open periods, after its two Yes (CLS_TRABAJADORc.FiniquitoBorraCalculoNomina):
     ''' the engine's lines (CAPTURADO 0) go, also one holding a CAP1 (the salary's days), and his capture (DIAS) stays.
+    ''' Before it, a settlement that carries all captures (CONFIJOS 1) takes his capture alone (CargaCapturasFijasFiniquitos).
     ''' </summary>
     <Fact>
     Public Sub TheWorkersPayrollIsDeletedButHisCaptures()
         Dim Lineas As String = "FROM dbTRABNOMI_ACT WHERE CLAVE_TRABAJADOR = '1002' AND CLAVE_PERIODO = '202402'"
         DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbTRABNOMI_ACT (CLAVE_TRABAJADOR, CLAVE_CONCEPTO, CLAVE_PERIODO, CLAVE_EMPRESA, CAP1, TOTAL, CAPTURADO) VALUES " &
             "('1002', '01', '202402', '01', 1, 550, 0), ('1002', '51', '202402', '01', 0, 61.36, 0)", gCONFIG.SystemConnectionString)
+        DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbFINIQUITOS (ID, CLAVE_TRABAJADOR, CLAVE_COMPANIA, CONFIJOS) VALUES (9002, '1002', '01', 1)", gCONFIG.SystemConnectionString)
         Try
+            Assert.Equal({"DIAS"}, LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc.CargaCapturasFijasFiniquitos(9002).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("CLAVE_CONCEPTO"))))
+            Borra("1002")
             LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc.FiniquitoBorraCalculoNomina("1002")
             Assert.Equal({"DIAS"}, DataAccess.SqlHelper.ExecuteDatatable("SELECT CLAVE_CONCEPTO " & Lineas, gCONFIG.SystemConnectionString).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
         Finally

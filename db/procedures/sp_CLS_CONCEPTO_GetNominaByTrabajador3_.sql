@@ -1,7 +1,7 @@
 -- sp_CLS_CONCEPTO_GetNominaByTrabajador3_ @CLAVE_EMPRESA, @TIPO_NOMINA, @CLAVE_TRABAJADOR (CLS_CONCEPTO.GetNominaByTrabajador3): the worker's
 -- concepts in the current period of the payroll type, earnings first; Gravado is the total less its exempt part.
 SELECT N.ID, N.CLAVE_CONCEPTO, C.txt79 AS descripcion,
-  CASE WHEN COALESCE(N.CAP1, 0) <> 0 OR COALESCE(N.CAP2, 0) <> 0 OR COALESCE(N.CAP3, 0) <> 0 THEN 'SI' ELSE 'NO' END AS Capturado,
+  CASE WHEN N.CAPTURADO = 1 THEN 'SI' ELSE 'NO' END AS Capturado,
   N.CAP1 AS Cap1, N.CAP2 AS Cap2, N.CAP3 AS Cap3, N.TOTAL AS Total, N.EXENTO AS Exento, COALESCE(N.TOTAL, 0) - COALESCE(N.EXENTO, 0) AS Gravado
 FROM dbTRABNOMI_ACT N INNER JOIN dbENC46 T ON T.CLAVE_EMPRESA = N.CLAVE_EMPRESA AND T.txt61 = N.CLAVE_PERIODO
   LEFT JOIN dbENC49 C ON C.cve93 = N.CLAVE_CONCEPTO
