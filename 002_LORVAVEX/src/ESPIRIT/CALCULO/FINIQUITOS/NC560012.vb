@@ -1,7 +1,7 @@
 Namespace ESPIRIT.CALCULO.FINIQUITOS
 ''' <summary>
 ''' The integrity errors a calculation found (Operacion "RI" for a settlement's): the rows of
-''' dtDatatable in a grid. The company, payroll, branch and period name what was checked.
+''' dtDatatable in a grid, closed by Cerrar or Esc. The company, payroll, branch and period name what was checked.
 ''' </summary>
 Public Class NC560012
     Inherits System.Windows.Forms.Form
@@ -14,11 +14,14 @@ Public Class NC560012
     Public Property dtDatatable As DataTable
 
     Private ReadOnly dgErrores As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False}
+    Private ReadOnly btnCerrar As New Button With {.Text = "&Cerrar", .Dock = DockStyle.Bottom, .DialogResult = DialogResult.Cancel}
 
     Public Sub New()
         Text = "ERRORES DE INTEGRIDAD"
         Size = New Size(700, 400)
         Controls.Add(dgErrores)
+        Controls.Add(btnCerrar)
+        CancelButton = btnCerrar
     End Sub
 
     Private Sub NC560012_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
