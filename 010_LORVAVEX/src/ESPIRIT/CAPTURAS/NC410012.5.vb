@@ -175,7 +175,7 @@ Partial Public Class NC410012
     Private Sub txtTipoTrabajador_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtTipoTrabajador.LostFocus
         ValidaValores()
     End Sub
-    ' Set while a check shows its message: under Mono, closing the box raises LostFocus again.
+    ' Set while a check shows its message: under Mono, closing the box raises LostFocus again; the field's Focus waits until Mono has moved the focus where the user went.
     Private lValidando As Boolean
     Private Sub ValidaValores()
         If lValidando Then Exit Sub
@@ -188,15 +188,15 @@ Partial Public Class NC410012
         ElseIf Val(txtDiasAplicar.Text) > 16 Then
             MessageBox.Show("Dias Fuera de Rango (Maximo 16)", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtDiasAplicar.Text = "15"
-            txtDiasAplicar.Focus()
+            BeginInvoke(New MethodInvoker(Sub() txtDiasAplicar.Focus()))
         ElseIf Val(txtDiasAplicar.Text) >= 1 And Val(txtDiasAplicar.Text) <= 16 And txtTipoTrabajador.Text = "" Then
             MessageBox.Show("Debe especificar Tipo Trabajador", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtTipoTrabajador.Text = ""
-            txtTipoTrabajador.Focus()
+            BeginInvoke(New MethodInvoker(Sub() txtTipoTrabajador.Focus()))
         ElseIf Val(txtDiasAplicar.Text) = 0 And txtTipoTrabajador.Text <> "" Then
             MessageBox.Show("Debe especificar Dias Aplicar", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtDiasAplicar.Text = "0"
-            txtDiasAplicar.Focus()
+            BeginInvoke(New MethodInvoker(Sub() txtDiasAplicar.Focus()))
         End If
         BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub

@@ -528,7 +528,7 @@ Public Class NC530013
             MessageBox.Show("ValidaNumerosEnteros : " & ex.Message)
         End Try
     End Sub
-    ' Set while a check shows its message: under Mono, closing the box raises LostFocus again.
+    ' Set while a check shows its message: under Mono, closing the box raises LostFocus again; the field's Focus waits until Mono has moved the focus where the user went.
     Private lValidando As Boolean
     ''' <summary>
     ''' One handler serves six boxes, so the year lookup runs whenever any of them loses focus, but
@@ -563,7 +563,7 @@ Public Class NC530013
                 If Not CStr(comando.ExecuteScalar()) = "" Then
                     MessageBox.Show("Año ya Existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     txtAnio.Text = "0"
-                    txtAnio.Focus()
+                    BeginInvoke(New MethodInvoker(Sub() txtAnio.Focus()))
                 End If
 
                 connexion.Close()

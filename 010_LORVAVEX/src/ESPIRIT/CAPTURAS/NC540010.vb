@@ -487,7 +487,7 @@ Public Class NC540010
         End If
     End Sub
 
-    ' Set while a check shows its message: under Mono, closing the box raises LostFocus again.
+    ' Set while a check shows its message: under Mono, closing the box raises LostFocus again; the field's Focus waits until Mono has moved the focus where the user went.
     Private lValidando As Boolean
     Private Sub txtClave_LostFocus1(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtClave.LostFocus
         If lValidando Then Exit Sub
@@ -499,7 +499,7 @@ Public Class NC540010
             Try
                 If txtClave.Text.Trim = String.Empty Then
                     MessageBox.Show("Clave debe tener valor.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    txtClave.Focus()
+                    BeginInvoke(New MethodInvoker(Sub() txtClave.Focus()))
                 Else
                     Dim SqlConn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
                     SqlConn.Open()
@@ -513,7 +513,7 @@ Public Class NC540010
                     If CStr(SqlCmd.ExecuteScalar) <> "" Then
                         MessageBox.Show("Clave ya Existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         txtClave.Text = ""
-                        txtClave.Focus()
+                        BeginInvoke(New MethodInvoker(Sub() txtClave.Focus()))
                     End If
                 End If
             Catch ex As System.Exception
