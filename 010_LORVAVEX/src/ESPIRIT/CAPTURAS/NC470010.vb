@@ -740,10 +740,10 @@ Public Class NC470010
 
                     MessageBox.Show("El Periodo ya Existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
-                    ' Clearing the box and refocusing it keeps a duplicate code from reaching
-                    ' Guardar_Click.
+                    ' Clearing the box and refocusing it, once Mono has moved the focus where the
+                    ' user went, keeps a duplicate code from reaching Guardar_Click.
                     txtPeriodoNomina.Text = ""
-                    txtPeriodoNomina.Focus()
+                    BeginInvoke(New MethodInvoker(Sub() txtPeriodoNomina.Focus()))
                 End If
 
             End If
