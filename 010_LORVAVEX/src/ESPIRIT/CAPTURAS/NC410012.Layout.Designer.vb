@@ -220,6 +220,7 @@ Partial Class NC410012
         pnlLayoutHeader.Controls.Add(New System.Windows.Forms.Label With {.Text = "Sucursal", .Location = New System.Drawing.Point(10, 41), .AutoSize = True})
         cmbSucursales.Location = New System.Drawing.Point(140, 38)
         cmbSucursales.Size = New System.Drawing.Size(260, 20)
+        cmbSucursales.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         pnlLayoutHeader.Controls.Add(cmbSucursales)
         LinkLabel1.Text = "Ayuda"
         LinkLabel1.Location = New System.Drawing.Point(590, 38)
@@ -588,6 +589,7 @@ Partial Class NC410012
         TabPage4.Controls.Add(New System.Windows.Forms.Label With {.Text = "Aumento", .Location = New System.Drawing.Point(460, 69), .AutoSize = True})
         txtAumento.Location = New System.Drawing.Point(590, 66)
         txtAumento.Size = New System.Drawing.Size(260, 20)
+        txtAumento.Text = "0"
         TabPage4.Controls.Add(txtAumento)
         TabPage4.Controls.Add(New System.Windows.Forms.Label With {.Text = "Personal", .Location = New System.Drawing.Point(10, 97), .AutoSize = True})
         cmbPersonal.Location = New System.Drawing.Point(140, 94)
@@ -602,6 +604,7 @@ Partial Class NC410012
         TabPage4.Controls.Add(New System.Windows.Forms.Label With {.Text = "Aumento UMA", .Location = New System.Drawing.Point(10, 125), .AutoSize = True})
         txtAumentoUMA.Location = New System.Drawing.Point(140, 122)
         txtAumentoUMA.Size = New System.Drawing.Size(260, 20)
+        txtAumentoUMA.Text = "0"
         TabPage4.Controls.Add(txtAumentoUMA)
         TabPage4.Controls.Add(New System.Windows.Forms.Label With {.Text = "Tipo Contrato", .Location = New System.Drawing.Point(460, 125), .AutoSize = True})
         cmbTipoContrato.Location = New System.Drawing.Point(590, 122)
