@@ -214,6 +214,8 @@ Partial Public Class NC100010
     End Sub
 
     Private Sub txtTurnoActual_LostFocus(sender As Object, e As EventArgs) Handles txtTurnoActual.LostFocus
+        If lValidando Then Exit Sub
+        lValidando = True
         Try
             If (lContinua) Then
                 If (txtTurnoActual.Text.Trim <> String.Empty) Then
@@ -222,13 +224,14 @@ Partial Public Class NC100010
                     If Me.dtTURNOS.Select("CLAVE_HORARIO='" + Me.txtTurnoActual.Text.Trim.Replace("'", "''") + "'").Length <= 0 Then
                         MessageBox.Show("Clave de Turno no existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Me.txtTurnoActual.Text = ""
-                        Me.txtTurnoActual.Focus()
+                        BeginInvoke(New MethodInvoker(Sub() Me.txtTurnoActual.Focus()))
                     End If
                 End If
             End If
         Catch ex As Exception
             MessageBox.Show("txtTurnoActual_LostFocus : " + ex.Message)
         End Try
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 #End Region
 
@@ -422,32 +425,41 @@ Partial Public Class NC100010
     End Sub
 
     Private Sub txtCuentaBanco_LostFocus(sender As Object, e As EventArgs) Handles txtCuentaBanco.LostFocus
+        If lValidando Then Exit Sub
+        lValidando = True
         If (Me.txtCuentaBanco.Text.Trim <> String.Empty) Then
             ' A True result from ValidaCuentas_ is treated as a duplicate. Focus goes back to the
             ' box and the text is kept. "CTA", "CLA" and "TAR" choose which number is checked.
             If mTRABAJADOR.ValidaCuentas_(Me.txtClaveTrabajador.Text.Trim, Me.txtCuentaBanco.Text.Trim, "CTA") Then
                 MessageBox.Show("El numero de Cuenta Banco ya existe.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                Me.txtCuentaBanco.Focus()
+                BeginInvoke(New MethodInvoker(Sub() Me.txtCuentaBanco.Focus()))
             End If
         End If
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
     Private Sub txtCLABE_LostFocus(sender As Object, e As EventArgs) Handles txtCLABE.LostFocus
+        If lValidando Then Exit Sub
+        lValidando = True
         If (Me.txtCLABE.Text.Trim <> String.Empty) Then
             If mTRABAJADOR.ValidaCuentas_(Me.txtClaveTrabajador.Text.Trim, Me.txtCLABE.Text.Trim, "CLA") Then
                 MessageBox.Show("El numero de CLABE ya existe.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                Me.txtCLABE.Focus()
+                BeginInvoke(New MethodInvoker(Sub() Me.txtCLABE.Focus()))
             End If
         End If
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
     Private Sub txtNumTarjeta_LostFocus(sender As Object, e As EventArgs) Handles txtNumTarjeta.LostFocus
+        If lValidando Then Exit Sub
+        lValidando = True
         If (Me.txtNumTarjeta.Text.Trim <> String.Empty) Then
             If mTRABAJADOR.ValidaCuentas_(Me.txtClaveTrabajador.Text.Trim, Me.txtNumTarjeta.Text.Trim, "TAR") Then
                 MessageBox.Show("El numero de Tarjeta ya existe.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                Me.txtNumTarjeta.Focus()
+                BeginInvoke(New MethodInvoker(Sub() Me.txtNumTarjeta.Focus()))
             End If
         End If
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
 End Class

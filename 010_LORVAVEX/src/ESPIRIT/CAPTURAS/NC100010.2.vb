@@ -476,6 +476,8 @@ Partial Public Class NC100010
     ''' cancels validation, so focus stays in the field.
     ''' </summary>
     Private Sub txtClaveTrabajador_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles txtClaveTrabajador.Validating
+        If lValidando Then e.Cancel = True : Exit Sub
+        lValidando = True
         Try
             If _modo_operacion = "A" Then
                 'Verifica que no existe trabajador
@@ -492,6 +494,7 @@ Partial Public Class NC100010
         Catch ex As Exception
             MessageBox.Show("txtClaveTrabajador_Validating : " & ex.Message)
         End Try
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
     Private Sub txtCompania_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtCompania.GotFocus
@@ -554,7 +557,12 @@ Partial Public Class NC100010
         ayudaSucursal()
         lContinua = True
     End Sub
+    ' Set while a check shows its message: under Mono, the box takes the focus from the field the user clicked, whose own check
+    ' would run, and closing it raises LostFocus again; the field's Focus waits until Mono has moved the focus where the user went.
+    Private lValidando As Boolean
     Private Sub txtSucursal_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtSucursal.LostFocus
+        If lValidando Then Exit Sub
+        lValidando = True
         Try
             If lContinua Then
                 ' An empty branch is rejected with an error and focus returns. A valid branch
@@ -569,16 +577,17 @@ Partial Public Class NC100010
                         MessageBox.Show("Clave de sucursal no existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         txtSucursal.Text = ""
                         lblSucursal.Text = ""
-                        txtSucursal.Focus()
+                        BeginInvoke(New MethodInvoker(Sub() txtSucursal.Focus()))
                     End If
                 Else
                     MessageBox.Show("Debe Seleccionar Sucursal.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    txtSucursal.Focus()
+                    BeginInvoke(New MethodInvoker(Sub() txtSucursal.Focus()))
                 End If
             End If
         Catch ex As Exception
             MessageBox.Show("txtSucursal_LostFocus : " & ex.Message)
         End Try
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
     Private Sub txtDepto_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDepto.GotFocus
     End Sub

@@ -12,6 +12,8 @@ Partial Public Class NC100010
 
     Private Sub txtDepto_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtDepto.LostFocus
         Dim dr() As DataRow
+        If lValidando Then Exit Sub
+        lValidando = True
 
         Try
 
@@ -49,14 +51,15 @@ Partial Public Class NC100010
                             ' An unknown key is cleared and focus returns to the box. Exit Sub
                             ' leaves the position catalog as it was.
                             Me.txtDepto.Text = "" : Me.lblDepto.Text = ""
-                            Me.txtDepto.Focus()
+                            BeginInvoke(New MethodInvoker(Sub() Me.txtDepto.Focus()))
+                            BeginInvoke(New MethodInvoker(Sub() lValidando = False))
                             Exit Sub
                         End If
                     Else
                         MessageBox.Show("Debe Seleccionar Departamento.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Stop)
                         ' Focus goes back to the box, so the user cannot leave the department
                         ' empty while lContinua is on.
-                        Me.txtDepto.Focus()
+                        BeginInvoke(New MethodInvoker(Sub() Me.txtDepto.Focus()))
 
                     End If
 
@@ -67,6 +70,7 @@ Partial Public Class NC100010
         Catch ex As Exception
             MessageBox.Show("txtDepto_LostFocus : " & ex.Message)
         End Try
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
 
 
     End Sub
@@ -95,7 +99,11 @@ Partial Public Class NC100010
         ' Without a department there is nothing to filter positions by, so leaving the position
         ' box does nothing.
         If txtDepto.Text.Trim <> String.Empty Then
+            If lValidando Then Exit Sub
+            lValidando = True
             ValidaPlazas()
+            ' Declining to add openings closes the screen.
+            If Not IsDisposed Then BeginInvoke(New MethodInvoker(Sub() lValidando = False))
         End If
     End Sub
     Private Sub ValidaPlazas()
@@ -168,7 +176,7 @@ Partial Public Class NC100010
 
                                 Me.lblCambioPuesto.Visible = True
                                 Me.cmbCambioPuesto.Visible = True
-                                Me.cmbCambioPuesto.Focus()
+                                BeginInvoke(New MethodInvoker(Sub() Me.cmbCambioPuesto.Focus()))
                             Else
                                 Me.lblCambioPuesto.Visible = False
                                 Me.cmbCambioPuesto.Visible = False
@@ -226,12 +234,12 @@ Partial Public Class NC100010
                     Else
                         MessageBox.Show("Clave del puesto no existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         Me.txtPuesto.Text = "" : Me.lblPuesto.Text = ""
-                        Me.txtPuesto.Focus()
+                        BeginInvoke(New MethodInvoker(Sub() Me.txtPuesto.Focus()))
                     End If
 
                 Else
                     MessageBox.Show("Debe Seleccionar Puesto.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Stop)
-                    Me.txtPuesto.Focus()
+                    BeginInvoke(New MethodInvoker(Sub() Me.txtPuesto.Focus()))
                 End If
 
             End If

@@ -37,6 +37,8 @@ Partial Public Class NC100010
         If Me.txtPuesto.Text.Trim = String.Empty Then
             Exit Sub
         End If
+        If lValidando Then Exit Sub
+        lValidando = True
         dt = dtPUESTOS.Select("CLAVE_PUESTO='" & Me.txtPuesto.Text.Trim & "' AND clave_depto = '" & Me.txtDepto.Text.Trim & "'")
         _SueldoBase = Double.Parse(IIf(Not IsDBNull(dt(0)("sueldo_base")), dt(0)("sueldo_base"), 0))
         If Double.Parse(Me.txtSueldoDiario.Text.Trim) > _SueldoBase Then
@@ -44,8 +46,9 @@ Partial Public Class NC100010
             Me.txtSueldoDiario.Text = Me.txtSueldoDiario.Tag
             Me.txtSueldoIntegrado.Text = Me.txtSueldoIntegrado.Tag
             Me.txtSueldoInfonavit.Text = Me.txtSueldoInfonavit.Tag
-            Me.txtSueldoDiario.Focus()
+            BeginInvoke(New MethodInvoker(Sub() Me.txtSueldoDiario.Focus()))
         End If
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
     ''' <summary>
@@ -80,6 +83,8 @@ Partial Public Class NC100010
     ''' so the check digit is 3.
     ''' </summary>
     Private Sub txtAfiliacion_Validating(sender As Object, e As ComponentModel.CancelEventArgs) Handles txtAfiliacion.Validating
+        If lValidando Then e.Cancel = True : Exit Sub
+        lValidando = True
         ' charArray is replaced below by the 10 leading characters. intArray has 11 slots and only
         ' 10 are used.
         Dim charArray() As Char = New Char(10) {}
@@ -144,9 +149,12 @@ Partial Public Class NC100010
             MessageBox.Show("Número de afiliación no valido: Formato incorrecto", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             e.Cancel = True
         End Try
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
     Private Sub txtRFC_Validating(sender As Object, e As ComponentModel.CancelEventArgs) Handles txtRFC.Validating
+        If lValidando Then e.Cancel = True : Exit Sub
+        lValidando = True
         Try
             ' A duplicate RFC clears the box and refocuses it; e.Cancel is not set.
             If lContinua = True Then
@@ -161,6 +169,7 @@ Partial Public Class NC100010
         Catch ex As Exception
             MessageBox.Show("txtRFC_Validating : " & ex.Message)
         End Try
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
     ''' <summary>
@@ -168,34 +177,42 @@ Partial Public Class NC100010
     ''' recalculation. Dates are read in the current culture through IsDate and CDate.
     ''' </summary>
     Private Sub mskFechaAlta_LostFocus(sender As Object, e As System.EventArgs) Handles mskFechaAlta.LostFocus
+        If lValidando Then Exit Sub
+        lValidando = True
         If mCATALOGOS.CC_APLICA = True Then
             If IsDate(Me.mskFechaAlta.Text) = True Then
                 If CDate(Me.mskFechaAlta.Text.Trim) < (_cc_fecha_aplicar.Date) Then
                     MessageBox.Show("La Fecha de Alta no puede ser menor a " & _cc_fecha_aplicar.ToShortDateString.Trim, "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Me.mskFechaAlta.Text = _cc_fecha_aplicar.ToShortDateString
-                    Me.mskFechaAlta.Focus()
+                    BeginInvoke(New MethodInvoker(Sub() Me.mskFechaAlta.Focus()))
+                    BeginInvoke(New MethodInvoker(Sub() lValidando = False))
                     Exit Sub
                 End If
             End If
         End If
         If lContinua = True And IsDate(Me.mskFechaAlta.Text) = False Then
             MessageBox.Show("Indique fecha de Alta", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            Me.mskFechaAlta.Focus()
+            BeginInvoke(New MethodInvoker(Sub() Me.mskFechaAlta.Focus()))
+            BeginInvoke(New MethodInvoker(Sub() lValidando = False))
             Exit Sub
         End If
         ' The mode is compared untrimmed here, unlike the Trim used in txtSueldos_Leave.
         If _modo_operacion <> "A" Then
             CalculaSalarioDiarioIntegrado()
         End If
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
     Private Sub mskFechaIngreso_LostFocus(sender As Object, e As System.EventArgs) Handles mskFechaIngreso.LostFocus
+        If lValidando Then Exit Sub
+        lValidando = True
         If mCATALOGOS.CC_APLICA = True Then
             If IsDate(Me.mskFechaIngreso.Text) = True Then
                 If CDate(Me.mskFechaIngreso.Text.Trim) < (_cc_fecha_aplicar.Date) Then
                     MessageBox.Show("La Fecha de Reingreso no puede ser menor a " & _cc_fecha_aplicar.ToShortDateString.Trim, "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Me.mskFechaIngreso.Text = _cc_fecha_aplicar.ToShortDateString
-                    Me.mskFechaIngreso.Focus()
+                    BeginInvoke(New MethodInvoker(Sub() Me.mskFechaIngreso.Focus()))
+                    BeginInvoke(New MethodInvoker(Sub() lValidando = False))
                     Exit Sub
                 End If
             End If
@@ -203,7 +220,8 @@ Partial Public Class NC100010
 
         If lContinua = True And IsDate(Me.mskFechaIngreso.Text) = False Then
             MessageBox.Show("Indique fecha de Reingreso", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            Me.mskFechaIngreso.Focus()
+            BeginInvoke(New MethodInvoker(Sub() Me.mskFechaIngreso.Focus()))
+            BeginInvoke(New MethodInvoker(Sub() lValidando = False))
             Exit Sub
         End If
         'Si es bimestre en el combo  de variable 0
@@ -216,16 +234,20 @@ Partial Public Class NC100010
         End If
         ' Unlike the hire and change dates, this recalculates in every mode.
         CalculaSalarioDiarioIntegrado()
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
 
     End Sub
 
     Private Sub mskFechaModificacion_LostFocus(sender As Object, e As System.EventArgs) Handles mskFechaModificacion.LostFocus
+        If lValidando Then Exit Sub
+        lValidando = True
         If mCATALOGOS.CC_APLICA = True Then
             If IsDate(Me.mskFechaModificacion.Text) = True Then
                 If CDate(Me.mskFechaModificacion.Text.Trim) < (_cc_fecha_aplicar.Date) Then
                     MessageBox.Show("La Fecha de Modificacion no puede ser menor a " & _cc_fecha_aplicar.ToShortDateString.Trim, "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Me.mskFechaModificacion.Text = _cc_fecha_aplicar.ToShortDateString
-                    Me.mskFechaModificacion.Focus()
+                    BeginInvoke(New MethodInvoker(Sub() Me.mskFechaModificacion.Focus()))
+                    BeginInvoke(New MethodInvoker(Sub() lValidando = False))
                     Exit Sub
                 End If
             End If
@@ -237,13 +259,15 @@ Partial Public Class NC100010
         If lContinua = True And IsDate(Me.mskFechaModificacion.Text) = False And band = 0 Then
             If (Me.txtSueldoDiario.Text.Trim <> Me.txtSueldoDiario.Tag) Or (Me.txtSueldoIntegrado.Text.Trim <> Me.txtSueldoIntegrado.Tag) Then
                 MessageBox.Show("Indique fecha de Modificacion", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                Me.mskFechaModificacion.Focus()
+                BeginInvoke(New MethodInvoker(Sub() Me.mskFechaModificacion.Focus()))
                 band = 1
+                BeginInvoke(New MethodInvoker(Sub() lValidando = False))
                 Exit Sub
             End If
         ElseIf _modo_operacion <> "M" Then
             CalculaSalarioDiarioIntegrado()
         End If
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
     ''' <summary>

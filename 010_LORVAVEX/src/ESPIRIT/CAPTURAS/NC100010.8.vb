@@ -362,6 +362,8 @@ Partial Public Class NC100010
     End Sub
 
     Private Sub txtCurp_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles txtCurp.Validating
+        If lValidando Then e.Cancel = True : Exit Sub
+        lValidando = True
 
         Try
             If Me.lContinua = True Then
@@ -394,6 +396,7 @@ Partial Public Class NC100010
         Catch ex As Exception
             MessageBox.Show("txtCurp_Validating : " + ex.Message)
         End Try
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
     ''' <summary>
@@ -447,6 +450,8 @@ Partial Public Class NC100010
     End Sub
 
     Private Sub txtTurno_LostFocus1(sender As Object, e As EventArgs) Handles txtTurno.LostFocus
+        If lValidando Then Exit Sub
+        lValidando = True
         Try
             If Me.lContinua = True Then
                 If txtTurno.Text.Trim <> String.Empty Then
@@ -455,7 +460,7 @@ Partial Public Class NC100010
                     If dtTURNOS.Select("CLAVE_HORARIO='" + txtTurno.Text.Trim.Replace("'", "''") + "'").Length <= 0 Then
                         MessageBox.Show("Clave de Turno no existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Hand)
                         txtTurno.Text = ""
-                        txtTurno.Focus()
+                        BeginInvoke(New MethodInvoker(Sub() txtTurno.Focus()))
                     End If
                 End If
             End If
@@ -464,6 +469,7 @@ Partial Public Class NC100010
             MessageBox.Show("txtTurno_LostFocus : " + ex.Message)
 
         End Try
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
     Private Sub usrINFONAVIT_ActualizaABCInfonavit(sender As Object, e As EventArgs) Handles usrINFONAVIT.ActualizaABCInfonavit

@@ -155,6 +155,8 @@ Partial Public Class NC100010
 
         Dim _sd As Double
         Dim _si As Double
+        If lValidando Then Exit Sub
+        lValidando = True
 
         If Me.txtSueldoDiario.Text.Trim <> String.Empty Then
             _sd = Double.Parse(Me.txtSueldoDiario.Text.Trim)
@@ -175,10 +177,12 @@ Partial Public Class NC100010
             ' A rejected value is replaced with 0. Exiting here keeps that value out of
             ' txtSueldoInfonavit.
             Me.txtSueldoIntegrado.Text = "0"
+            BeginInvoke(New MethodInvoker(Sub() lValidando = False))
             Exit Sub
         End If
         ' The Infonavit wage follows the integrated wage only after the check passes.
         Me.txtSueldoInfonavit.Text = Me.txtSueldoIntegrado.Text
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
     Private Sub cmbTipoNomina_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbTipoNomina.SelectedIndexChanged
 

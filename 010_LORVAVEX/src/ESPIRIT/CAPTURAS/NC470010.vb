@@ -1341,15 +1341,20 @@ Public Class NC470010
         dtpCorteInicial.Value = dtpFechaInicial.Value
     End Sub
 
+    ' Set while a check shows its message: under Mono, closing the box raises LostFocus again; the field's Focus waits until Mono has moved the focus where the user went.
+    Private lValidando As Boolean
     Private Sub dtpFechaFinal_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles dtpFechaFinal.LostFocus
+        If lValidando Then Exit Sub
+        lValidando = True
         ' Corte final and fecha de pago are copied before the order check, so they take the new
         ' value even when the message below fires.
         dtpCorteFinal.Value = dtpFechaFinal.Value
         dtpFechaPago.Value = dtpFechaFinal.Value
         If dtpFechaFinal.Value < dtpFechaInicial.Value Then
             MessageBox.Show("Fecha Final no Puede ser Menor a Fecha Inicial", "", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            dtpFechaFinal.Focus()
+            BeginInvoke(New MethodInvoker(Sub() dtpFechaFinal.Focus()))
         End If
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
     Private Sub cmbAcumula_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbAcumula.LostFocus
@@ -1389,10 +1394,13 @@ Public Class NC470010
     End Sub
 
     Private Sub dtpCorteFinal_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles dtpCorteFinal.LostFocus
+        If lValidando Then Exit Sub
+        lValidando = True
         If dtpCorteFinal.Value < dtpCorteInicial.Value Then
             MessageBox.Show("Fecha Final Corte no Puede ser Menor a Fecha Inicial Corte", "", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            dtpCorteFinal.Focus()
+            BeginInvoke(New MethodInvoker(Sub() dtpCorteFinal.Focus()))
         End If
+        BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
 
     ''' <summary>
