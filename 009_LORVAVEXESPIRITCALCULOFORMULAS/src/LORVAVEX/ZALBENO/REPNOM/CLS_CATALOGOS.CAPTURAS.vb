@@ -125,17 +125,17 @@ Partial Public Class CLS_CATALOGOS
         Return Catalogo("sp_CLS_CATALOGOS_GetCatPuestosUnicoJerarquicos_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_PUESTO", Puesto))
     End Function
 
-    ''' <summary>The company's departments whose positions can join a group (CLAVE_DEPTO, DES_DEPTO).</summary>
+    ''' <summary>The company's departments whose positions can join a group (CLAVE_DEPTO, DESCRIPCION).</summary>
     Public Shared Function GetDepartamentoByGrupoPuestos(ByVal Empresa As String) As DataTable
         Return Catalogo("sp_CLS_CATALOGOS_GetDepartamentoByGrupoPuestos_", New SqlParameter("@CLAVE_EMPRESA", Empresa))
     End Function
 
-    ''' <summary>The department's positions in no group yet (CLAVE_DEPTO, CLAVE_PUESTO, DES_PUESTO); the group's id is handed on.</summary>
+    ''' <summary>The department's positions in no group yet (CLAVE_DEPTO, CLAVE_PUESTO, DESCRIPCION); the group's id is handed on.</summary>
     Public Shared Function GetPuestosByGrupoPuestos(ByVal Empresa As String, ByVal Depto As String, ByVal IdGrupo As Integer) As DataTable
         Return Catalogo("sp_CLS_CATALOGOS_GetPuestosByGrupoPuestos_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_DEPTO", Depto), New SqlParameter("@ID_GRUPO", IdGrupo))
     End Function
 
-    ''' <summary>Puts the department's position in the group.</summary>
+    ''' <summary>Puts the department's position in the group; T puts all its positions in no group yet.</summary>
     Public Shared Sub IntegraPuestoByGrupo(ByVal Empresa As String, ByVal Grupo As String, ByVal Depto As String, ByVal Puesto As String)
         Catalogo("sp_CLS_CATALOGOS_IntegraPuestoByGrupo_", New SqlParameter("@CLAVE_EMPRESA", Empresa), New SqlParameter("@CLAVE_GRUPO", Grupo),
                  New SqlParameter("@CLAVE_DEPTO", Depto), New SqlParameter("@CLAVE_PUESTO", Puesto))
