@@ -554,5 +554,16 @@ Module MOD_FUNCIONES
 
     End Function
 
+    ''' <summary>
+    ''' Gives the focus back to the field a check names after its message, once Mono has moved the focus to the box the
+    ''' user clicked (the checks call it through BeginInvoke). Under Mono that box still holds the mouse, as the message
+    ''' took the button's release, and the next click, even into the field, would go to it and run the check again.
+    ''' </summary>
+    Public Sub DevuelveFoco(ByVal Campo As Control)
+        Dim Activo As Control = Campo.FindForm().ActiveControl
+        If Activo IsNot Nothing Then Activo.Capture = False
+        Campo.Focus()
+    End Sub
+
 End Module
 End Namespace
