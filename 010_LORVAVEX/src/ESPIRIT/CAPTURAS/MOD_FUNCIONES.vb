@@ -556,13 +556,16 @@ Module MOD_FUNCIONES
 
     ''' <summary>
     ''' Gives the focus back to the field a check names after its message, once Mono has moved the focus to the box the
-    ''' user clicked (the checks call it through BeginInvoke). Under Mono that box still holds the mouse, as the message
-    ''' took the button's release, and the next click, even into the field, would go to it and run the check again.
+    ''' user clicked (the call waits for it through the form's BeginInvoke). Under Mono that box still holds the mouse, as
+    ''' the message took the button's release, and the next click, even into the field, would go to it and run the check again.
     ''' </summary>
     Public Sub DevuelveFoco(ByVal Campo As Control)
-        Dim Activo As Control = Campo.FindForm().ActiveControl
-        If Activo IsNot Nothing Then Activo.Capture = False
-        Campo.Focus()
+        Dim Forma As Form = Campo.FindForm()
+        Forma.BeginInvoke(New MethodInvoker(Sub()
+                                                Dim Activo As Control = Forma.ActiveControl
+                                                If Activo IsNot Nothing Then Activo.Capture = False
+                                                Campo.Focus()
+                                            End Sub))
     End Sub
 
 End Module

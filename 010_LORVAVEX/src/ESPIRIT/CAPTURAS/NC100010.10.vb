@@ -224,7 +224,7 @@ Partial Public Class NC100010
                     If Me.dtTURNOS.Select("CLAVE_HORARIO='" + Me.txtTurnoActual.Text.Trim.Replace("'", "''") + "'").Length <= 0 Then
                         MessageBox.Show("Clave de Turno no existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Me.txtTurnoActual.Text = ""
-                        BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.txtTurnoActual)))
+                        DevuelveFoco(Me.txtTurnoActual)
                     End If
                 End If
             End If
@@ -432,7 +432,7 @@ Partial Public Class NC100010
             ' box and the text is kept. "CTA", "CLA" and "TAR" choose which number is checked.
             If mTRABAJADOR.ValidaCuentas_(Me.txtClaveTrabajador.Text.Trim, Me.txtCuentaBanco.Text.Trim, "CTA") Then
                 MessageBox.Show("El numero de Cuenta Banco ya existe.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.txtCuentaBanco)))
+                DevuelveFoco(Me.txtCuentaBanco)
             End If
         End If
         BeginInvoke(New MethodInvoker(Sub() lValidando = False))
@@ -444,7 +444,7 @@ Partial Public Class NC100010
         If (Me.txtCLABE.Text.Trim <> String.Empty) Then
             If mTRABAJADOR.ValidaCuentas_(Me.txtClaveTrabajador.Text.Trim, Me.txtCLABE.Text.Trim, "CLA") Then
                 MessageBox.Show("El numero de CLABE ya existe.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.txtCLABE)))
+                DevuelveFoco(Me.txtCLABE)
             End If
         End If
         BeginInvoke(New MethodInvoker(Sub() lValidando = False))
@@ -456,7 +456,7 @@ Partial Public Class NC100010
         If (Me.txtNumTarjeta.Text.Trim <> String.Empty) Then
             If mTRABAJADOR.ValidaCuentas_(Me.txtClaveTrabajador.Text.Trim, Me.txtNumTarjeta.Text.Trim, "TAR") Then
                 MessageBox.Show("El numero de Tarjeta ya existe.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.txtNumTarjeta)))
+                DevuelveFoco(Me.txtNumTarjeta)
             End If
         End If
         BeginInvoke(New MethodInvoker(Sub() lValidando = False))

@@ -577,11 +577,11 @@ Partial Public Class NC100010
                         MessageBox.Show("Clave de sucursal no existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         txtSucursal.Text = ""
                         lblSucursal.Text = ""
-                        BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(txtSucursal)))
+                        DevuelveFoco(txtSucursal)
                     End If
                 Else
                     MessageBox.Show("Debe Seleccionar Sucursal.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(txtSucursal)))
+                    DevuelveFoco(txtSucursal)
                 End If
             End If
         Catch ex As Exception

@@ -51,7 +51,7 @@ Partial Public Class NC100010
                             ' An unknown key is cleared and focus returns to the box. Exit Sub
                             ' leaves the position catalog as it was.
                             Me.txtDepto.Text = "" : Me.lblDepto.Text = ""
-                            BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.txtDepto)))
+                            DevuelveFoco(Me.txtDepto)
                             BeginInvoke(New MethodInvoker(Sub() lValidando = False))
                             Exit Sub
                         End If
@@ -59,7 +59,7 @@ Partial Public Class NC100010
                         MessageBox.Show("Debe Seleccionar Departamento.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Stop)
                         ' Focus goes back to the box, so the user cannot leave the department
                         ' empty while lContinua is on.
-                        BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.txtDepto)))
+                        DevuelveFoco(Me.txtDepto)
 
                     End If
 
@@ -176,7 +176,7 @@ Partial Public Class NC100010
 
                                 Me.lblCambioPuesto.Visible = True
                                 Me.cmbCambioPuesto.Visible = True
-                                BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.cmbCambioPuesto)))
+                                DevuelveFoco(Me.cmbCambioPuesto)
                             Else
                                 Me.lblCambioPuesto.Visible = False
                                 Me.cmbCambioPuesto.Visible = False
@@ -234,12 +234,12 @@ Partial Public Class NC100010
                     Else
                         MessageBox.Show("Clave del puesto no existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         Me.txtPuesto.Text = "" : Me.lblPuesto.Text = ""
-                        BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.txtPuesto)))
+                        DevuelveFoco(Me.txtPuesto)
                     End If
 
                 Else
                     MessageBox.Show("Debe Seleccionar Puesto.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Stop)
-                    BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.txtPuesto)))
+                    DevuelveFoco(Me.txtPuesto)
                 End If
 
             End If

@@ -46,7 +46,7 @@ Partial Public Class NC100010
             Me.txtSueldoDiario.Text = Me.txtSueldoDiario.Tag
             Me.txtSueldoIntegrado.Text = Me.txtSueldoIntegrado.Tag
             Me.txtSueldoInfonavit.Text = Me.txtSueldoInfonavit.Tag
-            BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.txtSueldoDiario)))
+            DevuelveFoco(Me.txtSueldoDiario)
         End If
         BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
@@ -184,7 +184,7 @@ Partial Public Class NC100010
                 If CDate(Me.mskFechaAlta.Text.Trim) < (_cc_fecha_aplicar.Date) Then
                     MessageBox.Show("La Fecha de Alta no puede ser menor a " & _cc_fecha_aplicar.ToShortDateString.Trim, "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Me.mskFechaAlta.Text = _cc_fecha_aplicar.ToShortDateString
-                    BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.mskFechaAlta)))
+                    DevuelveFoco(Me.mskFechaAlta)
                     BeginInvoke(New MethodInvoker(Sub() lValidando = False))
                     Exit Sub
                 End If
@@ -192,7 +192,7 @@ Partial Public Class NC100010
         End If
         If lContinua = True And IsDate(Me.mskFechaAlta.Text) = False Then
             MessageBox.Show("Indique fecha de Alta", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.mskFechaAlta)))
+            DevuelveFoco(Me.mskFechaAlta)
             BeginInvoke(New MethodInvoker(Sub() lValidando = False))
             Exit Sub
         End If
@@ -211,7 +211,7 @@ Partial Public Class NC100010
                 If CDate(Me.mskFechaIngreso.Text.Trim) < (_cc_fecha_aplicar.Date) Then
                     MessageBox.Show("La Fecha de Reingreso no puede ser menor a " & _cc_fecha_aplicar.ToShortDateString.Trim, "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Me.mskFechaIngreso.Text = _cc_fecha_aplicar.ToShortDateString
-                    BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.mskFechaIngreso)))
+                    DevuelveFoco(Me.mskFechaIngreso)
                     BeginInvoke(New MethodInvoker(Sub() lValidando = False))
                     Exit Sub
                 End If
@@ -220,7 +220,7 @@ Partial Public Class NC100010
 
         If lContinua = True And IsDate(Me.mskFechaIngreso.Text) = False Then
             MessageBox.Show("Indique fecha de Reingreso", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.mskFechaIngreso)))
+            DevuelveFoco(Me.mskFechaIngreso)
             BeginInvoke(New MethodInvoker(Sub() lValidando = False))
             Exit Sub
         End If
@@ -246,7 +246,7 @@ Partial Public Class NC100010
                 If CDate(Me.mskFechaModificacion.Text.Trim) < (_cc_fecha_aplicar.Date) Then
                     MessageBox.Show("La Fecha de Modificacion no puede ser menor a " & _cc_fecha_aplicar.ToShortDateString.Trim, "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Me.mskFechaModificacion.Text = _cc_fecha_aplicar.ToShortDateString
-                    BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.mskFechaModificacion)))
+                    DevuelveFoco(Me.mskFechaModificacion)
                     BeginInvoke(New MethodInvoker(Sub() lValidando = False))
                     Exit Sub
                 End If
@@ -259,7 +259,7 @@ Partial Public Class NC100010
         If lContinua = True And IsDate(Me.mskFechaModificacion.Text) = False And band = 0 Then
             If (Me.txtSueldoDiario.Text.Trim <> Me.txtSueldoDiario.Tag) Or (Me.txtSueldoIntegrado.Text.Trim <> Me.txtSueldoIntegrado.Tag) Then
                 MessageBox.Show("Indique fecha de Modificacion", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(Me.mskFechaModificacion)))
+                DevuelveFoco(Me.mskFechaModificacion)
                 band = 1
                 BeginInvoke(New MethodInvoker(Sub() lValidando = False))
                 Exit Sub

@@ -460,7 +460,7 @@ Partial Public Class NC100010
                     If dtTURNOS.Select("CLAVE_HORARIO='" + txtTurno.Text.Trim.Replace("'", "''") + "'").Length <= 0 Then
                         MessageBox.Show("Clave de Turno no existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Hand)
                         txtTurno.Text = ""
-                        BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(txtTurno)))
+                        DevuelveFoco(txtTurno)
                     End If
                 End If
             End If

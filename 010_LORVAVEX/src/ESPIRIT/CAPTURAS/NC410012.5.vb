@@ -188,15 +188,15 @@ Partial Public Class NC410012
         ElseIf Val(txtDiasAplicar.Text) > 16 Then
             MessageBox.Show("Dias Fuera de Rango (Maximo 16)", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtDiasAplicar.Text = "15"
-            BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(txtDiasAplicar)))
+            DevuelveFoco(txtDiasAplicar)
         ElseIf Val(txtDiasAplicar.Text) >= 1 And Val(txtDiasAplicar.Text) <= 16 And txtTipoTrabajador.Text = "" Then
             MessageBox.Show("Debe especificar Tipo Trabajador", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtTipoTrabajador.Text = ""
-            BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(txtTipoTrabajador)))
+            DevuelveFoco(txtTipoTrabajador)
         ElseIf Val(txtDiasAplicar.Text) = 0 And txtTipoTrabajador.Text <> "" Then
             MessageBox.Show("Debe especificar Dias Aplicar", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtDiasAplicar.Text = "0"
-            BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(txtDiasAplicar)))
+            DevuelveFoco(txtDiasAplicar)
         End If
         BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub

@@ -743,7 +743,7 @@ Public Class NC470010
                     ' Clearing the box and refocusing it, once Mono has moved the focus where the
                     ' user went, keeps a duplicate code from reaching Guardar_Click.
                     txtPeriodoNomina.Text = ""
-                    BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(txtPeriodoNomina)))
+                    DevuelveFoco(txtPeriodoNomina)
                 End If
 
             End If
@@ -1352,7 +1352,7 @@ Public Class NC470010
         dtpFechaPago.Value = dtpFechaFinal.Value
         If dtpFechaFinal.Value < dtpFechaInicial.Value Then
             MessageBox.Show("Fecha Final no Puede ser Menor a Fecha Inicial", "", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(dtpFechaFinal)))
+            DevuelveFoco(dtpFechaFinal)
         End If
         BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub
@@ -1398,7 +1398,7 @@ Public Class NC470010
         lValidando = True
         If dtpCorteFinal.Value < dtpCorteInicial.Value Then
             MessageBox.Show("Fecha Final Corte no Puede ser Menor a Fecha Inicial Corte", "", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(dtpCorteFinal)))
+            DevuelveFoco(dtpCorteFinal)
         End If
         BeginInvoke(New MethodInvoker(Sub() lValidando = False))
     End Sub

@@ -563,7 +563,7 @@ Public Class NC530013
                 If Not CStr(comando.ExecuteScalar()) = "" Then
                     MessageBox.Show("Año ya Existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     txtAnio.Text = "0"
-                    BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(txtAnio)))
+                    DevuelveFoco(txtAnio)
                 End If
 
                 connexion.Close()

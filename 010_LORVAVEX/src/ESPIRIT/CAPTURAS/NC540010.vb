@@ -499,7 +499,7 @@ Public Class NC540010
             Try
                 If txtClave.Text.Trim = String.Empty Then
                     MessageBox.Show("Clave debe tener valor.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(txtClave)))
+                    DevuelveFoco(txtClave)
                 Else
                     Dim SqlConn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
                     SqlConn.Open()
@@ -513,7 +513,7 @@ Public Class NC540010
                     If CStr(SqlCmd.ExecuteScalar) <> "" Then
                         MessageBox.Show("Clave ya Existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         txtClave.Text = ""
-                        BeginInvoke(New MethodInvoker(Sub() DevuelveFoco(txtClave)))
+                        DevuelveFoco(txtClave)
                     End If
                 End If
             Catch ex As System.Exception
