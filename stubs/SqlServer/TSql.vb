@@ -4,7 +4,7 @@
 ' 'MM/dd/yyyy' date strings, and @names in one case; @@IDENTITY, @@ROWCOUNT, 'True'/'False' as bits,
 ' text CONVERTs compared as text and integer ones as numbers, the IDENTITY, PRIMARY KEY CLUSTERED … ON [PRIMARY] and
 ' DEFAULT getdate() of CREATE and ALTER TABLE, #temporary tables, INFORMATION_SCHEMA.TABLES and
-' COLUMNS, @@TRANCOUNT, a number with a word right after it; and it puts a semicolon between the
+' COLUMNS, @@TRANCOUNT, a number with a word right after it, DELETE alias FROM … JOIN; and it puts a semicolon between the
 ' statements of a batch. The functions SQLite lacks are in SqlFunctions.
 Imports System.Globalization
 Imports System.Text
@@ -96,7 +96,7 @@ Public Module TSql
             Dim semi As Integer = parts(k).IndexOf(";"c)
             parts(k) = If(semi < 0, parts(k).TrimEnd & " LIMIT " & limit, parts(k).Substring(0, semi) & " LIMIT " & limit & parts(k).Substring(semi))
         End If
-        Return ConvertsAs(ConvertsAs(String.Concat(parts), "n?(var)?char", "TEXT"), "(big|small|tiny)?int", "INTEGER")
+        Return ConvertsAs(ConvertsAs(DeletesJoined(String.Concat(parts)), "n?(var)?char", "TEXT"), "(big|small|tiny)?int", "INTEGER")
     End Function
 
     ''' <summary>The statements of translated text: its parts between semicolons outside quotes.</summary>
@@ -193,6 +193,18 @@ Public Module TSql
             sql = sql.Substring(0, at) & "CAST(" & sql.Substring(at, j + 1 - at) & " AS " & affinity & ")" & sql.Substring(j + 1)
             start = at + "CAST(CONVERT".Length
         Loop
+    End Function
+
+    ''' <summary>
+    ''' DELETE alias FROM table alias JOIN … WHERE …, which SQLite lacks: DELETE FROM the alias's table WHERE
+    ''' its rowid is one of those that the join selects.
+    ''' </summary>
+    Private Function DeletesJoined(ByVal sql As String) As String
+        Return Regex.Replace(sql, "\bDELETE\s+(""?\w+""?)\s+FROM\s+([^;]*)", Function(m)
+            Dim target As String = m.Groups(1).Value
+            Dim table As Match = Regex.Match(m.Groups(2).Value, "(?:^|,|\bJOIN)\s*(""?\w+""?)\s+(?:AS\s+)?" & Regex.Escape(target) & "(?![\w.])", RegexOptions.IgnoreCase)
+            Return "DELETE FROM " & If(table.Success, table.Groups(1).Value, target) & " WHERE rowid IN (SELECT " & target & ".rowid FROM " & m.Groups(2).Value & ")"
+        End Function, RegexOptions.IgnoreCase)
     End Function
 End Module
 
