@@ -443,6 +443,7 @@ Partial Class NC410012
         TabPage3.Controls.Add(New System.Windows.Forms.Label With {.Text = "Tipo Cambio", .Location = New System.Drawing.Point(460, 41), .AutoSize = True})
         txtTipoCambio.Location = New System.Drawing.Point(590, 38)
         txtTipoCambio.Size = New System.Drawing.Size(260, 20)
+        txtTipoCambio.Text = "0"
         TabPage3.Controls.Add(txtTipoCambio)
         TabPage3.Controls.Add(New System.Windows.Forms.Label With {.Text = "Tipo Prima Vacacional", .Location = New System.Drawing.Point(10, 69), .AutoSize = True})
         cmbTipoPrimaVacacional.Location = New System.Drawing.Point(140, 66)
@@ -457,6 +458,7 @@ Partial Class NC410012
         TabPage3.Controls.Add(New System.Windows.Forms.Label With {.Text = "Dias Proyecta", .Location = New System.Drawing.Point(10, 97), .AutoSize = True})
         txtDiasProyecta.Location = New System.Drawing.Point(140, 94)
         txtDiasProyecta.Size = New System.Drawing.Size(260, 20)
+        txtDiasProyecta.Text = "0"
         TabPage3.Controls.Add(txtDiasProyecta)
         TabPage3.Controls.Add(New System.Windows.Forms.Label With {.Text = "Dias Aplicar", .Location = New System.Drawing.Point(460, 97), .AutoSize = True})
         txtDiasAplicar.Location = New System.Drawing.Point(590, 94)
@@ -473,6 +475,7 @@ Partial Class NC410012
         TabPage3.Controls.Add(New System.Windows.Forms.Label With {.Text = "Complemento Importe", .Location = New System.Drawing.Point(10, 153), .AutoSize = True})
         txtComplementoImporte.Location = New System.Drawing.Point(140, 150)
         txtComplementoImporte.Size = New System.Drawing.Size(260, 20)
+        txtComplementoImporte.Text = "0"
         TabPage3.Controls.Add(txtComplementoImporte)
         TabPage3.Controls.Add(New System.Windows.Forms.Label With {.Text = "Complemento PTU", .Location = New System.Drawing.Point(460, 153), .AutoSize = True})
         cmbComplementoPTU.Location = New System.Drawing.Point(590, 150)

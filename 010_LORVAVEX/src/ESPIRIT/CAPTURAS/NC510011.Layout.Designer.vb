@@ -273,10 +273,12 @@ Partial Class NC510011
         TabPage1.Controls.Add(New System.Windows.Forms.Label With {.Text = "Exento SM", .Location = New System.Drawing.Point(460, 237), .AutoSize = True})
         txtEXsm.Location = New System.Drawing.Point(590, 234)
         txtEXsm.Size = New System.Drawing.Size(260, 20)
+        txtEXsm.Text = "0"
         TabPage1.Controls.Add(txtEXsm)
         TabPage1.Controls.Add(New System.Windows.Forms.Label With {.Text = "Exento pesos", .Location = New System.Drawing.Point(10, 265), .AutoSize = True})
         txtEXpesos.Location = New System.Drawing.Point(140, 262)
         txtEXpesos.Size = New System.Drawing.Size(260, 20)
+        txtEXpesos.Text = "0"
         TabPage1.Controls.Add(txtEXpesos)
         TabPage1.Controls.Add(New System.Windows.Forms.Label With {.Text = "Tope Cap1", .Location = New System.Drawing.Point(460, 265), .AutoSize = True})
         txtTopeCap1.Location = New System.Drawing.Point(590, 262)

@@ -322,6 +322,7 @@ Partial Class NC560011
         TabPage4.Controls.Add(New System.Windows.Forms.Label With {.Text = "IVA", .Location = New System.Drawing.Point(10, 41), .AutoSize = True})
         txtiva.Location = New System.Drawing.Point(140, 38)
         txtiva.Size = New System.Drawing.Size(260, 20)
+        txtiva.Text = "0"
         TabPage4.Controls.Add(txtiva)
         TabPage5.Text = "Fondo de ahorro"
         TabPage5.AutoScroll = True
