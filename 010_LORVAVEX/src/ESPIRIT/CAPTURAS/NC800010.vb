@@ -404,6 +404,18 @@ Public Class NC800010
         txtPorcentaje.Focus()
     End Sub
 
+    Private Sub btnExcel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExcel.Click
+        btnEditar.Enabled = False
+        btnBorrar.Enabled = False
+        btnCerrar.Enabled = False
+
+        ExportaDataGridToExcel(dgProrrateo)
+
+        btnEditar.Enabled = True
+        btnBorrar.Enabled = True
+        btnCerrar.Enabled = True
+    End Sub
+
     Private Sub btnCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar.Click
         pnlCaptura.Visible = False
     End Sub
@@ -464,11 +476,14 @@ Public Class NC800010
             ' trailing % makes this a prefix match. A * or % typed by the user also acts as a
             ' wildcard, and an unmatched [ makes the filter throw, which the Catch reports. When
             ' the grid has no source, tablita is Nothing and the Catch shows that error instead.
+            ' Mono's grid begins editing a cell as its rows change, and takes the focus from the name the user types.
+            Dim Foco As Boolean = txtNombre.Focused
             tablita.DefaultView.RowFilter = "nombre_completo like '" & txtNombre.Text.Replace("'", "''") & "%'"
             ' With no matches, no row is selected.
             If tablita.DefaultView.Count > 0 Then
                 dgDatos.Select(0)
             End If
+            If Foco AndAlso Not txtNombre.Focused Then txtNombre.Focus()
         Catch ex As Exception
             MessageBox.Show("txtNombre_TextChanged : " & ex.Message)
         End Try
