@@ -251,6 +251,8 @@ Public Class CTRL_TRABAJADORES
         End If
 
 
+        ' Mono's grid begins editing a cell as its rows change, and takes the focus from the key the user types.
+        Dim Foco As Boolean = txtClave.Focused
         ' This replaces the whole RowFilter, so any name criteria from txtnomcomp are dropped.
         Me.dtTRABAJADORES.DefaultView.RowFilter = lcFiltro
         ' Aceptar stays enabled only while at least one row passes the filter.
@@ -260,6 +262,7 @@ Public Class CTRL_TRABAJADORES
         Else
             btnAceptar.Enabled = False
         End If
+        If Foco AndAlso Not txtClave.Focused Then txtClave.Focus()
     End Sub
 
     Private Sub btnAceptar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnAceptar.Click

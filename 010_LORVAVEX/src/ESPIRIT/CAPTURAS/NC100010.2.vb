@@ -454,7 +454,8 @@ Partial Public Class NC100010
                 End If
 
                 ' Closes the form after any branch that reached its end, including a mode letter
-                ' that matched no branch.
+                ' that matched no branch. Under Mono a close that a field's check cancels would leave the screen behind disabled.
+                DialogResult = DialogResult.OK
                 Close()
                 Dispose(True)
 
@@ -468,6 +469,7 @@ Partial Public Class NC100010
         ' Cancel runs the same saved-record check as closing before it disposes the form.
         ValidaRegistroGrabado()
         lContinua = False
+        DialogResult = DialogResult.Cancel
         Close()
         Dispose(True)
     End Sub
