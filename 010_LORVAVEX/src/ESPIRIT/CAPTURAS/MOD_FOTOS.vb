@@ -17,9 +17,9 @@ Module MOD_FOTOS
             ' The threshold is 15000 bytes. Smaller files are copied without being decoded or
             ' resized.
             If FileInfo.Length > 15000 Then 'SI EL TAMAŃO DEL ARCHIVO ES MAYOR A 15 Kb
-                ' If the path has no backslash, LastIndexOf returns -1 and the whole string is
-                ' kept as the name.
-                Dim NewFileName As String = FullFileName.Substring(FullFileName.LastIndexOf("\") + 1)
+                ' If the path has no separator ("\", or the host's), LastIndexOfAny returns -1 and the whole
+                ' string is kept as the name.
+                Dim NewFileName As String = FullFileName.Substring(FullFileName.LastIndexOfAny({"\"c, System.IO.Path.DirectorySeparatorChar}) + 1)
 
                 System.IO.Directory.CreateDirectory(Application.StartupPath & "\tmp")   'CREAR CARPETA tmp
 
@@ -40,7 +40,7 @@ Module MOD_FOTOS
 
                 Return NewFullName
             Else
-                Dim NewFileName As String = FullFileName.Substring(FullFileName.LastIndexOf("\") + 1)
+                Dim NewFileName As String = FullFileName.Substring(FullFileName.LastIndexOfAny({"\"c, System.IO.Path.DirectorySeparatorChar}) + 1)
 
                 System.IO.Directory.CreateDirectory(Application.StartupPath & "\tmp")   'CREAR CARPETA tmp
 
@@ -147,9 +147,9 @@ Module MOD_FOTOS
             grafico_uno.DrawImage(SourceToImage, 0, 0, vImagenPeque.Width, vImagenPeque.Height)
 
             'UNA VEZ SE HAYA ACHICADO LA IMAGEN PROCEDEMOS A COMPRIMIRLA
-            SaveJPGComprimida(vImagenPeque, Application.StartupPath & "\tmp\" & FileName, 85)
+            SaveJPGComprimida(vImagenPeque, System.IO.Path.Combine(Application.StartupPath, "tmp", FileName), 85)
 
-            Dim vImagenPequeComprimida As New System.Drawing.Bitmap(Application.StartupPath & "\tmp\" & FileName)
+            Dim vImagenPequeComprimida As New System.Drawing.Bitmap(System.IO.Path.Combine(Application.StartupPath, "tmp", FileName))
 
             Dim vImagenComprimidaChico As New System.Drawing.Bitmap(vImagenPequeComprimida.Width, vImagenPequeComprimida.Height)
 

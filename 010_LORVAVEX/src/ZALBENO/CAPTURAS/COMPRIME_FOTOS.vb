@@ -250,9 +250,9 @@ Public Class COMPRIME_FOTOS
             g.DrawImage(SourceToImage, 0, 0, NuevoTamano.Width, NuevoTamano.Height)
             ' Saves at JPEG quality 85 over the source file in the folder. This works only because
             ' CopiaImagen already released the original bitmap.
-            SaveJPGComprimida(NuevoTamano, Me.txtDirectorio.Text & "\" & FileName, 85)
+            SaveJPGComprimida(NuevoTamano, Me.txtDirectorio.Text & Path.DirectorySeparatorChar & FileName, 85)
 
-            Dim ImagenFromfile As New Bitmap(Me.txtDirectorio.Text & "\" & FileName)
+            Dim ImagenFromfile As New Bitmap(Me.txtDirectorio.Text & Path.DirectorySeparatorChar & FileName)
             Dim NuevoTamanoFromFile As New Bitmap(ImagenFromfile.Width, ImagenFromfile.Height)
             Dim gFromFile As Graphics = Graphics.FromImage(NuevoTamanoFromFile)
             gFromFile.DrawImage(ImagenFromfile, 0, 0, NuevoTamanoFromFile.Width, NuevoTamanoFromFile.Height)
