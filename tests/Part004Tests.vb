@@ -182,7 +182,8 @@ Public Class Part004Tests
 
     ''' <summary>
     ''' The viewer's own Cerrar closes it and gives the expiry screen that opened it back its input, so
-    ''' that a second report can be asked for (under Mono a modal form disposed before it is closed does not).
+    ''' that a second report can be asked for, also when other events are handled before the viewer's loop
+    ''' looks at it again (under Mono a modal form disposed in its loop does not).
     ''' </summary>
     <Fact>
     Public Sub TheViewersCerrarGivesTheScreenBack()
@@ -191,6 +192,7 @@ Public Class Part004Tests
             AddHandler visor.Tick, Sub()
                                        For Each otra In Application.OpenForms.OfType(Of LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR).ToList()
                                            Control(Of Button)(otra, "btnCerrar").PerformClick()
+                                           Application.DoEvents()
                                        Next
                                    End Sub
             F.Show()

@@ -28,7 +28,10 @@ Public Class CR_VISOR
 
     Private Sub btnCerrar_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
         Me.Close()
-        Me.Dispose(True)
+        ' Shown by ShowDialog, the viewer is closed and its loop ends; disposed within that loop, Mono
+        ' would wait on for the quit that the destroyed window posts to itself, which it drops once X
+        ' has told the window gone, and the screen behind would stay disabled.
+        If Not Me.Modal Then Me.Dispose(True)
     End Sub
 
     Private Sub HideCrStatusBar_()
