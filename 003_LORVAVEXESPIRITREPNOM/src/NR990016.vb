@@ -1,7 +1,7 @@
 ''' <summary>
 ''' The UUID synchronization's result (NR990015): the receipts of a query (Dtmovs), or, with none
 ''' given, the relation loaded to the temporary table; Aceptar applies that relation to the
-''' receipts of the type (Tipo) with the screen's operation.
+''' receipts of the type (Tipo) with the screen's operation. Cerrar or Esc closes it.
 ''' </summary>
 Public Class NR990016
     Inherits Form
@@ -12,6 +12,7 @@ Public Class NR990016
 
     Private ReadOnly dtgMovs As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False}
     Private WithEvents btnAceptar As New Button With {.Text = "&Aceptar", .Dock = DockStyle.Bottom}
+    Private ReadOnly btnCerrar As New Button With {.Text = "&Cerrar", .Dock = DockStyle.Bottom, .DialogResult = DialogResult.Cancel}
 
     Public Sub New()
         Text = "NR990016"
@@ -19,6 +20,8 @@ Public Class NR990016
         StartPosition = FormStartPosition.CenterScreen
         Controls.Add(dtgMovs)
         Controls.Add(btnAceptar)
+        Controls.Add(btnCerrar)
+        CancelButton = btnCerrar
     End Sub
 
     Private Sub NR990016_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
