@@ -127,8 +127,10 @@ Partial Public Class NR720010
     Private Sub llenacolgrid(ByVal dt As DataTable)
         Dim AddCol As Object = New DataGridTextBoxColumn
         Dim tableStyle As Object = New DataGridTableStyle
-        ' Binds the grid and drops any earlier table styles before new column styles are built.
+        ' Binds the grid and drops any earlier table styles before new column styles are built; the new
+        ' list can be written to Excel again (btnExcel_Click disables the button for the list it wrote).
         DataGrid1.Enabled = dt.Rows.Count > 0
+        btnExcel.Enabled = True
         DataGrid1.DataSource = dt
         DataGrid1.TableStyles.Clear()
         tableStyle.MappingName = dt.TableName
