@@ -14,6 +14,8 @@ Module SUB_MAIN
         Try
             CLS_INICIO.GetConfiguracionGeneral()
             gCONFIG.CONN_STRING_SIST = gCONFIG.SystemConnectionString
+            ' es-MX, as CLS_INICIO.Start sets it for the other programs: pesos, and the day/month order of dates.
+            System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("es-MX")
 
             Application.EnableVisualStyles()
             Dim Login As String = String.Empty
