@@ -50,6 +50,8 @@ INSERT INTO dbTRABACUM_M (CLAVE_TRABAJADOR, CLAVE_CONCEPTO, CLAVE_EMPRESA, ANIO,
 -- 011: the book "Acumulados Anual" and the stamped receipts report.
 INSERT INTO dbBOOKS (Id, Name, Description, ModuleName, HeaderTableName, DetailTableName, Version) VALUES (164, 'Acumulados Anual', 'Acumulados Anual', 'Espirit', 'dbENC164', 'dbDET164', '1');
 INSERT INTO dbREPORTS (Id, Name, Description, ReportType, SQLStatement, ActualizarPorChk) VALUES (1, 'GetRecibosTimbrados', 'Recibos timbrados', 1, 'usp_GetRecibosTimbrados', 0);
+-- 007: the books of the master ledgers that the project's receipts are imported from (CLS_gMaestra_DAL).
+INSERT INTO dbBOOKS (Id, Name, Description, ModuleName, HeaderTableName, DetailTableName, Version) VALUES (165, 'gmaestra', 'Libro maestro', 'GUARDATA', 'GMAESTRA', NULL, '1'), (166, 'gmaestraSAT', 'Libro maestro SAT', 'AUDITANET', 'GMAESTRASAT', NULL, '1');
 
 -- The payroll calculation (part 009): the parameters of the company's branch 01 for 2024 (formulario PAL, the period's own
 -- dates for absences, vacations and incapacities), the 2024 income tax and 2023 employment credit tables, monthly

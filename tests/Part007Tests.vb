@@ -128,9 +128,11 @@ Public Class Part007Tests
         Assert.Equal("XML001", groups.Rows.Cast(Of DataRow).Single()("Clave"))
     End Sub
 
-    <Fact>
-    Public Sub TheMasterLedgerReceiptsOfAMonthAreImportedDateByDate()
-        Dim uuids As String() = {Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper}
+    ''' <summary>
+    ''' The import configured for project 1, origin AUDITANET, whose master ledger (the stand-in's own database, in a
+    ''' project file of the test's own) holds two payroll receipts of January 2024 and an invoice, under the UUIDs given.
+    ''' </summary>
+    Friend Shared Sub LibroMaestro(ByVal uuids As String())
         Using cn As New SqlClient.SqlConnection(CONFIG.SystemConnectionString)
             cn.Open()
             Dim cm As New SqlClient.SqlCommand("DELETE FROM GMAESTRASAT; DELETE FROM dbINVERTCONFIG; INSERT INTO dbINVERTCONFIG (IdProject, Origin, ProcessAutomatic) VALUES (1, 'AUDITANET', 0)", cn)
@@ -149,6 +151,12 @@ Public Class Part007Tests
             Dim project As New CLS_ProjectInfo With {.Id = 1, .EbookServer = server, .EbookDatabase = CONFIG.DbSystem, .EbookUser = CONFIG.Username, .EbookPassword = CONFIG.Password}
             Call New Xml.Serialization.XmlSerializer(GetType(List(Of CLS_ProjectInfo))).Serialize(fs, New List(Of CLS_ProjectInfo) From {project})
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheMasterLedgerReceiptsOfAMonthAreImportedDateByDate()
+        Dim uuids As String() = {Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper}
+        LibroMaestro(uuids)
         Try
             Dim bal As New CLS_gMaestra_BAL With {.CallBack = NewCallBack()}
             bal.InitGetReceipt(2024, "1", "Todos", "Todos", 100)

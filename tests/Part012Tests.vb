@@ -218,4 +218,30 @@ Public Class Part012Tests
             Directory.Delete(salida, True)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' AABAV with parameters (xINC300011): Importar stages the month's payroll receipts of the configured project's
+    ''' ledger, found by its book (gmaestraSAT), that the database's own ReciboNomina, named with the database, lacks.
+    ''' </summary>
+    <Fact>
+    Public Sub AABAVImportsTheLedgersReceiptsOfTheMonth()
+        Dim uuids As String() = {Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper}
+        Dim campo As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Part007Tests.LibroMaestro(uuids)
+        Try
+            Using F As New InvertNomina.Forms.xINC300011
+                Assert.Empty(Part010ReportTests.Mensajes(Sub()
+                                                             F.Show()
+                                                             CType(F.GetType().GetField("Year", campo).GetValue(F), TextEdit).Text = "2024"
+                                                             CType(F.GetType().GetField("Month", campo).GetValue(F), ComboBoxEdit).SelectedIndex = 0
+                                                             CType(F.GetType().GetProperty("RibbonControl", campo).GetValue(F), DevExpress.XtraBars.Ribbon.RibbonControl).Items.OfType(Of BarButtonItem).Single(Function(b) b.Caption = "Importar").PerformClick()
+                                                         End Sub, Pantalla:=F))
+            End Using
+            Assert.Equal(2, CInt(SqlHelper.ExecuteScalar(String.Format("SELECT COUNT(*) FROM ReciboNomina WHERE UUID IN ('{0}', '{1}', '{2}')", uuids(0), uuids(1), uuids(2)), [GLOBAL].CONFIG.SystemConnectionString)))
+        Finally
+            File.Delete(LORVAVEX.CONSOFT.CoreFoundation.Chk_Net.BusinessLayer.CLS_Project.FileName)
+            SqlHelper.ExecuteNonQuery("DELETE FROM dbINVERTCONFIG", [GLOBAL].CONFIG.SystemConnectionString)
+            Call New InvertNominaCore.DataLayer.CLS_ImportINomina_DAL().TrucateBooks()
+        End Try
+    End Sub
 End Class

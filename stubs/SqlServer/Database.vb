@@ -47,11 +47,13 @@ Public Class Database
     Public Const DateFormat As String = "yyyy-MM-dd HH:mm:ss"
     Private Shared ReadOnly CreateLock As New Object
     Private ReadOnly _cn As SqliteConnection
+    Private ReadOnly _catalog As String
     Private _formatOnly As Boolean
     Private _browse As Boolean
 
     Public Sub New(ByVal catalog As String)
         If catalog.IndexOfAny(Path.GetInvalidFileNameChars) >= 0 Then Throw New ArgumentException("Invalid database name.")
+        _catalog = catalog
         SyncLock CreateLock
             Dim fileName As String = Path.Combine(DataFolder, catalog.ToUpperInvariant & ".db")  ' names without case, as SQL Server's
             Dim isNew As Boolean = Not File.Exists(fileName)
@@ -94,7 +96,7 @@ Public Class Database
     Public Function Execute(ByVal sql As String, ByVal params As Dictionary(Of String, Object)) As List(Of Object)
         Dim m As Match = Regex.Match(sql, "^\s*EXEC(UTE)?\s+([\w\.\[\]]+)\s*;?\s*$", RegexOptions.IgnoreCase)
         If m.Success Then Return CallProcedure(m.Groups(2).Value, params)
-        Return RunScript(TSql.Translate(sql, AddressOf Exists), params)
+        Return RunScript(TSql.Translate(sql, AddressOf Exists, _catalog), params)
     End Function
 
     ''' <summary>BEGIN, COMMIT or ROLLBACK of the connection's transaction.</summary>
@@ -105,7 +107,7 @@ Public Class Database
     Public Function CallProcedure(ByVal name As String, ByVal params As Dictionary(Of String, Object)) As List(Of Object)
         Dim fileName As String = ProcedureFile(name)
         If fileName Is Nothing Then Throw New InvalidOperationException("Could not find stored procedure '" & name & "'.")
-        Return RunScript(TSql.Translate(File.ReadAllText(fileName), AddressOf Exists), params)
+        Return RunScript(TSql.Translate(File.ReadAllText(fileName), AddressOf Exists, _catalog), params)
     End Function
 
     ''' <summary>
@@ -188,7 +190,7 @@ Public Class Database
             Dim m As Match = Regex.Match(s, "^EXEC(?:UTE)?\s+([\w\.""]+)\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim fileName As String = ProcedureFile(m.Groups(1).Value.Replace("""", ""))
             If fileName Is Nothing Then Throw New InvalidOperationException("Could not find stored procedure '" & m.Groups(1).Value & "'.")
-            Dim text As String = TSql.Translate(File.ReadAllText(fileName), AddressOf Exists)
+            Dim text As String = TSql.Translate(File.ReadAllText(fileName), AddressOf Exists, _catalog)
             Dim declared As List(Of String) = Regex.Matches(text, "@\w+").Cast(Of Match).Select(Function(n) n.Value).Distinct(StringComparer.OrdinalIgnoreCase).ToList()
             Dim args As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
             Dim position As Integer = 0

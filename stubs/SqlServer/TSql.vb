@@ -13,10 +13,11 @@ Imports Microsoft.Data.Sqlite
 
 Public Module TSql
 
-    Public Function Translate(ByVal sql As String, ByVal exists As Func(Of String, Boolean)) As String
+    ''' <summary>The SQLite text of a T-SQL batch sent to the database catalog, whose name before dbo. names the database itself.</summary>
+    Public Function Translate(ByVal sql As String, ByVal exists As Func(Of String, Boolean), ByVal catalog As String) As String
         Dim m As Match = Regex.Match(sql, "^\s*IF\s+OBJECT_ID\s*\(\s*N?'([^']*)'\s*\)\s+IS\s+(NOT\s+)?NULL\s+BEGIN\s+(.*)\s+END\s*;?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         If m.Success Then
-            Return If(exists(m.Groups(1).Value) = m.Groups(2).Success, Translate(m.Groups(3).Value, exists), String.Empty)
+            Return If(exists(m.Groups(1).Value) = m.Groups(2).Success, Translate(m.Groups(3).Value, exists, catalog), String.Empty)
         End If
 
         ' UTILFN_SPLIT(@list, 'separator'), the table of the list's items (column VALUE).
@@ -53,7 +54,7 @@ Public Module TSql
             If k > 0 Then s = Regex.Replace(s, "^\s*\+", "||")
             ' A number and the word written right after it are two tokens, as T-SQL reads IF 1 >= 2024BEGIN.
             s = Regex.Replace(s, "(?<![\w@#$.])(\d+)(?=[A-DF-WYZa-df-wyz_])", "$1 ")
-            s = Regex.Replace(s, "\[?\bdbo\]?\.", "", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "(\[?\b" & Regex.Escape(catalog) & "\]?\.)?\[?\bdbo\]?\.", "", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bINFORMATION_SCHEMA\.(TABLES|COLUMNS)\b", "INFORMATION_SCHEMA_$1", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\[([^\]]*)\]", """$1""")
             s = Regex.Replace(s, "\bISNULL\s*\(", "IFNULL(", RegexOptions.IgnoreCase)

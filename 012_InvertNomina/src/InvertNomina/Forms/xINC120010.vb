@@ -7,14 +7,14 @@ Namespace InvertNomina.Forms
     ''' <summary>
     ''' Keys AAB and AABAV, Importación XML: Importar reads the receipts into the staging books, the
     ''' XML files of a folder when the configured origin is XML (CLS_ImportNomiva_BAL.ImportXMl),
-    ''' else the month's receipts of the configured project, RowsPerPage at a time
+    ''' else the month's receipts of the configured project, RowsPerPage at a time (1500 where the menu names none)
     ''' (CLS_gMaestra_BAL.InitGetReceipt), and shows what was staged (GetSummaryDetails); Migrar
     ''' moves the staged receipts to InvertNomina's tables (ExectStoredMigration).
     ''' </summary>
     Public Class xINC120010
         Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
 
-        Public Property RowsPerPage As Integer
+        Public Property RowsPerPage As Integer = 1500
         Private WithEvents CallBack As New CLS_BackgroundCallBack
         Private ReadOnly Folder, Year As TextEdit
         Private ReadOnly Month As ComboBoxEdit
