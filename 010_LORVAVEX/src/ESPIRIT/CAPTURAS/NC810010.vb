@@ -404,10 +404,12 @@ Public Class NC810010
             Me.ContratoxTextBox.Text = .contrato_Por
             Me.CuentadeBancoTextBox.Text = .cuenta_Banco
             Me.CurpTextBox.Text = .CURP
-            Me.CompaniaComboBox.SelectedItem = .cve_Empresa
-            Me.SucursalComboBox.SelectedItem = .cve_Sucursal
-            Me.DepartamentoComboBox.SelectedItem = .cve_Departamento
-            Me.PuestoComboBox.SelectedItem = .cve_Puesto
+            ' The combos bound to rows hold no text, and .NET leaves their selection where the text is
+            ' no item; Mono would clear it, so the text is given only where an item is that text.
+            If Me.CompaniaComboBox.Items.Contains(.cve_Empresa) Then Me.CompaniaComboBox.SelectedItem = .cve_Empresa
+            If Me.SucursalComboBox.Items.Contains(.cve_Sucursal) Then Me.SucursalComboBox.SelectedItem = .cve_Sucursal
+            If Me.DepartamentoComboBox.Items.Contains(.cve_Departamento) Then Me.DepartamentoComboBox.SelectedItem = .cve_Departamento
+            If Me.PuestoComboBox.Items.Contains(.cve_Puesto) Then Me.PuestoComboBox.SelectedItem = .cve_Puesto
             Me.DocumentoProbatorioTextBox.Text = .documento_Probatorio
             Me.EdadTextBox.Text = .edad
             Me.eMailTextBox.Text = .eMail
@@ -447,7 +449,7 @@ Public Class NC810010
             Me.SexoTextBox.SelectedItem = .sexo
             Me.SustituyeAComboBox.SelectedValue = .sustituye_A
             Me.TelefonosTextBox.Text = .telefono
-            Me.TipoEmpleadoComboBox.SelectedItem = .tipo_Empleado
+            If Me.TipoEmpleadoComboBox.Items.Contains(.tipo_Empleado) Then Me.TipoEmpleadoComboBox.SelectedItem = .tipo_Empleado
             Me.UMFTextBox.Text = .UMF
 
             Me.TipoContratoComboBox.SelectedItem = .tipo_Contrato
