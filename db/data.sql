@@ -7,7 +7,7 @@ INSERT INTO dbENC102 VALUES (1, '01', 'EMPRESA DEMO SA DE CV', 'EDE010101AAA', '
 INSERT INTO dbENC7 (NUM_DOC, cve16, cve349, txt12, txt163) VALUES (1, '01', '01', 'MATRIZ', 'A1234567890');
 INSERT INTO dbENC128 (NUM_DOC, cve13, cve14, num156) VALUES (1, 'A1234567890', 'A', 0.54355);
 -- The satellites a branch is served by (NC580011): R receipts, A audit, G safekeeping.
-INSERT INTO dbCONFIG_SATELITES (PRODUCTO, REFERENCIA) VALUES ('R', 'RECIBOS'), ('A', 'AUDITORIA'), ('G', 'RESGUARDO');
+INSERT INTO dbCONFIG_SATELITES (PRODUCTO, REFERENCIA) VALUES ('ReciboNet', 'RECIBOS'), ('AuditaNet', 'AUDITORIA'), ('Guardata', 'RESGUARDO');
 INSERT INTO dbENC2 (NUM_DOC, cve3, txt2, CLAVE_EMPRESA, cve4, CVE_CATEGORIA, cve_division, clave_supervisor) VALUES (1, '01', 'ADMINISTRACION', '01', '01', '01', '01', '9');
 -- The company's division and the department categories (NC610011 selects 00 for a new department).
 INSERT INTO dbDIVISIONES (CLAVE, DESCRIPCION, CUENTA, CLAVE_EMPRESA) VALUES ('01', 'CORPORATIVO', '', '01');

@@ -110,7 +110,7 @@ Public Class NC900011
     Private Sub btnAceptar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAceptar.Click
 
         Try
-
+            If Not ValidaCapturas() Then Exit Sub
 
             CLS_CATALOGOS.ActualizaSatelites(ID, cmbProducto.Text.Trim, txtReferencia.Text.Trim, txtInstancia.Text.Trim, txtUsuario.Text.Trim, txtPassword.Text.Trim, txtDBEbook.Text.Trim, txtDBEstuder.Text.Trim, txtDBPassword.Text.Trim)
 
