@@ -77,6 +77,8 @@ Public Class NC310010
         pnlCaptura.Visible = False
         dgDatos.Height = 240
         dgDatos.Focus()
+        ' The grid gives up the focus before LimpiaCampos_ unbinds it: Mono's grid throws when it loses the focus unbound.
+        txtClaveTrabajador.Focus()
         LimpiaCampos_()
         dtpFechaCalculo.Value = Date.Now.Date
         btnFactores.Enabled = False
@@ -85,7 +87,6 @@ Public Class NC310010
         btnAceptar.Enabled = False
         Button1.Enabled = False
         Button2.Enabled = False
-        txtClaveTrabajador.Focus()
     End Sub
 
     Private Sub btnGuardar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGuardar.Click
@@ -515,6 +516,7 @@ Public Class NC310010
     Private Sub GetVacacionesTrabajador_()
         Try
             dtVACACIONES.Clear()
+            dtVACACIONES2.Clear()
             Dim dt As DataTable
             ' The "T" list feeds the grid and the balances. The "V" list is only used to check the
             ' start date.
