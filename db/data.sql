@@ -277,6 +277,8 @@ INSERT INTO dbENC49 VALUES
   (9228, '54E', 'D', NULL, '54E', NULL, NULL, NULL), (9229, '58C', 'D', NULL, '58C', NULL, NULL, NULL), (9230, 'COS1', 'C', NULL, 'COS1', NULL, NULL, NULL), (9231, 'COS2', 'C', NULL, 'COS2', NULL, NULL, NULL), (9232, 'COS3', 'C', NULL, 'COS3', NULL, NULL, NULL), (9233, 'COS4', 'C', NULL, 'COS4', NULL, NULL, NULL),
   (9234, 'EX40', 'C', NULL, 'EX40', NULL, NULL, NULL), (9235, 'EX41', 'C', NULL, 'EX41', NULL, NULL, NULL), (9236, 'EX46', 'C', NULL, 'EX46', NULL, NULL, NULL), (9237, 'HRSTR', 'C', NULL, 'HRSTR', NULL, NULL, NULL), (9238, 'PIPRCV', 'C', NULL, 'PIPRCV', NULL, NULL, NULL), (9239, 'PSEX', 'C', NULL, 'PSEX', NULL, NULL, NULL),
   (9240, 'SDN', 'C', NULL, 'SDN', NULL, NULL, NULL), (9241, '54F', 'D', NULL, '54F', NULL, NULL, NULL);
+-- Every concept of the sample is in force (cve95 'V', the state NC510011 keeps), as the catalogs of 30 and 011 list them.
+UPDATE dbENC49 SET cve95 = 'V';
 -- The workers' extra data that RSA's canteen deduction reads: none uses the canteen.
 UPDATE dbENC73 SET USO_COMEDOR = 'NO';
 -- A third teacher and his class hours in the open period, which the engine loads for the teachers' formulario (CBMAESTROS).

@@ -1,5 +1,6 @@
 -- sp_CLS_TRABAJADOR_GetAcumuladosAnuales_ @CLAVE_TRABAJADOR, @ANIO, @CLAVE_EMPRESA, @OPERACION (CLS_TRABAJADOR.GetAcumuladosAnualesPorEmpresa):
--- the worker's totals of the year in the company, by concept.
-SELECT A.CLAVE_CONCEPTO, C.txt79 AS descripcion, A.ANUAL AS anual, A.AGUINALDO AS aguinaldo, A.PTU AS ptu, A.FINIQUITO AS finiquito, A.FONDOAHORRO AS fondoahorro
+-- the worker's totals of the year in the company, by concept (0 where none is kept).
+SELECT A.CLAVE_CONCEPTO, C.txt79 AS descripcion, IFNULL(A.ANUAL, 0) AS anual, IFNULL(A.AGUINALDO, 0) AS aguinaldo, IFNULL(A.PTU, 0) AS ptu,
+  IFNULL(A.FINIQUITO, 0) AS finiquito, IFNULL(A.FONDOAHORRO, 0) AS fondoahorro
 FROM dbTRABACUM_A A LEFT JOIN dbENC49 C ON C.cve93 = A.CLAVE_CONCEPTO
 WHERE A.CLAVE_TRABAJADOR = @CLAVE_TRABAJADOR AND A.ANIO = @ANIO AND A.CLAVE_EMPRESA = @CLAVE_EMPRESA ORDER BY A.CLAVE_CONCEPTO;
