@@ -3,7 +3,8 @@
 ' CreateObject finds this class by its ProgId in the program's folder. Workbooks keep the cells
 ' that are set; SaveAs writes them to the file named, as CSV. Showing Excel (Visible = True) writes
 ' each workbook to its file (Book1.csv… in the Documents folder until it is saved), and the file
-' follows the cells set while Excel is shown.
+' follows the cells set while Excel is shown. A date is written as the sheet shows it, in the culture
+' of the program that started Excel (day-first under es-MX).
 
 Imports System.Globalization
 Imports System.IO
@@ -16,6 +17,8 @@ Namespace Excel
     <ProgId("Excel.Application")>
     Public Class Application
         Private mVisible As Boolean
+        ''' <summary>The program's culture as it starts Excel, in which the sheet shows dates.</summary>
+        Friend ReadOnly Culture As CultureInfo = CultureInfo.CurrentCulture
 
         Public Sub New()
             Workbooks = New Workbooks(Me)
@@ -131,7 +134,7 @@ Namespace Excel
                 Dim csv As New StringBuilder
                 For Each sheet In used
                     If used.Count > 1 Then csv.AppendLine(sheet.Name)
-                    sheet.AppendCsv(csv)
+                    sheet.AppendCsv(csv, mApplication.Culture)
                 Next
                 File.WriteAllText(mFileName, csv.ToString())
             End SyncLock
@@ -181,7 +184,7 @@ Namespace Excel
             Workbook.ActiveSheet = Me
         End Sub
 
-        Friend Sub AppendCsv(ByVal csv As StringBuilder)
+        Friend Sub AppendCsv(ByVal csv As StringBuilder, ByVal culture As CultureInfo)
             Dim rows = Values.Keys.Max(Function(p) p.Y)
             Dim cols = Values.Keys.Max(Function(p) p.X)
             For r = 1 To rows
@@ -189,7 +192,7 @@ Namespace Excel
                 For c = 1 To cols
                     Dim v As Object = Nothing
                     Values.TryGetValue(New Point(c, r), v)
-                    Dim text = Convert.ToString(v, CultureInfo.InvariantCulture)
+                    Dim text = If(TypeOf v Is Date, CDate(v).ToString(If(CDate(v).TimeOfDay = TimeSpan.Zero, "d", "g"), culture), Convert.ToString(v, CultureInfo.InvariantCulture))
                     ' A leading apostrophe only marks the value as text.
                     If TypeOf v Is String AndAlso text.StartsWith("'") Then text = text.Substring(1)
                     If text.IndexOfAny({","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then text = """" & text.Replace("""", """""") & """"
