@@ -162,7 +162,7 @@ Partial Public Class NC100010
                 txtOtroTel.Text = .Telefono3.Trim
                 txtNumero.Text = .Numero.Trim
                 ' A zero or negative postal code is shown as "0".
-                txtCP.Text = IIf(.CP > 0, .CP.ToString, "0")
+                txtCP.Text = IIf(.CP > 0, .CP.ToString("00000"), "0")
 
                 _Paso = "17"
                 ' Runs after txtCP is filled, so it sees this worker's postal code.

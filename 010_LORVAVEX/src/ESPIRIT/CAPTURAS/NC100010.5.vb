@@ -106,7 +106,7 @@ Partial Public Class NC100010
                 .Numero = txtNumero.Text.Trim
                 .Colonia = txtColonia.Text.Trim
                 ' Val reads leading digits and ignores the rest without throwing. "" gives 0,
-                ' "12A" gives 12 and "06000" gives 6000, losing the leading zero.
+                ' "12A" gives 12 and "06000" gives 6000, shown again with its five digits.
                 .CP = Val(txtCP.Text.Trim)
                 .Telefono1 = txtTelefono.Text.Trim
                 .Telefono2 = txtCelular.Text.Trim

@@ -591,10 +591,12 @@ Partial Class NC100010
         lblModificacion.Text = "Fecha modificación"
         lblModificacion.Location = New System.Drawing.Point(662, 265)
         lblModificacion.AutoSize = True
+        lblModificacion.Visible = False
         tpGeneral.Controls.Add(lblModificacion)
         mskFechaModificacion.Location = New System.Drawing.Point(792, 262)
         mskFechaModificacion.Size = New System.Drawing.Size(176, 20)
         mskFechaModificacion.Mask = "00/00/0000"
+        mskFechaModificacion.Visible = False
         tpGeneral.Controls.Add(mskFechaModificacion)
         lblCambioPuesto.Text = "Causa del cambio"
         lblCambioPuesto.Location = New System.Drawing.Point(10, 293)
