@@ -75,9 +75,9 @@ Namespace LORVAVEX.PROCNASA
                 cm.ExecuteNonQuery()
             End Using
         End Sub
-        ''' <summary>The folder's path as the screens join a file name to it (Ruta + "\" + name): without a closing separator.</summary>
+        ''' <summary>The folder's path with one closing separator, as NC330011 joins a file name to it (a caller that adds "\" itself gets two, which both hosts read as one).</summary>
         Public Function mod_path_(ByVal Ruta As String) As String
-            Return Ruta.TrimEnd("\"c, "/"c)
+            Return Ruta.TrimEnd("\"c, "/"c) & IO.Path.DirectorySeparatorChar
         End Function
     End Module
 End Namespace

@@ -227,7 +227,8 @@ INSERT INTO dbENC49 VALUES
 -- document types; the first worker's address.
 INSERT INTO dbENC23 VALUES (201, '01', 'CONTRATO POR TIEMPO DETERMINADO', 'contratos/Contrato.rpt', '0', '01', 1), (207, '07', 'CONTRATO POR TIEMPO INDETERMINADO', 'contratos/Contrato.rpt', '0', '01', 1);
 INSERT INTO dbTIPODOCUMENTO VALUES ('01', 'ALTA'), ('02', 'REINGRESO'), ('03', 'PLANTA');
-INSERT INTO dbDOMICILIOS VALUES ('1001', 'REFORMA', '10', 'CENTRO', 'CUAUHTEMOC', 'CIUDAD DE MEXICO', 6000);
+INSERT INTO dbTRABAJADOR_CAPTURA (CLAVE_TRABAJADOR, PROPIEDAD, VALOR) VALUES ('1001', 'Calle', 'REFORMA'), ('1001', 'Numero', '10'), ('1001', 'Colonia', 'CENTRO'),
+  ('1001', 'Poblacion', 'CUAUHTEMOC'), ('1001', 'Estado', 'CDMX'), ('1001', 'CP', '6000');
 INSERT INTO dbDOCUMENTOSVARIOS VALUES ('CT', '01', 'CONTRATO POR TIEMPO DETERMINADO'), ('CT', '07', 'CONTRATO POR TIEMPO INDETERMINADO');
 -- The renewal contract that mass contracts propose (02) and the company's contract types with their file and category (0 eventual, 1 planta).
 INSERT INTO dbENC23 VALUES (202, '02', 'CONTRATO DE RENOVACION', 'contratos/Contrato.rpt', '0', '01', 1);

@@ -346,7 +346,7 @@ Public Class NC330010
                 lblPoblacion.Text = .Poblacion.Trim
                 lblEstado.Text = .Estado.Trim
                 ' A CP of 0 is shown blank.
-                lblCp.Text = IIf(.CP > 0, .CP.ToString, "")
+                lblCp.Text = IIf(.CP > 0, .CP.ToString("00000"), "")
                 picFoto.Image = .GetFotografia
             End With
         Catch ex As Exception
@@ -398,6 +398,7 @@ Public Class NC330010
             btnNuevo.Enabled = True
             btnImprimir.Enabled = False
             btnBorrar.Enabled = False
+            fecha_final_contrato_activo = Nothing
         End If
     End Sub
 

@@ -371,7 +371,7 @@ Public Class NC330011
                 lblPoblacion.Text = .Poblacion.Trim
                 lblEstado.Text = .Estado.Trim
                 ' A postal code of 0 is shown blank.
-                lblCp.Text = IIf(.CP > 0, .CP.ToString(), "")
+                lblCp.Text = IIf(.CP > 0, .CP.ToString("00000"), "")
 
                 'cargar la foto
                 picFoto.Image = .GetFotografia()
@@ -421,6 +421,7 @@ Public Class NC330011
             btnNuevo.Enabled = True
             btnImprimir.Enabled = False
             btnBorrar.Enabled = False
+            fecha_final_contrato_activo = Nothing
         End If
 
     End Sub

@@ -322,7 +322,7 @@ Public Class NC330012
         End Try
     End Sub
 
-    Private Sub dgContratos_CurrentCellChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub dgContratos_CurrentCellChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dgContratos.CurrentCellChanged
         If lContinua2 Then
             Dim celdaActual As DataGridCell
             Dim cuantos As Int32
@@ -457,7 +457,7 @@ Public Class NC330012
                 lblPoblacion.Text = .Poblacion.Trim
                 lblEstado.Text = .Estado.Trim
                 ' A CP of zero or less is shown blank.
-                lblCp.Text = IIf(.CP > 0, .CP.ToString(), "")
+                lblCp.Text = IIf(.CP > 0, .CP.ToString("00000"), "")
                 picFoto.Image = .GetFotografia
             End With
 
@@ -498,6 +498,7 @@ Public Class NC330012
                 btnNuevo.Enabled = True
                 btnImprimir.Enabled = False
                 btnBorrar.Enabled = False
+                fecha_final_contrato_activo = Nothing
             End If
 
         Catch ex As Exception
