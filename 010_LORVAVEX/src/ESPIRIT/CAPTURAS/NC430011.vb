@@ -120,7 +120,7 @@ Public Class NC430011
         End If
     End Sub
 
-    Private Sub txts_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtEditarDuracion.KeyPress, txtEditarDuracion.KeyPress
+    Private Sub txts_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtEditarDuracion.KeyPress, txtDuracion.KeyPress
         Dim Keyascii As Short = CShort(Asc(e.KeyChar))
 
         Keyascii = NumerosCantidad(Keyascii, CType(sender, TextBox).Text)

@@ -353,7 +353,6 @@ Partial Class NC430012
         '
         'pnlBotones1
         '
-        Me.pnlBotones1.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.pnlBotones1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.pnlBotones1.Controls.Add(Me.btnSalir)
         Me.pnlBotones1.Controls.Add(Me.btnImprimir)
