@@ -14,7 +14,9 @@ INSERT INTO dbDIVISIONES (CLAVE, DESCRIPCION, CUENTA, CLAVE_EMPRESA) VALUES ('01
 INSERT INTO dbCATCATEGORIADEP (CLAVE_CAT, DESCRIPCION) VALUES ('00', 'SIN CATEGORIA'), ('01', 'ADMINISTRATIVA');
 INSERT INTO dbENC5 (NUM_DOC, cve10, txt6, CLAVE_EMPRESA, CLAVE_DEPTO, txt342, num10, CUOTA_SINDICAL, FACTOR_SD, TOPE_SM, PROY_IMPORTE, num9, CVE_STPS_OCUPACION) VALUES (1, '01', 'AUXILIAR', '01', '01', 'F1', 5, 0, 1, 25, 0, 1000, '08');
 INSERT INTO dbENC4 VALUES (1, 'F1', 'F1', 'PRESTACIONES DE LEY', '01', 'SI');
-INSERT INTO dbDET4 (NUM_DOC, cve9, num2, num3, num4, num7) VALUES (1, 1, 15, 12, 25, 1.0493), (1, 2, 15, 14, 25, 1.0500), (1, 3, 15, 16, 25, 1.0507), (1, 4, 15, 18, 25, 1.0514), (1, 5, 15, 20, 25, 1.0521);
+-- The benefits by year of seniority (bonus and vacation days, premium %, factor) up to the tenth, past what the workers reach.
+INSERT INTO dbDET4 (NUM_DOC, cve9, num2, num3, num4, num7) VALUES (1, 1, 15, 12, 25, 1.0493), (1, 2, 15, 14, 25, 1.0500), (1, 3, 15, 16, 25, 1.0507), (1, 4, 15, 18, 25, 1.0514), (1, 5, 15, 20, 25, 1.0521),
+  (1, 6, 15, 22, 25, 1.0562), (1, 7, 15, 22, 25, 1.0562), (1, 8, 15, 22, 25, 1.0562), (1, 9, 15, 22, 25, 1.0562), (1, 10, 15, 22, 25, 1.0562);
 
 INSERT INTO dbENC70 (NUM_DOC, txt107, txt110) VALUES (1, '12345678911', 'INDETERMINADO'), (2, '12345678929', 'INDETERMINADO'), (3, '12345678903', 'INDETERMINADO');
 INSERT INTO dbENC73 (NUM_DOC, cve116, cve117, txt123, BANCO, TIPO_PAGO, DESCANSO1, DESCANSO2) VALUES
@@ -211,6 +213,8 @@ INSERT INTO dbCAT_BANCOS (clave, nombre, clave_banco, CLAVE_SAT) VALUES ('01', '
 INSERT INTO dbCAT_BANCOS_SAT (CLAVE, DESCRIPCION) VALUES ('002', 'BANAMEX'), ('012', 'BBVA BANCOMER'), ('014', 'SANTANDER'), ('072', 'BANORTE');
 -- Part 009: the tax rule (reglamento) of the salary (01), the seventh day (02), the vacations (20) and their premium (21): ordinary pay (80).
 INSERT INTO dbCONCEPTOS_CONFIG (CLAVE_CONCEPTO, reglamento) VALUES ('01', 80), ('02', 80), ('20', 80), ('21', 80);
+-- Part 002: a settlement's proportional vacations (20A) are ordinary pay (80), its bonus (30) is taxed apart (86: 51B).
+INSERT INTO dbCONCEPTOS_CONFIG (CLAVE_CONCEPTO, reglamento) VALUES ('20A', 80), ('30', 86);
 -- Part 009: the concepts the formularios CRYSTAL_INS and SYVILIA name that the catalog lacked (P 01-49, D 50-99, C the others).
 INSERT INTO dbENC49 VALUES
   (9001, '01A', 'P', NULL, '01A', NULL, NULL, NULL), (9002, '01B', 'P', NULL, '01B', NULL, NULL, NULL), (9003, '07', 'P', NULL, '07', NULL, NULL, NULL), (9004, '08', 'P', NULL, '08', NULL, NULL, NULL), (9005, '10A', 'P', NULL, '10A', NULL, NULL, NULL), (9006, '12', 'P', NULL, '12', NULL, NULL, NULL),

@@ -40,6 +40,32 @@ Public Class Part002Tests
         Assert.Equal(0, CInt(lineas))
     End Sub
 
+    ''' <summary>
+    ''' The tax of a settlement reopened (Modificar) with its proportional vacations and bonus captured (20A: 5 days, 2750;
+    ''' 30: 10000) and calculated again: the vacations are ordinary pay, taxed in 51 with the 16 days' salary (01: 8800) on
+    ''' the monthly table, 893.63 + 16% of 11550 - 11128.02; the bonus past its 30 minimum wages exempt (2532.10) is taxed
+    ''' apart in 51B, at the rate (21.36%) by which its share of a month (2532.10 / 365 * 30) raises the tax on 30 days' wage.
+    ''' </summary>
+    <Fact>
+    Public Sub ASettlementsVacationsAndBonusAreTaxed()
+        Calcula("1002", Nothing, #1/31/2024#).Dispose()
+        Dim id As Integer = CInt(DataAccess.SqlHelper.ExecuteScalar("SELECT ID FROM dbFINIQUITOS WHERE CLAVE_TRABAJADOR = '1002'", gCONFIG.SystemConnectionString))
+        DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbFINIQUITOSDET (ID_FINIQUITO, CLAVE_CONCEPTO, CAP1, CAP2, CAP3, TOTAL, EXENTO, CAPTURADO) VALUES " &
+            String.Format("({0}, '20A', 5, 0, 0, 0, 0, 1), ({0}, '30', 10000, 0, 0, 0, 0, 1)", id), gCONFIG.SystemConnectionString)
+        Using F As New NC620010_01(id) With {.ModoOperacion = "CAMBIOS", .Operacion = "F", .ClaveEmpresa = "01"}
+            Responde(F, Nothing, Sub()
+                                     F.Show()
+                                     Ctl(Of Button)(F, "btnCalcularFiniquito").PerformClick()
+                                 End Sub)
+            Dim conceptos As DataTable = CType(Ctl(Of DataGrid)(F, "dgDatos").DataSource, DataTable)
+            Dim Total As Func(Of String, Decimal) = Function(clave) CDec(conceptos.Select("CLAVE_CONCEPTO = '" & clave & "'").Single()("total"))
+            Assert.Equal(11550D, Total("PGR1"))
+            Assert.Equal(961.15D, Total("51"))
+            Assert.Equal(540.86D, Total("51B"))
+        End Using
+        Borra("1002")
+    End Sub
+
     ''' <summary>Imprimir after the calculation shows the company's receipt (NC620010_R_PALLADIUM for PAL), exported here.</summary>
     <Fact>
     Public Sub TheSettlementsReceiptIsPrinted()

@@ -102,7 +102,7 @@ Public Class SqlServerTests
             tablas.GetMethod(CStr(c(0))).Invoke(Nothing, c.Skip(1).ToArray())
         Next
         Dim rows As Func(Of String, Integer) = Function(name) DirectCast(tablas.GetField(name).GetValue(Nothing), DataTable).Rows.Count
-        Assert.Equal({3, 3, 3, 6, 1, 3, 1, 2, 1, 5, 3, 7}, {rows("gdtTRABAJADORES"), rows("gdtDATOsNOMINA"), rows("gdtPERcDEDUC"), rows("gdtACUMULADOS"),
+        Assert.Equal({3, 3, 3, 6, 1, 3, 1, 2, 1, 10, 3, 7}, {rows("gdtTRABAJADORES"), rows("gdtDATOsNOMINA"), rows("gdtPERcDEDUC"), rows("gdtACUMULADOS"),
                      rows("gdtSALDOS"), rows("gdtMOVIMIENTOS"), rows("gdtFALTAS"), rows("gdtINCAPACIDADES"), rows("dbMINIMOS"),
                      rows("dbTIPOSINTEGRACION"), rows("gdtPERcNOMINaANTERIOR"), rows("gdtFESTIVOS")})
     End Sub
