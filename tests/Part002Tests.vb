@@ -66,6 +66,25 @@ Public Class Part002Tests
         Borra("1002")
     End Sub
 
+    ''' <summary>
+    ''' Modificar, then Calcular, on a settlement of a single line (as 65 makes one calculated with no benefits or payroll):
+    ''' under Mono the grid takes its one row, and the screen shows none of its own errors (its messages with no title).
+    ''' </summary>
+    <Fact>
+    Public Sub ASettlementOfOneLineIsReopenedAndCalculated()
+        Calcula("1003", Nothing, #1/31/2024#).Dispose()
+        DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbFINIQUITOSDET WHERE CLAVE_CONCEPTO <> '01' AND ID_FINIQUITO IN (SELECT ID FROM dbFINIQUITOS WHERE CLAVE_TRABAJADOR = '1003')", gCONFIG.SystemConnectionString)
+        Dim titulos As New List(Of String)
+        Using F As New NC620010_01(CInt(DataAccess.SqlHelper.ExecuteScalar("SELECT ID FROM dbFINIQUITOS WHERE CLAVE_TRABAJADOR = '1003'", gCONFIG.SystemConnectionString))) With {.ModoOperacion = "CAMBIOS", .Operacion = "F", .ClaveEmpresa = "01"}
+            Responde(F, Nothing, Sub()
+                                     F.Show()
+                                     Ctl(Of Button)(F, "btnCalcularFiniquito").PerformClick()
+                                 End Sub, titulos)
+        End Using
+        Borra("1003")
+        Assert.DoesNotContain("", titulos)
+    End Sub
+
     ''' <summary>Imprimir after the calculation shows the company's receipt (NC620010_R_PALLADIUM for PAL), exported here.</summary>
     <Fact>
     Public Sub TheSettlementsReceiptIsPrinted()

@@ -547,6 +547,8 @@ Partial Public Class NC620010_01
             ' The cast assumes the DataSource is a DataTable. A null source throws here and the
             ' error is shown.
             dt = dgDatos.DataSource
+            ' Unbound while it is refilled, so that Mono's DataGrid takes the rows anew when it is bound again below.
+            dgDatos.DataSource = Nothing
             dt.Clear()
 
             Dim concepto As CLS_CONCEPTO
@@ -572,6 +574,7 @@ Partial Public Class NC620010_01
             ' AcceptChanges makes the loaded rows count as unchanged, so only later edits show as
             ' changes.
             dt.AcceptChanges()
+            dgDatos.DataSource = dt
 
             If dt.Rows.Count > 0 Then
                 ' Highlights the first row of the sorted view.
