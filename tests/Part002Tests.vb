@@ -103,8 +103,9 @@ Public Class Part002Tests
 
     ''' <summary>
     ''' Cierre of code 02 on a settlement calculated with a termination today (the formulario counts the
-    ''' bonus and vacations to today, so the period around today is added): the cheque, Acumular, S; then
-    ''' DESAFINIQUITOS takes it out of the totals and it is open again.
+    ''' bonus and vacations to today, so the period around today is added): the cheque, Acumular, S keep the
+    ''' cheque and add its lines to the worker's totals of the month, bimester and year (its salary, 01, is
+    ''' read here); then DESAFINIQUITOS takes them out of the totals and it is open again.
     ''' </summary>
     <Fact>
     Public Sub ASettlementIsClosedThenReopened()
@@ -115,6 +116,8 @@ Public Class Part002Tests
         Try
             Calcula("1003", Nothing, Date.Today).Dispose()
             Dim id As Integer = CInt(DataAccess.SqlHelper.ExecuteScalar("SELECT ID FROM dbFINIQUITOS WHERE CLAVE_TRABAJADOR = '1003'", gCONFIG.SystemConnectionString))
+            Dim sueldo As Decimal = CDec(DataAccess.SqlHelper.ExecuteScalar("SELECT TOTAL FROM dbFINIQUITOSDET WHERE CLAVE_CONCEPTO = '01' AND ID_FINIQUITO = " & id, gCONFIG.SystemConnectionString))
+            Dim antes As Decimal() = Acumulados("1003")
             Dim F As New NC620010_01(id) With {.ModoOperacion = "CIERRE", .Operacion = "F", .ClaveEmpresa = "01"}
             Responde(F, Nothing, Sub()
                                      F.Show()
@@ -123,6 +126,8 @@ Public Class Part002Tests
                                      Ctl(Of TextBox)(F, "txtContinua").Text = "S"
                                  End Sub)
             Assert.Equal("SI", CerradoDe(id))
+            Assert.Equal(123D, CDec(DataAccess.SqlHelper.ExecuteScalar("SELECT CHEQUE FROM dbFINIQUITOS WHERE ID = " & id, gCONFIG.SystemConnectionString)))
+            Assert.Equal(antes.Select(Function(a) a + sueldo), Acumulados("1003"))
             Using D As New DESACUMULA_FINIQUITO
                 D.Show()
                 Dim cerrados As DataGridView = DirectCast(D.Controls(0), DataGridView)
@@ -130,6 +135,7 @@ Public Class Part002Tests
                 Ctl(Of Button)(D, "btnDesacumular").PerformClick()
             End Using
             Assert.Equal("NO", CerradoDe(id))
+            Assert.Equal(antes, Acumulados("1003"))
         Finally
             DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbDET46 WHERE cve64 = 'HOY'", gCONFIG.SystemConnectionString)
             Borra("1003")
@@ -173,6 +179,15 @@ Public Class Part002Tests
             DataAccess.SqlHelper.ExecuteNonQuery("DELETE " & Lineas & " AND CAPTURADO = 0", gCONFIG.SystemConnectionString)
         End Try
     End Sub
+
+    ''' <summary>The worker's salary (01) accumulated in today's month, bimester and year, and the year's settlement part.</summary>
+    Private Shared Function Acumulados(ByVal Trabajador As String) As Decimal()
+        Dim Mes As String = {"enero", "febrero", "marzo", "abril", "mayo", "junio", "julio", "agosto", "septiembre", "octubre", "noviembre", "diciembre"}(Date.Today.Month - 1)
+        Dim Donde As String = ") FROM {0} WHERE CLAVE_TRABAJADOR = '" & Trabajador & "' AND CLAVE_CONCEPTO = '01' AND ANIO = " & Date.Today.Year
+        Return {Mes & String.Format(Donde, "dbTRABACUM_M"), "bimestre_" & (Date.Today.Month + 1) \ 2 & String.Format(Donde, "dbTRABACUM_B"),
+                "ANUAL" & String.Format(Donde, "dbTRABACUM_A"), "FINIQUITO" & String.Format(Donde, "dbTRABACUM_A")}.
+            Select(Function(q) CDec(DataAccess.SqlHelper.ExecuteScalar("SELECT TOTAL(" & q, gCONFIG.SystemConnectionString))).ToArray()
+    End Function
 
     Private Shared Function CerradoDe(ByVal Id As Integer) As String
         Return CStr(DataAccess.SqlHelper.ExecuteScalar("SELECT CERRADO FROM dbFINIQUITOS WHERE ID = " & Id, gCONFIG.SystemConnectionString))

@@ -1582,7 +1582,7 @@ Partial Public Class CLS_FINIQUITO
     End Sub
 
     ''' <summary>
-    ''' Closes the settlement by Id with FechaAplicacion as the application date.
+    ''' Closes the settlement by Id with FechaAplicacion as the application date and its Cheque.
     ''' </summary>
     Public Sub Close()
         Dim tcn As SqlConnection
@@ -1598,6 +1598,7 @@ Partial Public Class CLS_FINIQUITO
                 .CommandText = "sp_CLS_FINIQUITO_CloseFiniquito_"
                 .Parameters.Add("@ID_FINIQUITO", _ID)
                 .Parameters.Add("@fecha_aplicacion", _fecha_finiquito)
+                .Parameters.Add("@cheque", _cheque)
                 .ExecuteNonQuery()
             End With
         Catch ex As Exception
