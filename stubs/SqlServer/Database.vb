@@ -194,7 +194,7 @@ Public Class Database
             Dim declared As List(Of String) = Regex.Matches(text, "@\w+").Cast(Of Match).Select(Function(n) n.Value).Distinct(StringComparer.OrdinalIgnoreCase).ToList()
             Dim args As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
             Dim position As Integer = 0
-            For Each a As Match In Regex.Matches(m.Groups(2).Value, "(?:(@\w+)\s*=\s*)?('(?:[^']|'')*'|[^,]+)")
+            For Each a As Match In Regex.Matches(m.Groups(2).Value, "\s*(?:(@\w+)\s*=\s*)?('(?:[^']|'')*'|[^,]+)")
                 Dim name As String = If(a.Groups(1).Success, a.Groups(1).Value, If(position < declared.Count, declared(position), "@" & position))
                 args(name) = Scalar("SELECT " & a.Groups(2).Value.Trim, vars)
                 position += 1

@@ -301,7 +301,9 @@ Public Module SqlFunctions
             If Not Date.TryParse(CStr(v), Inv, DateTimeStyles.None, d) Then Return v
             Return d.ToString(If(st = 103, "dd/MM/yyyy", If(st = 101, "MM/dd/yyyy", If(st = 112, "yyyyMMdd", Database.DateFormat))), Inv)
         ElseIf t.Contains("DATE") Then
-            If TypeOf v Is String AndAlso st = 103 Then Return DateText(Date.ParseExact(CStr(v), "dd/MM/yyyy", Inv))
+            ' Style 103 reads day/month/year; a date parameter (its text here) stays the date it is.
+            Dim dmy As Date
+            If TypeOf v Is String AndAlso st = 103 AndAlso Date.TryParseExact(CStr(v), {"dd/MM/yyyy", "dd/MM/yyyy HH:mm:ss"}, Inv, DateTimeStyles.None, dmy) Then Return DateText(dmy)
             Dim d As Date = CDate(AsDate(v))
             Return DateText(If(t = "DATE", d.Date, d))
         ElseIf t.Contains("INT") OrElse t = "BIT" Then
