@@ -33,7 +33,9 @@ Namespace LORVAVEX.PROCNASA.BusinessLayer
                             Else
                                 Dim values(dt.Columns.Count - 1) As Object
                                 For i As Integer = 0 To Math.Min(reader.FieldCount, dt.Columns.Count) - 1
+                                    ' An empty field of a CSV is an empty cell, which a workbook reads as null.
                                     values(i) = If(reader.GetValue(i), DBNull.Value)
+                                    If "".Equals(values(i)) Then values(i) = DBNull.Value
                                 Next
                                 dt.Rows.Add(values)
                             End If

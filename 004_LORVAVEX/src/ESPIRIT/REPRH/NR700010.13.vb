@@ -407,12 +407,19 @@ Partial Public Class NR700010
 
     ''' <summary>Shapes dt and TableStyle1 for the workers sheet that Cargar_Trabajadores reads.</summary>
     Private Sub CatTrabajadores()
-        Columnas("{wrap(a)}")
+        Columnas("id clave nombre a_paterno a_materno alta_reingreso activo t_factor factor s_diario s_variable s_integrado s_infonavit cve_empresa cve_sucursal " &
+                 "cve_depto cve_ccosto cve_puesto calle numero colonia cp municipio estado telefono1 telefono2 telefono3 sexo edo_civil escolaridad f_nacimiento " &
+                 "l_nacimiento nom_padre nom_madre nacionalidad carrera localidad rfc cta_banco descanso1 descanso2 tipo_nomina turno forma_pago derecho_ptu " &
+                 "afiliacion curp tipo_contrato semana_reducida unidad_medica llamar_a telefono_a tipo_sangre numero_tarjeta correo")
     End Sub
 
     ''' <summary>Shapes dt and TableStyle1 for the extended workers sheet of Cargar_Trabajadores_Integral.</summary>
     Private Sub CatTrabajadores_Integral()
-        Columnas("{wrap(b)}")
+        Columnas("id clave nombre a_paterno a_materno alta_reingreso activo t_factor des_factor categoria_factor factor s_diario s_variable s_integrado " &
+                 "s_infonavit cve_empresa des_empresa rfc_empresa cve_regpatronal des_regpatronal cve_sucursal des_sucursal cve_depto des_depto cve_ccosto " &
+                 "des_ccosto cve_puesto des_puesto calle numero colonia cp municipio estado telefono1 telefono2 telefono3 sexo edo_civil escolaridad f_nacimiento " &
+                 "l_nacimiento nom_padre nom_madre nacionalidad carrera localidad rfc cta_banco descanso1 descanso2 tipo_nomina des_nomina categoria_nomina turno " &
+                 "des_turno forma_pago derecho_ptu afiliacion curp tipo_contrato semana_reducida unidad_medica llamar_a telefono_a tipo_sangre numero_tarjeta correo")
     End Sub
 
     ''' <summary>
