@@ -56,11 +56,11 @@ Public Class Part004Tests
     End Sub
 
     ''' <summary>
-    ''' 72 transfers company 01's departments to a second company: Exportar lists them keyed for it, Excel writes
-    ''' them where 70 reads them, and 70 imports them into that company.
+    ''' 72 transfers company 01's departments, then its positions, to a second company in one session: Exportar lists each
+    ''' catalog keyed for it, Excel writes it where 70 reads it, and 70 imports the departments and the positions into that company.
     ''' </summary>
     <Fact>
-    Public Sub DepartmentsOfACompanyGoThrough72And70IntoAnother()
+    Public Sub DepartmentsAndPositionsOfACompanyGoThrough72And70IntoAnother()
         gUSUARIO = New CLS_USUARIO With {.Login = "user"}
         LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbENC102 (NUM_DOC, cve153, txt204) VALUES (72, '72', 'DESTINO'); " &
             "INSERT INTO dbENC1 (NUM_DOC, cve1, txt1, CLAVE_EMPRESA) VALUES (72, '01', 'OFICINAS', '72')", gCONFIG.SystemConnectionString)
@@ -73,28 +73,35 @@ Public Class Part004Tests
                                       End Sub
             mensajes.Start()
             F.Show()
-            Control(Of ComboBox)(F, "cmbCatalogo").SelectedIndex = 4
-            Control(Of ComboBox)(F, "cmbEmpresaDes").SelectedValue = "72"
-            Control(Of Button)(F, "btnexportar").PerformClick()
-            Assert.Equal("Registros : " & CType(Control(Of DataGrid)(F, "DataGrid1").DataSource, DataTable).Rows.Count, Control(Of Label)(F, "Label3").Text)
-            Control(Of Button)(F, "btnExcel").PerformClick()
+            For Each catalogo In {4, 6}
+                Control(Of ComboBox)(F, "cmbCatalogo").SelectedIndex = catalogo
+                Control(Of ComboBox)(F, "cmbEmpresaDes").SelectedValue = "72"
+                Control(Of Button)(F, "btnexportar").PerformClick()
+                Assert.Equal("Registros : " & CType(Control(Of DataGrid)(F, "DataGrid1").DataSource, DataTable).Rows.Count, Control(Of Label)(F, "Label3").Text)
+                Control(Of Button)(F, "btnExcel").PerformClick()
+            Next
         End Using
         Dim vistas As List(Of String) = Importa(Nothing)
+        vistas.AddRange(Importa(Nothing, 9, "Cat_Puestos.xls"))
         Dim departamento As Object = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT txt2 FROM dbENC2 WHERE cve3 = '01' AND CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
+        Dim puesto As Object = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT txt6 || ' ' || CLAVE_DEPTO || ' ' || txt342 || ' ' || num10 FROM dbENC5 " &
+            "WHERE cve10 = '01' AND CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
         LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbENC102 WHERE cve153 = '72'; DELETE FROM dbENC1 WHERE CLAVE_EMPRESA = '72'; " &
-            "DELETE FROM dbENC2 WHERE CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
+            "DELETE FROM dbENC2 WHERE CLAVE_EMPRESA = '72'; DELETE FROM dbENC5 WHERE CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
         Assert.DoesNotContain(vistas, Function(v) v.StartsWith("NR700011"))
         Assert.Equal("ADMINISTRACION", CStr(departamento))
+        Assert.Equal("AUXILIAR 01 F1 5", CStr(puesto))
     End Sub
 
     ''' <summary>
-    ''' Runs the import screen's Abrir, Revisar and Importar, where enabled, on the departments' sheet (where the
-    ''' program looks for it, with or without MONO_IOMAP) with the row given, or as it is where none is given, as a complement; the windows it opened meanwhile, closed: the errors screen with its rows.
+    ''' Runs the import screen's Abrir, Revisar and Importar, where enabled, on the catalog's sheet (where the program looks for
+    ''' it, with or without MONO_IOMAP; the departments' by default) with the department given, or as it is where none is given,
+    ''' as a complement; the windows it opened meanwhile, closed: the errors screen with its rows.
     ''' </summary>
-    Private Shared Function Importa(ByVal fila() As String) As List(Of String)
+    Private Shared Function Importa(ByVal fila() As String, Optional ByVal catalogo As Integer = 7, Optional ByVal nombreArchivo As String = "Cat_Deptos.xls") As List(Of String)
         Dim carpeta As String = Path.Combine(Application.StartupPath, "exportar")
         Directory.CreateDirectory(carpeta)
-        Dim archivo As String = Application.StartupPath & "\exportar\Cat_Deptos.xls"
+        Dim archivo As String = Application.StartupPath & "\exportar\" & nombreArchivo
         If fila IsNot Nothing Then
             Dim hoja As New DataTable
             For Each c In {"empresa", "clave", "nombre", "cta_contable", "cve_centro", "cve_division"}
@@ -124,7 +131,7 @@ Public Class Part004Tests
                                         Next
                                     End Sub
             cierra.Start()
-            Control(Of ComboBox)(F, "cmbCatalogo").SelectedIndex = 7
+            Control(Of ComboBox)(F, "cmbCatalogo").SelectedIndex = catalogo
             Control(Of ComboBox)(F, "cmbOperacion").SelectedIndex = 1
             For Each boton In {"btnAceptar", "btnRevisar", "btnexportar"}
                 If Control(Of Button)(F, boton).Enabled Then GetType(NR700010).GetMethod(boton & "_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(F, {Nothing, EventArgs.Empty})
