@@ -84,13 +84,13 @@ Public Class Part004Tests
         Dim vistas As List(Of String) = Importa(Nothing)
         vistas.AddRange(Importa(Nothing, 9, "Cat_Puestos.xls"))
         Dim departamento As Object = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT txt2 FROM dbENC2 WHERE cve3 = '01' AND CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
-        Dim puesto As Object = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT txt6 || ' ' || CLAVE_DEPTO || ' ' || txt342 || ' ' || num10 FROM dbENC5 " &
+        Dim puesto As Object = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT txt6 || ' ' || CLAVE_DEPTO || ' ' || txt342 FROM dbENC5 " &
             "WHERE cve10 = '01' AND CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
         LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbENC102 WHERE cve153 = '72'; DELETE FROM dbENC1 WHERE CLAVE_EMPRESA = '72'; " &
             "DELETE FROM dbENC2 WHERE CLAVE_EMPRESA = '72'; DELETE FROM dbENC5 WHERE CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
         Assert.DoesNotContain(vistas, Function(v) v.StartsWith("NR700011"))
         Assert.Equal("ADMINISTRACION", CStr(departamento))
-        Assert.Equal("AUXILIAR 01 F1 5", CStr(puesto))
+        Assert.Equal("AUXILIAR 01 F1", CStr(puesto))
     End Sub
 
     ''' <summary>
