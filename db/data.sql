@@ -173,6 +173,8 @@ INSERT INTO RECIBOSTIMBRADOS VALUES ('01', '01', '1', '202401', '1001', 'A1B2C3D
   ('01', '01', '1', '202401', '1002', 'A1B2C3D4-0002-4000-8000-000000001002', 7419.85, '2024-01-15 00:00:00', '2024-01-16 10:05:00', NULL);
 -- 010 calendars: two federal entities and their payroll tax (NC500010); the ISR table and settings of payroll type 1 (NC520010).
 INSERT INTO dbENC194 (clave, descripcion, abreviacion, porcentaje) VALUES ('09', 'CIUDAD DE MEXICO', 'CDMX', 3.00), ('15', 'ESTADO DE MEXICO', 'MEX', 3.00);
+-- The sample address's postal code, which the employee capture looks up for its entity and municipality.
+INSERT INTO dbCPMUNICIPIOS VALUES ('06000', 'CDMX', 'CUAUHTEMOC');
 UPDATE dbENC46 SET TABLA_ISPT = '55' WHERE NUM_DOC = 1;
 UPDATE dbDET46 SET SECUENCIA = CASE cve64 WHEN '202401' THEN 1 ELSE 2 END, SECUENCIAS_MES = 2, MES_CONTABLE = 'ENERO' WHERE NUM_DOC = 1;
 -- 010 (NC380010 … NC910010): the worker's CURP and bank account, the company's change reasons, an institution, a teacher's classes.
