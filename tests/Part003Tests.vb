@@ -128,6 +128,30 @@ Public Class Part003Tests
         End Try
     End Sub
 
+    ''' <summary>The payroll detail (873) with Mostrar Firmas gives the company's signatures that 72 keeps for its format (0), not another format's.</summary>
+    <Fact>
+    Public Sub ThePayrollDetailGivesTheCompanysSignaturesOfItsFormat()
+        Dim sql As String = gCONFIG.SystemConnectionString
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbCAT_GRUPOS (Clave, Nombre) SELECT '01', 'GRUPO DEMO' WHERE NOT EXISTS (SELECT 1 FROM dbCAT_GRUPOS WHERE Clave = '01'); " &
+            "INSERT INTO dbFIRMAS (CLAVE_EMPRESA, OPERACION, TITULO1, SUBTITULO1A) VALUES ('01', 0, 'ELABORO', 'ANA RUIZ'), ('01', 1, 'ENTREGO', 'RH')", sql)
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        Dim archivo As String = Path.GetTempFileName()
+        Try
+            Using F As Form = LORVAVEX.ESPIRIT.REPNOM.SUB_MAIN.GetForma("873")
+                F.Show()
+                Control(Of CheckBox)(F, "chkMostrarFirma").Checked = True
+                Part010ReportTests.Mensajes(Sub() Control(Of Button)(F, "btnAceptar").PerformClick(), archivo, F)
+            End Using
+            Dim reporte As String = File.ReadAllText(archivo)
+            Assert.Contains(String.Join(vbTab, "1001", "JUAN PEREZ LOPEZ", "P", "1", "SUELDO"), reporte)
+            Assert.Contains(String.Join(vbTab, "ELABORO", "", "", "", "", "", "", "", "ANA RUIZ"), reporte)
+            Assert.DoesNotContain("ENTREGO", reporte)
+        Finally
+            File.Delete(archivo)
+            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbFIRMAS WHERE CLAVE_EMPRESA = '01'", sql)
+        End Try
+    End Sub
+
     ''' <summary>The receipt screens (86B, 850016, 850018) offer the receipt formats alone, not the contract documents beside them.</summary>
     <Fact>
     Public Sub TheReceiptFormatsLeaveTheContractsOut()

@@ -1,7 +1,7 @@
 Imports CrystalDecisions.CrystalReports.Engine
 
 Namespace Global.LORVAVEX
-''' <summary>Typed report over the embedded definition PreNomina_Unico.rpt: the payroll detail: the user's chosen workers' lines of the period.</summary>
+''' <summary>Typed report over the embedded definition PreNomina_Unico.rpt: the payroll detail: the user's chosen workers' lines of the period, with their company's signatures of the format (@OPERACION) when @MostrarFirmas is SI.</summary>
 Public Class PreNomina_Unico
     Inherits ReportClass
 
