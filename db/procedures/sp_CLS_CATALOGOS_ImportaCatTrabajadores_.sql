@@ -1,11 +1,13 @@
 -- sp_CLS_CATALOGOS_ImportaCatTrabajadores_ @Operacion, @CveTrab, @CveEmpresa and the worker's record as the sheet names it: name, entry date, state,
 -- factor and salaries, branch, department, position, address, personal data, payroll, account, affiliation and mail (CLS_CATALOGOS.ImportaCatTrabajadores,
--- NR700010): Operacion 'I' empties the workers for a first load; 'C' keeps the worker of the company in the worker tables, added when new.
+-- NR700010): Operacion 'I' empties the workers for a first load; 'C' keeps the worker of the company in the worker tables, added when new, and his
+-- address where the employee capture keeps it (dbTRABAJADOR_CAPTURA, which dbDOMICILIOS reads).
 DELETE FROM dbENC70 WHERE @Operacion = 'I';
 DELETE FROM dbENC73 WHERE @Operacion = 'I';
 DELETE FROM dbENC76 WHERE @Operacion = 'I';
 DELETE FROM dbENC77 WHERE @Operacion = 'I';
-DELETE FROM dbDOMICILIOS WHERE @Operacion = 'I' OR (@Operacion = 'C' AND CLAVE_TRABAJADOR = @CveTrab);
+DELETE FROM dbTRABAJADOR_CAPTURA WHERE PROPIEDAD IN ('Calle', 'Numero', 'Colonia', 'Poblacion', 'Estado', 'CP')
+  AND (@Operacion = 'I' OR (@Operacion = 'C' AND CLAVE_TRABAJADOR = @CveTrab));
 DELETE FROM dbTRABCORREO WHERE @Operacion = 'I' OR (@Operacion = 'C' AND CLAVE_TRABAJADOR = @CveTrab);
 INSERT INTO dbENC70 (NUM_DOC) SELECT N FROM (SELECT IFNULL(MAX(NUM_DOC), 0) + 1 AS N FROM dbENC70)
 WHERE @Operacion = 'C' AND NOT EXISTS (SELECT 1 FROM dbENC77 WHERE cve107 = @CveTrab AND cve340 = @CveEmpresa);
@@ -27,6 +29,7 @@ UPDATE dbENC73 SET cve116 = @tipo_nomina, cve117 = @turno, txt123 = @Rfc, TIPO_P
 WHERE NUM_DOC = (SELECT num75 FROM dbENC77 WHERE cve107 = @CveTrab AND cve340 = @CveEmpresa);
 UPDATE dbENC76 SET fha146 = CONVERT(DATETIME, NULLIF(@f_nacimiento, ''), 103), txt143 = @sexo, txt138 = @edo_civil
 WHERE NUM_DOC = (SELECT num76 FROM dbENC77 WHERE cve107 = @CveTrab AND cve340 = @CveEmpresa);
-INSERT INTO dbDOMICILIOS (CLAVE_TRABAJADOR, CALLE, NUMERO, COLONIA, POBLACION, ESTADO, CP)
-SELECT @CveTrab, @Calle, @Numero, @Colonia, @Municipio, @Estado, NULLIF(@Cp, '') WHERE @Operacion = 'C';
+INSERT INTO dbTRABAJADOR_CAPTURA (CLAVE_TRABAJADOR, PROPIEDAD, VALOR)
+SELECT @CveTrab, P, V FROM (SELECT 'Calle' AS P, @Calle AS V UNION ALL SELECT 'Numero', @Numero UNION ALL SELECT 'Colonia', @Colonia
+  UNION ALL SELECT 'Poblacion', @Municipio UNION ALL SELECT 'Estado', @Estado UNION ALL SELECT 'CP', NULLIF(@Cp, '')) WHERE @Operacion = 'C';
 INSERT INTO dbTRABCORREO (CLAVE_TRABAJADOR, CORREO_ELECTRONICO) SELECT @CveTrab, @correo WHERE @Operacion = 'C' AND IFNULL(@correo, '') <> '';
