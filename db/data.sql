@@ -165,7 +165,7 @@ INSERT INTO dbENC49 VALUES
 -- Part 003: the company's group.
 INSERT INTO dbCAT_GRUPOS (Clave, Nombre) VALUES ('01', 'GRUPO DEMO');
 -- Part 003: the payroll receipt's format and the receipts' files, their report beside the program; the branch's ReciboNet project (Projects.sys).
-INSERT INTO dbENC23 VALUES (1, '1', 'RECIBO DE NOMINA', 'Recibos/ReciboUsuario.rpt', '0', '01', 1);
+INSERT INTO dbENC23 (NUM_DOC, cve40, txt29, txt30, INFORMACION, CLAVE_EMPRESA, APLICA) VALUES (1, '1', 'RECIBO DE NOMINA', 'Recibos/ReciboUsuario.rpt', '0', '01', 1);
 INSERT INTO dbRECIBOS_CONFIG VALUES ('Recibos/Recibo.rpt', 'Recibos/Recibo.rpt', 'Recibos/Recibo.rpt', 'Recibos/Recibo.rpt');
 INSERT INTO dbRECIBONET_SUCURSAL VALUES ('01', '01', 1);
 -- The receipts of 202401 that ReciboNet stamped (NR990015 synchronizes them), 1003's still pending.
@@ -231,16 +231,22 @@ INSERT INTO dbENC49 VALUES
   (9055, 'TARJ', 'C', NULL, 'TARJ', NULL, NULL, NULL), (9056, '2%SN', 'C', NULL, '2%SN', NULL, NULL, NULL), (9057, 'BIETU', 'C', NULL, 'BIETU', NULL, NULL, NULL);
 -- The contract documents (dbENC23: 01 for a set term, 07 for an indefinite one, planta; each printed by contratos/Contrato.rpt) and the
 -- document types; the first worker's address.
-INSERT INTO dbENC23 VALUES (201, '01', 'CONTRATO POR TIEMPO DETERMINADO', 'contratos/Contrato.rpt', '0', '01', 1), (207, '07', 'CONTRATO POR TIEMPO INDETERMINADO', 'contratos/Contrato.rpt', '0', '01', 1);
+INSERT INTO dbENC23 (NUM_DOC, cve40, txt29, txt30, INFORMACION, CLAVE_EMPRESA, APLICA) VALUES (201, '01', 'CONTRATO POR TIEMPO DETERMINADO', 'contratos/Contrato.rpt', '0', '01', 1), (207, '07', 'CONTRATO POR TIEMPO INDETERMINADO', 'contratos/Contrato.rpt', '0', '01', 1);
 INSERT INTO dbTIPODOCUMENTO VALUES ('01', 'ALTA'), ('02', 'REINGRESO'), ('03', 'PLANTA');
 INSERT INTO dbTRABAJADOR_CAPTURA (CLAVE_TRABAJADOR, PROPIEDAD, VALOR) VALUES ('1001', 'Calle', 'REFORMA'), ('1001', 'Numero', '10'), ('1001', 'Colonia', 'CENTRO'),
   ('1001', 'Poblacion', 'CUAUHTEMOC'), ('1001', 'Estado', 'CDMX'), ('1001', 'CP', '6000');
 INSERT INTO dbDOCUMENTOSVARIOS VALUES ('CT', '01', 'CONTRATO POR TIEMPO DETERMINADO'), ('CT', '07', 'CONTRATO POR TIEMPO INDETERMINADO');
 -- The renewal contract that mass contracts propose (02) and the company's contract types with their file and category (0 eventual, 1 planta).
-INSERT INTO dbENC23 VALUES (202, '02', 'CONTRATO DE RENOVACION', 'contratos/Contrato.rpt', '0', '01', 1);
+INSERT INTO dbENC23 (NUM_DOC, cve40, txt29, txt30, INFORMACION, CLAVE_EMPRESA, APLICA) VALUES (202, '02', 'CONTRATO DE RENOVACION', 'contratos/Contrato.rpt', '0', '01', 1);
 INSERT INTO dbDOCUMENTOSVARIOS VALUES ('CT', '02', 'CONTRATO DE RENOVACION');
 INSERT INTO dbTIPOSCONTRATOS (CLAVE_COMPANIA, CLAVE, DESCRIPCION, ruta, categoria) VALUES ('01', '01', 'CONTRATO POR TIEMPO DETERMINADO', 'contratos/Contrato.rpt', 0),
   ('01', '02', 'CONTRATO DE RENOVACION', 'contratos/Contrato.rpt', 0), ('01', '07', 'CONTRATO POR TIEMPO INDETERMINADO', 'contratos/Contrato.rpt', 1);
+-- The documents NC550010 issues: a worker's (DV, 2 empleado: the workers chosen) and the company's (DF, 3 formato).
+INSERT INTO dbENC23 (NUM_DOC, cve40, txt29, txt30, INFORMACION, CLAVE_EMPRESA, APLICA) VALUES (210, '10', 'CONSTANCIA DE EMPLEO', 'contratos/Constancia.rpt', '0', '01', 1),
+  (211, '11', 'RELACION DE PERSONAL', 'contratos/Relacion.rpt', '0', '01', 1);
+INSERT INTO dbDOCUMENTOSVARIOS VALUES ('DV', '10', 'CONSTANCIA DE EMPLEO'), ('DF', '11', 'RELACION DE PERSONAL');
+INSERT INTO dbTIPOSCONTRATOS (CLAVE_COMPANIA, CLAVE, DESCRIPCION, ruta, categoria) VALUES ('01', '10', 'CONSTANCIA DE EMPLEO', 'contratos/Constancia.rpt', 2),
+  ('01', '11', 'RELACION DE PERSONAL', 'contratos/Relacion.rpt', 3);
 -- 010 (NC410012): how a period's ISR is projected, and the company's modes (the parameter keeps the mode's letter).
 INSERT INTO dbCRITERIOSISR VALUES (0, 'NO PROYECTA'), (1, 'PROYECTA EL PERIODO');
 INSERT INTO dbMODOOPERACION VALUES ('A', 'A'), ('B', 'B'), ('C', 'C');
