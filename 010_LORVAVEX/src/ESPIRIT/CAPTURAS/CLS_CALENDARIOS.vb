@@ -112,6 +112,8 @@ Public Class CLS_CALENDARIOS
 
         Dim inicio As Date = FechaInicial.Date
         Dim numero As Integer = 1
+        ' A caller that names no kind of period (NC450010) generates ordinary payroll periods, NC450011's first kind.
+        Dim Especial1 As String = If(ESPECIAL_1, "NO"), Especial2 As String = If(ESPECIAL_2, "NO")
         Do While inicio <= FechaFinal.Date
             Dim finMes As Date = New Date(inicio.Year, inicio.Month, 1).AddMonths(1).AddDays(-1)
             Dim fin As Date, diasPago As Integer = Dias
@@ -125,7 +127,7 @@ Public Class CLS_CALENDARIOS
             End Select
             If fin > FechaFinal.Date Then fin = FechaFinal.Date
             dt.Rows.Add(tipo_nomina, Categoria, ejercicio, inicio, fin, Meses(fin.Month - 1), ejercicio.ToString & numero.ToString("00"), 0, 0, "NO",
-                        diasPago, "NO", TipoPeriodo(ESPECIAL_1, ESPECIAL_2), ESPECIAL_1, ESPECIAL_2)
+                        diasPago, "NO", TipoPeriodo(Especial1, Especial2), Especial1, Especial2)
             inicio = fin.AddDays(1)
             numero += 1
         Loop

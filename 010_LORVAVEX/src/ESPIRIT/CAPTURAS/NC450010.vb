@@ -146,6 +146,9 @@ Public Class NC450010
                     .fechafinal = dtpFechaFinal.Value
                     .dias = CInt(txtDiasPeriodo.Text)
                     .ejercicio = CInt(cmbEjercicio.Text.Trim)
+                    ' Guardar keeps the calendars for the payroll type's company and the user, as NC450011 passes them.
+                    .CveEmpresa = dtCATALOGO_TIPO_NOMINA.Select("CLAVE_NOMINA='" & txtTipoNomina.Text.Trim.Replace("'", "''") & "'")(0)("CLAVE_EMPRESA")
+                    .usuario = gUSUARIO.Login
                     .ShowDialog()
                 End With
             End If
