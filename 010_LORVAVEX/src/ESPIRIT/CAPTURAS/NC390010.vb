@@ -57,6 +57,28 @@ Public Class NC390010
         If e.KeyCode = Keys.Enter Then Me.ProcessTabKey(True)
     End Sub
     Private Sub btnGrabar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGrabar.Click
+        Try
+            ' While none of its discounts is applied, the balance is the whole total.
+            If CInt(lblAplicados.Text) = 0 Then lblSaldo.Text = Format(CDbl(txtMontoTotal.Text), "0.00")
+            Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST), cmd As New SqlCommand("DELETE FROM dbENC197 WHERE Cve314=@Cve314 and Cve315=@Cve315; " &
+                    "INSERT INTO dbENC197 (Cve314, Cve315, MONTO_TOTAL, PERIODOS, DESCUENTO, PERIODO_INICIO, APLICAR, SALDO, APLICADOS) " &
+                    "VALUES (@Cve314, @Cve315, @MONTO_TOTAL, @PERIODOS, @DESCUENTO, @PERIODO_INICIO, @APLICAR, @SALDO, @APLICADOS)", cn)
+                cmd.Parameters.AddWithValue("@Cve314", _CLAVE_TRABAJADOR.Trim())
+                cmd.Parameters.AddWithValue("@Cve315", _CLAVE_CONCEPTO.Trim())
+                cmd.Parameters.AddWithValue("@MONTO_TOTAL", CDbl(txtMontoTotal.Text))
+                cmd.Parameters.AddWithValue("@PERIODOS", CInt(txtPeriodos.Text))
+                cmd.Parameters.AddWithValue("@DESCUENTO", CDbl(txtDescuento.Text))
+                cmd.Parameters.AddWithValue("@PERIODO_INICIO", txtPeriodoInicio.Text.Trim())
+                cmd.Parameters.AddWithValue("@APLICAR", IIf(chkAplicarDeduccion.Checked, "SI", "NO"))
+                cmd.Parameters.AddWithValue("@SALDO", CDbl(lblSaldo.Text))
+                cmd.Parameters.AddWithValue("@APLICADOS", CInt(lblAplicados.Text))
+                cn.Open()
+                cmd.ExecuteNonQuery()
+            End Using
+            MessageBox.Show("Registro Actualizado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        Catch ex As Exception
+            MessageBox.Show("btnGrabar_Click : " & ex.Message)
+        End Try
     End Sub
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
         Me.Dispose(True)
@@ -183,6 +205,25 @@ Public Class NC390010
         End Try
     End Sub
     Private Sub LoadConcepto_(ByVal ClaveConcepto As String, ByVal ClaveTrabajador As String)
+        Try
+            Dim dt As New DataTable
+            Using da As New SqlDataAdapter("Select * from dbENC197 where Cve314=@Cve314 and Cve315=@Cve315", gCONFIG.CONN_STRING_SIST)
+                da.SelectCommand.Parameters.AddWithValue("@Cve314", ClaveTrabajador)
+                da.SelectCommand.Parameters.AddWithValue("@Cve315", ClaveConcepto)
+                da.Fill(dt)
+            End Using
+            With dt.Rows(0)
+                txtMontoTotal.Text = Format(.Item("MONTO_TOTAL"), "0.00")
+                txtPeriodos.Text = .Item("PERIODOS")
+                txtDescuento.Text = Format(.Item("DESCUENTO"), "0.00")
+                txtPeriodoInicio.Text = .Item("PERIODO_INICIO")
+                chkAplicarDeduccion.Checked = (.Item("APLICAR") = "SI")
+                lblSaldo.Text = Format(.Item("SALDO"), "0.00")
+                lblAplicados.Text = .Item("APLICADOS")
+            End With
+        Catch ex As Exception
+            MessageBox.Show("LoadConcepto_ : " & ex.Message)
+        End Try
     End Sub
     Private Sub ayudaTrabajadoresByNombre_()
         Try
