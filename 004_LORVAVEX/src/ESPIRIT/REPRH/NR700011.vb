@@ -45,7 +45,7 @@ Public Class NR700011
     Private Sub btnSalir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSalir.Click
 
         Me.Close()
-        Me.Dispose()
+        If Not Me.Modal Then Me.Dispose()
 
     End Sub
 

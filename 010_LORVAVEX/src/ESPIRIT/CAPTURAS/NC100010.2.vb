@@ -457,7 +457,7 @@ Partial Public Class NC100010
                 ' that matched no branch. Under Mono a close that a field's check cancels would leave the screen behind disabled.
                 DialogResult = DialogResult.OK
                 Close()
-                Dispose(True)
+                If Not Modal Then Dispose(True)
 
             End If
         Catch ex As Exception
@@ -471,7 +471,7 @@ Partial Public Class NC100010
         lContinua = False
         DialogResult = DialogResult.Cancel
         Close()
-        Dispose(True)
+        If Not Modal Then Dispose(True)
     End Sub
     ''' <summary>
     ''' In new-hire mode an empty key only warns and refocuses without cancelling. An existing key

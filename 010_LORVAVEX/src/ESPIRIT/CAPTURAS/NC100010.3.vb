@@ -226,7 +226,7 @@ Partial Public Class NC100010
                                 ' cleared first so focus events fired during teardown skip
                                 ' validation.
                                 Me.Close()
-                                Me.Dispose(True)
+                                If Not Me.Modal Then Me.Dispose(True)
 
                             End If
                         End If

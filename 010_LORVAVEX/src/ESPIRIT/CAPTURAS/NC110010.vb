@@ -64,7 +64,7 @@ Public Class NC110010
             CLS_TRABAJADOR.ExitTrabajadorenLinea(mTRABAJADOR.ClaveCompania.Trim, _CLAVE_TRABAJADOR, gUSUARIO.Login.Trim, "CONSULTA")
         End If
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
     End Sub
 
     Private Sub LoadKardexTrabajador(ByVal ClaveTrabajador As String)

@@ -212,7 +212,7 @@ Partial Public Class NC390012
         ' Closes the form. btnSalir is also the CancelButton, so Esc reaches this
         ' handler.
         Close()
-        Dispose(True)
+        If Not Modal Then Dispose(True)
     End Sub
 
     Private Sub btnGuardar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGuardar.Click

@@ -141,7 +141,7 @@ Public Class NC440011
     End Sub
     Private Sub btnCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar.Click
         Me.Close()
-        Me.Dispose(False)
+        If Not Me.Modal Then Me.Dispose(False)
     End Sub
     Private Sub ayudaLogo()
         Try

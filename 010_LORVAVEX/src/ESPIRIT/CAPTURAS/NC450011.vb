@@ -129,7 +129,7 @@ Public Class NC450011
     End Sub
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
     End Sub
     Private Function validaDatos() As Boolean
 

@@ -114,7 +114,7 @@ Public Class NC520011
 
     Private Sub btnCerrar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
         Close()
-        Dispose(True)
+        If Not Modal Then Dispose(True)
     End Sub
     Private Sub SetCatalogosGenerales()
         dtTABLASISPT = CLS_PERIODO.GetTablasISPT()

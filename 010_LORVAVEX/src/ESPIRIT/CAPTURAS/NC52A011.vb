@@ -90,7 +90,7 @@ Public Class NC52A011
             _descripcion = Mid(_descripcion, 1, 4000)
             CreaBitacora()
             Close()
-            Dispose(True)
+            If Not Modal Then Dispose(True)
         Catch ex As Exception
             MessageBox.Show("Registro Actualizado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try

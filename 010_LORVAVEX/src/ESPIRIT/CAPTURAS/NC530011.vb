@@ -78,7 +78,7 @@ Public Class NC530011
 
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
         Close()
-        Dispose(True)
+        If Not Modal Then Dispose(True)
     End Sub
 
 

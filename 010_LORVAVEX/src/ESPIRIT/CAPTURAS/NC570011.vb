@@ -53,7 +53,7 @@ Public Class NC570011
     End Sub
     Private Sub btnCerrar_Click(sender As Object, e As EventArgs) Handles btnCerrar.Click
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
     End Sub
     ''' <summary>
     ''' These defaults come first. In edit mode TomaDatos overwrites them.

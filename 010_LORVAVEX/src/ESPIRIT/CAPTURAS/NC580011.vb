@@ -49,7 +49,7 @@ Public Class NC580011
     ''' </summary>
     Private Sub btnCerrar_Click(sender As Object, e As EventArgs) Handles btnCerrar.Click
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
     End Sub
 
     ''' <summary>

@@ -69,7 +69,7 @@ Public Class NC690011
     End Sub
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
     End Sub
     Private Sub SetCatalogosGenerales()
         ' Only "E" loads an existing entry. Any other value leaves the fields empty for a new one.

@@ -70,7 +70,7 @@ Public Class NC710011
 
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
     End Sub
     Private Sub SetCatalogosGenerales()
         If Operacion = "E" Then

@@ -95,7 +95,7 @@ Public Class NC740011
     '-----------------------------------------------------------------------------
     Private Sub btnCerrar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
     End Sub
 
     '-----------------------------------------------------------------------------

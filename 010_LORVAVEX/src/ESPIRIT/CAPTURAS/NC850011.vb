@@ -74,7 +74,7 @@ Public Class NC850011
 
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
     End Sub
 
     Private Sub SetCatalogosGenerales()
@@ -148,7 +148,7 @@ Public Class NC850011
             ' Closes the form only after the save and the audit entry succeed. On an exception the
             ' form stays open.
             Me.Close()
-            Me.Dispose(True)
+            If Not Me.Modal Then Me.Dispose(True)
         Catch ex As Exception
             MessageBox.Show("btnAceptar_Click : " & ex.Message)
         End Try

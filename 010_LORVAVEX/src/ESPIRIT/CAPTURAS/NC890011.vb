@@ -80,7 +80,7 @@ Public Class NC890011
 
     Private Sub btnCerrar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
     End Sub
     Dim _SALARIO_MINIMO As Double
     Private Sub SetCatalogosGenerales()

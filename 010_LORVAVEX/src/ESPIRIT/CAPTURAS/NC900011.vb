@@ -55,7 +55,7 @@ Public Class NC900011
 
 
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
 
     End Sub
 

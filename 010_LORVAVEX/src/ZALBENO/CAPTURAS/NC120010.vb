@@ -108,7 +108,7 @@ Public Class NC120010
             ' the dialog stays open.
             mEXTRAS.SaveDatosExtras()
             Me.Close()
-            Me.Dispose(True)
+            If Not Me.Modal Then Me.Dispose(True)
         Catch ex As Exception
             MessageBox.Show("Button1_Click : " & ex.Message)
         End Try
@@ -205,7 +205,7 @@ Public Class NC120010
 
 	Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
 		Me.Close()
-		Me.Dispose(True)
+		If Not Me.Modal Then Me.Dispose(True)
 	End Sub
 
     Public Sub VerificaTrabajadorExtras(ByVal CveEmp As String, ByVal CveTrab As String)

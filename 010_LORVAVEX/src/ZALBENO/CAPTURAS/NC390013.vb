@@ -89,7 +89,7 @@ Public Class NC390013
 
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
     End Sub
 
 #End Region
@@ -430,7 +430,7 @@ Public Class NC390013
         ' The form is disposed whether the user answers Yes or No. Declining the confirmation also
         ' closes the screen.
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
     End Sub
 
 #End Region

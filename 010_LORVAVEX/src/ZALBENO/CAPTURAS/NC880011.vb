@@ -80,7 +80,7 @@ Public Class NC880011
     Private Sub btnCerrar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
 
         Close()
-        Dispose(True)
+        If Not Modal Then Dispose(True)
     End Sub
 
 #End Region

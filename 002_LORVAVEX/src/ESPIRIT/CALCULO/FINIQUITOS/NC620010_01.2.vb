@@ -325,7 +325,7 @@ Namespace ESPIRIT.CALCULO.FINIQUITOS
 
             ' The lock is released before the form is disposed.
             Me.Close()
-            Me.Dispose()
+            If Not Me.Modal Then Me.Dispose()
         End Sub
 
 #End Region

@@ -641,7 +641,7 @@ Partial Public Class NC620010_01
 
     Private Sub btnCancelar2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar2.Click
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
     End Sub
 
     ''' <summary>

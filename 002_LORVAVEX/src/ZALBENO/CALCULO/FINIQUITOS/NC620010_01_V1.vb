@@ -88,13 +88,13 @@ Partial Public Class NC620010_01
         ' Runs on every path, including cancellations and integrity errors, so the form is gone
         ' after any close attempt.
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
 
     End Sub
 
     Private Sub btnCancelar3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar3.Click
         Me.Close()
-        Me.Dispose(True)
+        If Not Me.Modal Then Me.Dispose(True)
     End Sub
 
     ''' <summary>
