@@ -100,7 +100,8 @@ Public Class NC490010
         End If
     End Sub
     Private Sub btnCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar.Click
-        Me.Dispose(False)
+        Me.Close()
+        If Not Me.Modal Then Me.Dispose(False)
     End Sub
 
     '*************************************************************************************************
