@@ -96,7 +96,7 @@ Public Class NC430011
         End If
     End Sub
 
-    Private Sub txts_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtEditarDuracion.TextChanged
+    Private Sub txts_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtEditarDuracion.TextChanged, txtDuracion.TextChanged
         If lCargado Then
             ' ------------------------- CONTROLA DURACION ---------------------------
             If sender Is txtDuracion Then
@@ -265,8 +265,8 @@ Public Class NC430011
     End Sub
 
     Public Sub GetCatalogoVencimientos()
-        ' CInt fails on an empty text. txtDuracion can hold 0 here when the renewal document is
-        ' not category 0.
+        ' txts_TextChanged resets an empty txtDuracion to 1. It can hold 0 here when the renewal
+        ' document is not category 0.
         dtVENCIMIENTOS = CLS_CONTRATOS.GetVencimientosContratos2(_CVEDOCUMENTO.Trim(), dtpFechaInicial.Value, dtpFechaFinal.Value, CInt(txtDuracion.Text.Trim)) 'fecha desde hasta,duracion 
         Label9.Text = "Empleados : " & dtVENCIMIENTOS.Rows.Count
 
