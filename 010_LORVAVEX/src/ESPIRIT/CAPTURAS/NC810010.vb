@@ -404,12 +404,12 @@ Public Class NC810010
             Me.ContratoxTextBox.Text = .contrato_Por
             Me.CuentadeBancoTextBox.Text = .cuenta_Banco
             Me.CurpTextBox.Text = .CURP
-            ' The combos bound to rows hold no text, and .NET leaves their selection where the text is
-            ' no item; Mono would clear it, so the text is given only where an item is that text.
-            If Me.CompaniaComboBox.Items.Contains(.cve_Empresa) Then Me.CompaniaComboBox.SelectedItem = .cve_Empresa
-            If Me.SucursalComboBox.Items.Contains(.cve_Sucursal) Then Me.SucursalComboBox.SelectedItem = .cve_Sucursal
-            If Me.DepartamentoComboBox.Items.Contains(.cve_Departamento) Then Me.DepartamentoComboBox.SelectedItem = .cve_Departamento
-            If Me.PuestoComboBox.Items.Contains(.cve_Puesto) Then Me.PuestoComboBox.SelectedItem = .cve_Puesto
+            ' Each combo bound to rows shows the kept "key-description" text; the company is selected
+            ' first, since its row fills the branches, the branch the departments, and so on.
+            SeleccionaClave(Me.CompaniaComboBox, .cve_Empresa)
+            SeleccionaClave(Me.SucursalComboBox, .cve_Sucursal)
+            SeleccionaClave(Me.DepartamentoComboBox, .cve_Departamento)
+            SeleccionaClave(Me.PuestoComboBox, .cve_Puesto)
             Me.DocumentoProbatorioTextBox.Text = .documento_Probatorio
             Me.EdadTextBox.Text = .edad
             Me.eMailTextBox.Text = .eMail
@@ -449,11 +449,17 @@ Public Class NC810010
             Me.SexoTextBox.SelectedItem = .sexo
             Me.SustituyeAComboBox.SelectedValue = .sustituye_A
             Me.TelefonosTextBox.Text = .telefono
-            If Me.TipoEmpleadoComboBox.Items.Contains(.tipo_Empleado) Then Me.TipoEmpleadoComboBox.SelectedItem = .tipo_Empleado
+            SeleccionaClave(Me.TipoEmpleadoComboBox, .tipo_Empleado)
             Me.UMFTextBox.Text = .UMF
 
             Me.TipoContratoComboBox.SelectedItem = .tipo_Contrato
         End With
+    End Sub
+
+    ''' <summary>Selects the row that shows the kept text; a text no row shows leaves the selection where it is.</summary>
+    Private Sub SeleccionaClave(ByVal combo As ComboBox, ByVal clave As String)
+        Dim i As Integer = combo.FindStringExact(clave)
+        If i >= 0 Then combo.SelectedIndex = i
     End Sub
 
     ''' <summary>
