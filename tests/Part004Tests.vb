@@ -190,25 +190,45 @@ Public Class Part004Tests
     ''' <summary>
     ''' The viewer's own Cerrar closes it and gives the expiry screen that opened it back its input, so
     ''' that a second report can be asked for, also when other events are handled before the viewer's loop
-    ''' looks at it again (under Mono a modal form disposed in its loop does not).
+    ''' looks at it again, and when the screen, shown modally as the program shows it, kept the X keyboard
+    ''' that typing its dates gave it (Mono closes no form while another modal one is the active form).
     ''' </summary>
     <Fact>
     Public Sub TheViewersCerrarGivesTheScreenBack()
         gUSUARIO = New CLS_USUARIO With {.Login = "user"}
-        Using F As New NR300010, visor As New Timer With {.Interval = 200}
+        Dim veces As Integer, habilitada As Boolean
+        Using F As New NR300010, teclea As New Timer With {.Interval = 200}, visor As New Timer With {.Interval = 200}
             AddHandler visor.Tick, Sub()
                                        For Each otra In Application.OpenForms.OfType(Of LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR).ToList()
+                                           veces += 1
+                                           If veces > 1 Then otra.DialogResult = DialogResult.Abort : Exit For
                                            Control(Of Button)(otra, "btnCerrar").PerformClick()
                                            Application.DoEvents()
                                        Next
                                    End Sub
-            F.Show()
-            visor.Start()
-            Control(Of Button)(F, "btnAceptar").PerformClick()
-            visor.Stop()
-            Assert.True(F.Enabled)
+            AddHandler teclea.Tick, Sub()
+                                        teclea.Stop()
+                                        Dim pantalla As IntPtr = XOpenDisplay(IntPtr.Zero)
+                                        XSetInputFocus(pantalla, F.Handle, 1, IntPtr.Zero)
+                                        XCloseDisplay(pantalla)
+                                        Control(Of DateTimePicker)(F, "dtpInicio").Value = #1/1/2027#
+                                        visor.Start()
+                                        Control(Of Button)(F, "btnAceptar").PerformClick()
+                                        visor.Stop()
+                                        habilitada = F.Enabled
+                                        F.Close()
+                                    End Sub
+            teclea.Start()
+            F.ShowDialog()
         End Using
+        Assert.Equal(1, veces)
+        Assert.True(habilitada)
     End Sub
+
+    ''' <summary>Gives a window the X keyboard, as typing into it does (RevertToPointerRoot once it is gone).</summary>
+    Private Declare Function XOpenDisplay Lib "libX11" (ByVal nombre As IntPtr) As IntPtr
+    Private Declare Function XSetInputFocus Lib "libX11" (ByVal pantalla As IntPtr, ByVal ventana As IntPtr, ByVal revertirA As Integer, ByVal tiempo As IntPtr) As Integer
+    Private Declare Function XCloseDisplay Lib "libX11" (ByVal pantalla As IntPtr) As Integer
 
     Private Shared Function Control(Of T)(ByVal F As Form, ByVal Nombre As String) As T
         Return DirectCast(F.GetType().GetProperty(Nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F), T)

@@ -27,6 +27,9 @@ Public Class CR_VISOR
     End Sub
 
     Private Sub btnCerrar_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
+        ' Mono closes no form while another one shown modally is the active form, as the screen behind is once typing
+        ' gave it the X keyboard: the result ends the viewer's loop all the same, as Close does on .NET.
+        Me.DialogResult = DialogResult.Cancel
         Me.Close()
         ' Shown by ShowDialog, the viewer is closed and its loop ends; disposed within that loop, Mono
         ' would wait on for the quit that the destroyed window posts to itself, which it drops once X
