@@ -248,8 +248,8 @@ CREATE TABLE IF NOT EXISTS dbSTPSOcupaciones (ID INTEGER PRIMARY KEY, CLAVE TEXT
 -- Cost centers per company: cve1 key, txt1 name, cve2 account (NC600011).
 -- (CVE_FIDEICOMISO: the cost center's trust, which NC790010 looks up before deleting one.)
 CREATE TABLE dbENC1 (NUM_DOC INT PRIMARY KEY, cve1 VARCHAR(10), txt1 VARCHAR(100), CLAVE_EMPRESA VARCHAR(10), CVE_FIDEICOMISO VARCHAR(10), cve2 VARCHAR(30));
--- What an expiry procedure (sp_RH_GetDatosVence…) prepares for its report (NR30001x_R), by TIPO.
-CREATE TABLE RH_VENCIMIENTOS (TIPO VARCHAR(20), CLAVE_TRABAJADOR VARCHAR(10), NOMBRE VARCHAR(160), DOCUMENTO VARCHAR(20), FECHA_INICIAL DATETIME, FECHA_VENCE DATETIME);
+-- What an expiry procedure (sp_RH_GetDatosVence…) prepares for its report (NR30001x_R), by TIPO, each worker with his company.
+CREATE TABLE RH_VENCIMIENTOS (TIPO VARCHAR(20), CLAVE_EMPRESA VARCHAR(10), CLAVE_TRABAJADOR VARCHAR(10), NOMBRE VARCHAR(160), DOCUMENTO VARCHAR(20), FECHA_INICIAL DATETIME, FECHA_VENCE DATETIME);
 -- What the catalog review (CLS_CATALOGOS.ValidaIntegridadCatalogos) found wrong, by sheet row.
 CREATE TABLE IMPORTAR_ERRORES (LINEA INT, ERROR VARCHAR(500));
 -- The training courses that the catalog import (NR700010) loads: the courses and their instructors, the instructors, the courses programmed and their workers.

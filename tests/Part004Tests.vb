@@ -20,7 +20,7 @@ Public Class Part004Tests
 
     ''' <summary>
     ''' The expiry screen's Contratos runs sp_RH_GetDatosVenceContratos_ for the dates and shows
-    ''' NR300012_R in the viewer, whose report is exported here: the contract that ends in March, by
+    ''' NR300012_R in the viewer, whose report is exported here: the contract that ends in March, once, by
     ''' department, and not the one that ends in January.
     ''' </summary>
     <Fact>
@@ -32,7 +32,7 @@ Public Class Part004Tests
 
         Assert.Equal({"CR_VISOR"}, textos.ToArray())
         Assert.Contains("@CampoAgrupacion = Departamento", reporte)
-        Assert.Contains(String.Join(vbTab, "01", "1002", "MARIA GOMEZ MARTINEZ", "TEMPORAL"), reporte)
+        Assert.Single(reporte.Split(vbLf).Where(Function(l) l.Contains(String.Join(vbTab, "01", "1002", "MARIA GOMEZ MARTINEZ", "TEMPORAL"))))
         Assert.DoesNotContain("1003", reporte)
     End Sub
 
@@ -143,12 +143,14 @@ Public Class Part004Tests
     End Function
 
     ''' <summary>
-    ''' The expiry screen's Aceptar for the kind (cmbVencimiento's index) and dates: the report shown in the viewer,
-    ''' exported; the windows it opened meanwhile, closed, in textos.
+    ''' The expiry screen's Aceptar for the kind (cmbVencimiento's index) and dates, company 01 chosen while 70 has imported
+    ''' its workers into company 02 as well: the report shown in the viewer, exported; the windows it opened meanwhile, closed, in textos.
     ''' </summary>
     Private Shared Function Vencimientos(ByVal tipo As Integer, ByVal inicio As Date, ByVal final As Date, ByVal textos As List(Of String)) As String
         gUSUARIO = New CLS_USUARIO With {.Login = "user"}
         Dim archivo As String = Path.GetTempFileName()
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbENC77 (NUM_DOC, cve107, txt91, txt92, txt93, cve340, cve111, cve109, cve343) " &
+            "SELECT NUM_DOC + 1000, cve107, txt91, txt92, txt93, '02', cve111, cve109, cve343 FROM dbENC77 WHERE cve107 IN ('1001', '1002', '1003')", gCONFIG.SystemConnectionString)
         Using F As New NR300010, visor As New Timer With {.Interval = 200}
             AddHandler visor.Tick, Sub()
                                        For Each otra As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot F).ToList()
@@ -164,6 +166,7 @@ Public Class Part004Tests
             visor.Start()
             Control(Of Button)(F, "btnAceptar").PerformClick()
         End Using
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbENC77 WHERE NUM_DOC > 1000 AND cve340 = '02'", gCONFIG.SystemConnectionString)
         Dim reporte As String = File.ReadAllText(archivo)
         File.Delete(archivo)
         Return reporte
@@ -171,7 +174,7 @@ Public Class Part004Tests
 
     ''' <summary>
     ''' FM3 (0) and Tarjeta de Salud (1) run their procedure for the dates and show their report
-    ''' (NR300010_R, NR300011_R): the worker whose document expires between the dates, not the others.
+    ''' (NR300010_R, NR300011_R): the worker whose document expires between the dates, once, not the others.
     ''' </summary>
     <Theory>
     <InlineData(0, "VencimientoFM3")>
@@ -183,7 +186,7 @@ Public Class Part004Tests
         Dim reporte As String = Vencimientos(tipo, #5/1/2027#, #5/31/2027#, textos)
 
         Assert.Equal({"CR_VISOR"}, textos.ToArray())
-        Assert.Contains(String.Join(vbTab, "01", "1001", "JUAN PEREZ LOPEZ"), reporte)
+        Assert.Single(reporte.Split(vbLf).Where(Function(l) l.Contains(String.Join(vbTab, "01", "1001", "JUAN PEREZ LOPEZ"))))
         Assert.DoesNotContain("1003", reporte)
     End Sub
 

@@ -3,8 +3,8 @@
 -- the screen's SQL conditions ("(T.cve111 in ('01','05'))", " and (T.cve343 = 'SI')"): a key is kept when the condition
 -- names it; the grouping's keys are not applied.
 DELETE FROM RH_VENCIMIENTOS WHERE TIPO = 'CONTRATO';
-INSERT INTO RH_VENCIMIENTOS (TIPO, CLAVE_TRABAJADOR, NOMBRE, DOCUMENTO, FECHA_INICIAL, FECHA_VENCE)
-SELECT 'CONTRATO', T.cve107, T.txt93 || ' ' || T.txt91 || ' ' || T.txt92, H.tipo_contrato, H.fecha_inicial, H.fecha_final
+INSERT INTO RH_VENCIMIENTOS (TIPO, CLAVE_EMPRESA, CLAVE_TRABAJADOR, NOMBRE, DOCUMENTO, FECHA_INICIAL, FECHA_VENCE)
+SELECT 'CONTRATO', T.cve340, T.cve107, T.txt93 || ' ' || T.txt91 || ' ' || T.txt92, H.tipo_contrato, H.fecha_inicial, H.fecha_final
 FROM dbTRAHISCO H JOIN dbENC77 T ON T.cve107 = H.CLAVE_TRABAJADOR LEFT JOIN dbENC73 N ON N.NUM_DOC = T.num75
 WHERE T.cve340 = @CVEEMPRESA AND H.fecha_final BETWEEN @FECHA_I AND @FECHA_F
   AND instr(@FILTROSUCURSAL, '''' || T.cve111 || '''') > 0
