@@ -57,13 +57,15 @@ Public Class Part004Tests
 
     ''' <summary>
     ''' 72 transfers company 01's departments, then its positions, to a second company in one session: Exportar lists each
-    ''' catalog keyed for it, Excel writes it where 70 reads it, and 70 imports the departments and the positions into that company.
+    ''' catalog keyed for it, Excel writes it where 70 reads it, and 70 imports the departments, with their account and division, and
+    ''' the positions into that company; a second Complemento of the departments' sheet changes nothing.
     ''' </summary>
     <Fact>
     Public Sub DepartmentsAndPositionsOfACompanyGoThrough72And70IntoAnother()
         gUSUARIO = New CLS_USUARIO With {.Login = "user"}
         LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbENC102 (NUM_DOC, cve153, txt204) VALUES (72, '72', 'DESTINO'); " &
-            "INSERT INTO dbENC1 (NUM_DOC, cve1, txt1, CLAVE_EMPRESA) VALUES (72, '01', 'OFICINAS', '72')", gCONFIG.SystemConnectionString)
+            "INSERT INTO dbENC1 (NUM_DOC, cve1, txt1, CLAVE_EMPRESA) VALUES (72, '01', 'OFICINAS', '72'); " &
+            "UPDATE dbENC2 SET txt3 = '5101-001' WHERE cve3 = '01' AND CLAVE_EMPRESA = '01'", gCONFIG.SystemConnectionString)
         Directory.CreateDirectory(Path.Combine(Application.StartupPath, "exportar"))
         Using F As New NR720010, mensajes As New Timer With {.Interval = 200}
             AddHandler mensajes.Tick, Sub()
@@ -81,15 +83,20 @@ Public Class Part004Tests
                 Control(Of Button)(F, "btnExcel").PerformClick()
             Next
         End Using
+        Dim hoja As String = Application.StartupPath & "\exportar\Cat_Deptos.xls"
+        File.Copy(hoja, hoja & ".2")
         Dim vistas As List(Of String) = Importa(Nothing)
+        File.Move(hoja & ".2", hoja)
+        vistas.AddRange(Importa(Nothing))
         vistas.AddRange(Importa(Nothing, 9, "Cat_Puestos.xls"))
-        Dim departamento As Object = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT txt2 FROM dbENC2 WHERE cve3 = '01' AND CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
+        Dim departamento As Object = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT txt2 || ' ' || txt3 || ' ' || cve_division || ' ' || COUNT(*) FROM dbENC2 " &
+            "WHERE cve3 = '01' AND CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
         Dim puesto As Object = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT txt6 || ' ' || CLAVE_DEPTO || ' ' || txt342 FROM dbENC5 " &
             "WHERE cve10 = '01' AND CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
         LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbENC102 WHERE cve153 = '72'; DELETE FROM dbENC1 WHERE CLAVE_EMPRESA = '72'; " &
-            "DELETE FROM dbENC2 WHERE CLAVE_EMPRESA = '72'; DELETE FROM dbENC5 WHERE CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
+            "DELETE FROM dbENC2 WHERE CLAVE_EMPRESA = '72'; DELETE FROM dbENC5 WHERE CLAVE_EMPRESA = '72'; UPDATE dbENC2 SET txt3 = NULL WHERE cve3 = '01' AND CLAVE_EMPRESA = '01'", gCONFIG.SystemConnectionString)
         Assert.DoesNotContain(vistas, Function(v) v.StartsWith("NR700011"))
-        Assert.Equal("ADMINISTRACION", CStr(departamento))
+        Assert.Equal("ADMINISTRACION 5101-001 01 1", CStr(departamento))
         Assert.Equal("AUXILIAR 01 F1", CStr(puesto))
     End Sub
 
