@@ -20,7 +20,7 @@ Public Class Part004Tests
 
     ''' <summary>
     ''' The expiry screen's Contratos runs sp_RH_GetDatosVenceContratos_ for the dates and shows
-    ''' NR300012_R in the viewer, whose report is exported here: the contract that ends in March, by
+    ''' NR300012_R in the viewer, whose report is exported here: the contract that ends in March, once, by
     ''' department, and not the one that ends in January.
     ''' </summary>
     <Fact>
@@ -32,7 +32,7 @@ Public Class Part004Tests
 
         Assert.Equal({"CR_VISOR"}, textos.ToArray())
         Assert.Contains("@CampoAgrupacion = Departamento", reporte)
-        Assert.Contains(String.Join(vbTab, "01", "1002", "MARIA GOMEZ MARTINEZ", "TEMPORAL"), reporte)
+        Assert.Single(reporte.Split(vbLf).Where(Function(l) l.Contains(String.Join(vbTab, "01", "1002", "MARIA GOMEZ MARTINEZ", "TEMPORAL"))))
         Assert.DoesNotContain("1003", reporte)
     End Sub
 
@@ -57,13 +57,15 @@ Public Class Part004Tests
 
     ''' <summary>
     ''' 72 transfers company 01's departments, then its positions, to a second company in one session: Exportar lists each
-    ''' catalog keyed for it, Excel writes it where 70 reads it, and 70 imports the departments and the positions into that company.
+    ''' catalog keyed for it, Excel writes it where 70 reads it, and 70 imports the departments, with their account and division, and
+    ''' the positions into that company; a second Complemento of the departments' sheet changes nothing.
     ''' </summary>
     <Fact>
     Public Sub DepartmentsAndPositionsOfACompanyGoThrough72And70IntoAnother()
         gUSUARIO = New CLS_USUARIO With {.Login = "user"}
         LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbENC102 (NUM_DOC, cve153, txt204) VALUES (72, '72', 'DESTINO'); " &
-            "INSERT INTO dbENC1 (NUM_DOC, cve1, txt1, CLAVE_EMPRESA) VALUES (72, '01', 'OFICINAS', '72')", gCONFIG.SystemConnectionString)
+            "INSERT INTO dbENC1 (NUM_DOC, cve1, txt1, CLAVE_EMPRESA) VALUES (72, '01', 'OFICINAS', '72'); " &
+            "UPDATE dbENC2 SET txt3 = '5101-001' WHERE cve3 = '01' AND CLAVE_EMPRESA = '01'", gCONFIG.SystemConnectionString)
         Directory.CreateDirectory(Path.Combine(Application.StartupPath, "exportar"))
         Using F As New NR720010, mensajes As New Timer With {.Interval = 200}
             AddHandler mensajes.Tick, Sub()
@@ -81,15 +83,20 @@ Public Class Part004Tests
                 Control(Of Button)(F, "btnExcel").PerformClick()
             Next
         End Using
+        Dim hoja As String = Application.StartupPath & "\exportar\Cat_Deptos.xls"
+        File.Copy(hoja, hoja & ".2")
         Dim vistas As List(Of String) = Importa(Nothing)
+        File.Move(hoja & ".2", hoja)
+        vistas.AddRange(Importa(Nothing))
         vistas.AddRange(Importa(Nothing, 9, "Cat_Puestos.xls"))
-        Dim departamento As Object = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT txt2 FROM dbENC2 WHERE cve3 = '01' AND CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
+        Dim departamento As Object = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT txt2 || ' ' || txt3 || ' ' || cve_division || ' ' || COUNT(*) FROM dbENC2 " &
+            "WHERE cve3 = '01' AND CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
         Dim puesto As Object = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT txt6 || ' ' || CLAVE_DEPTO || ' ' || txt342 FROM dbENC5 " &
             "WHERE cve10 = '01' AND CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
         LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbENC102 WHERE cve153 = '72'; DELETE FROM dbENC1 WHERE CLAVE_EMPRESA = '72'; " &
-            "DELETE FROM dbENC2 WHERE CLAVE_EMPRESA = '72'; DELETE FROM dbENC5 WHERE CLAVE_EMPRESA = '72'", gCONFIG.SystemConnectionString)
+            "DELETE FROM dbENC2 WHERE CLAVE_EMPRESA = '72'; DELETE FROM dbENC5 WHERE CLAVE_EMPRESA = '72'; UPDATE dbENC2 SET txt3 = NULL WHERE cve3 = '01' AND CLAVE_EMPRESA = '01'", gCONFIG.SystemConnectionString)
         Assert.DoesNotContain(vistas, Function(v) v.StartsWith("NR700011"))
-        Assert.Equal("ADMINISTRACION", CStr(departamento))
+        Assert.Equal("ADMINISTRACION 5101-001 01 1", CStr(departamento))
         Assert.Equal("AUXILIAR 01 F1", CStr(puesto))
     End Sub
 
@@ -143,12 +150,14 @@ Public Class Part004Tests
     End Function
 
     ''' <summary>
-    ''' The expiry screen's Aceptar for the kind (cmbVencimiento's index) and dates: the report shown in the viewer,
-    ''' exported; the windows it opened meanwhile, closed, in textos.
+    ''' The expiry screen's Aceptar for the kind (cmbVencimiento's index) and dates, company 01 chosen while 70 has imported
+    ''' its workers into company 02 as well: the report shown in the viewer, exported; the windows it opened meanwhile, closed, in textos.
     ''' </summary>
     Private Shared Function Vencimientos(ByVal tipo As Integer, ByVal inicio As Date, ByVal final As Date, ByVal textos As List(Of String)) As String
         gUSUARIO = New CLS_USUARIO With {.Login = "user"}
         Dim archivo As String = Path.GetTempFileName()
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbENC77 (NUM_DOC, cve107, txt91, txt92, txt93, cve340, cve111, cve109, cve343) " &
+            "SELECT NUM_DOC + 1000, cve107, txt91, txt92, txt93, '02', cve111, cve109, cve343 FROM dbENC77 WHERE cve107 IN ('1001', '1002', '1003')", gCONFIG.SystemConnectionString)
         Using F As New NR300010, visor As New Timer With {.Interval = 200}
             AddHandler visor.Tick, Sub()
                                        For Each otra As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot F).ToList()
@@ -164,6 +173,7 @@ Public Class Part004Tests
             visor.Start()
             Control(Of Button)(F, "btnAceptar").PerformClick()
         End Using
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbENC77 WHERE NUM_DOC > 1000 AND cve340 = '02'", gCONFIG.SystemConnectionString)
         Dim reporte As String = File.ReadAllText(archivo)
         File.Delete(archivo)
         Return reporte
@@ -171,7 +181,7 @@ Public Class Part004Tests
 
     ''' <summary>
     ''' FM3 (0) and Tarjeta de Salud (1) run their procedure for the dates and show their report
-    ''' (NR300010_R, NR300011_R): the worker whose document expires between the dates, not the others.
+    ''' (NR300010_R, NR300011_R): the worker whose document expires between the dates, once, not the others.
     ''' </summary>
     <Theory>
     <InlineData(0, "VencimientoFM3")>
@@ -183,32 +193,52 @@ Public Class Part004Tests
         Dim reporte As String = Vencimientos(tipo, #5/1/2027#, #5/31/2027#, textos)
 
         Assert.Equal({"CR_VISOR"}, textos.ToArray())
-        Assert.Contains(String.Join(vbTab, "01", "1001", "JUAN PEREZ LOPEZ"), reporte)
+        Assert.Single(reporte.Split(vbLf).Where(Function(l) l.Contains(String.Join(vbTab, "01", "1001", "JUAN PEREZ LOPEZ"))))
         Assert.DoesNotContain("1003", reporte)
     End Sub
 
     ''' <summary>
     ''' The viewer's own Cerrar closes it and gives the expiry screen that opened it back its input, so
     ''' that a second report can be asked for, also when other events are handled before the viewer's loop
-    ''' looks at it again (under Mono a modal form disposed in its loop does not).
+    ''' looks at it again, and when the screen, shown modally as the program shows it, kept the X keyboard
+    ''' that typing its dates gave it (Mono closes no form while another modal one is the active form).
     ''' </summary>
     <Fact>
     Public Sub TheViewersCerrarGivesTheScreenBack()
         gUSUARIO = New CLS_USUARIO With {.Login = "user"}
-        Using F As New NR300010, visor As New Timer With {.Interval = 200}
+        Dim veces As Integer, habilitada As Boolean
+        Using F As New NR300010, teclea As New Timer With {.Interval = 200}, visor As New Timer With {.Interval = 200}
             AddHandler visor.Tick, Sub()
                                        For Each otra In Application.OpenForms.OfType(Of LORVAVEX.ESPIRIT.CAPTURAS.CR_VISOR).ToList()
+                                           veces += 1
+                                           If veces > 1 Then otra.DialogResult = DialogResult.Abort : Exit For
                                            Control(Of Button)(otra, "btnCerrar").PerformClick()
                                            Application.DoEvents()
                                        Next
                                    End Sub
-            F.Show()
-            visor.Start()
-            Control(Of Button)(F, "btnAceptar").PerformClick()
-            visor.Stop()
-            Assert.True(F.Enabled)
+            AddHandler teclea.Tick, Sub()
+                                        teclea.Stop()
+                                        Dim pantalla As IntPtr = XOpenDisplay(IntPtr.Zero)
+                                        XSetInputFocus(pantalla, F.Handle, 1, IntPtr.Zero)
+                                        XCloseDisplay(pantalla)
+                                        Control(Of DateTimePicker)(F, "dtpInicio").Value = #1/1/2027#
+                                        visor.Start()
+                                        Control(Of Button)(F, "btnAceptar").PerformClick()
+                                        visor.Stop()
+                                        habilitada = F.Enabled
+                                        F.Close()
+                                    End Sub
+            teclea.Start()
+            F.ShowDialog()
         End Using
+        Assert.Equal(1, veces)
+        Assert.True(habilitada)
     End Sub
+
+    ''' <summary>Gives a window the X keyboard, as typing into it does (RevertToPointerRoot once it is gone).</summary>
+    Private Declare Function XOpenDisplay Lib "libX11" (ByVal nombre As IntPtr) As IntPtr
+    Private Declare Function XSetInputFocus Lib "libX11" (ByVal pantalla As IntPtr, ByVal ventana As IntPtr, ByVal revertirA As Integer, ByVal tiempo As IntPtr) As Integer
+    Private Declare Function XCloseDisplay Lib "libX11" (ByVal pantalla As IntPtr) As Integer
 
     Private Shared Function Control(Of T)(ByVal F As Form, ByVal Nombre As String) As T
         Return DirectCast(F.GetType().GetProperty(Nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F), T)
