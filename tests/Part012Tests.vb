@@ -80,6 +80,20 @@ Public Class Part012Tests
         End Try
     End Sub
 
+    ''' <summary>The accumulations and their reconciliation show each concept's SAT key as 51 keeps it (REFERENCIA_SAT), not its state.</summary>
+    <Fact>
+    Public Sub TheReconciliationShowsTheConceptsSATKey()
+        Dim cn As String = [GLOBAL].CONFIG.SystemConnectionString
+        SqlHelper.ExecuteNonQuery("INSERT INTO dbCONCEPTOS_CONFIG (CLAVE_CONCEPTO, REFERENCIA_SAT) VALUES ('51', '002')", cn)
+        Try
+            Assert.Equal("002", CStr(New CLS_AcumuladosMensualBAL().GetAcum("1001", "01", "2024", "INVERT").Select("CLAVE_CONCEPTO = '51'").Single()("clave_sat")))
+            Dim anual As DataTable = New CLS_AcumuladosAnualBAL().GetAcumConciliacionAnual(Nothing, "2024", "INVERT", "01")
+            Assert.Equal({"002"}, anual.Select("CLAVE_CONCEPTO = '51'").Select(Function(r) CStr(r("clave_sat"))).Distinct().ToArray())
+        Finally
+            SqlHelper.ExecuteNonQuery("DELETE FROM dbCONCEPTOS_CONFIG WHERE CLAVE_CONCEPTO = '51'", cn)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' The monthly summary (AAN, xINC220010): the company's imported receipts of the year by month,
     ''' under the year's rules (7 the perceptions, 8 the deductions, by regime); a cancelled receipt

@@ -4,14 +4,14 @@ Namespace BusinessLayer
     ''' <summary>
     ''' A worker's accumulated totals per concept for a year, as the payroll keeps them: by month
     ''' (dbTRABACUM_M), by bimester (dbTRABACUM_B) and by year (dbTRABACUM_A), each concept with its
-    ''' description (txt79), type (Tipo) and SAT key (clave_sat) from the concepts book (dbENC49).
+    ''' description (txt79), type (Tipo) from the concepts book (dbENC49) and SAT key (clave_sat) as 51 keeps it (dbCONCEPTOS_CONFIG.REFERENCIA_SAT).
     ''' </summary>
     Public Class CLS_AcumuladosMensualBAL
         Friend Shared ReadOnly Meses As String() = {"Enero", "Febrero", "Marzo", "Abril", "Mayo", "Junio", "Julio", "Agosto", "Septiembre", "Octubre", "Noviembre", "Diciembre"}
 
         Friend Shared Function GetAcum(ByVal Tabla As String, ByVal Columnas As String, ByVal Trabajador As String, ByVal Empresa As String, ByVal Anio As String) As DataTable
-            Return Execute(String.Format("SELECT a.CLAVE_CONCEPTO, c.txt79, {1}, c.cve94 AS Tipo, c.cve95 AS clave_sat FROM {0} a " &
-                                         "LEFT JOIN dbENC49 c ON c.cve93 = a.CLAVE_CONCEPTO WHERE a.CLAVE_TRABAJADOR = @p0 AND a.CLAVE_EMPRESA = @p1 AND a.ANIO = @p2 " &
+            Return Execute(String.Format("SELECT a.CLAVE_CONCEPTO, c.txt79, {1}, c.cve94 AS Tipo, k.REFERENCIA_SAT AS clave_sat FROM {0} a " &
+                                         "LEFT JOIN dbENC49 c ON c.cve93 = a.CLAVE_CONCEPTO LEFT JOIN dbCONCEPTOS_CONFIG k ON k.CLAVE_CONCEPTO = a.CLAVE_CONCEPTO WHERE a.CLAVE_TRABAJADOR = @p0 AND a.CLAVE_EMPRESA = @p1 AND a.ANIO = @p2 " &
                                          "ORDER BY a.CLAVE_CONCEPTO", Tabla, Columnas), Trabajador, Empresa, Anio)
         End Function
 
@@ -29,10 +29,10 @@ Namespace BusinessLayer
                 "INNER JOIN ComplementoNomina_INV C ON C.NUM_DOC = X.IdComplementoNomina INNER JOIN ReciboNomina_INV R ON R.NUM_DOC = C.IdReciboNomina " &
                 "WHERE R.Cancelado = 0 AND R.EmisorRFC = (SELECT txt205 FROM dbENC102 WHERE cve153 = @p1) AND YEAR(C.FechaPago) = @p2 AND (@p3 = 0 OR MONTH(C.FechaPago) = @p3) " &
                 "GROUP BY C.NumEmpleado, X.Clave"
-            Return Execute(String.Format("SELECT a.CLAVE_TRABAJADOR, a.CLAVE_CONCEPTO, c.txt79 AS Descripcion, a.ANIO, c.cve94 AS Tipo, c.cve95 AS clave_sat, {1} AS {3}, " &
+            Return Execute(String.Format("SELECT a.CLAVE_TRABAJADOR, a.CLAVE_CONCEPTO, c.txt79 AS Descripcion, a.ANIO, c.cve94 AS Tipo, k.REFERENCIA_SAT AS clave_sat, {1} AS {3}, " &
                                          "x.Exento, x.BaseGravada, IFNULL(x.Exento, 0) + IFNULL(x.BaseGravada, 0) AS Comprobacion, " &
                                          "CASE WHEN ROUND(IFNULL(x.Exento, 0) + IFNULL(x.BaseGravada, 0), 2) = ROUND(IFNULL({1}, 0), 2) THEN 1 ELSE 0 END AS verificacion " &
-                                         "FROM {0} a LEFT JOIN dbENC49 c ON c.cve93 = a.CLAVE_CONCEPTO " &
+                                         "FROM {0} a LEFT JOIN dbENC49 c ON c.cve93 = a.CLAVE_CONCEPTO LEFT JOIN dbCONCEPTOS_CONFIG k ON k.CLAVE_CONCEPTO = a.CLAVE_CONCEPTO " &
                                          "LEFT JOIN ({2}) x ON x.NumEmpleado = a.CLAVE_TRABAJADOR AND x.Clave = a.CLAVE_CONCEPTO " &
                                          "WHERE (@p0 IS NULL OR a.CLAVE_TRABAJADOR = @p0) AND a.CLAVE_EMPRESA = @p1 AND a.ANIO = @p2 " &
                                          "ORDER BY a.CLAVE_TRABAJADOR, a.CLAVE_CONCEPTO", Tabla, Importe, recibos, Nombre), Trabajador, Empresa, CInt(Anio), Mes)
