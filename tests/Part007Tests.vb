@@ -80,7 +80,7 @@ Public Class Part007Tests
 
         Assert.Contains(Steps, Function(s) s.StepCustom = "FINISHED")
         Assert.Equal(1, CInt(Scalar(String.Format("SELECT COUNT(*) FROM ReciboNomina_INV WHERE UUID = '{0}' AND EmisorRFC = 'EMP010101AAA' AND ApellidoM = 'GARCIA'", uuid))))
-        Dim complement As String = String.Format("SELECT C.NUM_DOC FROM ComplementoNomina_INV C INNER JOIN ReciboNomina_INV R ON C.IdReciboNomina = R.NUM_DOC WHERE R.UUID = '{0}' AND C.NumEmpleado = 'E001' AND C.FechaPago = '2024-01-15'", uuid)
+        Dim complement As String = String.Format("SELECT C.NUM_DOC FROM ComplementoNomina_INV C INNER JOIN ReciboNomina_INV R ON C.IdReciboNomina = R.NUM_DOC WHERE R.UUID = '{0}' AND C.NumEmpleado = 'E001' AND C.FechaPago = '2024-01-15 00:00:00'", uuid)
         Assert.Equal(10000D, CDec(Scalar("SELECT SUM(ImporteGravado) FROM PercepcionesNomina_INV WHERE IdComplementoNomina IN (" & complement & ")")))
         Assert.Equal(1500D, CDec(Scalar("SELECT SUM(Importe) FROM DeduccionesNomina_INV WHERE TipoDeduccion = '002' AND IdComplementoNomina IN (" & complement & ")")))
         Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM ReciboNomina")))
@@ -91,7 +91,7 @@ Public Class Part007Tests
         Dim uuid As String = Guid.NewGuid.ToString.ToUpper
         Import(Receipt(uuid, Version:="3.3")).ExectStoredMigration()
 
-        Dim complement As String = String.Format("SELECT C.NUM_DOC FROM ComplementoNomina_INV C INNER JOIN ReciboNomina_INV R ON C.IdReciboNomina = R.NUM_DOC WHERE R.UUID = '{0}' AND R.Version = '3.3' AND C.NumEmpleado = 'E001' AND C.FechaInicioRelLaboral = '2020-01-01'", uuid)
+        Dim complement As String = String.Format("SELECT C.NUM_DOC FROM ComplementoNomina_INV C INNER JOIN ReciboNomina_INV R ON C.IdReciboNomina = R.NUM_DOC WHERE R.UUID = '{0}' AND R.Version = '3.3' AND C.NumEmpleado = 'E001' AND C.FechaInicioRelLaboral = '2020-01-01 00:00:00'", uuid)
         Assert.Equal(10000D, CDec(Scalar("SELECT SUM(ImporteGravado) FROM PercepcionesNomina_INV WHERE TipoPercepcion = '001' AND IdComplementoNomina IN (" & complement & ")")))
     End Sub
 
