@@ -258,4 +258,32 @@ Public Class Part012Tests
             Call New InvertNominaCore.DataLayer.CLS_ImportINomina_DAL().TrucateBooks()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' AABAV without parameters (xINC120010): Importar migrates the ledger's receipts of the month date by date, and
+    ''' its grid keeps what each date imported, its payment date a date.
+    ''' </summary>
+    <Fact>
+    Public Sub AABAVShowsTheReceiptsItImported()
+        Dim uuids As String() = {Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper}
+        Dim campo As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Part007Tests.LibroMaestro(uuids)
+        Try
+            Using F As New InvertNomina.Forms.xINC120010
+                Assert.Empty(Part010ReportTests.Mensajes(Sub()
+                                                             F.Show()
+                                                             CType(F.GetType().GetField("Year", campo).GetValue(F), TextEdit).Text = "2024"
+                                                             CType(F.GetType().GetField("Month", campo).GetValue(F), ComboBoxEdit).SelectedIndex = 0
+                                                             CType(F.GetType().GetProperty("RibbonControl", campo).GetValue(F), DevExpress.XtraBars.Ribbon.RibbonControl).Items.OfType(Of BarButtonItem).Single(Function(b) b.Caption = "Importar").PerformClick()
+                                                         End Sub, Pantalla:=F))
+                Dim resumen As DataTable = CType(CType(F.GetType().GetField("Grid", campo).GetValue(F), GridControl).DataSource, DataTable)
+                Assert.Equal(2, resumen.Rows.Cast(Of DataRow).Sum(Function(r) CInt(r("Recibos"))))
+                Assert.Equal(New Date(2024, 1, 15), Assert.IsType(Of Date)(resumen.Rows(0)("FechaPago")))
+            End Using
+        Finally
+            File.Delete(LORVAVEX.CONSOFT.CoreFoundation.Chk_Net.BusinessLayer.CLS_Project.FileName)
+            SqlHelper.ExecuteNonQuery("DELETE FROM dbINVERTCONFIG", [GLOBAL].CONFIG.SystemConnectionString)
+            Call New InvertNominaCore.DataLayer.CLS_ImportINomina_DAL().TrucateBooks()
+        End Try
+    End Sub
 End Class

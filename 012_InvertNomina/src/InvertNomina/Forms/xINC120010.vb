@@ -8,8 +8,9 @@ Namespace InvertNomina.Forms
     ''' Keys AAB and AABAV, Importación XML: Importar reads the receipts into the staging books, the
     ''' XML files of a folder when the configured origin is XML (CLS_ImportNomiva_BAL.ImportXMl),
     ''' else the month's receipts of the configured project, RowsPerPage at a time (1500 where the menu names none)
-    ''' (CLS_gMaestra_BAL.InitGetReceipt), and shows what was staged (GetSummaryDetails); Migrar
-    ''' moves the staged receipts to InvertNomina's tables (ExectStoredMigration).
+    ''' (CLS_gMaestra_BAL.InitGetReceipt, which migrates each payment date's receipts as it stages them), and
+    ''' shows what was staged (GetSummaryDetails; of the project, each date's summary that InitGetReceipt reports);
+    ''' Migrar moves the staged receipts to InvertNomina's tables (ExectStoredMigration).
     ''' </summary>
     Public Class xINC120010
         Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
@@ -20,6 +21,7 @@ Namespace InvertNomina.Forms
         Private ReadOnly Month As ComboBoxEdit
         Private ReadOnly Grid As GridControl
         Private LastStep As String
+        Private Imported As DataTable
 
         Public Sub New()
             Text = "Importación XML"
@@ -38,13 +40,14 @@ Namespace InvertNomina.Forms
 
         Private Sub Import()
             Dim bal As New CLS_ImportNomiva_BAL With {.CallBack = CallBack}
+            Imported = Nothing
             If New CLS_InvertConfig_BAL().GetConfig().Origin.Equals("XML") Then
                 bal.ImportXMl(Folder.Text.Trim, Guid.NewGuid().ToString())
+                bal.GetSummaryDetails(True)
             Else
                 Dim gMaestraBAL As New CLS_gMaestra_BAL With {.CallBack = CallBack}
                 gMaestraBAL.InitGetReceipt(CInt(Year.Text), Month.Text, "0", Nothing, RowsPerPage)
             End If
-            bal.GetSummaryDetails(True)
         End Sub
 
         Private Sub Migrate()
@@ -55,6 +58,11 @@ Namespace InvertNomina.Forms
 
         Private Sub CallBack_GralCallBack(sender As Object, e As CLS_BackgroundResponse) Handles CallBack.GralCallBack
             LastStep = e.Response.StepCustom
+            If LastStep = "LOADDATA" Then
+                If Imported IsNot Nothing Then Imported.Merge(e.Response.TableValue)
+                Imported = If(Imported, e.Response.TableValue)
+                e.Response.TableValue = Imported
+            End If
             ShowStep(Grid, e)
         End Sub
     End Class
