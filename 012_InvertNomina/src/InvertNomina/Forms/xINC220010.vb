@@ -116,6 +116,11 @@ Public Class xINC220010
     End Sub
 
     Private Sub CallBack_GralCallBack(ByVal sender As Object, ByVal e As BackgroundTask.CLS_BackgroundResponse)
+        ' The query's thread reports on the screen's own: Mono's grid fails when worked from another.
+        If InvokeRequired Then
+            Invoke(New Action(Sub() CallBack_GralCallBack(sender, e)))
+            Return
+        End If
         Try
             ' Callback steps in order: INIT clears the grid and shows the splash, LOADDATA binds
             ' the result, and FINISHED turns events back on. ERROR only reports the message and

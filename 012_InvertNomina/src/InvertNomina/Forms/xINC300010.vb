@@ -490,6 +490,13 @@ Public Class xINC300010
     ''' entry.
     ''' </summary>
     Private Sub CallBack_GralCallBack(sender As Object, e As CLS_BackgroundResponse)
+        ' The import's thread reports on the screen's own (Mono's grid fails when worked from another); turning the
+        ' controls off still ends that thread, as the Abort below did when it ran there.
+        If InvokeRequired Then
+            Invoke(New Action(Sub() CallBack_GralCallBack(sender, e)))
+            If e.Response.StepCustom = "DisableControl" AndAlso Not e.Response.BoolValue Then CallBack.Abort()
+            Return
+        End If
 
         Try
             Select Case e.Response.StepCustom
