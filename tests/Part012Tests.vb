@@ -80,6 +80,20 @@ Public Class Part012Tests
         End Try
     End Sub
 
+    ''' <summary>The accumulations and their reconciliation show each concept's SAT key as 51 keeps it (REFERENCIA_SAT), not its state.</summary>
+    <Fact>
+    Public Sub TheReconciliationShowsTheConceptsSATKey()
+        Dim cn As String = [GLOBAL].CONFIG.SystemConnectionString
+        SqlHelper.ExecuteNonQuery("INSERT INTO dbCONCEPTOS_CONFIG (CLAVE_CONCEPTO, REFERENCIA_SAT) VALUES ('51', '002')", cn)
+        Try
+            Assert.Equal("002", CStr(New CLS_AcumuladosMensualBAL().GetAcum("1001", "01", "2024", "INVERT").Select("CLAVE_CONCEPTO = '51'").Single()("clave_sat")))
+            Dim anual As DataTable = New CLS_AcumuladosAnualBAL().GetAcumConciliacionAnual(Nothing, "2024", "INVERT", "01")
+            Assert.Equal({"002"}, anual.Select("CLAVE_CONCEPTO = '51'").Select(Function(r) CStr(r("clave_sat"))).Distinct().ToArray())
+        Finally
+            SqlHelper.ExecuteNonQuery("DELETE FROM dbCONCEPTOS_CONFIG WHERE CLAVE_CONCEPTO = '51'", cn)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' The monthly summary (AAN, xINC220010): the company's imported receipts of the year by month,
     ''' under the year's rules (7 the perceptions, 8 the deductions, by regime); a cancelled receipt
@@ -238,6 +252,34 @@ Public Class Part012Tests
                                                          End Sub, Pantalla:=F))
             End Using
             Assert.Equal(2, CInt(SqlHelper.ExecuteScalar(String.Format("SELECT COUNT(*) FROM ReciboNomina WHERE UUID IN ('{0}', '{1}', '{2}')", uuids(0), uuids(1), uuids(2)), [GLOBAL].CONFIG.SystemConnectionString)))
+        Finally
+            File.Delete(LORVAVEX.CONSOFT.CoreFoundation.Chk_Net.BusinessLayer.CLS_Project.FileName)
+            SqlHelper.ExecuteNonQuery("DELETE FROM dbINVERTCONFIG", [GLOBAL].CONFIG.SystemConnectionString)
+            Call New InvertNominaCore.DataLayer.CLS_ImportINomina_DAL().TrucateBooks()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' AABAV without parameters (xINC120010): Importar migrates the ledger's receipts of the month date by date, and
+    ''' its grid keeps what each date imported, its payment date a date.
+    ''' </summary>
+    <Fact>
+    Public Sub AABAVShowsTheReceiptsItImported()
+        Dim uuids As String() = {Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper}
+        Dim campo As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Part007Tests.LibroMaestro(uuids)
+        Try
+            Using F As New InvertNomina.Forms.xINC120010
+                Assert.Empty(Part010ReportTests.Mensajes(Sub()
+                                                             F.Show()
+                                                             CType(F.GetType().GetField("Year", campo).GetValue(F), TextEdit).Text = "2024"
+                                                             CType(F.GetType().GetField("Month", campo).GetValue(F), ComboBoxEdit).SelectedIndex = 0
+                                                             CType(F.GetType().GetProperty("RibbonControl", campo).GetValue(F), DevExpress.XtraBars.Ribbon.RibbonControl).Items.OfType(Of BarButtonItem).Single(Function(b) b.Caption = "Importar").PerformClick()
+                                                         End Sub, Pantalla:=F))
+                Dim resumen As DataTable = CType(CType(F.GetType().GetField("Grid", campo).GetValue(F), GridControl).DataSource, DataTable)
+                Assert.Equal(2, resumen.Rows.Cast(Of DataRow).Sum(Function(r) CInt(r("Recibos"))))
+                Assert.Equal(New Date(2024, 1, 15), Assert.IsType(Of Date)(resumen.Rows(0)("FechaPago")))
+            End Using
         Finally
             File.Delete(LORVAVEX.CONSOFT.CoreFoundation.Chk_Net.BusinessLayer.CLS_Project.FileName)
             SqlHelper.ExecuteNonQuery("DELETE FROM dbINVERTCONFIG", [GLOBAL].CONFIG.SystemConnectionString)
