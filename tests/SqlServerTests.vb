@@ -30,6 +30,8 @@ Public Class SqlServerFixture
         gCONFIG.CONN_STRING_PASS = gCONFIG.PassConnectionString
         gCONFIG.CONN_STRING_BOOK = gCONFIG.SystemConnectionString
         CONFIG = gCONFIG
+        ' The programs run under es-MX from their start (CLS_INICIO.Start), so does Excel that they start.
+        Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("es-MX")
         Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SqlServer.dll")
         _process = Process.Start(New ProcessStartInfo("dotnet", """" & exe & """ """ & _data & """ " & _port) With {.UseShellExecute = False})
         Dim until As Date = Date.Now.AddSeconds(60)

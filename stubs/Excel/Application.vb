@@ -4,7 +4,8 @@
 ' that are set; SaveAs writes them to the file named, as CSV. Showing Excel (Visible = True) writes
 ' each workbook to its file (Book1.csv… in the Documents folder until it is saved), and the file
 ' follows the cells set while Excel is shown. A date is written as the sheet shows it, in the culture
-' of the program that started Excel (day-first under es-MX).
+' the program had as it first started Excel (day-first under es-MX), as Excel keeps dates as dates
+' whatever culture the program sets later.
 
 Imports System.Globalization
 Imports System.IO
@@ -17,10 +18,11 @@ Namespace Excel
     <ProgId("Excel.Application")>
     Public Class Application
         Private mVisible As Boolean
-        ''' <summary>The program's culture as it starts Excel, in which the sheet shows dates.</summary>
-        Friend ReadOnly Culture As CultureInfo = CultureInfo.CurrentCulture
+        ''' <summary>The program's culture as it first started Excel, in which the sheets show dates.</summary>
+        Friend Shared Culture As CultureInfo
 
         Public Sub New()
+            If Culture Is Nothing Then Culture = CultureInfo.CurrentCulture
             Workbooks = New Workbooks(Me)
         End Sub
 
@@ -134,7 +136,7 @@ Namespace Excel
                 Dim csv As New StringBuilder
                 For Each sheet In used
                     If used.Count > 1 Then csv.AppendLine(sheet.Name)
-                    sheet.AppendCsv(csv, mApplication.Culture)
+                    sheet.AppendCsv(csv, Application.Culture)
                 Next
                 File.WriteAllText(mFileName, csv.ToString())
             End SyncLock
