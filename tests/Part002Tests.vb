@@ -105,7 +105,8 @@ Public Class Part002Tests
     ''' Cierre of code 02 on a settlement calculated with a termination today (the formulario counts the
     ''' bonus and vacations to today, so the period around today is added): the cheque, Acumular, S keep the
     ''' cheque and add its lines to the worker's totals of the month, bimester and year (its salary, 01, is
-    ''' read here); then DESAFINIQUITOS takes them out of the totals and it is open again.
+    ''' read here); then DESAFINIQUITOS takes them out of the totals and it is open again. The totals that the month already
+    ''' held (150.15, the payroll's) are then exactly what they were, as SQL Server's decimals keep them, with no floating residue.
     ''' </summary>
     <Fact>
     Public Sub ASettlementIsClosedThenReopened()
@@ -113,11 +114,16 @@ Public Class Part002Tests
         Dim fin As String = Format(If(inicio.Day = 1, inicio.AddDays(14), inicio.AddMonths(1).AddDays(-16)), "yyyy-MM-dd")
         DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbDET46 (NUM_DOC, cve64, num49, fha64, fha65, num48, fha538, fha539, txt388, FECHA_PAGO, EJERCICIO) VALUES " &
             String.Format("(1, 'HOY', 1, '{0}', '{1}', 15, '{0}', '{1}', 'ABIERTO', '{1}', {2})", Format(inicio, "yyyy-MM-dd"), fin, inicio.Year), gCONFIG.SystemConnectionString)
+        Dim Acumulado As String = "150.15, '1003', '01', '01', " & Date.Today.Year & ")"
+        DataAccess.SqlHelper.ExecuteNonQuery(String.Format("INSERT INTO dbTRABACUM_M ({0}, CLAVE_TRABAJADOR, CLAVE_CONCEPTO, CLAVE_EMPRESA, ANIO) VALUES ({1}; " &
+            "INSERT INTO dbTRABACUM_B (bimestre_{2}, CLAVE_TRABAJADOR, CLAVE_CONCEPTO, CLAVE_EMPRESA, ANIO) VALUES ({1}; " &
+            "INSERT INTO dbTRABACUM_A (ANUAL, FINIQUITO, CLAVE_TRABAJADOR, CLAVE_CONCEPTO, CLAVE_EMPRESA, ANIO) VALUES (150.15, {1}",
+            Meses(Date.Today.Month - 1), Acumulado, (Date.Today.Month + 1) \ 2), gCONFIG.SystemConnectionString)
         Try
             Calcula("1003", Nothing, Date.Today).Dispose()
             Dim id As Integer = CInt(DataAccess.SqlHelper.ExecuteScalar("SELECT ID FROM dbFINIQUITOS WHERE CLAVE_TRABAJADOR = '1003'", gCONFIG.SystemConnectionString))
             Dim sueldo As Decimal = CDec(DataAccess.SqlHelper.ExecuteScalar("SELECT TOTAL FROM dbFINIQUITOSDET WHERE CLAVE_CONCEPTO = '01' AND ID_FINIQUITO = " & id, gCONFIG.SystemConnectionString))
-            Dim antes As Decimal() = Acumulados("1003")
+            Dim antes As Double() = Acumulados("1003")
             Dim F As New NC620010_01(id) With {.ModoOperacion = "CIERRE", .Operacion = "F", .ClaveEmpresa = "01"}
             Responde(F, Nothing, Sub()
                                      F.Show()
@@ -127,7 +133,7 @@ Public Class Part002Tests
                                  End Sub)
             Assert.Equal("SI", CerradoDe(id))
             Assert.Equal(123D, CDec(DataAccess.SqlHelper.ExecuteScalar("SELECT CHEQUE FROM dbFINIQUITOS WHERE ID = " & id, gCONFIG.SystemConnectionString)))
-            Assert.Equal(antes.Select(Function(a) a + sueldo), Acumulados("1003"))
+            Assert.Equal(antes.Select(Function(a) CDec(a) + sueldo), Acumulados("1003").Select(Function(a) CDec(a)))
             Using D As New DESACUMULA_FINIQUITO
                 D.Show()
                 Dim cerrados As DataGridView = DirectCast(D.Controls(0), DataGridView)
@@ -138,6 +144,9 @@ Public Class Part002Tests
             Assert.Equal(antes, Acumulados("1003"))
         Finally
             DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbDET46 WHERE cve64 = 'HOY'", gCONFIG.SystemConnectionString)
+            For Each Tabla As String In {"M", "B", "A"}
+                DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbTRABACUM_" & Tabla & " WHERE CLAVE_TRABAJADOR = '1003' AND ANIO = " & Date.Today.Year, gCONFIG.SystemConnectionString)
+            Next
             Borra("1003")
         End Try
     End Sub
@@ -180,13 +189,15 @@ Public Class Part002Tests
         End Try
     End Sub
 
+    Private Shared ReadOnly Meses As String() = {"enero", "febrero", "marzo", "abril", "mayo", "junio", "julio", "agosto", "septiembre", "octubre", "noviembre", "diciembre"}
+
     ''' <summary>The worker's salary (01) accumulated in today's month, bimester and year, and the year's settlement part.</summary>
-    Private Shared Function Acumulados(ByVal Trabajador As String) As Decimal()
-        Dim Mes As String = {"enero", "febrero", "marzo", "abril", "mayo", "junio", "julio", "agosto", "septiembre", "octubre", "noviembre", "diciembre"}(Date.Today.Month - 1)
+    Private Shared Function Acumulados(ByVal Trabajador As String) As Double()
+        Dim Mes As String = Meses(Date.Today.Month - 1)
         Dim Donde As String = ") FROM {0} WHERE CLAVE_TRABAJADOR = '" & Trabajador & "' AND CLAVE_CONCEPTO = '01' AND ANIO = " & Date.Today.Year
         Return {Mes & String.Format(Donde, "dbTRABACUM_M"), "bimestre_" & (Date.Today.Month + 1) \ 2 & String.Format(Donde, "dbTRABACUM_B"),
                 "ANUAL" & String.Format(Donde, "dbTRABACUM_A"), "FINIQUITO" & String.Format(Donde, "dbTRABACUM_A")}.
-            Select(Function(q) CDec(DataAccess.SqlHelper.ExecuteScalar("SELECT TOTAL(" & q, gCONFIG.SystemConnectionString))).ToArray()
+            Select(Function(q) CDbl(DataAccess.SqlHelper.ExecuteScalar("SELECT TOTAL(" & q, gCONFIG.SystemConnectionString))).ToArray()
     End Function
 
     Private Shared Function CerradoDe(ByVal Id As Integer) As String

@@ -66,6 +66,7 @@ Public Class Database
                         Dim f As String = Path.Combine(DbFolder, name)
                         If File.Exists(f) Then Run(File.ReadAllText(f), Nothing)
                     Next
+                    KeepDecimalScales()
                 End If
             Catch
                 _cn.Dispose()
@@ -90,6 +91,24 @@ Public Class Database
                 End If
             Next
         End SyncLock
+    End Sub
+
+    ''' <summary>
+    ''' SQL Server keeps a DECIMAL(p,s) value to its s places, where SQLite keeps a floating value: each
+    ''' table's triggers round what a statement writes into such a column, so that amounts added and taken
+    ''' out again leave no residue.
+    ''' </summary>
+    Private Sub KeepDecimalScales()
+        Dim columns As ResultSet = DirectCast(Run("SELECT m.name, p.name, CAST(TRIM(SUBSTR(p.type, INSTR(p.type, ',') + 1), ' )') AS INTEGER) " &
+            "FROM sqlite_master m, pragma_table_info(m.name) p WHERE m.type = 'table' AND (p.type LIKE 'DEC%(%,%)' OR p.type LIKE 'NUMERIC(%,%)')", Nothing)(0), ResultSet)
+        For Each table In columns.Rows.GroupBy(Function(r) CStr(r(0)))
+            Dim names As String = String.Join(", ", table.Select(Function(r) """" & CStr(r(1)) & """"))
+            Dim rounded As String = String.Join(", ", table.Select(Function(r) String.Format("""{0}"" = CASE WHEN typeof(""{0}"") = 'real' THEN ROUND(""{0}"", {1}) ELSE ""{0}"" END", r(1), r(2))))
+            For Each trigger In {"INSERT", "UPDATE OF " & names}
+                Run(String.Format("CREATE TRIGGER ""{0}_{1}_scale"" AFTER {2} ON ""{0}"" BEGIN UPDATE ""{0}"" SET {3} WHERE rowid = NEW.rowid; END",
+                                  table.Key, trigger.Split(" "c)(0), trigger, rounded), Nothing)
+            Next
+        Next
     End Sub
 
     ''' <summary>A SQL batch, or sp_executesql's statement with its parameters.</summary>
