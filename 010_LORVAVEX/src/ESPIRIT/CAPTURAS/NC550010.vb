@@ -199,7 +199,7 @@ Public Class NC550010
 
             If System.IO.File.Exists(Archivo) Then
 
-                If cmbCategoria.SelectedIndex = 0 Then
+                If cmbCategoria.SelectedIndex = 0 AndAlso ValidaEmpleado() Then
                     isContinua = True
                     Dim tem As String
 
@@ -448,9 +448,14 @@ Public Class NC550010
             Dim dtEmpleados As DataTable
 
             dtEmpleados = dgTrabajadores1.DataSource
+            ' Mono's grid begins editing a cell as its rows change, and takes the focus from the key the user types;
+            ' unbound while it is filtered, so that it takes the rows anew after a filter that left none.
+            Dim Foco As Boolean = txtTrabajador.Focused
+            dgTrabajadores1.DataSource = Nothing
             ' Prefix match on the employee key. Single quotes are doubled for the filter literal,
             ' so "O'B" becomes "CLAVE_TRABAJADOR like 'O''B%'".
             dtEmpleados.DefaultView.RowFilter = "CLAVE_TRABAJADOR like '" & txtTrabajador.Text.Replace("'", "''") & "%'"
+            dgTrabajadores1.DataSource = dtEmpleados
 
             If dtEmpleados.DefaultView.Count > 0 Then
                 ' Highlights the first match so btnSelect moves it.
@@ -459,6 +464,7 @@ Public Class NC550010
             Else
                 btnSelect.Enabled = False
             End If
+            If Foco AndAlso Not txtTrabajador.Focused Then txtTrabajador.Focus()
 
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("txtClave_TextChanged : " & ex.Message)
