@@ -473,6 +473,7 @@ Public Class NC530013
             Sqlcmdmov.Dispose()
 
             MessageBox.Show("Factor de Integracion borrado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            dgDatos.UnSelect(dgDatos.CurrentRowIndex)
             GetDetallesIntegracion()
 
         End If
