@@ -236,9 +236,9 @@ Public Class Part004Tests
     End Sub
 
     ''' <summary>Gives a window the X keyboard, as typing into it does (RevertToPointerRoot once it is gone).</summary>
-    Private Declare Function XOpenDisplay Lib "libX11" (ByVal nombre As IntPtr) As IntPtr
-    Private Declare Function XSetInputFocus Lib "libX11" (ByVal pantalla As IntPtr, ByVal ventana As IntPtr, ByVal revertirA As Integer, ByVal tiempo As IntPtr) As Integer
-    Private Declare Function XCloseDisplay Lib "libX11" (ByVal pantalla As IntPtr) As Integer
+    Friend Declare Function XOpenDisplay Lib "libX11" (ByVal nombre As IntPtr) As IntPtr
+    Friend Declare Function XSetInputFocus Lib "libX11" (ByVal pantalla As IntPtr, ByVal ventana As IntPtr, ByVal revertirA As Integer, ByVal tiempo As IntPtr) As Integer
+    Friend Declare Function XCloseDisplay Lib "libX11" (ByVal pantalla As IntPtr) As Integer
 
     Private Shared Function Control(Of T)(ByVal F As Form, ByVal Nombre As String) As T
         Return DirectCast(F.GetType().GetProperty(Nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F), T)

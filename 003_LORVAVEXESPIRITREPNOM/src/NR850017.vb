@@ -36,6 +36,7 @@ Public Class NR850017
 
     Private Sub btnAceptar_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnAceptar.Click
         CLS_CATALOGOS.ActualizaRecibos(txtOriginal.Text, txtCopia.Text, txtPenOriginal.Text, txtPenCopia.Text)
+        DialogResult = DialogResult.Cancel
         Close()
     End Sub
 End Class

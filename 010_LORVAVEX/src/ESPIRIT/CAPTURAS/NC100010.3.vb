@@ -225,6 +225,7 @@ Partial Public Class NC100010
                                 ' Declining to add openings closes the whole screen. lContinua is
                                 ' cleared first so focus events fired during teardown skip
                                 ' validation.
+                                Me.DialogResult = DialogResult.Cancel
                                 Me.Close()
                                 If Not Me.Modal Then Me.Dispose(True)
 

@@ -64,6 +64,7 @@ Public Class NC400010
     End Sub
 
     Private Sub btnCerrar_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCerrar.Click
+        DialogResult = DialogResult.Cancel
         Close()
     End Sub
 End Class

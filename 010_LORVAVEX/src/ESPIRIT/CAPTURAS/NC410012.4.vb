@@ -217,6 +217,7 @@ Partial Public Class NC410012
 
     Private Sub btnCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar.Click
         ' A disposed form cannot be shown again; a new instance is needed to reopen the screen.
+        Me.DialogResult = DialogResult.Cancel
         Me.Close()
         If Not Me.Modal Then Me.Dispose(True)
     End Sub

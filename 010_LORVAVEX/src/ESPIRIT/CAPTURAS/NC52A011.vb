@@ -89,6 +89,7 @@ Public Class NC52A011
             ' Caps the audit text at 4000 characters.
             _descripcion = Mid(_descripcion, 1, 4000)
             CreaBitacora()
+            DialogResult = DialogResult.Cancel
             Close()
             If Not Modal Then Dispose(True)
         Catch ex As Exception

@@ -77,6 +77,7 @@ Public Class NC530011
 
 
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
+        DialogResult = DialogResult.Cancel
         Close()
         If Not Modal Then Dispose(True)
     End Sub

@@ -205,6 +205,7 @@ Public Class NC530013
         End Try
     End Sub
     Private Sub btnCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar.Click
+        DialogResult = DialogResult.Cancel
         Close()
     End Sub
     Private Sub btnExportar_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExportar.Click

@@ -84,6 +84,7 @@ Public Class NC530014
     End Sub
 
     Private Sub btnCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar.Click
+        Me.DialogResult = DialogResult.Cancel
         Me.Close()
     End Sub
 

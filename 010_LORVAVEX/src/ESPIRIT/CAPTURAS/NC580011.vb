@@ -48,6 +48,7 @@ Public Class NC580011
     ''' Closes the form without saving anything captured.
     ''' </summary>
     Private Sub btnCerrar_Click(sender As Object, e As EventArgs) Handles btnCerrar.Click
+        Me.DialogResult = DialogResult.Cancel
         Me.Close()
         If Not Me.Modal Then Me.Dispose(True)
     End Sub

@@ -61,10 +61,12 @@ Public Class NC670011
                                 ", Tipo de Cambio: " & txtClave.Text.Trim & "-" & txtDescripcion.Text.Trim}
         oParam.InsertBitacoraUsuarios()
         MessageBox.Show("Registro Actualizado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        DialogResult = DialogResult.Cancel
         Close()
     End Sub
 
     Private Sub btnCerrar_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCerrar.Click
+        DialogResult = DialogResult.Cancel
         Close()
     End Sub
 End Class

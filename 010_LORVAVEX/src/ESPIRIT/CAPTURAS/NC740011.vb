@@ -94,6 +94,7 @@ Public Class NC740011
     ' Fecha       : Febrero 2013
     '-----------------------------------------------------------------------------
     Private Sub btnCerrar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
+        Me.DialogResult = DialogResult.Cancel
         Me.Close()
         If Not Me.Modal Then Me.Dispose(True)
     End Sub

@@ -64,10 +64,12 @@ Public Class NC750011
             .Bita_Descripcion = "CATALOGO INSTITUCIONES, GRABAR Operacion: " & IIf(Operacion = "A", "ALTA", "EDITAR") & ", Instituto: " & txtClave.Text.Trim & "-" & txtNombre.Text.Trim}
         oParam.InsertBitacoraUsuarios()
         MessageBox.Show("Registro Actualizado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        DialogResult = DialogResult.Cancel
         Close()
     End Sub
 
     Private Sub btnCerrar_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCerrar.Click
+        DialogResult = DialogResult.Cancel
         Close()
     End Sub
 End Class

@@ -46,6 +46,7 @@ Public Class NC760011
     End Sub
 
     Private Sub btnCerrar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
+        Me.DialogResult = DialogResult.Cancel
         Me.Close()
         If Not Me.Modal Then Me.Dispose(True)
     End Sub

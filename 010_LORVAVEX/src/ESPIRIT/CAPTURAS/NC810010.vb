@@ -234,6 +234,7 @@ Public Class NC810010
             ' The form closes only when Save reports more than zero. Otherwise it stays open with
             ' the data entered.
             If bal.Save(Me.m_RequisicionInfo) > 0 Then
+                Me.DialogResult = DialogResult.Cancel
                 Me.Close()
             Else
                 MessageBox.Show("No Guardado")
@@ -247,6 +248,7 @@ Public Class NC810010
     End Sub
 
     Private Sub ExitButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExitButton.Click
+        Me.DialogResult = DialogResult.Cancel
         Me.Close()
     End Sub
 

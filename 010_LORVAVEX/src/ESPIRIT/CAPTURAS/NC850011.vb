@@ -73,6 +73,7 @@ Public Class NC850011
     End Sub
 
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
+        Me.DialogResult = DialogResult.Cancel
         Me.Close()
         If Not Me.Modal Then Me.Dispose(True)
     End Sub
@@ -147,6 +148,7 @@ Public Class NC850011
             MessageBox.Show("Registro Actualizado", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
             ' Closes the form only after the save and the audit entry succeed. On an exception the
             ' form stays open.
+            Me.DialogResult = DialogResult.Cancel
             Me.Close()
             If Not Me.Modal Then Me.Dispose(True)
         Catch ex As Exception

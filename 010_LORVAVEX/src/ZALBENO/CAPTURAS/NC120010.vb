@@ -107,6 +107,7 @@ Public Class NC120010
             ' The dialog closes only if the save throws nothing; on error the message shows and
             ' the dialog stays open.
             mEXTRAS.SaveDatosExtras()
+            Me.DialogResult = DialogResult.Cancel
             Me.Close()
             If Not Me.Modal Then Me.Dispose(True)
         Catch ex As Exception
@@ -204,6 +205,7 @@ Public Class NC120010
     End Sub
 
 	Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+		Me.DialogResult = DialogResult.Cancel
 		Me.Close()
 		If Not Me.Modal Then Me.Dispose(True)
 	End Sub

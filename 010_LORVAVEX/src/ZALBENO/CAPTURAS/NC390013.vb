@@ -88,6 +88,7 @@ Public Class NC390013
     End Sub
 
     Private Sub btnCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
+        Me.DialogResult = DialogResult.Cancel
         Me.Close()
         If Not Me.Modal Then Me.Dispose(True)
     End Sub
@@ -429,6 +430,7 @@ Public Class NC390013
         End If
         ' The form is disposed whether the user answers Yes or No. Declining the confirmation also
         ' closes the screen.
+        Me.DialogResult = DialogResult.Cancel
         Me.Close()
         If Not Me.Modal Then Me.Dispose(True)
     End Sub

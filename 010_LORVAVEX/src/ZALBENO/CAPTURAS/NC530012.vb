@@ -158,6 +158,7 @@ Public Class NC530012
     End Sub
 
     Private Sub btnCancelar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancelar.Click
+        Me.DialogResult = DialogResult.Cancel
         Me.Close()
     End Sub
 

@@ -79,6 +79,7 @@ Public Class NC880011
     End Sub
     Private Sub btnCerrar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCerrar.Click
 
+        DialogResult = DialogResult.Cancel
         Close()
         If Not Modal Then Dispose(True)
     End Sub

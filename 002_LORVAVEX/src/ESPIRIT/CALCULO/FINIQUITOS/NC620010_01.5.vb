@@ -640,6 +640,7 @@ Partial Public Class NC620010_01
     End Sub
 
     Private Sub btnCancelar2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar2.Click
+        Me.DialogResult = DialogResult.Cancel
         Me.Close()
         If Not Me.Modal Then Me.Dispose(True)
     End Sub

@@ -87,12 +87,14 @@ Partial Public Class NC620010_01
         End If
         ' Runs on every path, including cancellations and integrity errors, so the form is gone
         ' after any close attempt.
+        Me.DialogResult = DialogResult.Cancel
         Me.Close()
         If Not Me.Modal Then Me.Dispose(True)
 
     End Sub
 
     Private Sub btnCancelar3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar3.Click
+        Me.DialogResult = DialogResult.Cancel
         Me.Close()
         If Not Me.Modal Then Me.Dispose(True)
     End Sub
