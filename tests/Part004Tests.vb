@@ -218,9 +218,7 @@ Public Class Part004Tests
                                    End Sub
             AddHandler teclea.Tick, Sub()
                                         teclea.Stop()
-                                        Dim pantalla As IntPtr = XOpenDisplay(IntPtr.Zero)
-                                        XSetInputFocus(pantalla, F.Handle, 1, IntPtr.Zero)
-                                        XCloseDisplay(pantalla)
+                                        DaTeclado(F)
                                         Control(Of DateTimePicker)(F, "dtpInicio").Value = #1/1/2027#
                                         visor.Start()
                                         Control(Of Button)(F, "btnAceptar").PerformClick()
@@ -236,9 +234,15 @@ Public Class Part004Tests
     End Sub
 
     ''' <summary>Gives a window the X keyboard, as typing into it does (RevertToPointerRoot once it is gone).</summary>
-    Friend Declare Function XOpenDisplay Lib "libX11" (ByVal nombre As IntPtr) As IntPtr
-    Friend Declare Function XSetInputFocus Lib "libX11" (ByVal pantalla As IntPtr, ByVal ventana As IntPtr, ByVal revertirA As Integer, ByVal tiempo As IntPtr) As Integer
-    Friend Declare Function XCloseDisplay Lib "libX11" (ByVal pantalla As IntPtr) As Integer
+    Friend Shared Sub DaTeclado(ByVal F As Form)
+        Dim pantalla As IntPtr = XOpenDisplay(IntPtr.Zero)
+        XSetInputFocus(pantalla, F.Handle, 1, IntPtr.Zero)
+        XCloseDisplay(pantalla)
+    End Sub
+
+    Private Declare Function XOpenDisplay Lib "libX11" (ByVal nombre As IntPtr) As IntPtr
+    Private Declare Function XSetInputFocus Lib "libX11" (ByVal pantalla As IntPtr, ByVal ventana As IntPtr, ByVal revertirA As Integer, ByVal tiempo As IntPtr) As Integer
+    Private Declare Function XCloseDisplay Lib "libX11" (ByVal pantalla As IntPtr) As Integer
 
     Private Shared Function Control(Of T)(ByVal F As Form, ByVal Nombre As String) As T
         Return DirectCast(F.GetType().GetProperty(Nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F), T)

@@ -59,8 +59,7 @@ Namespace InvertNomina.Forms
         Private Sub CallBack_GralCallBack(sender As Object, e As CLS_BackgroundResponse) Handles CallBack.GralCallBack
             LastStep = e.Response.StepCustom
             If LastStep = "LOADDATA" Then
-                If Imported IsNot Nothing Then Imported.Merge(e.Response.TableValue)
-                Imported = If(Imported, e.Response.TableValue)
+                If Imported Is Nothing Then Imported = e.Response.TableValue Else Imported.Merge(e.Response.TableValue)
                 e.Response.TableValue = Imported
             End If
             ShowStep(Grid, e)
