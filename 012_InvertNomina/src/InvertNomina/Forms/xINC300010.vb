@@ -491,8 +491,9 @@ Public Class xINC300010
     ''' </summary>
     Private Sub CallBack_GralCallBack(sender As Object, e As CLS_BackgroundResponse)
         ' The import's thread reports on the screen's own (Mono's grid fails when worked from another); turning the
-        ' controls off still ends that thread, as the Abort below did when it ran there.
-        If InvokeRequired Then
+        ' controls off still ends that thread, as the Abort below did when it ran there. A closed screen has no handle,
+        ' so, as on .NET, its timer's runs report on their own thread (Mono's Invoke would throw there).
+        If InvokeRequired AndAlso IsHandleCreated Then
             Invoke(New Action(Sub() CallBack_GralCallBack(sender, e)))
             If e.Response.StepCustom = "DisableControl" AndAlso Not e.Response.BoolValue Then CallBack.Abort()
             Return
