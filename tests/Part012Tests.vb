@@ -207,6 +207,37 @@ Public Class Part012Tests
     ''' </summary>
     <Fact>
     Public Sub AnXMLImportRunIsLoggedDone()
+        CorridaXML(Sub(F) Part010ReportTests.Mensajes(Sub()
+                                                          F.Show()
+                                                          F.InitData()
+                                                      End Sub, Pantalla:=F))
+    End Sub
+
+    ''' <summary>
+    ''' The monitor closed by its close box (ShowDialog, not disposed, its handle gone) keeps its timer, as on .NET: the
+    ''' run it starts then reports on its own thread and ends done, throwing nothing that would end the menu.
+    ''' </summary>
+    <Fact>
+    Public Sub AClosedMonitorsNextRunEndsDone()
+        CorridaXML(Sub(F)
+                       AddHandler F.Shown, Sub() F.Close()
+                       F.ShowDialog()
+                       Dim fallo As Exception = Nothing
+                       Dim corrida As New Threading.Thread(Sub()
+                                                               Try
+                                                                   F.InitData()
+                                                               Catch ex As Exception
+                                                                   fallo = ex
+                                                               End Try
+                                                           End Sub) With {.IsBackground = True}
+                       corrida.Start()
+                       Assert.True(corrida.Join(60000))
+                       Assert.Null(fallo)
+                   End Sub)
+    End Sub
+
+    ''' <summary>Runs the monitor with the XML origin on a folder holding one receipt: the receipt is staged and the run logged OK.</summary>
+    Private Shared Sub CorridaXML(ByVal Corre As Action(Of InvertNomina.Forms.xINC300010))
         Dim cn As String = [GLOBAL].CONFIG.SystemConnectionString
         Dim entrada As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "xml-" & Guid.NewGuid().ToString("N"))).FullName
         Dim salida As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "lotes-" & Guid.NewGuid().ToString("N"))).FullName
@@ -216,10 +247,7 @@ Public Class Part012Tests
         Call New CLS_InvertConfig_BAL().SaveConfig(New InvertNominaCore.EntityObjects.CLS_InvertConfig_INFO With {.Origin = "XML", .ProcessAutomatic = True, .InputPath = entrada, .OutputPath = salida})
         Try
             Using F As New InvertNomina.Forms.xINC300010
-                Part010ReportTests.Mensajes(Sub()
-                                          F.Show()
-                                          F.InitData()
-                                      End Sub, Pantalla:=F)
+                Corre(F)
             End Using
             Assert.Equal(1, CInt(SqlHelper.ExecuteScalar(String.Format("SELECT COUNT(*) FROM ReciboNomina WHERE UUID = '{0}'", uuid), cn)))
             Assert.Equal("OK", CStr(SqlHelper.ExecuteScalar("SELECT Estatus FROM BitacoraImportacion WHERE NUM_DOC = (SELECT MAX(NUM_DOC) FROM BitacoraImportacion)", cn)))
