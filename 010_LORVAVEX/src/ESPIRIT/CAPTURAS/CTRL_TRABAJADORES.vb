@@ -252,13 +252,17 @@ Public Class CTRL_TRABAJADORES
 
 
         ' Mono's grid begins editing a cell as its rows change, and takes the focus from the key the user types;
-        ' unbound while it is filtered, so that it takes the rows anew after a filter that left none.
+        ' unbound while it is filtered, so that it takes the rows anew after a filter that left none, and bound
+        ' again also when the filter refuses the key.
         Dim Foco As Boolean = txtClave.Focused
         Dim Fuente As Object = dgDatos.DataSource
         dgDatos.DataSource = Nothing
-        ' This replaces the whole RowFilter, so any name criteria from txtnomcomp are dropped.
-        Me.dtTRABAJADORES.DefaultView.RowFilter = lcFiltro
-        dgDatos.DataSource = Fuente
+        Try
+            ' This replaces the whole RowFilter, so any name criteria from txtnomcomp are dropped.
+            Me.dtTRABAJADORES.DefaultView.RowFilter = lcFiltro
+        Finally
+            dgDatos.DataSource = Fuente
+        End Try
         ' Aceptar stays enabled only while at least one row passes the filter.
         If dtTRABAJADORES.DefaultView.Count > 0 Then
             dgDatos.Select(0)

@@ -449,13 +449,17 @@ Public Class NC550010
 
             dtEmpleados = dgTrabajadores1.DataSource
             ' Mono's grid begins editing a cell as its rows change, and takes the focus from the key the user types;
-            ' unbound while it is filtered, so that it takes the rows anew after a filter that left none.
+            ' unbound while it is filtered, so that it takes the rows anew after a filter that left none, and bound
+            ' again also when the filter refuses the key.
             Dim Foco As Boolean = txtTrabajador.Focused
             dgTrabajadores1.DataSource = Nothing
-            ' Prefix match on the employee key. Single quotes are doubled for the filter literal,
-            ' so "O'B" becomes "CLAVE_TRABAJADOR like 'O''B%'".
-            dtEmpleados.DefaultView.RowFilter = "CLAVE_TRABAJADOR like '" & txtTrabajador.Text.Replace("'", "''") & "%'"
-            dgTrabajadores1.DataSource = dtEmpleados
+            Try
+                ' Prefix match on the employee key. Single quotes are doubled for the filter literal,
+                ' so "O'B" becomes "CLAVE_TRABAJADOR like 'O''B%'".
+                dtEmpleados.DefaultView.RowFilter = "CLAVE_TRABAJADOR like '" & txtTrabajador.Text.Replace("'", "''") & "%'"
+            Finally
+                dgTrabajadores1.DataSource = dtEmpleados
+            End Try
 
             If dtEmpleados.DefaultView.Count > 0 Then
                 ' Highlights the first match so btnSelect moves it.

@@ -477,11 +477,15 @@ Public Class NC800010
             ' wildcard, and an unmatched [ makes the filter throw, which the Catch reports. When
             ' the grid has no source, tablita is Nothing and the Catch shows that error instead.
             ' Mono's grid begins editing a cell as its rows change, and takes the focus from the name the user types;
-            ' unbound while it is filtered, so that it takes the rows anew after a filter that left none.
+            ' unbound while it is filtered, so that it takes the rows anew after a filter that left none, and bound
+            ' again also when the filter refuses the name.
             Dim Foco As Boolean = txtNombre.Focused
             dgDatos.DataSource = Nothing
-            tablita.DefaultView.RowFilter = "nombre_completo like '" & txtNombre.Text.Replace("'", "''") & "%'"
-            dgDatos.DataSource = tablita
+            Try
+                tablita.DefaultView.RowFilter = "nombre_completo like '" & txtNombre.Text.Replace("'", "''") & "%'"
+            Finally
+                dgDatos.DataSource = tablita
+            End Try
             ' With no matches, no row is selected.
             If tablita.DefaultView.Count > 0 Then
                 dgDatos.Select(0)
