@@ -590,6 +590,7 @@ Public Class NC550010
                     dtEmpleados.DefaultView.RowFilter = ""
                 End If
             Next
+            btnAceptar.Enabled = IIf(dtFiltro.DefaultView.Count > 0, True, False)
             TotalesEmp(dtEmpleados, dtFiltro)
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("btnCargaTodos_Click : " & ex.Message)
@@ -614,6 +615,7 @@ Public Class NC550010
                     dtFiltro.Rows.Remove(RW)
                 End If
             Next
+            btnAceptar.Enabled = IIf(dtFiltro.DefaultView.Count > 0, True, False)
 
             TotalesEmp(dtEmpleados, dtFiltro)
 
