@@ -177,8 +177,10 @@ INSERT INTO dbENC194 (clave, descripcion, abreviacion, porcentaje) VALUES ('09',
 INSERT INTO dbCPMUNICIPIOS VALUES ('06000', 'CDMX', 'CUAUHTEMOC');
 UPDATE dbENC46 SET TABLA_ISPT = '55' WHERE NUM_DOC = 1;
 UPDATE dbDET46 SET SECUENCIA = CASE cve64 WHEN '202401' THEN 1 ELSE 2 END, SECUENCIAS_MES = 2, MES_CONTABLE = 'ENERO' WHERE NUM_DOC = 1;
--- 010 (NC380010 … NC910010): the worker's CURP and bank account, the company's change reasons, an institution, a teacher's classes.
+-- 010 (NC380010 … NC910010): the workers' CURP and bank accounts, the company's change reasons, an institution, a teacher's classes.
 UPDATE dbENC73 SET CURP = 'PELJ800101HDFRPN09', CUENTA_BANCARIA = '0123456789', CUENTA_CLABE = '012180001234567891' WHERE NUM_DOC = 1;
+UPDATE dbENC73 SET CURP = 'GOMM850505MDFMRR02', CUENTA_BANCARIA = '1234567891' WHERE NUM_DOC = 2;
+UPDATE dbENC73 SET CURP = 'RULL900909HDFZRS03' WHERE NUM_DOC = 3;
 INSERT INTO dbENC105 VALUES ('P', '01', 'PROMOCION', 'user');
 INSERT INTO dbINSTITUCIONES (CLAVE, DESCRIPCION, CVE_TIPO) VALUES ('UNAM', 'UNIVERSIDAD NACIONAL AUTONOMA DE MEXICO', 0);
 INSERT INTO dbCLASESMAESTROS VALUES ('01', '1002', 'MAT1', 'MATEMATICAS I', 150.00), ('01', '1002', 'FIS1', 'FISICA I', 180.00);
@@ -268,9 +270,7 @@ INSERT INTO dtENC_ESCOLARIDAD VALUES ('01', 'PRIMARIA'), ('02', 'SECUNDARIA'), (
 INSERT INTO dtDET_ESCOLARIDAD VALUES ('01', 'CONTADURIA', '04'), ('02', 'ADMINISTRACION', '04');
 INSERT INTO dbPUESTOS_SUELDO VALUES ('01', '01', 1000.00);
 INSERT INTO dbTRABAJADOR_CAPTURA (CLAVE_TRABAJADOR, PROPIEDAD, VALOR) VALUES ('1001', 'Escolaridad', '04'), ('1001', 'Carrera', '01'), ('1002', 'Escolaridad', '04'),
-  ('1002', 'Carrera', '02'), ('1003', 'Escolaridad', '03'), ('1001', 'Curp', 'PELJ800101HDFRPN01'), ('1002', 'Curp', 'GOMM850505MDFMRR02'),
-  ('1003', 'Curp', 'RULL900909HDFZRS03'), ('1001', 'TurnoActual', '01'), ('1002', 'TurnoActual', '01'), ('1003', 'TurnoActual', '01'),
-  ('1001', 'CuentaBancaria', '1234567890'), ('1002', 'CuentaBancaria', '1234567891'),
+  ('1002', 'Carrera', '02'), ('1003', 'Escolaridad', '03'), ('1001', 'TurnoActual', '01'), ('1002', 'TurnoActual', '01'), ('1003', 'TurnoActual', '01'),
   ('1001', 'EstadoCivil', 'CASADO'), ('1002', 'EstadoCivil', 'SOLTERO'), ('1003', 'EstadoCivil', 'SOLTERO');
 -- Part 009: the concepts the other formularios name in their full run that the catalog lacked (P 01-49, D 50-99, C the others, or the kind of the rule that computes it).
 INSERT INTO dbENC49 VALUES

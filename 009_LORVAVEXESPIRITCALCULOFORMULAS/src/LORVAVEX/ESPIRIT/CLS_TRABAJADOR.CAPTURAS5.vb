@@ -52,13 +52,13 @@ Namespace Global.LORVAVEX.ESPIRIT
 
         ''' <summary>What the capture keeps besides the worker tables, a row each.</summary>
         Private Shared ReadOnly Capturados As String() = {"Calle", "Numero", "Colonia", "CP", "Telefono1", "Telefono2", "Telefono3", "Poblacion", "Padre", "Madre",
-            "EstadoCivil", "Nacionalidad", "Escolaridad", "Carrera", "Estado", "LugarNacimiento", "Localidad", "EstadoNivel", "Cveinstituto", "Comisiones",
-            "CuentaBancaria", "TurnoActual", "ControlInterno", "Descanso1", "Descanso2", "TipoPago", "PTU", "CuotaSindical", "Clave_Banco", "Numero_Tarjeta", "CLABE",
-            "Regimen", "Curp", "Afore", "AportacionVoluntaria", "SemanaReducida", "FolioCredito", "ValorCredito", "ValorBimestral", "FechaIniciaCredito",
-            "FechaOtorgamiento", "UnidadMedica", "TipoCredito", "TipoJornada", "CorreoElectronico", "CalcularNomina", "TarjetaSalud", "vig_tarjeta", "Induccion",
-            "Locker", "Referencia", "VencimientoFM3", "LlamarAccidente", "TelefonoAccidente", "TipoSangre", "Puntuacion", "Beneficiario1", "Porcentaje1",
-            "Beneficiario2", "Porcentaje2", "Beneficiario3", "Porcentaje3", "Beneficiario4", "Porcentaje4", "OmiteCalculo", "OficioPension", "FechaInicioPension",
-            "ValorPension", "FechaOtorgaPension", "TipoPension", "TratamientoPension", "Desplazado", "VencimientoFM2", "DocActa", "DocComprobante", "DocCredencial",
+            "EstadoCivil", "Nacionalidad", "Escolaridad", "Carrera", "Estado", "LugarNacimiento", "Localidad", "EstadoNivel", "Cveinstituto",
+            "TurnoActual", "ControlInterno", "Descanso1", "Descanso2", "TipoPago", "PTU", "Clave_Banco",
+            "Regimen", "Afore", "AportacionVoluntaria", "SemanaReducida", "FolioCredito", "ValorCredito", "ValorBimestral", "FechaIniciaCredito",
+            "FechaOtorgamiento", "UnidadMedica", "TipoCredito", "TipoJornada", "CorreoElectronico", "TarjetaSalud", "vig_tarjeta", "Induccion",
+            "Locker", "VencimientoFM3", "LlamarAccidente", "TelefonoAccidente", "TipoSangre", "Puntuacion", "Beneficiario1", "Porcentaje1",
+            "Beneficiario2", "Porcentaje2", "Beneficiario3", "Porcentaje3", "Beneficiario4", "Porcentaje4", "OmiteCalculo", "OficioPension",
+            "FechaOtorgaPension", "Desplazado", "VencimientoFM2", "DocActa", "DocComprobante", "DocCredencial",
             "DocConstancia", "DocImss", "DocFotos", "DocCurp", "DocRfc", "DocTarjeta", "SINODocTarjeta", "DocCroc", "SINODocCroc", "DocAntecedentes",
             "SINODocAntecedentes", "DocCartilla", "SINODocCartilla", "DocLicencia", "SINODocLicencia", "DocRetencion", "DocLaborales", "DocNogravidez",
             "SINONogravidez", "DocInduccion", "DocPoliza", "SueldoMensual", "TipoTrabajador", "CausaCambioPuesto", "cve_cambio_puesto", "Antiguedad",
@@ -116,7 +116,11 @@ Namespace Global.LORVAVEX.ESPIRIT
                      New SqlParameter("@SUELDO_INFONAVIT", SueldoInfonavit), New SqlParameter("@AFILIACION", Afiliacion), New SqlParameter("@TIPO_CONTRATO", TipoContratacion),
                      New SqlParameter("@TIPO_NOMINA", ClaveTipoNomina), New SqlParameter("@TURNO", ClaveTurno), New SqlParameter("@RFC", RFC),
                      New SqlParameter("@TIPO_PAGO", TipoPago), New SqlParameter("@BANCO", Clave_Banco), New SqlParameter("@PTU", PTU), New SqlParameter("@DESCANSO1", Descanso1), New SqlParameter("@DESCANSO2", Descanso2),
-                     New SqlParameter("@FECHA_NACIMIENTO", Fecha(FechaNacimiento)), New SqlParameter("@SEXO", Sexo))
+                     New SqlParameter("@FECHA_NACIMIENTO", Fecha(FechaNacimiento)), New SqlParameter("@SEXO", Sexo), New SqlParameter("@CUENTA_BANCARIA", CuentaBancaria),
+                     New SqlParameter("@NUMERO_TARJETA", Numero_Tarjeta), New SqlParameter("@CUENTA_CLABE", CLABE), New SqlParameter("@CALCULAR_NOMINA", CalcularNomina),
+                     New SqlParameter("@COMISIONES", Comisiones), New SqlParameter("@CUOTA_SINDICAL", CuotaSindical), New SqlParameter("@CURP", Curp), New SqlParameter("@REFERENCIA", Referencia),
+                     New SqlParameter("@FECHA_INICIO_PENSION", Fecha(FechaInicioPension)), New SqlParameter("@TIPO_PENSION", TipoPension),
+                     New SqlParameter("@TRATAMIENTO_PENSION", TratamientoPension), New SqlParameter("@VALOR_PENSION", ValorPension))
             Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
                 cn.Open()
                 For Each nombre As String In Capturados
