@@ -230,7 +230,7 @@ Partial Public Class NC100010
     ''' listed.
     ''' </summary>
     Private Sub FiltraNiveles()
-        dtGRADO = CLS_GENERAL.GetCatGradoAcademico(Me.cmbEscolaridad.SelectedValue, "")
+        dtGRADO = CLS_GENERAL.GetCatGradoAcademico(If(Me.cmbEscolaridad.SelectedValue, ""), "")
         If Not dtGRADO Is Nothing Then
             If dtGRADO.Rows.Count > 0 Then
                 Me.cmbCarrera.Enabled = True
