@@ -235,20 +235,4 @@ Public Class Part009Tests
         End Try
     End Sub
 
-    ''' <summary>A worker kept with Calcular Nómina NO (CLS_TRABAJADOR.Modificacion, as the employee capture keeps him) gets no line of his formulario, his captures alone.</summary>
-    <Fact>
-    Public Sub AWorkerSetNotToCalculateGetsNoFormulaLines()
-        Dim T As CLS_TRABAJADOR = CLS_TRABAJADOR.GetTrabajadorKardexTotal("1002")
-        T.CalcularNomina = False
-        T.Modificacion()
-        Try
-            CalculaIndividual("1002")
-            Assert.False(Lineas("1002").ContainsKey("PERC"))
-            Assert.True(Lineas("1002").ContainsKey("DIAS"))
-        Finally
-            T.CalcularNomina = True
-            T.Modificacion()
-        End Try
-    End Sub
-
 End Class

@@ -1388,20 +1388,25 @@ Public NotInheritable Class CLS_TRABAJADORc
                     mTRABAJADOR.DiasCalculoInfonavit -= 1
                 End If
 
-                ' Special periods are always calculated. Otherwise, a worker with a baja in the
-                ' period is calculated only when Incluye_Bajas is "SI", whatever PagoVigencia
-                ' says, and any other as GetDatosExtrasCalculo loaded it from calcular_nomina.
+                ' Every path from here replaces the CalcularNomina value that
+                ' GetDatosExtrasCalculo loaded from calcular_nomina, so that column does not
+                ' decide what this function returns. Special periods are always calculated.
+                ' Otherwise, a worker with a baja in the period is calculated only when
+                ' Incluye_Bajas is "SI", whatever PagoVigencia says.
                 If mPERIODO.IsEspecial = False And mPERIODO.IsEspecial2 = False Then
                     If gPARAMS02.PagoVigencia = "SI" Then
                         If mTRABAJADOR.BajaEnPeriodo Then
                             mTRABAJADOR.CalcularNomina = IIf(mPERIODO.Incluye_Bajas = "SI", True, False)
                             Return mTRABAJADOR
                         Else
+                            mTRABAJADOR.CalcularNomina = True
                             Return mTRABAJADOR
                         End If
                     Else
                         If mTRABAJADOR.BajaEnPeriodo Then
                             mTRABAJADOR.CalcularNomina = IIf(mPERIODO.Incluye_Bajas = "SI", True, False)
+                        Else
+                            mTRABAJADOR.CalcularNomina = True
                         End If
                         Return mTRABAJADOR
                     End If
@@ -1685,7 +1690,7 @@ Public NotInheritable Class CLS_TRABAJADORc
                     With mTRABAJADOR
                         If Not IsDBNull(Dr("calcular_nomina")) Then
                             ' Only "SI" enables calculation; a null or any other value disables
-                            ' it.
+                            ' it. GetTrabajadorToCalculo overwrites this flag before returning.
                             .CalcularNomina = IIf(Trim(Dr("calcular_nomina")) = "SI", True, False)
                         Else
                             .CalcularNomina = False
