@@ -35,8 +35,8 @@ Public Class Part003Tests
             Dim reporte As String = File.ReadAllText(archivo)
 
             Assert.Contains("@PERIODO_ANTERIOR = 202401", reporte)
-            Assert.Contains(String.Join(vbTab, "P", "1", "SUELDO", "3", "18750", "1", "6400", "-12350"), reporte)
-            Assert.Contains(String.Join(vbTab, "D", "51", "ISR", "3", "1644.22", "0", "0", "-1644.22"), reporte)
+            Assert.Contains(String.Join(vbTab, "P", "1", "SUELDO", "3", "18750.00", "1", "6400.00", "-12350.00"), reporte)
+            Assert.Contains(String.Join(vbTab, "D", "51", "ISR", "3", "1644.22", "0", "0.00", "-1644.22"), reporte)
             Assert.DoesNotContain("DIAS", reporte)
         Finally
             File.Delete(archivo)

@@ -61,22 +61,23 @@ Public Class Part012Tests
 
     ''' <summary>
     ''' The accumulations screen's reconciliation: the month's accumulated amount of each concept
-    ''' against the company's imported receipts of the worker, a cancelled one left out.
+    ''' against the company's imported receipts of the worker, a cancelled one left out; their sum is a
+    ''' decimal to the cent, as SQL Server sums a NUMERIC column (256.10 + 256.30 in floating point is 512.4000000000001).
     ''' </summary>
     <Fact>
     Public Sub TheReconciliationChecksTheAccumulatedAmountsAgainstTheImportedReceipts()
         Dim cn As String = [GLOBAL].CONFIG.SystemConnectionString
         SqlHelper.ExecuteNonQuery("INSERT INTO ReciboNomina_INV (NUM_DOC, EmisorRFC, Cancelado) VALUES (9111, 'EDE010101AAA', 0), (9112, 'EDE010101AAA', 1); " &
                                   "INSERT INTO ComplementoNomina_INV (NUM_DOC, IdReciboNomina, FechaPago, NumEmpleado) VALUES (9211, 9111, '2024-01-15', '1001'), (9212, 9112, '2024-01-31', '1001'); " &
-                                  "INSERT INTO DeduccionesNomina_INV (NUM_DOC, IdComplementoNomina, Clave, Importe) VALUES (9411, 9211, '51', 512.40), (9412, 9212, '51', 99)", cn)
+                                  "INSERT INTO DeduccionesNomina_INV (NUM_DOC, IdComplementoNomina, Clave, Importe) VALUES (9411, 9211, '51', 256.10), (9412, 9212, '51', 99), (9413, 9211, '51', 256.30)", cn)
         Try
             Dim enero As DataTable = New CLS_AcumuladosMensualBAL().GetAcumConciliacion("1001", "2024", "Enero", "INVERT", "01")
             Dim isr As DataRow = enero.Select("CLAVE_CONCEPTO = '51'").Single()
-            Assert.Equal({512.4D, 512.4D, 1D}, {CDec(isr("ImportePagado")), CDec(isr("Comprobacion")), CDec(isr("verificacion"))})
+            Assert.Equal({512.4D, 512.4D, 1D}, {CDec(isr("ImportePagado")), Assert.IsType(Of Decimal)(isr("Comprobacion")), CDec(isr("verificacion"))})
             Assert.Equal(0, CInt(enero.Select("CLAVE_CONCEPTO = 'DIAS'").Single()("verificacion")))
         Finally
             SqlHelper.ExecuteNonQuery("DELETE FROM ReciboNomina_INV WHERE NUM_DOC IN (9111, 9112); DELETE FROM ComplementoNomina_INV WHERE NUM_DOC IN (9211, 9212); " &
-                                      "DELETE FROM DeduccionesNomina_INV WHERE NUM_DOC IN (9411, 9412)", cn)
+                                      "DELETE FROM DeduccionesNomina_INV WHERE NUM_DOC IN (9411, 9412, 9413)", cn)
         End Try
     End Sub
 
@@ -261,13 +262,14 @@ Public Class Part012Tests
 
     ''' <summary>
     ''' AABAV without parameters (xINC120010): Importar migrates the ledger's receipts of the month date by date, and
-    ''' its grid keeps what each date imported, its payment date a date.
+    ''' its grid keeps what each date imported, its payment date a date, whole pesos on one date and cents on the next.
     ''' </summary>
     <Fact>
     Public Sub AABAVShowsTheReceiptsItImported()
         Dim uuids As String() = {Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper}
         Dim campo As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Part007Tests.LibroMaestro(uuids)
+        SqlHelper.ExecuteNonQuery("UPDATE GMAESTRASAT SET XMLSAT = REPLACE(XMLSAT, 'TotalDeducciones=""1500.00""', 'TotalDeducciones=""1410.35""') WHERE NUM_DOC = 2", [GLOBAL].CONFIG.SystemConnectionString)
         Try
             Using F As New InvertNomina.Forms.xINC120010
                 Assert.Empty(Part010ReportTests.Mensajes(Sub()
@@ -277,7 +279,7 @@ Public Class Part012Tests
                                                              CType(F.GetType().GetProperty("RibbonControl", campo).GetValue(F), DevExpress.XtraBars.Ribbon.RibbonControl).Items.OfType(Of BarButtonItem).Single(Function(b) b.Caption = "Importar").PerformClick()
                                                          End Sub, Pantalla:=F))
                 Dim resumen As DataTable = CType(CType(F.GetType().GetField("Grid", campo).GetValue(F), GridControl).DataSource, DataTable)
-                Assert.Equal(2, resumen.Rows.Cast(Of DataRow).Sum(Function(r) CInt(r("Recibos"))))
+                Assert.Equal({1500D, 1410.35D}, resumen.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("TotalDeducciones"))).ToArray())
                 Assert.Equal(New Date(2024, 1, 15), Assert.IsType(Of Date)(resumen.Rows(0)("FechaPago")))
             End Using
         Finally

@@ -266,9 +266,11 @@ Public Class Database
                     cm.Parameters.AddWithValue(m.Value, ToSqlite(v))
                 End If
             Next
+            ' A statement alone: the types of the columns that SQLite computes are told from its text.
+            Dim statement As String = If(TSql.Statements(text).Count = 1, text, Nothing)
             Using rd As SqliteDataReader = cm.ExecuteReader()
                 Do
-                    If rd.FieldCount > 0 Then items.Add(ReadResult(rd))
+                    If rd.FieldCount > 0 Then items.Add(ReadResult(rd, statement))
                 Loop While rd.NextResult()
                 If rd.RecordsAffected >= 0 Then items.Add(CLng(rd.RecordsAffected))
             End Using
@@ -313,15 +315,19 @@ Public Class Database
 
     ''' <summary>
     ''' Reads a result set and gives each column the SQL Server type of its declared type in
-    ''' the schema, or, for an expression, of the values it holds. With NO_BROWSETABLE it tells each
+    ''' the schema, or, for an expression, of the declared types it reads as SQL Server types the
+    ''' expression (ResultTypes, from the statement's text), else of the values it holds. With NO_BROWSETABLE it tells each
     ''' column's base table and name and whether it is a key; with FMTONLY it keeps no rows.
     ''' </summary>
-    Private Function ReadResult(ByVal rd As SqliteDataReader) As ResultSet
+    Private Function ReadResult(ByVal rd As SqliteDataReader, ByVal statement As String) As ResultSet
         Dim rs As New ResultSet
         Dim decl(rd.FieldCount - 1) As String
+        Dim computed As List(Of String) = If(statement Is Nothing, Nothing, ResultTypes.Of(statement, AddressOf TableColumns))
         For i As Integer = 0 To rd.FieldCount - 1
             rs.Columns.Add(New Column With {.Name = rd.GetName(i)})
             decl(i) = rd.GetDataTypeName(i).ToUpperInvariant
+            ' No declared type (SQLite names the value's storage instead): the expression's.
+            If computed IsNot Nothing AndAlso computed.Count = rd.FieldCount AndAlso computed(i) IsNot Nothing AndAlso {"INTEGER", "REAL", "TEXT", "BLOB"}.Contains(decl(i)) Then decl(i) = computed(i).ToUpperInvariant
         Next
         If _browse Then
             For Each info As DataRow In rd.GetSchemaTable().Rows
@@ -351,7 +357,23 @@ Public Class Database
         Return rs
     End Function
 
-    Private Shared Function KindOf(ByVal decl As String, ByVal values As List(Of Object)) As ColumnKind
+    ''' <summary>Each column of a table (of the database schema, Nothing for any) and its declared type.</summary>
+    Private Function TableColumns(ByVal schema As String, ByVal table As String) As List(Of KeyValuePair(Of String, String))
+        Dim columns As New List(Of KeyValuePair(Of String, String))
+        Using cm As SqliteCommand = _cn.CreateCommand()
+            cm.CommandText = "SELECT name, type FROM pragma_table_info(@T" & If(schema Is Nothing, ")", ", @S)")
+            cm.Parameters.AddWithValue("@T", table)
+            If schema IsNot Nothing Then cm.Parameters.AddWithValue("@S", schema)
+            Using rd As SqliteDataReader = cm.ExecuteReader()
+                Do While rd.Read()
+                    columns.Add(New KeyValuePair(Of String, String)(rd.GetString(0), rd.GetString(1)))
+                Loop
+            End Using
+        End Using
+        Return columns
+    End Function
+
+    Friend Shared Function KindOf(ByVal decl As String, ByVal values As List(Of Object)) As ColumnKind
         Select Case True
             Case decl = "INTEGER" OrElse decl = "REAL" OrElse decl = "TEXT" OrElse decl = "BLOB"
                 If values.Any(Function(v) TypeOf v Is String) Then Return ColumnKind.String
