@@ -386,8 +386,11 @@ Public Class NC550010
 
                 RW = CType(Me.dgTrabajadores1.BindingContext(Me.dgTrabajadores1.DataSource, Me.dgTrabajadores1.DataMember).Current, DataRowView).Row
                 ' ImportRow adds a copy, so the original must still be removed from the candidate
-                ' table.
+                ' table. Mono's grid makes no row for the first one added to a table that shows none, and keeps its current
+                ' row for good after; unbound while a worker is added, so that it takes the rows anew (as in <, >> and <<).
+                dgTrabajadores2.DataSource = Nothing
                 dtFiltro.ImportRow(RW)
+                dgTrabajadores2.DataSource = dtFiltro
 
                 dtEmpleados.Rows.Remove(RW)
 
@@ -423,7 +426,9 @@ Public Class NC550010
 
                 ' Takes the current row of the selection grid and returns it to the candidates.
                 RW = CType(Me.dgTrabajadores1.BindingContext(Me.dgTrabajadores2.DataSource, Me.dgTrabajadores2.DataMember).Current, DataRowView).Row
+                dgTrabajadores1.DataSource = Nothing
                 dtEmpleados.ImportRow(RW)
+                dgTrabajadores1.DataSource = dtEmpleados
 
                 dtFiltro.Rows.Remove(RW)
 
@@ -583,7 +588,9 @@ Public Class NC550010
 
                 If Not dtEmpleados Is Nothing AndAlso (dtEmpleados.Rows.Count > 0) Then
                     RW = CType(Me.dgTrabajadores1.BindingContext(Me.dgTrabajadores1.DataSource, Me.dgTrabajadores1.DataMember).Current, DataRowView).Row
+                    dgTrabajadores2.DataSource = Nothing
                     dtFiltro.ImportRow(RW)
+                    dgTrabajadores2.DataSource = dtFiltro
                     dtEmpleados.Rows.Remove(RW)
                     ' Clearing the filter on each pass keeps every remaining row reachable through
                     ' the current position.
@@ -611,7 +618,9 @@ Public Class NC550010
             For x = 1 To dtFiltro.Rows.Count
                 If Not dtFiltro Is Nothing AndAlso dtFiltro.Rows.Count > 0 Then
                     RW = CType(Me.dgTrabajadores2.BindingContext(Me.dgTrabajadores2.DataSource, Me.dgTrabajadores2.DataMember).Current, DataRowView).Row
+                    dgTrabajadores1.DataSource = Nothing
                     dtEmpleados.ImportRow(RW)
+                    dgTrabajadores1.DataSource = dtEmpleados
                     dtFiltro.Rows.Remove(RW)
                 End If
             Next
