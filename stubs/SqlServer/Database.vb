@@ -266,11 +266,9 @@ Public Class Database
                     cm.Parameters.AddWithValue(m.Value, ToSqlite(v))
                 End If
             Next
-            ' A statement alone: the types of the columns that SQLite computes are told from its text.
-            Dim statement As String = If(TSql.Statements(text).Count = 1, text, Nothing)
             Using rd As SqliteDataReader = cm.ExecuteReader()
                 Do
-                    If rd.FieldCount > 0 Then items.Add(ReadResult(rd, statement))
+                    If rd.FieldCount > 0 Then items.Add(ReadResult(rd, text))
                 Loop While rd.NextResult()
                 If rd.RecordsAffected >= 0 Then items.Add(CLng(rd.RecordsAffected))
             End Using
@@ -322,12 +320,13 @@ Public Class Database
     Private Function ReadResult(ByVal rd As SqliteDataReader, ByVal statement As String) As ResultSet
         Dim rs As New ResultSet
         Dim decl(rd.FieldCount - 1) As String
-        Dim computed As List(Of String) = If(statement Is Nothing, Nothing, ResultTypes.Of(statement, AddressOf TableColumns))
+        ' Told from the text, a statement alone, only when a column has no declared type.
+        Dim computed As New Lazy(Of List(Of String))(Function() If(TSql.Statements(statement).Count = 1, ResultTypes.Of(statement, AddressOf TableColumns), Nothing))
         For i As Integer = 0 To rd.FieldCount - 1
             rs.Columns.Add(New Column With {.Name = rd.GetName(i)})
             decl(i) = rd.GetDataTypeName(i).ToUpperInvariant
             ' No declared type (SQLite names the value's storage instead): the expression's.
-            If computed IsNot Nothing AndAlso computed.Count = rd.FieldCount AndAlso computed(i) IsNot Nothing AndAlso {"INTEGER", "REAL", "TEXT", "BLOB"}.Contains(decl(i)) Then decl(i) = computed(i).ToUpperInvariant
+            If {"INTEGER", "REAL", "TEXT", "BLOB"}.Contains(decl(i)) AndAlso computed.Value IsNot Nothing AndAlso computed.Value.Count = rd.FieldCount AndAlso computed.Value(i) IsNot Nothing Then decl(i) = computed.Value(i).ToUpperInvariant
         Next
         If _browse Then
             For Each info As DataRow In rd.GetSchemaTable().Rows
