@@ -235,4 +235,42 @@ Public Class Part009Tests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' An Infonavit credit that the employee capture keeps (CLS_TRABAJADOR.Modificacion, as NC100010's Grabar calls it) is the one the capture
+    ''' shows back and the one the engine reads: a percentage credit gives PAL's 65, that percentage of the integrated salary over the paid days;
+    ''' a credit of type NINGUNO (the capture's first item) gives none.
+    ''' </summary>
+    <Fact>
+    Public Sub TheCapturedInfonavitCreditIsTheEnginesDeduction()
+        Dim Graba = Sub(tipo As Integer)
+                        Dim T As CLS_TRABAJADOR = CLS_TRABAJADOR.GetTrabajadorKardexTotal("1001")
+                        T.FolioCredito = "1234567890"
+                        T.FechaIniciaCredito = #1/1/2024#
+                        T.ValorCredito = 20
+                        T.TipoCredito = tipo
+                        T.Modificacion()
+                    End Sub
+        Try
+            Graba(1)
+            With CLS_TRABAJADOR.GetTrabajadorKardexTotal("1001")
+                Assert.Equal({"1234567890", "01/01/2024", "20", "1"}, {.FolioCredito, .FechaIniciaCredito.ToShortDateString, CStr(.ValorCredito), CStr(.TipoCredito)})
+            End With
+            CalculaIndividual("1001")
+            ' 20% of the integrated salary (420.28) over the 16 days paid.
+            Assert.Equal(1344.9, CDbl(Lineas("1001")("65")("TOTAL")))
+            ' A settlement reads the same credit, and the type of its latest movement in the Infonavit movements tab (1, a suspension).
+            Dim T As CLS_TRABAJADOR = CLS_TRABAJADOR.GetTrabajadorKardexTotal("1001")
+            T.ActualizaMovimientoInfonavit("N", 0, "1234567890", #1/1/2024#, #1/1/2024#, 1, #1/1/2024#, 0, 20)
+            T.ActualizaMovimientoInfonavit("A", 0, "1234567890", #1/1/2024#, #1/1/2024#, 1, #2/1/2024#, 1, 0)
+            Dim finiquito As New CLS_TRABAJADORc With {.Clave = "1001"}
+            finiquito.GetTrabajadorDatosInfonavit()
+            Assert.Equal({1, 1}, {finiquito.TipoCredito, finiquito.Tipo_mov_infonavit})
+            Graba(0)
+            CalculaIndividual("1001")
+            Assert.False(Lineas("1001").ContainsKey("65"))
+        Finally
+            SqlHelper.ExecuteNonQuery("UPDATE dbENC70 SET NUM_CRED_INFO = NULL, FECHA_I_CRED = NULL, PORC_CRED_INFO = NULL, TIPO_CREDITO_INFO = NULL WHERE NUM_DOC = 1; DELETE FROM dbMOVSINFONAVIT", gCONFIG.SystemConnectionString)
+        End Try
+    End Sub
+
 End Class

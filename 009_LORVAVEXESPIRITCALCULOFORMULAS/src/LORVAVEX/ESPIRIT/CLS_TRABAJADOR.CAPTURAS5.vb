@@ -54,8 +54,8 @@ Namespace Global.LORVAVEX.ESPIRIT
         Private Shared ReadOnly Capturados As String() = {"Calle", "Numero", "Colonia", "CP", "Telefono1", "Telefono2", "Telefono3", "Poblacion", "Padre", "Madre",
             "EstadoCivil", "Nacionalidad", "Escolaridad", "Carrera", "Estado", "LugarNacimiento", "Localidad", "EstadoNivel", "Cveinstituto",
             "TurnoActual", "ControlInterno", "Descanso1", "Descanso2", "TipoPago", "PTU", "Clave_Banco",
-            "Regimen", "Afore", "AportacionVoluntaria", "SemanaReducida", "FolioCredito", "ValorCredito", "ValorBimestral", "FechaIniciaCredito",
-            "FechaOtorgamiento", "UnidadMedica", "TipoCredito", "TipoJornada", "CorreoElectronico", "TarjetaSalud", "vig_tarjeta", "Induccion",
+            "Regimen", "Afore", "AportacionVoluntaria", "SemanaReducida",
+            "UnidadMedica", "TipoJornada", "CorreoElectronico", "TarjetaSalud", "vig_tarjeta", "Induccion",
             "Locker", "VencimientoFM3", "LlamarAccidente", "TelefonoAccidente", "TipoSangre", "Puntuacion", "Beneficiario1", "Porcentaje1",
             "Beneficiario2", "Porcentaje2", "Beneficiario3", "Porcentaje3", "Beneficiario4", "Porcentaje4", "OmiteCalculo", "OficioPension",
             "FechaOtorgaPension", "Desplazado", "VencimientoFM2", "DocActa", "DocComprobante", "DocCredencial",
@@ -120,7 +120,9 @@ Namespace Global.LORVAVEX.ESPIRIT
                      New SqlParameter("@NUMERO_TARJETA", Numero_Tarjeta), New SqlParameter("@CUENTA_CLABE", CLABE), New SqlParameter("@CALCULAR_NOMINA", CalcularNomina),
                      New SqlParameter("@COMISIONES", Comisiones), New SqlParameter("@CUOTA_SINDICAL", CuotaSindical), New SqlParameter("@CURP", Curp), New SqlParameter("@REFERENCIA", Referencia),
                      New SqlParameter("@FECHA_INICIO_PENSION", Fecha(FechaInicioPension)), New SqlParameter("@TIPO_PENSION", TipoPension),
-                     New SqlParameter("@TRATAMIENTO_PENSION", TratamientoPension), New SqlParameter("@VALOR_PENSION", ValorPension))
+                     New SqlParameter("@TRATAMIENTO_PENSION", TratamientoPension), New SqlParameter("@VALOR_PENSION", ValorPension),
+                     New SqlParameter("@FOLIO_CREDITO", FolioCredito), New SqlParameter("@FECHA_OTORGAMIENTO", Fecha(FechaOtorgamiento)), New SqlParameter("@FECHA_INICIA_CREDITO", Fecha(FechaIniciaCredito)),
+                     New SqlParameter("@VALOR_CREDITO", ValorCredito), New SqlParameter("@VALOR_BIMESTRAL", ValorBimestral), New SqlParameter("@TIPO_CREDITO", TipoCredito))
             Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
                 cn.Open()
                 For Each nombre As String In Capturados
