@@ -55,7 +55,7 @@ Namespace Global.LORVAVEX.ESPIRIT
             "EstadoCivil", "Nacionalidad", "Escolaridad", "Carrera", "Estado", "LugarNacimiento", "Localidad", "EstadoNivel", "Cveinstituto",
             "TurnoActual", "ControlInterno", "Descanso1", "Descanso2", "TipoPago", "PTU", "Clave_Banco",
             "Regimen", "Afore", "AportacionVoluntaria", "SemanaReducida", "FolioCredito", "ValorCredito", "ValorBimestral", "FechaIniciaCredito",
-            "FechaOtorgamiento", "UnidadMedica", "TipoCredito", "TipoJornada", "CorreoElectronico", "TarjetaSalud", "vig_tarjeta", "Induccion",
+            "FechaOtorgamiento", "UnidadMedica", "TipoCredito", "TipoJornada", "TarjetaSalud", "vig_tarjeta", "Induccion",
             "Locker", "VencimientoFM3", "LlamarAccidente", "TelefonoAccidente", "TipoSangre", "Puntuacion", "Beneficiario1", "Porcentaje1",
             "Beneficiario2", "Porcentaje2", "Beneficiario3", "Porcentaje3", "Beneficiario4", "Porcentaje4", "OmiteCalculo", "OficioPension",
             "FechaOtorgaPension", "Desplazado", "VencimientoFM2", "DocActa", "DocComprobante", "DocCredencial",
@@ -120,7 +120,8 @@ Namespace Global.LORVAVEX.ESPIRIT
                      New SqlParameter("@NUMERO_TARJETA", Numero_Tarjeta), New SqlParameter("@CUENTA_CLABE", CLABE), New SqlParameter("@CALCULAR_NOMINA", CalcularNomina),
                      New SqlParameter("@COMISIONES", Comisiones), New SqlParameter("@CUOTA_SINDICAL", CuotaSindical), New SqlParameter("@CURP", Curp), New SqlParameter("@REFERENCIA", Referencia),
                      New SqlParameter("@FECHA_INICIO_PENSION", Fecha(FechaInicioPension)), New SqlParameter("@TIPO_PENSION", TipoPension),
-                     New SqlParameter("@TRATAMIENTO_PENSION", TratamientoPension), New SqlParameter("@VALOR_PENSION", ValorPension))
+                     New SqlParameter("@TRATAMIENTO_PENSION", TratamientoPension), New SqlParameter("@VALOR_PENSION", ValorPension),
+                     New SqlParameter("@CORREO", CorreoElectronico))
             Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
                 cn.Open()
                 For Each nombre As String In Capturados
