@@ -1,6 +1,6 @@
 -- sp_CLS_TRABAJADOR_GetKardexTotal_ @CLAVE_TRABAJADOR (CLS_TRABAJADOR.GetTrabajadorKardexTotal, NC100010): the worker's record from the worker
 -- tables, each column named as the property it fills (the rest days by the name of the day, 1 Monday to 7 Sunday); whether he has
--- notes, and his latest termination; his mail address (dbTRABCORREO).
+-- notes, and his latest termination; his mail address (dbTRABCORREO) and his department's cost center.
 SELECT E.cve107 AS Clave, E.txt91 AS Paterno, E.txt92 AS Materno, E.txt93 AS Nombre, E.fha90 AS FechaIngreso, E.fha569 AS FechaAlta,
   E.cve340 AS ClaveCompania, E.cve111 AS ClaveSucursal, E.cve109 AS ClaveDepartamento, E.cve110 AS ClavePuesto, E.cve329 AS TipoFactor,
   E.num316 AS FactorIntegracion, E.num65 AS SueldoDiario, E.num66 AS SueldoVariable, E.num67 AS SueldoIntegrado, E.num273 AS SueldoInfonavit, E.cve343 AS Activo,
@@ -11,6 +11,7 @@ SELECT E.cve107 AS Clave, E.txt91 AS Paterno, E.txt92 AS Materno, E.txt93 AS Nom
   N.CUOTA_SINDICAL AS CuotaSindical, N.CURP AS Curp, N.REFERENCIA AS Referencia, N.FECHA_INICIO_PENSION AS FechaInicioPension, N.TIPO_PENSION AS TipoPension,
   N.TRATAMIENTO_PENSION AS TratamientoPension, N.VALOR_PENSION AS ValorPension,
   (SELECT C.CORREO_ELECTRONICO FROM dbTRABCORREO C WHERE C.CLAVE_TRABAJADOR = E.cve107) AS CorreoElectronico,
+  (SELECT D.cve4 FROM dbENC2 D WHERE D.CLAVE_EMPRESA = E.cve340 AND D.cve3 = E.cve109) AS ClaveCentroDeCosto,
   (SELECT COUNT(*) FROM dbNOTAS T WHERE T.CLAVE_TRABAJADOR = E.cve107) > 0 AS Tiene_Notas,
   (SELECT MAX(B.FECHA_BAJA) FROM dbBAJAS B WHERE B.CLAVE_TRABAJADOR = E.cve107) AS FechaBaja
 FROM dbENC77 E LEFT JOIN dbENC70 S ON S.NUM_DOC = E.num74 LEFT JOIN dbENC73 N ON N.NUM_DOC = E.num75 LEFT JOIN dbENC76 P ON P.NUM_DOC = E.num76

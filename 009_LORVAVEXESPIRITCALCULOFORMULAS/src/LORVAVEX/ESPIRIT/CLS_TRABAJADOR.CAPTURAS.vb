@@ -21,6 +21,7 @@ Namespace Global.LORVAVEX.ESPIRIT
             ClaveSucursal = Convert.ToString(r("clave_sucursal"))
             ClaveDepartamento = Convert.ToString(r("clave_depto"))
             ClavePuesto = Convert.ToString(r("clave_puesto"))
+            ClaveCentroDeCosto = Convert.ToString(r("clave_centro"))
             Activo = Convert.ToString(r("activo")).Trim = "SI"
             Imagen = If(IsDBNull(r("foto")), Nothing, CType(r("foto"), Byte()))
             TipoFactor = Convert.ToString(r("tipo_factor"))

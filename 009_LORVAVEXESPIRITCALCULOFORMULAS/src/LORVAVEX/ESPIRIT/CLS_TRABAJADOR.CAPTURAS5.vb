@@ -62,7 +62,7 @@ Namespace Global.LORVAVEX.ESPIRIT
             "DocConstancia", "DocImss", "DocFotos", "DocCurp", "DocRfc", "DocTarjeta", "SINODocTarjeta", "DocCroc", "SINODocCroc", "DocAntecedentes",
             "SINODocAntecedentes", "DocCartilla", "SINODocCartilla", "DocLicencia", "SINODocLicencia", "DocRetencion", "DocLaborales", "DocNogravidez",
             "SINONogravidez", "DocInduccion", "DocPoliza", "SueldoMensual", "TipoTrabajador", "CausaCambioPuesto", "cve_cambio_puesto", "Antiguedad",
-            "Req_Personal", "RespetaAntiguedad", "ClaveCentroDeCosto", "FechaImss", "FechaAntiguedad"}
+            "Req_Personal", "RespetaAntiguedad", "FechaImss", "FechaAntiguedad"}
 
         ''' <summary>The worker with the key as the capture shows him: his record, the rest of his capture and whether he has notes.</summary>
         Public Shared Function GetTrabajadorKardexTotal(ByVal ClaveTrabajador As String) As CLS_TRABAJADOR
