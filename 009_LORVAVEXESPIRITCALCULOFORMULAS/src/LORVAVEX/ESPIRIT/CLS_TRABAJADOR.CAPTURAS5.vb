@@ -55,14 +55,14 @@ Namespace Global.LORVAVEX.ESPIRIT
             "EstadoCivil", "Nacionalidad", "Escolaridad", "Carrera", "Estado", "LugarNacimiento", "Localidad", "EstadoNivel", "Cveinstituto",
             "TurnoActual", "ControlInterno", "Descanso1", "Descanso2", "TipoPago", "PTU", "Clave_Banco",
             "Regimen", "Afore", "AportacionVoluntaria", "SemanaReducida",
-            "UnidadMedica", "TipoJornada", "CorreoElectronico", "TarjetaSalud", "vig_tarjeta", "Induccion",
+            "UnidadMedica", "TipoJornada", "TarjetaSalud", "vig_tarjeta", "Induccion",
             "Locker", "VencimientoFM3", "LlamarAccidente", "TelefonoAccidente", "TipoSangre", "Puntuacion", "Beneficiario1", "Porcentaje1",
             "Beneficiario2", "Porcentaje2", "Beneficiario3", "Porcentaje3", "Beneficiario4", "Porcentaje4", "OmiteCalculo", "OficioPension",
             "FechaOtorgaPension", "Desplazado", "VencimientoFM2", "DocActa", "DocComprobante", "DocCredencial",
             "DocConstancia", "DocImss", "DocFotos", "DocCurp", "DocRfc", "DocTarjeta", "SINODocTarjeta", "DocCroc", "SINODocCroc", "DocAntecedentes",
             "SINODocAntecedentes", "DocCartilla", "SINODocCartilla", "DocLicencia", "SINODocLicencia", "DocRetencion", "DocLaborales", "DocNogravidez",
             "SINONogravidez", "DocInduccion", "DocPoliza", "SueldoMensual", "TipoTrabajador", "CausaCambioPuesto", "cve_cambio_puesto", "Antiguedad",
-            "Req_Personal", "RespetaAntiguedad", "ClaveCentroDeCosto", "FechaImss", "FechaAntiguedad"}
+            "Req_Personal", "RespetaAntiguedad", "FechaImss", "FechaAntiguedad"}
 
         ''' <summary>The worker with the key as the capture shows him: his record, the rest of his capture and whether he has notes.</summary>
         Public Shared Function GetTrabajadorKardexTotal(ByVal ClaveTrabajador As String) As CLS_TRABAJADOR
@@ -122,7 +122,8 @@ Namespace Global.LORVAVEX.ESPIRIT
                      New SqlParameter("@FECHA_INICIO_PENSION", Fecha(FechaInicioPension)), New SqlParameter("@TIPO_PENSION", TipoPension),
                      New SqlParameter("@TRATAMIENTO_PENSION", TratamientoPension), New SqlParameter("@VALOR_PENSION", ValorPension),
                      New SqlParameter("@FOLIO_CREDITO", FolioCredito), New SqlParameter("@FECHA_OTORGAMIENTO", Fecha(FechaOtorgamiento)), New SqlParameter("@FECHA_INICIA_CREDITO", Fecha(FechaIniciaCredito)),
-                     New SqlParameter("@VALOR_CREDITO", ValorCredito), New SqlParameter("@VALOR_BIMESTRAL", ValorBimestral), New SqlParameter("@TIPO_CREDITO", TipoCredito))
+                     New SqlParameter("@VALOR_CREDITO", ValorCredito), New SqlParameter("@VALOR_BIMESTRAL", ValorBimestral), New SqlParameter("@TIPO_CREDITO", TipoCredito),
+                     New SqlParameter("@CORREO", CorreoElectronico))
             Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
                 cn.Open()
                 For Each nombre As String In Capturados
