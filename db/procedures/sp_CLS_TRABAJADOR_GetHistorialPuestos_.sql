@@ -1,4 +1,7 @@
--- sp_CLS_TRABAJADOR_GetHistorialPuestos_ @CLAVE_TRABAJADOR, @CLAVE_EMPRESA (CLS_TRABAJADOR.GetHistorialPuestosEmpByEmpresa).
-SELECT H.ID, H.CLAVE_TRABAJADOR, H.FECHA_CAMBIO AS fecha_cambio, H.CLAVE AS CLAVE_PUESTO, P.txt6 AS nombre_puesto, H.MOTIVO_CAMBIO AS motivo_cambio, H.TIPO_CAMBIO AS tipo_cambio
+-- sp_CLS_TRABAJADOR_GetHistorialPuestos_ @CLAVE_TRABAJADOR, @CLAVE_EMPRESA (CLS_TRABAJADOR.GetHistorialPuestosEmpByEmpresa): motivo_cambio is the
+-- reason's description (dbENC105), or its key where the company's catalog has none.
+SELECT H.ID, H.CLAVE_TRABAJADOR, H.FECHA_CAMBIO AS fecha_cambio, H.CLAVE AS CLAVE_PUESTO, P.txt6 AS nombre_puesto, COALESCE(M.descripcion, H.MOTIVO_CAMBIO) AS motivo_cambio,
+  H.TIPO_CAMBIO AS tipo_cambio
 FROM dbHISTORIAL_DPS H LEFT JOIN dbENC5 P ON P.cve10 = H.CLAVE AND P.CLAVE_EMPRESA = H.CLAVE_EMPRESA
+  LEFT JOIN dbENC105 M ON M.cve154 = H.MOTIVO_CAMBIO AND M.cve_empresa = H.CLAVE_EMPRESA
 WHERE H.TIPO_HIST = 'P' AND H.CLAVE_TRABAJADOR = @CLAVE_TRABAJADOR AND H.CLAVE_EMPRESA = @CLAVE_EMPRESA ORDER BY H.FECHA_CAMBIO;

@@ -61,7 +61,7 @@ Namespace Global.LORVAVEX.ESPIRIT
             "FechaOtorgaPension", "Desplazado", "VencimientoFM2", "DocActa", "DocComprobante", "DocCredencial",
             "DocConstancia", "DocImss", "DocFotos", "DocCurp", "DocRfc", "DocTarjeta", "SINODocTarjeta", "DocCroc", "SINODocCroc", "DocAntecedentes",
             "SINODocAntecedentes", "DocCartilla", "SINODocCartilla", "DocLicencia", "SINODocLicencia", "DocRetencion", "DocLaborales", "DocNogravidez",
-            "SINONogravidez", "DocInduccion", "DocPoliza", "SueldoMensual", "TipoTrabajador", "CausaCambioPuesto", "cve_cambio_puesto", "Antiguedad",
+            "SINONogravidez", "DocInduccion", "DocPoliza", "SueldoMensual", "TipoTrabajador", "Antiguedad",
             "Req_Personal", "RespetaAntiguedad", "ClaveCentroDeCosto", "FechaImss", "FechaAntiguedad"}
 
         ''' <summary>The worker with the key as the capture shows him: his record, the rest of his capture and whether he has notes.</summary>
@@ -101,7 +101,7 @@ Namespace Global.LORVAVEX.ESPIRIT
             Guarda("R")
         End Sub
 
-        ''' <summary>Keeps the changes of the worker's record and capture; a change of salary is a movement (M) on FechaImss.</summary>
+        ''' <summary>Keeps the changes of the worker's record and capture; a change of salary is a movement (M) on FechaImss, a change of branch, department or position a row of his history on that date.</summary>
         Public Sub Modificacion()
             Guarda("M")
         End Sub
@@ -112,6 +112,8 @@ Namespace Global.LORVAVEX.ESPIRIT
                      New SqlParameter("@FECHA_INGRESO", Fecha(FechaIngreso)), New SqlParameter("@FECHA_ALTA", Fecha(FechaAlta)), New SqlParameter("@FECHA_IMSS", Fecha(FechaImss)),
                      New SqlParameter("@CLAVE_EMPRESA", ClaveCompania), New SqlParameter("@CLAVE_SUCURSAL", ClaveSucursal), New SqlParameter("@CLAVE_DEPTO", ClaveDepartamento),
                      New SqlParameter("@CLAVE_PUESTO", ClavePuesto), New SqlParameter("@TIPO_FACTOR", TipoFactor), New SqlParameter("@FACTOR", FactorIntegracion),
+                     New SqlParameter("@REEMPLAZA_SUC", ReemplazaSUC), New SqlParameter("@REEMPLAZA_DEP", ReemplazaDEP), New SqlParameter("@REEMPLAZA_PUE", ReemplazaPUE),
+                     New SqlParameter("@CAUSA_CAMBIO", cve_cambio_puesto),
                      New SqlParameter("@SUELDO_DIARIO", SueldoDiario), New SqlParameter("@SUELDO_VARIABLE", SueldoVariable), New SqlParameter("@SUELDO_INTEGRADO", SueldoIntegrado),
                      New SqlParameter("@SUELDO_INFONAVIT", SueldoInfonavit), New SqlParameter("@AFILIACION", Afiliacion), New SqlParameter("@TIPO_CONTRATO", TipoContratacion),
                      New SqlParameter("@TIPO_NOMINA", ClaveTipoNomina), New SqlParameter("@TURNO", ClaveTurno), New SqlParameter("@RFC", RFC),
