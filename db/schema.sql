@@ -626,3 +626,6 @@ CREATE TABLE dbMOVSMASIVOS (USUARIO VARCHAR(20), CLAVE_EMPRESA VARCHAR(10), CLAV
   OPERACION INT, ANTIGUEDAD VARCHAR(2), BAJ_FECHA DATETIME, REIN_FECHA DATETIME, REIN_SUCURSAL VARCHAR(10), REGPATDES VARCHAR(20));
 -- p010procC: the department categories a single position is replicated into (NC890011: sp_CAT_ActualizaRelReplica_, sp_CAT_GetRelMarcaReplica_).
 CREATE TABLE dbREL_PUESTO_CATEGORIA (CLAVE_EMPRESA VARCHAR(10), CLAVE_PUESTO VARCHAR(10), CLAVE_CATEGORIA VARCHAR(10));
+-- The mail server that 86B's "Enviar PDF a Correo" sends the receipts through (NR850019.CargaConfigEmail: the first row with a server);
+-- the sample holds none, so that mode reports the service as not configured.
+CREATE TABLE dbCONFIG99 (SmtpServer VARCHAR(100), SmtpPort VARCHAR(10), SmtpLogin VARCHAR(100), SmtpPass VARCHAR(100), SmtpSSL BIT, AdminEmail VARCHAR(100));
