@@ -172,9 +172,9 @@ INSERT INTO dbRECIBONET_SUCURSAL VALUES ('01', '01', 1);
 INSERT INTO RECIBOSTIMBRADOS VALUES ('01', '01', '1', '202401', '1001', 'A1B2C3D4-0001-4000-8000-000000001001', 5487.60, '2024-01-15 00:00:00', '2024-01-16 10:00:00', NULL),
   ('01', '01', '1', '202401', '1002', 'A1B2C3D4-0002-4000-8000-000000001002', 7419.85, '2024-01-15 00:00:00', '2024-01-16 10:05:00', NULL);
 -- 010 calendars: two federal entities and their payroll tax (NC500010); the ISR table and settings of payroll type 1 (NC520010).
-INSERT INTO dbENC194 (clave, descripcion, abreviacion, porcentaje) VALUES ('09', 'CIUDAD DE MEXICO', 'CDMX', 3.00), ('15', 'ESTADO DE MEXICO', 'MEX', 3.00);
+INSERT INTO dbENC194 (clave, descripcion, abreviacion, porcentaje) VALUES ('09', 'CIUDAD DE MEXICO', 'DF', 3.00), ('15', 'ESTADO DE MEXICO', 'MC', 3.00);
 -- The sample address's postal code, which the employee capture looks up for its entity and municipality.
-INSERT INTO dbCPMUNICIPIOS VALUES ('06000', 'CDMX', 'CUAUHTEMOC');
+INSERT INTO dbCPMUNICIPIOS VALUES ('06000', 'DF', 'CUAUHTEMOC');
 UPDATE dbENC46 SET TABLA_ISPT = '55' WHERE NUM_DOC = 1;
 UPDATE dbDET46 SET SECUENCIA = CASE cve64 WHEN '202401' THEN 1 ELSE 2 END, SECUENCIAS_MES = 2, MES_CONTABLE = 'ENERO' WHERE NUM_DOC = 1;
 -- 010 (NC380010 … NC910010): the workers' CURP and bank accounts, the company's change reasons, an institution, a teacher's classes.
@@ -237,7 +237,7 @@ INSERT INTO dbENC49 VALUES
 INSERT INTO dbENC23 (NUM_DOC, cve40, txt29, txt30, INFORMACION, CLAVE_EMPRESA, APLICA) VALUES (201, '01', 'CONTRATO POR TIEMPO DETERMINADO', 'contratos/Contrato.rpt', '0', '01', 1), (207, '07', 'CONTRATO POR TIEMPO INDETERMINADO', 'contratos/Contrato.rpt', '0', '01', 1);
 INSERT INTO dbTIPODOCUMENTO VALUES ('01', 'ALTA'), ('02', 'REINGRESO'), ('03', 'PLANTA');
 INSERT INTO dbTRABAJADOR_CAPTURA (CLAVE_TRABAJADOR, PROPIEDAD, VALOR) VALUES ('1001', 'Calle', 'REFORMA'), ('1001', 'Numero', '10'), ('1001', 'Colonia', 'CENTRO'),
-  ('1001', 'Poblacion', 'CUAUHTEMOC'), ('1001', 'Estado', 'CDMX'), ('1001', 'CP', '6000');
+  ('1001', 'Poblacion', 'CUAUHTEMOC'), ('1001', 'Estado', 'DF'), ('1001', 'CP', '6000');
 INSERT INTO dbDOCUMENTOSVARIOS VALUES ('CT', '01', 'CONTRATO POR TIEMPO DETERMINADO'), ('CT', '07', 'CONTRATO POR TIEMPO INDETERMINADO');
 -- The renewal contract that mass contracts propose (02) and the company's contract types with their file and category (0 eventual, 1 planta).
 INSERT INTO dbENC23 (NUM_DOC, cve40, txt29, txt30, INFORMACION, CLAVE_EMPRESA, APLICA) VALUES (202, '02', 'CONTRATO DE RENOVACION', 'contratos/Contrato.rpt', '0', '01', 1);
