@@ -21,7 +21,7 @@ INSERT INTO dbDET4 (NUM_DOC, cve9, num2, num3, num4, num7) VALUES (1, 1, 15, 12,
 INSERT INTO dbENC70 (NUM_DOC, txt107, txt110) VALUES (1, '12345678911', 'INDETERMINADO'), (2, '12345678929', 'INDETERMINADO'), (3, '12345678903', 'INDETERMINADO');
 INSERT INTO dbENC73 (NUM_DOC, cve116, cve117, txt123, BANCO, TIPO_PAGO, DESCANSO1, DESCANSO2) VALUES
   (1, '1', '01', 'PELJ800101AB1', '01', 'TARJETA', 7, 0), (2, '1', '01', 'GOMM850505CD2', '01', 'TARJETA', 7, 0), (3, '1', '01', 'RUIL900909EF3', '00', 'EFECTIVO', 7, 0);
-INSERT INTO dbENC76 VALUES (1, '1980-01-01 00:00:00', 'MASCULINO', NULL, NULL, NULL, NULL, NULL), (2, '1985-05-05 00:00:00', 'FEMENINO', NULL, NULL, NULL, NULL, NULL), (3, '1990-09-09 00:00:00', 'MASCULINO', NULL, NULL, NULL, NULL, NULL);
+INSERT INTO dbENC76 VALUES (1, '1980-01-01 00:00:00', 'MASCULINO', 'DF', '04', NULL, '01', NULL), (2, '1985-05-05 00:00:00', 'FEMENINO', NULL, '04', NULL, '02', NULL), (3, '1990-09-09 00:00:00', 'MASCULINO', NULL, '03', NULL, NULL, NULL);
 INSERT INTO dbENC77 VALUES
   (1, '1001', 'PEREZ', 'LOPEZ', 'JUAN', '2020-03-01 00:00:00', '2020-03-01 00:00:00', '01', '01', '01', '01', 'F1', 1.0507, 400.00, 0, 420.28, 420.28, 'SI', NULL, 1, 1, 1),
   (2, '1002', 'GOMEZ', 'MARTINEZ', 'MARIA', '2022-06-16 00:00:00', '2022-06-16 00:00:00', '01', '01', '01', '01', 'F1', 1.0500, 550.00, 0, 577.50, 577.50, 'SI', NULL, 2, 2, 2),
@@ -237,7 +237,7 @@ INSERT INTO dbENC49 VALUES
 INSERT INTO dbENC23 (NUM_DOC, cve40, txt29, txt30, INFORMACION, CLAVE_EMPRESA, APLICA) VALUES (201, '01', 'CONTRATO POR TIEMPO DETERMINADO', 'contratos/Contrato.rpt', '0', '01', 1), (207, '07', 'CONTRATO POR TIEMPO INDETERMINADO', 'contratos/Contrato.rpt', '0', '01', 1);
 INSERT INTO dbTIPODOCUMENTO VALUES ('01', 'ALTA'), ('02', 'REINGRESO'), ('03', 'PLANTA');
 INSERT INTO dbTRABAJADOR_CAPTURA (CLAVE_TRABAJADOR, PROPIEDAD, VALOR) VALUES ('1001', 'Calle', 'REFORMA'), ('1001', 'Numero', '10'), ('1001', 'Colonia', 'CENTRO'),
-  ('1001', 'Poblacion', 'CUAUHTEMOC'), ('1001', 'Estado', 'DF'), ('1001', 'CP', '6000');
+  ('1001', 'Poblacion', 'CUAUHTEMOC'), ('1001', 'CP', '6000');
 INSERT INTO dbDOCUMENTOSVARIOS VALUES ('CT', '01', 'CONTRATO POR TIEMPO DETERMINADO'), ('CT', '07', 'CONTRATO POR TIEMPO INDETERMINADO');
 -- The renewal contract that mass contracts propose (02) and the company's contract types with their file and category (0 eventual, 1 planta).
 INSERT INTO dbENC23 (NUM_DOC, cve40, txt29, txt30, INFORMACION, CLAVE_EMPRESA, APLICA) VALUES (202, '02', 'CONTRATO DE RENOVACION', 'contratos/Contrato.rpt', '0', '01', 1);
@@ -269,8 +269,7 @@ INSERT INTO dbHORARIOS VALUES ('01', '01', 'MATUTINO');
 INSERT INTO dtENC_ESCOLARIDAD VALUES ('01', 'PRIMARIA'), ('02', 'SECUNDARIA'), ('03', 'PREPARATORIA'), ('04', 'LICENCIATURA');
 INSERT INTO dtDET_ESCOLARIDAD VALUES ('01', 'CONTADURIA', '04'), ('02', 'ADMINISTRACION', '04');
 INSERT INTO dbPUESTOS_SUELDO VALUES ('01', '01', 1000.00);
-INSERT INTO dbTRABAJADOR_CAPTURA (CLAVE_TRABAJADOR, PROPIEDAD, VALOR) VALUES ('1001', 'Escolaridad', '04'), ('1001', 'Carrera', '01'), ('1002', 'Escolaridad', '04'),
-  ('1002', 'Carrera', '02'), ('1003', 'Escolaridad', '03'), ('1001', 'TurnoActual', '01'), ('1002', 'TurnoActual', '01'), ('1003', 'TurnoActual', '01'),
+INSERT INTO dbTRABAJADOR_CAPTURA (CLAVE_TRABAJADOR, PROPIEDAD, VALOR) VALUES ('1001', 'TurnoActual', '01'), ('1002', 'TurnoActual', '01'), ('1003', 'TurnoActual', '01'),
   ('1001', 'EstadoCivil', 'CASADO'), ('1002', 'EstadoCivil', 'SOLTERO'), ('1003', 'EstadoCivil', 'SOLTERO');
 -- Part 009: the concepts the other formularios name in their full run that the catalog lacked (P 01-49, D 50-99, C the others, or the kind of the rule that computes it).
 INSERT INTO dbENC49 VALUES

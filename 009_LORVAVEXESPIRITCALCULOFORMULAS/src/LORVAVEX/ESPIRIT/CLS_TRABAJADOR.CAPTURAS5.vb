@@ -52,7 +52,7 @@ Namespace Global.LORVAVEX.ESPIRIT
 
         ''' <summary>What the capture keeps besides the worker tables, a row each.</summary>
         Private Shared ReadOnly Capturados As String() = {"Calle", "Numero", "Colonia", "CP", "Telefono1", "Telefono2", "Telefono3", "Poblacion", "Padre", "Madre",
-            "EstadoCivil", "Nacionalidad", "Escolaridad", "Carrera", "Estado", "LugarNacimiento", "Localidad", "EstadoNivel", "Cveinstituto",
+            "EstadoCivil", "Nacionalidad", "Localidad", "EstadoNivel",
             "TurnoActual", "ControlInterno", "Descanso1", "Descanso2", "TipoPago", "PTU", "Clave_Banco",
             "Regimen", "Afore", "AportacionVoluntaria", "SemanaReducida", "FolioCredito", "ValorCredito", "ValorBimestral", "FechaIniciaCredito",
             "FechaOtorgamiento", "UnidadMedica", "TipoCredito", "TipoJornada", "CorreoElectronico", "TarjetaSalud", "vig_tarjeta", "Induccion",
@@ -120,7 +120,9 @@ Namespace Global.LORVAVEX.ESPIRIT
                      New SqlParameter("@NUMERO_TARJETA", Numero_Tarjeta), New SqlParameter("@CUENTA_CLABE", CLABE), New SqlParameter("@CALCULAR_NOMINA", CalcularNomina),
                      New SqlParameter("@COMISIONES", Comisiones), New SqlParameter("@CUOTA_SINDICAL", CuotaSindical), New SqlParameter("@CURP", Curp), New SqlParameter("@REFERENCIA", Referencia),
                      New SqlParameter("@FECHA_INICIO_PENSION", Fecha(FechaInicioPension)), New SqlParameter("@TIPO_PENSION", TipoPension),
-                     New SqlParameter("@TRATAMIENTO_PENSION", TratamientoPension), New SqlParameter("@VALOR_PENSION", ValorPension))
+                     New SqlParameter("@TRATAMIENTO_PENSION", TratamientoPension), New SqlParameter("@VALOR_PENSION", ValorPension),
+                     New SqlParameter("@ESCOLARIDAD", If(Escolaridad, "")), New SqlParameter("@CARRERA", If(Carrera, "")), New SqlParameter("@CVE_INSTITUTO", If(Cveinstituto, "")),
+                     New SqlParameter("@ESTADO", If(Estado, "")), New SqlParameter("@LUGAR_NACIMIENTO", If(LugarNacimiento, "")))
             Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
                 cn.Open()
                 For Each nombre As String In Capturados
