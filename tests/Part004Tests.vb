@@ -101,6 +101,49 @@ Public Class Part004Tests
     End Sub
 
     ''' <summary>
+    ''' 72 exports a company's worker with the personal values the employee capture kept (CLS_TRABAJADOR.Alta), and 70 imports him into another
+    ''' company: there the capture (NC100010) shows the same marital status, phones, parents, nationality, level, degree, birth state and
+    ''' locality, and his state stands where the capture keeps it.
+    ''' </summary>
+    <Fact>
+    Public Sub AWorkersPersonalValuesGoThrough72And70IntoAnotherCompany()
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbENC102 (NUM_DOC, cve153, txt204) VALUES (73, '73', 'ORIGEN')", gCONFIG.SystemConnectionString)
+        Dim origen As LORVAVEX.ESPIRIT.CLS_TRABAJADOR = LORVAVEX.ESPIRIT.CLS_TRABAJADOR.GetTrabajadorKardexTotal("1002")
+        origen.Clave = "9372" : origen.ClaveCompania = "73" : origen.EstadoCivil = "DIVORCIADO" : origen.Telefono1 = "5551112222" : origen.Telefono3 = "5553334444"
+        origen.Padre = "PEDRO GOMEZ" : origen.Madre = "ANA MARTINEZ" : origen.Nacionalidad = "MEXICANA" : origen.Escolaridad = "04" : origen.Carrera = "01"
+        origen.LugarNacimiento = "MC" : origen.Estado = "MC" : origen.Localidad = "TOLUCA"
+        origen.Alta()
+        Directory.CreateDirectory(Path.Combine(Application.StartupPath, "exportar"))
+        Try
+            Using F As New NR720010
+                Part010ReportTests.Mensajes(Sub()
+                                                F.Show()
+                                                Control(Of ComboBox)(F, "cmbEmpresaOri").SelectedValue = "73"
+                                                Control(Of ComboBox)(F, "cmbCatalogo").SelectedIndex = 8
+                                                Control(Of ComboBox)(F, "cmbEmpresaDes").SelectedValue = "01"
+                                                Control(Of Button)(F, "btnexportar").PerformClick()
+                                                Control(Of Button)(F, "btnExcel").PerformClick()
+                                            End Sub, Pantalla:=F)
+            End Using
+            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbENC77 WHERE cve107 = '9372'; DELETE FROM dbTRABAJADOR_CAPTURA WHERE CLAVE_TRABAJADOR = '9372'", gCONFIG.SystemConnectionString)
+            Assert.DoesNotContain(Importa(Nothing, 11, "Tra_Trabajadores.xls"), Function(v) v.StartsWith("NR700011"))
+            Using F As New LORVAVEX.ESPIRIT.CAPTURAS.NC100010("9372") With {.ModoOperacion = "M", .FiltroEmpresa = "01"}
+                Assert.Empty(Part010ReportTests.Mensajes(AddressOf F.Show, Pantalla:=F))
+                Assert.Equal({"DIVORCIADO", "5551112222", "5553334444", "PEDRO GOMEZ", "ANA MARTINEZ", "MEXICANA", "04", "01", "MC", "TOLUCA"},
+                             {Control(Of ComboBox)(F, "cmbEstadoCivil").Text, Control(Of TextBox)(F, "txtTelefono").Text, Control(Of TextBox)(F, "txtOtroTel").Text,
+                              Control(Of TextBox)(F, "txtPadre").Text, Control(Of TextBox)(F, "txtMadre").Text, Control(Of TextBox)(F, "txtNacionalidad").Text,
+                              CStr(Control(Of ComboBox)(F, "cmbEscolaridad").SelectedValue), CStr(Control(Of ComboBox)(F, "cmbCarrera").SelectedValue),
+                              CStr(Control(Of ComboBox)(F, "cmbLugarNacimiento").SelectedValue), Control(Of TextBox)(F, "txtLocalidad").Text})
+            End Using
+            Assert.Equal("MC", LORVAVEX.ESPIRIT.CLS_TRABAJADOR.GetTrabajadorKardexTotal("9372").Estado)
+        Finally
+            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbENC102 WHERE cve153 = '73'; DELETE FROM dbENC77 WHERE cve107 = '9372'; " &
+                "DELETE FROM dbTRABAJADOR_CAPTURA WHERE CLAVE_TRABAJADOR = '9372'; DELETE FROM dbMOVIMIENTOS WHERE CLAVE_TRABAJADOR = '9372'", gCONFIG.SystemConnectionString)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Runs the import screen's Abrir, Revisar and Importar, where enabled, on the catalog's sheet (where the program looks for
     ''' it, with or without MONO_IOMAP; the departments' by default) with the department given, or as it is where none is given,
     ''' as a complement; the windows it opened meanwhile, closed: the errors screen with its rows.

@@ -27,4 +27,6 @@ EXEC sp_CLS_CATALOGOS_ImportaCatTrabajadores_ @Operacion = @Operacion, @CveTrab 
   @Municipio = @Municipio, @Estado = @Estado, @sexo = @sexo, @edo_civil = @edo_civil, @f_nacimiento = @f_nacimiento, @Rfc = @Rfc, @Cuenta = @Cuenta,
   @descanso1 = @descanso1, @descanso2 = @descanso2, @tipo_nomina = @tipo_nomina, @turno = @turno, @forma_pago = @forma_pago,
   @derecho_ptu = @derecho_ptu, @afiliacion = @afiliacion, @curp = @curp, @tipo_contrato = @tipo_contrato, @numero_tarjeta = @numero_tarjeta,
-  @correo = @correo
+  @correo = @correo, @Telefono1 = @Telefono1, @Telefono2 = @Telefono2, @Telefono3 = @Telefono3, @escolaridad = @escolaridad, @l_nacimiento = @l_nacimiento,
+  @nom_padre = @nom_padre, @nom_madre = @nom_madre, @nacionalidad = @nacionalidad, @carrera = @carrera, @localidad = @localidad, @semana_reducida = @semana_reducida,
+  @unidad_medica = @unidad_medica, @llamar_a = @llamar_a, @telefono_a = @telefono_a, @tipo_sangre = @tipo_sangre
