@@ -52,7 +52,7 @@ Namespace Global.LORVAVEX.ESPIRIT
 
         ''' <summary>What the capture keeps besides the worker tables, a row each.</summary>
         Private Shared ReadOnly Capturados As String() = {"Calle", "Numero", "Colonia", "CP", "Telefono1", "Telefono2", "Telefono3", "Poblacion", "Padre", "Madre",
-            "EstadoCivil", "Nacionalidad", "Escolaridad", "Carrera", "Estado", "LugarNacimiento", "Localidad", "EstadoNivel", "Cveinstituto",
+            "EstadoCivil", "Nacionalidad", "Localidad", "EstadoNivel",
             "TurnoActual", "ControlInterno", "Descanso1", "Descanso2", "TipoPago", "PTU", "Clave_Banco",
             "Regimen", "Afore", "AportacionVoluntaria", "SemanaReducida",
             "UnidadMedica", "TipoJornada", "TarjetaSalud", "vig_tarjeta", "Induccion",
@@ -125,7 +125,9 @@ Namespace Global.LORVAVEX.ESPIRIT
                      New SqlParameter("@TRATAMIENTO_PENSION", TratamientoPension), New SqlParameter("@VALOR_PENSION", ValorPension),
                      New SqlParameter("@FOLIO_CREDITO", FolioCredito), New SqlParameter("@FECHA_OTORGAMIENTO", Fecha(FechaOtorgamiento)), New SqlParameter("@FECHA_INICIA_CREDITO", Fecha(FechaIniciaCredito)),
                      New SqlParameter("@VALOR_CREDITO", ValorCredito), New SqlParameter("@VALOR_BIMESTRAL", ValorBimestral), New SqlParameter("@TIPO_CREDITO", TipoCredito),
-                     New SqlParameter("@CORREO", CorreoElectronico))
+                     New SqlParameter("@CORREO", CorreoElectronico),
+                     New SqlParameter("@ESCOLARIDAD", If(Escolaridad, "")), New SqlParameter("@CARRERA", If(Carrera, "")), New SqlParameter("@CVE_INSTITUTO", If(Cveinstituto, "")),
+                     New SqlParameter("@ESTADO", If(Estado, "")), New SqlParameter("@LUGAR_NACIMIENTO", If(LugarNacimiento, "")))
             Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
                 cn.Open()
                 For Each nombre As String In Capturados
