@@ -430,10 +430,14 @@ FROM dbDET46 D INNER JOIN dbENC46 E ON E.NUM_DOC = D.NUM_DOC LEFT JOIN dbENC45 P
 -- positions and branches names it (dbENC89/dbDET89, as NC670010 checks them); a termination type and its classification while a
 -- worker's termination names them (cve145, cve352, as NC680010 and NC690010 check them).
 CREATE TABLE dbENC105 (cve154 VARCHAR(10), cve_empresa VARCHAR(10), descripcion VARCHAR(100), USUARIO VARCHAR(20));
-CREATE VIEW dbENC89 AS SELECT ID AS num_doc, CLAVE_EMPRESA AS clave_empresa FROM dbHISTORIAL_DPS
-  UNION ALL SELECT -ID, CLAVE_EMPRESA FROM dbBAJAS;
-CREATE VIEW dbDET89 AS SELECT ID AS num_doc, MOTIVO_CAMBIO AS cve355, NULL AS cve145, NULL AS cve352 FROM dbHISTORIAL_DPS
-  UNION ALL SELECT -ID, NULL, MOTIVO, CLASIFICACION FROM dbBAJAS;
+-- A worker's movements (cve139): his affiliation movements (num_doc > 0, as CTRL_BAJAS reads his latest: date fha188, IMSS date fha189,
+-- type cve144), a termination's with its reason and classification, and the changes of his history (num_doc < 0) with theirs.
+CREATE VIEW dbENC89 AS SELECT ID AS num_doc, CLAVE_TRABAJADOR AS cve139, CLAVE_EMPRESA AS clave_empresa FROM dbMOVIMIENTOS
+  UNION ALL SELECT -ID, CLAVE_TRABAJADOR, CLAVE_EMPRESA FROM dbHISTORIAL_DPS;
+CREATE VIEW dbDET89 AS SELECT M.ID AS num_doc, M.FECHA AS fha188, COALESCE(M.FECHA_IMSS, M.FECHA) AS fha189, M.MOV_TIPO AS cve144, NULL AS cve355,
+  B.MOTIVO AS cve145, B.CLASIFICACION AS cve352 FROM dbMOVIMIENTOS M
+  LEFT JOIN dbBAJAS B ON M.MOV_TIPO = 'B' AND B.CLAVE_TRABAJADOR = M.CLAVE_TRABAJADOR AND B.FECHA_BAJA = M.FECHA
+  UNION ALL SELECT -ID, NULL, NULL, NULL, MOTIVO_CAMBIO, NULL, NULL FROM dbHISTORIAL_DPS;
 -- The institutions catalogue (NC750010; the worker's CVE_INSTITUTO): CVE_TIPO 0 public, 1 private.
 CREATE TABLE dbINSTITUCIONES (ID INTEGER PRIMARY KEY, CLAVE TEXT, DESCRIPCION TEXT, CVE_TIPO INT DEFAULT 0, USUARIO TEXT);
 -- The integrated salaries a user calculated by a factor type (NC530014), until applied.
