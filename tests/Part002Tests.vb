@@ -189,6 +189,35 @@ Public Class Part002Tests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The seniority date that the employee capture (NC100010, a change for reason AA) gives 1002 is where his settlement
+    ''' counts the years of service from: 8 years from 01/03/2015 to 31/01/2024, where his hire in 2022 gave 1.
+    ''' </summary>
+    <Fact>
+    Public Sub ASeniorityDateGivenInTheCaptureCountsTheSettlementsYears()
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbENC105 VALUES ('AA', '01', 'AJUSTE DE ANTIGUEDAD', 'user')", gCONFIG.SystemConnectionString)
+        Try
+            Using F As New LORVAVEX.ESPIRIT.CAPTURAS.NC100010("1002") With {.ModoOperacion = "M", .FiltroEmpresa = "01"}
+                Responde(F, Nothing, Sub()
+                                         F.Show()
+                                         Assert.False(Ctl(Of MaskedTextBox)(F, "mskFechaAntiguedad").Visible) ' asked for only once AA is chosen
+                                         Captura(Ctl(Of TextBox)(F, "txtSueldoDiario"), Nothing) ' leaving the salary asks for the change's reason
+                                         Ctl(Of ComboBox)(F, "cmbCambioPuesto").SelectedValue = "P"
+                                         Ctl(Of ComboBox)(F, "cmbCambioPuesto").SelectedValue = "AA"
+                                         Ctl(Of MaskedTextBox)(F, "mskFechaAntiguedad").Text = #3/1/2015#.ToShortDateString
+                                         Ctl(Of Button)(F, "btnGrabar").PerformClick()
+                                     End Sub)
+            End Using
+            Using F As NC620010_01 = Calcula("1002", Nothing, #1/31/2024#)
+                Assert.Equal("8", Ctl(Of Label)(F, "lblAnios").Text)
+            End Using
+        Finally
+            DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbENC105 WHERE cve154 = 'AA'; UPDATE dbENC77 SET fha90 = fha569 WHERE cve107 = '1002'", gCONFIG.SystemConnectionString)
+            Borra("1002")
+        End Try
+    End Sub
+
     Private Shared ReadOnly Meses As String() = {"enero", "febrero", "marzo", "abril", "mayo", "junio", "julio", "agosto", "septiembre", "octubre", "noviembre", "diciembre"}
 
     ''' <summary>The worker's salary (01) accumulated in today's month, bimester and year, and the year's settlement part.</summary>

@@ -62,7 +62,7 @@ Namespace Global.LORVAVEX.ESPIRIT
             "DocConstancia", "DocImss", "DocFotos", "DocCurp", "DocRfc", "DocTarjeta", "SINODocTarjeta", "DocCroc", "SINODocCroc", "DocAntecedentes",
             "SINODocAntecedentes", "DocCartilla", "SINODocCartilla", "DocLicencia", "SINODocLicencia", "DocRetencion", "DocLaborales", "DocNogravidez",
             "SINONogravidez", "DocInduccion", "DocPoliza", "SueldoMensual", "TipoTrabajador", "CausaCambioPuesto", "cve_cambio_puesto", "Antiguedad",
-            "Req_Personal", "RespetaAntiguedad", "ClaveCentroDeCosto", "FechaImss", "FechaAntiguedad"}
+            "Req_Personal", "RespetaAntiguedad", "ClaveCentroDeCosto", "FechaImss"}
 
         ''' <summary>The worker with the key as the capture shows him: his record, the rest of his capture and whether he has notes.</summary>
         Public Shared Function GetTrabajadorKardexTotal(ByVal ClaveTrabajador As String) As CLS_TRABAJADOR
@@ -120,7 +120,8 @@ Namespace Global.LORVAVEX.ESPIRIT
                      New SqlParameter("@NUMERO_TARJETA", Numero_Tarjeta), New SqlParameter("@CUENTA_CLABE", CLABE), New SqlParameter("@CALCULAR_NOMINA", CalcularNomina),
                      New SqlParameter("@COMISIONES", Comisiones), New SqlParameter("@CUOTA_SINDICAL", CuotaSindical), New SqlParameter("@CURP", Curp), New SqlParameter("@REFERENCIA", Referencia),
                      New SqlParameter("@FECHA_INICIO_PENSION", Fecha(FechaInicioPension)), New SqlParameter("@TIPO_PENSION", TipoPension),
-                     New SqlParameter("@TRATAMIENTO_PENSION", TratamientoPension), New SqlParameter("@VALOR_PENSION", ValorPension))
+                     New SqlParameter("@TRATAMIENTO_PENSION", TratamientoPension), New SqlParameter("@VALOR_PENSION", ValorPension),
+                     New SqlParameter("@FECHA_ANTIGUEDAD", Fecha(FechaAntiguedad)))
             Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
                 cn.Open()
                 For Each nombre As String In Capturados

@@ -7,7 +7,7 @@ Namespace Global.LORVAVEX.ESPIRIT
     ''' </summary>
     Partial Public Class CLS_TRABAJADOR
 
-        ''' <summary>The date seniority counts from: the one the employee capture sets (a seniority kept from before), else the hire date.</summary>
+        ''' <summary>The date seniority counts from: the one the employee capture sets (a change for reason AA), else the entry date (fha90), where it is kept.</summary>
         Public Property FechaAntiguedad As Date
             Get
                 Return If(_FechaAntiguedad = Nothing, FechaIngreso, _FechaAntiguedad)

@@ -601,9 +601,11 @@ Partial Class NC100010
         lblCambioPuesto.Text = "Causa del cambio"
         lblCambioPuesto.Location = New System.Drawing.Point(10, 293)
         lblCambioPuesto.AutoSize = True
+        lblCambioPuesto.Visible = False
         tpGeneral.Controls.Add(lblCambioPuesto)
         cmbCambioPuesto.Location = New System.Drawing.Point(140, 290)
         cmbCambioPuesto.Size = New System.Drawing.Size(176, 20)
+        cmbCambioPuesto.Visible = False
         tpGeneral.Controls.Add(cmbCambioPuesto)
         tpGeneral.Controls.Add(New System.Windows.Forms.Label With {.Text = "Antigüedad factor", .Location = New System.Drawing.Point(336, 293), .AutoSize = True})
         lblAntFactor.Location = New System.Drawing.Point(466, 290)
