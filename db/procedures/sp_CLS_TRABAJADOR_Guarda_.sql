@@ -1,7 +1,8 @@
 -- sp_CLS_TRABAJADOR_Guarda_ @MOVIMIENTO (A hire, R re-entry, M change), @CLAVE_TRABAJADOR and the record (CLS_TRABAJADOR.Alta, Reingreso, Modificacion,
 -- NC100010): a hire adds the worker's rows to the worker tables; a hire or re-entry is an affiliation movement on its date, and so is a change of
 -- salary on the date of the change (FECHA_IMSS); then the record takes the capture's values (a hire's entry date is his FECHA_ALTA), active again
--- after a hire or re-entry. The entry date (fha90) is where seniority counts from: a change's seniority date (reason AA) replaces it.
+-- after a hire or re-entry. The entry date (fha90) is where seniority counts from: a change's seniority date (reason AA) replaces it, and a
+-- re-entry that respects seniority keeps it.
 INSERT INTO dbENC70 (NUM_DOC, txt107, txt110) SELECT N, @AFILIACION, @TIPO_CONTRATO FROM (SELECT COALESCE(MAX(NUM_DOC), 0) + 1 AS N FROM dbENC70)
 WHERE NOT EXISTS (SELECT 1 FROM dbENC77 WHERE cve107 = @CLAVE_TRABAJADOR);
 INSERT INTO dbENC73 (NUM_DOC, cve116, cve117, txt123) SELECT N, @TIPO_NOMINA, @TURNO, @RFC FROM (SELECT COALESCE(MAX(NUM_DOC), 0) + 1 AS N FROM dbENC73)
@@ -16,7 +17,7 @@ SELECT @CLAVE_TRABAJADOR, CASE @MOVIMIENTO WHEN 'A' THEN @FECHA_ALTA WHEN 'R' TH
   @SUELDO_DIARIO, @SUELDO_INTEGRADO, @SUELDO_VARIABLE, @CLAVE_EMPRESA, CASE @MOVIMIENTO WHEN 'A' THEN @FECHA_ALTA WHEN 'R' THEN @FECHA_INGRESO ELSE @FECHA_IMSS END, @SUELDO_INFONAVIT
 WHERE @MOVIMIENTO IN ('A', 'R') OR (@FECHA_IMSS IS NOT NULL AND EXISTS (SELECT 1 FROM dbENC77 WHERE cve107 = @CLAVE_TRABAJADOR
   AND (COALESCE(num65, 0) <> @SUELDO_DIARIO OR COALESCE(num67, 0) <> @SUELDO_INTEGRADO OR COALESCE(num66, 0) <> @SUELDO_VARIABLE)));
-UPDATE dbENC77 SET txt91 = @PATERNO, txt92 = @MATERNO, txt93 = @NOMBRE, fha90 = COALESCE(@FECHA_ANTIGUEDAD, @FECHA_ALTA), fha569 = @FECHA_ALTA, cve340 = @CLAVE_EMPRESA, cve111 = @CLAVE_SUCURSAL,
+UPDATE dbENC77 SET txt91 = @PATERNO, txt92 = @MATERNO, txt93 = @NOMBRE, fha90 = CASE WHEN @MOVIMIENTO = 'R' AND @RESPETA_ANTIGUEDAD = 1 THEN fha90 ELSE COALESCE(@FECHA_ANTIGUEDAD, @FECHA_ALTA) END, fha569 = @FECHA_ALTA, cve340 = @CLAVE_EMPRESA, cve111 = @CLAVE_SUCURSAL,
   cve109 = @CLAVE_DEPTO, cve110 = @CLAVE_PUESTO, cve329 = @TIPO_FACTOR, num316 = @FACTOR, num65 = @SUELDO_DIARIO, num66 = @SUELDO_VARIABLE, num67 = @SUELDO_INTEGRADO,
   num273 = @SUELDO_INFONAVIT, cve343 = CASE WHEN @MOVIMIENTO IN ('A', 'R') THEN 'SI' ELSE cve343 END
 WHERE cve107 = @CLAVE_TRABAJADOR;

@@ -121,7 +121,7 @@ Namespace Global.LORVAVEX.ESPIRIT
                      New SqlParameter("@COMISIONES", Comisiones), New SqlParameter("@CUOTA_SINDICAL", CuotaSindical), New SqlParameter("@CURP", Curp), New SqlParameter("@REFERENCIA", Referencia),
                      New SqlParameter("@FECHA_INICIO_PENSION", Fecha(FechaInicioPension)), New SqlParameter("@TIPO_PENSION", TipoPension),
                      New SqlParameter("@TRATAMIENTO_PENSION", TratamientoPension), New SqlParameter("@VALOR_PENSION", ValorPension),
-                     New SqlParameter("@FECHA_ANTIGUEDAD", Fecha(FechaAntiguedad)))
+                     New SqlParameter("@FECHA_ANTIGUEDAD", Fecha(FechaAntiguedad)), New SqlParameter("@RESPETA_ANTIGUEDAD", RespetaAntiguedad))
             Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
                 cn.Open()
                 For Each nombre As String In Capturados
