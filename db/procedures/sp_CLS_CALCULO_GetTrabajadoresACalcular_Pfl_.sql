@@ -3,7 +3,7 @@
 -- CLS_TRABAJADORc reads of each. An empty filter takes all; seniority is in whole years at the end of the current period.
 SELECT E.cve107 AS CLAVE_TRABAJADOR, E.txt93 AS nombre, E.txt91 AS paterno, E.txt92 AS materno, E.fha90 AS fechaing,
   E.cve111 AS CLAVE_SUCURSAL, E.cve109 AS CLAVE_DEPTO, E.cve110 AS CLAVE_PUESTO, E.cve329 AS TIPO_FACTOR,
-  E.num65 AS sd, E.num67 AS sdi, ROUND(E.num65 * 30.4, 2) AS sueldo_mensual,
+  E.num65 AS sd, E.num67 AS sdi, N.SUELDO_MENSUAL AS sueldo_mensual,
   CAST((julianday(D.fha65) - julianday(E.fha90)) / 365.25 AS INTEGER) AS antiguedad,
   P.CUOTA_SINDICAL AS CuotaSindPuesto, P.FACTOR_SD, P.TOPE_SM AS PUESTO_TOPE_SM, P.PROY_IMPORTE AS PUESTO_PROY_IMPORTE,
   N.VALES_FRECUENCIA, N.VALES_MES, N.VALES_TIPO, N.VALES_VALOR, N.REL_PERMITIR_CHECAR AS Rel_permitir_checar, N.REL_HORAS_EXTRAS AS rel_horas_extras,

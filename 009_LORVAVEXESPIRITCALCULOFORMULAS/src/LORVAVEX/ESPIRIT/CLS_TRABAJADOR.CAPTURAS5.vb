@@ -61,7 +61,7 @@ Namespace Global.LORVAVEX.ESPIRIT
             "FechaOtorgaPension", "Desplazado", "VencimientoFM2", "DocActa", "DocComprobante", "DocCredencial",
             "DocConstancia", "DocImss", "DocFotos", "DocCurp", "DocRfc", "DocTarjeta", "SINODocTarjeta", "DocCroc", "SINODocCroc", "DocAntecedentes",
             "SINODocAntecedentes", "DocCartilla", "SINODocCartilla", "DocLicencia", "SINODocLicencia", "DocRetencion", "DocLaborales", "DocNogravidez",
-            "SINONogravidez", "DocInduccion", "DocPoliza", "SueldoMensual", "TipoTrabajador", "CausaCambioPuesto", "cve_cambio_puesto", "Antiguedad",
+            "SINONogravidez", "DocInduccion", "DocPoliza", "TipoTrabajador", "CausaCambioPuesto", "cve_cambio_puesto", "Antiguedad",
             "Req_Personal", "RespetaAntiguedad", "ClaveCentroDeCosto", "FechaImss"}
 
         ''' <summary>The worker with the key as the capture shows him: his record, the rest of his capture and whether he has notes.</summary>
@@ -121,7 +121,7 @@ Namespace Global.LORVAVEX.ESPIRIT
                      New SqlParameter("@COMISIONES", Comisiones), New SqlParameter("@CUOTA_SINDICAL", CuotaSindical), New SqlParameter("@CURP", Curp), New SqlParameter("@REFERENCIA", Referencia),
                      New SqlParameter("@FECHA_INICIO_PENSION", Fecha(FechaInicioPension)), New SqlParameter("@TIPO_PENSION", TipoPension),
                      New SqlParameter("@TRATAMIENTO_PENSION", TratamientoPension), New SqlParameter("@VALOR_PENSION", ValorPension),
-                     New SqlParameter("@FECHA_ANTIGUEDAD", Fecha(FechaAntiguedad)), New SqlParameter("@RESPETA_ANTIGUEDAD", RespetaAntiguedad))
+                     New SqlParameter("@FECHA_ANTIGUEDAD", Fecha(FechaAntiguedad)), New SqlParameter("@RESPETA_ANTIGUEDAD", RespetaAntiguedad), New SqlParameter("@SUELDO_MENSUAL", SueldoMensual))
             Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
                 cn.Open()
                 For Each nombre As String In Capturados
