@@ -61,8 +61,8 @@ Namespace Global.LORVAVEX.ESPIRIT
             "FechaOtorgaPension", "Desplazado", "VencimientoFM2", "DocActa", "DocComprobante", "DocCredencial",
             "DocConstancia", "DocImss", "DocFotos", "DocCurp", "DocRfc", "DocTarjeta", "SINODocTarjeta", "DocCroc", "SINODocCroc", "DocAntecedentes",
             "SINODocAntecedentes", "DocCartilla", "SINODocCartilla", "DocLicencia", "SINODocLicencia", "DocRetencion", "DocLaborales", "DocNogravidez",
-            "SINONogravidez", "DocInduccion", "DocPoliza", "SueldoMensual", "TipoTrabajador", "Antiguedad",
-            "Req_Personal", "RespetaAntiguedad", "FechaImss", "FechaAntiguedad"}
+            "SINONogravidez", "DocInduccion", "DocPoliza", "TipoTrabajador", "Antiguedad",
+            "Req_Personal", "RespetaAntiguedad", "FechaImss"}
 
         ''' <summary>The worker with the key as the capture shows him: his record, the rest of his capture and whether he has notes.</summary>
         Public Shared Function GetTrabajadorKardexTotal(ByVal ClaveTrabajador As String) As CLS_TRABAJADOR
@@ -127,7 +127,8 @@ Namespace Global.LORVAVEX.ESPIRIT
                      New SqlParameter("@VALOR_CREDITO", ValorCredito), New SqlParameter("@VALOR_BIMESTRAL", ValorBimestral), New SqlParameter("@TIPO_CREDITO", TipoCredito),
                      New SqlParameter("@CORREO", CorreoElectronico),
                      New SqlParameter("@ESCOLARIDAD", If(Escolaridad, "")), New SqlParameter("@CARRERA", If(Carrera, "")), New SqlParameter("@CVE_INSTITUTO", If(Cveinstituto, "")),
-                     New SqlParameter("@ESTADO", If(Estado, "")), New SqlParameter("@LUGAR_NACIMIENTO", If(LugarNacimiento, "")))
+                     New SqlParameter("@ESTADO", If(Estado, "")), New SqlParameter("@LUGAR_NACIMIENTO", If(LugarNacimiento, "")),
+                     New SqlParameter("@FECHA_ANTIGUEDAD", Fecha(FechaAntiguedad)), New SqlParameter("@RESPETA_ANTIGUEDAD", RespetaAntiguedad), New SqlParameter("@SUELDO_MENSUAL", SueldoMensual))
             Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
                 cn.Open()
                 For Each nombre As String In Capturados
