@@ -1312,6 +1312,11 @@ Partial Class NC100010
         Controls.Add(pnlLayoutHeader)
         Controls.Add(pnlLayoutButtons)
         Controls.Add(StatusBar1)
+        ' The catalogs' combos take only their items, as the code reads each by its SelectedValue.
+        For Each cmb As System.Windows.Forms.ComboBox In {cmbJornada, cmbRegimen, cmbEmpresa, cmbCambioPuesto, cmbCarrera, cmbSupervisores, cmbBanco, cmbInstitutos,
+                                                          cmbEstadoNivel, cmbEstado, cmbLugarNacimiento, cmbEscolaridad, cmbTipoNomina, cmbTipoPago}
+            cmb.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Next
         ResumeLayout(False)
     End Sub
 End Class
