@@ -8,7 +8,7 @@ SELECT W.cve107 AS clave, W.txt93 AS nombre, W.txt91 AS a_paterno, W.txt92 AS a_
   C.nom_madre, C.nacionalidad, P.txt586 AS carrera, C.localidad, N.txt123 AS rfc, N.CUENTA_BANCARIA AS cta_banco, N.DESCANSO1 AS descanso1,
   N.DESCANSO2 AS descanso2, N.cve116 AS tipo_nomina, N.cve117 AS turno, N.TIPO_PAGO AS forma_pago, N.PTU AS derecho_ptu, I.txt107 AS afiliacion, N.CURP AS curp,
   I.txt110 AS tipo_contrato, C.semana_reducida, C.unidad_medica, C.llamar_a, C.telefono_a, C.tipo_sangre,
-  N.NUMERO_TARJETA AS numero_tarjeta, (SELECT CORREO_ELECTRONICO FROM dbTRABCORREO C WHERE C.CLAVE_TRABAJADOR = W.cve107) AS correo
+  N.NUMERO_TARJETA AS numero_tarjeta, (SELECT M.CORREO_ELECTRONICO FROM dbTRABCORREO M WHERE M.CLAVE_TRABAJADOR = W.cve107) AS correo
 FROM dbENC77 W LEFT JOIN dbENC70 I ON I.NUM_DOC = W.num74 LEFT JOIN dbENC73 N ON N.NUM_DOC = W.num75 LEFT JOIN dbENC76 P ON P.NUM_DOC = W.num76 LEFT JOIN dbDOMICILIOS D ON D.CLAVE_TRABAJADOR = W.cve107
 LEFT JOIN (SELECT CLAVE_TRABAJADOR, MAX(CASE PROPIEDAD WHEN 'Telefono1' THEN VALOR END) AS telefono1, MAX(CASE PROPIEDAD WHEN 'Telefono2' THEN VALOR END) AS telefono2,
   MAX(CASE PROPIEDAD WHEN 'Telefono3' THEN VALOR END) AS telefono3, MAX(CASE PROPIEDAD WHEN 'EstadoCivil' THEN VALOR END) AS edo_civil,
