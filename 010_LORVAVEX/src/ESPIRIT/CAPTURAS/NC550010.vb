@@ -449,6 +449,7 @@ Public Class NC550010
     End Sub
 
     Private Sub txtTrabajador_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtTrabajador.TextChanged
+        Dim Foco As Boolean = txtTrabajador.Focused
         Try
             Dim dtEmpleados As DataTable
 
@@ -456,7 +457,6 @@ Public Class NC550010
             ' Mono's grid begins editing a cell as its rows change, and takes the focus from the key the user types;
             ' unbound while it is filtered, so that it takes the rows anew after a filter that left none, and bound
             ' again also when the filter refuses the key.
-            Dim Foco As Boolean = txtTrabajador.Focused
             dgTrabajadores1.DataSource = Nothing
             Try
                 ' Prefix match on the employee key. Single quotes are doubled for the filter literal,
@@ -477,6 +477,8 @@ Public Class NC550010
 
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("txtClave_TextChanged : " & ex.Message)
+            ' Under Mono no box has the focus once the message is closed: the key box gets it back.
+            If Foco AndAlso Not txtTrabajador.Focused Then txtTrabajador.Focus()
         End Try
     End Sub
 

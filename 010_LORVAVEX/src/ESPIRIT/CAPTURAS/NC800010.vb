@@ -468,6 +468,7 @@ Public Class NC800010
     End Function
 
     Private Sub txtNombre_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtNombre.TextChanged
+        Dim Foco As Boolean = txtNombre.Focused
         Try
             Dim tablita As DataTable
             tablita = CType(dgDatos.DataSource, DataTable)
@@ -479,7 +480,6 @@ Public Class NC800010
             ' Mono's grid begins editing a cell as its rows change, and takes the focus from the name the user types;
             ' unbound while it is filtered, so that it takes the rows anew after a filter that left none, and bound
             ' again also when the filter refuses the name.
-            Dim Foco As Boolean = txtNombre.Focused
             dgDatos.DataSource = Nothing
             Try
                 tablita.DefaultView.RowFilter = "nombre_completo like '" & txtNombre.Text.Replace("'", "''") & "%'"
@@ -493,6 +493,8 @@ Public Class NC800010
             If Foco AndAlso Not txtNombre.Focused Then txtNombre.Focus()
         Catch ex As Exception
             MessageBox.Show("txtNombre_TextChanged : " & ex.Message)
+            ' Under Mono no box has the focus once the message is closed: the name box gets it back.
+            If Foco AndAlso Not txtNombre.Focused Then txtNombre.Focus()
         End Try
     End Sub
 
