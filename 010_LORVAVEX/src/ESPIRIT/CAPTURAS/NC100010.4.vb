@@ -165,7 +165,9 @@ Partial Public Class NC100010
                 txtCP.Text = IIf(.CP > 0, .CP.ToString("00000"), "0")
 
                 _Paso = "17"
-                ' Runs after txtCP is filled, so it sees this worker's postal code.
+                cmbEstado.SelectedValue = .Estado.Trim
+                ' Runs after txtCP is filled, so it sees this worker's postal code; one the table
+                ' knows sets its own state over the one kept.
                 TomaCodigoPostal()
 
                 'PESTAÑA DE PERSONAL, AREA DE DATOS PERSONALES
