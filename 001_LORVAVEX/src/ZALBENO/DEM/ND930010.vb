@@ -176,14 +176,19 @@ Public Class ND930010
 
     Private Sub btnGuardar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGuardar.Click
         Dim vGravadoExento As String
-        If ValidaCampos() Then
-            ' Index 0 is GRAVADO and index 1 is EXENTO, in the order set on the combo. Reordering
-            ' the items swaps the stored "G" and "E".
-            vGravadoExento = IIf(cmbGravadoExento.SelectedIndex = 0, "G", "E")
-            CLS_DECLARACION.InsertDeclaracionConfiguracion(CInt(txtRenglon.Text.Trim), txtConcepto.Text.Trim, vGravadoExento.Trim)
-            SetCatalogosGenerales()
-            LimpiaCampos_()
-        End If
+        Try
+            If ValidaCampos() Then
+                ' Index 0 is GRAVADO and index 1 is EXENTO, in the order set on the combo. Reordering
+                ' the items swaps the stored "G" and "E".
+                vGravadoExento = IIf(cmbGravadoExento.SelectedIndex = 0, "G", "E")
+                CLS_DECLARACION.InsertDeclaracionConfiguracion(CInt(txtRenglon.Text.Trim), txtConcepto.Text.Trim, vGravadoExento.Trim)
+                SetCatalogosGenerales()
+                LimpiaCampos_()
+            End If
+        Catch ex As Exception
+            MessageBox.Show("btnGuardar_Click : " & ex.Message)
+            txtRenglon.Focus()
+        End Try
     End Sub
 
     Private Sub btnCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar.Click
