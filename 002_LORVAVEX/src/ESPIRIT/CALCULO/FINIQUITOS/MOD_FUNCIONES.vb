@@ -35,11 +35,11 @@ Module MOD_FUNCIONES
         Catch ex As Exception
             MessageBox.Show("GetTipoFiniquitos : " & ex.Message)
         Finally
-            cnn.Close()
-            cmd.Dispose()
+            If cnn IsNot Nothing Then cnn.Close()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
-            cnn.Dispose()
+            If da IsNot Nothing Then da.Dispose()
+            If cnn IsNot Nothing Then cnn.Dispose()
         End Try
     End Function
 
@@ -93,11 +93,11 @@ Module MOD_FUNCIONES
         Catch ex As Exception
             MessageBox.Show("ActualizaTipoFiniquitos : " & ex.Message)
         Finally
-            cnn.Close()
-            cmd.Dispose()
+            If cnn IsNot Nothing Then cnn.Close()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
-            cnn.Dispose()
+            If da IsNot Nothing Then da.Dispose()
+            If cnn IsNot Nothing Then cnn.Dispose()
         End Try
     End Function
 
