@@ -136,10 +136,9 @@ Namespace ESPIRIT.CALCULO.FINIQUITOS
         '   Cerrar pantalla                     08Agosto2007A
         ' ---------------------------------------
         Private Sub NC620010_01_Closing(ByVal sender As Object, ByVal e As CancelEventArgs) Handles Me.Closing
-            ' Releases the one-user lock only for a settlement that was opened with an id. A
-            ' settlement inserted during this session is released through btnSalir_Click, which
-            ' checks mFINIQUITO.Id instead.
-            If (_ID_FINIQUITO > 0) Then
+            ' Releases the one-user lock for a settlement that was opened with an id or inserted
+            ' during this session, checking mFINIQUITO.Id the same way as btnSalir_Click.
+            If Not mFINIQUITO Is Nothing AndAlso mFINIQUITO.Id > 0 Then
                 CLS_TRABAJADOR.ExitFiniquitoenLinea(mFINIQUITO.Id, mFINIQUITO.ClaveTrabajador.Trim, gUSUARIO.Login.Trim, "")
             End If
 
@@ -214,7 +213,7 @@ Namespace ESPIRIT.CALCULO.FINIQUITOS
                         ' are written only when inserting. An update keeps the values stored at
                         ' insert time.
                         With mFINIQUITO
-                            .ClaveTrabajador = txtClaveTrabajador.Text
+                            .ClaveTrabajador = txtClaveTrabajador.Text.Trim
                             .Nombre = lblNombreTrabajador.Text
                             .RFC = lblRFC.Text
                             .ClaveCompania = lblClaveCompania.Text
@@ -383,7 +382,7 @@ Namespace ESPIRIT.CALCULO.FINIQUITOS
 
                             ' Only an exact key match in dtTRABAJADORES loads the worker.
                             ' Otherwise the fields are cleared and focus returns to the box.
-                            rowArray = dtTRABAJADORES.Select("CLAVE_TRABAJADOR='" & txtClaveTrabajador.Text & "'")
+                            rowArray = dtTRABAJADORES.Select("CLAVE_TRABAJADOR='" & txtClaveTrabajador.Text.Trim & "'")
 
                             If rowArray.Length > 0 Then ' Encontro clave
                                 row = rowArray(0)
@@ -643,7 +642,7 @@ Namespace ESPIRIT.CALCULO.FINIQUITOS
                     ' Marking the settlement "NO" and disabling printing forces a new calculation
                     ' before the adjusted settlement can be printed. Label26 shows the
                     ' pending-change notice.
-                    CLS_FINIQUITO.MarcaFiniquito(_ID_FINIQUITO, "NO")
+                    CLS_FINIQUITO.MarcaFiniquito(mFINIQUITO.Id, "NO")
                     btnImprimir1.Enabled = False 'se hizo ajuste y debe de calcular el finiquito nuevamente para imprimir
                     Label26.Visible = True
                 End If
