@@ -48,6 +48,7 @@ Partial Public Class NC620010_01
             Dim _RecibosFiniquitos As New RecibosFiniquitos(CObj(_ID_FINIQUITO))
             Me.Enabled = False
             _RecibosFiniquitos.ShowDialog()
+            _RecibosFiniquitos.Dispose()
             Me.Enabled = True
         End If
     End Sub
@@ -196,6 +197,9 @@ Partial Public Class NC620010_01
             _CR_VISOR.ReporteLogon(oRpt)
             _CR_VISOR.crvVisor.ReportSource = oRpt
             _CR_VISOR.ShowDialog()
+            _CR_VISOR.Dispose()
+            oRpt.Close()
+            oRpt.Dispose()
         Catch ex As Exception
             ' Any failure shows a message with the method name and is not rethrown. This covers a
             ' bad key, subreport name, parameter, logon or a Nothing mFINIQUITO, and the caller
