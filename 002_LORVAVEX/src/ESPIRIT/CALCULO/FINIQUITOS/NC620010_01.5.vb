@@ -49,7 +49,7 @@ Partial Public Class NC620010_01
                 cveTrabajador = Me.txtClaveTrabajador.Text.Trim
                 ' rows(0) assumes the employee key exists in dtTRABAJADORES. If it doesn't, the
                 ' index error is caught and reported with step 2, and both labels stay at "0.00".
-                rows = dtTRABAJADORES.Select("CLAVE_TRABAJADOR='" & Me.txtClaveTrabajador.Text & "'")
+                rows = dtTRABAJADORES.Select("CLAVE_TRABAJADOR='" & cveTrabajador.Replace("'", "''") & "'")
 
                 'Obtengo la empresa del trabajador
                 Val_1 = CStr(rows(0)("tipo_nomina"))
@@ -600,7 +600,9 @@ Partial Public Class NC620010_01
 
             If IO.File.Exists(path) Then
                 ' Image.FromFile keeps the file open for as long as the image is alive.
+                Dim oldImage As Image = picFoto.Image
                 picFoto.Image = Image.FromFile(path)
+                If Not oldImage Is Nothing Then oldImage.Dispose()
             Else
                 sql = "SELECT foto FROM dbENC77 WHERE cve107=@cve107;"
                 tbl = New DataTable
@@ -612,8 +614,7 @@ Partial Public Class NC620010_01
                         End Using
                     End Using
                 End Using
-                ' When there is no row or the column is DBNull, the previous picture stays on
-                ' screen.
+                ' When there is no row or the column is DBNull, the picture is cleared.
                 If tbl.Rows.Count > 0 Then
                     If Not IsDBNull(tbl.Rows(0)("foto")) Then
                         Dim bytes As Byte() = CType(tbl.Rows(0)("foto"), Byte())
@@ -631,7 +632,11 @@ Partial Public Class NC620010_01
                         Else
                             picFoto.Image = Nothing
                         End If
+                    Else
+                        picFoto.Image = Nothing
                     End If
+                Else
+                    picFoto.Image = Nothing
                 End If
             End If
         Catch ex As System.Exception
