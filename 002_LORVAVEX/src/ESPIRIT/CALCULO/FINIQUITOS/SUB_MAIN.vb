@@ -25,7 +25,7 @@ Module SUB_MAIN
             ' es-MX sets the day/month order used when anniversary date strings are parsed.
             System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("es-MX")
 
-            If aArrgs.Length > 0 Then
+            If aArrgs.Length > 1 Then
                 Dim Login As String = aArrgs(0)
                 Dim Pass As String = aArrgs(1)
                 If aArrgs.Length > 2 Then
@@ -63,7 +63,7 @@ Module SUB_MAIN
                 Case "64" : F = New NC640010
                 Case "65" : F = New NC650010
                 Case "DESAFINIQUITOS" : F = New DESACUMULA_FINIQUITO
-                Case 66 : F = New NC660010
+                Case "66" : F = New NC660010
                 Case Else
                     F = New NC620010
             End Select
@@ -110,7 +110,7 @@ Module SUB_MAIN
                 MessageBox.Show("No se encuentra disponible la Base de Datos del Sistema. Consulte con su administrador de sistemas", "Presione el boton para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return False
             Finally
-                cnn.Dispose()
+                If cnn IsNot Nothing Then cnn.Dispose()
             End Try
 
             Try
