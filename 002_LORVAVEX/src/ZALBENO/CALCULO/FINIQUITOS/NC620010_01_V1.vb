@@ -20,7 +20,9 @@ Partial Public Class NC620010_01
         ' A non-empty result means integrity errors. The error table itself is handed to NC560012
         ' under operation "RI", with the company, payroll, branch and period filters left blank.
         dtErrores = ExecutaValidaIntegridadFiniquito_(_ID_FINIQUITO)
-        If dtErrores.Rows.Count > 0 Then
+        If dtErrores Is Nothing Then
+            Error_I = True
+        ElseIf dtErrores.Rows.Count > 0 Then
             Error_I = True
             MessageBox.Show("ERRORES DE INTEGRIDAD", "Presiona el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Dim FormValidaIntegridad As New NC560012
