@@ -376,6 +376,7 @@ Public Class CTRL_PREFILTRO2EMP_TN
 
         Catch ex As Exception
             ' After the message the function returns Nothing.
+            cargado = True
             MessageBox.Show("setFiltroSQL :" & ex.Message)
         End Try
     End Function
@@ -613,13 +614,13 @@ Public Class CTRL_PREFILTRO2EMP_TN
         If cargado Then
 
             ' Level 1 is "Sucursal". It removes the Sucursal grouping at indice_sucursal, and an
-            ' index of 0 never removes anything. Any other level inserts it back.
+            ' index of 0 never removes anything. Any other level inserts it back when it is missing.
             If cmbNivel.SelectedIndex = 1 And indice_sucursal <> 0 Then
 
                 cmbAgrupacion.Items.RemoveAt(indice_sucursal)
                 cmbAgrupacion.SelectedIndex = 0
 
-            Else
+            ElseIf cmbNivel.SelectedIndex <> 1 AndAlso Not cmbAgrupacion.Items.Contains("Sucursal") Then
 
                 cmbAgrupacion.Items.Insert(indice_sucursal, "Sucursal")
 
@@ -660,8 +661,8 @@ Public Class CTRL_PREFILTRO2EMP_TN
 
         ' FiltroEmpresa must already hold the chosen company.
         dtPERIODOS = CLS_PERIODO.GetPeriodosByTipoNominaEmpresa(CType(cmbTipoNomina.SelectedValue, String), FiltroEmpresa.Trim)
-        cmbPeriodos.DataSource = dtPERIODOS
         cmbPeriodos.DisplayMember = "CLAVE_PERIODO"
+        cmbPeriodos.DataSource = dtPERIODOS
         ' Throws if the payroll type has no periods. It also fires
         ' cmbPeriodos_SelectedIndexChanged, which sets Clave_Periodo before ValidaCalculo reads
         ' it.
