@@ -583,8 +583,8 @@ Public Class CTRL_PREFILTRO2EMP_TN2
         Dim iTipoNomina As String = cmbTipoNomina.SelectedValue
 
         dtPERIODOS = CLS_PERIODO.GetPeriodosByTipoNominaEmpresa(iTipoNomina, FiltroEmpresa.Trim)
-        cmbPeriodos.DataSource = dtPERIODOS
         cmbPeriodos.DisplayMember = "CLAVE_PERIODO"
+        cmbPeriodos.DataSource = dtPERIODOS
         ' This raises cmbPeriodos_SelectedIndexChanged, which reads the current period and checks
         ' pending calculations. An empty period table throws here.
         cmbPeriodos.SelectedIndex = 0
