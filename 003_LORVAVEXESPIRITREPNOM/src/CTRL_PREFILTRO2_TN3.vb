@@ -565,8 +565,8 @@ Public Class CTRL_PREFILTRO2_TN3
 
     Private Sub FiltraPeriodos()
         dtPERIODOS = CLS_CATALOGOS.GetPeriodosByTipoNomina(cmbTipoNomina.SelectedValue)
-        cmbPeriodos.DataSource = dtPERIODOS
         cmbPeriodos.DisplayMember = "CLAVE_PERIODO"
+        cmbPeriodos.DataSource = dtPERIODOS
         ' Needs at least one period for the chosen payroll type. Binding and selecting also raise
         ' cmbPeriodos_SelectedIndexChanged.
         cmbPeriodos.SelectedIndex = 0
