@@ -210,7 +210,18 @@ Public Class NR730011
             ' branches and payroll types.
             LookUpEditEmpresa.ItemIndex = 0
         Else
+            dtCOMPANIAS.Clear()
+            LookUpEditEmpresa.Properties.DataSource = Nothing
+            LookUpEditEmpresa.Enabled = False
+            ChkListBoxSucursales.DataSource = Nothing
+            ChkListBoxSucursales.Enabled = False
+            LookUpEditTipoNomina.Properties.DataSource = Nothing
+            LookUpEditTipoNomina.Enabled = False
+            LookUpEditPeriodo.Enabled = False
+            LookUpEditPeriodo.Properties.DataSource = Nothing
+            btnExportar.Enabled = False
             btnAceptar.Enabled = False
+            ValidaBotonGenerar()
         End If
     End Sub
     Private Sub GetTipoNomina()
@@ -367,18 +378,20 @@ Public Class NR730011
 
                     ' A key is only appended when it does not already appear in the accumulated
                     ' comma-separated list, so each company and branch is passed once.
-                    If InStr(ClavesEmpresas, Empresas) = 0 Then ClavesEmpresas = ClavesEmpresas & Empresas & ","
-                    If InStr(ClavesSucursales, Sucursales) = 0 Then ClavesSucursales = ClavesSucursales & Sucursales & ","
+                    If InStr("," & ClavesEmpresas, "," & Empresas & ",") = 0 Then ClavesEmpresas = ClavesEmpresas & Empresas & ","
+                    If InStr("," & ClavesSucursales, "," & Sucursales & ",") = 0 Then ClavesSucursales = ClavesSucursales & Sucursales & ","
 
                 End If
             Next
 
             ' Drops the trailing comma left by the loop.
-            ClavesEmpresas = Mid(ClavesEmpresas, 1, Len(ClavesEmpresas) - 1)
-            ClavesSucursales = Mid(ClavesSucursales, 1, Len(ClavesSucursales) - 1)
+            If ClavesEmpresas.Length > 0 Then ClavesEmpresas = Mid(ClavesEmpresas, 1, Len(ClavesEmpresas) - 1)
+            If ClavesSucursales.Length > 0 Then ClavesSucursales = Mid(ClavesSucursales, 1, Len(ClavesSucursales) - 1)
 
             _Paso = "5"
-            If Continua Then
+            If ClavesSucursales.Length = 0 Then
+                MessageBox.Show("No selecciono ninguna sucursal", "Manifiesto", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            ElseIf Continua Then
 
                 P1 = P1.Remove(P1.Length - 1)
                 P2 = P2.Remove(P2.Length - 1)
