@@ -85,8 +85,8 @@ Public Class NR710010
             btnCancelar.Enabled = False
             Cursor.Current = Cursors.WaitCursor
             SetPeriodos_()
-            Dim rptDoc As New NR710011_R
-            Dim oVisor As New CR_VISOR
+            Using rptDoc As New NR710011_R
+            Using oVisor As New CR_VISOR
             oVisor.ReporteLogon(rptDoc)
             ' SetPeriodos_ reports its own errors and returns. If it failed, a period may be
             ' Nothing here and the exception lands in the catch below.
@@ -96,6 +96,8 @@ Public Class NR710010
             rptDoc.SetParameterValue("@CVEEMPRESA", FiltroEmpresa.Trim)
             oVisor.crvVisor.ReportSource = rptDoc
             oVisor.ShowDialog()
+            End Using
+            End Using
 
         Catch ex As Exception
             MessageBox.Show("btnAceptar_Click : " & ex.Message)
@@ -160,13 +162,15 @@ Public Class NR710010
                     Case "MENSUAL"
                         NumMeses = 12
                 End Select
-                ' The previous period key is the current key minus one, e.g. "2015" gives "2014".
-                periodoant = (CInt(mPERIODO_ACT.Clave.Trim) - 1)
+                ' The previous period key is the prior year's last period, e.g. "202401" on a weekly payroll gives "202352".
+                periodoant = (CInt(ejer) - 1) & Format(CInt(NumMeses), "00")
             Else
                 periodoant = (CInt(mPERIODO_ACT.Clave.Trim) - 1)
             End If
             mPERIODO_ANT = CLS_CATALOGOS.GetPeriodoByClaveFromBookEmpresa_(cmbNomina.SelectedValue, periodoant.Trim, FiltroEmpresa.Trim)
         Catch ex As Exception
+            mPERIODO_ACT = Nothing
+            mPERIODO_ANT = Nothing
             MessageBox.Show(" : " & ex.Message)
         End Try
     End Sub
