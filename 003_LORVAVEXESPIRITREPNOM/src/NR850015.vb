@@ -14,8 +14,8 @@ Public Class NR850015
 
     ''' <summary>
     ''' lContinua stays False during Load so the SelectedIndexChanged events raised while the combos
-    ''' are bound and preset skip the database refreshes. Because of this, the payment date is not
-    ''' read from the first period on load.
+    ''' are bound and preset skip the database refreshes. Load therefore reads the payment date of
+    ''' the first period itself.
     ''' </summary>
     Dim lSeleccionado As Boolean = False
     Dim lContinua As Boolean = False
@@ -67,6 +67,7 @@ Public Class NR850015
 
         lContinua = True
         FiltraTrabajadores()
+        SelFechaPago()
     End Sub
 
     Private Sub btnAceptar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAceptar.Click
@@ -168,6 +169,9 @@ Public Class NR850015
                 f.ReporteLogon(Rsp)
                 f.crvVisor.ReportSource = Rsp
                 f.ShowDialog()
+                f.Dispose()
+                Rsp.Close()
+                Rsp.Dispose()
             End If
 
         Catch ex As Exception
@@ -405,7 +409,7 @@ Public Class NR850015
 
         cmbPeriodos.DataSource = dtPERIODOS
         cmbPeriodos.DisplayMember = "CLAVE_PERIODO"
-        cmbPeriodos.SelectedIndex = 0
+        If cmbPeriodos.Items.Count > 0 Then cmbPeriodos.SelectedIndex = 0
     End Sub
 
     Private Sub FiltraTrabajadores()
@@ -472,7 +476,7 @@ Public Class NR850015
         ' CadenaFiltro2 is passed separately from CadenaFiltro. Index 0 covers both zero and
         ' non-zero amounts.
         If cmbTipoRecibo.SelectedIndex = 0 Then
-            CadenaFiltro2 = " (importe <> 0) or (importe = 0)"
+            CadenaFiltro2 = " ((importe <> 0) or (importe = 0))"
         ElseIf cmbTipoRecibo.SelectedIndex = 1 Then
             CadenaFiltro2 = " (importe <> 0) "
         ElseIf cmbTipoRecibo.SelectedIndex = 2 Then
