@@ -255,6 +255,10 @@ Public Class NR850016
                 oVisor.Dispose()
                 oVisor.Close()
             End If
+            If reporte IsNot Nothing Then
+                reporte.Close()
+                reporte.Dispose()
+            End If
             Cursor.Current = Cursors.Default
 
             btnAceptar.Enabled = True
@@ -492,14 +496,14 @@ Public Class NR850016
 
     ''' <summary>
     ''' When lContinua is set, rebinding fires cmbPeriodos_SelectedIndexChanged, which reloads the
-    ''' workers. SelectedIndex = 0 raises if the payroll type has no periods.
+    ''' workers. No period is selected if the payroll type has none.
     ''' </summary>
     Private Sub FiltraPeriodos()
         dtPERIODOS = CLS_PERIODO.GetPeriodosByTipoNominaEmpresa(cmbNomina.SelectedValue, FiltroEmpresa.Trim)
 
         cmbPeriodos.DataSource = dtPERIODOS
         cmbPeriodos.DisplayMember = "CLAVE_PERIODO"
-        cmbPeriodos.SelectedIndex = 0
+        If cmbPeriodos.Items.Count > 0 Then cmbPeriodos.SelectedIndex = 0
     End Sub
 
     Private Sub FiltraTrabajadores()
@@ -567,7 +571,7 @@ Public Class NR850016
         CadenaFiltroOriginal = CadenaFiltro
 
         If cmbTipoRecibo.SelectedIndex = 0 Then
-            CadenaFiltro2 = " (importe <> 0) or (importe = 0)"
+            CadenaFiltro2 = " ((importe <> 0) or (importe = 0))"
         ElseIf cmbTipoRecibo.SelectedIndex = 1 Then
             CadenaFiltro2 = " (importe > 0) "
         ElseIf cmbTipoRecibo.SelectedIndex = 2 Then
@@ -798,10 +802,10 @@ Public Class NR850016
                 oDaFecha.Fill(dt)
             End Using
         End Using
-        ' Raises if the period has no row, and this is not caught here. It also replaces any date
+        ' A period with no row leaves the date as it is. It also replaces any date
         ' the user typed whenever the period or payroll type changes. DataRow column lookup
         ' ignores case, so FECHA_PAGO finds the fecha_pago alias.
-        dtpFechaPago.Value = CDate(dt.Rows(0)("FECHA_PAGO"))
+        If dt.Rows.Count > 0 Then dtpFechaPago.Value = CDate(dt.Rows(0)("FECHA_PAGO"))
     End Sub
 
     Private Sub ValidaCalculo()
