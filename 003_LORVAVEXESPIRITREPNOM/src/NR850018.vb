@@ -572,8 +572,8 @@ Public Class NR850018
         dtPERIODOS = CLS_PERIODO.GetPeriodosByTipoNominaEmpresa(cmbNomina.SelectedValue, FiltroEmpresa.Trim)
         cmbPeriodos.DataSource = dtPERIODOS
         cmbPeriodos.DisplayMember = "CLAVE_PERIODO"
-        ' With no periods, setting SelectedIndex to 0 raises ArgumentOutOfRangeException.
-        cmbPeriodos.SelectedIndex = 0
+        ' With no periods, the list is left without a selection.
+        If (Not dtPERIODOS Is Nothing) AndAlso dtPERIODOS.Rows.Count > 0 Then cmbPeriodos.SelectedIndex = 0
     End Sub
 
     Private Sub FiltraTrabajadores()
@@ -663,7 +663,7 @@ Public Class NR850018
 
             If cmbTipoRecibo.SelectedIndex = 0 Then
                 ' Index 0 keeps every row with a non-null importe.
-                CadenaFiltro2 = " (importe <> 0) or (importe = 0)"
+                CadenaFiltro2 = " ((importe <> 0) or (importe = 0)) "
             ElseIf cmbTipoRecibo.SelectedIndex = 1 Then
                 CadenaFiltro2 = " (importe > 0) "
             ElseIf cmbTipoRecibo.SelectedIndex = 2 Then
@@ -867,7 +867,7 @@ Public Class NR850018
 
             ' Prefix match on the employee key. Selecting the first match makes it the row that
             ' ">" moves.
-            tablaUno.DefaultView.RowFilter = "CLAVE_TRABAJADOR like '" & txtClave.Text & "%'"
+            tablaUno.DefaultView.RowFilter = "CLAVE_TRABAJADOR like '" & txtClave.Text.Replace("'", "''") & "%'"
             If tablaUno.DefaultView.Count > 0 Then
                 Me.dtgTrab1.Select(0)
             End If
@@ -879,8 +879,8 @@ Public Class NR850018
     Private Sub SelFechaPago()
         dt = SqlHelper.ExecuteDatatable("select fha65 as fecha_pago from dbDET46 where (cve64 = '" & cmbPeriodos.Text.Trim.Replace("'", "''") & "')", gCONFIG.CONN_STRING_BOOK)
         ' DataRow column lookup ignores case, so the alias fecha_pago is found. If the period has
-        ' no row, this raises IndexOutOfRangeException.
-        Me.dtpFechaPago.Value = dt.Rows(0)("FECHA_PAGO")
+        ' no row, the payment date is left as it is.
+        If dt.Rows.Count > 0 Then Me.dtpFechaPago.Value = dt.Rows(0)("FECHA_PAGO")
     End Sub
 
     Private Sub ValidaCalculo()
