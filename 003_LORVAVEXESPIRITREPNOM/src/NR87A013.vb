@@ -110,12 +110,14 @@ Public Class NR87A013
             cmbEmpresa.SelectedIndex = 0
             HabilitaDesa(True)
             FiltraPorEmpresa()
-            ' Set only after the first full load. Until then every handler guarded by lContinua
-            ' ignores the SelectedIndexChanged events raised while DataSource and SelectedIndex
-            ' are being assigned.
+            ' Set after the first full load, or when a group has no companies. Until then every
+            ' handler guarded by lContinua ignores the SelectedIndexChanged events raised while
+            ' DataSource and SelectedIndex are being assigned.
             lContinua = True
         Else
             HabilitaDesa(False)
+            cmbGrupo.Enabled = True
+            lContinua = True
         End If
     End Sub
 
@@ -132,6 +134,7 @@ Public Class NR87A013
         Dim trab As String
         Dim strSoloResumen As String
         Dim strMostrarFirmas As String
+        Dim lPaso1 As Boolean = False
         Try
             strSoloResumen = IIf(chkbSoloResumen.Checked = True, "SI", "NO")
             strMostrarFirmas = IIf(chkMostrarFirma.Checked = True, "SI", "NO")
@@ -189,14 +192,16 @@ Public Class NR87A013
                 cmd.ExecuteNonQuery()
                 cmd.Parameters.Clear()
             Next
+            lPaso1 = True
 
         Catch ex As Exception
             MessageBox.Show("btnAceptar_Click (Paso 1)  : " & ex.Message)
         End Try
 
-        ' This block runs even when the first block failed, because the first failure only shows a
-        ' message.
+        ' This block is skipped when the first block failed, but its Finally still restores the
+        ' form.
         Try
+            If Not lPaso1 Then Exit Try
 
             cmd.CommandType = CommandType.StoredProcedure
             cmd.CommandText = "sp_rpt_ReciboCreaDatosGeneralesP1_"
@@ -253,6 +258,10 @@ Public Class NR87A013
                 frm.Dispose()
                 frm.Close()
             End If
+            If Not rpt Is Nothing Then
+                rpt.Close()
+                rpt.Dispose()
+            End If
             Cursor.Current = Cursors.Default
             btnAceptar.Enabled = True
             btnCancelar.Enabled = True
@@ -271,13 +280,16 @@ Public Class NR87A013
         ' The text is converted to Integer implicitly. An empty or non-numeric value throws.
         _ejercicio = cmbEjercicio.Text.Trim
         dtPERIODOS = CLS_CATALOGOS.GetPeriodosByTipoNominaEmpresaByGrupoEjercicio(cmbNomina.SelectedValue, FiltroEmpresa.Trim, FiltroGrupo.Trim, _ejercicio)
-        ' When no periods come back, cmbPeriodos keeps its previous list.
+        ' When no periods come back, cmbPeriodos is cleared.
         If Not dtPERIODOS Is Nothing AndAlso dtPERIODOS.Rows.Count > 0 Then
 
             cmbPeriodos.DataSource = dtPERIODOS
             cmbPeriodos.DisplayMember = "CLAVE_PERIODO"
             cmbPeriodos.SelectedIndex = 0
 
+        Else
+            cmbPeriodos.DataSource = Nothing
+            cmbPeriodos.Text = ""
         End If
     End Sub
 
@@ -682,11 +694,10 @@ Public Class NR87A013
                                                                        "N",
                                                                        FiltroGrupo.Trim,
                                                                        cmbFechaFin.SelectedIndex)
-        'Siempre ordena por CLAVE_TRABAJADOR
-        dtTRABAJADORES.DefaultView.Sort = "CLAVE_TRABAJADOR"
-        dtTRABAJADORES.DefaultView.AllowNew = False
-
         If Not dtTRABAJADORES Is Nothing AndAlso dtTRABAJADORES.Rows.Count > 0 Then
+            'Siempre ordena por CLAVE_TRABAJADOR
+            dtTRABAJADORES.DefaultView.Sort = "CLAVE_TRABAJADOR"
+            dtTRABAJADORES.DefaultView.AllowNew = False
             Dim dtTrabajadoresFiltrados As DataTable
             ' Clone copies the schema only. Every loaded worker starts selected in the right grid,
             ' and the left grid starts empty.
