@@ -447,6 +447,7 @@ Public Class NR990015
     Private Sub cmbNomina_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbNomina.SelectedIndexChanged
         If lContinua = True Then
             FiltraPeriodos()
+            If btnAceptar.Enabled Then ValidaCalculo()
         End If
     End Sub
 
@@ -537,6 +538,7 @@ Public Class NR990015
     Private Sub cmbEjercicio_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbEjercicio.SelectedIndexChanged
         If lContinua = True Then
             FiltraPeriodos()
+            If btnAceptar.Enabled Then ValidaCalculo()
         End If
     End Sub
 End Class
