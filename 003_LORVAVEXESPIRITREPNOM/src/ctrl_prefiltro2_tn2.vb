@@ -403,6 +403,7 @@ Public Class CTRL_PREFILTRO2_TN2
         Catch xc As Exception
             ' On any error, including text in txtMenoresA that CDbl cannot convert, the message is
             ' shown and the function returns Nothing.
+            cargado = True
             MessageBox.Show("setFiltroSQL :" & xc.Message)
         End Try
 
@@ -646,8 +647,8 @@ Public Class CTRL_PREFILTRO2_TN2
     Private Sub FiltraPeriodos()
         ' Obtiene Lista de Períodos
         dtPERIODOS = CLS_CATALOGOS.GetPeriodosByTipoNomina(cmbTipoNomina.SelectedValue)
-        cmbPeriodos.DataSource = dtPERIODOS
         cmbPeriodos.DisplayMember = "CLAVE_PERIODO"
+        cmbPeriodos.DataSource = dtPERIODOS
         ' Index 0 needs at least one period for the payroll type; an empty table throws here.
         cmbPeriodos.SelectedIndex = 0
     End Sub
