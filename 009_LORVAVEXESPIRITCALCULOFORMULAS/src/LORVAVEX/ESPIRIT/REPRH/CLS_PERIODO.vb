@@ -220,9 +220,9 @@ Partial Public Class CLS_PERIODO
       MessageBox.Show("GetConceptosNoCalculados : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If Not cmd Is Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If Not da Is Nothing Then da.Dispose()
       cn.Dispose()
 
     End Try
@@ -260,9 +260,9 @@ Partial Public Class CLS_PERIODO
       MessageBox.Show("GetConceptosNoCalculados : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If Not cmd Is Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If Not da Is Nothing Then da.Dispose()
       cn.Dispose()
 
     End Try
@@ -447,7 +447,7 @@ Partial Public Class CLS_PERIODO
   End Function
 
   ''' <summary>
-  ''' The lookup takes the current period key of the first header row and reloads it through
+  ''' The lookup takes the current period key of the header row for that payroll type and reloads it through
   ''' GetPeriodoByClaveFromBook_. Flags and MesAcumula therefore follow that method's rules, and
   ''' TipoNomina is left at 0 on this path.
   ''' </summary>
@@ -465,7 +465,7 @@ Partial Public Class CLS_PERIODO
                            "INNER JOIN dbo.dbDET46 " & _
                            "ON dbo.dbENC46.NUM_DOC = dbo.dbDET46.NUM_DOC " & _
                            "AND dbo.dbENC46.txt61 = dbo.dbDET46.cve64 " & _
-                           "WHERE(dbo.dbENC46.NUM_DOC > 0) "
+                           "WHERE(dbo.dbENC46.NUM_DOC > 0) AND (dbo.dbENC46.cve63 = '" & TipoNomina.Trim.Replace("'", "''") & "') "
 
       Dim dtcat As DataTable = SqlHelper.ExecuteDatatable(sSQL, gCONFIG.CONN_STRING_BOOK)
       If Not dtcat Is Nothing AndAlso dtcat.Rows.Count > 0 Then
@@ -704,9 +704,9 @@ Partial Public Class CLS_PERIODO
       MessageBox.Show("GetConceptosPeriodoActual : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If Not cmd Is Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If Not da Is Nothing Then da.Dispose()
       cn.Dispose()
 
     End Try
@@ -743,9 +743,9 @@ Partial Public Class CLS_PERIODO
       MessageBox.Show("GetPeriodosByTipoNominaEmpresa : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If Not cmd Is Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If Not da Is Nothing Then da.Dispose()
       cn.Dispose()
 
     End Try
