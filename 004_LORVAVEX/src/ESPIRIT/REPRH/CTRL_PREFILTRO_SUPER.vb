@@ -20,7 +20,7 @@ Public Class CTRL_PREFILTRO_SUPER
     Dim chklcompapun As Int32
     ''' <summary>
     ''' While False, chklSucursales_SelectedIndexChanged does nothing; it turns True only in
-    ''' CheckAllItems, setFiltroSQL and clbClaves.
+    ''' CheckAllItems, setFiltroSQL, clbClaves and that handler after its rebuild.
     ''' </summary>
     Dim cargado As Boolean = False
     Dim info As Boolean = False
@@ -344,10 +344,12 @@ Public Class CTRL_PREFILTRO_SUPER
                     Cursor.Current = Cursors.WaitCursor
                     chklSucursales.Enabled = False
                     ' Cleared before armaCadenaSQL, which selects items and re-enters this
-                    ' handler; the inner call sees info False and skips the rebuild, and
-                    ' armaCadenaSQL sets it back to True.
+                    ' handler; the inner call sees cargado False and does nothing, and
+                    ' armaCadenaSQL sets info back to True.
                     info = False
+                    cargado = False
                     Str = armaCadenaSQL(chklSucursales, "CLAVE_SUCURSAL", "(", ")")
+                    cargado = True
 
                     ' With no branch checked the string is "CLAVE_SUCURSAL in " plus ") And ", 24
                     ' characters; one key such as '1' gives 28, so under 25 means nothing is
