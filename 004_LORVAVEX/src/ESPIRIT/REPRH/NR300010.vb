@@ -191,10 +191,10 @@ Public Class NR300010
             btnCancelar.Enabled = False
             Cursor.Current = Cursors.WaitCursor
 
-            Dim con As SqlConnection = New SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Using con As SqlConnection = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             con.Open()
 
-            Dim cmd As New SqlCommand
+            Using cmd As New SqlCommand
 
             cmd.Connection = con
             ' CommandTimeout is in seconds, so 30000 is about 8 hours 20 minutes.
@@ -221,6 +221,8 @@ Public Class NR300010
 
             cmd.Dispose()
             con.Dispose()
+            End Using
+            End Using
 
             Dim rpt As New NR300010_R
 
@@ -253,10 +255,10 @@ Public Class NR300010
             btnCancelar.Enabled = False
             Cursor.Current = Cursors.WaitCursor
 
-            Dim con As SqlConnection = New SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Using con As SqlConnection = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             con.Open()
 
-            Dim cmd As New SqlCommand
+            Using cmd As New SqlCommand
 
             cmd.Connection = con
             cmd.CommandTimeout = 30000
@@ -280,6 +282,8 @@ Public Class NR300010
 
             cmd.Dispose()
             con.Dispose()
+            End Using
+            End Using
 
             Dim rpt As New NR300011_R
 
@@ -310,10 +314,10 @@ Public Class NR300010
             btnCancelar.Enabled = False
             Cursor.Current = Cursors.WaitCursor
 
-            Dim con As SqlConnection = New SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Using con As SqlConnection = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             con.Open()
 
-            Dim cmd As New SqlCommand
+            Using cmd As New SqlCommand
 
             cmd.Connection = con
             cmd.CommandTimeout = 30000
@@ -337,6 +341,8 @@ Public Class NR300010
 
             cmd.Dispose()
             con.Dispose()
+            End Using
+            End Using
 
             Dim rpt As New NR300012_R
 
@@ -367,10 +373,10 @@ Public Class NR300010
             btnCancelar.Enabled = False
             Cursor.Current = Cursors.WaitCursor
 
-            Dim con As SqlConnection = New SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Using con As SqlConnection = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             con.Open()
 
-            Dim cmd As New SqlCommand
+            Using cmd As New SqlCommand
 
             cmd.Connection = con
             cmd.CommandTimeout = 30000
@@ -396,6 +402,8 @@ Public Class NR300010
 
             cmd.Dispose()
             con.Dispose()
+            End Using
+            End Using
 
             Dim rpt As New NR300013_R
 
