@@ -318,7 +318,10 @@ Partial Public Class NR700010
                     .abono = "0"
                     .CveEmpresa = ""
                     .Operacion = "I"
-                    If .ImportaSaldos Then Exit Sub
+                    If .ImportaSaldos Then
+                        MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Exit Sub
+                    End If
                 End With
             End If
 
