@@ -594,7 +594,7 @@ Partial Public Class NR700010
             .HeaderText = "Clave"
             .NullText = ""
             .Width = 50
-            .MappingName = "ClaveEmpleado"
+            .MappingName = "clave"
             .Alignment = HorizontalAlignment.Left
         End With
         TableStyle1.GridColumnStyles.Add(Column02)
