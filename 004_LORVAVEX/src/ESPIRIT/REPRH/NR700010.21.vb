@@ -129,6 +129,7 @@ Partial Public Class NR700010
                 obj.NumHoras = ""
                 obj.Operacion = "I"
                 If obj.ImportaCatalogoCursos() Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
                 End If
             End If
