@@ -218,9 +218,12 @@ Partial Public Class NR700010
                 CpoClass.Rfc = ""
                 CpoClass.Operacion = "I"
                 ' With the first operation selected, one call with Operacion "I" and every field
-                ' blank runs before any row. A True result ends the import quietly, with no row
-                ' sent and no message shown.
-                If (CpoClass.ImportaCatalogoInstructores()) Then Exit Sub
+                ' blank runs before any row. A True result ends the import with an error message
+                ' and no row sent.
+                If (CpoClass.ImportaCatalogoInstructores()) Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Exit Sub
+                End If
             End If
             Label3.Visible = True
             ' Rows go out in grid order, one call each. Label3 shows the id of the current row.
