@@ -14,7 +14,7 @@ Partial Public Class NR700010
 
             ' Only when the first operation is selected, one call with operation "I" and empty
             ' keys runs before any row is sent. A True result ends the method there, so no rows
-            ' are imported and no message is shown.
+            ' are imported and an error message is shown.
             If (cmbOperacion.SelectedIndex = 0) Then
                 vcat.linea = 0
                 vcat.CveEmpresa = ""
@@ -24,6 +24,7 @@ Partial Public Class NR700010
                 Dim rs As Boolean
                 rs = vcat.ImportaRelacionInstCurso()
                 If rs = True Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
                 End If
             End If
