@@ -279,6 +279,22 @@ Partial Public Class NR700010
         boolcol26.Alignment = HorizontalAlignment.Left
         TableStyle1.GridColumnStyles.Add(boolcol26)
 
+        Dim boolcol27 As New DataGridTextBoxColumn
+        boolcol27.HeaderText = "aplica_sepd"
+        boolcol27.NullText = ""
+        boolcol27.Width = 40
+        boolcol27.MappingName = "aplica_sepd"
+        boolcol27.Alignment = HorizontalAlignment.Left
+        TableStyle1.GridColumnStyles.Add(boolcol27)
+
+        Dim boolcol28 As New DataGridTextBoxColumn
+        boolcol28.HeaderText = "aplica_subs"
+        boolcol28.NullText = ""
+        boolcol28.Width = 40
+        boolcol28.MappingName = "aplica_subs"
+        boolcol28.Alignment = HorizontalAlignment.Left
+        TableStyle1.GridColumnStyles.Add(boolcol28)
+
     End Sub
 
 
