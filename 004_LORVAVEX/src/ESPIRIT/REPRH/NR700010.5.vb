@@ -237,7 +237,7 @@ Partial Public Class NR700010
         TextCol2.HeaderText = "Clave"
         TextCol2.NullText = ""
         TextCol2.Width = 50
-        TextCol2.MappingName = "ClaveEmpleado"
+        TextCol2.MappingName = "clave"
         TextCol2.Alignment = HorizontalAlignment.Left
         TableStyle1.GridColumnStyles.Add(TextCol2)
         Dim TextCol3 As DataGridTextBoxColumn = New DataGridTextBoxColumn()
