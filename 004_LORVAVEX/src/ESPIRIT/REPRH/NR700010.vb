@@ -592,6 +592,7 @@ Partial Public Class NR700010
                 Else
                     tmpValida = False
                     btnSalir.Enabled = True
+                    btnAceptar.Enabled = True
                 End If
             Else
                 tmpValida = True
