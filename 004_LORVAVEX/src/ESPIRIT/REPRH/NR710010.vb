@@ -133,7 +133,7 @@ Public Class NR710010
         Dim fichero As String = Dir(txtarchivo.Text.Trim)
         If fichero <> Nothing Then
             btnAceptar.Enabled = True
-            btnexportar.Enabled = True
+            btnexportar.Enabled = False
         Else
             MessageBox.Show("El archivo " & txtarchivo.Text & " no existe")
             btnAceptar.Enabled = False
