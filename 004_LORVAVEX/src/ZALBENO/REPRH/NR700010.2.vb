@@ -104,8 +104,8 @@ Partial Public Class NR700010
 
                 cn_personal_2.linea = _linea + 1
                 ' The trimmed key is used only to name the employee in the failure message. A null
-                ' clave throws here and ends in the Catch.
-                Facceso = row("clave").trim
+                ' clave gives an empty name.
+                Facceso = row("clave").ToString().Trim
                 cn_personal_2.CveTrab = IIf(IsDBNull(row("clave")), "", row("clave"))
                 cn_personal_2.nombre = IIf(IsDBNull(row("nombre")), "", row("nombre"))
                 cn_personal_2.a_paterno = IIf(IsDBNull(row("a_paterno")), "", row("a_paterno"))
