@@ -108,7 +108,7 @@ Partial Public Class NR700010
                 trab.linea = _linea + 1
                 ' Read before the call so the failure message can name the employee even after the
                 ' object is reused.
-                ClaveRegistro = r.Item("clave").trim
+                ClaveRegistro = r.Item("clave").ToString.Trim
                 trab.CveTrab = IIf(Not IsDBNull(r.Item("clave")), r.Item("clave"), "")
                 trab.nombre = IIf(Not IsDBNull(r.Item("nombre")), r.Item("nombre"), "")
                 trab.a_paterno = IIf(Not IsDBNull(r.Item("a_paterno")), r.Item("a_paterno"), "")
