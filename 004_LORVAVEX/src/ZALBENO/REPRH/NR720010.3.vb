@@ -173,9 +173,9 @@ Partial Public Class NR720010
             MessageBox.Show("Importacion Terminada", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         Catch ex As Exception
-            ' Every failure ends here: the fetch, the binding, or a missing selection. ex is
-            ' discarded, so the message says nothing of the cause.
-            MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            ' Every failure ends here: the fetch, the binding, or a missing selection. The
+            ' message includes ex.Message, so the cause is shown.
+            MessageBox.Show("ERROR: Proceso Abortado : " & ex.Message, "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
     End Sub
@@ -289,6 +289,14 @@ Partial Public Class NR720010
         CS10.Alignment = HorizontalAlignment.Left
         TableStyle1.GridColumnStyles.Add(CS10)
 
+        Dim CS14 As New DataGridTextBoxColumn
+        CS14.HeaderText = "cheque"
+        CS14.NullText = ""
+        CS14.Width = 50
+        CS14.MappingName = "cheque"
+        CS14.Alignment = HorizontalAlignment.Left
+        TableStyle1.GridColumnStyles.Add(CS14)
+
         Dim CS11 As New DataGridTextBoxColumn
         CS11.HeaderText = "periodo"
         CS11.NullText = ""
@@ -352,7 +360,7 @@ Partial Public Class NR720010
             MessageBox.Show("Importacion Terminada", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         Catch ex As Exception
-            MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("ERROR: Proceso Abortado : " & ex.Message, "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
     End Sub
@@ -565,7 +573,7 @@ Partial Public Class NR720010
             MessageBox.Show("Importacion Terminada", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         Catch ex As Exception
-            MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("ERROR: Proceso Abortado : " & ex.Message, "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
     End Sub
