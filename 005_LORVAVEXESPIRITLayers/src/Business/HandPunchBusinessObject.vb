@@ -41,7 +41,9 @@ Public Class HandPunchBusinessObject
             StartAndValidateHandPunchApplication(ConfiguracionInfo)
 
             'GetList
-            GetAndProccessTransactions(ConfiguracionInfo)
+            If Not GetAndProccessTransactions(ConfiguracionInfo) Then
+                Return False
+            End If
 
             'Descargar tarjetas
             GetTransactionFromReaders(ConfiguracionInfo)
@@ -64,7 +66,9 @@ Public Class HandPunchBusinessObject
             MyErrorLogger.WriteToEventLog("Iniciando procesamiento de Transacciones [Batch].", "Espirit", EventLogEntryType.Information)
 
             'GetList
-            GetAndProccessTransactions(ConfiguracionInfo, 1)
+            If Not GetAndProccessTransactions(ConfiguracionInfo, 1) Then
+                Return False
+            End If
 
             MyErrorLogger.WriteToEventLog("Descarga de transacciones correctamente [Batch].", "Espirit", EventLogEntryType.Information)
             Return True
@@ -296,6 +300,7 @@ Public Class HandPunchBusinessObject
 
                 Catch ex As Exception
                     CounterErr += +1
+                    MyErrorLogger.WriteToEventLog(String.Format("[ReadAndSortTransactionsFile]: linea {0} invalida [{1}]: {2}", CounterAll, LineaTransaccion, ex.Message), "Espirit", EventLogEntryType.Warning)
                 End Try
             End While
 
