@@ -101,10 +101,10 @@ Public Class CLS_EstructuraDataObject
         If row IsNot Nothing Then
             Tipo = row("data_type")
             Select Case Tipo
-                Case "numeric"
+                Case "numeric", "decimal"
                     Field = Tipo & "(" & row("numeric_precision").ToString & "," & row("numeric_scale").ToString & ")"
-                Case "nvarchar"
-                    Field = Tipo & "(" & row("character_maximum_length") & ")"
+                Case "nvarchar", "varchar", "char", "varbinary"
+                    Field = Tipo & "(" & If(row("character_maximum_length").ToString = "-1", "max", row("character_maximum_length").ToString) & ")"
                 Case Else
                     Field = Tipo
             End Select
