@@ -20,7 +20,7 @@ Public Class CLS_RelojDataObject
 
         Try
 
-            Dim ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
+            Using ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
             ConnectionDB.Open()
 
             Dim CommandDB As New SqlCommand
@@ -41,6 +41,7 @@ Public Class CLS_RelojDataObject
             CommandDB.Dispose()
 
             Return DtResultado
+            End Using
 
         Catch ex As Exception
             Throw New Exception("GetFechasRelojHistorico : " & ex.Message)
@@ -58,7 +59,7 @@ Public Class CLS_RelojDataObject
 
         Try
 
-            Dim ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
+            Using ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
             ConnectionDB.Open()
 
             Dim CommandDB As New SqlCommand
@@ -82,6 +83,7 @@ Public Class CLS_RelojDataObject
             CommandDB.Dispose()
 
             Return DtResultado
+            End Using
 
         Catch ex As Exception
             Throw New Exception("GetRegistrosRelojHistorico : " & ex.Message)
@@ -94,7 +96,7 @@ Public Class CLS_RelojDataObject
 
         Try
 
-            Dim ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
+            Using ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
             ConnectionDB.Open()
 
             Dim CommandDB As New SqlCommand
@@ -117,6 +119,7 @@ Public Class CLS_RelojDataObject
             ' The procedure's result set is read and discarded. The method always returns 0, and
             ' failure is reported only by the exception.
             Return 0
+            End Using
 
         Catch ex As Exception
             Throw New Exception("CreaRegistrosRelojHistorico : " & ex.Message)
@@ -133,7 +136,7 @@ Public Class CLS_RelojDataObject
 
         Try
 
-            Dim ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
+            Using ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
             ConnectionDB.Open()
 
             Dim CommandDB As New SqlCommand
@@ -152,6 +155,7 @@ Public Class CLS_RelojDataObject
             CommandDB.Dispose()
 
             Return 0
+            End Using
 
         Catch ex As Exception
             Throw New Exception("RegresarRegistrosRelojHistorico : " & ex.Message)
@@ -168,7 +172,7 @@ Public Class CLS_RelojDataObject
 
         Try
 
-            Dim ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
+            Using ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
             ConnectionDB.Open()
 
             Dim CommandDB As New SqlCommand
@@ -187,6 +191,7 @@ Public Class CLS_RelojDataObject
             CommandDB.Dispose()
 
             Return 0
+            End Using
 
         Catch ex As Exception
             Throw New Exception("DepurarRegistrosRelojHistorico : " & ex.Message)
@@ -205,7 +210,7 @@ Public Class CLS_RelojDataObject
 
         Try
 
-            Dim ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
+            Using ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
             ConnectionDB.Open()
 
             Dim CommandDB As New SqlCommand
@@ -224,6 +229,7 @@ Public Class CLS_RelojDataObject
             CommandDB.Dispose()
 
             Return DtResultado
+            End Using
 
         Catch ex As Exception
             Throw New Exception("GetCatalogoLectores : " & ex.Message)
@@ -236,7 +242,7 @@ Public Class CLS_RelojDataObject
 
         Try
 
-            Dim ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
+            Using ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
             ConnectionDB.Open()
 
             Dim CommandDB As New SqlCommand
@@ -256,6 +262,7 @@ Public Class CLS_RelojDataObject
             CommandDB.Dispose()
 
             Return DtResultado
+            End Using
 
         Catch ex As Exception
             Throw New Exception("GetCatalogoCompaniasPfl : " & ex.Message)
@@ -553,6 +560,7 @@ Public Class CLS_RelojDataObject
                 RelojInfo.Origen_Operacion = CType(row.Item("ORIGEN_OPERACION"), Integer)
                 RelojInfo.Transfer_auto = CType(row.Item("TRANSFER_AUTO"), String)
                 RelojInfo.Transfer_Horas = CType(row.Item("TRANSFER_HORAS"), Integer)
+                RelojInfo.Horario_Nocturno = CType(row.Item("HORARIO_NOCTURNO"), Date)
 
                 Return RelojInfo
             End If
@@ -583,6 +591,7 @@ Public Class CLS_RelojDataObject
                 RelojInfo.ToleranciaRetardo = CType(row.Item("tolerancia_retardo"), Integer)
                 RelojInfo.RetardosFalta = CType(row.Item("ret_para_falta"), Integer)
                 RelojInfo.TiempoEntreChecada = CType(row.Item("tiempo_entre_chk"), Integer)
+                RelojInfo.ClaveEmpresa = row.Item("CLAVE_EMPRESA").ToString
                 RelojInfo.ClaveAusentismos = row.Item("CLAVE_AUSENTISMO").ToString
                 RelojInfo.ClaveRetardos = row.Item("CLAVE_RETARDOS").ToString
                 RelojInfo.ClaveHorasExtras = row.Item("CLAVE_HRS_EXTRA").ToString
@@ -997,7 +1006,7 @@ Public Class CLS_RelojDataObject
 
             ' Each worker returns every row sharing their maximum fecha, so exact ties produce
             ' more than one row per worker.
-            StrSql = "SELECT t1.* FROM dbTBCHECA t1 WHERE t1.fecha=(SELECT MAX(t2.fecha) FROM dbTBCHECA t2 WHERE (t2.CLAVE_TRABAJADOR=t1.CLAVE_TRABAJADOR)) --and (t1.fecha<@fecha) ORDER BY t1.CLAVE_TRABAJADOR"
+            StrSql = "SELECT t1.* FROM dbTBCHECA t1 WHERE t1.fecha=(SELECT MAX(t2.fecha) FROM dbTBCHECA t2 WHERE (t2.CLAVE_TRABAJADOR=t1.CLAVE_TRABAJADOR)) /*and (t1.fecha<@fecha)*/ ORDER BY t1.CLAVE_TRABAJADOR"
             Return ExecuteDatatable(StrSql, Nothing, Nothing)
         Catch ex As Exception
             Throw New Exception("GetLastCheckInCkeckOut" & ex.Message)
@@ -1130,7 +1139,7 @@ Public Class CLS_RelojDataObject
 
         Try
 
-            Dim ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
+            Using ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
             ConnectionDB.Open()
 
             Dim CommandDB As New SqlCommand
@@ -1154,6 +1163,7 @@ Public Class CLS_RelojDataObject
             CommandDB.Dispose()
 
             Return DtResultado
+            End Using
 
         Catch ex As Exception
             Throw New Exception("GetMovimientosDiaRelojChecador : " & ex.Message)
@@ -1168,7 +1178,7 @@ Public Class CLS_RelojDataObject
 
         Try
 
-            Dim ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
+            Using ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
             ConnectionDB.Open()
 
             Dim CommandDB As New SqlCommand
@@ -1190,6 +1200,7 @@ Public Class CLS_RelojDataObject
             CommandDB.Dispose()
 
             Return DtResultado
+            End Using
 
         Catch ex As Exception
             Throw New Exception("GetMovimientosDiaRelojChecador_Cap : " & ex.Message)
@@ -1434,7 +1445,7 @@ Public Class CLS_RelojDataObject
 
         Try
 
-            Dim ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
+            Using ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
             ConnectionDB.Open()
 
             Dim CommandDB As New SqlCommand
@@ -1459,6 +1470,7 @@ Public Class CLS_RelojDataObject
             CommandDB.Dispose()
 
             Return DtResultado
+            End Using
 
         Catch ex As Exception
             Throw New Exception("DAL.LoadTransferencia : " & ex.Message)
@@ -1473,7 +1485,7 @@ Public Class CLS_RelojDataObject
 
         Try
 
-            Dim ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
+            Using ConnectionDB As New SqlConnection(CONFIG.SystemConnectionString.Trim)
             ConnectionDB.Open()
 
             Dim CommandDB As New SqlCommand
@@ -1498,6 +1510,7 @@ Public Class CLS_RelojDataObject
             CommandDB.Dispose()
 
             Return DtResultado
+            End Using
 
         Catch ex As Exception
             Throw New Exception("DAL.TransferenciaChecadas : " & ex.Message)
