@@ -36,13 +36,13 @@ Public Class CLS_TrabajadorDataObject
             ' this.
             If (Not (t) Is Nothing AndAlso t.Rows.Count > 0) Then
                 Result = New CLS_TrabajadorInfo()
-                ' CStr and CType throw InvalidCastException on DBNull, so cve107, txt91–txt93
-                ' and fha90 must be non-null in the row. That exception reaches the Catch
-                ' below.
+                ' CStr and CType throw InvalidCastException on DBNull, so cve107 and fha90
+                ' must be non-null in the row; null name parts txt91–txt93 become empty
+                ' strings. That exception reaches the Catch below.
                 Result.Clave = CStr(t.Rows(0)("cve107"))
-                Result.Paterno = CStr(t.Rows(0)("txt91"))
-                Result.Materno = CStr(t.Rows(0)("txt92"))
-                Result.Nombre = CStr(t.Rows(0)("txt93"))
+                Result.Paterno = Convert.ToString(t.Rows(0)("txt91"))
+                Result.Materno = Convert.ToString(t.Rows(0)("txt92"))
+                Result.Nombre = Convert.ToString(t.Rows(0)("txt93"))
                 Result.FechaIngreso = CType(t.Rows(0)("fha90"), Date)
                 Result.FechaNacimiento = CType(t.Rows(0)("fha90"), Date)
                 ' ClaveTurno is always a single space here and is never read from the row.
