@@ -68,6 +68,7 @@ Public Class RelojServiceConfiguracionDataObject
             ConfigurationDataTable.WriteXml(configurationFile)
         Catch ex As Exception
             MyErrorLogger.WriteToEventLog(String.Format("EspiritReloj error al guardar configuración: {0}", ex.Message), "Espirit", EventLogEntryType.Error, "Application")
+            Return -1
         End Try
     End Function
 
