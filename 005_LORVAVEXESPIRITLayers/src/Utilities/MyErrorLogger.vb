@@ -26,6 +26,8 @@ Namespace Utilities
 
             Catch Ex As Exception
                 Return False
+            Finally
+                objEventLog.Dispose()
             End Try
         End Function
 
