@@ -238,7 +238,7 @@ Public Class CLS_ImportNomiva_BAL
                     ' UUID and FechaTimbrado both come from the first TimbreFiscalDigital row and
                     ' are stored as text.
                     rowReciboNomina("UUID") = DsXmlSerie.Tables("TimbreFiscalDigital").Rows(0)("UUID").ToString()
-                    rowReciboNomina("SATSello") = objComprobante.Serie
+                    rowReciboNomina("SATSello") = DsXmlSerie.Tables("TimbreFiscalDigital").Rows(0)("SelloSAT").ToString()
                     rowReciboNomina("NoCertificado") = objComprobante.NoCertificado
                     rowReciboNomina("FechaTimbrado") = DsXmlSerie.Tables("TimbreFiscalDigital").Rows(0)("FechaTimbrado").ToString()
                     rowReciboNomina("Subtotal") = objComprobante.SubTotal
@@ -292,17 +292,19 @@ Public Class CLS_ImportNomiva_BAL
                         nameJoin.AddRange(objComprobante.Receptor.Nombre.Split(" "))
                         LenghtPosition = nameJoin.Count - 1
 
-                        ' Needs at least two words. With one word LenghtPosition is 0, the index
-                        ' -1 throws, and the outer Catch ends the whole call.
-                        rowReciboNomina("ApellidoP") = nameJoin(LenghtPosition - 1)
-                        rowReciboNomina("ApellidoM") = nameJoin(LenghtPosition)
-                        ' Both calls use the same index: after the first removal the last word
-                        ' shifts down into that slot. With 4 words LenghtPosition is 3, so
-                        ' removing index 2 twice drops words 3 and 4 and leaves the first two for
-                        ' SNombre.
-                        nameJoin.RemoveAt(LenghtPosition - 1)
-                        nameJoin.RemoveAt(LenghtPosition - 1)
-                        rowReciboNomina("SNombre") = String.Join(" ", nameJoin)
+                        ' Needs at least two words. With one word LenghtPosition is 0 and the
+                        ' ApellidoP, ApellidoM and SNombre columns are left unset.
+                        If LenghtPosition > 0 Then
+                            rowReciboNomina("ApellidoP") = nameJoin(LenghtPosition - 1)
+                            rowReciboNomina("ApellidoM") = nameJoin(LenghtPosition)
+                            ' Both calls use the same index: after the first removal the last word
+                            ' shifts down into that slot. With 4 words LenghtPosition is 3, so
+                            ' removing index 2 twice drops words 3 and 4 and leaves the first two for
+                            ' SNombre.
+                            nameJoin.RemoveAt(LenghtPosition - 1)
+                            nameJoin.RemoveAt(LenghtPosition - 1)
+                            rowReciboNomina("SNombre") = String.Join(" ", nameJoin)
+                        End If
 
                     End If
 
@@ -557,7 +559,7 @@ Public Class CLS_ImportNomiva_BAL
                     rowReciboNomina("Folio") = objComprobante.Folio
                     rowReciboNomina("Fecha") = objComprobante.Fecha
                     rowReciboNomina("UUID") = DsXmlSerie.Tables("TimbreFiscalDigital").Rows(0)("UUID").ToString()
-                    rowReciboNomina("SATSello") = objComprobante.Serie
+                    rowReciboNomina("SATSello") = DsXmlSerie.Tables("TimbreFiscalDigital").Rows(0)("SelloSAT").ToString()
                     rowReciboNomina("NoCertificado") = objComprobante.NoCertificado
                     rowReciboNomina("FechaTimbrado") = DsXmlSerie.Tables("TimbreFiscalDigital").Rows(0)("FechaTimbrado").ToString()
                     rowReciboNomina("Subtotal") = objComprobante.SubTotal
@@ -585,11 +587,13 @@ Public Class CLS_ImportNomiva_BAL
                         nameJoin.AddRange(objComprobante.Receptor.Nombre.Split(" "))
                         LenghtPosition = nameJoin.Count - 1
 
-                        rowReciboNomina("ApellidoP") = nameJoin(LenghtPosition - 1)
-                        rowReciboNomina("ApellidoM") = nameJoin(LenghtPosition)
-                        nameJoin.RemoveAt(LenghtPosition - 1)
-                        nameJoin.RemoveAt(LenghtPosition - 1)
-                        rowReciboNomina("SNombre") = String.Join(" ", nameJoin)
+                        If LenghtPosition > 0 Then
+                            rowReciboNomina("ApellidoP") = nameJoin(LenghtPosition - 1)
+                            rowReciboNomina("ApellidoM") = nameJoin(LenghtPosition)
+                            nameJoin.RemoveAt(LenghtPosition - 1)
+                            nameJoin.RemoveAt(LenghtPosition - 1)
+                            rowReciboNomina("SNombre") = String.Join(" ", nameJoin)
+                        End If
 
                     End If
 
@@ -1143,7 +1147,7 @@ Public Class CLS_ImportNomiva_BAL
                     rowReciboNomina("Folio") = objComprobante.Folio
                     rowReciboNomina("Fecha") = objComprobante.Fecha
                     rowReciboNomina("UUID") = DsXmlSerie.Tables("TimbreFiscalDigital").Rows(0)("UUID").ToString()
-                    rowReciboNomina("SATSello") = objComprobante.Serie
+                    rowReciboNomina("SATSello") = DsXmlSerie.Tables("TimbreFiscalDigital").Rows(0)("SelloSAT").ToString()
                     rowReciboNomina("NoCertificado") = objComprobante.NoCertificado
                     rowReciboNomina("FechaTimbrado") = DsXmlSerie.Tables("TimbreFiscalDigital").Rows(0)("FechaTimbrado").ToString()
                     rowReciboNomina("Subtotal") = objComprobante.SubTotal
@@ -1189,11 +1193,13 @@ Public Class CLS_ImportNomiva_BAL
                         nameJoin.AddRange(objComprobante.Receptor.Nombre.Split(" "))
                         LenghtPosition = nameJoin.Count - 1
 
-                        rowReciboNomina("ApellidoP") = nameJoin(LenghtPosition - 1)
-                        rowReciboNomina("ApellidoM") = nameJoin(LenghtPosition)
-                        nameJoin.RemoveAt(LenghtPosition - 1)
-                        nameJoin.RemoveAt(LenghtPosition - 1)
-                        rowReciboNomina("SNombre") = String.Join(" ", nameJoin)
+                        If LenghtPosition > 0 Then
+                            rowReciboNomina("ApellidoP") = nameJoin(LenghtPosition - 1)
+                            rowReciboNomina("ApellidoM") = nameJoin(LenghtPosition)
+                            nameJoin.RemoveAt(LenghtPosition - 1)
+                            nameJoin.RemoveAt(LenghtPosition - 1)
+                            rowReciboNomina("SNombre") = String.Join(" ", nameJoin)
+                        End If
 
                     End If
 
@@ -1391,7 +1397,7 @@ Public Class CLS_ImportNomiva_BAL
                     rowReciboNomina("Folio") = objComprobante.Folio
                     rowReciboNomina("Fecha") = objComprobante.Fecha
                     rowReciboNomina("UUID") = DsXmlSerie.Tables("TimbreFiscalDigital").Rows(0)("UUID").ToString()
-                    rowReciboNomina("SATSello") = objComprobante.Serie
+                    rowReciboNomina("SATSello") = DsXmlSerie.Tables("TimbreFiscalDigital").Rows(0)("SelloSAT").ToString()
                     rowReciboNomina("NoCertificado") = objComprobante.NoCertificado
                     rowReciboNomina("FechaTimbrado") = DsXmlSerie.Tables("TimbreFiscalDigital").Rows(0)("FechaTimbrado").ToString()
                     rowReciboNomina("Subtotal") = objComprobante.SubTotal
@@ -1423,11 +1429,13 @@ Public Class CLS_ImportNomiva_BAL
                         nameJoin.AddRange(objComprobante.Receptor.Nombre.Split(" "))
                         LenghtPosition = nameJoin.Count - 1
 
-                        rowReciboNomina("ApellidoP") = nameJoin(LenghtPosition - 1)
-                        rowReciboNomina("ApellidoM") = nameJoin(LenghtPosition)
-                        nameJoin.RemoveAt(LenghtPosition - 1)
-                        nameJoin.RemoveAt(LenghtPosition - 1)
-                        rowReciboNomina("SNombre") = String.Join(" ", nameJoin)
+                        If LenghtPosition > 0 Then
+                            rowReciboNomina("ApellidoP") = nameJoin(LenghtPosition - 1)
+                            rowReciboNomina("ApellidoM") = nameJoin(LenghtPosition)
+                            nameJoin.RemoveAt(LenghtPosition - 1)
+                            nameJoin.RemoveAt(LenghtPosition - 1)
+                            rowReciboNomina("SNombre") = String.Join(" ", nameJoin)
+                        End If
 
                     End If
 
@@ -1505,6 +1513,7 @@ Public Class CLS_ImportNomiva_BAL
                                                     rowComplemento("FechaInicioRelLaboral") = att.Value
                                                 Case "Antiguedad".ToLower
                                                     'Error en SAT su nombre
+                                                    rowComplemento("Antiguedad") = att.Value
                                                 Case "Antigüedad".ToLower
                                                     rowComplemento("Antiguedad") = att.Value
                                                 Case "TipoContrato".ToLower
@@ -1817,7 +1826,7 @@ Public Class CLS_ImportNomiva_BAL
         If ConfigInvertInfo.Origin.Equals("XML") Then
             If ConfigInvertInfo.MoveFile Then
                 For Each subdir As String In Directory.GetDirectories(Path.Combine(ConfigInvertInfo.OutputPath, keyDirectorio))
-                    Directory.Move(subdir, Path.Combine(ConfigInvertInfo.OutputPath, keyDirectorio))
+                    Directory.Move(subdir, Path.Combine(ConfigInvertInfo.OutputPath, Path.GetFileName(subdir)))
                 Next
             End If
         End If
