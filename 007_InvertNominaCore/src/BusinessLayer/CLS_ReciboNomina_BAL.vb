@@ -983,7 +983,7 @@ Namespace BusinessLayer
                 Dim oTable As DataTable = NominaDAL.GetResumeLayout(Type, CveConcepto, Anio, Mes, CveEmpleado)
                 CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "OPENLAYOUT", .TableValue = oTable, .StrValue = CveConcepto})
             Catch ex As Exception
-
+                CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "ERROR", .MssgGral = "Error", .MssgError = ex.Message})
             End Try
         End Sub
         Public Sub GetResumeTimbrado(ByVal CallBack As CLS_BackgroundCallBack, ByVal Anio As Int32, ByVal Mes As Int32)
@@ -994,7 +994,7 @@ Namespace BusinessLayer
                 Dim oTable As DataTable = NominaDAL.GetResumeTimbrado(Anio, Mes)
                 CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "OPENTOTALES", .TableValue = oTable})
             Catch ex As Exception
-
+                CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "ERROR", .MssgGral = "Error", .MssgError = ex.Message})
             End Try
         End Sub
         Public Sub GetResumeDETTimbrado(ByVal CallBack As CLS_BackgroundCallBack, ByVal Anio As Int32, ByVal Mes As Int32)
@@ -1005,7 +1005,7 @@ Namespace BusinessLayer
                 Dim oTable As DataTable = NominaDAL.GetResumeDETTimbrado(Anio, Mes)
                 CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "OPENRESUME", .TableValue = oTable})
             Catch ex As Exception
-
+                CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "ERROR", .MssgGral = "Error", .MssgError = ex.Message})
             End Try
         End Sub
         Public Sub GetNominaPorEmpleadoMes(ByVal CallBack As CLS_BackgroundCallBack, ByVal Anio As Int32, ByVal Mes As Int32, NumEmpleado As String, TipoConcepto As String, CveConcepto As String)
@@ -1016,7 +1016,7 @@ Namespace BusinessLayer
                 Dim oTable As DataTable = NominaDAL.GetNominaPorEmpleado(Anio, Mes, NumEmpleado, TipoConcepto, CveConcepto)
                 CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "OPENRESUMEXML", .TableValue = oTable})
             Catch ex As Exception
-
+                CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "ERROR", .MssgGral = "Error", .MssgError = ex.Message})
             End Try
         End Sub
         Public Function getXMLPorEmpleado(NumEmpleado As String, Anio As Integer, UUID As String) As DataTable
@@ -1036,7 +1036,7 @@ Namespace BusinessLayer
                 Dim oTable As DataTable = NominaDAL.getTotNom(Mes, Anio, SoloTotales, ConViaticos)
                 CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "OPENTOTNOM", .TableValue = oTable})
             Catch ex As Exception
-
+                CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "ERROR", .MssgGral = "Error", .MssgError = ex.Message})
             End Try
         End Sub
 
@@ -1048,7 +1048,7 @@ Namespace BusinessLayer
                 Dim oTable As DataTable = NominaDAL.getISREmpleados(Anio, Mes)
                 CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "OPENISREMP", .TableValue = oTable})
             Catch ex As Exception
-
+                CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "ERROR", .MssgGral = "Error", .MssgError = ex.Message})
             End Try
         End Sub
 
