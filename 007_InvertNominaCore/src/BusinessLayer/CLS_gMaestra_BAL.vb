@@ -95,9 +95,9 @@ Namespace BusinessLayer
 
               Else
 
-                Dim SqlConnection = New SqlClient.SqlConnection(CONFIG.SystemConnectionString)
+                Using SqlConnection As New SqlClient.SqlConnection(CONFIG.SystemConnectionString)
                 SqlConnection.Open()
-                Dim Command As SqlClient.SqlCommand = SqlConnection.CreateCommand()
+                Using Command As SqlClient.SqlCommand = SqlConnection.CreateCommand()
                 ' One connection and command are reused for every migration call. The timeout is
                 ' in seconds.
                 Command.CommandTimeout = 9999
@@ -143,11 +143,11 @@ Namespace BusinessLayer
 
                       ' Validation runs on a pool thread, but Wait blocks until it finishes, so
                       ' pages are handled strictly one after another and dt is not replaced while
-                      ' still in use. A failure inside the task arrives wrapped in an
-                      ' AggregateException.
+                      ' still in use. A failure inside the task is rethrown as it was
+                      ' raised.
                       Task.Factory.StartNew(Sub()
                                               GImportNomina.GetRecibosValidateAndImport(dt)
-                                            End Sub).Wait()
+                                            End Sub).GetAwaiter().GetResult()
 
                       CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "ProcessOnRow", .IntValue = RowsAcumuladas})
                       CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "UPDATEROW", .MssgGral = $"Migrando Nómina | {Periodo} | Página {ITERA}/{VECES_ITERACION} | {FILAS_POR_ITERA} registros"})
@@ -183,7 +183,7 @@ Namespace BusinessLayer
 
                     Task.Factory.StartNew(Sub()
                                             GImportNomina.GetRecibosValidateAndImport(dt)
-                                          End Sub).Wait()
+                                          End Sub).GetAwaiter().GetResult()
 
                     CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "ProcessOnRow", .IntValue = RowsAcumuladas})
                     CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "UPDATEROW", .MssgGral = $"Migrando Nómina | {Periodo} | {FilasPeriodo} registros"})
@@ -208,6 +208,8 @@ Namespace BusinessLayer
                 dtCountEmp.Dispose()
                 Command.Dispose()
                 SqlConnection.Close()
+                End Using
+                End Using
                 CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "FIN", .BoolValue = InvertConfigInfo.ProcessAutomatic, .MssgGral = "Procesando", .MssgDet = "Cargando..."})
               End If
             End If
@@ -230,7 +232,7 @@ Namespace BusinessLayer
 
     ''' <summary>
     ''' The ByRef outputs receive the staging totals plus Old_Empleados and Old_Recibos. The local
-    ''' InvertConfigInfo hides the field, so BoolValue carries a new instance's ProcessAutomatic.
+    ''' InvertConfigInfo hides the field, so BoolValue reads the field's ProcessAutomatic through Me.
     ''' </summary>
     Sub totalesAcumulados(ByRef emplados1 As Integer, ByRef Recibos1 As Integer, ByVal TypeReporte As Boolean, ByVal total As Integer, ByVal Old_Empleados As Integer, ByVal Old_Recibos As Integer)
       Dim InvertConfigInfo As New CLS_InvertConfig_INFO
@@ -251,7 +253,7 @@ Namespace BusinessLayer
         emplados1 = DictionaryList(0).Value
         Recibos1 = DictionaryList(1).Value
 
-        CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "LOADDATA", .TableValue = dtTotalesPrevio, .DictionaryList = DictionaryList, .BoolValue = InvertConfigInfo.ProcessAutomatic})
+        CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "LOADDATA", .TableValue = dtTotalesPrevio, .DictionaryList = DictionaryList, .BoolValue = Me.InvertConfigInfo.ProcessAutomatic})
 
       Catch ex As Exception
         CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "ERROR", .MssgError = ex.Message, .MssgGral = "Procesando", .MssgDet = "Cargando..."})
