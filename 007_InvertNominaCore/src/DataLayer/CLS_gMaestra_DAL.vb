@@ -135,10 +135,10 @@ Public Class CLS_gMaestra_DAL
                 WhereCFDIVerision = String.Format("AND GM.VERSIONSAT = '{0}'", VersionCFDI.Replace("'", "''"))
             End If
 
-            Dim sqlConnection = New SqlConnection(ConnectionString)
+            Using sqlConnection = New SqlConnection(ConnectionString)
             sqlConnection.Open()
 
-            Dim sqlCommand = sqlConnection.CreateCommand()
+            Using sqlCommand = sqlConnection.CreateCommand()
 
             ' CommandTimeout is in seconds, so each query gets 30 minutes.
             sqlCommand.CommandTimeout = 1800
@@ -191,6 +191,8 @@ Public Class CLS_gMaestra_DAL
 
             sqlCommand.Dispose()
             sqlConnection.Close()
+            End Using
+            End Using
 
             Return dt
 
