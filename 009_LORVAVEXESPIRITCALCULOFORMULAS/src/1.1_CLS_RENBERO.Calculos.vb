@@ -96,6 +96,7 @@ Partial Public Class CLS_RENBERO : Implements I_FORMULARIO
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
 
     End Sub
