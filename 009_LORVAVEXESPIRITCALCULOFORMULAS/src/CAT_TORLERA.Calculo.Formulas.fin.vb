@@ -270,9 +270,8 @@ Public Class CLS_TORLERA_fin : Inherits CLS_TORLERA
                         Dim DiasPrestacion As Double
                         ' F09 uses whole years of service with a floor of 1.
                         DiasIngreso = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        ' Storing the Double quotient in an Integer rounds it. 548 days give 1.50,
-                        ' which rounds to 2.
-                        DiasIngreso = DiasIngreso / 365
+                        ' Integer division truncates the quotient. 548 days give 1.
+                        DiasIngreso = DiasIngreso \ 365
                         DiasIngreso = Convert.ToInt32(Decimal.Truncate(DiasIngreso))
                         DiasIngreso = IIf(DiasIngreso <= 0, 1, DiasIngreso)
                         DiasPrestacion = 0
@@ -397,9 +396,9 @@ Public Class CLS_TORLERA_fin : Inherits CLS_TORLERA
                         Dim pVacaciones As Double
                         Dim ImporteVacaiones As Double
 
-                        ' The year comes from the system clock, not from FechaBaja. Hires within
+                        ' The year comes from FechaBaja. Hires within
                         ' that year start at their hire date.
-                        mFechaInicioCalculo = CDate("01/01/" + Date.Now.Year.ToString)
+                        mFechaInicioCalculo = CDate("01/01/" + mFINIQUITO.FechaBaja.Year.ToString)
                         If mFINIQUITO.FechaIngreso >= mFechaInicioCalculo Then
                             mFechaInicioCalculo = mFINIQUITO.FechaIngreso
                         End If
@@ -445,7 +444,7 @@ Public Class CLS_TORLERA_fin : Inherits CLS_TORLERA
                         ' DiasPrestacion is an Integer, so a fractional AGUINALDO_DIF is rounded.
                         Dim DiasPrestacion As Integer
                         DiasVacacionesT = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        DiasVacacionesT = DiasVacacionesT / 365
+                        DiasVacacionesT = DiasVacacionesT \ 365
                         DiasVacacionesT = Convert.ToInt32(Decimal.Truncate(DiasVacacionesT))
                         DiasVacacionesT = IIf(DiasVacacionesT <= 0, 1, DiasVacacionesT)
                         DiasPrestacion = 0
@@ -471,7 +470,7 @@ Public Class CLS_TORLERA_fin : Inherits CLS_TORLERA
                     .Item("EX30").Total = TopeExento
                     .Item("30").Exento = TopeExento
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < TopeExento And TopeExento > 0 Then
+                ElseIf .Item("30").Total <= TopeExento And TopeExento > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -514,8 +513,8 @@ Public Class CLS_TORLERA_fin : Inherits CLS_TORLERA
                             .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -530,8 +529,8 @@ Public Class CLS_TORLERA_fin : Inherits CLS_TORLERA
                             .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * .Cap3
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * .Cap3
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * .Cap3
@@ -577,7 +576,7 @@ Public Class CLS_TORLERA_fin : Inherits CLS_TORLERA
                             DiasIndemn = mFINIQUITO.AntiguedadDias / 365
                         End If
 
-                        .Item("32A").Cap1 = DiasIndemn * (mTRABAJADOR.Antiguedad * 365)
+                        .Item("32A").Cap1 = DiasIndemn * 20
                         .Item("32A").Total = mTRABAJADOR.SueldoDiario * .Item("32A").Cap1
                     End If
 
@@ -594,7 +593,7 @@ Public Class CLS_TORLERA_fin : Inherits CLS_TORLERA
                             DiasIndemn = mFINIQUITO.AntiguedadDias / 365
                         End If
 
-                        .Item("32A").Cap1 = DiasIndemn * (mTRABAJADOR.Antiguedad * 365)
+                        .Item("32A").Cap1 = DiasIndemn * 20
                         .Item("32A").Total = mTRABAJADOR.SueldoDiario * .Item("32A").Cap1
 
                     End If
@@ -845,7 +844,7 @@ Public Class CLS_TORLERA_fin : Inherits CLS_TORLERA
                 .Item("45").Total = Valor
                 If .Item("45").Capturado Then
                     Valor = .Item("45").Cap1
-                    Valor = .Item("45").Cap2
+                    If .Item("45").Cap2 <> 0 Then Valor = .Item("45").Cap2
                 Else
                     Dim mFactor As Double
                     ' Worker types starting with "S" use ValesDespensaSp. All others use
@@ -946,7 +945,7 @@ Public Class CLS_TORLERA_fin : Inherits CLS_TORLERA
                         .Total = 0
                     End If
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -1023,7 +1022,7 @@ Public Class CLS_TORLERA_fin : Inherits CLS_TORLERA
                     If mSALDOS.Item("54") IsNot Nothing Then
                         ' Both fund balances plus twice the current 42, minus what 54B already
                         ' returned this year. 5000 + 5000 + 400 - 0 = 10400.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - PercepcionAnual
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + (mCONCEPTOS.Item("42").Total * 2) - PercepcionAnual
                     End If
                 End If
             End With
@@ -1482,8 +1481,8 @@ Public Class CLS_TORLERA_fin : Inherits CLS_TORLERA
                 End If
 
 
-                Dim sFilterAusentismos As String = "(cve146='" + mTRAB.Clave.Trim + "')"
-                ' Each gdtFALTAS row for the worker counts as one day.
+                Dim sFilterAusentismos As String = "(cve146='" + mTRAB.Clave.Trim + "') and (fha194>='" + Format(FechaInicial, "dd/MM/yyyy") + "' and fha194<='" + Format(FechaFinal, "dd/MM/yyyy") + "')"
+                ' Each gdtFALTAS row for the worker in the window counts as one day.
                 Dias = gdtFALTAS.Select(sFilterAusentismos).Length
 
                 'Nivelando al 10/08/21
