@@ -508,12 +508,12 @@ Partial Public Class CLS_ALDEVIA
                             Dim vMontoExento As Double, VExcento As Double
                             ' A hire date equal to the Date default falls back to FechaAlta.
                             Dim FechaIngreso As Date = IIf(mTRABAJADOR.FechaIngreso = #12:00:00 AM#, mTRABAJADOR.FechaAlta, mTRABAJADOR.FechaIngreso)
-                            ' This year's anniversary is rebuilt as a day/month/year string
-                            ' from the hire date and the system clock's year, not the
-                            ' period's, and parsed under the current culture. A hire date of
-                            ' 29 February makes CDate throw in a non-leap year, which ends in
-                            ' the Catch below with nothing posted.
-                            If FechaIngreso < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= CDate(FechaIngreso.Day.ToString & "/" & FechaIngreso.Month.ToString & "/" & Now.Year) And mPERIODO.FechaFinal >= CDate(FechaIngreso.Day.ToString & "/" & FechaIngreso.Month.ToString & "/" & Now.Year) Then
+                            ' The anniversary checked is the last one on or before the
+                            ' period's end, taken from the period's dates. A hire date of
+                            ' 29 February falls on 28 February in a non-leap year.
+                            Dim vAniversario As Date = FechaIngreso.AddYears(mPERIODO.FechaFinal.Year - FechaIngreso.Year)
+                            If vAniversario > mPERIODO.FechaFinal Then vAniversario = vAniversario.AddYears(-1)
+                            If FechaIngreso < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= vAniversario And mPERIODO.FechaFinal >= vAniversario Then
 
                                 ' Seniority counts days from hire to two months before the
                                 ' period start, divided by 365, truncated, plus one, so the
