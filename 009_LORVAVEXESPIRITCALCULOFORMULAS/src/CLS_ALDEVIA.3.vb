@@ -235,9 +235,9 @@ Partial Public Class CLS_ALDEVIA
                 Else
                     '-------- REGLA CORPORATIVA : SI INGRESO DESPUES DE ENERO, SE LE PAGA DESDE SU FECHA DE ALTA
 
-                    Dim WrnFechaInicial As Date = CDate("01/01/" & Date.Now.Year.ToString)   ' ENERO DEL ANIO ACTUAL
-                    ' The year comes from the system clock, not from mPERIODO, so the start
-                    ' date depends on when the run happens. A hire date on or after Jan 1
+                    Dim WrnFechaInicial As Date = CDate("01/01/" & mTRABAJADOR.FechaBaja.Year.ToString)   ' ENERO DEL ANIO DE BAJA
+                    ' The year comes from the termination date, so the start date is January 1
+                    ' of the year the worker left. A hire date on or after Jan 1
                     ' replaces it.
                     If mTRABAJADOR.FechaIngreso >= WrnFechaInicial Then
                         WrnFechaInicial = mTRABAJADOR.FechaIngreso
