@@ -196,10 +196,10 @@ Partial Public Class CLS_ALDEVIA
             ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Try
             With mCONCEPTOS
-                ' The check reads Cap1 of concept 62, while the amount assigned comes from concept
-                ' 63.
+                ' The check reads Cap1 of concept 62, and the amount assigned comes from the same
+                ' concept.
                 If .Item("62").Cap1 <> 0 Then
-                    .Item("62").Total = .Item("63").Cap1
+                    .Item("62").Total = .Item("62").Cap1
                 Else
                     .Item("62").Total = 0
                 End If
