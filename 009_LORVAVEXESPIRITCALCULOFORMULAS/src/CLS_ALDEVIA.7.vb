@@ -476,9 +476,10 @@ Partial Public Class CLS_ALDEVIA : Implements I_FORMULARIO
         Try
             With mCONCEPTOS
                 Dim mAGUI As Double
-                ' DateDiff by year counts calendar-year boundaries crossed, plus 1. A December
-                ' hire with a period ending the next January is looked up as seniority 2.
+                ' Seniority is the completed years of service, plus 1. A December hire with a
+                ' period ending the next January is looked up as seniority 1.
                 mDiasAnitg = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+                If DateAdd(DateInterval.Year, mDiasAnitg - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mDiasAnitg -= 1
                 mROW = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mDiasAnitg & "'")
                 ' With no matching seniority row the bonus stays 0, and 0 is still written to the
                 ' total.
@@ -508,6 +509,7 @@ Partial Public Class CLS_ALDEVIA : Implements I_FORMULARIO
                 ' This repeats the PROAG calculation but writes to AGUI, so changes to one must be
                 ' copied to the other.
                 mDiasAnitg = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+                If DateAdd(DateInterval.Year, mDiasAnitg - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mDiasAnitg -= 1
                 mROW = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mDiasAnitg & "'")
                 If (mROW.Length > 0) Then
                     mROW2 = mROW(0)
@@ -530,6 +532,7 @@ Partial Public Class CLS_ALDEVIA : Implements I_FORMULARIO
             With mCONCEPTOS
                 Dim mVACA As Double
                 mDiasAnitg = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+                If DateAdd(DateInterval.Year, mDiasAnitg - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mDiasAnitg -= 1
                 mROW = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mDiasAnitg & "'")
                 If (mROW.Length > 0) Then
                     mROW2 = mROW(0)
