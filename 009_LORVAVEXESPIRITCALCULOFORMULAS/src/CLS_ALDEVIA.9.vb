@@ -2,6 +2,7 @@ Imports LORVAVEX.ESPIRIT.MINETRA
 Imports LORVAVEX.TOSOFT.PROCESOS.NOMINAS
 Imports LORVAVEX.NOMINAS.FORMULAS
 Imports System.Windows.Forms
+Imports System.Globalization
 
 Partial Public Class CLS_ALDEVIA
     Implements I_FORMULARIO
@@ -37,17 +38,16 @@ Partial Public Class CLS_ALDEVIA
         End If
 
 
-        ' Convert.ToDateTime parses with the current culture, so the result is right only where
-        ' day/month/year is the expected order. In a month-first culture a day of 5 in month 3
-        ' reads as the 3rd of May.
-        Dim lfAniversarioEsteAño As Date = Convert.ToDateTime(lsFecha)
+        ' The string is parsed as day/month/year with the invariant culture, so the result does
+        ' not depend on the culture the program runs under.
+        Dim lfAniversarioEsteAño As Date = Date.ParseExact(lsFecha, "d/M/yyyy", CultureInfo.InvariantCulture)
         ' The difference is in whole days from this year's anniversary to now. It is zero or
         ' negative when the anniversary is today or still ahead.
         Dim lnDias As Integer = CInt(DateDiff(DateInterval.Day, lfAniversarioEsteAño, Date.Now))
 
-        ' Only an anniversary strictly before today counts as reached. On the anniversary day
-        ' itself, last year's date is returned.
-        If lnDias > 0 Then
+        ' An anniversary today or before counts as reached; only one still ahead falls back to
+        ' last year's date.
+        If lnDias >= 0 Then
             lnUltimoAniversario = lfAniversarioEsteAño
         Else
 
@@ -65,7 +65,7 @@ Partial Public Class CLS_ALDEVIA
                 lsFecha = CStr(lnMes) & "/" & CStr(lnDia) & "/" & CStr(Date.Now.Year - 1)
             End If
 
-            lnUltimoAniversario = Convert.ToDateTime(lsFecha)
+            lnUltimoAniversario = Date.ParseExact(lsFecha, "d/M/yyyy", CultureInfo.InvariantCulture)
         End If
 
         Return lnUltimoAniversario
@@ -83,8 +83,8 @@ Partial Public Class CLS_ALDEVIA
                                  ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
                                  ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) _
            Implements I_FORMULARIO.ProcesarCalculoNomina
-        ' Any exception stops the remaining steps for this worker. It is shown and not rethrown,
-        ' so the caller gets no error back.
+        ' Any exception stops the remaining steps for this worker. It is shown and passed on to
+        ' the caller.
         Try
             ' Workers with CalcularNomina False skip every step and get only the placeholder
             ' entry.
@@ -119,6 +119,7 @@ Partial Public Class CLS_ALDEVIA
             ' MessageBox.Show blocks until the user closes it, so a batch run pauses at every
             ' failing worker.
             MessageBox.Show("CLS_ALDEVIA.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -173,6 +174,7 @@ Partial Public Class CLS_ALDEVIA
 
         Catch ex As Exception
             MessageBox.Show("CLS_ALDEVIA.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -215,6 +217,7 @@ Partial Public Class CLS_ALDEVIA
         End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -258,6 +261,7 @@ Partial Public Class CLS_ALDEVIA
 
         Catch ex As Exception
             MessageBox.Show("CLS_HYATTcc.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -290,6 +294,7 @@ Partial Public Class CLS_ALDEVIA
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
