@@ -283,6 +283,7 @@ Partial Public Class CLS_ALDEVIA
                 .Item("11").Total = 0
                 .Item("BIMS").Total = 0
                 Dim nDescansoT As New CLS_TIEMPoEXTRA
+                Dim bPrimera As Boolean = True
 
                 For Each consHE_ As CLS_TIEMPoEXTRA In mCONCEPTOSHrs
                     With consHE_
@@ -298,9 +299,10 @@ Partial Public Class CLS_ALDEVIA
                         nDescansoT.HorasExtraTotales += .HorasExtraTotales
 
                         nDescansoT.ClavePeriodo = .ClavePeriodo
-                        ' Total counts each change of Semana from one entry to the next, with
-                        ' the first entry compared against the new object's Semana.
+                        ' Total counts each change of Semana from one entry to the next. The
+                        ' first entry only sets Semana and is not counted.
                         ' ClavePeriodo and Semana end up holding the last entry's values.
+                        If bPrimera Then nDescansoT.Semana = .Semana : bPrimera = False
                         nDescansoT.Total += IIf(nDescansoT.Semana <> .Semana, 1, 0)
                         nDescansoT.Semana = .Semana
 
@@ -341,7 +343,7 @@ Partial Public Class CLS_ALDEVIA
                         If .Item("11").Cap1 <> 0 Then INTERA_ = .Item("11").Cap1
 
                         vmHE11 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, INTERA_)
-                        .Item("11").Cap1 += INTERA_
+                        .Item("11").Cap1 = INTERA_
                         .Item("11").Total += vmHE11(0)
                         .Item("PGR1").Total += vmHE11(2)
                         .Item("11").Exento = 0
@@ -362,7 +364,7 @@ Partial Public Class CLS_ALDEVIA
                         If .Item("11").Cap1 <> 0 Then
                             INTERA_ = .Item("11").Cap1
                             vmHE11 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, INTERA_)
-                            .Item("11").Cap1 += INTERA_
+                            .Item("11").Cap1 = INTERA_
                             .Item("11").Total += vmHE11(0)
                             .Item("PGR1").Total += vmHE11(2)
                             .Item("11").Exento = 0
@@ -422,6 +424,9 @@ Partial Public Class CLS_ALDEVIA
                         INTERA_ = nDescansoT.HorasExtraAnteriores - nHoras_
                         vmHE11 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, INTERA_)
                         vmID = vmHE11(0) : vmID1 = vmHE11(1) : vmID2 = vmHE11(2)
+                        .Item("11").Cap1 = INTERA_
+                        .Item("11").Total += vmHE11(0)
+                        .Item("PGR1").Total += vmHE11(2)
 
                     Else
                         INTERA_ = nDescansoT.HorasExtraAnteriores
