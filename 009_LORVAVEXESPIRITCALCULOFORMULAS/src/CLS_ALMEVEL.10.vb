@@ -147,10 +147,10 @@ Partial Public Class CLS_ALMEVEL
         Try
             Periodo = mPERIODO
             CONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years. The
+            ' Seniority counts completed years up to the period end. The
             ' +1 makes the first year 1. For example, hired in December with a period ending the
-            ' next January gives 1 + 1 = 2.
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' next January gives 0 + 1 = 1.
+            antiguedad = AntiguedadCumplida(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim rtipotrabajador As DataRow, rts() As DataRow
             Dim dvac As Integer, pprima As Double
@@ -185,7 +185,7 @@ Public Function c_AGUI_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc
         Try
             Periodo = mPERIODO
             CONCEPTOS = mCONCEPTOS
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AntiguedadCumplida(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim rtipotrabajador As DataRow, rts() As DataRow
             Dim dvac As Integer, pprima As Double
@@ -228,7 +228,7 @@ Public Function c_AGUI_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc
         Try
             Periodo = mPERIODO
             CONCEPTOS = mCONCEPTOS
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AntiguedadCumplida(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             'BUSCO LOS DIAS DE VACACIONES
 
             strQuery = "CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & antiguedad & "'"
@@ -269,7 +269,7 @@ Public Function c_PROPV_PROVISION_PRIMA_VACACIONES_(ByVal mTRABAJADOR As CLS_TRA
         Try
             Periodo = mPERIODO
             CONCEPTOS = mCONCEPTOS
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AntiguedadCumplida(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             'BUSCO LOS DIAS DE VACACIONES
 
             strQuery = "CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & antiguedad & "'"
@@ -557,12 +557,12 @@ Public Function c_DOS_POR_CIENTO_SN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                     ' comma added to the key stops key "1" from matching list entry "10,", so
                     ' every key in Conceptos2pSn must be followed by a comma, including the last
                     ' one.
-                    If InStr(gPARAMS02.Conceptos2pSn, clave) And .TipoConcepto.Trim() = "P" And .Total <> 0 And .Totaliza Then
+                    If InStr("," & gPARAMS02.Conceptos2pSn, "," & clave) And .TipoConcepto.Trim() = "P" And .Total <> 0 And .Totaliza Then
                         mCONCEPTOS("2%SN").Total += .Total * gPARAMS02._2PorcientoSobreNomina
                         mCONCEPTOS("B2%N").Total += .Total
                     End If
                     ' The IETU base adds every listed concept whatever its type or Totaliza flag.
-                    If InStr(gPARAMS02.ConceptosIETU, .Clave.Trim) Then
+                    If InStr("," & gPARAMS02.ConceptosIETU & ",", "," & .Clave.Trim & ",") Then
                         mCONCEPTOS("BIETU").Total += .Total
                     End If
                 End With
@@ -571,6 +571,12 @@ Public Function c_DOS_POR_CIENTO_SN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
             MessageBox.Show("c_DOS_POR_CIENTO_SN_ : " & ex.Message)
         End Try
 
+    End Function
+
+    Private Function AntiguedadCumplida(ByVal ingreso As Date, ByVal fecha As Date) As Integer
+        Dim anios As Integer = DateDiff(DateInterval.Year, ingreso, fecha)
+        If fecha < ingreso.AddYears(anios) Then anios -= 1
+        Return anios
     End Function
 
 End Class
