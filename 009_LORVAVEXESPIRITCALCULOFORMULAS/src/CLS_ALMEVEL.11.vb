@@ -1,6 +1,7 @@
 Option Strict Off
 Option Explicit On
 Imports System.Windows.Forms
+Imports System.Globalization
 Imports LORVAVEX.ESPIRIT.MOD_CLASES
 Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 Imports LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CALCULO_NOMINA_FUNCION
@@ -72,9 +73,7 @@ Partial Public Class CLS_ALMEVEL
                             .Item("61").InsertIncidencia(mTRABAJADOR.Clave)
                         End If
                         If .Item("50").Cap1 <> 0 Then
-                            ' Cap1 is overwritten with the reduced value, so each pass lowers it
-                            ' by the current CHEQ total again.
-                            .Item("50").Cap1 = .Item("50").Cap1 - .Item("CHEQ").Total
+                            ' Cap1 already holds the value net of CHEQ and is taken as is.
                             .Item("50").Total = .Item("50").Cap1
                             .Item("50").Capturado = True
                             .Item("50").InsertIncidencia(mTRABAJADOR.Clave)
@@ -196,13 +195,12 @@ Partial Public Class CLS_ALMEVEL
         Else
             mCadena = CStr(mMesIngreso) & "/" & CStr(mDiaIngreso) & "/" & Date.Now.Year.ToString
         End If
-        ' Convert.ToDateTime parses with the current culture, so this reads correctly only where
-        ' dates are written day/month/year.
-        mFecha1 = Convert.ToDateTime(mCadena)
+        ' The string is parsed as day/month/year whatever the current culture.
+        mFecha1 = DateTime.ParseExact(mCadena, "d/M/yyyy", CultureInfo.InvariantCulture)
         ' DateDiff counts day boundaries, so a run on the anniversary date itself gives 0 and
-        ' falls through to the previous year; only a date strictly before today counts as this
-        ' year's anniversary.
-        If CInt(DateDiff(DateInterval.Day, mFecha1, Date.Now)) > 0 Then
+        ' counts as this year's anniversary; only a date after today falls through to the
+        ' previous year.
+        If CInt(DateDiff(DateInterval.Day, mFecha1, Date.Now)) >= 0 Then
             fnUltimoAniversario = mFecha1
         Else
             If (mDiaIngreso = 2 And mMesIngreso = 29) Then
@@ -216,7 +214,7 @@ Partial Public Class CLS_ALMEVEL
             Else
                 mCadena = CStr(mMesIngreso) & "/" & CStr(mDiaIngreso) & "/" & Date.Now.Year - 1
             End If
-            fnUltimoAniversario = Convert.ToDateTime(mCadena)
+            fnUltimoAniversario = DateTime.ParseExact(mCadena, "d/M/yyyy", CultureInfo.InvariantCulture)
         End If
 
     End Function
@@ -381,8 +379,9 @@ Partial Public Class CLS_ALMEVEL
 
         Catch ex As Exception
             ' An exception that escapes a step stops the remaining steps for this worker, leaving
-            ' its concepts partly calculated.
+            ' its concepts partly calculated, and is passed on to the caller after it is shown.
             MessageBox.Show("ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -435,6 +434,7 @@ Partial Public Class CLS_ALMEVEL
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
