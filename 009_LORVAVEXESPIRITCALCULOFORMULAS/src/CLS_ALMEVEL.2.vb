@@ -133,6 +133,7 @@ Partial Public Class CLS_ALMEVEL
                             .HorasExtraAnteriores += aHorasExtra.HorasExtraAnteriores
                             .HorasExtraTotales += aHorasExtra.HorasExtraTotales
                             .HorasExtra_fijas += aHorasExtra.HorasExtra_fijas
+                            .IsSemanaTrunca = .IsSemanaTrunca Or aHorasExtra.IsSemanaTrunca
 
 
                             ' ClavePeriodo and Semana are taken from the last row merged into the
@@ -142,7 +143,7 @@ Partial Public Class CLS_ALMEVEL
 
                         End With
 
-                        mHorasExtraCollection.Add(mHorasExtra)
+                        If Not mHorasExtraCollection.Contains(mHorasExtra) Then mHorasExtraCollection.Add(mHorasExtra)
                         SemanaExt = aHorasExtra.Semana
                     Next
 
@@ -172,7 +173,7 @@ Partial Public Class CLS_ALMEVEL
                         aHorasExtra.HorasExtraDobles += IIf(aHorasExtra.HorasExtraActuales >= TopeActual, TopeActual, aHorasExtra.HorasExtraActuales)
                         aHorasExtra.HorasExtraTriples += IIf(aHorasExtra.HorasExtraActuales >= TopeActual, aHorasExtra.HorasExtraActuales - TopeActual, 0)
 
-                        If Not mHorasExtra.IsSemanaTrunca Then
+                        If Not aHorasExtra.IsSemanaTrunca Then
 
                             HrsDobles05 = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, aHorasExtra.HorasExtraDobles, 0, CInt(TopeAnterior), AcumulodoExentos)
 
@@ -391,6 +392,7 @@ Partial Public Class CLS_ALMEVEL
                     If AcumEx + Importes(3) > Tope Then
                         Importes(1) = Tope - AcumEx
                         If Importes(1) < 0 Then Importes(1) = 0
+                        Importes(2) = Importes(0) - Importes(1)
                         Importes(3) = Tope
                     Else
                         Importes(3) = AcumEx + Importes(3)
@@ -487,6 +489,7 @@ Partial Public Class CLS_ALMEVEL
                     If AcumEx + Importes(3) > Tope Then
                         Importes(1) = Tope - AcumEx
                         If Importes(1) < 0 Then Importes(1) = 0
+                        Importes(2) = Importes(0) - Importes(1)
                         Importes(3) = Tope
                     Else
                         Importes(3) = AcumEx + Importes(3)
@@ -541,6 +544,7 @@ Partial Public Class CLS_ALMEVEL
                     If AcumEx + Importes(3) > Tope Then
                         Importes(1) = Tope - AcumEx
                         If Importes(1) < 0 Then Importes(1) = 0
+                        Importes(2) = Importes(0) - Importes(1)
                         Importes(3) = Tope
                     Else
                         Importes(3) = AcumEx + Importes(3)
