@@ -422,14 +422,14 @@ Partial Public Class CLS_ALMEVEL
 
                 Else
 
-                    ' InStr does substring matching, so any department key found inside the
-                    ' NoPagaFondoDepto text skips the fund. Exiting here leaves concept 42,
+                    ' A department key that appears as a whole entry in the NoPagaFondoDepto
+                    ' list skips the fund. Exiting here leaves concept 42,
                     ' EX42 and EXEN unchanged from their prior values.
-                    If (InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) <> 0) Then
+                    If EnListaClaves(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento) Then
                         Exit Function
                     End If
 
-                    If (InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) <> 0) Then
+                    If EnListaClaves(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto) Then
                         Exit Function
                     End If
 
@@ -623,6 +623,14 @@ Partial Public Class CLS_ALMEVEL
         Catch ex As Exception
             MessageBox.Show("p_43_LiquidacionFondoAhorroTrabajador : " & ex.Message)
         End Try
+    End Function
+    Private Function EnListaClaves(ByVal mLISTA As String, ByVal mCLAVE As String) As Boolean
+        If mLISTA Is Nothing OrElse mCLAVE Is Nothing Then Return False
+        Dim mSEPARADORES As Char() = New Char() {","c, ";"c, " "c, "|"c, ControlChars.Tab}
+        For Each mITEM As String In mLISTA.Split(mSEPARADORES, StringSplitOptions.RemoveEmptyEntries)
+            If mITEM.Trim = mCLAVE.Trim Then Return True
+        Next
+        Return False
     End Function
 
 
