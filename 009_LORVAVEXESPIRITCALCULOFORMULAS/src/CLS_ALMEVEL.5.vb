@@ -468,12 +468,12 @@ Partial Public Class CLS_ALMEVEL : Implements I_FORMULARIO
                             Ingreso_Gravable = IIf(TotalDE > 0, mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total, 0)
                         Else
                             ' Outside month end, income is annualised to DiasProyecta days:
-                            ' (accumulated PGR1 + current PGR1) / TotalDE * DiasProyecta. With
+                            ' (accumulated PGR1 + current PGR1) / DiasEfectivos * DiasProyecta. With
                             ' nothing accumulated, 7500 over 15 days and DiasProyecta 30.4 gives
-                            ' 15200. IIf evaluates both arguments, so with TotalDE zero this
+                            ' 15200. IIf evaluates both arguments, so with DiasEfectivos zero this
                             ' Double division yields Infinity or NaN instead of throwing, and the
                             ' 0 branch is then taken.
-                            Ingreso_Gravable = IIf(TotalDE > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total) / TotalDE * DiasProyecta, 0)
+                            Ingreso_Gravable = IIf(TotalDE > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total) / DiasEfectivos * DiasProyecta, 0)
                         End If
 
                         ' A captured PGR1 replaces both the concept total and the taxable base.
