@@ -618,7 +618,7 @@ Public Function d_52_Imss(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO A
 
         mDIAS_PREVIOS = mDIAS_PREVIOS - (aCI("DINCAP").AcumuladoMensual + aCI("DIASM").AcumuladoMensual + aCI("DIAST").AcumuladoMensual)
         Dim mDiasPrevios As Integer
-        If mDiasPrevios >= 7 Then
+        If mDIAS_PREVIOS >= 7 Then
             mDIAS_PREVIOS = mDIAS_PREVIOS - 7
         Else
             mDIAS_PREVIOS = 0
@@ -650,9 +650,8 @@ Public Function d_52_Imss(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO A
 
             If oCONCEPTO.Cap1 <> 0 Then
                 oCONCEPTO.Total = oCONCEPTO.Cap1
-                ' Only a Cap1 capture is also added to DNOM, which d_51_ISPT_SA_ counts as
+                ' A captured quota is not added to DNOM, which d_51_ISPT_SA_ counts as
                 ' payroll days.
-                mCONCEPTOS("DNOM").Total += oCONCEPTO.Cap1
             ElseIf oCONCEPTO.Cap2 <> 0 Then
                 oCONCEPTO.Total = oCONCEPTO.Cap2
             ElseIf oCONCEPTO.Cap3 <> 0 Then
