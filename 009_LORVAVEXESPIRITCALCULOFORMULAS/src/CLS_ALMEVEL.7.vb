@@ -197,7 +197,7 @@ Partial Public Class CLS_ALMEVEL
                             If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 4 Then '% del Salario
                                 ' Only credits granted on or before this date take their
                                 ' percentage from the salary-range table.
-                                If (oTRABAJADOR.FechaOtorgamiento <= "30/1/1998") Then
+                                If (oTRABAJADOR.FechaOtorgamiento <= New Date(1998, 1, 30)) Then
                                     dSalMin = GetSalarioMinimo_(oTRABAJADOR, oPERIODO)
                                     ' Integrated salary as a multiple of the minimum wage selects
                                     ' the table row with Rango_inferior < x <= Rango_superior. For
