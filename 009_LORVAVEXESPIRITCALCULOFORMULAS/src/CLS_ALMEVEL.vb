@@ -67,9 +67,10 @@ Partial Public Class CLS_ALMEVEL
             End With
 
         Catch ex As Exception
-            ' The error is only shown. The function returns normally with whatever totals were
-            ' already written, and the caller gets no sign of the failure.
+            ' The error is shown and then passed on to the caller, so totals that were only
+            ' partly written are not used as if the calculation had finished.
             MessageBox.Show("p_01_SUELDO_ : " & ex.Message)
+            Throw
         End Try
 
     End Function
