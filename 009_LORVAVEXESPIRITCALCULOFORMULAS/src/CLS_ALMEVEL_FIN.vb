@@ -182,14 +182,14 @@ Public Class CLS_ALMEVEL_fin
                             '_____________________________________________________
                         Else
                             '_____________________________________________________
-                            .Item("EX18").Total = vUMAxHorasTope - .Item("EX10").Total - .Item("EX17").Total
+                            .Item("EX18").Total = Math.Max(0, vUMAxHorasTope - .Item("EX10").Total - .Item("EX17").Total)
                             .Item("PGR1").Total += (.Item("18").Total - .Item("EX18").Total)
-                            .Item("18").Exento = vUMAxHorasTope - .Item("EX10").Total - .Item("EX17").Total
+                            .Item("18").Exento = Math.Max(0, vUMAxHorasTope - .Item("EX10").Total - .Item("EX17").Total)
                             .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                             '_____________________________________________________
                         End If
-                        ' Only EX18 is lifted to 0.01 when the remaining cap is used up or
-                        ' negative. 18.Exento and 18.Gravado keep the unclamped figure.
+                        ' Only EX18 is lifted to 0.01 when the remaining cap is used up.
+                        ' 18.Exento and 18.Gravado keep the figure floored at 0.
                         If .Item("EX18").Total <= 0 Then
                             .Item("EX18").Total = 0.01
                         End If
@@ -316,25 +316,20 @@ Public Class CLS_ALMEVEL_fin
                         'que le corresponden
 
                         Dim vAniosTrabajados As Integer
-                        ' The quotient of "/" is a Double, and storing it in the Integer
-                        ' rounds it to the nearest whole number (ties to even). Truncate on
-                        ' the next line therefore sees a whole number already. For example,
-                        ' 548 days gives 1.501 and stores 2, while 547 days gives 1.499 and
-                        ' stores 1.
-                        vAniosTrabajados = CInt(DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1) / 365
+                        ' Integer division "\" drops the fraction, so only whole years are
+                        ' counted. For example, 548 days and 547 days both store 1.
+                        vAniosTrabajados = CInt(DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1) \ 365
                         vAniosTrabajados = System.Decimal.ToInt32(System.Decimal.Truncate(vAniosTrabajados))
                         vAniosTrabajados = IIf(vAniosTrabajados <= 0, 1, vAniosTrabajados)
 
                         Dim vVacacionesExtras As Double = 0
 
                         Dim vDataFiniquitos As DataTable = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", vAniosTrabajados)
-                        If vDataFiniquitos IsNot Nothing Then
+                        If vDataFiniquitos IsNot Nothing AndAlso vDataFiniquitos.Rows.Count > 0 Then
 
                             Dim vRowFil As DataRow
 
-                            ' Rows(0) on an empty table throws. The Catch below shows the
-                            ' error, and the 21 seeding at the end of this method is then
-                            ' skipped.
+                            ' An empty table leaves the extra days at 0.
                             vRowFil = vDataFiniquitos.Rows(0)
                             ' A DBNull column counts as 0 days.
                             vVacacionesExtras = IIf(Not IsDBNull(vRowFil("VACACIONES_DIF")), vRowFil("VACACIONES_DIF"), 0)
@@ -412,10 +407,9 @@ Public Class CLS_ALMEVEL_fin
 
                     If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
 
-                        ' The year comes from the system clock, not from FechaBaja. If the
-                        ' leave date is before 1 January of the current year, the day count
-                        ' below becomes 0.
-                        Dim vInicio As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                        ' The year comes from FechaBaja, so counting starts on 1 January of
+                        ' the leave year.
+                        Dim vInicio As Date = CDate("01/01/" & mTRABAJADOR.FechaBaja.Year.ToString)
                         If mTRABAJADOR.FechaIngreso >= vInicio Then
                             vInicio = mTRABAJADOR.FechaIngreso
                         End If
@@ -449,10 +443,10 @@ Public Class CLS_ALMEVEL_fin
 
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                         Dim vAniosTrabajados As Integer
-                        ' Same year count as in p_20A_VacacionesProporcion: it is rounded on
-                        ' assignment, then raised to at least 1, so the factor lookup never
+                        ' Same year count as in p_20A_VacacionesProporcion: it is truncated to
+                        ' whole years, then raised to at least 1, so the factor lookup never
                         ' asks for year 0.
-                        vAniosTrabajados = CInt(DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1) / 365
+                        vAniosTrabajados = CInt(DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1) \ 365
                         vAniosTrabajados = System.Decimal.ToInt32(System.Decimal.Truncate(vAniosTrabajados))
                         vAniosTrabajados = IIf(vAniosTrabajados <= 0, 1, vAniosTrabajados)
 
@@ -547,11 +541,10 @@ Public Class CLS_ALMEVEL_fin
                         .Total = mFINIQUITO.AntiguedadMonto
 
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        ' The branch is chosen by IndemnizacionMeses, while the days come from
-                        ' AntiguedadMeses × 30. For example, 3 months gives 90 days × daily
-                        ' wage.
-                        .Cap1 = (mFINIQUITO.AntiguedadMeses * 30)
-                        .Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                        ' The days come from IndemnizacionMeses × 30. For example, 3 months
+                        ' gives 90 days × daily wage.
+                        .Cap1 = (mFINIQUITO.IndemnizacionMeses * 30)
+                        .Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
 
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
@@ -572,8 +565,8 @@ Public Class CLS_ALMEVEL_fin
                         .Total = mFINIQUITO.AntiguedadMonto
 
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        .Cap1 = (mFINIQUITO.AntiguedadMeses * 30)
-                        .Total = (mFINIQUITO.AntiguedadMeses * 30) * .Cap3
+                        .Cap1 = (mFINIQUITO.IndemnizacionMeses * 30)
+                        .Total = (mFINIQUITO.IndemnizacionMeses * 30) * .Cap3
 
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = (mFINIQUITO.IndeminizacionDias)
@@ -1077,10 +1070,9 @@ Public Class CLS_ALMEVEL_fin
                 Else
                     If Not mSALDOS.Item("54") Is Nothing Then
                         ' Both saldos plus twice this run's 42, less what 54B returned this
-                        ' year; for example, 5000 + 5000 + 2 × 300 − 1000 = 9600. Saldo 54A is
-                        ' needed whenever 54 exists; if it is missing, the step ends in the
-                        ' Catch with Total unchanged.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - vAcumuladoF_AHO_ANUAL
+                        ' year; for example, 5000 + 5000 + 2 × 300 − 1000 = 9600. A missing
+                        ' saldo 54A counts as 0.
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") Is Nothing, 0, mSALDOS.Item("54A").Saldo) + (mCONCEPTOS.Item("42").Total * 2) - vAcumuladoF_AHO_ANUAL
                     End If
                 End If
             End With
@@ -1171,11 +1163,9 @@ Public Class CLS_ALMEVEL_fin
                     vAnio -= 1
                 End If
 
-                ' The date strings are day-first. Under a month-first culture, CDate fails on
-                ' day 23 and the method ends in the Catch without touching DAUS or DVIG.
-                Dim vFecInicialT As Date = CDate("23/" & vMes & "/" & vAnio)
+                Dim vFecInicialT As Date = New Date(vAnio, vMes, 23)
                 'Fecha fin 
-                Dim vFecFinalT As Date = CDate("22/" & mPERIODO.FechaCorteFinal.Month.ToString & "/" & mPERIODO.FechaCorteFinal.Year.ToString)
+                Dim vFecFinalT As Date = New Date(mPERIODO.FechaCorteFinal.Year, mPERIODO.FechaCorteFinal.Month, 22)
 
                 TablaInaciste = mTRABAJADOR.GetAusentismos
                 If TablaInaciste IsNot Nothing Then
