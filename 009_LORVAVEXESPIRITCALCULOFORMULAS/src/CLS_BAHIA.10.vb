@@ -242,10 +242,11 @@ Partial Public Class CLS_BAHIA
             Call c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)                                                               ' 2PORCIENTO
 
         Catch ex As Exception
-            ' Errors are shown in a message box and not rethrown. The caller carries on, and
-            ' any concepts set before the failing step stay as they were. Every step after the
+            ' Errors are shown in a message box and then rethrown to the caller. Any
+            ' concepts set before the failing step stay as they were. Every step after the
             ' failure is skipped, including net pay and rounding.
             MessageBox.Show("CLS_BAHIA.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
