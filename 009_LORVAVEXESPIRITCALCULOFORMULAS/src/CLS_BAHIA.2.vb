@@ -68,6 +68,7 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
                     oTiempoExtraAcum.HorasExtraActuales += oTiempoExtra.HorasExtraActuales
                     oTiempoExtraAcum.HorasExtraAnteriores += oTiempoExtra.HorasExtraAnteriores
                     oTiempoExtraAcum.HorasExtraTotales += oTiempoExtra.HorasExtraTotales
+                    oTiempoExtraAcum.IsSemanaTrunca = oTiempoExtraAcum.IsSemanaTrunca Or oTiempoExtra.IsSemanaTrunca
 
                     oTiempoExtraAcum.ClavePeriodo = oTiempoExtra.ClavePeriodo
                     oTiempoExtraAcum.Semana = oTiempoExtra.Semana
@@ -87,7 +88,7 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
                     oTiempoExtra.HorasExtraDobles += IIf(oTiempoExtra.HorasExtraActuales >= nTOPE, nTOPE, oTiempoExtra.HorasExtraActuales)
                     'TRIPLES
                     oTiempoExtra.HorasExtraTriples += IIf(oTiempoExtra.HorasExtraActuales >= nTOPE, (oTiempoExtra.HorasExtraActuales - nTOPE), 0)
-                    If Not oTiempoExtraAcum.IsSemanaTrunca Then
+                    If Not oTiempoExtra.IsSemanaTrunca Then
                         ' vTOPE_L is passed as nExentos, so the exempt ceiling here is 5 times
                         ' the daily cap for one unit.
                         oSUB10 = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, oTiempoExtra.HorasExtraDobles, 0, vTOPE_L, vSumaAcumEx, oCONCEPTO("10").Exento_UMA)
@@ -97,8 +98,8 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
                         oCONCEPTO("10").Exento += oSUB10(1)
                         oCONCEPTO("10").Gravado = oCONCEPTO("10").Total - oCONCEPTO("10").Exento
                         ' Index 3 of the result is the running exempt figure after this call,
-                        ' and it is added into vSumaAcumEx.
-                        vSumaAcumEx += oSUB10(3)
+                        ' and it becomes vSumaAcumEx.
+                        vSumaAcumEx = Math.Max(vSumaAcumEx, oSUB10(3))
 
                         oSUB11 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, oTiempoExtra.HorasExtraTriples)
                         oCONCEPTO("11").Cap1 += oTiempoExtra.HorasExtraTriples
@@ -113,7 +114,7 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
                         oCONCEPTO("EX17").Total += oSUBFES(1)
                         oCONCEPTO("17").Exento += oSUBFES(1)
                         oCONCEPTO("17").Gravado = oCONCEPTO("17").Total - oCONCEPTO("17").Exento
-                        vSumaAcumEx += oSUBFES(3)
+                        vSumaAcumEx = Math.Max(vSumaAcumEx, oSUBFES(3))
 
                         oSUBDES = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, oTiempoExtra.DescansoActuales, 0, vTOPE_L, vSumaAcumEx, oCONCEPTO("18").AplicaUMA)
                         oCONCEPTO("18").Cap1 += oTiempoExtra.DescansoActuales
@@ -121,7 +122,7 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
                         oCONCEPTO("EX18").Total += oSUBDES(1)
                         oCONCEPTO("18").Exento += oSUBDES(1)
                         oCONCEPTO("18").Gravado = oCONCEPTO("18").Total - oCONCEPTO("18").Exento
-                        vSumaAcumEx += oSUBDES(3)
+                        vSumaAcumEx = Math.Max(vSumaAcumEx, oSUBDES(3))
                     End If
 
                 Next
