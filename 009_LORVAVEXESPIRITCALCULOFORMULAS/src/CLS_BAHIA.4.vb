@@ -252,10 +252,10 @@ Partial Public Class CLS_BAHIA
                         ' At month end the real monthly total is used instead of a projection.
                         mSDM = IIf(mDiasActuales > 0, mANUALES.Item("PGR1").AcumuladoMensual + mCONCEPTOS.Item("PGR1").Total, 0)
                     Else
-                        ' Projects the month from the average per current day. The average covers
-                        ' only this period's days, not the accumulated ones. Example: 3000 over 7
+                        ' Projects the month from the average per day. The average covers this
+                        ' period's days plus the ones accumulated in the month. Example: 3000 over 7
                         ' days with DiasProyecta 30.4 gives 13028.57.
-                        mSDM = IIf(mDiasActuales > 0, (((mANUALES.Item("PGR1").AcumuladoMensual + mCONCEPTOS.Item("PGR1").Total) / mDiasActuales) * mDiasProyecta), 0)
+                        mSDM = IIf(mDiasActuales > 0, (((mANUALES.Item("PGR1").AcumuladoMensual + mCONCEPTOS.Item("PGR1").Total) / mDiasTotales) * mDiasProyecta), 0)
                     End If
 
 
@@ -779,6 +779,9 @@ Partial Public Class CLS_BAHIA
                     .Item("PGR1").Total = .Item("PGR1").Cap3
                     mSDMEXE = (.Item("PGR1").Total / mSDN) * mDiasProyectar
                 End If
+                If mSDN = 0 Then
+                    mSDMEXE = 0
+                End If
 
                 Dim mTI As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mSDMEXE)
                 Dim mTC As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(mSDMEXE)
@@ -843,6 +846,7 @@ Partial Public Class CLS_BAHIA
 
                 'Cuando se captura el ISPT (Concepto 51) directamente
                 If .Item("51").Capturado Then
+                    .Item("51A").Total = 0
                     If .Item("51").Cap1 <> 0 Then
                         .Item("51").Total = .Item("51").Cap1
                     ElseIf .Item("51").Cap2 <> 0 Then
