@@ -597,9 +597,9 @@ Partial Public Class CLS_BAHIA
                 End If
                 If gPARAMS02.PagoVigencia = "NO" Then
                     If mTRABAJADORObj.ClaveTipoNomina.Trim = "1" And mAusentismos >= 6 Then
-                        mCONCEPTOc("DVIG").Total = 6
+                        mCONCEPTOc("DVIG").Total = 0
                     ElseIf mTRABAJADORObj.ClaveTipoNomina.Trim = "2" And mAusentismos >= 15 Then
-                        mCONCEPTOc("DVIG").Total = 15
+                        mCONCEPTOc("DVIG").Total = 0
                     Else
                         ' The absences are subtracted from the days left after vacation and leave.
                         ' For example, 6 - 2 = 4.
