@@ -148,7 +148,7 @@ Partial Public Class CLS_BAHIA
                 ' The trailing comma matches the format of Conceptos2pSn, whose keys are each
                 ' followed by a comma.
                 ValConceptosPorc = oConcepto.Clave.Trim & ","
-                If (InStr(gPARAMS02.Conceptos2pSn, ValConceptosPorc) And _
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & ValConceptosPorc) And _
                     oConcepto.TipoConcepto.Trim = "P" And _
                     oConcepto.Total <> 0 And _
                     oConcepto.Totaliza) Then
@@ -218,8 +218,7 @@ Partial Public Class CLS_BAHIA
                     End If
 
                     If .Item("50").Cap1 <> 0 Then
-                        ' Cap1 is rewritten in place, so each run lowers it by CHEQ again.
-                        .Item("50").Cap1 = .Item("50").Cap1 - .Item("CHEQ").Total
+                        ' Cap1 already holds the amount net of CHEQ, so it is used as it is.
                         .Item("50").Total = .Item("50").Cap1
                         .Item("50").Capturado = True
                         .Item("50").InsertIncidencia(mTRABAJADOR.Clave)
@@ -355,9 +354,8 @@ Partial Public Class CLS_BAHIA
         Else
             lcStringDate = CStr(lcDia) & "/" & CStr(lcMes) & "/" & DateTime.Now.Year.ToString
         End If
-        ' Convert.ToDateTime reads the string with the current culture, so the culture must take
-        ' day before month for this text.
-        lcFechaEncontrada = Convert.ToDateTime(lcStringDate)
+        ' The string is read as day/month/year whatever the current culture.
+        lcFechaEncontrada = DateTime.ParseExact(lcStringDate, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         lcFechaReferencia = lcFechaEncontrada
         ' Both dates fall on the same day when the anniversary is today, which gives a difference
         ' of 0 and falls through to last year.
@@ -375,7 +373,7 @@ Partial Public Class CLS_BAHIA
         Else
             lcStringDate = CStr(lcDia) & "/" & CStr(lcMes) & "/" & CStr(DateTime.Now.Year - 1)
         End If
-        lcFechaEncontrada = Convert.ToDateTime(lcStringDate)
+        lcFechaEncontrada = DateTime.ParseExact(lcStringDate, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         lcFechaReferencia = lcFechaEncontrada
         Return lcFechaReferencia
     End Function
