@@ -413,7 +413,7 @@ Partial Public Class CLS_BAHIA
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     Else
                         If .Cap2 <> 0 Then
                             .Total = .Cap2
@@ -531,6 +531,8 @@ Partial Public Class CLS_BAHIA
                         ' Cap1 counts rooms priced at gPARAMS02.CuartosExtras, so 3 rooms at 50
                         ' gives 150. Cap2 is then added as a fixed amount.
                         .Item("04").Total = .Item("04").Cap1 * gPARAMS02.CuartosExtras
+                    Else
+                        .Item("04").Total = 0
                     End If
                     .Item("04").Total += .Item("04").Cap2
                 End If
