@@ -117,7 +117,7 @@ Partial Public Class CLS_BELRETRO
                             sFILTROP = "(cve146='" & mTRABAJADOR.Clave.Trim & "') and (fha194>='" & Format(cfechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(cfechaFinal, "dd/MM/yyyy") & "') and (tipo ='R')"
                             Dim rowsR() As DataRow
                             rowsR = gdtFALTAS.Select(sFILTROP)
-                            DIASPR = 0
+                            DIASPR = rowsR.Length
                             If (mTRABAJADOR.ClaveTipoNomina.Trim = "1" And DIASPR > 6) Then DIASPR = 6
                             .Item("DIASR").Cap1 = DIASPR
                             .Item("DIASR").Total = DIASPR
@@ -635,14 +635,14 @@ Partial Public Class CLS_BELRETRO
             End With
 
             For Each CONCEPTO In mCONCEPTOS
-                ' The trailing comma makes key "4" match only an entry "4," and not the "49,"
-                ' entry. It also means every key in the parameter, including the last one, must be
+                ' The surrounding commas make key "4" match only an entry "4," and not the "49,"
+                ' or "14," entries. It also means every key in the parameter, including the last one, must be
                 ' followed by a comma.
-                COCEPTO_BUSCAR = CONCEPTO.Clave.Trim & ","
+                COCEPTO_BUSCAR = "," & CONCEPTO.Clave.Trim & ","
                 ' InStr returns a position, and 0 means not found. With Option Strict Off, And-ing
                 ' it with the Boolean, taken as -1 or 0, is nonzero only when the key is found and
                 ' the concept is a perception ("P").
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, COCEPTO_BUSCAR) And (CONCEPTO.TipoConcepto.Trim = "P") Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), COCEPTO_BUSCAR) And (CONCEPTO.TipoConcepto.Trim = "P") Then
                     ' This adds to whatever 49 already holds and does not reset it first, so
                     ' running it twice for the same worker counts the amounts twice.
                     mCONCEPTOS.Item("49").Total += CONCEPTO.Total
