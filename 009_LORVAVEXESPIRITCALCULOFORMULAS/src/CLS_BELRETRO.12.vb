@@ -201,9 +201,9 @@ Partial Public Class CLS_BELRETRO
 
             Dim oRowsPorcImss() As DataRow
             Dim objPORCIMSS As DataRow
-            ' Takes the newest rate row dated on or before the current time, not the period date.
+            ' Takes the newest rate row dated on or before the period's final date.
             ' With no row, every rate but rtp stays 0.
-            oRowsPorcImss = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            oRowsPorcImss = dbPORCIMSS.Select("FECHA<=#" & objPERIODO.FechaFinal.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#", "FECHA DESC")
             If oRowsPorcImss.Length > 0 Then
                 objPORCIMSS = oRowsPorcImss(0)
                 cfp = objPORCIMSS("cfp")
