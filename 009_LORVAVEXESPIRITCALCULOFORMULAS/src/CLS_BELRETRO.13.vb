@@ -262,18 +262,18 @@ Partial Public Class CLS_BELRETRO
             For Each mConcepto In mCONCEPTOS
                 Dim Clave As String
                 ' Every key in Conceptos2pSn must be followed by a comma, the last one included.
-                ' Otherwise that key is never found. The comma also keeps "1," from matching
-                ' inside "10,".
+                ' Otherwise that key is never found. The commas keep "1," from matching
+                ' inside "10," or "11,".
                 Clave = mConcepto.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, Clave) And mConcepto.TipoConcepto.Trim = "P" And mConcepto.Total <> 0 And mConcepto.Totaliza = True Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & Clave) And mConcepto.TipoConcepto.Trim = "P" And mConcepto.Total <> 0 And mConcepto.Totaliza = True Then
                     ' Example: a rate of 0.02 on a 1000 total adds 20 to 2%SN and 1000 to the base
                     ' B2%N.
                     mCONCEPTOS("2%SN").Total += (mConcepto.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS("B2%N").Total += mConcepto.Total
                 End If
-                ' No comma is appended here, so a concept counts wherever its key appears as text
+                ' A concept counts only when its key appears as a whole comma-separated entry
                 ' in ConceptosIETU. BIETU takes any concept type, zero totals included.
-                If InStr(gPARAMS02.ConceptosIETU, mConcepto.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mConcepto.Clave.Trim & ",") > 0 Then
                     mCONCEPTOS("BIETU").Total += mConcepto.Total
                 End If
             Next
