@@ -20,7 +20,7 @@ Partial Public Class CLS_BELRETRO
         Try
             Dim lCONCEPTO As CLS_CONCEPTO
             ' The Try wraps the whole loop. An exception on one concept skips every concept after
-            ' it, and the caller goes on because the error is only shown, not rethrown.
+            ' it, and the error is shown and then rethrown to the caller.
             For Each lCONCEPTO In mCONCEPTOS
                 If lCONCEPTO.TipoConcepto.Trim.ToUpper = "D" Then
                     ' A captured amount always wins over the balance path. A captured concept
@@ -51,8 +51,9 @@ Partial Public Class CLS_BELRETRO
                 End If
             Next
         Catch ex As Exception
-            ' The exception is shown and then swallowed.
+            ' The exception is shown and then rethrown.
             MessageBox.Show("fnAplicaSaldoSyDeducciones : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -73,8 +74,8 @@ Partial Public Class CLS_BELRETRO
         ' year is used instead.
         If mesCumple = 2 And vDia = 29 Then
             If Not Date.IsLeapYear(Date.Now.Year) Then
-                ' The string is built day first, as "d/m/yyyy". The parse below therefore depends
-                ' on the thread culture reading dates as day/month/year.
+                ' The string is built day first, as "d/m/yyyy", and parsed below as
+                ' day/month/year whatever the thread culture is.
                 mSFecha = CStr(vDia - 1) & "/" & mesCumple & "/" & Date.Now.Year.ToString
             Else
                 mSFecha = vDia & "/" & mesCumple & "/" & Date.Now.Year.ToString
@@ -83,7 +84,7 @@ Partial Public Class CLS_BELRETRO
             mSFecha = vDia & "/" & mesCumple & "/" & Date.Now.Year.ToString
         End If
         ' The parsed date has no time part, so it is midnight of the anniversary.
-        mCumpleaños = Convert.ToDateTime(CStr(mSFecha))
+        mCumpleaños = Date.ParseExact(mSFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' DateDiff by day truncates the elapsed time. On the anniversary itself, midnight to now
         ' is less than one day, so the result is 0 and this branch is not taken. For example, with
@@ -102,7 +103,7 @@ Partial Public Class CLS_BELRETRO
             Else
                 mSFecha = vDia & "/" & mesCumple & "/" & (Date.Now.Year - 1)
             End If
-            Return Convert.ToDateTime(CStr(mSFecha))
+            Return Date.ParseExact(mSFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
 
     End Function
@@ -118,8 +119,8 @@ Partial Public Class CLS_BELRETRO
                     ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                     ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
                     ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
-        ' Any exception stops the remaining steps for this employee and is only shown, so the
-        ' concepts can be left partly computed.
+        ' Any exception stops the remaining steps for this employee; it is shown and then
+        ' rethrown to the caller.
         Try
             ' When CalcularNomina is False, none of the day, earning or deduction steps run. Only
             ' the not-calculated concept is set.
@@ -341,6 +342,7 @@ Partial Public Class CLS_BELRETRO
         Catch ex As Exception
             ' The message names ProcesarCalculo, not the full method name.
             MessageBox.Show("CLS_BELRETRO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
