@@ -229,6 +229,7 @@ Partial Public Class CLS_BELRETRO
                             mConceptos_.HorasExtraTotales += mHorasExtras10.HorasExtraTotales
 
                             mConceptos_.HorasExtra_fijas += mHorasExtras10.HorasExtra_fijas
+                            mConceptos_.IsSemanaTrunca = mConceptos_.IsSemanaTrunca Or mHorasExtras10.IsSemanaTrunca
                             mConceptos_.ClavePeriodo = mHorasExtras10.ClavePeriodo
                             mConceptos_.Semana = mHorasExtras10.Semana
                             '--------------------------------------------------------------------------------
@@ -274,7 +275,7 @@ Partial Public Class CLS_BELRETRO
 
 
                             'Horas dobles y triples diferente a semana trunca
-                            If Not mConceptos_.IsSemanaTrunca Then
+                            If Not mHorasExtras10.IsSemanaTrunca Then
 
                                 ' Concepts are charged against the week's exempt budget in a fixed
                                 ' order: double hours, then holidays, then rest days, then fixed
@@ -396,7 +397,7 @@ Partial Public Class CLS_BELRETRO
                                     mCONCEPTOS.Item("EX10").Total += cHRSFIJA(1)
                                     mCONCEPTOS.Item("10C").Exento += cHRSFIJA(1)
                                     mCONCEPTOS.Item("10C").Gravado = mCONCEPTOS.Item("10C").Total - mCONCEPTOS.Item("10C").Exento
-                                    A_Hrs_Exentas -= cDescan(1)
+                                    A_Hrs_Exentas -= cHRSFIJA(1)
                                     A_Hrs_Exentas = IIf(A_Hrs_Exentas <= 0, 0, A_Hrs_Exentas)
 
                                 ElseIf Not mCONCEPTOS.Item("10C").Total = 0 And A_Dbls_Pagar >= 0 Then
