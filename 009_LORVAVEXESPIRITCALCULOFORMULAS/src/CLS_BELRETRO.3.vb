@@ -74,9 +74,10 @@ Partial Public Class CLS_BELRETRO
                                 ' already set on 10, 17 and 18. Those concepts must therefore be
                                 ' calculated before this one, or their Exento values are stale.
                                 ' When their sum alone exceeds the cap, 10C's exempt part becomes
-                                ' the cap minus that sum.
+                                ' zero and the whole amount is taxable.
                                 If .Item("10").Exento + .Item("17").Exento + .Item("18").Exento > mTopeExentoHorasDobles Then
-                                    .Item("10C").Exento = mTopeExentoHorasDobles - (.Item("10").Exento + .Item("17").Exento + .Item("18").Exento)
+                                    .Item("10C").Exento = Math.Max(0, mTopeExentoHorasDobles - (.Item("10").Exento + .Item("17").Exento + .Item("18").Exento))
+                                    .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                                 End If
                             End If
                             ' EX10 and EXEN accumulate with +=, so running this formula twice in
@@ -511,11 +512,13 @@ Partial Public Class CLS_BELRETRO
                     If mDiasDelMes = 31 And Mid(mPeriodoActual.Categoria, 1, 1) = "Q" And mPeriodoActual.IsMesFin And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
                         mDentroMesConfianza = 1
                     End If
-                    ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                    ' anniversaries. Someone hired in December and evaluated in January of the
-                    ' next year counts 1, plus 1 here gives 2, and that value must exist as an
-                    ' antiguedad key in the table.
+                    ' DateDiff by year counts calendar-year boundaries crossed, so one is taken
+                    ' off when the anniversary has not yet been reached. The completed years
+                    ' plus 1 must exist as an antiguedad key in the table.
                     Dim mAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    If DateAdd(DateInterval.Year, mAntiguedad - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then
+                        mAntiguedad -= 1
+                    End If
                     Dim mTipoIntegrad() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mAntiguedad & "'")
                     Dim mDiasVacaciones As Integer, mPorcentajePrimaVacacional As Double
                     mPorcentajePrimaVacacional = 0
