@@ -84,7 +84,7 @@ Partial Public Class CLS_BELRETRO
                     ' added to EXEN below.
                     mC("EX21").Total = 0.01
                     mC("21").Exento = 0.01
-                    mC("21").Gravado = mC("21").Total
+                    mC("21").Gravado = mC("21").Total - mC("21").Exento
                 End If
             Else
                 ' Both sides of And are always evaluated. A total of zero, or one at or above
@@ -95,8 +95,8 @@ Partial Public Class CLS_BELRETRO
                     mC("21").Exento = mC("21").Total
                     mC("21").Gravado = mC("21").Total - mC("21").Exento
                 Else
-                    mC("EX21").Total = mExento21_Limite
-                    mC("21").Exento = mExento21_Limite
+                    mC("EX21").Total = If(mC("21").Total > 0, mExento21_Limite, 0)
+                    mC("21").Exento = mC("EX21").Total
                     mC("21").Gravado = mC("21").Total - mC("21").Exento
                 End If
             End If
