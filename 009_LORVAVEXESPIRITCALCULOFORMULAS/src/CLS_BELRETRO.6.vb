@@ -133,6 +133,7 @@ Partial Public Class CLS_BELRETRO : Implements I_FORMULARIO
 
             ' Payrolls of type F end with 42 and EX42 at zero, whatever was computed above.
             If mESPERIODO.TipoNomina = eTipoNomina.F Then
+                cCONCEPTOS.Item("EXEN").Total -= cCONCEPTOS.Item("EX42").Total
                 cCONCEPTOS.Item("42").Total = 0
                 cCONCEPTOS.Item("EX42").Total = 0
                 cCONCEPTOS.Item("42").Exento = 0
@@ -487,9 +488,6 @@ Partial Public Class CLS_BELRETRO : Implements I_FORMULARIO
                 ValesDespensa = IIf(mTRABAJADOR.CategoriaFactor = "S", gPARAMS02.ValesDespensaSc, gPARAMS02.ValesDespensaCc) * TotalTrabajados
 
             End If
-
-            ' Amounts above the ceiling are dropped here, not taxed.
-            If ValesDespensa > ValesDespensaMensual Then ValesDespensa = ValesDespensaMensual
 
             'PANTALLA
             ValesDespensa += cCONCEPTOS.Item("02G").Total * ValesDespensa100
