@@ -54,9 +54,9 @@ Partial Public Class CLS_BELRETRO
                         ' instead of throwing, and the 0 branch is the one kept.
                         lRESULTADO = IIf(lDIAS > 0, mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total, 0)
                     Else
-                        ' Example: (accumulated 1000 + current 500) / 15 days × 30 = 3000
-                        ' projected.
-                        lRESULTADO = IIf(lDIAS > 0, ((mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total) / (lDias) * lFactorDiasProyecta), 0)
+                        ' The month's pay so far over the month's days so far. Example:
+                        ' (accumulated 1000 + current 500) / (0 + 15 days) × 30 = 3000 projected.
+                        lRESULTADO = IIf(lDIAS > 0, ((mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total) / (lDias + lPGR1_ACUM) * lFactorDiasProyecta), 0)
                     End If
 
                     ' A captured PGR1 replaces both the total and the taxable base, in Cap1,
@@ -552,18 +552,18 @@ Partial Public Class CLS_BELRETRO
                 lDias = .Item("DNOM").Total + .Item("DPEND").Total
 
                 ''Sueldos / dias pagados (proyecta)
-                lRESULTADO = ((.Item("PGR1").Total) / (lDias)) * lFactorDiasProyecta
+                lRESULTADO = If(lDias <> 0, ((.Item("PGR1").Total) / (lDias)) * lFactorDiasProyecta, 0)
                 ' Unlike d_51_ISPT_, a captured PGR1 is still projected from lDias here. It is
                 ' not used as a monthly base as is.
                 If .Item("PGR1").Cap1 <> 0 Then
                     .Item("PGR1").Total = .Item("PGR1").Cap1
-                    lRESULTADO = ((.Item("PGR1").Total) / (lDias)) * lFactorDiasProyecta
+                    lRESULTADO = If(lDias <> 0, ((.Item("PGR1").Total) / (lDias)) * lFactorDiasProyecta, 0)
                 ElseIf .Item("PGR1").Cap2 <> 0 Then
                     .Item("PGR1").Total = .Item("PGR1").Cap2
-                    lRESULTADO = ((.Item("PGR1").Total) / (lDias)) * lFactorDiasProyecta
+                    lRESULTADO = If(lDias <> 0, ((.Item("PGR1").Total) / (lDias)) * lFactorDiasProyecta, 0)
                 ElseIf .Item("PGR1").Cap3 <> 0 Then
                     .Item("PGR1").Total = .Item("PGR1").Cap3
-                    lRESULTADO = ((.Item("PGR1").Total) / (lDias)) * lFactorDiasProyecta
+                    lRESULTADO = If(lDias <> 0, ((.Item("PGR1").Total) / (lDias)) * lFactorDiasProyecta, 0)
                 End If
 
                 Dim t113 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(lRESULTADO)
