@@ -262,10 +262,10 @@ Partial Public Class CLS_BELRETRO
 
                             Dim mDtSQL As DataRow()
                             Dim mDtrCAT As DataRow
-                            ' Uses the newest rate row dated on or before the current clock.
+                            ' Uses the newest rate row dated on or before the period's final date.
                             ' If there is none, every rate stays 0 and the calculated
                             ' contribution comes out 0.
-                            mDtSQL = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                            mDtSQL = dbPORCIMSS.Select("FECHA<=#" & mPERIODO.FechaFinal.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#", "FECHA DESC")
                             If mDtSQL.Length > 0 Then
                                 mDtrCAT = mDtSQL(0)
                                 ' A DBNull column counts as a 0 rate, so that part contributes
