@@ -64,18 +64,20 @@ Partial Public Class CLS_BELRETRO
                                 If mTRABAJADOR.InfonavitProporcional Then
                                     ' Proportional mode starts from DiasCalculoInfonavit. It then
                                     ' subtracts one day per absence row and per disability row
-                                    ' dated from FechaIniciaCredito through the end of the period.
+                                    ' dated from the later of FechaIniciaCredito and the start of
+                                    ' the period through the end of the period.
                                     mDiasbase = mTRABAJADOR.DiasCalculoInfonavit
+                                    Dim mDesde As Date = If(.FechaIniciaCredito > mPERIODO.FechaInicial, .FechaIniciaCredito, mPERIODO.FechaInicial)
 
                                     'Buscar faltas en ese periodo a partir de la fecha de inicia credito infonavit
-                                    Filtro = "(cve146='" + .Clave.Trim.Replace("'", "''") + "') and (fha194>='" + Format(.FechaIniciaCredito, "dd/MM/yyyy") + "' and fha194<='" + Format(mPERIODO.FechaFinal, "dd/MM/yyyy") + "') and (tipo IN ('F','O','P','R','S'))"
+                                    Filtro = "(cve146='" + .Clave.Trim.Replace("'", "''") + "') and (fha194>='" + Format(mDesde, "dd/MM/yyyy") + "' and fha194<='" + Format(mPERIODO.FechaFinal, "dd/MM/yyyy") + "') and (tipo IN ('F','O','P','R','S'))"
                                     ' Each matching row counts as one day; rows are counted, not
                                     ' summed. The worker key has its quotes doubled so it fits
                                     ' inside the Select expression.
                                     mFilasFAL = MOD_TABLAS.gdtFALTAS.Select(Filtro)
                                     Dias = mFilasFAL.Length
 
-                                    Filtro = "(CLAVE_TRABAJADOR='" + .Clave.Trim.Replace("'", "''") + "') and (FECHA>='" + Format(.FechaIniciaCredito, "dd/MM/yyyy") + "' and FECHA<='" + Format(mPERIODO.FechaFinal, "dd/MM/yyyy") + "') and (tipo in ('I','M','T'))"
+                                    Filtro = "(CLAVE_TRABAJADOR='" + .Clave.Trim.Replace("'", "''") + "') and (FECHA>='" + Format(mDesde, "dd/MM/yyyy") + "' and FECHA<='" + Format(mPERIODO.FechaFinal, "dd/MM/yyyy") + "') and (tipo in ('I','M','T'))"
                                     mFilasFAL = MOD_TABLAS.gdtINCAPACIDADES.Select(Filtro)
                                     ' Disabilities of types I, M and T are added to the absences
                                     ' before subtracting.
