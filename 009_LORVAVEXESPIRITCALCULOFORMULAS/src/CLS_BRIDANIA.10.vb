@@ -146,9 +146,10 @@ Partial Public Class CLS_BRIDANIA
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The error is shown and the method returns normally, so the caller sees no exception.
+            ' The error is shown and then passed on, so the caller sees the exception.
             ' The worker's concepts stay as far as the steps got before the failure.
             MessageBox.Show("CLS_BRIDANIA.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -213,6 +214,7 @@ Partial Public Class CLS_BRIDANIA
 
         Catch ex As Exception
             MessageBox.Show("CLS_BRIDANIA.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
 
         End Try
     End Sub
@@ -252,6 +254,7 @@ Partial Public Class CLS_BRIDANIA
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_BRIDANIA.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -293,6 +296,7 @@ Partial Public Class CLS_BRIDANIA
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_BRIDANIA.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -345,6 +349,7 @@ Partial Public Class CLS_BRIDANIA
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
