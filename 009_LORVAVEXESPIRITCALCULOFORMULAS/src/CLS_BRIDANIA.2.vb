@@ -51,7 +51,8 @@ Partial Public Class CLS_BRIDANIA
                             .HorasExtra_fijas = .HorasExtra_fijas + oHE.HorasExtra_fijas
                             .ClavePeriodo = oHE.ClavePeriodo
                             .Semana = oHE.Semana
-                            nColl.Add(oHES)
+                            .IsSemanaTrunca = .IsSemanaTrunca Or oHE.IsSemanaTrunca
+                            If oHE.Semana <> Unset Then nColl.Add(oHES)
                         End With
                         ' Unset holds the week of the previous entry for the comparison above.
                         Unset = oHE.Semana
@@ -87,13 +88,15 @@ Partial Public Class CLS_BRIDANIA
                             .HorasExtraDobles = .HorasExtraDobles + IIf(oHE.HorasExtraActuales >= Dobles02, Dobles02, oHE.HorasExtraActuales)
                             .HorasExtraTriples = .HorasExtraTriples + IIf(oHE.HorasExtraActuales >= Dobles02, oHE.HorasExtraActuales - Dobles02, 0)
                         End With
-                        If Not oHES.IsSemanaTrunca Then
+                        If Not oHE.IsSemanaTrunca Then
                             ' Returned slots: 0 amount, 1 exempt part of this call, 2 taxable
                             ' part, 3 exempt accumulated for the week.
                             Dobles = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, oHE.HorasExtraDobles, 0, Dobles01, AcumExDobles, .Item("10").Exento_UMA)
                             .Item("10").Cap1 = .Item("10").Cap1 + oHE.HorasExtraDobles
                             .Item("10").Total = .Item("10").Total + Dobles(0)
-                            AcumExDobles = AcumExDobles + Dobles(3)
+                            .Item("EX10").Total = .Item("EX10").Total + Dobles(1)
+                            .Item("10").Exento = .Item("EX10").Total
+                            AcumExDobles = Max(AcumExDobles, Dobles(3))
                             UtilizadosEnCapt = Dobles(1)
                             ' The remaining weekly cap drops by the exempt part used and never
                             ' goes below zero.
@@ -111,7 +114,7 @@ Partial Public Class CLS_BRIDANIA
                             Festivo = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, oHE.FestivoActual, 0, Dobles01, AcumExDobles, .Item("17").Exento_UMA)
                             .Item("17").Cap1 = .Item("17").Cap1 + oHE.FestivoActual
                             .Item("17").Total = .Item("17").Total + Festivo(0)
-                            AcumExDobles = AcumExDobles + Festivo(3)
+                            AcumExDobles = Max(AcumExDobles, Festivo(3))
                             UtilizadosEnCapt = Festivo(1)
                             If UtilizadosEnCapt >= PendienteUms Then
                                 ' When the holiday used no exempt part but concept 17 already has
@@ -134,7 +137,7 @@ Partial Public Class CLS_BRIDANIA
                             Descanso = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, oHE.DescansoActuales, 0, Dobles01, AcumExDobles, .Item("18").Exento_UMA)
                             .Item("18").Cap1 = .Item("18").Cap1 + oHE.DescansoActuales
                             .Item("18").Total = .Item("18").Total + Descanso(0)
-                            AcumExDobles = AcumExDobles + Descanso(3)
+                            AcumExDobles = Max(AcumExDobles, Descanso(3))
                             UtilizadosEnCapt = Descanso(1)
                             If UtilizadosEnCapt >= PendienteUms Then
                                 PendienteUms = 0
@@ -202,6 +205,7 @@ Partial Public Class CLS_BRIDANIA
                         If AcumEx + AUX(3) > PendienteUms Then
                             AUX(1) = PendienteUms - AcumEx
                             If AUX(1) < 0 Then AUX(1) = 0
+                            AUX(2) = AUX(0) - AUX(1)
                             AUX(3) = PendienteUms
                         Else
                             AUX(3) = AcumEx + AUX(3)
@@ -418,7 +422,8 @@ Partial Public Class CLS_BRIDANIA
                             ' five-unit cap.
                             Dim AcumEx As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If AcumEx > ExentoParTiempo5 Then
-                                .Item("10C").Exento = ExentoParTiempo5 - AcumEx
+                                .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total
                             End If
                         End If
                         .Item("EX10").Total = .Item("EX10").Total + .Item("10C").Exento
