@@ -134,8 +134,11 @@ Partial Public Class CLS_BRIDANIA
                         ' A cap that has already been exceeded gives zero, never a negative
                         ' exemption.
                         If mEXENTO_PRIMA < 0 Then mEXENTO_PRIMA = 0
+                        .Item("EX21").Total = IIf(.Item("21").Total < mEXENTO_PRIMA, .Item("21").Total, mEXENTO_PRIMA)
                     End If
                 End If
+                .Item("21").Exento = .Item("EX21").Total
+                .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_21_PRIMA_VACACIONAL_PROPORCIONAL_: " & ex.Message)
@@ -189,6 +192,7 @@ Partial Public Class CLS_BRIDANIA
                     If mPERIODO.IsMesFin And gPARAMS02.Frecuencia_PrimaVac.Trim = "FM" Then mVIGENCIA = True
                 End If
 
+                .Item("EX21").Total = 0
                 ' Paid only when hired before the window starts and the anniversary falls
                 ' inside it.
                 If mVIGENCIA And mFECHAINGRESO < mFINICIO And mFINICIO <= CDate(mFECHADECORTE) And mFFINAL >= CDate(mFECHADECORTE) Then
@@ -235,8 +239,11 @@ Partial Public Class CLS_BRIDANIA
                         End If
 
                         If mEXENTO_PRIMA < 0 Then mEXENTO_PRIMA = 0
+                        .Item("EX21").Total = IIf(.Item("21").Total < mEXENTO_PRIMA, .Item("21").Total, mEXENTO_PRIMA)
                     End If
                 End If
+                .Item("21").Exento = .Item("EX21").Total
+                .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                 ' This runs whether or not the anniversary fell in this period, adding EX21 to
                 ' EXEN each call.
                 .Item("EXEN").Total += .Item("EX21").Total
@@ -267,6 +274,7 @@ Partial Public Class CLS_BRIDANIA
                     End If
                 End If
 
+                .Item("EX21").Total = 0
                 If Not mCONCEPTOSANUALES Is Nothing Then
                     mexentoEx_Anual = mCONCEPTOSANUALES.Item("EX21")
 
@@ -279,7 +287,10 @@ Partial Public Class CLS_BRIDANIA
                     End If
 
                     If mEXENTO_PRIMA < 0 Then mEXENTO_PRIMA = 0
+                    .Item("EX21").Total = IIf(.Item("21").Total < mEXENTO_PRIMA, .Item("21").Total, mEXENTO_PRIMA)
                 End If
+                .Item("21").Exento = .Item("EX21").Total
+                .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                 .Item("EXEN").Total += .Item("EX21").Total
             End With
         Catch ex As Exception
@@ -366,6 +377,9 @@ Partial Public Class CLS_BRIDANIA
             mExentoAguinaldo = mExentoAguinaldo - mANUALES.Item("EX30").AcumuladoAnual
             mExentoAguinaldo = IIf(mExentoAguinaldo < 0, 0, mExentoAguinaldo)
             If mExentoAguinaldo = 0 Then mExentoAguinaldo = 0
+            mCONCEPTOS.Item("30").Exento = IIf(mCONCEPTOS.Item("30").Total < mExentoAguinaldo, mCONCEPTOS.Item("30").Total, mExentoAguinaldo)
+            mCONCEPTOS.Item("30").Gravado = mCONCEPTOS.Item("30").Total - mCONCEPTOS.Item("30").Exento
+            mCONCEPTOS.Item("EX30").Total = mCONCEPTOS.Item("30").Exento
         Catch ex As Exception
             MessageBox.Show("p_30_AGUINALDO_ : " & ex.Message)
         End Try
@@ -391,6 +405,9 @@ Partial Public Class CLS_BRIDANIA
                 End If
             End With
             Dim mExentoP_T_U As Double = IIf(mCONCEPTOS.Item("31").Exento_UMA, gPARAMS02.UMA_Diario * 15, gPARAMS02.SalarioMinimoDf * 15)
+            mCONCEPTOS.Item("31").Exento = IIf(mCONCEPTOS.Item("31").Total < mExentoP_T_U, mCONCEPTOS.Item("31").Total, mExentoP_T_U)
+            mCONCEPTOS.Item("31").Gravado = mCONCEPTOS.Item("31").Total - mCONCEPTOS.Item("31").Exento
+            mCONCEPTOS.Item("EX31").Total = mCONCEPTOS.Item("31").Exento
         Catch ex As Exception
             MessageBox.Show("p_31_PTU_PAGO_ : " & ex.Message)
         End Try
