@@ -96,6 +96,7 @@ Partial Public Class CLS_BRIDANIA
                                 mCONCEPTOS("42").Cap3 = mTOT_42_EMP
                                 mCONCEPTOS("42").Total = mTOT_42_EMP
                                 mCONCEPTOS("42").Capturado = False
+                                .Item("42").Exento = mTOT_42_EMP
                             End If
                         Else
                             'DEPARTAMENTOS Y PUESTOS QUE NO RECIBEN FONDO DE AHORRO
@@ -596,7 +597,7 @@ Partial Public Class CLS_BRIDANIA
                             If mPERIODO.IsMesFin = True Then
                                 Percepciones = IIf(mDiasVacas > 0, mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total, 0)
                             Else
-                                Percepciones = IIf(mDiasVacas > 0, ((mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total) / mDiasVacas * mDiasProyeccionISR), 0)
+                                Percepciones = IIf(mDiasVacas > 0, ((mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total) / (mDiasVacasAcumulados + mDiasVacas) * mDiasProyeccionISR), 0)
                             End If
 
                             ' A captured PGR1 replaces both the period total and the tax base
