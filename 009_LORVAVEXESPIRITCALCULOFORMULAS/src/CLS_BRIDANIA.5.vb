@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports LORVAVEX.ESPIRIT.CLASES
 Imports LORVAVEX.ESPIRIT.CALCULO.TABLAS
 Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
@@ -224,9 +225,9 @@ Partial Public Class CLS_BRIDANIA
                         '******************************************
                         If mANUALES("CRED").AcumuladoMensual + mCONS("CRED").Total > TopeCred Then
                             ' When the month's subsidy would pass TopeCred, this period's subsidy
-                            ' becomes only the amount over the cap. Example: accumulated 300,
+                            ' becomes only the room left under the cap. Example: accumulated 300,
                             ' computed 200, cap 400 gives 100.
-                            mCONS("CRED").Total = mANUALES("CRED").AcumuladoMensual + mCONS("CRED").Total - TopeCred
+                            mCONS("CRED").Total = TopeCred - mANUALES("CRED").AcumuladoMensual
                         End If
                         '----------------------------------
                     Else
@@ -255,10 +256,11 @@ Partial Public Class CLS_BRIDANIA
             If mCONS("590Z").Capturado Then mCONS("590Z").Total = mCONS("590Z").Cap1
 
             Dim ajuste_anual_ As Double = 0.0
-            ' The annual adjustment runs only when the month already holds PGR1 and concept 51.
+            ' The annual adjustment runs only when the month already holds PGR1 and concept 51,
+            ' and neither IMP1 nor CRED is captured.
             ' Example: imp 1500, sub_ 200 and accumulated 51 of 1500 give -200, refunded as 200
             ' through 890Z at month end.
-            If mANUALES("PGR1").AcumuladoMensual > 0 And mANUALES("51").AcumuladoMensual > 0 Then
+            If mANUALES("PGR1").AcumuladoMensual > 0 And mANUALES("51").AcumuladoMensual > 0 And Not mCONS("IMP1").Capturado And Not mCONS("CRED").Capturado Then
                 'CALCULO DEL AJUSTE ANUAL
                 ajuste_anual_ = (imp - sub_)
                 ajuste_anual_ = ajuste_anual_ - mANUALES("51").AcumuladoMensual
@@ -740,7 +742,7 @@ Partial Public Class CLS_BRIDANIA
                 Dim DT_IMSS_ As DataRow()
                 Dim ROW_IMSS_ As DataRow
                 'FECHA ACTUAL DEL DESCUENTO DE IMSS
-                DT_IMSS_ = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                DT_IMSS_ = MOD_TABLAS.dbPORCIMSS.Select("FECHA<=#" & mPERIODO.FechaInicial.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture) & "#", "FECHA DESC")
                 If DT_IMSS_.Length > 0 Then
                     'FECHA ACTUAL DEL DESCUENTO DE IMSS
                     ROW_IMSS_ = DT_IMSS_.First
