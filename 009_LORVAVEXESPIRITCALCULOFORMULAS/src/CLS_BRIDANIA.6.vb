@@ -138,7 +138,7 @@ Partial Public Class CLS_BRIDANIA
                                 ' Credits granted up to the cutoff date take their percentage from
                                 ' the discount table by wage band. Later ones use ValorCredito
                                 ' itself as the percentage.
-                                If mTRABAJADOR.FechaOtorgamiento <= "30/1/1998" Then
+                                If mTRABAJADOR.FechaOtorgamiento <= #1/30/1998# Then
 
                                     Salario_minimo = IIf(mCONCEPTOS.Item("56").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                                     ' Sbc is the integrated daily wage in multiples of the UMA or
