@@ -248,9 +248,9 @@ Partial Public Class CLS_BRIDANIA
                 For Each concepto As CLS_CONCEPTO In mCONCEPTOS
                     Dim ConceptoC As String = concepto.Clave.Trim & ","
 
-                    ' A key matches when it appears in the list followed by a comma, so the last
-                    ' key also needs a trailing comma.
-                    If InStr(gPARAMS02.ConceptosPrevisionSocial, ConceptoC) And (concepto.TipoConcepto.Trim = "P") Then
+                    ' A key matches when it appears in the list as a whole entry followed by a
+                    ' comma, so the last key also needs a trailing comma.
+                    If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & ConceptoC) And (concepto.TipoConcepto.Trim = "P") Then
                         .Item("49").Total += concepto.Total
                     End If
                 Next
@@ -508,9 +508,9 @@ Partial Public Class CLS_BRIDANIA
                         Dim nBonoDirectoros As Integer = 0
                         If ((DIAS_DEL_MES = 31) And (Mid$(.Categoria, 1, 1) = "Q") And (.IsMesFin) And (Mid$(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C") And (gPARAMS02.PagoConfianza)) Then nBonoDirectoros = 1
 
-                        ' DateDiff counts year boundaries crossed, so joining on Dec 31 and ending
-                        ' on Jan 1 gives 1 + 1 = 2.
-                        Dim nAntig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Completed years of service plus 1, so joining on Dec 31 and ending on
+                        ' Jan 1 gives 0 + 1 = 1.
+                        Dim nAntig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                         Dim wFAUS As Integer
                         Dim dw() As DataRow
@@ -554,7 +554,7 @@ Partial Public Class CLS_BRIDANIA
                         Dim nBonoDirectoros As Integer = 0
                         If ((DIAS_DEL_MES = 31) And (Mid$(.Categoria, 1, 1) = "Q") And (.IsMesFin) And (Mid$(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C") And (gPARAMS02.PagoConfianza)) Then nBonoDirectoros = 1
 
-                        Dim nAntig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        Dim nAntig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                         Dim dw() As DataRow
                         Dim nDiasX As Integer
@@ -576,6 +576,12 @@ Partial Public Class CLS_BRIDANIA
         Catch ex As Exception
             MessageBox.Show("c_PVAC_PROVISION_VACACIONES_() : " & ex.Message)
         End Try
+    End Function
+
+    Private Function AniosCumplidos(ByVal dIngreso As DateTime, ByVal dFinal As DateTime) As Integer
+        Dim n As Integer = CInt(DateDiff(DateInterval.Year, dIngreso, dFinal))
+        If dIngreso.AddYears(n) > dFinal Then n -= 1
+        Return n
     End Function
 
 
