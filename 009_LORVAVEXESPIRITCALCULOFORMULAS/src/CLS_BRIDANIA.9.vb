@@ -95,7 +95,7 @@ Partial Public Class CLS_BRIDANIA
                     mCONCEPTOS("B2%N").Total += ConceptoP.Total
                 End If
 
-                If InStr(gPARAMS02.ConceptosIETU, ConceptoP.Clave.Trim) Then
+                If InStr(gPARAMS02.ConceptosIETU, CADENA) Then
                     mCONCEPTOS("BIETU").Total += ConceptoP.Total
                 End If
             Next
@@ -298,9 +298,8 @@ Partial Public Class CLS_BRIDANIA
             Aniv = CStr(Dia) & "/" & CStr(Mes) & "/" & Date.Now.Year.ToString()
         End If
 
-        ' Convert.ToDateTime parses with the current culture, so this string needs a
-        ' day/month/year culture.
-        Resultado = Convert.ToDateTime(Aniv)
+        ' The string is parsed as day/month/year whatever the current culture is.
+        Resultado = Date.ParseExact(Aniv, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' Date.Now carries the time of day and whole days are counted, so an anniversary that
         ' falls today gives 0 here and last year's date is returned.
@@ -317,7 +316,7 @@ Partial Public Class CLS_BRIDANIA
             Else
                 Aniv = CStr(Dia) & "/" & CStr(Mes) & "/" & CStr(Date.Now.Year - 1)
             End If
-            fnUltimoAniversario = Convert.ToDateTime(Aniv)
+            fnUltimoAniversario = Date.ParseExact(Aniv, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         End If
     End Function
