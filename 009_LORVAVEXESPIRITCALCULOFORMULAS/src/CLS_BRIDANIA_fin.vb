@@ -123,8 +123,11 @@ Public Class CLS_BRIDANIA_fin
                         lCONCEPTOS("18").Gravado = lCONCEPTOS("18").Total - lCONCEPTOS("18").Exento
                     Else
                         lCONCEPTOS("EX18").Total = cEX - lCONCEPTOS("EX10").Total - lCONCEPTOS("EX17").Total
+                        If lCONCEPTOS("EX18").Total <= 0 Then
+                            lCONCEPTOS("EX18").Total = 0
+                        End If
                         lCONCEPTOS("PGR1").Total += (lCONCEPTOS("18").Total - lCONCEPTOS("EX18").Total)
-                        lCONCEPTOS("18").Exento = cEX - lCONCEPTOS("EX10").Total - lCONCEPTOS("EX17").Total
+                        lCONCEPTOS("18").Exento = lCONCEPTOS("EX18").Total
                         lCONCEPTOS("18").Gravado = lCONCEPTOS("18").Total - lCONCEPTOS("18").Exento
                     End If
                     ' When 10 and 17 have already used more than the cap, cEX minus them is
@@ -260,7 +263,7 @@ Public Class CLS_BRIDANIA_fin
                     ' For F09, seniority is turned into whole years with a minimum of 1. Those
                     ' years select the row of vacation days returned by FactoresDiferentes.
                     DiasPendientes = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                    DiasPendientes = DiasPendientes / 365
+                    DiasPendientes = DiasPendientes \ 365
                     DiasPendientes = Decimal.Truncate(DiasPendientes)
                     DiasPendientes = IIf(DiasPendientes <= 0, 1, DiasPendientes)
                     Dim pvraRe As Double = 0
@@ -404,10 +407,10 @@ Public Class CLS_BRIDANIA_fin
                         dataRows = AusentismosTrabajdor.Select(PreCaptura)
                         cantidadausentismos = dataRows.Length
                     End If
-                    ' DateDiff + 1 counts both the start and the end day. Absences of type F, P, X
-                    ' and S in the range are then subtracted. A leave date before the start date
-                    ' sets the days to zero.
-                    DiasTrabajados = DateDiff(DateInterval.Day, mFechaIngresoCalculado, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+                    ' DateDiff plus the day added below counts both the start and the end day.
+                    ' Absences of type F, P, X and S in the range are subtracted. A leave date
+                    ' before the start date sets the days to zero.
+                    DiasTrabajados = DateDiff(DateInterval.Day, mFechaIngresoCalculado, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
                     DiasTrabajados -= cantidadausentismos
                     If mFINIQUITO.FechaBaja >= mFechaIngresoCalculado Then
                         DiasTrabajados += 1
@@ -429,7 +432,7 @@ Public Class CLS_BRIDANIA_fin
                 ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                     Dim DiasPendientes As Integer
                     DiasPendientes = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                    DiasPendientes = DiasPendientes / 365
+                    DiasPendientes = DiasPendientes \ 365
                     DiasPendientes = Decimal.Truncate(DiasPendientes)
                     DiasPendientes = IIf(DiasPendientes <= 0, 1, DiasPendientes)
                     Dim pvraRe As Integer = 0
@@ -502,8 +505,8 @@ Public Class CLS_BRIDANIA_fin
                             .Total = lFINIQUITO.AntiguedadMonto
                             Exit Function
                         ElseIf lFINIQUITO.IndemnizacionMeses <> 0 Then
-                            .Cap1 = lFINIQUITO.AntiguedadMeses * 30
-                            .Total = lFINIQUITO.AntiguedadMeses * 30 * lTRABAJADOR.SueldoDiario
+                            .Cap1 = lFINIQUITO.IndemnizacionMeses * 30
+                            .Total = lFINIQUITO.IndemnizacionMeses * 30 * lTRABAJADOR.SueldoDiario
                             Exit Function
                         ElseIf lFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = lFINIQUITO.IndeminizacionDias
@@ -521,8 +524,8 @@ Public Class CLS_BRIDANIA_fin
                             .Total = lFINIQUITO.AntiguedadMonto
                             Exit Function
                         ElseIf lFINIQUITO.IndemnizacionMeses <> 0 Then
-                            .Cap1 = lFINIQUITO.AntiguedadMeses * 30
-                            .Total = lFINIQUITO.AntiguedadMeses * 30 * .Cap3
+                            .Cap1 = lFINIQUITO.IndemnizacionMeses * 30
+                            .Total = lFINIQUITO.IndemnizacionMeses * 30 * .Cap3
                             Exit Function
                         ElseIf lFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = lFINIQUITO.IndeminizacionDias
@@ -563,7 +566,7 @@ Public Class CLS_BRIDANIA_fin
                     Else
                         VeintePivot = mFINIQUITO.AntiguedadDias / 365
                     End If
-                    mCONCEPTOS("32A").Cap1 = (VeintePivot) * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS("32A").Cap1 = (VeintePivot) * 20
                     mCONCEPTOS("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS("32A").Cap1
                 End If
                 ' This runs after the F03 block and computes the same values, so for an F03 worker
@@ -577,7 +580,7 @@ Public Class CLS_BRIDANIA_fin
                     Else
                         VeintePivot = mFINIQUITO.AntiguedadDias / 365
                     End If
-                    mCONCEPTOS("32A").Cap1 = (VeintePivot) * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS("32A").Cap1 = (VeintePivot) * 20
                     mCONCEPTOS("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS("32A").Cap1
                 End If
             End If
