@@ -138,7 +138,7 @@ Partial Public Class CLS_BRISATIX
                     sdsPI = .Item("DVIG").Total / 6
                 End If
                 .Item("SEPD").Cap1 = 0
-                .Item("SEPD").Total = 0
+                .Item("SEPD").Total = sdsPI
                 ' Deductions apply only when PagoVigencia is "NO" and the DAUS computed earlier is
                 ' below 7. This means c_DAUS_DiasAusentismos must run before this formula.
                 If gPARAMS02.PagoVigencia = "NO" And .Item("DAUS").Total < 7 Then
@@ -226,7 +226,7 @@ Partial Public Class CLS_BRISATIX
                         .Item("02I").Cap1 = .Item("DIASC").Total
                         .Item("02I").Total = dAux * mTRABAJADOR.SueldoDiario
                         .Item("02I").Exento = 0
-                        .Item("02I").Gravado = dAux * mTRABAJADOR.SueldoDiario * -1
+                        .Item("02I").Gravado = dAux * mTRABAJADOR.SueldoDiario
                     End If
 
                     If .Item("DIASX").Total >= 1 Then
@@ -235,7 +235,7 @@ Partial Public Class CLS_BRISATIX
                         .Item("02J").Cap1 = .Item("DIASX").Total
                         .Item("02J").Total = dAux * mTRABAJADOR.SueldoDiario
                         .Item("02J").Exento = 0
-                        .Item("02J").Gravado = dAux * mTRABAJADOR.SueldoDiario * -1
+                        .Item("02J").Gravado = dAux * mTRABAJADOR.SueldoDiario
                     End If
 
                     ' DAUS is recomputed only after the deductions above have used the earlier
@@ -280,7 +280,7 @@ Partial Public Class CLS_BRISATIX
             Dim mCon As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim mPer As CLS_PERIODO = mPERIODO
 
-            MessageBox.Show("FechaInicial : " & mPer.FechaInicial & "   FechaFinal : " & mPer.FechaFinal)
+            System.Diagnostics.Debug.WriteLine("FechaInicial : " & mPer.FechaInicial & "   FechaFinal : " & mPer.FechaFinal)
             Dim vDatos As DataTable
             Dim vTotal As Integer
             vDatos = mTra.GetAusentismos()
@@ -293,7 +293,7 @@ Partial Public Class CLS_BRISATIX
                 Dim dFJ() As DataRow = vDatos.Select(vFiltro)
                 vTotal = dFJ.Length
             End If
-            MessageBox.Show("FechaInicial : " & mPer.FechaInicial & "   FechaFinal : " & mPer.FechaFinal & "  total: " & vTotal)
+            System.Diagnostics.Debug.WriteLine("FechaInicial : " & mPer.FechaInicial & "   FechaFinal : " & mPer.FechaFinal & "  total: " & vTotal)
             ' When GetAusentismos returns Nothing, DPE is set to 0.
             mCon("DPE").Total = vTotal
         Catch ex As Exception
