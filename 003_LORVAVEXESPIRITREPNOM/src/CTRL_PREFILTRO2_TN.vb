@@ -362,6 +362,7 @@ Public Class CTRL_PREFILTRO2_TN
             Return sFiltro
         Catch ex As Exception
             ' After the message the function returns Nothing, so Filtro is Nothing.
+            Me.cargado = True
             MessageBox.Show("setFiltroSQL :" & ex.Message)
         End Try
     End Function
@@ -547,12 +548,12 @@ Public Class CTRL_PREFILTRO2_TN
     Private Sub cmbNivel_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbNivel.SelectedIndexChanged
         If cargado Then
             ' Level index 1 (Sucursal) removes the item at indice_sucursal from the grouping list
-            ' and selects the first item; any other level inserts Sucursal back at that position.
-            ' Nothing changes until cargado is True.
+            ' and selects the first item; any other level inserts Sucursal back at that position
+            ' when it is missing. Nothing changes until cargado is True.
             If Me.cmbNivel.SelectedIndex = 1 And Not indice_sucursal = 0 Then
                 Me.cmbAgrupacion.Items.RemoveAt(indice_sucursal)
                 cmbAgrupacion.SelectedIndex = 0
-            Else
+            ElseIf Me.cmbNivel.SelectedIndex <> 1 AndAlso Not Me.cmbAgrupacion.Items.Contains("Sucursal") Then
                 Me.cmbAgrupacion.Items.Insert(indice_sucursal, "Sucursal")
             End If
         End If
@@ -587,8 +588,8 @@ Public Class CTRL_PREFILTRO2_TN
         'Actualiza Catalogo de Periodos cada que el usuario
         'cambie el tipo de nómina.
         dtPERIODOS = CLS_CATALOGOS.GetPeriodosByTipoNomina(cmbTipoNomina.SelectedValue)
-        cmbPeriodos.DataSource = dtPERIODOS
         cmbPeriodos.DisplayMember() = "CLAVE_PERIODO"
+        cmbPeriodos.DataSource = dtPERIODOS
         ' Needs at least one period for the payroll type. Selecting it fills Clave_Periodo through
         ' cmbPeriodos_SelectedIndexChanged, which ValidaCalculo reads next.
         cmbPeriodos.SelectedIndex = 0
