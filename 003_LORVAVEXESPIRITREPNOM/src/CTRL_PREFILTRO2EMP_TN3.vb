@@ -575,8 +575,8 @@ Public Class CTRL_PREFILTRO2EMP_TN3
     Private Sub FiltraPeriodos()
 
         dtPERIODOS = CLS_PERIODO.GetPeriodosByTipoNominaEmpresa(CStr(cmbTipoNomina.SelectedValue), FiltroEmpresa.Trim)
-        cmbPeriodos.DataSource = dtPERIODOS
         cmbPeriodos.DisplayMember = "CLAVE_PERIODO"
+        cmbPeriodos.DataSource = dtPERIODOS
         ' Expects at least one period for the payroll type and company, since SelectedIndex 0
         ' throws on an empty list. Selecting raises cmbPeriodos_SelectedIndexChanged, which sets
         ' Clave_Periodo.
