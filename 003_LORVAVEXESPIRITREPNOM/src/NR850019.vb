@@ -420,8 +420,8 @@ Public Class NR850019
         dtPERIODOS = CLS_PERIODO.GetPeriodosByTipoNominaEmpresa(cmbNomina.SelectedValue, FiltroEmpresa.Trim)
         cmbPeriodos.DataSource = dtPERIODOS
         cmbPeriodos.DisplayMember = "CLAVE_PERIODO"
-        ' Expects at least one period; an empty table makes this assignment throw.
-        cmbPeriodos.SelectedIndex = 0
+        ' With no periods, the list is left without a selection.
+        If cmbPeriodos.Items.Count > 0 Then cmbPeriodos.SelectedIndex = 0
 
     End Sub
     ''' <summary>
@@ -505,7 +505,7 @@ Public Class NR850019
             ' conditions travel separately in CadenaFiltro2.
             CadenaFiltroOriginal = CadenaFiltro
             If cmbTipoRecibo.SelectedIndex = 0 Then
-                CadenaFiltro2 = " (importe <> 0) or (importe = 0)"
+                CadenaFiltro2 = " ((importe <> 0) or (importe = 0))"
             ElseIf cmbTipoRecibo.SelectedIndex = 1 Then
                 CadenaFiltro2 = " (importe > 0) "
             ElseIf cmbTipoRecibo.SelectedIndex = 2 Then
@@ -734,9 +734,9 @@ Public Class NR850019
 
         dt = SqlHelper.ExecuteDatatable("SELECT D.FECHA_PAGO FROM dbENC46 E INNER JOIN dbDET46 D ON E.NUM_DOC = D.NUM_DOC WHERE (E.CLAVE_EMPRESA = '" & FiltroEmpresa.Trim.Replace("'", "''") & "') AND (E.cve63 = '" & cmbNomina.SelectedValue.ToString.Replace("'", "''") & "') AND (D.cve64 = '" & cmbPeriodos.Text.Trim.Replace("'", "''") & "')", gCONFIG.CONN_STRING_BOOK)
 
-        ' The period must have a payment-date row for this company and payroll type; the first row
-        ' is used.
-        dtpFechaPago.Value = dt.Rows(0)("FECHA_PAGO")
+        ' The first payment-date row of the period for this company and payroll type is used; with
+        ' none, the date is left as it is.
+        If dt.Rows.Count > 0 Then dtpFechaPago.Value = dt.Rows(0)("FECHA_PAGO")
 
     End Sub
 
