@@ -166,6 +166,65 @@ Public Class Part003Tests
         Assert.Empty(recibos.GetRecibosTimbrados("F", "01", "01", "1", "202401", "2026-12-14", "2026-12-14", "TIMBRADOS").Rows)
     End Sub
 
+    ''' <summary>
+    ''' The control figures on the first period of a year (202401) compare it with the last period of the year
+    ''' before (202324 on the fortnightly payroll), not with a period 202400 that no calendar holds.
+    ''' </summary>
+    <Fact>
+    Public Sub TheControlFiguresOfAYearsFirstPeriodCompareWithTheLastOfTheYearBefore()
+        Dim sql As String = gCONFIG.SystemConnectionString
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("UPDATE dbENC46 SET txt61 = '202401' WHERE NUM_DOC = 1; " &
+            "INSERT INTO dbDET46 (NUM_DOC, cve64, num49, fha64, fha65, num48, fha538, fha539, txt388, FECHA_PAGO, EJERCICIO) VALUES " &
+            "(1, '202324', 2, '2023-12-16 00:00:00', '2023-12-31 00:00:00', 16, '2023-12-16 00:00:00', '2023-12-31 00:00:00', 'CERRADO', '2023-12-31 00:00:00', 2023)", sql)
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        Dim archivo As String = Path.GetTempFileName()
+        Try
+            Using F As Form = LORVAVEX.ESPIRIT.REPNOM.SUB_MAIN.GetForma("71")
+                F.Show()
+                Part010ReportTests.Mensajes(Sub() F.Controls.Find("btnAceptar", True).OfType(Of Button).Single().PerformClick(), archivo, F)
+            End Using
+            Dim reporte As String = File.ReadAllText(archivo)
+            Assert.Contains("@PERIODO_ACTUAL = 202401", reporte)
+            Assert.Contains("@PERIODO_ANTERIOR = 202324", reporte)
+        Finally
+            File.Delete(archivo)
+            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("UPDATE dbENC46 SET txt61 = '202402' WHERE NUM_DOC = 1; DELETE FROM dbDET46 WHERE NUM_DOC = 1 AND cve64 = '202324'", sql)
+        End Try
+    End Sub
+
+    ''' <summary>The payroll receipts (850015) send the payment date of the period they open on, not today's.</summary>
+    <Fact>
+    Public Sub TheReceiptsTakeThePaymentDateOfThePeriodTheyOpenOn()
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        Using F As Form = LORVAVEX.ESPIRIT.REPNOM.SUB_MAIN.GetForma("850015")
+            Part010ReportTests.Mensajes(Sub() F.Show(), Pantalla:=F)
+            Assert.Equal("202402", Control(Of ComboBox)(F, "cmbPeriodos").Text)
+            Assert.Equal(#1/31/2024#, Control(Of DateTimePicker)(F, "dtpFechaPago").Value.Date)
+        End Using
+    End Sub
+
+    ''' <summary>The receipt screens take a payroll type with no periods yet: the period list is left empty, and the screen stays.</summary>
+    <Theory>
+    <InlineData("850015")>
+    <InlineData("850016")>
+    <InlineData("850018")>
+    <InlineData("86B")>
+    Public Sub TheReceiptScreensTakeAPayrollTypeWithNoPeriods(ByVal Codigo As String)
+        Dim sql As String = gCONFIG.SystemConnectionString
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbENC46 (NUM_DOC, cve63, CLAVE_EMPRESA, CATEGORIA, txt60, txt61) VALUES (6201, '62', '01', 'SEMANAL', 'SEMANAL NUEVA', '')", sql)
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        Try
+            Using F As Form = LORVAVEX.ESPIRIT.REPNOM.SUB_MAIN.GetForma(Codigo)
+                Part010ReportTests.Mensajes(Sub() F.Show(), Pantalla:=F)
+                Control(Of ComboBox)(F, "cmbNomina").SelectedValue = "62"
+                Assert.Equal("62", Control(Of ComboBox)(F, "cmbNomina").SelectedValue)
+                Assert.Equal(0, Control(Of ComboBox)(F, "cmbPeriodos").Items.Count)
+            End Using
+        Finally
+            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbENC46 WHERE NUM_DOC = 6201", sql)
+        End Try
+    End Sub
+
     Private Shared Function Control(Of T)(ByVal F As Form, ByVal Nombre As String) As T
         Return DirectCast(F.GetType().GetProperty(Nombre, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F), T)
     End Function
