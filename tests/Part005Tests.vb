@@ -36,6 +36,15 @@ Public Class Part005Tests
     End Sub
 
     <Fact>
+    Public Sub WorkerWithoutMaternalNameIsRead()
+        Exec("INSERT INTO dbENC77 (NUM_DOC, cve107, txt91, txt93, fha90, cve343) VALUES (504, '504', 'SOLIS', 'LUZ', '2022-06-01 00:00:00', 'SI')")
+
+        Dim trabajador As CLS_TrabajadorInfo = New CLS_TrabajadorBusinessObject().GetTrabajadorActivo(504)
+        Assert.Equal("SOLIS", trabajador.Paterno)
+        Assert.Equal("", trabajador.Materno)
+    End Sub
+
+    <Fact>
     Public Sub CurrentPayrollCarriesTheConceptAndLeavesOutEntriesWithoutPeriod()
         Exec("INSERT INTO dbENC49 (NUM_DOC, cve93, txt79, cve94) VALUES (601, 'P601', 'SUELDO', 'P')")
         Exec("INSERT INTO dbTRABNOMI_ACT (CLAVE_PERIODO, CLAVE_TRABAJADOR, CLAVE_CONCEPTO, total) VALUES ('601', '501', 'P601', 1500.5)")
