@@ -132,6 +132,20 @@ Public Class Part005Tests
     End Sub
 
     <Fact>
+    Public Sub ClockConfigurationLoadedAndSavedBackKeepsItsCompanyAndNightShift()
+        Dim bo As New CLS_RelojBusinessObject
+        bo.SaveConfiguracionRelojByEmpresa("RC", New CLS_RelojInfo With {.Clave = "R901", .ClaveEmpresa = "RC", .Mensaje = "HOLA", .Horario_Nocturno = #1/1/1900 10:00:00 PM#})
+
+        Dim reloj As CLS_RelojInfo = bo.GetConfiguracionRelojByClaveByEmpresa("RC", "R901")
+        reloj.Mensaje = "ADIOS"
+        bo.SaveConfiguracionRelojByEmpresa("RC", reloj)
+        Dim porClave As CLS_RelojInfo = bo.GetConfiguracionRelojByClave("R901")
+        Assert.Equal("ADIOS", porClave.Mensaje)
+        bo.SaveConfiguracionReloj(porClave)
+        Assert.Equal(#1/1/1900 10:00:00 PM#, bo.GetConfiguracionRelojByClaveByEmpresa("RC", "R901").Horario_Nocturno)
+    End Sub
+
+    <Fact>
     Public Sub WorkerRequisitionIsSavedReadListedAndDeleted()
         Dim bal As New CLS_RequisicionTrabajadorBAL
         Dim requisicion As New CLS_RequisicionTrabajadorInfo With {.Nombres = "LUIS", .apellido_Paterno = "DIAZ", .cve_Empresa = "HP", .activo = True,
