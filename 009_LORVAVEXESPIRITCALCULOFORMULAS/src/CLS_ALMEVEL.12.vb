@@ -5,8 +5,7 @@ Imports MinetraCore.v5._2._5._2
 Partial Public Class CLS_ALMEVEL : Implements I_FORMULARIO
    ''' <summary>
    ''' Runs only when CalcularNomina is true; otherwise nothing is posted for this worker. Any
-   ''' exception stops the remaining steps, shows a message box and is not rethrown, so the caller
-   ''' goes on to the next worker.
+   ''' exception stops the remaining steps, shows a message box and is passed on to the caller.
    ''' </summary>
    Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
        Try
@@ -31,6 +30,7 @@ Partial Public Class CLS_ALMEVEL : Implements I_FORMULARIO
            ' The method name in the message tells the user which flow failed. Only ex.Message is
            ' shown; the stack trace is lost.
            MessageBox.Show("ProcesarCalculoFondoAhorro : " & ex.Message)
+           Throw
        End Try
    End Sub
    ''' <summary>
@@ -59,6 +59,7 @@ Partial Public Class CLS_ALMEVEL : Implements I_FORMULARIO
            End If
        Catch ex As Exception
            MessageBox.Show("ProcesarCalculoPTU : " & ex.Message)
+           Throw
        End Try
    End Sub
    ''' <summary>
@@ -80,6 +81,7 @@ Partial Public Class CLS_ALMEVEL : Implements I_FORMULARIO
            End If
        Catch ex As Exception
            MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+           Throw
        End Try
    End Sub
    Public Sub ProcesarCalculoContingencia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoContingencia
