@@ -429,11 +429,12 @@ Partial Public Class CLS_ALMEVEL
 
             With mCONCEPTOS
 
-                ' The anniversary is built as day/month/year text and parsed by CDate under the
-                ' current culture, so day must come before month. The year is taken from the
-                ' system clock, not from the period. A 29 February hire date cannot be parsed in a
-                ' non-leap year and ends in the error message.
-                If mdFechaAlta < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= CDate(mdFechaAlta.Day.ToString + "/" + mdFechaAlta.Month.ToString + "/" + CStr(Date.Now.Year)) And mPERIODO.FechaFinal >= CDate(mdFechaAlta.Day.ToString + "/" + mdFechaAlta.Month.ToString + "/" + CStr(Date.Now.Year)) Then
+                ' The anniversary checked is the last one on or before the period's end, taken
+                ' from the period's dates. A 29 February hire date falls on 28 February in a
+                ' non-leap year.
+                Dim mdAniversario As Date = mdFechaAlta.AddYears(mPERIODO.FechaFinal.Year - mdFechaAlta.Year)
+                If mdAniversario > mPERIODO.FechaFinal Then mdAniversario = mdAniversario.AddYears(-1)
+                If mdFechaAlta < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= mdAniversario And mPERIODO.FechaFinal >= mdAniversario Then
 
                     ' With f_vaca = 12, a daily wage of 400 and f_pvaca = 25, the premium is 1200.
                     .Item("21").Total = miVacaciones * mTRABAJADOR.SueldoDiario * (miPorcentaje_ / 100)
