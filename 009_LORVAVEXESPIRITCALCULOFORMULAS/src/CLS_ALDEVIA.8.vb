@@ -10,10 +10,10 @@ Partial Public Class CLS_ALDEVIA
         Try
             Dim mCONCEPTO_1 As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
-            ' DateDiff with a year interval counts calendar-year boundaries crossed, not
-            ' completed years. The +1 makes the first year 1, and a December hire with a
-            ' period ending the next January already gives 2.
+            ' Seniority is the completed years of service; the +1 makes the first year 1, so a
+            ' December hire with a period ending the next January gives 1.
             Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            If DateAdd(DateInterval.Year, Antiguedad - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then Antiguedad -= 1
             Dim dbVacaciones As System.Data.DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antiguedad & "'")
 
             Dim Total As Double
@@ -283,7 +283,7 @@ Partial Public Class CLS_ALDEVIA
                 ' The trailing comma lets a key match a whole comma-terminated entry, so
                 ' Conceptos2pSn must end every key with a comma, including the last.
                 gConceptos = mCONCEPTO.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, gConceptos) And (mCONCEPTO.TipoConcepto.Trim = "P") Then
+                If InStr("," & gPARAMS02.Conceptos2pSn, "," & gConceptos) And (mCONCEPTO.TipoConcepto.Trim = "P") Then
                     ' 2%SN is not reset here, so each call adds onto its current total. The
                     ' rate is applied as a fraction, not divided by 100. Example: 10,000 at
                     ' 0.02 adds 200.
