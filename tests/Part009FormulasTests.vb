@@ -181,4 +181,20 @@ Public Class Part009FormulasTests
         Assert.Equal(0.0, C.Item("SGIRO").Total)
     End Sub
 
+    ''' <summary>
+    ''' ALMEVEL's settlement (CLS_ALMEVEL_fin): an indemnity given in months pays 30 days a month at the daily wage, at the
+    ''' worker's wage or, for F05, at the rate in Cap3, whatever the seniority months hold.
+    ''' </summary>
+    <Fact>
+    Public Sub AlmevelSettlementPaysTheIndemnityMonths()
+        For Each clave As String In {"F01", "F05"}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+            C.Item("32").Cap3 = 400
+            Dim F As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 0}
+            Call New CLS_ALMEVEL_fin().p_32_Indemnizacion(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C, F)
+            Assert.Equal(90.0, C.Item("32").Cap1)
+            Assert.Equal(36000.0, C.Item("32").Total)
+        Next
+    End Sub
+
 End Class
