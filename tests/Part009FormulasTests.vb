@@ -197,4 +197,63 @@ Public Class Part009FormulasTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' BAHIA (#62): a week of overtime marked truncated is not paid, and the exempt share used by double hours and
+    ''' holidays is counted once, so the rest day still finds its exempt half under the weekly ceiling (5 minimum wages).
+    ''' </summary>
+    <Fact>
+    Public Sub BahiaSkipsTruncatedWeeksAndCountsTheExemptShareOnce()
+        gPARAMS02.SalarioMinimoDf = 200
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 EXEN", "10 11 17 18", "")
+        C.Item("17").AplicaUma = "NO"
+        C.Item("18").AplicaUma = "NO"
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 4, .FestivoActual = 1, .DescansoActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4, .IsSemanaTrunca = True})
+
+        Call New CLS_BAHIA().p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+
+        ' Week 1 only: 4 double hours at 400 / 8 x 2; each of 400, 800 and 800 is half exempt, 1000 in all.
+        Assert.Equal(4.0, C.Item("10").Cap1)
+        Assert.Equal(400.0, C.Item("10").Total)
+        Assert.Equal(400.0, C.Item("18").Exento)
+        Assert.Equal(1000.0, C.Item("EXEN").Total)
+    End Sub
+
+    ''' <summary>
+    ''' BAHIA (#62): with PagoVigencia NO, a weekly worker absent the whole week has no days in force.
+    ''' </summary>
+    <Fact>
+    Public Sub BahiaWorkerAbsentAllWeekHasNoDaysInForce()
+        gPARAMS02.PagoVigencia = "NO"
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .DiasTrabajados = 7, .ClaveTipoNomina = "1"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DIASC DDESC DPXP DIASF DINCAP DIASM DIAST DIASO DIASP DIASR DIASS", "", "")
+        C.Item("DIASF").Total = 6
+
+        Call New CLS_BAHIA().c_DVIG_DiasTrabajados(T, New CLS_PERIODO, C)
+
+        Assert.Equal(0.0, C.Item("DVIG").Total)
+    End Sub
+
+    ''' <summary>
+    ''' BELRETRO (#62): paid-leave days, left out of the days in force that the salary pays, are paid by 02I at the
+    ''' daily wage, whether captured as days or taken from DIASC.
+    ''' </summary>
+    <Fact>
+    Public Sub BelretroPaysPaidLeaveDaysCapturedOrNot()
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        For Each capturado As Boolean In {True, False}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            C.Item("02I").Capturado = capturado
+            C.Item("02I").Cap1 = If(capturado, 2, 0)
+            C.Item("DIASC").Total = If(capturado, 0, 2)
+
+            Call New CLS_BELRETRO().p_02I_PermisoCSueldo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+
+            Assert.Equal(800.0, C.Item("02I").Total)
+            Assert.Equal(800.0, C.Item("02I").Gravado)
+        Next
+    End Sub
+
 End Class
