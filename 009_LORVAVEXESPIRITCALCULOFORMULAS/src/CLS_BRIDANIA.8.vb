@@ -360,8 +360,8 @@ Partial Public Class CLS_BRIDANIA
                 Dim wRetiro As Double
 
                 ' Rows are sorted newest first, so row 0 holds the latest rates not dated after
-                ' now. With no row, every rate stays 0 and so does every rate-based part.
-                dwRows = dbPORCIMSS.Select("FECHA<='" & Now() & "'", "FECHA DESC")
+                ' the period's start. With no row, every rate stays 0 and so does every rate-based part.
+                dwRows = dbPORCIMSS.Select("FECHA<=#" & oPeriodo.FechaInicial.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#", "FECHA DESC")
 
                 If dwRows.Length > 0 Then
                     rwRes = dwRows(0)
