@@ -51,10 +51,9 @@ Partial Public Class CLS_BRIDANIA
 
             Dim c_vac_pl As Integer
             c_vac_pl = CInt(IIf(Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0))
-            ' DateDiff by year counts calendar-year changes, not completed years, and the +1
-            ' makes the first year look up antiguedad 1. A hire in November with a period
-            ' ending in January of the next year gives 1 + 1 = 2.
-            Dim myDELTA As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            ' Completed years of service, and the +1 makes the first year look up antiguedad 1.
+            ' A hire in November with a period ending in January of the next year gives 0 + 1 = 1.
+            Dim myDELTA As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' Single quotes are doubled so the worker type stays a literal inside the
             ' DataTable filter.
             Dim zRw() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & myDELTA & "'")
