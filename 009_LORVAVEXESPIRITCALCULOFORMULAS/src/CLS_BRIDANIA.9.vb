@@ -84,17 +84,17 @@ Partial Public Class CLS_BRIDANIA
             mCONCEPTOS("B2%N").Total = 0
             mCONCEPTOS("BIETU").Total = 0
             For Each ConceptoP As CLS_CONCEPTO In mCONCEPTOS
-                ' The trailing comma stops a key from matching the start of a longer key in
-                ' the list, so "PR," does not match "PRIM,".
+                ' The commas around the key stop it from matching part of a longer key in the
+                ' list, so "PR," does not match "PRIM," and "1," does not match "51,".
                 CADENA = ConceptoP.Clave.Trim & ","
                 ' InStr returns 0 when the key is absent, which makes the whole condition
                 ' false.
-                If (InStr(gPARAMS02.Conceptos2pSn, CADENA) And (ConceptoP.TipoConcepto.Trim = "P") And (ConceptoP.Total <> 0) And (ConceptoP.Totaliza)) Then
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & CADENA) And (ConceptoP.TipoConcepto.Trim = "P") And (ConceptoP.Total <> 0) And (ConceptoP.Totaliza)) Then
                     mCONCEPTOS("2%SN").Total += ConceptoP.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += ConceptoP.Total
                 End If
 
-                If InStr(gPARAMS02.ConceptosIETU, CADENA) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", ""), "," & CADENA) Then
                     mCONCEPTOS("BIETU").Total += ConceptoP.Total
                 End If
             Next
