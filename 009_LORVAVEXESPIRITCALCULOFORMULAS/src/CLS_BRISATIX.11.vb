@@ -469,9 +469,9 @@ Partial Public Class CLS_BRISATIX
             Dim mCon As CLS_COLLECTION_CONCEPTOS
             mCon = mCONCEPTOS
 
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years. A
-            ' hire in December with a period ending the next January gives 1 + 1 = 2.
-            Dim ANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service plus 1. A hire in December with a period ending the
+            ' next January gives 0 + 1 = 1.
+            Dim ANTIGUEDAD As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim DAntiguedad() As DataRow
             Dim dAguinaldos As Double
@@ -501,7 +501,7 @@ Partial Public Class CLS_BRISATIX
             Dim mCon As CLS_COLLECTION_CONCEPTOS
             mCon = mCONCEPTOS
 
-            Dim ANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim ANTIGUEDAD As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim DAntiguedad() As DataRow
             Dim dAguinaldos As Double
@@ -525,7 +525,7 @@ Partial Public Class CLS_BRISATIX
             Dim mCon As CLS_COLLECTION_CONCEPTOS
             mCon = mCONCEPTOS
 
-            Dim ANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim ANTIGUEDAD As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim DAntiguedad() As DataRow
             Dim dVacacInaprop As Double
@@ -541,6 +541,12 @@ Partial Public Class CLS_BRISATIX
         Catch ex As Exception
             MessageBox.Show("c_PVAC_PROVISION_VACACIONES_() : " & ex.Message)
         End Try
+    End Function
+
+    Private Function AniosCumplidos(ByVal dIngreso As DateTime, ByVal dFinal As DateTime) As Integer
+        Dim n As Integer = CInt(DateDiff(DateInterval.Year, dIngreso, dFinal))
+        If dIngreso.AddYears(n) > dFinal Then n -= 1
+        Return n
     End Function
 
 End Class
