@@ -256,4 +256,88 @@ Public Class Part009FormulasTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' BRIDANIA (#62): overtime pays only the weeks that are not truncated, and half of the double hours, up to five
+    ''' units a week, is exempt in EX10, concept 10 and EXEN.
+    ''' </summary>
+    <Fact>
+    Public Sub BridaniaOvertimePaysWholeWeeksWithHalfExempt()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 EXEN", "10 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 6})
+
+        Call New CLS_BRIDANIA().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone: 6 hours at 400 / 8 x 2 = 600, of which 300 is exempt (under 5 x 100).
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+        Assert.Equal(300.0, C.Item("10").Exento)
+        Assert.Equal(300.0, C.Item("EXEN").Total)
+    End Sub
+
+    ''' <summary>
+    ''' BRIDANIA (#62): the year-end bonus is exempt up to 30 days of UMA, kept in its Exento and in EX30, and the rest is
+    ''' taxable.
+    ''' </summary>
+    <Fact>
+    Public Sub BridaniaBonusSplitsExemptAndTaxable()
+        gPARAMS02.UMA_Diario = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        C.Item("30").Cap1 = 15
+        C.Item("30").Exento_UMA = True
+
+        Call New CLS_BRIDANIA().p_30_AGUINALDO_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C, Conceptos("EX30", "", ""))
+
+        ' 15 days at 400 = 6000; 30 x 100 = 3000 exempt.
+        Assert.Equal(6000.0, C.Item("30").Total)
+        Assert.Equal(3000.0, C.Item("30").Exento)
+        Assert.Equal(3000.0, C.Item("30").Gravado)
+        Assert.Equal(3000.0, C.Item("EX30").Total)
+    End Sub
+
+    ''' <summary>
+    ''' BRIDANIA settlements (#62): a dismissal with three fixed months of indemnity pays 90 days, and the F03 indemnity
+    ''' pays 20 days a year of seniority.
+    ''' </summary>
+    <Fact>
+    Public Sub BridaniaSettlementPaysThreeMonthsAndTwentyDaysAYear()
+        Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400, .Antiguedad = 2}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32 32A", "32 32A", "")
+        Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "02", .IndemnizacionMeses = 3}
+        Dim F As New CLS_BRIDANIA_fin
+
+        F.p_32_Indemnizacion(T, New CLS_PERIODO, C, Q)
+        Q.ClaveFiniquito = "F03"
+        Q.AntiguedadDias = 730
+        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, Q)
+
+        Assert.Equal(90.0, C.Item("32").Cap1)
+        Assert.Equal(36000.0, C.Item("32").Total)
+        ' 730 days are 2 years, at 20 days each.
+        Assert.Equal(40.0, C.Item("32A").Cap1)
+        Assert.Equal(16000.0, C.Item("32A").Total)
+    End Sub
+
+    ''' <summary>
+    ''' BRISATIX (#62): the seventh day counts a sixth of the payroll days, and paid leave (DIASC) is paid with its
+    ''' seventh-day share, taxed by the same amount.
+    ''' </summary>
+    <Fact>
+    Public Sub BrisatixSeventhDayCountsAndPaidLeaveIsTaxed()
+        gPARAMS02.PagoVigencia = "NO"
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("SEPD DNOM DVIG DAUS DIASF DIASJ DIASM DIAST DIASO DIASP DIASR DIASS DIASC DIASX DINCAP 02I", "02I", "")
+        C.Item("DNOM").Total = 6
+        C.Item("DIASC").Total = 1
+
+        Call New CLS_BRISATIX().c_SEPD_SeptimoDia(New CLS_TRABAJADORc With {.SueldoDiario = 300}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C)
+
+        Assert.Equal(1.0, C.Item("SEPD").Total)
+        ' 1 day x 1.16 x 300.
+        Assert.Equal(348.0, C.Item("02I").Total, 2)
+        Assert.Equal(348.0, C.Item("02I").Gravado, 2)
+    End Sub
+
 End Class
