@@ -198,6 +198,30 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
+    ''' ALMEVEL (#62): two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
+    ''' </summary>
+    <Fact>
+    Public Sub AlmevelOvertimePaysEachWeekOnceAndSkipsTruncatedWeeks()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        ' The minimum wage's zone is looked up by branch; a branch with no row gives no minimum.
+        Dim sucursales As New DataTable
+        sucursales.Columns.Add("CLAVE_SUCURSAL")
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTRAHISSUjoindbSUCURSALjoindbREGIPATR").SetValue(Nothing, sucursales)
+
+        Call New CLS_ALMEVEL().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .ClaveSucursal = "1"}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone: 6 hours at 400 / 8 x 2 = 600.
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+    End Sub
+
+    ''' <summary>
     ''' BAHIA (#62): a week of overtime marked truncated is not paid, and the exempt share used by double hours and
     ''' holidays is counted once, so the rest day still finds its exempt half under the weekly ceiling (5 minimum wages).
     ''' </summary>
