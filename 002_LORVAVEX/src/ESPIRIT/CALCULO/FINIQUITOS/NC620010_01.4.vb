@@ -44,8 +44,7 @@ Partial Public Class NC620010_01
         ' ShowDialog. It also runs when the report failed, since that error is caught and only
         ' shown.
         If gPARAMS02.ClaveFormulario.ToUpper.Trim = "HYATTRM" Then
-            ' The receipts dialog gets _ID_FINIQUITO, while the report gets mFINIQUITO.Id.
-            Dim _RecibosFiniquitos As New RecibosFiniquitos(CObj(_ID_FINIQUITO))
+            Dim _RecibosFiniquitos As New RecibosFiniquitos(CObj(mFINIQUITO.Id))
             Me.Enabled = False
             _RecibosFiniquitos.ShowDialog()
             _RecibosFiniquitos.Dispose()
