@@ -350,11 +350,13 @@ Partial Public Class CTRL_PREFILTRO
             If (Label3.Enabled = True Or _is_filtroDepto = True) AndAlso info = True Then  ' 1.2.2.5
                 Cursor.Current = Cursors.WaitCursor
                 chklSucursales.Enabled = False
-                ' info is cleared before armaCadenaSQL moves the branch selection. The nested
-                ' SelectedIndexChanged calls that causes then skip this block. armaCadenaSQL sets
+                ' info and cargado are cleared before armaCadenaSQL moves the branch selection. The
+                ' nested SelectedIndexChanged calls that causes then do nothing. armaCadenaSQL sets
                 ' info back to True when it ends.
                 info = False
+                cargado = False
                 Str = Me.armaCadenaSQL(chklSucursales, "CLAVE_SUCURSAL", "(", ")")
+                cargado = True
                 ' "CLAVE_SUCURSAL in " plus ") And " is 24 characters, which is what armaCadenaSQL
                 ' returns when no branch is checked. Any checked key, even an empty one, gives at
                 ' least 27, so below 25 means no branches.
