@@ -102,8 +102,6 @@ Partial Public Class NR700010
         dt.Columns.Add("abono", GetType(System.String))
         dt.Columns.Add("empresa", GetType(System.String))
 
-        ' The "cheque" column gets no grid style, so it is loaded and imported but not shown in
-        ' the grid.
         TableStyle1.GridColumnStyles.Clear()
 
         Dim TextCol5 As New DataGridTextBoxColumn()
@@ -185,6 +183,14 @@ Partial Public Class NR700010
         TextCol14.MappingName = "descripcion"
         TextCol14.Alignment = HorizontalAlignment.Left
         TableStyle1.GridColumnStyles.Add(TextCol14)
+
+        Dim TextCol18 As New DataGridTextBoxColumn()
+        TextCol18.HeaderText = "cheque"
+        TextCol18.NullText = ""
+        TextCol18.Width = 50
+        TextCol18.MappingName = "cheque"
+        TextCol18.Alignment = HorizontalAlignment.Left
+        TableStyle1.GridColumnStyles.Add(TextCol18)
 
         Dim TextCol15 As New DataGridTextBoxColumn()
         TextCol15.HeaderText = "periodo"
