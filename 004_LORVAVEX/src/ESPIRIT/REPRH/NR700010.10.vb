@@ -380,9 +380,10 @@ Partial Public Class NR700010
                 _CATALOGOS.importe = "0"
                 _CATALOGOS.Operacion = "I"
 
-                ' A True result ends the method without a message, the status label or any row
-                ' being sent.
+                ' A True result ends the method with the abort message, without the status label or
+                ' any row being sent.
                 If _CATALOGOS.ImportaCatFactores = True Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
                 End If
             End If
