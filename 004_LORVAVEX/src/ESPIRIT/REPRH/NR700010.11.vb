@@ -389,7 +389,10 @@ Partial Public Class NR700010
 
                 dc.Operacion = "I" ' Primera Inserción
                 ' If this first call fails, the method returns before any data row is sent.
-                If dc.ImportaCatPuestos = True Then Exit Sub
+                If dc.ImportaCatPuestos = True Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Exit Sub
+                End If
             End If
 
             Me.Label3.Visible = True
