@@ -210,8 +210,9 @@ Partial Public Class NR700010
                 _CatGral.CategoriaT = Nothing
                 _CatGral.Operacion = "I"
                 ' A True result is treated as failure in the row loop too, so here it stops the
-                ' import before any row is sent, with no message.
+                ' import before any row is sent, with the abort message.
                 If _CatGral.ImportaCatTurnos Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
                 End If
             End If
