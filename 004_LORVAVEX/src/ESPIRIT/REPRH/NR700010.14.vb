@@ -403,6 +403,7 @@ Partial Public Class NR700010
                     .Operacion = "I"
 
                     If .ImportaMovimientosAfiliatorios = True Then
+                        MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Exit Sub
                     End If
 
