@@ -230,6 +230,7 @@ Partial Public Class NR700010
                 cls.CveEmpresa = ""
                 cls.Operacion = "I"
                 If cls.ImportaRegistroIncapacidades() Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
                 End If
 
