@@ -151,8 +151,9 @@ Partial Public Class NR700010
 
 
                 ' A True result counts as failure here and in the row loop. At this point it ends
-                ' the export without sending any row and without showing a message.
+                ' the export without sending any row, with the abort message.
                 If catalogos.ImportaRegistroVacaciones() Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
                 End If
 
@@ -513,8 +514,9 @@ Partial Public Class NR700010
                 catalogos.CveEmpresa = ""
                 catalogos.Operacion = "I"
 
-                ' A True result ends the export before any row is sent, without showing a message.
+                ' A True result ends the export before any row is sent, with the abort message.
                 If catalogos.ImportaHistInfonavit() Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
                 End If
 
