@@ -298,6 +298,7 @@ Partial Class NR700010
 
                     .Operacion = "I"
                     If .ImportaAcumulados() Then
+                        MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Exit Sub
                     End If
                 End With
