@@ -367,7 +367,10 @@ Partial Public Class NR700010
                 clsDatosCat.CveEmpresa = ""
                 clsDatosCat.Descripcion = ""
                 clsDatosCat.Operacion = "I"
-                If clsDatosCat.ImportaCatGrupos Then Exit Sub
+                If clsDatosCat.ImportaCatGrupos Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Exit Sub
+                End If
             End If
 
             Label3.Visible = True
