@@ -38,9 +38,10 @@ Partial Public Class NR700010
                 rh.Total = "0"
                 rh.Exento = "0"
                 rh.Operacion = "I"
-                ' A True result ends the routine here with no message, and Label3 stays hidden.
+                ' A True result ends the routine here with the abort message, and Label3 stays hidden.
                 ' The loop uses the same True value as its abort signal.
                 If rh.ImportaFiniquitos = True Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
                 End If
             End If
