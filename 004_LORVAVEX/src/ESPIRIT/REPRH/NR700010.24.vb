@@ -30,6 +30,7 @@ Partial Public Class NR700010
                     .CveEmpresa = ""
                     .Operacion = "I"
                     If .ImportaProgramacionCursos = True Then
+                        MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Exit Sub
                     End If
                 End With
@@ -303,6 +304,7 @@ Partial Public Class NR700010
                     .CveTrab = ""
                     .Operacion = "I"
                     If .ImportaRelacionProgTrabajadores = True Then
+                        MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Exit Sub
                     End If
                 End With
