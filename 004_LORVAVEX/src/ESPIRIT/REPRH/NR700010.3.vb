@@ -121,6 +121,7 @@ Partial Public Class NR700010
                 cls.cvegrupo = ""
                 cls.Operacion = "I"
                 If cls.ImportaCatEmpresas() Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
                 End If
             End If
