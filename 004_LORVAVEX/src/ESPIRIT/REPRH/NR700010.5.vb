@@ -51,7 +51,10 @@ Partial Public Class NR700010
                     .Aplica_Sepd = ""
                     .Aplica_Subs = ""
                     .Operacion = "I"
-                    If .ImportaFrecuenciaPago Then Exit Sub
+                    If .ImportaFrecuenciaPago Then
+                        MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Exit Sub
+                    End If
                 End With
             End If
 
