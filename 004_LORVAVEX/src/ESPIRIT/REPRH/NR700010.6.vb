@@ -130,6 +130,7 @@ Partial Public Class NR700010
 
                 obj.Operacion = "I"
                 If obj.ImportaCatRegPatronal Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
                 End If
             End If
