@@ -50,6 +50,7 @@ Partial Public Class NR700010
                 ' ImportaCatSucursales returning True is treated as failure, here and in the row
                 ' loop.
                 If obj.ImportaCatSucursales() Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
                 End If
             End If
@@ -321,8 +322,9 @@ Partial Public Class NR700010
                 obj.Cuenta = ""
                 obj.Operacion = "I"
                 ' A True result from ImportaCatCenCostos is treated as failure. Here it ends the
-                ' import silently, and inside the loop it shows the abort message.
+                ' import with the abort message, as inside the loop.
                 If obj.ImportaCatCenCostos() Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
                 End If
             End If
