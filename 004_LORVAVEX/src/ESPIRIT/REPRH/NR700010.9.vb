@@ -238,7 +238,10 @@ Partial Public Class NR700010
                     .Descripcion = ""
                     .Cuenta = ""
                     .Operacion = "I"
-                    If .ImportaCatDivisiones() Then Exit Sub
+                    If .ImportaCatDivisiones() Then
+                        MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Exit Sub
+                    End If
                 End With
             End If
 
@@ -516,7 +519,10 @@ Partial Public Class NR700010
                     .CveDivision = ""
 
                     .Operacion = "I"
-                    If .ImportaCatDeptos() Then Exit Sub
+                    If .ImportaCatDeptos() Then
+                        MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Exit Sub
+                    End If
                 End With
             End If
 
