@@ -167,6 +167,7 @@ Partial Public Class NR700010
                     .Operacion = "I"
 
                     If .ImportaHistorialesSDP Then
+                        MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Exit Sub
                     End If
                 End With
@@ -430,6 +431,7 @@ Partial Public Class NR700010
                     .Omite_Empresa = "NO"
 
                     If .ImportaRegistroAusentismos Then
+                        MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Exit Sub
                     End If
                 End With
