@@ -85,8 +85,11 @@ Partial Public Class NR700010
                 cn_personal.numero_tarjeta = ""
                 cn_personal.correo = ""
                 cn_personal.Operacion = "I"
-                ' If this call fails, no row is sent and no message is shown.
-                If (cn_personal.ImportaCatTrabajadoresIntegral()) Then Exit Sub
+                ' If this call fails, no row is sent and the abort message is shown.
+                If (cn_personal.ImportaCatTrabajadoresIntegral()) Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Exit Sub
+                End If
             End If
 
             Label3.Visible = True
