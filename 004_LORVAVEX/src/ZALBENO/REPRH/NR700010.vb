@@ -85,8 +85,9 @@ Partial Public Class NR700010
                 trab.correo = ""
                 trab.Operacion = "I"
                 ' True from ImportaCatTrabajadores is treated as failure, as in the loop. Here the
-                ' run ends before any row is sent and no message is shown.
+                ' run ends before any row is sent, with the abort message.
                 If trab.ImportaCatTrabajadores() Then
+                    MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
                     Exit Sub
                 End If
                 'fin de insert de datos falso
