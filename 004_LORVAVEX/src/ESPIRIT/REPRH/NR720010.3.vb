@@ -587,10 +587,10 @@ Partial Public Class NR720010
             MessageBox.Show("Importacion Terminada", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         Catch ex As Exception
-            ' The exception is neither shown nor rethrown. Every failure in the block, from an
-            ' unset filter or key to the export call itself, ends with this same fixed text, and
+            ' The exception's message is shown, not rethrown. Every failure in the block, from
+            ' an unset filter or key to the export call itself, ends with this same text, and
             ' the success message is skipped.
-            MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("ERROR: Proceso Abortado : " & ex.Message, "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
 
