@@ -587,9 +587,9 @@ Partial Public Class NR720010
             End With
             MessageBox.Show("Importacion Terminada", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
-            ' The exception detail is not shown, only the abort notice. Label3 keeps its previous
+            ' The abort notice shows the exception's message. Label3 keeps its previous
             ' count, because it is set only after a successful export.
-            MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("ERROR: Proceso Abortado : " & ex.Message, "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -680,9 +680,9 @@ Partial Public Class NR720010
             End With
             MessageBox.Show("Importacion Terminada", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
-            ' As in Exportar_Sucursales, the exception detail is not shown and Label3 keeps its
+            ' As in Exportar_Sucursales, the exception's message is shown and Label3 keeps its
             ' previous count.
-            MessageBox.Show("ERROR: Proceso Abortado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("ERROR: Proceso Abortado : " & ex.Message, "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
