@@ -218,6 +218,38 @@ Public Class Part002Tests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A settlement saved in the session (the screen opened with no id): a concept added after Calcular (01's days, in
+    ''' the concept capture) marks it to be calculated again, and closing the window gives up its one-user lock.
+    ''' </summary>
+    <Fact>
+    Public Sub ASettlementSavedInTheSessionIsMarkedAndReleased()
+        Dim F As NC620010_01 = Calcula("1003", Nothing, #1/31/2024#)
+        Dim id As Integer = CInt(DataAccess.SqlHelper.ExecuteScalar("SELECT ID FROM dbFINIQUITOS WHERE CLAVE_TRABAJADOR = '1003'", gCONFIG.SystemConnectionString))
+        Try
+            Using captura As New Timer With {.Interval = 300}
+                AddHandler captura.Tick, Sub()
+                                             For Each otra As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot F AndAlso x.Modal).ToList()
+                                                 If TypeOf otra Is NC620010_03 Then
+                                                     CType(otra.Controls(0).Controls(0), ComboBox).SelectedValue = "01"
+                                                     CType(otra.AcceptButton, Button).PerformClick()
+                                                 Else
+                                                     otra.Close()
+                                                 End If
+                                             Next
+                                         End Sub
+                captura.Start()
+                Ctl(Of Button)(F, "btnAgregarConcepto").PerformClick()
+            End Using
+            Assert.Equal("NO", CStr(DataAccess.SqlHelper.ExecuteScalar("SELECT CALCULADO FROM dbFINIQUITOS WHERE ID = " & id, gCONFIG.SystemConnectionString)))
+            F.Close()
+            Assert.Equal(0, CInt(DataAccess.SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM dbFINIENLINEA WHERE ID = " & id, gCONFIG.SystemConnectionString)))
+        Finally
+            F.Dispose()
+            Borra("1003")
+        End Try
+    End Sub
+
     Private Shared ReadOnly Meses As String() = {"enero", "febrero", "marzo", "abril", "mayo", "junio", "julio", "agosto", "septiembre", "octubre", "noviembre", "diciembre"}
 
     ''' <summary>The worker's salary (01) accumulated in today's month, bimester and year, and the year's settlement part.</summary>
