@@ -143,6 +143,23 @@ Public Class Part004Tests
         End Try
     End Sub
 
+    ''' <summary>Revisar of a Carga Inicial over a catalog that holds rows (the departments), answered No: Abrir is enabled again, to open another sheet.</summary>
+    <Fact>
+    Public Sub ACargaInicialNotConfirmedGivesAbrirBack()
+        Using F As New NR700010, cierra As New Timer With {.Interval = 200}
+            AddHandler cierra.Tick, Sub()
+                                        For Each otra As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot F).ToList()
+                                            otra.Close()
+                                        Next
+                                    End Sub
+            cierra.Start()
+            Control(Of ComboBox)(F, "cmbCatalogo").SelectedIndex = 7
+            Control(Of ComboBox)(F, "cmbOperacion").SelectedIndex = 0
+            GetType(NR700010).GetMethod("btnRevisar_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(F, {Nothing, EventArgs.Empty})
+            Assert.True(Control(Of Button)(F, "btnAceptar").Enabled)
+        End Using
+    End Sub
+
     ''' <summary>
     ''' Runs the import screen's Abrir, Revisar and Importar, where enabled, on the catalog's sheet (where the program looks for
     ''' it, with or without MONO_IOMAP; the departments' by default) with the department given, or as it is where none is given,
