@@ -88,12 +88,17 @@ Partial Public Class ND920010
         Dispose(True)
     End Sub
     Private Sub btnGuardar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGuardar.Click
-        If ValidaCampos() Then
-            CLS_DECLARACION.InsertDeclaracionRenglon(CInt(Me.txtRenglon.Text.Trim), Me.txtDescripcion.Text.Trim)
-            Call SetCatalogosGenerales() 'Carga Grid con Registros
-            ' Clearing also hides the capture panel and restores the tall grid.
-            Call LimpiaCampos_()
-        End If
+        Try
+            If ValidaCampos() Then
+                CLS_DECLARACION.InsertDeclaracionRenglon(CInt(Me.txtRenglon.Text.Trim), Me.txtDescripcion.Text.Trim)
+                Call SetCatalogosGenerales() 'Carga Grid con Registros
+                ' Clearing also hides the capture panel and restores the tall grid.
+                Call LimpiaCampos_()
+            End If
+        Catch ex As Exception
+            MessageBox.Show("btnGuardar_Click : " & ex.Message)
+            Me.txtRenglon.Focus()
+        End Try
     End Sub
     Private Sub btnCancelar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancelar.Click
         Call LimpiaCampos_()
