@@ -96,6 +96,15 @@ Public Class Part007Tests
     End Sub
 
     <Fact>
+    Public Sub AReceiverOfOneWordIsImportedWithTheSatSeal()
+        Dim uuid As String = Guid.NewGuid.ToString.ToUpper
+        Import(Receipt(uuid).Replace("Nombre=""JUAN PEREZ GARCIA""", "Nombre=""JUAN""")).ExectStoredMigration()
+
+        Assert.Equal("", String.Join(" | ", Steps.Where(Function(s) s.StepCustom = "ERROR").Select(Function(s) s.MssgError)))
+        Assert.Equal("BBBB", Scalar(String.Format("SELECT SATSello FROM ReciboNomina_INV WHERE UUID = '{0}' AND Nombre = 'JUAN'", uuid)))
+    End Sub
+
+    <Fact>
     Public Sub AReceiptImportedAgainIsKeptOnceAndOtherDocumentsAreLogged()
         Dim uuid As String = Guid.NewGuid.ToString.ToUpper
         Import(Receipt(uuid)).ExectStoredMigration()
