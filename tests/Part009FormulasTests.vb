@@ -364,4 +364,31 @@ Public Class Part009FormulasTests
         Assert.Equal(348.0, C.Item("02I").Gravado, 2)
     End Sub
 
+    ''' <summary>
+    ''' TORLERA's settlement (CLS_TORLERA_fin, #62): the indemnity of 20 days a year pays 20 days for each year of an
+    ''' F03 settlement (5 years at 400 a day), the indemnity of an F01 settlement with its months set pays those months
+    ''' of 30 days, and an aguinaldo equal to the year's exempt cap (30 minimum wages of 100) is wholly exempt.
+    ''' </summary>
+    <Fact>
+    Public Sub TorleraSettlementPaysTheIndemnityAndExemptsTheAguinaldoUpToTheCap()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .Antiguedad = 5}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32 32A PGR3", "30 32 32A", "")
+        C.Item("30").Capturado = True
+        C.Item("30").Cap1 = 3000
+        Dim F As New CLS_TORLERA_fin
+
+        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 1825})
+        F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .IndemnizacionMeses = 3})
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01"})
+
+        Assert.Equal(100.0, C.Item("32A").Cap1)
+        Assert.Equal(40000.0, C.Item("32A").Total)
+        Assert.Equal(90.0, C.Item("32").Cap1)
+        Assert.Equal(36000.0, C.Item("32").Total)
+        Assert.Equal(3000.0, C.Item("30").Exento)
+        Assert.Equal(3000.0, C.Item("EX30").Total)
+        Assert.Equal(0.0, C.Item("30").Gravado)
+    End Sub
+
 End Class
