@@ -312,9 +312,10 @@ Partial Public Class CLS_BELRETRO
     Public Function c_PROAG_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim objCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            ' DateDiff by Year counts calendar years crossed, not full anniversaries. Hired in
-            ' December with the period ending the next January gives 2.
+            ' DateDiff by Year counts calendar years crossed, so one is taken off when the
+            ' anniversary has not yet been reached: completed years plus 1.
             Dim mANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            If DateAdd(DateInterval.Year, mANTIGUEDAD - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mANTIGUEDAD -= 1
             Dim oRows() As DataRow
             ' The factor and seniority must match a row. Otherwise the provision is 0.
             oRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIGUEDAD & "'")
@@ -344,6 +345,7 @@ Partial Public Class CLS_BELRETRO
                 prima_dominical = 1
             End If
             Dim mANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            If DateAdd(DateInterval.Year, mANTIGUEDAD - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mANTIGUEDAD -= 1
             Dim oRows() As DataRow
             oRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIGUEDAD & "'")
             Dim mAguinaldo As Double
@@ -370,6 +372,7 @@ Partial Public Class CLS_BELRETRO
                 prima_dominical = 1
             End If
             Dim mANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            If DateAdd(DateInterval.Year, mANTIGUEDAD - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mANTIGUEDAD -= 1
             Dim oRows() As DataRow
             oRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIGUEDAD & "'")
             Dim mVacaciones As Double
@@ -390,6 +393,7 @@ Partial Public Class CLS_BELRETRO
             Dim objCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim prima_septimo_dia As Integer = IIf(Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0)
             Dim mANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            If DateAdd(DateInterval.Year, mANTIGUEDAD - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mANTIGUEDAD -= 1
             Dim oRows() As DataRow
             oRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIGUEDAD & "'")
             Dim mPrimaVacaciones As Double
