@@ -306,10 +306,10 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
             Dim oCONCEPTOS = mCONCEPTOS
 
             Dim ANTIERiOR As Integer
-            ' DateDiff by year counts calendar-year boundaries crossed, not full anniversaries.
-            ' The + 1 makes the first year 1. Someone hired in December whose period ends the next
-            ' January is looked up as year 2.
+            ' DateDiff by year counts calendar-year boundaries crossed, so one is taken off when
+            ' the anniversary has not yet been reached. The + 1 makes the first year 1.
             ANTIERiOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+            If DateAdd(DateInterval.Year, ANTIERiOR - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then ANTIERiOR -= 1
 
             Dim PROVABONOAG As Double
             ' The years are matched as a quoted value against the antiguedad column. If no row
@@ -341,6 +341,7 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
 
             Dim ANTIERiOR As Integer
             ANTIERiOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+            If DateAdd(DateInterval.Year, ANTIERiOR - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then ANTIERiOR -= 1
 
             Dim PROVABONOAG As Double
             Dim strWhere As String = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANTIERiOR & "'"
@@ -368,6 +369,7 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
             Dim oCONCEPTOS = mCONCEPTOS
             Dim ANTIERiOR As Integer
             ANTIERiOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+            If DateAdd(DateInterval.Year, ANTIERiOR - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then ANTIERiOR -= 1
 
             Dim PROVVACACIONES As Double
             Dim strWhere As String = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANTIERiOR & "'"
@@ -396,6 +398,7 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
             Dim oCONCEPTOS = mCONCEPTOS
             Dim ANTIERiOR As Integer
             ANTIERiOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+            If DateAdd(DateInterval.Year, ANTIERiOR - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then ANTIERiOR -= 1
 
             Dim PROVPRIMAVACACIONES As Double
             Dim strWhere As String = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANTIERiOR & "'"
