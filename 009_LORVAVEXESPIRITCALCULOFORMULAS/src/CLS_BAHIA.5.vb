@@ -269,8 +269,8 @@ Partial Public Class CLS_BAHIA
 
                     Dim dr As DataRow()
 
-                    ' Uses the newest rate row dated on or before the current moment.
-                    dr = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' Uses the newest rate row dated on or before the period's final date.
+                    dr = dbPORCIMSS.Select("FECHA<=#" & Periodo.FechaFinal.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#", "FECHA DESC")
 
                     Dim cpt, pdt, crpt, ivt, cvt As Double
                     Dim cvst, ivst As Integer
