@@ -170,12 +170,12 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
             Dim SBColumnaB As Double = UMA * 25
             Dim SBColumnaC As Double = UMA * 3
 
-            Dim strWhere As String = "FECHA<='" & Now & "'"
+            Dim strWhere As String = "FECHA<=#" & oPERIODO.FechaFinal.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#"
             Dim strSort As String = "FECHA DESC"
             Dim DR As DataRow
             ' The rows are sorted newest first, so DRS(0) is the latest rate row dated at or
-            ' before now. If no row matches, every rate stays 0 and only the work-risk part can be
-            ' non-zero.
+            ' before the period's final date. If no row matches, every rate stays 0 and only the
+            ' work-risk part can be non-zero.
             Dim DRS() As DataRow = dbPORCIMSS.Select(strWhere, strSort)
             Dim PORCIMSS_CFP As Double
             Dim PORCIMSS_CPP As Double
