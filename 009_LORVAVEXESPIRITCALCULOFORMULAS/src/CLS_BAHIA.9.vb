@@ -325,6 +325,7 @@ Partial Public Class CLS_BAHIA
             Next
         Catch ex As Exception
             MessageBox.Show("fnAplicaSaldoSyDeducciones : " & ex.Message)
+            Throw
         End Try
     End Sub
 
