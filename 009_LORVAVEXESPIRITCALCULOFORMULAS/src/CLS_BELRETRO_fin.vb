@@ -2271,6 +2271,7 @@ Partial Public Class CLS_BELRETRO_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
 
     End Sub
