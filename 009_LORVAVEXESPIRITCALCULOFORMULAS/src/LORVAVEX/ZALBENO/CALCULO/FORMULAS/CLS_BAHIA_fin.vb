@@ -1186,6 +1186,7 @@ Public Class CLS_BAHIA_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 End Class
