@@ -93,10 +93,10 @@ Partial Public Class CLS_BELRETRO
                             If daysinmonth = 31 And (Mid(.Categoria, 1, 1) = "Q" And .IsMesFin = True And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True) Then
                                 AplicaAguinaldoDoble = 1
                             End If
-                            ' DateDiff by year counts calendar year boundaries crossed, not
-                            ' completed years, and the +1 makes the first year 1. A worker hired
-                            ' in December with a period ending the next January gets 1 + 1 = 2.
+                            ' DateDiff by year counts calendar year boundaries crossed, so one is taken off
+                            ' when the anniversary has not yet been reached: completed years plus 1.
                             Dim intYear As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday) + 1
+                            If DateAdd(DateInterval.Year, intYear - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then intYear -= 1
                             Dim datarows As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & intYear & "'")
 
                             ' Only the first matching row is used. With no match
