@@ -271,10 +271,10 @@ Public Class CLS_LORVINOR_fin
                             mCONCEPTOS.Item("30").Total = 0
                         End If
                     Else
-                        ' The window starts on 1 January of the current system year, or on the
+                        ' The window starts on 1 January of the leave date's year, or on the
                         ' hire date if that is later. "01/01" reads the same whether the
                         ' culture puts the day or the month first.
-                        Dim FechaBase As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                        Dim FechaBase As Date = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                         If mFINIQUITO.FechaIngreso >= FechaBase Then
                             FechaBase = mFINIQUITO.FechaIngreso
                         End If
@@ -292,7 +292,7 @@ Public Class CLS_LORVINOR_fin
                             rowsFaltas = tbAusentismos.Select(sFILTRO).Length
                         End If
 
-                        Dim Dias As Integer = CInt(DateDiff(DateInterval.Day, FechaBase, mFINIQUITO.FechaBaja) + 1)
+                        Dim Dias As Integer = CInt(DateDiff(DateInterval.Day, FechaBase, mFINIQUITO.FechaBaja))
                         Dias = Dias - rowsFaltas
                         If (mFINIQUITO.FechaBaja >= FechaBase) Then
                             'Se incluye el ultimo dia.
@@ -363,8 +363,8 @@ Public Class CLS_LORVINOR_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf Not mFINIQUITO.IndemnizacionMeses = 0.0 Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = ((mFINIQUITO.AntiguedadMeses * 30)) * mTRABAJADOR.SueldoDiario
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = ((mFINIQUITO.IndemnizacionMeses * 30)) * mTRABAJADOR.SueldoDiario
                         ElseIf Not mFINIQUITO.IndeminizacionDias = 0.0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -378,8 +378,8 @@ Public Class CLS_LORVINOR_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf Not mFINIQUITO.IndemnizacionMeses = 0.0 Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = ((mFINIQUITO.AntiguedadMeses * 30)) * .Cap3
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = ((mFINIQUITO.IndemnizacionMeses * 30)) * .Cap3
                         ElseIf Not mFINIQUITO.IndeminizacionDias = 0.0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * .Cap3
@@ -628,8 +628,8 @@ Public Class CLS_LORVINOR_fin
                             .Item("EXEN").Total += .Item("EX49").Total
                             .Item("PGR1").Total += (.Item("45").Total - .Item("EX49").Total)
 
-                            .Item("49").Exento = EX49
-                            .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                            .Item("45").Exento = EX49
+                            .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
                         End If
                     End With
                 End With
@@ -659,7 +659,7 @@ Public Class CLS_LORVINOR_fin
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -846,7 +846,9 @@ Public Class CLS_LORVINOR_fin
                         ' Return is balances 54 and 54A plus twice concept 42, less what was
                         ' already returned this year. For example, 5000 + 5000 + 2 × 200 − 0 =
                         ' 10400.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - AcumFA
+                        Dim Saldo54A As Double = 0
+                        If Not mSALDOS.Item("54A") Is Nothing Then Saldo54A = mSALDOS.Item("54A").Saldo
+                        .Total = mSALDOS.Item("54").Saldo + Saldo54A + (mCONCEPTOS.Item("42").Total * 2) - AcumFA
                     End If
                 End If
             End With
@@ -913,8 +915,8 @@ Public Class CLS_LORVINOR_fin
                             Mes = 12
                             Ano = Ano - 1
                         End If
-                        Dim FECHAINI As Date = CDate("23/" & Mes & "/" & Ano)
-                        Dim FECHAFIN As Date = CDate("22/" & .FechaCorteFinal.Month.ToString & "/" & .FechaCorteFinal.Year.ToString)
+                        Dim FECHAINI As Date = New Date(Ano, Mes, 23)
+                        Dim FECHAFIN As Date = New Date(.FechaCorteFinal.Year, .FechaCorteFinal.Month, 22)
                         Dim num As Integer = 0
                         Dim dtTable As DataTable = mTRABAJADOR.GetAusentismos()
                         If dtTable IsNot Nothing Then
