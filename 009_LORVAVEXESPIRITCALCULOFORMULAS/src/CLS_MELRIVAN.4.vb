@@ -159,6 +159,8 @@ Partial Public Class CLS_MELRIVAN
             If mCONCEPTOS.Item("42").Capturado Then
                 ' A captured Cap1 is taken as the contribution itself and becomes Total.
                 mSALARIO_DIARIO = mCONCEPTOS.Item("42").Cap1
+                mUMA = IIf(mCONCEPTOS.Item("42").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
+                mMONTO_TOPE = mUMA * 30 * 10 * 0.13 / 2
 
                 If mSALARIO_DIARIO > mMONTO_TOPE Then
                     mCONC.Item("42").Exento = mMONTO_TOPE
@@ -766,13 +768,13 @@ Partial Public Class CLS_MELRIVAN
             'CHANTAJE
             If mCONC.Item("PGR1").Cap1 <> 0 Then
                 mCONC.Item("PGR1").Total = mCONC.Item("PGR1").Cap1
-                TOTAL_ING = mCONC.Item("PGR1").Total / TOTAL_DED * 30.4166
+                TOTAL_ING = If(TOTAL_DED > 0, mCONC.Item("PGR1").Total / TOTAL_DED * 30.4166, 0.0)
             ElseIf mCONC.Item("PGR1").Cap2 <> 0 Then
                 mCONC.Item("PGR1").Total = mCONC.Item("PGR1").Cap2
-                TOTAL_ING = mCONC.Item("PGR1").Total / TOTAL_DED * 30.4166
+                TOTAL_ING = If(TOTAL_DED > 0, mCONC.Item("PGR1").Total / TOTAL_DED * 30.4166, 0.0)
             ElseIf mCONC.Item("PGR1").Cap3 <> 0 Then
                 mCONC.Item("PGR1").Total = mCONC.Item("PGR1").Cap3
-                TOTAL_ING = mCONC.Item("PGR1").Total / TOTAL_DED * 30.4166
+                TOTAL_ING = If(TOTAL_DED > 0, mCONC.Item("PGR1").Total / TOTAL_DED * 30.4166, 0.0)
             End If
 
             mTAB_ISPT = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(TOTAL_ING)
