@@ -41,8 +41,8 @@ Partial Public Class CLS_MELRIVAN
 
                     Cantidad_Total = .Item("DVIG").Total + .Item("DVAC").Total + .Item("20A").Cap1 + .Item("DPEND").Total
                     ' The period amount is scaled to a month of 30.4166 days. For example,
-                    ' 7,500 over 15 days gives 15,208.30. With zero days, Double division
-                    ' yields Infinity or NaN instead of an exception.
+                    ' 7,500 over 15 days gives 15,208.30. With zero days the base is set to 0
+                    ' below.
                     Cantidad_Mes = ((.Item("PGR1").Total + .Item("PSGR").Total) / Cantidad_Total) * DiasQuincena
 
 
@@ -57,6 +57,10 @@ Partial Public Class CLS_MELRIVAN
                     ElseIf .Item("PGR1").Cap3 <> 0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap3
                         Cantidad_Mes = (.Item("PGR1").Total / Cantidad_Total) * DiasQuincena
+                    End If
+
+                    If Cantidad_Total = 0 Then
+                        Cantidad_Mes = 0
                     End If
 
                     Dim TablaImpuesto As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(Cantidad_Mes)
