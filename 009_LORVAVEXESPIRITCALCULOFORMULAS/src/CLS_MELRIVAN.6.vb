@@ -281,7 +281,7 @@ Partial Public Class CLS_MELRIVAN
         Try
 
             If mCONCEPTOS("62").Cap1 <> 0 Then
-                mCONCEPTOS("62").Total = mCONCEPTOS("63").Cap1
+                mCONCEPTOS("62").Total = mCONCEPTOS("62").Cap1
             Else
                 mCONCEPTOS("62").Total = 0
             End If
