@@ -194,7 +194,6 @@ Partial Public Class CLS_MELRIVAN
                         Next
 
                         mTotalConsiderado = IIf(.Item("49").Total <= mLimitePrevisionSocial, .Item("49").Total, mLimitePrevisionSocial)
-                        mTotalConsiderado = 0
 
                         .Item("EX49").Total = mTotalConsiderado
                         ' EXEN and PGR1 are accumulated, not set, so anything reading them
