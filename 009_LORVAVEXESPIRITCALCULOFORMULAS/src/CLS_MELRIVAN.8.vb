@@ -278,7 +278,7 @@ Partial Public Class CLS_MELRIVAN
                 ' InStr returns the match position, or 0 when the key is absent. Under And with
                 ' the Boolean (True is -1), any nonzero position passes. For example, a total of
                 ' 10000 with a factor of 0.02 adds 200.
-                If ((InStr(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.Conceptos2pSn, CodigoConc) And mC.TipoConcepto.Trim = "P") And mC.Total <> 0 And mC.Totaliza) Then
+                If ((InStr("," & Replace(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.Conceptos2pSn, " ", ""), "," & CodigoConc) And mC.TipoConcepto.Trim = "P") And mC.Total <> 0 And mC.Totaliza) Then
                     mCONCEPTOS.Item("2%SN").Total += mC.Total * gPARAMS02._2PorcientoSobreNomina
                 End If
             Next
@@ -322,11 +322,14 @@ Partial Public Class CLS_MELRIVAN
                     'en caso de que se seleccione una opcion del CAP1, 2 o 3 se asigna este valor
                     If (.Item("01A").Cap1 <> 0) Or (.Item("01A").Cap2 <> 0) Or (.Item("01A").Cap3 <> 0) Then
 
-                        ' Cap1 is multiplied by TipoCambio, while Cap3 is used as is. With Cap1 =
-                        ' 1000 and a rate of 20, 01A is 20000 and mTotal01A is half of that,
+                        ' Cap1 is multiplied by TipoCambio, while Cap2 and Cap3 are used as is.
+                        ' With Cap1 = 1000 and a rate of 20, 01A is 20000 and mTotal01A is half of that,
                         ' 10000.
                         If (.Item("01A").Cap1 <> 0) Then
                             .Item("01A").Total = .Item("01A").Cap1 * mTC
+                            mTotal01A = .Item("01A").Total / 2
+                        ElseIf (.Item("01A").Cap2 <> 0) Then
+                            .Item("01A").Total = .Item("01A").Cap2
                             mTotal01A = .Item("01A").Total / 2
                         ElseIf (.Item("01A").Cap3 <> 0) Then
                             .Item("01A").Total = .Item("01A").Cap3
@@ -431,9 +434,9 @@ Partial Public Class CLS_MELRIVAN
                     End If
 
                     mC.Exento = 0
-                    ' The exact, untrimmed text NORMAL makes the whole total taxable. Any other
-                    ' class, including a padded NORMAL, gives 0.
-                    mC.Gravado = IIf(mC.ClaseCon = "NORMAL", mC.Total, 0)
+                    ' The text NORMAL, ignoring padding, makes the whole total taxable. Any other
+                    ' class gives 0.
+                    mC.Gravado = IIf(mC.ClaseCon.Trim = "NORMAL", mC.Total, 0)
                 End If
             Next
         Catch ex As Exception
