@@ -60,8 +60,8 @@ Partial Public Class CLS_MELRIVAN
                                      ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                      ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
                                      ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
-        ' Any exception is shown in a message box and not rethrown. The steps after the
-        ' failing one do not run, and the caller carries on as if this worker had finished.
+        ' Any exception is shown in a message box and then rethrown. The steps after the
+        ' failing one do not run, and the caller receives the exception.
         Try
             ' Workers with CALCULARNOMINA off get only c_NO_CALCULADO_INCAPACITADO, and none
             ' of the steps below.
@@ -173,6 +173,7 @@ Partial Public Class CLS_MELRIVAN
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_MELRIVAN.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
