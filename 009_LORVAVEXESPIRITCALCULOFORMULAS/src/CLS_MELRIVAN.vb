@@ -61,7 +61,7 @@ Partial Public Class CLS_MELRIVAN
             With mCONCEPTOS("02")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
-                        .Total = .Cap1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                         ' Only a captured Cap1 is added to DVIG; Cap2 and Cap3 set the amount
                         ' without changing the day count.
                         mCONCEPTOS.Item("DVIG").Total += .Cap1
@@ -285,6 +285,7 @@ Partial Public Class CLS_MELRIVAN
                     .Item("10").Total = .Item("10").Cap1
                 Else
                     Dim mCONCEPTOShp As New CLS_TIEMPoEXTRA
+                    Dim wPrimera As Boolean = True
                     ' Sums all entries of the period into one record; ClavePeriodo and Semana
                     ' end as those of the last entry.
                     For Each mCONCEPTOHp As CLS_TIEMPoEXTRA In mCONCEPTOSHrs
@@ -304,11 +305,12 @@ Partial Public Class CLS_MELRIVAN
                         'Otros campos
                         mCONCEPTOShp.ClavePeriodo = mCONCEPTOHp.ClavePeriodo
                         ' Counts how often Semana changes between consecutive entries,
-                        ' starting from the new object's initial Semana. Total is only a
+                        ' starting from the first entry's Semana. Total is only a
                         ' scratch counter here and is set back to zero once the multiplier is
                         ' taken from it.
-                        mCONCEPTOShp.Total += IIf(mCONCEPTOShp.Semana = mCONCEPTOHp.Semana, 0, 1)
+                        mCONCEPTOShp.Total += IIf(wPrimera OrElse mCONCEPTOShp.Semana = mCONCEPTOHp.Semana, 0, 1)
                         mCONCEPTOShp.Semana = mCONCEPTOHp.Semana
+                        wPrimera = False
                     Next
 
                     'Variables
@@ -453,6 +455,9 @@ Partial Public Class CLS_MELRIVAN
                             .Item("EX10").Total += mHrsExtDbs(1) 'exento
                             .Item("PGR1").Total += mHrsExtDbs(2) 'gravado
 
+                            .Item("10").Exento += mHrsExtDbs(1)
+                            .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
+
                             wHrsExtr = mCONCEPTOShp.HorasExtraAnteriores - wHrsMaximo
 
                             mHrsExtTrs = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, wHrsExtr)
@@ -460,6 +465,13 @@ Partial Public Class CLS_MELRIVAN
                             mMontoAnterior = mHrsExtTrs(0)
                             mMontoAnterior1 = mHrsExtTrs(1)
                             mMontoAnterior2 = mHrsExtTrs(2)
+
+                            .Item("11").Cap1 = wHrsExtr
+                            .Item("11").Total += mHrsExtTrs(0)
+                            .Item("PGR1").Total += mHrsExtTrs(2)
+
+                            .Item("11").Exento = 0
+                            .Item("11").Gravado = .Item("11").Total - .Item("11").Exento
 
                         Else
                             'Ninguna sale triple todas extras
@@ -478,11 +490,14 @@ Partial Public Class CLS_MELRIVAN
                             .Item("EX10").Total += mHrsExtDbs(1) 'exento
                             .Item("PGR1").Total += mHrsExtDbs(2) 'gravado
 
+                            .Item("10").Exento += mHrsExtDbs(1)
+                            .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
 
                         End If
 
                         If .Item("17").Cap2 <> 0 Then
                             .Item("17").Total = .Item("17").Cap2
+                            .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                         Else
                             wHrsExtr = mCONCEPTOShp.FestivoAnteriores
 
@@ -498,6 +513,9 @@ Partial Public Class CLS_MELRIVAN
                             .Item("17").Total += mHrsFstvo(0)
                             .Item("EX17").Total += mHrsFstvo(1)
                             .Item("PGR1").Total += mHrsFstvo(2)
+
+                            .Item("17").Exento += mHrsFstvo(1)
+                            .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                         End If
 
                         wHrsExtr = mCONCEPTOShp.DescansoAnteriores
@@ -514,6 +532,9 @@ Partial Public Class CLS_MELRIVAN
                         .Item("18").Total += mHrsDscnso(0)
                         .Item("EX18").Total += mHrsDscnso(1)
                         .Item("PGR1").Total += mHrsDscnso(2)
+
+                        .Item("18").Exento += mHrsDscnso(1)
+                        .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
 
                     End If
                 End If
