@@ -106,9 +106,9 @@ Public Class CLS_MELRIVAN_fin
                         Else
                             ' Exempt is whatever is left of the cap after EX10. The cap is
                             ' recomputed with this concept's own Exento_UMA flag.
-                            .Item("EX17").Total = (exentoTope - .Item("EX10").Total)
+                            .Item("EX17").Total = Math.Max(exentoTope - .Item("EX10").Total, 0)
                             .Item("PGR1").Total += (.Item("17").Total - .Item("EX17").Total)
-                            .Item("17").Exento = (exentoTope) - .Item("EX10").Total
+                            .Item("17").Exento = .Item("EX17").Total
                             .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                         End If
                     End If
@@ -134,13 +134,13 @@ Public Class CLS_MELRIVAN_fin
                             .Item("18").Exento = .Item("18").Total / 2
                             .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                         Else
-                            .Item("EX18").Total = exentoTope - .Item("EX10").Total - .Item("EX17").Total
+                            .Item("EX18").Total = Math.Max(exentoTope - .Item("EX10").Total - .Item("EX17").Total, 0)
                             .Item("PGR1").Total += (.Item("18").Total - .Item("EX18").Total)
-                            .Item("18").Exento = (exentoTope) - .Item("EX10").Total - .Item("EX17").Total
+                            .Item("18").Exento = .Item("EX18").Total
                             .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                         End If
-                        ' Only EX18.Total is floored at zero; 18.Exento and the amount added to
-                        ' PGR1 keep the values computed above.
+                        ' EX18.Total is never below zero here; 18.Exento and the amount added to
+                        ' PGR1 use that floored value.
                         If .Item("EX18").Total <= 0 Then .Item("EX18").Total = 0
 
                     End If
@@ -292,9 +292,9 @@ Public Class CLS_MELRIVAN_fin
     Public Function p_20B_LiqSaldoVacaciones(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As CLS_FINIQUITO)
         Try
             With mCONCEPTOS
-                ' These are Integer, so fractional days from Cap1 or the table are rounded on
-                ' assignment, e.g. 2.5 becomes 2 under VB's round-half-to-even.
-                Dim Dias, Prestacion, Antiguedad As Integer
+                ' Dias is Double so fractional days from Cap1 or the table are kept, e.g. 2.5
+                ' stays 2.5.
+                Dim Dias As Double, Prestacion, Antiguedad As Integer
                 If .Item("20B").Capturado Then
                     Dias = .Item("20B").Cap1
                 Else
