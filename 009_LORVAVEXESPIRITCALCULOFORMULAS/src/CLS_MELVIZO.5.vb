@@ -245,6 +245,7 @@ Partial Public Class CLS_MELVIZO
                     .Item("57").Total = 0
                     ' With no balance collection, the total stays 0.
                     If mSALDOS IsNot Nothing Then
+                        Dim SALDO_TOT As Double = 0
                         For Each SALDO In mSALDOS
                             If SALDO.ClaveConcepto = "57" Then
                                 SALDO_ACT = SALDO.Saldo - SALDO.Descuento
@@ -252,9 +253,9 @@ Partial Public Class CLS_MELVIZO
                                 ' it, otherwise only the remaining balance. For example, Saldo 300
                                 ' with Descuento 500 deducts 300 and leaves 0.
                                 .Item("57").Total += IIf(SALDO_ACT > 0, SALDO.Descuento, SALDO.Saldo)
-                                ' Total sums every "57" entry, but Saldo keeps only the remainder
-                                ' of the last matching entry.
-                                .Item("57").Saldo = IIf(SALDO_ACT > 0, SALDO_ACT, 0)
+                                ' Total and Saldo both sum every "57" entry.
+                                SALDO_TOT += IIf(SALDO_ACT > 0, SALDO_ACT, 0)
+                                .Item("57").Saldo = SALDO_TOT
                             End If
                         Next
                     End If
