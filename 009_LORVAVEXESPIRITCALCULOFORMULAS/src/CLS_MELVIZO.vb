@@ -268,6 +268,7 @@ Partial Public Class CLS_MELVIZO
                     'Festivos
                     Dim ImporteFestivo As Double()
                     Dim Horas, nTempHoras, MontoAnterior, ExentoAnterior, nExentos As Double
+                    Dim PrimeraFila As Boolean = True
                     For Each nHr As CLS_TIEMPoEXTRA In mCONCEPTOSHrs
                         With HorasExtras
                             .DescansoActuales += nHr.DescansoActuales
@@ -286,8 +287,9 @@ Partial Public Class CLS_MELVIZO
                             ' HorasExtras.Total is used only as a counter here. It goes up
                             ' each time Semana differs from the previous row's. Semana and
                             ' ClavePeriodo end up holding the last row's values.
-                            .Total += IIf(.Semana = nHr.Semana, 0, 1)
+                            .Total += IIf(PrimeraFila OrElse .Semana = nHr.Semana, 0, 1)
                             .Semana = nHr.Semana
+                            PrimeraFila = False
 
                         End With
                     Next
@@ -402,12 +404,17 @@ Partial Public Class CLS_MELVIZO
                             .Item("10").Total += ImporteDiasExentos(0)
                             .Item("EX10").Total += ImporteDiasExentos(1)
                             .Item("PGR1").Total += ImporteDiasExentos(2)
+                            .Item("10").Exento += ImporteDiasExentos(1)
+                            .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
 
                             Horas = HorasExtras.HorasExtraAnteriores - LimiteExentos
                             HorasTriples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, Horas)
                             UMA = HorasTriples(0)
                             UMA = HorasTriples(1)
                             nExentos = HorasTriples(2)
+                            .Item("11").Cap1 += Horas
+                            .Item("11").Total += HorasTriples(0)
+                            .Item("PGR1").Total += HorasTriples(2)
                         Else
                             Horas = HorasExtras.HorasExtraAnteriores
                             ImporteDiasExentos = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, Horas, 0, CInt(ExentoUMA), .Item("10").Exento_UMA)
@@ -420,11 +427,14 @@ Partial Public Class CLS_MELVIZO
                             .Item("10").Total += ImporteDiasExentos(0)
                             .Item("EX10").Total += ImporteDiasExentos(1)
                             .Item("PGR1").Total += ImporteDiasExentos(2)
+                            .Item("10").Exento += ImporteDiasExentos(1)
+                            .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
                         End If
                         'Festivos
                         If .Item("17").Cap2 <> 0 Then
-
+                            ImporteFestivo = New Double(3) {}
                             .Item("17").Total = .Item("17").Cap2
+                            .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                         Else
 
                             Horas = HorasExtras.FestivoAnteriores
@@ -437,6 +447,8 @@ Partial Public Class CLS_MELVIZO
                             .Item("17").Total += ImporteFestivo(0)
                             .Item("EX17").Total += ImporteFestivo(1)
                             .Item("PGR1").Total += ImporteFestivo(2)
+                            .Item("17").Exento += ImporteFestivo(1)
+                            .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
 
                         End If
                         'Dias Descanso Prima Dominical
@@ -451,6 +463,8 @@ Partial Public Class CLS_MELVIZO
                         .Item("18").Total += ImporteDias(0)
                         .Item("EX18").Total += ImporteDias(1)
                         .Item("PGR1").Total += ImporteDias(2)
+                        .Item("18").Exento += ImporteDias(1)
+                        .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
 
                     End If
                     ' EXEN adds up the exempt parts of double hours, holidays and rest days.
