@@ -294,10 +294,10 @@ Public Class CLS_MELVIZO_fin
                     End If
                 Else
 
-                    ' Accrual runs from 1 January of the current year, or from the hire date if
+                    ' Accrual runs from 1 January of the leave date's year, or from the hire date if
                     ' that is later. Day and month are both 1, so the string reads the same under
                     ' day-first or month-first settings.
-                    dtInicial = CDate("01/01/" & Date.Now.Year.ToString)
+                    dtInicial = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                     If mFINIQUITO.FechaIngreso >= dtInicial Then
                         dtInicial = mFINIQUITO.FechaIngreso
                     End If
@@ -346,7 +346,7 @@ Public Class CLS_MELVIZO_fin
                     .Item("EX30").Total = GravUma
                     .Item("30").Exento = GravUma
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < GravUma And GravUma > 0 Then
+                ElseIf .Item("30").Total <= GravUma And GravUma > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -635,13 +635,13 @@ Public Class CLS_MELVIZO_fin
                             ' period's days only, even in later periods of the month.
                             If .Item("PGR1").Cap1 <> 0 Then
                                 .Item("PGR1").Total = .Item("PGR1").Cap1
-                                BAsegravable = (.Item("PGR1").Total / _dias_laborados_pdp) * 30.4166
+                                BAsegravable = IIf(_dias_laborados_pdp > 0, (.Item("PGR1").Total / _dias_laborados_pdp) * 30.4166, .Item("PGR1").Total)
                             ElseIf .Item("PGR1").Cap2 <> 0 Then
                                 .Item("PGR1").Total = .Item("PGR1").Cap2
-                                BAsegravable = (.Item("PGR1").Total / _dias_laborados_pdp) * 30.4166
+                                BAsegravable = IIf(_dias_laborados_pdp > 0, (.Item("PGR1").Total / _dias_laborados_pdp) * 30.4166, .Item("PGR1").Total)
                             ElseIf .Item("PGR1").Cap3 <> 0 Then
                                 .Item("PGR1").Total = .Item("PGR1").Cap3
-                                BAsegravable = (.Item("PGR1").Total / _dias_laborados_pdp) * 30.4166
+                                BAsegravable = IIf(_dias_laborados_pdp > 0, (.Item("PGR1").Total / _dias_laborados_pdp) * 30.4166, .Item("PGR1").Total)
                             End If
 
                             Dim tablaDer113, tablaDer115 As CLS_TABLAS_IMPUESTOS
