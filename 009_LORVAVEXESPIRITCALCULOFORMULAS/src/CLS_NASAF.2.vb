@@ -449,7 +449,7 @@ Partial Public Class CLS_NASAF
                         .Total = 0
                     End If
                     .Exento = .Total
-                    mCONCEPTOS.Item("EX44").Total = .Exento
+                    mCONCEPTOS.Item("EX44").Total += .Exento
                 Else
                     'Totalizar importe del fondo con el saldo acumulado
                     If Not mSALDOS.Item("54A") Is Nothing Then
@@ -485,7 +485,8 @@ Partial Public Class CLS_NASAF
                         .Item("44Z").Total = .Item("44Z").Cap2
                     ElseIf .Item("44Z").Cap3 <> 0 Then
                         .Item("44Z").Total = .Item("44Z").Cap3
-
+                    Else
+                        .Item("44Z").Total = 0
                     End If
                 Else
                     ' Without a capture, 44Z is the sum of 44, 44A and 28. It must run after those
