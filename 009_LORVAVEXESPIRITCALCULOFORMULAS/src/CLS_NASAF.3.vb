@@ -160,10 +160,10 @@ Partial Public Class CLS_NASAF : Implements I_FORMULARIO
                             mIMPUESTO_T = IIf(mDias > 0.0, mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + .Item("PSGR").Total + mANUALES.Item("PSGR").AcumuladoMensual, 0)
                         Else
                             ' Outside month-end, the month's taxable income so far is projected to
-                            ' DiasProyecta days. For example, 6000 accumulated plus 4000 now, over
-                            ' 15 days with DiasProyecta 30.4, gives 10000 / 15 * 30.4 = 20266.67.
+                            ' DiasProyecta days. For example, 6000 accumulated over 15 days plus 4000
+                            ' now over 15 days, with DiasProyecta 30.4, gives 10000 / 30 * 30.4 = 10133.33.
                             ' When mDias is zero or negative the base is 0.
-                            mIMPUESTO_T = IIf(mDias > 0.0, ((mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + .Item("PSGR").Total + mANUALES.Item("PSGR").AcumuladoMensual) / mDias) * mNumDiasProyectados, 0)
+                            mIMPUESTO_T = IIf(mDias > 0.0, ((mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + .Item("PSGR").Total + mANUALES.Item("PSGR").AcumuladoMensual) / (mDias + mDiasAcumulados)) * mNumDiasProyectados, 0)
                         End If
 
 
