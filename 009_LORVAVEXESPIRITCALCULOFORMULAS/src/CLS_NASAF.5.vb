@@ -486,19 +486,19 @@ Partial Public Class CLS_NASAF
 
             For Each C In mCONCEPTOS
                 mCLAVE = C.Clave.Trim & ","
-                ' A key matches only when it appears in ConceptosPrevisionSocial followed by a
-                ' comma, so the last entry in the list also needs a trailing comma. Only
+                ' A key matches only when it is a whole entry of ConceptosPrevisionSocial followed
+                ' by a comma, so the last entry in the list also needs a trailing comma. Only
                 ' perception concepts ("P") count.
-                If (InStr(gPARAMS02.ConceptosPrevisionSocial, mCLAVE) > 0) And C.TipoConcepto.Trim = "P" Then
+                If (InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & mCLAVE) > 0) And C.TipoConcepto.Trim = "P" Then
                     ' Adds onto the existing 49 Total without resetting it first, so a second
                     ' run in the same calculation counts every matching perception twice.
                     CONCEPTOS.Item("49").Total += C.Total
                 End If
             Next
 
-            ' The exempt share of 49 is set to the whole accumulated amount, with no limit
-            ' applied.
+            ' The exempt share of 49 is the accumulated amount, capped at the computed limit.
             CONCEPTOS.Item("EX49").Total = CONCEPTOS.Item("49").Total
+            If CONCEPTOS.Item("EX49").Total > mLIMITE Then CONCEPTOS.Item("EX49").Total = mLIMITE
 
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
