@@ -220,10 +220,8 @@ Partial Public Class CLS_NASAF
                 FlgMesAnterior = 1
 
             End If
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years.
-            ' Hired in December with the period ending the next January gives 1, so mAnio is
-            ' 2.
             mAnio = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            If DateAdd(DateInterval.Year, mAnio - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mAnio -= 1
             Dim fromfields As String
             Dim drTTablas() As DataRow
             Dim drTabla As DataRow
@@ -275,6 +273,7 @@ Partial Public Class CLS_NASAF
 
             End If
             mAnio = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            If DateAdd(DateInterval.Year, mAnio - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mAnio -= 1
             Dim fromfields As String
             Dim drTTablas() As DataRow
             Dim drTabla2 As DataRow
@@ -350,6 +349,7 @@ Partial Public Class CLS_NASAF
             Dim drTabla As DataRow
             Dim mAnio As Integer
             mAnio = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            If DateAdd(DateInterval.Year, mAnio - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mAnio -= 1
             Dim fromfields As String
             Dim drTTablas() As DataRow
             Dim dias_vacaciones As Integer
@@ -386,17 +386,17 @@ Partial Public Class CLS_NASAF
             mCONCEPTOS("B2%N").Total = 0
             mCONCEPTOS("BIETU").Total = 0
             For Each miCONCEPTO In mCONCEPTOS
-                ' The key plus a comma must appear in Conceptos2pSn, so the last key in that
-                ' list needs a trailing comma to match.
+                ' The key plus a comma must be a whole entry of Conceptos2pSn, so the last key in
+                ' that list needs a trailing comma to match.
                 vCONCEPTOS_EVALUAR = (miCONCEPTO.Clave.Trim()) & ","
-                If InStr(gPARAMS02.Conceptos2pSn, vCONCEPTOS_EVALUAR) And miCONCEPTO.TipoConcepto.Trim = "P" And Not miCONCEPTO.Total = 0 And miCONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & vCONCEPTOS_EVALUAR) And miCONCEPTO.TipoConcepto.Trim = "P" And Not miCONCEPTO.Total = 0 And miCONCEPTO.Totaliza Then
                     mCONCEPTOS("2%SN").Total += miCONCEPTO.Total * (gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS("B2%N").Total += miCONCEPTO.Total
 
                 End If
-                ' Here the key is matched without a comma, so it counts whenever it appears
-                ' anywhere inside ConceptosIETU.
-                If InStr(gPARAMS02.ConceptosIETU, miCONCEPTO.Clave.Trim()) Then
+                ' Here the key counts only when it equals one of the comma-separated entries
+                ' of ConceptosIETU.
+                If Array.Exists(gPARAMS02.ConceptosIETU.Split(","c), Function(s) s.Trim() = miCONCEPTO.Clave.Trim()) Then
                     mCONCEPTOS("BIETU").Total += miCONCEPTO.Total
                 End If
             Next
