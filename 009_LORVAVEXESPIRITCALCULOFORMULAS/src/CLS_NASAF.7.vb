@@ -1,5 +1,6 @@
 Option Explicit On
 Imports System.Windows.Forms
+Imports System.Globalization
 
 Imports LORVAVEX.ESPIRIT
 Imports LORVAVEX.ESPIRIT.MODELO
@@ -66,6 +67,7 @@ Partial Public Class CLS_NASAF
         Catch ex As Exception
             ' An error ends the loop, so deductions after the failing one are left untouched.
             MessageBox.Show("fnAplicaSaldoSyDeducciones : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -98,9 +100,9 @@ Partial Public Class CLS_NASAF
 
         End If
 
-        ' Convert.ToDateTime reads the text with the current culture, so that culture must
-        ' read the day/month/year order built above.
-        sFechaUltimoAniversario = Convert.ToDateTime(sFechaAniversario)
+        ' The text is read in the day/month/year order built above, whatever the current
+        ' culture.
+        sFechaUltimoAniversario = DateTime.ParseExact(sFechaAniversario, "d/M/yyyy", CultureInfo.InvariantCulture)
         ' Example: hired 15 March, today 10 January. This year's date still lies ahead, so
         ' last year's 15 March is returned.
         If CInt(DateDiff(DateInterval.Day, sFechaUltimoAniversario, Date.Now)) > 0 Then
@@ -119,7 +121,7 @@ Partial Public Class CLS_NASAF
                 sFechaAniversario = sDIA & "/" & sMES & "/" & Date.Now.Year - 1
             End If
 
-            sFechaUltimoAniversario = Convert.ToDateTime(sFechaAniversario)
+            sFechaUltimoAniversario = DateTime.ParseExact(sFechaAniversario, "d/M/yyyy", CultureInfo.InvariantCulture)
             Return sFechaUltimoAniversario
         End If
 
@@ -578,8 +580,9 @@ Partial Public Class CLS_NASAF
 
         Catch ex As Exception
             ' Any error stops the rest of this worker's calculation. Concepts already written
-            ' keep their values, and only a message is shown.
+            ' keep their values; a message is shown and the error is passed to the caller.
             MessageBox.Show("CLS_NASAF.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -646,6 +649,7 @@ Partial Public Class CLS_NASAF
 
         Catch ex As Exception
             MessageBox.Show("CLS_NASAF.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
