@@ -294,11 +294,11 @@ Public Class CLS_NASAF_fin
                     mCONCEPTOS.Item("21").Cap1 = 0
                     mCONCEPTOS.Item("21").Capturado = False
                 ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
-                    ' Dividing into an Integer rounds to nearest, with halves going to even. For
-                    ' example, 548 days is 1.501, which gives 2 years, while 547 gives 1. The
+                    ' Integer division drops the fraction, so only whole years count. For
+                    ' example, 548 days is 1.501, which gives 1 year, as does 547. The
                     ' result is forced to at least 1 year before the lookup.
                     Dim mAnios As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    mAnios = mAnios / 365
+                    mAnios = mAnios \ 365
                     mAnios = Convert.ToInt32(Decimal.Truncate(mAnios))
                     mAnios = IIf(mAnios <= 0, 1, mAnios)
 
@@ -444,9 +444,9 @@ Public Class CLS_NASAF_fin
             Else
                 If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
                     Dim mPeriodoI As DateTime
-                    ' January 1 of the current clock year, not of the leaving year. The "01/01/"
+                    ' January 1 of the leaving year. The "01/01/"
                     ' string reads the same in day-first and month-first cultures.
-                    mPeriodoI = "01/01/" & Date.Now.Year.ToString
+                    mPeriodoI = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                     ' For a worker hired this year, counting starts from the hire date.
                     If mFINIQUITO.FechaIngreso >= mPeriodoI Then mPeriodoI = mFINIQUITO.FechaIngreso
                     Dim ausentismo As DataTable = TRABAJADOR.GetAusentismos
@@ -462,7 +462,7 @@ Public Class CLS_NASAF_fin
                     End If
 
                     Dim mDias As Integer
-                    mDias = DateDiff(DateInterval.Day, mPeriodoI, mFINIQUITO.FechaBaja) + 1
+                    mDias = DateDiff(DateInterval.Day, mPeriodoI, mFINIQUITO.FechaBaja)
                     mDias = mDias - cont
                     ' A leaving date before the start gives 0 days and no bonus.
                     If mFINIQUITO.FechaBaja >= mPeriodoI Then mDias += 1 Else mDias = 0
@@ -475,7 +475,7 @@ Public Class CLS_NASAF_fin
                     CONCEPTOS.Item("30").Total = dAguinaldo
                 ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                     Dim mAnios As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    mAnios = mAnios / 365
+                    mAnios = mAnios \ 365
                     mAnios = Convert.ToInt32(Decimal.Truncate(mAnios))
                     mAnios = IIf(mAnios <= 0, 1, mAnios)
 
@@ -507,7 +507,7 @@ Public Class CLS_NASAF_fin
                 CONCEPTOS.Item("30").Exento = mMontoExento_30
                 CONCEPTOS.Item("30").Gravado = CONCEPTOS.Item("30").Total - CONCEPTOS.Item("30").Exento
 
-            ElseIf CONCEPTOS.Item("30").Total < mMontoExento_30 And mMontoExento_30 > 0 Then
+            ElseIf CONCEPTOS.Item("30").Total <= mMontoExento_30 And mMontoExento_30 > 0 Then
                 CONCEPTOS.Item("EX30").Total = CONCEPTOS.Item("30").Total
                 CONCEPTOS.Item("30").Exento = CONCEPTOS.Item("30").Total
                 CONCEPTOS.Item("30").Gravado = CONCEPTOS.Item("30").Total - CONCEPTOS.Item("30").Exento
@@ -560,8 +560,8 @@ Public Class CLS_NASAF_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -576,8 +576,8 @@ Public Class CLS_NASAF_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * .Cap3
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * .Cap3
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * .Cap3
@@ -625,7 +625,7 @@ Public Class CLS_NASAF_fin
                     Else
                         mDias = mFINIQUITO.AntiguedadDias / 365
                     End If
-                    mCONCEPTOS.Item("32A").Cap1 = mDias * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS.Item("32A").Cap1 = mDias * 20
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
                 ' Recomputes the same values as the F03 block, so a worker who meets both
@@ -638,7 +638,7 @@ Public Class CLS_NASAF_fin
                     Else
                         mDias = mFINIQUITO.AntiguedadDias / 365
                     End If
-                    mCONCEPTOS.Item("32A").Cap1 = mDias * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS.Item("32A").Cap1 = mDias * 20
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
             End If
@@ -984,9 +984,9 @@ Public Class CLS_NASAF_fin
                 End If
 
                 ' The full total is exempt while the total plus this month's accumulated amount
-                ' stays within the cap; otherwise the whole cap is exempt. Example: cap 1,500,
+                ' stays within the cap; otherwise only the cap left after it is exempt. Example: cap 1,500,
                 ' accumulated 200 and total 600 give 800 ≤ 1,500, so all 600 is exempt.
-                Dim mExentoValesDespensa As Double = IIf((CONCEPTOS.Item("45").Total + ANUALES.Item("45").AcumuladoMensual) <= mExentoUMA45, CONCEPTOS.Item("45").Total, mExentoUMA45)
+                Dim mExentoValesDespensa As Double = IIf((CONCEPTOS.Item("45").Total + ANUALES.Item("45").AcumuladoMensual) <= mExentoUMA45, CONCEPTOS.Item("45").Total, Math.Max(mExentoUMA45 - ANUALES.Item("45").AcumuladoMensual, 0))
                 CONCEPTOS.Item("EX49").Total = mExentoValesDespensa
 
                 CONCEPTOS.Item("EXEN").Total = CONCEPTOS.Item("EXEN").Total + CONCEPTOS.Item("EX49").Total
@@ -1086,7 +1086,7 @@ Public Class CLS_NASAF_fin
                         .Total = 0
                     End If
                 Else
-                    If mSALDOS.Item("49Y") Is Nothing = False Then
+                    If mSALDOS.Item("64") Is Nothing = False Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -1193,7 +1193,8 @@ Public Class CLS_NASAF_fin
                     If Not mSALDOS.Item("54") Is Nothing Then
                         ' Both savings balances plus twice this period's 42, less what 54B already
                         ' returned this year. Example: 5,000 + 5,000 + 2×200 − 1,000 = 9,400.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (CONCEPTOS.Item("42").Total * 2) - mAcumuladoTrabajadorPatronal
+                        .Total = mSALDOS.Item("54").Saldo + (CONCEPTOS.Item("42").Total * 2) - mAcumuladoTrabajadorPatronal
+                        If mSALDOS.Item("54A") IsNot Nothing Then .Total += mSALDOS.Item("54A").Saldo
                     End If
                 End If
             End With
@@ -1617,7 +1618,8 @@ Public Class CLS_NASAF_fin
                                         ByVal LiqPrestamos As Boolean)
 
         ' Each shown step catches its own errors and shows a message, so a failing step does not
-        ' stop the rest. This catch only sees errors raised outside them.
+        ' stop the rest. This catch sees errors raised outside them, and the one that
+        ' fnAplicaSaldoSyDeducciones passes on, and passes them to the caller.
         Try
             'CONTROLA
 
@@ -1746,6 +1748,7 @@ Public Class CLS_NASAF_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
 
     End Sub
