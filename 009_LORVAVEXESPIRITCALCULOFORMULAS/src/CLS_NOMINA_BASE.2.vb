@@ -52,11 +52,12 @@ Partial Public Class CLS_NOMINA_BASE
                 mTieXtra.HorasExtraAnteriores += mTIEMPOEXTRA.HorasExtraAnteriores
                 mTieXtra.HorasExtraTotales += mTIEMPOEXTRA.HorasExtraTotales
                 mTieXtra.HorasExtra_fijas += mTIEMPOEXTRA.HorasExtra_fijas
+                mTieXtra.IsSemanaTrunca = mTieXtra.IsSemanaTrunca Or mTIEMPOEXTRA.IsSemanaTrunca
 
 
                 mTieXtra.ClavePeriodo = mTIEMPOEXTRA.ClavePeriodo
                 mTieXtra.Semana = mTIEMPOEXTRA.Semana
-                mTIEMPOEXTRA_COLL.Add(mTieXtra)
+                If mTIEMPOEXTRA.Semana <> nSemana Then mTIEMPOEXTRA_COLL.Add(mTieXtra)
                 nSemana = mTIEMPOEXTRA.Semana
             Next
             nSemana = 0
@@ -90,7 +91,7 @@ Partial Public Class CLS_NOMINA_BASE
                 mTIEMPOEXTRA.HorasExtraDobles += IIf(mTIEMPOEXTRA.HorasExtraActuales >= MdEx, MdEx, mTIEMPOEXTRA.HorasExtraActuales)
                 mTIEMPOEXTRA.HorasExtraTriples += IIf(mTIEMPOEXTRA.HorasExtraActuales >= MdEx, mTIEMPOEXTRA.HorasExtraActuales - MdEx, 0)
 
-                If Not mTieXtra.IsSemanaTrunca Then
+                If Not mTIEMPOEXTRA.IsSemanaTrunca Then
                     ' The blocks below draw from the same weekly cap in this order, so moving a
                     ' block changes which concept receives the exemption. nMtoDistrExento carries
                     ' the exempt amount already used this week into each helper, which trims its
@@ -151,7 +152,7 @@ Partial Public Class CLS_NOMINA_BASE
                         MontoExentoMax -= SiExentos
                         MontoExentoMax = IIf(MontoExentoMax <= 0, 0, MontoExentoMax)
 
-                    ElseIf nCONCEPTOS("17").Total <> 0 And SiExentos > 0 Then
+                    ElseIf nCONCEPTOS("17").Total <> 0 And SiExentos >= 0 Then
                         nCONCEPTOS("EX17").Total += 0
                         nCONCEPTOS("17").Exento += 0
                         nCONCEPTOS("17").Gravado = nCONCEPTOS("17").Total - nCONCEPTOS("17").Exento
@@ -203,8 +204,8 @@ Partial Public Class CLS_NOMINA_BASE
                         MontoExentoMax = CDbl(IIf(MontoExentoMax <= 0, 0, MontoExentoMax))
 
                     ElseIf nCONCEPTOS("10C").Total <> 0 And SiExentos >= 0 Then
-                        nCONCEPTOS("EX10").Total += SiExentos
-                        nCONCEPTOS("10C").Exento += SiExentos
+                        nCONCEPTOS("EX10").Total += 0
+                        nCONCEPTOS("10C").Exento += 0
                         nCONCEPTOS("10C").Gravado = nCONCEPTOS("10C").Total - nCONCEPTOS("10C").Exento
                         MontoExentoMax = 0
                     End If
