@@ -302,12 +302,12 @@ Partial Public Class CLS_NOMINA_BASE
                     Else
                         If v_monto > .Item("21").Total And .Item("21").Total > 0 Then
                             .Item("EX21").Total = .Item("21").Total
-                            .Item("PGR1").Total += (.Item("21").Total - v_monto)
+                            .Item("PGR1").Total += (.Item("21").Total - .Item("EX21").Total)
                             .Item("21").Exento = .Item("21").Total
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         Else
-                            .Item("EX21").Total = v_monto
-                            .Item("21").Exento = v_monto
+                            .Item("EX21").Total = Min(v_monto, .Item("21").Total)
+                            .Item("21").Exento = .Item("EX21").Total
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
 
@@ -423,13 +423,13 @@ Partial Public Class CLS_NOMINA_BASE
                         Else
 
                             If v_monto > .Item("21").Total And .Item("21").Total > 0 Then
-                                .Item("EX21").Total = v_monto
-                                .Item("PGR1").Total += (.Item("21").Total - v_monto)
-                                .Item("21").Exento = v_monto
+                                .Item("EX21").Total = .Item("21").Total
+                                .Item("PGR1").Total += (.Item("21").Total - .Item("EX21").Total)
+                                .Item("21").Exento = .Item("21").Total
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             Else
-                                .Item("EX21").Total = .Item("21").Total
-                                .Item("21").Exento = .Item("21").Total
+                                .Item("EX21").Total = Min(v_monto, .Item("21").Total)
+                                .Item("21").Exento = .Item("EX21").Total
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             End If
 
@@ -496,8 +496,8 @@ Partial Public Class CLS_NOMINA_BASE
                             .Item("21").Exento = .Item("21").Total
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         Else
-                            .Item("EX21").Total = v_monto
-                            .Item("21").Exento = v_monto
+                            .Item("EX21").Total = Min(v_monto, .Item("21").Total)
+                            .Item("21").Exento = .Item("EX21").Total
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
                     End If
