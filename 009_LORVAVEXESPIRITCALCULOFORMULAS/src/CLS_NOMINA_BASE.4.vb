@@ -389,7 +389,7 @@ Partial Public Class CLS_NOMINA_BASE : Implements I_FORMULARIO
                         .Total = 0
                     End If
                     .Exento = .Total
-                    mCONCEPTOS("EX44").Total = .Exento
+                    mCONCEPTOS("EX44").Total += .Exento
                 Else
                     If mSALDOS("54A") IsNot Nothing Then
                         .Total = mSALDOS("54A").Saldo
@@ -398,7 +398,7 @@ Partial Public Class CLS_NOMINA_BASE : Implements I_FORMULARIO
                     .Total += mCONCEPTOS("42").Total
                     .Exento += mCONCEPTOS("42").Total
                     ' This adds to EX44 instead of replacing it, so p_44 must run first. The
-                    ' captured branch above replaces EX44 instead, dropping what p_44 stored.
+                    ' captured branch above also adds to EX44, keeping what p_44 stored.
                     mCONCEPTOS("EX44").Total += .Exento
                 End If
             End With
@@ -416,8 +416,6 @@ Partial Public Class CLS_NOMINA_BASE : Implements I_FORMULARIO
 
             With mCONCEPTOS
 
-                ' If captured with all three values zero, Total keeps its earlier value instead of
-                ' being set to 0.
                 If .Item("44Z").Capturado = True Then
                     If .Item("44Z").Cap1 <> 0 Then
                         .Item("44Z").Total = .Item("44Z").Cap1
@@ -425,6 +423,8 @@ Partial Public Class CLS_NOMINA_BASE : Implements I_FORMULARIO
                         .Item("44Z").Total = .Item("44Z").Cap2
                     ElseIf .Item("44Z").Cap3 <> 0 Then
                         .Item("44Z").Total = .Item("44Z").Cap3
+                    Else
+                        .Item("44Z").Total = 0
                     End If
                 Else
                     .Item("44Z").Total = .Item("44").Total + .Item("44A").Total + .Item("28").Total
