@@ -553,7 +553,7 @@ Partial Public Class CLS_NOMINA_BASE
                 ' test fails. Each clave gets a trailing comma before the search, so every
                 ' entry in ConceptosPrevisionSocial, the last one included, must end with a
                 ' comma to be found.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, strClaveConcepto) And CONCEPTO.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & strClaveConcepto) And CONCEPTO.TipoConcepto.Trim = "P" Then
                     ' The sum is added to whatever 49.Total holds on entry, because this
                     ' method never zeroes it.
                     CONCEPTOS("49").Total += CONCEPTO.Total
