@@ -46,6 +46,7 @@ Partial Public Class CLS_NOMINA_BASE
 
         Catch ex As Exception
             MessageBox.Show("fnAplicaSaldoSyDeducciones : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -65,8 +66,8 @@ Partial Public Class CLS_NOMINA_BASE
         ' instead. For example, a hire on 29/02/2016 gives 28/02/2023 in 2023.
         If MES_INGRESO = 2 And DIA_INGRESO = 29 Then
             If Date.IsLeapYear(Date.Now.Year) = False Then
-                ' The string is built day first, and Convert.ToDateTime parses it with the current
-                ' culture.
+                ' The string is built day first, and it is parsed as day/month/year whatever the
+                ' current culture.
                 Fecha = CStr(DIA_INGRESO - 1) & "/" & CStr(MES_INGRESO) & "/" & Date.Now.Year.ToString
             Else
                 Fecha = CStr(DIA_INGRESO) & "/" & CStr(MES_INGRESO) & "/" & Date.Now.Year.ToString
@@ -74,7 +75,7 @@ Partial Public Class CLS_NOMINA_BASE
         Else
             Fecha = CStr(DIA_INGRESO) & "/" & CStr(MES_INGRESO) & "/" & Date.Now.Year.ToString
         End If
-        FECHAui = Convert.ToDateTime(Fecha)
+        FECHAui = Date.ParseExact(Fecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         ' DateDiff counts whole days, so an anniversary falling today gives 0 and the previous
         ' year's date is returned. For example, a hire on 15/03/2010 gives 15/03/2024 on
         ' 20/03/2024, and 15/03/2023 on 10/03/2024.
@@ -90,14 +91,14 @@ Partial Public Class CLS_NOMINA_BASE
             Else
                 Fecha = CStr(DIA_INGRESO) & "/" & CStr(MES_INGRESO) & "/" & CStr(Date.Now.Year - 1)
             End If
-            fnUltimoAniversario = Convert.ToDateTime(Fecha)
+            fnUltimoAniversario = Date.ParseExact(Fecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
     End Function
 
     ''' <summary>
     ''' Regular payroll for one worker: day counts, then perceptions, tax bases, deductions,
     ''' provisions and totals, all written into mCONCEPTOS. Any exception skips the remaining steps
-    ''' and leaves partial results in the collection.
+    ''' and is shown and passed on to the caller.
     ''' </summary>
     Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                                     ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
@@ -261,6 +262,7 @@ Partial Public Class CLS_NOMINA_BASE
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_NOMINA_BASE.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -321,6 +323,7 @@ Partial Public Class CLS_NOMINA_BASE
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_NOMINA_BASE.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -348,6 +351,7 @@ Partial Public Class CLS_NOMINA_BASE
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_NOMINA_BASE.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -377,6 +381,7 @@ Partial Public Class CLS_NOMINA_BASE
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_NOMINA_BASE.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -428,6 +433,7 @@ Partial Public Class CLS_NOMINA_BASE
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
 
     End Sub
