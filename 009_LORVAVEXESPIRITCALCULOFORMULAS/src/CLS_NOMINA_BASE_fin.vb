@@ -134,8 +134,9 @@ Public Class CLS_NOMINA_BASE_fin
                             .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                         Else
                             .Item("EX18").Total = tope_UMA - .Item("EX10").Total - .Item("EX17").Total
+                            If .Item("EX18").Total < 0 Then .Item("EX18").Total = 0
                             .Item("PGR1").Total += .Item("18").Total - .Item("EX18").Total
-                            .Item("18").Exento = tope_UMA - .Item("EX10").Total - .Item("EX17").Total
+                            .Item("18").Exento = .Item("EX18").Total
                             .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                         End If
 
@@ -239,7 +240,7 @@ Public Class CLS_NOMINA_BASE_fin
 
                 ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                     Dim anos As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    anos = anos / 365
+                    anos = anos \ 365
                     anos = Decimal.Truncate(anos)
                     ' At least one year is used for the factor lookup.
                     anos = CInt(IIf(anos <= 0, 1, anos))
@@ -353,10 +354,9 @@ Public Class CLS_NOMINA_BASE_fin
                         .Item("30").Total = 0
                     End If
                 Else
-                    ' The year comes from the system clock, not from FechaBaja, so the count
-                    ' starts on 1 January of the current year. "01/01" reads the same in day-first
-                    ' and month-first cultures.
-                    fecha1 = CDate("01/01/" + Now.Year.ToString)
+                    ' The year comes from FechaBaja, so the count starts on 1 January of the
+                    ' year of exit. "01/01" reads the same in day-first and month-first cultures.
+                    fecha1 = CDate("01/01/" + mFINIQUITO.FechaBaja.Year.ToString)
                     ' A worker hired this year counts from FechaIngreso instead.
                     If mFINIQUITO.FechaIngreso >= fecha1 Then fecha1 = mFINIQUITO.FechaIngreso
                     Dim dtausent As DataTable
@@ -398,7 +398,7 @@ Public Class CLS_NOMINA_BASE_fin
                     .Item("EX30").Total = tope_uma
                     .Item("30").Exento = tope_uma
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < tope_uma And tope_uma > 0 Then
+                ElseIf .Item("30").Total <= tope_uma And tope_uma > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -470,7 +470,7 @@ Public Class CLS_NOMINA_BASE_fin
                     Else
                         multiplicador = mFINIQUITO.AntiguedadDias / 365
                     End If
-                    mCONCEPTOS.Item("32A").Cap1 = multiplicador * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS.Item("32A").Cap1 = multiplicador * 20
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
                 ' This check is independent of the F03 check. When both hold, this block
@@ -483,7 +483,7 @@ Public Class CLS_NOMINA_BASE_fin
                     Else
                         multiplicador = mFINIQUITO.AntiguedadDias / 365
                     End If
-                    mCONCEPTOS.Item("32A").Cap1 = multiplicador * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS.Item("32A").Cap1 = multiplicador * 20
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
             End If
@@ -722,7 +722,7 @@ Public Class CLS_NOMINA_BASE_fin
 
                     If tope_uma > 0 Then
                         If ((desp + anua.Item("45").AcumuladoMensual) > tope_uma) Then
-                            desp = tope_uma
+                            desp = Math.Max(0, tope_uma - anua.Item("45").AcumuladoMensual)
                         End If
                     End If
                     ' Rounds to whole units with an exact half going down: 150.5 becomes 150 and
@@ -734,8 +734,9 @@ Public Class CLS_NOMINA_BASE_fin
                     End If
                     Dim Exento45 As Double
                     ' The whole amount is exempt while it plus the month's accumulated vouchers
-                    ' stays within the cap; otherwise the exempt part is the cap itself.
-                    Exento45 = IIf((cons.Item("45").Total + anua.Item("45").AcumuladoMensual) <= tope_uma, cons.Item("45").Total, tope_uma)
+                    ' stays within the cap; otherwise the exempt part is what the month's
+                    ' accumulated vouchers leave of the cap.
+                    Exento45 = IIf(tope_uma > 0, Math.Min(desp, cons.Item("45").Total), 0)
                     cons.Item("EX49").Total = Exento45
                     cons.Item("EXEN").Total += cons.Item("EX49").Total
                     cons.Item("PGR1").Total += cons.Item("45").Total - cons.Item("EX49").Total
@@ -801,7 +802,7 @@ Public Class CLS_NOMINA_BASE_fin
     Public Function p_49Y_LiquidacionCajaAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION)
         Try
             With mCONCEPTOS.Item("49Y")
-                If .Capturado Then .Total = .Cap1 Else If mSALDOS.Item("49Y") IsNot Nothing Then .Total = mSALDOS.Item("64").Saldo
+                If .Capturado Then .Total = .Cap1 Else If mSALDOS.Item("64") IsNot Nothing Then .Total = mSALDOS.Item("64").Saldo
             End With
         Catch ex As Exception
             MessageBox.Show("d_49Y_LiquidacionCajaAhorro : " + ex.Message)
@@ -863,7 +864,8 @@ Public Class CLS_NOMINA_BASE_fin
                     ' The refund is both fund balances plus this period's 42 contribution twice
                     ' (the worker and the matching company share), less what was already returned
                     ' this year. Example: 5000 + 5000 + 2 × 200 − 0 = 10400.
-                    .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - devfondo_anual
+                    .Total = mSALDOS.Item("54").Saldo + (mCONCEPTOS.Item("42").Total * 2) - devfondo_anual
+                    If mSALDOS.Item("54A") IsNot Nothing Then .Total += mSALDOS.Item("54A").Saldo
                 End If
             End With
         Catch ex As Exception
@@ -1289,6 +1291,7 @@ Public Class CLS_NOMINA_BASE_fin
             c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " + ex.Message)
+            Throw
         End Try
 
     End Sub
