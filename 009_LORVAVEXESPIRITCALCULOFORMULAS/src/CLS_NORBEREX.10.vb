@@ -86,9 +86,9 @@ Partial Public Class CLS_NORBEREX
                     SalarioMov = DiasTrabajadosAjustado - mvarTrabajador.DiasMovimiento
                     DiasMovimientoTrabajador = mvarTrabajador.DiasMovimiento
                     SalarioMovAnt = mvarTrabajador.SalarioIntegradoAnterior
-                    ' Vacation, pending and DAUS/DIPE days are added to the days at the previous
-                    ' salary here, and again to the movement days below.
-                    mCON.Total = SalarioMovAnt * (SalarioMov + DiasVaca + DiasPend + Diass) * 0.02
+                    ' Vacation, pending and DAUS/DIPE days are added only to the movement days
+                    ' below, at the current salary.
+                    mCON.Total = SalarioMovAnt * (SalarioMov) * 0.02
                     curSueldoIntegrado = mvarTrabajador.SueldoIntegrado
                     mCON.Total = mCON.Total + (curSueldoIntegrado * (DiasMovimientoTrabajador + DiasVaca + DiasPend + Diass) * 0.02)
                     mvarConceptos("PIPRCV").Total = mvarConceptos("PIPRCV").Total + mCON.Total
@@ -99,9 +99,9 @@ Partial Public Class CLS_NORBEREX
                 End If
                 ' A negative provision, for example from large negative DAUS days, is stored as
                 ' zero.
+                mvarConceptos("PIPRCV").Total = mvarConceptos("PIPRCV").Total - IIf(mCON.Total < 0, mCON.Total, 0)
                 mCON.Total = IIf(mCON.Total < 0, 0, mCON.Total)
 
-                mvarConceptos("PIPRCV").Total = IIf(mCON.Total < 0, 0, mCON.Total)
 
             End If
 
@@ -340,10 +340,10 @@ Partial Public Class CLS_NORBEREX
             mCONCEPTOS("2%SN").Total = 0
 
             For Each mCon In mCONCEPTOS
-                ' The trailing comma matches a key in the comma-separated list Conceptos2pSn, so
-                ' every key in that list must be followed by a comma.
-                Clave = mCon.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, Clave) And _
+                ' The surrounding commas match a whole key in the comma-separated list
+                ' Conceptos2pSn, so every key in that list must be followed by a comma.
+                Clave = "," & mCon.Clave.Trim & ","
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), Clave) And _
                             mCon.TipoConcepto.Trim = "P" And _
                             mCon.Total <> 0 And _
                             mCon.Totaliza = True Then
