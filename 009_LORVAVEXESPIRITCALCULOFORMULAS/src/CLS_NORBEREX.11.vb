@@ -259,10 +259,10 @@ Partial Public Class CLS_NORBEREX
             If mTRABAJADOR.CalcularNomina = True Then
                 p_28_BonoFidelidad(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 p_36_BonoDesempeño(mTRABAJADOR, mPERIODO, mCONCEPTOS)
-                d_51x_REGLAMENTO_86_PTU_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 c_PERC_PERCEPCIONES_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 c_EXEN_EXENTOS_NOMINA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 c_PGR1_PERCEPCION_GRAVADA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
+                d_51x_REGLAMENTO_86_PTU_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 ' Here c_DOS_POR_CIENTO_SN_ runs before deductions and net pay, while the
                 ' other runs call it last.
                 c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
