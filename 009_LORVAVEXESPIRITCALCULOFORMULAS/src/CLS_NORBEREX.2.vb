@@ -26,9 +26,9 @@ Partial Public Class CLS_NORBEREX
                             Dim mArrRows_Festivo() As System.Data.DataRow
                             ' The filter uses the month and day columns: days from the start cut
                             ' date to the end of its month, or from the start of the end cut month
-                            ' to the end cut date.
+                            ' to the end cut date. When both cut dates share a month, both must hold.
                             Descripcion = "(mes = " & mPERIODO.FechaCorteInicial.Month & " AND dia >= " & mPERIODO.FechaCorteInicial.Day & ") " &
-                                            "OR (mes = " & mPERIODO.FechaCorteFinal.Month & " AND dia <= " & mPERIODO.FechaCorteFinal.Day & ")"
+                                            IIf(mPERIODO.FechaCorteInicial.Month = mPERIODO.FechaCorteFinal.Month, "AND", "OR") & " (mes = " & mPERIODO.FechaCorteFinal.Month & " AND dia <= " & mPERIODO.FechaCorteFinal.Day & ")"
                             mArrRows_Festivo = gdtFESTIVOS.Select(Descripcion)
                             If mArrRows_Festivo.Length > 0 Then
                                 ' Only the first matched holiday is checked, dated in the year of
@@ -54,8 +54,8 @@ Partial Public Class CLS_NORBEREX
                     Else
                         ' Only the room left under the limit goes in slot 1. For example, limit
                         ' 1000, earlier 800 and total 600 give 200 in slot 1 and 400 in slot 2.
-                        SUB_FESTIVO(1) = Dblsueldo - MontoAnterior
-                        SUB_FESTIVO(2) = SUB_FESTIVO(0) - Dblsueldo + MontoAnterior
+                        SUB_FESTIVO(1) = Math.Max(Dblsueldo - MontoAnterior, 0)
+                        SUB_FESTIVO(2) = SUB_FESTIVO(0) - SUB_FESTIVO(1)
                     End If
                 End With
             End With
@@ -343,7 +343,7 @@ Partial Public Class CLS_NORBEREX
                             .Item("21").Gravado = .Item("21").Total
                         End If
                     Else
-                        If Exentos > .Item("21").Total And .Item("21").Total > 0 Then
+                        If Exentos < .Item("21").Total And .Item("21").Total > 0 Then
                             .Item("EX21").Total = Exentos
                             .Item("PGR1").Total += .Item("21").Total - Exentos
                             .Item("21").Exento = Exentos
@@ -446,7 +446,7 @@ Partial Public Class CLS_NORBEREX
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
                     Else
-                        If exentos > .Item("21").Total And .Item("21").Total > 0 Then
+                        If exentos < .Item("21").Total And .Item("21").Total > 0 Then
                             .Item("EX21").Total = exentos
                             .Item("PGR1").Total += .Item("21").Total - exentos
                             .Item("21").Exento = exentos
