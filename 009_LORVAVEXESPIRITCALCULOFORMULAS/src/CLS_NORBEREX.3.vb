@@ -351,6 +351,7 @@ Partial Public Class CLS_NORBEREX
 
                         Dim CHistorial4 As Data.DataTable = mTRAB.GetAusentismos
                         Dim mFiltroA As String, mRowsAusentismos As Integer
+                        mRowsAusentismos = 0
                         If CHistorial4 IsNot Nothing Then
                             ' DataTable filter expressions need date literals inside # in
                             ' MM/dd/yyyy form. Only absence types F, P, X and S are counted.
@@ -359,7 +360,6 @@ Partial Public Class CLS_NORBEREX
                                        "(tipo_ausentismo IN ('F','P','X','S'))"
                             mRowsAusentismos = CHistorial4.Select(mFiltroA).Length
                         End If
-                        mRowsAusentismos = 0
 
                         ' Both ends are counted. For example, January 1 to March 31 of a non-leap
                         ' year is 89 + 1 = 90 days.
@@ -589,10 +589,10 @@ Partial Public Class CLS_NORBEREX
                         If mFINIQUITO.AntiguedadMonto <> 0 Then
                             .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                             .Total = mFINIQUITO.AntiguedadMonto
-                        ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
+                        ElseIf mFINIQUITO.AntiguedadMeses <> 0 Then
                             .Cap1 = mFINIQUITO.AntiguedadMeses * 30
                             .Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
-                        ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
+                        ElseIf mFINIQUITO.AntiguedadDias <> 0 Then
                             .Cap1 = mFINIQUITO.AntiguedadDias
                             ' For example, 20 days × 300 × 7 years = 42000.
                             .Total = mFINIQUITO.AntiguedadDias * mTRABAJADOR.SueldoDiario * JD
