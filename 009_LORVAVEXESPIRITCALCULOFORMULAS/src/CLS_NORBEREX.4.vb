@@ -309,7 +309,7 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
                     ' RedondeoResultado	= 0
                     Dim UMA_DIARIO As Double = IIf(.Item("42").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                     Dim UMA_DIARIO_EXENTO As Double = IIf(mCONCEPTOS.Item("42").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
-                    Dim MONTO_ANUAL_FONDO_AHORRO As Double = (UMA_DIARIO * 10) * 0.12
+                    Dim MONTO_ANUAL_FONDO_AHORRO As Double = (UMA_DIARIO * 10) * 0.13
                     Dim EXENTO_ANUAL_FONDO_AHORRO As Double
                     MONTO_ANUAL_FONDO_AHORRO = MONTO_ANUAL_FONDO_AHORRO * mPERIODO.Dias
                     ' Exempt ceiling is 30 days of 10 UMA at 13%. For example, 100 * 30 * 10 *
