@@ -111,8 +111,8 @@ Implements I_FORMULARIO
 
 
                    ' When PGR1 is captured, Pgr is rebuilt from the period Total over
-                   ' baseGravable days times 30. This applies in every period and replaces the
-                   ' month-to-date figure above. If all caps are zero, the existing Total is
+                   ' baseGravable days times 30. With baseGravable above 0 this applies in every
+                   ' period and replaces the figure above. If all caps are zero, the existing Total is
                    ' still used.
                    If Do_Percepciones_X_Concepto.Item("PGR1").Capturado Then
                        If Do_Percepciones_X_Concepto.Item("PGR1").Cap1 <> 0 Then
@@ -122,7 +122,7 @@ Implements I_FORMULARIO
                        ElseIf Do_Percepciones_X_Concepto.Item("PGR1").Cap3 <> 0 Then
                            Do_Percepciones_X_Concepto.Item("PGR1").Total = Do_Percepciones_X_Concepto.Item("PGR1").Cap3
                        End If
-                       Pgr = (Do_Percepciones_X_Concepto.Item("PGR1").Total / baseGravable) * 30
+                       If baseGravable > 0 Then Pgr = (Do_Percepciones_X_Concepto.Item("PGR1").Total / baseGravable) * 30
                    End If
 
                    Dim TablaISPT As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(Pgr)
