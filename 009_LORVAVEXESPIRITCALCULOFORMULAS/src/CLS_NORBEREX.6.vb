@@ -29,18 +29,18 @@ Partial Public Class CLS_NORBEREX
             Dim sc_dicg As Double
             Dim sc_dincap As Double
             Dim sc_diasm As Double
-            Dim DVIG As Integer
-            Dim DVAC As Integer
-            Dim DINCAP As Integer
-            Dim DIASM As Integer
-            Dim DIAST As Integer
-            Dim DAUS As Integer
+            Dim DVIG As Double
+            Dim DVAC As Double
+            Dim DINCAP As Double
+            Dim DIASM As Double
+            Dim DIAST As Double
+            Dim DAUS As Double
             Dim iAusentismos As Double
 
             '' INICIALIZACIÓN DE VARIABLES
             With mCONCEPTOS
-                ' Totals are converted to Integer with VB rounding, which rounds halves to
-                ' even: 7.5 becomes 8 and 6.5 becomes 6. DVIG already includes DICG, and DAUS
+                ' Totals are kept as Double, so half days such as 7.5 or 6.5 are kept
+                ' as they are. DVIG already includes DICG, and DAUS
                 ' includes DIPE.
                 DVIG = .Item("DVIG").Total + .Item("DICG").Total
                 DVAC = .Item("DVAC").Total
@@ -343,6 +343,7 @@ Partial Public Class CLS_NORBEREX
                     If Not mSALDOS Is Nothing Then
                         Dim cSALDOS As CLS_SALDOS
                         Dim pagoRestante As Double
+                        Dim saldoAcumulado As Double = 0
                         For Each cSALDOS In mSALDOS
                             If cSALDOS.ClaveConcepto = "54D" Then
                                 pagoRestante = (cSALDOS.Saldo - cSALDOS.Descuento)
@@ -352,10 +353,11 @@ Partial Public Class CLS_NORBEREX
                                 ' Descuento 250 charge 250 and leave 750; Saldo 300 and
                                 ' Descuento 500 charge 300 and leave 0.
                                 .Item("54D").Total += IIf(pagoRestante > 0, cSALDOS.Descuento, cSALDOS.Saldo)
-                                ' Saldo is overwritten on each matching balance, so with
-                                ' several 54D balances only the last one remains, while Total
+                                ' Saldo holds the sum of the remaining balances of all
+                                ' matching 54D balances, just as Total
                                 ' adds them all.
-                                .Item("54D").Saldo = IIf(pagoRestante > 0, pagoRestante, 0)
+                                saldoAcumulado += IIf(pagoRestante > 0, pagoRestante, 0)
+                                .Item("54D").Saldo = saldoAcumulado
                             End If
                         Next
                     End If
@@ -427,10 +429,10 @@ Partial Public Class CLS_NORBEREX
                 Dim sc_dias_aplic As Integer = CInt(DVIG + DVAC + DPEND + DICG + DAUS + DINCAP + DIASM + DIAST)
 
                 ' When the credit starts inside the period, the days count runs from the
-                ' credit start to the period end with no extra day. Example: a start on the
-                ' 10th and an end on the 15th give 5.
+                ' credit start to the period end, both included. Example: a start on the
+                ' 10th and an end on the 15th give 6.
                 If mTRABAJADOR.FechaIniciaCredito > mPERIODO.FechaInicial Then
-                    sc_dias_aplic = DateDiff(DateInterval.Day, mTRABAJADOR.FechaIniciaCredito, mPERIODO.FechaFinal)
+                    sc_dias_aplic = Math.Max(0L, DateDiff(DateInterval.Day, mTRABAJADOR.FechaIniciaCredito, mPERIODO.FechaFinal) + 1)
                 End If
 
 
