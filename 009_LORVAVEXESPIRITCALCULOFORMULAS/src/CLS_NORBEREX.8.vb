@@ -117,12 +117,12 @@ Partial Public Class CLS_NORBEREX : Implements I_FORMULARIO
             Dim strBuscar As String
 
             ' Only perception concepts ("P") with a non-zero total are added. The key is searched
-            ' with a trailing comma, so every key in ConceptosPrevisionSocial must be followed by
-            ' a comma, the last one included.
+            ' as a whole entry between commas, so every key in ConceptosPrevisionSocial must be
+            ' followed by a comma, the last one included.
             For Each oCONCEPTO In mCONCEPTOS
-                strBuscar = oCONCEPTO.Clave.Trim() & ","
+                strBuscar = "," & oCONCEPTO.Clave.Trim() & ","
 
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, strBuscar) And oCONCEPTO.TipoConcepto.Trim() = "P" And oCONCEPTO.Total <> 0 Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), strBuscar) And oCONCEPTO.TipoConcepto.Trim() = "P" And oCONCEPTO.Total <> 0 Then
                     ' This adds to whatever 49 already holds rather than replacing it.
                     oCONCEPTOS.Item("49").Total += oCONCEPTO.Total
                 End If
