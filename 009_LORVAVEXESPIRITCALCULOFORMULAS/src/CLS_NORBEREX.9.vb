@@ -205,35 +205,35 @@ Partial Public Class CLS_NORBEREX
                     Dim SalarioIntegrado As Double = lTRABAJADOR.SueldoIntegrado
 
                     ' The second half repeats every formula with the current integrated salary
-                    ' over DiasMovimiento days.
-                    cfp = SMZ * (DiasInc2 + DVAC + DPEND + DINCAP + DIASM + DIAST) * (pcfp / 100)
+                    ' over DiasMovimiento days only; the other day kinds are in the first half.
+                    cfp = SMZ * (DiasInc2) * (pcfp / 100)
                     If SalarioIntegrado > ExDoble1 Then
-                        ccp = (SalarioIntegrado - ExDoble1) * (DiasInc2 + DVAC + DPEND + DINCAP + DIASM + DIAST) * (pcpp / 100)
+                        ccp = (SalarioIntegrado - ExDoble1) * (DiasInc2) * (pcpp / 100)
                     Else
                         ccp = 0
                     End If
-                    pdp = SalarioIntegrado * (DiasInc2 + DVAC + DPEND + DINCAP + DIASM + DIAST) * (ppdp / 100)
-                    crpp = SalarioIntegrado * (DiasInc2 + DVAC + DPEND + DINCAP + DIASM + DIAST) * (pcrpp / 100)
-                    rt = SalarioIntegrado * (DiasInc2 + DVAC + DPEND + DAUS + DIPE + DINCAP + DIASM + DIAST) * (riesgo / 100)
+                    pdp = SalarioIntegrado * (DiasInc2) * (ppdp / 100)
+                    crpp = SalarioIntegrado * (DiasInc2) * (pcrpp / 100)
+                    rt = SalarioIntegrado * (DiasInc2) * (riesgo / 100)
                     If SalarioIntegrado >= credito Then
-                        ivp = SMZ * pivst * (DiasInc2 + DVAC + DPEND + DAUS + DIPE + DINCAP + DIASM + DIAST) * (pivp / 100)
+                        ivp = SMZ * pivst * (DiasInc2) * (pivp / 100)
                     Else
-                        ivp = SalarioIntegrado * (DiasInc2 + DVAC + DPEND + DAUS + DIPE + DINCAP + DIASM + DIAST) * (pivp / 100)
+                        ivp = SalarioIntegrado * (DiasInc2) * (pivp / 100)
                     End If
-                    guarderia = SalarioIntegrado * (DiasInc2 + DVAC + DPEND + DAUS + DIPE + DINCAP + DIASM + DIAST) * (pguard / 100)
+                    guarderia = SalarioIntegrado * (DiasInc2) * (pguard / 100)
                     If SalarioIntegrado >= credito Then
-                        PROCV = SMZ * pivst * (DiasInc2 + DVAC + DPEND + DAUS + DIPE) * (pcvp / 100)
-                        APINF = ExDoble1 * (DiasInc2 + DVAC + DPEND) * (pAPINF / 100)
+                        PROCV = SMZ * pivst * (DiasInc2) * (pcvp / 100)
+                        APINF = ExDoble1 * (DiasInc2) * (pAPINF / 100)
                     Else
-                        PROCV = SalarioIntegrado * (DiasInc2 + DVAC + DPEND + DAUS + DIPE + DINCAP + DIASM + DIAST) * (pcvp / 100)
-                        APINF = SalarioIntegrado * (DiasInc2 + DVAC + DPEND) * (pAPINF / 100)
+                        PROCV = SalarioIntegrado * (DiasInc2) * (pcvp / 100)
+                        APINF = SalarioIntegrado * (DiasInc2) * (pAPINF / 100)
                     End If
 
                     ' Adds to the first-half amount assigned above.
                     lCONCEPTOS("PIMSP").Total += cfp + ccp + pdp + crpp + rt + ivp + guarderia
                     lCONCEPTOS("PIPRCV").Total += PROCV
-                    lCONCEPTOS("PROIV").Total = ivp
-                    lCONCEPTOS("PROCV").Total = PROCV
+                    lCONCEPTOS("PROIV").Total += ivp
+                    lCONCEPTOS("PROCV").Total += PROCV
 
                     ' DiasInc1 turns negative when DiasMovimiento exceeds DiasInc, which can
                     ' push a sum below zero. Each total is floored at 0 only after both halves
@@ -247,7 +247,7 @@ Partial Public Class CLS_NORBEREX
                     ' Day sets differ by insurance branch. Fixed quota, excess, cash benefits
                     ' and pensioner medical leave out DAUS and DIPE, while work risk,
                     ' invalidity and nursery include them. The split branch above uses the
-                    ' same sets in each half.
+                    ' same sets in its first half.
                     cfp = SMZ * (DVIG + DVAC + DPEND + DINCAP + DIASM + DIAST) * (pcfp / 100)
                     '2.-Enfermedad y Maternidad             Excedente  
                     '       Sueldo Integrado-Tres Salarios Minimos de la Zona
