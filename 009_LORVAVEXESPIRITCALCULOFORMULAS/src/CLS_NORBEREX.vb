@@ -516,7 +516,8 @@ Partial Public Class CLS_NORBEREX
 
                     tHrs.ClavePeriodo = mHrs.ClavePeriodo
                     tHrs.Semana = mHrs.Semana
-                    mHrsColl.Add(tHrs)
+                    tHrs.IsSemanaTrunca = tHrs.IsSemanaTrunca Or mHrs.IsSemanaTrunca
+                    If mHrs.Semana <> semanaactual Then mHrsColl.Add(tHrs)
 
                     semanaactual = mHrs.Semana
                 Next
@@ -531,9 +532,8 @@ Partial Public Class CLS_NORBEREX
                     mHrs.HorasExtraDobles += IIf(mHrs.HorasExtraActuales >= 9, 9, mHrs.HorasExtraActuales)
                     mHrs.HorasExtraTriples += IIf(mHrs.HorasExtraActuales >= 9, mHrs.HorasExtraActuales - 9, 0)
 
-                    ' The truncated-week check reads tHrs, the last week entry built in the loop
-                    ' above.
-                    If Not tHrs.IsSemanaTrunca Then
+                    ' The truncated-week check reads the current week entry.
+                    If Not mHrs.IsSemanaTrunca Then
                         ' HORAS EXTRA SEMANALES
                         mresult = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mHrs.HorasExtraDobles, 0, nExentos, .Item("10").Exento_UMA)
                         .Item("10").Cap1 += mHrs.HorasExtraDobles
