@@ -27,12 +27,14 @@ Public Class CLS_NORBEREX_fin
             M = mTRABAJADOR
             'Limpieza de Conceptos que se van a Calcular
             With mCONCEPTOS
-                ' Only 10, 11 and EX10 are cleared. When not captured, 17, 18, EX17 and EX18 keep
+                ' 10, 11, EX10, EX17 and EX18 are cleared. When not captured, 17 and 18 keep
                 ' their previous totals.
                 .Item("10").Total = 0
                 .Item("11").Total = 0
                 'horas extras
                 .Item("EX10").Total = 0
+                .Item("EX17").Total = 0
+                .Item("EX18").Total = 0
             End With
             ' Taken from the hours captured on concept 10 and reused for 17 and 18. Under 9 hours
             ' the exempt cap is 5 times the daily base; from 9 on it is 10 times. With a daily
@@ -110,9 +112,9 @@ Public Class CLS_NORBEREX_fin
                             .Item("17").Exento = .Item("17").Total / 2
                             .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                         Else
-                            .Item("EX17").Total = UMA_exento - .Item("EX10").Total
+                            .Item("EX17").Total = Math.Max(0, UMA_exento - .Item("EX10").Total)
                             .Item("PGR1").Total += .Item("17").Total - .Item("EX17").Total
-                            .Item("17").Exento = UMA_exento - .Item("EX10").Total
+                            .Item("17").Exento = .Item("EX17").Total
                             .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                         End If
                     End If
@@ -137,9 +139,9 @@ Public Class CLS_NORBEREX_fin
                             .Item("18").Exento = .Item("18").Total / 2
                             .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                         Else
-                            .Item("EX18").Total = UMA_exento - .Item("EX10").Total - .Item("EX17").Total
+                            .Item("EX18").Total = Math.Max(0, UMA_exento - .Item("EX10").Total - .Item("EX17").Total)
                             .Item("PGR1").Total += .Item("18").Total - .Item("EX18").Total
-                            .Item("18").Exento = UMA_exento - .Item("EX10").Total - .Item("EX17").Total
+                            .Item("18").Exento = .Item("EX18").Total
                             .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                         End If
                         'Ajuste del exento para que no quede negativo
@@ -200,6 +202,7 @@ Public Class CLS_NORBEREX_fin
 
             If mTRABAJADOR.SueldoDiario <= UMA Then
                 K.Exento = K.Total
+                K.Gravado = 0
             Else
 
 
@@ -253,6 +256,7 @@ Public Class CLS_NORBEREX_fin
 
             If mTRABAJADOR.SueldoDiario <= UMA Then
                 K.Exento = K.Total
+                K.Gravado = 0
             Else
 
                 If K.Total * 0.5 <= UMA_exento Then
@@ -357,6 +361,9 @@ Public Class CLS_NORBEREX_fin
                     If Not mSALDOS.Item("54") Is Nothing Then
                         .Total = mSALDOS.Item("54").Saldo
                         .Exento = mSALDOS.Item("54").Saldo
+                    Else
+                        .Total = 0
+                        .Exento = 0
                     End If
                     '------ SOLICITAN DE AHORA EN ADELANTE 2 POR CIENTO 30 ENERO 2012
                     ' LA EMPRESA ESTA PIDIENDO OTRO CONCEPTO PARA PAGAR EL RETIRO HASTA EL 2% DEL SUELDO
@@ -400,6 +407,9 @@ Public Class CLS_NORBEREX_fin
                     If Not mSALDOS.Item("54A") Is Nothing Then
                         .Total = mSALDOS.Item("54A").Saldo
                         .Exento = mSALDOS.Item("54A").Saldo
+                    Else
+                        .Total = 0
+                        .Exento = 0
                     End If
                     '------ SOLICITAN DE AHORA EN ADELANTE 2 POR CIENTO 30 ENERO 2012
                     ' LA EMPRESA ESTA PIDIENDO OTRO CONCEPTO PARA PAGAR EL RETIRO HASTA EL 2% DEL SUELDO
@@ -449,6 +459,7 @@ Public Class CLS_NORBEREX_fin
                     Else
                         despen = 0
                     End If
+                    .Item("45A").Total = despen
 
                 Else
                     ' Worker types starting with "S" use ValesDespensaSp as the rate; all others
@@ -473,7 +484,7 @@ Public Class CLS_NORBEREX_fin
                         despen = (mTRABAJADOR.SueldoDiario * (DIAS + despen_giv)) * tope_sm  '30 mayo 2018 se agrega + despen_giv de la anterior nomina
                     End If
                     If despen > UMA * (DIAS + despen_giv) Then '30 mayo 2018 se agrega + despen_giv
-                        despen = UMA
+                        despen = UMA * (DIAS + despen_giv)
                     End If
                     ' Rounds half down: 600.5 becomes 600 and 600.51 becomes 601. Truncation goes
                     ' toward zero, so a negative amount is only truncated.
@@ -607,6 +618,14 @@ Public Class CLS_NORBEREX_fin
                     ' −200 goes to 51A.
                     Subsidio = .Item("IMP1").Total - .Item("CRED").Total
 
+                    If Subsidio > 0 Then
+                        .Item("51").Total = Subsidio
+                        .Item("51A").Total = 0
+                    Else
+                        .Item("51").Total = 0
+                        .Item("51A").Total = Subsidio
+                    End If
+
                     'cuando se está en mes contable; sin importar la quincena se hace el calculo anual
                     If mPERIODO.IsMesFin = True Then
                         Dim DiasDelMes As Integer = Date.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
@@ -645,14 +664,6 @@ Public Class CLS_NORBEREX_fin
                     End If
 
                     'TERMINA ISPT
-
-                    If Subsidio > 0 Then
-                        .Item("51").Total = Subsidio
-                        .Item("51A").Total = 0
-                    Else
-                        .Item("51").Total = 0
-                        .Item("51A").Total = Subsidio
-                    End If
 
                     '**FINIQUITO**
                     'Verificamos el Reglamento Anterior
