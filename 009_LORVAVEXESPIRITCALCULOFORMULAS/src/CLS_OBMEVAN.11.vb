@@ -26,9 +26,10 @@ Partial Public Class CLS_OBMEVAN
                 End With
             End With
         Catch Err As Exception
-            ' Errors are only shown in a message box. The concept keeps whatever Total it had, the
-            ' caller is not told, and these functions return nothing.
+            ' Errors are shown in a message box and then passed on to the caller. The concept keeps
+            ' whatever Total it had, and these functions return nothing.
             MessageBox.Show("d_55_PENSION_ALIMENTICIA_ : " & Err.Message)
+            Throw
         End Try
 
     End Function
@@ -163,9 +164,10 @@ Partial Public Class CLS_OBMEVAN
             End With
 
         Catch Err As Exception
-            ' A failure partway through can leave Total at an earlier value. The error is only
-            ' shown to the user.
+            ' A failure partway through can leave Total at an earlier value. The error is shown to
+            ' the user and then passed on to the caller.
             MessageBox.Show("d_56_CREDITO_INFONAVIT_ : " & Err.Message)
+            Throw
         End Try
 
     End Function
