@@ -188,11 +188,9 @@ Partial Public Class CLS_OBMEVAN : Implements I_FORMULARIO
                              "and fha194<='" & Format(pFechaFinal, "dd/MM/yyyy") & "') " & _
                              "and (tipo ='R')"
 
-                MOD_TABLAS.gdtFALTAS.Select(lstrFiltro)
+                Resultado = MOD_TABLAS.gdtFALTAS.Select(lstrFiltro).Length
 
-                Resultado = 0
-
-                If oTRABAJADOR.ClaveTipoNomina.Trim = "1" And "2" And "3" And "4" And Resultado > 6 Then
+                If (oTRABAJADOR.ClaveTipoNomina.Trim = "1" Or oTRABAJADOR.ClaveTipoNomina.Trim = "2" Or oTRABAJADOR.ClaveTipoNomina.Trim = "3" Or oTRABAJADOR.ClaveTipoNomina.Trim = "4") And Resultado > 6 Then
                     Resultado = 6
                 End If
 
