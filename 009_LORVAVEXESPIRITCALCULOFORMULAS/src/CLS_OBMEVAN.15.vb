@@ -58,10 +58,11 @@ Partial Public Class CLS_OBMEVAN
                 Dim mAno As Integer
                 Dim mValor As Double
                 Dim row() As DataRow
-                ' DateDiff by year counts calendar-year boundaries crossed, not full
-                ' anniversaries, and +1 makes the first year 1. Hired in December with a period
-                ' ending the next January gives 1, so mAno is 2.
+                ' DateDiff by year counts calendar-year boundaries crossed, so one is taken off
+                ' when the anniversary in the final year is not reached yet, and +1 makes the
+                ' first year 1. Hired in December with a period ending the next January gives 1.
                 mAno = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+                If DateAdd(DateInterval.Year, mAno - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mAno -= 1
                 ' The filter needs an exact match on both factor key and seniority. With no row,
                 ' mValor stays 0 and PROAG is written as 0.
                 row = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mAno & "'")
@@ -95,6 +96,7 @@ Partial Public Class CLS_OBMEVAN
                             AjustePeriodicidad = 1
                         End If
                         mAno = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+                        If DateAdd(DateInterval.Year, mAno - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mAno -= 1
                         row = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mAno & "'")
                         If row.Length > 0 Then
                             ' Unlike PROAG, this adds SEPD days and the 31st-day adjustment to the
@@ -128,6 +130,7 @@ Partial Public Class CLS_OBMEVAN
                             AjustePeriodicidad = 1
                         End If
                         mAno = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+                        If DateAdd(DateInterval.Year, mAno - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mAno -= 1
                         row = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mAno & "'")
                         If row.Length > 0 Then
                             mValor = CInt(row(0)("dias_vacaciones")) / 365 * (mCONCEPTOS.Item("DNOM").Total + mCONCEPTOS.Item("SEPD").Total + mCONCEPTOS.Item("DPEND").Total + AjustePeriodicidad) * mTRABAJADOR.SueldoDiario
@@ -153,6 +156,7 @@ Partial Public Class CLS_OBMEVAN
                 Dim mValor As Double
                 Dim row() As DataRow
                 mAno = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+                If DateAdd(DateInterval.Year, mAno - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mAno -= 1
                 row = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mAno & "'")
                 If row.Length > 0 Then
                     Dim mDiasVac As Integer, mPorcentajeVac As Double
@@ -427,9 +431,9 @@ Partial Public Class CLS_OBMEVAN
                         .Total += (mCONCEPTO.Total)
                     End With
                 End If
-                ' This test is a plain substring search with no separator, and it applies to
+                ' This test matches whole comma-separated keys, and it applies to
                 ' concepts of any type, total or Totaliza setting.
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") > 0 Then
                     With mCONCEPTOS.Item("BIETU")
                         .Total += (mCONCEPTO.Total)
                     End With
