@@ -390,8 +390,9 @@ Partial Public Class CLS_OBMEVAN
             ' Any exception in a step stops the rest of this worker's calculation, but the
             ' concepts already computed stay in mCONCEPTOS. The modal box blocks the run until it
             ' is dismissed and names neither the worker nor the step, only the exception text. The
-            ' exception is not rethrown, so the caller carries on as if the worker were complete.
+            ' exception is then rethrown, so the caller learns the worker is incomplete.
             MessageBox.Show("CLS_OBMEVAN.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -461,8 +462,9 @@ Partial Public Class CLS_OBMEVAN
 
         Catch ex As Exception
             ' Same handling as the regular payroll. The error is shown, the remaining bonus steps
-            ' for this worker are skipped, and the caller sees no exception.
+            ' for this worker are skipped, and the exception is rethrown to the caller.
             MessageBox.Show("CLS_OBMEVAN.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
