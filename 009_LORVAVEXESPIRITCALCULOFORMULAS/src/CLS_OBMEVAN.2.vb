@@ -220,8 +220,9 @@ Partial Public Class CLS_OBMEVAN : Implements I_FORMULARIO
 
                         mHORASEXTRAS.ClavePeriodo = MES.ClavePeriodo
                         mHORASEXTRAS.Semana = MES.Semana
+                        mHORASEXTRAS.IsSemanaTrunca = mHORASEXTRAS.IsSemanaTrunca Or MES.IsSemanaTrunca
 
-                        mCONCEPTOSHORASEXTRAS.Add(mHORASEXTRAS)
+                        If MES.Semana <> NSEMANA Then mCONCEPTOSHORASEXTRAS.Add(mHORASEXTRAS)
 
                         NSEMANA = MES.Semana
                     Next
@@ -260,7 +261,7 @@ Partial Public Class CLS_OBMEVAN : Implements I_FORMULARIO
                         '-----------------------------------------------------------------
                         'HORAS-EXTRAS-DOBLES
                         '------------------------------------------------------------------
-                        If mHORASEXTRAS.IsSemanaTrunca = False Then
+                        If MES.IsSemanaTrunca = False Then
                             IE = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR,
                                                      mPERIODO,
                                                      MES.HorasExtraDobles,
@@ -570,6 +571,7 @@ Partial Public Class CLS_OBMEVAN : Implements I_FORMULARIO
                     If AcumEx + nValue(3) > SALARIOMINIMOEXENTO Then
                         nValue(1) = SALARIOMINIMOEXENTO - AcumEx
                         If nValue(1) < 0 Then nValue(1) = 0
+                        nValue(2) = nValue(0) - nValue(1)
                         nValue(3) = SALARIOMINIMOEXENTO
 
                     Else
@@ -686,6 +688,7 @@ Partial Public Class CLS_OBMEVAN : Implements I_FORMULARIO
                     If AcumEx + nValue(3) > SALARIOMINIMOEXENTO Then
                         nValue(1) = SALARIOMINIMOEXENTO - AcumEx
                         If nValue(1) < 0 Then nValue(1) = 0
+                        nValue(2) = nValue(0) - nValue(1)
                         nValue(3) = SALARIOMINIMOEXENTO
                     Else
                         nValue(3) = AcumEx + nValue(3)
