@@ -63,6 +63,7 @@ Partial Public Class CLS_OBMEVAN
                     If AcumEx + mRES(3) > mEXE Then
                         mRES(1) = mEXE - AcumEx
                         If mRES(1) < 0 Then mRES(1) = 0
+                        mRES(2) = mRES(0) - mRES(1)
                         mRES(3) = mEXE
                     Else
                         mRES(3) = AcumEx + mRES(3)
