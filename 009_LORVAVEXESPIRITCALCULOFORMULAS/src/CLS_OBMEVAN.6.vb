@@ -134,7 +134,7 @@ Partial Public Class CLS_OBMEVAN
                 Else
                     ' Without annual accumulations the full cap is applied in this call, with
                     ' no record of what was exempted earlier in the year.
-                    If Exento > xConceptos("21").Total And xConceptos("21").Total > 0 Then 'TOTAL  SI EL IMPORTE ES MENOR A LA UMA
+                    If Exento > xConceptos("21").Total Then 'TOTAL  SI EL IMPORTE ES MENOR A LA UMA
                         xConceptos("EX21").Total = xConceptos("21").Total
                         xConceptos("21").Exento = xConceptos("21").Total
                         xConceptos("21").Gravado = xConceptos("21").Total - xConceptos("21").Exento
@@ -216,7 +216,7 @@ Partial Public Class CLS_OBMEVAN
                 End If
             Else
 
-                If Exento > xConceptos("21").Total And xConceptos("21").Total > 0 Then  'TOTAL   SI EL IMPORTE ES MENOR A LA UMA
+                If Exento > xConceptos("21").Total Then  'TOTAL   SI EL IMPORTE ES MENOR A LA UMA
                     xConceptos("EX21").Total = xConceptos("21").Total
                     xConceptos("21").Exento = xConceptos("21").Total
                     xConceptos("21").Gravado = xConceptos("21").Total - xConceptos("21").Exento
@@ -395,9 +395,9 @@ Partial Public Class CLS_OBMEVAN
         Try
             Dim xConceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
-            ' Monto is an Integer here, unlike the Double used for the 10 de mayo
-            ' gratification. The sum is rounded on assignment, for example 14.5 becomes 14.
-            Dim Monto As Integer = mCONCEPTOS("DNOM").Total + mCONCEPTOS("DPEND").Total
+            ' Monto is a Double here, as for the 10 de mayo gratification, so fractional
+            ' days such as 14.5 are kept.
+            Dim Monto As Double = mCONCEPTOS("DNOM").Total + mCONCEPTOS("DPEND").Total
             Monto = IIf(Monto > 0, Monto + mCONCEPTOS("SEPD").Total, Monto)
 
             ' PERCEPCIONES
