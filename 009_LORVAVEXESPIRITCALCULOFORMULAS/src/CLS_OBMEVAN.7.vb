@@ -99,11 +99,12 @@ Partial Public Class CLS_OBMEVAN
                     End If
 
                     Dim mAntiguedad As Integer
-                    ' DateDiff with DateInterval.Year counts calendar-year boundaries crossed, not
-                    ' full years served. A hire on 31/12/2020 with FechaFinal 01/01/2021 gives 1 +
-                    ' 1 = 2, and a hire in the same calendar year gives 1. This value must match
+                    ' DateDiff with DateInterval.Year counts calendar-year boundaries crossed, so one
+                    ' is taken off when the anniversary is not reached yet: completed years plus 1.
+                    ' A hire on 31/12/2020 with FechaFinal 01/01/2021 gives 1. This value must match
                     ' the antiguedad column of dbTIPOSINTEGRACION.
                     mAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    If DateAdd(DateInterval.Year, mAntiguedad - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then mAntiguedad -= 1
 
                     Dim mDiasHabiles As Double
                     Dim mRowTipi() As DataRow
@@ -263,9 +264,9 @@ Partial Public Class CLS_OBMEVAN
                 mLimiteTotal = mLimiteExcento1 * mDias
                 Dim mPagosDia As Double
 
-                ' Both outcomes are 7, so the fixed amounts below are divided by 7 for every
-                ' category.
-                mPagosDia = IIf(Microsoft.VisualBasic.Mid(mPERIODO.Categoria, 1, 1) = "S", 7, 7)
+                ' Fixed amounts below are divided by 7 for a category starting with "S" and by 15
+                ' otherwise.
+                mPagosDia = IIf(Microsoft.VisualBasic.Mid(mPERIODO.Categoria, 1, 1) = "S", 7, 15)
 
                 With .Item("40")
 
