@@ -177,16 +177,16 @@ Partial Public Class CLS_OBMEVAN
                             End If
 
                         End If
-                        .Item("42").Cap1 = dblDevengado
+                        If Not .Item("42").Capturado Then .Item("42").Cap1 = dblDevengado
                         .Item("42").Total = dblCalculo
                         .Item("EX42").Total = .Item("42").Exento
 
                         ' Only the part above the exempt amount is added to PSGR, so EX42 must be
                         ' set before this line.
-                        .Item("PSGR").Total += (.Item("42").Total - .Item("EX42").Total)
+                        If mPERIODO.TipoNomina <> 6 Then .Item("PSGR").Total += (.Item("42").Total - .Item("EX42").Total)
 
-                        ' For payroll type 6 the concept and its exempt tracker are zeroed. This
-                        ' happens after PSGR has already been accumulated.
+                        ' For payroll type 6 the concept and its exempt tracker are zeroed, and
+                        ' nothing is added to PSGR.
                         If mPERIODO.TipoNomina = 6 Then
                             .Item("42").Total = 0
                             .Item("EX42").Total = 0
