@@ -238,10 +238,10 @@ Partial Public Class CLS_OBMEVAN
                     ' Mid-month the amount becomes a monthly base. For example, with nothing
                     ' accumulated, 7,500 over 15 days with 30.4 projection days gives 7,500 /
                     ' 15 × 30.4 = 15,200. IIf evaluates both arguments, so the division still
-                    ' runs when mDiasAus is 0. With Doubles that yields Infinity or NaN
+                    ' runs when mDiasAus is 0. With Doubles that yields a number, Infinity or NaN
                     ' instead of throwing, and the 0 branch is then chosen.
                     mSueldoReal = IIf(mDiasAus > 0, (mManuales("PGR1").AcumuladoMensual + mConceptos_("PGR1").Total _
-                                                     + mManuales("PSGR").AcumuladoMensual + mConceptos_("PSGR").Total) / mDiasAus * mMultiplo, 0)
+                                                     + mManuales("PSGR").AcumuladoMensual + mConceptos_("PSGR").Total) / (mDiasAus + mNumDiasArrastre) * mMultiplo, 0)
                 End If
 
                 ' The first nonzero capture replaces PGR1 and is taken directly as the monthly
