@@ -453,7 +453,7 @@ Public Class CLS_OBMEVAN_fin
 
     ''' <summary>
     ''' Proportional Christmas bonus. A captured Cap1 is taken as an amount, not as days. The
-    ''' computed path counts days from the start of the current calendar year, or from the hire date
+    ''' computed path counts days from the start of the termination year, or from the hire date
     ''' if that is later, up to the termination date. Key "F09" uses the fixed table instead.
     ''' </summary>
     Public Function p_30_AguinaldoProporcion(ByVal mTRABAJADOR As CLS_TRABAJADORc,
@@ -479,8 +479,8 @@ Public Class CLS_OBMEVAN_fin
                 End If
             Else
                 If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
-                    ' The year comes from the system clock, not from the termination date.
-                    Dim fecha As Date = "01/01/" + Date.Now.Year.ToString
+                    ' The year comes from the termination date, not from the system clock.
+                    Dim fecha As Date = "01/01/" + mFINIQUITO.FechaBaja.Year.ToString
 
                     If mFINIQUITO.FechaIngreso >= fecha Then
                         fecha = mFINIQUITO.FechaIngreso
@@ -528,7 +528,7 @@ Public Class CLS_OBMEVAN_fin
 
                     Dim ndias As Integer = 0
                     Dim tabla As DataTable = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", plazo)
-                    If Not tabla Is Nothing Then
+                    If Not tabla Is Nothing AndAlso tabla.Rows.Count > 0 Then
                         Dim r As DataRow = tabla.Rows(0)
                         ndias = IIf(Not IsDBNull(r.Item("AGUINALDO_DIF")), r.Item("AGUINALDO_DIF"), 0)
                     End If
@@ -549,7 +549,7 @@ Public Class CLS_OBMEVAN_fin
                 conceptos.Item("EX30").Total = Tope
                 conceptos.Item("30").Exento = (Tope)
                 conceptos.Item("30").Gravado = conceptos.Item("30").Total - conceptos.Item("30").Exento
-            ElseIf conceptos.Item("30").Total < Tope And Tope > 0 Then
+            ElseIf conceptos.Item("30").Total <= Tope And Tope > 0 Then
                 conceptos.Item("EX30").Total = conceptos.Item("30").Total
                 conceptos.Item("30").Exento = (conceptos.Item("30").Total)
                 conceptos.Item("30").Gravado = conceptos.Item("30").Total - conceptos.Item("30").Exento
@@ -656,7 +656,7 @@ Public Class CLS_OBMEVAN_fin
                         Else
                             Antiguedad = (mFINIQUITO.AntiguedadDias / 365)
                         End If
-                        mCONCEPTOS.Item("32A").Cap1 = (Antiguedad * (mTRABAJADOR.Antiguedad * 365))
+                        mCONCEPTOS.Item("32A").Cap1 = (Antiguedad * 20)
                         mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                     End If
                     '4) Con 15 años o más de antigüedad
@@ -668,7 +668,7 @@ Public Class CLS_OBMEVAN_fin
                         Else
                             Antiguedad = (mFINIQUITO.AntiguedadDias / 365)
                         End If
-                        mCONCEPTOS.Item("32A").Cap1 = (Antiguedad * (mTRABAJADOR.Antiguedad * 365))
+                        mCONCEPTOS.Item("32A").Cap1 = (Antiguedad * 20)
 
                         mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                     End If
@@ -987,7 +987,7 @@ Public Class CLS_OBMEVAN_fin
 
             If conceptos.Item("45").Capturado Then
                 total = conceptos.Item("45").Cap1
-                total = conceptos.Item("45").Cap2
+                If conceptos.Item("45").Cap2 <> 0 Then total = conceptos.Item("45").Cap2
             Else
                 ' A worker type starting with "S" uses the ValesDespensaSp rate; any other type
                 ' uses ValesDespensaCp. Example: 400 * 15 * 0.1 = 600.
@@ -1106,7 +1106,7 @@ Public Class CLS_OBMEVAN_fin
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS("49Y") Is Nothing Then
+                    If Not mSALDOS("64") Is Nothing Then
                         .Total = mSALDOS("64").Saldo
                     End If
                 End If
@@ -1206,7 +1206,7 @@ Public Class CLS_OBMEVAN_fin
                     End If
                 Else
                     If Not mSALDOS("54") Is Nothing Then
-                        .Total = mSALDOS("54").Saldo + mSALDOS("54A").Saldo + (conceptos.Item("42").Total * 2) - Accumulado
+                        .Total = mSALDOS("54").Saldo + If(mSALDOS("54A") Is Nothing, 0, mSALDOS("54A").Saldo) + (conceptos.Item("42").Total * 2) - Accumulado
                     End If
                 End If
             End With
@@ -1740,7 +1740,7 @@ Public Class CLS_OBMEVAN_fin
             If conceptos.Item("DIASF").Capturado = True Then
                 conceptos.Item("DIASF").Total = conceptos.Item("DIASF").Cap1
             Else
-                ' Counts type 'F' rows within the period dates, capped at 6 for payroll type "1".
+                ' Counts type 'F' rows within the window dates, capped at 6 for payroll type "1".
                 If gPARAMS02.PagoVigencia = "NO" Then
                     Dim query As String
                     Dim fecha1 As Date
@@ -1758,7 +1758,7 @@ Public Class CLS_OBMEVAN_fin
                     End If
 
                     query = "(cve146='" + TRABAJADOR.Clave + "') and " + _
-                            "(fha194>='" + Format(PERIODO.FechaInicial, "dd/MM/yyyy") + "' and fha194<='" + Format(PERIODO.FechaFinal, "dd/MM/yyyy") + "') and " + _
+                            "(fha194>='" + Format(fecha1, "dd/MM/yyyy") + "' and fha194<='" + Format(fecha2, "dd/MM/yyyy") + "') and " + _
                             "(tipo='F')"
                     total = gdtFALTAS.Select(query).Length
                     If TRABAJADOR.ClaveTipoNomina.Trim = "1" And total > 6 Then total = 6
@@ -2066,6 +2066,7 @@ Public Class CLS_OBMEVAN_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " + ex.Message)
+            Throw
         End Try
     End Sub
 
