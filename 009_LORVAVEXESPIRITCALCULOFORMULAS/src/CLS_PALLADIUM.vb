@@ -272,7 +272,7 @@ Public Class CLS_PALLADIUM
                         If CONCEPTOS("11").Cap1 <> 0 Then
                             Hora_Extra_Triples = CONCEPTOS("11").Cap1
                             Porcentaje_triples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, Hora_Extra_Triples)
-                            CONCEPTOS("11").Cap1 += Hora_Extra_Triples
+                            CONCEPTOS("11").Cap1 = Hora_Extra_Triples
                             CONCEPTOS("11").Total += Porcentaje_triples(0)
                             CONCEPTOS("PGR1").Total += Porcentaje_triples(2)
                             CONCEPTOS("11").Exento = 0
@@ -319,12 +319,19 @@ Public Class CLS_PALLADIUM
                         CONCEPTOS("10").Total += Porcentaje_doblesP(0)
                         CONCEPTOS("EX10").Total += Porcentaje_doblesP(1)
                         CONCEPTOS("PGR1").Total += Porcentaje_doblesP(2)
+                        CONCEPTOS("10").Exento += Porcentaje_doblesP(1)
+                        CONCEPTOS("10").Gravado = CONCEPTOS("10").Total - CONCEPTOS("10").Exento
                         If mTRABAJADOR.TipoTrabajador.Trim = "SA" Then
                             Hora_Extra_Triples = TIEMPOEXTRA.HorasExtraAnteriores - Exento_Doble_anterior
                             Porcentaje_triples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, Hora_Extra_Triples)
                             Total_Triples = Porcentaje_triples(0)
                             Total_Exentos = Porcentaje_triples(1)
                             PGR1 = Porcentaje_triples(2)
+                            CONCEPTOS("11").Cap1 += Hora_Extra_Triples
+                            CONCEPTOS("11").Total += Porcentaje_triples(0)
+                            CONCEPTOS("PGR1").Total += Porcentaje_triples(2)
+                            CONCEPTOS("11").Exento = 0
+                            CONCEPTOS("11").Gravado = CONCEPTOS("11").Total - CONCEPTOS("11").Exento
                         Else
                             ' Here the hours above the threshold are added to 15.Cap1 even when it
                             ' already holds a value.
@@ -341,6 +348,8 @@ Public Class CLS_PALLADIUM
                         CONCEPTOS("10").Total += Porcentaje_doblesP(0)
                         CONCEPTOS("EX10").Total += Porcentaje_doblesP(1)
                         CONCEPTOS("PGR1").Total += Porcentaje_doblesP(2)
+                        CONCEPTOS("10").Exento += Porcentaje_doblesP(1)
+                        CONCEPTOS("10").Gravado = CONCEPTOS("10").Total - CONCEPTOS("10").Exento
                     End If
                     'Descanso Festivo
                     Dias_festivos = TIEMPOEXTRA.FestivoAnteriores
@@ -350,22 +359,26 @@ Public Class CLS_PALLADIUM
                     Total_festivo_anterior = Porcentaje_festivosP(0)
                     Total_Exentos = Porcentaje_festivosP(1)
                     PGR1 = Porcentaje_festivosP(2)
-                    Porcentaje_festivosP = SUB_DESCANSO_FESTIVO_(mTRABAJADOR, mPERIODO, Dias_festivos, Total_festivo_anterior, Num_Exentos)
+                    Porcentaje_festivosP = SUB_DESCANSO_FESTIVO_(mTRABAJADOR, mPERIODO, Dias_festivos, Total_Exentos, Num_Exentos)
                     CONCEPTOS("17").Cap1 += Dias_festivos
                     CONCEPTOS("17").Total += Porcentaje_festivosP(0)
                     CONCEPTOS("EX17").Total += Porcentaje_festivosP(1)
                     CONCEPTOS("PGR1").Total += Porcentaje_festivosP(2)
+                    CONCEPTOS("17").Exento += Porcentaje_festivosP(1)
+                    CONCEPTOS("17").Gravado = CONCEPTOS("17").Total - CONCEPTOS("17").Exento
                     'Descanso 
                     Descanso_anteriores = TIEMPOEXTRA.DescansoAnteriores
                     Porcentaje_descansos = SUB_DESCANSO_FESTIVO_(mTRABAJADOR, mPERIODO, Descanso_anteriores, Porcentaje_doblesP(1) + Porcentaje_festivosP(1), Num_Exentos)
                     Total_Descanso_anterior = Porcentaje_descansos(0)
                     Total_Exentos = Porcentaje_descansos(1)
                     PGR1 = Porcentaje_descansos(2)
-                    Porcentaje_descansos = SUB_DESCANSO_FESTIVO_(mTRABAJADOR, mPERIODO, Descanso_anteriores, Total_Descanso_anterior, Num_Exentos)
+                    Porcentaje_descansos = SUB_DESCANSO_FESTIVO_(mTRABAJADOR, mPERIODO, Descanso_anteriores, Total_Exentos, Num_Exentos)
                     CONCEPTOS("18").Cap1 += Descanso_anteriores
                     CONCEPTOS("18").Total += Porcentaje_descansos(0)
                     CONCEPTOS("EX18").Total += Porcentaje_descansos(1)
                     CONCEPTOS("PGR1").Total += Porcentaje_descansos(2)
+                    CONCEPTOS("18").Exento += Porcentaje_descansos(1)
+                    CONCEPTOS("18").Gravado = CONCEPTOS("18").Total - CONCEPTOS("18").Exento
                 End If
 
                 ' These additions are replaced later, when c_EXEN_ExentosNomina rebuilds EXEN from
@@ -800,6 +813,8 @@ Public Class CLS_PALLADIUM
             End If
 
             CONCEPTOS("PGR1").Total += CONCEPTOS("29").Total
+            CONCEPTOS("29").Exento = 0
+            CONCEPTOS("29").Gravado = CONCEPTOS("29").Total - CONCEPTOS("29").Exento
 
         Catch ex As Exception
             MessageBox.Show("p_29_OTRAS_PERCEPCIONES_() : " & ex.Message)
@@ -985,7 +1000,7 @@ Public Class CLS_PALLADIUM
                 SalarioDiario = nSalarioMinimo * 30 * 10 * 0.13 / 30
                 Dim DiasPeriodo = PERIODO.Dias
                 If TRABAJADOR.TipoTrabajador.Trim = "SA" Then : Empresa = gPARAMS02.FondoAhorroSp : Else : Empresa = gPARAMS02.FondoAhorroCp : End If
-                If (TRABAJADOR.ClaveDepartamento.Trim = "2001") Or (TRABAJADOR.ClaveDepartamento = "2002") Then : Empresa = 0 : End If
+                If (TRABAJADOR.ClaveDepartamento.Trim = "2001") Or (TRABAJADOR.ClaveDepartamento.Trim = "2002") Then : Empresa = 0 : End If
                 FondoAhorro = TRABAJADOR.SueldoDiario * Empresa
                 ' Example: SueldoDiario 500 at rate 0.13 gives 65 a day, under 260, so 15 days pay
                 ' 975. At SueldoDiario 3000 the daily 390 exceeds 260, so 15 days pay 3900.
@@ -1891,7 +1906,7 @@ Public Class CLS_PALLADIUM
             Else
                 If TRABAJADOR.TipoTrabajador.Trim = "SA" Then
                     CONCEPTOS("61").Total = gPARAMS02.SeguroVidaSindicato
-                ElseIf Mid(TRABAJADOR.TipoTrabajador, 1) = "C" Then
+                ElseIf Mid(TRABAJADOR.TipoTrabajador, 1, 1) = "C" Then
                     CONCEPTOS("61").Total = 30
                 End If
             End If
@@ -2685,13 +2700,13 @@ Public Class CLS_PALLADIUM
             mCONCEPTOS("2%SN").Total = 0
             For Each CONCEPTOS In mCONCEPTOS
 
-                ' Only a trailing comma is added, so a key that ends a longer listed key also
-                ' matches: "1," is found inside "01,".
-                cClaves = CONCEPTOS.Clave.Trim & ","
+                ' Commas on both sides match a whole listed key: ",1," is not found inside
+                ' ",01,".
+                cClaves = "," & CONCEPTOS.Clave.Trim & ","
 
                 ' And combines the InStr position bitwise with the Boolean terms. True is -1 with
                 ' every bit set, so any non-zero position behaves as True and 0 as False.
-                If InStr(gPARAMS02.Conceptos2pSn, cClaves) And CONCEPTOS.TipoConcepto.Trim = "P" And
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), cClaves) And CONCEPTOS.TipoConcepto.Trim = "P" And
                         CONCEPTOS.Total <> 0 And CONCEPTOS.Totaliza Then
                     mCONCEPTOS("2%SN").Total += CONCEPTOS.Total * gPARAMS02._2PorcientoSobreNomina
                 End If
