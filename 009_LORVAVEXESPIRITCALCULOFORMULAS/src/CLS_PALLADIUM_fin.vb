@@ -624,7 +624,7 @@ Public Class CLS_PALLADIUM_fin
                         Else
                             xAPORT = gPARAMS02.FondoAhorroCp
                         End If
-                        If mTRABAJADOR.ClaveDepartamento.Trim = "2001" Or mTRABAJADOR.ClaveDepartamento = "2002" Then
+                        If mTRABAJADOR.ClaveDepartamento.Trim = "2001" Or mTRABAJADOR.ClaveDepartamento.Trim = "2002" Then
                             xAPORT = 0
                         End If
 
@@ -853,8 +853,8 @@ fin0_:
                             .Item("IMP1").Total = 0
                         End If
 
-                        If .Item("IMP1").Total < 0 Then
-                            .Item("800").Total = .Item("IMP1").Total * -1
+                        If xTOT < 0 Then
+                            .Item("800").Total = xTOT * -1
                             .Item("51").Total = 0
                             .Item("51A").Total = 0
                         End If
