@@ -525,10 +525,10 @@ Partial Public Class CLS_PELBENEX
                 Dim pConcepto As String
                 pConcepto = (item.Clave.Trim & ",")
                 ' InStr returns a position, and And with True (-1) keeps it nonzero, so the test
-                ' passes when "key," appears anywhere in the list and TipoConcepto is P. Each key
-                ' in ConceptosPrevisionSocial must be followed by a comma. A key also matches
-                ' inside a longer key that ends with it.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, pConcepto) And item.TipoConcepto.Trim = "P" Then
+                ' passes when "key," appears as a whole entry in the list and TipoConcepto is P.
+                ' Each key in ConceptosPrevisionSocial must be followed by a comma. A key does
+                ' not match inside a longer key that ends with it.
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & pConcepto) And item.TipoConcepto.Trim = "P" Then
                     ' This adds onto whatever Total 49 already holds. Nothing here resets it, so
                     ' the result depends on 49 starting the run at 0.
                     vCONCEPTOS("49").Total += item.Total
