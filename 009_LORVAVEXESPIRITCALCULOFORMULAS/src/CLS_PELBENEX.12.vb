@@ -219,7 +219,7 @@ Partial Public Class CLS_PELBENEX
                         .Item("02I").Cap1 = .Item("DIASC").Total
                         .Item("02I").Total = DiasDescansados * mTRABAJADOR.SueldoDiario
                         .Item("02I").Exento = 0
-                        .Item("02I").Gravado = DiasDescansados * mTRABAJADOR.SueldoDiario * -1
+                        .Item("02I").Gravado = DiasDescansados * mTRABAJADOR.SueldoDiario
                     End If
                     If (.Item("DIASX").Total >= 1) Then
                         DiasDescansados = .Item("DIASX").Total * fSeptimoDia
@@ -227,7 +227,7 @@ Partial Public Class CLS_PELBENEX
                         .Item("02J").Cap1 = .Item("DIASX").Total
                         .Item("02J").Total = DiasDescansados * mTRABAJADOR.SueldoDiario
                         .Item("02J").Exento = 0
-                        .Item("02J").Gravado = DiasDescansados * mTRABAJADOR.SueldoDiario * -1
+                        .Item("02J").Gravado = DiasDescansados * mTRABAJADOR.SueldoDiario
                     End If
 
                     If ((gPARAMS02.PagoVigencia = "NO") And (.Item("DAUS").Total < 7)) Then
@@ -281,9 +281,9 @@ Partial Public Class CLS_PELBENEX
             With mTRABAJADOR
                 Dim Periodo = mPERIODO
                 With mCONCEPTOS
-                    ' Shows a message box on every call, and again at the end with the count; each
-                    ' one waits for the user.
-                    MessageBox.Show("FechaInicial : " & Periodo.FechaInicial & "   FechaFinal : " & Periodo.FechaFinal)
+                    ' Writes the period dates to debug output on every call, and again at the end
+                    ' with the count.
+                    System.Diagnostics.Debug.WriteLine("FechaInicial : " & Periodo.FechaInicial & "   FechaFinal : " & Periodo.FechaFinal)
                     Dim dtAusentismos As DataTable
                     Dim Registros As String
                     Dim ArregloREG As DataRow()
@@ -299,7 +299,7 @@ Partial Public Class CLS_PELBENEX
                         ArregloREG = dtAusentismos.Select(Registros)
                         total_dias = ArregloREG.Length
                     End If
-                    MessageBox.Show("FechaInicial : " & Periodo.FechaInicial & "   FechaFinal : " & Periodo.FechaFinal & "  total: " & total_dias)
+                    System.Diagnostics.Debug.WriteLine("FechaInicial : " & Periodo.FechaInicial & "   FechaFinal : " & Periodo.FechaFinal & "  total: " & total_dias)
                     ' Without an absence table total_dias keeps its default 0, so DPE is written
                     ' as 0.
                     .Item("DPE").Total = total_dias
