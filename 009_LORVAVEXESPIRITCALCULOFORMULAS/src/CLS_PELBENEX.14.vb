@@ -243,9 +243,10 @@ Partial Public Class CLS_PELBENEX
             End If
         Catch ex As Exception
             ' An exception stops the remaining steps for this worker. Steps already run keep
-            ' what they wrote, and the error is only shown in a message box, not passed back
+            ' what they wrote, and the error is shown in a message box and passed back
             ' to the caller.
             MessageBox.Show("CLS_PELBENEX.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -310,6 +311,7 @@ Partial Public Class CLS_PELBENEX
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_PELBENEX.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -343,9 +345,10 @@ Partial Public Class CLS_PELBENEX
             End If
 
         Catch ex As Exception
-            ' As in the other two payrolls, a failure only shows a message, and the steps
-            ' already run for this worker keep their results.
+            ' As in the other two payrolls, a failure shows a message and is passed back; the
+            ' steps already run for this worker keep their results.
             MessageBox.Show("CLS_PELBENEX.ProcesarCalculoFondoAhorro : " + ex.Message)
+            Throw
         End Try
     End Sub
 
