@@ -24,7 +24,7 @@ Partial Public Class CLS_PELBENEX
                                   ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
                                   ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoPTU
         ' Any exception from a step ends the run for this worker. The remaining steps are skipped,
-        ' and the error is shown in a message box instead of being passed to the caller.
+        ' and the error is shown in a message box and then passed to the caller.
         Try
 
             ' When CalcularNomina is False, none of the PTU steps run. Only
@@ -66,6 +66,7 @@ Partial Public Class CLS_PELBENEX
             ' The prefix names the class and method, so the message shows which payroll run
             ' failed.
             MessageBox.Show("CLS_PELBENEX.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -82,8 +83,8 @@ Partial Public Class CLS_PELBENEX
                                   ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                   ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
                                   ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoPeriodoEspecial
-        ' As in the PTU run, a failing step stops the remaining steps and is only reported in a
-        ' message box.
+        ' As in the PTU run, a failing step stops the remaining steps, is reported in a
+        ' message box and is passed to the caller.
         Try
 
             ' There is no branch for CalcularNomina being False, so such a worker gets no step at
@@ -103,6 +104,7 @@ Partial Public Class CLS_PELBENEX
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
