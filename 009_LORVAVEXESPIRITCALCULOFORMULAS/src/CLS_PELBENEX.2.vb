@@ -248,12 +248,12 @@ Partial Public Class CLS_PELBENEX
                     ' The key list is searched as text with InStr, and a result of 0 means the key
                     ' is absent. Spacing between entries does not affect the search.
                     ElseIf .TipoFactor.Trim() = "SA" AndAlso
-                           InStr("00203, 00204, 00205, 00402, 00403, 00404, 01306, 01307, 01308, " +
+                           InStr("," & Replace("00203, 00204, 00205, 00402, 00403, 00404, 01306, 01307, 01308, " +
                                 "02812, 02813, 02814, 03101, 03102, 03103, 04510, 04511, 04512, " +
                                 "06002, 06003, 06004, 06301, 06302, 06303, 06602, 06614, 06905, " +
                                 "06906, 06907, 07607, 07608, 07609, 07706, 07707, 07708, 14201, " +
-                                "14202, 14203, 14801, 14802, 14803, 01865, 01864, 01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403",
-                                 .ClavePuesto.Trim()) <> 0 Then
+                                "14202, 14203, 14801, 14802, 14803, 01865, 01864, 01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403", " ", "") & ",",
+                                 "," & .ClavePuesto.Trim() & ",") <> 0 Then
 
                         ' The incentive is 10% of the daily wage times the counted days. For
                         ' example, 400 × 15 = 6000, which gives 600.
@@ -297,12 +297,12 @@ Partial Public Class CLS_PELBENEX
                         mCONCEPTOS.Item("07").Total = mCONCEPTOS.Item("07").Cap1
 
                     ElseIf .TipoFactor.Trim() = "SA" AndAlso
-                           InStr("00203,00204,00205,00402,00403,00404,00602,01306,01307,01308," +
+                           InStr(",00203,00204,00205,00402,00403,00404,00602,01306,01307,01308," +
                                  "02812,02813,02814,03101,03102,03103,04509,04510,04511,04512," +
                                  "06002,06003,06004,06301,06302,06303,06602,06614,06905,06906," +
                                  "06907,07607,07608,07609,07706,07707,07708,14201,14202,14203,14801," +
-                                 "14802,14803,01865,01864,01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403",
-                                 .ClavePuesto.Trim()) <> 0 Then
+                                 "14802,14803,01865,01864,01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403,",
+                                 "," & .ClavePuesto.Trim() & ",") <> 0 Then
 
                         ' The fixed 133 is prorated over the period's days. For example, 133 / 15
                         ' × 12 days = 106.40.
@@ -358,8 +358,8 @@ Partial Public Class CLS_PELBENEX
                     ' Only department 045 with one of the listed position keys qualifies.
                     ' TipoFactor is not checked here.
                     ElseIf .ClaveDepartamento.Trim() = "045" AndAlso
-                           InStr("04509,04521",
-                                 .ClavePuesto.Trim()) <> 0 Then
+                           InStr(",04509,04521,",
+                                 "," & .ClavePuesto.Trim() & ",") <> 0 Then
 
                         ' This uses the same 133 proration as 07, but with the capped day count
                         ' worked out above.
