@@ -100,12 +100,13 @@ Partial Public Class CLS_PELBENEX
                         mSemanaMayor.HorasExtraTotales = mSemanaMayor.HorasExtraTotales + mCONCEPTOHrs.HorasExtraTotales
 
                         mSemanaMayor.HorasExtra_fijas = mSemanaMayor.HorasExtra_fijas + mCONCEPTOHrs.HorasExtra_fijas
+                        mSemanaMayor.IsSemanaTrunca = mSemanaMayor.IsSemanaTrunca Or mCONCEPTOHrs.IsSemanaTrunca
 
 
                         mSemanaMayor.ClavePeriodo = mCONCEPTOHrs.ClavePeriodo
                         mSemanaMayor.Semana = mCONCEPTOHrs.Semana
 
-                        mSemanaTrunca.Add(mSemanaMayor)
+                        If mCONCEPTOHrs.Semana <> nSemanaAnt Then mSemanaTrunca.Add(mSemanaMayor)
 
 
 
@@ -144,7 +145,7 @@ Partial Public Class CLS_PELBENEX
                         mCONCEPTOHrs.HorasExtraDobles = mCONCEPTOHrs.HorasExtraDobles + If(mCONCEPTOHrs.HorasExtraActuales >= nHorasExtras, nHorasExtras, mCONCEPTOHrs.HorasExtraActuales)
                         mCONCEPTOHrs.HorasExtraTriples = mCONCEPTOHrs.HorasExtraTriples + If(mCONCEPTOHrs.HorasExtraActuales >= nHorasExtras, mCONCEPTOHrs.HorasExtraActuales - nHorasExtras, 0)
 
-                        If Not mSemanaMayor.IsSemanaTrunca Then
+                        If Not mCONCEPTOHrs.IsSemanaTrunca Then
                             '---------------------------------------------------------------------------------------
                             '..HORAS dobles
                             '---------------------------------------------------------------------------------------
@@ -275,15 +276,15 @@ Partial Public Class CLS_PELBENEX
                                 auxopera3 = auxopera3 - mRESULT4(1)
                                 auxopera3 = If(auxopera3 <= 0, 0, auxopera3)
                             ' Unlike the holiday branch, this one also accepts zero rest-day
-                            ' exempt, and it zeroes the budget. So once rest-day pay exists
-                            ' and the budget is spent or empty, fixed overtime gets no exempt
-                            ' share this week.
+                            ' exempt, and it zeroes the budget only when rest-day exempt was
+                            ' generated. So once rest-day pay exists and the budget is spent,
+                            ' fixed overtime gets no exempt share this week.
                             ElseIf .Item("18").Total <> 0 And mFestivos >= 0 Then
 
                                 .Item("EX18").Total = .Item("EX18").Total + 0
                                 .Item("18").Exento = .Item("18").Exento + 0
                                 .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
-                                auxopera3 = 0
+                                auxopera3 = If(mFestivos > 0, 0, auxopera3)
                             End If
 
                             '------------------------------------------------------------------------------------------------------------
