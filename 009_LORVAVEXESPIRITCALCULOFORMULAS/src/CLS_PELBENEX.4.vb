@@ -24,9 +24,9 @@ Partial Public Class CLS_PELBENEX
             'SI EL USUARIO CAPTURO EL IMPORTE DE VACIONES
             If mC.Item("20").Capturado Then
                 'VALIDAR QUE NO SEA = 0
-                If mC.Item("20").Cap1 = 0 Then
-                    ' Capturing zero days also clears DVAC, so the later vacation concepts
-                    ' find no days.
+                If mC.Item("20").Cap1 = 0 And mC.Item("20").Cap2 = 0 Then
+                    ' Capturing zero days and no amount also clears DVAC, so the later vacation
+                    ' concepts find no days.
                     mC.Item("20").Total = 0
                     mC.Item("DVAC").Cap1 = 0
                     mC.Item("DVAC").Total = 0
@@ -207,13 +207,13 @@ Partial Public Class CLS_PELBENEX
             Dim mCANUALES As CLS_COLLECTION_CONCEPTOS = mCONCEPTOSANUALES
 
             If mC.Item("21").Capturado Then
-                If mC.Item("21").Cap1 = 0 Then
+                If mC.Item("21").Cap1 = 0 And mC.Item("21").Cap3 = 0 Then
                     mC.Item("21").Total = 0
                 Else
-                    If mC.Item("21").Cap1 <> 0 Then
+                    If mC.Item("21").Cap1 <> 0 And mC.Item("21").Cap2 = 0 Then
                         mC.Item("21").Total = mC.Item("21").Cap1 * mTRABAJ.SueldoDiario * (mTRABAJ.f_pvaca / 100)
                     Else
-                        If mC.Item("21").Cap2 <> 0 Then
+                        If mC.Item("21").Cap1 <> 0 Then
                             mC.Item("21").Total = mC.Item("21").Cap1 * mTRABAJ.SueldoDiario * (mC.Item("21").Cap2 / 100)
                         Else
                             mC.Item("21").Total = mC.Item("21").Cap3
@@ -269,6 +269,7 @@ Partial Public Class CLS_PELBENEX
                             mC.Item("21").Gravado = mC.Item("21").Total - mC.Item("21").Exento
                         Else
                             mC.Item("EX21").Total = 0
+                            mC.Item("PGR1").Total += mC.Item("21").Total
                             mC.Item("21").Exento = 0
                             mC.Item("21").Gravado = mC.Item("21").Total - mC.Item("21").Exento
                         End If
@@ -413,7 +414,7 @@ Partial Public Class CLS_PELBENEX
             Dim mPorcentajePrima As Integer = 0
             Dim mTotalExentadoAnual As Double
             Dim mExentoEn As Double = IIf(mC.Item("21").Exento_UMA, gPARAMS02.UMA_Diario * 15, gPARAMS02.SalarioMinimoDf * 15)
-            Dim mFechaBase As String
+            Dim mFechaBase As Date
             Dim mFechaTrabajador As Date
             Dim mFechaMinima As Date
             Dim mFechaMaxima As Date
@@ -425,12 +426,12 @@ Partial Public Class CLS_PELBENEX
 
 
             ' A 29 February start becomes 28 February when the period year is not a leap year,
-            ' so the anniversary string below is a real date.
+            ' so the anniversary below is a real date.
             If Not mPER.IsBisiesto And mFechaTrabajador.Day.ToString = "29" And mFechaTrabajador.Month.ToString = "2" Then
                 mFechaTrabajador = mFechaTrabajador.AddDays(-1)
             End If
 
-            mFechaBase = mFechaTrabajador.Day.ToString & "/" & mFechaTrabajador.Month.ToString & "/" & mPER.Ejercicio.ToString.Trim
+            mFechaBase = New Date(mPER.Ejercicio, mFechaTrabajador.Month, mFechaTrabajador.Day)
 
             ' PA uses the period's own dates as the window and checks every period.
             If gPARAMS02.Frecuencia_PrimaVac.Trim = "PA" Then
@@ -442,8 +443,8 @@ Partial Public Class CLS_PELBENEX
             ' IM and FM use the whole accumulating month as the window. Only the first period
             ' of that month (IM) or the last one (FM) passes the check.
             If gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Or gPARAMS02.Frecuencia_PrimaVac.Trim = "FM" Then
-                mFechaMinima = CDate("1" & "/" & mPER.MesAcumula & "/" & mPER.Ejercicio)
-                mFechaMaxima = CDate(mPER.Dias_Mes & "/" & mPER.MesAcumula & "/" & mPER.Ejercicio)
+                mFechaMinima = New Date(mPER.Ejercicio, mPER.MesAcumula, 1)
+                mFechaMaxima = New Date(mPER.Ejercicio, mPER.MesAcumula, mPER.Dias_Mes)
                 If mPER.IsMesInicio And gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Then
                     mValidaPeriodo = True
                 End If
@@ -456,8 +457,7 @@ Partial Public Class CLS_PELBENEX
 
             ' The prima is paid only when this run matches the chosen frequency, the worker
             ' started before the window opens, and this year's anniversary falls inside the
-            ' window. mFechaBase is a day/month/year string compared with dates, so the
-            ' conversion depends on a culture that reads the day first.
+            ' window.
             If mValidaPeriodo = True And mFechaTrabajador < mFechaMinima And mFechaMinima <= mFechaBase And mFechaMaxima >= mFechaBase Then
 
                 ' Seniority is counted in whole years up to two months before the period
