@@ -451,9 +451,9 @@ Partial Public Class CLS_PELBENEX
                         lcDuracion = lcDuracion - 3
                     End If
 
-                    ' InStr gives the position found, and any non-zero position counts as True
-                    ' here. The listed factor types pay EG on the daily wage, split 40/60.
-                    If InStr("CB,CC,CD,CE,SA", lTRABAJADOR.TipoFactor.Trim) Then 'EXCEPCIONES POR TIPO DE RIESGO
+                    ' The factor type must equal one of the listed codes exactly.
+                    ' The listed factor types pay EG on the daily wage, split 40/60.
+                    If Array.IndexOf(Split("CB,CC,CD,CE,SA", ","), lTRABAJADOR.TipoFactor.Trim) >= 0 Then 'EXCEPCIONES POR TIPO DE RIESGO
                         If lcTipo.Trim = "EG" Then 'ENFERMEDAD GENERAL
                             ' Example: a daily wage of 500 for 7 days gives 1400 here and 2100 in
                             ' 46B.
