@@ -477,8 +477,7 @@ Partial Public Class CLS_PELBENEX
 
                     ResultadoIMPPFIN = .Item("IMP1").Total - .Item("CRED").Total
 
-                    ' A net of exactly zero leaves 51 and 51A as they were, because this
-                    ' method does not reset them first.
+                    ' A net of exactly zero sets both 51 and 51A to zero.
                     If ResultadoIMPPFIN > 0 Then
                         If Not mPERIODO.IsMesFin Then
                             .Item("51").Total = ResultadoIMPPFIN - mANUALES.Item("51A").AcumuladoMensual
@@ -499,6 +498,9 @@ Partial Public Class CLS_PELBENEX
                             .Item("51A").Total = ResultadoIMPPFIN / DiasBimestre * (DiasEfectivosProyectados - .Item("DAUS").Total)
                         End If
                         .Item("51").Total = 0.0
+                    Else
+                        .Item("51").Total = 0.0
+                        .Item("51A").Total = 0.0
                     End If
 
                     ' Here the cap is applied first and the other concept cleared after. 51A
@@ -638,8 +640,7 @@ Partial Public Class CLS_PELBENEX
                     End If
 
                     ' SUBS is always zero by this point, so this is IMP1 less CRED. A net of
-                    ' exactly zero leaves 51 and 51A as they were, because they are not reset
-                    ' in this method.
+                    ' exactly zero sets both 51 and 51A to zero.
                     ResultadoISPTSinSUBS = .Item("IMP1").Total - (.Item("SUBS").Total + .Item("CRED").Total)
 
                     If ResultadoISPTSinSUBS > 0 Then
@@ -648,6 +649,9 @@ Partial Public Class CLS_PELBENEX
                     ElseIf ResultadoISPTSinSUBS < 0 Then
                         .Item("51").Total = 0
                         .Item("51A").Total = ResultadoISPTSinSUBS
+                    Else
+                        .Item("51").Total = 0
+                        .Item("51A").Total = 0
                     End If
 
                     If .Item("51").Capturado Then
