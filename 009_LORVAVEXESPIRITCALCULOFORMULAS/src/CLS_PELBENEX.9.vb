@@ -260,7 +260,7 @@ Partial Public Class CLS_PELBENEX
                                     ' Credits granted on or before that date take the percentage
                                     ' from the discount table. Later credits use ValorCredito
                                     ' directly.
-                                    If .FechaOtorgamiento <= "30/1/1998" Then
+                                    If .FechaOtorgamiento <= New Date(1998, 1, 30) Then
                                         'CALCULO PARA DOS TIPOS DE CREDITOS EXISTENTES
                                         'EL ORIGINAL Y POSTERIOR A 1998
 
@@ -318,7 +318,12 @@ Partial Public Class CLS_PELBENEX
                                     ' 2000 / 61 * 15 ≈ 491.80. With Double arithmetic a zero
                                     ' Dias_Bim yields Infinity or NaN instead of an exception, so
                                     ' the Catch is not reached.
-                                    mANU1.Total = (mSalMin * 2) / mPer.Dias_Bim * faltas
+                                    If .FechaIniciaCredito >= mPer.FechaInicial And
+                                       .FechaIniciaCredito <= mPer.FechaFinal Then
+                                        mANU1.Total = mSalMin
+                                    Else
+                                        mANU1.Total = (mSalMin * 2) / mPer.Dias_Bim * faltas
+                                    End If
 
                                     mUMA = (60 * .8176) / 100
                                     mSDI_UMA = .ValorCredito / 30
