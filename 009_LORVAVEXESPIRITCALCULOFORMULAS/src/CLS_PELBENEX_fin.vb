@@ -409,7 +409,7 @@ Public Class CLS_PELBENEX_fin : Inherits CLS_PELBENEX
                         .Item("21").Cap2 = mTRABAJADOR_.f_pvaca
 
                     ElseIf .Item("21").Cap2 <> 0 Then
-                        .Item("21").Total = (.Item("21").Cap1 * mTRABAJADOR_.SueldoDiario) * (.Item("21").Cap2 / 100)
+                        .Item("21").Total = (mDiasVacAcumlados_ * mTRABAJADOR_.SueldoDiario) * (.Item("21").Cap2 / 100)
 
                     ElseIf .Item("21").Cap3 <> 0 Then
                         .Item("21").Total = .Item("21").Cap3
@@ -503,6 +503,8 @@ Top_:
 
                 If .Item("20B").Capturado Then
                     mSaldoVac = .Item("20B").Cap1
+                    mPrestacion = .Item("20B").Cap2
+                    mDuracion = .Item("20B").Cap3
                 ElseIf mFINIQUITO.PagaVac = "SI" Then
                     drv = gdtVACACIONESSALDOS.Select("CLAVE_TRABAJADOR = '" & mFINIQUITO.ClaveTrabajador & "'")
                     If drv.Length > 0 Then
@@ -533,8 +535,8 @@ Top_:
 
     ''' <summary>
     ''' Vacation premium. For captures, all-zero clears it; otherwise Cap3 as an amount comes first,
-    ''' then Cap1 days at f_pvaca. Captured premiums use the full 15-unit cap, not reduced by annual
-    ''' EX21. EXTRA settlements are left untouched.
+    ''' then Cap1 days at f_pvaca, then Cap2 percent of the 20A days. Captured premiums use the full
+    ''' 15-unit cap, not reduced by annual EX21. EXTRA settlements are left untouched.
     ''' </summary>
     Function p_21_PRIMA_VACACIONAL_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                         ByVal mPERIODO As CLS_PERIODO, _
@@ -556,7 +558,7 @@ Top_:
                         .Item("21").Total = (.Item("21").Cap1 * mTRABAJADOR.SueldoDiario) * (mTRABAJADOR.f_pvaca / 100)
                         .Item("21").Cap2 = mTRABAJADOR.f_pvaca
                     ElseIf .Item("21").Cap2 <> 0 Then
-                        .Item("21").Total = (.Item("21").Cap1 * mTRABAJADOR.SueldoDiario) * (.Item("21").Cap2 / 100)
+                        .Item("21").Total = (.Item("20A").Cap1 * mTRABAJADOR.SueldoDiario) * (.Item("21").Cap2 / 100)
                     End If
 
                     Dim mTopeExentoPrimaVac_ As Double
@@ -737,7 +739,7 @@ _montos:
                         GoTo _montos
                     End If
 
-                    mFechaIniTemp_ = "01/01/" & Date.Now.Year.ToString
+                    mFechaIniTemp_ = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
 
                     If mFINIQUITO.FechaIngreso >= mFechaIniTemp_ Then
                         mFechaIniTemp_ = mFINIQUITO.FechaIngreso
@@ -852,8 +854,8 @@ _montos:
 
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
 
-                        mConcepto.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        mConcepto.Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                        mConcepto.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        mConcepto.Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
 
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
 
@@ -874,8 +876,8 @@ _montos:
 
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
 
-                        mConcepto.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        mConcepto.Total = (mFINIQUITO.AntiguedadMeses * 30) * mConcepto.Cap3
+                        mConcepto.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        mConcepto.Total = (mFINIQUITO.IndemnizacionMeses * 30) * mConcepto.Cap3
 
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
 
@@ -1301,7 +1303,7 @@ _montos:
                         mTopeExentoDiario = Decimal.Truncate(mTopeExentoDiario)
                     End If
 
-                    If .Item("45").Capturado Or .Item("45").Cap1 <> 0 Or .Item("45").Cap1 = 0 Then
+                    If .Item("45").Capturado Or .Item("45").Cap1 <> 0 Then
 
                         .Item("45").Total = .Item("45").Cap1
 
@@ -1375,7 +1377,7 @@ _montos:
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS("49Y") Is Nothing Then
+                    If Not mSALDOS("64") Is Nothing Then
                         .Total = mSALDOS("64").Saldo
                     End If
                 End If
@@ -1506,6 +1508,7 @@ _montos:
                     .Item("PGR1").Total = .Item("PGR1").Cap3
                     mACEPercepciones_A = ((.Item("PGR1").Total / mACEDias) * mDiasProyecta)
                 End If
+                If mACEDias <= 0 And (.Item("PGR1").Cap1 <> 0 Or .Item("PGR1").Cap2 <> 0 Or .Item("PGR1").Cap3 <> 0) Then mACEPercepciones_A = 0
 
                 Dim mTablaISR As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mACEPercepciones_A)
                 Dim mTablaSUBSIDIO As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(mACEPercepciones_A)
@@ -1897,7 +1900,7 @@ _montos:
                         ' units, lower bound exclusive and upper inclusive, and the column by
                         ' ValorCredito 20, 25 or 30. Any other ValorCredito is used as the
                         ' percentage itself, and with no matching row the percentage stays 0.
-                        If mTRABAJADOR_.FechaOtorgamiento <= CDate("30/1/1998") Then
+                        If mTRABAJADOR_.FechaOtorgamiento <= New Date(1998, 1, 30) Then
                             mSALARIO_MINIMO = IIf(mCONCEPTOS("56").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
 
                             mNumVecesSMG = mTRABAJADOR_.SueldoIntegrado / mSALARIO_MINIMO
@@ -2438,6 +2441,7 @@ _montos:
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
