@@ -35,10 +35,9 @@ Partial Public Class CLS_PELDADOR
                 End If
                 'Si fué capturado }
             Else 'Si no fué capturado {->
-                ' DateDiff with DateInterval.Year counts calendar-year boundaries crossed, not
-                ' completed years, and one is added. A worker hired in December whose period ends
-                ' the next January gets 1 + 1 = 2. Within the hiring year the value is 1.
-                Dim antiguedad As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+                ' Seniority is the number of completed years plus one. A worker hired in December
+                ' whose period ends the next January gets 0 + 1 = 1. Within the first year the value is 1.
+                Dim antiguedad As Integer = AntiguedadAnios(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal)
                 Dim calculo As Double
                 ' antiguedad is matched as a quoted string together with the trimmed worker type.
                 ' If no row matches, calculo stays 0, so the provision becomes 0.
@@ -81,7 +80,7 @@ Partial Public Class CLS_PELDADOR
                 End If
                 'Si fué capturado }
             Else 'Si no fué capturado {->
-                Dim antiguedad As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+                Dim antiguedad As Integer = AntiguedadAnios(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal)
                 Dim calculo As Double
                 Dim registros_integracion As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & antiguedad & "'")
                 If registros_integracion.Length > 0 Then
@@ -311,10 +310,10 @@ Partial Public Class CLS_PELDADOR
             Dim StrBusca As String
             mCONCEPTOS.Item("2%SN").Total = 0
             For Each mCONCEPTO In mCONCEPTOS
-                ' The trailing comma makes the search look for "key," inside the comma-separated
-                ' list. A nonzero InStr position counts as found.
-                StrBusca = mCONCEPTO.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, StrBusca) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
+                ' The surrounding commas make the search look for ",key," inside the comma-separated
+                ' list, with a leading comma added to it. A nonzero InStr position counts as found.
+                StrBusca = "," & mCONCEPTO.Clave.Trim & ","
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), StrBusca) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
                     ' The parameter is applied as stored, without dividing by 100, unlike
                     ' FactorSubcidio.
                     mCONCEPTOS.Item("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
@@ -465,5 +464,11 @@ Partial Public Class CLS_PELDADOR
             MessageBox.Show("fnAplicaPercepciones : " & ex.Message)
         End Try
     End Sub
+
+    Private Function AntiguedadAnios(ByVal ingreso As Date, ByVal fechaFinal As Date) As Integer
+        Dim anios As Integer = CInt(DateDiff(DateInterval.Year, ingreso, fechaFinal))
+        If ingreso.AddYears(anios) > fechaFinal Then anios -= 1
+        Return anios + 1
+    End Function
 
 End Class
