@@ -41,10 +41,11 @@ Partial Public Class CLS_PELDADOR
 
         Catch ex As Exception
 
-            ' The exception is shown and not rethrown, so the method returns normally and the
-            ' caller cannot tell that this employee's run failed. The message box blocks until the
+            ' The exception is shown and then rethrown, so the caller can tell that this
+            ' employee's run failed. The message box blocks until the
             ' user closes it.
             MessageBox.Show("CLS_GARDAZO.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
