@@ -242,8 +242,9 @@ Partial Public Class CLS_PELDADOR
                 End If
 
                 If mTRABAJADOR.SueldoDiario <= SM Then
-                    ' In this branch Gravado is not written and keeps the value it already held.
+                    ' In this branch the whole amount is exempt and Gravado is 0.
                     .Exento = .Total
+                    .Gravado = 0
                 Else
                     If .Total * 0.5 <= exDiario Then
                         .Exento = .Total * 0.5
