@@ -17,7 +17,7 @@ Partial Public Class CLS_PELDADOR
         Dim TBL_INTEG() As DataRow
         Dim tAntiguedad, FechaIngreso As Date
         Dim SUELDO_DIARIO As Double
-        Dim config_frecuenciafactor, config_fechafactor As String
+        Dim config_frecuenciafactor As String, config_fechafactor As Date
 
         Dim mStartDate As Date
         Dim mEndDate As Date
@@ -42,15 +42,13 @@ Partial Public Class CLS_PELDADOR
                 FechaIngreso = IIf(TRAB.FechaIngreso = Nothing, TRAB.FechaAlta, TRAB.FechaIngreso)
 
                 ' In non-leap years a 29 February hire date is moved to the 28th, so that the
-                ' anniversary string built next forms a valid date.
+                ' anniversary built next is a valid date.
                 If Not PERIODO.IsBisiesto And FechaIngreso.Day.ToString = "29" And FechaIngreso.Month.ToString = "2" Then
                     FechaIngreso = FechaIngreso.AddDays(-1)
                 End If
 
-                ' This is the anniversary in the current exercise, written day first. The
-                ' comparisons below convert it with the current culture, so they rely on a
-                ' day-first date format.
-                config_fechafactor = FechaIngreso.Day.ToString + "/" + FechaIngreso.Month.ToString + "/" + PERIODO.Ejercicio.ToString.Trim
+                ' This is the anniversary in the current exercise, built as a Date.
+                config_fechafactor = New Date(PERIODO.Ejercicio, FechaIngreso.Month, FechaIngreso.Day)
 
                 ' "PA" uses the payroll period as the range and always applies.
                 If gPARAMS02.Frecuencia_PrimaVac.Trim = "PA" Then
@@ -62,11 +60,11 @@ Partial Public Class CLS_PELDADOR
                 If gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Or gPARAMS02.Frecuencia_PrimaVac.Trim = "FM" Then
                     Dim config_ultimodia_actual As String
 
-                    ' This is also a day-first string, so the same culture rule applies.
-                    mStartDate = CDate("1" + "/" + CStr(PERIODO.MesAcumula) + "/" + CStr(PERIODO.Ejercicio))
+                    ' The month's bounds are built as Dates too.
+                    mStartDate = New Date(PERIODO.Ejercicio, PERIODO.MesAcumula, 1)
                     ' Dias_Mes is used as the last day of the accumulation month.
                     config_ultimodia_actual = CStr(PERIODO.Dias_Mes)
-                    mEndDate = CDate(config_ultimodia_actual + "/" + CStr(PERIODO.MesAcumula) + "/" + CStr(PERIODO.Ejercicio))
+                    mEndDate = New Date(PERIODO.Ejercicio, PERIODO.MesAcumula, CInt(config_ultimodia_actual))
 
                     If PERIODO.IsMesInicio And gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Then isRango = True
                     If PERIODO.IsMesFin And gPARAMS02.Frecuencia_PrimaVac.Trim = "FM" Then isRango = True
@@ -461,9 +459,9 @@ Partial Public Class CLS_PELDADOR
 
                     Dim tMontoAgui30 As Double
 
-                    ' Accrual starts on 1 January of the year in which the calculation runs,
+                    ' Accrual starts on 1 January of the year of the termination date,
                     ' or on the hire date if that is later.
-                    FECHA_INI_CALCULF = CDate("01" & "/" & "01" & "/" & Date.Now.Year.ToString)
+                    FECHA_INI_CALCULF = CDate("01" & "/" & "01" & "/" & mFINIQUITO.FechaBaja.Year.ToString)
                     If mFINIQUITO.FechaIngreso >= FECHA_INI_CALCULF Then FECHA_INI_CALCULF = mFINIQUITO.FechaIngreso
 
                     Dim mRowAusAgui() As System.Data.DataRow
@@ -506,7 +504,7 @@ Partial Public Class CLS_PELDADOR
                     .Item("EX30").Total = mMontoExcento30
                     .Item("30").Exento = mMontoExcento30
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < mMontoExcento30 And mMontoExcento30 > 0 Then
+                ElseIf .Item("30").Total <= mMontoExcento30 And mMontoExcento30 > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -652,13 +650,13 @@ Partial Public Class CLS_PELDADOR
                     End If
                 Else
                     If mFINIQUITO.AntiguedadMonto <> 0 Then
-                        mConcepto.Cap1 = mFINIQUITO.AntiguedadMonto / mConcepto.Cap3
+                        mConcepto.Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                         mConcepto.Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                         ' Months count as 30 days each: 3 months give 90 days, and × 500 gives
                         ' 45000.
-                        mConcepto.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        mConcepto.Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                        mConcepto.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        mConcepto.Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         mConcepto.Cap1 = mFINIQUITO.IndeminizacionDias
                         mConcepto.Total = (mFINIQUITO.IndeminizacionDias) * mTRABAJADOR.SueldoDiario
