@@ -514,8 +514,8 @@ Partial Public Class CLS_PELDADOR
                     Else
                         ' Workers on the punctuality or attendance exclusion lists get no concept
                         ' 43.
-                        If InStr(gPARAMS02.Trab_p_punt, mTRABAJADOR.Clave.Trim) <> 0 Then Exit Function
-                        If InStr(gPARAMS02.Trab_p_asis, mTRABAJADOR.Clave.Trim) <> 0 Then Exit Function
+                        If InStr(gPARAMS02.Trab_p_punt, "," & mTRABAJADOR.Clave.Trim & ",") <> 0 Then Exit Function
+                        If InStr(gPARAMS02.Trab_p_asis, "," & mTRABAJADOR.Clave.Trim & ",") <> 0 Then Exit Function
 
                         If InStr(gPARAMS02.NoPagaFondoDepto, "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then
                             Exit Function
