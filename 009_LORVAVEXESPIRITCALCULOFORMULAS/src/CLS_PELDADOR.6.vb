@@ -67,7 +67,7 @@ Partial Public Class CLS_PELDADOR
                     Dim guarderiasPorcentaje As Integer = 0
 
                     ' Porcentajes del patron DSS
-                    Dim rowsPorcIMSS() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    Dim rowsPorcIMSS() As DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If rowsPorcIMSS.Length > 0 Then
                         Dim rowPORCIMSS As DataRow = rowsPorcIMSS(0)
                         dssPatronTemporalCuotafija = IIf(Not IsDBNull(rowPORCIMSS("cpt")), rowPORCIMSS("cpt"), 0)
