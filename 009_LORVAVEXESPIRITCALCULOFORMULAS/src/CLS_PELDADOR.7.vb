@@ -582,15 +582,14 @@ Partial Public Class CLS_PELDADOR
         Try
             With mCONCEPTOS
                 With mTRABAJADOR
-                    ' This writes concept 72, the same entry d_72_TRANSPORTE sets, so whichever
-                    ' runs later decides the total. Cap1 counts days: 2 days at a SueldoDiario of
+                    ' This writes concept 73. Cap1 counts days: 2 days at a SueldoDiario of
                     ' 400 give 800. Cap2 is an amount. An entry that is uncaptured or all zero
                     ' leaves Total unchanged.
-                    If mCONCEPTOS.Item("72").Capturado Then
-                        If mCONCEPTOS.Item("72").Cap1 <> 0 Then
-                            mCONCEPTOS.Item("72").Total = mCONCEPTOS.Item("72").Cap1 * mTRABAJADOR.SueldoDiario
-                        ElseIf mCONCEPTOS.Item("72").Cap2 <> 0 Then
-                            mCONCEPTOS.Item("72").Total = mCONCEPTOS.Item("72").Cap2
+                    If mCONCEPTOS.Item("73").Capturado Then
+                        If mCONCEPTOS.Item("73").Cap1 <> 0 Then
+                            mCONCEPTOS.Item("73").Total = mCONCEPTOS.Item("73").Cap1 * mTRABAJADOR.SueldoDiario
+                        ElseIf mCONCEPTOS.Item("73").Cap2 <> 0 Then
+                            mCONCEPTOS.Item("73").Total = mCONCEPTOS.Item("73").Cap2
                         End If
                     End If
                 End With
