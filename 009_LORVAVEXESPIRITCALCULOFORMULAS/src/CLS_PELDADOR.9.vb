@@ -447,10 +447,10 @@ Partial Public Class CLS_PELDADOR
                 mLIMIN = mumaDIAS * 3
             End With
             Dim vdrRows() As DataRow
-            ' Only rate rows dated up to now are kept, newest first, so row 0 holds the rates in
-            ' force today. If no row matches, every rate stays 0. In that case only the work-risk
+            ' Only rate rows dated up to the period's end are kept, newest first, so row 0 holds the
+            ' rates in force then. If no row matches, every rate stays 0. In that case only the work-risk
             ' part, mPRT, can be nonzero.
-            vdrRows = dbPORCIMSS.Select("FECHA<='" & Now() & "'", "FECHA DESC")
+            vdrRows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
             Dim mCFP, mCPP, mPDP, mBASE, mCRPP, mRT, mGUARD, mIVSTRABAJO, mRETIRO, mIVI, mCVI, mAPINF As Double
             'Agrega los porcentajes de IMSS
@@ -618,10 +618,12 @@ Partial Public Class CLS_PELDADOR
                 End If
             Else
                 Dim vnAntiguedad As Integer
-                ' DateDiff by Year counts calendar-year boundaries crossed, not completed years. A
-                ' hire in December with a period end the next January gives 1 + 1 = 2. The "+ 1"
+                ' DateDiff by Year counts calendar-year boundaries crossed, not completed years, so
+                ' one is taken off when the anniversary is not yet reached. A hire in December with
+                ' a period end the next January gives 1. The "+ 1"
                 ' makes the first year of service look up antiguedad 1.
                 vnAntiguedad = DateDiff(Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                If vnAntiguedad > 1 AndAlso DateAdd(Year, vnAntiguedad - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then vnAntiguedad = vnAntiguedad - 1
                 Dim vdrRows() As DataRow
                 Dim acumular As Double
                 ' The lookup needs an exact match on worker type and seniority. With no match,
@@ -672,6 +674,7 @@ Partial Public Class CLS_PELDADOR
             Else
                 Dim vnAntiguedad As Integer
                 vnAntiguedad = DateDiff(Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                If vnAntiguedad > 1 AndAlso DateAdd(Year, vnAntiguedad - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then vnAntiguedad = vnAntiguedad - 1
                 Dim vdrRows() As DataRow
                 Dim acumular As Double
                 ' This uses the same seniority lookup and formula as PROAG but writes the AGUI
