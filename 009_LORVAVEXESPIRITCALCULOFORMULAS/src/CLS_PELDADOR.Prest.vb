@@ -69,11 +69,12 @@ Partial Public Class CLS_SYTETIX
             End If
 
 
-            ' Only Exento is assigned in this branch, and Gravado keeps its earlier value.
+            ' In this branch the whole total is exempt and Gravado is 0.
             ' Otherwise half the total is exempt up to the cap. Example: cap 500, Total 1200 gives
             ' Exento 500 and Gravado 700; Total 800 gives Exento 400 and Gravado 400.
             If mTRABAJADOR.SueldoDiario <= minimo2 Then
                 mCONCEPTO.Exento = mCONCEPTO.Total
+                mCONCEPTO.Gravado = mCONCEPTO.Total - mCONCEPTO.Exento
             Else
                 If mCONCEPTO.Total * 0.5 <= Horas3x8 Then
                     mCONCEPTO.Exento = mCONCEPTO.Total * 0.5
@@ -448,17 +449,16 @@ ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
             Dim mPrimaExentaAcumulada As Double
             Dim mPrimaGravableAcumulada As Double
             'INICIO TRASLADADO DEL CALCULO DE PRIMA VACACIONAL ANIVERSARIO
-            Dim mfechaS As String = ""
+            Dim mfechaS As Date
             Dim mFechaIngreso As Date = IIf(mtrabajador1.FechaIngreso = Nothing, mtrabajador1.FechaAlta, mtrabajador1.FechaIngreso)
             ' A 29 February hire date is moved to the 28th in a non-leap year so the anniversary
             ' text names a real date.
             If mPeriodo01.IsBisiesto = False And mFechaIngreso.Day.ToString() = "29" And mFechaIngreso.Month.ToString() = "2" Then
                 mFechaIngreso = mFechaIngreso.AddDays(-1)
             End If
-            ' The anniversary is built as d/M/yyyy text and compared with dates in the condition
-            ' below, so it converts to a Date with the current culture and only reads as intended
-            ' under day-first ordering. The same holds for the month bounds built from MesAcumula.
-            mfechaS = mFechaIngreso.Day.ToString() & "/" & mFechaIngreso.Month.ToString() & "/" & mPeriodo01.Ejercicio.ToString.Trim()
+            ' The anniversary is built as a Date in the period's year and compared with dates in
+            ' the condition below. The month bounds are built from MesAcumula the same way.
+            mfechaS = New Date(CInt(mPeriodo01.Ejercicio.ToString.Trim()), mFechaIngreso.Month, mFechaIngreso.Day)
             Dim fehcainici As Date
             Dim FechaFinal As Date
             Dim mValida_ As Boolean = False
@@ -468,8 +468,8 @@ ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
                 mValida_ = True
             End If
             If gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Or gPARAMS02.Frecuencia_PrimaVac.Trim = "FM" Then
-                fehcainici = "1/" & mPeriodo01.MesAcumula & "/" & mPeriodo01.Ejercicio
-                FechaFinal = mPeriodo01.Dias_Mes & "/" & mPeriodo01.MesAcumula & "/" & mPeriodo01.Ejercicio
+                fehcainici = New Date(CInt(mPeriodo01.Ejercicio.ToString.Trim()), CInt(mPeriodo01.MesAcumula), 1)
+                FechaFinal = New Date(CInt(mPeriodo01.Ejercicio.ToString.Trim()), CInt(mPeriodo01.MesAcumula), CInt(mPeriodo01.Dias_Mes))
                 If mPeriodo01.IsMesInicio = True And gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Then
                     mValida_ = True
                 End If
