@@ -357,7 +357,7 @@ Partial Public Class CLS_PELDADOR
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS("DIPE").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
@@ -422,7 +422,7 @@ Partial Public Class CLS_PELDADOR
 
 
                 If .Capturado Then
-                    .Total = .Cap1 * mTRABAJADOR.SueldoDiario
+                    .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     mCONCEPTOS("DIASS").Total = .Cap1
                 Else
                     ' Days come from DIASS, and the amount is negated.
@@ -453,7 +453,7 @@ Partial Public Class CLS_PELDADOR
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS("DINCAP").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
@@ -488,7 +488,7 @@ Partial Public Class CLS_PELDADOR
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS("DIASM").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
@@ -522,7 +522,7 @@ Partial Public Class CLS_PELDADOR
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS("DIAST").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
@@ -599,8 +599,9 @@ Partial Public Class CLS_PELDADOR
 
                         mCONCEPTOSHRS_AUX_ACTUAL.ClavePeriodo = mCONCEPTOSHRS_ACTUAL.ClavePeriodo
                         mCONCEPTOSHRS_AUX_ACTUAL.Semana = mCONCEPTOSHRS_ACTUAL.Semana
+                        mCONCEPTOSHRS_AUX_ACTUAL.IsSemanaTrunca = mCONCEPTOSHRS_AUX_ACTUAL.IsSemanaTrunca Or mCONCEPTOSHRS_ACTUAL.IsSemanaTrunca
 
-                        mCONCEPTOSHRS_AUX.Add(mCONCEPTOSHRS_AUX_ACTUAL)
+                        If mCONCEPTOSHRS_ACTUAL.Semana <> mSEM1 Then mCONCEPTOSHRS_AUX.Add(mCONCEPTOSHRS_AUX_ACTUAL)
                         mSEM1 = mCONCEPTOSHRS_ACTUAL.Semana
                     Next
 
@@ -614,7 +615,7 @@ Partial Public Class CLS_PELDADOR
                         mCONCEPTOSHRS_ACTUAL.HorasExtraDobles += IIf(mCONCEPTOSHRS_ACTUAL.HorasExtraActuales >= decanso, decanso, mCONCEPTOSHRS_ACTUAL.HorasExtraActuales)
                         mCONCEPTOSHRS_ACTUAL.HorasExtraTriples += IIf(mCONCEPTOSHRS_ACTUAL.HorasExtraActuales >= decanso, mCONCEPTOSHRS_ACTUAL.HorasExtraActuales - decanso, 0)
 
-                        If mCONCEPTOSHRS_AUX_ACTUAL.IsSemanaTrunca = False Then
+                        If mCONCEPTOSHRS_ACTUAL.IsSemanaTrunca = False Then
 
                             Dim mRESULTADOS_ACT() As Double
                             Dim mRESULTADOS_EXE() As Double
