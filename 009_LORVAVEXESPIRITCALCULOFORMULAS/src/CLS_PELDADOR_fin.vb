@@ -463,11 +463,12 @@ Public Class CLS_PELDADOR_fin : Inherits CLS_PELDADOR
                     cSs = gdtFESTIVOS.Select(vSTR)
 
                     If cSs.Length > 0 Then
-                        ' The holiday date is built as day/month/year from the cutoff start year
-                        ' and parsed with CDate under the current culture. Only the first matching
+                        ' The holiday date is built from its day and month, with the cutoff start
+                        ' year for the start month and the cutoff end year otherwise. Only the first matching
                         ' holiday is checked. If it falls on or before FechaModificacion, the
                         ' previous salary prices the days.
-                        If CDate(cSs(0)("dia").ToString & "/" & cSs(0)("mes").ToString & "/" & mP.FechaCorteInicial.Year) <=
+                        If (New DateTime(If(CInt(cSs(0)("mes")) = mP.FechaCorteInicial.Month, mP.FechaCorteInicial.Year, mP.FechaCorteFinal.Year),
+                                         CInt(cSs(0)("mes")), CInt(cSs(0)("dia")))) <=
                                     mT.FechaModificacion Then
                             wSalarioDiario = mT.SalarioAnterior
                         End If
@@ -565,6 +566,7 @@ Public Class CLS_PELDADOR_fin : Inherits CLS_PELDADOR
 
             If mTRABAJADOR.SueldoDiario <= FRANQUEO Then
                 mC.Exento = mC.Total
+                mC.Gravado = 0
             Else
                 ' Half is exempt up to the cap. Example: rate 100 gives cap 500; total 1200 gives
                 ' exempt 500 and taxable 700.
@@ -614,6 +616,7 @@ Public Class CLS_PELDADOR_fin : Inherits CLS_PELDADOR
 
             If mTRABAJADOR.SueldoDiario <= mFRANQUEO Then
                 mC.Exento = mC.Total
+                mC.Gravado = 0
             Else
                 If mC.Total * 0.5 <= mEXCEDENTE Then
                     mC.Exento = mC.Total * 0.5
