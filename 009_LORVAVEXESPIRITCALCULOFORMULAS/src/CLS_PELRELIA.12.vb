@@ -565,20 +565,24 @@ Partial Public Class CLS_PELRELIA
             ' AplicaUma "SI", and from the minimum wage otherwise.
             Prevision_Social = CDbl(Decimal.Truncate(CDec(CDbl(IIf(xCONCEPTOS.Item("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * LimitesPrevisionSocial)))
             For Each dCONCEPTO In mCONCEPTOS
-                ' The list is read as comma-terminated keys, so the trailing comma stops key "4"
-                ' from matching the start of "49,".
-                ClaveBuscar = dCONCEPTO.Clave.Trim & ","
+                ' The list is read as comma-terminated keys, and a comma is put before both the
+                ' list (without spaces) and the key, so a key matches only a whole entry.
+                ClaveBuscar = "," & dCONCEPTO.Clave.Trim & ","
                 ' InStr returns 0 when the key is absent; with Option Strict off, the True from
                 ' the second test keeps the position in the bitwise And, so any nonzero position
                 ' counts as a match.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, ClaveBuscar) And dCONCEPTO.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), ClaveBuscar) And dCONCEPTO.TipoConcepto.Trim = "P" Then
                     ' This adds onto whatever 49 already holds, and nothing resets it here, so
                     ' running the method twice for the same period adds the earnings twice.
                     xCONCEPTOS.Item("49").Total += dCONCEPTO.Total
                 End If
             Next
-            ' EX49 receives the full sum of 49.
-            xCONCEPTOS.Item("EX49").Total = xCONCEPTOS.Item("49").Total
+            ' EX49 receives the sum of 49, up to the limit of rate times days.
+            If xCONCEPTOS.Item("49").Total > Prevision_Social Then
+                xCONCEPTOS.Item("EX49").Total = Prevision_Social
+            Else
+                xCONCEPTOS.Item("EX49").Total = xCONCEPTOS.Item("49").Total
+            End If
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
