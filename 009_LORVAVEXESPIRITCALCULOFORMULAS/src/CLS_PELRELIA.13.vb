@@ -89,9 +89,10 @@ Partial Public Class CLS_PELRELIA
                 Else
                     dblXDIA = .Item("DVIG").Total / 6
                 End If
-                ' Both shares are one sixth of the days. For example, DVIG 12 gives SEPD 2.
+                ' Both shares are one sixth of the days. For example, with PagoVigencia other
+                ' than "NO", DVIG 12 gives SEPD 2.
                 oCONCEPTOS("SEPD").Cap1 = .Item("DNOM").Total / 6
-                oCONCEPTOS("SEPD").Total = .Item("DVIG").Total / 6
+                oCONCEPTOS("SEPD").Total = dblXDIA
                 ' Periods of exactly 7 days get no seventh-day share; both fields are forced
                 ' to zero.
                 If oPERIODO.Dias = 7 Then
@@ -260,9 +261,9 @@ Partial Public Class CLS_PELRELIA
 
 
                 Dim intDia As Integer = 0
-                ' The newest rate row dated up to now is used. If there is none, every rate
-                ' stays 0 and PIMSP comes out as 0.
-                tPORCIMSS = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                ' The newest rate row dated up to the period start is used. If there is none,
+                ' every rate stays 0 and PIMSP comes out as 0.
+                tPORCIMSS = dbPORCIMSS.Select("FECHA<='" & oPERIODO.FechaInicial & "'", "FECHA DESC")
                 If tPORCIMSS.Length > 0 Then
                     fPORCIMSS = tPORCIMSS(0)
 
