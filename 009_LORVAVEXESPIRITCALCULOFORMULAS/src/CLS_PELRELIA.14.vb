@@ -192,19 +192,18 @@ Partial Public Class CLS_PELRELIA
             mCONCEPTOS.Item("BIETU").Total = 0
 
             For Each Concepto In mCONCEPTOS
-                ' The key gets a trailing comma so it must appear in Conceptos2pSn as a
-                ' comma-terminated entry.
-                ConceptoTemp = Concepto.Clave.Trim & ","
-                If InStr(gParams02.Conceptos2pSn, ConceptoTemp) And _
+                ' A comma goes before the list (spaces removed) and on both sides of the key, so
+                ' the key matches only a whole comma-terminated entry of Conceptos2pSn.
+                ConceptoTemp = "," & Concepto.Clave.Trim & ","
+                If InStr("," & Replace("" & gParams02.Conceptos2pSn, " ", ""), ConceptoTemp) And _
                     Concepto.TipoConcepto.Trim = "P" And Concepto.Total <> 0 And Concepto.Totaliza Then
                     mCONCEPTOS.Item("2%SN").Total += Concepto.Total * gParams02._2PorcientoSobreNomina
                     mCONCEPTOS.Item("B2%N").Total += Concepto.Total
                 End If
 
-                ' This test uses the bare key without the comma, so it matches wherever the key
-                ' appears as text inside ConceptosIETU. It counts any concept type, whether or not
-                ' it totalizes.
-                If InStr(gParams02.ConceptosIETU, Concepto.Clave.Trim) Then
+                ' This test matches the key only as a whole comma-separated entry of
+                ' ConceptosIETU. It counts any concept type, whether or not it totalizes.
+                If InStr("," & Replace("" & gParams02.ConceptosIETU, " ", "") & ",", "," & Concepto.Clave.Trim & ",") > 0 Then
                     mCONCEPTOS.Item("BIETU").Total += Concepto.Total
                 End If
 
