@@ -17,7 +17,7 @@ Partial Public Class CLS_PELRELIA
                                             ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
 
         ' Any exception stops the remaining steps for this worker. The message is shown and the
-        ' sub returns normally, so the caller never sees the exception and the concepts stay as
+        ' exception is passed on to the caller, and the concepts stay as
         ' far as they got.
         Try
 
@@ -300,6 +300,7 @@ Partial Public Class CLS_PELRELIA
         Catch ex As Exception
             ' The prefix names ProcesarCalculo, not ProcesarCalculoNomina.
             MessageBox.Show("CLS_PELRELIA.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -312,7 +313,7 @@ Partial Public Class CLS_PELRELIA
                                              ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
                                              ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
 
-        ' As in the normal payroll, any exception is shown and swallowed. Later steps for this
+        ' As in the normal payroll, any exception is shown and passed on. Later steps for this
         ' worker are skipped.
         Try
             If mTRABAJADOR.CalcularNomina = True Then
@@ -376,6 +377,7 @@ Partial Public Class CLS_PELRELIA
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 End Class
