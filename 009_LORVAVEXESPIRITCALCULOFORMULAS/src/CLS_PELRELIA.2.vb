@@ -250,10 +250,11 @@ Partial Public Class CLS_PELRELIA
                             Registro02.HorasExtraAnteriores += Registro01.HorasExtraAnteriores
                             Registro02.HorasExtraTotales += Registro01.HorasExtraTotales
                             Registro02.HorasExtra_fijas += Registro01.HorasExtra_fijas
+                            Registro02.IsSemanaTrunca = Registro02.IsSemanaTrunca Or Registro01.IsSemanaTrunca
                             Registro02.ClavePeriodo = Registro01.ClavePeriodo
                             Registro02.Semana = Registro01.Semana
 
-                            ConceptosHrs.Add(Registro02)
+                            If Registro01.Semana <> lSemAnt Then ConceptosHrs.Add(Registro02)
 
                             lSemAnt = Registro01.Semana
                         Next
@@ -287,7 +288,7 @@ Partial Public Class CLS_PELRELIA
                             Registro01.HorasExtraDobles += IIf(Registro01.HorasExtraActuales >= nExentosH, nExentosH, Registro01.HorasExtraActuales) 'Horas Dobles del Periodo
                             Registro01.HorasExtraTriples += IIf(Registro01.HorasExtraActuales >= nExentosH, Registro01.HorasExtraActuales - nExentosH, 0) 'Horas Triples del Periodo
 
-                            If Registro02.IsSemanaTrunca = False Then
+                            If Registro01.IsSemanaTrunca = False Then
                                 CapturaCalculada = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, Registro01.HorasExtraDobles, 0, Semana, AcumEx, .Item("10").Exento_UMA)
                                 .Item("10").Cap1 += Registro01.HorasExtraDobles
                                 .Item("10").Total += CapturaCalculada(0)
@@ -408,7 +409,7 @@ Partial Public Class CLS_PELRELIA
                                     .Item("EX10").Total += CapturaCalculada3(1)
                                     .Item("10C").Exento += CapturaCalculada3(1)
                                     .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
-                                    Dias = Dias - DescansoCalculado(1)
+                                    Dias = Dias - CapturaCalculada3(1)
                                     Dias = IIf(Dias <= 0, 0, Dias)
                                 ElseIf .Item("10C").Total <> 0 And HorasGrabadas >= 0 Then
                                     .Item("EX10").Total += 0
