@@ -123,7 +123,8 @@ Partial Public Class CLS_PELRELIA
                             GResumen = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If GResumen > limit1 Then
 
-                                .Item("10C").Exento = limit1 - GResumen
+                                .Item("10C").Exento = Math.Max(0, limit1 - GResumen)
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
 
                             End If
 
@@ -236,12 +237,12 @@ Partial Public Class CLS_PELRELIA
 
                     If aplica Then
                         ' Caso 8.- Departamento No elegible
-                        If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim, CompareMethod.Binary) Then
+                        If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & gPARAMS02.NoPagaFondoDepto & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",", CompareMethod.Binary) > 0 Then
                             Exit Function
                         End If
 
                         ' Caso 9.- Puesto No elegible
-                        If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim, CompareMethod.Binary) Then
+                        If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & gPARAMS02.NoPagaFondoPuesto & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",", CompareMethod.Binary) > 0 Then
                             Exit Function
                         End If
 
