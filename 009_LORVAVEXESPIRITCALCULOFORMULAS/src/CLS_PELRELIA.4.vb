@@ -150,7 +150,7 @@ Partial Public Class CLS_PELRELIA
                                 ' cap ends with Gravado 0.
                                 If UMA15 > mCONCEPTOS.Item("21").Total Then
                                     mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
-                                    mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - UMA15)
+                                    mCONCEPTOS.Item("PGR1").Total += Max(0.0, mCONCEPTOS.Item("21").Total - UMA15)
                                     mCONCEPTOS.Item("21").Exento = (mCONCEPTOS.Item("21").Total)
                                     mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                                 Else
@@ -259,12 +259,12 @@ Partial Public Class CLS_PELRELIA
                         Else
                             If UMA15 > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
                                 mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
-                                mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - UMA15)
+                                mCONCEPTOS.Item("PGR1").Total += Max(0.0, mCONCEPTOS.Item("21").Total - UMA15)
                                 mCONCEPTOS.Item("21").Exento = (mCONCEPTOS.Item("21").Total)
                                 mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                             Else
-                                mCONCEPTOS.Item("EX21").Total = UMA15
-                                mCONCEPTOS.Item("21").Exento = (UMA15)
+                                mCONCEPTOS.Item("EX21").Total = Min(UMA15, Max(0.0, mCONCEPTOS.Item("21").Total))
+                                mCONCEPTOS.Item("21").Exento = (mCONCEPTOS.Item("EX21").Total)
                                 mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                             End If
                         End If
@@ -393,12 +393,12 @@ Partial Public Class CLS_PELRELIA
                                     ' alone.
                                     If UMA15 > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
                                         mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
-                                        mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - UMA15)
+                                        mCONCEPTOS.Item("PGR1").Total += Max(0.0, mCONCEPTOS.Item("21").Total - UMA15)
                                         mCONCEPTOS.Item("21").Exento = (mCONCEPTOS.Item("21").Total)
                                         mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                                     Else
-                                        mCONCEPTOS.Item("EX21").Total = UMA15
-                                        mCONCEPTOS.Item("21").Exento = (UMA15)
+                                        mCONCEPTOS.Item("EX21").Total = Min(UMA15, Max(0.0, mCONCEPTOS.Item("21").Total))
+                                        mCONCEPTOS.Item("21").Exento = (mCONCEPTOS.Item("EX21").Total)
                                         mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                                     End If
                                 End If
@@ -475,12 +475,12 @@ Partial Public Class CLS_PELRELIA
                         Else
                             If UMA15 > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
                                 mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
-                                mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - UMA15)
+                                mCONCEPTOS.Item("PGR1").Total += Max(0.0, mCONCEPTOS.Item("21").Total - UMA15)
                                 mCONCEPTOS.Item("21").Exento = (mCONCEPTOS.Item("21").Total)
                                 mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                             Else
-                                mCONCEPTOS.Item("EX21").Total = UMA15
-                                mCONCEPTOS.Item("21").Exento = (UMA15)
+                                mCONCEPTOS.Item("EX21").Total = Min(UMA15, Max(0.0, mCONCEPTOS.Item("21").Total))
+                                mCONCEPTOS.Item("21").Exento = (mCONCEPTOS.Item("EX21").Total)
                                 mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                             End If
                         End If
