@@ -98,14 +98,14 @@ Partial Public Class CLS_PELRELIA
 
 
             Dim Diferencia2 As Double = 0
-            ' When the difference is exactly zero, neither branch runs, so 51 and 51A keep
-            ' whatever Total they already had.
+            ' A difference of exactly zero lands in the second branch, so both 51 and 51A
+            ' are set to zero.
             Diferencia2 = Conceptos("IMP1").Total - (Conceptos("CRED").Total)
             If Diferencia2 > 0 Then
                 Conceptos("51").Total = Diferencia2
 
                 Conceptos("51A").Total = 0
-            ElseIf Diferencia2 < 0 Then
+            Else
                 Conceptos("51").Total = 0
 
                 Conceptos("51A").Total = Diferencia2
@@ -212,6 +212,10 @@ Partial Public Class CLS_PELRELIA
             ElseIf Conceptos("PGR1").Cap3 <> 0 Then
                 Conceptos("PGR1").Total = Conceptos("PGR1").Cap3
                 TotalPercepciones = Conceptos("PGR1").Total / DiasCalculo * dDiasPeriodo
+            End If
+            ' With no days to prorate over, there is nothing to project.
+            If DiasCalculo = 0 Then
+                TotalPercepciones = 0
             End If
 
             '----- TABLA I.S.R.
@@ -503,8 +507,10 @@ Partial Public Class CLS_PELRELIA
 
                     obj.CalculoReglamento113SinSubsEmp_(mSueldoMensual)
                     ' Effective monthly rate of the tax table, applied to PGR3. A zero daily
-                    ' salary makes this 0 / 0, which is NaN.
-                    _Factor = obj.ISPT / mSueldoMensual
+                    ' salary leaves the factor at 0.
+                    If mSueldoMensual <> 0 Then
+                        _Factor = obj.ISPT / mSueldoMensual
+                    End If
 
                     isptManual = mCONCEPTOS("PGR3").Total * _Factor
                     ' A negative result is moved to concept 800 as a positive amount, and 51C is
