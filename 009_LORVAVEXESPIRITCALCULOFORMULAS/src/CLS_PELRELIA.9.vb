@@ -100,10 +100,10 @@ Partial Public Class CLS_PELRELIA
 
                     BaseImss = oTrabajador.SueldoIntegrado
 
-                    ' The rate row is the most recent one whose FECHA is not after the current
-                    ' clock, not the period date. If no row qualifies, every rate stays 0, so
+                    ' The rate row is the most recent one whose FECHA is not after the period
+                    ' start date. If no row qualifies, every rate stays 0, so
                     ' every computed branch and the total come out 0.
-                    rows = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    rows = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaInicial & "'", "FECHA DESC")
                     If rows.Length > 0 Then
                         rowTabla = rows(0)
                         ' A DBNull rate column counts as 0.
@@ -157,6 +157,7 @@ Partial Public Class CLS_PELRELIA
 
         Catch ex As Exception
             MessageBox.Show("d_52_IMSS_ : " & ex.Message)
+            Throw
         End Try
 
     End Function
@@ -383,7 +384,7 @@ Partial Public Class CLS_PELRELIA
             Dim devDias As Integer = 0
 
             ' Same extra-day rule as in d_52_Imss, but it does not check the operation.
-            If (diasMes = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin) And (oTrabajador.CategoriaFactor = "C" And gPARAMS02.PagoConfianza) Then
+            If (System.DateTime.DaysInMonth(oPeriodo.FechaInicial.Year, oPeriodo.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin) And (oTrabajador.CategoriaFactor = "C" And gPARAMS02.PagoConfianza) Then
                 devDias = 1
             End If
             oConcepto = mCONCEPTOS("56")
@@ -485,6 +486,7 @@ Partial Public Class CLS_PELRELIA
             End If
         Catch ex As Exception
             MessageBox.Show("d_56_CREDITO_INFONAVIT_ : " & ex.Message)
+            Throw
         End Try
     End Function
 
