@@ -711,12 +711,12 @@ Partial Public Class CLS_PELRELIA_033
             TotalPrevision = Salario * DiasCalculoPrevision
             TotalPrevision = System.Decimal.Truncate(TotalPrevision)
 
-            ' ConceptosPrevisionSocial is searched for the key followed by a comma, so every key
+            ' ConceptosPrevisionSocial is searched for the whole key between commas, so every key
             ' in that list, the last included, needs a trailing comma. Only concepts of type "P"
             ' are added.
             For Each XCONCEPTO As CLS_CONCEPTO In mCONCEPTOS
-                Dim Clave As String = XCONCEPTO.Clave.Trim & ","
-                If (InStr(gPARAMS02.ConceptosPrevisionSocial, Clave) And (XCONCEPTO.TipoConcepto.Trim = "P")) Then
+                Dim Clave As String = "," & XCONCEPTO.Clave.Trim & ","
+                If (InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), Clave) And (XCONCEPTO.TipoConcepto.Trim = "P")) Then
                     ' The Total of 49 is not reset first, so the sum adds to whatever it already
                     ' holds.
                     CONCEPTOS("49").Total += XCONCEPTO.Total
