@@ -8,8 +8,8 @@ Partial Public Class CLS_PELRELIA_033
     Implements I_FORMULARIO
 
  ''' <summary>
- ''' Every routine catches all errors and only shows a message, so a failed step leaves totals
- ''' partly updated and the calculation goes on.
+ ''' Every routine catches all errors and shows a message. Most then let the calculation go on,
+ ''' so a failed step leaves totals partly updated; the foreign currency routine passes the error on.
  ''' </summary>
  Public Function c_DEDU_DEDUCCIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
@@ -185,15 +185,15 @@ Partial Public Class CLS_PELRELIA_033
                 ' The trailing comma means the key must appear followed by a comma, so every entry
                 ' in Conceptos2pSn, the last included, must end with one.
                 ConcAnalizar = oConc.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, ConcAnalizar) And oConc.TipoConcepto.Trim = "P" And oConc.Total <> 0 And oConc.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & ConcAnalizar) And oConc.TipoConcepto.Trim = "P" And oConc.Total <> 0 And oConc.Totaliza Then
                     ' B2%N gets the full base and 2%SN the base times the parameter factor. Only
                     ' totalling perceptions that are nonzero and listed count.
                     mCONCEPTOS.Item("2%SN").Total += oConc.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS.Item("B2%N").Total += oConc.Total
                 End If
 
-                ' Here the key is matched without a comma, as a plain substring of ConceptosIETU.
-                If InStr(gPARAMS02.ConceptosIETU, oConc.Clave.Trim) Then
+                ' Here the key is matched as a whole comma-delimited entry of ConceptosIETU.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & oConc.Clave.Trim & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += oConc.Total
                 End If
 
@@ -295,6 +295,7 @@ Partial Public Class CLS_PELRELIA_033
 
         Catch ex As Exception
             MessageBox.Show("c_01A_DIVISAS_EXTRANJERAS_() : " & ex.Message)
+            Throw
         End Try
     End Function
     Public Function c_IETU(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
