@@ -368,6 +368,7 @@ Partial Public Class CLS_PELRELIA_033
             End If 'CALCULAR NOMINA
         Catch ex As Exception
             MessageBox.Show("CLS_PELRELIA_033.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub 'ProcesarCalculoNomina
     ''' <summary>
@@ -427,6 +428,7 @@ Partial Public Class CLS_PELRELIA_033
         Catch ex As Exception
             ' Same handling as the regular run, with a different message prefix.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
         '--------------------------------------------------------------- AGUINALDO
     End Sub 'ProcesarCalculoAguinaldo
