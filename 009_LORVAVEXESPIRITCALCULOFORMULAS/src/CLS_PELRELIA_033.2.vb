@@ -271,8 +271,9 @@ Partial Public Class CLS_PELRELIA_033
 
                             mTiempo_Extra.ClavePeriodo = mHoras.ClavePeriodo
                             mTiempo_Extra.Semana = mHoras.Semana
+                            mTiempo_Extra.IsSemanaTrunca = mTiempo_Extra.IsSemanaTrunca Or mHoras.IsSemanaTrunca
 
-                            mCOLeCTION_HRS.Add(mTiempo_Extra)
+                            If mHoras.Semana <> Semana Then mCOLeCTION_HRS.Add(mTiempo_Extra)
                             Semana = mHoras.Semana
                         Next
                         Semana = 0
@@ -303,7 +304,7 @@ Partial Public Class CLS_PELRELIA_033
                             mHoras.HorasExtraDobles += IIf(mHoras.HorasExtraActuales >= HORAS_EXTRA_DOBLES_EXENTOS, HORAS_EXTRA_DOBLES_EXENTOS, mHoras.HorasExtraActuales)
                             mHoras.HorasExtraTriples += IIf(mHoras.HorasExtraActuales >= HORAS_EXTRA_DOBLES_EXENTOS, mHoras.HorasExtraActuales - HORAS_EXTRA_DOBLES_EXENTOS, 0)
 
-                            If mTiempo_Extra.IsSemanaTrunca = False Then
+                            If mHoras.IsSemanaTrunca = False Then
 
                                 Dim ArrHD() As Double = Me.SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mHoras.HorasExtraDobles, 0, NOEXENTO, AcumExentos, .Item("10").Exento_UMA)
                                 .Item("10").Cap1 += mHoras.HorasExtraDobles
@@ -317,6 +318,7 @@ Partial Public Class CLS_PELRELIA_033
                                 If ExentoMontoDOBLES >= TOPe_ Then
                                     .Item("EX10").Total += TOPe_
                                     .Item("10").Exento += TOPe_
+                                    .Item("PGR1").Total += ArrHD(0) - TOPe_
                                     .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
                                     TOPe_ = 0
                                 Else
@@ -343,13 +345,13 @@ Partial Public Class CLS_PELRELIA_033
                                 AcumExentos += ARR_FESTIvo(3)
                                 Dim MontoExento As Double = ARR_FESTIvo(1)
 
-                                ' With budget left and holiday pay present, the helper's full
-                                ' exempt amount is taken as it is, not trimmed to the remaining
-                                ' budget, and the budget then drops to 0.
+                                ' With budget left and holiday pay present, the helper's exempt
+                                ' amount is taken up to the remaining budget, and the budget then
+                                ' drops to 0.
                                 If MontoExento >= TOPe_ Or (TOPe_ > 0 And .Item("17").Total <> 0 And mHoras.FestivoActual > 0) Then
                                     If TOPe_ > 0 Then
-                                        .Item("EX17").Total += ARR_FESTIvo(1)
-                                        .Item("17").Exento += ARR_FESTIvo(1)
+                                        .Item("EX17").Total += Math.Min(MontoExento, TOPe_)
+                                        .Item("17").Exento += Math.Min(MontoExento, TOPe_)
                                         .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                         TOPe_ = 0
                                     ' With no budget left, nothing more is exempt; Gravado is just
@@ -419,7 +421,7 @@ Partial Public Class CLS_PELRELIA_033
                                     .Item("EX10").Total += ArrHDF(1)
                                     .Item("10C").Exento += ArrHDF(1)
                                     .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
-                                    TOPe_ -= ARR_DESCANSO(1)
+                                    TOPe_ -= ArrHDF(1)
                                     TOPe_ = IIf(TOPe_ <= 0, 0, TOPe_)
                                 ElseIf .Item("10C").Total <> 0 And MontoExento >= 0 Then
                                     .Item("EX10").Total += 0
@@ -539,6 +541,7 @@ Partial Public Class CLS_PELRELIA_033
                         If (AcumEx + Arrresp(3)) > Exentos Then
                             Arrresp(1) = Exentos - AcumEx
                             If Arrresp(1) < 0 Then Arrresp(1) = 0
+                            Arrresp(2) = Arrresp(0) - Arrresp(1)
                             Arrresp(3) = Exentos
                         Else
                             Arrresp(3) = AcumEx + Arrresp(3)
