@@ -42,6 +42,7 @@ Partial Public Class CLS_PELRELIA_033
                 If AcumEx + Montos(3) > MontoExento Then
                     Montos(1) = MontoExento - AcumEx
                     If Montos(1) < 0 Then Montos(1) = 0
+                    Montos(2) = Montos(0) - Montos(1)
                     Montos(3) = MontoExento
                 Else
                     Montos(3) = AcumEx + Montos(3)
@@ -92,6 +93,7 @@ Partial Public Class CLS_PELRELIA_033
                 If AcumEx + Montos(3) > MontoExento Then
                     Montos(1) = MontoExento - AcumEx
                     If Montos(1) < 0 Then Montos(1) = 0
+                    Montos(2) = Montos(0) - Montos(1)
                     Montos(3) = MontoExento
                 Else
                     Montos(3) = AcumEx + Montos(3)
@@ -163,7 +165,11 @@ Partial Public Class CLS_PELRELIA_033
                             ' This reads the Exento already set on concepts 10, 17 and 18, so
                             ' those must be calculated before this one.
                             crit = (.Item("10").Exento + .Item("17").Exento + .Item("18").Exento)
-                            If crit > MontoExento Then .Item("10C").Exento = MontoExento - crit
+                            If crit + .Item("10C").Exento > MontoExento Then
+                                .Item("10C").Exento = MontoExento - crit
+                                If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
+                            End If
                         End If
                         ' Exento is added to both EX10 and EXEN totals.
                         .Item("EX10").Total += .Item("10C").Exento
@@ -263,8 +269,8 @@ Partial Public Class CLS_PELRELIA_033
                             If sino = True Then
                                 ' Leaving here keeps Total at 0 and skips the Exento and Gravado
                                 ' assignments below.
-                                If InStr(gPARAMS02.NoPagaFondoDepto, trab.ClaveDepartamento.Trim) <> 0 Then Exit Function
-                                If InStr(gPARAMS02.NoPagaFondoPuesto, trab.ClavePuesto.Trim) <> 0 Then Exit Function
+                                If trab.ClaveDepartamento.Trim <> "" AndAlso InStr("," & gPARAMS02.NoPagaFondoDepto & ",", "," & trab.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
+                                If trab.ClavePuesto.Trim <> "" AndAlso InStr("," & gPARAMS02.NoPagaFondoPuesto & ",", "," & trab.ClavePuesto.Trim & ",") <> 0 Then Exit Function
                                 PromX_CONCEPTOS = .Item("DVIG").Total + .Item("DVAC").Total + .Item("SEPD").Total
 
                                 DescansoTrab = .Item("DVAC").Total + .Item("DIASC").Total + .Item("DPEND").Total
