@@ -64,9 +64,11 @@ Partial Public Class CLS_PELRELIA_033
                 PagoConfianza = 1
             End If
 
-            ' DateDiff by year counts calendar-year boundaries, not full years. A December hire
-            ' checked the following January gives 1 + 1 = 2.
+            ' DateDiff by year counts calendar-year boundaries, so one is taken off when the last
+            ' anniversary has not been reached by the period end: a December hire checked the
+            ' following January gives 1.
             Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            If Antiguedad > 1 AndAlso DateAdd(DateInterval.Year, Antiguedad - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then Antiguedad -= 1
             ' Quotes are doubled so the worker type cannot break the Select filter. Antiguedad is
             ' compared as quoted text.
             drTablaIntegracion = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & Antiguedad & "'")
@@ -340,13 +342,13 @@ Partial Public Class CLS_PELRELIA_033
                                 End If
                             End With
                         ElseIf VAC_EXENTO > .Item("21").Total And .Item("21").Total > 0 Then
-                            .Item("EX21").Total = VAC_EXENTO
+                            .Item("EX21").Total = .Item("21").Total
                             .Item("PGR1").Total += .Item("21").Total - VAC_EXENTO
-                            .Item("21").Exento = VAC_EXENTO
+                            .Item("21").Exento = .Item("21").Total
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         Else
-                            .Item("EX21").Total = .Item("21").Total
-                            .Item("21").Exento = .Item("21").Total
+                            .Item("EX21").Total = VAC_EXENTO
+                            .Item("21").Exento = VAC_EXENTO
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
                     End If
