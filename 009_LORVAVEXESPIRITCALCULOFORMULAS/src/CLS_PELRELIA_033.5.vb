@@ -257,10 +257,11 @@ Partial Public Class CLS_PELRELIA_033
         Try
             Dim _AGUINALDO As Double, _Pendientes, _ANTIGUEDAD_ As Integer
             With mCONCEPTOS
-                ' This limit is 30 daily UMA or minimum-wage units and is not reduced by the
-                ' year's accumulated exemption. Nothing is added to PGR2 here; only 30 and EX30
-                ' are set.
+                ' This limit is 30 daily UMA or minimum-wage units, reduced by the year's
+                ' accumulated exemption and floored at zero. Nothing is added to PGR2 here; only
+                ' 30 and EX30 are set.
                 Dim Limite As Double = CDbl(IIf(mCONCEPTOS("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30
+                Limite = Math.Max(0, Limite - CDbl(mANUALES("EX30").AcumuladoAnual))
                 Dim _DiasMes As Integer = System.DateTime.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
 
                 If .Item("30").Capturado Then
@@ -285,11 +286,11 @@ Partial Public Class CLS_PELRELIA_033
                         _Pendientes = 1 'QUINCENA AL FINAL
                     End If
 
-                    ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                    ' years. A hire in late December with a period ending in early January gives
-                    ' 1, so the lookup uses antiguedad 2. The +1 makes a worker in the same
-                    ' calendar year match antiguedad 1.
+                    ' DateDiff by year counts calendar-year boundaries crossed, so one is taken
+                    ' off when the last anniversary has not been reached by the period end. The
+                    ' +1 makes a worker in the first year of service match antiguedad 1.
                     _ANTIGUEDAD_ = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+                    If _ANTIGUEDAD_ > 1 AndAlso DateAdd(DateInterval.Year, _ANTIGUEDAD_ - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then _ANTIGUEDAD_ -= 1
                     Dim _aguinaldo_x_dia As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & _ANTIGUEDAD_ & "'")
                     If _aguinaldo_x_dia.Length > 0 Then
                         ' When no row matches the worker type and seniority, _AGUINALDO stays 0
