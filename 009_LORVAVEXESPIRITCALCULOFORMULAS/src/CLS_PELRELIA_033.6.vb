@@ -224,9 +224,9 @@ Partial Public Class CLS_PELRELIA_033
                     mCONCEPTOS("42").Total = mImporte
                     mCONCEPTOS("42").Capturado = False
                 End If
-                ' A captured amount becomes the exempt part as is. Neither mTopeFondo nor
-                ' mTopeExento is applied in this branch.
-                mCONCEPTOS("42").Exento = mImporte
+                ' A captured amount becomes the exempt part up to the remaining monthly
+                ' exemption. mTopeFondo is not applied in this branch.
+                mCONCEPTOS("42").Exento = IIf(mImporte > mTopeExento, mTopeExento, mImporte)
             Else
                 ' Matching needs the parameter list to be comma-delimited with a leading and
                 ' trailing comma, such as ",304,1022,". Without them the first and last codes
@@ -515,9 +515,9 @@ Partial Public Class CLS_PELRELIA_033
                     End If
                 Else
                     With mCONCEPTOS
-                        ' Same formula as the worker liquidation, also based on "54" and not
-                        ' "54A". Exento and Gravado are not set here.
-                        .Item("43A").Total = .Item("54").AcumuladoAnual - (.Item("71").Total / 2)
+                        ' Same formula as the worker liquidation, but based on the company
+                        ' balance "54A". Exento and Gravado are not set here.
+                        .Item("43A").Total = .Item("54A").AcumuladoAnual - (.Item("71").Total / 2)
                     End With
                 End If
             End With
