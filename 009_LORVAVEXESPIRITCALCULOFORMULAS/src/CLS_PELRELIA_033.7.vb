@@ -373,8 +373,9 @@ Partial Public Class CLS_PELRELIA_033 : Implements I_FORMULARIO
                     ImpuestoDiarioPTU = (Imp86MenPTU / 365) * 30.4
                     ImpuestoSinAdicionalBrutoMensualPTU = ImpuestoSinAdicionalBrutoMensual + ImpuestoDiarioPTU + mCONCEPTOSx("16A").Total
                     _Imp_SumadoA_9_PTU.CalculoReglamento113SinSubsEmp_(ImpuestoSinAdicionalBrutoMensualPTU)
+                    _Imp_SumadoA_9_AGUI.CalculoReglamento113SinSubsEmp_(ImpuestoSinAdicionalBrutoMensual + mCONCEPTOSx("16A").Total)
 
-                    ImpuestoPTU86 = _Imp_SumadoA_9_PTU.ISPT - _Imp_9_MENS.ISPT
+                    ImpuestoPTU86 = _Imp_SumadoA_9_PTU.ISPT - _Imp_SumadoA_9_AGUI.ISPT
 
                     If ImpuestoDiarioPTU <> 0 Then
                         Saldo_Result = ImpuestoPTU86 / ImpuestoDiarioPTU
@@ -455,7 +456,7 @@ Partial Public Class CLS_PELRELIA_033 : Implements I_FORMULARIO
                         ' Outside month end the month's taxable income is projected from the
                         ' days paid; e.g. 5,000 over 15 days with 30.4 projected days gives
                         ' 10,133.33. With no days paid the base is 0.
-                        BaseGravApl = IIf(DiasAPagar > 0, ((mANUALES("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES("PSGR").AcumuladoMensual + .Item("PSGR").Total) / DiasAPagar) * DiasProyectar, 0)
+                        BaseGravApl = IIf(DiasAPagar > 0, ((mANUALES("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES("PSGR").AcumuladoMensual + .Item("PSGR").Total) / (DiasAPagar + DiasAPagarManual)) * DiasProyectar, 0)
                     End If
                     ' A captured PGR1 replaces the base as it stands, and the first non-zero
                     ' capture wins. Outside month end it is still scaled down to paid days
