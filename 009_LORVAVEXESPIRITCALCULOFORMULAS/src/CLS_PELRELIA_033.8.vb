@@ -136,8 +136,8 @@ Partial Public Class CLS_PELRELIA_033
 
             Dim DIAS As Double = MOD_GLOBAL.gPARAMS02.DiasProyecta
             DIAS = 30.4166
-            ' The period's day count. A zero here makes the Double divisions give Infinity or
-            ' NaN instead of throwing, so the Catch does not fire.
+            ' The period's day count. A zero here gives a monthly salary of 0, so the scaled
+            ' results are 0.
             Dim DIVISOR As Double = mCONCEPTOS.Item("DNOM").Total + mCONCEPTOS.Item("DPEND").Total
             Dim mSueldo, mLimiteInferior, mQuota, mExcedente, mPorExcedente, mPorExcedenteS, mISR, mISRSUBS, mISRRS As Double
             Dim mISR2 As Double
@@ -157,6 +157,8 @@ Partial Public Class CLS_PELRELIA_033
                 mCONCEPTOS.Item("PGR1").Total = mCONCEPTOS.Item("PGR1").Cap3
                 mSueldo = mCONCEPTOS.Item("PGR1").Total / DIVISOR * DIAS
             End If
+
+            If DIVISOR = 0 Then mSueldo = 0
 
             Dim mTabla, mTablaS, mTablaC As CLS_TABLAS_IMPUESTOS
             mTabla = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mSueldo)
@@ -240,6 +242,7 @@ Partial Public Class CLS_PELRELIA_033
 
         Catch ex As Exception
             MessageBox.Show("d_51_ISPT_SA_ (" & oTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
     End Function
 
@@ -442,10 +445,10 @@ Partial Public Class CLS_PELRELIA_033
 
                 impuesto.CalculoReglamento113SinSubsEmp_(VarSueldoDiario)
 
-                ' Effective rate on a month of salary. A zero SueldoDiario gives NaN here, not
-                ' an exception. For example, 1,240 / 12,400 = 0.10, so a PGR3 of 5,000 gives
+                ' Effective rate on a month of salary. A zero SueldoDiario gives a rate of 0.
+                ' For example, 1,240 / 12,400 = 0.10, so a PGR3 of 5,000 gives
                 ' 500.
-                iTasa = impuesto.ISPT / VarSueldoDiario
+                iTasa = If(VarSueldoDiario = 0, 0, impuesto.ISPT / VarSueldoDiario)
 
                 Dim resultado As Double = mCONCEPTOS.Item("PGR3").Total * iTasa
 
