@@ -111,12 +111,11 @@ Partial Public Class CLS_PELRELIA_033
 
 
             ' Captured amounts take precedence: the first non-zero of Cap1, Cap2 and Cap3
-            ' becomes the total. Only a Cap1 capture also adds its amount to DNOM's total. 52A
+            ' becomes the total. 52A
             ' is not written on this path.
             If cIMSS.Capturado Then
                 If cIMSS.Cap1 <> 0 Then
                     cIMSS.Total = cIMSS.Cap1
-                    mCONCEPTOS("DNOM").Total += cIMSS.Cap1
                 ElseIf cIMSS.Cap2 <> 0 Then
                     cIMSS.Total = cIMSS.Cap2
                 ElseIf cIMSS.Cap3 <> 0 Then
@@ -148,9 +147,9 @@ Partial Public Class CLS_PELRELIA_033
 
 
                 'Obtengo el porcentaje de los descuentos del imss tomando la tabla
-                Dim DeduccionesIMSS() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
-                ' Rates come from the newest row dated up to the current clock, not the period
-                ' dates. With no row, every rate and cap multiple stays 0, so the computed 52
+                Dim DeduccionesIMSS() As DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
+                ' Rates come from the newest row dated up to the period's final date.
+                ' With no row, every rate and cap multiple stays 0, so the computed 52
                 ' total is 0.
                 If DeduccionesIMSS.Length > 0 Then
                     Dim drIMSS As DataRow = DeduccionesIMSS(0)
@@ -212,9 +211,10 @@ Partial Public Class CLS_PELRELIA_033
             End If
 
         Catch ex As Exception
-            ' The error is shown and swallowed. Totals assigned before the failure remain, and
+            ' The error is shown and passed on to the caller. Totals assigned before the failure remain, and
             ' a missing concept key ends up here.
             MessageBox.Show("d_52_IMSS_ : " & ex.Message)
+            Throw
         End Try
 
     End Function
