@@ -191,20 +191,20 @@ Public Class CLS_PELRELIA_033_fin : Inherits CLS_PELRELIA_033
                                 .Item("19").Gravado = .Item("19").Total - .Item("19").Exento
                             End If
                         ElseIf .Item("19").Cap1 <> 0 Then
-                            ' InStr does a substring match against the parameter list. A short
-                            ' key that appears inside any listed key also counts as excluded.
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalTT, mTRABAJADOR.TipoTrabajador.Trim) <> 0 Then
+                            ' Entries are matched wrapped in commas, as in p_19_PRIMA_DOMINICAL_,
+                            ' so each list must begin and end with a comma.
+                            If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & mTRABAJADOR.TipoTrabajador.Trim & ",") <> 0 Then
                                 ' Setting Capturado to False makes later steps treat the
                                 ' concept as not captured. GoTo leaves through the label after
                                 ' End Try, so Total and EX19 keep their incoming values.
                                 .Item("19").Capturado = False
                                 GoTo salir
                             End If
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, mTRABAJADOR.ClaveDepartamento.Trim) <> 0 Then
+                            If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then
                                 .Item("19").Capturado = False
                                 GoTo salir
                             End If
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, mTRABAJADOR.ClavePuesto.Trim) <> 0 Then
+                            If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
                                 .Item("19").Capturado = False
                                 GoTo salir
                             End If
@@ -311,9 +311,8 @@ SALIR:
 
                         AcumDias = 0
                         Dim tbl_aux As DataTable = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", mDias)
-                        If tbl_aux IsNot Nothing Then
-                            ' Only the first row is read. An empty table throws here, and the
-                            ' catch below leaves the concept as it was.
+                        If tbl_aux IsNot Nothing AndAlso tbl_aux.Rows.Count > 0 Then
+                            ' Only the first row is read. An empty table gives zero days.
                             Dim Row As DataRow = tbl_aux.Rows(0)
                             AcumDias = IIf(Not IsDBNull(Row("VACACIONES_DIF")), Row("VACACIONES_DIF"), 0)
                         End If
@@ -431,11 +430,9 @@ SALIR:
                             Dim Ausentismos As DataTable
                             Dim ExpresionFiltro As String
                             Dim dias_ausentismo As Integer
-                            ' The year comes from the system clock, not from the leaving date.
-                            ' A settlement dated in an earlier year is still counted from
-                            ' January 1 of the current year. "01/01" reads the same as
+                            ' The year comes from the leaving date. "01/01" reads the same as
                             ' day/month or month/day.
-                            FechaInicioAno = "01/01/" & Date.Now.Year.ToString
+                            FechaInicioAno = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                             If mFINIQUITO.FechaIngreso >= FechaInicioAno Then
                                 FechaInicioAno = mFINIQUITO.FechaIngreso
                             End If
@@ -465,7 +462,7 @@ SALIR:
 
                             AcumDias = 0
                             Dim tbl_aux As DataTable = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", mDias)
-                            If tbl_aux IsNot Nothing Then
+                            If tbl_aux IsNot Nothing AndAlso tbl_aux.Rows.Count > 0 Then
                                 Dim Row As DataRow = tbl_aux.Rows(0)
                                 AcumDias = IIf(Not IsDBNull(Row("AGUINALDO_DIF")), Row("AGUINALDO_DIF"), 0)
                             End If
@@ -532,10 +529,10 @@ SALIR:
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                             '14/04/2015
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30D
-                            ' The test is on IndemnizacionMeses, but the days are
-                            ' AntiguedadMeses × 30. Example: 3 months gives 90 days.
-                            .Total = mFINIQUITO.AntiguedadMeses * 30D * mTRABAJADOR.SueldoDiario
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30D
+                            ' The days are IndemnizacionMeses × 30. Example: 3 months gives
+                            ' 90 days.
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30D * mTRABAJADOR.SueldoDiario
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -551,8 +548,8 @@ SALIR:
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                             '14/04/2015
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30D
-                            .Total = mFINIQUITO.AntiguedadMeses * 30D * .Cap3
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30D
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30D * .Cap3
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * .Cap3
@@ -603,7 +600,7 @@ SALIR:
                     'FINIQUITO X MUTUO ACUERDO
                     'SE PAGA POR TODOS LOS DIAS TRABAJADOS
 
-                    mCONCEPTOS.Item("32A").Cap1 = aux * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS.Item("32A").Cap1 = aux * 20
                     ' Overwrites the Total set from Cap2 on the captured path whenever aux > 0
                     ' and this condition holds.
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
@@ -612,7 +609,7 @@ SALIR:
                 ' Seniority here is the worker's, not the settlement's. When F03 also applies,
                 ' the same values are simply computed again.
                 If mTRABAJADOR.Antiguedad >= 15 Then
-                    mCONCEPTOS.Item("32A").Cap1 = aux * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS.Item("32A").Cap1 = aux * 20
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
 
@@ -998,7 +995,7 @@ SALIR:
                         .Total = 0
                     End If
                 Else
-                    If Not (mSALDOS.Item("49Y") Is Nothing) Then
+                    If Not (mSALDOS.Item("64") Is Nothing) Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -1086,7 +1083,7 @@ SALIR:
                     ' Example: balances of 5000 and 5000, a concept 42 fund of 300 and 9000
                     ' already returned this year give 5000 + 5000 + 600 − 9000 = 1600.
                     If Not (mSALDOS.Item("54") Is Nothing) Then
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - FActual
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") Is Nothing, 0, mSALDOS.Item("54A").Saldo) + (mCONCEPTOS.Item("42").Total * 2) - FActual
                     End If
                 End If
             End With
@@ -1607,6 +1604,7 @@ SALIR:
             c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
