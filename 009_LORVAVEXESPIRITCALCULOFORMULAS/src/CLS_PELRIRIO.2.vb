@@ -64,7 +64,8 @@ Partial Public Class CLS_PELRIRIO
 
                 mTiempoSemanaTempCal.ClavePeriodo = mTiempoExtra.ClavePeriodo
                 mTiempoSemanaTempCal.Semana = mTiempoExtra.Semana
-                mTiempoExtraColl.Add(mTiempoSemanaTempCal)
+                mTiempoSemanaTempCal.IsSemanaTrunca = mTiempoSemanaTempCal.IsSemanaTrunca Or mTiempoExtra.IsSemanaTrunca
+                If mTiempoExtra.Semana <> UltimaSemana Then mTiempoExtraColl.Add(mTiempoSemanaTempCal)
                 UltimaSemana = mTiempoExtra.Semana
 
             Next
@@ -97,8 +98,8 @@ Partial Public Class CLS_PELRIRIO
 
                     'ACUMULAR LOS EXENTOS ANTERIORES
                     If mTiempoExtra.Semana <> UltimaSemana Then Acum_Ex_Anteriores = 0
-                    ' This holds the row count from the grouping loop, not the number of weeks.
-                    NumExentosAcumulados = i
+                    ' This holds the rest days of the week, rounded up to whole days.
+                    NumExentosAcumulados = IIf((mTiempoExtra.DescansoActuales - Fix(CDec(mTiempoExtra.DescansoActuales))) > 0, Fix(CDec(mTiempoExtra.DescansoActuales)) + 1, Fix(CDec(mTiempoExtra.DescansoActuales)))
 
                     NumeroExetos = IIf(Mid(lPeriodo.Categoria, 1, 1) = "Q", 18, 9)
                     ' This overwrites the value above, so 9 is always the double-hour cap.
@@ -112,7 +113,7 @@ Partial Public Class CLS_PELRIRIO
 
 
                     'SI LA SEMANA NO ES TRUNCA
-                    If mTiempoSemanaTempCal.IsSemanaTrunca = False Then
+                    If mTiempoExtra.IsSemanaTrunca = False Then
 
                         '---------------CALCULO DE Dobles-----------------
                         ValorConceptos = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mTiempoExtra.HorasExtraDobles, 0, NumExentosAcumulados, Acum_Ex_Anteriores, lConceptos("10").Exento_UMA)
@@ -160,7 +161,7 @@ Partial Public Class CLS_PELRIRIO
                         'acumulado
                         .Item("17").Cap1 += mTiempoExtra.FestivoActual
                         .Item("17").Total += ValorConceptos3(0)
-                        Acum_Ex_Anteriores += ValorConceptos3(3)
+                        Acum_Ex_Anteriores += ValorConceptos3(1)
 
                         L = ValorConceptos3(1)
                         If L >= LimitExentosDobles Then
@@ -233,7 +234,7 @@ Partial Public Class CLS_PELRIRIO
                             .Item("EX10").Total += ValorConceptos4(1)
                             .Item("10C").Exento += ValorConceptos4(1)
                             .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
-                            LimitExentosDobles -= ValorConceptos2(1)
+                            LimitExentosDobles -= ValorConceptos4(1)
                             LimitExentosDobles = IIf((LimitExentosDobles <= 0), 0, LimitExentosDobles)
                         ElseIf .Item("10C").Total <> 0 And L >= 0 Then
                             .Item("EX10").Total += 0
@@ -374,8 +375,8 @@ Partial Public Class CLS_PELRIRIO
         End Try
     End Function
     ''' <summary>
-    ''' Same split as the holiday formula, but nExentos is used as passed. The caller passes the row
-    ''' count, not the day count.
+    ''' Same split as the holiday formula, but nExentos is used as passed. The caller passes the rest
+    ''' days rounded up to whole days.
     ''' </summary>
     Private Function SUB_DESCANSO_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, Dias As Double, MontoAnterior As Double, nExentos As Double, AcumEx As Double, AplicaUMA As String) As Double()
         Dim Result(4) As Double
