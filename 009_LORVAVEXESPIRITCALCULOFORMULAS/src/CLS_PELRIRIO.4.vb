@@ -159,9 +159,9 @@ Partial Public Class CLS_PELRIRIO
 
                     '   TASAS DE APORTACION DE LEY
                     ' Y aqui busca las TASAS CUOTA PATRONAL que estan registradas en la tabla PORCENTAJESDEIMSS
-                    dr = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    dr = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
-                    ' Rates come from the newest PORCENTAJESDEIMSS row dated on or before now, and
+                    ' Rates come from the newest PORCENTAJESDEIMSS row dated on or before the period's end, and
                     ' a DBNull column reads as 0. With no row at all, every rate and both
                     ' multipliers stay 0. With Imss_Tope and Imss_Excedente at 0, the capped
                     ' branches below run with a zero base, so every component is 0.
@@ -398,7 +398,7 @@ Partial Public Class CLS_PELRIRIO
                             'SI EL SUELDO INTEGRADO ESTA EN EL RANGO QUE EL PORCENTAJE DE %20,25 o 30 Tomar El Indicado
 
 
-                            If (oTrabajador.FechaOtorgamiento <= "30/1/1998") Then
+                            If (oTrabajador.FechaOtorgamiento <= New Date(1998, 1, 30)) Then
                                 'Deberá tomar en cuenta el rango del sueldo integrado y el % que está en ese rango.
 
                                 Dim dbINFO() As DataRow
