@@ -468,7 +468,7 @@ Partial Public Class CLS_PELRIRIO
                 Clave = Concepto_Percepcion.Clave.Trim & ","
                 ' The key plus a comma is searched in the parameter list, so every key there, the
                 ' last one included, needs a trailing comma. Only perceptions ('P') count.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, Clave) And Concepto_Percepcion.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & Clave) And Concepto_Percepcion.TipoConcepto.Trim = "P" Then
                     Concepto("49").Total += Concepto_Percepcion.Total
                 End If
             Next
