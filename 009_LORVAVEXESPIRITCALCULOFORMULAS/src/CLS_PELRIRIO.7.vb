@@ -59,9 +59,9 @@ Partial Public Class CLS_PELRIRIO
 
             Dim dbTABLAcotNew_ As System.Data.DataRow()
 
-            ' Takes the rate row with the latest FECHA up to the run time, not the period dates.
+            ' Takes the rate row with the latest FECHA up to the period's final date.
             ' With no row, every rate below stays 0.
-            dbTABLAcotNew_ = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            dbTABLAcotNew_ = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
             If dbTABLAcotNew_.Length > 0 Then
 
@@ -219,10 +219,9 @@ Partial Public Class CLS_PELRIRIO
 
             Dim dias_aguinaldo As Double
 
-            ' DateDiff by year counts calendar-year boundaries, not completed years. A worker
-            ' hired on Dec 31 has seniority 2 on Jan 1, and 1 in the first calendar year.
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year,
-                                                 mTRABAJADOR.FechaIngreso,
+            ' Seniority counts completed years of service up to the period end, plus one. A
+            ' worker hired on Dec 31 has seniority 1 until the next Dec 31.
+            Dim antiguedad As Integer = fnAniosCumplidos(mTRABAJADOR.FechaIngreso,
                                                  mPERIODO.FechaFinal) + 1
 
             Dim dbTIPOSINTEGRACIONNew As System.Data.DataRow()
@@ -246,6 +245,12 @@ Partial Public Class CLS_PELRIRIO
             MessageBox.Show("c_AGUI_PROVISION_AGUINALDO_() : " & ex.Message)
         End Try
     End Function
+
+    Private Function fnAniosCumplidos(ByVal mDesde As Date, ByVal mHasta As Date) As Integer
+        Dim anios As Integer = mHasta.Year - mDesde.Year
+        If mDesde.AddYears(anios) > mHasta Then anios -= 1
+        Return anios
+    End Function
 #End Region
 
 #Region "PROVISION DE VACACIONES"
@@ -267,8 +272,7 @@ Partial Public Class CLS_PELRIRIO
 
             Dim dias_vacaciones As Double
 
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year,
-                                                 mTRABAJADOR.FechaIngreso,
+            Dim antiguedad As Integer = fnAniosCumplidos(mTRABAJADOR.FechaIngreso,
                                                  mPERIODO.FechaFinal) + 1
 
             Dim dbTIPOSINTEGRACIONNew As System.Data.DataRow()
@@ -332,8 +336,7 @@ Partial Public Class CLS_PELRIRIO
             'PARA SABER SI ES QUINCENA 1 O 2
             Dim SF_Factor As Integer = IIf(Mid(Periodo.Categoria, 1, 1) = "S", 1, 0)
 
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year,
-                                                 mTRABAJADOR.FechaIngreso,
+            Dim antiguedad As Integer = fnAniosCumplidos(mTRABAJADOR.FechaIngreso,
                                                  mPERIODO.FechaFinal) + 1
 
 
@@ -378,11 +381,11 @@ Partial Public Class CLS_PELRIRIO
             mCONCEPTOS.Item("BIETU").Total = 0
 
             For Each mCONCEPTO In mCONCEPTOS
-                ' The trailing comma lets key "P1" match the list entry "P1," without matching
-                ' "P10,". InStr's nonzero position counts as True.
+                ' The commas around the key let "P1" match the list entry "P1," without matching
+                ' "P10," or "AP1,". InStr's nonzero position counts as True.
                 lx_conceptos = mCONCEPTO.Clave.Trim & ","
 
-                If InStr(gPARAMS02.Conceptos2pSn, lx_conceptos) And mCONCEPTO.TipoConcepto.Trim = "P" And Not mCONCEPTO.Total = 0 And
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & lx_conceptos) And mCONCEPTO.TipoConcepto.Trim = "P" And Not mCONCEPTO.Total = 0 And
                        mCONCEPTO.Totaliza Then
                     ' The rate is applied as a fraction, not divided by 100. A base of 5,000 at
                     ' 0.02 gives 100.
@@ -392,7 +395,7 @@ Partial Public Class CLS_PELRIRIO
 
                 ' Unlike 2%SN, this accumulates any listed concept, whatever its type or Totaliza
                 ' flag.
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & lx_conceptos) Then
                     mCONCEPTOS.Item("BIETU").Total += mCONCEPTO.Total
                 End If
 
