@@ -400,8 +400,8 @@ Partial Public Class CLS_MELRIVAN
                 End If
             Else
                 ' Day and month are both 01, so parsing does not depend on the culture. The year
-                ' comes from the machine clock, not from the period's exercise.
-                mfechanicio = "01/01/" & Date.Now.Year.ToString
+                ' comes from the leave date.
+                mfechanicio = "01/01/" & Trabajador.FechaBaja.Year.ToString
 
                 If Trabajador.FechaIngreso >= mfechanicio Then
                     mfechanicio = Trabajador.FechaIngreso
