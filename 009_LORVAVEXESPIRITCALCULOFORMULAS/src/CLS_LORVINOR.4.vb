@@ -560,10 +560,8 @@ Partial Public Class CLS_LORVINOR
             mCONCEPTOS2("EX49").Total = mEXENTO2
             mCONCEPTOS2("EXEN").Total += mCONCEPTOS2("EX49").Total 'Se suma Importe Gravable Anaual
             mCONCEPTOS2("PGR1").Total += mCONCEPTOS2("45").Total - mCONCEPTOS2("EX49").Total
-            ' Exento and Gravado go to concept 49, not 45. Gravado is taken from the Total that 49
-            ' already holds.
-            mCONCEPTOS2("49").Exento = mEXENTO2
-            mCONCEPTOS2("49").Gravado = mCONCEPTOS2("49").Total - mCONCEPTOS2("49").Exento
+            mCONCEPTOS2("45").Exento = mEXENTO2
+            mCONCEPTOS2("45").Gravado = mCONCEPTOS2("45").Total - mCONCEPTOS2("45").Exento
 
 
         Catch ex As Exception
