@@ -75,9 +75,9 @@ Partial Public Class CLS_MELVIZO
                     ' Exento is zeroed and Gravado is set for every perception that reaches this
                     ' point, including non-captured ones left at zero.
                     mConcepto.Exento = 0
-                    ' ClaseCon is compared exactly, with no trim and case-sensitive. Any class
+                    ' ClaseCon is compared without padding and case-sensitive. Any class
                     ' other than NORMAL counts as fully non-taxable here.
-                    mConcepto.Gravado = IIf(mConcepto.ClaseCon = "NORMAL", mConcepto.Total, 0)
+                    mConcepto.Gravado = IIf(mConcepto.ClaseCon.Trim = "NORMAL", mConcepto.Total, 0)
                 End If
             Next
         Catch ex As Exception
