@@ -163,8 +163,8 @@ Partial Public Class CLS_MELVIZO
                                   ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                   ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
                                   ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
-        ' Any exception skips all remaining steps for this worker. Concepts keep whatever was set
-        ' before the failure.
+        ' Any exception skips all remaining steps for this worker; it is shown and then rethrown,
+        ' so the caller receives it.
         Try
 
             c_DVAC_DIAS_VACACIONES_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
@@ -296,6 +296,7 @@ Partial Public Class CLS_MELVIZO
 
         Catch ex As Exception
             MessageBox.Show("CLS_MELVIZO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
