@@ -17,9 +17,8 @@ Partial Public Class CLS_LORVINOR
                                             , ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION _
                                             , ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
 
-        ' Any exception is caught and shown in a message box, and the sub then returns normally.
-        ' The caller is not told it failed, and concepts set before the failing step stay as they
-        ' were.
+        ' Any exception is shown in a message box and then rethrown, so the caller receives it.
+        ' The steps after the failing one do not run.
         Try
             If mTRABAJADOR.CalcularNomina = True Then
                 c_DIASF_DiasFaltaInjustificada(mTRABAJADOR, mPERIODO, mCONCEPTOS)
@@ -168,6 +167,7 @@ Partial Public Class CLS_LORVINOR
             End If
         Catch ex As Exception
             Windows.Forms.MessageBox.Show("CLS_ZENRANOR.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
