@@ -602,13 +602,13 @@ Partial Public Class CLS_MELVIZO
                 ' prorated formula and leaves PSGR out.
                 If wCONCEPTOS("PGR1").Cap1 <> 0 Then
                     wCONCEPTOS("PGR1").Total = wCONCEPTOS("PGR1").Cap1
-                    Tope = wCONCEPTOS("PGR1").Total / (DiasLaborados) * 30.4166
+                    Tope = IIf(DiasLaborados > 0, wCONCEPTOS("PGR1").Total / (DiasLaborados) * 30.4166, 0)
                 ElseIf wCONCEPTOS("PGR1").Cap2 <> 0 Then
                     wCONCEPTOS("PGR1").Total = wCONCEPTOS("PGR1").Cap2
-                    Tope = wCONCEPTOS("PGR1").Total / (DiasLaborados) * 30.4166
+                    Tope = IIf(DiasLaborados > 0, wCONCEPTOS("PGR1").Total / (DiasLaborados) * 30.4166, 0)
                 ElseIf wCONCEPTOS("PGR1").Cap3 <> 0 Then
                     wCONCEPTOS("PGR1").Total = wCONCEPTOS("PGR1").Cap3
-                    Tope = wCONCEPTOS("PGR1").Total / (DiasLaborados) * 30.4166
+                    Tope = IIf(DiasLaborados > 0, wCONCEPTOS("PGR1").Total / (DiasLaborados) * 30.4166, 0)
                 End If
 
                 Dim TablaIsr = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(Tope)
