@@ -822,6 +822,7 @@ Partial Public Class CLS_LORVINOR
                     CONCEPTOS.Item("PGR1").Total = CONCEPTOS.Item("PGR1").Cap3
                     DnProyectada = CONCEPTOS.Item("PGR1").Total / DnSemanal * DiasProyecta
                 End If
+                If DnSemanal = 0 Then DnProyectada = 0
 
                 ' Impuesto
                 TablaIMPUESTO = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(DnProyectada)
