@@ -391,4 +391,132 @@ Public Class Part009FormulasTests
         Assert.Equal(0.0, C.Item("30").Gravado)
     End Sub
 
+    ''' <summary>
+    ''' The branch's minimum wage (zone A, 100 a day) and no incapacity table for the formulas that read them; the
+    ''' tables are put back after.
+    ''' </summary>
+    Private Shared Sub ConTablas(ByVal Prueba As Action)
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Sucursales As Reflection.FieldInfo = Tablas.GetField("dbTRAHISSUjoindbSUCURSALjoindbREGIPATR")
+        Dim Minimos As Reflection.FieldInfo = Tablas.GetField("dbMINIMOS")
+        Dim Incapacidades As Reflection.FieldInfo = Tablas.GetField("gdtINCAPACIDADES")
+        Dim Antes As Object() = {Sucursales.GetValue(Nothing), Minimos.GetValue(Nothing), Incapacidades.GetValue(Nothing)}
+        Dim S As New DataTable
+        S.Columns.Add("CLAVE_SUCURSAL")
+        S.Columns.Add("minimo")
+        S.Rows.Add("1", "A")
+        Dim M As New DataTable
+        M.Columns.Add("minimo_a", GetType(Double))
+        M.Rows.Add(100.0)
+        Try
+            Sucursales.SetValue(Nothing, S)
+            Minimos.SetValue(Nothing, M)
+            Incapacidades.SetValue(Nothing, Nothing)
+            Prueba()
+        Finally
+            Sucursales.SetValue(Nothing, Antes(0))
+            Minimos.SetValue(Nothing, Antes(1))
+            Incapacidades.SetValue(Nothing, Antes(2))
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' LORVINOR (#64): a settlement run in a later year than the leave pays the aguinaldo of the leave year, from
+    ''' the hire date (20 October) to the leave date (31 December), both counted once; an indemnity given in months
+    ''' pays 30 days a month; and the payroll's grocery vouchers keep their exempt part on concept 45.
+    ''' </summary>
+    <Fact>
+    Public Sub LorvinorPaysTheLeaveYearsAguinaldoTheIndemnityMonthsAndSplitsTheVouchers()
+        ConTablas(
+            Sub()
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2 32 DVIG DVAC DIASC DAUS 45 49 EX49 EXEN PGR1", "30 32 45 49", "")
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                Dim F As New CLS_LORVINOR_fin
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""),
+                                           New FINIQUITOS.CLS_FINIQUITO With {.FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja})
+                F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .IndemnizacionMeses = 3})
+                C.Item("DVIG").Total = 15
+                C.Item("45").Capturado = True
+                C.Item("45").Cap1 = 500
+                Call New CLS_LORVINOR().p_45_ValesDespensa(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+
+                ' 73 days of 15 / 365 = 3 days at 400.
+                Assert.Equal(3.0, C.Item("30").Cap1, 6)
+                Assert.Equal(1200.0, C.Item("30").Total, 6)
+                Assert.Equal(90.0, C.Item("32").Cap1)
+                Assert.Equal(36000.0, C.Item("32").Total)
+                ' 500 of vouchers, under 15 days of the minimum wage, all exempt.
+                Assert.Equal(500.0, C.Item("45").Exento)
+                Assert.Equal(0.0, C.Item("45").Gravado)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' MELRIVAN (#64): overtime of one week, even in two rows, is exempt under one week's ceiling (5 UMA of 50);
+    ''' the seventh day captured as days is paid at the daily wage; the savings fund loan takes its own capture.
+    ''' </summary>
+    <Fact>
+    Public Sub MelrivanExemptsOneWeeksOvertimeOnceAndPaysCapturedDays()
+        gPARAMS02.UMA_Diario = 50
+        gPARAMS02.SalarioMinimoDf = 50
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 BIMS PGR1 EXEN 02 DVIG 62 63", "10 11 17 18 02", "62 63")
+        C.Item("10").Exento_UMA = True
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        C.Item("02").Capturado = True
+        C.Item("02").Cap1 = 1
+        C.Item("62").Cap1 = 300
+        Dim F As New CLS_MELRIVAN
+
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+        F.p_02_SeptimoDia(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+        F.d_62_DESCUENTO_PRESTAMO_FONDO_AHORRO_(T, New CLS_PERIODO, C, Nothing)
+
+        ' 6 hours at 400 / 8 x 2 = 600; half would be 300, the ceiling is 250.
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(250.0, C.Item("EX10").Total)
+        Assert.Equal(250.0, C.Item("10").Exento)
+        Assert.Equal(400.0, C.Item("02").Total)
+        Assert.Equal(300.0, C.Item("62").Total)
+    End Sub
+
+    ''' <summary>
+    ''' MELVIZO (#64): one week of overtime is exempt under one week's ceiling; the settlement's aguinaldo runs
+    ''' over the leave year, and an aguinaldo equal to the exempt cap (30 UMA of 100) is wholly exempt.
+    ''' </summary>
+    <Fact>
+    Public Sub MelvizoExemptsOneWeeksOvertimeOnceAndPaysTheLeaveYearsAguinaldo()
+        gPARAMS02.UMA_Diario = 50
+        gPARAMS02.SalarioMinimoDf = 50
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 BIMS PGR1 EXEN 30 EX30", "10 11 17 18 30", "")
+        C.Item("10").Exento_UMA = True
+        C.Item("30").Exento_UMA = True
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        Call New CLS_MELVIZO().p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(250.0, C.Item("EX10").Total)
+
+        gPARAMS02.UMA_Diario = 100
+        Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+        Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
+        Dim F As New CLS_MELVIZO_fin
+        ConTablas(Sub() F.p_30_AGUINALDO_(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q))
+        ' 73 days of 15 / 365 = 3 days at 400.
+        Assert.Equal(3.0, C.Item("30").Cap1, 6)
+        Assert.Equal(1200.0, C.Item("30").Total, 6)
+
+        C.Item("30").Capturado = True
+        C.Item("30").Cap1 = 3000
+        F.p_30_AGUINALDO_(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q)
+        Assert.Equal(3000.0, C.Item("EX30").Total)
+        Assert.Equal(3000.0, C.Item("30").Exento)
+        Assert.Equal(0.0, C.Item("30").Gravado)
+    End Sub
+
 End Class
