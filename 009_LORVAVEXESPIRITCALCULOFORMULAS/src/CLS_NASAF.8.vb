@@ -38,9 +38,10 @@ Partial Public Class CLS_NASAF : Implements I_FORMULARIO
             c_DEDU_DEDUCCIONES_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             c_CHEQ_NOMINA_ELECTRONICA2_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
-            ' An error stops this worker's run at the failing step and shows a message box.
-            ' Concepts from earlier steps are not undone.
+            ' An error stops this worker's run at the failing step, shows a message box and
+            ' is passed on to the caller.
             MessageBox.Show("CLS_NASAF.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPTU(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
@@ -73,6 +74,7 @@ Partial Public Class CLS_NASAF : Implements I_FORMULARIO
 
         Catch ex As Exception
             MessageBox.Show("CLS_NASAF.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
@@ -117,6 +119,7 @@ Partial Public Class CLS_NASAF : Implements I_FORMULARIO
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
