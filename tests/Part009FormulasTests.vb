@@ -519,4 +519,122 @@ Public Class Part009FormulasTests
         Assert.Equal(0.0, C.Item("30").Gravado)
     End Sub
 
+    ''' <summary>
+    ''' NASAF and NOMINA_BASE settlements (CLS_NASAF_fin, CLS_NOMINA_BASE_fin, #64): the 20-days-a-year indemnity of an F03
+    ''' settlement pays 20 days for each year (5 years at 400 a day), an aguinaldo equal to the year's exempt cap (30 minimum
+    ''' wages of 100) is wholly exempt, and the savings-box payout is the balance kept on its deduction 64; NASAF's F05
+    ''' indemnity in months pays those months of 30 days at the rate in Cap3.
+    ''' </summary>
+    <Fact>
+    Public Sub NasafAndNominaBaseSettlementsPayIndemnityAguinaldoAndSavingsBox()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .Antiguedad = 5}
+        For Each F As Object In New Object() {New CLS_NASAF_fin, New CLS_NOMINA_BASE_fin}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32 32A 49Y PGR3", "30 32 32A 49Y", "")
+            C.Item("30").Capturado = True
+            C.Item("30").Cap1 = 3000
+            Dim S As New CLS_SALDOS_COLLECTION
+            S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+
+            Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 1825}
+            If TypeOf F Is CLS_NASAF_fin Then CType(F, CLS_NASAF_fin).p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, Q) Else CType(F, CLS_NOMINA_BASE_fin).p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, Q)
+            F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01"})
+            F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Conceptos("49Y", "", ""), S)
+
+            Assert.Equal(100.0, C.Item("32A").Cap1)
+            Assert.Equal(40000.0, C.Item("32A").Total)
+            Assert.Equal(3000.0, C.Item("30").Exento)
+            Assert.Equal(0.0, C.Item("30").Gravado)
+            Assert.Equal(1500.0, C.Item("49Y").Total)
+        Next
+        Dim C5 As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+        C5.Item("32").Cap3 = 400
+        Call New CLS_NASAF_fin().p_32_Indemnizacion(T, New CLS_PERIODO, C5, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F05", .IndemnizacionMeses = 3})
+        Assert.Equal(90.0, C5.Item("32").Cap1)
+        Assert.Equal(36000.0, C5.Item("32").Total)
+    End Sub
+
+    ''' <summary>
+    ''' NASAF and NOMINA_BASE (#64): paid-leave days, left out of the days in force that the salary pays, are paid by 02I at
+    ''' the daily wage (NASAF whether captured as days or taken from DIASC); and the company's captured fund refund 44A adds
+    ''' its exempt part to the worker's in EX44, while a 44Z captured with no amount pays nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub NasafAndNominaBasePayPaidLeaveAndKeepBothFundRefundsExempt()
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        For Each F As Object In New Object() {New CLS_NASAF, New CLS_NOMINA_BASE}
+            For Each capturado As Boolean In If(TypeOf F Is CLS_NASAF, {True, False}, {False})
+                Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+                L.Item("02I").Capturado = capturado
+                L.Item("02I").Cap1 = If(capturado, 2, 0)
+                L.Item("DIASC").Total = If(capturado, 0, 2)
+                F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+                Assert.Equal(800.0, L.Item("02I").Total)
+            Next
+
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("42 44 44A EX44 44Z 28", "44 44A 44Z 28", "")
+            C.Item("44A").Capturado = True
+            C.Item("44A").Cap1 = 500
+            C.Item("44Z").Capturado = True
+            C.Item("44Z").Total = 700
+            Dim S As New CLS_SALDOS_COLLECTION
+            S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 1000})
+
+            F.p_44_DevolucionFondoAhorroTrabajador(T, New CLS_PERIODO, C, Nothing, S, Nothing)
+            F.p_44A_DevolucionFondoAhorroEmpresa(T, New CLS_PERIODO, C, Nothing, S, Nothing)
+            F.p_44Z_LIQFAEMPTRAB_(T, New CLS_PERIODO, C)
+
+            Assert.Equal(1500.0, C.Item("EX44").Total)
+            Assert.Equal(0.0, C.Item("44Z").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' NOMINA_BASE (#64): a week of overtime marked truncated is not paid; the week after it is.
+    ''' </summary>
+    <Fact>
+    Public Sub NominaBaseOvertimeSkipsTruncatedWeeks()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 6})
+
+        Call New CLS_NOMINA_BASE().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone: 6 hours at 400 / 8 x 2 = 600.
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+    End Sub
+
+    ''' <summary>
+    ''' NASAF (#64): the aguinaldo and vacation provisions take the table row of the year of service in progress, so a
+    ''' worker hired in June 2019 is in his fifth year at the end of March 2024 (6 of 15 days of the period at 365 a year).
+    ''' </summary>
+    <Fact>
+    Public Sub NasafProvisionsTakeTheYearOfServiceInProgress()
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "5", 15, 12, 25)
+        tabla.Rows.Add("A", "6", 30, 24, 50)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #6/1/2019#}
+        Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #3/16/2024#, .FechaFinal = #3/31/2024#}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI PVAC PROPV", "", "")
+        C.Item("DNOM").Total = 15
+        Dim F As New CLS_NASAF
+
+        F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+        F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+        F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+
+        ' 15 days x 15 / 365 x 365; 12 days; 12 days x 25%.
+        Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+        Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+        Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+    End Sub
+
 End Class
