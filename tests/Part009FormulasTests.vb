@@ -637,4 +637,199 @@ Public Class Part009FormulasTests
         Assert.Equal(45.0, C.Item("PROPV").Total, 2)
     End Sub
 
+    ''' <summary>
+    ''' NORBEREX and PALLADIUM (#64): a listed key counts only as a whole entry of its list, spaces after the commas
+    ''' allowed, so concept 1 is not taken for the listed 01, in the 2% payroll tax and in social welfare (49).
+    ''' </summary>
+    <Fact>
+    Public Sub NorberexAndPalladiumMatchWholeListedKeys()
+        gPARAMS02.Conceptos2pSn = "10, 01,"
+        gPARAMS02.ConceptosPrevisionSocial = "10, 01,"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Try
+            For Each F As Object In New Object() {New CLS_NORBEREX, New CLS_PALLADIUM}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("1 01 2%SN 49 EX49", "1 01", "")
+                C.Item("1").Total = 1000
+                C.Item("01").Total = 500
+
+                If TypeOf F Is CLS_NORBEREX Then
+                    F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+                    F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+                    Assert.Equal(500.0, C.Item("49").Total)
+                Else
+                    F.c_2pSn_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+                End If
+
+                Assert.Equal(10.0, C.Item("2%SN").Total, 2)
+            Next
+        Finally
+            ' No stored parameter resets these, so the runs in mode A must not see them.
+            gPARAMS02.Conceptos2pSn = ""
+            gPARAMS02.ConceptosPrevisionSocial = ""
+            gPARAMS02._2PorcientoSobreNomina = 0
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' NORBEREX (#64): with no yearly concepts the vacation premium is exempt up to 15 minimum wages and taxable above:
+    ''' 3000 splits 1500 and 1500, and 1000 is wholly exempt, adding nothing to PGR1.
+    ''' </summary>
+    <Fact>
+    Public Sub NorberexVacationPremiumIsExemptUpToTheCap()
+        gPARAMS02.SalarioMinimoDf = 100
+        For Each total As Double In {3000.0, 1000.0}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1", "21", "")
+            C.Item("21").Capturado = True
+            C.Item("21").Cap2 = total
+
+            Call New CLS_NORBEREX().p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}, New CLS_PERIODO, C, Nothing, "")
+
+            Assert.Equal(Math.Min(total, 1500.0), C.Item("21").Exento)
+            Assert.Equal(Math.Min(total, 1500.0), C.Item("EX21").Total)
+            Assert.Equal(total - C.Item("21").Exento, C.Item("21").Gravado)
+            Assert.Equal(total - C.Item("21").Exento, C.Item("PGR1").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' NORBEREX's settlement (CLS_NORBEREX_fin, #64): overtime (10, cap 5 UMA) and Sunday and rest-day work (17, 18, cap 5
+    ''' minimum wages) share one exempt cap, and once 10 has used it 17 and 18 are wholly taxable, never negative; EX17
+    ''' and EX18 are cleared when 17 and 18 are not captured; at or below the base wage 17 and 18 are wholly exempt.
+    ''' </summary>
+    <Fact>
+    Public Sub NorberexSettlementOvertimeNeverGoesBelowZeroExempt()
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.UMA_Diario = 200
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 11 17 18 EX10 EX17 EX18 PGR1", "10 11 17 18", "")
+        For Each clave As String In {"10", "17", "18"}
+            C.Item(clave).Capturado = True
+        Next
+        C.Item("10").Cap1 = 8
+        C.Item("10").Exento_UMA = True
+        C.Item("17").Cap1 = 1
+        C.Item("18").Cap1 = 1
+        Dim F As New CLS_NORBEREX_fin
+
+        F.p_10_HORAS_EXTRAS_FIN(New CLS_TRABAJADORc With {.SueldoDiario = 800}, New CLS_PERIODO, C, Nothing)
+
+        ' 10: 8 hours at 800 / 8 x 2 = 1600, 800 exempt (under 1000); 17 and 18: 1600 each, nothing left under 500.
+        Assert.Equal(800.0, C.Item("EX10").Total)
+        For Each clave As String In {"17", "18"}
+            Assert.Equal(0.0, C.Item("EX" & clave).Total)
+            Assert.Equal(0.0, C.Item(clave).Exento)
+            Assert.Equal(1600.0, C.Item(clave).Gravado)
+        Next
+        Assert.Equal(4000.0, C.Item("PGR1").Total)
+
+        C.Item("17").Capturado = False
+        C.Item("18").Capturado = False
+        C.Item("EX17").Total = 300
+        C.Item("EX18").Total = 300
+        F.p_10_HORAS_EXTRAS_FIN(New CLS_TRABAJADORc With {.SueldoDiario = 800}, New CLS_PERIODO, C, Nothing)
+        Assert.Equal(0.0, C.Item("EX17").Total)
+        Assert.Equal(0.0, C.Item("EX18").Total)
+
+        For Each clave As String In {"17", "18"}
+            C.Item(clave).Capturado = True
+            C.Item(clave).Cap1 = 0
+            C.Item(clave).Cap2 = 500
+            C.Item(clave).Gravado = 999
+        Next
+        F.p_17_TiempoExtraFestivoTrabajado(New CLS_TRABAJADORc With {.SueldoDiario = 50}, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+        F.p_18_DescansoTrabajado(New CLS_TRABAJADORc With {.SueldoDiario = 50}, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+        For Each clave As String In {"17", "18"}
+            Assert.Equal(500.0, C.Item(clave).Exento)
+            Assert.Equal(0.0, C.Item(clave).Gravado)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' NORBEREX's settlement (CLS_NORBEREX_fin, #64): seniority given in months pays 30 days a month and given in days
+    ''' pays the days by the years; with no savings balance the worker's and company's fund payouts are this period's 42
+    ''' alone, however often the settlement is worked out; a captured cash grocery amount is paid.
+    ''' </summary>
+    <Fact>
+    Public Sub NorberexSettlementPaysSeniorityFundAndCapturedGroceries()
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .Antiguedad = 7.8}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32A 42 44 44A EX44 45A DVIG DVAC DPEND DICG", "32A 44 44A 45A", "42")
+        Dim F As New CLS_NORBEREX_fin
+
+        F.p_32A_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.AntiguedadMeses = 3})
+        Assert.Equal(90.0, C.Item("32A").Cap1)
+        Assert.Equal(36000.0, C.Item("32A").Total)
+        ' 20 days at 400 by 7 whole years.
+        F.p_32A_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.AntiguedadDias = 20})
+        Assert.Equal(56000.0, C.Item("32A").Total)
+
+        C.Item("42").Total = 200
+        C.Item("44").Total = 1000
+        C.Item("44A").Total = 1000
+        F.p_44_LiquidacionFondoAhorroTrabajador(T, New CLS_PERIODO, C, Nothing, New CLS_SALDOS_COLLECTION, Nothing)
+        F.p_44A_LiquidacionFondoAhorroEmpresa(T, New CLS_PERIODO, C, Nothing, New CLS_SALDOS_COLLECTION, Nothing)
+        Assert.Equal(200.0, C.Item("44").Total)
+        Assert.Equal(200.0, C.Item("44A").Total)
+        Assert.Equal(400.0, C.Item("EX44").Total)
+
+        C.Item("45A").Capturado = True
+        C.Item("45A").Cap1 = 500
+        F.p_45A_DESPENSA_EFECTIVO(T, New CLS_PERIODO With {.FechaInicial = #1/1/2024#}, C, Nothing)
+        Assert.Equal(500.0, C.Item("45A").Total)
+        Assert.Equal(500.0, C.Item("45A").Gravado)
+    End Sub
+
+    ''' <summary>
+    ''' NORBEREX (#64): a week of overtime marked truncated is not paid, whichever week it is; the other week's 6 double
+    ''' hours at 400 / 8 x 2 are, half exempt under 5 minimum wages.
+    ''' </summary>
+    <Fact>
+    Public Sub NorberexOvertimeSkipsTheTruncatedWeek()
+        gPARAMS02.SalarioMinimoDf = 100
+        For Each trunca As Integer In {1, 2}
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+            Dim kardex As New DataTable
+            kardex.Columns.Add("fecha_movimiento", GetType(Date))
+            kardex.Columns.Add("tipo_movimiento")
+            GetType(CLS_TRABAJADOR).GetField("_kardex", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(T, kardex)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+            Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = If(trunca = 1, 3, 6), .IsSemanaTrunca = trunca = 1})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = If(trunca = 2, 3, 6), .IsSemanaTrunca = trunca = 2})
+
+            Call New CLS_NORBEREX().p_10_HorasExtras(T, New CLS_PERIODO, C, H)
+
+            Assert.Equal(6.0, C.Item("10").Cap1)
+            Assert.Equal(600.0, C.Item("10").Total)
+            Assert.Equal(300.0, C.Item("EX10").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' PALLADIUM (#64): captured triple hours are paid as captured, not doubled; other perceptions (29) are taxable;
+    ''' a worker of a type starting with C pays the life insurance of 30.
+    ''' </summary>
+    <Fact>
+    Public Sub PalladiumPaysTripleHoursOtherPerceptionsAndLifeInsurance()
+        gPARAMS02.NoPagaFondoDepto = ""
+        Dim sucursales As New DataTable
+        sucursales.Columns.Add("CLAVE_SUCURSAL")
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTRAHISSUjoindbSUCURSALjoindbREGIPATR").SetValue(Nothing, sucursales)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .TipoTrabajador = "CB", .ClaveSucursal = "1", .ClaveDepartamento = "100"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 15 17 EX17 18 EX18 BIMS PGR1 EXEN 29 61", "10 11 15 17 18 29", "61")
+        C.Item("11").Cap1 = 2
+        C.Item("29").Cap1 = 500
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 4})
+        Dim F As New CLS_PALLADIUM
+
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+        F.p_29_OTRAS_PERCEPCIONES_(T, New CLS_PERIODO, C)
+        F.d_61_SEGURO_DE_VIDA_(T, New CLS_PERIODO, C)
+
+        ' 2 hours at 400 / 8 x 3.
+        Assert.Equal(2.0, C.Item("11").Cap1)
+        Assert.Equal(300.0, C.Item("11").Total)
+        Assert.Equal(500.0, C.Item("29").Gravado)
+        Assert.Equal(30.0, C.Item("61").Total)
+    End Sub
+
 End Class
