@@ -401,10 +401,11 @@ Partial Public Class CLS_OBMEVAN
                     If lDiasMes = 31 And LETRA_CATEGORIA = "Q" And lPERIODO.IsMesFin And LETRA_TIPO = "C" And gPARAMS02.PagoConfianza Then
                         lSUMAMAL = 1
                     End If
-                    ' DateDiff by year counts calendar-year changes rather than full years of
-                    ' service. The +1 then selects the table row for the year in progress, so a
-                    ' December hire with a January period end already gives 2.
+                    ' DateDiff by year counts calendar-year changes, so one is taken off when the
+                    ' anniversary is not reached yet. The +1 then selects the table row for the year
+                    ' in progress, so a December hire with a January period end gives 1.
                     Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    If DateAdd(DateInterval.Year, Antiguedad - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then Antiguedad -= 1
 
 
                     ' The worker type has its single quotes doubled because it sits inside a
