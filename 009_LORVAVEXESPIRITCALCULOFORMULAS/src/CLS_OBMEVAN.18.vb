@@ -28,9 +28,10 @@ Partial Public Class CLS_OBMEVAN
                 c_CHEQ_NOMINA_ELECTRONICA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch exx As Exception
-            ' The error is shown and not rethrown, so the caller sees a normal return. Steps that
-            ' ran before the failure stay applied, and the remaining steps are skipped.
+            ' The error is shown and rethrown, so the caller learns the worker is incomplete.
+            ' Steps that ran before the failure stay applied, and the remaining steps are skipped.
             MessageBox.Show("CLS_OBMEVAN.ProcesarCalculoFondoAhorro : " & exx.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -63,6 +64,7 @@ Partial Public Class CLS_OBMEVAN
             End If
         Catch exx As Exception
             MessageBox.Show("CLS_OBMEVAN.ProcesarCalculoPTU : " & exx.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -98,6 +100,7 @@ Partial Public Class CLS_OBMEVAN
             End If
         Catch exx As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & exx.Message)
+            Throw
         End Try
     End Sub
 
