@@ -832,4 +832,133 @@ Public Class Part009FormulasTests
         Assert.Equal(30.0, C.Item("61").Total)
     End Sub
 
+    ''' <summary>
+    ''' OBMEVAN (#64): a week of overtime marked truncated is not paid, whatever the flag of the last week; the other week
+    ''' pays its double hours.
+    ''' </summary>
+    <Fact>
+    Public Sub ObmevanOvertimeSkipsTheTruncatedWeek()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 15 17 EX17 18 EX18 HRSEX HRSTR PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 6})
+
+        Call New CLS_OBMEVAN().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone: 6 hours at 400 / 8 x 2 = 600.
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+    End Sub
+
+    ''' <summary>
+    ''' OBMEVAN (#64): captures are taken from their own concept and kept: 51E takes its Cap2 whatever 56C holds, and a
+    ''' captured savings fund (42) pays the same amount when the payroll is calculated again.
+    ''' </summary>
+    <Fact>
+    Public Sub ObmevanKeepsTheCapturedAmounts()
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("51E 56C 42 EX42 PSGR DVAC DVAA SEPVA DVIG SEPD DPEND DIASC DAUS DINCAP DIASO", "42", "51E")
+        C.Item("51E").Cap2 = 250
+        C.Item("42").Capturado = True
+        C.Item("42").Cap1 = 500
+        Dim F As New CLS_OBMEVAN
+        Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400}
+
+        F.d_51E_ComplementoSubsidioEmpleo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+        For vez As Integer = 1 To 2
+            F.p_42_FondoAhorro(T, New CLS_PERIODO, C, Conceptos("EX42", "", ""), Nothing, Nothing, "N")
+        Next
+
+        Assert.Equal(250.0, C.Item("51E").Total)
+        Assert.Equal(500.0, C.Item("42").Cap1)
+        Assert.Equal(500.0, C.Item("42").Total)
+    End Sub
+
+    ''' <summary>
+    ''' OBMEVAN (#64): the fixed punctuality premium of a fortnight is paid by the 15 days of the fortnight, and a vacation
+    ''' premium captured as nothing exempts nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub ObmevanPaysTheFortnightPremiumAndNoExemptionOnNoPremium()
+        gPARAMS02.SalarioMinimoDf = 1000
+        gPARAMS02.PremioPuntualidadCc = 1500
+        Dim faltas As New DataTable
+        For Each columna As String In {"cve146", "fha194", "tipo"}
+            faltas.Columns.Add(columna)
+        Next
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("gdtFALTAS").SetValue(Nothing, faltas)
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("02G 02T 40 DVAC DVAA DINCAP DPEND DNOM SEPD SEPVA DAUS 01 05 20 20F 21 EX21 EXEN", "40 21", "")
+        C.Item("DNOM").Total = 15
+        C.Item("21").Capturado = True
+        Dim F As New CLS_OBMEVAN
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+
+        F.p_40_PremioPuntualidad(T, New CLS_PERIODO With {.Categoria = "QUINCENAL", .TipoNomina = 2}, C, Nothing, Nothing, Nothing)
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(T, New CLS_PERIODO, C, Nothing)
+        gPARAMS02.PremioPuntualidadCc = 0
+
+        ' 1500 / 15 x 15 days.
+        Assert.Equal(1500.0, C.Item("40").Total, 2)
+        Assert.Equal(0.0, C.Item("EX21").Total)
+        Assert.Equal(0.0, C.Item("21").Gravado)
+        Assert.Equal(0.0, C.Item("EXEN").Total)
+    End Sub
+
+    ''' <summary>
+    ''' OBMEVAN (#64): the aguinaldo and its provision take the seniority row of the completed years: a worker hired in
+    ''' December is in his first year in the next January (15 days a year, not the second year's 30).
+    ''' </summary>
+    <Fact>
+    Public Sub ObmevanAguinaldoTakesTheSeniorityOfCompletedYears()
+        gPARAMS02.SalarioMinimoDf = 1000
+        Dim factores As New DataTable
+        factores.Columns.Add("CLAVE_FACTOR")
+        For Each columna As String In {"antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            factores.Columns.Add(columna, GetType(Integer))
+        Next
+        factores.Rows.Add("SA", 1, 15, 12, 25)
+        factores.Rows.Add("SA", 2, 30, 14, 25)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, factores)
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PROAG DNOM DPEND", "30", "")
+        C.Item("DNOM").Total = 365
+        Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 1, .TipoTrabajador = "SA", .FechaIngreso = New Date(2023, 12, 15)}
+        Dim P As New CLS_PERIODO With {.FechaInicial = New Date(2024, 1, 1), .FechaFinal = New Date(2024, 1, 15)}
+        Dim F As New CLS_OBMEVAN
+
+        F.p_30_AGUINALDONOM_(T, P, C, Nothing)
+        F.c_PROAG_PROVISION_AGUINALDO_(T, P, C)
+
+        ' 15 days / 365 x 365 days at 1 a day.
+        Assert.Equal(15.0, C.Item("30").Total, 6)
+        Assert.Equal(15.0, C.Item("PROAG").Total, 6)
+    End Sub
+
+    ''' <summary>
+    ''' OBMEVAN's settlement (CLS_OBMEVAN_fin, #64): the indemnity of an F03 settlement pays 20 days for each year (5
+    ''' years at 400 a day), an aguinaldo equal to the year's exempt cap (30 minimum wages of 100) is wholly exempt, and
+    ''' the savings box pays the balance of its deduction (64).
+    ''' </summary>
+    <Fact>
+    Public Sub ObmevanSettlementPaysTwentyDaysAYearTheExemptAguinaldoAndTheSavingsBox()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .Antiguedad = 5}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32A PGR3 49Y", "30 32A 49Y", "")
+        C.Item("30").Capturado = True
+        C.Item("30").Cap1 = 3000
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 2500})
+        Dim F As New CLS_OBMEVAN_fin
+
+        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 1825})
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01"})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Nothing, S)
+
+        Assert.Equal(100.0, C.Item("32A").Cap1)
+        Assert.Equal(40000.0, C.Item("32A").Total)
+        Assert.Equal(3000.0, C.Item("30").Exento)
+        Assert.Equal(0.0, C.Item("30").Gravado)
+        Assert.Equal(2500.0, C.Item("49Y").Total)
+    End Sub
+
 End Class
