@@ -322,7 +322,7 @@ Partial Public Class CLS_PELRIRIO
         Dim diasvac As Integer = 0
         Dim dias As Integer = 0
         Dim FechaIngreso As Date
-        Dim FechaIngresoComparar As String
+        Dim FechaIngresoComparar As Date
         Dim TOPEXENTO As Double
         Dim SMG As Double
         Dim periodoprimavacini As Date
@@ -340,15 +340,13 @@ Partial Public Class CLS_PELRIRIO
             FechaIngreso = VB.IIf(Trabajador.FechaIngreso = Nothing, Trabajador.FechaAlta, Trabajador.FechaIngreso)
 
             ' In a non-leap period, a February 29 hire date moves to February 28 so that the
-            ' anniversary string above names a real date.
+            ' anniversary built below names a real date.
             If Not PERIODO.IsBisiesto And VB.Day(FechaIngreso).ToString = "29" And VB.Month(FechaIngreso).ToString = "2" Then
                 FechaIngreso = VB.DateAdd(DateInterval.Day, -1, FechaIngreso)
             End If
 
-            ' The anniversary in the period's year, built as a d/m/yyyy string. It is turned into
-            ' a Date when compared below, so it relies on the current culture reading day before
-            ' month.
-            FechaIngresoComparar = VB.Day(FechaIngreso).ToString & "/" & VB.Month(FechaIngreso).ToString & "/" & PERIODO.Ejercicio.ToString.Trim
+            ' The anniversary in the period's year, built as a Date.
+            FechaIngresoComparar = New Date(PERIODO.Ejercicio, VB.Month(FechaIngreso), VB.Day(FechaIngreso))
             ' PA uses the period's own dates and always applies. IM and FM use the whole
             ' accumulation month, and apply only in its first (IM) or last (FM) period. Any other
             ' value leaves aplica False, so nothing is computed.
@@ -358,8 +356,8 @@ Partial Public Class CLS_PELRIRIO
                 aplica = True
             End If
             If gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Or gPARAMS02.Frecuencia_PrimaVac.Trim = "FM" Then
-                periodoprimavacini = "1/" & PERIODO.MesAcumula & "/" & PERIODO.Ejercicio
-                periodoprimavacfin = PERIODO.Dias_Mes & "/" & PERIODO.MesAcumula & "/" & PERIODO.Ejercicio
+                periodoprimavacini = New Date(PERIODO.Ejercicio, PERIODO.MesAcumula, 1)
+                periodoprimavacfin = New Date(PERIODO.Ejercicio, PERIODO.MesAcumula, PERIODO.Dias_Mes)
                 If PERIODO.IsMesInicio = True And gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Then
                     aplica = True
                 End If
