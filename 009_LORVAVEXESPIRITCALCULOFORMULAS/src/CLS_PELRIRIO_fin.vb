@@ -355,10 +355,10 @@ Public Class CLS_PELRIRIO_fin
                 End If
             Else
                 If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
-                    ' The bonus year starts on 1 January of the machine's current year, not the
-                    ' period's year. Day and month are both 01, so parsing the string does not
-                    ' depend on the date order of the regional settings.
-                    Dim dFechaIni As Date = "01/01/" & Date.Now.Year.ToString
+                    ' The bonus year starts on 1 January of the leaving date's year. Day and month
+                    ' are both 01, so parsing the string does not depend on the date order of the
+                    ' regional settings.
+                    Dim dFechaIni As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                     If mFINIQUITO.FechaIngreso >= dFechaIni Then dFechaIni = mFINIQUITO.FechaIngreso
                     Dim dtAusentismos As DataTable = TRABAJADOR.GetAusentismos
                     Dim mCriterio As String
