@@ -371,6 +371,7 @@ Partial Public Class CLS_PELRIRIO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_PELRIRIO.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
