@@ -961,4 +961,153 @@ Public Class Part009FormulasTests
         Assert.Equal(2500.0, C.Item("49Y").Total)
     End Sub
 
+    ''' <summary>
+    ''' PELDADOR (#64): captured leave, suspension and incapacity days reduce pay as the calculated ones do (2 days at
+    ''' 400 are -800), and the overpaid salary is written to its own concept 73, leaving transport (72) as it was.
+    ''' </summary>
+    <Fact>
+    Public Sub PeldadorCapturedLeaveDaysReducePayAndOverpaidSalaryKeepsItsConcept()
+        Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("06A 06C 02B 02C 02D DIPE DIASS DINCAP DIASM DIAST 72 73", "06A 06C 02B 02C 02D", "72 73")
+        For Each clave As String In {"06A", "06C", "02B", "02C", "02D", "73"}
+            C.Item(clave).Capturado = True
+            C.Item(clave).Cap1 = 2
+        Next
+        C.Item("72").Total = 50
+        Dim F As New CLS_PELDADOR
+
+        F.p_06A_PermisoSinGoce(T, New CLS_PERIODO, C)
+        F.p_06C_Suspension(T, New CLS_PERIODO, C)
+        F.p_07_IncapacidadGeneral(T, New CLS_PERIODO, C)
+        F.p_07B_IncapacidadMaternidad(T, New CLS_PERIODO, C)
+        F.p_07C_IncapacidadRiesgo(T, New CLS_PERIODO, C)
+        F.d_73_SUELDOPAGADODEMAS(T, New CLS_PERIODO, C, Nothing)
+
+        For Each clave As String In {"06A", "06C", "02B", "02C", "02D"}
+            Assert.Equal(-800.0, C.Item(clave).Total)
+        Next
+        Assert.Equal(800.0, C.Item("73").Total)
+        Assert.Equal(50.0, C.Item("72").Total)
+    End Sub
+
+    ''' <summary>
+    ''' PELDADOR and PELRIRIO (#64): two overtime rows of the same week are paid once, as one week, and a week marked
+    ''' truncated is not paid.
+    ''' </summary>
+    <Fact>
+    Public Sub PeldadorAndPelririoOvertimePaysEachWeekOnceAndSkipsTruncatedWeeks()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        For Each pelririo As Boolean In {False, True}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+            C.Item("17").AplicaUma = "NO"
+            C.Item("18").AplicaUma = "NO"
+            Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+            Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400}
+
+            If pelririo Then
+                Call New CLS_PELRIRIO().p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+            Else
+                Call New CLS_PELDADOR().p_10_HorasExtras(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+            End If
+
+            ' Week 2 alone: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
+            Assert.Equal(6.0, C.Item("10").Cap1)
+            Assert.Equal(600.0, C.Item("10").Total)
+            Assert.Equal(300.0, C.Item("EX10").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' PELDADOR's settlement (#64): an indemnity given in months pays 30 days a month whatever the seniority months
+    ''' hold, one given as an amount records its days at the daily wage, and an aguinaldo equal to the year's exempt cap
+    ''' (30 minimum wages of 100) is wholly exempt.
+    ''' </summary>
+    <Fact>
+    Public Sub PeldadorSettlementPaysTheIndemnityMonthsAndExemptsTheAguinaldoUpToTheCap()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32", "30 32", "")
+        C.Item("30").Capturado = True
+        C.Item("30").Cap1 = 3000
+        Dim F As New CLS_PELDADOR
+
+        F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.IndemnizacionMeses = 3, .AntiguedadMeses = 0})
+        Assert.Equal(90.0, C.Item("32").Cap1)
+        Assert.Equal(36000.0, C.Item("32").Total)
+        F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.AntiguedadMonto = 12000})
+        Assert.Equal(30.0, C.Item("32").Cap1)
+        Assert.Equal(12000.0, C.Item("32").Total)
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO)
+
+        Assert.Equal(3000.0, C.Item("30").Exento)
+        Assert.Equal(3000.0, C.Item("EX30").Total)
+        Assert.Equal(0.0, C.Item("30").Gravado)
+    End Sub
+
+    ''' <summary>
+    ''' PELDADOR and PELRIRIO (#64): a concept counts in the 2% payroll tax, the IETU base and social welfare only when
+    ''' its whole key is in the parameter's list: with "11" listed, concept 1 is left out.
+    ''' </summary>
+    <Fact>
+    Public Sub PeldadorAndPelririoMatchWholeKeysInConceptLists()
+        gPARAMS02.Conceptos2pSn = "11,"
+        gPARAMS02.ConceptosIETU = "11"
+        gPARAMS02.ConceptosPrevisionSocial = "11,"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        For Each pelririo As Boolean In {False, True}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("1 11 2%SN B2%N BIETU 49 EX49", "1 11", "")
+            C.Item("1").Total = 1000
+            C.Item("11").Total = 500
+
+            If pelririo Then
+                Dim F As New CLS_PELRIRIO
+                F.c_DOS_POR_CIENTO_SN_(Nothing, Nothing, C)
+                F.c_49_PREVISION_SOCIAL_(Nothing, Nothing, C)
+                Assert.Equal(500.0, C.Item("BIETU").Total)
+                Assert.Equal(500.0, C.Item("49").Total)
+            Else
+                Call New CLS_PELDADOR().c_DOS_POR_CIENTO_SN_(Nothing, Nothing, C)
+            End If
+
+            ' 2% of concept 11 alone.
+            Assert.Equal(10.0, C.Item("2%SN").Total, 2)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' PELDADOR and PELRIRIO (#64): the vacation provision looks up the completed years of service plus one, so a
+    ''' worker hired in December is still in year 1 the next January: 12 days a year, not 14, by 15 days at 400.
+    ''' </summary>
+    <Fact>
+    Public Sub PeldadorAndPelririoProvisionsLookUpCompletedYears()
+        Dim tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima"}
+            tipos.Columns.Add(columna)
+        Next
+        tipos.Rows.Add("S", "1", "12", "25")
+        tipos.Rows.Add("S", "2", "14", "25")
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim antes As Object = campo.GetValue(Nothing)
+        campo.SetValue(Nothing, tipos)
+        Try
+            Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoTrabajador = "S", .FechaIngreso = New Date(2023, 12, 15)}
+            Dim P As New CLS_PERIODO With {.FechaInicial = New Date(2024, 1, 1), .FechaFinal = New Date(2024, 1, 15), .Categoria = "QUINCENAL"}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("PVAC DVIG DICG DVAC DPEND DINCAP DIASM DIAST DAUS DNOM SEPD", "", "")
+            C.Item("DVIG").Total = 15
+            C.Item("DNOM").Total = 15
+
+            Call New CLS_PELDADOR().c_PVAC_ProvisionVacaciones(T, P, C)
+            Assert.Equal(197.26, C.Item("PVAC").Total, 2)
+            C.Item("PVAC").Total = 0
+            Call New CLS_PELRIRIO().c_PVAC_PROVISION_VACACIONES_(T, P, C)
+            Assert.Equal(197.26, C.Item("PVAC").Total, 2)
+        Finally
+            campo.SetValue(Nothing, antes)
+        End Try
+    End Sub
+
 End Class
