@@ -182,20 +182,19 @@ Public Class CLS_PELRELIA_fin
                             End If
 
                         ElseIf .Item("19").Cap1 <> 0 Then
-                            ' InStr matches substrings, so a code found anywhere inside the
-                            ' exclusion list string counts as listed, including inside a longer
-                            ' code.
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalTT, mTRABAJADOR.TipoTrabajador.Trim) <> 0 Then
+                            ' As in the payroll, a code counts as listed only as a whole
+                            ' comma-wrapped entry of the exclusion list.
+                            If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & mTRABAJADOR.TipoTrabajador.Trim & ",") <> 0 Then
                                 .Item("19").Capturado = False
                                 ' Leaving here clears the captured flag but does not reset the
                                 ' "19" total or its split.
                                 Exit Function
                             End If
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, mTRABAJADOR.ClaveDepartamento.Trim) <> 0 Then
+                            If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then
                                 .Item("19").Capturado = False
                                 Exit Function
                             End If
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, mTRABAJADOR.ClavePuesto.Trim) <> 0 Then
+                            If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
                                 .Item("19").Capturado = False
                                 Exit Function
                             End If
