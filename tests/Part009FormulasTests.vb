@@ -1110,4 +1110,112 @@ Public Class Part009FormulasTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' PELRELIA (#64): overtime pays only the weeks that are not truncated, each week judged by its own flag.
+    ''' </summary>
+    <Fact>
+    Public Sub PelreliaOvertimeSkipsTheTruncatedWeek()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 6})
+
+        Call New CLS_PELRELIA().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+    End Sub
+
+    ''' <summary>
+    ''' PELRELIA (#64): the concept lists of social welfare, the 2% payroll tax and IETU take a key only as a whole
+    ''' entry (key 1 is not in "21,"), and the social welfare exemption stops at the minimum wage times the days.
+    ''' </summary>
+    <Fact>
+    Public Sub PelreliaConceptListsMatchWholeKeysAndSocialWelfareIsCapped()
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.ConceptosPrevisionSocial = "21, 27,"
+        gPARAMS02.Conceptos2pSn = "21,"
+        gPARAMS02.ConceptosIETU = "21"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("1 21 27 49 EX49 DNOM DPEND 2%SN B2%N BIETU", "1 21 27", "")
+        C.Item("1").Total = 100
+        C.Item("21").Total = 1000
+        C.Item("27").Total = 800
+        C.Item("DNOM").Total = 15
+        Dim F As New CLS_PELRELIA
+
+        F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+        F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+
+        ' 49 sums 21 and 27; 15 days at 100 cap its exemption at 1500.
+        Assert.Equal(1800.0, C.Item("49").Total)
+        Assert.Equal(1500.0, C.Item("EX49").Total)
+        Assert.Equal(1000.0, C.Item("B2%N").Total)
+        Assert.Equal(20.0, C.Item("2%SN").Total)
+        Assert.Equal(1000.0, C.Item("BIETU").Total)
+    End Sub
+
+    ''' <summary>
+    ''' PELRELIA (#64): an exemption is never negative nor more than is paid. A vacation premium under the cap of 15
+    ''' minimum wages is wholly exempt and takes nothing off the taxed income, no premium exempts nothing, and fixed
+    ''' overtime gets no exemption once the other overtime has used the week's cap.
+    ''' </summary>
+    <Fact>
+    Public Sub PelreliaExemptionsAreNeverNegativeNorMoreThanPaid()
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.UMA_Diario = 100
+        Dim F As New CLS_PELRELIA
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 700}
+        For Each capturada As Boolean In {False, True}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN 20 20A", "21 20 20A", "")
+            C.Item("21").Capturado = True
+            C.Item("21").Cap2 = If(capturada, 0, 500)
+            C.Item("21").Cap3 = If(capturada, 500, 0)
+            If capturada Then
+                F.p_21_PRIMA_VACACIONAL_CAPTURADA_(T, New CLS_PERIODO, C, Nothing)
+            Else
+                F.p_21_PRIMA_VACACIONAL_(T, New CLS_PERIODO, C, Nothing)
+            End If
+            Assert.Equal(500.0, C.Item("EX21").Total)
+            Assert.Equal(0.0, C.Item("21").Gravado)
+            Assert.Equal(0.0, C.Item("PGR1").Total)
+        Next
+
+        gPARAMS02.TipoPrimaVacacional = "C"
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_(T, New CLS_PERIODO, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("EXEN").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+
+        ' 7 captured fixed hours at 700 / 7 x 2 = 1400; double hours already hold 600 of the cap of 500.
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        X.Item("10").Exento = 600
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 7
+        F.p_10C_HORAS_EXTRAS_FIJAS_(T, New CLS_PERIODO, X, Nothing)
+        Assert.Equal(0.0, X.Item("10C").Exento)
+        Assert.Equal(1400.0, X.Item("10C").Gravado)
+        Assert.Equal(0.0, X.Item("EXEN").Total)
+    End Sub
+
+    ''' <summary>
+    ''' PELRELIA (#64): with PagoVigencia NO the seventh day is a sixth of the payroll days, not of the days in force.
+    ''' </summary>
+    <Fact>
+    Public Sub PelreliaSeventhDayFollowsThePayrollDaysWithoutPayByValidity()
+        gPARAMS02.PagoVigencia = "NO"
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("SEPD DNOM DVIG DAUS DIASF DINCAP DIASM DIAST DIASO DIASP DIASR DIASS", "", "")
+        C.Item("DNOM").Total = 12
+        C.Item("DVIG").Total = 6
+
+        Call New CLS_PELRELIA().c_SEPD_SeptimoDia(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+
+        Assert.Equal(2.0, C.Item("SEPD").Total)
+    End Sub
+
 End Class
