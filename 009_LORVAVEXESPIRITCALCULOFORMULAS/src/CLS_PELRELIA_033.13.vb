@@ -417,9 +417,11 @@ Partial Public Class CLS_PELRELIA_033
         Dim gAntiguedad As Integer
         Try
             gCONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year boundaries crossed, so a hire in December
-            ' shows seniority 2 in January. The +1 makes the first calendar year look up row 1.
+            ' DateDiff by year counts calendar-year boundaries crossed, so one is taken off when
+            ' the last anniversary has not been reached by the period end. The +1 makes the
+            ' first year of service look up row 1.
             gAntiguedad = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
+            If gAntiguedad > 1 AndAlso DateAdd(DateInterval.Year, gAntiguedad - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then gAntiguedad -= 1
             ' antiguedad is matched as a quoted string. When no row matches, gAgui stays 0 and
             ' PROAG is set to 0.
             gFilas = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & gAntiguedad & "'")
@@ -452,6 +454,7 @@ Partial Public Class CLS_PELRELIA_033
             End If
 
             gAntiguedad = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
+            If gAntiguedad > 1 AndAlso DateAdd(DateInterval.Year, gAntiguedad - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then gAntiguedad -= 1
             gFilas = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & gAntiguedad & "'")
             If gFilas.Length > 0 Then
                 gRow = gFilas(0)
@@ -484,6 +487,7 @@ Partial Public Class CLS_PELRELIA_033
             End If
 
             gAntiguedad = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
+            If gAntiguedad > 1 AndAlso DateAdd(DateInterval.Year, gAntiguedad - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then gAntiguedad -= 1
             gFilas = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & gAntiguedad & "'")
             If gFilas.Length > 0 Then
                 gRow = gFilas(0)
@@ -508,6 +512,7 @@ Partial Public Class CLS_PELRELIA_033
         Try
             gCONCEPTOS = mCONCEPTOS
             gAntiguedad = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
+            If gAntiguedad > 1 AndAlso DateAdd(DateInterval.Year, gAntiguedad - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then gAntiguedad -= 1
             gFilas = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & gAntiguedad & "'")
             If gFilas.Length > 0 Then
                 gRow = gFilas(0)
