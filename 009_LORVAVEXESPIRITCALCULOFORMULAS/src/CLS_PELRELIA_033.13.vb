@@ -258,7 +258,7 @@ Partial Public Class CLS_PELRELIA_033
 
             'Para la provision del imss seguro cobro rcv y primas de trabajo consultar la siguiente tabla dbo.PorcentajeIMSS 
 
-            gFilas = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            gFilas = dbPORCIMSS.Select("FECHA<='" & gPERIODO.FechaFinal & "'", "FECHA DESC")
 
             If gFilas.Length > 0 Then
                 gRow = gFilas(0)
