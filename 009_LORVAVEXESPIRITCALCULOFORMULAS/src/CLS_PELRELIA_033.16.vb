@@ -29,9 +29,9 @@ Partial Public Class CLS_PELRELIA_033
                 End If
             End With
         Catch exp As Exception
-            ' The error is shown and not rethrown, so the sub returns normally and steps already
-            ' run keep their results.
+            ' The error is shown and passed on, so the caller does not keep the steps already run.
             MessageBox.Show("CLS_PELRELIA_033.ProcesarCalculoFondoAhorro : " & exp.Message)
+            Throw
         End Try
     End Sub
 
@@ -61,6 +61,7 @@ Partial Public Class CLS_PELRELIA_033
             End With
         Catch exp As Exception
             MessageBox.Show("CLS_PELRELIA_033.ProcesarCalculoPTU : " & exp.Message)
+            Throw
         End Try
     End Sub
 
@@ -96,6 +97,7 @@ Partial Public Class CLS_PELRELIA_033
             End If
         Catch exp As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & exp.Message)
+            Throw
         End Try
     End Sub
 
