@@ -1218,4 +1218,153 @@ Public Class Part009FormulasTests
         Assert.Equal(2.0, C.Item("SEPD").Total)
     End Sub
 
+    ''' <summary>
+    ''' PELRELIA_033 (#64): overtime pays only the weeks that are not truncated, and a holiday's exempt part is taken
+    ''' only up to what the week's budget (5 minimum wages of 100) still holds after the double hours.
+    ''' </summary>
+    <Fact>
+    Public Sub PelreliaOvertimeSkipsTruncatedWeeksAndKeepsTheHolidayInTheBudget()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 8, .FestivoActual = 2})
+
+        Call New CLS_PELRELIA_033().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone: 8 hours at 400 / 8 x 2 = 800, half (400) exempt, leaving 100 of the 500 for the 1600 holiday.
+        Assert.Equal(8.0, C.Item("10").Cap1)
+        Assert.Equal(800.0, C.Item("10").Total)
+        Assert.Equal(400.0, C.Item("10").Exento)
+        Assert.Equal(100.0, C.Item("17").Exento)
+        Assert.Equal(1500.0, C.Item("17").Gravado)
+        Assert.Equal(500.0, C.Item("EXEN").Total)
+    End Sub
+
+    ''' <summary>
+    ''' PELRELIA_033's settlement (CLS_PELRELIA_033_fin, #64): an indemnity given in months pays 30 days a month at the
+    ''' wage (F01) or at the rate in Cap3 (F05), the F03 indemnity pays 20 days a year, and the bonus of a leave in an
+    ''' earlier year counts from 1 January of the leave's year.
+    ''' </summary>
+    <Fact>
+    Public Sub PelreliaSettlementPaysIndemnityMonthsTwentyDaysAYearAndTheLeaveYearsBonus()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_PELRELIA_033_fin
+        For Each clave As String In {"F01", "F05"}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+            C.Item("32").Cap3 = 400
+            F.p_32_Indemnizacion(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3})
+            Assert.Equal(90.0, C.Item("32").Cap1)
+            Assert.Equal(36000.0, C.Item("32").Total)
+        Next
+
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9064", .SueldoDiario = 365, .Antiguedad = 2, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32A", "30 32A", "")
+        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, A, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 730})
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#})
+
+        ' 730 days are 2 years at 20 days; the whole of 2023 gives the 15 bonus days, 3000 of them exempt.
+        Assert.Equal(40.0, A.Item("32A").Cap1)
+        Assert.Equal(14600.0, A.Item("32A").Total)
+        Assert.Equal(15.0, A.Item("30").Cap1, 6)
+        Assert.Equal(5475.0, A.Item("30").Total, 6)
+        Assert.Equal(3000.0, A.Item("30").Exento)
+    End Sub
+
+    ''' <summary>
+    ''' PELRELIA_033 (#64): the weekly bonus of payroll type 6 takes its days factor by completed years (a December hire
+    ''' is in his first year in January), and a captured bonus is exempt only up to what the year's 30 minimum wages
+    ''' still leave.
+    ''' </summary>
+    <Fact>
+    Public Sub PelreliaWeeklyBonusUsesCompletedYearsAndTheYearsRemainingExemption()
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.PagoConfianza = False
+        Dim factores As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo"}
+            factores.Columns.Add(columna)
+        Next
+        factores.Rows.Add("T", "1", "15")
+        factores.Rows.Add("T", "2", "20")
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, factores)
+        Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "T", .FechaIngreso = #12/20/2023#}
+        Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/1/2024#, .FechaFinal = #1/7/2024#}
+        Dim anuales As CLS_COLLECTION_CONCEPTOS = Conceptos("EX30", "", "")
+        anuales.Item("EX30").AcumuladoAnual = 1000
+
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 DNOM DPEND", "30", "")
+        C.Item("DNOM").Total = 7
+        Call New CLS_PELRELIA_033().p_30_AGUINALDONOM_(T, P, C, anuales)
+        ' 15 / 365 x 7 days x 365.
+        Assert.Equal(105.0, C.Item("30").Total, 6)
+
+        C = Conceptos("30 EX30 DNOM DPEND", "30", "")
+        C.Item("30").Capturado = True
+        C.Item("30").Cap1 = 3000
+        Call New CLS_PELRELIA_033().p_30_AGUINALDONOM_(T, P, C, anuales)
+        Assert.Equal(2000.0, C.Item("30").Exento)
+        Assert.Equal(1000.0, C.Item("30").Gravado)
+        Assert.Equal(2000.0, C.Item("EX30").Total)
+    End Sub
+
+    ''' <summary>
+    ''' PELRELIA_033 (#64): fixed overtime is exempt only up to what concepts 10, 17 and 18 leave of the 5 minimum wages,
+    ''' and an anniversary vacation premium under its cap (15 minimum wages) is exempt as it is, with nothing taxable.
+    ''' </summary>
+    <Fact>
+    Public Sub PelreliaFixedOvertimeAndVacationPremiumStayWithinTheirExemptCaps()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        C.Item("10").Exento = 400
+        C.Item("10C").Capturado = True
+        C.Item("10C").Cap1 = 3
+
+        Call New CLS_PELRELIA_033().p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.SueldoDiario = 700}, New CLS_PERIODO, C, Nothing)
+
+        ' 3 hours at 700 / 7 x 2 = 600; half would be 300, but 400 of the 500 is already exempt.
+        Assert.Equal(600.0, C.Item("10C").Total)
+        Assert.Equal(100.0, C.Item("10C").Exento)
+        Assert.Equal(500.0, C.Item("10C").Gravado)
+
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = 400, .f_vaca = 12, .f_pvaca = 25}
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+
+        Call New CLS_PELRELIA_033().p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+
+        ' 12 x 400 x 25% = 1200, under 15 x 100.
+        Assert.Equal(1200.0, V.Item("21").Total)
+        Assert.Equal(1200.0, V.Item("21").Exento)
+        Assert.Equal(0.0, V.Item("21").Gravado)
+        Assert.Equal(1200.0, V.Item("EX21").Total)
+    End Sub
+
+    ''' <summary>
+    ''' PELRELIA_033 (#64): the payroll-tax, IETU and social-welfare lists name whole keys, so concept 10 does not count
+    ''' where only 110 is listed.
+    ''' </summary>
+    <Fact>
+    Public Sub PelreliaListedConceptsMatchTheWholeKey()
+        gPARAMS02.Conceptos2pSn = "110,"
+        gPARAMS02.ConceptosIETU = "110"
+        gPARAMS02.ConceptosPrevisionSocial = "110,"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 110 2%SN B2%N BIETU 49 EX49 DNOM DPEND", "10 110", "")
+        C.Item("10").Total = 500
+        C.Item("110").Total = 1000
+
+        Dim F As New CLS_PELRELIA_033
+        F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+        F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+
+        Assert.Equal(1000.0, C.Item("B2%N").Total)
+        Assert.Equal(20.0, C.Item("2%SN").Total)
+        Assert.Equal(1000.0, C.Item("BIETU").Total)
+        Assert.Equal(1000.0, C.Item("49").Total)
+    End Sub
+
 End Class
