@@ -341,10 +341,9 @@ Partial Public Class CLS_NORBEREX
                             .Item("30").Total = 0
                         End If
                     Else
-                        ' The start is January 1 of the current system year, not of the
-                        ' termination year. Day and month are both 01, so the date parses the same
-                        ' under any culture.
-                        Dim mAAIni As Date = CDate("01/01/" & DateTime.Now.Year.ToString)
+                        ' The start is January 1 of the termination year. Day and month are both 01,
+                        ' so the date parses the same under any culture.
+                        Dim mAAIni As Date = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                         '-- FECHA DE INICIO DE AÑO: 01/01/2020
                         '-- FECHA DE INGRESO DEL EMPLEADO: 07/03/2023
                         If mFINIQUITO.FechaIngreso >= mAAIni Then mAAIni = mTRAB.FechaIngreso
