@@ -364,8 +364,8 @@ Public Class CLS_PALLADIUM_fin
                 Else
                     Dim xfi As Date
                     ' Day and month are both 1, so this converts to 1 January whatever the
-                    ' culture's day/month order. The year is today's, not that of FechaBaja.
-                    xfi = "01/01/" & DateTime.Now.Year.ToString
+                    ' culture's day/month order. The year is that of FechaBaja.
+                    xfi = "01/01/" & mTRABAJADOR.FechaBaja.Year.ToString
                     ' Hires during the current year accrue only from the hire date.
                     If mTRABAJADOR.FechaIngreso >= xfi Then xfi = mTRABAJADOR.FechaIngreso
                     Dim dt As DataTable = mTRABAJADOR.GetAusentismos
