@@ -406,9 +406,9 @@ Public Class CLS_PELRELIA_fin
                         .Item("30").Total = 0
                     End If
                 ElseIf mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
-                    ' The start is 1 January of the year on the machine clock, not of the leave
-                    ' date. It moves to the hire date when the worker joined after that day.
-                    Dim mSegunAnualidad As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                    ' The start is 1 January of the leave date's year. It moves to the hire date
+                    ' when the worker joined after that day.
+                    Dim mSegunAnualidad As Date = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                     If mFINIQUITO.FechaIngreso >= mSegunAnualidad Then
                         mSegunAnualidad = mFINIQUITO.FechaIngreso
                     End If
