@@ -375,16 +375,16 @@ Public Class CLS_PELRIRIO_fin
                     End If
 
                     Dim mDescansoA As Integer
-                    ' Days run from the start date to the leaving date, counting both ends, minus
-                    ' absences of types F, P, X and S.
-                    mDescansoA = DateDiff(DateInterval.Day, dFechaIni, mFINIQUITO.FechaBaja) + 1
+                    ' Days run from the start date to the leaving date, minus absences of types F,
+                    ' P, X and S.
+                    mDescansoA = DateDiff(DateInterval.Day, dFechaIni, mFINIQUITO.FechaBaja)
                     mDescansoA = mDescansoA - mCuentaAusentismo
-                    ' Leaving before the start date gives 0 days; otherwise one more day is added.
+                    ' Leaving before the start date gives 0 days; otherwise the last day is added.
                     If mFINIQUITO.FechaBaja >= dFechaIni Then mDescansoA = mDescansoA + 1 Else mDescansoA = 0
 
-                    ' Example: 1 Jan to 31 Mar is 90 days; with 2 absences that is 88, plus 1
-                    ' gives 89. At 15 bonus days a year, 15 / 365 × 89 = 3.66 days, and at a daily
-                    ' wage of 400 that is 1463.01.
+                    ' Example: 1 Jan to 31 Mar is 89 days apart; with 2 absences that is 87, plus
+                    ' the last day 88. At 15 bonus days a year, 15 / 365 × 88 = 3.62 days, and at a
+                    ' daily wage of 400 that is 1446.58.
                     Dim dAguinal As Double = TRABAJADOR.PrestacionAguinaldo / 365
                     Dim mDiasProporcion As Integer = mDescansoA
                     Dim mTotal As Double = dAguinal * mDiasProporcion * TRABAJADOR.SueldoDiario
