@@ -1367,4 +1367,31 @@ Public Class Part009FormulasTests
         Assert.Equal(1000.0, C.Item("49").Total)
     End Sub
 
+    ''' <summary>
+    ''' NORBEREX, PALLADIUM, PELBENEX, PELRELIA and PELRIRIO (#64): a settlement's proportional aguinaldo runs from 1 January of
+    ''' the leave year, whatever today's year, and counts the leave day once.
+    ''' </summary>
+    <Fact>
+    Public Sub SettlementAguinaldoRunsOverTheLeaveYear()
+        ConTablas(
+            Sub()
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1",
+                                                   .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
+                Dim F As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja}
+                For Each Calcula As Action(Of CLS_COLLECTION_CONCEPTOS) In {
+                        Sub(C) Call New CLS_NORBEREX().p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), F),
+                        Sub(C) Call New CLS_PALLADIUM_fin().p_30_AGUINALDO_(T, New CLS_PERIODO, C),
+                        Sub(C) Call New CLS_PELBENEX_fin().p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), F),
+                        Sub(C) Call New CLS_PELRELIA_fin().p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), F),
+                        Sub(C) Call New CLS_PELRIRIO_fin().p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), F)}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR1 PGR2 EXEN", "30", "")
+                    Calcula(C)
+
+                    ' 73 days of 15 / 365 = 3 days at 400.
+                    Assert.Equal(1200.0, C.Item("30").Total, 6)
+                Next
+            End Sub)
+    End Sub
+
 End Class
