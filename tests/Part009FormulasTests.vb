@@ -599,11 +599,12 @@ Public Class Part009FormulasTests
         Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C EXEN", "10 11 17 18 10C", "")
         Dim H As New CLS_TIEMPoEXTRA_COLLECTION
         H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
-        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 6})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
 
         Call New CLS_NOMINA_BASE().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
 
-        ' Week 2 alone: 6 hours at 400 / 8 x 2 = 600.
+        ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600.
         Assert.Equal(6.0, C.Item("10").Cap1)
         Assert.Equal(600.0, C.Item("10").Total)
     End Sub
@@ -779,7 +780,7 @@ Public Class Part009FormulasTests
 
     ''' <summary>
     ''' NORBEREX (#64): a week of overtime marked truncated is not paid, whichever week it is; the other week's 6 double
-    ''' hours at 400 / 8 x 2 are, half exempt under 5 minimum wages.
+    ''' hours at 400 / 8 x 2 are, once for its two rows, half exempt under 5 minimum wages.
     ''' </summary>
     <Fact>
     Public Sub NorberexOvertimeSkipsTheTruncatedWeek()
@@ -792,8 +793,9 @@ Public Class Part009FormulasTests
             GetType(CLS_TRABAJADOR).GetField("_kardex", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(T, kardex)
             Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
             Dim H As New CLS_TIEMPoEXTRA_COLLECTION
-            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = If(trunca = 1, 3, 6), .IsSemanaTrunca = trunca = 1})
-            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = If(trunca = 2, 3, 6), .IsSemanaTrunca = trunca = 2})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = trunca = 1})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = If(trunca = 1, 2, 1), .HorasExtraActuales = 3})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = trunca = 2})
 
             Call New CLS_NORBEREX().p_10_HorasExtras(T, New CLS_PERIODO, C, H)
 
@@ -843,11 +845,12 @@ Public Class Part009FormulasTests
         Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 15 17 EX17 18 EX18 HRSEX HRSTR PGR1 EXEN", "10 10C 11 17 18", "")
         Dim H As New CLS_TIEMPoEXTRA_COLLECTION
         H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
-        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 6})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
 
         Call New CLS_OBMEVAN().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
 
-        ' Week 2 alone: 6 hours at 400 / 8 x 2 = 600.
+        ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600.
         Assert.Equal(6.0, C.Item("10").Cap1)
         Assert.Equal(600.0, C.Item("10").Total)
     End Sub
@@ -1120,11 +1123,12 @@ Public Class Part009FormulasTests
         Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
         Dim H As New CLS_TIEMPoEXTRA_COLLECTION
         H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
-        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 6})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
 
         Call New CLS_PELRELIA().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
 
-        ' Week 2 alone: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
+        ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
         Assert.Equal(6.0, C.Item("10").Cap1)
         Assert.Equal(600.0, C.Item("10").Total)
         Assert.Equal(300.0, C.Item("EX10").Total)
@@ -1229,11 +1233,12 @@ Public Class Part009FormulasTests
         Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
         Dim H As New CLS_TIEMPoEXTRA_COLLECTION
         H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
-        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 8, .FestivoActual = 2})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4, .FestivoActual = 2})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
 
         Call New CLS_PELRELIA_033().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
 
-        ' Week 2 alone: 8 hours at 400 / 8 x 2 = 800, half (400) exempt, leaving 100 of the 500 for the 1600 holiday.
+        ' Week 2 alone, once for its two rows: 8 hours at 400 / 8 x 2 = 800, half (400) exempt, leaving 100 of the 500 for the 1600 holiday.
         Assert.Equal(8.0, C.Item("10").Cap1)
         Assert.Equal(800.0, C.Item("10").Total)
         Assert.Equal(400.0, C.Item("10").Exento)
