@@ -204,11 +204,11 @@ Partial Public Class CLS_PELBENEX : Implements I_FORMULARIO
       mCONCEPTOS("B2%N").Total = 0
       mCONCEPTOS("BIETU").Total = 0
       For Each Concepto In mCONCEPTOS
-        ' A comma is appended so the key is looked up as a list entry. Every key in Conceptos2pSn
-        ' must be followed by a comma.
+        ' The key is looked up between commas as a whole list entry, so "1," does not match "51,".
+        ' Every key in Conceptos2pSn must be followed by a comma.
         TEMPORAL = Concepto.Clave.Trim + ","
         'SE AGREGA Concepto.Totaliza. 06 JUN 07
-        If InStr(gPARAMS02.Conceptos2pSn, TEMPORAL) And Concepto.TipoConcepto.Trim = "P" And Concepto.Total <> 0 And Concepto.Totaliza() Then
+        If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & TEMPORAL) And Concepto.TipoConcepto.Trim = "P" And Concepto.Total <> 0 And Concepto.Totaliza() Then
           mCONCEPTOS("2%SN").Total += Concepto.Total * gPARAMS02._2PorcientoSobreNomina
           mCONCEPTOS("B2%N").Total += Concepto.Total
         End If
