@@ -167,8 +167,7 @@ Partial Public Class CLS_PELBENEX
             ' ------------------------------------------------
             mISPTtmp = mConc("IMP1").Total - mConc("CRED").Total
 
-            ' A net of exactly zero enters neither branch, so 51 and 51A keep whatever totals
-            ' they already held.
+            ' A net of exactly zero sets both 51 and 51A to zero.
             If mISPTtmp > 0 Then
                 If mPeri.IsMesFin Then
                     '   ANTICIPO DE DIAS ASIMILADOS
@@ -219,6 +218,9 @@ Partial Public Class CLS_PELBENEX
                 mConc("51").Total = 0
                 ' 51A keeps the negative sign of the net amount.
                 mConc("51A").Total = mISPTtmp
+            Else
+                mConc("51").Total = 0
+                mConc("51A").Total = 0
             End If
 
             '   CAPTURA DIRECTA DE ISPT 01
