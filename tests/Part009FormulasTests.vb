@@ -1399,4 +1399,141 @@ Public Class Part009FormulasTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' PELBENEX's settlement (CLS_PELBENEX_fin, #64): an indemnity given in months pays 30 days a month, at the daily wage
+    ''' or, for F05, at the rate in Cap3; the savings box pays the balance of its deduction 64; a premium captured as a
+    ''' percentage alone applies it to the vacation days accrued in 20A; uncaptured vouchers are the wage by the net days
+    ''' by the voucher factor, under the month's exempt cap.
+    ''' </summary>
+    <Fact>
+    Public Sub PelbenexSettlementPaysIndemnityMonthsSavingsBoxPremiumAndVouchers()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        ' The voucher factor has no row in the sample's parameters, so it is put back for the runs that load them.
+        Dim factor As Double = gPARAMS02.ValesDespensaCp
+        gPARAMS02.ValesDespensaCp = 0.1
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .TipoTrabajador = "C"}
+        Dim F As New CLS_PELBENEX_fin
+        For Each clave As String In {"F01", "F05"}
+            Dim C32 As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+            C32.Item("32").Cap3 = 400
+            F.p_32_Indemnizacion(T, New CLS_PERIODO, C32, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 0})
+            Assert.Equal(90.0, C32.Item("32").Cap1)
+            Assert.Equal(36000.0, C32.Item("32").Total)
+        Next
+
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20A 21 EX21 49Y 45 49 EX49 DVIG DFXV DPEND DIASC DINCAP DIASF DIASJ DIASM DIAST DIASP DIASR DIASS DIASX", "20A 21 49Y 45 49", "")
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Nothing, S)
+        Assert.Equal(1500.0, C.Item("49Y").Total)
+
+        C.Item("20A").Cap1 = 10
+        C.Item("21").Capturado = True
+        C.Item("21").Cap2 = 50
+        F.p_21_PRIMA_VACACIONAL_FIN_(T, New CLS_PERIODO, C, Nothing, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01"})
+        ' 10 days at 400, at 50%.
+        Assert.Equal(2000.0, C.Item("21").Total)
+
+        C.Item("DVIG").Total = 15
+        F.p_45_ValesDespensa_FIN(T, New CLS_PERIODO With {.FechaInicial = New Date(2024, 1, 1)}, C, Nothing, S, Nothing)
+        ' 400 x 15 x 0.1 = 600, under 3040 / 31 x 15 = 1471, all exempt.
+        gPARAMS02.ValesDespensaCp = factor
+        Assert.Equal(600.0, C.Item("45").Total)
+        Assert.Equal(600.0, C.Item("45").Exento)
+    End Sub
+
+    ''' <summary>
+    ''' PELBENEX (#64): overtime skips a week marked truncated, and a week with no rest day keeps its exempt budget for
+    ''' fixed overtime though an earlier week paid a rest day.
+    ''' </summary>
+    <Fact>
+    Public Sub PelbenexOvertimeSkipsTruncatedWeeksAndKeepsTheBudgetForFixedHours()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .DescansoActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtra_fijas = 7})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+
+        Call New CLS_PELBENEX().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C, H)
+
+        Assert.Equal(0.0, C.Item("10").Cap1)
+        Assert.Equal(0.0, C.Item("10").Total)
+        ' The rest day pays 800, half exempt; week 2's fixed hours pay 400 / 7 x 2 x 7 = 800, half exempt.
+        Assert.Equal(400.0, C.Item("18").Exento)
+        Assert.Equal(800.0, C.Item("10C").Total)
+        Assert.Equal(400.0, C.Item("10C").Exento)
+    End Sub
+
+    ''' <summary>
+    ''' PELBENEX (#64): a vacation amount captured without days is paid, and so is a premium amount; with the year's
+    ''' exempt cap spent, the whole premium is taxable in PGR1.
+    ''' </summary>
+    <Fact>
+    Public Sub PelbenexPaysCapturedVacationAndPremiumAmounts()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20 DVAC PGR1 21 EX21 DPVA", "20 21", "")
+        C.Item("20").Capturado = True
+        C.Item("20").Cap2 = 1500
+        C.Item("21").Capturado = True
+        C.Item("21").Cap3 = 700
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("EX21", "", "")
+        A.Item("EX21").AcumuladoAnual = 1500
+        Dim F As New CLS_PELBENEX
+
+        F.p_20_VACACIONES_(T, New CLS_PERIODO, C)
+        F.p_21_PRIMA_VACACIONAL_(T, New CLS_PERIODO, C, A)
+
+        Assert.Equal(1500.0, C.Item("20").Total)
+        Assert.Equal(700.0, C.Item("21").Total)
+        Assert.Equal(0.0, C.Item("21").Exento)
+        Assert.Equal(2200.0, C.Item("PGR1").Total)
+    End Sub
+
+    ''' <summary>
+    ''' PELBENEX (#64): keys are looked up whole. A blank position key earns no productivity incentive, and a perception
+    ''' with key 1 is neither social welfare nor in the 2% payroll tax when only 51 is listed.
+    ''' </summary>
+    <Fact>
+    Public Sub PelbenexMatchesWholeKeysOnly()
+        ' Both lists have no row in the sample's parameters, so they are put back for the runs that load them.
+        Dim prevision As String = gPARAMS02.ConceptosPrevisionSocial, dosPorCiento As String = gPARAMS02.Conceptos2pSn
+        gPARAMS02.ConceptosPrevisionSocial = "51,"
+        gPARAMS02.Conceptos2pSn = "51,"
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND DIASC 06 PGR1 1 DNOM 49 EX49 45 2%SN B2%N BIETU", "06 1", "")
+        C.Item("DVIG").Total = 15
+        C.Item("1").Total = 100
+        Dim F As New CLS_PELBENEX
+
+        F.p_06_IncentivoProductividad(New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoFactor = "SA", .ClavePuesto = ""}, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+        F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+        F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+        gPARAMS02.ConceptosPrevisionSocial = prevision
+        gPARAMS02.Conceptos2pSn = dosPorCiento
+
+        Assert.Equal(0.0, C.Item("06").Total)
+        Assert.Equal(0.0, C.Item("49").Total)
+        Assert.Equal(0.0, C.Item("B2%N").Total)
+    End Sub
+
+    ''' <summary>
+    ''' PELBENEX (#64): a fixed-quota INFONAVIT credit starting inside the period charges twice the quota over the
+    ''' bimester's days for the days from its start, once.
+    ''' </summary>
+    <Fact>
+    Public Sub PelbenexInfonavitChargesTheStartingQuotaOnce()
+        Dim P As New CLS_PERIODO With {.FechaInicial = New Date(2024, 1, 1), .FechaFinal = New Date(2024, 1, 15), .Dias = 15, .Dias_Bim = 60}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DVIG DVAC DIASC DPEND SEPD DFXV DIASZ", "", "56")
+        C.Item("DVIG").Total = 15
+
+        Call New CLS_PELBENEX().d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.Clave = "1001", .TipoCredito = 2, .ValorCredito = 900, .FechaIniciaCredito = New Date(2024, 1, 5)}, P, C, Nothing, Nothing, Nothing)
+
+        ' 900 x 2 / 60 x 10 days from the 5th to the 15th.
+        Assert.Equal(300.0, C.Item("56").Total, 2)
+    End Sub
+
 End Class
