@@ -1454,14 +1454,15 @@ Public Class Part009FormulasTests
         Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
         Dim H As New CLS_TIEMPoEXTRA_COLLECTION
         H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .DescansoActuales = 1})
-        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtra_fijas = 7})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtra_fijas = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtra_fijas = 3})
         H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
 
         Call New CLS_PELBENEX().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C, H)
 
         Assert.Equal(0.0, C.Item("10").Cap1)
         Assert.Equal(0.0, C.Item("10").Total)
-        ' The rest day pays 800, half exempt; week 2's fixed hours pay 400 / 7 x 2 x 7 = 800, half exempt.
+        ' The rest day pays 800, half exempt; week 2's fixed hours, once for its two rows, pay 400 / 7 x 2 x 7 = 800, half exempt.
         Assert.Equal(400.0, C.Item("18").Exento)
         Assert.Equal(800.0, C.Item("10C").Total)
         Assert.Equal(400.0, C.Item("10C").Exento)
