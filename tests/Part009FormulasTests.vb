@@ -590,23 +590,27 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' NOMINA_BASE (#64): a week of overtime marked truncated is not paid; the week after it is.
+    ''' NOMINA_BASE, OBMEVAN and PELRELIA (#64): a week of overtime marked truncated is not paid, each week judged by its
+    ''' own flag, and a week given in two rows is paid once.
     ''' </summary>
     <Fact>
-    Public Sub NominaBaseOvertimeSkipsTruncatedWeeks()
+    Public Sub OvertimeSkipsTruncatedWeeksAndPaysAWeekInTwoRowsOnce()
         gPARAMS02.UMA_Diario = 100
         gPARAMS02.SalarioMinimoDf = 100
-        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C EXEN", "10 11 17 18 10C", "")
-        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
-        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
-        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
-        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        For Each Formula As Object In {New CLS_NOMINA_BASE, New CLS_OBMEVAN, New CLS_PELRELIA}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 15 17 EX17 18 EX18 HRSEX HRSTR PGR1 EXEN", "10 10C 11 17 18", "")
+            Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
 
-        Call New CLS_NOMINA_BASE().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+            Formula.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
 
-        ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600.
-        Assert.Equal(6.0, C.Item("10").Cap1)
-        Assert.Equal(600.0, C.Item("10").Total)
+            ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
+            Assert.Equal(6.0, C.Item("10").Cap1)
+            Assert.Equal(600.0, C.Item("10").Total)
+            Assert.Equal(300.0, C.Item("EX10").Total)
+        Next
     End Sub
 
     ''' <summary>
@@ -832,27 +836,6 @@ Public Class Part009FormulasTests
         Assert.Equal(300.0, C.Item("11").Total)
         Assert.Equal(500.0, C.Item("29").Gravado)
         Assert.Equal(30.0, C.Item("61").Total)
-    End Sub
-
-    ''' <summary>
-    ''' OBMEVAN (#64): a week of overtime marked truncated is not paid, whatever the flag of the last week; the other week
-    ''' pays its double hours.
-    ''' </summary>
-    <Fact>
-    Public Sub ObmevanOvertimeSkipsTheTruncatedWeek()
-        gPARAMS02.UMA_Diario = 100
-        gPARAMS02.SalarioMinimoDf = 100
-        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 15 17 EX17 18 EX18 HRSEX HRSTR PGR1 EXEN", "10 10C 11 17 18", "")
-        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
-        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
-        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
-        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
-
-        Call New CLS_OBMEVAN().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
-
-        ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600.
-        Assert.Equal(6.0, C.Item("10").Cap1)
-        Assert.Equal(600.0, C.Item("10").Total)
     End Sub
 
     ''' <summary>
@@ -1111,27 +1094,6 @@ Public Class Part009FormulasTests
         Finally
             campo.SetValue(Nothing, antes)
         End Try
-    End Sub
-
-    ''' <summary>
-    ''' PELRELIA (#64): overtime pays only the weeks that are not truncated, each week judged by its own flag.
-    ''' </summary>
-    <Fact>
-    Public Sub PelreliaOvertimeSkipsTheTruncatedWeek()
-        gPARAMS02.UMA_Diario = 100
-        gPARAMS02.SalarioMinimoDf = 100
-        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
-        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
-        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
-        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
-        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
-
-        Call New CLS_PELRELIA().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
-
-        ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
-        Assert.Equal(6.0, C.Item("10").Cap1)
-        Assert.Equal(600.0, C.Item("10").Total)
-        Assert.Equal(300.0, C.Item("EX10").Total)
     End Sub
 
     ''' <summary>
