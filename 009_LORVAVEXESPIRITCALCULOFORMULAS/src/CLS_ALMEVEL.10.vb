@@ -150,7 +150,7 @@ Partial Public Class CLS_ALMEVEL
             ' Seniority counts completed years up to the period end. The
             ' +1 makes the first year 1. For example, hired in December with a period ending the
             ' next January gives 0 + 1 = 1.
-            antiguedad = AntiguedadCumplida(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim rtipotrabajador As DataRow, rts() As DataRow
             Dim dvac As Integer, pprima As Double
@@ -185,7 +185,7 @@ Public Function c_AGUI_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc
         Try
             Periodo = mPERIODO
             CONCEPTOS = mCONCEPTOS
-            antiguedad = AntiguedadCumplida(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim rtipotrabajador As DataRow, rts() As DataRow
             Dim dvac As Integer, pprima As Double
@@ -228,7 +228,7 @@ Public Function c_AGUI_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc
         Try
             Periodo = mPERIODO
             CONCEPTOS = mCONCEPTOS
-            antiguedad = AntiguedadCumplida(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             'BUSCO LOS DIAS DE VACACIONES
 
             strQuery = "CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & antiguedad & "'"
@@ -269,7 +269,7 @@ Public Function c_PROPV_PROVISION_PRIMA_VACACIONES_(ByVal mTRABAJADOR As CLS_TRA
         Try
             Periodo = mPERIODO
             CONCEPTOS = mCONCEPTOS
-            antiguedad = AntiguedadCumplida(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             'BUSCO LOS DIAS DE VACACIONES
 
             strQuery = "CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & antiguedad & "'"
@@ -571,12 +571,6 @@ Public Function c_DOS_POR_CIENTO_SN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
             MessageBox.Show("c_DOS_POR_CIENTO_SN_ : " & ex.Message)
         End Try
 
-    End Function
-
-    Private Function AntiguedadCumplida(ByVal ingreso As Date, ByVal fecha As Date) As Integer
-        Dim anios As Integer = DateDiff(DateInterval.Year, ingreso, fecha)
-        If fecha < ingreso.AddYears(anios) Then anios -= 1
-        Return anios
     End Function
 
 End Class

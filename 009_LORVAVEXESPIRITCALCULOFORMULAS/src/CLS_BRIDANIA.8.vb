@@ -578,11 +578,5 @@ Partial Public Class CLS_BRIDANIA
         End Try
     End Function
 
-    Private Function AniosCumplidos(ByVal dIngreso As DateTime, ByVal dFinal As DateTime) As Integer
-        Dim n As Integer = CInt(DateDiff(DateInterval.Year, dIngreso, dFinal))
-        If dIngreso.AddYears(n) > dFinal Then n -= 1
-        Return n
-    End Function
-
 
 End Class

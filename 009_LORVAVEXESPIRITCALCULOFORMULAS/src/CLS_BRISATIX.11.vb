@@ -543,10 +543,4 @@ Partial Public Class CLS_BRISATIX
         End Try
     End Function
 
-    Private Function AniosCumplidos(ByVal dIngreso As DateTime, ByVal dFinal As DateTime) As Integer
-        Dim n As Integer = CInt(DateDiff(DateInterval.Year, dIngreso, dFinal))
-        If dIngreso.AddYears(n) > dFinal Then n -= 1
-        Return n
-    End Function
-
 End Class

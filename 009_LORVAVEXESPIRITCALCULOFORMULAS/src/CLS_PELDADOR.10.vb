@@ -37,7 +37,7 @@ Partial Public Class CLS_PELDADOR
             Else 'Si no fué capturado {->
                 ' Seniority is the number of completed years plus one. A worker hired in December
                 ' whose period ends the next January gets 0 + 1 = 1. Within the first year the value is 1.
-                Dim antiguedad As Integer = AntiguedadAnios(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal)
+                Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim calculo As Double
                 ' antiguedad is matched as a quoted string together with the trimmed worker type.
                 ' If no row matches, calculo stays 0, so the provision becomes 0.
@@ -80,7 +80,7 @@ Partial Public Class CLS_PELDADOR
                 End If
                 'Si fué capturado }
             Else 'Si no fué capturado {->
-                Dim antiguedad As Integer = AntiguedadAnios(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal)
+                Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim calculo As Double
                 Dim registros_integracion As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & antiguedad & "'")
                 If registros_integracion.Length > 0 Then
@@ -464,11 +464,5 @@ Partial Public Class CLS_PELDADOR
             MessageBox.Show("fnAplicaPercepciones : " & ex.Message)
         End Try
     End Sub
-
-    Private Function AntiguedadAnios(ByVal ingreso As Date, ByVal fechaFinal As Date) As Integer
-        Dim anios As Integer = CInt(DateDiff(DateInterval.Year, ingreso, fechaFinal))
-        If ingreso.AddYears(anios) > fechaFinal Then anios -= 1
-        Return anios + 1
-    End Function
 
 End Class

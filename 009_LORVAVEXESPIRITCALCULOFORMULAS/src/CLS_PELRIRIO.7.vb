@@ -221,7 +221,7 @@ Partial Public Class CLS_PELRIRIO
 
             ' Seniority counts completed years of service up to the period end, plus one. A
             ' worker hired on Dec 31 has seniority 1 until the next Dec 31.
-            Dim antiguedad As Integer = fnAniosCumplidos(mTRABAJADOR.FechaIngreso,
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso,
                                                  mPERIODO.FechaFinal) + 1
 
             Dim dbTIPOSINTEGRACIONNew As System.Data.DataRow()
@@ -245,12 +245,6 @@ Partial Public Class CLS_PELRIRIO
             MessageBox.Show("c_AGUI_PROVISION_AGUINALDO_() : " & ex.Message)
         End Try
     End Function
-
-    Private Function fnAniosCumplidos(ByVal mDesde As Date, ByVal mHasta As Date) As Integer
-        Dim anios As Integer = mHasta.Year - mDesde.Year
-        If mDesde.AddYears(anios) > mHasta Then anios -= 1
-        Return anios
-    End Function
 #End Region
 
 #Region "PROVISION DE VACACIONES"
@@ -272,7 +266,7 @@ Partial Public Class CLS_PELRIRIO
 
             Dim dias_vacaciones As Double
 
-            Dim antiguedad As Integer = fnAniosCumplidos(mTRABAJADOR.FechaIngreso,
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso,
                                                  mPERIODO.FechaFinal) + 1
 
             Dim dbTIPOSINTEGRACIONNew As System.Data.DataRow()
@@ -336,7 +330,7 @@ Partial Public Class CLS_PELRIRIO
             'PARA SABER SI ES QUINCENA 1 O 2
             Dim SF_Factor As Integer = IIf(Mid(Periodo.Categoria, 1, 1) = "S", 1, 0)
 
-            Dim antiguedad As Integer = fnAniosCumplidos(mTRABAJADOR.FechaIngreso,
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso,
                                                  mPERIODO.FechaFinal) + 1
 
 

@@ -2165,5 +2165,12 @@ Public Module MOD_FUNCIONES
     End Function
 
 
+    ''' <summary>The whole years from one date to another: an anniversary after the second date is not counted.</summary>
+    Public Function AniosCumplidos(ByVal dIngreso As Date, ByVal dFinal As Date) As Integer
+        Dim n As Integer = CInt(DateDiff(DateInterval.Year, dIngreso, dFinal))
+        If dIngreso.AddYears(n) > dFinal Then n -= 1
+        Return n
+    End Function
+
 End Module
 End Namespace
