@@ -70,8 +70,9 @@ Partial Public Class CLS_PELRIRIO
 
         Catch ex As Exception
             ' An exception stops the loop. Concepts already handled keep their new values, and the
-            ' caller is not told of the failure.
+            ' exception is passed on to the caller.
             MessageBox.Show("fnAplicaSaldoSyDeducciones : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -104,14 +105,14 @@ Partial Public Class CLS_PELRIRIO
         Else
             feccad = CStr(dia) + "/" + CStr(mes) + "/" + DateTime.Now.Year.ToString()
         End If
-        ' The text is built day/month/year and read with the current culture, so a day-first
-        ' culture is assumed.
-        FecRes = Convert.ToDateTime(feccad)
+        ' The text is built day/month/year and read as day/month/year whatever the current
+        ' culture.
+        FecRes = DateTime.ParseExact(feccad, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         dif = CInt(DateDiff(DateInterval.Day, FecRes, DateTime.Now))
-        ' This year's date is used only when a positive number of days separates it from now.
+        ' This year's date is used when it falls today or earlier.
         ' Otherwise the same month and day of the previous year is returned. Example: hire date
         ' 15/03/2010. On 10/06/2024 the result is 15/03/2024; on 01/02/2024 it is 15/03/2023.
-        If dif > 0 Then
+        If dif >= 0 Then
             UltimoAniv = FecRes
         Else
             If mes = 2 And dia = 29 Then
@@ -125,7 +126,7 @@ Partial Public Class CLS_PELRIRIO
             Else
                 feccad = CStr(dia) + "/" + CStr(mes) + "/" + CStr(DateTime.Now.Year - 1)
             End If
-            UltimoAniv = Convert.ToDateTime(feccad)
+            UltimoAniv = DateTime.ParseExact(feccad, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
         Return UltimoAniv
     End Function
