@@ -90,7 +90,7 @@ Partial Public Class CLS_PELRIRIO
 						' Daily rate times projected month days. With PGR1 = 3000, 15 days this
 						' period, none before and DiasProyecta = 30.4, the base is 3000 / 15 *
 						' 30.4 = 6080.
-						Resultado = .Item("PGR1").Total / ImpuestoTotal * GravadoMes
+						Resultado = (.Item("PGR1").Total + mANU("PGR1").AcumuladoMensual) / ImpuestoTotal * GravadoMes
 					End If
 
 					' A captured PGR1 replaces the base after projection, so the captured figure
