@@ -71,10 +71,11 @@ Partial Public Class CLS_PM_BAQ
                         tmpTiempoExtra.HorasExtraAnteriores += x_THE.HorasExtraAnteriores
                         tmpTiempoExtra.HorasExtraTotales += x_THE.HorasExtraTotales
                         tmpTiempoExtra.HorasExtra_fijas += x_THE.HorasExtra_fijas
+                        tmpTiempoExtra.IsSemanaTrunca = tmpTiempoExtra.IsSemanaTrunca Or x_THE.IsSemanaTrunca
 
                         tmpTiempoExtra.ClavePeriodo = x_THE.ClavePeriodo
                         tmpTiempoExtra.Semana = x_THE.Semana
-                        xTIEMPoEXTRA.Add(tmpTiempoExtra)
+                        If Not xTIEMPoEXTRA.Contains(tmpTiempoExtra) Then xTIEMPoEXTRA.Add(tmpTiempoExtra)
                         SemanaAnterior = x_THE.Semana
 
                     Next
@@ -111,9 +112,8 @@ Partial Public Class CLS_PM_BAQ
                         Horas = Horas - HORAS_DOBLES
                         Horas = IIf(Horas <= 0, 0, Horas)
 
-                        ' tmpTiempoExtra still holds the last entry built by the grouping
-                        ' loop, so this flag has the same value on every pass.
-                        If Not tmpTiempoExtra.IsSemanaTrunca Then
+                        ' Each grouped entry is checked against its own truncated-week flag.
+                        If Not x_THE.IsSemanaTrunca Then
                             Dim matrizHrsDblsEx() As Double
                             matrizHrsDblsEx = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, HORAS_DOBLES, _
                                                                       0, DIAS, HoraDoble_ACUM, .Item("10").Exento_UMA)
@@ -218,10 +218,9 @@ Partial Public Class CLS_PM_BAQ
                                 .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                                 HoraTriple = HoraTriple - matrizDescans(1)
                                 HoraTriple = IIf(HoraTriple <= 0, 0, HoraTriple)
-                            ' Also matches when this week's rest day exemption is zero but
-                            ' concept 18 already has a total. In that case the remaining
-                            ' budget is cleared, so fixed overtime gets no exemption.
-                            ElseIf .Item("18").Total <> 0 And Cantidad_Descanso >= 0 Then
+                            ' Matches when this week has a rest day exemption but no budget
+                            ' is left. The budget stays cleared.
+                            ElseIf .Item("18").Total <> 0 And Cantidad_Descanso > 0 Then
                                 .Item("EX18").Total += 0
                                 .Item("18").Exento += 0
                                 .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
@@ -252,7 +251,7 @@ Partial Public Class CLS_PM_BAQ
                                 .Item("EX10").Total += matrizHrsExtraFijas(1)
                                 .Item("10C").Exento += matrizHrsExtraFijas(1)
                                 .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
-                                HoraTriple = HoraTriple - matrizDescans(1)
+                                HoraTriple = HoraTriple - matrizHrsExtraFijas(1)
                                 HoraTriple = IIf(HoraTriple <= 0, 0, HoraTriple)
                             ElseIf .Item("10C").Total <> 0 And Cantidad_Extras_Fijas >= 0 Then
                                 .Item("EX10").Total += 0
