@@ -521,7 +521,7 @@ Partial Public Class CLS_PM_BAQ
 
                         End With
                     Else
-                        If mUMA_SMG > .Item("21").Total And .Item("21").Total > 0 Then
+                        If .Item("21").Total > mUMA_SMG Then
                             .Item("EX21").Total = mUMA_SMG
                             .Item("PGR1").Total += CDbl(.Item("21").Total - mUMA_SMG)
                             .Item("21").Exento = mUMA_SMG
