@@ -580,7 +580,7 @@ FINE:
                         .Total = 0
                     End If
                     .Exento = .Total
-                    mCONCEPTOS("EX44").Total = .Exento
+                    mCONCEPTOS("EX44").Total += .Exento
                 Else
                     If mSALDOS("54A") IsNot Nothing Then
                         .Total = mSALDOS("54A").Saldo
