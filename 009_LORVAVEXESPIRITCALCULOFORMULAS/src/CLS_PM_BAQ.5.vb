@@ -157,7 +157,7 @@ Partial Public Class CLS_PM_BAQ
                             .Item("45P").Total = ((mTRABAJADOR.SueldoMensual / 2) - .Item("01").Total)
 
                             If .Item("45P").Total > mTOPE_EX Then
-                                .Item("45P").Exento = .Item("45P").Total - mTOPE_EX
+                                .Item("45P").Exento = mTOPE_EX
                             Else
                                 .Item("45P").Exento = .Item("45P").Total
                             End If
@@ -329,10 +329,9 @@ Partial Public Class CLS_PM_BAQ
                         '// Credito
                         mCredito_S = mTABLA_C.CuotaFija
                         If mPERIODO.IsMesFin Then
-                            ' At month end the credit already granted this month is removed first,
-                            ' and the rest is prorated by days counted over the period's days.
+                            ' At month end, as with the tax, the credit already granted this month
+                            ' is removed from the month's credit.
                             mCredito_S -= mANUALES.Item("CRED").AcumuladoMensual
-                            mCredito_S = mCredito_S / mPERIODO.Dias * dias_proyecta
 
                         Else
                             mCredito_S = mCredito_S / mDiasxPeriodo * dias_proyecta
