@@ -201,7 +201,7 @@ Partial Public Class CLS_PM_BAQ
                     ISR.CalculoReglamento113_(SueldoDiarioMensual)
                     ' For example, 300 * 31 = 9300. If ISPT is 930, the rate is 0.1, and a PGR3
                     ' total of 5000 gives 500.
-                    TasaISR = ISR.ISPT / SueldoDiarioMensual
+                    If SueldoDiarioMensual <> 0 Then TasaISR = ISR.ISPT / SueldoDiarioMensual Else TasaISR = 0
                     ImporteISR = mCONCEPTOS("PGR3").Total * TasaISR
                     .Total = ImporteISR
                 End If
