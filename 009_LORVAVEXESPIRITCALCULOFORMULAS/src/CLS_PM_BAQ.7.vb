@@ -552,11 +552,11 @@ Partial Public Class CLS_PM_BAQ
 
             For Each _concepto In mCONCEPTOS
 
-                CadConceptos = _concepto.Clave.Trim & ","
+                CadConceptos = "," & _concepto.Clave.Trim & ","
                 ' InStr returns the match position, and any non-zero position counts as found.
                 ' Each key in ConceptosPrevisionSocial must be followed by a comma, including the
                 ' last one.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, CadConceptos) And
+                If InStr("," & gPARAMS02.ConceptosPrevisionSocial.Replace(" ", ""), CadConceptos) And
                     _concepto.TipoConcepto.Trim = "P" Then
                     ' Totals are added to the current value of "49", so it must start this pass at
                     ' zero.
