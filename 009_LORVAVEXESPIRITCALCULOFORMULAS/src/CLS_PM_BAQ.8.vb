@@ -184,7 +184,7 @@ Partial Public Class CLS_PM_BAQ
             Dim xDIASMES As Integer = DateTime.DaysInMonth(Year(xPER.FechaInicial), Month(xPER.FechaInicial))
             Dim xDE31 As Integer = 0   '1=SI, 0=NO
             If xDIASMES = 31 And Mid(xPER.Categoria, 1, 1) = "Q" And xPER.IsMesFin And Mid(xTRAB.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then xDE31 = 1
-            Dim xantig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim xantig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim dr As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & xantig & "'")
             Dim xVAC As Double
             If dr.Length > 0 Then
@@ -258,7 +258,7 @@ Partial Public Class CLS_PM_BAQ
             Dim xCON = mCONCEPTOS
             Dim xFACTORSUA As Integer = IIf(Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0)
 
-            Dim xantig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim xantig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim dr As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & xantig & "'")
             If dr.Length > 0 Then
                 Dim xDIAVACA As Integer = dr(0).Item("dias_vacaciones")
@@ -288,7 +288,7 @@ Partial Public Class CLS_PM_BAQ
                     mCONCEPTOS("2%SN").Total += oCON.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += oCON.Total
                 End If
-                If InStr(gPARAMS02.ConceptosIETU, oCON.Clave.Trim) Then mCONCEPTOS("BIETU").Total += oCON.Total
+                If InStr("," & gPARAMS02.ConceptosIETU.Replace(" ", "") & ",", "," & oCON.Clave.Trim & ",") Then mCONCEPTOS("BIETU").Total += oCON.Total
             Next
         Catch ex As Exception
             MessageBox.Show("c_DOS_POR_CIENTO_SN_ : " & ex.Message)
