@@ -1,6 +1,7 @@
 Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 Imports LORVAVEX.ESPIRIT.CALCULO
 Imports LORVAVEX.ESPIRIT.MOD_FUNCIONES
+Imports System.Globalization
 
 Partial Public Class CLS_PM_BAQ
     Implements I_FORMULARIO
@@ -114,12 +115,12 @@ Partial Public Class CLS_PM_BAQ
             strFecha = Dia & "/" & Mes & "/" & Date.Now.Year.ToString()
         End If
 
-        ' The string is built day first and parsed with the current culture, so the result depends
-        ' on that culture reading day/month/year order.
-        Dim Fecha As Date = Convert.ToDateTime(strFecha)
+        ' The string is built day first and parsed with that exact day/month/year pattern,
+        ' whatever the current culture.
+        Dim Fecha As Date = Date.ParseExact(strFecha, "d/M/yyyy", CultureInfo.InvariantCulture)
         ' The week arguments have no effect for DateInterval.Day. When this year's date is not yet
-        ' behind today, the previous year is used instead.
-        If CInt(DateDiff(DateInterval.Day, Fecha, Date.Now, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) > 0 Then
+        ' reached by today, the previous year is used instead.
+        If CInt(DateDiff(DateInterval.Day, Fecha, Date.Now, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) >= 0 Then
             Return Fecha
         Else
             If Mes = 2 And Dia = 29 Then
@@ -131,7 +132,7 @@ Partial Public Class CLS_PM_BAQ
             Else
                 strFecha = Dia & "/" & Mes & "/" & (Date.Now.Year - 1)
             End If
-            Fecha = Convert.ToDateTime(strFecha)
+            Fecha = Date.ParseExact(strFecha, "d/M/yyyy", CultureInfo.InvariantCulture)
             Return Fecha
         End If
     End Function
