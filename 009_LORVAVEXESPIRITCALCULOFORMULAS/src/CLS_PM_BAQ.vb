@@ -436,13 +436,12 @@ Partial Public Class CLS_PM_BAQ
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     Else
                         .Total = 0
                     End If
-                    If .Total > 0 Then .Total = .Total * -1
                     'CALCULOS AUTOMATICOS
                 Else
                     .Cap1 = mCONCEPTOS("DIASC").Total
