@@ -22,12 +22,12 @@ Public Class CLS_PM_BAQ_fin
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
-                    ' Totals are reset so a rerun does not carry old amounts. EX17 and EX18
-                    ' are not reset here. If 17 is not captured, whatever EX17 already holds
-                    ' still counts against 18's cap.
+                    ' Totals are reset so a rerun does not carry old amounts. EX18 is not
+                    ' reset here.
                     .Item("10").Total = 0
                     .Item("11").Total = 0
                     .Item("EX10").Total = 0
+                    .Item("EX17").Total = 0
                     Dim tipo__ As Integer, Impo_, Base__ As Double
 
                     ' Set before the capture checks, so 17 and 18 use it even when 10 is not
@@ -280,7 +280,7 @@ Public Class CLS_PM_BAQ_fin
                             ' whole years for the factor table.
                             dias_Ingreso = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
 
-                            dias_Ingreso /= 365
+                            dias_Ingreso \= 365
 
                             dias_Ingreso = Convert.ToInt32(Math.Truncate(CDec(dias_Ingreso)))
 
@@ -290,9 +290,9 @@ Public Class CLS_PM_BAQ_fin
                             Dim rowADI As DataRow
                             Dim TABLA_ADI As DataTable
                             TABLA_ADI = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", dias_Ingreso)
-                            If TABLA_ADI IsNot Nothing Then
+                            If TABLA_ADI IsNot Nothing AndAlso TABLA_ADI.Rows.Count > 0 Then
                                 ' Only the first row returned is used. A table with no rows
-                                ' throws here and ends in the message box.
+                                ' is treated like no table.
                                 rowADI = TABLA_ADI.Rows(0)
                                 CAP_ADI = IIf(IsDBNull(rowADI("VACACIONES_DIF")) = False, rowADI("VACACIONES_DIF"), 0)
 
@@ -420,7 +420,7 @@ Public Class CLS_PM_BAQ_fin
                         End If
                     Else
                         ' ----------------- Fecha de Ingreso en el Año Actual 
-                        fecha_ing__ = "01/01/" & Date.Now.Year.ToString
+                        fecha_ing__ = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
 
                         ' A hire date later in the year moves the start forward, so absences
                         ' before hiring are not counted.
@@ -466,14 +466,13 @@ Public Class CLS_PM_BAQ_fin
                     FrmImporte_ -= mANUALES.Item("EX30").AcumuladoAnual
                     FrmImporte_ = IIf(FrmImporte_ < 0, 0, FrmImporte_)
 
-                    ' When Total equals the remaining cap exactly, none of these branches runs
-                    ' and the exempt fields keep their earlier values. Nothing is added to
-                    ' PGR1 here.
+                    ' When Total equals the remaining cap exactly, all of it is exempt.
+                    ' Nothing is added to PGR1 here.
                     If .Item("30").Total > FrmImporte_ And FrmImporte_ > 0 Then
                         .Item("EX30").Total = FrmImporte_
                         .Item("30").Exento = FrmImporte_
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                    ElseIf .Item("30").Total < FrmImporte_ And FrmImporte_ > 0 Then
+                    ElseIf .Item("30").Total <= FrmImporte_ And FrmImporte_ > 0 Then
                         .Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = .Item("30").Total
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -557,7 +556,7 @@ Public Class CLS_PM_BAQ_fin
                         Else
                             Dias_ = (mFINIQUITO.AntiguedadDias / 365)
                         End If
-                        .Item("32A").Cap1 = Dias_ * (mTRABAJADOR.Antiguedad * 365)
+                        .Item("32A").Cap1 = Dias_ * 20
                         .Item("32A").Total = (mTRABAJADOR.SueldoDiario * .Item("32A").Cap1)
                     End If
                     ' This runs after the F03 block and with the same formula. When both
@@ -573,7 +572,7 @@ Public Class CLS_PM_BAQ_fin
                         Else
                             Dias_ = (mFINIQUITO.AntiguedadDias / 365)
                         End If
-                        .Item("32A").Cap1 = Dias_ * (mTRABAJADOR.Antiguedad * 365)
+                        .Item("32A").Cap1 = Dias_ * 20
                         .Item("32A").Total = (mTRABAJADOR.SueldoDiario * .Item("32A").Cap1)
                     End If
 
@@ -858,9 +857,9 @@ Public Class CLS_PM_BAQ_fin
 
                         Dim IMPORTE_EXENTO_ As Double
                         ' The exempt part is the full amount while amount plus the month's
-                        ' accumulated total stays within the cap. Otherwise it is the whole
-                        ' cap, with nothing subtracted for what the month already holds.
-                        IMPORTE_EXENTO_ = IIf((.Item("45").Total + mANUALES.Item("45").AcumuladoMensual) <= imp_base, .Item("45").Total, imp_base)
+                        ' accumulated total stays within the cap. Otherwise it is what is left
+                        ' of the cap after the month's accumulated total.
+                        IMPORTE_EXENTO_ = IIf((.Item("45").Total + mANUALES.Item("45").AcumuladoMensual) <= imp_base, .Item("45").Total, Math.Max(0, imp_base - mANUALES.Item("45").AcumuladoMensual))
 
                         ' The exempt part is booked under 49 and EX49, not 45. The taxable
                         ' rest of 45 goes to PGR1.
@@ -940,7 +939,7 @@ Public Class CLS_PM_BAQ_fin
                 If .Capturado Then
                     .Total = .Cap1
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
