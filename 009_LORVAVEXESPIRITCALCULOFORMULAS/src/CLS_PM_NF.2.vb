@@ -77,9 +77,10 @@ Partial Public Class CLS_PM_NF
                             .HorasExtra_fijas += mTIEMPOEXTRA.HorasExtra_fijas
                             .ClavePeriodo = mTIEMPOEXTRA.ClavePeriodo
                             .Semana = mTIEMPOEXTRA.Semana
+                            .IsSemanaTrunca = .IsSemanaTrunca Or mTIEMPOEXTRA.IsSemanaTrunca
 
                         End With
-                        mTIEMPOEXTRAT.Add(mTIEMPOEXTRAC)
+                        If mTIEMPOEXTRA.Semana <> NumSemana Then mTIEMPOEXTRAT.Add(mTIEMPOEXTRAC)
                         NumSemana = mTIEMPOEXTRA.Semana
                     Next
 
@@ -114,10 +115,9 @@ Partial Public Class CLS_PM_NF
                         Km = IIf(HrsAdicionales > NF, NF, HrsAdicionales)
                         HrsAdicionales = HrsAdicionales - Km
                         HrsAdicionales = IIf(HrsAdicionales <= 0, 0, HrsAdicionales)
-                        ' The flag is read from mTIEMPOEXTRAC, the last aggregate built by the
-                        ' first loop. It therefore gates every week the same way, and a truncated
-                        ' result adds nothing for any week.
-                        If mTIEMPOEXTRAC.IsSemanaTrunca = False Then
+                        ' The flag is read from the current weekly aggregate, so each week is
+                        ' gated on its own, and a truncated week adds nothing.
+                        If mTIEMPOEXTRA.IsSemanaTrunca = False Then
 
                             HorasDobles = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, Km _
                                                                 , 0, nExentos, AcumEx, mCONCEPTOS.Item("10").Exento_UMA)
