@@ -435,7 +435,7 @@ Partial Public Class CLS_PM_NF
                         .Total = 0
                     End If
                     .Exento = .Total
-                    mCONCEPTOS.Item("EX44").Total = .Exento
+                    mCONCEPTOS.Item("EX44").Total += .Exento
                 Else
                     If Not mSALDOS.Item("54A") Is Nothing Then
                         .Total = mSALDOS.Item("54A").Saldo
