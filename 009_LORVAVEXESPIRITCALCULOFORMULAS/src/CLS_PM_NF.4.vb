@@ -174,7 +174,7 @@ Partial Public Class CLS_PM_NF
                         ' salary of 20000 with 8000 in 01 gives 2000.
                         oCONCEPTOS("45P").Total = (oTRABAJADOR.SueldoMensual / 2) - oCONCEPTOS("01").Total
                         If oCONCEPTOS("45P").Total > TOPE_PREVISION Then
-                            oCONCEPTOS("45P").Exento = oCONCEPTOS("45P").Total - TOPE_PREVISION
+                            oCONCEPTOS("45P").Exento = TOPE_PREVISION
                         Else
                             oCONCEPTOS("45P").Exento = oCONCEPTOS("45P").Total
                         End If
