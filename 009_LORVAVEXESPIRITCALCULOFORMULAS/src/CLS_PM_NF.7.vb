@@ -587,10 +587,10 @@ Partial Public Class CLS_PM_NF
             ' Each concept key is matched with a trailing comma, so every key in
             ' ConceptosPrevisionSocial must end with a comma, the last one included.
             For Each gCONCEPTO_PREVISION In mCONCEPTOS
-                Str_Conceptos_Prevision_social = gCONCEPTO_PREVISION.Clave.Trim & ","
+                Str_Conceptos_Prevision_social = "," & gCONCEPTO_PREVISION.Clave.Trim & ","
                 ' InStr returns a position, so any match is non-zero and counts as true in the
                 ' And. Only perception concepts ("P") are added.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, Str_Conceptos_Prevision_social) And gCONCEPTO_PREVISION.TipoConcepto.Trim() = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), Str_Conceptos_Prevision_social) And gCONCEPTO_PREVISION.TipoConcepto.Trim() = "P" Then
                     ' Totals are added onto the current value of 49, so 49 must start at zero for
                     ' each worker and period.
                     gCONCEPTOS.Item("49").Total += gCONCEPTO_PREVISION.Total
