@@ -468,7 +468,7 @@ Partial Public Class CLS_PM_NF
                 End If
 
                 ' para calcular la base ietu
-                If InStr(gPARAMS02.ConceptosIETU, lConcepto.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & lConcepto.Clave.Trim & ",") > 0 Then
                     mCONCEPTOS("BIETU").Total += lConcepto.Total
                 End If
             Next
