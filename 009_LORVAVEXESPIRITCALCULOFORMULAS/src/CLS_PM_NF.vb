@@ -416,18 +416,17 @@ Partial Public Class CLS_PM_NF
                            ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                            ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
-            ' On the captured path this follows p_02A_FaltaInjust, with DIASC as the day counter.
+            ' DIASC is the day counter; the days are paid, as c_DVIG_DiasTrabajados leaves them out.
             With mCONCEPTOS.Item("02I")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     Else
                         .Total = 0
                     End If
-                    If .Total > 0 Then .Total *= -1
                 Else
                     .Cap1 = mCONCEPTOS.Item("DIASC").Total
                     .Total = (mCONCEPTOS.Item("DIASC").Total * mTRABAJADOR.SueldoDiario)
