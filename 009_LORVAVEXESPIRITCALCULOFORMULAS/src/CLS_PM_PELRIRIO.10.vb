@@ -59,9 +59,10 @@ Partial Public Class CLS_PM_PELRIRIO
 
             End If
         Catch ex As Exception
-            ' An exception stops the remaining steps and is only shown in a message box, so the
-            ' caller goes on with whatever the earlier steps already stored.
+            ' An exception stops the remaining steps. It is shown in a message box and then
+            ' passed on to the caller.
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
