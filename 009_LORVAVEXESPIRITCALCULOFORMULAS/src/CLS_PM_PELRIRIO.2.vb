@@ -71,7 +71,9 @@ Partial Public Class CLS_PM_PELRIRIO
 
                         End With
 
-                        qHORASEXTRAS.Add(qHORASEXTRAS_Component)
+                        If qHORASEXTRASAux.Semana <> SemAnterior Then
+                            qHORASEXTRAS.Add(qHORASEXTRAS_Component)
+                        End If
                         SemAnterior = qHORASEXTRASAux.Semana
                     Next qHORASEXTRASAux
                     '-----------------------------------------
@@ -233,10 +235,10 @@ Partial Public Class CLS_PM_PELRIRIO
                                 FD5UMA -= ValDescanso(1)
                                 FD5UMA = IIf(FD5UMA <= 0, 0, FD5UMA)
 
-                            ' When concept 18 has a total but its exempt part is zero while
-                            ' room remains, this branch still zeroes the remaining weekly
-                            ' room, so fijas gets no exempt part that week.
-                            ElseIf .Item("18").Total <> 0 And ValExento >= 0 Then
+                            ' When this week's descanso has an amount but its exempt part is
+                            ' zero while room remains, this branch still zeroes the remaining
+                            ' weekly room, so fijas gets no exempt part that week.
+                            ElseIf ValDescanso(0) <> 0 And ValExento >= 0 Then
 
                                 .Item("EX18").Total += 0
                                 .Item("18").Exento += 0
