@@ -327,7 +327,7 @@ Partial Public Class CLS_PM_PELRIRIO
           vCONCEPTOS("21").Gravado = vCONCEPTOS("21").Total - vCONCEPTOS("21").Exento
         ElseIf exentoAcumuladoMultiImp > 0 Then
           vCONCEPTOS("EX21").Total = exentoAcumuladoMultiImp
-          ' Only this branch adds the part above the remaining exemption to PGR1.
+          ' Of these three branches, only this one adds the part above the remaining exemption to PGR1.
           vCONCEPTOS("PGR1").Total += vCONCEPTOS("21").Total - exentoAcumuladoMultiImp
           vCONCEPTOS("21").Exento = exentoAcumuladoMultiImp
           vCONCEPTOS("21").Gravado = vCONCEPTOS("21").Total - vCONCEPTOS("21").Exento
@@ -337,13 +337,13 @@ Partial Public Class CLS_PM_PELRIRIO
           vCONCEPTOS("21").Gravado = vCONCEPTOS("21").Total - vCONCEPTOS("21").Exento
         End If
       Else
-        If dBASEEXCENTO > vCONCEPTOS("21").Total And vCONCEPTOS("21").Total > 0 Then
+        If dBASEEXCENTO >= vCONCEPTOS("21").Total Then
           vCONCEPTOS("EX21").Total = vCONCEPTOS("21").Total
-          vCONCEPTOS("PGR1").Total += vCONCEPTOS("21").Total - dBASEEXCENTO
           vCONCEPTOS("21").Exento = vCONCEPTOS("21").Total
           vCONCEPTOS("21").Gravado = vCONCEPTOS("21").Total - vCONCEPTOS("21").Exento
         Else
           vCONCEPTOS("EX21").Total = (dBASEEXCENTO)
+          vCONCEPTOS("PGR1").Total += vCONCEPTOS("21").Total - dBASEEXCENTO
           vCONCEPTOS("21").Exento = (dBASEEXCENTO)
           vCONCEPTOS("21").Gravado = vCONCEPTOS("21").Total - vCONCEPTOS("21").Exento
         End If
@@ -465,7 +465,7 @@ Partial Public Class CLS_PM_PELRIRIO
             vCONCEPTOS("21").Gravado = vCONCEPTOS("21").Total - vCONCEPTOS("21").Exento
           End If
         Else
-          If dBASEEXCENTO > vCONCEPTOS("21").Total And vCONCEPTOS("21").Total > 0 Then
+          If dBASEEXCENTO < vCONCEPTOS("21").Total Then
             vCONCEPTOS("EX21").Total = dBASEEXCENTO
             vCONCEPTOS("PGR1").Total += vCONCEPTOS("21").Total - dBASEEXCENTO
             vCONCEPTOS("21").Exento = dBASEEXCENTO
