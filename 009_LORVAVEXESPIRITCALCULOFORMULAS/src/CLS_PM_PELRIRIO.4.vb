@@ -482,7 +482,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
                         .Total = 0
                     End If
                     .Exento = .Total
-                    mCONCEPTOS("EX44").Total = .Exento
+                    mCONCEPTOS("EX44").Total += .Exento
                     Exit Function
                 Else
                     If mSALDOS("54A") IsNot Nothing Then
