@@ -139,7 +139,7 @@ Partial Public Class CLS_PM_PELRIRIO
                 ' untouched.
                 mCON("45P").Total = mTRAB.SueldoMensual - mCON("01").Total
                 If mCON("45P").Total > ExentoRegla111 Then
-                    mCON("45P").Exento = mCON("45P").Total - ExentoRegla111
+                    mCON("45P").Exento = ExentoRegla111
                 Else
                     mCON("45P").Exento = mCON("45P").Total
                 End If
