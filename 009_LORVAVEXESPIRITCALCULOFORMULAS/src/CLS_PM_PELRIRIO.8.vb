@@ -539,12 +539,12 @@ Partial Public Class CLS_PM_PELRIRIO
         Try
             With mCONCEPTOS
                 For Each mCONCEPTO As CLS_CONCEPTO In mCONCEPTOS
-                    Dim mClave As String = mCONCEPTO.Clave.Trim & ","
+                    Dim mClave As String = "," & mCONCEPTO.Clave.Trim & ","
                     ' InStr gives the match position or 0, and under Option Strict Off "And"
                     ' with the Boolean works bitwise. A nonzero position And True stays
-                    ' nonzero, so only a listed perception ("P") passes. The trailing comma
-                    ' added to the key matches entries of the comma-separated parameter list.
-                    If (InStr(gPARAMS02.ConceptosPrevisionSocial, mClave) And (mCONCEPTO.TipoConcepto.Trim = "P")) Then
+                    ' nonzero, so only a listed perception ("P") passes. The commas around
+                    ' the key and the list match whole entries of the comma-separated list.
+                    If (InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", "") & ",", mClave) And (mCONCEPTO.TipoConcepto.Trim = "P")) Then
                         ' This adds onto the total concept 49 already holds; it is not reset
                         ' here, so the sum starts from the value 49 has on entry.
                         mCONCEPTOS("49").Total += mCONCEPTO.Total
