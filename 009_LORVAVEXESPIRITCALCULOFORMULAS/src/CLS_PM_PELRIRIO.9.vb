@@ -59,10 +59,10 @@ Partial Public Class CLS_PM_PELRIRIO
 
             Dim mDvac As Integer = 0
 
-            ' The rate row is the most recent one dated on or before the current clock time, not
-            ' the period dates, so recalculating an old period uses today's rates. If no row
+            ' The rate row is the most recent one dated on or before the period's end date, so
+            ' recalculating an old period uses the rates in force for it. If no row
             ' matches, every rate stays 0 and those components come out 0.
-            DRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            DRow = dbPORCIMSS.Select("FECHA<='" & oPeriodo.FechaFinal & "'", "FECHA DESC")
 
             If DRow.Length > 0 Then
                 dr = DRow(0)
@@ -319,7 +319,7 @@ Partial Public Class CLS_PM_PELRIRIO
 
             Dim antic As Integer
 
-            antic = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antic = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             DRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antic & "'")
             If DRow.Length > 0 Then
@@ -461,7 +461,7 @@ Partial Public Class CLS_PM_PELRIRIO
 
             Dim mantig As Integer
 
-            mantig = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            mantig = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             DRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mantig & "'")
 
@@ -524,9 +524,9 @@ Partial Public Class CLS_PM_PELRIRIO
                     mCONCEPTOS("B2%N").Total += concepto.Total
                 End If
 
-                ' The IETU list is searched without a separator, so a key contained inside another
-                ' listed key also counts.
-                If InStr(gPARAMS02.ConceptosIETU, concepto.Clave.Trim) <> 0 Then mCONCEPTOS("BIETU").Total += concepto.Total
+                ' The IETU list is searched as whole comma-separated keys, so a key contained
+                ' inside another listed key does not count.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & concepto.Clave.Trim & ",") <> 0 Then mCONCEPTOS("BIETU").Total += concepto.Total
 
             Next
 
