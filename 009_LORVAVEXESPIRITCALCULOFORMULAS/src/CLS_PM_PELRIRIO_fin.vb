@@ -328,7 +328,7 @@ Public Class CLS_PM_PELRIRIO_fin
                             Dim auxAntig As Integer
 
                             auxAntig = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                            auxAntig /= 365
+                            auxAntig \= 365
                             auxAntig = System.Convert.ToInt32(System.Decimal.Truncate(CDec(auxAntig)))
                             ' Seniority under one year is treated as 1 year for the table lookup.
                             auxAntig = IIf(auxAntig <= 0, 1, auxAntig)
@@ -459,7 +459,7 @@ Public Class CLS_PM_PELRIRIO_fin
                     Else
                         ' No Capturados
                         ' Proporcionar
-                        Dim inicio As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                        Dim inicio As Date = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                         If mFINIQUITO.FechaIngreso >= inicio Then inicio = mFINIQUITO.FechaIngreso
 
                         Dim AntiguedadDias As Integer
@@ -517,7 +517,7 @@ Public Class CLS_PM_PELRIRIO_fin
                         .Item("30").Exento = auxAguinaldoCapturado
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
 
-                    ElseIf .Item("30").Total < auxAguinaldoCapturado And auxAguinaldoCapturado > 0 Then
+                    ElseIf .Item("30").Total <= auxAguinaldoCapturado And auxAguinaldoCapturado > 0 Then
                         .Item("EX30").Total = .Item("30").Total
 
                         .Item("30").Exento = .Item("30").Total
@@ -608,7 +608,7 @@ Public Class CLS_PM_PELRIRIO_fin
                             ' years, so 11. 3700 days stays 10.137.
                             AniosTrabajados = If(AniosTrabajados - (System.Decimal.Truncate(AniosTrabajados)) >= 0.49, (System.Decimal.Truncate(AniosTrabajados) + 1), (mFINIQUITO.AntiguedadDias / 365))
 
-                            .Item("32A").Cap1 = AniosTrabajados * (mTRABAJADOR.Antiguedad * 365)
+                            .Item("32A").Cap1 = AniosTrabajados * 20
                             .Item("32A").Total = mTRABAJADOR.SueldoDiario * .Item("32A").Cap1
                         End If
 
@@ -980,7 +980,7 @@ Public Class CLS_PM_PELRIRIO_fin
                     If .Capturado Then
                         ' A captured Cap1 is taken as the payout amount.
                         .Total = .Cap1
-                    ElseIf Not mSALDOS.Item("49Y") Is Nothing Then
+                    ElseIf Not mSALDOS.Item("64") Is Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End With
@@ -1057,7 +1057,7 @@ Public Class CLS_PM_PELRIRIO_fin
                             ' Returns both fund balances plus twice this period's 42 contribution,
                             ' less what 54B already deducted this year. Example: 5000 + 5000 + 2 *
                             ' 200 - 1000 = 9400.
-                            .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - acumuladoFondoP
+                            .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") Is Nothing, 0, mSALDOS.Item("54A").Saldo) + (mCONCEPTOS.Item("42").Total * 2) - acumuladoFondoP
                         End If
                     End If
                 End With : End With
