@@ -182,6 +182,10 @@ Public Class CLS_QRMTY
                 .Item("10").Total = 0
                 .Item("EX10").Total = 0
                 .Item("11").Total = 0
+                .Item("17").Total = 0
+                .Item("EX17").Total = 0
+                .Item("18").Total = 0
+                .Item("EX18").Total = 0
                 .Item("BIMS").Total = 0
             End With
 
@@ -269,7 +273,7 @@ Public Class CLS_QRMTY
                     If mCONCEPTOS("11").Cap1 <> 0 Then
                         HorasTotales = mCONCEPTOS("11").Cap1
                         mHET = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, HorasTotales)
-                        mCONCEPTOS("11").Cap1 += HorasTotales
+                        mCONCEPTOS("11").Cap1 = HorasTotales
                         mCONCEPTOS("11").Total += mHET(0)
                         mCONCEPTOS("PGR1").Total += mHET(2)
                         mCONCEPTOS("11").Exento = 0
@@ -312,6 +316,8 @@ Public Class CLS_QRMTY
                     mCONCEPTOS("10").Total += mHED(0)
                     mCONCEPTOS("EX10").Total += mHED(1)
                     mCONCEPTOS("PGR1").Total += mHED(2)
+                    mCONCEPTOS("10").Exento += mHED(1)
+                    mCONCEPTOS("10").Gravado = mCONCEPTOS("10").Total - mCONCEPTOS("10").Exento
 
                     HorasTotales = HorasExtras.HorasExtraAnteriores - JornadaSemanal
 
@@ -319,6 +325,10 @@ Public Class CLS_QRMTY
                     Dim MontoTriplesAnteriores As Double = mHET(0)
                     Dim MontoTriplesExentos As Double = mHET(1)
                     Dim MontoTriplesGravados As Double = mHET(2)
+                    mCONCEPTOS("11").Total += mHET(0)
+                    mCONCEPTOS("PGR1").Total += mHET(2)
+                    mCONCEPTOS("11").Exento = 0
+                    mCONCEPTOS("11").Gravado = mCONCEPTOS("11").Total - mCONCEPTOS("11").Exento
                 Else
                     HorasTotales = HorasExtras.HorasExtraAnteriores
                     Dim mHEDA() As Double = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, HorasTotales, 0, nExentos)
@@ -331,6 +341,8 @@ Public Class CLS_QRMTY
                     mCONCEPTOS("10").Total += mHED(0)
                     mCONCEPTOS("EX10").Total += mHED(1)
                     mCONCEPTOS("PGR1").Total += mHED(2)
+                    mCONCEPTOS("10").Exento += mHED(1)
+                    mCONCEPTOS("10").Gravado = mCONCEPTOS("10").Total - mCONCEPTOS("10").Exento
                 End If
 
                 ' The truncated-week holiday and rest-day amounts are added to Total, their EX
@@ -751,9 +763,9 @@ Public Class CLS_QRMTY
                 With mCONCEPTOS("21")
                     If .Capturado Then
                         If .Cap1 <> 0 Then
-                            ' A captured Cap1 is a day count multiplied by PorcentajePrima as
-                            ' stored, without dividing it by 100.
-                            .Total = (.Cap1 * mTRABAJADOR.SueldoDiario) * PorcentajePrima
+                            ' A captured Cap1 is a day count multiplied by PorcentajePrima
+                            ' divided by 100, as in the automatic path.
+                            .Total = (.Cap1 * mTRABAJADOR.SueldoDiario) * (PorcentajePrima / 100)
                         ElseIf .Cap2 <> 0 Then
                             .Total = .Cap2
                         ElseIf .Cap3 <> 0 Then
@@ -800,7 +812,7 @@ Public Class CLS_QRMTY
                             mCONCEPTOS("21").Gravado = mCONCEPTOS("21").Total - mCONCEPTOS("21").Exento
                         End If
                     End With
-                ElseIf SalarioMinimo > mCONCEPTOS("21").Total And mCONCEPTOS("21").Total > 0 Then
+                ElseIf mCONCEPTOS("21").Total > SalarioMinimo And mCONCEPTOS("21").Total > 0 Then
                     mCONCEPTOS("EX21").Total = SalarioMinimo
                     mCONCEPTOS("PGR1").Total += (mCONCEPTOS("21").Total - SalarioMinimo)
                     mCONCEPTOS("21").Exento = SalarioMinimo
@@ -962,14 +974,14 @@ Public Class CLS_QRMTY
                     .Item("40").Gravado = .Item("40").Total - .Item("40").Exento
 
                 ElseIf .Item("40").Cap2 <> 0 Then
-                    .Item("40").Total = .Item("40").Cap1
+                    .Item("40").Total = .Item("40").Cap2
                     .Item("PGR1").Total += .Item("40").Total
                     .Item("PERC").Total += .Item("40").Total
                     .Item("40").Exento = 0
                     .Item("40").Gravado = .Item("40").Total - .Item("40").Exento
 
                 ElseIf .Item("40").Cap3 <> 0 Then
-                    .Item("40").Total = .Item("40").Cap1
+                    .Item("40").Total = .Item("40").Cap3
                     .Item("PGR1").Total += .Item("40").Total
                     .Item("PERC").Total += .Item("40").Total
                     .Item("40").Exento = 0
@@ -1005,14 +1017,14 @@ Public Class CLS_QRMTY
                     .Item("41").Gravado = .Item("41").Total - .Item("41").Exento
 
                 ElseIf .Item("41").Cap2 <> 0 Then
-                    .Item("41").Total = .Item("41").Cap1
+                    .Item("41").Total = .Item("41").Cap2
                     .Item("PGR1").Total += .Item("41").Total
                     .Item("PERC").Total += .Item("41").Total
                     .Item("41").Exento = 0
                     .Item("41").Gravado = .Item("41").Total - .Item("41").Exento
 
                 ElseIf .Item("41").Cap3 <> 0 Then
-                    .Item("41").Total = .Item("41").Cap1
+                    .Item("41").Total = .Item("41").Cap3
                     .Item("PGR1").Total += .Item("41").Total
                     .Item("PERC").Total += .Item("41").Total
                     .Item("41").Exento = 0
@@ -1174,8 +1186,8 @@ Public Class CLS_QRMTY
                     .Item("EX49").Total = mEXENTO
                     .Item("EXEN").Total += .Item("EX49").Total
                     .Item("PGR1").Total += (.Item("45").Total - .Item("EX49").Total)
-                    .Item("49").Exento = mEXENTO
-                    .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                    .Item("45").Exento = mEXENTO
+                    .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
                 End With
 
             End With
@@ -1201,10 +1213,10 @@ Public Class CLS_QRMTY
                         .Total = 0
                     End If
                 Else
-                    ' Without a capture the result goes to mANUALES("71"), not to the period
-                    ' concept. It is twice the annual 42 accumulated, which d_54 deducts in the
+                    ' Without a capture the result goes to the period concept. It is twice the
+                    ' annual 42 accumulated, which d_54 deducts in the
                     ' same amount, less what 71 has already paid. e.g. 42 = 5000, paid 0 → 10000.
-                    mANUALES("71").Total = mANUALES("42").AcumuladoAnual * 2 - mANUALES("71").AcumuladoAnual
+                    .Total = mANUALES("42").AcumuladoAnual * 2 - mANUALES("71").AcumuladoAnual
                 End If
             End With
         Catch ex As Exception
@@ -1524,8 +1536,8 @@ Public Class CLS_QRMTY
                     .Total = 0
                 Else
 
-                    mCONCEPTOS("30").Total = 0
-                    Dim mP30 As Double = ((mCONCEPTOS("DVAC").Total * mCONCEPTOS("21").Total) + mCONCEPTOS("30").Total) / 365
+                    Dim mTotal30 As Double = 0
+                    Dim mP30 As Double = ((mCONCEPTOS("DVAC").Total * mCONCEPTOS("21").Total) + mTotal30) / 365
                     Dim mBonos As Double = ((((mCONCEPTOS("10").Total + mCONCEPTOS("19").Total + mCONCEPTOS("18").Total) + mCONCEPTOS("17").Total) + mCONCEPTOS("45").Total) / mTRABAJADOR.DiasTrabajados)
                     Dim mSueldoIntegrado As Double = mTRABAJADOR.SueldoIntegrado
 
@@ -2171,10 +2183,11 @@ Public Class CLS_QRMTY
                 Dim mCONCEPTOS2 As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
                 Dim Dias As Integer = (mCONCEPTOS2("DVIG").Total + mCONCEPTOS2("DVAC").Total + mCONCEPTOS2("DPEND").Total)
                 Dim TopeSalarial As Double = Decimal.Truncate(CDec(CDbl(GetSalarioMinimo_(mTRABAJADOR, mPeriodo2)) * Dias))
+                mCONCEPTOS("49").Total = 0
                 For Each Concepto As CLS_CONCEPTO In mCONCEPTOS
-                    ' InStr matches substrings, so a key like "4" also matches an entry "45" in
-                    ' the list. 49 is not reset first, so its previous total is included.
-                    If InStr(gPARAMS02.ConceptosPrevisionSocial, Concepto.Clave.Trim) Then
+                    ' The list is wrapped in commas, so each key matches only a whole entry.
+                    ' 49 is reset first, so its previous total is not included.
+                    If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", "") & ",", "," & Concepto.Clave.Trim & ",") Then
                         mCONCEPTOS("49").Total += Concepto.Total
                     End If
                 Next
