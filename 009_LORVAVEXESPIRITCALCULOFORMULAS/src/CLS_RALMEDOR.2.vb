@@ -456,13 +456,15 @@ Partial Public Class CLS_RALMEDOR
         Try
             Dim xSueldoMinimo1 As Double = GetSalarioMinimo_(mTRABAJADOR2, mPERIODO2) * 15
             Dim xFechaIngreso As Date = IIf(mTRABAJADOR2.FechaIngreso = Date.MinValue, mTRABAJADOR2.FechaAlta, mTRABAJADOR2.FechaIngreso)
+            Dim xAniversario As Date = xFechaIngreso.AddYears(mPERIODO2.FechaInicial.Year - xFechaIngreso.Year)
+            If xAniversario < mPERIODO2.FechaInicial Then xAniversario = xFechaIngreso.AddYears(mPERIODO2.FechaFinal.Year - xFechaIngreso.Year)
 
             With mCONCEPTOS
                 ' This runs only when the worker was hired before the period starts and the hire
-                ' day and month, placed in the current calendar year, fall inside the period.
+                ' day and month, placed in the period's year, fall inside the period.
                 ' Otherwise item 21 keeps the values it came in with, and only the EXEN addition
                 ' at the end runs.
-                If xFechaIngreso < mPERIODO2.FechaInicial And mPERIODO2.FechaInicial <= CDate(xFechaIngreso.Day.ToString & "/" & xFechaIngreso.Month.ToString & "/" & Date.Now.Year) And mPERIODO2.FechaFinal >= CDate(xFechaIngreso.Day.ToString & "/" & xFechaIngreso.Month.ToString & "/" & Date.Now.Year) Then
+                If xFechaIngreso < mPERIODO2.FechaInicial And mPERIODO2.FechaInicial <= xAniversario And mPERIODO2.FechaFinal >= xAniversario Then
                     ' Seniority is measured up to two months before the period start. This keeps
                     ' the truncated year count below the anniversary that falls in this period,
                     ' even when the period starts on that day. The +1 then counts that
