@@ -614,7 +614,6 @@ Partial Public Class CLS_RALMEDOR
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         .Total = .Cap1
-                        mCONCEPTOS.Item("DVIG").Total += .Cap1
                     ElseIf .Cap2 Then
                         .Total = .Cap2
                     ElseIf .Cap3 Then
