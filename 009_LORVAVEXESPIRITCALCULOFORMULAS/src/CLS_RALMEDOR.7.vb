@@ -12,10 +12,11 @@ Partial Public Class CLS_RALMEDOR
             Dim drsDATATABLE() As System.Data.DataRow
             Dim vANTIG As Integer
             vCONCEPTOS = mCONCEPTOS
-            ' DateDiff by year compares only the year parts. A hire on the last day of one
-            ' year and a period ending the next day give 1, so vANTIG is 2. The +1 makes this
+            ' DateDiff by year compares only the year parts, so one is taken off while the
+            ' anniversary is still after the period end. The +1 makes this
             ' the seniority year being worked, which is the key looked up in the table.
             vANTIG = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            If DateAdd(DateInterval.Year, vANTIG - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then vANTIG -= 1
 
             drsDATATABLE = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vANTIG & "'")
             If drsDATATABLE.Length > 0 Then
@@ -281,10 +282,10 @@ Partial Public Class CLS_RALMEDOR
 
             For Each vCONCEPTO In mCONCEPTOS
                 vCVE_CONCEPTO = vCONCEPTO.Clave.Trim & ","
-                ' The trailing comma added to the key means a key matches only where the list
-                ' has it followed by a comma, so the last entry of Conceptos2pSn needs one
+                ' The commas put around the key mean a key matches only a whole entry of the
+                ' list, so the last entry of Conceptos2pSn needs a trailing comma
                 ' too. Only nonzero perceptions that total are counted.
-                If InStr(gPARAMS02.Conceptos2pSn, vCVE_CONCEPTO) And vCONCEPTO.TipoConcepto.Trim = "P" And vCONCEPTO.Total <> 0 And vCONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & vCVE_CONCEPTO) And vCONCEPTO.TipoConcepto.Trim = "P" And vCONCEPTO.Total <> 0 And vCONCEPTO.Totaliza Then
                     ' _2PorcientoSobreNomina is used as a plain multiplier, not divided by 100
                     ' as FactorSubcidio is.
                     mCONCEPTOS("2%SN").Total = mCONCEPTOS("2%SN").Total + (vCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
@@ -342,15 +343,17 @@ Partial Public Class CLS_RALMEDOR
             vDiasEnElMes = DateTime.DaysInMonth(Year(vPeriodo.FechaInicial), Month(vPeriodo.FechaInicial))
             vMontoDivisas = vConceptos("50").Total
 
-            ' Runs only when 01A has some capture. With only Cap2 set, 01A.Total is left as it
-            ' was and vMontoCheque stays 0.
+            ' Runs only when 01A has some capture.
             If vConceptos("01A").Cap1 <> 0 Or _
                vConceptos("01A").Cap2 <> 0 Or _
                vConceptos("01A").Cap3 <> 0 Then
                 If vConceptos("01A").Cap1 <> 0 Then
-                    ' Cap1 is multiplied by TipoCambio, while Cap3 is taken as is. For
+                    ' Cap1 is multiplied by TipoCambio, while Cap2 and Cap3 are taken as is. For
                     ' example, 1000 × 20 = 20000, and half of it, 10000, is the cheque share.
                     vConceptos("01A").Total = vConceptos("01A").Cap1 * gPARAMS02.TipoCambio
+                    vMontoCheque = vConceptos("01A").Total / 2
+                ElseIf vConceptos("01A").Cap2 <> 0 Then
+                    vConceptos("01A").Total = vConceptos("01A").Cap2
                     vMontoCheque = vConceptos("01A").Total / 2
                 ElseIf vConceptos("01A").Cap3 <> 0 Then
                     vConceptos("01A").Total = vConceptos("01A").Cap3
