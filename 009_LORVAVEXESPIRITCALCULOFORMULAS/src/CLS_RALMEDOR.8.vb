@@ -25,7 +25,7 @@ Partial Public Class CLS_RALMEDOR
                                      ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
 
         ' Any exception stops the remaining steps for this employee. Values already written to
-        ' mCONCEPTOS stay as they are, and the error reaches the user only as a message box, not
+        ' mCONCEPTOS stay as they are; the error is shown in a message box and then passed on to
         ' the caller.
         Try
 
@@ -145,6 +145,7 @@ Partial Public Class CLS_RALMEDOR
 
         Catch ex As Exception
             MessageBox.Show("CLS_RALMEDOR.ProcesarCalculo : " + ex.Message)
+            Throw
         End Try
 
     End Sub
