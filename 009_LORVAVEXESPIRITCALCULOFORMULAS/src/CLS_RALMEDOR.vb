@@ -271,9 +271,9 @@ Partial Public Class CLS_RALMEDOR
                         .HorasExtraAnteriores += lTIEMPo.HorasExtraAnteriores
                         .HorasExtraTotales += lTIEMPo.HorasExtraTotales
                         .ClavePeriodo = lTIEMPo.ClavePeriodo
-                        ' Counts each record whose Semana differs from the one before it; any
-                        ' count above zero makes iExentos 2, which doubles the exempt caps in the
-                        ' overtime and rest-day helpers.
+                        ' Counts each record whose Semana differs from the one before it, the
+                        ' first record included; a count above one makes iExentos 2, which doubles
+                        ' the exempt caps in the overtime and rest-day helpers.
                         .Total += IIf(mTIEMPo.Semana <> lTIEMPo.Semana, 1, 0)
                         mTIEMPo.Semana = lTIEMPo.Semana
                     End With
@@ -284,7 +284,7 @@ Partial Public Class CLS_RALMEDOR
                 Dim NumeronDia As Integer
                 NumeronDia = 18
                 Dim iExentos As Double
-                iExentos = IIf(mTIEMPo.Total > 0, 2, 1)
+                iExentos = IIf(mTIEMPo.Total > 1, 2, 1)
 
                 Dim HorasAExtras() As Double
                 Dim HorasAExtrasAnteriores() As Double
@@ -322,7 +322,7 @@ Partial Public Class CLS_RALMEDOR
                         If .Item("11").Cap1 <> 0 Then aHorasProcesar = .Item("11").Cap1
 
                         HorasAExtrasAnteriores = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, aHorasProcesar)
-                        .Item("11").Cap1 += aHorasProcesar
+                        .Item("11").Cap1 = aHorasProcesar
                         .Item("11").Total += HorasAExtrasAnteriores(0)
                         .Item("PGR1").Total += HorasAExtrasAnteriores(2)
 
@@ -341,7 +341,7 @@ Partial Public Class CLS_RALMEDOR
                         If .Item("11").Cap1 <> 0 Then
                             aHorasProcesar = .Item("11").Cap1
                             HorasAExtrasAnteriores = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, aHorasProcesar)
-                            .Item("11").Cap1 += aHorasProcesar
+                            .Item("11").Cap1 = aHorasProcesar
                             .Item("11").Total += HorasAExtrasAnteriores(0)
                             .Item("PGR1").Total += HorasAExtrasAnteriores(2)
 
@@ -411,12 +411,15 @@ Partial Public Class CLS_RALMEDOR
 
                         aHorasProcesar = mTIEMPo.HorasExtraAnteriores - NumeronDia
 
-                        ' In this branch the triple-hour amounts are computed but not posted to
-                        ' item 11 or PGR1.
+                        ' In this branch the triple-hour amounts are posted to item 11 and PGR1,
+                        ' without Exento or Gravado.
                         HorasAExtrasAnteriores = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, aHorasProcesar)
                         MontoTotalAcumulado = HorasAExtrasAnteriores(0)
                         MontoExentoAcumulado = HorasAExtrasAnteriores(1)
                         MontoGravadoAcumulado = HorasAExtrasAnteriores(2)
+                        .Item("11").Cap1 += aHorasProcesar
+                        .Item("11").Total += HorasAExtrasAnteriores(0)
+                        .Item("PGR1").Total += HorasAExtrasAnteriores(2)
 
 
                     Else
