@@ -485,7 +485,7 @@ Public Class CLS_RALMEDOR_fin
 
 
                 If .Item("51").Capturado Then .Item("51").Total = .Item("51").Cap1
-                If .Item("51").Capturado Then .Item("51A").Total = .Item("51A").Cap1
+                If .Item("51A").Capturado Then .Item("51A").Total = .Item("51A").Cap1
 
             End With
 
