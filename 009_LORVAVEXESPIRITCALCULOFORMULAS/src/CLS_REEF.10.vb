@@ -10,8 +10,8 @@ Partial Public Class CLS_REEF
     ''' <summary>
     ''' Regular payroll run for one employee, called once per worker through I_FORMULARIO. The
     ''' call order is fixed: day counts, then earnings, then exempt and taxable totals, then
-    ''' deductions, provisions and final totals. Any exception is caught here and only shown in
-    ''' a message box, so the caller never sees the failure. Whatever earlier steps already
+    ''' deductions, provisions and final totals. Any exception is shown in a message box and
+    ''' then rethrown, so the caller sees the failure. Whatever earlier steps already
     ''' wrote to mCONCEPTOS stays in place.
     ''' </summary>
     Public Sub ProcesarCalculoNomina(mTRABAJADOR As CLS_TRABAJADORc,
@@ -143,6 +143,7 @@ Partial Public Class CLS_REEF
 
         Catch ex As Exception
             MessageBox.Show("CLS_REEF.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
