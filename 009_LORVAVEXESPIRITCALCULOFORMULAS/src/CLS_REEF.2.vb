@@ -206,8 +206,8 @@ Partial Public Class CLS_REEF
                 mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("17").Total
                 mCONCEPTOS.Item("17").Exento = 0
 
-                ' Fewer than 2 days use a cap of 5 units; 2 or more use 10. Exento stays 0
-                ' unless half the Total is above that cap.
+                ' Fewer than 2 days use a cap of 5 units; 2 or more use 10. Exento is half
+                ' the Total, limited to that cap.
                 If mCONCEPTOS.Item("17").Cap1 < 2 Then
 
                     ' Example: 1 day at a daily salary of 600 gives a Total of 1200, and half
@@ -215,11 +215,15 @@ Partial Public Class CLS_REEF
                     ' Gravado is 700.
                     If (mCONCEPTOS.Item("17").Total / 2 > (mUMA * 5)) Then
                         mCONCEPTOS.Item("17").Exento = (mUMA * 5)
+                    Else
+                        mCONCEPTOS.Item("17").Exento = mCONCEPTOS.Item("17").Total / 2
                     End If
 
                 Else
                     If (mCONCEPTOS.Item("17").Total / 2 > (mUMA * 10)) Then
                         mCONCEPTOS.Item("17").Exento = (mUMA * 10)
+                    Else
+                        mCONCEPTOS.Item("17").Exento = mCONCEPTOS.Item("17").Total / 2
                     End If
 
                 End If
