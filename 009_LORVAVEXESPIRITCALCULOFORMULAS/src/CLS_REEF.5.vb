@@ -116,9 +116,10 @@ Partial Public Class CLS_REEF
                         If mPERIODO_.IsMesFin Then
                             DCRED = DCRED - mANUALES_("CRED").AcumuladoMensual
                         Else
-                            ' Outside the month end the credit is only prorated to the days so
-                            ' far. Unlike the tax, no accumulated credit is subtracted here.
+                            ' Outside the month end the credit is prorated to the days so
+                            ' far. As with the tax, the accumulated credit is subtracted here.
                             DCRED = (DCRED / DiasProyecta) * DiasPeriodo
+                            DCRED = DCRED - mANUALES_("CRED").AcumuladoMensual
                         End If
                         mCONCEPTOS_("CRED").Total = DCRED
                         '
