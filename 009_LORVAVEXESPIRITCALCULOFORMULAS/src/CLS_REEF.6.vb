@@ -371,9 +371,9 @@ Partial Public Class CLS_REEF
                             mCONCEPTOS_L.Item("56").Total = mRESULTADO_CREDITO_INFONAVIT * (mDV + mCONCEPTOS_L.Item("DPEND").Total + mCONCEPTOS_L.Item("DVAC").Total + mCONCEPTOS_L.Item("DPXP").Total)
                         Else
                             Dim mSalario_minimo As Double = IIf(mCONCEPTOS_L.Item("56").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
-                            Dim MFACTOR_SUBSIDIO As Double
+                            Dim MFACTOR_SUBSIDIO As Double = mSalario_minimo
 
-                            mCONCEPTOS_L.Item("56").Total = MFACTOR_SUBSIDIO * mTRABAJADOR.ValorCredito * 2 / mPERIODO_L.Dias_Bim * mDIAS_VIGENTES
+                            mCONCEPTOS_L.Item("56").Total = MFACTOR_SUBSIDIO * mTRABAJADOR.ValorCredito * 2 / mPERIODO_L.Dias_Bim * (mDV + mCONCEPTOS_L.Item("DPEND").Total + mCONCEPTOS_L.Item("DVAC").Total + mCONCEPTOS_L.Item("DPXP").Total)
                         End If
 
                     Else
