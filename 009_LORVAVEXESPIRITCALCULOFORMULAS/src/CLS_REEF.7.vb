@@ -45,9 +45,10 @@ Partial Public Class CLS_REEF
 
             End With
         Catch ex As Exception
-            ' Errors are only shown to the user and swallowed. The function returns nothing and
-            ' the payroll run goes on with whatever Total held.
+            ' Errors are shown to the user and then passed on, so the caller learns of the
+            ' failure instead of going on with whatever Total held.
             MessageBox.Show("d_60_SEGVIDAMONT_() : " & ex.Message)
+            Throw
         End Try
     End Function
 
