@@ -151,11 +151,11 @@ Partial Public Class CLS_REEF
             mCONCEPTOS("2%SN").Total = 0
             mCONCEPTOS("B2%N").Total = 0
             For Each oCONCEPTO In mCONCEPTOS
-                ' The trailing comma stops key "1" from matching "10,". Every entry in
+                ' The commas around the key stop key "1" from matching "10," or "11,". Every entry in
                 ' Conceptos2pSn, including the last, must end with a comma.
                 sClaveConcepto = oCONCEPTO.Clave.Trim & ","
 
-                If InStr(gPARAMS02.Conceptos2pSn, sClaveConcepto) And oCONCEPTO.TipoConcepto.Trim = "P" And oCONCEPTO.Total <> 0 And oCONCEPTO.Totaliza Then
+                If InStr(("," & gPARAMS02.Conceptos2pSn).Replace(" ", ""), "," & sClaveConcepto) And oCONCEPTO.TipoConcepto.Trim = "P" And oCONCEPTO.Total <> 0 And oCONCEPTO.Totaliza Then
                     ' Example: a total of 10,000 with a factor of 0.02 adds 200 to 2%SN and
                     ' 10,000 to the base B2%N.
                     mCONCEPTOS("2%SN").Total += (oCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
