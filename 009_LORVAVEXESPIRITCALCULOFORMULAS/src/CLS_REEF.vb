@@ -59,7 +59,7 @@ Partial Public Class CLS_REEF
             With mCONCEPTOS.Item("02")
                 If .Capturado = True Then
                     If .Cap1 <> 0 Then 'DIAS DE SEPTIMO
-                        .Total = .Cap1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                         ' Only captured days in Cap1 add to DVIG; amounts captured in Cap2 or Cap3
                         ' do not.
                         mCONCEPTOS.Item("DVIG").Total = mCONCEPTOS.Item("DVIG").Total + .Cap1
@@ -262,9 +262,10 @@ Partial Public Class CLS_REEF
                         semana.HorasExtraActuales += dato.HorasExtraActuales
                         semana.HorasExtraAnteriores += dato.HorasExtraAnteriores
                         semana.HorasExtraTotales += dato.HorasExtraTotales
+                        semana.IsSemanaTrunca = semana.IsSemanaTrunca Or dato.IsSemanaTrunca
                         semana.ClavePeriodo = dato.ClavePeriodo
                         semana.Semana = dato.Semana
-                        semanas.Add(semana)
+                        If Not semanas.Contains(semana) Then semanas.Add(semana)
                         nSemana = dato.Semana
                     Next
                     For Each dato In semanas
@@ -275,7 +276,7 @@ Partial Public Class CLS_REEF
                         ' triple; for example, 12 hours gives 9 double and 3 triple.
                         dato.HorasExtraDobles += IIf(dato.HorasExtraActuales >= 9, 9, dato.HorasExtraActuales)
                         dato.HorasExtraTriples += IIf(dato.HorasExtraActuales >= 9, dato.HorasExtraActuales - 9, 0)
-                        If Not semana.IsSemanaTrunca Then
+                        If Not dato.IsSemanaTrunca Then
                             Dim TIEMPoEXTRA() As Double
                             Dim TIEMPoEXTRA2() As Double
                             Dim TIEMPoEXTRA3() As Double
