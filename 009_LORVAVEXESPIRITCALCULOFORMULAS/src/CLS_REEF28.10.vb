@@ -193,9 +193,11 @@ Partial Public Class CLS_REEF28
             If mTRABAJADOR.CalcularNomina Then
                 c_DPTU_DIAS_PTU_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 p_31_PTU_PAGO_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
-                ' Unlike the other runs, earnings are not totalled before the exempt step
-                ' here. The only totalling comes after the deductions.
+                ' Earnings are totalled here for the exempt and taxable steps, then again at
+                ' the end after the deductions.
+                c_PERC_PERCEPCIONES_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 c_EXEN_EXENTOS_NOMINA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
+                c_PGR1_PERCEPCION_GRAVADA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 d_51_ISPT_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
                 ' The PTU variant of d_51x runs here instead of d_51x_REGLAMENTO_86_.
                 d_51x_REGLAMENTO_86_PTU_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
