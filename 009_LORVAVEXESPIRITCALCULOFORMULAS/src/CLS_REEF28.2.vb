@@ -175,19 +175,23 @@ Partial Public Class CLS_REEF28
 
                     .Item("17").Exento = 0
 
-                    ' Fewer than 2 days uses a 5-day cap, otherwise a 10-day cap. The exemption is
-                    ' set only when half the total exceeds the cap. Example: cap base 200, Cap1 1,
+                    ' Fewer than 2 days uses a 5-day cap, otherwise a 10-day cap. Half the total is
+                    ' exempt up to the cap. Example: cap base 200, Cap1 1,
                     ' SueldoDiario 600 gives a total of 1200. Half of that is 600, which is not
-                    ' above 1000, so Exento stays 0 and everything is taxable.
+                    ' above 1000, so 600 is exempt and 600 is taxable.
                     If .Item("17").Cap1 < 2 Then
                         If (.Item("17").Total / 2) > (salminexento * 5) Then
 
                             .Item("17").Exento = salminexento * 5
+                        Else
+                            .Item("17").Exento = .Item("17").Total / 2
                         End If
                     Else
                         If (.Item("17").Total / 2) > (salminexento * 10) Then
 
                             .Item("17").Exento = salminexento * 10
+                        Else
+                            .Item("17").Exento = .Item("17").Total / 2
                         End If
 
                     End If
