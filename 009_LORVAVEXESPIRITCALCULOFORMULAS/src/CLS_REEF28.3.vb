@@ -10,7 +10,7 @@ Partial Public Class CLS_REEF28
         Dim Acumulado As Date
         Dim UMA15 As Double
         Dim Alpha As Double
-        Dim Fecha As String
+        Dim Fecha As Date
         Dim tFechaIni As Date, tFechaFin As Date
         Dim PrimaPorRecibir As Boolean = False
         Try
@@ -28,9 +28,9 @@ Partial Public Class CLS_REEF28
                     Acumulado = Acumulado.AddDays(-1)
                 End If
 
-                ' The anniversary in the period's year, built day first. The comparisons below
-                ' turn this string back into a Date using the current culture's date order.
-                Fecha = Acumulado.Day.ToString & "/" & Acumulado.Month.ToString & "/" & mPERIODO.Ejercicio.ToString.Trim
+                ' The anniversary in the period's year, built from its year, month and day so
+                ' the comparisons below do not depend on the current culture's date order.
+                Fecha = DateSerial(CInt(mPERIODO.Ejercicio.ToString.Trim), Acumulado.Month, Acumulado.Day)
                 ' "PA" checks the anniversary against this pay period, and the premium is due
                 ' every period. With any code other than PA, IM or FM, PrimaPorRecibir stays
                 ' False and no premium is computed.
@@ -43,8 +43,8 @@ Partial Public Class CLS_REEF28
                 ' The premium is due only in the month's first period (IM) or last period
                 ' (FM).
                 If gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Or gPARAMS02.Frecuencia_PrimaVac.Trim = "FM" Then
-                    tFechaIni = "1/" & mPERIODO.MesAcumula & "/" & mPERIODO.Ejercicio
-                    tFechaFin = mPERIODO.Dias_Mes & "/" & mPERIODO.MesAcumula & "/" & mPERIODO.Ejercicio
+                    tFechaIni = DateSerial(CInt(mPERIODO.Ejercicio.ToString.Trim), CInt(mPERIODO.MesAcumula), 1)
+                    tFechaFin = DateSerial(CInt(mPERIODO.Ejercicio.ToString.Trim), CInt(mPERIODO.MesAcumula), CInt(mPERIODO.Dias_Mes))
                     If mPERIODO.IsMesInicio And gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Then
                         PrimaPorRecibir = True
                     End If
