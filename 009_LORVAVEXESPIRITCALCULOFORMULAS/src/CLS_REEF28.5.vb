@@ -103,6 +103,7 @@ Partial Public Class CLS_REEF28
                     mCred -= mA("CRED").AcumuladoMensual
                 Else
                     mCred = mCred / ISR_DiasProyecta * DIAS_ENTRE_MES
+                    mCred -= mA("CRED").AcumuladoMensual
                 End If
                 mC("CRED").Total = mCred
                 '-----------------------------------------------------------------------UBICAR CREDITO AL EMPLEO
@@ -376,7 +377,7 @@ Partial Public Class CLS_REEF28
             Dim mPGR1 As Double
             Dim Dias_Laborados As Double = mC("DVIG").Total + mC("DVAC").Total + mC("DPEND").Total
             '---------------- COMPARACION SOLO 1 VEZ
-            mPGR1 = (mC("PGR1").Total / Dias_Laborados) * Secuencia_DiasProyecta
+            mPGR1 = If(Dias_Laborados > 0, (mC("PGR1").Total / Dias_Laborados) * Secuencia_DiasProyecta, 0)
             '/*/*/*/*/* PERCEPCION BRUTA QUINCENAL/MENSUAL
             '---------------------------------------------------------------------------PERCEPCION BRUTA QUINCENAL/MENSUAL/*/*/*/*/*
             '/*/*/*/*/* CALCULO DIARIO O PROYECTADO
