@@ -100,10 +100,9 @@ Partial Public Class CLS_REEF28
             If oCONCEPTO.Capturado Then
                 If oCONCEPTO.Cap1 <> 0 Then
                     oCONCEPTO.Total = oCONCEPTO.Cap1
-                    ' Cap1 also overwrites the DVIG total. Any concept computed later in the
-                    ' same run that reads DVIG as a day count (credit 56, canteen 59) then
-                    ' uses this captured amount.
-                    mCONCEPTOS("DVIG").Total = oCONCEPTO.Cap1
+                    ' Cap1 leaves the DVIG total as it is, so concepts computed later in the
+                    ' same run that read DVIG as a day count (credit 56, canteen 59) still
+                    ' get days.
                 ElseIf oCONCEPTO.Cap2 <> 0 Then
                     oCONCEPTO.Total = oCONCEPTO.Cap2
                 ElseIf oCONCEPTO.Cap3 <> 0 Then
@@ -122,11 +121,10 @@ Partial Public Class CLS_REEF28
             dPIS_12_13 = (oCONCEPTOS("DVAC").Total * oCONCEPTOS("21").Total + oCONCEPTOS("30").Total) / 365
             dPIS_12_13_PERC = CDbl(oCONCEPTOS("10").Total + oCONCEPTOS("19").Total + oCONCEPTOS("18").Total + oCONCEPTOS("17").Total + oCONCEPTOS("45").Total) / oTRABAJADOR.DiasTrabajados
             SBC_ = oTRABAJADOR.SueldoIntegrado
-            ' The newest rate row dated on or before the current clock time is used, not one
-            ' tied to the period dates, so recalculating an earlier period after a rate change
-            ' picks up the new rates. If no row matches, every rate and cap stays zero and the
-            ' calculated total comes out zero.
-            rowPorcIMSS = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' The newest rate row dated on or before the period's final date is used, so
+            ' recalculating an earlier period keeps the rates valid for that period. If no row
+            ' matches, every rate and cap stays zero and the calculated total comes out zero.
+            rowPorcIMSS = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If rowPorcIMSS.Length > 0 Then
                 row = rowPorcIMSS(0)
                 dPorc_Enfermedad = CDbl(IIf(Not IsDBNull(row("cpt")), row("cpt"), 0))
@@ -170,9 +168,9 @@ Partial Public Class CLS_REEF28
             mCONCEPTOS("52").Total = d52_descentrado_IMS + d52_descentrado_RIESGO + d52_descentrado_INV_VIDA + d52_pago_IMS + d52_pago_RIESGO
             mCONCEPTOS("52A").Total = 0
         Catch ex As Exception
-            ' Any error is shown in a message box and swallowed. The concept keeps whatever
-            ' total was set before the failure, and the caller is not told.
+            ' Any error is shown in a message box and then passed on to the caller.
             MessageBox.Show("d_52_IMSS_ : " & ex.Message)
+            Throw
         End Try
     End Function
     Public Function d_53_VALES_DESPENSA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
@@ -428,9 +426,10 @@ Partial Public Class CLS_REEF28
                         numIncapacidades = Incapacidades.Length
                         ' Each absence or disability record found since the credit start takes
                         ' off one day. Example: credit starts on the 10th, period ends on the
-                        ' 15th, giving 6 days; one absence leaves 5. Enough records make the
-                        ' count, and so the total, negative.
+                        ' 15th, giving 6 days; one absence leaves 5. The count never goes
+                        ' below zero.
                         dDiasDescentrados = dDiasDescentrados - (numIncapacidades + numFaltas)
+                        If dDiasDescentrados < 0 Then dDiasDescentrados = 0
 
                         ValorCredito = (oTRABAJADOR.ValorCredito * 2) / oPERIODO.Dias_Bim
                         oCONCEPTOS("56").Total = ValorCredito * dDiasDescentrados
@@ -444,7 +443,7 @@ Partial Public Class CLS_REEF28
                         oCONCEPTOS("56").Total = ValorCredito * (DoDVIG_DPTOT + oCONCEPTOS("DPEND").Total + oCONCEPTOS("DVAC").Total + oCONCEPTOS("DPXP").Total)
                     Else
                         dValorUMA_S_M = CDbl(IIf(oCONCEPTOS("56").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf))
-                        oCONCEPTOS("56").Total = (dPorcSubsidio * oTRABAJADOR.ValorCredito * 2) / oPERIODO.Dias_Bim * dDiasDelMes
+                        oCONCEPTOS("56").Total = (dValorUMA_S_M * oTRABAJADOR.ValorCredito * 2) / oPERIODO.Dias_Bim * dDiasDelMes
                     End If
                 Else
                     ' For other credit types, a charge applies only when the credit starts
@@ -487,6 +486,7 @@ Partial Public Class CLS_REEF28
             End If
         Catch ex As Exception
             MessageBox.Show("d_56_CREDITO_INFONAVIT_ : " & ex.Message)
+            Throw
         End Try
     End Function
     Public Function d_56A_AJUSTE_INFONAVIT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
