@@ -405,6 +405,7 @@ Partial Public Class CLS_REEF28
             End With
         Catch ex As Exception
             MessageBox.Show("c_PIMSP_PROVISION_IMSS_ : " & ex.Message)
+            Throw
         End Try
     End Function
 
