@@ -174,11 +174,11 @@ Partial Public Class CLS_REEF28
             mCONCEPTOS("B2%N").Total = 0
 
             For Each mCONCEPTO In mCONCEPTOS
-                MCVE2 = mCONCEPTO.Clave.Trim & ","
+                MCVE2 = "," & mCONCEPTO.Clave.Trim & ","
 
-                ' Each key gets a trailing comma before the lookup, so every key in the
-                ' Conceptos2pSn list must also end with a comma.
-                If (InStr(gPARAMS02.Conceptos2pSn, MCVE2) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0) And mCONCEPTO.Totaliza Then
+                ' Each key is wrapped in commas and the list, without spaces, gets a leading comma
+                ' before the lookup, so every key in the Conceptos2pSn list must also end with a comma.
+                If (InStr("," & gPARAMS02.Conceptos2pSn.Replace(" ", ""), MCVE2) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0) And mCONCEPTO.Totaliza Then
                     ' The rate multiplies the total as it stands, unlike FactorSubcidio, which is
                     ' divided by 100. A rate of 0.02 turns 5000 into 100.
                     mCONCEPTOS("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
@@ -421,9 +421,8 @@ Partial Public Class CLS_REEF28
             kFIN = kMES & "/" & kDIA & "/" & Date.Now.Year.ToString
         End If
 
-        ' The date string is parsed with the current culture, so it only yields the intended date
-        ' under a day/month/year culture.
-        Dim FechaFin As Date = Convert.ToDateTime(kFIN)
+        ' The date string is parsed as day/month/year whatever the current culture.
+        Dim FechaFin As Date = DateTime.ParseExact(kFIN, "d/M/yyyy", Globalization.CultureInfo.InvariantCulture)
         If DateDiff(DateInterval.Day, FechaFin, CDate(Date.Now)) > 0 Then
             fnUltimoAniversario = FechaFin
         Else
@@ -437,7 +436,7 @@ Partial Public Class CLS_REEF28
             Else
                 kFIN = kMES & "/" & kDIA & "/" & (Date.Now.Year - 1).ToString
             End If
-            FechaFin = Convert.ToDateTime(kFIN)
+            FechaFin = DateTime.ParseExact(kFIN, "d/M/yyyy", Globalization.CultureInfo.InvariantCulture)
             fnUltimoAniversario = FechaFin
         End If
     End Function
