@@ -80,7 +80,7 @@ Partial Public Class CLS_REEF28 : Implements I_FORMULARIO
             With mCONCEPTOS.Item("02")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
-                        .Total = .Cap1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                         ' A captured seventh-day count in Cap1 is added to DVIG, the same as the
                         ' computed one, but amounts in Cap2 or Cap3 are not.
                         mCONCEPTOS.Item("DVIG").Total += .Cap1
@@ -343,9 +343,10 @@ Partial Public Class CLS_REEF28 : Implements I_FORMULARIO
                         TExtra.HorasExtraActuales += te.HorasExtraActuales
                         TExtra.HorasExtraAnteriores += te.HorasExtraAnteriores
                         TExtra.HorasExtraTotales += te.HorasExtraTotales
+                        TExtra.IsSemanaTrunca = TExtra.IsSemanaTrunca Or te.IsSemanaTrunca
                         TExtra.ClavePeriodo = te.ClavePeriodo
                         TExtra.Semana = te.Semana
-                        TiemposExtras.Add(TExtra)
+                        If te.Semana <> nextra Then TiemposExtras.Add(TExtra)
                         nextra = te.Semana
                     Next
                     Dim nExentos As Double
@@ -359,7 +360,7 @@ Partial Public Class CLS_REEF28 : Implements I_FORMULARIO
                         te.HorasExtraDobles += IIf(te.HorasExtraActuales >= 9, 9, te.HorasExtraActuales)
                         te.HorasExtraTriples += IIf(te.HorasExtraActuales >= 9, te.HorasExtraActuales - 9, 0)
 
-                        If Not TExtra.IsSemanaTrunca Then
+                        If Not te.IsSemanaTrunca Then
                             Dim ARR_Rst() As Double
 
                             ' The exempt part goes both to the concept and to EX10, and EX10 is
