@@ -185,10 +185,10 @@ Public Class CLS_REEF28_fin
                         CONCEPTOS("18").Exento = CONCEPTOS("18").Total / 2
                         CONCEPTOS("18").Gravado = CONCEPTOS("18").Total - CONCEPTOS("18").Exento
                     Else
-                        CONCEPTOS("EX18").Total = CantEx - CONCEPTOS("EX10").Total - CONCEPTOS("EX17").Total
+                        CONCEPTOS("EX18").Total = Math.Max(CantEx - CONCEPTOS("EX10").Total - CONCEPTOS("EX17").Total, 0)
 
                         CONCEPTOS("PGR1").Total += CONCEPTOS("18").Total - CONCEPTOS("EX18").Total
-                        CONCEPTOS("18").Exento = CantEx - CONCEPTOS("EX10").Total - CONCEPTOS("EX17").Total
+                        CONCEPTOS("18").Exento = CONCEPTOS("EX18").Total
                         CONCEPTOS("18").Gravado = CONCEPTOS("18").Total - CONCEPTOS("18").Exento
                     End If
 
@@ -421,7 +421,7 @@ Public Class CLS_REEF28_fin
 
                 'Ajustado para editar la fecha de inicio de calculo de aguinaldo, para que pueda calcularse a pesar de que el
                 'trabajador aun cuenta con dias disponibles de vacaciones. 12/Abril/2016.
-                FechaInicioAguinaldo = CDate("01/01/" & Date.Now.Year.ToString)
+                FechaInicioAguinaldo = CDate("01/01/" & Year(CDate(mFINIQUITO.FechaBaja)).ToString)
 
                 '*******************************************************************
 
@@ -475,7 +475,7 @@ Public Class CLS_REEF28_fin
 
                 CONCEPTOS("30").Exento = CantEx
                 CONCEPTOS("30").Gravado = CONCEPTOS("30").Total - CONCEPTOS("30").Exento
-            ElseIf CONCEPTOS("30").Total < CantEx And CantEx > 0 Then
+            ElseIf CONCEPTOS("30").Total <= CantEx And CantEx > 0 Then
                 CONCEPTOS("EX30").Total = CONCEPTOS("30").Total
 
                 CONCEPTOS("30").Exento = CONCEPTOS("30").Total
@@ -528,8 +528,8 @@ Public Class CLS_REEF28_fin
                     ConcAux.Cap1 = mFINIQUITO.AntiguedadMonto / StSueldo
                     ConcAux.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                    ConcAux.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    ConcAux.Total = mFINIQUITO.AntiguedadMeses * 30 * StSueldo
+                    ConcAux.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    ConcAux.Total = mFINIQUITO.IndemnizacionMeses * 30 * StSueldo
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     ConcAux.Cap1 = mFINIQUITO.IndeminizacionDias
                     ' Example: 90 days × 400 = 36000.
@@ -867,7 +867,7 @@ Public Class CLS_REEF28_fin
                     ConcAux.Total = 0
                 End If
             Else
-                If Not mSALDOS("49Y") Is Nothing Then
+                If Not mSALDOS("64") Is Nothing Then
                     ConcAux.Total = mSALDOS("64").Saldo
                 End If
             End If
