@@ -258,9 +258,9 @@ Public Class CLS_REEF_fin : Inherits CLS_REEF
                         .Item("30").Total = 0
                     End If
                 Else
-                    ' The year start comes from the system clock's year. It is then moved to
+                    ' The year start comes from the termination date's year. It is then moved to
                     ' FechaIngreso when the employee joined later that year.
-                    Dim FechaIniAnio As Date = "01/01/" & Now.Year.ToString
+                    Dim FechaIniAnio As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                     Dim Faltas As Integer = 0
                     If mFINIQUITO.FechaIngreso > FechaIniAnio Then FechaIniAnio = mFINIQUITO.FechaIngreso
                     Dim ftAusentismos As DataTable = TrabPago.GetAusentismos
@@ -293,7 +293,7 @@ Public Class CLS_REEF_fin : Inherits CLS_REEF
                     .Item("EX30").Total = UMA
                     .Item("30").Exento = UMA
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < UMA And UMA > 0 Then
+                ElseIf .Item("30").Total <= UMA And UMA > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -334,8 +334,8 @@ Public Class CLS_REEF_fin : Inherits CLS_REEF
                         If mFINIQUITO.IndemnizacionMeses <> 0 Then
                             ' Months count as 30 days each. Example: 3 months at a wage of 500
                             ' give 90 days and 45000.
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * SDTrab
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * SDTrab
                         Else
                             If mFINIQUITO.IndeminizacionDias <> 0 Then
                                 .Cap1 = mFINIQUITO.IndeminizacionDias
@@ -574,8 +574,8 @@ Public Class CLS_REEF_fin : Inherits CLS_REEF
                         .Total = 0
                     End If
                 Else
-                    ' Without a 49Y entry in mSALDOS, Total keeps its previous value.
-                    If mSALDOS("49Y") IsNot Nothing Then
+                    ' Without a 64 entry (the savings box balance) in mSALDOS, Total keeps its previous value.
+                    If mSALDOS("64") IsNot Nothing Then
                         .Total = mSALDOS("64").Saldo
                     End If
                 End If
