@@ -637,11 +637,11 @@ Partial Public Class CLS_RENBERO
             Dim pConcepto As CLS_CONCEPTO
 
             For Each pConcepto In mCONCEPTOS
-                pFormula = pConcepto.Clave.Trim & ","
-                ' InStr returns 0 when the key with its trailing comma is absent. A found position
+                pFormula = "," & pConcepto.Clave.Trim & ","
+                ' InStr returns 0 when the key with its surrounding commas is absent. A found position
                 ' And True (-1) stays nonzero, so only listed concepts of type "P" are summed. The
                 ' list must end each key with a comma, the last one included.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, pFormula) And (pConcepto.TipoConcepto.Trim = "P") Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), pFormula) And (pConcepto.TipoConcepto.Trim = "P") Then
                     ' This adds to whatever Total concept 49 already holds, so running the
                     ' function twice for the same worker doubles the amount. The sum only includes
                     ' totals already computed before this call.
@@ -649,9 +649,13 @@ Partial Public Class CLS_RENBERO
                 End If
             Next
 
-            ' EX49 is also accumulated with +=, so it keeps any earlier value and gains the whole
-            ' current Total of 49.
-            pCONCEPTOS("EX49").Total += pCONCEPTOS("49").Total
+            ' EX49 is also accumulated with +=, so it keeps any earlier value and gains the
+            ' current Total of 49, limited to pSalarioMinimo.
+            If pCONCEPTOS("49").Total > pSalarioMinimo Then
+                pCONCEPTOS("EX49").Total += pSalarioMinimo
+            Else
+                pCONCEPTOS("EX49").Total += pCONCEPTOS("49").Total
+            End If
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
