@@ -173,10 +173,9 @@ Partial Public Class CLS_RENBERO : Implements I_FORMULARIO
             Dim pcvp As Double = 0
             Dim APINF As Double = 0
 
-            ' This takes the newest rate row dated at or before the current clock time, not
-            ' the period date. If no row matches, every rate stays 0 and every part of PIMSP
-            ' is 0.
-            Dim drOtros As DataRow() = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' This takes the newest rate row dated at or before the period's start date. If no
+            ' row matches, every rate stays 0 and every part of PIMSP is 0.
+            Dim drOtros As DataRow() = dbPORCIMSS.Select("FECHA<='" & Periodo.FechaInicial & "'", "FECHA DESC")
             If drOtros.Length > 0 Then
                 Dim drPorcImss As DataRow = drOtros(0)
                 pCUOTAF = drPorcImss("cfp")
