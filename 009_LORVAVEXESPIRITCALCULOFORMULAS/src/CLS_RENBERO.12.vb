@@ -221,7 +221,7 @@ Partial Public Class CLS_RENBERO
                     End If
 
                     ' Campo para IETU exclusivo con la suma de todos los conceptos elegidos para considerar IETU sin calculos de 2% y demas
-                    If InStr(gPARAMS02.ConceptosIETU, cCONCEPTO.Clave.Trim) Then
+                    If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & cCONCEPTO.Clave.Trim & ",") Then
                         .item("BIETU").Total += (cCONCEPTO.Total)
                     End If
 
