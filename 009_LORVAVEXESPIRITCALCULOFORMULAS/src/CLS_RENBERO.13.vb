@@ -16,7 +16,7 @@ Partial Public Class CLS_RENBERO
     ''' Calculates one worker for one regular period by filling the concept collection in a fixed
     ''' order. The order is: day counters, then earnings, then earnings totals, then gated tax and
     ''' deductions, then provisions, then final totals. An exception stops the remaining steps for
-    ''' this worker and shows a message box, and the caller is not told.
+    ''' this worker, shows a message box, and is passed on to the caller.
     ''' </summary>
     Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                     ByVal mPERIODO As CLS_PERIODO, _
@@ -323,14 +323,15 @@ Partial Public Class CLS_RENBERO
         Catch ex As Exception
             ' The class name in the message identifies which formula class failed.
             MessageBox.Show("CLS_RENBERO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
 
     ''' <summary>
     ''' Year-end bonus payroll. The bonus days are computed before the bonus amount. Totals are
-    ''' computed before tax, and recomputed after the deductions and before net pay. It has the same
-    ''' exception handling as the regular payroll.
+    ''' computed before tax, and recomputed after the deductions and before net pay. Like the regular
+    ''' payroll it shows exceptions in a message box, but it does not pass them on to the caller.
     ''' </summary>
     Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                     ByVal mPERIODO As CLS_PERIODO, _
