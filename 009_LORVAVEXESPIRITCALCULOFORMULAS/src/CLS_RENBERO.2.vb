@@ -189,7 +189,8 @@ Partial Public Class CLS_RENBERO
                             ' those must be calculated before this one in the period run.
                             acumulado = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If acumulado > TopeExento Then
-                                .Item("10C").Exento = TopeExento - acumulado
+                                .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total
                             End If
 
                         End If
