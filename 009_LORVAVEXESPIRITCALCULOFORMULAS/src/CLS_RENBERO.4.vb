@@ -214,9 +214,10 @@ Partial Public Class CLS_RENBERO
                 With mTRABAJADOR
                     With mPERIODO
 
-                        ' Here the cap is the full 30 days. Amounts already exempt this year
-                        ' are not subtracted, and nothing is added to PGR2.
-                        gTopeExentoAguinaldo = CDbl(IIf(mCONCEPTOS.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30
+                        ' Here the cap starts at the full 30 days. Amounts already exempt this year
+                        ' are subtracted from it, and nothing is added to PGR2.
+                        gTopeExentoAguinaldo = CDbl(IIf(mCONCEPTOS.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30 - mANUALES.Item("EX30").AcumuladoAnual
+                        If gTopeExentoAguinaldo < 0 Then gTopeExentoAguinaldo = 0
 
                         'Dias Mes
                         gDiasMes = Date.DaysInMonth(Year(.FechaInicial), Month(.FechaInicial))
@@ -244,11 +245,10 @@ Partial Public Class CLS_RENBERO
                                 gPaseCorto = 1
                             End If
 
-                            ' DateDiff by year counts calendar-year boundaries crossed, not
-                            ' completed years, and 1 is added. A hire in December with a
-                            ' period ending the next January gives 1 + 1 = 2, which is the row
-                            ' looked up as antiguedad.
-                            gAntiguedad = DateAndTime.DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                            ' Completed years of service are counted, and 1 is added. A hire
+                            ' in December with a period ending the next January gives
+                            ' 0 + 1 = 1, which is the row looked up as antiguedad.
+                            gAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                             ' If no row matches the worker type and seniority,
                             ' gDiasProporcionales stays 0 and the year-end bonus works out to
                             ' 0.
