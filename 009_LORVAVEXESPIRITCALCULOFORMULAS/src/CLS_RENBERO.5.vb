@@ -128,7 +128,7 @@ Partial Public Class CLS_RENBERO
             Dim mSalarioBase As Double = CDbl(IIf(lCONCEPTOS.ITEM("45A").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * mDIAS
             If lCONCEPTOS.ITEM("45A").Capturado Then
                 lCONCEPTOS.ITEM("45A").Total = lCONCEPTOS.ITEM("45A").Cap1
-            ElseIf lTRABAJADOR.CategoriaFactor = "C" Then
+            ElseIf lTRABAJADOR.CategoriaFactor.Trim = "C" Then
                 lCONCEPTOS.ITEM("45A").Total = lTRABAJADOR.SueldoDiario * mDIAS * 0.1
             End If
             ' The cap of base × days applies to captured amounts as well. The whole complement is
