@@ -38,8 +38,7 @@ Partial Public Class CLS_RENBERO
                 Dim BaseFactor As Double
                 ' The period's taxable amount is projected to a Dias-length base for the tables.
                 ' With PGR1 1500, TotalPercepciones 15 and Dias 30.4166, BaseFactor is 1500 / 15 *
-                ' 30.4166 = 3041.66. A zero TotalPercepciones makes this Double division give NaN
-                ' or Infinity, and no exception is raised.
+                ' 30.4166 = 3041.66. A zero TotalPercepciones sets BaseFactor to 0 below.
                 BaseFactor = (.Item("PGR1").Total / TotalPercepciones * Dias) 'SI GRAVADO LUNES MIERCOLES Y VIERNES EL FACTOR SE SACA CON ESTE GRAVADO  31/10/2013
 
 
@@ -58,6 +57,7 @@ Partial Public Class CLS_RENBERO
 
                     BaseFactor = (.Item("PGR1").Total / TotalPercepciones * Dias)
                 End If
+                If TotalPercepciones = 0 Then BaseFactor = 0
 
 
                 Dim TablaIsr113 As CLS_TABLAS_IMPUESTOS
@@ -418,9 +418,9 @@ Partial Public Class CLS_RENBERO
                 Isr.CalculoReglamento113SinSubsEmp_(SueldoMensual)
 
 
-                ' Effective monthly rate applied to PGR3. A zero SueldoDiario makes this 0 / 0,
-                ' which is NaN in Double.
-                FactorISR = Isr.ISPT / SueldoMensual
+                ' Effective monthly rate applied to PGR3. A zero SueldoDiario leaves the rate at
+                ' 0.
+                If SueldoMensual <> 0 Then FactorISR = Isr.ISPT / SueldoMensual
                 ISRImpl = mCONCEPTOS.Item("PGR3").Total * FactorISR
                 ' A negative rate means the subsidy exceeds the tax. That amount is moved to 800
                 ' as a positive value, and 51C is set to 0.
@@ -539,9 +539,9 @@ Partial Public Class CLS_RENBERO
                     .Item("51E").Total = .Item("51E").Cap1
 
                 Else
-                    If .Item("56C").Cap2 Then
+                    If .Item("51E").Cap2 Then
                         .Item("51E").Total = .Item("51E").Cap2
-                    ElseIf .Item("56C").Cap3 Then
+                    ElseIf .Item("51E").Cap3 Then
                         .Item("51E").Total = .Item("51E").Cap3
                     End If
                 End If
