@@ -131,13 +131,11 @@ Partial Public Class CLS_RENBERO
                 diasIVT = IIf(diasIVT < 0, 0, diasIVT)
                 diasCVT = IIf(diasCVT < 0, 0, diasCVT)
 
-                ' For a captured value, the first nonzero of Cap1, Cap2 and Cap3 wins. Only Cap1
-                ' is also added to DNOM. 52A is not touched in this branch or in the minimum-wage
-                ' branch.
+                ' For a captured value, the first nonzero of Cap1, Cap2 and Cap3 wins. 52A is not
+                ' touched in this branch or in the minimum-wage branch.
                 If cIMSSPatron.Capturado Then
                     If cIMSSPatron.Cap1 <> 0 Then
                         cIMSSPatron.Total = cIMSSPatron.Cap1
-                        mCONCEPTOS.Item("DNOM").Total += cIMSSPatron.Cap1
                     ElseIf cIMSSPatron.Cap2 <> 0 Then
                         cIMSSPatron.Total = cIMSSPatron.Cap2
                     ElseIf cIMSSPatron.Cap3 <> 0 Then
@@ -507,7 +505,7 @@ Partial Public Class CLS_RENBERO
             'MODIFICACION PAGO A CONFIANZA DIA EXTRA (31)
             AdicionalConfianza = 0
             ' Unlike d_52_Imss, this test has no check on the operation.
-            If (tDias = 31 And
+            If (DateTime.DaysInMonth(p.FechaInicial.Year, p.FechaInicial.Month) = 31 And
                 (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And
                 mPERIODO.IsMesFin = True And
                 t.CategoriaFactor = "C" And
