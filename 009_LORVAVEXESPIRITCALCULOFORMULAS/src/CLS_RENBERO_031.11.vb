@@ -522,10 +522,10 @@ Partial Public Class CLS_RENBERO_031
 
             For Each oConcepto As CLS_CONCEPTO In mCONCEPTOS
                 Dim Q As String = oConcepto.Clave.Trim & ","
-                ' A code matches only when it is followed by a comma in ConceptosPrevisionSocial,
+                ' A code matches only as a whole entry of ConceptosPrevisionSocial, spaces aside,
                 ' so the last code in the list needs a trailing comma too. Only perception
                 ' concepts, type "P", are added.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, Q) And (oConcepto.TipoConcepto.Trim = "P") Then
+                If InStr("," & gPARAMS02.ConceptosPrevisionSocial.Replace(" ", ""), "," & Q) And (oConcepto.TipoConcepto.Trim = "P") Then
                     ' This adds onto the existing 49 total, so calling the method twice in one run
                     ' doubles it. For example, listed concepts of 100 and 50 add 150.
                     Co("49").Total += oConcepto.Total
