@@ -268,11 +268,11 @@ Partial Public Class CLS_RENBERO_031
                    Dim porcentaje_aportacion As Double
                    Dim DiasIncapacidad As Integer = 0
 
-                   ' The rate row is the newest with FECHA up to the current clock, not up to the
-                   ' period dates. With no row, every rate stays 0. Only retiro, cvp and APINF
+                   ' The rate row is the newest with FECHA up to the period start date. With no
+                   ' row, every rate stays 0. Only retiro, cvp and APINF
                    ' are guarded against DBNull. A DBNull in any other column throws, and the
                    ' whole provision is skipped through the catch.
-                   Dim drPOR() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                   Dim drPOR() As DataRow = dbPORCIMSS.Select("FECHA<=#" & pPERIODO.FechaInicial.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#", "FECHA DESC")
                    If drPOR.Length > 0 Then
                        With drPOR(0)
                            CuotaFija = .Item("cfp")
