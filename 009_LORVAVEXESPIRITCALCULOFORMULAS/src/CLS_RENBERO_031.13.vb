@@ -379,10 +379,10 @@ Partial Public Class CLS_RENBERO_031
         ' culture reads it wrongly or throws. This method has no Try, so a parse failure reaches
         ' the caller.
         vAniversario = Convert.ToDateTime(StrAniversario)
-        ' An anniversary that falls today gives a difference of 0 and so returns last year's date.
-        ' For a hire on 15/03, a call on 15/03 gives last year's 15/03, and a call on 16/03 gives
+        ' An anniversary that falls today gives a difference of 0 and counts as this year's.
+        ' For a hire on 15/03, a call on 14/03 gives last year's 15/03, and a call on 15/03 gives
         ' this year's.
-        If (CInt(DateDiff(DateInterval.Day, vAniversario, Date.Now)) > 0) Then 'El aniversario es presente este año
+        If (CInt(DateDiff(DateInterval.Day, vAniversario, Date.Now)) >= 0) Then 'El aniversario es presente este año
             Return vAniversario
         Else
             If AnioCompleto = 2 And diaCompleto = 29 Then ' lo cambio a febrero 28 por q el año no es bisiesto
