@@ -292,9 +292,10 @@ Partial Public Class CLS_RENBERO_031
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The error is shown and not rethrown, so the caller moves on. Concepts already
-            ' written for this employee keep their partial values.
+            ' The error is shown and rethrown, so the caller does not move on with the
+            ' partial values already written for this employee.
             MessageBox.Show("CLS_RENBERO_031.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -356,6 +357,7 @@ Partial Public Class CLS_RENBERO_031
         Catch ex As Exception
             ' This message has no class prefix, unlike the one in the regular period.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
