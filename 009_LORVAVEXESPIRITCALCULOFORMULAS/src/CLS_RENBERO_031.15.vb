@@ -16,8 +16,8 @@ Partial Public Class CLS_RENBERO_031
     Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                    ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
-        ' Any exception is shown in a message box and swallowed. Steps already run for this
-        ' worker keep their results in mCONCEPTOS, and the caller carries on.
+        ' Any exception is shown in a message box and rethrown. Steps already run for this
+        ' worker keep their results in mCONCEPTOS.
         Try
 
 
@@ -48,6 +48,7 @@ Partial Public Class CLS_RENBERO_031
 
         Catch ex As Exception
             MessageBox.Show("CLS_RENBERO_031.ProcesarCalculoFondoAhorro : " + ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -155,6 +156,7 @@ Partial Public Class CLS_RENBERO_031
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " + ex.Message)
+            Throw
         End Try
 
     End Sub
