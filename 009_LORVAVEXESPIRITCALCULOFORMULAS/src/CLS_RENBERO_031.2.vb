@@ -187,10 +187,11 @@ Partial Public Class CLS_RENBERO_031
 							xASSEMANA.HorasExtraAnteriores += mCONCEPTOHRS.HorasExtraAnteriores
 							xASSEMANA.HorasExtraTotales += mCONCEPTOHRS.HorasExtraTotales
 							xASSEMANA.HorasExtra_fijas += mCONCEPTOHRS.HorasExtra_fijas
+							xASSEMANA.IsSemanaTrunca = xASSEMANA.IsSemanaTrunca Or mCONCEPTOHRS.IsSemanaTrunca
 							xASSEMANA.ClavePeriodo = mCONCEPTOHRS.ClavePeriodo
 							xASSEMANA.Semana = mCONCEPTOHRS.Semana
 
-							mSEMANACollection.Add(xASSEMANA)
+							If mCONCEPTOHRS.Semana <> sem Then mSEMANACollection.Add(xASSEMANA)
 							sem = mCONCEPTOHRS.Semana
 						Next
 
@@ -229,7 +230,7 @@ Partial Public Class CLS_RENBERO_031
 							mTIEMPOEX.HorasExtraTriples += IIf(mTIEMPOEX.HorasExtraActuales >= mHRSxD_TRI, mTIEMPOEX.HorasExtraActuales - (mHRSxD_TRI), 0)
 
 
-							If xASSEMANA.IsSemanaTrunca = False Then
+							If mTIEMPOEX.IsSemanaTrunca = False Then
 								horasDobles_05_ = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mTIEMPOEX.HorasExtraDobles, 0, xTotalGravableDobles, mMONTO_Exedente_P, .Item("10").Exento_UMA)
 								.Item("10").Cap1 += mTIEMPOEX.HorasExtraDobles
 								.Item("10").Total += horasDobles_05_(0)
@@ -268,15 +269,16 @@ Partial Public Class CLS_RENBERO_031
 								'exento gravado
 								If nMONTOEX >= mMONTO_DOBLES Or ((mMONTO_DOBLES > 0) And .Item("17").Total <> 0 And (mTIEMPOEX.FestivoActual > 0)) Then
 
-									' While any limit is left, the whole exempt part of the
-									' holiday pay is taken, and then the limit is closed for this
-									' week.
+									' While any limit is left, the exempt part of the holiday pay
+									' is taken up to that limit, which is reduced by what is
+									' used.
 									If (mMONTO_DOBLES > 0) Then
 
-										.Item("EX17").Total += festivos_17_(1)
-										.Item("17").Exento += festivos_17_(1)
+										Dim nEX17 As Double = Math.Min(festivos_17_(1), mMONTO_DOBLES)
+										.Item("EX17").Total += nEX17
+										.Item("17").Exento += nEX17
 										.Item("17").Gravado = .Item("17").Total - .Item("17").Exento
-										mMONTO_DOBLES = 0
+										mMONTO_DOBLES -= nEX17
 
 									ElseIf .Item("17").Total <> 0 And (nMONTOEX > 0) Then
 
@@ -495,7 +497,7 @@ Partial Public Class CLS_RENBERO_031
 
 					Dim Total_GVEX As Double
 					Dim VC_EXENTO As Double = IIf(ExentoUMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
-					Dim MONTO_EXENTO As Double = VC_EXENTO * 5
+					Dim MONTO_EXENTO As Double = VC_EXENTO * IIf(Mid$(mPERIODO.Categoria, 1, 1) = "Q", 10, 5)
 					'I)****************************** Regresa "Gravado y Exento" de las Horas "Dobles"
 					Total_GVEX = ((.SueldoDiario / 7) * 2) * Horas
 					Total_ExDo_(0) = Total_GVEX
