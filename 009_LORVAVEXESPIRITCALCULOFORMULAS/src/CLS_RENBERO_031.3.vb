@@ -158,8 +158,10 @@ Partial Public Class CLS_RENBERO_031 : Implements I_FORMULARIO
                             ' Reads the exempt amounts already set on 10, 17 and 18, so those
                             ' concepts must be calculated before this one in the same run.
                             UsoExento = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
-                            If UsoExento > Exento Then
+                            If UsoExento + .Item("10C").Exento > Exento Then
                                 .Item("10C").Exento = Exento - UsoExento
+                                If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
                         End If
 
