@@ -57,10 +57,8 @@ Partial Public Class CLS_RENBERO_031 : Implements I_FORMULARIO
                         ' starting "C", and PagoConfianza set.
                         If ld_DiasMes = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then IsQuincena31 = 1
 
-                        ' DateDiff by year counts calendar-year boundaries, not completed
-                        ' years of service. A December hire gets 2 in a period ending the
-                        ' following January.
-                        Dim ld_Ejercicio As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' The year of service in progress: completed years at FechaFinal plus one.
+                        Dim ld_Ejercicio As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' Single quotes are doubled so the worker type cannot break the
                         ' DataTable.Select filter. antiguedad is compared as quoted text.
                         Dim data As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & ld_Ejercicio & "'")
@@ -232,8 +230,8 @@ Partial Public Class CLS_RENBERO_031 : Implements I_FORMULARIO
                                     .Item("21").Exento = .Item("21").Total
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 Else
-                                    .Item("EX21").Total = ldb_limite
-                                    .Item("21").Exento = ldb_limite
+                                    .Item("EX21").Total = IIf(.Item("21").Total > 0, ldb_limite, 0)
+                                    .Item("21").Exento = .Item("EX21").Total
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 End If
 
@@ -355,10 +353,10 @@ Partial Public Class CLS_RENBERO_031 : Implements I_FORMULARIO
 
                                 Else
                                     If ldb_limite > .Item("21").Total And .Item("21").Total > 0 Then
-                                        .Item("EX21").Total = ldb_limite
+                                        .Item("EX21").Total = .Item("21").Total
                                         .Item("PGR1").Total += (.Item("21").Total - ldb_limite)
 
-                                        .Item("21").Exento = ldb_limite
+                                        .Item("21").Exento = .Item("21").Total
                                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                     Else
                                         .Item("EX21").Total = .Item("21").Total
@@ -442,8 +440,8 @@ Partial Public Class CLS_RENBERO_031 : Implements I_FORMULARIO
                                     .Item("21").Exento = .Item("21").Total
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 Else
-                                    .Item("EX21").Total = ldb_limite
-                                    .Item("21").Exento = ldb_limite
+                                    .Item("EX21").Total = IIf(.Item("21").Total > 0, ldb_limite, 0)
+                                    .Item("21").Exento = .Item("EX21").Total
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 End If
 
