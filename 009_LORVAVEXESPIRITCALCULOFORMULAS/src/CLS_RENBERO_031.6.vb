@@ -503,8 +503,8 @@ Partial Public Class CLS_RENBERO_031
                         .Total = 0
                     End If
                 Else
-                    ' Division binds first: annual 54 accumulated minus half of 71's total.
-                    .Total = mCONCEPTOS("54").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
+                    ' Division binds first: annual 54A accumulated minus half of 71's total.
+                    .Total = mCONCEPTOS("54A").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
 
                 End If
             End With
