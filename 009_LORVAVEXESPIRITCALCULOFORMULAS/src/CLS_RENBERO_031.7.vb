@@ -563,7 +563,7 @@ Partial Public Class CLS_RENBERO_031
                             ' yields 0.
                             ImpDel = CDbl(IIf(Dias_10 > 0, mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total, 0)) ''incapac 24/09/2014
                         Else
-                            ImpDel = CDbl(IIf(Dias_10 > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / Dias_10 * DiasProyecta, 0)) ''incapac 24/09/2014
+                            ImpDel = CDbl(IIf(Dias_10 > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / (Dias_10 + Dias_11) * DiasProyecta, 0)) ''incapac 24/09/2014
                         End If
                         ' A captured PGR1 replaces the projected base and is used as the monthly
                         ' amount as is, with no projection.
