@@ -315,7 +315,7 @@ Partial Public Class CLS_RENBERO_031_fin
                         ' service years. At least 1 year is used, so a short service still looks
                         ' up a row.
                         mDiasDiferencia = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        mDiasDiferencia = mDiasDiferencia / 365
+                        mDiasDiferencia = mDiasDiferencia \ 365
                         'Quitando los decimales
                         mDiasDiferencia = Decimal.Truncate(mDiasDiferencia)
                         mDiasDiferencia = IIf(mDiasDiferencia <= 0, 1, mDiasDiferencia)
@@ -462,10 +462,9 @@ Partial Public Class CLS_RENBERO_031_fin
                         'Comparamos si es finiquito entonces el aguinaldo se pagará desde la ultima vez que se pago ó desde el día de su ingreso.
                         'El ultimo pago se asumira que fue el 1 de enero.
                         If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
-                            ' Uses Jan 1 of the current calendar year, not of the termination
-                            ' year. Day and month are both 01, so the string converts the same
-                            ' under any date culture.
-                            mFechaInicial = "01/01/" & Date.Now.Year.ToString
+                            ' Uses Jan 1 of the termination year. Day and month are both 01, so
+                            ' the string converts the same under any date culture.
+                            mFechaInicial = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                             ' Hired this year: count from the hire date instead.
                             If mFINIQUITO.FechaIngreso >= mFechaInicial Then
                                 mFechaInicial = mFINIQUITO.FechaIngreso
@@ -496,7 +495,7 @@ Partial Public Class CLS_RENBERO_031_fin
 
 
                             mDiasDiferencia = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                            mDiasDiferencia = mDiasDiferencia / 365
+                            mDiasDiferencia = mDiasDiferencia \ 365
                             'Quitando los decimales
                             mDiasDiferencia = Decimal.Truncate(mDiasDiferencia)
                             mDiasDiferencia = IIf(mDiasDiferencia <= 0, 1, mDiasDiferencia)
@@ -524,7 +523,7 @@ Partial Public Class CLS_RENBERO_031_fin
                         .Item("EX30").Total = mLimExento
                         .Item("30").Exento = mLimExento
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                    ElseIf .Item("30").Total < mLimExento And mLimExento > 0 Then
+                    ElseIf .Item("30").Total <= mLimExento And mLimExento > 0 Then
                         .Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = .Item("30").Total
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -568,8 +567,8 @@ Partial Public Class CLS_RENBERO_031_fin
                         .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        .Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                        .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        .Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -584,8 +583,8 @@ Partial Public Class CLS_RENBERO_031_fin
                         .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        .Total = (mFINIQUITO.AntiguedadMeses * 30) * .Cap3
+                        .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        .Total = (mFINIQUITO.IndemnizacionMeses * 30) * .Cap3
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = mFINIQUITO.IndeminizacionDias * .Cap3
@@ -601,7 +600,7 @@ Partial Public Class CLS_RENBERO_031_fin
     End Function
 
     ''' <summary>
-    ''' Cap1 = years × Antiguedad × 365, and Total = daily salary × Cap1. This applies only for F03
+    ''' Cap1 = years × 20, and Total = daily salary × Cap1. This applies only for F03
     ''' or an Antiguedad of 15 or more, and it then replaces even a captured Total. Nothing is
     ''' exempt.
     ''' </summary>
@@ -630,11 +629,11 @@ Partial Public Class CLS_RENBERO_031_fin
                 End If
                 If iDiasAño > 0 Then
                     If mFINIQUITO.ClaveFiniquito = "F03" Then
-                        mCONCEPTOS.Item("32A").Cap1 = iDiasAño * (mTRABAJADOR.Antiguedad * 365)
+                        mCONCEPTOS.Item("32A").Cap1 = iDiasAño * 20
                         mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                     End If
                     If mTRABAJADOR.Antiguedad >= 15 Then
-                        mCONCEPTOS.Item("32A").Cap1 = iDiasAño * (mTRABAJADOR.Antiguedad * 365)
+                        mCONCEPTOS.Item("32A").Cap1 = iDiasAño * 20
                         mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                     End If
                 End If
@@ -1092,7 +1091,7 @@ Partial Public Class CLS_RENBERO_031_fin
                 Else
                     'Capturar el saldo del fondo de ahorro y pasarlo
                     ' al cálculo del finiquito
-                    If Not (mSALDOS.Item("49Y") Is Nothing) Then
+                    If Not (mSALDOS.Item("64") Is Nothing) Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
