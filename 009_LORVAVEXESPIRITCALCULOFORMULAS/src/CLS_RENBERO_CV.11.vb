@@ -525,9 +525,9 @@ Partial Public Class CLS_RENBERO_CV
 
 #Region "49_PREVISION_SOCIAL"
     ''' <summary>
-    ''' Adds the Totals of listed concepts of type "P" onto concept 49, then adds 49's Total
-    ''' onto EX49. Both use +=, so neither is reset here, and running this twice for the same
-    ''' employee counts everything twice.
+    ''' Adds the Totals of listed concepts of type "P" onto concept 49, then adds 49's Total,
+    ''' up to Tope, onto EX49. Both use +=, so neither is reset here, and running this twice for
+    ''' the same employee counts everything twice.
     ''' </summary>
     Public Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim iConceptos As CLS_COLLECTION_CONCEPTOS
@@ -541,15 +541,15 @@ Partial Public Class CLS_RENBERO_CV
                 Dias = CInt(.Item("DNOM").Total + .Item("DPEND").Total)
                 Dim Tope As Double = Decimal.Truncate(CDbl(IIf(.Item("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * Dias)
                 For Each Concepto As CLS_CONCEPTO In mCONCEPTOS
-                    Clave = Concepto.Clave.Trim & ","
-                    ' A key matches when the key followed by a comma occurs in
-                    ' ConceptosPrevisionSocial, so every entry in that list, including the
+                    Clave = "," & Concepto.Clave.Trim & ","
+                    ' A key matches when it occurs as a whole entry in ConceptosPrevisionSocial,
+                    ' followed by a comma, so every entry in that list, including the
                     ' last, needs a trailing comma.
-                    If InStr(gPARAMS02.ConceptosPrevisionSocial, Clave) And Concepto.TipoConcepto.Trim = "P" Then
+                    If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), Clave) And Concepto.TipoConcepto.Trim = "P" Then
                         .Item("49").Total += Concepto.Total
                     End If
                 Next
-                .Item("EX49").Total += .Item("49").Total
+                .Item("EX49").Total += Min(.Item("49").Total, Tope)
             End With
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
