@@ -202,10 +202,10 @@ Partial Public Class CLS_RENBERO_CV
             mCONCEPTOS("B2%N").Total = 0
             mCONCEPTOS("BIETU").Total = 0
             For Each mCONCEPTO As CLS_CONCEPTO In mCONCEPTOS
-                ' The key is searched with a trailing comma, so entries in Conceptos2pSn are
+                ' The key is searched between commas, so entries in Conceptos2pSn are
                 ' expected to be comma terminated. A nonzero InStr position counts as found.
-                Dim Buscar As String = mCONCEPTO.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, Buscar) _
+                Dim Buscar As String = "," & mCONCEPTO.Clave.Trim & ","
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), Buscar) _
                 And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 _
                 And mCONCEPTO.Totaliza = True Then
                     ' The tax grows by the concept total times the configured factor. With a
