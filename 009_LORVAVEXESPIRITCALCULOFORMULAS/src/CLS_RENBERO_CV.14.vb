@@ -338,6 +338,7 @@ Partial Public Class CLS_RENBERO_CV
             ' set by earlier steps keep their values, and the modal message box blocks the run
             ' until it is dismissed.
             MessageBox.Show("CLS_RENBERO_CV.ProcesarCalculo : " + ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -415,6 +416,7 @@ Partial Public Class CLS_RENBERO_CV
             ' A failure leaves the bonus concepts computed so far as they are and shows only
             ' the exception message.
             MessageBox.Show("ProcesarCalculoAguinaldo : " + ex.Message())
+            Throw
         End Try
 
     End Sub
