@@ -220,12 +220,13 @@ Partial Public Class CLS_RENBERO_CV
                             .HorasExtraAnteriores += rowHrs.HorasExtraAnteriores
                             .HorasExtraTotales += rowHrs.HorasExtraTotales
                             .HorasExtra_fijas += rowHrs.HorasExtra_fijas
+                            .IsSemanaTrunca = .IsSemanaTrunca Or rowHrs.IsSemanaTrunca
 
                             .ClavePeriodo = rowHrs.ClavePeriodo
                             .Semana = rowHrs.Semana
 
                         End With
-                        HrsPeriodo.Add(HrsDob)
+                        If Not HrsPeriodo.Contains(HrsDob) Then HrsPeriodo.Add(HrsDob)
                         Semana = rowHrs.Semana
                     Next
 
@@ -264,7 +265,7 @@ Partial Public Class CLS_RENBERO_CV
                         rowHrs.HorasExtraTriples += IIf(rowHrs.HorasExtraActuales >= TopeHDobles, rowHrs.HorasExtraActuales - TopeHDobles, 0)
                         ''''''''''''''''''''' SECCION A ", CALCULA EXTRAS DOBLES"
 
-                        If Not HrsDob.IsSemanaTrunca Then
+                        If Not rowHrs.IsSemanaTrunca Then
 
                             Dim aDobles() As Double = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, rowHrs.HorasExtraDobles, 0, CInt(NumRenglones), ExtraAnterior, .Item("10").Exento_UMA)
                             .Item("10").Cap1 += rowHrs.HorasExtraDobles
@@ -400,7 +401,7 @@ Partial Public Class CLS_RENBERO_CV
                                     .Item("EX10").Total += aFijas(1)
                                     .Item("10C").Exento += aFijas(1)
                                     .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
-                                    FestivoAnterior -= aDescanso(1)
+                                    FestivoAnterior -= aFijas(1)
                                     FestivoAnterior = IIf(FestivoAnterior <= 0, 0, FestivoAnterior)
 
                                 Else
