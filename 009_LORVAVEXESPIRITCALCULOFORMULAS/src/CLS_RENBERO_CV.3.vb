@@ -201,7 +201,7 @@ Partial Public Class CLS_RENBERO_CV
                     GRAVADO_UMA = ValorUMA * 5
 
                     If .Item("10C").Total <> 0 Then
-                        If mTRABAJADOR.SueldoDiario <= ValorUMA Then
+                        If mTRABAJADOR.SueldoDiario <= gPARAMS02.SalarioMinimoDf Then
                             .Item("10C").Exento = .Item("10C").Total
                             .Item("10C").Gravado = 0
                         Else
@@ -218,7 +218,8 @@ Partial Public Class CLS_RENBERO_CV
                             ' adjustment below runs only when their sum exceeds the ceiling.
                             Dim EX10_17 As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If EX10_17 > GRAVADO_UMA Then
-                                .Item("10C").Exento = GRAVADO_UMA - EX10_17
+                                .Item("10C").Exento = Math.Max(0, GRAVADO_UMA - EX10_17)
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
 
                         End If
@@ -332,8 +333,8 @@ Partial Public Class CLS_RENBERO_CV
 
                             ' Leaving here keeps Total at 0 and does not touch Exento or
                             ' Gravado.
-                            If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) Then Exit Function
-                            If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) Then Exit Function
+                            If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
+                            If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then Exit Function
 
                             DiasTr5 = mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("DVAC").Total + mCONCEPTOS.Item("SEPD").Total
 
