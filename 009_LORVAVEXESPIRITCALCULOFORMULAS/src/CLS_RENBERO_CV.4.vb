@@ -57,10 +57,8 @@ Partial Public Class CLS_RENBERO_CV
                         If mDiasMes = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
                             mFinMesBis = 1
                         End If
-                        ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                        ' years. The +1 makes the first year 1, and a worker hired in December
-                        ' whose period ends the next January gets 2.
-                        mAntig = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+                        ' Completed years of service plus one, so the first year of service is 1.
+                        mAntig = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                         mDatos = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' " & _
                                                          "AND antiguedad = '" & mAntig & "'")
@@ -221,7 +219,7 @@ Partial Public Class CLS_RENBERO_CV
                     mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                 End If
             Else
-                If mUMA20 > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                If mUMA20 > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total >= 0 Then
                     mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
                     mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - mUMA20)
                     mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
@@ -346,14 +344,14 @@ Partial Public Class CLS_RENBERO_CV
                             mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                         End If
                     Else
-                        If mUMA20 > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                        If mUMA20 > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total >= 0 Then
+                            mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
+                            mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
+                            mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
+                        Else
                             mCONCEPTOS.Item("EX21").Total = mUMA20
                             mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - mUMA20)
                             mCONCEPTOS.Item("21").Exento = mUMA20
-                            mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
-                        Else
-                            mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
-                            mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
                             mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                         End If
                     End If
