@@ -280,11 +280,12 @@ Partial Public Class CLS_RENBERO_CV
                 .Item("EX42").Total = .Item("42").Exento
                 ' PSGR gets only the taxable part (Total minus the exempt amount) through +=, so
                 ' this formula must run once per calculation. The TipoNomina 6 block below runs
-                ' after this and does not take the amount back out of PSGR.
+                ' after this and takes the amount back out of PSGR.
                 .Item("PSGR").Total += (.Item("42").Total - .Item("EX42").Total)
 
                 If mPERIODO.TipoNomina = 6 Then
 
+                    .Item("PSGR").Total -= (.Item("42").Total - .Item("EX42").Total)
                     .Item("42").Total = 0
                     .Item("EX42").Total = 0
                     .Item("42").Exento = 0
