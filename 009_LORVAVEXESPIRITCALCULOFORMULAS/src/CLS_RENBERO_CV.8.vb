@@ -434,7 +434,7 @@ Partial Public Class CLS_RENBERO_CV
             ' days in the calendar month of the period start.
             DiasMes = IIf(oTrabajador.CategoriaFactor.Trim = "C", 30, Date.DaysInMonth(mPago.FechaInicial.Year, mPago.FechaInicial.Month))
             Dim incapacidadPat As Integer = 0
-            If DiasMes = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And oTrabajador.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+            If Date.DaysInMonth(mPago.FechaInicial.Year, mPago.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And oTrabajador.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                 ' Despite its name, this value is one day added to Dias_dato on the
                 ' non-proportional path.
                 incapacidadPat = 1
