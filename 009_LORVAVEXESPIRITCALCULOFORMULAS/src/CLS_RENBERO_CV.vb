@@ -413,8 +413,8 @@ Partial Public Class CLS_RENBERO_CV
     End Function
 
     ''' <summary>
-    ''' Paid permit, concept "02I", with days in DIASC. Captured Cap1 days give a negative
-    ''' amount, and Cap2 and Cap3 are used as entered.
+    ''' Paid permit, concept "02I", with days in DIASC, paid at the daily salary whether the days
+    ''' are captured in Cap1 or counted. Cap2 and Cap3 are used as entered.
     ''' </summary>
     Public Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
@@ -422,7 +422,7 @@ Partial Public Class CLS_RENBERO_CV
                 If .Capturado = True Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS("DIASC").Total = .Cap1
-                        .Total = CDbl((.Cap1 * mTRABAJADOR.SueldoDiario)) * -1
+                        .Total = CDbl((.Cap1 * mTRABAJADOR.SueldoDiario))
                     ElseIf .Cap2 <> 0 Then
                         .Total = CDbl(.Cap2)
                     ElseIf .Cap3 <> 0 Then
