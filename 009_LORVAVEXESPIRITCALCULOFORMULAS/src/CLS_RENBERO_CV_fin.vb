@@ -349,11 +349,10 @@ Partial Public Class CLS_RENBERO_CV_fin
                             mCONCEPTOS.Item("21").Cap1 = 0
                             mCONCEPTOS.Item("21").Capturado = False
                             Dim dias As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                            ' Storing dias / 365 in an Integer rounds to the nearest whole number,
-                            ' with halves going to even. For example, 550 days is 1.507 and
-                            ' becomes 2 years, and 182 days is 0.499 and becomes 0, which the next
-                            ' lines raise to 1.
-                            dias = dias / 365
+                            ' Integer division drops the fraction. For example, 550 days is 1.507
+                            ' and becomes 1 year, and 182 days is 0.499 and becomes 0, which the
+                            ' next lines raise to 1.
+                            dias = dias \ 365
                             dias = Convert.ToInt32(Decimal.Truncate(dias))
                             dias = IIf(dias <= 0, 1, dias)
                             Dim cntVacaciones As Double = 0
@@ -529,9 +528,9 @@ Partial Public Class CLS_RENBERO_CV_fin
 
 
                             Dim Inicio As Date
-                            ' January 1 of the current clock year, not of FechaBaja. "01/01" reads
+                            ' January 1 of the year of FechaBaja. "01/01" reads
                             ' the same whether the culture puts the day or the month first.
-                            Inicio = CDate("01/01/" & Now.Year.ToString)
+                            Inicio = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
 
                             ' A worker hired during the year is prorated from the hire date.
                             If mFINIQUITO.FechaIngreso >= Inicio Then Inicio = mFINIQUITO.FechaIngreso
@@ -564,10 +563,9 @@ Partial Public Class CLS_RENBERO_CV_fin
                         ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
 
                             Dim dias As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                            ' Same year count as in p_20A: the division is stored in an Integer,
-                            ' which rounds to the nearest year. Anything under one year ends up as
-                            ' 1.
-                            dias = dias / 365
+                            ' Same year count as in p_20A: integer division drops the fraction.
+                            ' Anything under one year ends up as 1.
+                            dias = dias \ 365
                             dias = Convert.ToInt32(Decimal.Truncate(dias))
                             dias = IIf(dias <= 0, 1, dias)
                             Dim cntAguinaldo As Integer = 0
@@ -604,7 +602,7 @@ Partial Public Class CLS_RENBERO_CV_fin
 
                     CalcAguinaldoExento = IIf(CalcAguinaldoExento < 0, 0, CalcAguinaldoExento)
 
-                    If .Item("30").Total > CalcAguinaldoExento And CalcAguinaldoExento > 0 Then
+                    If .Item("30").Total >= CalcAguinaldoExento And CalcAguinaldoExento > 0 Then
 
                         .Item("EX30").Total = CalcAguinaldoExento
                         .Item("30").Exento = CalcAguinaldoExento
@@ -683,10 +681,10 @@ Partial Public Class CLS_RENBERO_CV_fin
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                             'se captura por meses
 
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
                             ' Months count as 30 days each. Three months at 400 a day give 90 days
                             ' and 36,000.
-                            .Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                            .Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
 
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             'se captura por dias
@@ -714,8 +712,8 @@ Partial Public Class CLS_RENBERO_CV_fin
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                             'se captura por meses
 
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = (mFINIQUITO.AntiguedadMeses * 30) * .Cap3
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = (mFINIQUITO.IndemnizacionMeses * 30) * .Cap3
 
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             'se captura por dias
@@ -775,14 +773,14 @@ Partial Public Class CLS_RENBERO_CV_fin
 
                     If mFINIQUITO.ClaveFiniquito = "F03" Then
 
-                        .Item("32A").Cap1 = factor * (mTRABAJADOR.Antiguedad * 365)
+                        .Item("32A").Cap1 = factor * 20
                         .Item("32A").Total = .Item("32A").Cap1 * mTRABAJADOR.SueldoDiario
 
                     End If
 
                     If (mTRABAJADOR.Antiguedad >= 15) Then
 
-                        .Item("32A").Cap1 = factor * (mTRABAJADOR.Antiguedad * 365)
+                        .Item("32A").Cap1 = factor * 20
                         .Item("32A").Total = .Item("32A").Cap1 * mTRABAJADOR.SueldoDiario
 
                     End If
@@ -1337,7 +1335,7 @@ Partial Public Class CLS_RENBERO_CV_fin
                         End If
                     Else
 
-                        If mSALDOS.Item("49Y") IsNot Nothing Then
+                        If mSALDOS.Item("64") IsNot Nothing Then
 
                             .Total = mSALDOS.Item("64").Saldo
 
