@@ -274,7 +274,7 @@ Public Class CLS_RENBERO_fin   'Herreda Explicación: necesito la heredad para o
                         ' Whole years of service, never below 1, choose the row from
                         ' FactoresDiferentes.
                         Dim diferencia As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        diferencia = diferencia / 365
+                        diferencia = diferencia \ 365
                         diferencia = Convert.ToInt32(Decimal.Truncate(diferencia))
                         diferencia = IIf(diferencia <= 0, 1, diferencia)
 
@@ -406,10 +406,9 @@ Public Class CLS_RENBERO_fin   'Herreda Explicación: necesito la heredad para o
                             .Item("30").Total = 0
                         End If
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
-                        ' The start of the current calendar year comes from the system clock, not
-                        ' the leaving date. Day and month are both 1, so the culture's date order
-                        ' does not matter.
-                        dFechaIngreso = "01/01/" + Date.Now.Year.ToString
+                        ' The start of the calendar year of the leaving date. Day and month are
+                        ' both 1, so the culture's date order does not matter.
+                        dFechaIngreso = "01/01/" + mFINIQUITO.FechaBaja.Year.ToString
                         ' Someone hired this year accrues from the hiring date.
                         If mFINIQUITO.FechaIngreso >= dFechaIngreso Then
                             dFechaIngreso = mFINIQUITO.FechaIngreso
@@ -437,7 +436,7 @@ Public Class CLS_RENBERO_fin   'Herreda Explicación: necesito la heredad para o
 
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                         Dim diferencia As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        diferencia = diferencia / 365
+                        diferencia = diferencia \ 365
                         diferencia = Convert.ToInt32(Decimal.Truncate(diferencia))
                         diferencia = IIf(diferencia <= 0, 1, diferencia)
 
@@ -509,8 +508,8 @@ Public Class CLS_RENBERO_fin   'Herreda Explicación: necesito la heredad para o
                     oCONCEPTO.Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                     oCONCEPTO.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                    oCONCEPTO.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    oCONCEPTO.Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                    oCONCEPTO.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    oCONCEPTO.Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     oCONCEPTO.Cap1 = mFINIQUITO.IndeminizacionDias
                     oCONCEPTO.Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -526,8 +525,8 @@ Public Class CLS_RENBERO_fin   'Herreda Explicación: necesito la heredad para o
                     oCONCEPTO.Cap1 = mFINIQUITO.AntiguedadMonto / oCONCEPTO.Cap3
                     oCONCEPTO.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                    oCONCEPTO.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    oCONCEPTO.Total = mFINIQUITO.AntiguedadMeses * 30 * oCONCEPTO.Cap3
+                    oCONCEPTO.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    oCONCEPTO.Total = mFINIQUITO.IndemnizacionMeses * 30 * oCONCEPTO.Cap3
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     oCONCEPTO.Cap1 = mFINIQUITO.IndeminizacionDias
                     oCONCEPTO.Total = mFINIQUITO.IndeminizacionDias * oCONCEPTO.Cap3
@@ -571,12 +570,12 @@ Public Class CLS_RENBERO_fin   'Herreda Explicación: necesito la heredad para o
                 ' An amount is worked out only for F03 or for 15 or more years of seniority. In
                 ' all other cases an uncaptured 32A keeps its previous total.
                 If mFINIQUITO.ClaveFiniquito = "F03" Then
-                    mCONCEPTOS.Item("32A").Cap1 = Dias * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS.Item("32A").Cap1 = Dias * 20
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
 
                 If mTRABAJADOR.Antiguedad >= 15 Then
-                    mCONCEPTOS.Item("32A").Cap1 = Dias * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS.Item("32A").Cap1 = Dias * 20
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
             End If
@@ -962,7 +961,7 @@ Public Class CLS_RENBERO_fin   'Herreda Explicación: necesito la heredad para o
                         .Total = 0
                     End If
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -1045,7 +1044,7 @@ Public Class CLS_RENBERO_fin   'Herreda Explicación: necesito la heredad para o
                 Else
                     If mSALDOS.Item("54") IsNot Nothing Then
                         'devolucion de fondo de ahorro emp y tra
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + oCONCEPTOS.Item("42").Total * 2 - AcumuladoAnual
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + oCONCEPTOS.Item("42").Total * 2 - AcumuladoAnual
                     End If
                 End If
             End With
