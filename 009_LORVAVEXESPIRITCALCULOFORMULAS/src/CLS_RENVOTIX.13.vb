@@ -158,11 +158,11 @@ Partial Public Class CLS_RENVOTIX
             gCONCEPTOS = mCONCEPTOS
             For Each XCONCEPTO As CLS_CONCEPTO In mCONCEPTOS
                 Dim mCLAVE_CONCEPTO As String = XCONCEPTO.Clave.Trim & ","
-                ' Each key is searched with its trailing comma, so ConceptosPrevisionSocial is
+                ' Each key is searched with a comma on both sides, so ConceptosPrevisionSocial is
                 ' expected to list keys each followed by a comma. Only perceptions (type "P")
                 ' count, and their totals are added onto whatever "49" already holds, because it
                 ' is not reset here.
-                If (InStr(gPARAMS02.ConceptosPrevisionSocial, mCLAVE_CONCEPTO) And XCONCEPTO.TipoConcepto.Trim = "P") Then
+                If (InStr("," & gPARAMS02.ConceptosPrevisionSocial.Replace(" ", ""), "," & mCLAVE_CONCEPTO) And XCONCEPTO.TipoConcepto.Trim = "P") Then
                     gCONCEPTOS("49").Total += XCONCEPTO.Total
                 End If
             Next
@@ -497,9 +497,9 @@ Partial Public Class CLS_RENVOTIX
         Dim ANTIGUEDAD As Integer
         Try
             gCONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years, and 1
-            ' is added. Someone hired in December whose period ends the following January gets 2.
-            ANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Seniority is the completed years of service, and 1 is added. Someone hired in
+            ' December whose period ends the following January gets 1.
+            ANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             mDR_TIPO_INTEGRACION = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & ANTIGUEDAD & "'")
 
             ' When no row matches the worker type and seniority, the provision stays 0.
