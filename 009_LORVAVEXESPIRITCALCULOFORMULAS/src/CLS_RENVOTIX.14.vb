@@ -23,10 +23,9 @@ Partial Public Class CLS_RENVOTIX
                 vATRASO_AUSENTISMO = 1
             End If
 
-            ' DateDiff by year counts calendar-year boundaries crossed, not full
-            ' anniversaries; +1 makes the first year 1. Hired in December with a period ending
-            ' the next January gives 1, so seniority 2.
-            vANOS = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Seniority is the completed years of service; +1 makes the first year 1. Hired in
+            ' December with a period ending the next January gives seniority 1.
+            vANOS = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' Quotes are doubled so a worker type containing an apostrophe stays inside the
             ' filter literal. Seniority is matched as a quoted value, so the table must hold a
             ' row for every seniority that occurs.
@@ -63,7 +62,7 @@ Partial Public Class CLS_RENVOTIX
                 vATRASO_AUSENTISMO = 1
             End If
 
-            vANOS = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            vANOS = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             vPAR_FALTANTES = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & vANOS & "'")
 
             If vPAR_FALTANTES.Length > 0 Then
@@ -87,7 +86,7 @@ Partial Public Class CLS_RENVOTIX
             Dim vIMPORTE As Double
             Dim vPAR_FALTANTES() As DataRow
 
-            vANOS = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            vANOS = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             vPAR_FALTANTES = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & vANOS & "'")
 
             If vPAR_FALTANTES.Length > 0 Then
@@ -321,9 +320,9 @@ Partial Public Class CLS_RENVOTIX
                     mCONCEPTOS("2%SN").Total += vCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += vCONCEPTO.Total
                 End If
-                ' No comma is added here, so a key matches anywhere inside ConceptosIETU,
-                ' including inside a longer key.
-                If InStr(gPARAMS02.ConceptosIETU, vCONCEPTO.Clave.Trim) Then
+                ' The list and the key are wrapped in commas, so a key matches only a whole
+                ' entry of ConceptosIETU, with or without a trailing comma.
+                If InStr("," & gPARAMS02.ConceptosIETU.Replace(" ", "") & ",", "," & vCONCEPTO.Clave.Trim & ",") Then
                     mCONCEPTOS("BIETU").Total += vCONCEPTO.Total
                 End If
             Next
