@@ -117,7 +117,7 @@ Partial Public Class CLS_RENVOTIX
         End If
 
         'fAniv es el aniversario de este año.
-        fAniv = Convert.ToDateTime(auxFecha)
+        fAniv = DateTime.ParseExact(auxFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         'calculamos dias de diferencia
         Dim dias As Integer
@@ -141,7 +141,7 @@ Partial Public Class CLS_RENVOTIX
             Else
                 auxFecha = diaAniv & "/" & mesAniv & "/" & DateTime.Now.Year - 1
             End If
-            fAniv2 = Convert.ToDateTime(auxFecha)
+            fAniv2 = DateTime.ParseExact(auxFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
 
         Return fAniv2
