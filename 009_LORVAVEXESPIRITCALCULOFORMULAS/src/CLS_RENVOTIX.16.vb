@@ -27,9 +27,8 @@ Partial Public Class CLS_RENVOTIX
                                ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) _
                                Implements I_FORMULARIO.ProcesarCalculoNomina
 
-        ' Any exception stops the remaining steps for this employee, shows a message box and then
-        ' returns normally. Concepts already written keep their partial values, and the caller is
-        ' not told of the failure.
+        ' Any exception stops the remaining steps for this employee, shows a message box and is
+        ' then raised again to the caller. Concepts already written keep their partial values.
         Try
             ' Day counts run for every operating mode. Earnings, tax and deductions depend on the
             ' mode tested below.
@@ -322,6 +321,7 @@ Partial Public Class CLS_RENVOTIX
 
         Catch ex As Exception
             MessageBox.Show("CLS_RENVOTIX.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -337,7 +337,7 @@ Partial Public Class CLS_RENVOTIX
 
 
         ' As in the payroll, an exception skips the remaining steps and leaves partial values,
-        ' reported only through a message box.
+        ' reported through a message box and raised again to the caller.
         Try
             If mTRABAJADOR.CalcularNomina = True Then
 
@@ -392,6 +392,7 @@ Partial Public Class CLS_RENVOTIX
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
