@@ -220,9 +220,10 @@ Partial Public Class CLS_RENVOTIX
                             DesTiem.HorasExtraAnteriores += InstanteNEX.HorasExtraAnteriores
                             DesTiem.HorasExtraTotales += InstanteNEX.HorasExtraTotales
                             DesTiem.HorasExtra_fijas += InstanteNEX.HorasExtra_fijas
+                            DesTiem.IsSemanaTrunca = DesTiem.IsSemanaTrunca Or InstanteNEX.IsSemanaTrunca
                             DesTiem.ClavePeriodo = InstanteNEX.ClavePeriodo
                             DesTiem.Semana = InstanteNEX.Semana
-                            ListHorasExt.Add(DesTiem)
+                            If InstanteNEX.Semana <> Semana Then ListHorasExt.Add(DesTiem)
                             Semana = InstanteNEX.Semana
                         Next
                         Semana = 0
@@ -249,7 +250,7 @@ Partial Public Class CLS_RENVOTIX
 
                             InstanteNEX.HorasExtraDobles += IIf(InstanteNEX.HorasExtraActuales >= TotalGrav, TotalGrav, InstanteNEX.HorasExtraActuales)
                             InstanteNEX.HorasExtraTriples += IIf(InstanteNEX.HorasExtraActuales >= TotalGrav, InstanteNEX.HorasExtraActuales - TotalGrav, 0)
-                            If DesTiem.IsSemanaTrunca = False Then
+                            If InstanteNEX.IsSemanaTrunca = False Then
                                 ' LineasHE(3) carries the week's running exempt sum. It is fed
                                 ' back as AcumEx so that later calls in the same week respect one
                                 ' cap.
@@ -290,8 +291,8 @@ Partial Public Class CLS_RENVOTIX
                                 ' hours are positive).
                                 If (evaExentos >= Exentos) Or (Exentos > 0) And (Not .Item("17").Total = 0) And (InstanteNEX.FestivoActual > 0) Then
                                     If Exentos > 0 Then
-                                        .Item("EX17").Total += LineasHE(1)
-                                        .Item("17").Exento += LineasHE(1)
+                                        .Item("EX17").Total += Math.Min(LineasHE(1), Exentos)
+                                        .Item("17").Exento += Math.Min(LineasHE(1), Exentos)
                                         .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                         Exentos = 0
                                     ElseIf (Not .Item("17").Total = 0) And (evaExentos > 0) Then
