@@ -180,6 +180,8 @@ Partial Public Class CLS_RENVOTIX
                                 TOTEX10 = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                                 If TOTEX10 > ExentoConcepto Then
                                     .Item("10C").Exento = ExentoConcepto - TOTEX10
+                                    If .Item("10C").Exento < 0.0 Then .Item("10C").Exento = 0
+                                    .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                                 End If
                             End If
                             ' EX10 and EXEN are running sums, so they must be cleared before a
@@ -281,10 +283,10 @@ Partial Public Class CLS_RENVOTIX
                                     ' Both exclusions jump past the Exento and Gravado
                                     ' assignments. Total stays zero and those two fields keep what
                                     ' they held before.
-                                    If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim()) Then GoTo salir
+                                    If mTRABAJADOR.ClaveDepartamento.Trim() <> "" AndAlso InStr("," & gPARAMS02.NoPagaFondoDepto.Replace(" ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim() & ",") > 0 Then GoTo salir
 
 
-                                    If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim()) Then GoTo salir
+                                    If mTRABAJADOR.ClavePuesto.Trim() <> "" AndAlso InStr("," & gPARAMS02.NoPagaFondoPuesto.Replace(" ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim() & ",") > 0 Then GoTo salir
 
                                     TotDiasPart = .Item("DVIG").Total + .Item("DVAC").Total + .Item("SEPD").Total
 
