@@ -338,7 +338,7 @@ Partial Public Class CLS_RENVOTIX
 
                                 If mTRABAJADOR.ClaveCompania.Trim = "009" Then
                                     mCONCEPTOS.Item("21").Cap3 = mCONCEPTOS.Item("21").Total / 365
-                                    Dim mDiasPrima As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(FechaIngreso.Day.ToString & "/" & FechaIngreso.Month.ToString & "/" & Date.Now.Year)) And (mPERIODO.FechaFinal >= CDate(FechaIngreso.Day.ToString & "/" & FechaIngreso.Month.ToString & "/" & Date.Now.Year))
+                                    Dim mDiasPrima As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(mFechaInPrima)) And (mPERIODO.FechaFinal >= CDate(mFechaInPrima))
                                     mCONCEPTOS.Item("21").Total = mCONCEPTOS.Item("21").Cap3 * mDiasPrima
                                 End If
                                 If Not mCONCEPTOSANUALES Is Nothing Then
@@ -372,13 +372,13 @@ Partial Public Class CLS_RENVOTIX
                                     End If
                                 Else
                                     If s_22 > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
-                                        mCONCEPTOS.Item("EX21").Total = s_22
+                                        mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
                                         mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("21").Total - s_22
-                                        mCONCEPTOS.Item("21").Exento = s_22
+                                        mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
                                         mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                                     Else
-                                        mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
-                                        mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
+                                        mCONCEPTOS.Item("EX21").Total = s_22
+                                        mCONCEPTOS.Item("21").Exento = s_22
                                         mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                                     End If
                                 End If
