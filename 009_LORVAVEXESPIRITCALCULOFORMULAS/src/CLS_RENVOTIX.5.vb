@@ -255,7 +255,7 @@ Partial Public Class CLS_RENVOTIX
             'SE CALCULA POR DIAS NOMINA
             With mCONCEPTOS
                 'Se obtiene cual es el exento
-                Dim vExento As Double = IIf(mCONCEPTOS.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30
+                Dim vExento As Double = Math.Max(0, IIf(mCONCEPTOS.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30 - mANUALES.Item("EX30").AcumuladoAnual)
 
                 ' The month of the period's start date decides whether the extra 31st day applies.
                 Dim vDiasMes As Integer = Date.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
