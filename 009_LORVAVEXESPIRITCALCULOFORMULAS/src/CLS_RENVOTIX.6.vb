@@ -442,8 +442,8 @@ exit_function:
                     CONCEPTO.Total = 0
                 End If
             Else
-                ' Uses the same balance 54 and concept 71 as the worker settlement.
-                CONCEPTO.Total = (mCONCEPTOS("54").AcumuladoAnual) - mCONCEPTOS("71").Total / 2
+                ' Uses the company balance 54A and the same concept 71 as the worker settlement.
+                CONCEPTO.Total = (mCONCEPTOS("54A").AcumuladoAnual) - mCONCEPTOS("71").Total / 2
             End If
 
         Catch ex As Exception
