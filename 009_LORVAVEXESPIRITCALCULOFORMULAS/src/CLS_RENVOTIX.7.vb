@@ -484,8 +484,7 @@ Partial Public Class CLS_RENVOTIX : Implements I_FORMULARIO
 
                 'calcular la resta de impuesto-credito
                 Dim mISRTOTAL As Double = 0
-                ' When tax equals credit, neither 51 nor 51A is written, so both keep whatever
-                ' totals they had.
+                ' When tax equals credit, both 51 and 51A are cleared.
                 mISRTOTAL = lConceptos("IMP1").Total - lConceptos("CRED").Total
 
                 'Determinar si va al 51 a pago o al 51A a devolucion
@@ -495,6 +494,9 @@ Partial Public Class CLS_RENVOTIX : Implements I_FORMULARIO
                 ElseIf mISRTOTAL < 0 Then
                     lConceptos("51").Total = 0
                     lConceptos("51A").Total = mISRTOTAL 'a dev
+                Else
+                    lConceptos("51").Total = 0
+                    lConceptos("51A").Total = 0
                 End If
 
                 'determinar si hay crédito
@@ -654,6 +656,9 @@ Partial Public Class CLS_RENVOTIX : Implements I_FORMULARIO
                 ElseIf mISRTOTAL < 0 Then
                     lConceptos("51").Total = 0
                     lConceptos("51A").Total = mISRTOTAL 'a dev
+                Else
+                    lConceptos("51").Total = 0
+                    lConceptos("51A").Total = 0
                 End If
 
                 ' The first nonzero capture wins. If all three are zero the computed value stays,
