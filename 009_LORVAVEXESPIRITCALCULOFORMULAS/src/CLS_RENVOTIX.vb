@@ -574,8 +574,7 @@ Partial Public Class CLS_RENVOTIX
 
     End Function
     ''' <summary>
-    ''' Paid-leave concept. A captured Cap1 is recorded in DIASC, and the captured day path is
-    ''' negated like the deductions.
+    ''' Paid-leave concept. A captured Cap1 is recorded in DIASC, and the days are paid.
     ''' </summary>
     Public Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc _
                                       , ByVal mPERIODO As CLS_PERIODO _
@@ -589,7 +588,7 @@ Partial Public Class CLS_RENVOTIX
                 If .Capturado = True Then
                     If .Cap1 <> 0.0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario) * -1
+                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario)
                     ElseIf .Cap2 <> 0.0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0.0 Then
