@@ -292,7 +292,7 @@ Public Class CLS_RENVOTIX_fin
 
                                 ' The lookup key is years of service as a whole number, never less
                                 ' than 1.
-                                mDIAS = mDIAS / 365
+                                mDIAS = mDIAS \ 365
                                 mDIAS = CInt(Decimal.Truncate(mDIAS))
                                 mDIAS = IIf(mDIAS <= 0, 1, mDIAS)
                                 mDiasVacacCmpnyCia = 0
@@ -430,10 +430,9 @@ Public Class CLS_RENVOTIX_fin
                             Dim mDIAS, mFACTOR, mTOTAL As Double
                             Dim mDIASAUS As Integer
                             Dim mFILTHO As String
-                            ' The year start comes from the system clock, not from the year of
-                            ' FechaBaja. For workers hired this year, the count starts at the hire
-                            ' date instead.
-                            Dim FECHA_Aguinaldo As Date = "01/01/" & Date.Now.Year.ToString()
+                            ' The year start comes from the year of FechaBaja. For workers hired
+                            ' that year, the count starts at the hire date instead.
+                            Dim FECHA_Aguinaldo As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString()
                             If mFINIQUITO.FechaIngreso >= FECHA_Aguinaldo Then
                                 FECHA_Aguinaldo = mFINIQUITO.FechaIngreso
                             End If
@@ -469,7 +468,7 @@ Public Class CLS_RENVOTIX_fin
                                     mFINIQUITO.FechaIngreso, _
                                     mFINIQUITO.FechaBaja) + 1
 
-                            mDIAS = mDIAS / 365
+                            mDIAS = mDIAS \ 365
                             mDIAS = CInt(Decimal.Truncate(mDIAS))
                             mDIAS = IIf(mDIAS <= 0, 1, mDIAS)
                             mDiasVacacCmpnyCia = 0
@@ -498,7 +497,7 @@ Public Class CLS_RENVOTIX_fin
                         mCONCEPTOS("30").Exento = nlLimite
                         mCONCEPTOS("30").Gravado = mCONCEPTOS("30").Total - mCONCEPTOS("30").Exento
 
-                    ElseIf mCONCEPTOS("30").Total < nlLimite And nlLimite > 0 Then
+                    ElseIf mCONCEPTOS("30").Total <= nlLimite And nlLimite > 0 Then
                         mCONCEPTOS("EX30").Total = mCONCEPTOS("30").Total
                         mCONCEPTOS("30").Exento = mCONCEPTOS("30").Total
                         mCONCEPTOS("30").Gravado = mCONCEPTOS("30").Total - mCONCEPTOS("30").Exento
@@ -548,8 +547,8 @@ Public Class CLS_RENVOTIX_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            .Cap1 = (mFINIQUITO.AntiguedadMeses * 30)
-                            .Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                            .Cap1 = (mFINIQUITO.IndemnizacionMeses * 30)
+                            .Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -564,8 +563,8 @@ Public Class CLS_RENVOTIX_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            .Cap1 = (mFINIQUITO.AntiguedadMeses * 30)
-                            .Total = (mFINIQUITO.AntiguedadMeses * 30) * .Cap3
+                            .Cap1 = (mFINIQUITO.IndemnizacionMeses * 30)
+                            .Total = (mFINIQUITO.IndemnizacionMeses * 30) * .Cap3
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * .Cap3
@@ -611,11 +610,11 @@ Public Class CLS_RENVOTIX_fin
             ' same values. In those cases a captured Total from Cap2 is overwritten.
             If dIDEM > 0 Then
                 If mFINIQUITO.ClaveFiniquito = "F03" Then
-                    mCONCEPTOS("32A").Cap1 = dIDEM * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS("32A").Cap1 = dIDEM * 20
                     mCONCEPTOS("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS("32A").Cap1
                 End If
                 If mTRABAJADOR.Antiguedad >= 15 Then
-                    mCONCEPTOS("32A").Cap1 = dIDEM * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS("32A").Cap1 = dIDEM * 20
                     mCONCEPTOS("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS("32A").Cap1
                 End If
             End If
@@ -1039,7 +1038,7 @@ Public Class CLS_RENVOTIX_fin
                     Else
                         .Total = 0
                     End If
-                ElseIf mSALDOS("49Y") IsNot Nothing Then
+                ElseIf mSALDOS("64") IsNot Nothing Then
                     .Total = mSALDOS("64").Saldo
                 End If
             End With
