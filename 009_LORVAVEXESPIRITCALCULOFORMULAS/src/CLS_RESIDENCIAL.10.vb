@@ -152,7 +152,7 @@ Partial Public Class CLS_RESIDENCIAL
                     End If
 
                     'Integración de Variable (BIETU) para concepto (IETU) Correo 20090416
-                    If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) <> 0 Then
+                    If InStr("," & gPARAMS02.ConceptosIETU.Replace(" ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") <> 0 Then
                         .Item("BIETU").Total = .Item("BIETU").Total + (mCONCEPTO.Total)
                     End If
 
@@ -211,6 +211,9 @@ Partial Public Class CLS_RESIDENCIAL
                     'Paso 1: Verificar las columnas del concepto, asignando el total ala totalizadora encontrada.
                     If .Item("01A").Cap1 <> 0 Then
                         .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                        importe_EN_CAPTURA = .Item("01A").Total / 2
+                    ElseIf .Item("01A").Cap2 <> 0 Then
+                        .Item("01A").Total = .Item("01A").Cap2
                         importe_EN_CAPTURA = .Item("01A").Total / 2
                     ElseIf .Item("01A").Cap3 <> 0 Then
                         .Item("01A").Total = .Item("01A").Cap3
