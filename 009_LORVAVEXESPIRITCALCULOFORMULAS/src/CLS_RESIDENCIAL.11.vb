@@ -200,9 +200,10 @@ Partial Public Class CLS_RESIDENCIAL
 
         Catch ex As Exception
             ' Any exception stops the remaining steps for this employee. Nothing here undoes the
-            ' steps that already ran, and the exception is not rethrown, so the caller gets no
+            ' steps that already ran, and the exception is rethrown, so the caller gets the
             ' error. MessageBox.Show is modal and waits for the user once per failing employee.
             MessageBox.Show("CLS_RESIDENCIAL.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -254,6 +255,7 @@ Partial Public Class CLS_RESIDENCIAL
 
         Catch ex As Exception
             MessageBox.Show("CLS_RESIDENCIAL.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
