@@ -519,7 +519,7 @@ Public Class CLS_PELRIRIO_fin
                         DiasIndemnizacion = mFINIQUITO.AntiguedadDias / 365
                     End If
 
-                    mCONCEPTOS.Item("32A").Cap1 = DiasIndemnizacion * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS.Item("32A").Cap1 = DiasIndemnizacion * 20
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
                 If mTRABAJADOR.Antiguedad >= 15 Then
@@ -533,7 +533,7 @@ Public Class CLS_PELRIRIO_fin
                         DiasIndemnizacion = mFINIQUITO.AntiguedadDias / 365
                     End If
 
-                    mCONCEPTOS.Item("32A").Cap1 = DiasIndemnizacion * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS.Item("32A").Cap1 = DiasIndemnizacion * 20
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
 
                 End If
@@ -801,9 +801,10 @@ Public Class CLS_PELRIRIO_fin
                 End If
                 Dim TotalExento As Double
                 ' The exempt part is the full amount while it plus the month's accumulated 45 fits
-                ' under the ceiling; otherwise it is the ceiling. The exemption is recorded under
-                ' EX49 and 49, while PGR1 gets 45's total minus it.
-                TotalExento = IIf(CONCEPTOS.Item("45").Total + mANUALES.Item("45").AcumuladoMensual <= TopeMensual, CONCEPTOS.Item("45").Total, TopeMensual)
+                ' under the ceiling; otherwise it is what the month's accumulated 45 leaves of the
+                ' ceiling, never below zero. The exemption is recorded under EX49 and 49, while
+                ' PGR1 gets 45's total minus it.
+                TotalExento = IIf(CONCEPTOS.Item("45").Total + mANUALES.Item("45").AcumuladoMensual <= TopeMensual, CONCEPTOS.Item("45").Total, Math.Max(TopeMensual - mANUALES.Item("45").AcumuladoMensual, 0))
                 CONCEPTOS.Item("EX49").Total = TotalExento
                 CONCEPTOS.Item("EXEN").Total += CONCEPTOS.Item("EX49").Total
                 CONCEPTOS.Item("PGR1").Total += (CONCEPTOS.Item("45").Total - CONCEPTOS.Item("EX49").Total)
@@ -868,7 +869,7 @@ Public Class CLS_PELRIRIO_fin
                     .Total = .Cap1
 
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then .Total = mSALDOS.Item("64").Saldo
+                    If mSALDOS.Item("64") IsNot Nothing Then .Total = mSALDOS.Item("64").Saldo
                 End If
             End With
         Catch ex As Exception
@@ -1022,7 +1023,7 @@ Public Class CLS_PELRIRIO_fin
                         ' 42 is counted twice because 44 and 44A each add this run's contribution
                         ' once. Example: 5000 + 5000 + 2 × 250 − 1000 already returned this year =
                         ' 9500. Antiguedad here holds the annual accumulation of 54B.
-                        .Total = (mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (Conceptos.Item("42").Total * 2)) - Antiguedad
+                        .Total = (mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + (Conceptos.Item("42").Total * 2)) - Antiguedad
                     End If
                 End If
             End With
