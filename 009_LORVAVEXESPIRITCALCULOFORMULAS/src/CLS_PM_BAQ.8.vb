@@ -157,9 +157,8 @@ Partial Public Class CLS_PM_BAQ
             Dim xDIASMES As Integer = DateTime.DaysInMonth(Year(xPER.FechaInicial), Month(xPER.FechaInicial))
             Dim xDE31 As Integer = 0   '1=SI, 0=NO
             If xDIASMES = 31 And Mid(xPER.Categoria, 1, 1) = "Q" And xPER.IsMesFin And Mid(xTRAB.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then xDE31 = 1
-            ' DateDiff by year counts calendar-year boundaries, not completed years. A hire in
-            ' December with a period ending the next January gives 1 + 1 = 2.
-            Dim xantig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' The year of service in progress: completed years plus one.
+            Dim xantig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' With no row for the worker type and seniority, the bonus stays 0.
             Dim dr As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & xantig & "'")
             Dim xAGUI As Double
