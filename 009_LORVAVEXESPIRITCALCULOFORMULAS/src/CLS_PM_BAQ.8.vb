@@ -280,10 +280,10 @@ Partial Public Class CLS_PM_BAQ
             mCONCEPTOS("B2%N").Total = 0
             mCONCEPTOS("BIETU").Total = 0
             For Each oCON As CLS_CONCEPTO In mCONCEPTOS
-                Dim xallclaves As String = oCON.Clave.Trim & ","
+                Dim xallclaves As String = "," & oCON.Clave.Trim & ","
                 ' The key is matched with a trailing comma, so every entry in Conceptos2pSn must
                 ' end with a comma to be found.
-                If InStr(gPARAMS02.Conceptos2pSn, xallclaves) And oCON.TipoConcepto.Trim = "P" And oCON.Total <> 0 And oCON.Totaliza Then
+                If InStr("," & gPARAMS02.Conceptos2pSn.Replace(" ", ""), xallclaves) And oCON.TipoConcepto.Trim = "P" And oCON.Total <> 0 And oCON.Totaliza Then
                     mCONCEPTOS("2%SN").Total += oCON.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += oCON.Total
                 End If
