@@ -91,6 +91,7 @@ Partial Public Class CLS_PM_BAQ
             Next
         Catch ex As Exception
             MessageBox.Show("fnAplicaSaldoSyDeducciones : " & ex.Message)
+            Throw
         End Try
 
     End Sub
