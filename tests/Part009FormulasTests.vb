@@ -1499,4 +1499,196 @@ Public Class Part009FormulasTests
         Assert.Equal(300.0, C.Item("56").Total, 2)
     End Sub
 
+    ''' <summary>
+    ''' PM_BAQ (#66): overtime skips a week marked truncated, pays a week given in two rows once, and a week with no
+    ''' rest day keeps its exempt budget (5 minimum wages of 100) for fixed overtime though an earlier week paid one.
+    ''' </summary>
+    <Fact>
+    Public Sub PmBaqOvertimeSkipsTruncatedWeeksPaysAWeekOnceAndKeepsTheBudgetForFixedHours()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .DescansoActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtra_fijas = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtra_fijas = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+
+        Call New CLS_PM_BAQ().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        Assert.Equal(0.0, C.Item("10").Total)
+        ' The rest day pays 800, half exempt; week 2's 7 fixed hours pay 400 / 7 x 2 x 7 = 800, half exempt.
+        Assert.Equal(400.0, C.Item("18").Exento)
+        Assert.Equal(800.0, C.Item("10C").Total)
+        Assert.Equal(400.0, C.Item("10C").Exento)
+    End Sub
+
+    ''' <summary>
+    ''' PM_BAQ (#66): paid leave (02I) is paid at the daily wage whether captured as days or taken from DIASC; social
+    ''' welfare 45P above its cap (15 months of UMA 100) is exempt up to the cap; and the 2% payroll tax, IETU and
+    ''' social welfare lists, typed with spaces, take a key only as a whole entry (key 1 is not in "5, 11,").
+    ''' </summary>
+    <Fact>
+    Public Sub PmBaqPaysPaidLeaveCapsSocialWelfareAndMatchesWholeKeys()
+        gPARAMS02.UMA_Diario = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .SueldoMensual = 100000}
+        Dim F As New CLS_PM_BAQ
+        For Each capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = capturado
+            L.Item("02I").Cap1 = If(capturado, 2, 0)
+            L.Item("DIASC").Total = If(capturado, 0, 2)
+            F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, L.Item("02I").Total)
+        Next
+
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("01 45P 1 11 2%SN B2%N BIETU 49 EX49", "01 45P 1 11", "")
+        C.Item("01").Total = 1000
+        F.p_45P_Prevision_Social(T, New CLS_PERIODO, C, Nothing)
+        ' 100000 / 2 - 1000 = 49000, over 100 x 30 x 15 = 45000.
+        Assert.Equal(49000.0, C.Item("45P").Total)
+        Assert.Equal(45000.0, C.Item("45P").Exento)
+
+        Dim listas As String() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.ConceptosPrevisionSocial}
+        gPARAMS02.Conceptos2pSn = "5, 11,"
+        gPARAMS02.ConceptosIETU = "5, 11,"
+        gPARAMS02.ConceptosPrevisionSocial = "5, 11,"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        C.Item("1").Total = 1000
+        C.Item("11").Total = 500
+        F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, C)
+        F.c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, C)
+        gPARAMS02.Conceptos2pSn = listas(0)
+        gPARAMS02.ConceptosIETU = listas(1)
+        gPARAMS02.ConceptosPrevisionSocial = listas(2)
+
+        Assert.Equal(500.0, C.Item("B2%N").Total)
+        Assert.Equal(500.0, C.Item("BIETU").Total)
+        Assert.Equal(500.0, C.Item("49").Total)
+    End Sub
+
+    ''' <summary>
+    ''' PM_BAQ (#66): the vacation and aguinaldo provisions look up the year of service in progress, so a worker hired
+    ''' in December is still in year 1 the next January; and an anniversary vacation premium under its cap (15 minimum
+    ''' wages of 100) is exempt as it is, with nothing taxable.
+    ''' </summary>
+    <Fact>
+    Public Sub PmBaqProvisionsAndPremiumTakeTheYearOfServiceAndItsCap()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima", "dias_aguinaldo"}
+            tipos.Columns.Add(columna)
+        Next
+        tipos.Rows.Add("S", "1", "12", "25", "15")
+        tipos.Rows.Add("S", "2", "14", "25", "20")
+        tipos.Rows.Add("S", "4", "12", "25", "15")
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim antes As Object = campo.GetValue(Nothing)
+        campo.SetValue(Nothing, tipos)
+        Try
+            Dim F As New CLS_PM_BAQ
+            Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoTrabajador = "S", .FechaIngreso = New Date(2023, 12, 15)}
+            Dim P As New CLS_PERIODO With {.FechaInicial = New Date(2024, 1, 1), .FechaFinal = New Date(2024, 1, 15), .Categoria = "QUINCENAL"}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("PVAC AGUI COSO COS3 DNOM SEPD DPEND", "", "")
+            C.Item("DNOM").Total = 15
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+            ' 12 and 15 days a year, by 15 days at 400.
+            Assert.Equal(197.26, C.Item("PVAC").Total, 2)
+            Assert.Equal(246.58, C.Item("AGUI").Total, 2)
+
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            T.FechaIngreso = New Date(2020, 3, 3)
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, New CLS_PERIODO With {.FechaInicial = New Date(2024, 3, 1), .FechaFinal = New Date(2024, 3, 15), .Ejercicio = 2024, .IsBisiesto = True}, V, Nothing)
+            ' Year 4: 12 x 400 x 25% = 1200, under 15 x 100.
+            Assert.Equal(1200.0, V.Item("21").Total)
+            Assert.Equal(1200.0, V.Item("21").Exento)
+            Assert.Equal(0.0, V.Item("21").Gravado)
+        Finally
+            campo.SetValue(Nothing, antes)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' PELRIRIO (#66): a weekly payroll in the month's second week projects the month's base from the month's pay over
+    ''' the month's days, so a week paid at the same daily rate as the week before is taxed as that week alone.
+    ''' </summary>
+    <Fact>
+    Public Sub PelririoProjectsTheMonthFromItsPayAndDaysSoFar()
+        Dim dias As Double = gPARAMS02.DiasProyecta
+        gPARAMS02.DiasProyecta = 30.4
+        Dim Impuesto As New List(Of Double)
+        For Each acumulado As Double In {0, 2800}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DVAA SEPVA DAUS PGR1 IMP1 SUBS CRED 51 51A 800", "", "")
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DVAA SEPVA DAUS PGR1 IMP1 CRED", "", "")
+            C.Item("DVIG").Total = 7
+            C.Item("PGR1").Total = 2800
+            A.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+            A.Item("PGR1").AcumuladoMensual = acumulado
+            Call New CLS_PELRIRIO().d_51_ISPT_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C, A)
+            Impuesto.Add(C.Item("IMP1").Total)
+        Next
+        gPARAMS02.DiasProyecta = dias
+
+        Assert.NotEqual(0.0, Impuesto(0))
+        Assert.Equal(Impuesto(0), Impuesto(1), 6)
+    End Sub
+
+    ''' <summary>
+    ''' PM_BAQ's and PELRIRIO's settlements (#66): the F03 indemnity pays 20 days a year (730 days are 2 years), the
+    ''' savings box pays the balance of its deduction 64, and vouchers are exempt only for what the month's accumulated
+    ''' vouchers leave of the cap (100 a day for 15 days); PM_BAQ's aguinaldo equal to the year's cap (30 minimum
+    ''' wages) is wholly exempt and a rest day's exempt part takes no stale holiday exemption.
+    ''' </summary>
+    <Fact>
+    Public Sub PmBaqAndPelririoSettlementsPayTwentyDaysAYearTheSavingsBoxAndTheVouchersLeftUnderTheCap()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .Antiguedad = 2}
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("45 EX30", "", "")
+        A.Item("45").AcumuladoMensual = 1000
+        For Each baq As Boolean In {True, False}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32A 49Y 45 49 EX49 EXEN PGR1 DVIG DNOM SEPD DPEND 30 EX30", "32A 49Y 45 49 30", "")
+            C.Item("DVIG").Total = 15
+            C.Item("45").Capturado = True
+            C.Item("45").Cap1 = 1000
+            Dim Finiquito As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 730}
+            If baq Then
+                Dim F As New CLS_PM_BAQ_fin
+                F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, Finiquito)
+                F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, A, S)
+                F.p_45_ValesDespensa_FIN(T, New CLS_PERIODO, C, A, S, Nothing)
+                C.Item("30").Capturado = True
+                C.Item("30").Cap1 = 3000
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, A, Finiquito)
+                Assert.Equal(3000.0, C.Item("30").Exento)
+                Assert.Equal(0.0, C.Item("30").Gravado)
+
+                Dim H As CLS_COLLECTION_CONCEPTOS = Conceptos("10 11 EX10 17 EX17 18 EX18 PGR1", "10 11 17 18", "")
+                H.Item("EX17").Total = 300
+                H.Item("18").Capturado = True
+                H.Item("18").Cap1 = 1
+                F.p_10_HORAS_EXTRAS_FIN(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, H, Nothing)
+                ' 2 x 400 for the rest day, half of it exempt, under 5 x 100.
+                Assert.Equal(400.0, H.Item("18").Exento)
+            Else
+                Dim F As New CLS_PELRIRIO_fin
+                F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, Finiquito)
+                F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, A, S)
+                F.p_45_ValesDespensa_FIN(T, New CLS_PERIODO, C, A, S, Nothing)
+            End If
+
+            Assert.Equal(40.0, C.Item("32A").Cap1)
+            Assert.Equal(14600.0, C.Item("32A").Total)
+            Assert.Equal(1500.0, C.Item("49Y").Total)
+            ' 1000 more vouchers on 1000 already paid: 500 of the 1500 is left exempt, the other 500 is taxable.
+            Assert.Equal(500.0, C.Item("EX49").Total)
+            Assert.Equal(500.0, C.Item("PGR1").Total)
+        Next
+    End Sub
+
 End Class
