@@ -68,6 +68,7 @@ Partial Public Class CLS_PM_PELRIRIO
 
                             .ClavePeriodo = qHORASEXTRASAux.ClavePeriodo
                             .Semana = qHORASEXTRASAux.Semana
+                            .IsSemanaTrunca = .IsSemanaTrunca Or qHORASEXTRASAux.IsSemanaTrunca
 
                         End With
 
@@ -122,7 +123,7 @@ Partial Public Class CLS_PM_PELRIRIO
                         '---------------------------------------------------
                         'Cap 11: Horas Extras Triples
                         '---------------------------------------------------
-                        If qHORASEXTRAS_Component.IsSemanaTrunca = False Then
+                        If qHORASEXTRASAux.IsSemanaTrunca = False Then
 
                             ValHoraDbl = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, Aux, 0, OrdDPosSubs, HePosSubs, .Item("10").Exento_UMA)
 
@@ -290,7 +291,7 @@ Partial Public Class CLS_PM_PELRIRIO
 
                             Semana = qHORASEXTRASAux.Semana
 
-                        End If 'qHORASEXTRAS_Component.IsSemanaTrunca = False
+                        End If 'qHORASEXTRASAux.IsSemanaTrunca = False
                     Next qHORASEXTRASAux
 
                     ' The three exempt buckets are added onto EXEN's existing value; EXEN is
