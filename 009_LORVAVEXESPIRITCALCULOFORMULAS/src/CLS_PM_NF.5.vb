@@ -115,9 +115,9 @@ Partial Public Class CLS_PM_NF
                 Dim mIVSTP As Integer
 
 
-                ' Rows are sorted newest first, so mRows(0) is the rate set in force at the moment
-                ' the payroll runs, not at the period date.
-                mRows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                ' Rows are sorted newest first, so mRows(0) is the rate set in force at the
+                ' period's final date.
+                mRows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                 ' With no row, every rate stays 0 and the computed deduction is 0.
                 If mRows.Length > 0 Then
