@@ -70,10 +70,10 @@ Partial Public Class CLS_PM_NF
             ' counts.
             lMesConTreintaYUno = 0
 
-            ' Takes the rate row dated at or before the current clock time, newest first. With
+            ' Takes the rate row dated at or before the period's final date, newest first. With
             ' no row every percentage stays 0, and every quota built on a percentage comes out
             ' 0.
-            lRows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            lRows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If lRows.Length > 0 Then
                 lRow = lRows(0)
 
