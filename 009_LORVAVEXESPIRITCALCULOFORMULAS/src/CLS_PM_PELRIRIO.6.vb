@@ -98,7 +98,7 @@ Partial Public Class CLS_PM_PELRIRIO : Implements I_FORMULARIO
                 'BASADO EN FECHA MENOR O IGUAL A FECHA ACTUAL
                 'VALIDA PORCENTAJES PROGRAMADOS PARA ENTRAR EN VIGOR EN FUTURO
                 '=======================================================
-                Dim drs As DataRow() = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                Dim drs As DataRow() = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                 Dim dtr As DataRow
 
                 Dim cpt, pdt, crpt, ivt, cvt As Double
