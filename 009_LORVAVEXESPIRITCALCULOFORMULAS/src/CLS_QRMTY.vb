@@ -1542,9 +1542,9 @@ Public Class CLS_QRMTY
                     Dim mSueldoIntegrado As Double = mTRABAJADOR.SueldoIntegrado
 
 
-                    ' Takes the newest rate row whose FECHA is not later than the current time.
+                    ' Takes the newest rate row whose FECHA is not later than the period's final date.
                     ' With no row all rates stay 0.
-                    droPorcIMSS = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    droPorcIMSS = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If droPorcIMSS.Length > 0 Then
                         mPORC = droPorcIMSS(0)
                         mCPT = IIf(Not IsDBNull(mPORC.Item("cpt")), mPORC.Item("cpt"), 0)
@@ -2325,7 +2325,7 @@ Public Class CLS_QRMTY
             Dim mRiesgoTrabajo, mCVST, mIVST As Double
 
 
-            droPorcIMSS = dbPORCIMSS.Select("FECHA<='" & Now() & "'", "FECHA DESC")
+            droPorcIMSS = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If droPorcIMSS.Length > 0 Then
                 mPORC = droPorcIMSS(0)
                 ' These reads have no DBNull check. A null rate fails to convert, the message box
@@ -2388,7 +2388,7 @@ Public Class CLS_QRMTY
             Dim mCRP, mCVP, mAPINF, mIVST As Double
 
             Dim mCONCEPTOS2 As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            droPorcIMSS = dbPORCIMSS.Select("FECHA<='" & Now() & "'", "FECHA DESC")
+            droPorcIMSS = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If droPorcIMSS.Length > 0 Then
                 mPORC = droPorcIMSS(0)
                 mCRP = IIf(Not IsDBNull(mPORC.Item("retiro")), mPORC.Item("retiro"), 0)
