@@ -232,9 +232,9 @@ Partial Public Class CLS_PM_NF
                 lMesConTreintaYUno = 1
             End If
 
-            ' DateDiff by year counts calendar-year boundaries, not anniversaries. Hiring in
-            ' December with a period ending the next January gives 1 + 1 = 2.
-            lAntiguedadCalculo = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            ' Completed years plus one: hiring in December with a period ending the next
+            ' January gives 0 + 1 = 1.
+            lAntiguedadCalculo = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             lRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & lAntiguedadCalculo & "'")
             If lRows.Length > 0 Then
@@ -281,7 +281,7 @@ Partial Public Class CLS_PM_NF
                 lMesConTreintaYUno = 1
             End If
 
-            lAntiguedadCalculo = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            lAntiguedadCalculo = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             lRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & lAntiguedadCalculo & "'")
             If lRows.Length > 0 Then
@@ -423,7 +423,7 @@ Partial Public Class CLS_PM_NF
             lQuincena = IIf(Strings.Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0)
 
 
-            lAntiguedadCalculo = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            lAntiguedadCalculo = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             lRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & lAntiguedadCalculo & "'")
             If lRows.Length > 0 Then
