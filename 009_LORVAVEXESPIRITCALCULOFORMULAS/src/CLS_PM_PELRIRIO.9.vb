@@ -258,10 +258,9 @@ Partial Public Class CLS_PM_PELRIRIO
 
             Dim antic As Integer
 
-            ' DateDiff by year counts year boundaries crossed, not completed years, and the +1
-            ' makes the first year 1. Someone hired in December with a period ending the next
-            ' January gets 2 after one month.
-            antic = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years, and the +1 makes the first year 1. Someone hired in December
+            ' with a period ending the next January gets 1.
+            antic = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' With no matching factor/antiquity row, mAgui stays 0 and the bonus provision is 0.
             DRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antic & "'")
