@@ -2422,10 +2422,9 @@ Public Class CLS_QRMTY
         Dim Antiguedad As Integer
         Try
             Dim mCONCEPTOS2 As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year changes, not full years: hire in December with
-            ' the period in the next January gives 1, plus 1 = 2. p_21 counts whole 365-day years
-            ' instead.
-            Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years plus 1: hire in December with the period in the next January
+            ' gives 0 + 1 = 1.
+            Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             droTiposInt = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antiguedad & "'")
             If droTiposInt.Length > 0 Then
                 ' e.g. 15 bonus days / 365 × 15 paid days × 400 = 246.58. With no matching row the
@@ -2447,7 +2446,7 @@ Public Class CLS_QRMTY
         Dim Antiguedad As Integer
         Try
             Dim mCONCEPTOS2 As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             droTiposInt = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antiguedad & "'")
             If droTiposInt.Length > 0 Then
                 nFactor = (CInt(droTiposInt(0).Item("dias_vacaciones")) / 365) * (mCONCEPTOS2("DVIG").Total + mCONCEPTOS2("DVAC").Total + mCONCEPTOS2("DPEND").Total)
