@@ -456,11 +456,11 @@ Partial Public Class CLS_PM_NF
             mCONCEPTOS("BIETU").Total = 0
 
             For Each lConcepto In mCONCEPTOS
-                ' A trailing comma is appended because Conceptos2pSn is matched as a
-                ' comma-terminated list of keys.
+                ' The key between commas matches only a whole entry of the comma-separated
+                ' Conceptos2pSn list.
                 lClave = lConcepto.Clave.Trim & ","
                 ' para calcular el gravado sobre nomina (perceociones totalizables no grabadas)
-                If InStr(gPARAMS02.Conceptos2pSn, lClave) And lConcepto.TipoConcepto.Trim = "P" And lConcepto.Total <> 0 And lConcepto.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & lClave) And lConcepto.TipoConcepto.Trim = "P" And lConcepto.Total <> 0 And lConcepto.Totaliza Then
                     ' _2PorcientoSobreNomina is applied as a plain multiplier, so it must hold
                     ' a fraction. Example: 10,000 at 0.02 adds 200.
                     mCONCEPTOS("2%SN").Total += (lConcepto.Total * gPARAMS02._2PorcientoSobreNomina)
