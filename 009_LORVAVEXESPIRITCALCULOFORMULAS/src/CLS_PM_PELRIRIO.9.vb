@@ -508,15 +508,15 @@ Partial Public Class CLS_PM_PELRIRIO
 
             For Each concepto As CLS_CONCEPTO In mCONCEPTOS
 
-                ' The trailing comma stops a key from matching the start of a longer key, so "1"
-                ' does not match inside "10,". Every key in Conceptos2pSn, including the last,
+                ' The commas around the key stop it from matching inside a longer key, so "1"
+                ' does not match "10," nor "11,". Every key in Conceptos2pSn, including the last,
                 ' must end with a comma to be found.
                 cadena = concepto.Clave.Trim & ","
 
                 ''PROTECCION DE CUANDO EL IMSS SALE EN LA LISTA DE PERCEPCIONES 
                 ''EL TOTALIZA ESTA EN TRUE PERO EN LA NOMINA NO SE TOTALIZA, NI SE CONSIDERA COMO PERCEPCION
                 ''SI ESTE CONCEPTO VIENE EN TOTAL MAYOR A CERO NO SE PUEDE RESTAR, EN PERCEPCIONES SOLO LO ESTA AGREGANDO
-                If InStr(gPARAMS02.Conceptos2pSn, cadena) <> 0 And concepto.TipoConcepto.Trim = "P" And concepto.Total <> 0 And concepto.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & cadena) <> 0 And concepto.TipoConcepto.Trim = "P" And concepto.Total <> 0 And concepto.Totaliza Then
                     ' The rate is multiplied without /100, so a 2% rate is stored as 0.02. A base
                     ' of 1000 then adds 20.
                     mCONCEPTOS("2%SN").Total += concepto.Total * gPARAMS02._2PorcientoSobreNomina
