@@ -2570,9 +2570,8 @@ Public Class CLS_QRMTY
             mCONCEPTOS("2%SN").Total = 0
             For Each mCONCEPTO In mCONCEPTOS
                 Conceptos2pSn = mCONCEPTO.Clave.Trim & ","
-                ' The key plus a comma is searched as a substring, so key "1" also matches an
-                ' entry "11," in the list.
-                If InStr(gPARAMS02.Conceptos2pSn, Conceptos2pSn) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
+                ' The key between commas is searched, so key "1" matches only a whole entry "1,".
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & Conceptos2pSn) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
                     mCONCEPTOS("2%SN").Total += (mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
                 End If
             Next mCONCEPTO
