@@ -365,9 +365,10 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 
             Catch ex As Exception
 
-                ' An error stops the remaining steps for this worker and leaves its concepts
-                ' partly calculated. The run only shows a message.
+                ' An error stops the remaining steps for this worker; it is shown and passed on
+                ' to the caller.
                 MessageBox.Show("CLS_PM_NF.ProcesarCalculo : " & ex.Message)
+                Throw
 
             End Try
 
@@ -422,6 +423,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
             Catch ex As Exception
 
                 MessageBox.Show("CLS_PM_NF.ProcesarCalculoAguinaldo : " & ex.Message)
+                Throw
 
             End Try
 
@@ -453,6 +455,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
             Catch ex As Exception
 
                 MessageBox.Show("CLS_PM_NF.ProcesarCalculoFondoAhorro : " & ex.Message)
+                Throw
 
             End Try
 
@@ -493,6 +496,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
             Catch ex As Exception
 
                 MessageBox.Show("CLS_PM_NF.ProcesarCalculoPTU : " & ex.Message)
+                Throw
 
             End Try
 
