@@ -511,8 +511,9 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
             Catch Ex As Exception
 
                 ' Any exception skips the remaining steps for this employee, including totals and
-                ' payment, and is only shown in a message box.
+                ' payment; it is shown in a message box and passed on to the caller.
                 MessageBox.Show("CLS_PM_PELRIRIO.ProcesarCalculo : " & Ex.Message)
+                Throw
 
             End Try
         End Sub
@@ -595,6 +596,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
             Catch Ex As Exception
 
                 MessageBox.Show("CLS_PM_PELRIRIO.ProcesarCalculoAguinaldo : " & Ex.Message)
+                Throw
 
             End Try
 
@@ -642,6 +644,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
             Catch Ex As Exception
 
                 MessageBox.Show("CLS_PM_PELRIRIO.ProcesarCalculoFondoAhorro : " & Ex.Message)
+                Throw
 
             End Try
 
@@ -688,6 +691,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
             Catch Ex As Exception
 
                 MessageBox.Show("CLS_PM_PELRIRIO.ProcesarCalculoPTU : " & Ex.Message)
+                Throw
 
             End Try
 
