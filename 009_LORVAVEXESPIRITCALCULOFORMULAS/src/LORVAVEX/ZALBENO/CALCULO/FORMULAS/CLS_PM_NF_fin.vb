@@ -1465,6 +1465,7 @@ Public Class CLS_PM_NF_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
