@@ -1517,6 +1517,7 @@ Public Class CLS_PM_PELRIRIO_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
