@@ -72,9 +72,9 @@ Partial Public Class CLS_PM_NF
 
             End If
         Catch ex As Exception
-            ' An exception skips every remaining step, leaving earlier results in place; it is
-            ' only shown, not rethrown, so the caller carries on.
+            ' An exception skips every remaining step; it is shown and passed on to the caller.
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
