@@ -2780,6 +2780,7 @@ Public Class CLS_QRMTY
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -2808,6 +2809,7 @@ Public Class CLS_QRMTY
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_QRMTY.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -2831,6 +2833,7 @@ Public Class CLS_QRMTY
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_PALLADIUM.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPTU(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoPTU
@@ -2855,6 +2858,7 @@ Public Class CLS_QRMTY
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
