@@ -259,10 +259,8 @@ Public Class CLS_PM_NF_fin
                     ' F09 works in whole years of service, with a minimum of 1, to look up the
                     ' days in FactoresDiferentes.
                     Dim mAntiguedadDias = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    ' Assigning a Double to an Integer rounds to the nearest value rather than
-                    ' truncating. 547 days (1.499) gives 1 and 548 days (1.501) gives 2, so the
-                    ' Int below changes nothing.
-                    Dim mAntiguedadAnos As Integer = mAntiguedadDias / 365
+                    ' Integer division truncates: 547 days gives 1 and 548 days gives 1.
+                    Dim mAntiguedadAnos As Integer = mAntiguedadDias \ 365
 
                     mAntiguedadAnos = Int(mAntiguedadAnos)
                     mAntiguedadAnos = IIf(mAntiguedadAnos <= 0, 1, mAntiguedadAnos)
