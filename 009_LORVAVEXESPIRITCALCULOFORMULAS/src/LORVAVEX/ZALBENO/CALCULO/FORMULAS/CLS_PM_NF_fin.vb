@@ -373,7 +373,7 @@ Public Class CLS_PM_NF_fin
                 Else
                     ' Day and month are both 01, so the string parses the same under any date
                     ' culture.
-                    Dim mAntig = CDate("01/01/" & Now.Year.ToString)
+                    Dim mAntig = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                     If mFINIQUITO.FechaIngreso >= mAntig Then
                         mAntig = mFINIQUITO.FechaIngreso
                     End If
