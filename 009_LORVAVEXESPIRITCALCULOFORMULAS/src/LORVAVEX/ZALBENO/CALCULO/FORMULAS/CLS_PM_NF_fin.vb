@@ -420,7 +420,7 @@ Public Class CLS_PM_NF_fin
                     .Item("30").Exento = mIExtra
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
                 Else
-                    If .Item("30").Total < mIExtra And mIExtra > 0 Then
+                    If .Item("30").Total <= mIExtra And mIExtra > 0 Then
                         .Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = .Item("30").Total
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
