@@ -906,7 +906,7 @@ Public Class CLS_PM_NF_fin
                 If .Capturado Then
                     .Total = .Cap1
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
