@@ -999,7 +999,7 @@ Public Class CLS_PM_NF_fin
                 Else
                     If mSALDOS.Item("54") IsNot Nothing Then
                         ' Only runs when saldo 54 exists. Otherwise Total keeps its earlier value.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - mAcumAnual
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") Is Nothing, 0, mSALDOS.Item("54A").Saldo) + (mCONCEPTOS.Item("42").Total * 2) - mAcumAnual
                     End If
                 End If
             End With
