@@ -220,21 +220,21 @@ Public Class CLS_PM_PELRIRIO_fin
                         End If
 
                     ElseIf .Item("19").Cap1 <> 0 Then
-                        ' InStr matches substrings, so a code excludes the worker when it appears
-                        ' anywhere inside the parameter list.
-                        If (InStr(gPARAMS02.NoPagaPrimaDominicalTT, mTRABAJADOR.TipoTrabajador.Trim)) Then
+                        ' As in the payroll, a code excludes the worker only as a whole
+                        ' comma-wrapped entry of the parameter list.
+                        If (InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & mTRABAJADOR.TipoTrabajador.Trim & ",")) Then
                             ' An excluded worker is unflagged and the method exits, leaving Total
                             ' as it was.
                             .Item("19").Capturado = False
                             Exit Function
                         End If
 
-                        If (InStr(gPARAMS02.NoPagaPrimaDominicalDepto, mTRABAJADOR.ClaveDepartamento.Trim)) Then
+                        If (InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & mTRABAJADOR.ClaveDepartamento.Trim & ",")) Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
 
-                        If (InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, mTRABAJADOR.ClavePuesto.Trim)) Then
+                        If (InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & mTRABAJADOR.ClavePuesto.Trim & ",")) Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
