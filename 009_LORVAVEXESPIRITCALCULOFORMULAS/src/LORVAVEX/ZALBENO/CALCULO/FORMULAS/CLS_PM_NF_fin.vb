@@ -181,13 +181,12 @@ Public Class CLS_PM_NF_fin
                             End If
                         Else
                             If .Item("19").Cap1 <> 0 Then
-                                ' InStr does a substring search in the configured lists, so a code
-                                ' matches if it appears anywhere in the list text. On a match the
-                                ' concept is unmarked and the method leaves with no Total
-                                ' computed.
-                                If InStr(gPARAMS02.NoPagaPrimaDominicalTT, mTRABAJADOR.TipoTrabajador.Trim) Then .Item("19").Capturado = False : Exit Function
-                                If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, mTRABAJADOR.ClaveDepartamento.Trim) Then .Item("19").Capturado = False : Exit Function
-                                If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, mTRABAJADOR.ClavePuesto.Trim) Then .Item("19").Capturado = False : Exit Function
+                                ' As in the payroll, a code matches only as a whole comma-wrapped
+                                ' entry of the configured list. On a match the concept is unmarked
+                                ' and the method leaves with no Total computed.
+                                If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & mTRABAJADOR.TipoTrabajador.Trim & ",") Then .Item("19").Capturado = False : Exit Function
+                                If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") Then .Item("19").Capturado = False : Exit Function
+                                If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & mTRABAJADOR.ClavePuesto.Trim & ",") Then .Item("19").Capturado = False : Exit Function
                                 ' A worker whose rest day is Sunday gets no premium.
                                 If mTRABAJADOR.Descanso1.Trim = "DOMINGO" Or mTRABAJADOR.Descanso2.Trim = "DOMINGO" Then .Item("19").Capturado = False : Exit Function
                                 .Item("19").Total = .Item("19").Cap1 * mTRABAJADOR.SueldoDiario * gPARAMS02.PrimaDominical
