@@ -1691,4 +1691,203 @@ Public Class Part009FormulasTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' PM_NF and PM_PELRIRIO (#66): two overtime rows of the same week are paid once, as one week, and a week marked
+    ''' truncated is not paid, whichever row of the week carries the mark.
+    ''' </summary>
+    <Fact>
+    Public Sub PmNfAndPmPelririoOvertimePaysEachWeekOnceAndSkipsTruncatedWeeks()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        For Each pelririo As Boolean In {False, True}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+            Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+            Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400}
+
+            If pelririo Then
+                Call New CLS_PM_PELRIRIO().p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+            Else
+                Call New CLS_PM_NF().p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+            End If
+
+            ' Week 2 alone: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
+            Assert.Equal(600.0, C.Item("10").Total)
+            Assert.Equal(300.0, C.Item("EX10").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' PM_NF and PM_PELRIRIO (#66): paid leave days are paid (2 days at 400 are +800) whether captured or taken from
+    ''' DIASC, as the days in force leave them out; social welfare above the cap (45000 at a UMA of 100) exempts the
+    ''' cap; a captured company fund refund adds its exemption to the worker's in EX44; and a proportional vacation
+    ''' premium of nothing exempts nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub PmNfAndPmPelririoPayLeaveCapSocialWelfareAndKeepBothFundRefundsExempt()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .SueldoMensual = 200000, .f_pvaca = 25}
+        For Each capturado As Boolean In {True, False}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            C.Item("02I").Capturado = capturado
+            C.Item("02I").Cap1 = If(capturado, 2, 0)
+            C.Item("DIASC").Total = If(capturado, 0, 2)
+
+            Call New CLS_PM_NF().p_02I_PermisoCSueldo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+
+            Assert.Equal(800.0, C.Item("02I").Total)
+        Next
+
+        For Each pelririo As Boolean In {False, True}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("01 45P 51 52 42 44 44A EX44 20 20A 21 EX21 PGR1 EXEN", "01 45P 44 44A 20 20A 21", "51 52")
+            C.Item("01").Total = 1000
+            For Each clave As String In {"44", "44A"}
+                C.Item(clave).Capturado = True
+            Next
+            C.Item("44").Cap1 = 1000
+            C.Item("44A").Cap1 = 500
+
+            If pelririo Then
+                Dim F As New CLS_PM_PELRIRIO
+                F.p_45P_Prevision_Social(T, New CLS_PERIODO, C, Nothing)
+                F.p_44_DevolucionFondoAhorroTrabajador(T, New CLS_PERIODO, C, Nothing, New CLS_SALDOS_COLLECTION, Nothing)
+                F.p_44A_DevolucionFondoAhorroEmpresa(T, New CLS_PERIODO, C, Nothing, New CLS_SALDOS_COLLECTION, Nothing)
+                F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(T, New CLS_PERIODO, C, Nothing)
+                Assert.Equal(0.0, C.Item("21").Exento)
+                Assert.Equal(0.0, C.Item("21").Gravado)
+            Else
+                Dim F As New CLS_PM_NF
+                F.p_45P_Prevision_Social(T, New CLS_PERIODO, C, Nothing)
+                F.p_44_DevolucionFondoAhorroTrabajador(T, New CLS_PERIODO, C, Nothing, New CLS_SALDOS_COLLECTION, Nothing)
+                F.p_44A_DevolucionFondoAhorroEmpresa(T, New CLS_PERIODO, C, Nothing, New CLS_SALDOS_COLLECTION, Nothing)
+            End If
+
+            Assert.Equal(45000.0, C.Item("45P").Exento)
+            Assert.Equal(1500.0, C.Item("EX44").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' PM_NF and PM_PELRIRIO (#66): social welfare, the 2% payroll tax and the IETU base take a concept only when its
+    ''' whole key is in the parameter's list, typed with spaces or not: with "11" listed, concept 1 is left out.
+    ''' </summary>
+    <Fact>
+    Public Sub PmNfAndPmPelririoMatchWholeKeysInConceptLists()
+        gPARAMS02.Conceptos2pSn = "11, 21,"
+        gPARAMS02.ConceptosIETU = "11, 21"
+        gPARAMS02.ConceptosPrevisionSocial = "11, 21,"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        For Each pelririo As Boolean In {False, True}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("1 11 21 2%SN B2%N BIETU 49 EX49", "1 11 21", "")
+            C.Item("1").Total = 1000
+            C.Item("11").Total = 500
+            C.Item("21").Total = 100
+
+            If pelririo Then
+                Dim F As New CLS_PM_PELRIRIO
+                F.c_DOS_POR_CIENTO_SN_(Nothing, Nothing, C)
+                F.c_49_PREVISION_SOCIAL_(Nothing, Nothing, C)
+            Else
+                Dim F As New CLS_PM_NF
+                F.c_DOS_POR_CIENTO_SN_(Nothing, Nothing, C)
+                F.c_49_PREVISION_SOCIAL_(Nothing, Nothing, C)
+            End If
+
+            Assert.Equal(600.0, C.Item("B2%N").Total)
+            Assert.Equal(600.0, C.Item("BIETU").Total)
+            Assert.Equal(600.0, C.Item("49").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' PM_PELRIRIO's and PM_NF's settlements (#66): the indemnity of F03 and of 15 years or more is 20 days a year
+    ''' (5 and 15 years at 400 a day), an aguinaldo equal to the year's exempt cap (30 minimum wages of 100) is wholly
+    ''' exempt, and the savings box pays the balance of its deduction (64).
+    ''' </summary>
+    <Fact>
+    Public Sub PmPelririoAndPmNfSettlementsPayTwentyDaysAYearTheExemptAguinaldoAndTheSavingsBox()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 2500})
+        For Each pelririo As Boolean In {True, False}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32A 49Y", "30 32A 49Y", "")
+            C.Item("30").Capturado = True
+            C.Item("30").Cap1 = 3000
+            Dim F03 As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 1825}
+            Dim F01 As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .AntiguedadDias = 5475}
+            Dim Cinco As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .Antiguedad = 5}
+            Dim Quince As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .Antiguedad = 15}
+            Dim Indemnizacion(1) As Double
+
+            If pelririo Then
+                Dim F As New CLS_PM_PELRIRIO_fin
+                F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(Cinco, New CLS_PERIODO, C, F03)
+                Indemnizacion(0) = C.Item("32A").Total
+                F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(Quince, New CLS_PERIODO, C, F01)
+                Indemnizacion(1) = C.Item("32A").Total
+                F.p_30_AguinaldoProporcion(Cinco, New CLS_PERIODO, C, Conceptos("EX30", "", ""), F01)
+                F.p_49Y_LiquidacionCajaAhorro(Cinco, New CLS_PERIODO, C, Nothing, S)
+            Else
+                Dim F As New CLS_PM_NF_fin
+                F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(Cinco, New CLS_PERIODO, C, F03)
+                Indemnizacion(0) = C.Item("32A").Total
+                F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(Quince, New CLS_PERIODO, C, F01)
+                Indemnizacion(1) = C.Item("32A").Total
+                F.p_30_AguinaldoProporcion(Cinco, New CLS_PERIODO, C, Conceptos("EX30", "", ""), F01)
+                F.p_49Y_LiquidacionCajaAhorro(Cinco, New CLS_PERIODO, C, Nothing, S)
+            End If
+
+            Assert.Equal(40000.0, Indemnizacion(0))
+            Assert.Equal(120000.0, Indemnizacion(1))
+            Assert.Equal(3000.0, C.Item("30").Exento)
+            Assert.Equal(0.0, C.Item("30").Gravado)
+            Assert.Equal(2500.0, C.Item("49Y").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' QRMTY (#66): triple hours captured on concept 11 stay as captured (2 hours, 300 at 400 a day); the uncaptured
+    ''' savings fund payout is paid on concept 71 (twice the year's 42 less what 71 paid); captured vouchers above the
+    ''' days' exempt cap (10 days of 100) keep their taxable part on concept 45; and social welfare (49) is counted
+    ''' afresh from the whole listed keys.
+    ''' </summary>
+    <Fact>
+    Public Sub QrmtyKeepsCapturedTripleHoursPaysTheFundSplitsTheVouchersAndCountsSocialWelfareOnce()
+        ConTablas(
+            Sub()
+                gPARAMS02.ConceptosPrevisionSocial = "11, 45,"
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("1 10 EX10 11 17 EX17 18 EX18 BIMS PGR1 EXEN 71 05 45 49 EX49 DVIG DVAC DPEND", "1 10 11 17 18 71 45", "")
+                C.Item("11").Cap1 = 2
+                C.Item("45").Capturado = True
+                C.Item("45").Cap1 = 2000
+                C.Item("DVIG").Total = 10
+                C.Item("1").Total = 999
+                C.Item("49").Total = 999
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 10})
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("42 71", "", "")
+                A.Item("42").AcumuladoAnual = 5000
+                A.Item("71").AcumuladoAnual = 1000
+                Dim F As New CLS_QRMTY
+
+                F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+                F.p_71_DEVOLUCION_FONDO_AHORRO_(T, New CLS_PERIODO, C, A)
+                F.p_45_VALES_DESPENSA_(T, New CLS_PERIODO, C)
+                F.c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, C)
+
+                Assert.Equal(2.0, C.Item("11").Cap1)
+                Assert.Equal(300.0, C.Item("11").Total)
+                Assert.Equal(9000.0, C.Item("71").Total)
+                ' 2000 capped at 15.2 minimum wages (1520), of which 10 x 100 is exempt.
+                Assert.Equal(1000.0, C.Item("45").Exento)
+                Assert.Equal(520.0, C.Item("45").Gravado)
+                Assert.Equal(1820.0, C.Item("49").Total)
+            End Sub)
+    End Sub
+
 End Class
