@@ -1223,6 +1223,7 @@ Public Class CLS_REEF_fin : Inherits CLS_REEF
 
         Catch var_err As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & var_err.Message)
+            Throw
         End Try
     End Sub
 
