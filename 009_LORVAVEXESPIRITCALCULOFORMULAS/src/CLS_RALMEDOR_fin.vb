@@ -630,6 +630,7 @@ Public Class CLS_RALMEDOR_fin
 
         Catch ex As Exception
             MessageBox.Show("CLS_RALMEDOR_fin.ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
 
     End Sub
