@@ -199,10 +199,12 @@ Partial Public Class CLS_REEF
 
                 If oCONCEPTOS("01A").Cap1 <> 0 Then
                     ' Cap1 is an amount in foreign currency. Example: 500 at a TipoCambio of
-                    ' 20 gives 10,000, and _01A is then 5,000. Cap3 is taken as already
-                    ' converted. When only Cap2 is set, the 01A total is left unchanged and
-                    ' _01A stays 0.
+                    ' 20 gives 10,000, and _01A is then 5,000. Cap2 and Cap3 are taken as
+                    ' already converted.
                     oCONCEPTOS("01A").Total = (oCONCEPTOS("01A").Cap1 * gPARAMS02.TipoCambio)
+                    _01A = oCONCEPTOS("01A").Total / 2
+                ElseIf oCONCEPTOS("01A").Cap2 <> 0 Then
+                    oCONCEPTOS("01A").Total = oCONCEPTOS("01A").Cap2
                     _01A = oCONCEPTOS("01A").Total / 2
                 ElseIf oCONCEPTOS("01A").Cap3 <> 0 Then
                     oCONCEPTOS("01A").Total = oCONCEPTOS("01A").Cap3
