@@ -43,6 +43,7 @@ Partial Public Class CLS_RALMEDOR
             Dim vANTIG As Integer
             vCONCEPTOS = mCONCEPTOS
             vANTIG = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            If DateAdd(DateInterval.Year, vANTIG - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then vANTIG -= 1
 
             drsDATATABLE = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vANTIG & "'")
             If drsDATATABLE.Length > 0 Then
@@ -63,6 +64,7 @@ Partial Public Class CLS_RALMEDOR
             Dim vANTIG As Integer
             vCONCEPTOS = mCONCEPTOS
             vANTIG = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            If DateAdd(DateInterval.Year, vANTIG - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then vANTIG -= 1
 
             drsDATATABLE = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vANTIG & "'")
             If drsDATATABLE.Length > 0 Then
@@ -85,6 +87,7 @@ Partial Public Class CLS_RALMEDOR
             Dim vPORC_PRIMA As Double
             vCONCEPTOS = mCONCEPTOS
             vANTIG = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            If DateAdd(DateInterval.Year, vANTIG - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then vANTIG -= 1
 
             drsDATATABLE = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vANTIG & "'")
             If drsDATATABLE.Length > 0 Then
