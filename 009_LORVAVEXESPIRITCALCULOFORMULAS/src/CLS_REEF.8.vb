@@ -433,9 +433,10 @@ Partial Public Class CLS_REEF
                 Dim anios_trabajados As Integer
                 Dim drow As DataRow()
                 Dim valor As Double
-                ' DateDiff by year counts calendar-year boundaries, not anniversaries. Someone
-                ' hired late in one year and paid early in the next already counts as 2.
+                ' DateDiff by year counts calendar-year boundaries, not anniversaries, so one is
+                ' taken off while the anniversary is still after the period end.
                 anios_trabajados = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                If DateAdd(DateInterval.Year, anios_trabajados - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then anios_trabajados -= 1
                 ' antiguedad is compared as text. The factor key is trimmed first.
                 drow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & anios_trabajados & "'")
 
@@ -464,6 +465,7 @@ Partial Public Class CLS_REEF
                 Dim drow As DataRow()
                 Dim valor As Double
                 anios_trabajados = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                If DateAdd(DateInterval.Year, anios_trabajados - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then anios_trabajados -= 1
                 drow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & anios_trabajados & "'")
 
                 If drow.Length > 0 Then
@@ -486,6 +488,7 @@ Partial Public Class CLS_REEF
                 Dim drow As DataRow()
                 Dim valor As Double
                 anios_trabajados = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                If DateAdd(DateInterval.Year, anios_trabajados - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then anios_trabajados -= 1
                 drow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & anios_trabajados & "'")
 
                 If drow.Length > 0 Then
@@ -510,6 +513,7 @@ Partial Public Class CLS_REEF
                 Dim porcentaje_prima As Double
                 Dim valor As Double
                 anios_trabajados = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                If DateAdd(DateInterval.Year, anios_trabajados - 1, mTRABAJADOR.FechaIngreso) > mPERIODO.FechaFinal Then anios_trabajados -= 1
                 drow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & anios_trabajados & "'")
 
                 If drow.Length > 0 Then
