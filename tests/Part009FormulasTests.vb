@@ -1890,4 +1890,138 @@ Public Class Part009FormulasTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' RALMEDOR (#66): overtime of one week, even in two rows, is exempt under one week's ceiling (5 x 100); triple hours
+    ''' captured in 11 are paid as captured and not doubled; a captured IMSS amount leaves the days in force alone; the
+    ''' savings fund loan takes its own capture.
+    ''' </summary>
+    <Fact>
+    Public Sub RalmedorExemptsOneWeeksOvertimeOnceAndKeepsTheCapturedAmounts()
+        ConTablas(
+            Sub()
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 BIMS PGR1 EXEN 52 62 63 DVIG", "10 11 17 18", "52 62 63")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 8})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 8})
+                C.Item("11").Cap1 = 2
+                Dim F As New CLS_RALMEDOR
+
+                F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+                ' 16 hours at 400 / 8 x 2 = 1600, half of it over the week's 500; 2 triple hours at 150.
+                Assert.Equal(1600.0, C.Item("10").Total)
+                Assert.Equal(500.0, C.Item("EX10").Total)
+                Assert.Equal(2.0, C.Item("11").Cap1)
+                Assert.Equal(300.0, C.Item("11").Total)
+
+                C.Item("DVIG").Total = 15
+                C.Item("52").Capturado = True
+                C.Item("52").Cap1 = 300
+                F.d_52_Imss(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+                Assert.Equal(300.0, C.Item("52").Total)
+                Assert.Equal(15.0, C.Item("DVIG").Total)
+
+                C.Item("62").Cap1 = 250
+                F.d_62_DESCUENTO_PRESTAMO_FONDO_AHORRO_(T, New CLS_PERIODO, C, Nothing)
+                Assert.Equal(250.0, C.Item("62").Total)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' RALMEDOR and REEF (#66): the anniversary premium of a 2024 period is paid when the hire date's anniversary falls
+    ''' in it, whatever the clock's year (fourth year: 16 days at 400 at 25%, 1500 of it exempt); the aguinaldo provision
+    ''' of a worker hired in December 2023 takes the first year's row in January 2024 (15 days of 15 / 365 at 365).
+    ''' </summary>
+    <Fact>
+    Public Sub RalmedorAndReefTakeTheSeniorityYearOfThePeriod()
+        Dim tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            tipos.Columns.Add(columna)
+        Next
+        tipos.Rows.Add("A", "1", "15", "12", "25")
+        tipos.Rows.Add("A", "2", "30", "24", "50")
+        tipos.Rows.Add("A", "4", "15", "16", "25")
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim antes As Object = campo.GetValue(Nothing)
+        campo.SetValue(Nothing, tipos)
+        Try
+            ConTablas(
+                Sub()
+                    Dim P As New CLS_PERIODO With {.FechaInicial = New Date(2024, 1, 1), .FechaFinal = New Date(2024, 1, 15)}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN DVIG DVAC DPEND AGUI", "21", "")
+                    Call New CLS_RALMEDOR().p_21_PRIMA_VACACIONAL_ANIVERSARIO_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoTrabajador = "A", .ClaveSucursal = "1", .FechaIngreso = New Date(2020, 1, 10)}, P, C, Nothing)
+                    Assert.Equal(1600.0, C.Item("21").Total)
+                    Assert.Equal(1500.0, C.Item("21").Exento)
+
+                    Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = New Date(2023, 12, 15)}
+                    C.Item("DVIG").Total = 15
+                    Call New CLS_RALMEDOR().c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+                    Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+                    C.Item("AGUI").Total = 0
+                    Call New CLS_REEF().c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+                    Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+                End Sub)
+        Finally
+            campo.SetValue(Nothing, antes)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' REEF (#66): overtime skips a week marked truncated and pays a week given in two rows once; a seventh day captured
+    ''' as days is paid at the daily wage.
+    ''' </summary>
+    <Fact>
+    Public Sub ReefOvertimePaysEachWeekOnceSkipsTruncatedWeeksAndPaysCapturedSeventhDays()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN 02 DVIG", "10 11 17 18 02", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        Dim F As New CLS_REEF
+
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+        ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600, half of it exempt.
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+
+        C.Item("02").Capturado = True
+        C.Item("02").Cap1 = 1
+        F.p_02_SeptimoDia(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+        Assert.Equal(400.0, C.Item("02").Total)
+    End Sub
+
+    ''' <summary>
+    ''' REEF's settlement (CLS_REEF_fin, #66): an indemnity given in months pays 30 days a month; a settlement run in a
+    ''' later year than the leave pays the aguinaldo of the leave year, from the hire date (20 October) to the leave date
+    ''' (31 December); the savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub ReefSettlementPaysTheIndemnityMonthsTheLeaveYearsAguinaldoAndTheSavingsBox()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32 49Y", "30 32 49Y", "")
+        Dim F As New CLS_REEF_fin
+
+        F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .IndemnizacionMeses = 3})
+        Assert.Equal(90.0, C.Item("32").Cap1)
+        Assert.Equal(36000.0, C.Item("32").Total)
+
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja})
+        ' 73 days of 15 / 365 = 3 days at 400, under the 3000 exempt.
+        Assert.Equal(1200.0, C.Item("30").Total, 6)
+        Assert.Equal(1200.0, C.Item("30").Exento, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Nothing, S)
+        Assert.Equal(1500.0, C.Item("49Y").Total)
+    End Sub
+
 End Class
