@@ -469,6 +469,7 @@ Partial Public Class CLS_REEF28
                         Incapacidades = gdtINCAPACIDADES.Select(strFIL)
                         numIncapacidades = Incapacidades.Length
                         dDiasDescentrados = dDiasDescentrados - (numIncapacidades + numFaltas)
+                        If dDiasDescentrados < 0 Then dDiasDescentrados = 0
 
                         ValorCredito = (oTRABAJADOR.ValorCredito * 2) / oPERIODO.Dias_Bim
                         oCONCEPTOS("56").Total = ValorCredito * dDiasDescentrados
