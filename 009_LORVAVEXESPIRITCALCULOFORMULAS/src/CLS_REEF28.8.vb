@@ -325,9 +325,9 @@ Partial Public Class CLS_REEF28
             topeInt = Tope * 25
             topeInt25 = Tope * 3
 
-            ' The newest rate row dated on or before now is used; with no row every rate stays
-            ' zero.
-            result = dbPORCIMSS.Select("FECHA<='" & Now() & "'", "FECHA DESC")
+            ' The newest rate row dated on or before the period's final date is used; with no row
+            ' every rate stays zero.
+            result = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If result.Length > 0 Then
                 registro = result(0)
                 CFP = registro.Item("cfp")
