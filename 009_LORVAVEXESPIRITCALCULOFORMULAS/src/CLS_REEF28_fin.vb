@@ -1467,8 +1467,9 @@ Public Class CLS_REEF28_fin
             Tope2 = StUMA * VECES_UMA
             Tope23 = StUMA * 3
 
-            ' Takes the newest rate row dated up to now. With no row, every rate stays 0.
-            StRow = dbPORCIMSS.Select("FECHA<='" & VB.Now & "'", "FECHA DESC")
+            ' Takes the newest rate row dated up to the period's final date. With no row, every
+            ' rate stays 0.
+            StRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
             If StRow.Length > 0 Then
                 StCU = StRow(0)
