@@ -144,9 +144,9 @@ Public Class CLS_REEF28_fin
                         CONCEPTOS("17").Exento = CONCEPTOS("17").Total / 2
                         CONCEPTOS("17").Gravado = CONCEPTOS("17").Total - CONCEPTOS("17").Exento
                     Else
-                        CONCEPTOS("EX17").Total = CantEx - CONCEPTOS("EX10").Total
+                        CONCEPTOS("EX17").Total = Math.Max(CantEx - CONCEPTOS("EX10").Total, 0)
                         CONCEPTOS("PGR1").Total += CONCEPTOS("17").Total - CONCEPTOS("EX17").Total
-                        CONCEPTOS("17").Exento = CantEx - CONCEPTOS("EX10").Total
+                        CONCEPTOS("17").Exento = CONCEPTOS("EX17").Total
                         CONCEPTOS("17").Gravado = CONCEPTOS("17").Total - CONCEPTOS("17").Exento
                     End If
                 End If
