@@ -2024,4 +2024,129 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, C.Item("49Y").Total)
     End Sub
 
+    ''' <summary>
+    ''' REEF28 (#66): a week of overtime given in two rows is paid once, and a week is left unpaid when any of its rows
+    ''' is marked truncated; the 2% payroll tax takes the listed keys whole, in a list typed with spaces.
+    ''' </summary>
+    <Fact>
+    Public Sub Reef28OvertimeWeeksAndTheTwoPercentListTakeEachWeekAndKeyOnce()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+
+        Call New CLS_REEF28().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+
+        gPARAMS02.Conceptos2pSn = "01, 11,"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("01 1 11 2%SN B2%N", "01 1 11", "")
+        D.Item("01").Total = 1000
+        D.Item("1").Total = 500
+        D.Item("11").Total = 300
+        Call New CLS_REEF28().c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+        gPARAMS02.Conceptos2pSn = ""
+
+        Assert.Equal(1300.0, D.Item("B2%N").Total)
+        Assert.Equal(26.0, D.Item("2%SN").Total, 6)
+    End Sub
+
+    ''' <summary>
+    ''' REEF28 (#66): a credit in times the minimum wage (type 3) with no subsidy factor charges the base by the
+    ''' credit; a credit starting late in the period with more absences since than days charges nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub Reef28InfonavitChargesTypeThreeAndNeverANegativeAmount()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Antes As Object() = {Tablas.GetField("gdtFALTAS").GetValue(Nothing), Tablas.GetField("gdtINCAPACIDADES").GetValue(Nothing)}
+        Dim Faltas As New DataTable
+        For Each columna As String In {"cve146", "fha194", "tipo"}
+            Faltas.Columns.Add(columna)
+        Next
+        For Each dia As String In {"14/01/2024", "15/01/2024", "15/01/2024"}
+            Faltas.Rows.Add("1001", dia, "F")
+        Next
+        Dim Incapacidades As New DataTable
+        Incapacidades.Columns.Add("CLAVE_TRABAJADOR")
+        Incapacidades.Columns.Add("fecha")
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.FactorSubcidio = 0
+        Dim P As New CLS_PERIODO With {.FechaInicial = New Date(2024, 1, 1), .FechaFinal = New Date(2024, 1, 15), .FechaCorteFinal = New Date(2024, 1, 15), .Dias = 15, .Dias_Bim = 60}
+        Try
+            Tablas.GetField("gdtFALTAS").SetValue(Nothing, Faltas)
+            Tablas.GetField("gdtINCAPACIDADES").SetValue(Nothing, Incapacidades)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DVIG DPEND DVAC DPXP", "", "56")
+            C.Item("56").AplicaUma = "SI"
+            Call New CLS_REEF28().d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.Clave = "1001", .TipoCredito = 3, .ValorCredito = 3}, P, C, Nothing, Nothing, Nothing)
+            ' 100 x 3 x 2 / 60 x 15 days.
+            Assert.Equal(150.0, C.Item("56").Total, 6)
+
+            Dim Inicio As New Date(2024, 1, 14)
+            Call New CLS_REEF28().d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.Clave = "1001", .TipoCredito = 2, .ValorCredito = 900,
+                                                                                   .FechaOtorgamiento = Inicio, .FechaIniciaCredito = Inicio}, P, C, Nothing, Nothing, Nothing)
+            ' 2 days from the 14th, 3 absences since.
+            Assert.Equal(0.0, C.Item("56").Total)
+        Finally
+            Tablas.GetField("gdtFALTAS").SetValue(Nothing, Antes(0))
+            Tablas.GetField("gdtINCAPACIDADES").SetValue(Nothing, Antes(1))
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' REEF28's settlement (CLS_REEF28_fin, #66): overtime exempt parts never go below zero when the hours' exempt
+    ''' takes a larger base than the holiday's and rest day's; a settlement run in a later year pays the aguinaldo of
+    ''' the leave year, all exempt when it equals the cap; an indemnity given in months pays 30 days a month; the
+    ''' savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub Reef28SettlementKeepsExemptsAtZeroPaysTheLeaveYearsAguinaldoIndemnityMonthsAndSavingsBox()
+        ConTablas(
+            Sub()
+                gPARAMS02.UMA_Diario = 200
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 1000, .PrestacionAguinaldo = 15, .ClaveSucursal = "1",
+                                                   .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
+                Dim F As New CLS_REEF28_fin
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 11 EX10 17 EX17 18 EX18 PGR1 30 EX30 32 49Y", "10 11 17 18 30 32 49Y", "")
+                For Each clave As String In {"10", "17", "18"}
+                    C.Item(clave).Capturado = True
+                Next
+                C.Item("10").Cap1 = 8
+                C.Item("10").Exento_UMA = True
+                C.Item("17").Cap1 = 1
+                C.Item("18").Cap1 = 1
+                F.p_10_HORAS_EXTRAS_FIN(T, New CLS_PERIODO, C, Nothing)
+
+                ' 8 hours at 1000 / 8 x 2 = 2000, half exempt under 5 x 200; the holiday's and rest day's cap, 5 x 100, is used up.
+                Assert.Equal(1000.0, C.Item("EX10").Total)
+                Assert.Equal(0.0, C.Item("EX17").Total)
+                Assert.Equal(0.0, C.Item("17").Exento)
+                Assert.Equal(0.0, C.Item("18").Exento)
+                Assert.Equal(2000.0, C.Item("18").Gravado)
+
+                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja, .IndemnizacionMeses = 3}
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q)
+                F.p_32_Indemnizacion(T, New CLS_PERIODO, C, Q)
+                Dim S As New CLS_SALDOS_COLLECTION
+                S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+                F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Conceptos("49Y", "", ""), S)
+
+                ' 73 days of 15 / 365 = 3 days at 1000, the cap of 30 x 100.
+                Assert.Equal(3000.0, C.Item("30").Total, 6)
+                Assert.Equal(3000.0, C.Item("30").Exento, 6)
+                Assert.Equal(90.0, C.Item("32").Cap1)
+                Assert.Equal(90000.0, C.Item("32").Total)
+                Assert.Equal(1500.0, C.Item("49Y").Total)
+            End Sub)
+    End Sub
+
 End Class
