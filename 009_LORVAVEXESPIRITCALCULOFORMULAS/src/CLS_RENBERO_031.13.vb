@@ -162,10 +162,10 @@ Partial Public Class CLS_RENBERO_031
             Dim CLAVE As String
             For Each CONCEPTO In mCONCEPTOS
                 CLAVE = CONCEPTO.Clave.Trim & ","
-                ' Keys are matched with a trailing comma, so every key in Conceptos2pSn needs a
+                ' Keys are matched whole, spaces aside, so every key in Conceptos2pSn needs a
                 ' comma after it, including the last. And works on the InStr position because True
                 ' converts to -1, so any nonzero position stays nonzero.
-                If (InStr(gPARAMS02.Conceptos2pSn, CLAVE) _
+                If (InStr("," & gPARAMS02.Conceptos2pSn.Replace(" ", ""), "," & CLAVE) _
                   And CONCEPTO.TipoConcepto.Trim = "P" _
                   And CONCEPTO.Total <> 0 _
                   And CONCEPTO.Totaliza) Then
@@ -174,9 +174,8 @@ Partial Public Class CLS_RENBERO_031
                     mCONCEPTOS.Item("2%SN").Total += (CONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS.Item("B2%N").Total += CONCEPTO.Total
                 End If
-                ' BIETU matches the key without the comma and with no type, total or Totaliza
-                ' filter.
-                If (InStr(gPARAMS02.ConceptosIETU, CONCEPTO.Clave.Trim)) Then
+                ' BIETU matches the whole key with no type, total or Totaliza filter.
+                If (InStr("," & gPARAMS02.ConceptosIETU.Replace(" ", "") & ",", "," & CLAVE)) Then
                     mCONCEPTOS.Item("BIETU").Total = mCONCEPTOS.Item("BIETU").Total + CONCEPTO.Total
                 End If
             Next
