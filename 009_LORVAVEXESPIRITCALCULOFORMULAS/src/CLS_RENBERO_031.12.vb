@@ -405,9 +405,8 @@ Partial Public Class CLS_RENBERO_031
                Dim pCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
 			Try
-				' DateDiff counts calendar-year boundaries, not anniversaries. Hired in
-				' December with the period ending the next January gives 1 + 1 = 2.
-				Dim antig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+				' The year of service in progress: completed years at FechaFinal plus one.
+				Dim antig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 				' antiguedad is matched as text. With no matching row the provision stays 0.
 				Dim sFiltro As String = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antig & "'"
 				Dim drTipoIntegra() As System.Data.DataRow = dbTIPOSINTEGRACION.Select(sFiltro)
@@ -460,7 +459,7 @@ Partial Public Class CLS_RENBERO_031
 
 
                    Dim Aguinaldo As Double
-                   Dim antig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                   Dim antig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                    Dim sFiltro As String = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antig & "'"
                    Dim drTipoIntegra() As System.Data.DataRow = dbTIPOSINTEGRACION.Select(sFiltro)
 
@@ -503,7 +502,7 @@ Partial Public Class CLS_RENBERO_031
 
 
                    Dim pvacac As Double
-                   Dim antig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                   Dim antig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                    Dim sFiltro As String = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antig & "'"
                    Dim drTipoIntegra() As System.Data.DataRow = dbTIPOSINTEGRACION.Select(sFiltro)
 
@@ -532,7 +531,7 @@ Partial Public Class CLS_RENBERO_031
                Try
                    Dim PropPrima As Double
 
-                   Dim antig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                   Dim antig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                    Dim sFiltro As String = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antig & "'"
                    Dim drTipoIntegra() As System.Data.DataRow = dbTIPOSINTEGRACION.Select(sFiltro)
 
