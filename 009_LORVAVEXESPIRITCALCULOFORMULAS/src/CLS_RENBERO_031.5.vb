@@ -256,10 +256,8 @@ Partial Public Class CLS_RENBERO_031
                        ' starting with C, and PagoConfianza switched on.
                        If mTotalDias = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin = True And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then mDobleFactor = 1
 
-                       ' DateDiff by year counts calendar-year boundaries crossed, not full years
-                       ' served. The +1 makes the first year 1, so a hire late in one year
-                       ' already reaches 2 in the next calendar year.
-                       mantiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                       ' Completed years at FechaFinal plus one, so the first year is 1.
+                       mantiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                        ' Doubling single quotes keeps a quote in the worker type from breaking
                        ' the filter expression. Seniority is compared as a quoted string.
                        Dim mFacInteg() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & mantiguedad & "'")
