@@ -122,7 +122,7 @@ Partial Public Class CLS_RENBERO_031
                     '-------------- Calculados--------------
                     Dim Sueldo_integrado As Double = oPrestamo.SueldoIntegrado
                     'consulta de las tablas de porcentajes en la BD
-                    datErow = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    datErow = MOD_TABLAS.dbPORCIMSS.Select("FECHA<=#" & mPERIODO.FechaInicial.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#", "FECHA DESC")
                     ' With no row, every rate stays 0 and every part below computes as 0.
                     If datErow.Length > 0 Then
                         dtrOW = datErow(0)
