@@ -89,6 +89,7 @@ Partial Public Class CLS_RENBERO_031
 
         Catch ex As Exception
             MessageBox.Show("CLS_RENBERO_031.ProcesarCalculoPTU : " + ex.Message)
+            Throw
         End Try
 
 
@@ -181,6 +182,7 @@ Partial Public Class CLS_RENBERO_031
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoContingencia : " + ex.Message)
+            Throw
         End Try
 
 
@@ -203,6 +205,7 @@ Partial Public Class CLS_RENBERO_031
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoEspecial2 : " + ex.Message)
+            Throw
         End Try
 
     End Sub
