@@ -2149,4 +2149,104 @@ Public Class Part009FormulasTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' RENBERO_031 (#66): a week of overtime marked truncated is not paid and a week given in two rows is paid once;
+    ''' fixed overtime is exempt only up to what concepts 10, 17 and 18 leave of the 5 minimum wages; a vacation premium
+    ''' of nothing exempts nothing; and the social-welfare, payroll-tax and IETU lists take a key only as a whole entry,
+    ''' spaces after the commas aside (key 9 is not in "29, 45,").
+    ''' </summary>
+    <Fact>
+    Public Sub Renbero031OvertimeExemptionsAndConceptListsFollowTheirRules()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_RENBERO_031
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        X.Item("10").Exento = 400
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 3
+        F.p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.SueldoDiario = 700}, New CLS_PERIODO, X, Nothing)
+
+        ' 3 hours at 700 / 7 x 2 = 600; half would be 300, but 400 of the 500 is already exempt.
+        Assert.Equal(100.0, X.Item("10C").Exento)
+        Assert.Equal(500.0, X.Item("10C").Gravado)
+
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, New CLS_PERIODO, V, Nothing)
+        Assert.Equal(0.0, V.Item("21").Exento)
+        Assert.Equal(0.0, V.Item("21").Gravado)
+        Assert.Equal(0.0, V.Item("EX21").Total)
+
+        gPARAMS02.ConceptosPrevisionSocial = "29, 45,"
+        gPARAMS02.Conceptos2pSn = "29, 45,"
+        gPARAMS02.ConceptosIETU = "29, 45"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("9 45 49 EX49 DNOM DPEND 2%SN B2%N BIETU", "9 45", "")
+        L.Item("9").Total = 50
+        L.Item("45").Total = 1000
+        L.Item("DNOM").Total = 15
+        F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, L)
+        F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, L)
+
+        Assert.Equal(1000.0, L.Item("49").Total)
+        Assert.Equal(1000.0, L.Item("B2%N").Total)
+        Assert.Equal(20.0, L.Item("2%SN").Total)
+        Assert.Equal(1000.0, L.Item("BIETU").Total)
+    End Sub
+
+    ''' <summary>
+    ''' RENBERO_031's settlement (CLS_RENBERO_031_fin, #66): the proportional aguinaldo runs from 1 January of the leave
+    ''' year, whatever today's year; an aguinaldo equal to the exempt cap (30 minimum wages of 100) is wholly exempt; an
+    ''' indemnity given in months pays 30 days a month; the F03 indemnity pays 20 days for each year (5 years at 400 a
+    ''' day); and the savings-box payout is the balance kept on its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub Renbero031SettlementPaysAguinaldoIndemnityAndSavingsBox()
+        gPARAMS02.SalarioMinimoDf = 100
+        ConTablas(
+            Sub()
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1",
+                                                   .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja, .Antiguedad = 5}
+                Dim F As New CLS_RENBERO_031_fin
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32 32A 49Y PGR1 PGR2 EXEN", "30 32 32A 49Y", "")
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""),
+                                           New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja})
+                ' 73 days of 15 / 365 = 3 days at 400.
+                Assert.Equal(1200.0, C.Item("30").Total, 6)
+
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+                A.Item("30").Capturado = True
+                A.Item("30").Cap1 = 3000
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01"})
+                Assert.Equal(3000.0, A.Item("30").Exento)
+                Assert.Equal(0.0, A.Item("30").Gravado)
+                Assert.Equal(3000.0, A.Item("EX30").Total)
+
+                F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .IndemnizacionMeses = 3})
+                Assert.Equal(90.0, C.Item("32").Cap1)
+                Assert.Equal(36000.0, C.Item("32").Total)
+
+                F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 1825})
+                Assert.Equal(100.0, C.Item("32A").Cap1)
+                Assert.Equal(40000.0, C.Item("32A").Total)
+
+                Dim S As New CLS_SALDOS_COLLECTION
+                S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+                F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Conceptos("49Y", "", ""), S)
+                Assert.Equal(1500.0, C.Item("49Y").Total)
+            End Sub)
+    End Sub
+
 End Class
