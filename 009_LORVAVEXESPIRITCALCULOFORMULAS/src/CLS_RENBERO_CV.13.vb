@@ -213,10 +213,9 @@ Partial Public Class CLS_RENBERO_CV
                     mCONCEPTOS("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += mCONCEPTO.Total
                 End If
-                ' The IETU base uses a plain substring match with no comma and no type, total
-                ' or Totaliza filter. It adds every concept whose key appears anywhere in
-                ' ConceptosIETU.
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) > 0 Then
+                ' The IETU base matches the whole key between commas, with no type, total
+                ' or Totaliza filter.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") > 0 Then
                     mCONCEPTOS("BIETU").Total += mCONCEPTO.Total
                 End If
             Next
