@@ -309,10 +309,8 @@ Partial Public Class CLS_RENBERO_CV
             Dim Fconceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim mflAguinaldo As Double
 
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed
-            ' anniversaries. Hired in December with the period ending the next January gives 1 + 1
-            ' = 2. The +1 makes the first year match antiguedad 1.
-            Dim AnosDeServicio As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service. The +1 makes the first year match antiguedad 1.
+            Dim AnosDeServicio As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim dtRow As DataRow()
             ' antiguedad is compared as a quoted string, so the table value must match the year
@@ -345,7 +343,7 @@ Partial Public Class CLS_RENBERO_CV
             Dim AnosDeServicio As Integer
             Dim AplicaFechaRetardo As Integer = 0
             If DiasDelMes = 31 And Mid(Fperiodo.Categoria, 1, 1) = "Q" And Fperiodo.IsMesFin = True And Mid(Ftrabajador.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then AplicaFechaRetardo = 1
-            AnosDeServicio = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            AnosDeServicio = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim dtRow As DataRow()
             dtRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & AnosDeServicio & "'")
@@ -375,7 +373,7 @@ Partial Public Class CLS_RENBERO_CV
             Dim AnosDeServicio As Integer
             Dim AplicaFechaRetardo As Integer = 0
             If DiasDelMes = 31 And Mid(Fperiodo.Categoria, 1, 1) = "Q" And Fperiodo.IsMesFin = True And Mid(Ftrabajador.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then AplicaFechaRetardo = 1
-            AnosDeServicio = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            AnosDeServicio = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim dtRow As DataRow()
             dtRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & AnosDeServicio & "'")
@@ -399,7 +397,7 @@ Partial Public Class CLS_RENBERO_CV
             Dim Fconceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim mflVacaciones As Double
 
-            Dim AnosDeServicio As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim AnosDeServicio As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim dtRow As DataRow()
             dtRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & AnosDeServicio & "'")
