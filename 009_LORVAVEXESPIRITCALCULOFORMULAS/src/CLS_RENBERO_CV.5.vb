@@ -287,9 +287,8 @@ Partial Public Class CLS_RENBERO_CV
                     If mDia = 31 And Mid(mP.Categoria, 1, 1) = "Q" And mP.IsMesFin = True And Mid(mT.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
                         DiasMesCompleto = 1
                     End If
-                    ' DateDiff by year counts calendar-year boundaries, not full years. A start on
-                    ' Dec 31 and a period ending Jan 1 gives 1, so Annos is 2.
-                    Annos = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+                    ' Completed years of service plus one, so the first year is 1.
+                    Annos = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim foundRows As Data.DataRow()
                     ' Single quotes are doubled for the DataTable filter syntax. The seniority is
                     ' compared as quoted text.
