@@ -2249,4 +2249,111 @@ Public Class Part009FormulasTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' RENBERO_CV (#66): the payroll-tax, IETU and social-welfare lists name whole keys, typed with spaces or not, so
+    ''' concept 1 does not count where 51 is listed; social welfare is exempt up to the paid days by the minimum wage.
+    ''' </summary>
+    <Fact>
+    Public Sub RenberoCvMatchesWholeKeysAndCapsSocialWelfare()
+        Dim prevision As String = gPARAMS02.ConceptosPrevisionSocial, dosPorCiento As String = gPARAMS02.Conceptos2pSn, ietu As String = gPARAMS02.ConceptosIETU
+        gPARAMS02.ConceptosPrevisionSocial = "110, 51,"
+        gPARAMS02.Conceptos2pSn = "110, 51,"
+        gPARAMS02.ConceptosIETU = "110, 51"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("1 51 110 2%SN B2%N BIETU 49 EX49 DNOM DPEND", "1 51 110", "")
+        C.Item("1").Total = 100
+        C.Item("51").Total = 1000
+        C.Item("DNOM").Total = 5
+        Dim F As New CLS_RENBERO_CV
+
+        F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+        F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+        gPARAMS02.ConceptosPrevisionSocial = prevision
+        gPARAMS02.Conceptos2pSn = dosPorCiento
+        gPARAMS02.ConceptosIETU = ietu
+
+        Assert.Equal(1000.0, C.Item("B2%N").Total)
+        Assert.Equal(20.0, C.Item("2%SN").Total)
+        Assert.Equal(1000.0, C.Item("BIETU").Total)
+        Assert.Equal(1000.0, C.Item("49").Total)
+        ' 5 paid days by 100.
+        Assert.Equal(500.0, C.Item("EX49").Total)
+    End Sub
+
+    ''' <summary>
+    ''' RENBERO_CV (#66): paid leave is paid whether its days are captured or counted; overtime skips a week marked
+    ''' truncated and pays a week given in two rows once.
+    ''' </summary>
+    <Fact>
+    Public Sub RenberoCvPaysPaidLeaveAndEachOvertimeWeekOnce()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim F As New CLS_RENBERO_CV
+        For Each capturado As Boolean In {True, False}
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            D.Item("02I").Capturado = capturado
+            D.Item("02I").Cap1 = If(capturado, 2, 0)
+            D.Item("DIASC").Total = If(capturado, 0, 2)
+
+            F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, D, Nothing, Nothing, Nothing)
+
+            Assert.Equal(800.0, D.Item("02I").Total)
+        Next
+
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone: 4 hours at 400 / 8 x 2 = 400, of which 200 is exempt (under 5 x 100).
+        Assert.Equal(4.0, C.Item("10").Cap1)
+        Assert.Equal(400.0, C.Item("10").Total)
+        Assert.Equal(200.0, C.Item("10").Exento)
+        Assert.Equal(200.0, C.Item("EX10").Total)
+    End Sub
+
+    ''' <summary>
+    ''' RENBERO_CV's settlement (CLS_RENBERO_CV_fin, #66): an indemnity given in months pays 30 days a month, at the daily
+    ''' wage or, for F05, at the rate in Cap3; F03's indemnity is 20 days a year of service; the proportional aguinaldo
+    ''' runs from 1 January of the leave year, whatever today's year; the savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub RenberoCvSettlementPaysIndemnityAguinaldoAndSavingsBox()
+        Dim F As New CLS_RENBERO_CV_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .Antiguedad = 10}
+        For Each clave As String In {"F01", "F05"}
+            Dim C32 As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+            C32.Item("32").Cap3 = 400
+            F.p_32_Indemnizacion(T, New CLS_PERIODO, C32, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 0})
+            Assert.Equal(90.0, C32.Item("32").Cap1)
+            Assert.Equal(36000.0, C32.Item("32").Total)
+        Next
+
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32A 49Y", "32A 49Y", "")
+        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 3650})
+        ' 10 years by 20 days at 400.
+        Assert.Equal(200.0, C.Item("32A").Cap1)
+        Assert.Equal(80000.0, C.Item("32A").Total)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Nothing, S)
+        Assert.Equal(1500.0, C.Item("49Y").Total)
+
+        ConTablas(
+            Sub()
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                Dim W As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .FechaIngreso = New Date(Baja.Year, 10, 20)}
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+                F.p_30_AguinaldoProporcion(W, New CLS_PERIODO, A, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = W.FechaIngreso, .FechaBaja = Baja})
+                ' 73 days of 15 / 365 = 3 days at 400.
+                Assert.Equal(1200.0, A.Item("30").Total, 6)
+            End Sub)
+    End Sub
+
 End Class
