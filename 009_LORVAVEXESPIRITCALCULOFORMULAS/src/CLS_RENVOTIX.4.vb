@@ -65,10 +65,9 @@ Partial Public Class CLS_RENVOTIX
                             s_32 = 1
                         End If
 
-                        ' DateDiff by year counts calendar-year boundaries crossed, not
-                        ' completed years. A hire in December and a period end the next
-                        ' January give 1 + 1 = 2.
-                        mAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Completed years of service plus one. A hire in December and a
+                        ' period end the next January give 0 + 1 = 1.
+                        mAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' Single quotes are doubled so the worker type cannot break the filter
                         ' expression. If no row matches, the factor stays 0, which zeroes both
                         ' 20A and the factor stored in 21.
