@@ -292,11 +292,10 @@ Partial Public Class CLS_RENVOTIX
                     End If
 
 
-                    ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                    ' years, and the +1 makes the first year 1. For example, hired in December
-                    ' with the period ending the next January gives 1 + 1 = 2. This value must
-                    ' match the antiguedad column of dbTIPOSINTEGRACION.
-                    Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years of service, and the +1 makes the first year 1. For
+                    ' example, hired in December with the period ending the next January gives
+                    ' 0 + 1 = 1. This value must match the antiguedad column of dbTIPOSINTEGRACION.
+                    Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
 
                     ' Single quotes in the worker type are doubled to keep the DataTable.Select
