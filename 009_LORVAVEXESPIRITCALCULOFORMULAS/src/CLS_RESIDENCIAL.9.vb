@@ -306,9 +306,9 @@ Partial Public Class CLS_RESIDENCIAL
             'SueldoDiario
             With mCONCEPTOS
                 Dim vYear As Integer
-                ' DateDiff by Year counts calendar-year boundaries, not anniversaries. Hired in
-                ' December with a period ending the next January gives 1 + 1 = 2.
-                vYear = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' Completed years of service plus one. Hired in December with a period ending
+                ' the next January gives 0 + 1 = 1.
+                vYear = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                 Dim afil As Double
                 ' Looks up entitlement by worker type and that seniority value. With no matching
@@ -336,7 +336,7 @@ Partial Public Class CLS_RESIDENCIAL
             'SueldoDiario
             With mCONCEPTOS
                 Dim vYear As Integer
-                vYear = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                vYear = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                 Dim agui As Double
                 Dim aguis() As System.Data.DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vYear & "'")
@@ -362,7 +362,7 @@ Partial Public Class CLS_RESIDENCIAL
             'SueldoDiario
             With mCONCEPTOS
                 Dim vYear As Integer
-                vYear = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                vYear = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                 Dim Vacaciones As Double
                 Dim Vacs() As System.Data.DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vYear & "'")
@@ -384,7 +384,7 @@ Partial Public Class CLS_RESIDENCIAL
             'SueldoDiario
             With mCONCEPTOS
                 Dim vYear As Integer
-                vYear = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                vYear = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                 Dim prima As Double
                 Dim primitas() As System.Data.DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vYear & "'")
