@@ -310,11 +310,11 @@ Partial Public Class CLS_RENVOTIX
             mCONCEPTOS("BIETU").Total = 0.0
 
             For Each vCONCEPTO In mCONCEPTOS
-                ' The trailing comma keeps a key such as "1" from matching a longer entry like
-                ' "10,". Every entry in Conceptos2pSn, including the last, therefore needs a
-                ' following comma.
+                ' The key is looked up between commas as a whole entry, so "1" matches neither
+                ' "10," nor "11,". Every entry in Conceptos2pSn, including the last, therefore
+                ' needs a following comma.
                 vCON = vCONCEPTO.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, vCON) And vCONCEPTO.TipoConcepto.Trim = "P" And vCONCEPTO.Total <> 0 And vCONCEPTO.Totaliza Then
+                If InStr("," & gPARAMS02.Conceptos2pSn.Replace(" ", ""), "," & vCON) And vCONCEPTO.TipoConcepto.Trim = "P" And vCONCEPTO.Total <> 0 And vCONCEPTO.Totaliza Then
                     ' 2%SN accumulates the tax and B2%N accumulates its base, from the same
                     ' qualifying earnings.
                     mCONCEPTOS("2%SN").Total += vCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
