@@ -138,10 +138,11 @@ Partial Public Class CLS_RESIDENCIAL
                 .Item("B2%N").Total = 0
                 .Item("BIETU").Total = 0
                 For Each mCONCEPTO In mCONCEPTOS
-                    ' The list is comma-separated, so a comma is appended and the key must appear
-                    ' followed by a comma. Only nonzero earnings ("P") that total are counted.
+                    ' The list is comma-separated, so the key is looked up between commas and
+                    ' must appear followed by a comma. Only nonzero earnings ("P") that total are
+                    ' counted.
                     mClave = mCONCEPTO.Clave.Trim & ","
-                    If InStr(gPARAMS02.Conceptos2pSn, mClave) <> 0 And _
+                    If InStr("," & gPARAMS02.Conceptos2pSn.Replace(" ", ""), "," & mClave) <> 0 And _
                         mCONCEPTO.TipoConcepto.Trim = "P" And _
                         mCONCEPTO.Total <> 0 _
                         And mCONCEPTO.Totaliza Then
