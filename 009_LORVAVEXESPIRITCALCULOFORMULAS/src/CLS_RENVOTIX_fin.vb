@@ -173,21 +173,20 @@ Public Class CLS_RENVOTIX_fin
                                 mCONCEPTOS("19").Gravado = mCONCEPTOS("19").Total - mCONCEPTOS("19").Exento
                             End If
                         ElseIf mCONCEPTOS("19").Cap1 <> 0 Then
-                            ' These exclusion lists match by substring through InStr. A trimmed
-                            ' code found anywhere in the parameter string excludes the worker, so
-                            ' a short code can match inside a longer one. The exclusions apply
-                            ' only to the Cap1 path; an amount in Cap2 is always paid.
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalTT, mTRABAJADOR.TipoTrabajador.Trim()) <> 0 Then
+                            ' A nonblank code excludes the worker only when it is a whole entry of
+                            ' the comma-separated list. The exclusions apply only to the Cap1
+                            ' path; an amount in Cap2 is always paid.
+                            If mTRABAJADOR.TipoTrabajador.Trim() <> "" AndAlso InStr("," & gPARAMS02.NoPagaPrimaDominicalTT.Replace(" ", "") & ",", "," & mTRABAJADOR.TipoTrabajador.Trim() & ",") <> 0 Then
                                 ' Clearing Capturado and leaving early means no 19 or EX19 values
                                 ' are written, so any totals already set on them stay as they are.
                                 mCONCEPTOS("19").Capturado = False
                                 Exit Function
                             End If
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, mTRABAJADOR.ClaveDepartamento.Trim()) <> 0 Then
+                            If mTRABAJADOR.ClaveDepartamento.Trim() <> "" AndAlso InStr("," & gPARAMS02.NoPagaPrimaDominicalDepto.Replace(" ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim() & ",") <> 0 Then
                                 mCONCEPTOS("19").Capturado = False
                                 Exit Function
                             End If
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, mTRABAJADOR.ClavePuesto.Trim()) <> 0 Then
+                            If mTRABAJADOR.ClavePuesto.Trim() <> "" AndAlso InStr("," & gPARAMS02.NoPagaPrimaDominicalPuesto.Replace(" ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim() & ",") <> 0 Then
                                 mCONCEPTOS("19").Capturado = False
                                 Exit Function
                             End If
