@@ -1701,6 +1701,7 @@ Public Class CLS_RENVOTIX_fin
 
         Catch Ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & Ex.Message)
+            Throw
         End Try
     End Sub
 
