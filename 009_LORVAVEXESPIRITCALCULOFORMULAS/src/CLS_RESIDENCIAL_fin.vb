@@ -1465,6 +1465,7 @@ Partial Public Class CLS_RESIDENCIAL_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
