@@ -349,11 +349,11 @@ Partial Public Class CLS_RESIDENCIAL_fin
                     End If
                 Else
                     ' DETERMINA FECHA DE CORTE PARA LA PRESTACION DE AGUINALDO ========================================
-                    Dim tmp_fecha_corte As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                    Dim tmp_fecha_corte As Date = CDate("01/01/" & mTRABAJADOR.FechaBaja.Year.ToString)
 
-                    ' The cut-off year comes from Date.Now, not from the period or FechaBaja, and
-                    ' "01/01" reads the same in day-first and month-first order. Workers hired
-                    ' this year start counting at their hire date.
+                    ' The cut-off year comes from FechaBaja, and "01/01" reads the same in
+                    ' day-first and month-first order. Workers hired that year start counting at
+                    ' their hire date.
                     If CDate(mTRABAJADOR.FechaIngreso) >= tmp_fecha_corte Then
                         tmp_fecha_corte = mTRABAJADOR.FechaIngreso
                     End If
