@@ -834,7 +834,7 @@ Partial Public Class CLS_RESIDENCIAL_fin
                     Else
                         .Total = 0
                     End If
-                ElseIf mSALDOS.Item("49Y") IsNot Nothing Then
+                ElseIf mSALDOS.Item("64") IsNot Nothing Then
                     .Total = mSALDOS.Item("64").Saldo
                 End If
             End With
