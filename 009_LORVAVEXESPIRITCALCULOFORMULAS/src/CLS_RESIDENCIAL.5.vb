@@ -218,14 +218,16 @@ Partial Public Class CLS_RESIDENCIAL
 
             Dim qRESULTADO As Double = mCONCEPTO_RECIBO.Item("IMP1").Total - mCONCEPTO_RECIBO.Item("CRED").Total
 
-            ' A balance of exactly zero matches neither branch, so 51 and 51A keep their
-            ' earlier values.
+            ' A balance of exactly zero clears both 51 and 51A.
             If qRESULTADO > 0 Then
                 mCONCEPTO_RECIBO.Item("51").Total = qRESULTADO
                 mCONCEPTO_RECIBO.Item("51A").Total = 0
             ElseIf qRESULTADO < 0 Then
                 mCONCEPTO_RECIBO.Item("51").Total = 0
                 mCONCEPTO_RECIBO.Item("51A").Total = qRESULTADO
+            Else
+                mCONCEPTO_RECIBO.Item("51").Total = 0
+                mCONCEPTO_RECIBO.Item("51A").Total = 0
             End If
 
 
@@ -388,14 +390,16 @@ Partial Public Class CLS_RESIDENCIAL
             End If
             qSaldoISPT = mCONCEPTO_RECIBO.Item("IMP1").Total - (mCONCEPTO_RECIBO.Item("SUBS").Total + mCONCEPTO_RECIBO.Item("CRED").Total)
 
-            ' A zero balance matches neither branch, so 51 and 51A keep the values they had
-            ' before this call.
+            ' A zero balance clears both 51 and 51A.
             If qSaldoISPT > 0 Then
                 mCONCEPTO_RECIBO.Item("51").Total = qSaldoISPT
                 mCONCEPTO_RECIBO.Item("51A").Total = 0
             ElseIf qSaldoISPT < 0 Then
                 mCONCEPTO_RECIBO.Item("51").Total = 0
                 mCONCEPTO_RECIBO.Item("51A").Total = qSaldoISPT
+            Else
+                mCONCEPTO_RECIBO.Item("51").Total = 0
+                mCONCEPTO_RECIBO.Item("51A").Total = 0
             End If
             ' checar si esta de quel rollo !!!
             If mCONCEPTO_RECIBO.Item("IMP1").Total < 0 Then
