@@ -518,8 +518,8 @@ Partial Public Class CLS_RESIDENCIAL
 
 #Region "OK"
    ''' <summary>
-   ''' Paid permit. A captured Cap1 is negated, but the DIASC path below is not, so the two
-   ''' sources give opposite signs.
+   ''' Paid permit. A captured Cap1 is recorded in DIASC, and the days are paid as in the DIASC
+   ''' path below.
    ''' </summary>
    Public Function p_02I_PermisoCSueldo(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
       Try
@@ -529,7 +529,7 @@ Partial Public Class CLS_RESIDENCIAL
             If .Capturado = True Then
                If .Cap1 <> 0 Then
                   mCONCEPTOS.Item("DIASC").Total = .Cap1
-                  .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                  .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                Else
                   If .Cap2 <> 0 Then
                      .Total = .Cap2
