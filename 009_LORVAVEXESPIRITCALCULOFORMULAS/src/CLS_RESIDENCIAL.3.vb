@@ -317,11 +317,11 @@ Gravado:
                 Fecha_referencia = IIf(mTRABAJADOR.FechaIngreso = Date.MinValue, mTRABAJADOR.FechaAlta, mTRABAJADOR.FechaIngreso)
                 Dias_vaca = mTRABAJADOR.f_vaca
                 dias_Pvaca = mTRABAJADOR.f_pvaca
-                ' The anniversary is built from the reference day and month on the clock's
-                ' current year, not the period's year. The text is day/month/year, so CDate
+                ' The anniversary is built from the reference day and month on the period's
+                ' year (Ejercicio). The text is day/month/year, so CDate
                 ' relies on a day-first culture, and a 29 February reference in a non-leap
                 ' year cannot be built and ends in the catch.
-                If ((Fecha_referencia < mPERIODO.FechaInicial) And (mPERIODO.FechaInicial <= CDate(Fecha_referencia.Day.ToString & "/" & Fecha_referencia.Month.ToString & "/" & Date.Now.Year)) And (mPERIODO.FechaFinal >= CDate(Fecha_referencia.Day.ToString & "/" & Fecha_referencia.Month.ToString & "/" & Date.Now.Year))) Then
+                If ((Fecha_referencia < mPERIODO.FechaInicial) And (mPERIODO.FechaInicial <= CDate(Fecha_referencia.Day.ToString & "/" & Fecha_referencia.Month.ToString & "/" & mPERIODO.Ejercicio)) And (mPERIODO.FechaFinal >= CDate(Fecha_referencia.Day.ToString & "/" & Fecha_referencia.Month.ToString & "/" & mPERIODO.Ejercicio))) Then
                     ' f_vaca supplies the days and f_pvaca the percentage.
                     .Item("21").Total = Dias_vaca * mTRABAJADOR.SueldoDiario * (dias_Pvaca / 100)
                     .Item("21").Cap1 = Dias_vaca
