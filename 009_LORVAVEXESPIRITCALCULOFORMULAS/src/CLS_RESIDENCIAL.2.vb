@@ -88,8 +88,9 @@ Partial Public Class CLS_RESIDENCIAL
 
           mTIEMPoEXTRA.ClavePeriodo = mTIEMPoEXTRAA.ClavePeriodo
           mTIEMPoEXTRA.Semana = mTIEMPoEXTRAA.Semana
+          mTIEMPoEXTRA.IsSemanaTrunca = mTIEMPoEXTRA.IsSemanaTrunca Or mTIEMPoEXTRAA.IsSemanaTrunca
 
-          mTIEMPoEXTRAC.Add(mTIEMPoEXTRA)
+          If mTIEMPoEXTRAA.Semana <> nSem Then mTIEMPoEXTRAC.Add(mTIEMPoEXTRA)
           nSem = mTIEMPoEXTRAA.Semana
         Next
 
@@ -103,7 +104,7 @@ Partial Public Class CLS_RESIDENCIAL
           mTIEMPoEXTRAA.HorasExtraDobles += IIf(mTIEMPoEXTRAA.HorasExtraActuales >= nHoras, nHoras, mTIEMPoEXTRAA.HorasExtraActuales)
           mTIEMPoEXTRAA.HorasExtraTriples += IIf(mTIEMPoEXTRAA.HorasExtraActuales >= nHoras, mTIEMPoEXTRAA.HorasExtraActuales - nHoras, 0)
 
-          If Not mTIEMPoEXTRA.IsSemanaTrunca Then
+          If Not mTIEMPoEXTRAA.IsSemanaTrunca Then
             mDoblesReg = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mTIEMPoEXTRAA.HorasExtraDobles, 0, dSalarioMinimo, AcumExentoP)
             .Item("10").Cap1 += mTIEMPoEXTRAA.HorasExtraDobles
             .Item("10").Total += mDoblesReg(0)
