@@ -2356,4 +2356,139 @@ Public Class Part009FormulasTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' RENVOTIX and RESIDENCIAL settlements (CLS_RENVOTIX_fin, CLS_RESIDENCIAL_fin, #66): a settlement run in a later
+    ''' year than the leave pays the aguinaldo of the leave year (20 October to 31 December, 73 days of 15 / 365 at 400);
+    ''' an aguinaldo equal to the year's exempt cap (30 minimum wages of 100) is wholly exempt; an indemnity given in
+    ''' months pays those months of 30 days; the 20-days-a-year indemnity pays 20 days for each of 5 years; and the
+    ''' savings-box payout is the balance kept on its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub RenvotixAndResidencialSettlementsPayTheLeaveYearsAguinaldoIndemnityAndSavingsBox()
+        ConTablas(
+            Sub()
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1", .Antiguedad = 5,
+                                                   .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
+                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .IndemnizacionMeses = 3, .AntiguedadDias = 1825, .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja}
+                For Each F As Object In New Object() {New CLS_RENVOTIX_fin, New CLS_RESIDENCIAL_fin}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2 32 32A PGR3 49Y", "30 32 32A 49Y", "")
+                    Dim S As New CLS_SALDOS_COLLECTION
+                    S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+                    If TypeOf F Is CLS_RENVOTIX_fin Then F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q) Else F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""))
+                    Assert.Equal(3.0, C.Item("30").Cap1, 6)
+                    Assert.Equal(1200.0, C.Item("30").Total, 6)
+                    C.Item("30").Capturado = True
+                    C.Item("30").Cap1 = 3000
+                    If TypeOf F Is CLS_RENVOTIX_fin Then F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q) Else F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""))
+                    F.p_32_Indemnizacion(T, New CLS_PERIODO, C, Q)
+                    If TypeOf F Is CLS_RENVOTIX_fin Then CType(F, CLS_RENVOTIX_fin).p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, Q) Else CType(F, CLS_RESIDENCIAL_fin).p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, Q)
+                    F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Conceptos("49Y", "", ""), S)
+
+                    Assert.Equal(3000.0, C.Item("30").Exento)
+                    Assert.Equal(0.0, C.Item("30").Gravado)
+                    Assert.Equal(90.0, C.Item("32").Cap1)
+                    Assert.Equal(36000.0, C.Item("32").Total)
+                    Assert.Equal(100.0, C.Item("32A").Cap1, 6)
+                    Assert.Equal(40000.0, C.Item("32A").Total, 6)
+                    Assert.Equal(1500.0, C.Item("49Y").Total)
+                Next
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' RENVOTIX and RESIDENCIAL (#66): paid-leave days, left out of the days in force, are paid by 02I at the daily wage
+    ''' whether captured as days or taken from DIASC; a week of overtime marked truncated is not paid, each week judged by
+    ''' its own flag, and a week given in two rows is paid once.
+    ''' </summary>
+    <Fact>
+    Public Sub RenvotixAndResidencialPayPaidLeaveAndEachOvertimeWeekOnce()
+        ConTablas(
+            Sub()
+                gPARAMS02.UMA_Diario = 100
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                For Each F As Object In New Object() {New CLS_RENVOTIX, New CLS_RESIDENCIAL}
+                    For Each capturado As Boolean In {True, False}
+                        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+                        L.Item("02I").Capturado = capturado
+                        L.Item("02I").Cap1 = If(capturado, 2, 0)
+                        L.Item("DIASC").Total = If(capturado, 0, 2)
+                        F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+                        Assert.Equal(800.0, L.Item("02I").Total)
+                    Next
+
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 15 17 EX17 18 EX18 HRSEX HRSTR PGR1 PGR2 EXEN", "10 10C 11 17 18", "")
+                    Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                    H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+                    H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+                    H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+
+                    F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+                    ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
+                    Assert.Equal(6.0, C.Item("10").Cap1)
+                    Assert.Equal(600.0, C.Item("10").Total)
+                    Assert.Equal(300.0, C.Item("EX10").Total)
+                Next
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' RENVOTIX and RESIDENCIAL (#66): the aguinaldo, vacation and premium provisions take the table row of the year of
+    ''' service in progress (a worker hired in June 2019 is in his fifth year at the end of March 2024); and a listed key
+    ''' counts only as a whole entry of its list, spaces after the commas allowed, so concept 1 is not taken for the
+    ''' listed 01 in the 2% payroll tax, the IETU base or social welfare (49).
+    ''' </summary>
+    <Fact>
+    Public Sub RenvotixAndResidencialTakeTheYearOfServiceInProgressAndWholeListedKeys()
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "5", 15, 12, 25)
+        tabla.Rows.Add("A", "6", 30, 24, 50)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #6/1/2019#}
+        Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #3/16/2024#, .FechaFinal = #3/31/2024#}
+        gPARAMS02.Conceptos2pSn = "10, 01,"
+        gPARAMS02.ConceptosIETU = "10, 01"
+        gPARAMS02.ConceptosPrevisionSocial = "10, 01,"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Try
+            For Each F As Object In New Object() {New CLS_RENVOTIX, New CLS_RESIDENCIAL}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI PROAG PVAC PROPV 1 01 2%SN B2%N BIETU 49 EX49", "1 01", "")
+                C.Item("DNOM").Total = 15
+
+                F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+                F.c_PROAG_PROVISION_AGUINALDO_(T, P, C)
+                F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+                F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+
+                ' 15 days x 15 / 365 x 365; 12 days; 12 days x 25%.
+                Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+                Assert.Equal(225.0, C.Item("PROAG").Total, 2)
+                Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+                Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+
+                C.Item("1").Total = 1000
+                C.Item("01").Total = 500
+                F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+                If TypeOf F Is CLS_RENVOTIX Then
+                    F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+                    Assert.Equal(500.0, C.Item("49").Total)
+                End If
+                Assert.Equal(10.0, C.Item("2%SN").Total, 2)
+                Assert.Equal(500.0, C.Item("BIETU").Total)
+            Next
+        Finally
+            ' No stored parameter resets these, so the runs in mode A must not see them.
+            gPARAMS02.Conceptos2pSn = ""
+            gPARAMS02.ConceptosIETU = ""
+            gPARAMS02.ConceptosPrevisionSocial = ""
+            gPARAMS02._2PorcientoSobreNomina = 0
+        End Try
+    End Sub
+
 End Class
