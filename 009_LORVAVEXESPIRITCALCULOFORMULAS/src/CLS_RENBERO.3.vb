@@ -377,8 +377,8 @@ Partial Public Class CLS_RENBERO : Implements I_FORMULARIO
                                     .Item("21").Exento = .Item("21").Total
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 Else
-                                    .Item("EX21").Total = wExeUMA
-                                    .Item("21").Exento = wExeUMA
+                                    .Item("EX21").Total = IIf(.Item("21").Total > 0, wExeUMA, 0)
+                                    .Item("21").Exento = .Item("EX21").Total
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 End If
                             End If
@@ -452,8 +452,8 @@ Partial Public Class CLS_RENBERO : Implements I_FORMULARIO
                             .Item("21").Exento = .Item("21").Total
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         Else
-                            .Item("EX21").Total = wExeUMA
-                            .Item("21").Exento = wExeUMA
+                            .Item("EX21").Total = IIf(.Item("21").Total > 0, wExeUMA, 0)
+                            .Item("21").Exento = .Item("EX21").Total
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
                         .Item("EXEN").Total += .Item("EX21").Total
