@@ -68,9 +68,9 @@ Partial Public Class CLS_RENBERO : Implements I_FORMULARIO
                     End If
                     '------------------------------------------------------------------------------------
                     Dim wAntiguedad As Integer
-                    ' DateDiff by year counts calendar-year boundaries, not full years.
-                    ' Someone hired in December and paid in the next January gets 1 + 1 = 2.
-                    wAntiguedad = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+                    ' Completed years of service plus 1: someone hired in December and paid in
+                    ' the next January gets 0 + 1 = 1.
+                    wAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim _rowsTS() As DataRow
                     ' The lookup matches the trimmed worker type and the seniority as text.
                     ' With no matching row wVac stays 0, so 20A and 21.Cap1 become zero.
