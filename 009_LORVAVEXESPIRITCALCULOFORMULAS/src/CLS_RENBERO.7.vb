@@ -155,7 +155,7 @@ Partial Public Class CLS_RENBERO
 
                     _baseIMSS = mTRABAJADOR.SueldoIntegrado
 
-                    drIMSSPATRON = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    drIMSSPATRON = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaInicial & "'", "FECHA DESC")
                     ' The rows are ordered by FECHA descending, so index 0 is the most recent rate
                     ' row. With no row, every rate stays 0 and all five pieces come out 0.
                     If drIMSSPATRON.Length > 0 Then
