@@ -204,12 +204,12 @@ Partial Public Class CLS_RENBERO
                 .item("BIETU").Total = 0
 
                 For Each cCONCEPTO In mCONCEPTOS
-                    ' The trailing comma stops key 1 from matching the list entry 15, because
-                    ' "1," is not inside "15,".
-                    cPERC = cCONCEPTO.Clave.Trim & ","
+                    ' The surrounding commas stop key 1 from matching the list entries 15 and 21,
+                    ' because ",1," is inside neither ",15," nor ",21,".
+                    cPERC = "," & cCONCEPTO.Clave.Trim & ","
                     ' InStr returns a position, not a Boolean. And-ing it with True (-1)
                     ' leaves it nonzero, so a match at any position passes.
-                    If InStr(gPARAMS02.Conceptos2pSn, cPERC) And _
+                    If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), cPERC) And _
                        cCONCEPTO.TipoConcepto.Trim = "P" And _
                        cCONCEPTO.Total <> 0 And _
                        cCONCEPTO.Totaliza Then
