@@ -482,10 +482,9 @@ Partial Public Class CLS_RENBERO
 
         FECHADATE = Convert.ToDateTime(FECHASTR)
 
-        ' DateDiff by day must be greater than zero, so only a date at least one whole day
-        ' past counts as this year's anniversary. Otherwise the same day and month of the
-        ' previous year is returned.
-        If DateDiff(DateInterval.Day, FECHADATE, Date.Now) > 0 Then
+        ' This year's anniversary counts from its own day on. Before it, the same day and
+        ' month of the previous year is returned.
+        If DateDiff(DateInterval.Day, FECHADATE, Date.Now) >= 0 Then
             Return FECHADATE
         Else
 
