@@ -73,7 +73,7 @@ Partial Public Class CLS_RENBERO
                 End If
                 ' A "Q" period caps at 15 only when the worker's factor is "C" and PagoConfianza
                 ' is on; otherwise the count is not limited.
-                If Mid(pPeriodo.Categoria, 1, 1) = "Q" And pTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True And miDIASIncapacidad > 15 Then
+                If Mid(pPeriodo.Categoria, 1, 1) = "Q" And pTRABAJADOR.CategoriaFactor.Trim = "C" And gPARAMS02.PagoConfianza = True And miDIASIncapacidad > 15 Then
                     miDIASIncapacidad = 15
                 End If
 
