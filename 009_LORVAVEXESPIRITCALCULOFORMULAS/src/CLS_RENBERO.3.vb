@@ -268,7 +268,7 @@ Partial Public Class CLS_RENBERO : Implements I_FORMULARIO
             With mTRABAJADOR
                 With mPERIODO
                     With mCONCEPTOS
-                        If mTRABAJADOR.ClaveCompania.Trim = "003" And (mTRABAJADOR.CategoriaFactor = "S") Then
+                        If mTRABAJADOR.ClaveCompania.Trim = "003" And (mTRABAJADOR.CategoriaFactor.Trim = "S") Then
                             p_21_PRIMA_VACACIONAL_PROPORCIONAL_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mCONCEPTOSANUALES)
                         Else
                             Dim wFechaInicio As DateTime, wFechaIniPeriodo As DateTime, wFechaFin As DateTime, wFIngreAniv As Integer
