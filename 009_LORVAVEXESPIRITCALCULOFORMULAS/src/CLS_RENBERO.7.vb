@@ -98,7 +98,7 @@ Partial Public Class CLS_RENBERO
                 If (TotdiasMes = 31 And
                     (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And
                     mPERIODO.IsMesFin = True And
-                    mTRABAJADOR.CategoriaFactor = "C" And
+                    mTRABAJADOR.CategoriaFactor.Trim = "C" And
                     gPARAMS02.PagoConfianza = True And
                     operacion = "N") Then
                     ' The extra day applies only in a 31-day month when the category starts with Q
@@ -508,7 +508,7 @@ Partial Public Class CLS_RENBERO
             If (DateTime.DaysInMonth(p.FechaInicial.Year, p.FechaInicial.Month) = 31 And
                 (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And
                 mPERIODO.IsMesFin = True And
-                t.CategoriaFactor = "C" And
+                t.CategoriaFactor.Trim = "C" And
                 gPARAMS02.PagoConfianza = True) Then
                 AdicionalConfianza = 1
             End If
