@@ -442,7 +442,7 @@ Partial Public Class CLS_RENBERO
                     End If
 
                     'AUMENTANDO EL TOPE DE INCAPACIDAD PARA LA CATEGORIA DE CONFIANZA
-                    If Mid(oPer.Categoria, 1, 1) = "Q" And oTrab.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True And IncTotal > 15 Then
+                    If Mid(oPer.Categoria, 1, 1) = "Q" And oTrab.CategoriaFactor.Trim = "C" And gPARAMS02.PagoConfianza = True And IncTotal > 15 Then
                         IncTotal = 15
                     End If
                     oCon.Item("DINCAP").Cap1 = IncTotal
@@ -489,7 +489,7 @@ Partial Public Class CLS_RENBERO
                     End If
 
                     'AUMENTANDO EL TOPE DE INCAPACIDAD PARA LA CATEGORIA DE CONFIANZA
-                    If Mid(oPer.Categoria, 1, 1) = "Q" And oTrab.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True And IncTotal > 15 Then
+                    If Mid(oPer.Categoria, 1, 1) = "Q" And oTrab.CategoriaFactor.Trim = "C" And gPARAMS02.PagoConfianza = True And IncTotal > 15 Then
                         IncTotal = 15
                     End If
                     oCon.Item("DIASM").Cap1 = IncTotal
