@@ -331,7 +331,7 @@ Partial Public Class CLS_RENBERO
     ''' <summary>
     ''' Year-end bonus payroll. The bonus days are computed before the bonus amount. Totals are
     ''' computed before tax, and recomputed after the deductions and before net pay. Like the regular
-    ''' payroll it shows exceptions in a message box, but it does not pass them on to the caller.
+    ''' payroll it shows exceptions in a message box and passes them on to the caller.
     ''' </summary>
     Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                     ByVal mPERIODO As CLS_PERIODO, _
@@ -385,6 +385,7 @@ Partial Public Class CLS_RENBERO
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -417,6 +418,7 @@ Partial Public Class CLS_RENBERO
 
         Catch ex As Exception
             MessageBox.Show("CLS_RENBERO.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
 
     End Sub
