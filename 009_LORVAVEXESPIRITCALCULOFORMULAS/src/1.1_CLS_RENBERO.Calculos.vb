@@ -37,10 +37,10 @@ Partial Public Class CLS_RENBERO : Implements I_FORMULARIO
             End If
 
         Catch ex As Exception
-            ' The exception is shown and not rethrown, so the caller goes on to the next worker.
-            ' The steps after the failing one do not run, and nothing here undoes the steps
-            ' already run.
+            ' The exception is shown and passed on, so the caller does not keep the partial
+            ' results of the steps already run.
             MessageBox.Show("CLS_RENBERO.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
 
     End Sub
