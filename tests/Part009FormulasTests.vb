@@ -2491,4 +2491,110 @@ Public Class Part009FormulasTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' RENBERO's settlement (CLS_RENBERO_fin, #66): an indemnity given in months pays 30 days a month, at the daily wage
+    ''' or, for F05, at the rate in Cap3; an F03 indemnity pays 20 days a year; the aguinaldo runs over the leave year;
+    ''' the savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub RenberoSettlementPaysIndemnityMonthsTwentyDaysAYearTheLeaveYearsBonusAndTheSavingsBox()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_RENBERO_fin
+        For Each clave As String In {"F01", "F05"}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+            C.Item("32").Cap3 = 400
+            F.p_32_Indemnizacion(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3})
+            Assert.Equal(90.0, C.Item("32").Cap1)
+            Assert.Equal(36000.0, C.Item("32").Total)
+        Next
+
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9066", .SueldoDiario = 365, .Antiguedad = 2, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32A 49Y", "30 32A 49Y", "")
+        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, A, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 730})
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#})
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+
+        ' 730 days are 2 years at 20 days; the whole of 2023 gives the 15 bonus days, 3000 of them exempt.
+        Assert.Equal(40.0, A.Item("32A").Cap1)
+        Assert.Equal(14600.0, A.Item("32A").Total)
+        Assert.Equal(15.0, A.Item("30").Cap1, 6)
+        Assert.Equal(5475.0, A.Item("30").Total, 6)
+        Assert.Equal(3000.0, A.Item("30").Exento)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
+
+    ''' <summary>
+    ''' RENBERO (#66): paid leave days captured are paid as when counted; fixed overtime takes no negative exemption when
+    ''' concepts 10, 17 and 18 already spent the five-day cap; a premium of 0 takes no exemption.
+    ''' </summary>
+    <Fact>
+    Public Sub RenberoPaysCapturedLeaveAndNeverExemptsBelowZeroOrANoPremium()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim F As New CLS_RENBERO
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC 10 EX10 17 18 10C EXEN 20 20A 21 EX21", "02I 10 17 18 10C 20 20A 21", "")
+        C.Item("02I").Capturado = True
+        C.Item("02I").Cap1 = 2
+        C.Item("10").Exento = 600
+        C.Item("10C").Capturado = True
+        C.Item("10C").Cap1 = 9
+
+        F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+        F.p_10C_HORAS_EXTRAS_FIJAS_(T, New CLS_PERIODO, C, Nothing)
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(T, New CLS_PERIODO, C, Nothing)
+
+        Assert.Equal(800.0, C.Item("02I").Total)
+        ' 9 units of 400 / 7 x 2, all taxable.
+        Assert.Equal(0.0, C.Item("10C").Exento)
+        Assert.Equal(C.Item("10C").Total, C.Item("10C").Gravado)
+        Assert.Equal(0.0, C.Item("21").Gravado)
+        Assert.Equal(0.0, C.Item("EX21").Total)
+        Assert.Equal(0.0, C.Item("EXEN").Total)
+    End Sub
+
+    ''' <summary>
+    ''' RENBERO (#66): key 1 is not in the 2% payroll tax or IETU lists "21,"; the vacation provision looks up the
+    ''' completed years plus one (a December hire is in year 1 the next January: 12 days, not 14, by 15 days at 400);
+    ''' the anniversary falls on its own day.
+    ''' </summary>
+    <Fact>
+    Public Sub RenberoMatchesWholeKeysAndCountsCompletedYears()
+        Dim dosPorCiento As String = gPARAMS02.Conceptos2pSn, ietu As String = gPARAMS02.ConceptosIETU
+        gPARAMS02.Conceptos2pSn = "21,"
+        gPARAMS02.ConceptosIETU = "21,"
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("1 2%SN B2%N BIETU PVAC DNOM DPEND", "1", "")
+        C.Item("1").Total = 100
+        C.Item("DNOM").Total = 15
+        Dim F As New CLS_RENBERO
+        F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+        gPARAMS02.Conceptos2pSn = dosPorCiento
+        gPARAMS02.ConceptosIETU = ietu
+        Assert.Equal(0.0, C.Item("B2%N").Total)
+        Assert.Equal(0.0, C.Item("BIETU").Total)
+
+        Dim tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima"}
+            tipos.Columns.Add(columna)
+        Next
+        tipos.Rows.Add("S", "1", "12", "25")
+        tipos.Rows.Add("S", "2", "14", "25")
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim antes As Object = campo.GetValue(Nothing)
+        campo.SetValue(Nothing, tipos)
+        Try
+            Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoTrabajador = "S", .FechaIngreso = New Date(2023, 12, 15)}
+            F.c_PVAC_PROVISION_VACACIONES_(T, New CLS_PERIODO With {.FechaInicial = New Date(2024, 1, 1), .FechaFinal = New Date(2024, 1, 15), .Categoria = "QUINCENAL"}, C)
+            Assert.Equal(197.26, C.Item("PVAC").Total, 2)
+        Finally
+            campo.SetValue(Nothing, antes)
+        End Try
+
+        Assert.Equal(Date.Today, F.fnUltimoAniversario(Date.Today.AddYears(-4)))
+    End Sub
+
 End Class
