@@ -71,6 +71,7 @@ Partial Public Class CLS_RENBERO_CV
                                 .ClaveCompania.Trim <> "002" And
                                 .ClaveCompania.Trim <> "003" And
                                 .ClaveCompania.Trim <> "004" And
+                                .ClaveCompania.Trim <> "005" And
                                 .ClaveCompania.Trim <> "006" And
                                 .ClaveCompania.Trim <> "012") Or
                                (.ClaveCompania.Trim = "005" And .ClaveSucursal.Trim <> "005") Then
