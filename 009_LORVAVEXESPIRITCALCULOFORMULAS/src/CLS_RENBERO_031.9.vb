@@ -42,12 +42,12 @@ Partial Public Class CLS_RENBERO_031
                     .Item("58").Total = .Item("58").Cap1
                 ElseIf (mTRABAJADOR.CategoriaFactor.Trim() = "S") And (gPARAMS02.CuotaSindicalMonto <> 0) And _
                                                  ((mTRABAJADOR.ClaveCompania.Trim() <> "001") And (mTRABAJADOR.ClaveCompania.Trim() <> "002") And _
-                                                  (mTRABAJADOR.ClaveCompania.Trim() <> "003") And (mTRABAJADOR.ClaveCompania.Trim() <> "004") And _
+                                                  (mTRABAJADOR.ClaveCompania.Trim() <> "003") And (mTRABAJADOR.ClaveCompania.Trim() <> "004") And (mTRABAJADOR.ClaveCompania.Trim() <> "005") And _
                                                   (mTRABAJADOR.ClaveCompania.Trim() <> "006") And (mTRABAJADOR.ClaveCompania.Trim() <> "012")) _
                                                  Or (mTRABAJADOR.ClaveCompania.Trim() = "005" And mTRABAJADOR.ClaveSucursal.Trim() <> "005") Then
                     ' VB's And binds tighter than Or, so this flat dues amount applies in two
                     ' cases. The first is category S, a nonzero configured amount and a company
-                    ' outside 001, 002, 003, 004, 006 and 012. The second is company 005 with any
+                    ' outside 001, 002, 003, 004, 005, 006 and 012. The second is company 005 with any
                     ' branch other than 005, whatever the category or configured amount.
                     .Item("58").Total = gPARAMS02.CuotaSindicalMonto
                 ElseIf mTRABAJADOR.CategoriaFactor.Trim() = "S" Then
