@@ -2597,4 +2597,24 @@ Public Class Part009FormulasTests
         Assert.Equal(Date.Today, F.fnUltimoAniversario(Date.Today.AddYears(-4)))
     End Sub
 
+    ''' <summary>
+    ''' RENBERO, RENBERO_CV and RENBERO_031 (#66): company 005's branch 005 takes its category S union dues once a month,
+    ''' in the period that closes it, while its other branches take them every period.
+    ''' </summary>
+    <Fact>
+    Public Sub RenberoFamilyChargesBranch005sUnionDuesAtMonthEnd()
+        gPARAMS02.CuotaSindicalMonto = 100
+        Try
+            For Each F As Object In New Object() {New CLS_RENBERO, New CLS_RENBERO_CV, New CLS_RENBERO_031}
+                For Each Caso As Object() In New Object() {New Object() {"005", False, 0.0}, New Object() {"005", True, 100.0}, New Object() {"001", False, 100.0}}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM DVAC DPEND", "", "58")
+                    Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "005", .ClaveSucursal = Caso(0), .CategoriaFactor = "S", .TipoTrabajador = ""}
+                    F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = Caso(1)}, C, Conceptos("58", "", "58"))
+                    Assert.Equal(CDbl(Caso(2)), C.Item("58").Total)
+                Next
+            Next
+        Finally
+            gPARAMS02.CuotaSindicalMonto = 0
+        End Try
+    End Sub
 End Class
