@@ -413,8 +413,8 @@ Partial Public Class CLS_RESIDENCIAL
                     End If
                 Else
                     ' Uses the same formula as p_43_LiquidacionFondoAhorroTrabajador, based on
-                    ' 54 and 71.
-                    .Total = mCONCEPTOS.Item("54").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
+                    ' 54A and 71.
+                    .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
                 End If
             End With
         Catch ex As Exception
