@@ -289,8 +289,8 @@ Partial Public Class CLS_RESIDENCIAL
             Dim diasMensuales As Double
 
             ' diasIMSS counts DVIG, DPEND, DVAC, DIASC and SEPD from this receipt, while the
-            ' month accumulation adds only DVIG, DPEND and DVAC. diasMes is used only to scale
-            ' a month-end credit.
+            ' month accumulation adds only DVIG, DPEND and DVAC. diasMes spreads the mid-month
+            ' base and scales a month-end credit.
             diasIMSS = mCONCEPTO_RECIBO.Item("DVIG").Total + mCONCEPTO_RECIBO.Item("DPEND").Total + mCONCEPTO_RECIBO.Item("DVAC").Total + mCONCEPTO_RECIBO.Item("DIASC").Total + mCONCEPTO_RECIBO.Item("SEPD").Total
             diasMensuales = mCONCEPTO_MES.Item("DVIG").AcumuladoMensual + mCONCEPTO_MES.Item("DPEND").AcumuladoMensual + mCONCEPTO_MES.Item("DVAC").AcumuladoMensual
 
@@ -304,13 +304,13 @@ Partial Public Class CLS_RESIDENCIAL
                           mCONCEPTO_MES.Item("PGR1").AcumuladoMensual + mCONCEPTO_RECIBO.Item("PGR1").Total,
                           0)
                 Else
-                    ' Mid-month, the accumulated and current income is spread over diasIMSS
+                    ' Mid-month, the accumulated and current income is spread over diasMes
                     ' and projected to FactorProyeccion days, e.g. 3000 over 15 days with a
                     ' factor of 30 gives 6000. IIf evaluates both arguments, so the division
                     ' runs even when diasIMSS is 0. With Double operands that gives Infinity
                     ' or NaN instead of an exception, and the 0 is returned.
                     qSueldoNominal = IIf(diasIMSS > 0,
-                          (mCONCEPTO_MES.Item("PGR1").AcumuladoMensual + mCONCEPTO_RECIBO.Item("PGR1").Total) / diasIMSS * FactorProyeccion,
+                          (mCONCEPTO_MES.Item("PGR1").AcumuladoMensual + mCONCEPTO_RECIBO.Item("PGR1").Total) / diasMes * FactorProyeccion,
                           0)
                 End If
 
@@ -847,20 +847,18 @@ Partial Public Class CLS_RESIDENCIAL
             ' IMP1, SUBS, SUBN and CRED below are all scaled by Dias_IMSS_Actuales / 30.4166.
             FactorProyeccion = 30.4166
             Dim Dias_IMSS_Actuales As Double = mCONCEPTO_RECIBO.Item("DNOM").Total + mCONCEPTO_RECIBO.Item("DPEND").Total
-            ' Dias_IMSS_Actuales must be nonzero. This is Double division, so zero days gives
-            ' Infinity or NaN instead of an exception, and that value is passed to the table
-            ' lookups.
-            qSueldoMensual_EnImpuestos = mCONCEPTO_RECIBO.Item("PGR1").Total / Dias_IMSS_Actuales * FactorProyeccion
+            ' With zero days the monthly base is 0, so the prorated amounts below are 0.
+            qSueldoMensual_EnImpuestos = If(Dias_IMSS_Actuales <> 0, mCONCEPTO_RECIBO.Item("PGR1").Total / Dias_IMSS_Actuales * FactorProyeccion, 0.0)
 
             If mCONCEPTO_RECIBO.Item("PGR1").Cap1 <> 0 Then
                 mCONCEPTO_RECIBO.Item("PGR1").Total = mCONCEPTO_RECIBO.Item("PGR1").Cap1
-                qSueldoMensual_EnImpuestos = mCONCEPTO_RECIBO.Item("PGR1").Total / Dias_IMSS_Actuales * FactorProyeccion
+                qSueldoMensual_EnImpuestos = If(Dias_IMSS_Actuales <> 0, mCONCEPTO_RECIBO.Item("PGR1").Total / Dias_IMSS_Actuales * FactorProyeccion, 0.0)
             ElseIf mCONCEPTO_RECIBO.Item("PGR1").Cap2 <> 0 Then
                 mCONCEPTO_RECIBO.Item("PGR1").Total = mCONCEPTO_RECIBO.Item("PGR1").Cap2
-                qSueldoMensual_EnImpuestos = mCONCEPTO_RECIBO.Item("PGR1").Total / Dias_IMSS_Actuales * FactorProyeccion
+                qSueldoMensual_EnImpuestos = If(Dias_IMSS_Actuales <> 0, mCONCEPTO_RECIBO.Item("PGR1").Total / Dias_IMSS_Actuales * FactorProyeccion, 0.0)
             ElseIf mCONCEPTO_RECIBO.Item("PGR1").Cap3 <> 0 Then
                 mCONCEPTO_RECIBO.Item("PGR1").Total = mCONCEPTO_RECIBO.Item("PGR1").Cap3
-                qSueldoMensual_EnImpuestos = mCONCEPTO_RECIBO.Item("PGR1").Total / Dias_IMSS_Actuales * FactorProyeccion
+                qSueldoMensual_EnImpuestos = If(Dias_IMSS_Actuales <> 0, mCONCEPTO_RECIBO.Item("PGR1").Total / Dias_IMSS_Actuales * FactorProyeccion, 0.0)
             End If
 
             Dim oTABLA113 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(qSueldoMensual_EnImpuestos)
