@@ -530,9 +530,9 @@ Partial Public Class CLS_RESIDENCIAL
                 End If
                 If gPARAMS02.PagoVigencia = "NO" Then
                     If loTRABAJADOR.ClaveTipoNomina.Trim() = "1" And AusentismoNoJustificados >= 6 And (Not oPERIODO.IsAnioFin) Then
-                        oCONCEPTOS.Item("DVIG").Total = 6
+                        oCONCEPTOS.Item("DVIG").Total = 0
                     ElseIf loTRABAJADOR.ClaveTipoNomina.Trim() = "2" And AusentismoNoJustificados >= 15 Then
-                        oCONCEPTOS.Item("DVIG").Total = 15 'Nomina Quincenal = 15
+                        oCONCEPTOS.Item("DVIG").Total = 0 'Nomina Quincenal
                     Else
                         ' Below the per-payroll thresholds, absences are subtracted directly.
                         ' Example: DVIG 6 with 2 absence days gives 4.
