@@ -417,6 +417,9 @@ Partial Public Class CLS_ROYAL
                 ' unconditionally. What is left is the yearly cap of 15 daily wages minus what
                 ' was already exempted this year.
                 tmpExentoPrimaVac -= mCONCEPTOSANUALES.Item("EX21").AcumuladoAnual
+                If tmpExentoPrimaVac < 0 Then
+                    tmpExentoPrimaVac = 0
+                End If
 
                 If .Item("21").Capturado = True Then
 
