@@ -133,12 +133,12 @@ Partial Public Class CLS_ROYAL : Implements I_FORMULARIO
                                 ValorBim = (gPARAMS02.ValesDespensaSc / DiasMes) * Dias
                                 ValorBim = Redondea(ValorBim)
                                 ' Any amount above 500 becomes 501. An exempt part above the
-                                ' remaining limit becomes that limit plus one.
+                                ' remaining limit becomes that limit.
                                 ValorBim = IIf(ValorBim > LimiteUMA _
                                , LimiteUMA + 1 _
                                , ValorBim)
                                 ValorExento = IIf(ValorBim > LimiteUmaPeriodo _
-                                          , LimiteUmaPeriodo + 1 _
+                                          , LimiteUmaPeriodo _
                                           , ValorBim)
                             ElseIf Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" Then
                                 LimiteUMA = 751
@@ -426,13 +426,13 @@ Partial Public Class CLS_ROYAL : Implements I_FORMULARIO
                     ' leaving out PSGR. It is always scaled by days, whatever the period.
                     If .Item("PGR1").Cap1 <> 0.0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap1
-                        TotalGrav = .Item("PGR1").Total / DasLab * 30.4166
+                        TotalGrav = IIf(DasLab > 0, .Item("PGR1").Total / DasLab * 30.4166, 0.0)
                     ElseIf .Item("PGR1").Cap2 <> 0.0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap2
-                        TotalGrav = .Item("PGR1").Total / DasLab * 30.4166
+                        TotalGrav = IIf(DasLab > 0, .Item("PGR1").Total / DasLab * 30.4166, 0.0)
                     ElseIf .Item("PGR1").Cap3 <> 0.0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap3
-                        TotalGrav = .Item("PGR1").Total / DasLab * 30.4166
+                        TotalGrav = IIf(DasLab > 0, .Item("PGR1").Total / DasLab * 30.4166, 0.0)
                     End If
                     Dim TablaISRQuincenal As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(TotalGrav)
                     Dim TablaSubsQuincenal As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(TotalGrav)
