@@ -173,8 +173,8 @@ Partial Public Class CLS_ROYAL : Implements I_FORMULARIO
 
             tmp_DatosCalculo.CalculoReglamento113_(salario_base)
             ' This is ISPT as a fraction of the monthly base. With a daily salary of zero the
-            ' Double division gives NaN, which then reaches 51C.
-            tmp_PorcISPT = tmp_DatosCalculo.ISPT / salario_base
+            ' rate stays 0, so 51C is 0.
+            If salario_base <> 0 Then tmp_PorcISPT = tmp_DatosCalculo.ISPT / salario_base
 
             '3- APLICAR APORTACION A 51C
             tmp_perc51C = tmp_cjto("PGR3").Total
