@@ -71,7 +71,7 @@ Partial Public Class CLS_ROYAL
                             ' Credits granted on or before this date take their percentage from
                             ' the range table. Later ones use ValorCredito itself as the
                             ' percentage.
-                            If mTRABAJADOR.FechaOtorgamiento <= "30/1/1998" Then
+                            If mTRABAJADOR.FechaOtorgamiento <= New Date(1998, 1, 30) Then
 
                                 ' Daily UMA when the concept is flagged "SI", otherwise the DF
                                 ' minimum wage.
@@ -120,9 +120,10 @@ Partial Public Class CLS_ROYAL
                                 mINCAPACIDADES_NOMINA = gdtINCAPACIDADES.Select(mFILTRO).Length
 
 
-                                ' Can go below zero when absences exceed the days from the grant
-                                ' date, which makes the deduction negative.
+                                ' Kept at zero when absences exceed the days from the grant
+                                ' date, so the deduction never goes negative.
                                 mDAPLIC -= (mINCAPACIDADES_NOMINA + mFALTAS_NOMINA)
+                                If mDAPLIC < 0 Then mDAPLIC = 0
 
 
                                 Dim mValorCredito As Double = (mTRABAJADOR.ValorCredito * 2 / mPERIODO.Dias_Bim)
@@ -160,6 +161,7 @@ Partial Public Class CLS_ROYAL
 
 
                                 mDAPLIC -= (mINCAPACIDADES_NOMINA + mFALTAS_NOMINA)
+                                If mDAPLIC < 0 Then mDAPLIC = 0
 
 
                                 Dim mValorCredito As Double = (mTRABAJADOR.ValorCredito * 2 / mPERIODO.Dias_Bim)
@@ -516,6 +518,7 @@ Partial Public Class CLS_ROYAL
                     .Item("63").Total = 0
                     Dim e As Double
                     If mSALDOS Is Nothing Then Exit Function
+                    .Item("63").Saldo = 0
                     For Each s As CLS_SALDOS In mSALDOS
                         If s.ClaveConcepto = "63" Then
                             ' Charges the installment while it is less than the balance, otherwise
@@ -524,9 +527,8 @@ Partial Public Class CLS_ROYAL
                             e = s.Saldo - s.Descuento
                             ' Every matching balance row adds to the total.
                             .Item("63").Total += IIf(e > 0, s.Descuento, s.Saldo)
-                            ' Saldo is overwritten on each match, so it holds the remainder of the
-                            ' last matching row only.
-                            .Item("63").Saldo = IIf(e > 0, e, 0)
+                            ' Saldo adds the remainder of every matching row.
+                            .Item("63").Saldo += IIf(e > 0, e, 0)
                         End If
                     Next
                 End If
