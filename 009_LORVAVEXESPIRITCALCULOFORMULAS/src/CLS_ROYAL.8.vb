@@ -377,7 +377,7 @@ Partial Public Class CLS_ROYAL
     Public Function c_CHEQ_NOMINA_ELECTRONICA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim cCONCEPTOS As CLS_COLLECTION_CONCEPTOS
         Dim sSQL As String
-        Dim sqlcnn As SqlConnection
+        Dim sqlcnn As SqlConnection = Nothing
         Dim sqlcmd As SqlCommand
         Dim dt As New DataTable
         Try
@@ -432,6 +432,8 @@ Partial Public Class CLS_ROYAL
             End If
         Catch ex As Exception
             MessageBox.Show("c_CHEQ_NOMINA_ELECTRONICA_ : " & ex.Message)
+        Finally
+            If sqlcnn IsNot Nothing Then sqlcnn.Dispose()
         End Try
     End Function
 
