@@ -81,12 +81,13 @@ Partial Public Class CLS_ROYAL
             mCONCEPTOS("2%SN").Total = 0
 
             For Each Concept In mCONCEPTOS
-                Dim mClave As String = Concept.Clave.Trim & ","
+                Dim mClave As String = "," & Concept.Clave.Trim & ","
                 ' InStr returns the match position, and with Option Strict Off the And terms
                 ' combine bitwise on integers, so the test passes only when the key is found
-                ' and every other condition holds. The key is searched with a trailing comma,
-                ' so the Conceptos2pSn list is expected to end each key with a comma.
-                If InStr(gPARAMS02.Conceptos2pSn, mClave) And Concept.TipoConcepto.Trim = "P" And Concept.Total <> 0 And Concept.Totaliza Then
+                ' and every other condition holds. The key is searched between commas in the
+                ' list with its spaces removed, so the Conceptos2pSn list is expected to end
+                ' each key with a comma.
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), mClave) And Concept.TipoConcepto.Trim = "P" And Concept.Total <> 0 And Concept.Totaliza Then
                     ' The factor is multiplied as stored and not divided by 100, unlike
                     ' FactorSubcidio. Only perceptions flagged Totaliza with a non-zero total
                     ' add to 2%SN.
@@ -248,7 +249,7 @@ Partial Public Class CLS_ROYAL
 
         Try
             'Obtenemos las horas extras de la tabla horas extras.
-            Dim conn_replica As New System.Data.SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Using conn_replica As New System.Data.SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
             conn_replica.Open()
             Dim cmd_replica As New System.Data.SqlClient.SqlCommand
 
@@ -264,6 +265,7 @@ Partial Public Class CLS_ROYAL
             Dim adapter As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter(cmd_replica)
             adapter.Fill(_table)
             conn_replica.Close()
+            End Using
 
             If _table.Rows.Count > 0 Then
                 ' Only the cap1 column of the first row is read, and any further rows are
