@@ -282,6 +282,7 @@ Partial Public Class CLS_ROYAL
             oCONCEPTOS("10").Cap1 = 0
             oCONCEPTOS("10").Total = 0
             oCONCEPTOS("EX10").Total = 0
+            Dim mCap1_11 As Double = oCONCEPTOS("11").Cap1
             oCONCEPTOS("11").Cap1 = 0
             oCONCEPTOS("11").Total = 0
             oCONCEPTOS("BIMS").Total = 0
@@ -307,6 +308,7 @@ Partial Public Class CLS_ROYAL
 
                 oCONCEPTOHRS.Total = IIf(oCONCEPTOHRS.Semana <> DATAROW.Semana, 1, 0)
                 oCONCEPTOHRS.Semana = DATAROW.Semana
+                oCONCEPTOHRS.IsSemanaTrunca = DATAROW.IsSemanaTrunca
 
                 Dim Dobles() As Double
                 Dim Tiples() As Double
@@ -337,10 +339,11 @@ Partial Public Class CLS_ROYAL
 
                         mTotalPeriodicoHorExt_Actual = (oCONCEPTOHRS.HorasExtraActuales - nExentos) 'Las horas extras que quedan por caluclar después de las 9 primeras horasextras del periodo.
                         'Capturado--------------
-                        If oCONCEPTOS("11").Cap1 <> 0 And oCONCEPTOS("11").Capturado = True Then
+                        If mCap1_11 <> 0 And oCONCEPTOS("11").Capturado = True Then
                             ' A nonzero captured hour count for 11 replaces the computed hours
-                            ' beyond nine.
-                            mTotalPeriodicoHorExt_Actual = oCONCEPTOS("11").Cap1
+                            ' beyond nine, once, in the first week that reaches here.
+                            mTotalPeriodicoHorExt_Actual = mCap1_11
+                            mCap1_11 = 0
                         End If
                         'Capturado--------------
                         Tiples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, mTotalPeriodicoHorExt_Actual)
@@ -358,8 +361,9 @@ Partial Public Class CLS_ROYAL
                         oCONCEPTOS("10").Exento += Dobles(1)
                         oCONCEPTOS("10").Gravado += (Dobles(0) - Dobles(1))
                         'Es menor(Periodo Actual)
-                        If oCONCEPTOS("11").Cap1 <> 0 And oCONCEPTOS("11").Capturado = True Then
-                            mTotalPeriodicoHorExt_Actual = oCONCEPTOS("11").Cap1
+                        If mCap1_11 <> 0 And oCONCEPTOS("11").Capturado = True Then
+                            mTotalPeriodicoHorExt_Actual = mCap1_11
+                            mCap1_11 = 0
 
                             Tiples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, mTotalPeriodicoHorExt_Actual)
                             oCONCEPTOS("11").Cap1 += mTotalPeriodicoHorExt_Actual
@@ -377,7 +381,7 @@ Partial Public Class CLS_ROYAL
                         oCONCEPTOS("17").Total = oCONCEPTOS("17").Cap2
                         oCONCEPTOS("EX17").Total += Festivo(1)
                         oCONCEPTOS("17").Exento += Festivo(1)
-                        oCONCEPTOS("17").Gravado += (oCONCEPTOS("17").Total - oCONCEPTOS("17").Exento)
+                        oCONCEPTOS("17").Gravado = (oCONCEPTOS("17").Total - oCONCEPTOS("17").Exento)
                     Else
                         mTotalPeriodicoHorExt_Actual = oCONCEPTOHRS.FestivoActual
                         Festivo = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, mTotalPeriodicoHorExt_Actual, Dobles(1), ValorExento, oCONCEPTOS("17").Exento_UMA)
@@ -406,6 +410,8 @@ Partial Public Class CLS_ROYAL
                         oCONCEPTOS("10").Cap1 += mTotalPeriodicoHorExt_Actual
                         oCONCEPTOS("10").Total += Dobles(0)
                         oCONCEPTOS("EX10").Total += Dobles(1)
+                        oCONCEPTOS("10").Exento += Dobles(1)
+                        oCONCEPTOS("10").Gravado += (Dobles(0) - Dobles(1))
 
                         '----------------Fin Horas Dobles-----------------------------------'
                         mTotalPeriodicoHorExt_Actual = (oCONCEPTOHRS.HorasExtraAnteriores - nExentos) 'Las horas extras que quedan por caluclar después de las 9 primeras horasextras del periodo.
@@ -413,6 +419,10 @@ Partial Public Class CLS_ROYAL
                         montoAnterior = Tiples(0)
                         montoActual = Tiples(1)
                         DiasActual = Tiples(2)
+                        oCONCEPTOS("11").Cap1 += mTotalPeriodicoHorExt_Actual
+                        oCONCEPTOS("11").Total += Tiples(0)
+                        oCONCEPTOS("11").Exento = 0
+                        oCONCEPTOS("11").Gravado += Tiples(0)
                     Else 'Es menor
                         'Horas Dobles
                         mTotalPeriodicoHorExt_Actual = oCONCEPTOHRS.HorasExtraAnteriores
@@ -424,10 +434,17 @@ Partial Public Class CLS_ROYAL
                         oCONCEPTOS("10").Cap1 += mTotalPeriodicoHorExt_Actual
                         oCONCEPTOS("10").Total += Dobles(0)
                         oCONCEPTOS("EX10").Total += Dobles(1)
+                        oCONCEPTOS("10").Exento += Dobles(1)
+                        oCONCEPTOS("10").Gravado += (Dobles(0) - Dobles(1))
                     End If
 
                     If oCONCEPTOS("17").Cap2 <> 0 Then  'if exist captured festivo 
+                        mTotalPeriodicoHorExt_Actual = oCONCEPTOHRS.FestivoAnteriores
+                        Festivo = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, mTotalPeriodicoHorExt_Actual, Dobles(1), ValorExento, oCONCEPTOS("17").Exento_UMA)
                         oCONCEPTOS("17").Total = oCONCEPTOS("17").Cap2
+                        oCONCEPTOS("EX17").Total += Festivo(1)
+                        oCONCEPTOS("17").Exento += Festivo(1)
+                        oCONCEPTOS("17").Gravado = (oCONCEPTOS("17").Total - oCONCEPTOS("17").Exento)
                     Else
                         mTotalPeriodicoHorExt_Actual = oCONCEPTOHRS.FestivoAnteriores
                         Festivo = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, mTotalPeriodicoHorExt_Actual, Dobles(1), ValorExento, oCONCEPTOS("17").Exento_UMA)
@@ -438,6 +455,8 @@ Partial Public Class CLS_ROYAL
                         oCONCEPTOS("17").Cap1 += mTotalPeriodicoHorExt_Actual
                         oCONCEPTOS("17").Total += Festivo(0)
                         oCONCEPTOS("EX17").Total += Festivo(1)
+                        oCONCEPTOS("17").Exento += Festivo(1)
+                        oCONCEPTOS("17").Gravado += (Festivo(0) - Festivo(1))
                     End If
                     mTotalPeriodicoHorExt_Actual = oCONCEPTOHRS.DescansoAnteriores
                     Desc = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, mTotalPeriodicoHorExt_Actual, Dobles(1) + Festivo(1), ValorExento, oCONCEPTOS("18").Exento_UMA)
@@ -448,6 +467,8 @@ Partial Public Class CLS_ROYAL
                     oCONCEPTOS("18").Cap1 += mTotalPeriodicoHorExt_Actual
                     oCONCEPTOS("18").Total += Desc(0)
                     oCONCEPTOS("EX18").Total += Desc(1)
+                    oCONCEPTOS("18").Exento += Desc(1)
+                    oCONCEPTOS("18").Gravado += (Desc(0) - Desc(1))
                 End If
             Next
         Catch ex As Exception
