@@ -70,6 +70,7 @@ Public Class CLS_ROYAL_fin
                 .Item("10").Total = 0
                 .Item("11").Total = 0
                 .Item("EX10").Total = 0
+                .Item("EX17").Total = 0
                 ' mHORAS comes from the hours in 10.Cap1 but also scales the caps of 17 and
                 ' 18. Under 9 hours the cap is multiplied by 1; from 9 hours on, by 2.
                 Dim mHORAS As Integer = IIf(.Item("10").Cap1 < 9, 1, 2)
@@ -528,7 +529,7 @@ Public Class CLS_ROYAL_fin
                 mCONCEPTOSc.Item("EX30").Total = mExento
                 mCONCEPTOSc.Item("30").Exento = mExento
                 mCONCEPTOSc.Item("30").Gravado = mCONCEPTOSc.Item("30").Total - mCONCEPTOSc.Item("30").Exento
-            ElseIf mCONCEPTOSc.Item("30").Total < mExento And mExento > 0 Then
+            ElseIf mCONCEPTOSc.Item("30").Total <= mExento And mExento > 0 Then
                 mCONCEPTOSc.Item("EX30").Total = mCONCEPTOSc.Item("30").Total
                 mCONCEPTOSc.Item("30").Exento = mCONCEPTOSc.Item("30").Total
                 mCONCEPTOSc.Item("30").Gravado = mCONCEPTOSc.Item("30").Total - mCONCEPTOSc.Item("30").Exento
@@ -946,16 +947,16 @@ Public Class CLS_ROYAL_fin
                 End If
 
                 ' A captured PGR1 replaces the amount and is projected over this period's days
-                ' only.
+                ' only. With zero days, the captured amount is used as the monthly figure.
                 If mCONCEPTOSc.Item("PGR1").Cap1 <> 0 Then
                     mCONCEPTOSc.Item("PGR1").Total = mCONCEPTOSc.Item("PGR1").Cap1
-                    mSueldoDiarioMensual = (mCONCEPTOSc.Item("PGR1").Total / mDias) * 30.4166
+                    mSueldoDiarioMensual = IIf(mDias > 0, (mCONCEPTOSc.Item("PGR1").Total / mDias) * 30.4166, mCONCEPTOSc.Item("PGR1").Total)
                 ElseIf mCONCEPTOSc.Item("PGR1").Cap2 <> 0 Then
                     mCONCEPTOSc.Item("PGR1").Total = mCONCEPTOSc.Item("PGR1").Cap2
-                    mSueldoDiarioMensual = (mCONCEPTOSc.Item("PGR1").Total / mDias) * 30.4166
+                    mSueldoDiarioMensual = IIf(mDias > 0, (mCONCEPTOSc.Item("PGR1").Total / mDias) * 30.4166, mCONCEPTOSc.Item("PGR1").Total)
                 ElseIf mCONCEPTOSc.Item("PGR1").Cap3 <> 0 Then
                     mCONCEPTOSc.Item("PGR1").Total = mCONCEPTOSc.Item("PGR1").Cap3
-                    mSueldoDiarioMensual = (mCONCEPTOSc.Item("PGR1").Total / mDias) * 30.4166
+                    mSueldoDiarioMensual = IIf(mDias > 0, (mCONCEPTOSc.Item("PGR1").Total / mDias) * 30.4166, mCONCEPTOSc.Item("PGR1").Total)
                 End If
                 '31-10-2018
                 'Aqui que saque la Tabla de Impuesto que corresponde al sueldo diario Mensual.
