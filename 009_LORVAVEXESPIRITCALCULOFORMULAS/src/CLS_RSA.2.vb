@@ -271,7 +271,7 @@ Partial Public Class CLS_RSA
                         .Total = 0
                     End If
                 Else
-                    .Total = mCONCEPTOS.Item("54").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
+                    .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
                 End If
             End With
 
@@ -335,8 +335,8 @@ Partial Public Class CLS_RSA
                             .Item("EX49").Total = ValesExentos
                             .Item("EXEN").Total += .Item("EX49").Total
                             .Item("PGR1").Total += .Item("45").Total - .Item("EX49").Total
-                            .Item("49").Exento = ValesExentos
-                            .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                            .Item("45").Exento = ValesExentos
+                            .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
                         End If
                     End With
                 End With
