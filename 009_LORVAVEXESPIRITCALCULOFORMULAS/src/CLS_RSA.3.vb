@@ -45,6 +45,7 @@ Partial Public Class CLS_RSA
 
                     Dim SumaDiasMes As Double = (.Item("DVIG").AcumuladoMensual +
                                                   .Item("DPEND").AcumuladoMensual +
+                                                  .Item("DVAC").AcumuladoMensual +
                                                   .Item("DIASC").AcumuladoMensual +
                                                   .Item("SEPD").AcumuladoMensual)
 
@@ -604,6 +605,7 @@ Partial Public Class CLS_RSA
                     .Item("PGR1").Total = .Item("PGR1").Cap3
                     Proyeccion = .Item("PGR1").Total / SumaDias * DiasMesReal
                 End If
+                If SumaDias = 0 Then Proyeccion = 0
 
                 Dim TablaImp As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(Proyeccion)
                 Dim TablaSubs As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(Proyeccion)
