@@ -202,7 +202,7 @@ Partial Public Class CLS_RSA
                 Dim VAL2 As Double
                 ' Cash workers have TOTA rounded; every other payment type has CHEQ rounded,
                 ' and the other total keeps its cents. A null TipoPago raises an error here
-                ' that ends in the message box with nothing rounded.
+                ' that is shown in the message box and passed to the caller with nothing rounded.
                 If UCase(mTRABAJADOR.TipoPago.Trim) = "EFECTIVO" Then
                     ' Math.Round with no mode uses banker's rounding, so an exact half goes to
                     ' the even unit: 1234.50 becomes 1234 and 1235.50 becomes 1236.
@@ -228,6 +228,7 @@ Partial Public Class CLS_RSA
             End With
         Catch ex As Exception
             MessageBox.Show("d_REDO_REDONDEO_ : " & ex.Message)
+            Throw
         End Try
     End Function
 
