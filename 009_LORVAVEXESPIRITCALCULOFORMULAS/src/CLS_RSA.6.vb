@@ -52,10 +52,9 @@ Partial Public Class CLS_RSA
 
             Dim UnDataRow() As DataRow
             Dim BRow As DataRow
-            ' This takes the newest rate row dated on or before the current clock, not the
-            ' period's dates, so recalculating an old period uses today's rates. With no row,
-            ' every rate stays 0 and all parts below come out 0.
-            UnDataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' This takes the newest rate row dated on or before the period's final date. With
+            ' no row, every rate stays 0 and all parts below come out 0.
+            UnDataRow = dbPORCIMSS.Select("FECHA<='" & UnPeriodo.FechaFinal & "'", "FECHA DESC")
             If UnDataRow.Length > 0 Then
                 BRow = UnDataRow(0)
                 wCFP = BRow.Item("cfp")
@@ -190,11 +189,10 @@ Partial Public Class CLS_RSA
 
                 Dim vANTIG As Integer
 
-                ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                ' anniversaries. Hired in December with the period ending the next January
-                ' gives 1 + 1 = 2. With no matching row for type and seniority, the provision
-                ' stays 0.
-                vANTIG = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 ' añadi la comparacion mas uno por que no estaban saliendo bien los datos v2.0.7.1
+                ' Seniority counts completed anniversaries plus one. Hired in December with
+                ' the period ending the next January gives 0 + 1 = 1. With no matching row for
+                ' type and seniority, the provision stays 0.
+                vANTIG = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 ' añadi la comparacion mas uno por que no estaban saliendo bien los datos v2.0.7.1
 
                 Dim wPROVPM As Double
                 wPROVPM = 0
@@ -236,7 +234,7 @@ Partial Public Class CLS_RSA
 
                 Dim vANTIG As Integer
 
-                vANTIG = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 ' añadi la comparacion mas uno por que no estaban saliendo bien los datos v2.0.7.1
+                vANTIG = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 ' añadi la comparacion mas uno por que no estaban saliendo bien los datos v2.0.7.1
 
                 Dim wPROVPM As Double
                 wPROVPM = 0
@@ -270,7 +268,7 @@ Partial Public Class CLS_RSA
             With mCONCEPTOS
                 Dim ANTIG As Integer
 
-                ANTIG = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 ' añadi la comparacion mas uno por que no estaban saliendo bien los datos v2.0.7.1
+                ANTIG = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 ' añadi la comparacion mas uno por que no estaban saliendo bien los datos v2.0.7.1
 
                 Dim wPROVPM As Double
                 wPROVPM = 0
@@ -302,7 +300,7 @@ Partial Public Class CLS_RSA
             With mCONCEPTOS
                 Dim ANTIG As Integer
 
-                ANTIG = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 ' añadi la comparacion mas uno por que no estaban saliendo bien los datos v2.0.7.1
+                ANTIG = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 ' añadi la comparacion mas uno por que no estaban saliendo bien los datos v2.0.7.1
 
                 Dim wPROVPV As Double
                 wPROVPV = 0
@@ -546,10 +544,10 @@ Partial Public Class CLS_RSA
 
             For Each UnConcepto In mCONCEPTOS
                 CLAVE = UnConcepto.Clave.Trim & ","
-                ' Each key is searched with a trailing comma, so every entry in Conceptos2pSn,
+                ' Each key is searched between commas, so every entry in Conceptos2pSn,
                 ' including the last, must end in a comma. The factor is multiplied as is,
                 ' unlike the /100 percentages elsewhere in this class.
-                If InStr(gPARAMS02.Conceptos2pSn, CLAVE) And UnConcepto.TipoConcepto.Trim = "P" And UnConcepto.Total <> 0 And UnConcepto.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & CLAVE) And UnConcepto.TipoConcepto.Trim = "P" And UnConcepto.Total <> 0 And UnConcepto.Totaliza Then
                     mCONCEPTOS("2%SN").Total += UnConcepto.Total * gPARAMS02._2PorcientoSobreNomina
                 End If
             Next
