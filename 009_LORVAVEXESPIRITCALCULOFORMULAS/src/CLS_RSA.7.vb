@@ -1,4 +1,5 @@
 Imports System.Windows.Forms
+Imports System.Globalization
 Imports MinetraCore.MODELO_REPORTES
 Imports MinetraLogic.ReaderExcel
 Imports MinetraLogic.CMD_reportes
@@ -25,12 +26,13 @@ Partial Public Class CLS_RSA
                 If mCONCEPTOS.Item("01A").Cap1 <> 0 Or mCONCEPTOS.Item("01A").Cap2 <> 0 Or mCONCEPTOS.Item("01A").Cap3 <> 0 Then
 
                     Dim DIVISAS_USD As Double
-                    ' Cap1 is multiplied by gPARAMS02.TipoCambio, while Cap3 is taken as is.
-                    ' Example: Cap1 100 at TipoCambio 20 gives Total 2000 and DIVISAS_USD 1000. If
-                    ' only Cap2 is set, neither branch runs: 01A.Total keeps its prior value and
-                    ' DIVISAS_USD stays 0.
+                    ' Cap1 is multiplied by gPARAMS02.TipoCambio, while Cap2 and Cap3 are taken as is.
+                    ' Example: Cap1 100 at TipoCambio 20 gives Total 2000 and DIVISAS_USD 1000.
                     If mCONCEPTOS.Item("01A").Cap1 <> 0 Then
                         mCONCEPTOS.Item("01A").Total = mCONCEPTOS.Item("01A").Cap1 * gPARAMS02.TipoCambio
+                        DIVISAS_USD = mCONCEPTOS.Item("01A").Total / 2
+                    ElseIf mCONCEPTOS.Item("01A").Cap2 <> 0 Then
+                        mCONCEPTOS.Item("01A").Total = mCONCEPTOS.Item("01A").Cap2
                         DIVISAS_USD = mCONCEPTOS.Item("01A").Total / 2
                     ElseIf mCONCEPTOS.Item("01A").Cap3 <> 0 Then
                         mCONCEPTOS.Item("01A").Total = mCONCEPTOS.Item("01A").Cap3
@@ -189,10 +191,9 @@ Partial Public Class CLS_RSA
         Else
             lFecha = lDia & "/" & lMes & "/" & System.DateTime.Now.Year.ToString
         End If
-        ' Convert.ToDateTime parses with the current culture, and the string is built day first,
-        ' so this relies on a day/month/year culture. Under month-first settings a day above 12
-        ' throws, and lower days swap with the month.
-        lFechaGlobal = Convert.ToDateTime(lFecha)
+        ' The string is built day first and parsed with that exact day/month/year pattern,
+        ' independent of the current culture.
+        lFechaGlobal = Date.ParseExact(lFecha, "d/M/yyyy", CultureInfo.InvariantCulture)
         ' This year's anniversary is returned once DateDiff counts it more than zero days before
         ' now; otherwise the same day and month of last year. Example: hired on 15 August and run
         ' in March, this year's date is still ahead, so August of last year is returned.
@@ -208,7 +209,7 @@ Partial Public Class CLS_RSA
             Else
                 lFecha = lDia & "/" & lMes & "/" & (System.DateTime.Now.Year - 1)
             End If
-            lFechaGlobal = Convert.ToDateTime(lFecha)
+            lFechaGlobal = Date.ParseExact(lFecha, "d/M/yyyy", CultureInfo.InvariantCulture)
             Return lFechaGlobal
         End If
 
