@@ -23,9 +23,10 @@ Partial Public Class CLS_RSA
                 Me.c_CHEQ_NOMINA_ELECTRONICA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch e As Exception
-            ' The exception is not rethrown, so the caller gets a normal return with no sign
-            ' of failure. Each failing worker opens its own modal box.
+            ' The exception is rethrown after the message, so the caller sees the failure.
+            ' Each failing worker opens its own modal box.
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & e.Message)
+            Throw
         End Try
     End Sub
 
