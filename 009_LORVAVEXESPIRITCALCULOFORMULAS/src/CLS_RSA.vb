@@ -44,9 +44,10 @@ Partial Public Class CLS_RSA : Implements I_FORMULARIO
                 End With
             End With
         Catch ex As Exception
-            ' The error is shown and swallowed, and the function returns Nothing. Items already
+            ' The error is shown and then passed on to the caller. Items already
             ' updated before the failure keep their new values.
             MessageBox.Show("p_01_SUELDO_ : " & ex.Message)
+            Throw
         End Try
     End Function
 
