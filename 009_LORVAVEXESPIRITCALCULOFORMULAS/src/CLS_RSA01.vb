@@ -69,7 +69,7 @@ Partial Public Class CLS_RSA
                             .Semana = tHrs.Semana
                         End With
 
-                        tCONCEPTOS.Add(fCONCEPTO)
+                        If tHrs.Semana <> lastSemana Then tCONCEPTOS.Add(fCONCEPTO)
                         lastSemana = tHrs.Semana
 
                     Next
