@@ -270,7 +270,7 @@ Public Class CLS_RSA_fin
                 Else
                     ' Both day and month are 01, so this parses the same under day-first and
                     ' month-first cultures.
-                    fechainicial = CDate("01/01/" & Date.Now.Year.ToString)
+                    fechainicial = CDate("01/01/" & mTRABAJADOR.FechaBaja.Year.ToString)
                     If mTRABAJADOR.FechaIngreso >= fechainicial Then
                         fechainicial = mTRABAJADOR.FechaIngreso
                     End If
@@ -366,8 +366,8 @@ Public Class CLS_RSA_fin
                         .Total = mFINIQUITO.AntiguedadMonto
                     Else
                         If mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30 'modf20140411
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30 'modf20140411
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                         Else
                             If mFINIQUITO.IndeminizacionDias <> 0 Then
                                 .Cap1 = mFINIQUITO.IndeminizacionDias
@@ -593,7 +593,7 @@ Public Class CLS_RSA_fin
                         End If
                     End If
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -802,7 +802,7 @@ Public Class CLS_RSA_fin
                         ' Both savings balances plus concept 42 counted twice, less what was
                         ' already returned this year. With 1000 + 1000 + 2 × 200 − 500 the result
                         ' is 1900. This only happens when the 54 balance exists.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - mMonto
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") Is Nothing, 0, mSALDOS.Item("54A").Saldo) + (mCONCEPTOS.Item("42").Total * 2) - mMonto
                     End If
                 End If
             End With
