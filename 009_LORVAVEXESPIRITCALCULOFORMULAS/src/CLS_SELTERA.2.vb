@@ -170,10 +170,14 @@ Partial Public Class CLS_SELTERA
                     If .Item("17").Cap1 < 2 Then
                         If (.Item("17").Total / 2) > (mTOPEEXENTO * 5) Then
                             .Item("17").Exento = (mTOPEEXENTO * 5)
+                        Else
+                            .Item("17").Exento = .Item("17").Total / 2
                         End If
                     Else
                         If .Item("17").Total / 2 > (mTOPEEXENTO * 10) Then
                             .Item("17").Exento = (mTOPEEXENTO * 10)
+                        Else
+                            .Item("17").Exento = .Item("17").Total / 2
                         End If
                     End If
                     .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
