@@ -132,7 +132,7 @@ Partial Public Class CLS_SELTERA
                     End If
                 Else
                     'mientras hay saldos
-                    If UMA2 > TrabCONCEPTOS.Item("21").Total And TrabCONCEPTOS.Item("21").Total > 0 Then
+                    If UMA2 < TrabCONCEPTOS.Item("21").Total And TrabCONCEPTOS.Item("21").Total > 0 Then
                         TrabCONCEPTOS.Item("EX21").Total = UMA2
                         TrabCONCEPTOS.Item("PGR1").Total = TrabCONCEPTOS.Item("PGR1").Total + (TrabCONCEPTOS.Item("21").Total - UMA2)
                         TrabCONCEPTOS.Item("21").Exento = UMA2
@@ -217,7 +217,7 @@ Partial Public Class CLS_SELTERA
                 End If
             Else
                 'mientras hay saldos
-                If UMA2 > TrabCONCEPTOS.Item("21").Total And TrabCONCEPTOS.Item("21").Total > 0 Then
+                If UMA2 < TrabCONCEPTOS.Item("21").Total And TrabCONCEPTOS.Item("21").Total > 0 Then
                     TrabCONCEPTOS.Item("EX21").Total = UMA2
                     TrabCONCEPTOS.Item("PGR1").Total = TrabCONCEPTOS.Item("PGR1").Total + (TrabCONCEPTOS.Item("21").Total - UMA2)
                     TrabCONCEPTOS.Item("21").Exento = UMA2
