@@ -102,9 +102,9 @@ Partial Public Class CLS_SELTERA
                     If PERIODO.IsMesFin Then
                         ImporteCre = ImporteCre - mANUALES("CRED").AcumuladoMensual
                     Else
-                        ' Mid-month, the credit is prorated to the days covered so far, with no
-                        ' deduction of credit accumulated in the month.
-                        ImporteCre = ImporteCre / DiasTotales * DiasIncapacidadT
+                        ' Mid-month, the credit is prorated to the days covered so far, less the
+                        ' credit accumulated in the month.
+                        ImporteCre = ImporteCre / DiasTotales * DiasIncapacidadT - mANUALES("CRED").AcumuladoMensual
                     End If
 
 
@@ -361,17 +361,17 @@ Partial Public Class CLS_SELTERA
                 DiasTrabajados = mCONCEPTOS("DVIG").Total + mCONCEPTOS("DVAC").Total + mCONCEPTOS("DPEND").Total
 
                 ' For example, 3000 over 15 days gives 3000 / 15 * 30.4166 = 6083.32.
-                ImporteGravable = mCONCEPTOS("PGR1").Total / DiasTrabajados * DiasTotales
+                ImporteGravable = IIf(DiasTrabajados > 0, mCONCEPTOS("PGR1").Total / DiasTrabajados * DiasTotales, 0)
                 ' Unlike d_51_ISPT_, a captured PGR1 is still projected to a month.
                 If mCONCEPTOS("PGR1").Cap1 <> 0 Then
                     mCONCEPTOS("PGR1").Total = mCONCEPTOS("PGR1").Cap1
-                    ImporteGravable = mCONCEPTOS("PGR1").Total / DiasTrabajados * DiasTotales
+                    ImporteGravable = IIf(DiasTrabajados > 0, mCONCEPTOS("PGR1").Total / DiasTrabajados * DiasTotales, 0)
                 ElseIf mCONCEPTOS("PGR1").Cap2 <> 0 Then
                     mCONCEPTOS("PGR1").Total = mCONCEPTOS("PGR1").Cap2
-                    ImporteGravable = mCONCEPTOS("PGR1").Total / DiasTrabajados * DiasTotales
+                    ImporteGravable = IIf(DiasTrabajados > 0, mCONCEPTOS("PGR1").Total / DiasTrabajados * DiasTotales, 0)
                 ElseIf mCONCEPTOS("PGR1").Cap3 <> 0 Then
                     mCONCEPTOS("PGR1").Total = mCONCEPTOS("PGR1").Cap3
-                    ImporteGravable = mCONCEPTOS("PGR1").Total / DiasTrabajados * DiasTotales
+                    ImporteGravable = IIf(DiasTrabajados > 0, mCONCEPTOS("PGR1").Total / DiasTrabajados * DiasTotales, 0)
                 End If
 
 
