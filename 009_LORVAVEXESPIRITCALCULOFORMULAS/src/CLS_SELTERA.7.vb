@@ -25,9 +25,11 @@ Partial Public Class CLS_SELTERA : Implements I_FORMULARIO
                 mVALOR = System.Convert.ToDouble(Decimal.Truncate(CDec(mVALOR)))
                 ' Adds every concept listed in the parameters onto 49's existing total. Each
                 ' listed key must exist in mCONCEPTOS or the whole step ends in the Catch.
+                Dim mSUMA As Double = 0
                 For Each mCONCEPTO In gPARAMS02.ConceptosPrevisionSocial
-                    .Item("49").Total += .Item(mCONCEPTO).Total
+                    mSUMA += .Item(mCONCEPTO).Total
                 Next
+                .Item("49").Total += mSUMA
                 ' The exempt amount is the smaller of the total and the cap. A total of 2000
                 ' against a cap of 1507 gives 1507 exempt and 493 added to PGR1 as taxable.
                 mTOPE = IIf(.Item("49").Total <= mVALOR, .Item("49").Total, mVALOR)
@@ -155,7 +157,7 @@ Partial Public Class CLS_SELTERA : Implements I_FORMULARIO
             With mTRABAJADOR
                 With mCONCEPTOS
                     With mPERIODO
-                        MessageBox.Show("FechaInicial : " & mPERIODO.FechaInicial & _
+                        System.Diagnostics.Debug.WriteLine("FechaInicial : " & mPERIODO.FechaInicial & _
                                         "   FechaFinal : " & mPERIODO.FechaFinal)
                         Dim drsAusentismos As DataTable = mTRABAJADOR.GetAusentismos
                         Dim DiasPermisoSindical As Integer
@@ -167,7 +169,7 @@ Partial Public Class CLS_SELTERA : Implements I_FORMULARIO
 
                             DiasPermisoSindical = drsAusentismos.Select(mSeleccion).Length
                         End If
-                        MessageBox.Show("FechaInicial : " & mPERIODO.FechaInicial & "   FechaFinal : " & mPERIODO.FechaFinal & "  total: " & DiasPermisoSindical)
+                        System.Diagnostics.Debug.WriteLine("FechaInicial : " & mPERIODO.FechaInicial & "   FechaFinal : " & mPERIODO.FechaFinal & "  total: " & DiasPermisoSindical)
                         mCONCEPTOS.Item("DPE").Total = DiasPermisoSindical
                     End With
                 End With
