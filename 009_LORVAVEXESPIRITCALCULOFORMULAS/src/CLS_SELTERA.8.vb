@@ -198,10 +198,10 @@ Partial Public Class CLS_SELTERA
             mCONCEPTOS.Item("2%SN").Total = 0
             mCONCEPTOS.Item("B2%N").Total = 0
             For Each mCONCEPTO As CLS_CONCEPTO In mCONCEPTOS
-                ' The comma is appended because Conceptos2pSn is matched as a comma-separated
+                ' Commas are placed around the key because Conceptos2pSn is matched as a comma-separated
                 ' list, so every entry, including the last, must end with a comma.
-                mclave = mCONCEPTO.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, mclave) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
+                mclave = "," & mCONCEPTO.Clave.Trim & ","
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), mclave) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
                     ' With 10,000 in qualifying earnings and a rate of 0.02, 2%SN = 200 and
                     ' B2%N = 10,000.
                     mCONCEPTOS.Item("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
@@ -390,9 +390,9 @@ Partial Public Class CLS_SELTERA
                         End If
                     End If
                     mCONCEPTO.Exento = 0
-                    ' ClaseCon is compared without Trim, so only an exact "NORMAL" is taxed.
+                    ' ClaseCon is trimmed before comparing, so only "NORMAL" is taxed.
                     ' Exento is set to 0 just above, so such an earning is fully taxable.
-                    mCONCEPTO.Gravado = IIf(mCONCEPTO.ClaseCon = "NORMAL", mCONCEPTO.Total, 0)
+                    mCONCEPTO.Gravado = IIf(mCONCEPTO.ClaseCon.Trim = "NORMAL", mCONCEPTO.Total, 0)
 
                 End If
             Next
