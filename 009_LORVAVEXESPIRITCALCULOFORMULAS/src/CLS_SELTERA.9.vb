@@ -258,9 +258,11 @@ Partial Public Class CLS_SELTERA
                 c_DPTU_DIAS_PTU_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 p_31_PTU_PAGO_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
 
-                ' Here c_EXEN_EXENTOS_NOMINA_ runs with no c_PERC_PERCEPCIONES_ or
-                ' c_PGR1_PERCEPCION_GRAVADA_ call before it.
+                ' Here c_EXEN_EXENTOS_NOMINA_ runs between c_PERC_PERCEPCIONES_ and
+                ' c_PGR1_PERCEPCION_GRAVADA_, as in the other runs.
+                c_PERC_PERCEPCIONES_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 c_EXEN_EXENTOS_NOMINA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
+                c_PGR1_PERCEPCION_GRAVADA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
 
                 d_51_ISPT_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
                 d_51x_REGLAMENTO_86_PTU_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
