@@ -77,9 +77,9 @@ Partial Public Class CLS_SELTERA
             With mCONCEPTOS.Item("02")
                 If .Capturado Then
                     If .Cap1 Then
-                        ' A captured Cap1 becomes the Total unchanged and is also counted into
+                        ' A captured Cap1 is paid at the daily wage and is also counted into
                         ' DVIG. Cap2 and Cap3 are used only as amounts.
-                        .Total = .Cap1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                         mCONCEPTOS.Item("DVIG").Total += .Cap1
                     ElseIf .Cap2 Then
                         .Total = .Cap2
@@ -332,8 +332,9 @@ Partial Public Class CLS_SELTERA
                             .HorasExtraTotales += TMP_La.HorasExtraTotales
                             .ClavePeriodo = TMP_La.ClavePeriodo
                             .Semana = TMP_La.Semana
+                            .IsSemanaTrunca = .IsSemanaTrunca Or TMP_La.IsSemanaTrunca
                         End With
-                        TMP_CnceptosHrs.Add(TMP_Lb)
+                        If TMP_La.Semana <> lSemana Then TMP_CnceptosHrs.Add(TMP_Lb)
                         lSemana = TMP_La.Semana
 
                     Next
@@ -349,7 +350,7 @@ Partial Public Class CLS_SELTERA
                             .HorasExtraTriples += IIf(TMP_La.HorasExtraActuales >= 9, TMP_La.HorasExtraActuales - 9, 0)
                         End With
                         '“Actualización No 01, diciembre de 2019 al Convenio Colectivo de Trabajo Vigente.” 
-                        If Not TMP_Lb.IsSemanaTrunca Then
+                        If Not TMP_La.IsSemanaTrunca Then
                             ' Results are accumulated with += across weeks. Only 10, EX10 and 11
                             ' Totals are zeroed at the start. Cap1, Exento and the 17, 18, EX17
                             ' and EX18 values keep whatever they held before this call.
