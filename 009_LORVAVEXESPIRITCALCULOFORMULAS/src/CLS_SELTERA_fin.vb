@@ -396,9 +396,8 @@ Public Class CLS_SELTERA_fin
             Else
 
                 ' The parsed text has 01 for both day and month, so it reads the same in day-first
-                ' and month-first cultures. The year is the current calendar year, not the year of
-                ' the leave date.
-                Dim mFechaBaseLiquidacion As Date = "01/01/" & Date.Now.Year.ToString
+                ' and month-first cultures. The year is the year of the leave date.
+                Dim mFechaBaseLiquidacion As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                 ' Someone hired this year accrues from the hire date, not from January 1.
                 If mFINIQUITO.FechaIngreso > mFechaBaseLiquidacion Then
                     mFechaBaseLiquidacion = mFINIQUITO.FechaIngreso
@@ -439,7 +438,7 @@ Public Class CLS_SELTERA_fin
                 oCONCEPTOS("EX30").Total = mSMG
                 oCONCEPTOS("30").Exento = mSMG
                 oCONCEPTOS("30").Gravado = oCONCEPTOS("30").Total - oCONCEPTOS("30").Exento
-            ElseIf oCONCEPTOS("30").Total < mSMG And mSMG > 0 Then
+            ElseIf oCONCEPTOS("30").Total <= mSMG And mSMG > 0 Then
                 oCONCEPTOS("EX30").Total = oCONCEPTOS("30").Total
                 oCONCEPTOS("30").Exento = oCONCEPTOS("30").Total
                 oCONCEPTOS("30").Gravado = oCONCEPTOS("30").Total - oCONCEPTOS("30").Exento
@@ -484,8 +483,8 @@ Public Class CLS_SELTERA_fin
                     oCONCEPTO.Cap1 = mFINIQUITO.AntiguedadMonto / mSueldoIndemnizacion
                     oCONCEPTO.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then 'Indemnizacion
-                    oCONCEPTO.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    oCONCEPTO.Total = mFINIQUITO.AntiguedadMeses * 30 * mSueldoIndemnizacion
+                    oCONCEPTO.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    oCONCEPTO.Total = mFINIQUITO.IndemnizacionMeses * 30 * mSueldoIndemnizacion
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     oCONCEPTO.Cap1 = mFINIQUITO.IndeminizacionDias
                     oCONCEPTO.Total = mFINIQUITO.IndeminizacionDias * mSueldoIndemnizacion
@@ -783,7 +782,7 @@ Public Class CLS_SELTERA_fin
                     oCONCEPTO.Total = 0
                 End If
             Else
-                If mSALDOS("49Y") IsNot Nothing Then
+                If mSALDOS("64") IsNot Nothing Then
                     oCONCEPTO.Total = mSALDOS("64").Saldo
                 End If
             End If
@@ -1147,11 +1146,11 @@ Public Class CLS_SELTERA_fin
                 ayo -= 1
             End If
 
-            dtFechaIni = "23/" & mes & "/" & ayo
+            dtFechaIni = New Date(ayo, mes, 23)
 
             'Ultimo dia del corte.
             Dim dtFechaFin As Date
-            dtFechaFin = "22/" & mPERIODOxTRABAJADOR.FechaCorteFinal.Month.ToString & "/" & mPERIODOxTRABAJADOR.FechaCorteFinal.Year.ToString
+            dtFechaFin = New Date(mPERIODOxTRABAJADOR.FechaCorteFinal.Year, mPERIODOxTRABAJADOR.FechaCorteFinal.Month, 22)
 
             'Obtener fechas de ausentismos del ejercicio actual.
             Dim mDiasAusentismos As Integer
