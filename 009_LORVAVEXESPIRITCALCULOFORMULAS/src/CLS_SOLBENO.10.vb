@@ -19,8 +19,8 @@ Partial Public Class CLS_SOLBENO
                                    ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                                    ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
-        ' Any exception stops the remaining steps for this employee, shows a message and is not
-        ' rethrown. The caller then continues with partially computed concepts.
+        ' Any exception stops the remaining steps for this employee, shows a message and is
+        ' rethrown, so the caller does not take partially computed concepts as complete.
         Try
             If mTRABAJADOR.CalcularNomina = True Then
                 c_DAGU_DIAS_AGUINALDO_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
@@ -70,6 +70,7 @@ Partial Public Class CLS_SOLBENO
 
         Catch ex As Exception
             MessageBox.Show("CLS_NOMINA_BASE.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -181,6 +182,7 @@ Partial Public Class CLS_SOLBENO
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
