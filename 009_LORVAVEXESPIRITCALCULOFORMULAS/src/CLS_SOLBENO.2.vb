@@ -85,10 +85,11 @@ Partial Public Class CLS_SOLBENO
                     '' 22/09/2021. Horas Extras Fijas
                     lTIEMPOSemana.HorasExtra_fijas += lTIEMPOExtra.HorasExtra_fijas
                     '' 22/09/2021. Horas Extras Fijas
+                    lTIEMPOSemana.IsSemanaTrunca = lTIEMPOSemana.IsSemanaTrunca Or lTIEMPOExtra.IsSemanaTrunca
 
                     lTIEMPOSemana.ClavePeriodo = lTIEMPOExtra.ClavePeriodo
                     lTIEMPOSemana.Semana = lTIEMPOExtra.Semana
-                    lCONCEPTOSHrs.Add(lTIEMPOSemana)
+                    If lTIEMPOExtra.Semana <> SemanaAnt Then lCONCEPTOSHrs.Add(lTIEMPOSemana)
                     SemanaAnt = lTIEMPOExtra.Semana
 
                 Next
@@ -122,7 +123,7 @@ Partial Public Class CLS_SOLBENO
                     lTIEMPOExtra.HorasExtraDobles += IIf((lTIEMPOExtra.HorasExtraActuales >= fDoble), fDoble, lTIEMPOExtra.HorasExtraActuales)
                     lTIEMPOExtra.HorasExtraTriples += IIf((lTIEMPOExtra.HorasExtraActuales >= fDoble), (lTIEMPOExtra.HorasExtraActuales - fDoble), 0)
 
-                    If Not lTIEMPOSemana.IsSemanaTrunca Then
+                    If Not lTIEMPOExtra.IsSemanaTrunca Then
 
                         LiqExtra = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, lTIEMPOExtra.HorasExtraDobles, 0, c, AcumEx, lCONCEPTOS.Item("10").Exento_UMA)
                         lCONCEPTOS.Item("10").Cap1 += lTIEMPOExtra.HorasExtraDobles '03-02-2021
