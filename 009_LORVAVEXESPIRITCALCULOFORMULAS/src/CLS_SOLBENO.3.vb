@@ -215,7 +215,7 @@ Partial Public Class CLS_SOLBENO
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If mExentoTotal > .Item("21").Total And .Item("21").Total > 0 Then
+                    If mExentoTotal > .Item("21").Total And .Item("21").Total >= 0 Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += (.Item("21").Total - mExentoTotal)
                         .Item("21").Exento = .Item("21").Total
@@ -327,7 +327,7 @@ Partial Public Class CLS_SOLBENO
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
                     Else
-                        If mExentoTotal > .Item("21").Total And .Item("21").Total > 0 Then
+                        If .Item("21").Total > mExentoTotal Then
                             .Item("EX21").Total = mExentoTotal
                             .Item("PGR1").Total += (.Item("21").Total - mExentoTotal)
                             .Item("21").Exento = mExentoTotal
@@ -384,7 +384,7 @@ Partial Public Class CLS_SOLBENO
                     End If
 
                 Else
-                    If mExentoTotal > .Item("21").Total And .Item("21").Total > 0 Then
+                    If mExentoTotal > .Item("21").Total And .Item("21").Total >= 0 Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("21").Exento = .Item("21").Total
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
