@@ -67,7 +67,11 @@ ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_C
             ''GRABABLE
             If CONCEPTOS.Item("PGR1").Cap1 <> 0 Then
                 CONCEPTOS.Item("PGR1").Total = CONCEPTOS.Item("PGR1").Cap1
-                GrabableMens = CONCEPTOS.Item("PGR1").Total / DiasPagados * 30
+                If DiasPagados <> 0 Then
+                    GrabableMens = CONCEPTOS.Item("PGR1").Total / DiasPagados * 30
+                Else
+                    GrabableMens = 0
+                End If
             End If
 
             ' All three lookups use the final monthly base, so they must stay after the Cap1
