@@ -623,7 +623,7 @@ Siguiente:
                     ' The effective ISR rate on the monthly salary is applied to PGR3. For
                     ' example, a daily 300 over 31 days gives 9300. ISPT 930 gives a rate of 0.1,
                     ' so PGR3 5000 gives 500.
-                    n_328 = impcorto.ISPT / SuDiario
+                    If SuDiario <> 0 Then n_328 = impcorto.ISPT / SuDiario
                     elimp = mCONCEPTOS.Item("PGR3").Total * n_328
                     .Total = elimp
                 End If
