@@ -145,7 +145,7 @@ Partial Public Class CLS_SOLBENO
                 ' Each key is searched with a trailing comma, so every entry in
                 ' ConceptosPrevisionSocial, the last included, needs one. Only type P concepts
                 ' count.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, FiltroConceptos) And mCONCEPTO.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & FiltroConceptos) And mCONCEPTO.TipoConcepto.Trim = "P" Then
                     ' Adds onto the total 49 already holds; it is not cleared in this method.
                     mConceptosC.Item("49").Total += mCONCEPTO.Total
                 End If
@@ -228,7 +228,7 @@ Partial Public Class CLS_SOLBENO
             Dim mCVP As Double   '//Cesantia y vejez Patronal
             Dim mAPINF As Double  '//Aportacion infonavit
             '// Calcular Aporracion patronal IMSS
-            dr = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            dr = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODOC.FechaFinal & "'", "FECHA DESC")
             If dr.Length > 0 Then
                 ur = dr(0)
                 mCCF = ur("cfp")
@@ -345,9 +345,9 @@ Partial Public Class CLS_SOLBENO
             Dim mDiasMes As Integer = System.DateTime.DaysInMonth(Year(mPERIODOC.FechaInicial), Month(mPERIODOC.FechaInicial))
             Dim InsertaDiaDeMas As Integer = 0
             If mDiasMes = 31 And Mid(mPERIODOC.Categoria, 1, 1) = "Q" And mPERIODOC.IsMesFin = True And Mid(mTRABAJADORc.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then InsertaDiaDeMas = 1
-            ' DateDiff counts year boundaries crossed, not full years: a hire in December and a
-            ' period ending the next January give 1 + 1 = 2.
-            Dim AniosAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Only full years completed count: a hire in December and a period ending the next
+            ' January give 0 + 1 = 1.
+            Dim AniosAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' Seniority is matched as text against antiguedad; with no matching row the provision
             ' is 0.
             Dim drIntData As DataRow() = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & AniosAntiguedad & "'")
@@ -372,7 +372,7 @@ Partial Public Class CLS_SOLBENO
             Dim InsertaDiaDeMas As Integer = 0
             If mDiasMes = 31 And Mid(mPERIODOC.Categoria, 1, 1) = "Q" And mPERIODOC.IsMesFin = True And Mid(mTRABAJADORc.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then InsertaDiaDeMas = 1
 
-            Dim AniosAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim AniosAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim drIntData As DataRow() = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & AniosAntiguedad & "'")
             Dim mVacaNormal As Double
             ' Same base days and extra day as the year-end bonus, with dias_vacaciones instead.
@@ -406,7 +406,7 @@ Partial Public Class CLS_SOLBENO
             Dim mCONCEPTOSC As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim mDaPenalizaSabado As Integer = IIf(Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0)
 
-            Dim AniosAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim AniosAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim drIntData As DataRow() = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & AniosAntiguedad & "'")
             Dim mPrimaVacacionalNormal As Double
             If drIntData.Length > 0 Then
