@@ -28,7 +28,7 @@ Partial Public Class CLS_SOLBENO
                     mCONCEPTOS("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += mCONCEPTO.Total
                 End If
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                If InStr("," & gPARAMS02.ConceptosIETU.Replace(" ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") > 0 Then
                     mCONCEPTOS("BIETU").Total += mCONCEPTO.Total
                 End If
             Next
@@ -224,9 +224,8 @@ Partial Public Class CLS_SOLBENO
         Else
             mFechaAnivers = mDIA & "/" & mMES & "/" & Now.Year.ToString
         End If
-        ' The string is built as day/month/year, so parsing it depends on the current culture
-        ' reading the day first.
-        Aniversario = Convert.ToDateTime(mFechaAnivers)
+        ' The string is built as day/month/year and is parsed with that exact layout.
+        Aniversario = DateTime.ParseExact(mFechaAnivers, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         mFechaResultado = Aniversario
         RESULTADO = DateDiff(DateInterval.Day, Aniversario, Now)
         ' The anniversary date has no time part and Now does, so a result of 0 means the
@@ -243,7 +242,7 @@ Partial Public Class CLS_SOLBENO
             Else
                 mFechaAnivers = mDIA & "/" & mMES & "/" & Now.Year - 1
             End If
-            mFechaResultado = Convert.ToDateTime(mFechaAnivers)
+            mFechaResultado = DateTime.ParseExact(mFechaAnivers, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
         fnUltimoAniversario = mFechaResultado
     End Function
