@@ -405,7 +405,8 @@ Partial Public Class CLS_SOLBENO
     End Function
 
     ''' <summary>
-    ''' Captured values follow p_02A_FaltaInjust, with DIASC as the day counter.
+    ''' Paid leave, with DIASC as the day counter. c_DVIG takes these days out of the days in
+    ''' force, so they are paid here as an earning, captured or not.
     ''' </summary>
     Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc _
                         , ByVal mPERIODO As CLS_PERIODO _
@@ -417,14 +418,12 @@ Partial Public Class CLS_SOLBENO
                 If .Capturado = True Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     Else
                         .Total = 0
                     End If
-
-                    If .Total > 0 Then .Total = .Total * -1
                 Else
                     .Cap1 = mCONCEPTOS.Item("DIASC").Total
                     .Total = mCONCEPTOS.Item("DIASC").Total * mTRABAJADOR.SueldoDiario
