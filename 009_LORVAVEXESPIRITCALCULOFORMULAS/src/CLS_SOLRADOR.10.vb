@@ -13,10 +13,9 @@ Partial Public Class CLS_SOLRADOR
         Try
             Dim coleccionDeTiposIntegracion As DataRow()
             With mCONCEPTOS
-                ' DateDiff with Year counts calendar-year boundaries crossed, not completed years.
-                ' Someone hired in December whose period ends in January gets 1 + 1 = 2 after
-                ' about a month. The week arguments have no effect for the Year interval.
-                Dim mAntiguedad As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
+                ' Seniority is completed years of service plus 1, so someone hired in December
+                ' whose period ends in January gets 1.
+                Dim mAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 ' Single quotes in TipoTrabajador are doubled so the DataTable.Select filter stays
                 ' valid. antiguedad is compared as a quoted string. When no row matches, valor
                 ' stays 0 and AGUI is overwritten with 0.
@@ -40,7 +39,7 @@ Partial Public Class CLS_SOLRADOR
         Try
             Dim coleccionDeTiposIntegracion As DataRow()
             With mCONCEPTOS
-                Dim mAntiguedad As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
+                Dim mAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 coleccionDeTiposIntegracion = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & mAntiguedad & "'")
                 Dim valor As Double = 0
                 If coleccionDeTiposIntegracion.Length > 0 Then
@@ -59,7 +58,7 @@ Partial Public Class CLS_SOLRADOR
         Try
             Dim coleccionDeTiposIntegracion As DataRow()
             With mCONCEPTOS
-                Dim mAntiguedad As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
+                Dim mAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 coleccionDeTiposIntegracion = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & mAntiguedad & "'")
                 Dim valor As Double = 0
                 If coleccionDeTiposIntegracion.Length > 0 Then
@@ -347,7 +346,7 @@ Partial Public Class CLS_SOLRADOR
                         ' InStr returns a position, not a Boolean. This works because True
                         ' converts to -1, and a bitwise And of -1 with the position keeps it
                         ' nonzero. Any False operand or a zero position makes the whole test 0.
-                        If (InStr(gPARAMS02.Conceptos2pSn, s) And _
+                        If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & s) And _
                                         (.TipoConcepto.Trim = "P") And _
                                         (.Total <> 0) And _
                                         (.Totaliza) _
