@@ -110,7 +110,8 @@ Partial Public Class CLS_SOLRADOR
                         mHORAS_EXTRAS.HorasExtraTotales = mHORAS_EXTRAS.HorasExtraTotales + mTIEMPOEXTRA.HorasExtraTotales
                         mHORAS_EXTRAS.ClavePeriodo = mTIEMPOEXTRA.ClavePeriodo
                         mHORAS_EXTRAS.Semana = mTIEMPOEXTRA.Semana
-                        mTIEMPO.Add(mHORAS_EXTRAS)
+                        mHORAS_EXTRAS.IsSemanaTrunca = mHORAS_EXTRAS.IsSemanaTrunca Or mTIEMPOEXTRA.IsSemanaTrunca
+                        If mTIEMPOEXTRA.Semana <> SemTmp Then mTIEMPO.Add(mHORAS_EXTRAS)
                         SemTmp = mTIEMPOEXTRA.Semana
                     Next
 
@@ -126,7 +127,7 @@ Partial Public Class CLS_SOLRADOR
                         mTIEMPOEXTRA.HorasExtraDobles += IIf(mTIEMPOEXTRA.HorasExtraActuales >= NoExentos, NoExentos, mTIEMPOEXTRA.HorasExtraActuales)
                         mTIEMPOEXTRA.HorasExtraTriples += IIf(mTIEMPOEXTRA.HorasExtraActuales >= NoExentos, mTIEMPOEXTRA.HorasExtraActuales - NoExentos, 0)
 
-                        If Not mHORAS_EXTRAS.IsSemanaTrunca Then
+                        If Not mTIEMPOEXTRA.IsSemanaTrunca Then
                             ' Each helper returns: (0) the amount paid, (1) the exempt part, (2)
                             ' the taxable part, and (3) the exempt accumulator as the helper
                             ' computed it.
@@ -137,7 +138,7 @@ Partial Public Class CLS_SOLRADOR
                             .Item("PGR1").Total += mHRSDOBLES(2)
                             .Item("10").Exento += mHRSDOBLES(1)
                             .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
-                            AcumEx += mHRSDOBLES(3)
+                            AcumEx = Max(AcumEx, mHRSDOBLES(3))
 
                             mTRIPLES = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, mTIEMPOEXTRA.HorasExtraTriples)
                             .Item("11").Cap1 += mTIEMPOEXTRA.HorasExtraTriples
@@ -154,7 +155,7 @@ Partial Public Class CLS_SOLRADOR
                             .Item("PGR1").Total += nFestivo(2)
                             .Item("17").Exento += nFestivo(1)
                             .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
-                            AcumEx += nFestivo(3)
+                            AcumEx = Max(AcumEx, nFestivo(3))
 
                             nDescanso = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, mTIEMPOEXTRA.DescansoActuales, 0, nHrs, AcumEx)
                             .Item("18").Cap1 += mTIEMPOEXTRA.DescansoActuales
@@ -163,7 +164,7 @@ Partial Public Class CLS_SOLRADOR
                             .Item("PGR1").Total += nDescanso(2)
                             .Item("18").Exento += nDescanso(1)
                             .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
-                            AcumEx += nDescanso(3)
+                            AcumEx = Max(AcumEx, nDescanso(3))
                         End If
                     Next
 
