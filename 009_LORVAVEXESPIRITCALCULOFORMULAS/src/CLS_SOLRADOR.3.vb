@@ -149,9 +149,10 @@ Partial Public Class CLS_SOLRADOR
         'SE DEBERAN INDICAR LAS FORMULAS PARA DETERMINAR METODO PAGO, PROPORCIONAL, ANIVERSAROIO O CAPTURADA
         Try
             With mCONCEPTOS
-                ' A capture takes precedence over TipoPrimaVacacional. The whole amount goes to
+                ' A capture takes precedence over TipoPrimaVacacional unless it is "P" or "C",
+                ' which handle captures themselves. The whole amount goes to
                 ' Exento and EX21, and Gravado and EXEN are not touched on this path.
-                If .Item("21").Capturado = True Then
+                If .Item("21").Capturado = True AndAlso gPARAMS02.TipoPrimaVacacional <> "P" AndAlso gPARAMS02.TipoPrimaVacacional <> "C" Then
                     .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (mTRABAJADOR.f_pvaca / 100.0#)
                     .Item("21").Exento = .Item("21").Total
                     .Item("EX21").Total = .Item("21").Total
@@ -225,10 +226,10 @@ Partial Public Class CLS_SOLRADOR
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     Else
                         ' With no exemption left, EX21 and Exento are still set to 0.01 and
-                        ' Gravado takes the whole Total.
+                        ' Gravado takes the rest of Total.
                         .Item("EX21").Total = 0.01
                         .Item("21").Exento = 0.01
-                        .Item("21").Gravado = .Item("21").Total
+                        .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
                     ' Without annual data, the full limit applies on every call and nothing
