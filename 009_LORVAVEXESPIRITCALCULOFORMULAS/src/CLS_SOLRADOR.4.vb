@@ -696,8 +696,8 @@ Partial Public Class CLS_SOLRADOR
                 .Item("EXEN").Total += .Item("EX49").Total
                 .Item("PGR1").Total += (.Item("45").Total - .Item("EX49").Total)
 
-                .Item("49").Exento = mExento
-                .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                .Item("45").Exento = mExento
+                .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
             End With
         Catch ex As Exception
             MessageBox.Show("p_45_VALES_DESPENSA_  : " & ex.Message)
