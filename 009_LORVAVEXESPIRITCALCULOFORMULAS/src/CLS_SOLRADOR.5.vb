@@ -830,7 +830,7 @@ Partial Public Class CLS_SOLRADOR
 
                 mDiasActual = .Item("DNOM").Total + .Item("DPEND").Total
                 ' If DNOM plus DPEND is zero, this Double division gives Infinity or NaN rather
-                ' than an exception.
+                ' than an exception, so the base is taken as zero below in that case.
                 mBaseMensual = .Item("PGR1").Total / mDiasActual * mDiasProyecta
 
                 If .Item("PGR1").Cap1 <> 0 Then
@@ -842,6 +842,10 @@ Partial Public Class CLS_SOLRADOR
                 ElseIf .Item("PGR1").Cap3 <> 0 Then
                     .Item("PGR1").Total = .Item("PGR1").Cap3
                     mBaseMensual = .Item("PGR1").Total / mDiasActual * mDiasProyecta
+                End If
+
+                If mDiasActual = 0 Then
+                    mBaseMensual = 0
                 End If
 
                 Dim mTabla113 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mBaseMensual)
