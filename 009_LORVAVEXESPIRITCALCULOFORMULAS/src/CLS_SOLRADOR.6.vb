@@ -171,10 +171,11 @@ Partial Public Class CLS_SOLRADOR
                 'calculamos el impuesto sin subsidio al empleo para el sueldo base,
                 '+ su proporcion del 51:
                 lDB_ISPT_51.CalculoReglamento113_(lSB_51x)
-                ' Effective rate = tax / base. A SueldoDiario of 0 makes this a Double
-                ' division by zero, which yields NaN or Infinity rather than an exception, and
-                ' that value flows into 51C.
-                lPERCEPCIONES_MES = lDB_ISPT_51.ISPT / lSB_51x
+                ' Effective rate = tax / base. A SueldoDiario of 0 gives a base of 0, and the
+                ' rate then stays 0.
+                If lSB_51x <> 0 Then
+                    lPERCEPCIONES_MES = lDB_ISPT_51.ISPT / lSB_51x
+                End If
 
                 Dim lPGR3 As Double
                 ' A rate of 0.1 and PGR3 of 1000 give 51C = 100.
