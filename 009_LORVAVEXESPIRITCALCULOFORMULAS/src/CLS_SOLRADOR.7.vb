@@ -405,7 +405,7 @@ Partial Public Class CLS_SOLRADOR
                 If .Item("56").Total <> 0 Then
                     If .Item("66").Capturado Then
                         .Item("56").Total = .Item("56").Total + .Item("66").Cap1
-                    Else
+                    ElseIf .Item("56").Capturado Then
                         .Item("56").Total = .Item("56").Total + gPARAMS02.PolizaSeguroInfonavit
                     End If
                 Else
