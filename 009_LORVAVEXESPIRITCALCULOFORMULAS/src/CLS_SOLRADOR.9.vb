@@ -281,7 +281,7 @@ Partial Public Class CLS_SOLRADOR
 			
 			vPERIODO = mPERIODO
 			
-			MessageBox.Show("FechaInicial : " & vPERIODO.FechaInicial & "   FechaFinal : " & vPERIODO.FechaFinal)
+			System.Diagnostics.Debug.WriteLine("FechaInicial : " & vPERIODO.FechaInicial & "   FechaFinal : " & vPERIODO.FechaFinal)
 			vTABLA = vTRABAJADOR.GetAusentismos
 			If Not vTABLA Is Nothing Then
 				' Dates go into # literals as MM/dd/yyyy, and every matching 'PE' row counts as
@@ -289,7 +289,7 @@ Partial Public Class CLS_SOLRADOR
 				vSELECT = "(fecha_ausentismo>=#" & Format(vPERIODO.FechaInicial, "MM/dd/yyyy") & "#) AND (fecha_ausentismo<=#" & Format(vPERIODO.FechaFinal, "MM/dd/yyyy") & "#) AND (tipo_ausentismo IN ('PE'))"
 				vTOTAL = vTABLA.Select(vSELECT).Length
 			End If
-			MessageBox.Show("FechaInicial : " & vPERIODO.FechaInicial & "   FechaFinal : " & vPERIODO.FechaFinal & "  total: " & vTOTAL)
+			System.Diagnostics.Debug.WriteLine("FechaInicial : " & vPERIODO.FechaInicial & "   FechaFinal : " & vPERIODO.FechaFinal & "  total: " & vTOTAL)
 			vCONCEPTOS("DPE").Total = vTOTAL
 			
 		Catch ex As Exception
@@ -484,9 +484,9 @@ Partial Public Class CLS_SOLRADOR
 		Try
 			vCONCEPTOS = mCONCEPTOS
 			
-			' DateDiff by year counts year boundaries, not full years, so a hire in December with
-			' a period ending the next January gives 1 + 1 = 2.
-			vANTIGUEDAD = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
+			' Completed years of service plus one: a hire in December with a period ending the next
+			' January gives 0 + 1 = 1.
+			vANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 			vDAMONTOdbTIPOS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vANTIGUEDAD & "'")
 			' With no matching row for type and seniority, PROAG is set to 0.
 			If vDAMONTOdbTIPOS.Length > 0 Then
