@@ -81,15 +81,15 @@ Partial Public Class CLS_SOLRADOR
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
-                    ' The amount is read from concept 50 before the Capturado check. It is only
-                    ' added in the calculated branch, so a captured 01A total does not include it.
+                    ' The amount is read from concept 50 before the Capturado check. It is not
+                    ' added to the 01A total in either branch.
                     Dim pensionAlimenticia As Double = .Item("50").Cap1
                     If .Item("01A").Capturado Then
                         ' A captured Cap1 is used as the final amount, not as days.
                         .Item("01A").Total = .Item("01A").Cap1
                     Else
                         .Item("01A").Cap1 = .Item("DVIG").Total
-                        .Item("01A").Total = mTRABAJADOR.SueldoDiario * .Item("01A").Cap1 + pensionAlimenticia
+                        .Item("01A").Total = mTRABAJADOR.SueldoDiario * .Item("01A").Cap1
                     End If
                     .Item("01A").Exento = 0
                     .Item("01A").Gravado = .Item("01A").Total - .Item("01A").Exento
@@ -419,7 +419,7 @@ Partial Public Class CLS_SOLRADOR
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * (-1)
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
@@ -430,7 +430,8 @@ Partial Public Class CLS_SOLRADOR
                 Else
                     .Cap1 = mCONCEPTOS("DIASC").Total
                     ' Unlike the other day-based concepts in this region, this total is not
-                    ' multiplied by -1.
+                    ' multiplied by -1: c_DVIG takes these days out of the days in force, so they
+                    ' are paid here, captured or not.
                     .Total = mCONCEPTOS("DIASC").Total * mTRABAJADOR.SueldoDiario
                 End If
                 .Exento = 0
