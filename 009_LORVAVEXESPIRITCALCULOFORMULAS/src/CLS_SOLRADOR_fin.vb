@@ -223,10 +223,9 @@ Public Class CLS_SOLRADOR_fin
                     Dim mANIOS As Integer
                     Dim mDIAS As Double = 0
 
-                    ' Assigning the Double quotient to an Integer rounds it to the nearest
-                    ' whole number, so Truncate then leaves it unchanged. 548 days is 1.50
-                    ' years and gives 2; 547 days gives 1.
-                    mANIOS = mANIVERSARIO / 365
+                    ' The quotient is truncated to whole years before it is stored in the
+                    ' Integer. 548 days is 1.50 years and gives 1; 730 days gives 2.
+                    mANIOS = Math.Truncate(mANIVERSARIO / 365)
                     mANIOS = CInt(Decimal.Truncate(mANIOS))
 
                     ' Less than a year of service still looks up the one-year row.
@@ -363,7 +362,7 @@ Public Class CLS_SOLRADOR_fin
                         Dim mREGISTROS As DataTable
                         Dim mREGISTRO As DataRow
 
-                        mANIOS = mANIVERSARIO / 365
+                        mANIOS = Math.Truncate(mANIVERSARIO / 365)
                         mANIOS = CInt(Decimal.Truncate(mANIOS))
 
                         mANIOS = IIf(mANIOS <= 0, 1, mANIOS)
@@ -441,8 +440,8 @@ Public Class CLS_SOLRADOR_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -458,8 +457,8 @@ Public Class CLS_SOLRADOR_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * .Cap3
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * .Cap3
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * .Cap3
@@ -722,8 +721,8 @@ Public Class CLS_SOLRADOR_fin
                 mCON.Item("EXEN").Total += mCON.Item("EX49").Total
                 '   [PGR1] = R2C2 + R1C5  ( COLOCA EXCEDENTE EN PERCEPCIÓN GRAVADA )
                 mCON.Item("PGR1").Total += (mCON.Item("45").Total - mCON.Item("EX49").Total)
-                mCON.Item("49").Exento = mDesTop
-                mCON.Item("49").Gravado = mCON.Item("49").Total - mCON.Item("49").Exento
+                mCON.Item("45").Exento = mDesTop
+                mCON.Item("45").Gravado = mCON.Item("45").Total - mCON.Item("45").Exento
             End If
 
         Catch ex As Exception
@@ -751,7 +750,7 @@ Public Class CLS_SOLRADOR_fin
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS("49Y") Is Nothing Then
+                    If Not mSALDOS("64") Is Nothing Then
                         .Total = mSALDOS("64").Saldo
                     End If
                 End If
@@ -942,7 +941,7 @@ Public Class CLS_SOLRADOR_fin
                 Else
                     ' Without saldo 54, Total keeps its previous value.
                     If Not mSALDOS("54") Is Nothing Then
-                        .Total = (mSALDOS("54").Saldo + mSALDOS("54A").Saldo) + (mCON.Item("42").Total * 2) - (mFONDO_A_FAVOR)
+                        .Total = (mSALDOS("54").Saldo + If(mSALDOS("54A") Is Nothing, 0, mSALDOS("54A").Saldo)) + (mCON.Item("42").Total * 2) - (mFONDO_A_FAVOR)
                     End If
                 End If
             End With
