@@ -301,7 +301,7 @@ Partial Public Class CLS_SOLTANEX
 					With mPERIODO
 						Dim faltas As Integer
 
-						MessageBox.Show("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal)
+						System.Diagnostics.Debug.WriteLine("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal)
 
 						Dim dt As DataTable
 
@@ -320,7 +320,7 @@ Partial Public Class CLS_SOLTANEX
 							faltas = dtrows.Length
 						End If
 
-						MessageBox.Show("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal & "  total: " & faltas)
+						System.Diagnostics.Debug.WriteLine("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal & "  total: " & faltas)
 
 						mCONCEPTOS.Item("DPE").Total = faltas
 
