@@ -22,9 +22,9 @@ Partial Public Class CLS_SOLTANEX
             Concepto = mCONCEPTOS
 
             Dim Antiguedad As Integer
-            ' DateDiff by year counts calendar-year boundaries, not full years. Hired in December
-            ' with a period ending the next January gives 1 + 1 = 2.
-            Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service plus one. Hired in December with a period ending the next
+            ' January gives 0 + 1 = 1.
+            Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim dr2 As DataRow()
             dr2 = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antiguedad & "'")
@@ -278,15 +278,14 @@ Partial Public Class CLS_SOLTANEX
                 ' And is bitwise here on the InStr position. It behaves as a logical test only
                 ' because True is -1 and False is 0. The appended comma keeps key "1" from
                 ' matching the start of "10,".
-                If InStr(gPARAMS02.Conceptos2pSn, Conceptovb) And concepto.TipoConcepto.Trim = "P" And concepto.Total <> 0 And concepto.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & Conceptovb) And concepto.TipoConcepto.Trim = "P" And concepto.Total <> 0 And concepto.Totaliza Then
                     ' The rate is used as a multiplier, not divided by 100 as FactorSubcidio is.
                     mCONCEPTOS("2%SN").Total += concepto.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += concepto.Total
                 End If
-                ' This is matched without the trailing comma and for any concept type or Totaliza
-                ' flag, so BIETU also takes deductions and keys that are substrings of listed
-                ' ones.
-                If InStr(gPARAMS02.ConceptosIETU, concepto.Clave.Trim) Then mCONCEPTOS("BIETU").Total += concepto.Total
+                ' This is matched as a whole comma-delimited key and for any concept type or
+                ' Totaliza flag, so BIETU also takes listed deductions.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & concepto.Clave.Trim & ",") Then mCONCEPTOS("BIETU").Total += concepto.Total
             Next
 
         Catch ex As Exception
@@ -319,13 +318,16 @@ Partial Public Class CLS_SOLTANEX
                 With mCONCEPTOS
                     DiasAplicados = .Item("50").Total
                     Dim SueldoQuicesenal As Double
-                    ' This runs only when 01A has a manual capture. With only Cap2 set, 01A.Total
-                    ' is left unchanged and the half salary stays 0.
+                    ' This runs only when 01A has a manual capture. Cap2, like Cap3, is taken as
+                    ' the salary already in local currency.
                     If .Item("01A").Cap1 <> 0 Or .Item("01A").Cap2 <> 0 Or .Item("01A").Cap3 <> 0 Then
                         'SI TIENE LA CAPTURA MANUAL
                         If .Item("01A").Cap1 <> 0 Then
                             'SUELDO MENSUAL REAL EN DIVISAS * TIPO DE CAMBIO DEL DOLAR DE LOS PARAMETROS
                             .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                            SueldoQuicesenal = .Item("01A").Total / 2
+                        ElseIf .Item("01A").Cap2 <> 0 Then
+                            .Item("01A").Total = .Item("01A").Cap2
                             SueldoQuicesenal = .Item("01A").Total / 2
                         ElseIf .Item("01A").Cap3 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap3
