@@ -22,8 +22,8 @@ Partial Public Class CLS_SOLTANEX : Implements I_FORMULARIO
                                         ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
 
         ' Any exception stops the remaining steps for this worker. Concepts already set keep their
-        ' values, so the record can be left half calculated. The error is only shown, and the
-        ' method then returns normally.
+        ' values, so the record can be left half calculated. The error is shown and then passed
+        ' on to the caller.
         Try
 
             If mTRABAJADOR.CalcularNomina Then
@@ -253,6 +253,7 @@ Partial Public Class CLS_SOLTANEX : Implements I_FORMULARIO
             ' The message includes the method name to show which run failed. The worker and period
             ' are not in the message.
             MessageBox.Show("CLS_SOLTANEX.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -309,6 +310,7 @@ Partial Public Class CLS_SOLTANEX : Implements I_FORMULARIO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_SOLTANEX.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
