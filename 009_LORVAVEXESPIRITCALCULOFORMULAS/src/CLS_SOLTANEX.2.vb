@@ -235,9 +235,8 @@ Partial Public Class CLS_SOLTANEX : Implements I_FORMULARIO
                     ' Without "SA", or with a position that is not listed, Total keeps whatever
                     ' value it already had.
                     If mTRABAJADOR.TipoFactor.Trim = "SA" Then
-                        ' InStr returns the position of the trimmed code within the list, and any
-                        ' nonzero position counts as a match.
-                        If InStr("00203, 00204, 00205, 00402, 00403, 00404, 01306, 01307, 01308, 02812, 02813, 02814, 03101, 03102, 03103, 04510, 04511, 04512, 06002, 06003, 06004, 06301, 06302, 06303, 06602, 06614, 06905, 06906, 06907, 07607, 07608, 07609, 07706, 07707, 07708, 14201, 14202, 14203, 14801, 14802, 14803, 01865, 01864, 01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403", mTRABAJADOR.ClavePuesto.Trim) Then
+                        ' The trimmed code must equal one whole entry of the list.
+                        If InStr("," & Replace("00203, 00204, 00205, 00402, 00403, 00404, 01306, 01307, 01308, 02812, 02813, 02814, 03101, 03102, 03103, 04510, 04511, 04512, 06002, 06003, 06004, 06301, 06302, 06303, 06602, 06614, 06905, 06906, 06907, 07607, 07608, 07609, 07706, 07707, 07708, 14201, 14202, 14203, 14801, 14802, 14803, 01865, 01864, 01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403", " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") Then
                             Dim DevengadoDiario As Double = 0
 
                             ' The result is 10% of the daily wage times the days worked. For
@@ -281,7 +280,7 @@ Partial Public Class CLS_SOLTANEX : Implements I_FORMULARIO
 
                 Else
                     If mTRABAJADOR.TipoFactor.Trim = "SA" Then
-                        If InStr("00203,00204,00205,00402,00403,00404,00602,01306,01307,01308,02812,02813,02814,03101,03102,03103,04509,04510,04511,04512,06002,06003,06004,06301,06302,06303,06602,06614,06905,06906,06907,07607,07608,07609,07706,07707,07708,14201,14202,14203,14801,14802,14803,01865,01864,01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403", mTRABAJADOR.ClavePuesto.Trim) Then
+                        If InStr("," & "00203,00204,00205,00402,00403,00404,00602,01306,01307,01308,02812,02813,02814,03101,03102,03103,04509,04510,04511,04512,06002,06003,06004,06301,06302,06303,06602,06614,06905,06906,06907,07607,07608,07609,07706,07707,07708,14201,14202,14203,14801,14802,14803,01865,01864,01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403" & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") Then
                             Dim DevengadoDiario As Double = 0
 
                             ' 133 is spread over the period days and paid per day worked. With 15
@@ -339,7 +338,7 @@ Partial Public Class CLS_SOLTANEX : Implements I_FORMULARIO
                 Else
                     ' Only department "045" with one of these positions gets the computed premium.
                     If mTRABAJADOR.ClaveDepartamento.Trim = "045" Then
-                        If InStr("04509,04521", mTRABAJADOR.ClavePuesto.Trim) Then
+                        If InStr("," & "04509,04521" & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") Then
                             Dim DevengadoDiario As Double = 0
 
                             DevengadoDiario = 133 / mPERIODO.Dias
