@@ -181,8 +181,8 @@ Partial Public Class CLS_SOLTANEX
                             Exentos -= SubDescanso(1)
                             Exentos = IIf(Exentos <= 0, 0, Exentos)
                         ElseIf (.Item("10C").Total <> 0) And (IExXx3 >= 0) Then
-                            .Item("EX10").Total += IExXx3
-                            .Item("10C").Exento += IExXx3
+                            .Item("EX10").Total += 0
+                            .Item("10C").Exento += 0
                             .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             Exentos = 0
                         End If
