@@ -56,7 +56,7 @@ Partial Public Class CLS_SOLTANEX
                                 ' with 10 vacation days, 16 / 15 * 10 = 10.67.
                                 Pro = IIf(DiasFestivos > 0, 0, Pro * DiasVacacionesDisfrutadas)
                             ElseIf mTRABAJADOR.TipoFactor.Trim = "SA" Then
-                                If InStr("00203,00204,00205,00402,00403,00404,00405,00406,00410,01306,01307,01308,02812,02813,02814,03101,03102,03103,04510,04511,04512,06002,06003,06004,06301,06302,06303,06614,06905,06906,06907,07607,07608,07609,07706,07707,07708,14201,14202,14203,14204,14801,14802,14803,01865,01864,01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403", mTRABAJADOR.ClavePuesto.Trim) Then
+                                If InStr("," & "00203,00204,00205,00402,00403,00404,00405,00406,00410,01306,01307,01308,02812,02813,02814,03101,03102,03103,04510,04511,04512,06002,06003,06004,06301,06302,06303,06614,06905,06906,06907,07607,07608,07609,07706,07707,07708,14201,14202,14203,14204,14801,14802,14803,01865,01864,01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403" & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") Then
                                     ' In this branch DiasFestivos is not considered. A full 15-day
                                     ' period in a 15-day pay period pays the whole 148.5.
                                     Pro = 148.5 / mPERIODO.Dias
@@ -180,34 +180,34 @@ Partial Public Class CLS_SOLTANEX
                             Sdo += mCONCEPTOS.Item("DPEND").Total
                             Sdo = IIf(Sdo < 0, 0, Sdo)
 
-                            ' A comma is appended so the key must be followed by a comma inside
-                            ' the list string.
-                            Dim xPuestos As String = mTRABAJADOR.ClavePuesto.Trim & ","
+                            ' Commas are placed on both sides so the key must be a whole entry
+                            ' inside the list string.
+                            Dim xPuestos As String = "," & mTRABAJADOR.ClavePuesto.Trim & ","
                             ' Each list match overwrites Prov, and the lists are checked in this
                             ' order, so the last matching list sets the rate. A key found in both
                             ' a 250 and a 750 list is paid at 750.
-                            If InStr("00205,20207,00602,04509,00207,01308,01403,", xPuestos.Trim) Then
+                            If InStr("," & "00205,20207,00602,04509,00207,01308,01403,", xPuestos.Trim) Then
                                 Prov = 250 / mPERIODO.Dias
                                 Prov = Prov * Sdo
                             End If
 
 
-                            If InStr("01308,02814,06907,07609,07708,00205,00404,03103,04512,06004,06303,14203,14208,14803,01866,018611,2012,", xPuestos.Trim) Then
+                            If InStr("," & "01308,02814,06907,07609,07708,00205,00404,03103,04512,06004,06303,14203,14208,14803,01866,018611,2012,", xPuestos.Trim) Then
                                 Prov = 250 / mPERIODO.Dias
                                 Prov = Prov * Sdo
                             End If
 
-                            If InStr("00204,20206,00604,02211,10101,01307,01402,", xPuestos.Trim) Then
+                            If InStr("," & "00204,20206,00604,02211,10101,01307,01402,", xPuestos.Trim) Then
                                 Prov = 500 / mPERIODO.Dias
                                 Prov = Prov * Sdo
                             End If
 
-                            If InStr("01307,02813,02212,06906,07608,07707,00204,00403,03102,04511,06003,06302,14202,14207,14802,01867,018610,10105,", xPuestos.Trim) Then
+                            If InStr("," & "01307,02813,02212,06906,07608,07707,00204,00403,03102,04511,06003,06302,14202,14207,14802,01867,018610,10105,", xPuestos.Trim) Then
                                 Prov = 500 / mPERIODO.Dias
                                 Prov = Prov * Sdo
                             End If
 
-                            If InStr("2005,00213,20203,00206,00203,14314,01306,02812,06905,07607,07706,00203,00402,00406,00411,03101,04510,06002,06301,14201,14801,14204,01868,01869,06641,2010,01501,01502,01503,04701,19803,06701,06702,018614,018615,018616,018617,01501,01502,01503,01505,01506,01306,01401,", xPuestos.Trim) Then
+                            If InStr("," & "2005,00213,20203,00206,00203,14314,01306,02812,06905,07607,07706,00203,00402,00406,00411,03101,04510,06002,06301,14201,14801,14204,01868,01869,06641,2010,01501,01502,01503,04701,19803,06701,06702,018614,018615,018616,018617,01501,01502,01503,01505,01506,01306,01401,", xPuestos.Trim) Then
                                 Prov = 750 / mPERIODO.Dias
                                 Prov = Prov * Sdo
                             End If
