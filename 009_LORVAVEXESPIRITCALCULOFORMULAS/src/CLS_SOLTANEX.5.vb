@@ -20,7 +20,7 @@ Partial Public Class CLS_SOLTANEX
             ' A captured Cap1 is days. For example, 5 days × 300 daily wage = 1500. DVAC
             ' mirrors those days so later concepts can read them.
             If miCONCEPTOS.Item("20").Capturado = True Then
-                If miCONCEPTOS.Item("20").Cap1 = 0 Then
+                If miCONCEPTOS.Item("20").Cap1 = 0 And miCONCEPTOS.Item("20").Cap2 = 0 Then
                     miCONCEPTOS.Item("20").Total = 0
 
                     miCONCEPTOS.Item("DVAC").Cap1 = 0
@@ -197,7 +197,7 @@ Partial Public Class CLS_SOLTANEX
             Dim miCONCEPTOSANUALES = mCONCEPTOSANUALES
 
             If miCONCEPTOS.Item("21").Capturado = True Then
-                If miCONCEPTOS.Item("21").Cap1 = 0 Then
+                If miCONCEPTOS.Item("21").Cap1 = 0 And miCONCEPTOS.Item("21").Cap2 = 0 And miCONCEPTOS.Item("21").Cap3 = 0 Then
                     miCONCEPTOS.Item("21").Total = 0
                 ElseIf miCONCEPTOS.Item("21").Cap1 <> 0 Then
                     ' A captured Cap1 is days. For example, 6 days × 300 daily wage × 25 / 100
@@ -205,7 +205,7 @@ Partial Public Class CLS_SOLTANEX
                     miCONCEPTOS.Item("21").Total = (miCONCEPTOS.Item("21").Cap1 * miTRABAJADOR.SueldoDiario) * (miTRABAJADOR.f_pvaca / 100)
 
                 ElseIf miCONCEPTOS.Item("21").Cap2 <> 0 Then
-                    miCONCEPTOS.Item("21").Total = (miCONCEPTOS.Item("21").Cap1 * miTRABAJADOR.SueldoDiario) * (miCONCEPTOS.Item("21").Cap2 / 100)
+                    miCONCEPTOS.Item("21").Total = (miCONCEPTOS.Item("20").Total + miCONCEPTOS.Item("20A").Total) * (miCONCEPTOS.Item("21").Cap2 / 100)
 
                 Else
                     miCONCEPTOS.Item("21").Total = miCONCEPTOS.Item("21").Cap3
@@ -364,7 +364,7 @@ Partial Public Class CLS_SOLTANEX
                 End If
 
             Else
-                If UMA > miCONCEPTOS.Item("21").Total And miCONCEPTOS.Item("21").Total > 0 Then
+                If miCONCEPTOS.Item("21").Total > UMA And miCONCEPTOS.Item("21").Total > 0 Then
                     miCONCEPTOS.Item("EX21").Total = UMA
                     miCONCEPTOS.Item("21").Exento = UMA
                     miCONCEPTOS.Item("21").Gravado = miCONCEPTOS.Item("21").Total - miCONCEPTOS.Item("21").Exento
@@ -491,7 +491,7 @@ Partial Public Class CLS_SOLTANEX
                         miCONCEPTOS.Item("21").Gravado = miCONCEPTOS.Item("21").Total - miCONCEPTOS.Item("21").Exento
                     End If
                 Else
-                    If UMA > miCONCEPTOS.Item("21").Total And miCONCEPTOS.Item("21").Total > 0 Then
+                    If miCONCEPTOS.Item("21").Total > UMA And miCONCEPTOS.Item("21").Total > 0 Then
                         miCONCEPTOS.Item("EX21").Total = UMA
                         miCONCEPTOS.Item("PGR1").Total += (miCONCEPTOS.Item("21").Total - UMA)
                         miCONCEPTOS.Item("21").Exento = UMA
@@ -549,7 +549,7 @@ Partial Public Class CLS_SOLTANEX
                     miCONCEPTOS.Item("21").Gravado = miCONCEPTOS.Item("21").Total - miCONCEPTOS.Item("21").Exento
                 End If
             Else
-                If UMA > miCONCEPTOS.Item("21").Total And miCONCEPTOS.Item("21").Total > 0 Then
+                If miCONCEPTOS.Item("21").Total > UMA And miCONCEPTOS.Item("21").Total > 0 Then
                     miCONCEPTOS.Item("EX21").Total = UMA
                     miCONCEPTOS.Item("21").Exento = UMA
                     miCONCEPTOS.Item("21").Gravado = miCONCEPTOS.Item("21").Total - miCONCEPTOS.Item("21").Exento
