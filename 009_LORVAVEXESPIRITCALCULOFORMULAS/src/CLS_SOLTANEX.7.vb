@@ -331,10 +331,9 @@ Partial Public Class CLS_SOLTANEX
                                     wDU = wDU - 3
                                 End If
 
-                                ' InStr matches any substring of the list, not a whole code. An
-                                ' empty TipoFactor also matches, because InStr returns 1 for an
-                                ' empty search string.
-                                If InStr("CB,CC,CD,CE,SA", mTRABAJADOR.TipoFactor.Trim) <> 0 Then
+                                ' TipoFactor must equal one of the listed codes as a whole; a
+                                ' blank or partial code falls to the other rule.
+                                If Array.IndexOf(New String() {"CB", "CC", "CD", "CE", "SA"}, mTRABAJADOR.TipoFactor.Trim) >= 0 Then
                                     If wTP.Trim = "EG" Then
                                         ' In this factor group EG pays 40% and 60% of
                                         ' SueldoDiario; for example 500 * 4 days gives 800 to 46A
