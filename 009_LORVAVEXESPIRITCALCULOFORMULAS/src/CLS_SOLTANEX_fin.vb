@@ -290,7 +290,7 @@ Public Class CLS_SOLTANEX_fin : Inherits CLS_SOLTANEX
                             .Item("21").Cap2 = mT.f_pvaca
 
                         ElseIf .Item("21").Cap2 <> 0 Then
-                            .Item("21").Total = .Item("21").Cap1 * mT.SueldoDiario * (.Item("21").Cap2 / 100)
+                            .Item("21").Total = DiasProp * mT.SueldoDiario * (.Item("21").Cap2 / 100)
 
                         ElseIf .Item("21").Cap3 <> 0 Then
                             .Item("21").Total = .Item("21").Cap3
@@ -424,7 +424,7 @@ Public Class CLS_SOLTANEX_fin : Inherits CLS_SOLTANEX
                     ElseIf .Item("21").Cap1 <> 0 Then
                         .Item("21").Total = .Item("21").Cap1 * mT.SueldoDiario * (mT.f_pvaca / 100) : .Item("21").Cap2 = mT.f_pvaca
                     ElseIf .Item("21").Cap2 <> 0 Then
-                        .Item("21").Total = .Item("21").Cap1 * mT.SueldoDiario * (.Item("21").Cap2 / 100)
+                        .Item("21").Total = (.Item("20").Total + .Item("20A").Total) * (.Item("21").Cap2 / 100)
                     End If
 
                     Dim EXE As Double = IIf(.Item("21").Exento_UMA, gPARAMS02.UMA_Diario * 15, gPARAMS02.SalarioMinimoDf * 15)
@@ -508,7 +508,7 @@ Public Class CLS_SOLTANEX_fin : Inherits CLS_SOLTANEX
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If RemanenteExento > .Item("21").Total And .Item("21").Total > 0 Then
+                    If .Item("21").Total > RemanenteExento Then
                         .Item("EX21").Total = RemanenteExento
                         .Item("21").Exento = RemanenteExento
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
@@ -554,7 +554,7 @@ Public Class CLS_SOLTANEX_fin : Inherits CLS_SOLTANEX
                 Else
                     If Not mFINIQUITO.ClaveFiniquito.Trim = "EXTRA" Then
 
-                        Dim UltimoAniversario As Date = "01/01/" & DateTime.Now.Year.ToString
+                        Dim UltimoAniversario As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                         If mFINIQUITO.FechaIngreso >= UltimoAniversario Then UltimoAniversario = mFINIQUITO.FechaIngreso
 
                         Dim diasAusentismos As Integer = 0
@@ -647,8 +647,8 @@ Public Class CLS_SOLTANEX_fin : Inherits CLS_SOLTANEX
                         .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        .Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                        .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        .Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -663,8 +663,8 @@ Public Class CLS_SOLTANEX_fin : Inherits CLS_SOLTANEX
                         .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        .Total = (mFINIQUITO.AntiguedadMeses * 30) * .Cap3
+                        .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        .Total = (mFINIQUITO.IndemnizacionMeses * 30) * .Cap3
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = mFINIQUITO.IndeminizacionDias * .Cap3
@@ -1013,7 +1013,7 @@ Public Class CLS_SOLTANEX_fin : Inherits CLS_SOLTANEX
                             If ValeMes - Convert.ToDouble(Decimal.Truncate(ValeMes)) > 0.5 Then ValeMes = Decimal.Truncate(ValeMes) + 1 Else ValeMes = Decimal.Truncate(ValeMes)
 
 
-                            If .Item("45").Capturado = True Or Not .Item("45").Cap1 = 0 Or .Item("45").Cap1 = 0 Then
+                            If .Item("45").Capturado = True Or Not .Item("45").Cap1 = 0 Then
                                 ' The paid amount is Cap1. The exempt part is limited to the
                                 ' prorated cap and the excess is taxable. The same exemption is
                                 ' written onto 49 and EX49.
@@ -1078,7 +1078,7 @@ Public Class CLS_SOLTANEX_fin : Inherits CLS_SOLTANEX
                         .Total = 0
                     End If
 
-                ElseIf mSALDOS.Item("49Y") IsNot Nothing Then
+                ElseIf mSALDOS.Item("64") IsNot Nothing Then
                     .Total = mSALDOS.Item("64").Saldo
 
                 End If
