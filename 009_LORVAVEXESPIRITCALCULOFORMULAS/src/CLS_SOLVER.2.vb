@@ -451,7 +451,7 @@ Partial Public Class CLS_SOLVER
                     collConceptos("21").Gravado = collConceptos("21").Total - collConceptos("21").Exento
                 End If
             Else
-                If SMG > collConceptos("21").Total And collConceptos("21").Total > 0 Then
+                If collConceptos("21").Total > SMG Then
                     collConceptos("EX21").Total = SMG
                     collConceptos("PGR1").Total += collConceptos("21").Total - SMG
                     collConceptos("21").Exento = SMG
@@ -490,12 +490,12 @@ Partial Public Class CLS_SOLVER
             ' is used.
             FechaAnterior = IIf(Trabajador.FechaIngreso = Date.MinValue, Trabajador.FechaAlta, Trabajador.FechaIngreso)
 
-            ' The anniversary is built as a day/month/year text and compared with dates, so it
-            ' is parsed in the current culture and only works where the day comes first. It
-            ' uses the current calendar year, not the period's year. A start date on February
-            ' 29 gives no valid date in other years, so the conversion throws and ends in the
-            ' message box below.
-            If FechaAnterior < Periodo.FechaInicial And Periodo.FechaInicial <= (CStr(FechaAnterior.Day) & "/" & CStr(FechaAnterior.Month) & "/" & CStr(Date.Now.Year)) And Periodo.FechaFinal >= (CStr(FechaAnterior.Day) & "/" & CStr(FechaAnterior.Month) & "/" & CStr(Date.Now.Year)) Then
+            ' The anniversary is taken in the year of the period end, or in the year of the
+            ' period start when the period crosses into a new year. A start date on February
+            ' 29 falls on February 28 in other years.
+            Dim Aniversario As Date = FechaAnterior.AddYears(Periodo.FechaFinal.Year - FechaAnterior.Year)
+            If Aniversario > Periodo.FechaFinal Then Aniversario = FechaAnterior.AddYears(Periodo.FechaInicial.Year - FechaAnterior.Year)
+            If FechaAnterior < Periodo.FechaInicial And Periodo.FechaInicial <= Aniversario And Periodo.FechaFinal >= Aniversario Then
                 ' Counting only up to two months before the period start keeps the year now
                 ' being completed from counting twice. If the period opens exactly on the
                 ' anniversary, the full count would truncate to N and the +1 would give N+1.
@@ -537,7 +537,7 @@ Partial Public Class CLS_SOLVER
                         collConceptos("21").Gravado = collConceptos("21").Total - collConceptos("21").Exento
                     End If
                 Else
-                    If SMG > collConceptos("21").Total And collConceptos("21").Total > 0 Then
+                    If collConceptos("21").Total > SMG Then
                         collConceptos("EX21").Total = SMG
                         collConceptos("PGR1").Total += collConceptos("21").Total - SMG
                         collConceptos("21").Exento = SMG
