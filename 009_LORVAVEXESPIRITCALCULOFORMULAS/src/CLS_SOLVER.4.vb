@@ -64,8 +64,8 @@ Partial Public Class CLS_SOLVER
                         ' or the amounts are counted twice.
                         .Item("EXEN").Total += (.Item("EX49").Total)
                         .Item("PGR1").Total += (.Item("45").Total - .Item("EX49").Total)
-                        .Item("49").Exento = LIMITE_EXENCION_MENSUAL
-                        .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                        .Item("45").Exento = LIMITE_EXENCION_MENSUAL
+                        .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
 
                     End With
                 End With
@@ -607,7 +607,6 @@ Partial Public Class CLS_SOLVER
                         If .Item("52").Capturado Then
                             If .Item("52").Cap1 <> 0 Then
                                 .Item("52").Total = .Item("52").Cap1
-                                .Item("DVIG").Total += .Item("52").Cap1
                             ElseIf .Item("52").Cap2 <> 0 Then
                                 .Item("52").Total = .Item("52").Cap2
                             ElseIf .Item("52").Cap3 <> 0 Then
