@@ -547,7 +547,7 @@ Partial Public Class CLS_SOLVER
 
             ' cuotas IMSS de INFONAVIT
             If mTRABAJADOR.SueldoIntegrado >= uma25 Then
-                cuotaEntEnfMatPatronEspecie = (tSalarioMinimo * PorEntPatInvVidCeSantPat) * (oPeriodo.Dias - (Incapacidad + Faltas)) * (primaInfonavit / 100)
+                cuotaEntEnfMatPatronEspecie = uma25 * (oPeriodo.Dias - (Incapacidad + Faltas)) * (primaInfonavit / 100)
             Else
                 cuotaEntEnfMatPatronEspecie = mTRABAJADOR.SueldoIntegrado * (oPeriodo.Dias - (Incapacidad + Faltas)) * (primaInfonavit / 100)
             End If
@@ -555,7 +555,7 @@ Partial Public Class CLS_SOLVER
 
             'CUOTAS CESANTIA
             If mTRABAJADOR.SueldoIntegrado >= uma25 Then
-                dCotizaVejez = (tSalarioMinimo * PorEntPatInvVidCeSantPat) * (oPeriodo.Dias - (Incapacidad + Faltas)) * (cvp / 100)
+                dCotizaVejez = uma25 * (oPeriodo.Dias - (Incapacidad + Faltas)) * (cvp / 100)
                 sdDiasPeriodoCotiza = oConceptos.Item("DVIG").Total + oConceptos.Item("DVAC").Total + oConceptos.Item("DPEND").Total
                 TopeLimite = dAportacionPrestamoInfonavit / 100
             Else
