@@ -137,6 +137,7 @@ Partial Public Class CLS_SOLVER
             ' are not undone here. MessageBox.Show opens a modal dialog, so processing waits until
             ' the user closes it.
             MessageBox.Show("CLS_SOLVER.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -181,6 +182,7 @@ Partial Public Class CLS_SOLVER
 
         Catch ex As Exception
             MessageBox.Show("CLS_SOLVER.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
 
