@@ -309,7 +309,7 @@ Partial Public Class CLS_SOLVER
         Try
 
             If mCONCEPTOS.Item("62").Cap1 <> 0 Then
-                mCONCEPTOS.Item("62").Total = mCONCEPTOS.Item("63").Cap1
+                mCONCEPTOS.Item("62").Total = mCONCEPTOS.Item("62").Cap1
             Else
                 mCONCEPTOS.Item("62").Total = 0
             End If
