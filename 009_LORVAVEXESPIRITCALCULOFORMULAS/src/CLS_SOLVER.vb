@@ -51,7 +51,7 @@ Partial Public Class CLS_SOLVER
             With mCONCEPTOS.Item("02")
                 If .Capturado Then  'CAPTURADO
                     If .Cap1 Then
-                        .Total = .Cap1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                         ' A captured day count is still added to DVIG, as it is in the computed
                         ' case.
                         mCONCEPTOS.Item("DVIG").Total += .Cap1
@@ -351,7 +351,7 @@ Partial Public Class CLS_SOLVER
                             MontoActual = mCONCEPTOS.Item("11").Cap1
                         End If
                         LimiteTriples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, MontoActual)
-                        mCONCEPTOS.Item("11").Cap1 += MontoActual
+                        mCONCEPTOS.Item("11").Cap1 = MontoActual
                         mCONCEPTOS.Item("11").Total += LimiteTriples(0)
                         mCONCEPTOS.Item("PGR1").Total += LimiteTriples(2)
                         mCONCEPTOS.Item("11").Exento = 0
@@ -373,8 +373,8 @@ Partial Public Class CLS_SOLVER
                         If mCONCEPTOS.Item("11").Cap1 Then
                             MontoActual = mCONCEPTOS.Item("11").Cap1
                             LimiteTriples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, MontoActual)
-                            ' Cap1 receives the captured hours again on top of its current value.
-                            mCONCEPTOS.Item("11").Cap1 += MontoActual
+                            ' Cap1 keeps the captured hours.
+                            mCONCEPTOS.Item("11").Cap1 = MontoActual
                             mCONCEPTOS.Item("11").Total += LimiteTriples(0)
                             mCONCEPTOS.Item("PGR1").Total += LimiteTriples(2)
                             mCONCEPTOS.Item("11").Exento = 0
