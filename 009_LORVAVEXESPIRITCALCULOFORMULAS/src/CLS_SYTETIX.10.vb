@@ -40,10 +40,11 @@ Partial Public Class CLS_SYTETIX
             End If
 
         Catch ex As Exception
-            ' The error is only shown and not rethrown, so the caller goes on. Concepts already
+            ' The error is shown and then rethrown, so the caller does not go on. Concepts already
             ' set in mCONCEPTOS by earlier steps stay, and the later steps are skipped for this
             ' worker.
             MessageBox.Show("ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -80,6 +81,7 @@ Partial Public Class CLS_SYTETIX
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
 
     End Sub
