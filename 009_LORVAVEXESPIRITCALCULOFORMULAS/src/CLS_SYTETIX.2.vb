@@ -226,7 +226,7 @@ Partial Public Class CLS_SYTETIX : Implements I_FORMULARIO
                     mCONCEPTOS("EX30").Total = ANUAL_30
                     mCONCEPTOS("30").Exento = ANUAL_30
                     mCONCEPTOS("30").Gravado = mCONCEPTOS("30").Total - mCONCEPTOS("30").Exento
-                ElseIf mCONCEPTOS("30").Total < ANUAL_30 And ANUAL_30 > 0 Then
+                ElseIf mCONCEPTOS("30").Total <= ANUAL_30 And ANUAL_30 > 0 Then
                     mCONCEPTOS("EX30").Total = mCONCEPTOS("30").Total
                     mCONCEPTOS("30").Exento = mCONCEPTOS("30").Total
                     mCONCEPTOS("30").Gravado = mCONCEPTOS("30").Total - mCONCEPTOS("30").Exento
@@ -344,12 +344,12 @@ Partial Public Class CLS_SYTETIX : Implements I_FORMULARIO
                     ' The sources are tried in this order and the first nonzero one wins. If none
                     ' is set, Total is left unchanged. No exempt/taxable split is made here.
                     If mFINIQUITO.AntiguedadMonto <> 0 Then
-                        .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
+                        .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                         ' Months count as 30 days each.
-                        .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        .Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                        .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        .Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
