@@ -341,10 +341,10 @@ Partial Public Class CLS_SYTETIX
 						If .Item("43").Capturado Then
 							Monto = .Item("43").Cap1
 						Else
-							If InStr(gPARAMS02.Trab_p_punt, mTRABAJADOR.Clave.Trim) Then
+							If InStr(gPARAMS02.Trab_p_punt, "," + mTRABAJADOR.Clave.Trim + ",") Then
 								Exit Function
 							End If
-							If InStr(gPARAMS02.Trab_p_asis, mTRABAJADOR.Clave.Trim) Then
+							If InStr(gPARAMS02.Trab_p_asis, "," + mTRABAJADOR.Clave.Trim + ",") Then
 								Exit Function
 							End If
 							If InStr(gPARAMS02.NoPagaFondoDepto, "," + mTRABAJADOR.ClaveDepartamento.Trim + ",") Then
