@@ -165,7 +165,7 @@ Partial Public Class CLS_SYTETIX
             If (mPeriodo.IsMesFin = True) And (mConcepts("51A").Total < 0) Then
                 ' At month end a negative 51A is rescaled by accumulated plus current days over
                 ' Dyp. Example: -300 with 10 + 10 days and Dyp 30 becomes -200.
-                mConcepts("51A").Total = (mConcepts("51A").Total / Dyp) * (mCONCEPTOS_MANUALES("DVIG").AcumuladoMensual + DiasIspt)
+                mConcepts("51A").Total = (mConcepts("51A").Total / Dyp) * (DiasIsptAcum + DiasIspt)
             End If
 
             'Deja saber si el trabajador fue finiquitado en periodo mensual. 2011
@@ -793,9 +793,9 @@ Partial Public Class CLS_SYTETIX
                 Dim cvst As Integer
                 Dim ivst As Integer
 
-                ' The row is chosen by the machine clock, not the period dates. With no matching
+                ' The row is chosen by the period's final date. With no matching
                 ' row every rate stays 0, so 52 and 52A come out 0.
-                strSQL = "FECHA<='" & Now & "'"
+                strSQL = "FECHA<='" & mPERIODO.FechaFinal & "'"
 
                 dRow = dbPORCIMSS.Select(strSQL, "FECHA DESC")
 
