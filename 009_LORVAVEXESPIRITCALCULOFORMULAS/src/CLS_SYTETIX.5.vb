@@ -124,7 +124,7 @@ Partial Public Class CLS_SYTETIX
                     ' 1,300.
                     .Item("54C").Total = .Item("42").Total
 
-                    If Not mANUALES.Item("54") Is Nothing Then
+                    If Not mANUALES.Item("54C") Is Nothing Then
                         .Item("54C").Saldo = mANUALES.Item("54C").AcumuladoAnual + .Item("54C").Total
                     Else
                         .Item("54C").Saldo = .Item("54C").Total
