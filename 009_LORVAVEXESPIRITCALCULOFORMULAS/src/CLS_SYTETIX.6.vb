@@ -648,10 +648,12 @@ Partial Public Class CLS_SYTETIX
 
                 Else
                     Dim logROWS() As DataRow
-                    ' This filter has neither a date range nor a tipo condition, so every 'T' row
-                    ' of the worker counts. The general and maternity counts are limited to the
-                    ' disability dates.
-                    logROWS = gdtINCAPACIDADES.Select("CLAVE_TRABAJADOR='" & mTRABAJADOR.Clave & "' and clasificacion='T'")
+                    ' This filter has no tipo condition, so every 'T' row of the worker within the
+                    ' disability dates counts. Like the general and maternity counts, it is limited
+                    ' to the disability dates.
+                    logROWS = gdtINCAPACIDADES.Select("CLAVE_TRABAJADOR='" & mTRABAJADOR.Clave & "' and clasificacion='T'" & _
+                                    " and (fecha>='" & Format(gPARAMS02.FechaIncapacidadInicial, "dd/MM/yyyy") & "'" & _
+                                    " and fecha<='" & Format(gPARAMS02.FechaIncapacidadFinal, "dd/MM/yyyy") & "')")
                     If Not logROWS Is Nothing Then logINCAPACIDADES = logROWS.Length
                     .Total = logINCAPACIDADES
                 End If
