@@ -362,7 +362,7 @@ Partial Public Class CLS_SYTETIX
                         .Total = 0
                     End If
                 Else
-                    Dim vgAnios As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    Dim vgAnios As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim vRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vgAnios & "'")
                     Dim vRow As DataRow
                     Dim vgDiasVac As Double
