@@ -104,12 +104,12 @@ Partial Public Class CLS_SYTETIX
             ' Reset before summing, so running the formula again does not add the amount twice.
             mCONCEPTOS("2%SN").Total = 0
             For Each CPto In mCONCEPTOS
-                Cve = CPto.Clave.Trim & ","
+                Cve = "," & CPto.Clave.Trim & ","
                 ' InStr returns a position, and the Boolean terms convert to -1 under And, so any
                 ' match is non-zero. Conceptos2pSn must list keys each followed by a comma,
                 ' including the last one. The rate is applied as a fraction, not divided by 100:
                 ' 1000 × 0.02 = 20.
-                If InStr(gPARAMS02.Conceptos2pSn, Cve) And CPto.TipoConcepto.Trim = "P" And CPto.Total <> 0 And CPto.Totaliza = True Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), Cve) And CPto.TipoConcepto.Trim = "P" And CPto.Total <> 0 And CPto.Totaliza = True Then
                     mCONCEPTOS("2%SN").Total += CPto.Total * gPARAMS02._2PorcientoSobreNomina
                 End If
             Next
@@ -127,6 +127,7 @@ Partial Public Class CLS_SYTETIX
             ' Any type other than tarjeta or cheque, including an unknown one, clears TOTA.
             If UCase(mTRABAJADOR.TipoPago.Trim) = "TARJETA" Or (UCase(mTRABAJADOR.TipoPago.Trim) = "CHEQUE") Then
                 mCONCEPTOS("CHEQ").Total = 0
+                mCONCEPTOS("TARJ").Total = 0
             Else
                 mCONCEPTOS("TOTA").Total = 0
             End If
@@ -189,8 +190,14 @@ Partial Public Class CLS_SYTETIX
             CMD.CommandText = "sp_CAL_Get_No_Prima_"
             CMD.Parameters.Add("@clave_trabajador", clave_trabajador)
             Dim DR As New SqlDataAdapter(CMD)
-            DR.Fill(TABLA)
-            SQLcnn.Close()
+            Try
+                DR.Fill(TABLA)
+            Finally
+                SQLcnn.Close()
+                DR.Dispose()
+                CMD.Dispose()
+                SQLcnn.Dispose()
+            End Try
 
             If TABLA.Rows.Count > 0 Then
 
@@ -229,8 +236,14 @@ Partial Public Class CLS_SYTETIX
             CMD.CommandText = "sp_CAL_Get_No_Prima_"
             CMD.Parameters.Add("@clave_trabajador", clave_trabajador)
             Dim DR As New SqlDataAdapter(CMD)
-            DR.Fill(TABLA)
-            SQLcnn.Close()
+            Try
+                DR.Fill(TABLA)
+            Finally
+                SQLcnn.Close()
+                DR.Dispose()
+                CMD.Dispose()
+                SQLcnn.Dispose()
+            End Try
             If TABLA.Rows.Count > 0 Then
 
                 'MONTO 2
