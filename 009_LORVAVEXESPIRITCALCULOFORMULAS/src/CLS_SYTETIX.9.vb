@@ -413,7 +413,7 @@ Partial Public Class CLS_SYTETIX
                         '20170222_Cambio_Gravado_50
                         mSUNE_SIN_IMPUESTO = mR2
 
-                        mSUNE_SIN_IMPUESTO = IIf(mSUNE_SIN_IMPUESTO > 0, 0, mSUNE_SIN_IMPUESTO)
+                        mSUNE_SIN_IMPUESTO = IIf(mSUNE_SIN_IMPUESTO < 0, 0, mSUNE_SIN_IMPUESTO)
 
                         mCONCEPTOS("50").Total = mSUNE_SIN_IMPUESTO
                         mCONCEPTOS("50").Gravado = mSUNE_SIN_IMPUESTO
@@ -513,9 +513,9 @@ Partial Public Class CLS_SYTETIX
             End If
 
         Catch ex As Exception
-            ' Any exception is shown in a message box and the method returns normally.
-            ' Concepts set before the failure keep their values.
+            ' Any exception is shown in a message box and then passed on to the caller.
             System.Windows.Forms.MessageBox.Show("CLS_SYTETIX.ProcesarCalculo : " + ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -560,8 +560,9 @@ Partial Public Class CLS_SYTETIX
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' Errors are shown and swallowed, and concepts keep whatever was already written.
+            ' Errors are shown and then passed on to the caller.
             System.Windows.Forms.MessageBox.Show("ProcesarCalculoAguinaldo : " + ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -597,6 +598,7 @@ Partial Public Class CLS_SYTETIX
             End If
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("CLS_GARDAZO.ProcesarCalculoFondoAhorro : " + ex.Message)
+            Throw
         End Try
     End Sub
 End Class
