@@ -563,16 +563,18 @@ Partial Public Class CLS_SYTETIX : Implements I_FORMULARIO
                     _Montos(1) = _Montos(0) 'exento
                 Else
 
-                    ' Half of the amount is exempt while that half fits under the cap. Past
-                    ' the cap, the exempt part is the cap and the rest is taxable. With a
+                    ' Half of the amount is exempt while that half, plus the exempt amount
+                    ' already counted in MontoAnterior, fits under the cap. Past the cap, only
+                    ' the room left under the cap is exempt and the rest is taxable. With a
                     ' daily wage of 400 and 6 hours, the amount is 400 / 8 * 2 * 6 = 600. Half
-                    ' is 300, which is within a cap of 1000, so 300 is exempt and 300 taxable.
-                    If _Montos(0) / 2 <= ExentoCalculo Then
+                    ' is 300, which with MontoAnterior 0 is within a cap of 1000, so 300 is
+                    ' exempt and 300 taxable.
+                    If _Montos(0) / 2 + MontoAnterior <= ExentoCalculo Then
                         _Montos(1) = _Montos(0) / 2
                         _Montos(2) = _Montos(0) / 2
                     Else
-                        _Montos(1) = ExentoCalculo
-                        _Montos(2) = _Montos(0) - ExentoCalculo
+                        _Montos(1) = ExentoCalculo - MontoAnterior
+                        _Montos(2) = _Montos(0) - ExentoCalculo + MontoAnterior
 
                     End If
                 End If
