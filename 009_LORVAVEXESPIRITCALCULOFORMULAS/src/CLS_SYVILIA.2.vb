@@ -368,10 +368,10 @@ Partial Public Class CLS_SYVILIA
                     If .Item("DVAC").Total > 0.0# Then
                         ' This adds one sixth of the vacation days to concept 02. Example: 02.Cap1
                         ' at 0 and DVAC 12 give Cap1 2, so 02.Total grows by 2 × SueldoDiario and
-                        ' SEPD by 2. Both add the whole updated Cap1, not only this increment.
+                        ' SEPD by 2. Both add only this increment.
                         .Item("02").Cap1 += (.Item("DVAC").Total / 6.0#)
-                        .Item("02").Total += mTRABAJADOR.SueldoDiario * .Item("02").Cap1
-                        .Item("SEPD").Total += .Item("02").Cap1
+                        .Item("02").Total += mTRABAJADOR.SueldoDiario * (.Item("DVAC").Total / 6.0#)
+                        .Item("SEPD").Total += (.Item("DVAC").Total / 6.0#)
                     End If
                     .Item("PGR1").Total += .Item("20").Total
 
@@ -576,7 +576,9 @@ Partial Public Class CLS_SYVILIA
 
 
                 'sólo aplica para los trabajadores que su antiguedad
-                If fechaIngreso < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= CDate(fechaIngreso.Day.ToString & "/" & fechaIngreso.Month.ToString & "/" & DateTime.Now.Year) And mPERIODO.FechaFinal >= CDate(fechaIngreso.Day.ToString & "/" & fechaIngreso.Month.ToString & "/" & DateTime.Now.Year) Then
+                Dim aniversario As Date = fechaIngreso.AddYears(mPERIODO.FechaInicial.Year - fechaIngreso.Year)
+                If aniversario < mPERIODO.FechaInicial Then aniversario = fechaIngreso.AddYears(mPERIODO.FechaInicial.Year + 1 - fechaIngreso.Year)
+                If fechaIngreso < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= aniversario And mPERIODO.FechaFinal >= aniversario Then
 
                     Dim antiguedadTrab As Double
                     ' Seniority is counted up to two months before the period start, truncated to
