@@ -270,11 +270,11 @@ Partial Public Class CLS_SYVILIA
                         End If
                     End If
                 Else
-                    ' The count starts on January 1 of the current year by the machine clock,
-                    ' not the period's year. The date is built from a string and parsed with
+                    ' The count starts on January 1 of the termination date's year. The date
+                    ' is built from a string and parsed with
                     ' the current culture, which is unambiguous only because day and month are
                     ' both 01.
-                    Dim deFecha As Date = "01/" & "01/" & Date.Now.Year.ToString
+                    Dim deFecha As Date = "01/" & "01/" & MyTrab.FechaBaja.Year.ToString
                     ' A worker hired this year accrues from the hire date instead.
                     If MyTrab.FechaIngreso >= deFecha Then deFecha = MyTrab.FechaIngreso
 
