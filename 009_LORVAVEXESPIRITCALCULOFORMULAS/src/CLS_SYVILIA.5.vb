@@ -201,7 +201,7 @@ Partial Public Class CLS_SYVILIA
                                   "(tipo IN ('F','O','P','R','S'))"
 
                         rwMatches = gdtFALTAS.Select(sCadena)
-                        dTotalDiasFaltas = 0
+                        dTotalDiasFaltas = rwMatches.Length
 
                         'INCLUIR INCAPACIDADES
                         sCadena = "(CLAVE_TRABAJADOR='" & mTRAB.Clave.Trim() & "') and " & _
@@ -210,7 +210,7 @@ Partial Public Class CLS_SYVILIA
                                   "(tipo in ('I','M','T'))"
 
                         rwMatches = gdtINCAPACIDADES.Select(sCadena)
-                        dTotalDiasFaltas = 0
+                        dTotalDiasFaltas += rwMatches.Length
                         ' The day count is never allowed below zero, so an absence total larger
                         ' than the days cannot produce a negative deduction.
                         DiasInfonavit -= dTotalDiasFaltas
@@ -535,7 +535,7 @@ Partial Public Class CLS_SYVILIA
 
             With mCONCEPTOS
                 If .Item("62").Cap1 <> 0 Then
-                    .Item("62").Total = .Item("63").Cap1
+                    .Item("62").Total = .Item("62").Cap1
                 Else
                     .Item("62").Total = 0
                 End If
