@@ -26,10 +26,9 @@ Partial Public Class CLS_SYVILIA
             With mCONCEPTOS
                 Dim diff As Integer
                 Dim proav As Double
-                ' DateDiff by year counts calendar-year boundaries, not completed years. Someone
-                ' hired on the last day of a year, with a period ending the next day, gets 1 + 1 =
-                ' 2.
-                diff = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' The year count is the number of completed years of service plus 1, so someone
+                ' still in the first year of service gets 1.
+                diff = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 ' antiguedad is compared as text. When no row matches the worker type and
                 ' seniority, the provision is written as 0.
                 Dim rows As DataRow() = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & diff & "'")
@@ -243,7 +242,7 @@ Partial Public Class CLS_SYVILIA
                 ' Each key is matched with a trailing comma, so every entry in Conceptos2pSn must
                 ' end with a comma. The rate is used as a plain multiplier and is not divided by
                 ' 100.
-                If InStr(gPARAMS02.Conceptos2pSn, __concepto2pSN) And (cCONCEPTO.TipoConcepto.Trim = "P") And (cCONCEPTO.Total <> 0) And (cCONCEPTO.Totaliza) Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & __concepto2pSN) And (cCONCEPTO.TipoConcepto.Trim = "P") And (cCONCEPTO.Total <> 0) And (cCONCEPTO.Totaliza) Then
                     mCONCEPTOS.Item("2%SN").Total += cCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                 End If
             Next
@@ -282,6 +281,9 @@ Partial Public Class CLS_SYVILIA
                         ' Cap1 is converted with gPARAMS02.TipoCambio. For example, Cap1 100 at a
                         ' rate of 20 gives Total 2000 and base_complemento 1000.
                         .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                        base_complemento = .Item("01A").Total / 2
+                    ElseIf .Item("01A").Cap2 <> 0 Then
+                        .Item("01A").Total = .Item("01A").Cap2
                         base_complemento = .Item("01A").Total / 2
                     ElseIf .Item("01A").Cap3 <> 0 Then
                         .Item("01A").Total = .Item("01A").Cap3
