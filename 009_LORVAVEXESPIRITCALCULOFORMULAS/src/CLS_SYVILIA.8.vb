@@ -36,7 +36,7 @@ Xxx1:
         Dim total As Integer
 
         ' -- El Aniversario cae antes O es el Dia de hoy
-        total = DateDiff(DateInterval.Day, FechaAniversarioAño, Date.Now, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+        total = DateDiff(DateInterval.Day, FechaAniversarioAño, Date.Today, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
         ' Zero means the anniversary is today, so today counts as already reached. The week
         ' arguments play no part in a day count.
         If total >= 0 Then
@@ -227,9 +227,10 @@ Xxx2:
             End If
         Catch ex As Exception
             ' Any exception shows a message box and skips every remaining step for this worker,
-            ' totals included. It is not rethrown, so the caller cannot tell the calculation
+            ' totals included. It is then rethrown, so the caller can tell the calculation
             ' stopped early. The box blocks until it is dismissed.
             MessageBox.Show("CLS_SYVILIA.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
         '/
         '/
@@ -274,6 +275,7 @@ Xxx2:
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_SYVILIA.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
         '/
         '/
