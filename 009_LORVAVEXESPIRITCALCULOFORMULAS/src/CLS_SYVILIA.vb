@@ -228,6 +228,7 @@ Partial Public Class CLS_SYVILIA
                     'GET TOTAL DATOS DE TIEMPO EXTRA
                     Dim TiempoExtraTotal As New CLS_TIEMPoEXTRA
                     Dim xTempoExtra As CLS_TIEMPoEXTRA
+                    Dim PrimerRegistro As Boolean = True
                     For Each xTempoExtra In mCONCEPTOSHrs 'TIEMPO EXTRA DEL PERIODO TERMINADO O PRESENTE
                         With TiempoExtraTotal
                             .DescansoActuales += xTempoExtra.DescansoActuales
@@ -245,11 +246,12 @@ Partial Public Class CLS_SYVILIA
                             ' hour and day fields are sums over every record.
                             .ClavePeriodo = xTempoExtra.ClavePeriodo
                             ' Counts how often the week number changes from one record to the
-                            ' next, starting from the Semana of the new summary object. Records
-                            ' for weeks 5, 5, 6 give 2 when that starting value is not 5. Only
+                            ' next; the first record only sets the starting week. Records
+                            ' for weeks 5, 5, 6 give 1. Only
                             ' whether the count is above zero is used below.
-                            .Total += IIf(.Semana <> xTempoExtra.Semana, 1, 0)
+                            .Total += IIf(Not PrimerRegistro AndAlso .Semana <> xTempoExtra.Semana, 1, 0)
                             .Semana = xTempoExtra.Semana
+                            PrimerRegistro = False
                         End With
                         xTempoExtra = Nothing
                     Next xTempoExtra
@@ -284,7 +286,7 @@ Partial Public Class CLS_SYVILIA
                             ' above the threshold.
                             If .Item("11").Cap1 <> 0 Then DiasatrasoActual = .Item("11").Cap1
                             Res_Triples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, DiasatrasoActual)
-                            .Item("11").Cap1 += DiasatrasoActual
+                            .Item("11").Cap1 = DiasatrasoActual
                             .Item("11").Total += Res_Triples(0)
                             .Item("PGR1").Total += Res_Triples(2)
                             .Item("11").Exento = 0
@@ -303,7 +305,7 @@ Partial Public Class CLS_SYVILIA
                             If .Item("11").Cap1 <> 0 Then
                                 DiasatrasoActual = .Item("11").Cap1
                                 Res_Triples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, DiasatrasoActual)
-                                .Item("11").Cap1 += DiasatrasoActual
+                                .Item("11").Cap1 = DiasatrasoActual
                                 .Item("11").Total += Res_Triples(0)
                                 .Item("PGR1").Total += Res_Triples(2)
                                 .Item("11").Exento = 0
@@ -364,6 +366,10 @@ Partial Public Class CLS_SYVILIA
                             TmpHorasExtras = Res_Triples(0)
                             tmptotalexento = Res_Triples(1)
                             tmptotalgravado = Res_Triples(2)
+                            .Item("11").Cap1 += DiasatrasoActual
+                            .Item("11").Total += Res_Triples(0)
+                            .Item("11").Exento = 0
+                            .Item("11").Gravado = .Item("11").Total - .Item("11").Exento
                         Else
                             DiasatrasoActual = TiempoExtraTotal.HorasExtraAnteriores
                             Res_Actuales = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, DiasatrasoActual, 0, DiasxPagarTotales)
@@ -378,6 +384,7 @@ Partial Public Class CLS_SYVILIA
                         End If
                         If .Item("17").Cap2 <> 0 Then
                             .Item("17").Total = .Item("17").Cap2
+                            Res_Anteriores = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, TiempoExtraTotal.FestivoAnteriores, Res_Actuales(1), DiasxPagarTotales)
                         Else
                             DiasatrasoActual = TiempoExtraTotal.FestivoAnteriores
                             Res_Anteriores = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, DiasatrasoActual, Res_Actuales(1), DiasxPagarTotales)
@@ -451,9 +458,9 @@ Partial Public Class CLS_SYVILIA
             Dim exentoAtope As Double
             If Horas > 0 Then
                 salarioMinimo = GetSalarioMinimo_(xTRA, xPER)
-                ' The exempt ceiling is five minimum wages times nExentos. A minimum of 200 and
-                ' nExentos of 2 give 2000.
-                exentoAtope = salarioMinimo * 5 * nExentos
+                ' The exempt ceiling is five minimum wages times nExentos, less MontoAnterior and
+                ' never below zero. A minimum of 200, nExentos of 2 and no prior amount give 2000.
+                exentoAtope = Max(salarioMinimo * 5 * nExentos - MontoAnterior, 0)
                 ' The hourly rate is the daily wage over an 8-hour day, paid double. 400 daily and
                 ' 10 hours give 400 / 8 * 2 * 10 = 1000.
                 xTMP(0) = xTRA.SueldoDiario / 8 * 2 * Horas
@@ -494,7 +501,7 @@ Partial Public Class CLS_SYVILIA
                 salarioMinimo = GetSalarioMinimo_(xTRA, xPER)
                 ' This uses the same five-minimum-wage ceiling and split as the double-overtime
                 ' helper.
-                exentoAtope = salarioMinimo * 5 * nExentos
+                exentoAtope = Max(salarioMinimo * 5 * nExentos - MontoAnterior, 0)
                 ' Rest days are paid per day, not per hour, at double the daily wage. 400 daily
                 ' and 1 day give 800, of which 400 is exempt when the worker is above the minimum
                 ' and 400 fits under the ceiling.
