@@ -36,6 +36,7 @@ Partial Public Class CLS_SYVILIA_fin
                 .Item("10").Total = 0
                 .Item("11").Total = 0
                 .Item("EX10").Total = 0
+                .Item("EX17").Total = 0
                 'Esta parte calcula a horas de acuerdo a las horas capturadas
                 Dim idfactor As Integer = IIf(.Item("10").Cap1 < 9, 1, 2)
                 Dim mTOPEMINIMO As Double
@@ -157,9 +158,9 @@ Partial Public Class CLS_SYVILIA_fin
                             .Item("18").Exento = (.Item("18").Total / 2)
                             .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                         Else
-                            .Item("EX18").Total = (mTOPEEXENTO) - .Item("EX10").Total - .Item("EX17").Total
+                            .Item("EX18").Total = Math.Max(0, (mTOPEEXENTO) - .Item("EX10").Total - .Item("EX17").Total)
                             .Item("PGR1").Total += (.Item("18").Total - .Item("EX18").Total)
-                            .Item("18").Exento = (mTOPEEXENTO) - .Item("EX10").Total - .Item("EX17").Total
+                            .Item("18").Exento = .Item("EX18").Total
                             .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                         End If
 
@@ -449,6 +450,7 @@ Partial Public Class CLS_SYVILIA_fin
 
                 mCONCEPTOS.Item("SUBS").Total = 0.0
                 mCONCEPTOS.Item("SUBN").Total = 0.0
+                mCONCEPTOS.Item("800").Total = 0.0
 
 
                 ' Tax is computed on the month's accumulated taxable income: this settlement's
@@ -513,7 +515,7 @@ Partial Public Class CLS_SYVILIA_fin
                 ' A captured 51 overrides every result above, including the case where a refund
                 ' was sent to 800.
                 If mCONCEPTOS.Item("51").Capturado Then mCONCEPTOS.Item("51").Total = mCONCEPTOS.Item("51").Cap1
-                If mCONCEPTOS.Item("51").Capturado Then mCONCEPTOS.Item("51A").Total = mCONCEPTOS.Item("51A").Cap1
+                If mCONCEPTOS.Item("51A").Capturado Then mCONCEPTOS.Item("51A").Total = mCONCEPTOS.Item("51A").Cap1
             End With
         Catch ex As Exception
             MessageBox.Show("d_51_ISPT_FIN_ (" & mTRABAJADOR.Clave.Trim & "): " & ex.Message)
