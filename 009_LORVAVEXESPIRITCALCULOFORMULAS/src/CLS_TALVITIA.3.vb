@@ -261,7 +261,7 @@ Partial Public Class CLS_TALVITIA
                     CONCEPTOS("21").Gravado = CONCEPTOS("21").Total - CONCEPTOS("21").Exento
                 End If
             Else
-                If SMXDF > CONCEPTOS("21").Total And CONCEPTOS("21").Total > 0 Then
+                If SMXDF > CONCEPTOS("21").Total Then
                     CONCEPTOS("EX21").Total = CONCEPTOS("21").Total
                     CONCEPTOS("PGR1").Total += (CONCEPTOS("21").Total - SMXDF)
                     CONCEPTOS("21").Exento = CONCEPTOS("21").Total
@@ -376,14 +376,14 @@ Partial Public Class CLS_TALVITIA
                         CONCEPTOS("21").Gravado = CONCEPTOS("21").Total - CONCEPTOS("21").Exento
                     End If
                 Else
-                    If SMXDF > CONCEPTOS("21").Total And CONCEPTOS("21").Total > 0 Then
+                    If SMXDF > CONCEPTOS("21").Total Then
+                        CONCEPTOS("EX21").Total = CONCEPTOS("21").Total
+                        CONCEPTOS("21").Exento = CONCEPTOS("21").Total
+                        CONCEPTOS("21").Gravado = CONCEPTOS("21").Total - CONCEPTOS("21").Exento
+                    Else
                         CONCEPTOS("EX21").Total = SMXDF
                         CONCEPTOS("PGR1").Total += (CONCEPTOS("21").Total - SMXDF)
                         CONCEPTOS("21").Exento = SMXDF
-                        CONCEPTOS("21").Gravado = CONCEPTOS("21").Total - CONCEPTOS("21").Exento
-                    Else
-                        CONCEPTOS("EX21").Total = CONCEPTOS("21").Total
-                        CONCEPTOS("21").Exento = CONCEPTOS("21").Total
                         CONCEPTOS("21").Gravado = CONCEPTOS("21").Total - CONCEPTOS("21").Exento
                     End If
                 End If
@@ -436,7 +436,7 @@ Partial Public Class CLS_TALVITIA
                     CONCEPTOS("21").Gravado = CONCEPTOS("21").Total - CONCEPTOS("21").Exento
                 End If
             Else
-                If SMXDF > CONCEPTOS("21").Total And CONCEPTOS("21").Total > 0 Then
+                If SMXDF > CONCEPTOS("21").Total Then
                     CONCEPTOS("EX21").Total = CONCEPTOS("21").Total
                     CONCEPTOS("21").Exento = CONCEPTOS("21").Total
                     CONCEPTOS("21").Gravado = CONCEPTOS("21").Total - CONCEPTOS("21").Exento
