@@ -394,7 +394,7 @@ Partial Public Class CLS_TALVITIA
                         .Total = 0
                     End If
                     .Exento = .Total
-                    mCONCEPTOS.Item("EX44").Total = .Exento
+                    mCONCEPTOS.Item("EX44").Total += .Exento
                 Else
                     If Not mSALDOS("54A") Is Nothing Then
                         .Total = mSALDOS("54A").Saldo
