@@ -141,11 +141,12 @@ Partial Public Class CLS_TALVITIA
                     If mPERIODO.IsMesFin Then
                         BaseISR = mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total
                     Else
-                        ' Outside month end, the period's taxable income is scaled to DiasProyecta
-                        ' days by dividing it by DiasProyectados, which is current plus
-                        ' accumulated days this month. With Double arithmetic, a DiasProyectados
-                        ' of zero gives Infinity or NaN rather than an exception.
-                        BaseISR = (.Item("PGR1").Total + .Item("PSGR").Total) / DiasProyectados * DiasProyecta
+                        ' Outside month end, the month's taxable income so far (accumulated plus
+                        ' this period's) is scaled to DiasProyecta days by dividing it by
+                        ' DiasProyectados, which is current plus accumulated days this month.
+                        ' With Double arithmetic, a DiasProyectados of zero gives Infinity or NaN
+                        ' rather than an exception.
+                        BaseISR = (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / DiasProyectados * DiasProyecta
                     End If
 
                     ' A captured PGR1 replaces the base outright, skipping both the month-end
