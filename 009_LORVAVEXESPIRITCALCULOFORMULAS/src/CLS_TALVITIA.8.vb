@@ -568,11 +568,11 @@ Partial Public Class CLS_TALVITIA
         Try
             CONCEPTOS = mCONCEPTOS
             For Each CONCEPTO In mCONCEPTOS
-                ' The comma means the key must be followed by a comma in
-                ' ConceptosPrevisionSocial, so key 4 does not match inside "49,". The last key
+                ' The commas mean the key must be preceded and followed by a comma in
+                ' ConceptosPrevisionSocial, so key 4 does not match inside "49," or "14,". The last key
                 ' in the list needs its own trailing comma too, or it never matches.
-                CLAVE = CONCEPTO.Clave.Trim & ","
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, CLAVE) And CONCEPTO.TipoConcepto.Trim = "P" Then
+                CLAVE = "," & CONCEPTO.Clave.Trim & ","
+                If InStr(Replace("," & gPARAMS02.ConceptosPrevisionSocial, " ", ""), CLAVE) And CONCEPTO.TipoConcepto.Trim = "P" Then
                     With CONCEPTOS("49")
                         ' Concept 49 is not reset here, so these totals add to whatever 49
                         ' already holds. A second run in the same calculation would count them
