@@ -399,7 +399,7 @@ Public Class CLS_TALVITIA_fin
 
                         'Antigüedad
                         Antiguedad = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        Antiguedad = Antiguedad / 365
+                        Antiguedad = Antiguedad \ 365
                         Antiguedad = Fix(Antiguedad)
                         ' Less than one year of seniority counts as one.
                         If Antiguedad <= 0 Then Antiguedad = 1
@@ -518,7 +518,7 @@ Public Class CLS_TALVITIA_fin
                 Dim VAR_AUX_DIAS, DIAS_TRABAJADOS As Integer
 
                 'Dias trabajados este año
-                Dim FECHA_INICIO_ANO As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                Dim FECHA_INICIO_ANO As Date = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                 ' Counting starts at the hire date when the worker was hired this year.
                 If mFINIQUITO.FechaIngreso >= FECHA_INICIO_ANO Then
                     FECHA_INICIO_ANO = mFINIQUITO.FechaIngreso
@@ -558,13 +558,12 @@ Public Class CLS_TALVITIA_fin
             ' Floored at 0. With 1,000 already used the cap is 2,000, so 2,958.90 splits into
             ' 2,000 exempt and 958.90 taxable.
             TOPE_EXENTO_EX30 = IIf(TOPE_EXENTO_EX30 < 0, 0, TOPE_EXENTO_EX30)
-            ' When the total equals the cap exactly, no branch runs and EX30, Exento and Gravado
-            ' keep their previous values.
+            ' When the total equals the cap exactly, the whole total is exempt.
             If CONCEPTOS("30").Total > TOPE_EXENTO_EX30 And TOPE_EXENTO_EX30 > 0 Then
                 CONCEPTOS("EX30").Total = TOPE_EXENTO_EX30
                 CONCEPTOS("30").Exento = TOPE_EXENTO_EX30
                 CONCEPTOS("30").Gravado = CONCEPTOS("30").Total - CONCEPTOS("30").Exento
-            ElseIf CONCEPTOS("30").Total < TOPE_EXENTO_EX30 And TOPE_EXENTO_EX30 > 0 Then
+            ElseIf CONCEPTOS("30").Total <= TOPE_EXENTO_EX30 And TOPE_EXENTO_EX30 > 0 Then
                 CONCEPTOS("EX30").Total = CONCEPTOS("30").Total
                 CONCEPTOS("30").Exento = CONCEPTOS("30").Total
                 CONCEPTOS("30").Gravado = CONCEPTOS("30").Total - CONCEPTOS("30").Exento
@@ -642,7 +641,7 @@ Public Class CLS_TALVITIA_fin
                         Factor = mFINIQUITO.AntiguedadDias / 365
                     End If
 
-                    mCONCEPTOS("32A").Cap1 = Factor * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS("32A").Cap1 = Factor * 20
                     mCONCEPTOS("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS("32A").Cap1
                 End If
 
@@ -656,7 +655,7 @@ Public Class CLS_TALVITIA_fin
                         Factor = mFINIQUITO.AntiguedadDias / 365
                     End If
 
-                    mCONCEPTOS("32A").Cap1 = Factor * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS("32A").Cap1 = Factor * 20
                     mCONCEPTOS("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS("32A").Cap1
                 End If
             End If
@@ -992,7 +991,7 @@ Fin:
             With mCONCEPTOS("49Y")
                 If .Capturado Then
                     .Total = .Cap1
-                ElseIf mSALDOS("49Y") IsNot Nothing Then
+                ElseIf mSALDOS("64") IsNot Nothing Then
                     .Total = mSALDOS("64").Saldo
                 End If
             End With
