@@ -189,10 +189,11 @@ Partial Public Class CLS_TALVIVEL
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The exception is shown and not rethrown, so the caller gets no failure back.
+            ' The exception is shown and then rethrown, so the caller gets the failure back.
             ' Every step after the failing one is skipped, and work already done by earlier
             ' steps is not undone.
             MessageBox.Show("CLS_ZENRANOR.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -241,6 +242,7 @@ Partial Public Class CLS_TALVIVEL
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_ZENRANOR.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -268,6 +270,7 @@ Partial Public Class CLS_TALVIVEL
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_ZENRANOR.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -293,6 +296,7 @@ Partial Public Class CLS_TALVIVEL
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_ZENRANOR.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -313,6 +317,7 @@ Partial Public Class CLS_TALVIVEL
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoContingencia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoContingencia
