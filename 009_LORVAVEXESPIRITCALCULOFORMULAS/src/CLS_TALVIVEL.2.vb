@@ -215,7 +215,7 @@ Partial Public Class CLS_TALVIVEL
                         .Item("21").Exento = vIMPTANUAL
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
-                ElseIf vEXTRA > .Item("21").Total And .Item("21").Total > 0 Then
+                ElseIf .Item("21").Total > vEXTRA Then
                     .Item("EX21").Total = vEXTRA
                     .Item("PGR1").Total += .Item("21").Total - vEXTRA
                     .Item("21").Exento = vEXTRA
@@ -247,14 +247,12 @@ Partial Public Class CLS_TALVIVEL
                 Dim DIAS_PRIMAVAC As Integer = 0
                 DIAS_VAC = mTRABAJADOR.f_vaca
                 DIAS_PRIMAVAC = mTRABAJADOR.f_pvaca
-                ' Pays only when the hire date is before the period start and this year's
-                ' anniversary falls inside the period. The year comes from the system clock
-                ' (Date.Now), not from the period. The string is built day/month/year and CDate
-                ' reads it using the current culture.
-                If vFechaIngreso < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= CDate(
-                        vFechaIngreso.Day.ToString & "/" & vFechaIngreso.Month.ToString & "/" & Date.Now.Year) _
-                    And mPERIODO.FechaFinal >= CDate(
-                        vFechaIngreso.Day.ToString & "/" & vFechaIngreso.Month.ToString & "/" & Date.Now.Year) Then
+                ' Pays only when the hire date is before the period start and the anniversary
+                ' falls inside the period. The anniversary year is taken from the period.
+                Dim vAniversario As Date = vFechaIngreso.AddYears(mPERIODO.FechaInicial.Year - vFechaIngreso.Year)
+                If vAniversario < mPERIODO.FechaInicial Then vAniversario = vFechaIngreso.AddYears(mPERIODO.FechaFinal.Year - vFechaIngreso.Year)
+                If vFechaIngreso < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= vAniversario _
+                    And mPERIODO.FechaFinal >= vAniversario Then
                     ' DIAS_PRIMAVAC is a whole percentage. Example: 12 days at a daily wage of 400
                     ' and 25 give 1200.
                     .Item("21").Total = DIAS_VAC * mTRABAJADOR.SueldoDiario * (DIAS_PRIMAVAC / 100)
@@ -282,7 +280,7 @@ Partial Public Class CLS_TALVIVEL
                             .Item("21").Exento = vIMPTANUAL
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
-                    ElseIf vEXTRA > .Item("21").Total And .Item("21").Total > 0 Then
+                    ElseIf .Item("21").Total > vEXTRA Then
                         .Item("EX21").Total = vEXTRA
                         .Item("PGR1").Total += .Item("21").Total - vEXTRA
                         .Item("21").Exento = vEXTRA
@@ -337,7 +335,7 @@ Partial Public Class CLS_TALVIVEL
                         .Item("21").Exento = vIMPTANUAL
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
-                ElseIf vEXTRA > .Item("21").Total And .Item("21").Total > 0 Then
+                ElseIf .Item("21").Total > vEXTRA Then
                     .Item("EX21").Total = vEXTRA
                     .Item("PGR1").Total += .Item("21").Total - vEXTRA
                     .Item("21").Exento = vEXTRA
