@@ -287,9 +287,9 @@ Partial Public Class CLS_TALVIVEL
 
                     ' IIf evaluates both branches, so this Double division still runs when days
                     ' are 0. It yields infinity or NaN rather than an error, and 0 is then chosen.
-                    ' The numerator includes the accumulated month, but the divisor counts only
-                    ' this period's days.
-                    mPERIODO_PERCEPCIONES = IIf(mNumeroDiasTrabajdados > 0, ((mCONCEPTOS02.Item("PGR1").AcumuladoMensual + mConceptos_.Item("PGR1").Total) / mNumeroDiasTrabajdados * NumeroDiasMes), 0)
+                    ' The numerator includes the accumulated month, and the divisor counts the
+                    ' accumulated days as well as this period's days.
+                    mPERIODO_PERCEPCIONES = IIf(mNumeroDiasTrabajdados > 0, ((mCONCEPTOS02.Item("PGR1").AcumuladoMensual + mConceptos_.Item("PGR1").Total) / mNumeroDiasCalculo * NumeroDiasMes), 0)
 
                 End If
 
@@ -882,6 +882,7 @@ Partial Public Class CLS_TALVIVEL
                 mConceptos_.Item("PGR1").Total = mConceptos_.Item("PGR1").Cap3
                 mProyeccionMensual = mConceptos_.Item("PGR1").Total / mNumeroDiasTrabajadoImpuesto * NumeroDiasMes
             End If
+            If mNumeroDiasTrabajadoImpuesto = 0 Then mProyeccionMensual = 0
 
             mTabla113 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mProyeccionMensual)
             mTabla114 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(mProyeccionMensual)
