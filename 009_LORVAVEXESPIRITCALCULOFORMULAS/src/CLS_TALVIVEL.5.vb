@@ -399,9 +399,9 @@ Partial Public Class CLS_TALVIVEL
                         mSDINT = mTRABAJADOR_.SueldoIntegrado
 
                         '--------------------------------------------------------------------
-                        drqs = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                        drqs = dbPORCIMSS.Select("FECHA<='" & mPeriodo_.FechaFinal & "'", "FECHA DESC")
 
-                        ' Takes the newest rate row dated up to now. A null column counts as
+                        ' Takes the newest rate row dated up to the period's end. A null column counts as
                         ' 0, and if no row exists every rate stays 0, so the result is 0.
                         If drqs.Length > 0 Then
                             drq = drqs(0)
