@@ -53,12 +53,12 @@ Partial Public Class CLS_TALVIVEL
                         ' subtracted here.
                         If gPARAMS02.PagoVigencia = "NO" Then
                             ' When absences reach 6 (type "1") or 15 (type "2"), the total is
-                            ' set to that figure instead of being reduced. In other cases
+                            ' set to 0 instead of being reduced. In other cases
                             ' absences are subtracted, so DVIG 5 with 2 absence days gives 3.
                             If mTRABAJADOR.ClaveTipoNomina.Trim = "1" And xDIASAUS >= 6 Then
-                                .Item("DVIG").Total = 6
+                                .Item("DVIG").Total = 0
                             ElseIf mTRABAJADOR.ClaveTipoNomina.Trim = "2" And xDIASAUS >= 15 Then
-                                .Item("DVIG").Total = 15
+                                .Item("DVIG").Total = 0
                             Else
                                 .Item("DVIG").Total -= xDIASAUS
                             End If
@@ -177,7 +177,7 @@ Partial Public Class CLS_TALVIVEL
             With mTRABAJADOR
                 With mCONCEPTOS
                     With mPERIODO
-                        MessageBox.Show("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal)
+                        System.Diagnostics.Debug.WriteLine("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal)
                         Dim dt As DataTable = mTRABAJADOR.GetAusentismos
                         Dim Filter As String
                         Dim registros() As DataRow
@@ -191,7 +191,7 @@ Partial Public Class CLS_TALVIVEL
                             TDias = registros.Length
                         End If
 
-                        MessageBox.Show("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal & "  total: " & TDias)
+                        System.Diagnostics.Debug.WriteLine("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal & "  total: " & TDias)
                         mCONCEPTOS("DPE").Total = TDias
                     End With
                 End With
