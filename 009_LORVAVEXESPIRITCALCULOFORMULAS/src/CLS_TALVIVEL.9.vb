@@ -203,19 +203,19 @@ Partial Public Class CLS_TALVIVEL
             mCONCEPTOS.Item("BIETU").Total = 0 'Base del IETU
 
             For Each mCONCEPTO In mCONCEPTOS
-                ' The key is searched with a trailing comma, so every key in Conceptos2pSn
+                ' The key is searched between commas, so every key in Conceptos2pSn
                 ' must be followed by a comma, the last one included.
-                mClave = mCONCEPTO.Clave.Trim & ","
+                mClave = "," & mCONCEPTO.Clave.Trim & ","
                 ' InStr gives the position of the key, or 0 when it is absent. With the other
                 ' tests as -1 or 0, the bitwise And stays nonzero only when all of them hold.
-                If InStr(gPARAMS02.Conceptos2pSn, mClave) And mCONCEPTO.TipoConcepto.Trim() = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), mClave) And mCONCEPTO.TipoConcepto.Trim() = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
                     'El CONCEPTO ES DE 2% Y SU IMPORTE DEBE DE SER DIFERENTE DE CERO
                     mCONCEPTOS.Item("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS.Item("B2%N").Total += mCONCEPTO.Total 'Para saber la base
                 End If
 
                 'Base del ietu 21/01/2013
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += mCONCEPTO.Total
                 End If
             Next
@@ -438,9 +438,9 @@ Partial Public Class CLS_TALVIVEL
         Else
             vAUXFechaIngreso = CStr(mdiazdelmes) & "/" & mdiadeanio & "/" & Date.Now.Year.ToString
         End If
-        ' The text is day/month/year, and Convert.ToDateTime reads it with the current
-        ' culture, so this depends on a day-first culture.
-        FechaUltimoAniversarioAux = Convert.ToDateTime(vAUXFechaIngreso)
+        ' The text is day/month/year and is read with that exact pattern, whatever the
+        ' current culture.
+        FechaUltimoAniversarioAux = Date.ParseExact(vAUXFechaIngreso, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         ' DateDiff counts day boundaries, so an anniversary that falls today gives 0 and last
         ' year's date is used. Hired on 15 March and run on 10 June gives 15 March this year;
         ' run on 1 February gives 15 March last year.
@@ -458,7 +458,7 @@ Partial Public Class CLS_TALVIVEL
             Else
                 vAUXFechaIngreso = CStr(mdiazdelmes) & "/" & mdiadeanio & "/" & CStr(Date.Now.Year - 1)
             End If
-            FechaUltimoAniversario = Convert.ToDateTime(vAUXFechaIngreso)
+            FechaUltimoAniversario = Date.ParseExact(vAUXFechaIngreso, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
         Return FechaUltimoAniversario
     End Function
