@@ -39,20 +39,19 @@ Partial Public Class CLS_TALVIVEL_fin : Inherits CLS_TALVIVEL
                                 .Item("19").Gravado = .Item("19").Total - .Item("19").Exento
                             End If
                         ElseIf (.Item("19").Cap1 <> 0) Then
-                            ' InStr matches substrings, so a code found anywhere inside the
-                            ' configured list excludes the worker. A blank code returns a non-zero
-                            ' position against any non-empty list, so it is always excluded.
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalTT, mTRABAJADOR.TipoTrabajador.Trim) <> 0 Then
+                            ' A nonblank code excludes the worker only when it is a whole entry of
+                            ' the comma-separated list.
+                            If mTRABAJADOR.TipoTrabajador.Trim <> "" AndAlso InStr("," & gPARAMS02.NoPagaPrimaDominicalTT.Replace(" ", "") & ",", "," & mTRABAJADOR.TipoTrabajador.Trim & ",") <> 0 Then
                                 ' Returning here leaves the 19 Total, EX19 and PGR1 as they were
                                 ' before the call; only the captured flag is cleared.
                                 .Item("19").Capturado = False
                                 Exit Function
                             End If
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, mTRABAJADOR.ClaveDepartamento.Trim) <> 0 Then
+                            If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & gPARAMS02.NoPagaPrimaDominicalDepto.Replace(" ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then
                                 .Item("19").Capturado = False
                                 Exit Function
                             End If
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, mTRABAJADOR.ClavePuesto.Trim) <> 0 Then
+                            If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & gPARAMS02.NoPagaPrimaDominicalPuesto.Replace(" ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
                                 .Item("19").Capturado = False
                                 Exit Function
                             End If
@@ -341,9 +340,9 @@ Partial Public Class CLS_TALVIVEL_fin : Inherits CLS_TALVIVEL
                         .Item("30").Total = 0
                     End If
                 Else
-                    ' The year comes from the machine clock, not from the period. Day and month
+                    ' The year comes from the leaving date, not from the machine clock. Day and month
                     ' are both 01, so the parse does not depend on the culture's date order.
-                    Dim FechaUltimoAniversario As Date = CType("01/01/" & Date.Now.Year.ToString, Date)
+                    Dim FechaUltimoAniversario As Date = CType("01/01/" & TRABAJADOR.FechaBaja.Year.ToString, Date)
                     If TRABAJADOR.FechaIngreso >= FechaUltimoAniversario Then
                         FechaUltimoAniversario = TRABAJADOR.FechaIngreso
                     End If
@@ -447,8 +446,8 @@ Partial Public Class CLS_TALVIVEL_fin : Inherits CLS_TALVIVEL
                         .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        .Cap1 = (mFINIQUITO.AntiguedadMeses * 30)
-                        .Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                        .Cap1 = (mFINIQUITO.IndemnizacionMeses * 30)
+                        .Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = (mFINIQUITO.IndeminizacionDias)
                         .Total = (mFINIQUITO.IndeminizacionDias) * mTRABAJADOR.SueldoDiario
@@ -462,8 +461,8 @@ Partial Public Class CLS_TALVIVEL_fin : Inherits CLS_TALVIVEL
                         .Cap1 = (mFINIQUITO.AntiguedadMonto / .Cap3)
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        .Cap1 = (mFINIQUITO.AntiguedadMeses * 30)
-                        .Total = ((mFINIQUITO.AntiguedadMeses * 30) * (.Cap3))
+                        .Cap1 = (mFINIQUITO.IndemnizacionMeses * 30)
+                        .Total = ((mFINIQUITO.IndemnizacionMeses * 30) * (.Cap3))
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = (mFINIQUITO.IndeminizacionDias)
                         .Total = ((mFINIQUITO.IndeminizacionDias) * (.Cap3))
@@ -746,7 +745,7 @@ Partial Public Class CLS_TALVIVEL_fin : Inherits CLS_TALVIVEL
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -937,7 +936,7 @@ Partial Public Class CLS_TALVIVEL_fin : Inherits CLS_TALVIVEL
                     If Not mSALDOS.Item("54") Is Nothing Then
                         ' Adds both fund balances and twice the 42 contribution, then subtracts
                         ' what 54B has already returned this year.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (CONCEPTOS.Item("42").Total * 2) - mHistorial
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") Is Nothing, 0.0, mSALDOS.Item("54A").Saldo) + (CONCEPTOS.Item("42").Total * 2) - mHistorial
                     End If
                 End If
             End With
@@ -1012,8 +1011,8 @@ Partial Public Class CLS_TALVIVEL_fin : Inherits CLS_TALVIVEL
                     Año_ = Año_ - 1
                 End If
 
-                Dim inicio As Date = CType("23/" & Mes_ & "/" & Año_, Date)
-                Dim fin As Date = CType("22/" & PERIODO.FechaCorteFinal.Month.ToString & "/" & PERIODO.FechaCorteFinal.Year.ToString, Date)
+                Dim inicio As Date = New Date(Año_, Mes_, 23)
+                Dim fin As Date = New Date(PERIODO.FechaCorteFinal.Year, PERIODO.FechaCorteFinal.Month, 22)
 
                 Dim dta As DataTable = mTRABAJADOR.GetAusentismos()
                 Dim dtar() As DataRow
