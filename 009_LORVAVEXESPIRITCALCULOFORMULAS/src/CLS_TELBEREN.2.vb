@@ -279,8 +279,8 @@ Partial Public Class CLS_TELBEREN
                         ' month/day/year order, so the format must stay MM/dd/yyyy whatever the
                         ' machine culture is. Each matching row counts as one day, so two rows for
                         ' the same date subtract two days.
-                        mFiltro = "(fecha_ausentismo>=#" & Format(mFechaProp, "MM/dd/yyyy") & "#) AND " &
-                                  "(fecha_ausentismo<=#" & Format(mTrab.FechaBaja, "MM/dd/yyyy") & "#) AND " &
+                        mFiltro = "(fecha_ausentismo>=#" & Format(mFechaProp, "MM'/'dd'/'yyyy") & "#) AND " &
+                                  "(fecha_ausentismo<=#" & Format(mTrab.FechaBaja, "MM'/'dd'/'yyyy") & "#) AND " &
                                   "(tipo_ausentismo IN ('F','P','X','S'))"
 
                         mDiasIncap = mAUSENTISMOS.Select(mFiltro).Length
