@@ -138,8 +138,8 @@ Partial Public Class CLS_TELBEREN
                 ' worker and period counts the voucher twice.
                 mCONCEPTOS.Item("EXEN").Total += mCONCEPTOS.Item("EX49").Total
                 mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("45").Total - mCONCEPTOS.Item("EX49").Total
-                mCONCEPTOS.Item("49").Exento = ValeDespensaExento
-                mCONCEPTOS.Item("49").Gravado = mCONCEPTOS.Item("49").Total - mCONCEPTOS.Item("49").Exento
+                mCONCEPTOS.Item("45").Exento = ValeDespensaExento
+                mCONCEPTOS.Item("45").Gravado = mCONCEPTOS.Item("45").Total - mCONCEPTOS.Item("45").Exento
             End With
             End With
             End With
