@@ -95,6 +95,7 @@ Partial Public Class CLS_RESIDENCIAL
         Next
 
         For Each mTIEMPoEXTRAA In mTIEMPoEXTRAC
+          AcumExentoP = 0
           ' This 1 is also passed as nExentos to the double, holiday and rest-day helpers, so
           ' each week's exempt cap there is five minimum wages.
           dSalarioMinimo = 1
@@ -113,9 +114,8 @@ Partial Public Class CLS_RESIDENCIAL
             .Item("10").Exento += mDoblesReg(1)
             .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
 
-            ' AcumExentoP carries exempt amounts into the later calls of the same week and into
-            ' the following weeks, so the order double, holiday, rest day decides which concept
-            ' uses up the cap first.
+            ' AcumExentoP carries exempt amounts into the later calls of the same week, so the
+            ' order double, holiday, rest day decides which concept uses up the cap first.
             AcumExentoP += mDoblesReg(3)
 
             m10Triples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, mTIEMPoEXTRAA.HorasExtraTriples)
