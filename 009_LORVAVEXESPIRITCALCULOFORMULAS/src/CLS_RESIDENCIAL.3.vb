@@ -195,10 +195,11 @@ Gravado:
             'Si se paga vacaciones no disfrutadas, generalmente NO se le paga la prima
             'VERIFICAR SI SE LE PAGA PRIMA VACACIONAL
             With mCONCEPTOS
-                ' A captured 21 is settled here. The type routines are not called, the whole
-                ' amount goes to EX21, and nothing is added to PGR1 or EXEN. Example: Cap1 6
+                ' The P and C type routines handle a captured 21 themselves. With any other
+                ' type a captured 21 is settled here: the whole amount goes to EX21, and
+                ' nothing is added to PGR1 or EXEN. Example: Cap1 6
                 ' days, SueldoDiario 400 and f_pvaca 25 give 600.
-                If .Item("21").Capturado Then
+                If .Item("21").Capturado AndAlso gPARAMS02.TipoPrimaVacacional <> "P" AndAlso gPARAMS02.TipoPrimaVacacional <> "C" Then
                     .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (mTRABAJADOR.f_pvaca / 100)
                     .Item("EX21").Total = .Item("21").Total
                 ElseIf gPARAMS02.TipoPrimaVacacional = "P" Then
@@ -307,6 +308,7 @@ Gravado:
         Dim Dias_vaca As Integer = 0
         Dim dias_Pvaca As Integer = 0
         Dim Fecha_referencia As Date
+        Dim Fecha_aniversario As Date
         Try
             With mCONCEPTOS
 
@@ -317,11 +319,14 @@ Gravado:
                 Fecha_referencia = IIf(mTRABAJADOR.FechaIngreso = Date.MinValue, mTRABAJADOR.FechaAlta, mTRABAJADOR.FechaIngreso)
                 Dias_vaca = mTRABAJADOR.f_vaca
                 dias_Pvaca = mTRABAJADOR.f_pvaca
-                ' The anniversary is built from the reference day and month on the period's
-                ' year (Ejercicio). The text is day/month/year, so CDate
-                ' relies on a day-first culture, and a 29 February reference in a non-leap
-                ' year cannot be built and ends in the catch.
-                If ((Fecha_referencia < mPERIODO.FechaInicial) And (mPERIODO.FechaInicial <= CDate(Fecha_referencia.Day.ToString & "/" & Fecha_referencia.Month.ToString & "/" & mPERIODO.Ejercicio)) And (mPERIODO.FechaFinal >= CDate(Fecha_referencia.Day.ToString & "/" & Fecha_referencia.Month.ToString & "/" & mPERIODO.Ejercicio))) Then
+                ' The anniversary is the first occurrence of the reference day and month on
+                ' or after the period start. DateSerial moves a 29 February reference to
+                ' 1 March in a non-leap year.
+                Fecha_aniversario = DateSerial(mPERIODO.FechaInicial.Year, Fecha_referencia.Month, Fecha_referencia.Day)
+                If Fecha_aniversario < mPERIODO.FechaInicial Then
+                    Fecha_aniversario = DateSerial(mPERIODO.FechaInicial.Year + 1, Fecha_referencia.Month, Fecha_referencia.Day)
+                End If
+                If ((Fecha_referencia < mPERIODO.FechaInicial) And (mPERIODO.FechaInicial <= Fecha_aniversario) And (mPERIODO.FechaFinal >= Fecha_aniversario)) Then
                     ' f_vaca supplies the days and f_pvaca the percentage.
                     .Item("21").Total = Dias_vaca * mTRABAJADOR.SueldoDiario * (dias_Pvaca / 100)
                     .Item("21").Cap1 = Dias_vaca
