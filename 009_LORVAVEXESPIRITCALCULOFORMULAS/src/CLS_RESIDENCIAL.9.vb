@@ -31,9 +31,9 @@ Partial Public Class CLS_RESIDENCIAL
                 '#FN20210521
 
                 .Item("SEPD").Cap1 = .Item("DNOM").Total / 6
-                ' SEPD.Total always comes from DVIG, whatever PagoVigencia says, while Cap1 keeps
-                ' the DNOM share. Example: DVIG 6 gives 1 rest day.
-                .Item("SEPD").Total = .Item("DVIG").Total / 6
+                ' SEPD.Total comes from DNOM when PagoVigencia is "NO" and from DVIG otherwise,
+                ' while Cap1 keeps the DNOM share. Example: DVIG 6 gives 1 rest day.
+                .Item("SEPD").Total = spd
 
 
                 ' Rescaling happens only when PagoVigencia is "NO" and fewer than 7 absence days
