@@ -97,9 +97,10 @@ Partial Public Class CLS_RESIDENCIAL
          End With
 
       Catch ex As Exception
-         ' Exceptions are shown and swallowed. The run carries on with whatever totals had been
-         ' written before the failure.
+         ' Exceptions are shown and then passed on to the caller, so the run does not carry on
+         ' with partial totals.
          MessageBox.Show("p_01_SUELDO_ : " & ex.Message)
+         Throw
       End Try
    End Function
 #End Region
