@@ -1063,7 +1063,7 @@ Partial Public Class CLS_RESIDENCIAL_fin
                     End If
                 Else
                     If mSALDOS.Item("54") IsNot Nothing Then
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - tot
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + (mCONCEPTOS.Item("42").Total * 2) - tot
                     End If
                 End If
             End With
