@@ -2617,4 +2617,78 @@ Public Class Part009FormulasTests
             gPARAMS02.CuotaSindicalMonto = 0
         End Try
     End Sub
+    ''' <summary>
+    ''' RESIDENCIAL (#68): each week of overtime has its own exempt cap (5 minimum wages of 100), so a second week of 9
+    ''' double hours is as exempt as the first; and with PagoVigencia NO the seventh day is a sixth of the payroll days,
+    ''' not of the days in force.
+    ''' </summary>
+    <Fact>
+    Public Sub ResidencialGivesEachOvertimeWeekItsCapAndTheSeventhDayThePayrollDays()
+        ConTablas(
+            Sub()
+                gPARAMS02.UMA_Diario = 100
+                gPARAMS02.SalarioMinimoDf = 100
+                gPARAMS02.PagoVigencia = "NO"
+                Dim F As New CLS_RESIDENCIAL
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 9})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 9})
+                F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+                ' Each week: 9 hours at 400 / 8 x 2 = 900, half of it exempt.
+                Assert.Equal(1800.0, C.Item("10").Total)
+                Assert.Equal(900.0, C.Item("EX10").Total)
+                Assert.Equal(900.0, C.Item("10").Gravado)
+
+                Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("SEPD DNOM DVIG DAUS DIASF DINCAP DIASM DIAST DIASO DIASP DIASR DIASS DIASC DDESC DIASX DVAC", "", "")
+                S.Item("DNOM").Total = 6
+                S.Item("DVIG").Total = 3
+                F.c_SEPD_SeptimoDia(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, S)
+                Assert.Equal(1.0, S.Item("SEPD").Total)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' RESIDENCIAL (#68): with proportional premiums a captured premium of 20 days (20 x 400 x 25% = 2000) is exempt
+    ''' only up to 15 minimum wages of 100; and a weekly payroll in the month's second week projects the month's base from
+    ''' the month's pay over the month's days, so a week paid as the week before is taxed as that week alone.
+    ''' </summary>
+    <Fact>
+    Public Sub ResidencialCapsACapturedPremiumAndTaxesASecondWeekOnTheMonthsDays()
+        Dim tipo As String = gPARAMS02.TipoPrimaVacacional
+        Dim dias As Double = gPARAMS02.DiasProyecta
+        Try
+            ConTablas(
+                Sub()
+                    gPARAMS02.SalarioMinimoDf = 100
+                    gPARAMS02.TipoPrimaVacacional = "P"
+                    Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN 20 20A", "21 20 20A", "")
+                    V.Item("21").Capturado = True
+                    V.Item("21").Cap1 = 20
+                    Call New CLS_RESIDENCIAL().p_21_PRIMA_VACACIONAL_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1", .f_pvaca = 25}, New CLS_PERIODO, V, Nothing)
+                    Assert.Equal(2000.0, V.Item("21").Total)
+                    Assert.Equal(1500.0, V.Item("21").Exento)
+                    Assert.Equal(500.0, V.Item("21").Gravado)
+                End Sub)
+
+            gPARAMS02.DiasProyecta = 30.4
+            Dim Impuesto As New List(Of Double)
+            For Each acumulado As Double In {0, 2800}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC PGR1 IMP1 SUBS CRED 51 51A 800", "", "")
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DPEND DVAC PGR1 IMP1 CRED", "", "")
+                C.Item("DVIG").Total = 7
+                C.Item("PGR1").Total = 2800
+                A.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+                A.Item("PGR1").AcumuladoMensual = acumulado
+                Call New CLS_RESIDENCIAL().d_51_ISPT_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C, A)
+                Impuesto.Add(C.Item("IMP1").Total)
+            Next
+            Assert.NotEqual(0.0, Impuesto(0))
+            Assert.Equal(Impuesto(0), Impuesto(1), 6)
+        Finally
+            gPARAMS02.TipoPrimaVacacional = tipo
+            gPARAMS02.DiasProyecta = dias
+        End Try
+    End Sub
 End Class
