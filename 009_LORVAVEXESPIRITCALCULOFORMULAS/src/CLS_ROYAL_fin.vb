@@ -237,18 +237,17 @@ Public Class CLS_ROYAL_fin
                             .Item("19").Gravado = .Item("19").Total - .Item("19").Exento
                         End If
                     ElseIf .Item("19").Cap1 <> 0 Then
-                        ' InStr finds the code anywhere in the list text. A trimmed empty code
-                        ' always matches, because InStr returns 1 for an empty search string.
-                        ' Excluded workers have Capturado cleared and get no total.
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, mTRABAJADORc.TipoTrabajador.Trim) <> 0 Then
+                        ' As in the payroll, a code matches only as a whole comma-wrapped entry
+                        ' of the list. Excluded workers have Capturado cleared and get no total.
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & mTRABAJADORc.TipoTrabajador.Trim & ",") <> 0 Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, mTRABAJADORc.ClaveDepartamento.Trim) <> 0 Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & mTRABAJADORc.ClaveDepartamento.Trim & ",") <> 0 Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, mTRABAJADORc.ClavePuesto.Trim) <> 0 Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & mTRABAJADORc.ClavePuesto.Trim & ",") <> 0 Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
