@@ -440,7 +440,7 @@ Public Class CLS_ROYAL_fin
 
     ''' <summary>
     ''' Year-end bonus. When captured, the first non-zero of Cap1 and Cap2 is taken as the
-    ''' amount. Otherwise the days run from January 1 of the current year, or the hire date if
+    ''' amount. Otherwise the days run from January 1 of the leaving year, or the hire date if
     ''' later, to the leaving date, less absences. The exempt split applies either way, and PGR1
     ''' is not updated here.
     ''' </summary>
@@ -473,8 +473,8 @@ Public Class CLS_ROYAL_fin
                     mCONCEPTOSc.Item("30").Total = 0
                 End If
             Else
-                ' The year comes from Now, not from the leaving date.
-                Dim FechaInicialAguinaldo As Date = CDate("01/01/" & Now.Year.ToString)
+                ' The year is that of the leaving date.
+                Dim FechaInicialAguinaldo As Date = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                 If mFINIQUITO.FechaIngreso >= FechaInicialAguinaldo Then FechaInicialAguinaldo = mFINIQUITO.FechaIngreso
 
                 Dim dtTable As DataTable
