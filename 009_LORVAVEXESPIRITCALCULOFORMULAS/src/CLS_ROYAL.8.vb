@@ -96,10 +96,9 @@ Partial Public Class CLS_ROYAL
             Dim ivst As Double
             Dim guard21, infonavit21, APINF As Double
 
-            ' The rate row is picked by today's date, not by the period's dates: the newest row
-            ' with FECHA up to now. With no row every percentage stays 0, and so does every part
-            ' of the provision.
-            DRR = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' The rate row is the newest with FECHA up to the period's final date. With no row
+            ' every percentage stays 0, and so does every part of the provision.
+            DRR = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If DRR.Length > 0 Then
                 dr = DRR(0)
                 cfo = dr("cfp") 'GASTO_MEDICO
@@ -207,10 +206,9 @@ Partial Public Class CLS_ROYAL
         Try
             Dim cCONCEPTOS = mCONCEPTOS
             Dim salario As Double
-            ' DateDiff by year counts calendar-year boundaries crossed, plus 1. A hire in the last
-            ' month of one year with period end in the first month of the next gives 2. A period
-            ' within the hire year gives 1.
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service plus 1. A hire in the last month of one year with period
+            ' end in the first month of the next gives 1, as does a period within the hire year.
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim filas() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" &
                                                                 mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & antiguedad & "'")
             ' With no row for this type and seniority, salario stays 0 and PROAG is still
@@ -241,7 +239,7 @@ Partial Public Class CLS_ROYAL
             filas = gdtFALTAS.Select(criterio)
             numrows = filas.Length
             Dim salario As Double
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             filas = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" &
                                               mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & antiguedad & "'")
             If filas.Length > 0 Then
@@ -260,7 +258,7 @@ Partial Public Class CLS_ROYAL
         Try
             Dim cCONCEPTOS = mCONCEPTOS
             Dim salario As Double
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim filas() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" &
                                                                mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & antiguedad & "'")
             If filas.Length > 0 Then
@@ -279,7 +277,7 @@ Partial Public Class CLS_ROYAL
         Try
             Dim cCONCEPTOS = mCONCEPTOS
             Dim salario As Double
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim filas() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" &
                                                                mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & antiguedad & "'")
             If filas.Length > 0 Then
