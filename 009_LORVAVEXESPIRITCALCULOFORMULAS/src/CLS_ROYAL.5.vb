@@ -374,7 +374,7 @@ Partial Public Class CLS_ROYAL : Implements I_FORMULARIO
                     '------------------------------------------------------------------------------------------
                     'Bloque de obtencion de porcentajes 
 
-                    tmp_RowEnf = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    tmp_RowEnf = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                     If tmp_RowEnf.Length > 0 Then
                         tmp_RowV = tmp_RowEnf(0)
