@@ -436,6 +436,7 @@ Partial Public Class CLS_ROYAL
             '---------------------------------------------------------------------------------------------------------------
         Catch ex As Exception
             MessageBox.Show("CLS_ROYAL.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -470,6 +471,7 @@ Partial Public Class CLS_ROYAL
 
         Catch ex As Exception
             MessageBox.Show("CLS_ROYAL.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -507,6 +509,7 @@ Partial Public Class CLS_ROYAL
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
 
 
