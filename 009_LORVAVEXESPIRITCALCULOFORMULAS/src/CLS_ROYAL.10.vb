@@ -48,9 +48,10 @@ Partial Public Class CLS_ROYAL
             End If
 
         Catch ex As Exception
-            ' A failing step skips all later steps for this worker and shows the message
-            ' instead of throwing.
+            ' A failing step skips all later steps for this worker, shows the message and
+            ' passes the error on.
             MessageBox.Show("CLS_HYATTcc.ProcesarCalculoPTU : " + ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPeriodoEspecial(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoPeriodoEspecial
@@ -79,6 +80,7 @@ Partial Public Class CLS_ROYAL
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " + ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -90,6 +92,7 @@ Partial Public Class CLS_ROYAL
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoContingencia : " + ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoEspecial2(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoEspecial2
@@ -100,6 +103,7 @@ Partial Public Class CLS_ROYAL
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoEspecial2 : " + ex.Message)
+            Throw
         End Try
 
     End Sub
