@@ -1549,6 +1549,7 @@ Public Class CLS_ROYAL_fin
 
         Catch ex As Exception
             MessageBox.Show("CLS_ROYAL_fin.ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
 
     End Sub
