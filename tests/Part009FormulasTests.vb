@@ -2691,4 +2691,153 @@ Public Class Part009FormulasTests
             gPARAMS02.DiasProyecta = dias
         End Try
     End Sub
+    ''' <summary>
+    ''' ROYAL (#68): triple hours captured in 11 are paid once over two weeks; a week marked truncated pays its earlier
+    ''' hours (nine double with their exempt half, three triple) and its earlier rest day; a holiday amount captured in
+    ''' 17 is taxed once, whatever the weeks.
+    ''' </summary>
+    <Fact>
+    Public Sub RoyalOvertimePaysCapturedTripleHoursOnceAndTruncatedWeeksFromTheirEarlierHours()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 BIMS", "10 11 17 18", "")
+        C.Item("11").Capturado = True
+        C.Item("11").Cap1 = 2
+        C.Item("17").Cap2 = 500
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .IsSemanaTrunca = True, .HorasExtraActuales = 5, .HorasExtraAnteriores = 12, .DescansoAnteriores = 1})
+
+        Call New CLS_ROYAL().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C, H)
+
+        ' 4 + 4 + 9 hours at 400 / 8 x 2, half exempt; 2 captured and 3 earlier triple hours at 150.
+        Assert.Equal(1700.0, C.Item("10").Total)
+        Assert.Equal(850.0, C.Item("10").Exento)
+        Assert.Equal(850.0, C.Item("10").Gravado)
+        Assert.Equal(750.0, C.Item("11").Total)
+        Assert.Equal(500.0, C.Item("17").Gravado)
+        ' The rest day pays 800, half of it exempt.
+        Assert.Equal(800.0, C.Item("18").Total)
+        Assert.Equal(400.0, C.Item("18").Exento)
+    End Sub
+
+    ''' <summary>
+    ''' ROYAL (#68): a fixed Infonavit credit granted late in the period with more absences since than days charges
+    ''' nothing; the savings box loan keeps what is left of each of its loans; the 2% payroll tax list, typed with
+    ''' spaces, takes a key only as a whole entry; and the provisions of a worker hired in December take year 1 the
+    ''' next January.
+    ''' </summary>
+    <Fact>
+    Public Sub RoyalChargesNoNegativeCreditKeepsEveryLoansBalanceAndTakesWholeKeysAndYears()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Campos As String() = {"gdtFALTAS", "gdtINCAPACIDADES", "dbTIPOSINTEGRACION"}
+        Dim Antes As Object() = Array.ConvertAll(Campos, Function(c) Tablas.GetField(c).GetValue(Nothing))
+        Dim Faltas As New DataTable
+        For Each columna As String In {"cve146", "fha194", "tipo"}
+            Faltas.Columns.Add(columna)
+        Next
+        For Each dia As String In {"14/01/2024", "15/01/2024", "15/01/2024"}
+            Faltas.Rows.Add("1001", dia, "F")
+        Next
+        Dim Incapacidades As New DataTable
+        Incapacidades.Columns.Add("CLAVE_TRABAJADOR")
+        Incapacidades.Columns.Add("fecha")
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("S", "1", "12")
+        Tipos.Rows.Add("S", "2", "14")
+        Dim Lista As String = gPARAMS02.Conceptos2pSn
+        Dim P As New CLS_PERIODO With {.FechaInicial = New Date(2024, 1, 1), .FechaFinal = New Date(2024, 1, 15), .FechaCorteFinal = New Date(2024, 1, 15), .Dias_Bim = 60}
+        Dim F As New CLS_ROYAL
+        Try
+            Tablas.GetField("gdtFALTAS").SetValue(Nothing, Faltas)
+            Tablas.GetField("gdtINCAPACIDADES").SetValue(Nothing, Incapacidades)
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DVIG DPEND DVAC DPXP 63 PVAC 1 11 2%SN", "1 11", "56 63")
+            F.d_56_CREDITO_INFONAVIT_(New CLS_TRABAJADORc With {.Clave = "1001", .TipoCredito = 2, .ValorCredito = 900, .FechaOtorgamiento = New Date(2024, 1, 14)}, P, C, Nothing)
+            ' 2 days from the 14th, 3 absences since.
+            Assert.Equal(0.0, C.Item("56").Total)
+
+            Dim S As New CLS_SALDOS_COLLECTION
+            S.Add(New CLS_SALDOS With {.ClaveConcepto = "63", .Saldo = 1000, .Descuento = 200})
+            S.Add(New CLS_SALDOS With {.ClaveConcepto = "63", .Saldo = 500, .Descuento = 100})
+            F.d_63_PRESTAMO_CAJA_AHORRO_(New CLS_TRABAJADORc, P, C, S)
+            Assert.Equal(300.0, C.Item("63").Total)
+            Assert.Equal(1200.0, C.Item("63").Saldo)
+
+            gPARAMS02.Conceptos2pSn = "5, 11,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            C.Item("1").Total = 1000
+            C.Item("11").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, P, C)
+            Assert.Equal(10.0, C.Item("2%SN").Total, 6)
+
+            C.Item("DVIG").Total = 15
+            F.c_PVAC_PROVISION_VACACIONES_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoTrabajador = "S", .FechaIngreso = New Date(2023, 12, 15)}, P, C)
+            ' 12 days a year, by 15 days at 400.
+            Assert.Equal(197.26, C.Item("PVAC").Total, 2)
+        Finally
+            gPARAMS02.Conceptos2pSn = Lista
+            For i As Integer = 0 To Campos.Length - 1
+                Tablas.GetField(Campos(i)).SetValue(Nothing, Antes(i))
+            Next
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' ROYAL's settlement (CLS_ROYAL_fin, #68): a settlement run in a later year pays the aguinaldo of the leave year,
+    ''' all exempt when it equals what is left of the cap (30 UMA of 100); a rest day's exempt part takes no stale
+    ''' holiday exemption; the Sunday premium excludes a worker type only when it is a whole entry of the list.
+    ''' </summary>
+    <Fact>
+    Public Sub RoyalSettlementPaysTheLeaveYearsAguinaldoTheRestDayAndTheSundayPremium()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_ROYAL_fin
+        ConTablas(
+            Sub()
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+                C.Item("30").Exento_UMA = True
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
+                F.p_30_AGUINALDO_(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q)
+                ' 73 days of 15 / 365 = 3 days at 400.
+                Assert.Equal(1200.0, C.Item("30").Total, 6)
+
+                Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+                K.Item("30").Exento_UMA = True
+                K.Item("30").Capturado = True
+                K.Item("30").Cap1 = 3000
+                F.p_30_AGUINALDO_(T, New CLS_PERIODO, K, Conceptos("EX30", "", ""), Q)
+                Assert.Equal(3000.0, K.Item("30").Exento)
+                Assert.Equal(0.0, K.Item("30").Gravado)
+            End Sub)
+
+        Dim H As CLS_COLLECTION_CONCEPTOS = Conceptos("10 11 EX10 17 EX17 18 EX18 PGR1", "10 11 17 18", "")
+        H.Item("EX17").Total = 300
+        H.Item("18").Capturado = True
+        H.Item("18").Cap1 = 1
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, H, Nothing)
+        ' 2 x 400 for the rest day, half of it exempt, under 5 x 100.
+        Assert.Equal(400.0, H.Item("18").Exento)
+
+        Dim Antes As Object() = {gPARAMS02.NoPagaPrimaDominicalTT, gPARAMS02.PrimaDominical}
+        gPARAMS02.NoPagaPrimaDominicalTT = ",SA,SB,"
+        gPARAMS02.PrimaDominical = 0.25
+        Try
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("19 EX19 PGR1", "19", "")
+            D.Item("19").Cap1 = 2
+            F.p_19_PRIMA_DOMINICAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoTrabajador = "S", .ClaveDepartamento = "", .ClavePuesto = "",
+                                                           .Descanso1 = "", .Descanso2 = ""}, New CLS_PERIODO, D)
+            ' 2 Sundays at 400 x 25%, under 2 x 100.
+            Assert.Equal(200.0, D.Item("19").Total)
+        Finally
+            gPARAMS02.NoPagaPrimaDominicalTT = Antes(0)
+            gPARAMS02.PrimaDominical = Antes(1)
+        End Try
+    End Sub
 End Class
