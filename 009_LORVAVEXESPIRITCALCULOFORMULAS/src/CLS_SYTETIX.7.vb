@@ -98,7 +98,7 @@ Partial Public Class CLS_SYTETIX
                 UMA3 = UMA * 3
 
             ''  SELECT FROM DBPORCIMSS
-                vr = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                vr = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                 If vr.Length > 0 Then
                     df = vr(0)
                     CFP = df("cfp")                                                '' COTIZACION FIJA PATRON
@@ -304,11 +304,9 @@ Partial Public Class CLS_SYTETIX
                         .Total = 0
                     End If
                 Else
-                    ' DateDiff by year counts calendar-year boundaries, not completed years. A
-                    ' worker hired in December with a period ending the next January gets 1,
-                    ' so vgAnios is 2. The + 1 makes the first year of service look up
+                    ' The completed years, + 1, so the first year of service looks up
                     ' antiguedad 1.
-                    Dim vgAnios As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    Dim vgAnios As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     ' The lookup needs a row for this factor key and seniority. When none
                     ' exists, the total becomes 0 with no message.
                     Dim vRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vgAnios & "'")
@@ -412,7 +410,7 @@ Partial Public Class CLS_SYTETIX
                         .Total = 0
                     End If
                 Else
-                    Dim vgAnios As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    Dim vgAnios As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim vRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vgAnios & "'")
                     Dim vRow As DataRow
                     Dim vgDiasVac As Double
