@@ -188,10 +188,10 @@ Partial Public Class CLS_SYTETIX : Implements I_FORMULARIO
                     End If
                 Else
                     Dim xIngreso As DateTime
-                    ' The start year comes from the system clock, not from the period or the
-                    ' termination date. "01/01" reads the same whether the culture puts the day or
-                    ' the month first. A hire date later in that year replaces it.
-                    xIngreso = CDate("01/01/" & Date.Now.Year.ToString)
+                    ' The start year is the year of the termination date. "01/01" reads the same
+                    ' whether the culture puts the day or the month first. A hire date later in that
+                    ' year replaces it.
+                    xIngreso = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                     If mFINIQUITO.FechaIngreso >= xIngreso Then xIngreso = mFINIQUITO.FechaIngreso
                     '--------------
                     Dim mExpr As String, mAUSENTISMOS As DataTable
