@@ -2840,4 +2840,99 @@ Public Class Part009FormulasTests
             gPARAMS02.PrimaDominical = Antes(1)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' SYTETIX (#68): a January 2024 run takes the IMSS rates in force at the period's end, not today's (worker's pdt 1%
+    ''' of 500 for 15 days, employer's pdp 2%), and a worker hired in December 2023 is in his first year of service for the
+    ''' aguinaldo, vacation and premium provisions (15 days of 15, 12 and 12 at 25% over 365, at 365).
+    ''' </summary>
+    <Fact>
+    Public Sub SytetixTakesTheImssRatesOfThePeriodAndTheYearOfService()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Campos As Reflection.FieldInfo() = {Tablas.GetField("dbPORCIMSS"), Tablas.GetField("gdtREgPATRONALES"), Tablas.GetField("dbTIPOSINTEGRACION")}
+        Dim Antes As Object() = Campos.Select(Function(c) c.GetValue(Nothing)).ToArray()
+        Dim Tasas As New DataTable
+        Tasas.Columns.Add("FECHA", GetType(Date))
+        For Each columna As String In "cpt pdt crpt ivt cvt cvst ivst cfp cpp pdp crpp ivp guard retiro cvp APINF".Split(" "c)
+            Tasas.Columns.Add(columna, GetType(Double))
+        Next
+        Tasas.Rows.Add(#1/1/2024#, 0, 1, 0, 0, 0, 0, 0, 0, 0, 2, 0, 0, 0, 0, 0, 0)
+        Tasas.Rows.Add(#6/1/2025#, 0, 3, 0, 0, 0, 0, 0, 0, 0, 4, 0, 0, 0, 0, 0, 0)
+        Dim Registros As New DataTable
+        Registros.Columns.Add("CLAVE_TRABAJADOR")
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", "15", "12", "25")
+        Tipos.Rows.Add("A", "2", "30", "24", "50")
+        gPARAMS02.SalarioMinimoDf = 100
+        Campos(0).SetValue(Nothing, Tasas)
+        Campos(1).SetValue(Nothing, Registros)
+        Campos(2).SetValue(Nothing, Tipos)
+        Try
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .SueldoIntegrado = 500, .DiasTrabajados = 15, .TipoTrabajador = "A", .FechaIngreso = #12/15/2023#}
+            Dim P As New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("52 52A 50 DVIG DICG DVAC DPEND DINCAP DIASM DIAST DAUS DIPE DPXP 21 30 10 17 18 19 45 PIMSP PROIV PROCV AGUI PVAC PROPV", "", "52 52A")
+            C.Item("DVIG").Total = 15
+            Dim F As New CLS_SYTETIX
+            F.d_52_Imss(T, P, C)
+            F.c_PIMSP_ProvisionImss(T, P, C)
+            F.c_AGUI_ProvisionAguinaldo(T, P, C)
+            F.c_PVAC_ProvisionVacaciones(T, P, C)
+            F.c_PROPV_ProvisionPrimaVacaciones(T, P, C)
+
+            Assert.Equal(75.0, C.Item("52").Total, 2)
+            Assert.Equal(150.0, C.Item("PIMSP").Total, 2)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            For i As Integer = 0 To 2
+                Campos(i).SetValue(Nothing, Antes(i))
+            Next
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' SYTETIX (#68): at month end a negative tax balance (51A) is kept for the month's days, accumulated vacation days
+    ''' included (10 days worked now, 10 worked and 10 of vacation before: 30 of 30); only the whole listed key 01 pays the
+    ''' 2% payroll tax; and a card-paid worker whose payroll is not calculated keeps no card pay.
+    ''' </summary>
+    <Fact>
+    Public Sub SytetixKeepsTheMonthsTaxBalanceMatchesWholeKeysAndClearsAnUncalculatedCardPay()
+        Dim dias As Double = gPARAMS02.DiasProyecta
+        gPARAMS02.DiasProyecta = 30
+        gPARAMS02.Conceptos2pSn = "10, 01,"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Try
+            Dim F As New CLS_SYTETIX
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DPEND DVAC DIASC SEPD PGR1 PSGR IMP1 SUBS CRED 51 51A 800 PERC DAUS DINCAP", "", "")
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DPEND DVAC DIASC SEPD PGR1 PSGR IMP1 CRED DAUS DINCAP", "", "")
+            C.Item("DVIG").Total = 10
+            C.Item("PGR1").Total = 1000
+            A.Item("DVIG").AcumuladoMensual = 10
+            A.Item("DVAC").AcumuladoMensual = 10
+            A.Item("PGR1").AcumuladoMensual = 1000
+            F.d_51_ISPT_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO With {.MesFin = True}, C, A)
+            ' 2000 in the month: a tax of 94.57 less a credit of 406.83.
+            Assert.Equal(-312.26, C.Item("51A").Total, 2)
+
+            C = Conceptos("1 01 2%SN", "1 01", "")
+            C.Item("1").Total = 1000
+            C.Item("01").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+            Assert.Equal(10.0, C.Item("2%SN").Total, 2)
+
+            C = Conceptos("CHEQ TARJ TOTA", "", "")
+            C.Item("TARJ").Total = 500
+            F.ProcesarCalculoNomina(New CLS_TRABAJADORc With {.Clave = "1001", .CalcularNomina = False, .DiasTrabajados = 15, .TipoPago = "TARJETA"},
+                                    New CLS_PERIODO, C, New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION, Conceptos("01", "", ""))
+            Assert.Equal(0.0, C.Item("TARJ").Total)
+        Finally
+            gPARAMS02.DiasProyecta = dias
+            gPARAMS02.Conceptos2pSn = ""
+            gPARAMS02._2PorcientoSobreNomina = 0
+        End Try
+    End Sub
 End Class
