@@ -441,10 +441,9 @@ Partial Public Class CLS_TALVIVEL
         ' The text is day/month/year and is read with that exact pattern, whatever the
         ' current culture.
         FechaUltimoAniversarioAux = Date.ParseExact(vAUXFechaIngreso, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
-        ' DateDiff counts day boundaries, so an anniversary that falls today gives 0 and last
-        ' year's date is used. Hired on 15 March and run on 10 June gives 15 March this year;
-        ' run on 1 February gives 15 March last year.
-        If CInt(DateDiff(DateInterval.Day, FechaUltimoAniversarioAux, Date.Now)) > 0 Then
+        ' This year's anniversary counts from its own day on. Hired on 15 March and run on
+        ' 10 June gives 15 March this year; run on 1 February gives 15 March last year.
+        If CInt(DateDiff(DateInterval.Day, FechaUltimoAniversarioAux, Date.Now)) >= 0 Then
             FechaUltimoAniversario = FechaUltimoAniversarioAux
         Else
             If mdiadeanio = 2 And mdiazdelmes = 29 Then
