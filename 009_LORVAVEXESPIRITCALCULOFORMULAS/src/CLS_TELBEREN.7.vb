@@ -288,8 +288,8 @@ Partial Public Class CLS_TELBEREN
     End Sub
 
     ''' <summary>
-    ''' Returns this year's anniversary of FechaIngreso if DateDiff counts it as already past
-    ''' relative to Date.Now; otherwise it returns last year's. The result depends on the clock at
+    ''' Returns this year's anniversary of FechaIngreso from its own day on, relative to
+    ''' Date.Now; otherwise it returns last year's. The result depends on the clock at
     ''' run time, not on the period dates.
     ''' </summary>
     Private Function fnUltimoAniversario(ByVal FechaIngreso As Date) As Date
@@ -311,11 +311,10 @@ Partial Public Class CLS_TELBEREN
 
         mFechaUltimoAniversario = mDia & "/" & mMes & "/" & Date.Now.Year.ToString()
 salta1:
-        ' The text is built as day/month/year and parsed with Convert.ToDateTime under the current
-        ' culture. It therefore needs a culture that reads the day first, or the parse fails or
-        ' swaps day and month.
-        FechaANALISIS = Convert.ToDateTime(mFechaUltimoAniversario)
-        If (CInt(DateDiff(DateInterval.Day, FechaANALISIS, Date.Now)) > 0) Then
+        ' The text is built as day/month/year and read with that exact pattern, whatever the
+        ' current culture.
+        FechaANALISIS = Date.ParseExact(mFechaUltimoAniversario, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
+        If (CInt(DateDiff(DateInterval.Day, FechaANALISIS, Date.Now)) >= 0) Then
             fnUltimoAniversario = FechaANALISIS
         Else
 
@@ -331,7 +330,7 @@ salta1:
 
             mFechaUltimoAniversario = mDia & "/" & mMes & "/" & (Date.Now.Year - 1)
 salta2:
-            fnUltimoAniversario = Convert.ToDateTime(mFechaUltimoAniversario)
+            fnUltimoAniversario = Date.ParseExact(mFechaUltimoAniversario, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         End If
 
