@@ -1213,6 +1213,7 @@ Partial Public Class CLS_TALVIVEL_fin : Inherits CLS_TALVIVEL
             c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
