@@ -103,14 +103,14 @@ Partial Public Class CLS_TELBEREN
             ' The "2%SN" total is reset just above, so a repeated call recomputes it instead of
             ' adding to it.
             For Each oCONCEPTO In mCONCEPTOS
-                ' The trailing comma means a key matches only an entry written with a comma after
-                ' it in Conceptos2pSn. Key "01" then does not match the entry "01A,". Every entry
-                ' in that list, including the last, must end with a comma.
-                mFACTOR = (oCONCEPTO.Clave.Trim & ",")
+                ' The key is looked up between commas, so it matches only a whole entry of
+                ' Conceptos2pSn: key "1" matches neither "01A," nor "21,". Every entry in that
+                ' list, including the last, must end with a comma.
+                mFACTOR = ("," & oCONCEPTO.Clave.Trim & ",")
                 ' InStr gives a position that is combined bitwise with the Booleans, where True is
                 ' -1. The result is nonzero only when the key is found and all three conditions
                 ' hold. Only totalizing "P" concepts with a nonzero Total count.
-                If (InStr(gPARAMS02.Conceptos2pSn, mFACTOR) And (oCONCEPTO.TipoConcepto.Trim = "P") And (Not oCONCEPTO.Total = 0.0#) And (oCONCEPTO.Totaliza)) Then
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), mFACTOR) And (oCONCEPTO.TipoConcepto.Trim = "P") And (Not oCONCEPTO.Total = 0.0#) And (oCONCEPTO.Totaliza)) Then
                     mCONCEPTOS("2%SN").Total += oCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                 End If
             Next
@@ -490,6 +490,7 @@ salta2:
             '--------------------------------------------------------------------
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("CLS_TELBEREN.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -547,6 +548,7 @@ salta2:
             '--------------------------------------------------------------------
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("CLS_TELBEREN.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 End Class
