@@ -37,9 +37,9 @@ Partial Public Class CLS_TELBEREN : Implements I_FORMULARIO
                 'no se calcula
             End If
         Catch ex As Exception
-            ' The error is shown, not rethrown. Any steps after the failing one are skipped,
-            ' so the totals can be left partly closed.
+            ' The error is shown and rethrown. Any steps after the failing one are skipped.
             System.Windows.Forms.MessageBox.Show("ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -85,6 +85,7 @@ Partial Public Class CLS_TELBEREN : Implements I_FORMULARIO
             End If
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("CLS_HYATTcc.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -107,6 +108,7 @@ Partial Public Class CLS_TELBEREN : Implements I_FORMULARIO
             End If
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
