@@ -270,10 +270,10 @@ Partial Public Class CLS_TALVIVEL
                     salariosm25 = salariosm * 25
                     salariosm3 = salariosm * 3
 
-                    ' Takes the rate row with the latest FECHA not after now. With no row,
+                    ' Takes the rate row with the latest FECHA not after the period's end. With no row,
                     ' every rate from this table stays 0, and only the work-risk part can be
                     ' nonzero.
-                    mRowTabla = dbPORCIMSS.Select("FECHA<='" & Now() & "'", "FECHA DESC")
+                    mRowTabla = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                     If mRowTabla.Length > 0 Then
                         r = mRowTabla(0)
