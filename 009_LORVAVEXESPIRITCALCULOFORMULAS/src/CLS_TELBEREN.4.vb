@@ -75,10 +75,10 @@ Partial Public Class CLS_TELBEREN
                         Dim _ivst As Integer
 
                         ' Picks the most recent rate row whose FECHA is not later than the
-                        ' current clock time, not the period dates. If the table has no such
+                        ' period's end. If the table has no such
                         ' row, every rate and wage cap stays zero, so the calculated
                         ' contribution is zero.
-                        PORC__ = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                        PORC__ = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                         If PORC__.Length > 0 Then
                             With_ = PORC__(0)
