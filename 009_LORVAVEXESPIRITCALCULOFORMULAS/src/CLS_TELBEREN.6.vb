@@ -169,10 +169,10 @@ Partial Public Class CLS_TELBEREN : Implements I_FORMULARIO
                     Dim cfp, cpp, pdp, crpp, ivp, guard, ivst, retiro, CVP, APINF As Double
 
                     Dim rSalINM As DataRow()
-                    ' The newest rate row dated up to the time of the run is used, not the period
-                    ' date. If there is no row, every rate stays 0 and so do the contributions
+                    ' The newest rate row dated up to the period's end is used. If there is no
+                    ' row, every rate stays 0 and so do the contributions
                     ' that use it.
-                    rSalINM = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    rSalINM = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                     If rSalINM.Length > 0 Then
                         With rSalINM(0)
