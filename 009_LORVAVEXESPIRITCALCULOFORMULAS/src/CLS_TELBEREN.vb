@@ -485,10 +485,11 @@ Partial Public Class CLS_TELBEREN
 
                 ' FechaAlta is used when FechaIngreso is unset.
                 Dim fecha_antiguedad As DateTime = IIf(mTRABAJADOR.FechaIngreso = DateTime.MinValue, mTRABAJADOR.FechaAlta, mTRABAJADOR.FechaIngreso)
-                ' The anniversary is built as day/month/current system year text and parsed by
-                ' CDate under the current culture. It must fall inside the period, and the
+                ' The anniversary takes the period's year. It must fall inside the period, and the
                 ' seniority date must come before the period start.
-                If fecha_antiguedad < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= (CDate(fecha_antiguedad.Day.ToString & "/" & fecha_antiguedad.Month.ToString & "/" & Date.Now.Year)) And mPERIODO.FechaFinal >= (CDate(fecha_antiguedad.Day.ToString & "/" & fecha_antiguedad.Month.ToString & "/" & Date.Now.Year)) Then
+                Dim vAniversario As Date = fecha_antiguedad.AddYears(mPERIODO.FechaInicial.Year - fecha_antiguedad.Year)
+                If vAniversario < mPERIODO.FechaInicial Then vAniversario = fecha_antiguedad.AddYears(mPERIODO.FechaFinal.Year - fecha_antiguedad.Year)
+                If fecha_antiguedad < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= vAniversario And mPERIODO.FechaFinal >= vAniversario Then
 
                     ' Seniority is measured up to two months before the period start, truncated,
                     ' and counted as the year being entered: 1,800 days gives 4.93, then 4, then
