@@ -259,10 +259,9 @@ Partial Public Class CLS_TELBEREN
                     Dim mDiasProp As Integer
                     Dim mFechaProp As Date
 
-                    ' The year comes from the system clock, not from mPERIODO, so the start date
-                    ' depends on when the calculation runs. A hire date later than January 1
+                    ' The year is the leaving year. A hire date later than January 1
                     ' replaces it.
-                    mFechaProp = CDate("01/01/" & Date.Now.Year.ToString)
+                    mFechaProp = CDate("01/01/" & mTrab.FechaBaja.Year.ToString)
                     If mTrab.FechaIngreso >= mFechaProp Then
                         mFechaProp = mTrab.FechaIngreso
                     End If
