@@ -2935,4 +2935,144 @@ Public Class Part009FormulasTests
             gPARAMS02._2PorcientoSobreNomina = 0
         End Try
     End Sub
+
+    ''' <summary>
+    ''' TALVIVEL (#68): a weekly tax in the month's second week projects the month from the month's pay over the month's
+    ''' days; captured paid-leave days are paid, not charged; a weekly worker absent six days has no days in force; the
+    ''' anniversary premium is paid when the anniversary of the period's year falls in it, and exempts no more than
+    ''' itself; key 1 is not in the 2% payroll tax list "31,"; this year's anniversary counts on its own day.
+    ''' </summary>
+    <Fact>
+    Public Sub TalvivelProjectsTheMonthPaysLeaveAndTheAnniversaryPremiumAndMatchesWholeKeys()
+        Dim F As New CLS_TALVIVEL
+        Dim dias As Double = gPARAMS02.DiasProyecta
+        gPARAMS02.DiasProyecta = 30.4
+        Dim Impuesto As New List(Of Double)
+        For Each acumulado As Double In {0, 2800}
+            Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS PGR1 IMP1 SUBS CRED 51 51A 800", "", "")
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DPEND DVAC PGR1 IMP1 CRED", "", "")
+            I.Item("DVIG").Total = 7
+            I.Item("PGR1").Total = 2800
+            A.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+            A.Item("PGR1").AcumuladoMensual = acumulado
+            F.d_51_ISPT_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, I, A)
+            Impuesto.Add(I.Item("IMP1").Total)
+        Next
+        gPARAMS02.DiasProyecta = dias
+        Assert.NotEqual(0.0, Impuesto(0))
+        Assert.Equal(Impuesto(0), Impuesto(1), 6)
+
+        ConTablas(
+            Sub()
+                Dim vigencia As String = gPARAMS02.PagoVigencia, dosPorCiento As String = gPARAMS02.Conceptos2pSn
+                gPARAMS02.PagoVigencia = "NO"
+                gPARAMS02.Conceptos2pSn = "31,"
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1", .ClaveTipoNomina = "1", .DiasTrabajados = 7,
+                                                   .FechaIngreso = #3/20/2019#, .f_vaca = 12, .f_pvaca = 25}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC DVIG DVAC DDESC DPXP DIASF DINCAP DIASM DIAST DIASO DIASP DIASR DIASS 21 EX21 PGR1 EXEN 1 2%SN B2%N BIETU", "02I 21 1", "")
+                C.Item("02I").Capturado = True
+                C.Item("02I").Cap1 = 2
+                C.Item("DIASF").Total = 6
+                C.Item("1").Total = 100
+                Try
+                    F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+                    F.c_DVIG_DiasTrabajados(T, New CLS_PERIODO, C)
+                    F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, New CLS_PERIODO With {.FechaInicial = #3/16/2024#, .FechaFinal = #3/31/2024#}, C, Nothing)
+                    F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, C)
+                Finally
+                    gPARAMS02.PagoVigencia = vigencia
+                    gPARAMS02.Conceptos2pSn = dosPorCiento
+                End Try
+
+                Assert.Equal(800.0, C.Item("02I").Total)
+                Assert.Equal(0.0, C.Item("DVIG").Total)
+                ' 12 days at 400 and 25%, under the cap of 15 minimum wages (1500).
+                Assert.Equal(1200.0, C.Item("21").Total)
+                Assert.Equal(1200.0, C.Item("21").Exento)
+                Assert.Equal(0.0, C.Item("21").Gravado)
+                Assert.Equal(0.0, C.Item("B2%N").Total)
+            End Sub)
+
+        Assert.Equal(Date.Today, F.fnUltimoAniversario(Date.Today.AddYears(-4)))
+    End Sub
+
+    ''' <summary>
+    ''' TALVIVEL's and TELBEREN's settlements (#68): the proportional aguinaldo runs over the leave year (all of 2023 gives
+    ''' the 15 days, 3000 of them exempt); TALVIVEL's indemnity given in months pays 30 days a month, at the daily wage or,
+    ''' for F05, at the rate in Cap3, and its savings box pays the balance of deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub TalvivelAndTelberenSettlementsPayTheLeaveYearsAguinaldoIndemnityMonthsAndTheSavingsBox()
+        ConTablas(
+            Sub()
+                Dim T As New CLS_TRABAJADORc With {.Clave = "9066", .SueldoDiario = 365, .ClaveSucursal = "1", .PrestacionAguinaldo = 15,
+                                                   .FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#}
+                For Each F As Object In New Object() {New CLS_TALVIVEL_fin, New CLS_TELBEREN}
+                    Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2", "30", "")
+                    F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""))
+                    Assert.Equal(15.0, A.Item("30").Cap1, 6)
+                    Assert.Equal(5475.0, A.Item("30").Total, 6)
+                    Assert.Equal(3000.0, A.Item("30").Exento)
+                Next
+            End Sub)
+
+        Dim Fin As New CLS_TALVIVEL_fin
+        For Each clave As String In {"F01", "F05"}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+            C.Item("32").Cap3 = 400
+            Fin.p_32_Indemnizacion(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C,
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 40})
+            Assert.Equal(90.0, C.Item("32").Cap1)
+            Assert.Equal(36000.0, C.Item("32").Total)
+        Next
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        Dim Y As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y", "49Y", "")
+        Fin.p_49Y_LiquidacionCajaAhorro(New CLS_TRABAJADORc, New CLS_PERIODO, Y, Nothing, S)
+        Assert.Equal(1500.0, Y.Item("49Y").Total)
+    End Sub
+
+    ''' <summary>
+    ''' TELBEREN (#68): the vouchers' exempt and taxable split sits on 45 (1000 of vouchers under the 100 a day for 15 days
+    ''' are all exempt); key 1 is not in the 2% payroll tax list "21,"; the anniversary premium is paid when the anniversary
+    ''' of the period's year falls in it (the fifth year: 12 days at 400 and 25%).
+    ''' </summary>
+    <Fact>
+    Public Sub TelberenSplitsTheVouchersOn45MatchesWholeKeysAndPaysTheAnniversaryPremiumOfThePeriodsYear()
+        Dim F As New CLS_TELBEREN
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "5", 12, 25)
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim antes As Object = campo.GetValue(Nothing)
+        ConTablas(
+            Sub()
+                Dim dosPorCiento As String = gPARAMS02.Conceptos2pSn, factor As Double = gPARAMS02._2PorcientoSobreNomina
+                gPARAMS02.Conceptos2pSn = "21,"
+                gPARAMS02._2PorcientoSobreNomina = 0.02
+                campo.SetValue(Nothing, tabla)
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1", .TipoTrabajador = "A", .FechaIngreso = #3/20/2019#}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC 45 49 EX49 EXEN PGR1 1 2%SN 21 EX21", "45 1 21", "")
+                C.Item("DVIG").Total = 15
+                C.Item("45").Capturado = True
+                C.Item("45").Cap1 = 1000
+                C.Item("1").Total = 100
+                Try
+                    F.p_45_ValesDespensa(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+                    F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, C)
+                    F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, New CLS_PERIODO With {.FechaInicial = #3/16/2024#, .FechaFinal = #3/31/2024#}, C, Nothing)
+                Finally
+                    gPARAMS02.Conceptos2pSn = dosPorCiento
+                    gPARAMS02._2PorcientoSobreNomina = factor
+                    campo.SetValue(Nothing, antes)
+                End Try
+
+                Assert.Equal(1000.0, C.Item("45").Exento)
+                Assert.Equal(0.0, C.Item("45").Gravado)
+                Assert.Equal(0.0, C.Item("2%SN").Total)
+                Assert.Equal(1200.0, C.Item("21").Total)
+            End Sub)
+    End Sub
 End Class
