@@ -48,7 +48,7 @@ Partial Public Class CLS_SYVILIA
             With mCONCEPTOS
                 Dim diff As Integer
                 Dim proav As Double
-                diff = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                diff = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim rows As DataRow() = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & diff & "'")
                 If rows.Length > 0 Then
                     proav = CInt(rows(0)("dias_aguinaldo")) / 365 * (.Item("DVIG").Total + .Item("DVAC").Total + .Item("DPEND").Total) * mTRABAJADOR.SueldoDiario
@@ -64,7 +64,7 @@ Partial Public Class CLS_SYVILIA
             With mCONCEPTOS
                 Dim diff As Integer
                 Dim pvac As Double
-                diff = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                diff = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim rows As DataRow() = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & diff & "'")
                 If rows.Length > 0 Then
                     pvac = CInt(rows(0)("dias_vacaciones")) / 365 * (.Item("DVIG").Total + .Item("DVAC").Total + .Item("DPEND").Total) * mTRABAJADOR.SueldoDiario
@@ -80,7 +80,7 @@ Partial Public Class CLS_SYVILIA
             Dim prv As Double
             With mCONCEPTOS
                 Dim diff As Integer
-                diff = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                diff = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim rows As DataRow() = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & diff & "'")
                 If rows.Length > 0 Then
                     Dim dv As Integer = CInt(rows(0)("dias_vacaciones"))
