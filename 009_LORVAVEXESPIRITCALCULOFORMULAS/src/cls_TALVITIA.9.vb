@@ -285,9 +285,7 @@ Partial Public Class CLS_TALVITIA
                 MesUnDia = 1
             End If
 
-            ' DateDiff by year counts calendar-year boundaries, not full years. A hire in December
-            ' with a period ending the next January gives 1 + 1 = 2.
-            anio = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            anio = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' antiguedad is compared as a quoted text value. With no row, 0 is written.
             dr = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & anio & "'")
@@ -341,7 +339,7 @@ Partial Public Class CLS_TALVITIA
             If DiasDelMes = 31 And Mid(xPERIODO.Categoria, 1, 1) = "Q" And xPERIODO.IsMesFin And Mid(xTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
                 MesUnDia = 1
             End If
-            anio = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            anio = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             dr = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & anio & "'")
 
@@ -423,7 +421,7 @@ Partial Public Class CLS_TALVITIA
             bDiaS = IIf(Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0)
 
             Dim anio As Integer
-            anio = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            anio = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             dr = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & anio & "'")
 
             Dim vac As Integer
