@@ -455,17 +455,17 @@ Partial Public Class CLS_TALVITIA
             'Recorro TODOS los conceptos del trabajador.
 
             For Each cpto In mCONCEPTOS
-                ' The trailing comma stops a key from matching a longer key that starts with it.
+                ' The commas stop a key from matching inside a longer key.
                 ' Every key in Conceptos2pSn, including the last, must end with a comma.
                 CONC = cpto.Clave.Trim & ","
                 ' InStr returns a position, 0 when absent. And works bitwise here, so the test is
                 ' nonzero only when the key is found and the other tests are true.
-                If (InStr(gPARAMS02.Conceptos2pSn, CONC) And (cpto.TipoConcepto.Trim = "P") And (cpto.Total <> 0.0#) And (cpto.Totaliza)) Then
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & CONC) And (cpto.TipoConcepto.Trim = "P") And (cpto.Total <> 0.0#) And (cpto.Totaliza)) Then
                     mCONCEPTOS("2%SN").Total += cpto.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += cpto.Total
                 End If
 
-                If InStr(gPARAMS02.ConceptosIETU, cpto.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & cpto.Clave.Trim & ",") Then
                     mCONCEPTOS("BIETU").Total += cpto.Total
                 End If
 
