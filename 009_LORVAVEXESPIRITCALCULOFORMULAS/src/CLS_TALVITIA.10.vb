@@ -346,9 +346,10 @@ Partial Public Class CLS_TALVITIA
 
         Catch ex As Exception
             ' An exception stops the remaining steps for this employee and leaves the concepts
-            ' computed so far as they are. The message box waits for the user before the caller
-            ' continues.
+            ' computed so far as they are. The message box waits for the user, then the exception
+            ' is rethrown to the caller.
             MessageBox.Show("CLS_TALVITIA.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -415,6 +416,7 @@ Partial Public Class CLS_TALVITIA
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_TALVITIA.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
 
