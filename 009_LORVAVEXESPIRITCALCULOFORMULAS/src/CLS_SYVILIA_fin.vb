@@ -662,6 +662,7 @@ Partial Public Class CLS_SYVILIA_fin
             c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
             MessageBox.Show("CLS_SYVILIA_fin.ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
