@@ -308,19 +308,19 @@ Public Class CLS_TALVITIA_fin
                     End If
                 Else
                     If CONCEPTOS("19").Cap1 <> 0 Then
-                        ' InStr matches substrings: the parameter lists are plain strings, and a
-                        ' code counts as listed when it appears anywhere in them.
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, TRABAJADOR.TipoTrabajador.Trim()) Then
+                        ' Each code is matched between commas, as p_19 of the payroll does, so a
+                        ' code never matches inside a longer one.
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & TRABAJADOR.TipoTrabajador.Trim() & ",") Then
                             ' Excluded workers get Capturado set to False and leave at once; the
                             ' 19 total is not reset here.
                             CONCEPTOS("19").Capturado = False
                             Exit Function
                         End If
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, TRABAJADOR.ClaveDepartamento.Trim()) Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & TRABAJADOR.ClaveDepartamento.Trim() & ",") Then
                             CONCEPTOS("19").Capturado = False
                             Exit Function
                         End If
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, TRABAJADOR.ClavePuesto.Trim()) Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & TRABAJADOR.ClavePuesto.Trim() & ",") Then
                             CONCEPTOS("19").Capturado = False
                             Exit Function
                         End If
@@ -1357,6 +1357,7 @@ Fin:
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
