@@ -3075,4 +3075,154 @@ Public Class Part009FormulasTests
                 Assert.Equal(1200.0, C.Item("21").Total)
             End Sub)
     End Sub
+
+    ''' <summary>
+    ''' SYVILIA (#68): overtime given in two rows of one week is one week, so its exempt ceiling is 5 minimum wages once
+    ''' (500 of 100), and the rest day only gets what double hours left of it; captured triple hours stay as captured;
+    ''' vacations add their own sixth to the seventh day once; the fund loan deduction takes its own capture; the
+    ''' aguinaldo provisions take the year of service in progress; and a settlement's rest day is not cut by an EX17 left
+    ''' from an earlier run.
+    ''' </summary>
+    <Fact>
+    Public Sub SyviliaSharesOneWeeksExemptCeilingAndPaysVacationsAndProvisionsOnce()
+        ConTablas(
+            Sub()
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1", .TipoTrabajador = "A", .FechaIngreso = #6/1/2019#}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 BIMS 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+                C.Item("11").Cap1 = 2
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 9, .DescansoActuales = 1})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 9})
+                Call New CLS_SYVILIA().p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+                ' 18 hours at 400 / 8 x 2 = 1800, 500 exempt; the rest day 800, nothing left exempt; 2 triple hours 300.
+                Assert.Equal(1800.0, C.Item("10").Total)
+                Assert.Equal(500.0, C.Item("EX10").Total)
+                Assert.Equal(0.0, C.Item("EX18").Total)
+                Assert.Equal(500.0, C.Item("EXEN").Total)
+                Assert.Equal(2.0, C.Item("11").Cap1)
+                Assert.Equal(300.0, C.Item("11").Total)
+
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("02 DVAC SEPD 20 PGR1 62 63", "02 20", "62")
+                V.Item("02").Cap1 = 2
+                V.Item("02").Total = 800
+                V.Item("DVAC").Total = 6
+                V.Item("62").Cap1 = 250
+                V.Item("63").Cap1 = 99
+                Call New CLS_SYVILIA().p_20_VACACIONES_(T, New CLS_PERIODO, V)
+                Call New CLS_SYVILIA().d_62_DESCUENTO_PRESTAMO_FONDO_AHORRO_(T, New CLS_PERIODO, V, New CLS_SALDOS_COLLECTION)
+                Assert.Equal(3.0, V.Item("02").Cap1)
+                Assert.Equal(1200.0, V.Item("02").Total)
+                Assert.Equal(1.0, V.Item("SEPD").Total)
+                Assert.Equal(250.0, V.Item("62").Total)
+
+                Dim tabla As New DataTable
+                For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo"}
+                    tabla.Columns.Add(columna)
+                Next
+                tabla.Rows.Add("A", "5", 15)
+                tabla.Rows.Add("A", "6", 30)
+                GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND AGUI PROAG", "", "")
+                A.Item("DVIG").Total = 15
+                T.SueldoDiario = 365
+                Dim P As New CLS_PERIODO With {.FechaInicial = #3/16/2024#, .FechaFinal = #3/31/2024#}
+                Call New CLS_SYVILIA().c_AGUI_PROVISION_AGUINALDO_(T, P, A)
+                Call New CLS_SYVILIA().c_PROAG_PROVISION_AGUINALDO_(T, P, A)
+                ' Fifth year of service: 15 days x 15 / 365 x 365.
+                Assert.Equal(225.0, A.Item("AGUI").Total, 2)
+                Assert.Equal(225.0, A.Item("PROAG").Total, 2)
+
+                Dim Q As CLS_COLLECTION_CONCEPTOS = Conceptos("10 11 17 EX10 EX17 18 EX18 PGR1", "10 11 17 18", "")
+                For Each clave As String In {"10", "18"}
+                    Q.Item(clave).Capturado = True
+                Next
+                Q.Item("10").Cap1 = 8
+                Q.Item("18").Cap1 = 1
+                Q.Item("EX17").Total = 300
+                T.SueldoDiario = 400
+                Call New CLS_SYVILIA_fin().p_10_HORAS_EXTRAS_FIN(T, New CLS_PERIODO, Q, New CLS_TIEMPoEXTRA_COLLECTION)
+                ' 8 hours 800, 400 exempt; the rest day 800 gets the 100 left of 500.
+                Assert.Equal(400.0, Q.Item("EX10").Total)
+                Assert.Equal(100.0, Q.Item("18").Exento)
+                Assert.Equal(100.0, Q.Item("EX18").Total)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' TALVITIA (#68): captured paid-leave days are paid at the daily wage, as the DIASC days are; a proportional
+    ''' vacation premium of nothing exempts nothing; the company's fund refund adds its exempt part to the worker's in EX44;
+    ''' and social welfare (49) takes a key only as a whole entry of its list, so 4 is not taken for the listed 14.
+    ''' </summary>
+    <Fact>
+    Public Sub TalvitiaPaysCapturedLeaveExemptsNoEmptyPremiumAndKeepsBothRefundsExempt()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .f_pvaca = 25}
+        Dim F As New CLS_TALVITIA
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(800.0, L.Item("02I").Total)
+        Assert.Equal(2.0, L.Item("DIASC").Total)
+
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN 42 44 44A EX44 4 14 49 EX49", "20 20A 21 44 44A 4 14", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(T, New CLS_PERIODO, C, Nothing)
+        Assert.Equal(0.0, C.Item("EX21").Total)
+        Assert.Equal(0.0, C.Item("21").Gravado)
+        Assert.Equal(0.0, C.Item("EXEN").Total)
+
+        C.Item("44").Capturado = True
+        C.Item("44").Cap1 = 1000
+        C.Item("44A").Capturado = True
+        C.Item("44A").Cap1 = 500
+        F.p_44_DevolucionFondoAhorroTrabajador(T, New CLS_PERIODO, C, Nothing, New CLS_SALDOS_COLLECTION, Nothing)
+        F.p_44A_DevolucionFondoAhorroEmpresa(T, New CLS_PERIODO, C, Nothing, New CLS_SALDOS_COLLECTION, Nothing)
+        Assert.Equal(1500.0, C.Item("EX44").Total)
+
+        C.Item("4").Total = 100
+        C.Item("14").Total = 200
+        gPARAMS02.ConceptosPrevisionSocial = "10, 14,"
+        Try
+            F.c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, C)
+            Assert.Equal(200.0, C.Item("49").Total)
+        Finally
+            gPARAMS02.ConceptosPrevisionSocial = ""
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' TALVITIA's settlement (CLS_TALVITIA_fin, #68): run in a later year than the leave it pays the aguinaldo of the leave
+    ''' year (20 October to 31 December, 73 days of 15 / 365 at 400); an aguinaldo equal to the exempt cap (30 minimum
+    ''' wages of 100) is wholly exempt; F03 pays 20 days for each of 5 years; the savings box pays the balance of 64.
+    ''' </summary>
+    <Fact>
+    Public Sub TalvitiaSettlementPaysTheLeaveYearsAguinaldoTwentyDaysAYearAndTheSavingsBox()
+        ConTablas(
+            Sub()
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1", .Antiguedad = 5,
+                                                   .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
+                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 1825, .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja}
+                Dim F As New CLS_TALVITIA_fin
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32A 49Y", "30 32A 49Y", "")
+                Dim S As New CLS_SALDOS_COLLECTION
+                S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q)
+                Assert.Equal(3.0, C.Item("30").Cap1, 6)
+                Assert.Equal(1200.0, C.Item("30").Total, 6)
+                C.Item("30").Capturado = True
+                C.Item("30").Cap1 = 3000
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q)
+                F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, Q)
+                F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Conceptos("49Y", "", ""), S)
+
+                Assert.Equal(3000.0, C.Item("30").Exento)
+                Assert.Equal(0.0, C.Item("30").Gravado)
+                Assert.Equal(100.0, C.Item("32A").Cap1, 6)
+                Assert.Equal(40000.0, C.Item("32A").Total, 6)
+                Assert.Equal(1500.0, C.Item("49Y").Total)
+            End Sub)
+    End Sub
 End Class
