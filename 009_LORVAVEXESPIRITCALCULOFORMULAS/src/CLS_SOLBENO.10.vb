@@ -99,6 +99,7 @@ Partial Public Class CLS_SOLBENO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_NOMINA_BASE.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -130,6 +131,7 @@ Partial Public Class CLS_SOLBENO
 
         Catch ex As Exception
             MessageBox.Show("CLS_NOMINA_BASE.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
