@@ -403,6 +403,7 @@ Partial Public Class CLS_SOLBENO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_NOMINA_BASE.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 End Class
