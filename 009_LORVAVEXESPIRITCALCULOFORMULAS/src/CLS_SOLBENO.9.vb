@@ -13,13 +13,12 @@ Partial Public Class CLS_SOLBENO
             mCONCEPTOS("B2%N").Total = 0.0#
             mCONCEPTOS("BIETU").Total = 0.0#
             For Each mCONCEPTO As CLS_CONCEPTO In mCONCEPTOS
-                ' The trailing comma makes a key match only where the list has that key followed
-                ' by a comma, so every key in Conceptos2pSn, including the last, must end with a
-                ' comma.
+                ' Keys are matched whole, spaces aside, between a leading and a trailing comma, so
+                ' every key in Conceptos2pSn, including the last, must end with a comma.
                 Dim ClaveConcepto As String = mCONCEPTO.Clave.Trim & ","
                 ' InStr returns a position, and And here is bitwise: True is -1, so the result is
                 ' nonzero only when the key is found and the other three tests also hold.
-                If (InStr(gPARAMS02.Conceptos2pSn, ClaveConcepto) And _
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & ClaveConcepto) And _
                     mCONCEPTO.TipoConcepto.Trim = "P" And _
                     mCONCEPTO.Total <> 0.0# And _
                     mCONCEPTO.Totaliza) Then
