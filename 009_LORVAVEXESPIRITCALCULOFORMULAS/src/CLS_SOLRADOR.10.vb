@@ -356,10 +356,9 @@ Partial Public Class CLS_SOLRADOR
                             mCONCEPTOS.Item("2%SN").Total += (.Total * gPARAMS02._2PorcientoSobreNomina)
                             mCONCEPTOS.Item("B2%N").Total += .Total
                         End If
-                        ' The IETU list is matched without the comma and without the type or
-                        ' Totaliza filters, so any concept whose key appears in the list is
-                        ' summed.
-                        If InStr(gPARAMS02.ConceptosIETU, .Clave.Trim) Then
+                        ' The IETU list matches the whole key between commas, without the type
+                        ' or Totaliza filters.
+                        If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & .Clave.Trim & ",") Then
                             mCONCEPTOS.Item("BIETU").Total += .Total
                         End If
                     End With
