@@ -75,9 +75,10 @@ Partial Public Class CLS_SOLRADOR
             End If
 
         Catch ex As Exception
-            ' An exception stops the remaining steps for this worker. Concepts already set stay as
-            ' they are, and the message is only shown to the user.
+            ' An exception stops the remaining steps for this worker. The message is shown and the
+            ' error rethrown, so the caller does not take the concepts already set as complete.
             MessageBox.Show("CLS_SOLRADOR.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -108,6 +109,7 @@ Partial Public Class CLS_SOLRADOR
 
         Catch ex As Exception
             MessageBox.Show("CLS_SOLRADOR.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -139,6 +141,7 @@ Partial Public Class CLS_SOLRADOR
 
         Catch ex As Exception
             MessageBox.Show("CLS_SOLRADOR.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -158,6 +161,7 @@ Partial Public Class CLS_SOLRADOR
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
