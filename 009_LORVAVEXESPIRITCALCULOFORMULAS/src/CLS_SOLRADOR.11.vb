@@ -521,6 +521,7 @@ Partial Public Class CLS_SOLRADOR
 
         Catch ex As Exception
             MessageBox.Show("CLS_SOLRADOR.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
 
