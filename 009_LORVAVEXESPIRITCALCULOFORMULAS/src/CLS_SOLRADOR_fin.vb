@@ -1324,6 +1324,7 @@ Public Class CLS_SOLRADOR_fin
             Me.c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " + ex.Message)
+            Throw
         End Try
         '---terminan operaciones
     End Sub
