@@ -266,10 +266,8 @@ Partial Public Class CLS_SOLRADOR
             CadenaAniversario = CStr(mDia) & "/" & CStr(mMES) & "/" & Date.Now.Year.ToString
         End If
 
-        ' The date is built as day/month/year text and parsed with the current culture, so this
-        ' relies on a day-first date format. Under a month-first culture, a day above 12 fails to
-        ' parse and lower days swap with the month.
-        mFechaIngreso = Convert.ToDateTime(CadenaAniversario)
+        ' The date is built as day/month/year text and is parsed with that exact layout.
+        mFechaIngreso = DateTime.ParseExact(CadenaAniversario, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' DateDiff counts whole days, so on the anniversary day itself the difference is 0 and the
         ' previous year's date is returned. Only a date strictly before today counts as this
@@ -288,7 +286,7 @@ Partial Public Class CLS_SOLRADOR
                 CadenaAniversario = CStr(mDia) & "/" & CStr(mMES) & "/" & CStr(Date.Now.Year - 1)
             End If
 
-            mUltimoAniversario = Convert.ToDateTime(CadenaAniversario)
+            mUltimoAniversario = DateTime.ParseExact(CadenaAniversario, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
         Return mUltimoAniversario
     End Function
