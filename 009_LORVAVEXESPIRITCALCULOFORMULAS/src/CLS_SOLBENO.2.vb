@@ -130,7 +130,7 @@ Partial Public Class CLS_SOLBENO
                         ' Returned slots are (0) total pay, (1) exempt for this call, (2)
                         ' taxable part and (3) the week's running exempt including AcumEx.
                         lCONCEPTOS.Item("10").Total += LiqExtra(0)
-                        AcumEx += LiqExtra(3)
+                        AcumEx = Math.Max(AcumEx, LiqExtra(3))
                         vSum = LiqExtra(1)
 
                         ' Gravado is rebuilt as cumulative Total minus cumulative Exento, so
@@ -160,7 +160,7 @@ Partial Public Class CLS_SOLBENO
                         LiqFestivo = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, lTIEMPOExtra.FestivoActual, 0, c, AcumEx, lCONCEPTOS.Item("17").Exento_UMA)
                         lCONCEPTOS.Item("17").Cap1 += lTIEMPOExtra.FestivoActual
                         lCONCEPTOS.Item("17").Total += LiqFestivo(0)
-                        AcumEx += LiqFestivo(3)
+                        AcumEx = Math.Max(AcumEx, LiqFestivo(3))
                         vSum = LiqFestivo(1)
 
                         ' When the remaining cap is already zero, the holiday pay stays fully
@@ -201,7 +201,7 @@ Partial Public Class CLS_SOLBENO
                         LiqDescanso = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, lTIEMPOExtra.DescansoActuales, 0, c, AcumEx, lCONCEPTOS.Item("18").Exento_UMA)
                         lCONCEPTOS.Item("18").Cap1 += lTIEMPOExtra.DescansoActuales
                         lCONCEPTOS.Item("18").Total += LiqDescanso(0)
-                        AcumEx += LiqDescanso(3)
+                        AcumEx = Math.Max(AcumEx, LiqDescanso(3))
                         vSum = LiqDescanso(1)
 
                         If vSum >= nExentos_Descanso Then
