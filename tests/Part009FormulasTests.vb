@@ -3225,4 +3225,161 @@ Public Class Part009FormulasTests
                 Assert.Equal(1500.0, C.Item("49Y").Total)
             End Sub)
     End Sub
+
+    ''' <summary>
+    ''' SOLBENO and SOLRADOR (#68): paid-leave days, left out of the days in force, are paid by 02I at the daily wage
+    ''' whether captured as days or taken from DIASC; a week of overtime marked truncated is not paid, each week judged by
+    ''' its own flag, and a week given in two rows is paid once; a week's running exempt counts each kind once, so the
+    ''' rest day still finds its share of the five-day cap after the doubles and the holiday.
+    ''' </summary>
+    <Fact>
+    Public Sub SolbenoAndSolradorPayPaidLeaveAndEachOvertimeWeekOnce()
+        ConTablas(
+            Sub()
+                gPARAMS02.UMA_Diario = 100
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL"}
+                For Each F As Object In New Object() {New CLS_SOLBENO, New CLS_SOLRADOR}
+                    For Each capturado As Boolean In {True, False}
+                        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+                        L.Item("02I").Capturado = capturado
+                        L.Item("02I").Cap1 = If(capturado, 2, 0)
+                        L.Item("DIASC").Total = If(capturado, 0, 2)
+                        F.p_02I_PermisoCSueldo(T, P, L, Nothing, Nothing, Nothing)
+                        Assert.Equal(800.0, L.Item("02I").Total)
+                    Next
+
+                    Dim Claves As String = "10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN"
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos(Claves, "10 10C 11 17 18", "")
+                    Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                    H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+                    H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+                    H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+                    F.p_10_HORAS_EXTRAS_(T, P, C, H)
+                    ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
+                    Assert.Equal(6.0, C.Item("10").Cap1)
+                    Assert.Equal(600.0, C.Item("10").Total)
+                    Assert.Equal(300.0, C.Item("EX10").Total)
+
+                    ' 3 hours (300, 150 exempt), a quarter holiday (200, 100 exempt) and half a rest day (400): 250 of the cap
+                    ' of 500 is spent, so the rest day's half, 200, is exempt.
+                    Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos(Claves, "10 10C 11 17 18", "")
+                    Dim W As New CLS_TIEMPoEXTRA_COLLECTION
+                    W.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .FestivoActual = 0.25, .DescansoActuales = 0.5})
+                    F.p_10_HORAS_EXTRAS_(T, P, D, W)
+                    Assert.Equal(150.0, D.Item("EX10").Total)
+                    Assert.Equal(100.0, D.Item("EX17").Total)
+                    Assert.Equal(200.0, D.Item("EX18").Total)
+                Next
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' SOLBENO and SOLRADOR (#68): a proportional vacation premium of 0 takes no exemption; a captured premium under the
+    ''' proportional method is paid as captured and exempt up to 15 minimum wages; the aguinaldo, vacation and premium
+    ''' provisions take the table row of the year of service in progress (hired in June 2019, fifth year at the end of
+    ''' March 2024); and a listed key counts only as a whole entry, spaces allowed, so concept 1 is not taken for 01.
+    ''' </summary>
+    <Fact>
+    Public Sub SolbenoAndSolradorPremiumsProvisionsAndListsFollowTheirRules()
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "5", 15, 12, 25)
+        tabla.Rows.Add("A", "6", 30, 24, 50)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+        Dim Tipo As String = gPARAMS02.TipoPrimaVacacional
+        ConTablas(
+            Sub()
+                gPARAMS02.SalarioMinimoDf = 100
+                gPARAMS02.Conceptos2pSn = "10, 01,"
+                gPARAMS02.ConceptosIETU = "10, 01"
+                gPARAMS02.ConceptosPrevisionSocial = "10, 01,"
+                gPARAMS02._2PorcientoSobreNomina = 0.02
+                gPARAMS02.TipoPrimaVacacional = "P"
+                Try
+                    Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+                    Call New CLS_SOLBENO().p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, New CLS_PERIODO, Z, Nothing)
+                    Assert.Equal(0.0, Z.Item("EX21").Total)
+                    Assert.Equal(0.0, Z.Item("EXEN").Total)
+
+                    Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+                    V.Item("21").Capturado = True
+                    V.Item("21").Cap2 = 3000
+                    Call New CLS_SOLRADOR().p_21_PRIMA_VACACIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25, .ClaveSucursal = "1"}, New CLS_PERIODO, V, Nothing)
+                    Assert.Equal(3000.0, V.Item("21").Total)
+                    Assert.Equal(1500.0, V.Item("21").Exento)
+                    Assert.Equal(1500.0, V.Item("21").Gravado)
+
+                    Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #6/1/2019#}
+                    Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #3/16/2024#, .FechaFinal = #3/31/2024#}
+                    For Each F As Object In New Object() {New CLS_SOLBENO, New CLS_SOLRADOR}
+                        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI PVAC PROPV 1 01 2%SN B2%N BIETU 49 EX49", "1 01", "")
+                        C.Item("DNOM").Total = 15
+                        F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+                        F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+                        F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+                        ' 15 days x 15 / 365 x 365; 12 days; 12 days x 25%.
+                        Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+                        Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+                        Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+
+                        C.Item("1").Total = 1000
+                        C.Item("01").Total = 500
+                        F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+                        Assert.Equal(10.0, C.Item("2%SN").Total, 2)
+                        Assert.Equal(500.0, C.Item("BIETU").Total)
+                        If TypeOf F Is CLS_SOLBENO Then
+                            F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+                            Assert.Equal(500.0, C.Item("49").Total)
+                        End If
+                    Next
+                Finally
+                    ' No stored parameter resets these, so the runs in mode A must not see them.
+                    gPARAMS02.Conceptos2pSn = ""
+                    gPARAMS02.ConceptosIETU = ""
+                    gPARAMS02.ConceptosPrevisionSocial = ""
+                    gPARAMS02._2PorcientoSobreNomina = 0
+                    gPARAMS02.TipoPrimaVacacional = Tipo
+                End Try
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' SOLRADOR (#68): a settlement's indemnity given in months pays 30 days a month, at the daily wage or, for F05, at
+    ''' the rate in Cap3; the savings box pays the balance of its deduction 64; and the payroll's grocery vouchers keep
+    ''' their exempt part on concept 45.
+    ''' </summary>
+    <Fact>
+    Public Sub SolradorSettlementPaysIndemnityMonthsAndTheSavingsBoxAndTheVouchersKeepTheirSplit()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_SOLRADOR_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9068", .SueldoDiario = 400, .Aplica_Uma = "SI"}
+        For Each clave As String In {"F01", "F05"}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+            C.Item("32").Cap3 = 400
+            F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 60})
+            Assert.Equal(90.0, C.Item("32").Cap1)
+            Assert.Equal(36000.0, C.Item("32").Total)
+        Next
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y", "49Y", "")
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+
+        ' 900 captured, under 15.2 x 100 and under 100 x 10 days: all of it exempt.
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("45 49 EX49 EXEN PGR1 DVIG DVAC DIASC DAUS", "45 49", "")
+        V.Item("DVIG").Total = 10
+        V.Item("45").Capturado = True
+        V.Item("45").Cap1 = 900
+        F.p_45_ValesDespensa(T, New CLS_PERIODO, V, Nothing, Nothing, Nothing)
+        Assert.Equal(900.0, V.Item("45").Exento)
+        Assert.Equal(0.0, V.Item("45").Gravado)
+        Assert.Equal(0.0, V.Item("49").Exento)
+    End Sub
 End Class
