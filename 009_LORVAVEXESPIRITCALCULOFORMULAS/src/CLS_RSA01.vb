@@ -67,6 +67,7 @@ Partial Public Class CLS_RSA
                             .HorasExtraTotales += tHrs.HorasExtraTotales
                             .ClavePeriodo = tHrs.ClavePeriodo
                             .Semana = tHrs.Semana
+                            .IsSemanaTrunca = .IsSemanaTrunca Or tHrs.IsSemanaTrunca
                         End With
 
                         If tHrs.Semana <> lastSemana Then tCONCEPTOS.Add(fCONCEPTO)
@@ -95,10 +96,8 @@ Partial Public Class CLS_RSA
                             .HorasExtraTriples += IIf(tHrs.HorasExtraActuales >= 9, tHrs.HorasExtraActuales - 9, 0)
                         End With
 
-                        ' This tests fCONCEPTO, which after the first loop holds the last
-                        ' accumulator built. When it is True, nothing is priced in this pass
-                        ' for 10, 11, 17, 18 or PGR1.
-                        If fCONCEPTO.IsSemanaTrunca = True Then
+                        ' A truncated week prices nothing for 10, 11, 17, 18 or PGR1.
+                        If tHrs.IsSemanaTrunca = True Then
 
                         Else
                             fHorasDobles = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, tHrs.HorasExtraDobles, 0, nCantExentos)
