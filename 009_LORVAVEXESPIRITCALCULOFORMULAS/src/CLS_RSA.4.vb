@@ -82,9 +82,9 @@ Partial Public Class CLS_RSA
 
                     'evaluar la fecha de entrada vs fecha de vigencia
                     Dim SueldoFinal As Double = M_TRABAJADOR.SueldoIntegrado
-                    ' Only the most recent rate row dated on or before now is used. With no row,
-                    ' every rate stays 0 and the computed quota is 0.
-                    Dim dr() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' Only the most recent rate row dated on or before the period's final date is
+                    ' used. With no row, every rate stays 0 and the computed quota is 0.
+                    Dim dr() As DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                     If dr.Length > 0 Then
                         drTmp = dr(0)
