@@ -255,10 +255,9 @@ Partial Public Class CLS_SELTERA : Implements I_FORMULARIO
                     Dim mPFRP As Double
                     Dim mCVP As Double
                     Dim mAPINF As Double
-                    ' Takes the newest rate row dated on or before the current clock time, not
-                    ' the period's dates. If no row qualifies, every rate stays 0 and the
-                    ' whole provision comes out 0.
-                    mPROS = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' Takes the newest rate row dated on or before the period's final date. If
+                    ' no row qualifies, every rate stays 0 and the whole provision comes out 0.
+                    mPROS = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If (mPROS.Length > 0) Then
                         mPRO = mPROS(0)
                         mCFP = mPRO("cfp")
