@@ -76,9 +76,8 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                     ''''Esta Tabla es la que se actualizo '''' dbPORCIMSS
                     Dim dRow() As DataRow
 
-                    ' Rates come from the newest row dated up to the current clock, not up to the
-                    ' period dates. Recalculating an earlier period therefore uses today's rates.
-                    dRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' Rates come from the newest row dated up to the period's final date.
+                    dRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     Dim ROW As DataRow
                     Dim DIAS_FALTAS As Integer = 0
                     Dim DIAS_INASISTENCIAS As Integer = 0
