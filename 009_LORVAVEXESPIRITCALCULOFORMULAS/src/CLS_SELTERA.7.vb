@@ -346,10 +346,9 @@ Partial Public Class CLS_SELTERA : Implements I_FORMULARIO
         Try
             'PROVISION DE AGUINALDO
             With mCONCEPTOS
-                ' DateDiff by year counts calendar-year boundaries, not completed years.
-                ' Someone hired in December whose period ends the next January gets 1 + 1 = 2.
-                ' The value must match the table's antiguedad text.
-                Dim mANOS As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' Completed years plus one. Someone hired in December whose period ends the
+                ' next January gets 0 + 1 = 1. The value must match the table's antiguedad text.
+                Dim mANOS As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim mFACTORES As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANOS & "'")
                 Dim mAGUINALDO As Double
                 Dim mREG As DataRow
@@ -370,7 +369,7 @@ Partial Public Class CLS_SELTERA : Implements I_FORMULARIO
         Try
             'PROVISION DE AGUINALDO
             With mCONCEPTOS
-                Dim mANOS As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim mANOS As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim mFACTORES As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANOS & "'")
                 Dim mAGUINALDO As Double
                 Dim mREG As DataRow
@@ -392,7 +391,7 @@ Partial Public Class CLS_SELTERA : Implements I_FORMULARIO
             'TABLA DE CALCULOS
             'PROVISION DE VACACIONES
             With mCONCEPTOS
-                Dim mANOS As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim mANOS As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim mFACTORES As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANOS & "'")
                 Dim mVACACIONES As Double
                 Dim mREG As DataRow
@@ -412,7 +411,7 @@ Partial Public Class CLS_SELTERA : Implements I_FORMULARIO
         Try
             'Provision de prima de Vacaciones
             With mCONCEPTOS
-                Dim mANOS As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim mANOS As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim mFACTORES As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANOS & "'")
                 Dim mPROV_PRIMA_VACACIONES As Double
                 Dim mREG As DataRow
