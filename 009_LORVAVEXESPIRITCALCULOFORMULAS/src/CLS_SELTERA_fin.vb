@@ -49,17 +49,16 @@ Public Class CLS_SELTERA_fin
                         oCONCEPTOS("19").Gravado = oCONCEPTOS("19").Total - oCONCEPTOS("19").Exento
                     End If
                 ElseIf oCONCEPTOS("19").Cap1 <> 0 Then 'TOTAL Domingos
-                    ' InStr matches the code as a substring of the parameter text, so any listed
-                    ' text containing the code excludes the worker.
-                    If InStr(gPARAMS02.NoPagaPrimaDominicalTT, oTRABAJADOR.TipoTrabajador.Trim) Then
+                    ' The code is matched whole, between commas, as in p_19_PRIMA_DOMINICAL_.
+                    If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & oTRABAJADOR.TipoTrabajador.Trim & ",") Then
                         oCONCEPTOS("19").Capturado = False
                         Exit Function
                     End If
-                    If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, oTRABAJADOR.ClaveDepartamento.Trim) Then
+                    If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & oTRABAJADOR.ClaveDepartamento.Trim & ",") Then
                         oCONCEPTOS("19").Capturado = False
                         Exit Function
                     End If
-                    If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, oTRABAJADOR.ClavePuesto.Trim) Then
+                    If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & oTRABAJADOR.ClavePuesto.Trim & ",") Then
                         oCONCEPTOS("19").Capturado = False
                         Exit Function
                     End If
@@ -1307,9 +1306,9 @@ Public Class CLS_SELTERA_fin
             Dim mRETIRO As Double
             Dim mPORCENTAJE_TRABAJADOR_V As Double
 
-            ' Sorted newest first, so row 0 is the latest rate set dated no later than now. With
-            ' no row every rate stays 0 and the provision is 0.
-            Dim Registros() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' Sorted newest first, so row 0 is the latest rate set dated no later than the
+            ' period's final date. With no row every rate stays 0 and the provision is 0.
+            Dim Registros() As DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If Registros.Length > 0 Then
                 With Registros(0)
                     mCUOTA_FIJA_PATRON = .Item("cfp")
@@ -1598,6 +1597,7 @@ Public Class CLS_SELTERA_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
 
     End Sub
