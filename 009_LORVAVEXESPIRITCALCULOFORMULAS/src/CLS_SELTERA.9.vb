@@ -148,9 +148,10 @@ Partial Public Class CLS_SELTERA
 
         Catch ex As Exception
             ' An exception ends this worker's steps at the point of failure, and concepts already
-            ' set stay as they are. It is not rethrown, so control returns to the caller normally
-            ' after the message.
+            ' set stay as they are. It is rethrown after the message, so the caller sees the
+            ' failure.
             MessageBox.Show("CLS_SELTERA.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -197,6 +198,7 @@ Partial Public Class CLS_SELTERA
 
         Catch ex As Exception
             MessageBox.Show("CLS_SELTERA.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -235,6 +237,7 @@ Partial Public Class CLS_SELTERA
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -278,6 +281,7 @@ Partial Public Class CLS_SELTERA
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
 
 
@@ -326,6 +330,7 @@ Partial Public Class CLS_SELTERA
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
 
     End Sub
