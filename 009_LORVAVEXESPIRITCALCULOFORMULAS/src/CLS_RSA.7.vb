@@ -469,9 +469,10 @@ Partial Public Class CLS_RSA
 
         Catch ex As Exception
             ' MessageBox.Show blocks until dismissed. An exception reaching here skips the
-            ' remaining steps for this worker, leaves the concepts computed so far as they are,
-            ' and returns normally to the caller.
+            ' remaining steps for this worker and is rethrown after the message, so the caller
+            ' sees the failure.
             MessageBox.Show("CLS_RSA.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -501,6 +502,7 @@ Partial Public Class CLS_RSA
 
         Catch ex As Exception
             MessageBox.Show("CLS_RSA.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -523,6 +525,7 @@ Partial Public Class CLS_RSA
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
 
 
@@ -550,6 +553,7 @@ Partial Public Class CLS_RSA
 
         Catch ex As Exception
             MessageBox.Show("CLS_HYATTcc.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
 
 
