@@ -1063,6 +1063,7 @@ Public Class CLS_RSA_fin
         Catch ex As Exception
             ' This outer catch skips every remaining step when a call throws past its own handler.
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
