@@ -3382,4 +3382,107 @@ Public Class Part009FormulasTests
         Assert.Equal(0.0, V.Item("45").Gravado)
         Assert.Equal(0.0, V.Item("49").Exento)
     End Sub
+
+    ''' <summary>
+    ''' RSA's settlement (CLS_RSA_fin, #68): the proportional aguinaldo runs from 1 January of the leave year, whatever
+    ''' today's year; an indemnity given in months pays 30 days a month; the savings box pays the balance of its deduction
+    ''' 64.
+    ''' </summary>
+    <Fact>
+    Public Sub RsaSettlementPaysTheLeaveYearsAguinaldoIndemnityMonthsAndSavingsBox()
+        ConTablas(
+            Sub()
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1",
+                                                   .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
+                Dim F As New CLS_RSA_fin
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32 49Y PGR2", "30 32 49Y", "")
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""))
+                ' 73 days of 15 / 365 = 3 days at 400.
+                Assert.Equal(1200.0, C.Item("30").Total, 6)
+
+                F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .IndemnizacionMeses = 3})
+                Assert.Equal(90.0, C.Item("32").Cap1)
+                Assert.Equal(36000.0, C.Item("32").Total)
+
+                Dim S As New CLS_SALDOS_COLLECTION
+                S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+                F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Conceptos("49Y", "", ""), S)
+                Assert.Equal(1500.0, C.Item("49Y").Total)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' SELTERA's settlement (CLS_SELTERA_fin, #68): the aguinaldo runs from 1 January of the leave year and one equal to
+    ''' the exempt cap (30 minimum wages of 100) is wholly exempt; an indemnity given in months pays 30 days a month; the
+    ''' savings box pays the balance of 64; a captured vacation premium under the cap of 15 minimum wages is all exempt.
+    ''' </summary>
+    <Fact>
+    Public Sub SelteraSettlementPaysTheLeaveYearsAguinaldoIndemnityMonthsSavingsBoxAndExemptPremium()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15,
+                                           .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
+        Dim Fin As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja, .IndemnizacionMeses = 3}
+        Dim F As New CLS_SELTERA_fin
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 30 EX30 32 49Y PGR1 EXEN", "21 30 32 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Fin)
+        Assert.Equal(1200.0, C.Item("30").Total, 6)
+
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        A.Item("30").Capturado = True
+        A.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), Fin)
+        Assert.Equal(3000.0, A.Item("30").Exento)
+        Assert.Equal(0.0, A.Item("30").Gravado)
+
+        F.p_32_Indemnizacion(T, New CLS_PERIODO, C, Fin)
+        Assert.Equal(36000.0, C.Item("32").Total)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Conceptos("49Y", "", ""), S)
+        Assert.Equal(1500.0, C.Item("49Y").Total)
+
+        ' 2 days at 400 with a 25% premium: 200, under 15 x 100.
+        C.Item("21").Capturado = True
+        C.Item("21").Cap1 = 2
+        C.Item("21").Cap2 = 25
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(T, New CLS_PERIODO, C, Nothing)
+        Assert.Equal(200.0, C.Item("21").Exento)
+        Assert.Equal(0.0, C.Item("21").Gravado)
+    End Sub
+
+    ''' <summary>
+    ''' RSA and SELTERA (#68): the payroll-tax list names whole keys, typed with spaces or not, so concept 1 does not
+    ''' count where 51 is listed; overtime skips a week marked truncated and pays a week given in two rows once.
+    ''' </summary>
+    <Fact>
+    Public Sub RsaAndSelteraMatchWholeKeysAndPayEachOvertimeWeekOnce()
+        Dim dosPorCiento As String = gPARAMS02.Conceptos2pSn
+        gPARAMS02.Conceptos2pSn = "110, 51,"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+        For Each F As Object In {New CLS_RSA, New CLS_SELTERA}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("1 51 2%SN B2%N", "1 51", "")
+            L.Item("1").Total = 100
+            L.Item("51").Total = 1000
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, L)
+            Assert.Equal(20.0, L.Item("2%SN").Total)
+
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+            Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+            ConTablas(Sub() F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H))
+
+            ' Week 2 alone: 4 hours at 400 / 8 x 2 = 400, half of it exempt (under 5 x 100).
+            Assert.Equal(4.0, C.Item("10").Cap1)
+            Assert.Equal(400.0, C.Item("10").Total)
+            Assert.Equal(200.0, C.Item("10").Exento)
+        Next
+        gPARAMS02.Conceptos2pSn = dosPorCiento
+    End Sub
 End Class
