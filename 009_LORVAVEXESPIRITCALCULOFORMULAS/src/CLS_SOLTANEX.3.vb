@@ -51,7 +51,8 @@ Partial Public Class CLS_SOLTANEX
 
                         .ClavePeriodo = Horas.ClavePeriodo
                         .Semana = Horas.Semana
-                        mHorasxC.Add(mHorasx)
+                        .IsSemanaTrunca = .IsSemanaTrunca Or Horas.IsSemanaTrunca
+                        If Horas.Semana <> Semana Then mHorasxC.Add(mHorasx)
                     End With
                     Semana = Horas.Semana
                 Next
@@ -78,9 +79,8 @@ Partial Public Class CLS_SOLTANEX
                     '*******HORAS EXTRAS DOBLES
                     Hrs.HorasExtraDobles += IIf(Hrs.HorasExtraActuales >= TopHorasExtras, TopHorasExtras, Hrs.HorasExtraActuales)
                     Hrs.HorasExtraTriples += IIf(Hrs.HorasExtraActuales >= TopHorasExtras, Hrs.HorasExtraActuales - TopHorasExtras, 0)
-                    ' This reads mHorasx, the last week built in the grouping loop, not the
-                    ' current Hrs. Nothing is computed for a week when the flag is set.
-                    If Not (mHorasx.IsSemanaTrunca) Then
+                    ' Nothing is computed for a week when its flag is set.
+                    If Not (Hrs.IsSemanaTrunca) Then
                         ' Result layout: (0) total pay, (1) exempt part, (2) taxable part, (3)
                         ' exempt part again.
                         SubHOrasDobles = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, Hrs.HorasExtraDobles, 0, nrEx, AcumulEx, .Item("10").Exento_UMA)
