@@ -186,9 +186,9 @@ Public Class CLS_SOLTANEX_fin : Inherits CLS_SOLTANEX
             With C
 
                 '--------CALE PARA FINIQUITOS-----' 
-                Dim UltimoAniversario As Date = "01/01/" & Date.Now.Year.ToString
-                ' Absences are counted from January 1 of the year taken from the system clock, not
-                ' from FechaBaja, or from the hire date when that is later.
+                Dim UltimoAniversario As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
+                ' Absences are counted from January 1 of the year of FechaBaja, or from the hire
+                ' date when that is later.
                 If mFINIQUITO.FechaIngreso >= UltimoAniversario Then UltimoAniversario = mFINIQUITO.FechaIngreso
                 Dim tbl = mT.GetAusentismos()
                 Dim DiasAus As Integer
@@ -600,7 +600,7 @@ Public Class CLS_SOLTANEX_fin : Inherits CLS_SOLTANEX
                     .Item("EX30").Total = EXE
                     .Item("30").Exento = EXE
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < EXE And EXE > 0 Then
+                ElseIf .Item("30").Total <= EXE And EXE > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -680,8 +680,8 @@ Public Class CLS_SOLTANEX_fin : Inherits CLS_SOLTANEX
     End Function
     ''' <summary>
     ''' Indemnity of 20 days per year. A capture of Cap1 or Cap2 is an amount. Otherwise days =
-    ''' AntiguedadDias / 365 × Antiguedad × 365, which equals AntiguedadDias × Antiguedad. E.g. 20 ×
-    ''' 3 = 60 days, which is 18,000 at 300. It goes wholly taxable into PGR3.
+    ''' AntiguedadDias / 365 × 20. E.g. 1,095 days are 3 years, so 60 days, which is 18,000 at 300.
+    ''' It goes wholly taxable into PGR3.
     ''' </summary>
     Function p_32A_INDEMNIZACION_20_DIAS_AÑO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                     ByVal mPERIODO As CLS_PERIODO, _
@@ -700,8 +700,8 @@ Public Class CLS_SOLTANEX_fin : Inherits CLS_SOLTANEX
                         mCONCEPTOS.Item("32A").Total = 0
                     End If
                 Else
-                    mCONCEPTOS.Item("32A").Cap1 = (mFINIQUITO.AntiguedadDias / 365) * (mTRABAJADOR.Antiguedad * 365)
-                    mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * (mFINIQUITO.AntiguedadDias / 365) * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS.Item("32A").Cap1 = (mFINIQUITO.AntiguedadDias / 365) * 20
+                    mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * (mFINIQUITO.AntiguedadDias / 365) * 20
                 End If
 
                 .Item("PGR3").Total += .Item("32A").Total
