@@ -499,10 +499,9 @@ Partial Public Class CLS_SOLTANEX
 		Try
 			With mTRABAJADOR
 				With mCONCEPTOS
-					' DateDiff by year counts calendar-year boundaries, not full years. The +1
-					' makes the first year 1, so hiring in December with a period ending the next
-					' January gives 2.
-					Dim i_Interval As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+					' Completed years of service plus one, so hiring in December with a period
+					' ending the next January gives 1.
+					Dim i_Interval As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 					' Seniority is matched as a quoted string against antiguedad. A worker type or
 					' seniority with no row leaves the provision at 0.
 					Dim row As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & i_Interval & "'")
@@ -522,7 +521,7 @@ Partial Public Class CLS_SOLTANEX
 		Try
 			With mTRABAJADOR
 				With mCONCEPTOS
-					Dim i_Interval As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+					Dim i_Interval As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 					Dim row As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & i_Interval & "'")
 					Dim DiasAguinaldo As Double
 					If row.Length > 0 Then
@@ -540,7 +539,7 @@ Partial Public Class CLS_SOLTANEX
 		Try
 			With mTRABAJADOR
 				With mCONCEPTOS
-					Dim i_Interval As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+					Dim i_Interval As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 					Dim row As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & i_Interval & "'")
 					Dim DiasVacaciones As Double
 					If row.Length > 0 Then
