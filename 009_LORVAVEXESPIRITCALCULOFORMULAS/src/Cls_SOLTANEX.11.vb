@@ -669,7 +669,7 @@ Partial Public Class CLS_SOLTANEX : Implements I_FORMULARIO
                 ' ConceptosPrevisionSocial and its type is "P". InStr gives 0 when absent, which
                 ' makes the test false, so the list needs a comma after every key, the last one
                 ' included.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, mCONCEPTOS_PREVISION_SOCIAL) And mCONCEPTO.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & mCONCEPTOS_PREVISION_SOCIAL) And mCONCEPTO.TipoConcepto.Trim = "P" Then
                     ' This adds onto whatever Total concept 49 already holds, since it is not
                     ' reset before the loop.
                     mCONC("49").Total += mCONCEPTO.Total
