@@ -195,7 +195,7 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
                 ' The trailing comma means every key in Conceptos2pSn must be followed by a comma,
                 ' including the last one.
                 lClave = lCONCEPTO.Clave.Trim + ","
-                If InStr(gPARAMS02.Conceptos2pSn, lClave) And lCONCEPTO.TipoConcepto.Trim() = "P" And lCONCEPTO.Total <> 0 And lCONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & lClave) And lCONCEPTO.TipoConcepto.Trim() = "P" And lCONCEPTO.Total <> 0 And lCONCEPTO.Totaliza Then
                     mCONCEPTOS.Item("2%SN").Total += lCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                 End If
             Next
