@@ -616,7 +616,7 @@ Partial Public Class CLS_SOLVER
             oConceptos = mCONCEPTOS
 
             '   CALCULA LOS ANIOS   DE ANTIGUEDAD DEL TRABAJADOR POR PERIODOS ANUAL DE LIQUIDACION
-            Dim anios_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim anios_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             drTiposIntegraciones = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & anios_antiguedad & "'")
             ' When no row matches the worker type and seniority, the provision stays 0 and
@@ -650,7 +650,7 @@ Partial Public Class CLS_SOLVER
             oConceptos = mCONCEPTOS
 
             '   CALCULA LOS ANIOS   DE ANTIGUEDAD DEL TRABAJADOR POR PERIODOS ANUAL DE LIQUIDACION
-            Dim anios_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim anios_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             drTiposIntegraciones = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & anios_antiguedad & "'")
             If drTiposIntegraciones.Length > 0 Then
@@ -681,7 +681,7 @@ Partial Public Class CLS_SOLVER
             oConceptos = mCONCEPTOS
 
             '   CALCULA LOS ANIOS   DE ANTIGUEDAD DEL TRABAJADOR POR PERIODOS ANUAL DE LIQUIDACION
-            Dim anios_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim anios_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             drTiposIntegraciones = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & anios_antiguedad & "'")
             If drTiposIntegraciones.Length > 0 Then
