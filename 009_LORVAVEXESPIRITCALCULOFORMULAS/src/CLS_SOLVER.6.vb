@@ -11,9 +11,9 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
         Try
 
             Dim l_CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            ' DateDiff counts calendar-year boundaries crossed, not full years of service. A hire
-            ' in December with a period ending the next January gives 1, so the lookup uses 2.
-            Dim lDAYS_IN_YEAR As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service plus one. A hire in December with a period ending the
+            ' next January gives 0, so the lookup uses 1.
+            Dim lDAYS_IN_YEAR As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' Quotes in the worker type are doubled so the DataTable.Select filter stays valid.
             ' antiguedad is compared as a quoted string.
             Dim lRows As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & lDAYS_IN_YEAR & "'")
