@@ -3485,4 +3485,184 @@ Public Class Part009FormulasTests
         Next
         gPARAMS02.Conceptos2pSn = dosPorCiento
     End Sub
+
+    ''' <summary>
+    ''' SOLTANEX's settlement (CLS_SOLTANEX_fin, #68): run in a later year than the leave, the aguinaldo is that of the
+    ''' leave year (20 October to 31 December, 73 days of 15 / 365 at 400); an aguinaldo equal to the year's exempt cap
+    ''' (30 minimum wages of 100) is wholly exempt; an indemnity given in months pays those months of 30 days; the
+    ''' 20-days-a-year indemnity pays 20 days for each of 5 years; the savings box pays the balance of its deduction 64;
+    ''' and a proportional premium under the 15-wage cap is wholly exempt.
+    ''' </summary>
+    <Fact>
+    Public Sub SoltanexSettlementPaysTheLeaveYearsAguinaldoIndemnityMonthsTwentyDaysAYearAndTheSavingsBox()
+        ConTablas(
+            Sub()
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1", .Antiguedad = 5,
+                                                   .f_pvaca = 25, .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
+                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .IndemnizacionMeses = 3, .AntiguedadDias = 1825, .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja}
+                Dim F As New CLS_SOLTANEX_fin
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 30 EX30 32 32A PGR3 49Y", "20 20A 21 30 32 32A 49Y", "")
+                Dim S As New CLS_SALDOS_COLLECTION
+                S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q)
+                Assert.Equal(3.0, C.Item("30").Cap1, 6)
+                Assert.Equal(1200.0, C.Item("30").Total, 6)
+                C.Item("30").Capturado = True
+                C.Item("30").Cap1 = 7.5
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q)
+                F.p_32_Indemnizacion(T, New CLS_PERIODO, C, Q)
+                F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, Q)
+                F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Conceptos("49Y", "", ""), S)
+                C.Item("20A").Cap1 = 2
+                F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_FIN_(T, New CLS_PERIODO, C, Nothing)
+
+                Assert.Equal(3000.0, C.Item("30").Exento)
+                Assert.Equal(0.0, C.Item("30").Gravado)
+                Assert.Equal(90.0, C.Item("32").Cap1)
+                Assert.Equal(36000.0, C.Item("32").Total)
+                Assert.Equal(100.0, C.Item("32A").Cap1, 6)
+                Assert.Equal(40000.0, C.Item("32A").Total, 6)
+                Assert.Equal(1500.0, C.Item("49Y").Total)
+                ' 2 days x 400 x 25%.
+                Assert.Equal(200.0, C.Item("21").Total)
+                Assert.Equal(200.0, C.Item("21").Exento)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' SOLTANEX (#68): a week of overtime marked truncated is not paid, each week judged by its own flag, and a week
+    ''' given in two rows is paid once; a premium captured as a percent alone is that percent of the vacation pay, and
+    ''' a premium under the 15-wage cap is wholly exempt; the provisions take the table row of the year of service in
+    ''' progress (hired June 2019, fifth year at the end of March 2024); and the 2% payroll tax and IETU lists, typed
+    ''' with spaces, take concept 01 but not concept 1.
+    ''' </summary>
+    <Fact>
+    Public Sub SoltanexPaysEachOvertimeWeekOnceThePremiumsCaptureTheYearOfServiceAndWholeListedKeys()
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "5", 15, 12, 25)
+        tabla.Rows.Add("A", "6", 30, 24, 50)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+        gPARAMS02.Conceptos2pSn = "10, 01,"
+        gPARAMS02.ConceptosIETU = "10, 01"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Try
+            ConTablas(
+                Sub()
+                    gPARAMS02.UMA_Diario = 100
+                    gPARAMS02.SalarioMinimoDf = 100
+                    Dim F As New CLS_SOLTANEX
+                    Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1", .f_pvaca = 25}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN 20 20A 21 EX21 DPVA", "10 10C 11 17 18 20 20A 21", "")
+                    Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                    H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+                    H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+                    H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+                    F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+                    ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600, half of it exempt.
+                    Assert.Equal(6.0, C.Item("10").Cap1)
+                    Assert.Equal(600.0, C.Item("10").Total)
+                    Assert.Equal(300.0, C.Item("EX10").Total)
+
+                    C.Item("20").Total = 2000
+                    C.Item("21").Capturado = True
+                    C.Item("21").Cap2 = 25
+                    F.p_21_PRIMA_VACACIONAL_(T, New CLS_PERIODO, C, Nothing)
+                    Assert.Equal(500.0, C.Item("21").Total)
+                    Assert.Equal(500.0, C.Item("21").Exento)
+                    C.Item("20").Cap1 = 2
+                    F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(T, New CLS_PERIODO, C, Nothing)
+                    Assert.Equal(200.0, C.Item("21").Total)
+                    Assert.Equal(200.0, C.Item("21").Exento)
+                End Sub)
+
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #6/1/2019#}
+            Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #3/16/2024#, .FechaFinal = #3/31/2024#}
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI PVAC PROPV 1 01 2%SN B2%N BIETU", "1 01", "")
+            D.Item("DNOM").Total = 15
+            Dim S As New CLS_SOLTANEX
+            S.c_AGUI_PROVISION_AGUINALDO_(A, P, D)
+            S.c_PVAC_PROVISION_VACACIONES_(A, P, D)
+            S.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, P, D)
+            ' 15 days x 15 / 365 x 365; 12 days; 12 days x 25%.
+            Assert.Equal(225.0, D.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, D.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, D.Item("PROPV").Total, 2)
+            D.Item("1").Total = 1000
+            D.Item("01").Total = 500
+            S.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+            Assert.Equal(10.0, D.Item("2%SN").Total, 2)
+            Assert.Equal(500.0, D.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = ""
+            gPARAMS02.ConceptosIETU = ""
+            gPARAMS02._2PorcientoSobreNomina = 0
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' SOLVER (#68): captured triple hours keep their count and are paid once; a captured seventh day is its days at the
+    ''' daily wage; captured vouchers split into exempt and taxable on 45 itself; a captured social-security amount adds
+    ''' no days in force; a premium under the 15-wage cap is wholly exempt; and the premium provision takes the year of
+    ''' service in progress.
+    ''' </summary>
+    <Fact>
+    Public Sub SolverKeepsCapturedTripleHoursPaysTheSeventhDaySplitsTheVouchersAndExemptsASmallPremium()
+        ConTablas(
+            Sub()
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim F As New CLS_SOLVER
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1", .DiasTrabajados = 15}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 19 BIMS PGR1 EXEN 02 DVIG DVAC 45 49 EX49 52 20 20A 21 EX21", "10 11 17 18 19 02 45 49 20 20A 21", "52")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 4})
+                C.Item("11").Cap1 = 2
+                F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+                ' 2 hours at 400 / 8 x 3.
+                Assert.Equal(2.0, C.Item("11").Cap1)
+                Assert.Equal(300.0, C.Item("11").Total)
+
+                C.Item("02").Capturado = True
+                C.Item("02").Cap1 = 1
+                F.p_02_SeptimoDia(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+                Assert.Equal(400.0, C.Item("02").Total)
+
+                C.Item("DVIG").Total = 15
+                C.Item("45").Capturado = True
+                C.Item("45").Cap1 = 1000
+                F.p_45_ValesDespensa(T, New CLS_PERIODO, C, Conceptos("DVIG DVAC", "", ""), Nothing, Nothing)
+                Assert.Equal(1000.0, C.Item("45").Exento)
+                Assert.Equal(0.0, C.Item("45").Gravado)
+                C.Item("52").Capturado = True
+                C.Item("52").Cap1 = 250
+                F.d_52_Imss(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+                Assert.Equal(250.0, C.Item("52").Total)
+                Assert.Equal(15.0, C.Item("DVIG").Total)
+
+                ' 2000 x 25% = 500, under 15 x 100.
+                C.Item("20").Total = 2000
+                F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(T, New CLS_PERIODO, C, Nothing)
+                Assert.Equal(500.0, C.Item("21").Exento)
+                Assert.Equal(0.0, C.Item("21").Gravado)
+            End Sub)
+
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "5", 12, 25)
+        tabla.Rows.Add("A", "6", 24, 50)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND PROPV", "", "")
+        D.Item("DVIG").Total = 15
+        Call New CLS_SOLVER().c_PROPV_PROVISION_PRIMA_VACACIONES_(New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #6/1/2019#},
+                                                                  New CLS_PERIODO With {.FechaFinal = #3/31/2024#}, D)
+        ' 12 days / 365 x 15 x 365 x 25%.
+        Assert.Equal(45.0, D.Item("PROPV").Total, 2)
+    End Sub
 End Class
