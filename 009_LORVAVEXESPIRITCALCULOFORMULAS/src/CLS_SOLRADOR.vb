@@ -81,9 +81,6 @@ Partial Public Class CLS_SOLRADOR
         Try
             With mTRABAJADOR
                 With mCONCEPTOS
-                    ' The amount is read from concept 50 before the Capturado check. It is not
-                    ' added to the 01A total in either branch.
-                    Dim pensionAlimenticia As Double = .Item("50").Cap1
                     If .Item("01A").Capturado Then
                         ' A captured Cap1 is used as the final amount, not as days.
                         .Item("01A").Total = .Item("01A").Cap1
