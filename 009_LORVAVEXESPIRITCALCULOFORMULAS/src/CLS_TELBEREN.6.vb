@@ -282,11 +282,10 @@ Partial Public Class CLS_TELBEREN : Implements I_FORMULARIO
             Try
                 With mCONCEPTOS
                     Dim provision As Double = 0
-                    ' DateDiff by year counts calendar-year boundaries crossed, not full years
-                    ' served, and 1 is added. A hire in December with a period ending the next
-                    ' January gives antiguedad 2. If no factor row matches the worker type and
-                    ' this value, the provision stays 0.
-                    Dim antig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' The completed years, + 1: a hire in December with a period ending the
+                    ' next January gives antiguedad 1. If no factor row matches the worker type
+                    ' and this value, the provision stays 0.
+                    Dim antig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim rTIPSI() As DataRow
                     rTIPSI = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antig & "'")
                     If rTIPSI.Length > 0 Then
@@ -312,7 +311,7 @@ Partial Public Class CLS_TELBEREN : Implements I_FORMULARIO
             Try
                 With mCONCEPTOS
                     Dim provision As Double = 0
-                    Dim antig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    Dim antig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim rTIPSI() As DataRow
                     rTIPSI = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antig & "'")
                     If rTIPSI.Length > 0 Then
@@ -333,7 +332,7 @@ Partial Public Class CLS_TELBEREN : Implements I_FORMULARIO
             Try
                 With mCONCEPTOS
                     Dim provision As Double = 0
-                    Dim antig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    Dim antig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim rTIPSI() As DataRow
                     rTIPSI = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antig & "'")
                     If rTIPSI.Length > 0 Then
@@ -353,7 +352,7 @@ Partial Public Class CLS_TELBEREN : Implements I_FORMULARIO
             Try
                 With mCONCEPTOS
                     Dim provision As Double = 0
-                    Dim antig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    Dim antig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim rTIPSI() As DataRow
 
                     rTIPSI = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antig & "'")
