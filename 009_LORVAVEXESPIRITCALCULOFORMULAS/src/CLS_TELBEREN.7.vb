@@ -145,7 +145,7 @@ Partial Public Class CLS_TELBEREN
     '             CLAVE 01A DIVISAS EXTRANJERAS
     '----------------------------------------------------------
     Public Function c_01A_DIVISAS_EXTRANJERAS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Global.System.Object
-        ' Runs only when "01A" has a captured value. Its Total comes from Cap1 converted by
+        ' Runs only when "01A" has a captured value. Its Total comes from Cap1 or Cap2 converted by
         ' TipoCambio, or else from Cap3 taken as already converted. Half of that Total is the
         ' basis for "61".
         Try
@@ -166,10 +166,13 @@ Partial Public Class CLS_TELBEREN
                 '    EN CASO DE CAPTURARLA EN PRIMER CAPTURA
                 '-------------------------------------------
                 Dim mPOREX As Double
-                ' If only Cap2 is set, neither branch runs. The 01A Total is left as it was,
-                ' mPOREX stays 0, and a derived "61" becomes minus the "65A" total.
+                ' If Cap1 is not set, Cap2 is converted by TipoCambio in the same way; Cap3 is
+                ' used only when neither is set.
                 If (oCONCEPTOS("01A").Cap1 <> 0) Then
                     oCONCEPTOS("01A").Total = oCONCEPTOS("01A").Cap1 * gPARAMS02.TipoCambio
+                    mPOREX = oCONCEPTOS("01A").Total / 2
+                ElseIf oCONCEPTOS("01A").Cap2 <> 0 Then
+                    oCONCEPTOS("01A").Total = oCONCEPTOS("01A").Cap2 * gPARAMS02.TipoCambio
                     mPOREX = oCONCEPTOS("01A").Total / 2
                 ElseIf oCONCEPTOS("01A").Cap3 <> 0 Then
                     oCONCEPTOS("01A").Total = oCONCEPTOS("01A").Cap3
