@@ -304,7 +304,7 @@ Partial Public Class CLS_TELBEREN
                     ' Becomes the nExentos multiplier for the exempt cap. It is 2 when the
                     ' loaded rows span more than one week value and 1 otherwise. With a
                     ' minimum wage of 200, the cap is 1000 for one week and 2000 for two.
-                    Dim Porcentaje_Horas_Extras As Double = IIf(Mhds.Total > 0, 2, 1)
+                    Dim Porcentaje_Horas_Extras As Double = IIf(Mhds.Total > 1, 2, 1)
 
                     Mhds.Total = 0
 
@@ -338,7 +338,7 @@ Partial Public Class CLS_TELBEREN
                             ' hours.
                             If (.Item("11").Cap1 <> 0) Then Horas = .Item("11").Cap1 '//Tmp
                             Montos = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, Horas)
-                            .Item("11").Cap1 += Horas
+                            .Item("11").Cap1 = Horas
                             .Item("11").Total += Montos(0)
                             .Item("PGR1").Total += Montos(2)
                             .Item("11").Exento = 0
@@ -358,7 +358,7 @@ Partial Public Class CLS_TELBEREN
                             If (.Item("11").Cap1 <> 0) Then
                                 Horas = .Item("11").Cap1 '//Tmp
                                 Montos = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, Horas)
-                                .Item("11").Cap1 += Horas
+                                .Item("11").Cap1 = Horas
                                 .Item("11").Total += Montos(0)
                                 .Item("PGR1").Total += Montos(2)
                                 .Item("11").Exento = 0
@@ -442,6 +442,11 @@ Partial Public Class CLS_TELBEREN
                             Dim MontoExentoTriples As Double = Triples(0)
                             Dim MontoSuperavit As Double = Triples(1)
                             Dim GravadoTriples As Double = Triples(2)
+                            .Item("11").Cap1 = Horas
+                            .Item("11").Total += Triples(0)
+                            .Item("PGR1").Total += Triples(2)
+                            .Item("11").Exento = 0
+                            .Item("11").Gravado = .Item("11").Total - .Item("11").Exento
 
                         Else
                             Horas = Mhds.HorasExtraAnteriores
@@ -601,7 +606,8 @@ Partial Public Class CLS_TELBEREN
                 With mPERIODO
                     If (Dias > 0) Then
                         Dim SalarioMinimo As Double = GetSalarioMinimo_(mTRABAJADOR, mPERIODO)
-                        Dim ExentoPers As Double = SalarioMinimo * 5 * nExentos
+                        Dim ExentoPers As Double = SalarioMinimo * 5 * nExentos - MontoAnterior
+                        If (ExentoPers < 0) Then ExentoPers = 0
 
                         ' Rest days are paid per day, not per hour. Example: SueldoDiario 400
                         ' and 1 day give 800, of which 400 is the exempt half if within the
