@@ -148,14 +148,14 @@ Partial Public Class CLS_TELVEDEX
 
                                     'Descuento por cuotas fijas en pesos.
                                     monto = mTRABAJADOR.ValorCredito
-                                    ' When the credit starts inside this period, monto is
-                                    ' prorated from the start date to the period end.
+                                    ' When the credit starts inside this period, the days
+                                    ' charged run from the start date to the period end.
                                     If mTRABAJADOR.FechaIniciaCredito >= mPERIODO.FechaInicial And mTRABAJADOR.FechaIniciaCredito <= mPERIODO.FechaFinal Then
                                         ' DateDiff counts day boundaries, so a start on the
                                         ' 10th with a period end on the 15th gives 5 days, not
                                         ' 6.
                                         difDias = DateDiff(DateInterval.Day, mTRABAJADOR.FechaIniciaCredito, mPERIODO.FechaFinal)
-                                        monto = ((monto * 2) / mPERIODO.Dias_Bim) * difDias
+                                        diasInfo = difDias
                                     End If
                                     ' Twice the amount is spread over the bimester's days,
                                     ' then charged per day. For example, 1000 * 2 / 61 * 15 is
