@@ -546,7 +546,7 @@ Partial Public Class CLS_TELVEDEX
                 ' ConceptosPrevisionSocial must end with a comma. For example, "12,15," matches 12
                 ' and 15. A last key with no comma is never matched.
                 mCONPRE = mCONC.Clave.Trim & ","
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, mCONPRE) And mCONC.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & mCONPRE) > 0 And mCONC.TipoConcepto.Trim = "P" Then
                     ' Adds onto the current 49.Total; nothing here resets it first.
                     mCOL.Item("49").Total += mCONC.Total
                 End If
