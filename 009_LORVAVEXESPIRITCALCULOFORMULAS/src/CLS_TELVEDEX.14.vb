@@ -239,9 +239,10 @@ Partial Public Class CLS_TELVEDEX
             End If
 
         Catch ex As Exception
-            ' An exception only shows a message box and is not rethrown. The caller goes on to the
-            ' next worker, and whatever concepts were set before the failure stay in mCONCEPTOS.
+            ' An exception shows a message box and is then rethrown to the caller. Whatever
+            ' concepts were set before the failure stay in mCONCEPTOS.
             MessageBox.Show("CLS_TELVEDEX.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -299,9 +300,10 @@ Partial Public Class CLS_TELVEDEX
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' As in the regular payroll, an error is only shown in a message box and the bonus
-            ' totals may be left partly computed.
+            ' As in the regular payroll, an error is shown in a message box and rethrown to the
+            ' caller.
             MessageBox.Show("CLS_TELVEDEX.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -333,9 +335,9 @@ Partial Public Class CLS_TELVEDEX
                 c_CHEQ_NOMINA_ELECTRONICA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' Errors are shown in a message box only, and the settlement for this worker may be
-            ' left partial.
+            ' Errors are shown in a message box and rethrown to the caller.
             MessageBox.Show("CLS_TELVEDEX.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
 
     End Sub
