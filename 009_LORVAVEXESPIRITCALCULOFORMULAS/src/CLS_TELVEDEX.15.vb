@@ -40,9 +40,10 @@ Partial Public Class CLS_TELVEDEX
             End If
 
         Catch ex As Exception
-            ' The error is shown and swallowed, so the steps after the failing one are skipped
-            ' and earlier results stay in mCONCEPTOS. The caller is not told.
+            ' The error is shown and passed on, so the steps after the failing one are skipped
+            ' and earlier results stay in mCONCEPTOS. The caller receives the exception.
             MessageBox.Show("CLS_TELVEDEX.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -66,6 +67,7 @@ Partial Public Class CLS_TELVEDEX
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
 
     End Sub
