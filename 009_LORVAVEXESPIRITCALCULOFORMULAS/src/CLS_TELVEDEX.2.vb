@@ -237,9 +237,9 @@ As Object
                         mCONCEPTOS.Item("06").Total = mCONCEPTOS.Item("06").Cap1
                     ElseIf .TipoFactor.Trim = "SA" Then
 
-                        ' InStr gives the position of the trimmed job key inside the list text.
+                        ' InStr gives the position of the trimmed job key, wrapped in commas, inside the list text.
                         ' Any nonzero position counts as True.
-                        If InStr("02302, 02303,06301,06302,06303,14201,14202,14203,14801,14802,14803,20207,20203,20206,06002,06003,06004,03101,03102,04510,04511,04512,06641,", .ClavePuesto.Trim) Then
+                        If InStr(",02302,02303,06301,06302,06303,14201,14202,14203,14801,14802,14803,20207,20203,20206,06002,06003,06004,03101,03102,04510,04511,04512,06641,", "," & .ClavePuesto.Trim & ",") Then
                             pagoAdic = (.SueldoDiario * DiasTrab)
                             ' The top-up is 10% of the pay for the days worked. With a daily wage
                             ' of 200 and 14 days: 2800, then 280.
@@ -280,7 +280,7 @@ As Object
                     ' Captured days are paid at the daily wage, and Cap2 is added as a flat
                     ' amount.
                     .Item("07").Total = (.Item("07").Cap1 * mTRABAJADOR.SueldoDiario) + .Item("07").Cap2
-                ElseIf InStr("02302, 02303,06301,06302,06303,14201,14202,14203,14801,14802,14803,20207,20203,20206,06002,06003,06004,03101,03102,04510,04511,04512,06641,", mTRABAJADOR.ClavePuesto.Trim) Then
+                ElseIf InStr(",02302,02303,06301,06302,06303,14201,14202,14203,14801,14802,14803,20207,20203,20206,06002,06003,06004,03101,03102,04510,04511,04512,06641,", "," & mTRABAJADOR.ClavePuesto.Trim & ",") Then
                     ' A fixed 133 is spread over the days of the period and prorated by days
                     ' worked. With a 14-day period, 14 days gives 133 and 7 days gives 66.5. If
                     ' Dias is 0 the Double division gives Infinity instead of raising an error.
@@ -421,9 +421,10 @@ As Object
 
                         cltDESC.ClavePeriodo = cltHrs.ClavePeriodo
                         cltDESC.Semana = cltHrs.Semana
+                        cltDESC.IsSemanaTrunca = cltDESC.IsSemanaTrunca Or cltHrs.IsSemanaTrunca
 
 
-                        collDescto.Add(cltDESC)
+                        If cltHrs.Semana <> semana Then collDescto.Add(cltDESC)
                         semana = cltHrs.Semana
 
 
@@ -461,7 +462,7 @@ As Object
                         cltHrs.HorasExtraDobles += IIf((cltHrs.HorasExtraActuales >= MinHrsAl9), MinHrsAl9, cltHrs.HorasExtraActuales)
                         cltHrs.HorasExtraTriples += IIf((cltHrs.HorasExtraActuales >= MinHrsAl9), cltHrs.HorasExtraActuales - MinHrsAl9, 0)
 
-                        If cltDESC.IsSemanaTrunca = False Then
+                        If cltHrs.IsSemanaTrunca = False Then
 
                             tmp_HRSdobles = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, _
  cltHrs.HorasExtraDobles, 0, exeSemana, idxA, .Item("10").Exento_UMA)
@@ -568,7 +569,7 @@ cltHrs.FestivoActual, 0, exeSemana, idxA, .Item("17").Exento_UMA)
 
                             .Item("10C").Cap1 += cltHrs.HorasExtra_fijas
                             .Item("10C").Total += tmp_HRSDOB_fijAS(0)
-                            idxA += tmp_HRSDOB_fijAS(1)
+                            idxA += tmp_HRSDOB_fijAS(3)
 
                             exento = tmp_HRSDOB_fijAS(1)
                             If (exento >= Horas_10) And (Horas_10 > 0) Then
@@ -580,11 +581,11 @@ cltHrs.FestivoActual, 0, exeSemana, idxA, .Item("17").Exento_UMA)
                                 .Item("EX10").Total += tmp_HRSDOB_fijAS(1)
                                 .Item("10C").Exento += tmp_HRSDOB_fijAS(1)
                                 .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
-                                Horas_10 -= tmp_DES(1)
+                                Horas_10 -= tmp_HRSDOB_fijAS(1)
                                 Horas_10 = IIf(Horas_10 <= 0, 0, Horas_10)
                             ElseIf ((.Item("10C").Total <> 0) And (exento >= 0)) Then
-                                .Item("EX10").Total += exento
-                                .Item("10C").Exento += exento
+                                .Item("EX10").Total += 0
+                                .Item("10C").Exento += 0
                                 .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                                 Horas_10 = 0
                             End If
