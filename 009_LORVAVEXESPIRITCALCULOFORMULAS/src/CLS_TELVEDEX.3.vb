@@ -37,11 +37,12 @@ Partial Public Class CLS_TELVEDEX
                 End If
 
                 ' This applies the same 5-base cap to the running exempt total passed in through
-                ' AcumEx. It only lowers the exempt part, flooring it at 0. RESULT(2) is left as
-                ' computed above.
+                ' AcumEx. It lowers the exempt part, flooring it at 0, and RESULT(2) takes the
+                ' rest of the pay.
                 If AcumEx + RESULT(3) > MontoExentoHoras Then
                     RESULT(1) = MontoExentoHoras - AcumEx
                     If RESULT(1) < 0 Then RESULT(1) = 0
+                    RESULT(2) = RESULT(0) - RESULT(1)
                     RESULT(3) = MontoExentoHoras
                 Else
                     RESULT(3) = AcumEx + RESULT(3)
@@ -334,9 +335,9 @@ Partial Public Class CLS_TELVEDEX
             With mCONCEPTOS
                 nPeriodo = mPERIODO
                 Dim DiasPagados As Double = mPERIODO.Dias
-                ' Days worked are capped at the period's days before DPEND is added again. Pending
+                ' Days worked are capped at the period's days before DPEND is added. Pending
                 ' days can therefore raise the count above the period length.
-                Dim Sueldo As Double = .Item("DVIG").Total + .Item("DVAC").Total + .Item("DPEND").Total + .Item("DIASC").Total
+                Dim Sueldo As Double = .Item("DVIG").Total + .Item("DVAC").Total + .Item("DIASC").Total
                 Sueldo = IIf(Sueldo > DiasPagados, DiasPagados, Sueldo)
                 Sueldo += .Item("DPEND").Total
                 Sueldo = IIf(Sueldo < 0, 0, Sueldo)
@@ -346,12 +347,12 @@ Partial Public Class CLS_TELVEDEX
                     ' A captured amount replaces the position-based amount. Otherwise only listed
                     ' positions get a value, and other workers keep the Total already held.
                     .Item("13").Total = .Item("13").Cap1
-                ElseIf InStr("001001,001002," & _
+                ElseIf InStr(",001001,001002," & _
                            "001003,02302,02303,06301,06302,06303,14201,14202,14203,14801,14802,14803,20207," & _
                            "20203,20206,14204,06002,06003,06004,03101,03102," & _
                            "04510,04511," & _
                            "04512,06641," _
-                           , nTrabajador.ClavePuesto.Trim) <> 0 Then
+                           , "," & nTrabajador.ClavePuesto.Trim & ",") <> 0 Then
                     'SOLO APLICA PARA DETERMINADOS PUESTOS
                     Prima = 148.5 / nPeriodo.Dias
                     ' The 148.5 per period is prorated by days. Example: a 15-day period with 10
@@ -471,9 +472,9 @@ Partial Public Class CLS_TELVEDEX
                 Sueldo += mCONCEPTOS.Item("DPEND").Total
                 Sueldo = IIf(Sueldo < 0, 0, Sueldo)
 
-                ' InStr matches the position key as a substring of the list. An empty ClavePuesto
-                ' makes InStr return 1, so it counts as listed.
-                If InStr("001001,02302,06301,14201,14801,20203,14204,06002,03101,04510,06641,", nTrabajador.ClavePuesto.Trim) <> 0 Then
+                ' InStr matches the comma-wrapped position key against the list, so only whole
+                ' keys count as listed.
+                If InStr(",001001,02302,06301,14201,14801,20203,14204,06002,03101,04510,06641,", "," & nTrabajador.ClavePuesto.Trim & ",") <> 0 Then
                     ' Example: 750 per 15-day period with 10 days gives 750 / 15 * 10 = 500.
                     Compensaciones = 750 / nPeriodo.Dias
                     Compensaciones *= Sueldo
