@@ -603,8 +603,8 @@ Partial Public Class CLS_TELVEDEX
                         .Total = 0
                     End If
                 Else
-                    ' Same formula as the worker liquidation, also based on item 54.
-                    .Total = mCONCEPTOS("54").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
+                    ' Same formula as the worker liquidation, but based on item 54A.
+                    .Total = mCONCEPTOS("54A").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
                 End If
 
 
