@@ -59,8 +59,9 @@ Partial Public Class CLS_TELVEDEX
                         End If
 
                         ' InStr returns a position, so any non-zero result counts as a match
-                        ' against this comma-joined list.
-                        If InStr("CB,CC,CD,CE,SA", mTRABAJADOR.TipoFactor.Trim) Then
+                        ' against this comma-joined list. Both sides are wrapped in commas so
+                        ' only a whole code matches.
+                        If InStr(",CB,CC,CD,CE,SA,", "," & mTRABAJADOR.TipoFactor.Trim & ",") > 0 Then
                             If sTipo.Trim = "EG" Then
                                 ' The listed factor types split EG pay on SueldoDiario. At 500 a
                                 ' day for 4 days, 46A gets 800 and 46B gets 1200.
