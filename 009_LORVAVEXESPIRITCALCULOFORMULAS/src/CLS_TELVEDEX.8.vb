@@ -5,8 +5,8 @@ Partial Public Class CLS_TELVEDEX
     Implements I_FORMULARIO
     ''' <summary>
     ''' Sets IMP1 (tax), CRED (credit) and the net split into 51 (positive) or 51A (negative) for
-    ''' one worker and period. Any exception is shown in a message box and swallowed, so the
-    ''' collection can be left partly updated.
+    ''' one worker and period. Any exception is shown in a message box and then passed on to
+    ''' the caller.
     ''' </summary>
     Public Overridable Function d_51_ISPT_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
@@ -213,6 +213,7 @@ Partial Public Class CLS_TELVEDEX
         Catch ex As Exception
             ' mTRABAJADOR and its Clave must not be Nothing, or the handler itself throws.
             MessageBox.Show("d_51_ISR_ (" & mTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
 
     End Function
@@ -562,9 +563,9 @@ Partial Public Class CLS_TELVEDEX
 
             Dias = IIf(oPeriodo.Categoria = "SEMANAL", 7, 15)
 
-            ' Unlike d_51_ISPT_Proyecta, the current period is not subtracted here. For example, 3
-            ' remaining sequences of 15 days give 45.
-            DiasAcum = IIf(oPeriodo.IsMesFin = True, 0, DiasActual * Dias)
+            ' As in d_51_ISPT_Proyecta, the current period is subtracted here. For example, 3
+            ' remaining sequences of 15 days give 30.
+            DiasAcum = IIf(oPeriodo.IsMesFin = True, 0, (DiasActual - 1) * Dias)
 
             DiasNomina = oPeriodo.SecuenciasMes * Dias
 
