@@ -22,8 +22,8 @@ Partial Public Class CLS_TELVEDEX
             Dim DiasTrabajados As Double = CONC.Item("DNOM").Total + CONC.Item("DPEND").Total
             Dim BaseGravable As Double
             ' Projects pay for the days worked to a month. For example, PGR1 = 3,000 over 15
-            ' days gives 200 × 30.4166 = 6,083.32. If DNOM plus DPEND is zero, the Double
-            ' division gives Infinity or NaN rather than an exception.
+            ' days gives 200 × 30.4166 = 6,083.32. If DNOM plus DPEND is zero, the base is
+            ' taken as zero.
             BaseGravable = CONC.Item("PGR1").Total / DiasTrabajados * DiasDelPeriodo
             ' The first nonzero capture, in the order Cap1, Cap2, Cap3, replaces the PGR1
             ' total and the base is projected again. No Capturado flag is checked here.
@@ -37,6 +37,7 @@ Partial Public Class CLS_TELVEDEX
                 CONC.Item("PGR1").Total = CONC.Item("PGR1").Cap3
                 BaseGravable = CONC.Item("PGR1").Total / DiasTrabajados * DiasDelPeriodo
             End If
+            If DiasTrabajados = 0 Then BaseGravable = 0
             ' All three tables are looked up with the same monthly base: 113 for tax, 114 for
             ' subsidy and 115 for credit.
             Dim TABLA113 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(BaseGravable)
