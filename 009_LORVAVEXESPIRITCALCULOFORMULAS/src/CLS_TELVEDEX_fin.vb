@@ -256,10 +256,10 @@ Public Class CLS_TELVEDEX_fin
                         Try
 
                             Dim dtFechaIni As Date
-                            ' The year start comes from the system clock, not from the leave
-                            ' date. "01/01/" reads the same under day-first and month-first
+                            ' The year start comes from the leave date, not from the system
+                            ' clock. "01/01/" reads the same under day-first and month-first
                             ' cultures.
-                            dtFechaIni = "01/01/" & DateTime.Now.Year.ToString
+                            dtFechaIni = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                             ' For someone hired this year, counting starts at the hire date.
                             If mFINIQUITO.FechaIngreso >= dtFechaIni Then
                                 dtFechaIni = mFINIQUITO.FechaIngreso
@@ -575,7 +575,7 @@ Public Class CLS_TELVEDEX_fin
                                 .Item("21").Total = (.Item("21").Cap1 * mTRABAJADOR.SueldoDiario) * (mTRABAJADOR.f_pvaca / 100)
                                 .Item("21").Cap2 = mTRABAJADOR.f_pvaca
                             ElseIf .Item("21").Cap2 <> 0 Then
-                                .Item("21").Total = (.Item("21").Cap1 * mTRABAJADOR.SueldoDiario) * (.Item("21").Cap2 / 100)
+                                .Item("21").Total = (.Item("20").Total + .Item("20A").Total) * (.Item("21").Cap2 / 100)
                             End If
 
 
@@ -755,9 +755,9 @@ Public Class CLS_TELVEDEX_fin
 
                     Dim dtFechaIni As Date
 
-                    ' Same year start as in p_20A_VacacionesProporcion, taken from the system
-                    ' clock.
-                    dtFechaIni = "01/01/" & DateTime.Now.Year.ToString
+                    ' Same year start as in p_20A_VacacionesProporcion, taken from the leave
+                    ' date.
+                    dtFechaIni = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                     If mFINIQUITO.FechaIngreso >= dtFechaIni Then
                         dtFechaIni = mFINIQUITO.FechaIngreso
                     End If
@@ -824,7 +824,7 @@ Public Class CLS_TELVEDEX_fin
                     .Item("30").Exento = dblAntExentoLey
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
 
-                ElseIf .Item("30").Total < dblAntExentoLey And dblAntExentoLey > 0 Then
+                ElseIf .Item("30").Total <= dblAntExentoLey And dblAntExentoLey > 0 Then
 
                     .Item("EX30").Total = .Item("30").Total
 
@@ -885,10 +885,10 @@ Public Class CLS_TELVEDEX_fin
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                             'se capturo la indemnizacion por meses
-                            .Cap1 = (mFINIQUITO.AntiguedadMeses * 30)
+                            .Cap1 = (mFINIQUITO.IndemnizacionMeses * 30)
                             ' A month counts as 30 days: 3 months are 90 days, or 36000 at
                             ' 400.
-                            .Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                            .Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             'se captura la indemnizacion por dias 
                             .Cap1 = mFINIQUITO.IndeminizacionDias
@@ -1569,13 +1569,13 @@ Public Class CLS_TELVEDEX_fin
                 ' paid.
                 If (.Item("PGR1").Cap1 <> 0) Then
                     .Item("PGR1").Total = .Item("PGR1").Cap1
-                    ImpuestoProyectado = .Item("PGR1").Total / acumuladoGravado * DiasProyecta
+                    ImpuestoProyectado = IIf(acumuladoGravado > 0, .Item("PGR1").Total / acumuladoGravado * DiasProyecta, 0)
                 ElseIf (.Item("PGR1").Cap2 <> 0) Then
                     .Item("PGR1").Total = .Item("PGR1").Cap2
-                    ImpuestoProyectado = .Item("PGR1").Total / acumuladoGravado * DiasProyecta
+                    ImpuestoProyectado = IIf(acumuladoGravado > 0, .Item("PGR1").Total / acumuladoGravado * DiasProyecta, 0)
                 ElseIf (.Item("PGR1").Cap3 <> 0) Then
                     .Item("PGR1").Total = .Item("PGR1").Cap3
-                    ImpuestoProyectado = .Item("PGR1").Total / acumuladoGravado * DiasProyecta
+                    ImpuestoProyectado = IIf(acumuladoGravado > 0, .Item("PGR1").Total / acumuladoGravado * DiasProyecta, 0)
                 End If
 
                 tablaImpuestos1 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(ImpuestoProyectado)
@@ -1891,7 +1891,9 @@ Public Class CLS_TELVEDEX_fin
                 Else
                     'Es el saldo 54=TOTAL DEL FONDO DESCONTADO TRABAJADOR 
                     If (Not mSALDOS.Item("54") Is Nothing) Then
-                        .Total = (mSALDOS.Item("54").Saldo) + (mSALDOS.Item("54A").Saldo) + (mCONCEPTOS.Item("42").Total * 2) - monto
+                        Dim dblSaldo54A As Double = 0
+                        If (Not mSALDOS.Item("54A") Is Nothing) Then dblSaldo54A = mSALDOS.Item("54A").Saldo
+                        .Total = (mSALDOS.Item("54").Saldo) + (dblSaldo54A) + (mCONCEPTOS.Item("42").Total * 2) - monto
                     End If
 
                 End If
