@@ -449,7 +449,7 @@ Partial Public Class CLS_TORLERA
                                 " and (tipo ='R')"
 
                     Dim dr() As DataRow = MOD_TABLAS.gdtFALTAS.Select(StrFiltro)
-                    Total = 0
+                    Total = dr.Length
 
                     If c_FJ.ClaveTipoNomina.Trim = "1" And Total > 6 Then
                         Total = 6
