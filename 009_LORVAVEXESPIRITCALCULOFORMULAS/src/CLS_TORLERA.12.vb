@@ -136,18 +136,18 @@ Partial Public Class CLS_TORLERA
 
             Dim mClaves As String
             Dim mConc As CLS_CONCEPTO
-            ' Adds every perception whose key followed by a comma appears in
+            ' Adds every perception whose key appears as a whole comma-separated entry in
             ' ConceptosPrevisionSocial. The last key in that list also needs a trailing comma. The
             ' sum adds to the existing 49 Total, so it is not reset first.
             For Each mConc In mCONCEPTOS
                 mClaves = mConc.Clave.Trim & ","
-                If (InStr(gPARAMS02.ConceptosPrevisionSocial, mClaves)) And (mConc.TipoConcepto.Trim = "P") Then
+                If (InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & mClaves)) And (mConc.TipoConcepto.Trim = "P") Then
 
                     mCON("49").Total += mConc.Total
                 End If
             Next
-            ' The whole welfare amount is copied into EX49.
-            mCON("EX49").Total = mCON("49").Total
+            ' The welfare amount is copied into EX49, capped at the daily base times the days.
+            mCON("EX49").Total = IIf(mCON("49").Total > mImporte, mImporte, mCON("49").Total)
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
