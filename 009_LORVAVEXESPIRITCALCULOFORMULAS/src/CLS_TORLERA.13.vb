@@ -28,11 +28,11 @@ Partial Public Class CLS_TORLERA
                             intAjuste = 1
                         End If
                         '**********************
-                        Dim intAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + _
+                        Dim intAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + _
                             1
-                        ' DateDiff by year counts calendar-year boundaries crossed, not full years
-                        ' served. A hire on the last day of one year and a period ending the next
-                        ' day gives 1, so the seniority looked up here is 2. The row must match
+                        ' Full years served are counted from the hire date. A hire on the last
+                        ' day of one year and a period ending the next day gives 0, so the
+                        ' seniority looked up here is 1. The row must match
                         ' both the trimmed worker type and this seniority.
                         Dim drTiposIntegracion As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim() + "' AND antiguedad = '" & intAntiguedad & "'")
                         Dim dblTotalProvision As Double
@@ -68,7 +68,7 @@ Partial Public Class CLS_TORLERA
                              And (Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C") And (gPARAMS02.PagoConfianza))) Then
                             intAjuste = 1
                         End If
-                        Dim intAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + _
+                        Dim intAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + _
                             1
                         Dim drTiposIntegracion As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim() + "' AND antiguedad = '" & intAntiguedad & "'")
                         Dim dblTotalProvision As Double
@@ -90,7 +90,7 @@ Partial Public Class CLS_TORLERA
         Try
             With mCONCEPTOS
                 Dim intPeriodosPago As Integer = IIf(Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0)
-                Dim intAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + _
+                Dim intAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + _
                     1
                 Dim drTiposIntegracion As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim() + "' AND antiguedad = '" & intAntiguedad & "'")
                 Dim dblTotalProvision As Double
@@ -372,9 +372,9 @@ Partial Public Class CLS_TORLERA
                         .Item("2%SN").Total += Concepto.Total * gPARAMS02._2PorcientoSobreNomina
                         .Item("B2%N").Total += Concepto.Total
                     End If
-                    ' This test uses the bare key, with no comma and no type, zero or Totaliza
-                    ' filter. BIETU therefore adds any listed concept, deductions included.
-                    If InStr(gPARAMS02.ConceptosIETU, Concepto.Clave.Trim) Then
+                    ' This test matches the whole key between commas, with no type, zero or
+                    ' Totaliza filter. BIETU therefore adds any listed concept, deductions included.
+                    If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & Concepto.Clave.Trim & ",") Then
                         .Item("BIETU").Total += Concepto.Total
                     End If
                 Next
