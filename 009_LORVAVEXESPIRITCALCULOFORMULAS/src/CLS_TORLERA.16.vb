@@ -27,8 +27,9 @@ Partial Public Class CLS_TORLERA
 
         Catch ex As Exception
             ' An exception stops the remaining steps for this worker and shows a message. The
-            ' method then returns normally.
+            ' exception is then passed on to the caller.
             MessageBox.Show("CLS_TORLERA.ProcesarCalculoPTU : " & ex.Message)
+            Throw
 
         End Try
 
@@ -98,6 +99,7 @@ Partial Public Class CLS_TORLERA
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
 
         End Try
 
