@@ -150,11 +150,12 @@ Partial Public Class CLS_TORLERA
 							toHs.HorasExtraTotales += cHs.HorasExtraTotales
 
 							toHs.HorasExtra_fijas += cHs.HorasExtra_fijas
+							toHs.IsSemanaTrunca = toHs.IsSemanaTrunca Or cHs.IsSemanaTrunca
 
 							toHs.ClavePeriodo = cHs.ClavePeriodo
 							toHs.Semana = cHs.Semana
 
-							tdHs.Add(toHs)
+							If (cHs.Semana <> idsemana) Then tdHs.Add(toHs)
 							idsemana = cHs.Semana
 						Next
 						Dim arrFijas() As Double
@@ -187,7 +188,7 @@ Partial Public Class CLS_TORLERA
 
 							cHs.HorasExtraDobles += IIf(cHs.HorasExtraActuales >= NumExentos, NumExentos, cHs.HorasExtraActuales)
 							cHs.HorasExtraTriples += IIf(cHs.HorasExtraActuales >= NumExentos, cHs.HorasExtraActuales - NumExentos, 0)
-							If Not toHs.IsSemanaTrunca Then
+							If Not cHs.IsSemanaTrunca Then
 								arrDobles = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, cHs.HorasExtraDobles, 0, IncXSem, TotalValesDespensa, .Item("10").Exento_UMA)
 								.Item("10").Cap1 += cHs.HorasExtraDobles
 								.Item("10").Total += arrDobles(0)
