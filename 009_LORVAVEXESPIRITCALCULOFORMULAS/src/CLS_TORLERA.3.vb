@@ -79,6 +79,8 @@ Partial Public Class CLS_TORLERA
 
                         If retVal(1) < 0 Then retVal(1) = 0
 
+                        retVal(2) = retVal(0) - retVal(1)
+
                         retVal(3) = LimiteExento
 
                     Else
@@ -180,8 +182,10 @@ Partial Public Class CLS_TORLERA
                             ' formulas must run before this one in the same calculation.
                             mExentoAcum = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
 
-                            If mExentoAcum > LimiteExento Then
+                            If mExentoAcum + .Item("10C").Exento > LimiteExento Then
                                 .Item("10C").Exento = LimiteExento - mExentoAcum
+                                If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
 
                         End If
@@ -761,11 +765,10 @@ As Object
                             AplicaQuincena = 1
                         End If
 
-                        ' DateDiff by year counts calendar year changes, not anniversaries, and
-                        ' the +1 turns that into the current service year. Someone hired in
-                        ' December whose period ends the next January gets 1 from DateDiff, so
-                        ' NumAnios is 2.
-                        NumAnios = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' The completed years plus one give the current service year. Someone
+                        ' hired in December whose period ends the next January has completed
+                        ' none, so NumAnios is 1.
+                        NumAnios = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                         ' Apostrophes are doubled so the worker type stays a literal in the
                         ' DataTable filter. antiguedad is compared as text.
