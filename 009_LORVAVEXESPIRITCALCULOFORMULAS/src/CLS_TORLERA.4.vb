@@ -148,8 +148,8 @@ Partial Public Class CLS_TORLERA
                         .Item("21").Exento = .Item("21").Total
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     Else
-                        .Item("EX21").Total = EXENTO
-                        .Item("21").Exento = EXENTO
+                        .Item("EX21").Total = Min(EXENTO, .Item("21").Total)
+                        .Item("21").Exento = .Item("EX21").Total
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 End If
@@ -274,13 +274,13 @@ Partial Public Class CLS_TORLERA
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             End If
                         Else
-                            If EXENTO > .Item("21").Total And .Item("21").Total > 0.0R Then
-                                .Item("EX21").Total = EXENTO
-                                .Item("21").Exento = EXENTO
-                                .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
-                            Else
+                            If EXENTO > .Item("21").Total Then
                                 .Item("EX21").Total = .Item("21").Total
                                 .Item("21").Exento = .Item("21").Total
+                                .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
+                            Else
+                                .Item("EX21").Total = EXENTO
+                                .Item("21").Exento = EXENTO
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             End If
                         End If
