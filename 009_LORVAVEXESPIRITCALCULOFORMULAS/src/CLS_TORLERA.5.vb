@@ -136,10 +136,9 @@ Partial Public Class CLS_TORLERA : Implements I_FORMULARIO
                         mDIAEXTRA = 1
                     End If
 
-                    ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                    ' years. A hire in December with a period ending the next January gives a
-                    ' seniority of 2.
-                    mANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years plus one. A hire in December with a period ending the
+                    ' next January gives a seniority of 1.
+                    mANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     ' When no row matches the worker type and seniority, the daily fraction
                     ' stays 0 and the bonus is 0.
                     Dim MisRegistrosI() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIGUEDAD & "'")
