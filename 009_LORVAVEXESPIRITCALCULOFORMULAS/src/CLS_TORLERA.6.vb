@@ -239,9 +239,10 @@ Partial Public Class CLS_TORLERA
                             .Item("PSGR").Total += .Item("42").Total - .Item("EX42").Total
 
                             ' This reset runs after PSGR has already been increased. On a
-                            ' Finiquitos payroll the taxable part stays in PSGR even though 42
-                            ' and EX42 end at zero.
+                            ' Finiquitos payroll the taxable part is taken back out of PSGR
+                            ' before 42 and EX42 are set to zero.
                             If mPERIODO.TipoNomina = enuTipoNomina.Finiquitos Then
+                                .Item("PSGR").Total -= .Item("42").Total - .Item("EX42").Total
                                 .Item("42").Total = 0
                                 .Item("EX42").Total = 0
                                 .Item("42").Exento = 0
