@@ -262,7 +262,7 @@ Partial Public Class CLS_TORLERA
                   ' The month-to-date taxable amount is projected to a full month. Example: 7,000
                   ' taxable over 7 days with DiasProyecta 30.4 gives 30,400. At month end the real
                   ' accumulated amount is used with no projection.
-                  GRAVADO = IIf(TotalDiasTrabajados > 0, (.Item("PGR1").AcumuladoMensual + mCONCEPTOS.Item("PGR1").Total + .Item("PSGR").AcumuladoMensual + mCONCEPTOS.Item("PSGR").Total) / TotalDiasTrabajados * TotalDiasProyecta, 0)
+                  GRAVADO = IIf(TotalDiasTrabajados > 0, (.Item("PGR1").AcumuladoMensual + mCONCEPTOS.Item("PGR1").Total + .Item("PSGR").AcumuladoMensual + mCONCEPTOS.Item("PSGR").Total) / (TotalDiasTrabajadosm + TotalDiasTrabajados) * TotalDiasProyecta, 0)
                 End If
 
                 ' A captured PGR1 replaces the projected base outright and also overwrites the
@@ -542,6 +542,8 @@ Partial Public Class CLS_TORLERA
             .Item("PGR1").Total = .Item("PGR1").Cap3
             GRAVADOA113 = (.Item("PGR1").Total / TotalDiasTrabajados) * TotalDiasProyecta
           End If
+
+          If TotalDiasTrabajados = 0 Then GRAVADOA113 = 0
 
           'Tabulador 113...
           TablaImptos113 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(GRAVADOA113)
