@@ -289,9 +289,10 @@ Partial Public Class CLS_TORMEVIO
             End If
 
         Catch ex As Exception
-            ' Any exception is shown to the user and swallowed, so the caller gets no signal.
+            ' Any exception is shown to the user and then passed on to the caller.
             ' Concepts already calculated before the failing step keep their values.
             MessageBox.Show("CLS_LORROREN.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
 
@@ -365,9 +366,10 @@ Partial Public Class CLS_TORMEVIO
             End If
 
         Catch ex As Exception
-            ' Errors are shown and swallowed here too, leaving partial results in the
-            ' concepts.
+            ' Errors are shown and passed on to the caller here too, since partial results
+            ' remain in the concepts.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
