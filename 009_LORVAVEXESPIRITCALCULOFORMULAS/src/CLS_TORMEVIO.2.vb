@@ -136,6 +136,7 @@ Partial Public Class CLS_TORMEVIO
                     DespensaMensualUma = CDbl(IIf(.Item("08A").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 16
                     If .Item("31").Total <> 0 Then
                         .Item("08A").Total = DespensaMensualUma - .Item("31").Total
+                        If .Item("08A").Total < 0 Then .Item("08A").Total = 0
                     End If
                 End If
                 ' 08A goes to PGR2, while 08B goes to PGR1.
@@ -220,8 +221,9 @@ Partial Public Class CLS_TORMEVIO
 
                             FH.ClavePeriodo = DH.ClavePeriodo
                             FH.Semana = DH.Semana
+                            FH.IsSemanaTrunca = FH.IsSemanaTrunca Or DH.IsSemanaTrunca
 
-                            A2.Add(FH)
+                            If DH.Semana <> SemActual Then A2.Add(FH)
                             SemActual = DH.Semana
 
                         Next
@@ -260,14 +262,14 @@ Partial Public Class CLS_TORMEVIO
                             DH.HorasExtraDobles += IIf(DH.HorasExtraActuales >= xDia, xDia, DH.HorasExtraActuales)
                             DH.HorasExtraTriples += IIf(DH.HorasExtraActuales >= xDia, DH.HorasExtraActuales - xDia, 0)
 
-                            If FH.IsSemanaTrunca = False Then
+                            If DH.IsSemanaTrunca = False Then
                                 ' Result holds (0) pay, (1) exempt part, (2) taxable part, and (3)
                                 ' exempt accumulated so far this week, as built by
                                 ' SUB_HORAS_EXTRAS_DOBLES_P_.
                                 Result = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, DH.HorasExtraDobles, 0, xSem, AcumExento, .Item("10").Exento_UMA)
                                 .Item("10").Cap1 += DH.HorasExtraDobles
                                 .Item("10").Total += Result(0)
-                                AcumExento += Result(3)
+                                AcumExento = Result(3)
                                 vcxvxcvxv = Result(1)
                                 ' When the exempt part reaches what is left of the cap, only the
                                 ' cap is credited, and nothing more is exempt for this entry.
@@ -302,12 +304,12 @@ Partial Public Class CLS_TORMEVIO
                                 AcumExento += ResultFest(3)
                                 vcxvxcvxv = ResultFest(1)
                                 ' And binds tighter than Or here. Once holiday pay exists and some
-                                ' cap remains, the full exempt part is credited and the cap is
-                                ' closed for this entry.
+                                ' cap remains, the exempt part up to what is left of the cap is
+                                ' credited and the cap is closed for this entry.
                                 If vcxvxcvxv >= ExentoHra Or ExentoHra > 0 And .Item("17").Total <> 0 And DH.FestivoActual > 0 Then
                                     If ExentoHra > 0 Then
-                                        .Item("EX17").Total += ResultFest(1)
-                                        .Item("17").Exento += ResultFest(1)
+                                        .Item("EX17").Total += Math.Min(ResultFest(1), ExentoHra)
+                                        .Item("17").Exento += Math.Min(ResultFest(1), ExentoHra)
                                         .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                         ExentoHra = 0
                                     ElseIf .Item("17").Total <> 0 And vcxvxcvxv > 0 Then
@@ -456,6 +458,7 @@ Partial Public Class CLS_TORMEVIO
                         If (AcumEx + Result(3) > TopeAcumEx) Then
                             Result(1) = TopeAcumEx - AcumEx
                             If Result(1) < 0 Then Result(1) = 0
+                            Result(2) = Result(0) - Result(1)
                             Result(3) = TopeAcumEx
                         Else
                             Result(3) = AcumEx + Result(3)
