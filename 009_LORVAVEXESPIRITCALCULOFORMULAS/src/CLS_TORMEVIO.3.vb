@@ -115,6 +115,7 @@ Partial Public Class CLS_TORMEVIO
                     If Out(1) < 0 Then
                         Out(1) = 0
                     End If
+                    Out(2) = Out(0) - Out(1)
                     Out(3) = mUMA_MINIMO
                 Else
                     Out(3) = AcumEx + Out(3)
@@ -172,6 +173,7 @@ Partial Public Class CLS_TORMEVIO
                     If Out(1) < 0 Then
                         Out(1) = 0
                     End If
+                    Out(2) = Out(0) - Out(1)
                     Out(3) = mUMA_MINIMO
                 Else
                     Out(3) = AcumEx + Out(3)
@@ -259,7 +261,8 @@ Partial Public Class CLS_TORMEVIO
                             ' count here.
                             mEXENTO_ACUM = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If mEXENTO_ACUM > mUMA_MINIMO Then
-                                .Item("10C").Exento = mUMA_MINIMO - mEXENTO_ACUM
+                                .Item("10C").Exento = Math.Max(0, mUMA_MINIMO - mEXENTO_ACUM)
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
                         End If
 
