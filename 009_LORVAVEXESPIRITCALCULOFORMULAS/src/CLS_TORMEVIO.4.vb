@@ -151,9 +151,9 @@ Partial Public Class CLS_TORMEVIO
 					lv_DVD = 1
 				End If
 
-				' DateDiff by year counts calendar-year boundaries, not completed years. A hire on
-				' 15/12/2020 with a period ending 10/01/2021 gives 1, plus 1, so seniority is 2.
-				Dim lv_Antig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+				' Completed years of service, plus 1. A hire on 15/12/2020 with a period ending
+				' 10/01/2021 gives 0 completed years, so seniority is 1.
+				Dim lv_Antig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
 				Dim lv_Dt() As DataRow
 				Dim lv_Pin As Double
@@ -175,9 +175,9 @@ Partial Public Class CLS_TORMEVIO
 
 				'Se toma un porcentaje de la prima vacacional del sistema
 
-				.Item("21").Cap1 = lv_Pin
+				.Item("21").Cap1 = lv_Pin * (.Item("DNOM").Total + .Item("DPEND").Total + lv_DVD)
 				' Marking 21 as captured makes p_21_PRIMA_VACACIONAL_ use its captured branch,
-				' with Cap1 set to this factor.
+				' with Cap1 set to the proportional days.
 				.Item("21").Capturado = True
 
 				.Item("20A").Cap1 = lv_Pin
@@ -349,7 +349,7 @@ Partial Public Class CLS_TORMEVIO
 						.Item("21").Gravado = .Item("21").Total - .Item("21").Exento
 					End If
 				Else
-					If mBase > .Item("21").Total And .Item("21").Total > 0 Then
+					If mBase > .Item("21").Total And .Item("21").Total >= 0 Then
 						.Item("EX21").Total = .Item("21").Total
 						.Item("PGR1").Total += (.Item("21").Total - mBase)
 						.Item("21").Exento = .Item("21").Total
@@ -488,14 +488,14 @@ Partial Public Class CLS_TORMEVIO
 							.Item("21").Gravado = .Item("21").Total - .Item("21").Exento
 						End If
 					Else
-						If mBase > .Item("21").Total And .Item("21").Total > 0 Then
-							.Item("EX21").Total = mBase
+						If mBase > .Item("21").Total And .Item("21").Total >= 0 Then
+							.Item("EX21").Total = .Item("21").Total
 							.Item("PGR1").Total += (.Item("21").Total - mBase)
-							.Item("21").Exento = mBase
+							.Item("21").Exento = .Item("21").Total
 							.Item("21").Gravado = .Item("21").Total - .Item("21").Exento
 						Else
-							.Item("EX21").Total = .Item("21").Total
-							.Item("21").Exento = .Item("21").Total
+							.Item("EX21").Total = mBase
+							.Item("21").Exento = mBase
 							.Item("21").Gravado = .Item("21").Total - .Item("21").Exento
 						End If
 					End If
@@ -561,7 +561,7 @@ Partial Public Class CLS_TORMEVIO
 						.Item("21").Gravado = .Item("21").Total - .Item("21").Exento
 					End If
 				Else
-					If mBase > .Item("21").Total And .Item("21").Total > 0 Then
+					If mBase > .Item("21").Total And .Item("21").Total >= 0 Then
 						.Item("EX21").Total = .Item("21").Total
 						.Item("PGR1").Total += (.Item("21").Total - mBase)
 						.Item("21").Exento = .Item("21").Total
