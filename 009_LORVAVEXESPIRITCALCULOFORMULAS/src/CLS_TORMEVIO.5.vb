@@ -330,10 +330,9 @@ Partial Public Class CLS_TORMEVIO
                             End If
 
 
-                            ' DateDiff by year counts calendar year boundaries, not completed
-                            ' years. A hire in December and a period end the following January
-                            ' gives 1, so mAntig is 2.
-                            mAntig = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                            ' Completed years of service, plus 1. A hire in December and a
+                            ' period end the following January gives mAntig 1.
+                            mAntig = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
 
                             ' Doubling the apostrophe keeps a quote in the worker type from
