@@ -659,6 +659,7 @@ Partial Public Class CLS_TORMEVIO
                     .Item("PGR1").Total = .Item("PGR1").Cap3
                     Ab = (.Item("PGR1").Total / SALDO_DIAS) * DIASPROYECTA
                 End If
+                If SALDO_DIAS = 0.0 Then Ab = 0.0
                 'Obtenemos la tabla de impuesto
                 Dim Tabla_Imp113 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(Ab)
                 Dim Tabla_Imp114 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(Ab)
