@@ -424,10 +424,10 @@ Partial Public Class CLS_TORMEVIO
 					Dim Gv = (mCONCEPTOS.Item("DVAC").Total * mCONCEPTOS("21").Total + mCONCEPTOS("30").Total) / 365
 					Dim Pvd = (mCONCEPTOS.Item("10").Total + mCONCEPTOS.Item("19").Total + mCONCEPTOS.Item("18").Total + mCONCEPTOS.Item("17").Total + mCONCEPTOS.Item("45").Total) / DiasDerechoIMSS
 					Dim SalarioIntegrado = xTRABAJADOR.SueldoIntegrado
-					' Picks the newest rate row dated on or before the current clock, not the
-					' period date. With no matching row, every rate stays 0 and the computed
+					' Picks the newest rate row dated on or before the period start date.
+					' With no matching row, every rate stays 0 and the computed
 					' contribution is 0. A null column also counts as 0.
-					ROWS = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+					ROWS = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaInicial & "'", "FECHA DESC")
 					If ROWS.Length > 0 Then
 						ROW = ROWS(0)
 						CPT = IIf(Not IsDBNull(ROW("cpt")), ROW("cpt"), 0)
