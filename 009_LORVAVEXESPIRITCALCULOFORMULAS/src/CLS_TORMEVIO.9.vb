@@ -151,7 +151,7 @@ Partial Public Class CLS_TORMEVIO
                     ' 29.
                     Dim DiasBim As Double = IIf(.CategoriaFactor.Trim = "C", 30, DateTime.DaysInMonth(mPERIODO.FechaInicial.Year, mPERIODO.FechaInicial.Month))
                     Dim mAplicaSubsidioConfianza As Integer = 0
-                    If DiasBim = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And .CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+                    If DateTime.DaysInMonth(mPERIODO.FechaInicial.Year, mPERIODO.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And .CategoriaFactor.Trim = "C" And gPARAMS02.PagoConfianza Then
                         mAplicaSubsidioConfianza = 1
                     End If
                     mCONCEPTO = mCONCEPTOS.Item("56")
