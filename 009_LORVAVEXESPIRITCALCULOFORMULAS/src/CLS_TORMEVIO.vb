@@ -706,7 +706,7 @@ Partial Public Class CLS_TORMEVIO
 
                         'DIAS INCAPACIDAD A PAGO 
                         mCONCEPTOS("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
 
                     ElseIf .Cap2 <> 0 Then
                         '2.- SI TIENE PAGO VIGENCIA
