@@ -284,11 +284,11 @@ Salida:
                     Dim Dt As DataTable
                     Dim dR As DataRow
 
-                    ' Anos is Integer, so the day count divided by 365 is rounded to the nearest
-                    ' whole year as it is stored. For example, 547 days gives 1 and 548 days gives
-                    ' 2, so the Truncate on the next line has no fraction left to cut.
+                    ' Anos is Integer, so the day count is divided by 365 with integer division,
+                    ' which drops the fraction. For example, 547 days and 548 days both give 1, so
+                    ' the Truncate on the next line has no fraction left to cut.
                     Anos = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    Anos /= 365
+                    Anos \= 365
                     Anos = Convert.ToInt32(Math.Truncate(CDec(Anos)))
                     ' Less than a year counts as one year for the table lookup.
                     Anos = CInt(IIf(Anos <= 0, 1, Anos))
@@ -437,10 +437,9 @@ Salida:
                 End If
             Else
                 If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
-                    ' The year start is built from the current clock year, not the termination
-                    ' year. The string "01/01/yyyy" reads as 1 January whichever day/month order
-                    ' the culture uses.
-                    Dim mFechaInicioAguinaldo As Date = "01/01/" & Now.Year.ToString
+                    ' The year start is built from the termination year. The string "01/01/yyyy"
+                    ' reads as 1 January whichever day/month order the culture uses.
+                    Dim mFechaInicioAguinaldo As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                     ' Someone hired this year accrues from the hire date.
                     If mFINIQUITO.FechaIngreso >= mFechaInicioAguinaldo Then mFechaInicioAguinaldo = mFINIQUITO.FechaIngreso
                     'Dias de falta y vacaciones dentro del periodo
@@ -470,7 +469,7 @@ Salida:
                     Dim dR As DataRow
 
                     Anos = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    Anos /= 365
+                    Anos \= 365
                     Anos = Convert.ToInt32(Math.Truncate(CDec(Anos)))
                     Anos = CInt(IIf(Anos <= 0, 1, Anos))
 
@@ -492,13 +491,13 @@ Salida:
             Exento -= mANUALES("EX30").AcumuladoAnual
             Exento = IIf(Exento < 0, 0, Exento)
 
-            ' Above the remaining allowance only the allowance is exempt; below it the whole
+            ' Above the remaining allowance only the allowance is exempt; at or below it the whole
             ' amount is exempt; with no allowance left it is all taxable.
             If (colConceptos("30").Total > Exento) And Exento > 0 Then
                 colConceptos("EX30").Total = Exento
                 colConceptos("30").Exento = Exento
                 colConceptos("30").Gravado = colConceptos("30").Total - colConceptos("30").Exento
-            ElseIf (colConceptos("30").Total < Exento) And Exento > 0 Then
+            ElseIf (colConceptos("30").Total <= Exento) And Exento > 0 Then
                 colConceptos("EX30").Total = colConceptos("30").Total
                 colConceptos("30").Exento = colConceptos("30").Total
                 colConceptos("30").Gravado = colConceptos("30").Total - colConceptos("30").Exento
@@ -543,8 +542,8 @@ Salida:
                         mCto.Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                         mCto.Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        mCto.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        mCto.Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                        mCto.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        mCto.Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         mCto.Cap1 = mFINIQUITO.IndeminizacionDias
                         mCto.Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -559,8 +558,8 @@ Salida:
                         mCto.Cap1 = mFINIQUITO.AntiguedadMonto / mCto.Cap3
                         mCto.Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        mCto.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        mCto.Total = (mFINIQUITO.AntiguedadMeses * 30) * mCto.Cap3
+                        mCto.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        mCto.Total = (mFINIQUITO.IndemnizacionMeses * 30) * mCto.Cap3
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         mCto.Cap1 = mFINIQUITO.IndeminizacionDias
                         mCto.Total = mFINIQUITO.IndeminizacionDias * mCto.Cap3
@@ -1060,7 +1059,7 @@ Salida:
                     ConceptoPrestamo.Total = 0
                 End If
             Else
-                If mSALDOS("49Y") IsNot Nothing Then
+                If mSALDOS("64") IsNot Nothing Then
                     ConceptoPrestamo.Total = mSALDOS("64").Saldo
                 End If
             End If
@@ -1153,7 +1152,7 @@ Salida:
                     ' Both fund balances plus concept 42 twice, because 42 was added to both 44
                     ' and 44A, less what was prepaid this year. Example: 5000 + 5000 + 2 * 250 -
                     ' 1000 = 9500.
-                    ConceptoRembolsoTrabajador.Total = mSALDOS("54").Saldo + mSALDOS("54A").Saldo + colConceptos("42").Total * 2 - AcumuladoPrepago
+                    ConceptoRembolsoTrabajador.Total = mSALDOS("54").Saldo + If(mSALDOS("54A") IsNot Nothing, mSALDOS("54A").Saldo, 0) + colConceptos("42").Total * 2 - AcumuladoPrepago
                 End If
             End If
 
