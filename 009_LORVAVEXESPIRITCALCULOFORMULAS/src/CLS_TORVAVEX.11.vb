@@ -532,16 +532,18 @@ Partial Public Class CLS_TORVAVEX
                 ' The key is looked up with a trailing comma, so every entry in
                 ' ConceptosPrevisionSocial, the last one included, must end with a comma to
                 ' match.
-                _PercepcionesPrevision = _Percepcion.Clave.Trim & ","
+                _PercepcionesPrevision = "," & _Percepcion.Clave.Trim & ","
 
-                If (InStr(gPARAMS02.ConceptosPrevisionSocial, _PercepcionesPrevision) And _Percepcion.TipoConcepto.Trim = "P") Then
+                If (InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), _PercepcionesPrevision) And _Percepcion.TipoConcepto.Trim = "P") Then
                     ' Adds to the current Total of 49, which is not reset in this function.
                     _Conceptos.Item("49").Total += _Percepcion.Total
                 End If
             Next
 
-            ' Example: 49 at 300 and an exempt part of 45 at 120 give EX49 = 420.
+            ' Example: 49 at 300 and an exempt part of 45 at 120 give EX49 = 420, when that is
+            ' within the UMA limit.
             _Conceptos.Item("EX49").Total = _Conceptos.Item("49").Total + _Conceptos.Item("45").Exento
+            If _Conceptos.Item("EX49").Total > _UMA Then _Conceptos.Item("EX49").Total = _UMA
 
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
