@@ -26,8 +26,8 @@ Partial Public Class CLS_TORVAVEX
 
 
         ' Any exception ends the run for this worker at the failing step. Concepts filled in
-        ' before that step keep their values. The exception is not rethrown, so the caller goes on
-        ' to the next worker.
+        ' before that step keep their values. The exception is rethrown after it is shown, so the
+        ' caller sees that the run for this worker did not complete.
         Try
 
             ' When CalcularNomina is False, no day count, earning or deduction is computed. The
@@ -316,6 +316,7 @@ Partial Public Class CLS_TORVAVEX
             ' MessageBox.Show is modal, so a batch stops on each failing worker until the message
             ' is closed.
             MessageBox.Show("CLS_TORVAVEX.ProcesarCalculo : " & ex.Message)
+            Throw
 
         End Try
 
@@ -393,6 +394,7 @@ Partial Public Class CLS_TORVAVEX
         Catch ex As Exception
 
             MessageBox.Show("CLS_TORVAVEX.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
 
         End Try
 
@@ -435,9 +437,9 @@ Partial Public Class CLS_TORVAVEX
                 c_CHEQ_NOMINA_ELECTRONICA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' As in the other runs, the exception is shown and swallowed, and the caller continues
-            ' with the next worker.
+            ' As in the other runs, the exception is rethrown after it is shown.
             MessageBox.Show("CLS_TORVAVEX.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
