@@ -50,10 +50,11 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             End If
 
         Catch ex As Exception
-            ' The error is only shown, not rethrown, so the caller sees the run as finished. Steps
+            ' The error is shown and then rethrown, so the caller does not see the run as finished. Steps
             ' after the failing one are skipped for this employee, and concepts set before it stay
             ' as written.
             MessageBox.Show("CLS_TORVAVEX.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -86,9 +87,10 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             End If
 
         Catch ex As Exception
-            ' As in the PTU run, a failure is only shown and the remaining steps for this employee
+            ' As in the PTU run, a failure is shown and then rethrown, and the remaining steps for this employee
             ' are skipped.
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
