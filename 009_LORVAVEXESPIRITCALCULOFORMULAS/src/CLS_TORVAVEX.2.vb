@@ -380,11 +380,12 @@ Partial Public Class CLS_TORVAVEX
                         x_Consolidado.HorasExtra_fijas += x.HorasExtra_fijas
                         x_Consolidado.ClavePeriodo = x.ClavePeriodo
                         x_Consolidado.Semana = x.Semana
+                        x_Consolidado.IsSemanaTrunca = x_Consolidado.IsSemanaTrunca Or x.IsSemanaTrunca
 
                         '*****CAMBIO 30MAY2022  Insertar los registros consolidados 
                         'Los conceptos se trabajan dentro de la colección 'mCONCEPTOS' 
                         'Los ACUMULA LUEGO DEL CICLO POR SEMANA Y DEFINE QUE RUTINA LLAMAR Y LOS EXCLUYE EN Exento o Gravado
-                        mCONCEPTOSHrs_Consolidados.Add(x_Consolidado)
+                        If x.Semana <> Semanaanterior Then mCONCEPTOSHrs_Consolidados.Add(x_Consolidado)
                         Semanaanterior = x.Semana
                     Next
 
@@ -412,7 +413,7 @@ Partial Public Class CLS_TORVAVEX
                         x.HorasExtraDobles += IIf(x.HorasExtraActuales >= Limite_Dobles, Limite_Dobles, x.HorasExtraActuales)
                         x.HorasExtraTriples += IIf(x.HorasExtraActuales >= Limite_Dobles, x.HorasExtraActuales - Limite_Dobles, 0)
 
-                        If Not (x_Consolidado.IsSemanaTrunca) Then
+                        If Not (x.IsSemanaTrunca) Then
 
                             'Calcular las horas extras dobles
                             'Sub Calcular horas extras, criterios mismo metodo pero ya no quieren que se tome en cuenta la propiedad
@@ -558,8 +559,8 @@ Partial Public Class CLS_TORVAVEX
                                 Horas_Extras_Totales -= Resultado_Horas_Fijas(1)
                                 Horas_Extras_Totales = IIf(Horas_Extras_Totales <= 0, 0, Horas_Extras_Totales)
                             ElseIf Not (CONCEPTOS.Item("10C").Total = 0) And Aux_Horas_Extras > 0 Then
-                                CONCEPTOS.Item("EX10").Total += Aux_Horas_Extras
-                                CONCEPTOS.Item("10C").Exento += Aux_Horas_Extras
+                                CONCEPTOS.Item("EX10").Total += 0
+                                CONCEPTOS.Item("10C").Exento += 0
                                 CONCEPTOS.Item("10C").Gravado = CONCEPTOS.Item("10C").Total - CONCEPTOS.Item("10C").Exento
                                 Horas_Extras_Totales = 0
                             End If
@@ -577,6 +578,7 @@ Partial Public Class CLS_TORVAVEX
 
             Catch EX As Exception
                 MessageBox.Show("p_10_HORAS_EXTRAS_ : " & EX.Message)
+                Throw
             End Try
 
         End If
