@@ -335,9 +335,9 @@ Partial Public Class CLS_TORVAVEX
                 With mCONCEPTOS
 
                     .Item("20B").Total = 0
-                    ' InStr matches any substring of "SA,SE", not only the two whole codes. When
+                    ' The key is wrapped in commas, so only the two whole codes match. When
                     ' it fails, Total stays 0 but Exento and Gravado are not touched.
-                    If InStr("SA,SE", mTRABAJADOR.TipoFactor.Trim) Then
+                    If InStr(",SA,SE,", "," & mTRABAJADOR.TipoFactor.Trim & ",") Then
 
                         If .Item("20B").Capturado Then
                             .Item("20B").Total = .Item("20B").Cap1
@@ -416,7 +416,7 @@ Partial Public Class CLS_TORVAVEX
                             If .Item("21").Cap1 <> 0 Then
                                 .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (mTRABAJADOR.f_pvaca / 100)
                             ElseIf .Item("21").Cap2 <> 0 Then
-                                .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (.Item("21").Cap2 / 100)
+                                .Item("21").Total = (.Item("20").Total + .Item("20A").Total) * (.Item("21").Cap2 / 100)
                             Else
                                 .Item("21").Total = .Item("21").Cap3
                             End If
