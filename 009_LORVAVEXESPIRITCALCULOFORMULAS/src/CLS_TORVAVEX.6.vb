@@ -64,7 +64,7 @@ Partial Public Class CLS_TORVAVEX
                             End If
 
                             '''''ENFERMEDADES GRAVADAS
-                            If InStr("CB,CC,CD,CE,SA", mTRABAJADOR.TipoFactor.Trim) <> 0 Then
+                            If InStr(",CB,CC,CD,CE,SA,", "," & mTRABAJADOR.TipoFactor.Trim & ",") <> 0 Then
                                 ' Workers whose TipoFactor is in the list get EG split on the
                                 ' daily wage: 40% to 46A and 60% to 46B. For example, 500 × 7
                                 ' days = 3500 gives 1400 and 2100.
