@@ -54,7 +54,7 @@ Partial Public Class CLS_TORVAVEX
             Dim DiasT As Double = mC_TMP("DNOM").Total + mC_TMP("DPEND").Total
             ' Projects period income to a month. Example: PGR1 7500 over 15 days gives 7500 /
             ' 15 * 30.4166 = 15208.30.
-            Dim pgr11 As Double = mC_TMP("PGR1").Total / DiasT * mPeriodoAnual
+            Dim pgr11 As Double = IIf(DiasT <> 0, mC_TMP("PGR1").Total / DiasT * mPeriodoAnual, 0)
 
 
             ' The first nonzero of Cap1, Cap2, Cap3 replaces the PGR1 total, and the monthly
@@ -63,15 +63,15 @@ Partial Public Class CLS_TORVAVEX
             ' check Capturado.
             If mC_TMP("PGR1").Cap1 <> 0 Then
                 mC_TMP("PGR1").Total = mC_TMP("PGR1").Cap1
-                pgr11 = mC_TMP("PGR1").Total / DiasT * mPeriodoAnual
+                pgr11 = IIf(DiasT <> 0, mC_TMP("PGR1").Total / DiasT * mPeriodoAnual, 0)
             Else
                 If mC_TMP("PGR1").Cap2 <> 0 Then
                     mC_TMP("PGR1").Total = mC_TMP("PGR1").Cap2
-                    pgr11 = mC_TMP("PGR1").Total / DiasT * mPeriodoAnual
+                    pgr11 = IIf(DiasT <> 0, mC_TMP("PGR1").Total / DiasT * mPeriodoAnual, 0)
                 Else
                     If mC_TMP("PGR1").Cap3 <> 0 Then
                         mC_TMP("PGR1").Total = mC_TMP("PGR1").Cap3
-                        pgr11 = mC_TMP("PGR1").Total / DiasT * mPeriodoAnual
+                        pgr11 = IIf(DiasT <> 0, mC_TMP("PGR1").Total / DiasT * mPeriodoAnual, 0)
                     End If
                 End If
             End If
