@@ -167,12 +167,10 @@ Partial Public Class CLS_TORVAVEX
                                         ' start day itself. A credit starting on the 10th with a
                                         ' period ending on the 15th gives 5 days.
                                         Dim DiffenceFechas As Double = DateDiff(DateInterval.Day, mTRABAJADOR.FechaIniciaCredito, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-                                        ' Doubling the amount and dividing by Dias_Bim turns it
-                                        ' into a per-day rate over the bimester. For example,
-                                        ' (1000 * 2) / 60 * 5 = 166.67. The scaled amount then
-                                        ' goes through the per-day formula below like any other
-                                        ' fixed amount.
-                                        TotalCredito = (TotalCredito * 2) / mPERIODO.Dias_Bim * DiffenceFechas
+                                        ' The days charged are limited to those from the credit
+                                        ' start to the period end. The per-day formula below then
+                                        ' gives, for example, (1000 * 2) / 60 * 5 = 166.67.
+                                        DiasCotizadosInfonavit = IIf(DiffenceFechas < DiasCotizadosInfonavit, DiffenceFechas, DiasCotizadosInfonavit)
                                     End If
 
                                     'Calculando el Monto a pagar de Infonavit
