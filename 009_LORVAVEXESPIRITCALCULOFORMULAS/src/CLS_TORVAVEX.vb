@@ -125,10 +125,9 @@ Partial Public Class CLS_TORVAVEX
                         ' branch may run even when "01" was computed from SueldoDiario.
                         If mTRABAJADOR.GetValidaSueldosVigenciaMovimiento(mTRABAJADOR.ClaveCompania.Trim, .TipoNomina.ToString.Trim) = True Then
                             ' This uses whatever "01".Total holds at this point, so
-                            ' p_01_Sueldo must run before this method. The factor 0.1666 is
-                            ' slightly below one sixth. For example, 2100 gives 349.86 instead
-                            ' of 350.
-                            mCONCEPTO.Total = (mCONCEPTOS("01").Total * 0.1666)
+                            ' p_01_Sueldo must run before this method. The total is one sixth
+                            ' of it. For example, 2100 gives 350.
+                            mCONCEPTO.Total = (mCONCEPTOS("01").Total / 6)
                         Else
                             ' This is one sixth of the daily salary per valid day. For
                             ' example, a daily salary of 300 and 6 days in DVIG gives 50 × 6 =
