@@ -475,7 +475,7 @@ Public Class CLS_TORVAVEX_fin
                         .Item("21").Total = .Item("21").Cap1 * vTRABAJADOR.SueldoDiario * (vTRABAJADOR.f_pvaca / 100)
                         .Item("21").Cap2 = vTRABAJADOR.f_pvaca
                     ElseIf .Item("21").Cap2 <> 0 Then
-                        .Item("21").Total = .Item("21").Cap1 * vTRABAJADOR.SueldoDiario * (.Item("21").Cap2 / 100)
+                        .Item("21").Total = (.Item("20").Total + .Item("20A").Total) * (.Item("21").Cap2 / 100)
                     End If
 
 
@@ -579,7 +579,7 @@ Public Class CLS_TORVAVEX_fin
                         End If
                     End With
                 Else
-                    If vExentoMultiplo > .Item("21").Total And .Item("21").Total > 0 Then
+                    If .Item("21").Total > vExentoMultiplo And .Item("21").Total > 0 Then
                         .Item("EX21").Total = vExentoMultiplo
                         .Item("PGR1").Total += (.Item("21").Total - vExentoMultiplo)
                         .Item("21").Exento = vExentoMultiplo
@@ -652,7 +652,7 @@ Public Class CLS_TORVAVEX_fin
                     If mFINIQUITO.ClaveFiniquito.Trim <> "EXTRA" Then
 
                         'Aguinaldo
-                        vFechaInicio = "01/01/" & Now.Date.Year.ToString
+                        vFechaInicio = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                         If mFINIQUITO.FechaIngreso >= vFechaInicio Then
                             vFechaInicio = mFINIQUITO.FechaIngreso
                         End If
@@ -758,8 +758,8 @@ Public Class CLS_TORVAVEX_fin
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                             ' Months count as 30 days each. For example, 3 months × 30 × 400 =
                             ' 36000.
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -775,8 +775,8 @@ Public Class CLS_TORVAVEX_fin
                             .Total = mFINIQUITO.AntiguedadMonto
 
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * .Cap3
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * .Cap3
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * .Cap3
@@ -1181,7 +1181,7 @@ Public Class CLS_TORVAVEX_fin
                         Else
                             mValesDespensaExentosExtra = Decimal.Truncate(mValesDespensaExentosExtra)
                         End If
-                        If .Item("45").Capturado = True Or .Item("45").Cap1 <> 0 Or .Item("45").Cap1 = 0 Then
+                        If .Item("45").Capturado = True Or .Item("45").Cap1 <> 0 Then
                             ' The voucher total is taken from Cap1 and treated as fully exempt.
                             ' That same amount becomes EX49 and the exempt part of 49, whose
                             ' taxable part is its own Total minus it.
@@ -1262,7 +1262,7 @@ Public Class CLS_TORVAVEX_fin
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS("49Y") Is Nothing Then
+                    If Not mSALDOS("64") Is Nothing Then
                         .Total = mSALDOS("64").Saldo
                     End If
                 End If
