@@ -242,6 +242,7 @@ Partial Public Class CLS_VALMEVEL
 
         Catch ex As Exception
             MessageBox.Show("CLS_VALMEVEL.ProcesarCalculoAguinaldo : " + ex.Message)
+            Throw
         End Try
     End Sub
 
