@@ -59,8 +59,9 @@ Partial Public Class CLS_VALMEVEL
                         .HorasExtraTotales += mTIEMPOEXTRA.HorasExtraTotales
                         .ClavePeriodo = mTIEMPOEXTRA.ClavePeriodo
                         .Semana = mTIEMPOEXTRA.Semana
+                        .IsSemanaTrunca = .IsSemanaTrunca Or mTIEMPOEXTRA.IsSemanaTrunca
                     End With
-                    mTIEMPo_EXTRAS.Add(mTIEMPO_SEMANA)
+                    If mTIEMPOEXTRA.Semana <> mANTERIOR Then mTIEMPo_EXTRAS.Add(mTIEMPO_SEMANA)
                     mANTERIOR = mTIEMPOEXTRA.Semana
                 Next
                 For Each mTIEMPOEXTRA In mTIEMPo_EXTRAS
@@ -72,7 +73,7 @@ Partial Public Class CLS_VALMEVEL
                         ' The weekly object starts at zero, so += here simply takes the split.
                         .HorasExtraDobles += IIf(.HorasExtraActuales >= mEXENTO_HEXTRAS, mEXENTO_HEXTRAS, .HorasExtraActuales)
                         .HorasExtraTriples += IIf(.HorasExtraActuales >= mEXENTO_HEXTRAS, .HorasExtraActuales - mEXENTO_HEXTRAS, 0)
-                        If Not mTIEMPO_SEMANA.IsSemanaTrunca Then
+                        If Not .IsSemanaTrunca Then
                             'Calcular Dobles
                             nDATOS_HEXTRAS = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, .HorasExtraDobles, 0, mSDOS, mACUMULADO_EX)
                             mCONCEPTO_COL.Item("10").Cap1 = mCONCEPTO_COL.Item("10").Cap1 + .HorasExtraDobles
@@ -85,7 +86,7 @@ Partial Public Class CLS_VALMEVEL
                             ' helper call, so later weeks and later items see less room under the
                             ' cap. The doubles, holidays and rest days share this one running
                             ' figure, in that order.
-                            mACUMULADO_EX += nDATOS_HEXTRAS(3)
+                            If .HorasExtraDobles > 0 Then mACUMULADO_EX = nDATOS_HEXTRAS(3)
                             nDATOS_HTriples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, .HorasExtraTriples)
                             mCONCEPTO_COL.Item("11").Cap1 = mCONCEPTO_COL.Item("11").Cap1 + .HorasExtraTriples
                             mCONCEPTO_COL.Item("11").Total = mCONCEPTO_COL.Item("11").Total + nDATOS_HTriples(0)
@@ -100,7 +101,7 @@ Partial Public Class CLS_VALMEVEL
                             mCONCEPTO_COL.Item("PGR1").Total = mCONCEPTO_COL.Item("PGR1").Total + nDATOS_FESTIVOS(2)
                             mCONCEPTO_COL.Item("17").Exento = mCONCEPTO_COL.Item("17").Exento + nDATOS_FESTIVOS(1)
                             mCONCEPTO_COL.Item("17").Gravado = mCONCEPTO_COL.Item("17").Total - mCONCEPTO_COL.Item("17").Exento
-                            mACUMULADO_EX += nDATOS_FESTIVOS(3)
+                            If .FestivoActual > 0 Then mACUMULADO_EX = nDATOS_FESTIVOS(3)
                             nDATOS_DESCANSOS = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, .DescansoActuales, 0, mSDOS, mACUMULADO_EX)
                             mCONCEPTO_COL.Item("18").Cap1 = mCONCEPTO_COL.Item("18").Cap1 + .DescansoActuales
                             mCONCEPTO_COL.Item("18").Total = mCONCEPTO_COL.Item("18").Total + nDATOS_DESCANSOS(0)
@@ -108,7 +109,7 @@ Partial Public Class CLS_VALMEVEL
                             mCONCEPTO_COL.Item("PGR1").Total = mCONCEPTO_COL.Item("PGR1").Total + nDATOS_DESCANSOS(2)
                             mCONCEPTO_COL.Item("18").Exento = mCONCEPTO_COL.Item("18").Exento + nDATOS_DESCANSOS(1)
                             mCONCEPTO_COL.Item("18").Gravado = mCONCEPTO_COL.Item("18").Total - mCONCEPTO_COL.Item("18").Exento
-                            mACUMULADO_EX += nDATOS_DESCANSOS(3)
+                            If .DescansoActuales > 0 Then mACUMULADO_EX = nDATOS_DESCANSOS(3)
                         End If
                     End With
                 Next
