@@ -527,8 +527,8 @@ Partial Public Class CLS_VALMEVEL
                         .Item("EX49").Total = mEXENTO
                         .Item("EXEN").Total += .Item("EX49").Total
                         .Item("PGR1").Total += (.Item("45").Total - .Item("EX49").Total)
-                        .Item("49").Exento = mEXENTO
-                        .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                        .Item("45").Exento = mEXENTO
+                        .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
                     Else
                         ' Assigning to an Integer rounds the day sum, and halves round to even, so
                         ' 14.5 becomes 14.
@@ -573,8 +573,8 @@ Partial Public Class CLS_VALMEVEL
                         .Item("EX49").Total = mEXENTO
                         .Item("EXEN").Total += .Item("EX49").Total
                         .Item("PGR1").Total += (.Item("45").Total - .Item("EX49").Total)
-                        .Item("49").Exento = mEXENTO
-                        .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                        .Item("45").Exento = mEXENTO
+                        .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
                     End If
                 End With
             End With
