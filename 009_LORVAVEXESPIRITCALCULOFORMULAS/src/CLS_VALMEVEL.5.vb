@@ -783,20 +783,20 @@ Partial Public Class CLS_VALMEVEL : Implements I_FORMULARIO
                mDiasPago_P = mCON.Item("DNOM").Total + mCON.Item("DPEND").Total
                ' mDiasTranscurridos_P holds monthly projected income: PGR1 / days paid × 30.4166,
                ' e.g. 7,500 / 15 × 30.4166 = 15,208.30. It becomes the table base.
-               mDiasTranscurridos_P = (mCON.Item("PGR1").Total / mDiasPago_P) * mDiasMes_P
+               mDiasTranscurridos_P = IIf(mDiasPago_P > 0, (mCON.Item("PGR1").Total / mDiasPago_P) * mDiasMes_P, 0)
 
 
                ' A captured PGR1 is projected the same way, unlike in d_51_ISPT_, where the
                ' captured amount is itself the monthly base.
                If mCON.Item("PGR1").Cap1 <> 0.0 Then
                    mCON.Item("PGR1").Total = mCON.Item("PGR1").Cap1
-                   mDiasTranscurridos_P = (mCON.Item("PGR1").Total / mDiasPago_P) * mDiasMes_P
+                   mDiasTranscurridos_P = IIf(mDiasPago_P > 0, (mCON.Item("PGR1").Total / mDiasPago_P) * mDiasMes_P, 0)
                ElseIf mCON.Item("PGR1").Cap2 <> 0.0 Then
                    mCON.Item("PGR1").Total = mCON.Item("PGR1").Cap2
-                   mDiasTranscurridos_P = (mCON.Item("PGR1").Total / mDiasPago_P) * mDiasMes_P
+                   mDiasTranscurridos_P = IIf(mDiasPago_P > 0, (mCON.Item("PGR1").Total / mDiasPago_P) * mDiasMes_P, 0)
                ElseIf mCON.Item("PGR1").Cap3 <> 0.0 Then
                    mCON.Item("PGR1").Total = mCON.Item("PGR1").Cap3
-                   mDiasTranscurridos_P = (mCON.Item("PGR1").Total / mDiasPago_P) * mDiasMes_P
+                   mDiasTranscurridos_P = IIf(mDiasPago_P > 0, (mCON.Item("PGR1").Total / mDiasPago_P) * mDiasMes_P, 0)
                End If
                mBase_P = mDiasTranscurridos_P
                mTABLA_113 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mBase_P)
