@@ -235,7 +235,7 @@ Partial Public Class CLS_VALMEVEL
             ajusteKardex = oAnuales("DAUS").AcumuladoMensual
             ajusteKardex = ajusteKardex - (oAnuales("DINCAP").AcumuladoMensual + oAnuales("DIASM").AcumuladoMensual + oAnuales("DIAST").AcumuladoMensual)
 
-            If dias >= 7 Then
+            If ajusteKardex >= 7 Then
                 ajusteKardex = ajusteKardex - 7
 
             Else
