@@ -538,9 +538,9 @@ Partial Public Class CLS_VALMEVEL
                 ' y NO se suman estos días si está en Vigencia (PagoVigencia='SI')
                 If gPARAMS02.PagoVigencia = "NO" Then
                     If mTRABAJADORa.ClaveTipoNomina.Trim = "1" And mDiasAusentismo >= 6 Then
-                        mCONCEPTOSc.Item("DVIG").Total = 6
+                        mCONCEPTOSc.Item("DVIG").Total = 0
                     ElseIf mTRABAJADORa.ClaveTipoNomina.Trim = "2" And mDiasAusentismo >= 15 Then
-                        mCONCEPTOSc.Item("DVIG").Total = 15
+                        mCONCEPTOSc.Item("DVIG").Total = 0
                     Else
                         ' Otherwise absences come straight off, e.g. 15 less 2 absence days gives
                         ' 13.
