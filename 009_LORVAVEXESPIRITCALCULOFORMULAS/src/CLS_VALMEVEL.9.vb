@@ -80,7 +80,7 @@ Partial Public Class CLS_VALMEVEL
             With mTRABAJADOR
                 With mCONCEPTOS
                     With mPERIODO
-                        MessageBox.Show("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal)
+                        System.Diagnostics.Debug.WriteLine("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal)
                     End With
                     Dim ausentismos As DataTable
                     ausentismos = mTRABAJADOR.GetAusentismos()
@@ -95,7 +95,7 @@ Partial Public Class CLS_VALMEVEL
                         totDiasPE = ausentismos.Select(filter).Length
                     End If
                     With mPERIODO
-                        MessageBox.Show("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal & "  total: " & totDiasPE)
+                        System.Diagnostics.Debug.WriteLine("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal & "  total: " & totDiasPE)
                     End With
                     .Item("DPE").Total = totDiasPE
                 End With
