@@ -273,7 +273,7 @@ Public Class CLS_VALMEVEL_fin
     End Function
 
     ''' <summary>
-    ''' Proportional year-end bonus. Days run from the later of 1 January of the current year
+    ''' Proportional year-end bonus. Days run from the later of 1 January of the exit year
     ''' and the hire date up to the exit date, less absences. The exempt part is capped at 30
     ''' minimum daily wages minus what was already exempted this year.
     ''' </summary>
@@ -297,7 +297,7 @@ Public Class CLS_VALMEVEL_fin
                         End If
                     Else
                         '============================================================================================================================
-                        FechaAguinaldo = CDate("01/01/" & Date.Now.Year.ToString)
+                        FechaAguinaldo = CDate("01/01/" & mTRABAJADOR.FechaBaja.Year.ToString)
                         If mTRABAJADOR.FechaIngreso >= FechaAguinaldo Then FechaAguinaldo = mTRABAJADOR.FechaIngreso
 
                         '============================================================================================================================
@@ -402,8 +402,8 @@ Public Class CLS_VALMEVEL_fin
                             .Total = mFINIQUITO.AntiguedadMonto
                         Else
                             If mFINIQUITO.IndemnizacionMeses <> 0 Then
-                                .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                                .Total = ((mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario)
+                                .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                                .Total = ((mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario)
                             Else
                                 If mFINIQUITO.IndeminizacionDias <> 0 Then
                                     .Cap1 = mFINIQUITO.IndeminizacionDias
@@ -425,8 +425,8 @@ Public Class CLS_VALMEVEL_fin
                             .Total = mFINIQUITO.AntiguedadMonto
                         Else
                             If mFINIQUITO.IndemnizacionMeses <> 0 Then
-                                .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                                .Total = ((mFINIQUITO.AntiguedadMeses * 30) * .Cap3)
+                                .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                                .Total = ((mFINIQUITO.IndemnizacionMeses * 30) * .Cap3)
                             Else
                                 If mFINIQUITO.IndeminizacionDias <> 0 Then
                                     .Cap1 = mFINIQUITO.IndeminizacionDias
@@ -671,14 +671,14 @@ Public Class CLS_VALMEVEL_fin
                         ' Importe never exceeds the whole-number limit, because rounding up a
                         ' value at or below a whole number stays at or below it. So _Exento
                         ' equals the full total and nothing is added to PGR1. The exemption is
-                        ' recorded under EX49 and concept 49, and is also added to EXEN.
+                        ' recorded under EX49 and concept 45, and is also added to EXEN.
                         Dim _Exento As Double = IIf((.Item("45").Total <= LimiteExento), .Item("45").Total, LimiteExento)
                         .Item("EX49").Total = _Exento
                         .Item("EXEN").Total += .Item("EX49").Total
                         .Item("PGR1").Total += (.Item("45").Total - .Item("EX49").Total)
 
-                        .Item("49").Exento = _Exento
-                        .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                        .Item("45").Exento = _Exento
+                        .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
 
                     End With
                 End With
@@ -710,7 +710,7 @@ Public Class CLS_VALMEVEL_fin
                         End If
                     End If
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -906,7 +906,9 @@ Public Class CLS_VALMEVEL_fin
                         End If
                     Else
                         If mSALDOS.Item("54") IsNot Nothing Then
-                            .Total = (mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo) + (mCONCEPTOS.Item("42").Total * 2) - TopeDevolucionFA
+                            Dim Saldo54A As Double = 0
+                            If mSALDOS.Item("54A") IsNot Nothing Then Saldo54A = mSALDOS.Item("54A").Saldo
+                            .Total = (mSALDOS.Item("54").Saldo + Saldo54A) + (mCONCEPTOS.Item("42").Total * 2) - TopeDevolucionFA
                         End If
                     End If
                 End With
