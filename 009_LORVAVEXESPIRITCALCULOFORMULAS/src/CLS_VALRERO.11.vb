@@ -642,7 +642,7 @@ Partial Public Class CLS_VALRERO
 				' A comma is added to the key so it can be found in ConceptosPrevisionSocial,
 				' which must therefore end each key with a comma, as in "49,50,51,".
 				vClave = oConcepto.Clave.Trim() & ","
-				If InStr(gPARAMS02.ConceptosPrevisionSocial, vClave) <> 0 And oConcepto.TipoConcepto.Trim() = "P" Then
+				If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & vClave) <> 0 And oConcepto.TipoConcepto.Trim() = "P" Then
 					' This adds to whatever 49.Total holds on entry, and only concepts of type
 					' "P" are counted.
 					oCONCEPTOS.Item("49").Total += oConcepto.Total
@@ -652,6 +652,9 @@ Partial Public Class CLS_VALRERO
 			' EX49 reads 45.Exento as it stands now, so concept 45 has to be worked out before
 			' this formula.
 			oCONCEPTOS.Item("EX49").Total = oCONCEPTOS.Item("49").Total + oCONCEPTOS.Item("45").Exento
+			If oCONCEPTOS.Item("EX49").Total > vTope Then
+				oCONCEPTOS.Item("EX49").Total = vTope
+			End If
 		Catch ex As Exception
 			Windows.Forms.MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
 		End Try
