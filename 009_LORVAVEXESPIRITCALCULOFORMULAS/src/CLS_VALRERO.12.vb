@@ -15,10 +15,10 @@ Partial Public Class CLS_VALRERO
     Public Function c_PROPV_PROVISION_PRIMA_VACACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
-                ' DateDiff by year counts calendar-year boundaries crossed, not full years served,
-                ' so a hire in December and a period ending the next January give 1. The +1 then
-                ' makes the first year of service look up antiguedad 1.
-                Dim ManyCant As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' The completed years of service, so a hire in December and a period ending the
+                ' next January give 0. The +1 then makes the first year of service look up
+                ' antiguedad 1.
+                Dim ManyCant As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 ' Quotes in TipoTrabajador are doubled to keep the filter expression valid.
                 ' Antiguedad is compared as text.
                 Dim rwsCANT As DataRow() = dbTIPOSINTEGRACION.Select(String.Concat("CLAVE_FACTOR = '", mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''"), "' AND ", _
@@ -242,9 +242,9 @@ Partial Public Class CLS_VALRERO
                     mCONCEPTOS.Item("2%SN").Total += c.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS.Item("B2%N").Total += c.Total
                 End If
-                ' Here the key is matched as a plain substring of ConceptosIETU. Any concept type
-                ' is included, with or without Totaliza.
-                If InStr(gPARAMS02.ConceptosIETU, c.Clave.Trim) Then
+                ' Here the key is matched as a whole entry of the comma-separated ConceptosIETU.
+                ' Any concept type is included, with or without Totaliza.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & c.Clave.Trim & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += c.Total
                 End If
             Next
