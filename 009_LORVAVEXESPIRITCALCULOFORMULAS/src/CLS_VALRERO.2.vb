@@ -224,10 +224,8 @@ mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
                     If mCONCEPTOS.Item("06").Capturado = True Then
                         mCONCEPTOS.Item("06").Total = mCONCEPTOS.Item("06").Cap1
                     Else
-                        ' InStr searches the whole list as one piece of text, so a trimmed
-                        ' ClavePuesto qualifies when it appears anywhere inside it, even as part
-                        ' of a longer listed code.
-                        If .TipoFactor.Trim = "SA" AndAlso InStr("00203, 00204, 00205, 00402, 00403, 00404, 01306, 01307, 01308, 02812, 02813, 02814, 03101, 03102, 03103, 04510, 04511, 04512, 06002, 06003, 06004, 06301, 06302, 06303, 06602, 06614, 06905, 06906, 06907, 07607, 07608, 07609, 07706, 07707, 07708, 14201, 14202, 14203, 14801, 14802, 14803, 01865, 01864, 01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403", .ClavePuesto.Trim) <> 0 Then
+                        ' The trimmed ClavePuesto must equal one whole entry of the list.
+                        If .TipoFactor.Trim = "SA" AndAlso InStr("," & Replace("00203, 00204, 00205, 00402, 00403, 00404, 01306, 01307, 01308, 02812, 02813, 02814, 03101, 03102, 03103, 04510, 04511, 04512, 06002, 06003, 06004, 06301, 06302, 06303, 06602, 06614, 06905, 06906, 06907, 07607, 07608, 07609, 07706, 07707, 07708, 14201, 14202, 14203, 14801, 14802, 14803, 01865, 01864, 01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403", " ", "") & ",", "," & .ClavePuesto.Trim & ",") <> 0 Then
                             ' (((SUELDO DIARIO * 7) * DIAS) / 7) * 0.1 <-- division con * 7
                             'OSEA
                             ' SUELDO DIARIO * DIAS
@@ -263,10 +261,10 @@ mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
                         If mCONCEPTOS.Item("07").Capturado = True Then
                             mCONCEPTOS.Item("07").Total = mCONCEPTOS.Item("07").Cap1
                         Else
-                            ' Same text search as in p_06: a code found inside any listed entry
+                            ' Same match as in p_06: only a code equal to a listed entry
                             ' qualifies. This list differs slightly from the one in p_06, so the
                             ' two bonuses do not cover exactly the same positions.
-                            If mTRABAJADOR.TipoFactor.Trim = "SA" AndAlso InStr("00203,00204,00205,00402,00403,00404,00602,01306,01307,01308,02812,02813,02814,03101,03102,03103,04509,04510,04511,04512,06002,06003,06004,06301,06302,06303,06602,06614,06905,06906,06907,07607,07608,07609,07706,07707,07708,14201,14202,14203,14801,14802,14803,01865,01864,01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403", mTRABAJADOR.ClavePuesto.Trim) <> 0 Then
+                            If mTRABAJADOR.TipoFactor.Trim = "SA" AndAlso InStr("," & "00203,00204,00205,00402,00403,00404,00602,01306,01307,01308,02812,02813,02814,03101,03102,03103,04509,04510,04511,04512,06002,06003,06004,06301,06302,06303,06602,06614,06905,06906,06907,07607,07608,07609,07706,07707,07708,14201,14202,14203,14801,14802,14803,01865,01864,01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403" & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
 
                                 ' 133 / DIAS DEL PERIODO * NÚMERO DE DÍAS A PAGAR DEL COLABORADOR
                                 mSUELDO = 133 / .Dias
@@ -317,7 +315,7 @@ mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
                         If mCONCEPTOS.Item("07B").Capturado = True Then
                             mCONCEPTOS.Item("07B").Total = mCONCEPTOS.Item("07B").Cap1
                         Else
-                            If mTRABAJADOR.ClaveDepartamento.Trim = "045" AndAlso InStr("04509,04521", mTRABAJADOR.ClavePuesto.Trim) <> 0 Then
+                            If mTRABAJADOR.ClaveDepartamento.Trim = "045" AndAlso InStr("," & "04509,04521" & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
 
                                 ' 133 / DIAS DEL PERIODO * NÚMERO DE DÍAS A PAGAR DEL COLABORADOR
                                 mSUELDO = 133 / .Dias
