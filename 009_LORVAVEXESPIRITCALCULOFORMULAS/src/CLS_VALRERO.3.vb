@@ -57,7 +57,8 @@ Partial Public Class CLS_VALRERO
                     NewTrabajadorHr.HorasExtra_fijas += TrabajadorHr.HorasExtra_fijas
                     NewTrabajadorHr.ClavePeriodo = TrabajadorHr.ClavePeriodo
                     NewTrabajadorHr.Semana = TrabajadorHr.Semana
-                    TrabajadorHrs.Add(NewTrabajadorHr)
+                    NewTrabajadorHr.IsSemanaTrunca = NewTrabajadorHr.IsSemanaTrunca Or TrabajadorHr.IsSemanaTrunca
+                    If TrabajadorHr.Semana <> SemanaAnt Then TrabajadorHrs.Add(NewTrabajadorHr)
                     SemanaAnt = TrabajadorHr.Semana
                 Next
                 SemanaAnt = 0
@@ -84,7 +85,7 @@ Partial Public Class CLS_VALRERO
                     TrabajadorHr.HorasExtraDobles += IIf(TrabajadorHr.HorasExtraActuales >= KEY, KEY, TrabajadorHr.HorasExtraActuales)
                     TrabajadorHr.HorasExtraTriples += IIf(TrabajadorHr.HorasExtraActuales >= KEY, TrabajadorHr.HorasExtraActuales - KEY, 0)
 
-                    If Not NewTrabajadorHr.IsSemanaTrunca Then
+                    If Not TrabajadorHr.IsSemanaTrunca Then
 
                         ExentoHrs = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, TrabajadorHr.HorasExtraDobles, 0, CInt(PeriodoHrs), SubTotal, [SUB].Item("10").Exento_UMA)
                         [SUB].Item("10").Cap1 += TrabajadorHr.HorasExtraDobles
@@ -177,11 +178,11 @@ Partial Public Class CLS_VALRERO
                             [SUB].Item("EX10").Total += ExentoHrsFijas(1)
                             [SUB].Item("10C").Exento += ExentoHrsFijas(1)
                             [SUB].Item("10C").Gravado = [SUB].Item("10C").Total - [SUB].Item("10C").Exento
-                            TotalPrest -= ExentoDescanso(1)
+                            TotalPrest -= ExentoHrsFijas(1)
                             TotalPrest = IIf(TotalPrest <= 0, 0, TotalPrest)
                         ElseIf [SUB].Item("10C").Total <> 0 And FactorUma >= 0 Then
-                            [SUB].Item("EX10").Total += FactorUma
-                            [SUB].Item("10C").Exento += FactorUma
+                            [SUB].Item("EX10").Total += 0
+                            [SUB].Item("10C").Exento += 0
                             [SUB].Item("10C").Gravado = [SUB].Item("10C").Total - [SUB].Item("10C").Exento
                             TotalPrest = 0
                         End If
