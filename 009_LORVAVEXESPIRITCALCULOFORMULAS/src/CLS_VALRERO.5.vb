@@ -28,9 +28,9 @@ Partial Public Class CLS_VALRERO
             vacaciones = 0
 
             If C("20").Capturado Then
-                ' A captured zero removes the vacation from this period and clears the pending
-                ' days in DVAC.
-                If C("20").Cap1 = 0 Then
+                ' A captured zero in both Cap1 and Cap2 removes the vacation from this period and
+                ' clears the pending days in DVAC.
+                If C("20").Cap1 = 0 And C("20").Cap2 = 0 Then
                     'Se la estan quitando de este periodo al trabajador
                     C("20").Total = 0
                     C("DVAC").Cap1 = 0
@@ -208,13 +208,13 @@ Partial Public Class CLS_VALRERO
 
 
             If C("21").Capturado Then
-                If C("21").Cap1 = 0 Then
+                If C("21").Cap1 = 0 And C("21").Cap3 = 0 Then
                     C("21").Total = 0
-                ElseIf C("21").Cap1 <> 0 Then
+                ElseIf C("21").Cap1 <> 0 And C("21").Cap2 = 0 Then
                     ' Days times daily salary times the worker's premium percentage, e.g. 6 × 400
                     ' × 25% = 600.
                     C("21").Total = C("21").Cap1 * T.SueldoDiario * (T.f_pvaca / 100)
-                ElseIf C("21").Cap2 <> 0 Then
+                ElseIf C("21").Cap1 <> 0 Then
                     C("21").Total = C("21").Cap1 * T.SueldoDiario * (C("21").Cap2 / 100)
                 Else
                     C("21").Total = C("21").Cap3
@@ -429,13 +429,13 @@ Partial Public Class CLS_VALRERO
             Ingreso = IIf(T.FechaIngreso = #12:00:00 AM#, T.FechaAlta, T.FechaIngreso)
 
             ' A 29 February hire date becomes 28 February in a non-leap year, so the anniversary
-            ' string below stays a valid date for CDate.
+            ' date below stays valid.
             If P.IsBisiesto = False And Ingreso.Day.ToString = "29" And Ingreso.Month.ToString = "2" Then Ingreso = Ingreso.AddDays(-1)
 
 
-            ' The string is built as day/month/year and CDate reads it with the current culture,
-            ' so it parses as this anniversary only under a day-first culture.
-            Dim Aniver As String = Ingreso.Day.ToString & "/" & Ingreso.Month.ToString & "/" & P.Ejercicio.ToString.Trim  'aniversario
+            ' The anniversary is built from its year, month and day parts, so it does not
+            ' depend on the current culture.
+            Dim Aniver As Date = DateSerial(CInt(P.Ejercicio.ToString.Trim), Ingreso.Month, Ingreso.Day)  'aniversario
 
             Dim Desde As Date
             Dim Hasta As Date
@@ -452,9 +452,9 @@ Partial Public Class CLS_VALRERO
             ' IM and FM take the whole accumulation month and qualify only in its first (IM) or
             ' last (FM) period. Any other setting leaves isMesInicio False, so nothing is paid.
             If gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Or gPARAMS02.Frecuencia_PrimaVac.Trim = "FM" Then
-                Desde = "1" & "/" & P.MesAcumula & "/" & P.Ejercicio
+                Desde = DateSerial(CInt(P.Ejercicio), CInt(P.MesAcumula), 1)
                 ' Dias_Mes supplies the last day of the accumulation month.
-                Hasta = P.Dias_Mes & "/" & P.MesAcumula & "/" & P.Ejercicio
+                Hasta = DateSerial(CInt(P.Ejercicio), CInt(P.MesAcumula), CInt(P.Dias_Mes))
 
                 If P.IsMesInicio = True And gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Then
                     isMesInicio = True
