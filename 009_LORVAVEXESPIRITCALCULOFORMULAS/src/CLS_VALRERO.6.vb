@@ -371,7 +371,7 @@ Partial Public Class CLS_VALRERO
                         '------------------------------------------------------------------------------------------------------------------------------------------------'
 
                         'EN ESTA CADENA; BUSCO EL FACTOR, SI ESTA DENTRO DE LA CADENA
-                        If InStr("CB,CC,CD,CE,SA", cTRABAJADOR.TipoFactor.Trim) Then
+                        If InStr(",CB,CC,CD,CE,SA,", "," & cTRABAJADOR.TipoFactor.Trim & ",") > 0 Then
                             '-------
                             If tipo.Trim = "EG" Then                        '  TIPO "EG" == INCAPACIDAD GENERAL
                                 ' With the factor, a general incapacity splits the ordinary daily
