@@ -284,6 +284,7 @@ OTROS_51A:
                         If mCONCEPTOS("PGR1").Cap2 <> 0 Then mCONCEPTOS("PGR1").Total = mCONCEPTOS("PGR1").Cap2 : mPG1 = mCONCEPTOS("PGR1").Total / mDiasTrabajados * mPPDias : GoTo OTROS_PGR1
                         If mCONCEPTOS("PGR1").Cap3 <> 0 Then mCONCEPTOS("PGR1").Total = mCONCEPTOS("PGR1").Cap3 : mPG1 = mCONCEPTOS("PGR1").Total / mDiasTrabajados * mPPDias : GoTo OTROS_PGR1
 OTROS_PGR1:
+                        If mDiasTrabajados = 0 Then mPG1 = 0
 
                         'Calcula el ISPT y Subsidio al empleo del Mes
                         Dim mTABLA As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mPG1)
