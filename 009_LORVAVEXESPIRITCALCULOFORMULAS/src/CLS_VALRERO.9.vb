@@ -335,7 +335,7 @@ ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
                                     ' not count the start day. Ten days before FechaFinal with
                                     ' ValorCredito 1000 and Dias_Bim 60 gives 1000 × 2 / 60 ×
                                     ' 10 ≈ 333.33.
-                                    vSalInfo = vSalInfo * 2 / mPERIODO.Dias_Bim * vDVAC
+                                    vDiasCalculo = vDVAC
                                 End If
                                 ' ValorCredito is treated as a monthly amount spread over the
                                 ' bimester days, e.g. 1000 × 2 / 61 × 30 ≈ 983.61.
