@@ -373,7 +373,6 @@ Partial Public Class CLS_VALRERO
                 With mCONCEPTOS
                     'DIAS DE PE
                     With mPERIODO
-                        MessageBox.Show("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal)
                         Dim Dias_ As Integer
                         Dim Tabla As DataTable
                         Dim StrFiltro As String
@@ -390,7 +389,6 @@ Partial Public Class CLS_VALRERO
 
                             Dias_ = Tabla.Select(StrFiltro).Length
                         End If
-                        MessageBox.Show("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal & "  total: " & Dias_)
                         mCONCEPTOS.Item("DPE").Total = Dias_
                     End With
 
