@@ -603,7 +603,7 @@ Partial Public Class CLS_VALRERO
             With mCONCEPTOS.Item("02L")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
-                        mCONCEPTOS("DIASL").Total = .Cap1
+                        mCONCEPTOS("DIASJ").Total = .Cap1
                         .Total = (.Cap1 * mTRABAJADOR.SueldoDiario) * -1
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
