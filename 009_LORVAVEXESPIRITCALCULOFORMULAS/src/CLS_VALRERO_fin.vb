@@ -334,7 +334,7 @@ Partial Public Class CLS_VALRERO_fin
               CONCEPTOS("21").Cap2 = TRABAJADOR.f_pvaca
 
             ElseIf CONCEPTOS("21").Cap2 <> 0 Then
-              CONCEPTOS("21").Total = CONCEPTOS("21").Cap1 * TRABAJADOR.SueldoDiario * (CONCEPTOS("21").Cap2 / 100)
+              CONCEPTOS("21").Total = PORCENTAGE_ANUAL * TRABAJADOR.SueldoDiario * (CONCEPTOS("21").Cap2 / 100)
 
             ElseIf CONCEPTOS("21").Cap3 <> 0 Then
               CONCEPTOS("21").Total = CONCEPTOS("21").Cap3
@@ -501,7 +501,7 @@ Partial Public Class CLS_VALRERO_fin
           CONCEPTOS("21").Total = CONCEPTOS("21").Cap1 * TRABAJADOR.SueldoDiario * (TRABAJADOR.f_pvaca / 100)
           CONCEPTOS("21").Cap2 = TRABAJADOR.f_pvaca
         ElseIf CONCEPTOS("21").Cap2 <> 0 Then
-          CONCEPTOS("21").Total = CONCEPTOS("21").Cap1 * TRABAJADOR.SueldoDiario * (CONCEPTOS("21").Cap2 / 100)
+          CONCEPTOS("21").Total = (CONCEPTOS("20").Total + CONCEPTOS("20A").Total) * (CONCEPTOS("21").Cap2 / 100)
         End If
 
         Dim X15UMAS As Double
@@ -775,8 +775,8 @@ Partial Public Class CLS_VALRERO_fin
           CONCEPTO.Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
           CONCEPTO.Total = mFINIQUITO.AntiguedadMonto
         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-          CONCEPTO.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-          CONCEPTO.Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+          CONCEPTO.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+          CONCEPTO.Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
           CONCEPTO.Cap1 = mFINIQUITO.IndeminizacionDias
           CONCEPTO.Total = (mFINIQUITO.IndeminizacionDias) * mTRABAJADOR.SueldoDiario
@@ -792,8 +792,8 @@ Partial Public Class CLS_VALRERO_fin
           CONCEPTO.Cap1 = mFINIQUITO.AntiguedadMonto / CONCEPTO.Cap3
           CONCEPTO.Total = mFINIQUITO.AntiguedadMonto
         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-          CONCEPTO.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-          CONCEPTO.Total = (mFINIQUITO.AntiguedadMeses * 30) * CONCEPTO.Cap3
+          CONCEPTO.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+          CONCEPTO.Total = (mFINIQUITO.IndemnizacionMeses * 30) * CONCEPTO.Cap3
         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
           CONCEPTO.Cap1 = mFINIQUITO.IndeminizacionDias
           CONCEPTO.Total = (mFINIQUITO.IndeminizacionDias) * CONCEPTO.Cap3
@@ -1235,8 +1235,7 @@ Partial Public Class CLS_VALRERO_fin
 
 
       If CONCEPTOS("45").Capturado Or
-         CONCEPTOS("45").Cap1 <> 0 Or
-         CONCEPTOS("45").Cap1 = 0 Then
+         CONCEPTOS("45").Cap1 <> 0 Then
 
         ' Total is the captured Cap1 amount. The exempt part is that amount up to the prorated
         ' ceiling, and the rest is taxable. Example: 1200 with ceiling 1065 gives 1065 exempt
@@ -1925,6 +1924,7 @@ Partial Public Class CLS_VALRERO_fin
 
         DIAS_INJUST = IIf(DIAS_INJUST > FACTOR, FACTOR, DIAS_INJUST)
         DIAS_INJUST -= (CONCEPTOS("DINCAP").Total + CONCEPTOS("DFXV").Total + CONCEPTOS("DIASM").Total + CONCEPTOS("DIAST").Total)
+        If DIAS_INJUST < 0 Then DIAS_INJUST = 0
         CONCEPTOS("59").Cap2 = DIAS_INJUST
 
 
