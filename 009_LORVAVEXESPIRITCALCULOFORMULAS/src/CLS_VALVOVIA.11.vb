@@ -315,10 +315,10 @@ Partial Public Class CLS_VALVOVIA
                         .Item("REMA").Total = .Item("REMA").Cap1
                     End If
 
-                    If .Item("PERC").Total > .Item("REMA").Total Then
+                    If .Item("PERC").Total - .Item("DEDU").Total > .Item("REMA").Total Then
 
                         ' Example: PERC 5000, DEDU 1200, REMA 300 gives 65 = 3500. The guard above
-                        ' compares PERC with REMA only.
+                        ' compares PERC less DEDU with REMA.
                         Dim remanente As Double = .Item("PERC").Total - .Item("DEDU").Total
                         .Item("65").Total = remanente - .Item("REMA").Total
 
