@@ -510,8 +510,8 @@ Partial Public Class CLS_VALVOVIA
 
 
                         registros = gdtINCAPACIDADES.Select(MRFiltro$).Length
-                        If mTRABAJADOR.ClaveTipoNomina.Trim = "1" And registros >= 6 Then
-                            registros = 7
+                        If mTRABAJADOR.ClaveTipoNomina.Trim = "1" And registros > 6 Then
+                            registros = 6
                         End If
                         .Item("DINCAPR").Cap1 = registros
                         .Item("DINCAPR").Total = registros
