@@ -529,11 +529,11 @@ Partial Public Class CLS_VALVOVIA
 
             For Each Concepto In mCONCEPTOS
                 ConceptoCONSULTA = Concepto.Clave.Trim & ","
-                ' A concept counts only if its key followed by a comma appears in
+                ' A concept counts only if its key followed by a comma appears as a whole entry in
                 ' ConceptosPrevisionSocial. The last key in that list therefore needs a trailing
                 ' comma too. And does not short-circuit, so Clave and TipoConcepto are read for
                 ' every concept.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, ConceptoCONSULTA) And Concepto.TipoConcepto.Trim = "P" And Concepto.Total <> 0 Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & ConceptoCONSULTA) > 0 And Concepto.TipoConcepto.Trim = "P" And Concepto.Total <> 0 Then
                     pConceptos("49").Total += Concepto.Total
                 End If
             Next
@@ -564,7 +564,7 @@ Partial Public Class CLS_VALVOVIA
 
             For Each Concepto In mCONCEPTOS
                 ConceptoCONSULTA = Concepto.Clave.Trim & ","
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, ConceptoCONSULTA) And Concepto.TipoConcepto.Trim = "P" And Concepto.Total <> 0 Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & ConceptoCONSULTA) > 0 And Concepto.TipoConcepto.Trim = "P" And Concepto.Total <> 0 Then
                     pConceptos("49R").Total += Concepto.Total
                 End If
             Next
