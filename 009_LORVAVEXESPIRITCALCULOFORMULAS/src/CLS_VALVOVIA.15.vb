@@ -422,17 +422,20 @@ Partial Public Class CLS_VALVOVIA
                     Dim provGuarySP As Double = mTRABAJADOR.SueldoIntegrado * (mPERIODO.Dias - (DiasInca + IncapacidadesNEgativas)) * (GUARDERIAS_PRESTA_SOCIALES / 100)
 
                     Dim ProcCV As Double
+                    Dim P_RETIRO As Double
                     If mTRABAJADOR.SueldoIntegrado >= TresSMMEGDF Then
                         ProcCV = SalarioMinimo * INVALIDEZ_VIDA_TRABAJADOR * (mPERIODO.Dias - (DiasInca + IncapacidadesNEgativas)) * (CESANTIA_VEJEZ_PATRONAL / 100)
                         Dim PCV_V As Double = mCONCEPTOS.Item("DNOMR").Total
                         Dim RET_V As Double = mCONCEPTOS.Item("DPENDR").Total
                         Dim RES_T As Double = APO_INFONAV / 100
+                        P_RETIRO = SalarioMinimo * INVALIDEZ_VIDA_TRABAJADOR * (PCV_V + RET_V) * RES_T
                     Else
                         ProcCV = mTRABAJADOR.SueldoIntegrado * (mPERIODO.Dias - (DiasInca + IncapacidadesNEgativas)) * (CESANTIA_VEJEZ_PATRONAL / 100)
                         Dim PCV_V As Double = mTRABAJADOR.SueldoIntegrado
                         Dim RET_V As Double = mCONCEPTOS.Item("DNOMR").Total
                         Dim RES_T As Double = mCONCEPTOS.Item("DPENDR").Total
                         Dim PTRO_ As Double = APO_INFONAV / 100
+                        P_RETIRO = PCV_V * (RET_V + RES_T) * PTRO_
 
                     End If
 
@@ -448,7 +451,7 @@ Partial Public Class CLS_VALVOVIA
                     .Item("PROIVR").Total = provInvValid
                     .Item("PROCVR").Total = ProcCV
                     .Item("PIMSPR").Total = provCuotaFija + provCuotaPP_3SMM + provCuotaPD_EB + _
-                    provCuotaRP + provRT + provInvValid + provGuarySP + ProcCV
+                    provCuotaRP + provRT + provInvValid + provGuarySP + ProcCV + P_RETIRO
                 End With
             End With
         Catch ex As Exception
