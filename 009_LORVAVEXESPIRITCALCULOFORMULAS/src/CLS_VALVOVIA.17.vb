@@ -174,7 +174,7 @@ Partial Public Class CLS_VALVOVIA
                     mCONCEPTOS.Item("B2%N").Total += CONCEPTO.Total
                 End If
                 'IETU
-                If InStr(gPARAMS02.ConceptosIETU, CONCEPTO.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & CONCEPTO.Clave.Trim & ",") > 0 Then
                     mCONCEPTOS.Item("BIETU").Total += CONCEPTO.Total
                 End If
             Next
