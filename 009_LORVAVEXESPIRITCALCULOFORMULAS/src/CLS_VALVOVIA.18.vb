@@ -21,6 +21,9 @@ Partial Public Class CLS_VALVOVIA
                             ' Half of the converted amount feeds net pay. Example: Cap1 100 at
                             ' TipoCambio 20 gives Total 2000 and Extranjeros 1000.
                             Extranjeros = .Item("01A").Total / 2
+                        ElseIf .Item("01A").Cap2 <> 0 Then
+                            .Item("01A").Total = .Item("01A").Cap2
+                            Extranjeros = .Item("01A").Total / 2
                         ElseIf .Item("01A").Cap3 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap3
                             Extranjeros = .Item("01A").Total / 2
