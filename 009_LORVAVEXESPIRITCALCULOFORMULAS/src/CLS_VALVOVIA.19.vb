@@ -364,6 +364,7 @@ If mTRABAJADOR.CalcularNomina = True Then
       ' Any exception skips the remaining steps for this employee, and steps already run keep what
       ' they set. MessageBox.Show is modal, so processing waits until the message is closed.
       MessageBox.Show("CLS_VALVOVIA.ProcesarCalculo : " & ex.Message)
+      Throw
     End Try
 
 End Sub
