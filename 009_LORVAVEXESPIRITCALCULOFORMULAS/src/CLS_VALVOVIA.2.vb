@@ -178,7 +178,7 @@ Partial Public Class CLS_VALVOVIA
             If mC.Capturado = True Then
                 If mC.Cap1 <> 0 Then
                     mCONCEPTOS.Item("DIASC").Total = mC.Cap1
-                    mC.Total = mC.Cap1 * mTRABAJADOR.SueldoDiario * -1
+                    mC.Total = mC.Cap1 * mTRABAJADOR.SueldoDiario
                 Else
                     If mC.Cap2 <> 0 Then
                         mC.Total = mC.Cap2
@@ -193,8 +193,8 @@ Partial Public Class CLS_VALVOVIA
             Else
                 mC.Cap1 = mCONCEPTOS.Item("DIASC").Total
                 ' Without a capture the amount is not negated: DIASC days times the daily wage,
-                ' e.g. 3 days at 400 give 1200. The captured Cap1 branch above negates instead,
-                ' giving -1200 for the same input.
+                ' e.g. 3 days at 400 give 1200. The captured Cap1 branch above also gives 1200
+                ' for the same input.
                 mC.Total = mCONCEPTOS.Item("DIASC").Total * mTRABAJADOR.SueldoDiario
             End If
 
@@ -217,7 +217,7 @@ Partial Public Class CLS_VALVOVIA
             If mC.Capturado = True Then
                 If mC.Cap1 <> 0 Then
                     mCONCEPTOS.Item("DIASCR").Total = mC.Cap1
-                    mC.Total = mC.Cap1 * mTRABAJADOR.SueldoDiario * -1
+                    mC.Total = mC.Cap1 * mTRABAJADOR.SueldoDiario
                 Else
                     If mC.Cap2 <> 0 Then
                         mC.Total = mC.Cap2
