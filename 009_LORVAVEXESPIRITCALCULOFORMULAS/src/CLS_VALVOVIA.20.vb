@@ -14,8 +14,8 @@ Partial Public Class CLS_VALVOVIA
 #Region "PROCESOS_ESPECIALES"
     ''' <summary>
     ''' Runs the year-end bonus (concept 30) for one worker. Totals are built before the tax step
-    ''' and rebuilt after it. Any exception stops the remaining steps for this worker and is only
-    ''' shown in a message box, so the caller carries on as if the call succeeded.
+    ''' and rebuilt after it. Any exception stops the remaining steps for this worker, is shown in
+    ''' a message box and is then passed on to the caller.
     ''' </summary>
     Public Sub ProcesarCalculoAguinaldo(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
         Try
@@ -60,6 +60,7 @@ Partial Public Class CLS_VALVOVIA
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_VALVOVIA.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -84,6 +85,7 @@ Partial Public Class CLS_VALVOVIA
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_VALVOVIA.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -105,6 +107,7 @@ Partial Public Class CLS_VALVOVIA
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_VALVOVIA.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
