@@ -390,18 +390,18 @@ Partial Public Class CLS_VALVOVIA
                     ElseIf .Item("19R").Cap1 <> 0 Then
 
                         'validando que no lo pague a este tipo de trabajador
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, mTRABAJADOR.TipoTrabajador.Trim) Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & mTRABAJADOR.TipoTrabajador.Trim & ",") Then
                             ' Leaving here changes nothing on 19R, Capturado included.
                             Exit Function
                         End If
 
                         'validando que no pague a este departamento
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, mTRABAJADOR.ClaveDepartamento.Trim) Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") Then
                             Exit Function
                         End If
 
                         'validando que no pague a este puesto
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, mTRABAJADOR.ClavePuesto.Trim) Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & mTRABAJADOR.ClavePuesto.Trim & ",") Then
                             Exit Function
                         End If
 
