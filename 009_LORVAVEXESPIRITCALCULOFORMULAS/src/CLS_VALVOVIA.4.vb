@@ -152,7 +152,7 @@ Partial Public Class CLS_VALVOVIA
 
                             Else
 
-                                If mEX15vsm > mCONCEPTOS("21").Total And mCONCEPTOS("21").Total > 0 Then
+                                If mEX15vsm < mCONCEPTOS("21").Total And mCONCEPTOS("21").Total > 0 Then
                                     mCONCEPTOS("EX21").Total = mEX15vsm
                                     mCONCEPTOS("PGR1").Total += mCONCEPTOS("21").Total - mEX15vsm
                                     mCONCEPTOS("21").Exento = mEX15vsm
@@ -246,7 +246,7 @@ Partial Public Class CLS_VALVOVIA
                                 End If
                             Else 'GENERAMOS UNO DE ACUERDO A LO DEL PERIODO SERIA 15VSM DEL NUMERO HACIA EL ACTUAL PERIODO
 
-                                If mEX15vsm > mCONCEPTOS("21R").Total And mCONCEPTOS("21R").Total > 0 Then
+                                If mEX15vsm < mCONCEPTOS("21R").Total And mCONCEPTOS("21R").Total > 0 Then
                                     mCONCEPTOS("21R").Exento = mEX15vsm
                                     mCONCEPTOS("21R").Gravado = mCONCEPTOS("21R").Total - mCONCEPTOS("21R").Exento
                                 Else
@@ -292,14 +292,13 @@ Partial Public Class CLS_VALVOVIA
                             mPV = mTRABAJADOR.f_pvaca
 
 
-                            ' The anniversary date is built as day/month/year text and parsed with
-                            ' CDate, which follows the current culture's date order. A 29 February
-                            ' start date in a non-leap year cannot be parsed; the exception is
-                            ' caught and reported, and 21 stays as it came in. The start date must
+                            ' The anniversary date is the start date moved into the period's year
+                            ' with AddYears. A 29 February start date falls on 28 February in a
+                            ' non-leap year. The start date must
                             ' fall strictly before the period, so a hire inside the period never
                             ' qualifies here.
-                            If mFR < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= CDate(mFR.Day.ToString + "/" + mFR.Month.ToString + "/" + mPERIODO.Ejercicio.ToString.Trim) _
-                                And mPERIODO.FechaFinal >= CDate(mFR.Day.ToString + "/" + mFR.Month.ToString + "/" + mPERIODO.Ejercicio.ToString.Trim) Then
+                            If mFR < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= mFR.Date.AddYears(CInt(mPERIODO.Ejercicio.ToString.Trim) - mFR.Year) _
+                                And mPERIODO.FechaFinal >= mFR.Date.AddYears(CInt(mPERIODO.Ejercicio.ToString.Trim) - mFR.Year) Then
                                 Dim AniosAcumulados As Double = DateDiff(DateInterval.Day, mFR, mPERIODO.FechaInicial.AddMonths(-2)) / 365
                                 AniosAcumulados = System.Convert.ToDouble(System.Decimal.Truncate(AniosAcumulados))
 
@@ -342,7 +341,7 @@ Partial Public Class CLS_VALVOVIA
 
                                 Else 'GENERAMOS UNO DE ACUERDO A LO DEL PERIODO SERIA 15VSM DEL NUMERO HACIA EL ACTUAL PERIODO
 
-                                    If mEX15vsm > mCONCEPTOS("21").Total And mCONCEPTOS("21").Total > 0 Then
+                                    If mEX15vsm < mCONCEPTOS("21").Total And mCONCEPTOS("21").Total > 0 Then
                                         mCONCEPTOS("EX21").Total = mEX15vsm
                                         mCONCEPTOS("PGR1").Total += mCONCEPTOS("21").Total - mEX15vsm
                                         mCONCEPTOS("21").Exento = mEX15vsm
@@ -391,11 +390,11 @@ Partial Public Class CLS_VALVOVIA
                             mDV = mTRABAJADOR.f_vaca
                             mPV = mTRABAJADOR.f_pvaca
 
-                            ' This version builds the anniversary date with the system clock's
-                            ' year, not mPERIODO.Ejercicio. The result therefore depends on the
-                            ' date the payroll is run, not only on the period.
-                            If mFR < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= CDate(mFR.Day.ToString + "/" + mFR.Month.ToString + "/" + CStr(DateTime.Now.Year)) _
-                                And mPERIODO.FechaFinal >= CDate(mFR.Day.ToString + "/" + mFR.Month.ToString + "/" + CStr(DateTime.Now.Year)) Then
+                            ' This version builds the anniversary date with mPERIODO.Ejercicio,
+                            ' so the result depends on the period, not on the date the payroll
+                            ' is run.
+                            If mFR < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= mFR.Date.AddYears(CInt(mPERIODO.Ejercicio.ToString.Trim) - mFR.Year) _
+                                And mPERIODO.FechaFinal >= mFR.Date.AddYears(CInt(mPERIODO.Ejercicio.ToString.Trim) - mFR.Year) Then
                                 Dim AniosAcumulados As Double = DateDiff(DateInterval.Day, mFR, mPERIODO.FechaInicial.AddMonths(-2)) / 365
                                 AniosAcumulados = System.Convert.ToDouble(System.Decimal.Truncate(AniosAcumulados))
 
@@ -422,7 +421,7 @@ Partial Public Class CLS_VALVOVIA
                                     End If
                                 Else 'GENERAMOS UNO DE ACUERDO A LO DEL PERIODO SERIA 15VSM DEL NUMERO HACIA EL ACTUAL PERIODO
 
-                                    If mEX15vsm > mCONCEPTOS("21R").Total And mCONCEPTOS("21R").Total > 0 Then
+                                    If mEX15vsm < mCONCEPTOS("21R").Total And mCONCEPTOS("21R").Total > 0 Then
                                         mCONCEPTOS("21R").Exento = mEX15vsm
                                         mCONCEPTOS("21R").Gravado = mCONCEPTOS("21R").Total - mCONCEPTOS("21R").Exento
                                     Else
@@ -498,7 +497,7 @@ Partial Public Class CLS_VALVOVIA
 
                             Else
 
-                                If mEX15vsm > mCONCEPTOS("21").Total And mCONCEPTOS("21").Total > 0 Then
+                                If mEX15vsm < mCONCEPTOS("21").Total And mCONCEPTOS("21").Total > 0 Then
 
                                     mCONCEPTOS("EX21").Total = mEX15vsm
                                     mCONCEPTOS("PGR1").Total += mCONCEPTOS("21").Total - mEX15vsm
@@ -572,7 +571,7 @@ Partial Public Class CLS_VALVOVIA
 
                             Else
 
-                                If mEX15vsm > mCONCEPTOS("21R").Total And mCONCEPTOS("21R").Total > 0 Then
+                                If mEX15vsm < mCONCEPTOS("21R").Total And mCONCEPTOS("21R").Total > 0 Then
 
                                     mCONCEPTOS("21R").Exento = mEX15vsm
                                     mCONCEPTOS("21R").Gravado = mCONCEPTOS("21R").Total - mCONCEPTOS("21R").Exento
