@@ -418,10 +418,14 @@ Partial Public Class CLS_VALVOVIA
                         vTOPEAYUDAALIMENTOSCTOTAL = IIf(vTOPEAYUDAALIMENTOSCTOTAL > vTopeAyudaAlimenot, vTopeAyudaAlimenot, vTOPEAYUDAALIMENTOSCTOTAL)
                         .Item("39").Total = vTOPEAYUDAALIMENTOSCTOTAL
                         ' Only when REMA is strictly above the gross limit does this replace the
-                        ' floored and capped value, and it uses PERC alone without DEDU. At
-                        ' exactly the gross limit, the value from the lines above stands.
+                        ' value above with one floored and capped the same way, and it uses PERC
+                        ' alone without DEDU. At exactly the gross limit, the value from the
+                        ' lines above stands.
                         If .Item("REMA").Cap1 > vTopeBruto Then
-                            .Item("39").Total = vTopeBruto - .Item("PERC").Total
+                            vTOPEAYUDAALIMENTOSCTOTAL = vTopeBruto - .Item("PERC").Total
+                            vTOPEAYUDAALIMENTOSCTOTAL = IIf(vTOPEAYUDAALIMENTOSCTOTAL < 0, vAyuinaldo2Sm, vTOPEAYUDAALIMENTOSCTOTAL)
+                            vTOPEAYUDAALIMENTOSCTOTAL = IIf(vTOPEAYUDAALIMENTOSCTOTAL > vTopeAyudaAlimenot, vTopeAyudaAlimenot, vTOPEAYUDAALIMENTOSCTOTAL)
+                            .Item("39").Total = vTOPEAYUDAALIMENTOSCTOTAL
                         End If
 
                         'Verificamos si o trayetcoria de dias trabajados del periodo
