@@ -714,8 +714,8 @@ Partial Public Class CLS_VALVOVIA
                     .Item("EX49").Total += EXENTO__
                     .Item("EXEN").Total += .Item("EX49").Total
                     .Item("PGR1").Total += .Item("45").Total - .Item("EX49").Total
-                    .Item("49").Exento = EXENTO__
-                    .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                    .Item("45").Exento = EXENTO__
+                    .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
 
                 End With
             End With
@@ -786,6 +786,8 @@ Partial Public Class CLS_VALVOVIA
                     EXENTO__ = IIf(.Item("45R").Total <= VALE_DESPENSA__, .Item("45R").Total, VALE_DESPENSA__)
 
                     EXENTO__ = IIf(EXENTO__ <= 0, 0, EXENTO__)
+                    .Item("45R").Exento = EXENTO__
+                    .Item("45R").Gravado = .Item("45R").Total - .Item("45R").Exento
 
                 End With
             End With
