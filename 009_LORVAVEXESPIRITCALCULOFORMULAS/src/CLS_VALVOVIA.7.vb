@@ -734,7 +734,7 @@ Partial Public Class CLS_VALVOVIA
                                 If mPERIODO.IsMesFin Then
                                     BaseGProyectada = IIf(DiasProyecta > 0, (mANUALES.Item("PGR1R").AcumuladoMensual + mCONCEPTOS.Item("PGR1R").Total), 0)
                                 Else
-                                    BaseGProyectada = IIf(DiasProyecta > 0, (mANUALES.Item("PGR1").AcumuladoMensual + mCONCEPTOS.Item("PGR1R").Total) / DiasProyecta * DiasProyeccion, 0)
+                                    BaseGProyectada = IIf(DiasProyecta > 0, (mANUALES.Item("PGR1R").AcumuladoMensual + mCONCEPTOS.Item("PGR1R").Total) / DiasProyecta * DiasProyeccion, 0)
                                 End If
 
                                 '
