@@ -86,9 +86,10 @@ Partial Public Class CLS_VALVOVIA
             End With
 
         Catch ex As Exception
-            ' The error is shown and swallowed. Writes made before the failure stay in the
-            ' collections, and nothing is returned.
+            ' The error is shown and passed on to the caller. Writes made before the failure
+            ' stay in the collections.
             MessageBox.Show("p_01_SUELDO_ : " & ex.Message)
+            Throw
         End Try
 
     End Function
