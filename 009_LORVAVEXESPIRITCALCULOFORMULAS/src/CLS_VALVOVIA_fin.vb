@@ -263,7 +263,7 @@ Public Class CLS_VALVOVIA_fin
                             ' 365, with a minimum of 1 so the table lookup always gets a
                             ' positive key.
                             anos = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                            anos = anos / 365
+                            anos = anos \ 365
                             anos = Convert.ToInt32(Decimal.Truncate(anos))
                             anos = IIf(anos <= 0, 1, anos)
                             decV = 0
@@ -464,10 +464,10 @@ Public Class CLS_VALVOVIA_fin
 
                         If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
 
-                            ' The count starts on 1 January of the current system year, not
+                            ' The count starts on 1 January of the leaving date's year, not
                             ' the period's year. "01/01" parses the same in any day/month
                             ' order.
-                            FechaInicioProcesoCalculo = CDate("01/01/" & Date.Now.Year.ToString)
+                            FechaInicioProcesoCalculo = CDate("01/01/" & mTRABAJADOR.FechaBaja.Year.ToString)
 
                             ' A worker hired this year counts from the hiring date instead.
                             If mTRABAJADOR.FechaIngreso >= FechaInicioProcesoCalculo Then
@@ -718,8 +718,8 @@ Public Class CLS_VALVOVIA_fin
                         .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf Not mFINIQUITO.IndemnizacionMeses = 0 Then
-                        .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        .Total = ((mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario)
+                        .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        .Total = ((mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario)
                     ElseIf Not mFINIQUITO.IndeminizacionDias = 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = ((mFINIQUITO.IndeminizacionDias) * mTRABAJADOR.SueldoDiario)
@@ -733,8 +733,8 @@ Public Class CLS_VALVOVIA_fin
                         .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf Not mFINIQUITO.IndemnizacionMeses = 0 Then
-                        .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        .Total = ((mFINIQUITO.AntiguedadMeses * 30) * .Cap3)
+                        .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        .Total = ((mFINIQUITO.IndemnizacionMeses * 30) * .Cap3)
                     ElseIf Not mFINIQUITO.IndeminizacionDias = 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = ((mFINIQUITO.IndeminizacionDias) * .Cap3)
@@ -1034,7 +1034,7 @@ Public Class CLS_VALVOVIA_fin
                     End If
 
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -1215,7 +1215,7 @@ Public Class CLS_VALVOVIA_fin
 
                     End If
                 ElseIf Not mSALDOS.Item("54") Is Nothing Then
-                    .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - Acumulado
+                    .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") Is Nothing, 0, mSALDOS.Item("54A").Saldo) + (mCONCEPTOS.Item("42").Total * 2) - Acumulado
                 End If
 
             End With
@@ -1301,8 +1301,8 @@ Public Class CLS_VALVOVIA_fin
                             auxAño = auxAño - 1
                         End If
 
-                        FechaInicio = CDate("23/" & auxMes & "/" & auxAño)
-                        FechaFin = CDate("22/" & .FechaCorteFinal.Month.ToString & "/" & .FechaCorteFinal.Year.ToString)
+                        FechaInicio = New Date(auxAño, auxMes, 23)
+                        FechaFin = New Date(.FechaCorteFinal.Year, .FechaCorteFinal.Month, 22)
                         Dim DiasAusentismos As Integer
 
 
