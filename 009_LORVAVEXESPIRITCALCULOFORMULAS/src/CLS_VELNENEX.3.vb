@@ -392,7 +392,7 @@ Partial Public Class CLS_VELNENEX : Implements I_FORMULARIO
                                 .Item("40").Total = (.Item("01").Total + .Item("02P").Total + .Item("05").Total + .Item("20").Total) * gPARAMS02.PremioPuntualidadCp
                             End If
                         End If
-                        If (Not gPARAMS02.PremioPuntualidadSc = 0) Or (Not gPARAMS02.PremioPuntualidadCc = 0) Then
+                        If (Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "S" And Not gPARAMS02.PremioPuntualidadSc = 0) Or (Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) <> "S" And Not gPARAMS02.PremioPuntualidadCc = 0) Then
                             ' This prorates by the days counted in DVIG + DVAC + DPXP. Example:
                             ' 300 over a 15-day period with 12 + 0 + 0 days gives 300 / 15 × 12 =
                             ' 240.
@@ -448,7 +448,7 @@ Partial Public Class CLS_VELNENEX : Implements I_FORMULARIO
                                 .Item("41").Total = (.Item("01").Total + .Item("02P").Total + .Item("05").Total + .Item("20").Total) * gPARAMS02.PremioAsistenciaCp
                             End If
                         End If
-                        If (Not gPARAMS02.PremioAsistenciaSc = 0) Or (Not gPARAMS02.PremioAsistenciaCc = 0) Then
+                        If (Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "S" And Not gPARAMS02.PremioAsistenciaSc = 0) Or (Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) <> "S" And Not gPARAMS02.PremioAsistenciaCc = 0) Then
                             ' Prorated by DVIG + DVAC + DPXP over the period days. Example: 200 /
                             ' 14 × 7 = 100.
                             .Item("41").Total = .Item("41").Total / mPERIODO.Dias * (.Item("DVIG").Total + .Item("DVAC").Total + .Item("DPXP").Total)
