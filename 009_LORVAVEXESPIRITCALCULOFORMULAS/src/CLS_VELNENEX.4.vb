@@ -558,13 +558,13 @@ Partial Public Class CLS_VELNENEX
                 ' days, even outside the month's first period.
                 If ((.Item("PGR1").Cap1 <> 0)) Then
                     .Item("PGR1").Total = .Item("PGR1").Cap1
-                    DIAS_MES_ = .Item("PGR1").Total / DVIG_ * 30.4166
+                    DIAS_MES_ = IIf(DVIG_ > 0, .Item("PGR1").Total / DVIG_ * 30.4166, 0)
                 ElseIf (.Item("PGR1").Cap2 <> 0) Then
                     .Item("PGR1").Total = .Item("PGR1").Cap2
-                    DIAS_MES_ = .Item("PGR1").Total / DVIG_ * 30.4166
+                    DIAS_MES_ = IIf(DVIG_ > 0, .Item("PGR1").Total / DVIG_ * 30.4166, 0)
                 ElseIf (.Item("PGR1").Cap3 <> 0) Then
                     .Item("PGR1").Total = .Item("PGR1").Cap3
-                    DIAS_MES_ = .Item("PGR1").Total / DVIG_ * 30.4166
+                    DIAS_MES_ = IIf(DVIG_ > 0, .Item("PGR1").Total / DVIG_ * 30.4166, 0)
                 End If
                 Dim objTABLA As CLS_TABLAS_IMPUESTOS
                 Dim objTABLA2 As CLS_TABLAS_IMPUESTOS
