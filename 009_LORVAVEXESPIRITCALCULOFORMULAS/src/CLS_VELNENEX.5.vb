@@ -353,8 +353,8 @@ Partial Public Class CLS_VELNENEX
 
                     ' Splits the days at the movement. diasmov days are charged at the
                     ' previous integrated salary and DiasMovimiento days at the current one.
-                    ' Both halves add DAUS days to the first three quotas, so absences count
-                    ' twice.
+                    ' Only the first half adds DAUS days to the first three quotas, so absences
+                    ' count once.
                     diasmov = dias - mTRABAJADOR.DiasMovimiento
                     diasact = mTRABAJADOR.DiasMovimiento
 
@@ -427,7 +427,7 @@ Partial Public Class CLS_VELNENEX
                     End If
 
                     di = diasact
-                    da = .Item("DAUS").Total
+                    da = 0
                     di2 = .Item("DINCAP").Total
 
                     'CUOTA PATRONAL
