@@ -45,10 +45,10 @@ Partial Public Class CLS_VELNENEX
                     'Obtener conceptos
                     Dim dr() As DataRow
                     Dim dr1 As DataRow
-                    ' Rates come from the latest dbPORCIMSS row dated on or before the current
-                    ' clock, not the period dates, so recalculating an old period uses today's
-                    ' rates. With no row, every rate stays 0 and all IMSS provisions are 0.
-                    dr = dbPORCIMSS.Select("FECHA<='" & Now() & "'", "FECHA DESC")
+                    ' Rates come from the latest dbPORCIMSS row dated on or before the period's
+                    ' final date, so recalculating an old period uses the rates valid for it.
+                    ' With no row, every rate stays 0 and all IMSS provisions are 0.
+                    dr = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                     If dr.Length > 0 Then
                         dr1 = dr(0)
@@ -179,10 +179,9 @@ Partial Public Class CLS_VELNENEX
             With mCONCEPTOS
 
                 Dim DiasPrimerAno As Integer = 365
-                ' DateDiff by year counts calendar-year boundaries crossed, not completed years. A
-                ' hire in December and a period ending the next January gives 1, and the +1 makes
-                ' it 2. A first-year worker looks up antiguedad 1.
-                Dim anos As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal)
+                ' Completed years of service are counted, and the +1 gives the current year of
+                ' service. A first-year worker looks up antiguedad 1.
+                Dim anos As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal)
                 anos = anos + 1
                 Dim aguiProv As Double
 
@@ -214,7 +213,7 @@ Partial Public Class CLS_VELNENEX
             With mCONCEPTOS
 
                 Dim DiasPrimerAno As Integer = 365
-                Dim anos As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal)
+                Dim anos As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal)
                 anos = anos + 1
                 Dim aguiProv As Double
 
@@ -241,7 +240,7 @@ Partial Public Class CLS_VELNENEX
             With mCONCEPTOS
 
                 Dim DiasPrimerAno As Integer = 365
-                Dim anos As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal)
+                Dim anos As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal)
                 anos = anos + 1
                 Dim vacaProv As Double
 
@@ -266,7 +265,7 @@ Partial Public Class CLS_VELNENEX
             With mCONCEPTOS
 
                 Dim DiasPrimerAno As Integer = 365
-                Dim anos As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal)
+                Dim anos As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal)
                 anos = anos + 1
                 Dim provPV As Double
                 Dim dr() As DataRow
@@ -372,30 +371,33 @@ Partial Public Class CLS_VELNENEX
                             Dim QUERY As String
                             QUERY = "SELECT RTRIM(" + "T." + "cve343" + ") FROM dbENC77 T WHERE(T.cve107 =" + "@CLAVE" + ")" + " and " + "(T.cve343 = 'NO')"
                             Dim CON As New SqlConnection(gCONFIG.CONN_STRING_SIST)
-                            CON.Open()
-
                             Dim CMD As New SqlCommand
-                            CMD.Connection = CON
-                            CMD.CommandTimeout = 180
-                            CMD.CommandType = CommandType.Text
-                            CMD.CommandText = QUERY
-                            CMD.Parameters.AddWithValue("@CLAVE", mTRABAJADOR.Clave.Trim)
-
                             Dim da As New SqlDataAdapter(CMD)
-                            da.Fill(dt)
-                            ' In a PTU period, exactly one dbENC77 row for the worker with cve343
-                            ' 'NO' sends the net to TOTA instead of CHEQ. No row, or more than
-                            ' one, sends it to CHEQ.
-                            If dt.Rows.Count = 1 Then
-                                .Item("TOTA").Total = .Item("PERC").Total - .Item("DEDU").Total
-                            Else
-                                .Item("CHEQ").Total = .Item("PERC").Total - .Item("DEDU").Total
-                            End If
-                            CON.Close()
-                            CMD.Dispose()
-                            dt.Dispose()
-                            da.Dispose()
-                            CON.Dispose()
+                            Try
+                                CON.Open()
+
+                                CMD.Connection = CON
+                                CMD.CommandTimeout = 180
+                                CMD.CommandType = CommandType.Text
+                                CMD.CommandText = QUERY
+                                CMD.Parameters.AddWithValue("@CLAVE", mTRABAJADOR.Clave.Trim)
+
+                                da.Fill(dt)
+                                ' In a PTU period, exactly one dbENC77 row for the worker with cve343
+                                ' 'NO' sends the net to TOTA instead of CHEQ. No row, or more than
+                                ' one, sends it to CHEQ.
+                                If dt.Rows.Count = 1 Then
+                                    .Item("TOTA").Total = .Item("PERC").Total - .Item("DEDU").Total
+                                Else
+                                    .Item("CHEQ").Total = .Item("PERC").Total - .Item("DEDU").Total
+                                End If
+                            Finally
+                                CON.Close()
+                                CMD.Dispose()
+                                dt.Dispose()
+                                da.Dispose()
+                                CON.Dispose()
+                            End Try
                         Else
                             .Item("CHEQ").Total = .Item("PERC").Total - .Item("DEDU").Total
                         End If
@@ -528,9 +530,9 @@ Partial Public Class CLS_VELNENEX
             For Each Conc In mCONCEPTOS
                 Texto = Conc.Clave.Trim & ","
                 ' This is a substring search for the key followed by a comma, so every key in the
-                ' list needs a trailing comma. A key that ends another listed key also matches.
-                ' InStr's position is nonzero on a match.
-                If InStr(gPARAMS02.Conceptos2pSn, Texto) And Conc.TipoConcepto.Trim = "P" And Conc.Total <> 0 And Conc.Totaliza Then
+                ' list needs a trailing comma. A leading comma is added to both, so only whole
+                ' keys match. InStr's position is nonzero on a match.
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & Texto) And Conc.TipoConcepto.Trim = "P" And Conc.Total <> 0 And Conc.Totaliza Then
                     ' The parameter is applied as a direct factor, not divided by 100 like the
                     ' IMSS rates.
                     mCONCEPTOS.Item("2%SN").Total += (Conc.Total * gPARAMS02._2PorcientoSobreNomina)
