@@ -382,9 +382,10 @@ Partial Public Class CLS_VELNENEX
 
         Catch ex As Exception
             ' Any exception stops the remaining steps for this worker and keeps whatever earlier
-            ' steps already wrote into mCONCEPTOS. It shows a modal message instead of raising, so
-            ' the caller cannot tell the calculation failed.
+            ' steps already wrote into mCONCEPTOS. It shows a modal message and then raises the
+            ' exception again, so the caller can tell the calculation failed.
             MessageBox.Show("CLS_VELNENEX.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -430,6 +431,7 @@ Partial Public Class CLS_VELNENEX
             c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
             MessageBox.Show("CLS_VELNENEX.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -462,6 +464,7 @@ Partial Public Class CLS_VELNENEX
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -502,6 +505,7 @@ Partial Public Class CLS_VELNENEX
 
         Catch ex As Exception
             MessageBox.Show("CLS_HYATTcc.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -534,6 +538,7 @@ Partial Public Class CLS_VELNENEX
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
