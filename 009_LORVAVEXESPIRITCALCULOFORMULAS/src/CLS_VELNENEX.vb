@@ -212,6 +212,7 @@ Partial Public Class CLS_VELNENEX
                        .Item("10").Cap1 = 0
                        .Item("10").Total = 0
                        .Item("EX10").Total = 0
+                       Dim nTriplesCapturadas As Double = .Item("11").Cap1
                        .Item("11").Cap1 = 0
                        .Item("11").Total = 0
                        .Item("BIMS").Total = 0
@@ -242,13 +243,13 @@ Partial Public Class CLS_VELNENEX
                        ' excess goes to triple in 11. Example: 21 hours gives 18 double and 3
                        ' triple.
                        nExentos = 18
-                       ' Any week change makes nUltimoTipo 2, which doubles the exempt cap in the
+                       ' More than one week makes nUltimoTipo 2, which doubles the exempt cap in the
                        ' helpers. Total is then cleared so the aggregate carries no leftover
                        ' count.
-                       nUltimoTipo = IIf(MyCTEEx.Total > 0, 2, 1)
+                       nUltimoTipo = IIf(MyCTEEx.Total > 1, 2, 1)
                        MyCTEEx.Total = 0
-                       ' Full weeks use the Actuales counts and post exempt and taxable splits. A
-                       ' truncated week uses the Anteriores counts instead.
+                       ' Full weeks use the Actuales counts, and a truncated week uses the
+                       ' Anteriores counts instead. Both post exempt and taxable splits.
                        If Not MyCTEEx.IsSemanaTrunca Then
                            'Horas Extras
                            If MyCTEEx.HorasExtraActuales > nExentos Then
@@ -263,8 +264,8 @@ Partial Public Class CLS_VELNENEX
                                '- Triples.
                                nCantidad = MyCTEEx.HorasExtraActuales - nExentos
                                ' A captured 11.Cap1 replaces the computed triple hours.
-                               If .Item("11").Cap1 <> 0 Then
-                                   nCantidad = .Item("11").Cap1
+                               If nTriplesCapturadas <> 0 Then
+                                   nCantidad = nTriplesCapturadas
                                End If
                                nArrSub_Extra_Tri = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, nCantidad)
                                .Item("11").Cap1 += nCantidad
@@ -283,8 +284,8 @@ Partial Public Class CLS_VELNENEX
                                .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
                                ' At 18 hours or fewer, triple hours are paid only when 11.Cap1
                                ' was captured.
-                               If .Item("11").Cap1 <> 0 Then
-                                   nCantidad = .Item("11").Cap1
+                               If nTriplesCapturadas <> 0 Then
+                                   nCantidad = nTriplesCapturadas
                                    nArrSub_Extra_Tri = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, nCantidad)
                                    .Item("11").Cap1 += nCantidad
                                    .Item("11").Total += nArrSub_Extra_Tri(0)
@@ -338,12 +339,19 @@ Partial Public Class CLS_VELNENEX
                                .Item("10").Total += nArrSub_Extra(0)
                                .Item("EX10").Total += nArrSub_Extra(1)
                                .Item("PGR1").Total += nArrSub_Extra(2)
+                               .Item("10").Exento += nArrSub_Extra(1)
+                               .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
                                'Triples.
                                nCantidad = MyCTEEx.HorasExtraAnteriores - nExentos
                                nArrSub_Extra_Tri = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, nCantidad)
                                MontoAnterior = nArrSub_Extra_Tri(0)
                                MontoAnteriorDescanso = nArrSub_Extra_Tri(1)
                                nArrMontoAnterior = nArrSub_Extra_Tri(2)
+                               .Item("11").Cap1 += nCantidad
+                               .Item("11").Total += nArrSub_Extra_Tri(0)
+                               .Item("PGR1").Total += nArrSub_Extra_Tri(2)
+                               .Item("11").Exento = 0
+                               .Item("11").Gravado = .Item("11").Total - .Item("11").Exento
                            Else
                                nCantidad = MyCTEEx.HorasExtraAnteriores
                                nArrSub_Extra = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, nCantidad, 0, nUltimoTipo, .Item("10").Exento_UMA)
@@ -355,10 +363,18 @@ Partial Public Class CLS_VELNENEX
                                .Item("10").Total += nArrSub_Extra(0)
                                .Item("EX10").Total += nArrSub_Extra(1)
                                .Item("PGR1").Total += nArrSub_Extra(2)
+                               .Item("10").Exento += nArrSub_Extra(1)
+                               .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
                            End If
                            'Festivos
                            If .Item("17").Cap2 <> 0 Then
+                               nCantidad = MyCTEEx.FestivoAnteriores
+                               nArrSubFestivo = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, nCantidad, nArrSub_Extra(1), nUltimoTipo, .Item("17").Exento_UMA)
                                .Item("17").Total = .Item("17").Cap2
+                               .Item("EX17").Total += nArrSubFestivo(1)
+                               .Item("PGR1").Total += nArrSubFestivo(2)
+                               .Item("17").Exento += nArrSubFestivo(1)
+                               .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                            Else
                                nCantidad = MyCTEEx.FestivoAnteriores
                                nArrSubFestivo = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, nCantidad, nArrSub_Extra(1), nUltimoTipo, .Item("17").Exento_UMA)
@@ -370,6 +386,8 @@ Partial Public Class CLS_VELNENEX
                                .Item("17").Total += nArrSubFestivo(0)
                                .Item("EX17").Total += nArrSubFestivo(1)
                                .Item("PGR1").Total += nArrSubFestivo(2)
+                               .Item("17").Exento += nArrSubFestivo(1)
+                               .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                            End If
 
                            'Descanso
@@ -383,6 +401,8 @@ Partial Public Class CLS_VELNENEX
                            .Item("18").Total += nArrSubDescanso(0)
                            .Item("EX18").Total += nArrSubDescanso(1)
                            .Item("PGR1").Total += nArrSubDescanso(2)
+                           .Item("18").Exento += nArrSubDescanso(1)
+                           .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                        End If
 
                        ' EXEN collects the exempt parts of 10, 17 and 18 with +=, so a second
