@@ -569,13 +569,13 @@ Partial Public Class CLS_VELNENEX_CV
                     '---------------------CAMBIO 07/08/2018----------------------'
                     If .Item("PGR1").Cap1 <> 0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap1
-                        GRAVADO_SPT = (.Item("PGR1").Total / DIAS_PERIODO) * 30.4166
+                        GRAVADO_SPT = IIf(DIAS_PERIODO > 0, (.Item("PGR1").Total / DIAS_PERIODO) * 30.4166, 0)
                     ElseIf .Item("PGR1").Cap2 <> 0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap2
-                        GRAVADO_SPT = (.Item("PGR1").Total / DIAS_PERIODO) * 30.4166
+                        GRAVADO_SPT = IIf(DIAS_PERIODO > 0, (.Item("PGR1").Total / DIAS_PERIODO) * 30.4166, 0)
                     ElseIf .Item("PGR1").Cap3 <> 0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap3
-                        GRAVADO_SPT = (.Item("PGR1").Total / DIAS_PERIODO) * 30.4166
+                        GRAVADO_SPT = IIf(DIAS_PERIODO > 0, (.Item("PGR1").Total / DIAS_PERIODO) * 30.4166, 0)
                     End If
 
                     'CARGA CUOTA FIJA 
@@ -802,12 +802,11 @@ Partial Public Class CLS_VELNENEX_CV
                     Dim ISR_subsidiado_TOTAL As Double
                     ISR_subsidiado_TOTAL = .Item("IMP1").Total - .Item("CRED").Total
 
-                    ' When IMP1 equals CRED, neither branch runs, and 51 and 51A keep whatever
-                    ' values they had before this method.
+                    ' When IMP1 equals CRED, both 51 and 51A end at 0.
                     If ISR_subsidiado_TOTAL > 0 Then
                         .Item("51").Total = ISR_subsidiado_TOTAL
                         .Item("51A").Total = 0
-                    ElseIf ISR_subsidiado_TOTAL < 0 Then
+                    Else
                         .Item("51").Total = 0
                         .Item("51A").Total = ISR_subsidiado_TOTAL
                     End If
