@@ -353,10 +353,10 @@ Partial Public Class CLS_VELNENEX_CV
 
                         mSueldosaCotizar = (mTRABAJADOR.SalarioIntegradoAnterior)
 
-                        ' The rate row is the newest one dated on or before the machine clock,
-                        ' not the period dates. If no row qualifies, every percentage and cap
+                        ' The rate row is the newest one dated on or before the period's
+                        ' final date. If no row qualifies, every percentage and cap
                         ' stays 0, so the computed contribution is 0.
-                        mParamDR = MOD_TABLAS.dbPORCIMSS.Select("FECHA" & "<='" & Now & "'", "FECHA DESC")
+                        mParamDR = MOD_TABLAS.dbPORCIMSS.Select("FECHA" & "<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                         If mParamDR.Length > 0 Then
                             mPorcImss = mParamDR(0)
@@ -424,7 +424,7 @@ Partial Public Class CLS_VELNENEX_CV
                         mSUELDOS = ((.Item("10").Total + .Item("19").Total + .Item("18").Total + .Item("17").Total + .Item("45").Total) / mTRABAJADOR.DiasTrabajados)
 
                         mAguinaldoUpdatedBaseMensual = (mTRABAJADOR.SueldoIntegrado)
-                        mParamDR = MOD_TABLAS.dbPORCIMSS.Select("FECHA" & "<='" & Now & "'", "FECHA DESC")
+                        mParamDR = MOD_TABLAS.dbPORCIMSS.Select("FECHA" & "<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                         If mParamDR.Length > 0 Then
                             mPorcImss = mParamDR(0)
                             mCIV_Patronal_Porc = IIf(Not (IsDBNull(mPorcImss.Item("cpt"))), mPorcImss.Item("cpt"), 0)
@@ -496,7 +496,7 @@ Partial Public Class CLS_VELNENEX_CV
                         mSUELDOS = ((.Item("10").Total + .Item("19").Total + .Item("18").Total + .Item("17").Total + .Item("45").Total) / mTRABAJADOR.DiasTrabajados)
 
                         mAguinaldoUpdatedBaseMensual2 = (mTRABAJADOR.SueldoIntegrado)
-                        mParamDR = MOD_TABLAS.dbPORCIMSS.Select("FECHA" & "<='" & Now & "'", "FECHA DESC")
+                        mParamDR = MOD_TABLAS.dbPORCIMSS.Select("FECHA" & "<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                         If mParamDR.Length > 0 Then
                             mPorcImss = mParamDR(0)
