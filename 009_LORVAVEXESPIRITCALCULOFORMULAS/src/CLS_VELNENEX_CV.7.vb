@@ -592,10 +592,12 @@ Partial Public Class CLS_VELNENEX_CV
                     Dim lDinf As Date
                     Dim lPeriodo = mPERIODO
 
-                    ' The check uses the period's own dates, but the count below always ends
-                    ' at FechaCorteFinal. When the last movement falls outside the period,
-                    ' counting starts at FechaCorteInicial.
+                    ' The check uses the period's own dates and never starts before
+                    ' FechaCorteInicial, and the count below always ends at FechaCorteFinal.
+                    ' When the last movement falls outside that range, counting starts at
+                    ' FechaCorteInicial.
                     If mTRABAJADOR.FechaUltimoMov >= mPERIODO.FechaInicial And
+                       mTRABAJADOR.FechaUltimoMov >= lPeriodo.FechaCorteInicial And
                        mTRABAJADOR.FechaUltimoMov <= mPERIODO.FechaFinal Then
                         lDinf = mTRABAJADOR.FechaUltimoMov
                     Else
