@@ -480,9 +480,9 @@ Partial Public Class CLS_VALRERO
                 ' Recupera Porcentajes del IMSS_PVA
                 dtPorcIMSS = dbPORCIMSS
                 Dim Filas_ As DataRow()
-                ' The newest rate row with FECHA up to now is used. If no row matches, every
-                ' rate stays 0 and only the work-risk term p_iv can be nonzero.
-                Filas_ = dtPorcIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                ' The newest rate row with FECHA up to the period's end is used. If no row
+                ' matches, every rate stays 0 and only the work-risk term p_iv can be nonzero.
+                Filas_ = dtPorcIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
 
                 Dim cfp As Double
@@ -660,7 +660,7 @@ Partial Public Class CLS_VALRERO
 
         Try
             With mCONCEPTOS
-                Dim mANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim mANTIGUEDAD As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim mDiasAguinaldo As Double
                 Dim Filas_ As DataRow()
 
@@ -685,7 +685,7 @@ Partial Public Class CLS_VALRERO
 
         Try
             With mCONCEPTOS
-                Dim mANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim mANTIGUEDAD As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim mDiasVacaciones As Double
                 Dim Filas_ As DataRow()
 
