@@ -741,7 +741,7 @@ OTROS:
                 oConc.Total = oConc.Cap1
             Else
                 mSalImss = oTrabajador.SueldoIntegrado
-                sDR = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                sDR = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                 ' With no matching row, every rate stays 0 and every component is 0.
                 If sDR.Length > 0 Then
                     mDR = sDR(0)
