@@ -233,10 +233,10 @@ Partial Public Class CLS_VALRERO
             mCONCEPTOS.Item("B2%N").Total = 0
             mCONCEPTOS.Item("BIETU").Total = 0
             For Each c In mCONCEPTOS
-                ' The trailing comma means a key matches only where the list has that key text
-                ' followed by a comma.
+                ' The key with a trailing comma matches only a whole entry of the list, spaces
+                ' taken out.
                 ConCadena = c.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, ConCadena) And (c.TipoConcepto.Trim = "P") And (Not c.Total = 0) And c.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & ConCadena) And (c.TipoConcepto.Trim = "P") And (Not c.Total = 0) And c.Totaliza Then
                     ' The parameter is applied as a plain factor, so a factor of 0.02 on 1000 adds
                     ' 20. B2%N keeps the untaxed base.
                     mCONCEPTOS.Item("2%SN").Total += c.Total * gPARAMS02._2PorcientoSobreNomina
