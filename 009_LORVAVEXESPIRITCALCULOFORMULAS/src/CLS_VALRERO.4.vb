@@ -156,11 +156,10 @@ Partial Public Class CLS_VALRERO
                             ' A negative DPEND can pull the count below zero, so it is floored at
                             ' 0 to keep the amount from going negative.
                             mDIAS_TRABAJADOS = IIf(mDIAS_TRABAJADOS < 0, 0, mDIAS_TRABAJADOS)
-                            ' The trailing comma means a key cannot match just the opening digits
-                            ' of a longer listed code: "01861," is not found in "018611,". A key
-                            ' can still match the end of a longer entry.
-                            Dim mPTO As String = mTRABAJADOR.ClavePuesto.Trim & ","
-                            If InStr("00205,20207,00602,04509,00207,01308,01403,", mPTO.Trim) <> 0 Then
+                            ' The key between commas matches only a whole listed code: "01861" is
+                            ' not found in "018611," nor "1307" in "01307,".
+                            Dim mPTO As String = "," & mTRABAJADOR.ClavePuesto.Trim & ","
+                            If InStr("," & "00205,20207,00602,04509,00207,01308,01403,", mPTO.Trim) <> 0 Then
                                 ' Example: 250 / 15 days * 12 worked days = 200.
                                 mTOTAL_GRATIFICACIONES = (250 / mPERIODO.Dias)
                                 mTOTAL_GRATIFICACIONES *= mDIAS_TRABAJADOS
@@ -168,20 +167,20 @@ Partial Public Class CLS_VALRERO
                             ' These tiers are tested in sequence, and each match overwrites the
                             ' previous one. A key in both a 250 list and the 750 list gets 750.
                             ' Listing a key twice in the same tier changes nothing.
-                            If InStr("01308,02814,06907,07609,07708,00205,00404,03103,04512,06004,06303,14203,14208,14803,01866,018611,2012,", mPTO.Trim) <> 0 Then
+                            If InStr("," & "01308,02814,06907,07609,07708,00205,00404,03103,04512,06004,06303,14203,14208,14803,01866,018611,2012,", mPTO.Trim) <> 0 Then
                                 mTOTAL_GRATIFICACIONES = (250 / mPERIODO.Dias)
                                 mTOTAL_GRATIFICACIONES *= mDIAS_TRABAJADOS
                             End If
 
-                            If InStr("00204,20206,00604,02211,10101,01307,01402,", mPTO.Trim) <> 0 Then
+                            If InStr("," & "00204,20206,00604,02211,10101,01307,01402,", mPTO.Trim) <> 0 Then
                                 mTOTAL_GRATIFICACIONES = (500 / mPERIODO.Dias)
                                 mTOTAL_GRATIFICACIONES *= mDIAS_TRABAJADOS
                             End If
-                            If InStr("01307,02813,02212,06906,07608,07707,00204,00403,03102,04511,06003,06302,14202,14207,14802,01867,018610,10105,", mPTO.Trim) <> 0 Then
+                            If InStr("," & "01307,02813,02212,06906,07608,07707,00204,00403,03102,04511,06003,06302,14202,14207,14802,01867,018610,10105,", mPTO.Trim) <> 0 Then
                                 mTOTAL_GRATIFICACIONES = (500 / mPERIODO.Dias)
                                 mTOTAL_GRATIFICACIONES *= mDIAS_TRABAJADOS
                             End If
-                            If InStr("20203,00206,00203,14314,01306,02812,06905,07607,07706,00203,00402,00406,00411,03101,04510,06002,06301,14201,14801,14204,01868,01869,06641,2010,01501,01502,01503,04701,19803,06701,06702,018614,018615,018616,018617,01501,01502,01503,01505,01506,01306,01401,", mPTO.Trim) <> 0 Then
+                            If InStr("," & "20203,00206,00203,14314,01306,02812,06905,07607,07706,00203,00402,00406,00411,03101,04510,06002,06301,14201,14801,14204,01868,01869,06641,2010,01501,01502,01503,04701,19803,06701,06702,018614,018615,018616,018617,01501,01502,01503,01505,01506,01306,01401,", mPTO.Trim) <> 0 Then
                                 mTOTAL_GRATIFICACIONES = (750 / mPERIODO.Dias)
                                 mTOTAL_GRATIFICACIONES *= mDIAS_TRABAJADOS
                             End If
