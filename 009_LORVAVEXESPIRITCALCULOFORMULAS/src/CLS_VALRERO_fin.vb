@@ -230,10 +230,9 @@ Partial Public Class CLS_VALRERO_fin
 
     Try
 
-      ' The absence window starts on January 1 of the current year of DateTime.Now, or on the
-      ' hire date if that is later. It does not follow the period's year or the leaving date's
-      ' year.
-      Dim FECHAINICIOANIO As Date = CDate("01/01/" + DateTime.Now.Year.ToString)
+      ' The absence window starts on January 1 of the leaving date's year, or on the hire date
+      ' if that is later.
+      Dim FECHAINICIOANIO As Date = CDate("01/01/" + mFINIQUITO.FechaBaja.Year.ToString)
       If mFINIQUITO.FechaIngreso >= FECHAINICIOANIO Then FECHAINICIOANIO = mFINIQUITO.FechaIngreso
 
 
@@ -633,7 +632,7 @@ Partial Public Class CLS_VALRERO_fin
   ''' <summary>
   ''' Proportional year-end bonus (30). Captured 30 uses Cap1 days at the daily wage or Cap2 as an
   ''' amount. Otherwise, except for "EXTRA" settlements, the yearly bonus days accrue over the
-  ''' days from January 1 of the current year (or the hire date) to the leaving date. The amount
+  ''' days from January 1 of the leaving year (or the hire date) to the leaving date. The amount
   ''' is not added to PGR1 here.
   ''' </summary>
   Public Function _
@@ -669,7 +668,7 @@ Partial Public Class CLS_VALRERO_fin
       Else
 
         If mFINIQUITO.ClaveFiniquito.Trim <> "EXTRA" Then
-          FECHA_INICIO_ANIO = CDate("01/01/" & DateTime.Now.Year.ToString)
+          FECHA_INICIO_ANIO = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
 
           If mFINIQUITO.FechaIngreso >= FECHA_INICIO_ANIO Then FECHA_INICIO_ANIO = mFINIQUITO.FechaIngreso
 
@@ -717,13 +716,11 @@ Partial Public Class CLS_VALRERO_fin
       EXE30 -= mANUALES("EX30").AcumuladoAnual
       EXE30 = IIf(EXE30 < 0, 0, EXE30)
 
-      ' When Total equals EXE30 exactly and EXE30 is positive, no branch runs, and EX30, Exento
-      ' and Gravado keep their earlier values.
       If CONCEPTOS("30").Total > EXE30 And (EXE30) > 0 Then
         CONCEPTOS("EX30").Total = EXE30
         CONCEPTOS("30").Exento = EXE30
         CONCEPTOS("30").Gravado = CONCEPTOS("30").Total - CONCEPTOS("30").Exento
-      ElseIf CONCEPTOS("30").Total < EXE30 And (EXE30) > 0 Then
+      ElseIf CONCEPTOS("30").Total <= EXE30 And (EXE30) > 0 Then
         CONCEPTOS("EX30").Total = CONCEPTOS("30").Total
         CONCEPTOS("30").Exento = CONCEPTOS("30").Total
         CONCEPTOS("30").Gravado = CONCEPTOS("30").Total - CONCEPTOS("30").Exento
@@ -811,9 +808,8 @@ Partial Public Class CLS_VALRERO_fin
 
   ''' <summary>
   ''' Twenty-days-per-year indemnity (32A). Captured 32A takes Cap1 or Cap2 as an amount.
-  ''' Otherwise days = AntiguedadDias / 365 × Antiguedad × 365, which reduces to AntiguedadDias ×
-  ''' Antiguedad. For example, 20 × 3 years = 60 days, which at 300 is 18000. The whole amount is
-  ''' taxable here and goes into PGR3, not PGR1.
+  ''' Otherwise days = AntiguedadDias / 365 × 20. For example, 1095 days are 3 years, so 60 days,
+  ''' which at 300 is 18000. The whole amount is taxable here and goes into PGR3, not PGR1.
   ''' </summary>
   Public Function _
     p_32A_INDEMNIZACION_20_DIAS_AÑO_(
@@ -1287,9 +1283,8 @@ Partial Public Class CLS_VALRERO_fin
 
 
   ''' <summary>
-  ''' Savings-box payout (49Y). Captured Cap1, Cap2 or Cap3 come first. Otherwise, when a "49Y"
-  ''' balance exists, Total takes the saldo stored under "64". With no such balance, Total is left
-  ''' as it was.
+  ''' Savings-box payout (49Y). Captured Cap1, Cap2 or Cap3 come first. Otherwise, when a "64"
+  ''' balance exists, Total takes its saldo. With no such balance, Total is left as it was.
   ''' </summary>
   Public Function _
     p_49Y_LiquidacionCajaAhorro(
@@ -1314,7 +1309,7 @@ Partial Public Class CLS_VALRERO_fin
         Else
           CONCEPTO.Total = 0
         End If
-      ElseIf mSALDOS("49Y") IsNot Nothing Then
+      ElseIf mSALDOS("64") IsNot Nothing Then
         CONCEPTO.Total = mSALDOS("64").Saldo
       End If
 
@@ -1612,7 +1607,7 @@ Partial Public Class CLS_VALRERO_fin
 
         Dim SUELDOINTEGRADO As Double = TRABAJADOR.SueldoIntegrado
 
-        dr = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+        dr = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
         If dr.Length > 0 Then
           dr1 = dr(0)
           CUOTAPATRONAL = IIf(Not IsDBNull(dr1("cpt")), dr1("cpt"), 0)
