@@ -3665,4 +3665,174 @@ Public Class Part009FormulasTests
         ' 12 days / 365 x 15 x 365 x 25%.
         Assert.Equal(45.0, D.Item("PROPV").Total, 2)
     End Sub
+
+    ''' <summary>
+    ''' VALRERO (#70): its bonuses' position lists take a code only as a whole entry, so a blank position or a code inside
+    ''' a longer one ("1307" in "01307") gets no incentive, department bonus, gratification nor compensation; and the
+    ''' lists of social welfare, the 2% payroll tax and IETU take whole keys (9 is not in "19, 29,"), the social welfare
+    ''' exemption stopping at the minimum wage times the days.
+    ''' </summary>
+    <Fact>
+    Public Sub ValreroListsMatchWholePositionCodesAndConceptKeys()
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.ConceptosPrevisionSocial = "19, 29,"
+        gPARAMS02.Conceptos2pSn = "19, 29,"
+        gPARAMS02.ConceptosIETU = "19, 29"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Dim F As New CLS_VALRERO
+        Dim P As New CLS_PERIODO With {.Dias = 15}
+        For Each puesto As String In {"", "1307", "01307"}
+            Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoFactor = "SA", .ClaveDepartamento = "045", .ClavePuesto = puesto}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("06 07B 13 16 PGR1 DVIG DVAC DPEND DIASC DIASZ SEPD DINCAP DIASF DIASJ DIASM DIAST DIASP DIASR DIASS DIASX", "06 07B 13 16", "")
+            C.Item("DVIG").Total = 15
+            F.p_06_IncentivoProductividad(T, P, C, Nothing, Nothing, Nothing)
+            F.p_07B_PremioEficienciaSumSet(T, P, C, Nothing, Nothing, Nothing)
+            F.p_13_GRATIFICACIONES_(T, P, C)
+            F.p_16_COMPENSACIONES_(T, P, C)
+            ' Only 01307 is listed: 10% of 15 days at 400, 148.5 and 500 a period.
+            Assert.Equal(If(puesto = "01307", 600.0, 0.0), C.Item("06").Total, 6)
+            Assert.Equal(0.0, C.Item("07B").Total)
+            Assert.Equal(If(puesto = "01307", 148.5, 0.0), C.Item("13").Total, 6)
+            Assert.Equal(If(puesto = "01307", 500.0, 0.0), C.Item("16").Total, 6)
+        Next
+
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("9 29 45 49 EX49 DNOM DPEND 2%SN B2%N BIETU", "9 29", "")
+        L.Item("9").Total = 100
+        L.Item("29").Total = 1000
+        L.Item("DNOM").Total = 7
+        F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, L)
+        F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, L)
+        ' 49 takes 29 alone; 7 days at 100 cap its exemption at 700.
+        Assert.Equal(1000.0, L.Item("49").Total)
+        Assert.Equal(700.0, L.Item("EX49").Total)
+        Assert.Equal(1000.0, L.Item("B2%N").Total)
+        Assert.Equal(20.0, L.Item("2%SN").Total, 6)
+        Assert.Equal(1000.0, L.Item("BIETU").Total)
+    End Sub
+
+    ''' <summary>
+    ''' VALRERO (#70): a week of overtime in two rows is paid once (8 double hours, half exempt up to 5 minimum wages of
+    ''' 100), a truncated week is left out and fixed hours get no exemption once the week's cap is used; a captured
+    ''' vacation amount, premium percentage or premium amount is paid; a type 2 credit starting inside the period is
+    ''' prorated once; and the provisions look up the year of service in progress.
+    ''' </summary>
+    <Fact>
+    Public Sub ValreroPaysOvertimeOnceCapturedVacationsACreditsDaysAndTheYearOfService()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_VALRERO
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 700, .f_pvaca = 25}
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 4, .HorasExtra_fijas = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN 20 DVAC 21 EX21 DPVA", "10 11 17 18 10C 20 21", "")
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+        ' 8 hours at 700 / 8 x 2 = 1400, 500 exempt; a fixed hour at 700 / 7 x 2 = 200, none exempt.
+        Assert.Equal(8.0, C.Item("10").Cap1)
+        Assert.Equal(1400.0, C.Item("10").Total, 6)
+        Assert.Equal(500.0, C.Item("EX10").Total, 6)
+        Assert.Equal(200.0, C.Item("10C").Total, 6)
+        Assert.Equal(0.0, C.Item("10C").Exento)
+
+        C.Item("20").Capturado = True
+        C.Item("20").Cap2 = 900
+        C.Item("21").Capturado = True
+        C.Item("21").Cap1 = 6
+        C.Item("21").Cap2 = 50
+        F.p_20_VACACIONES_(T, New CLS_PERIODO, C)
+        F.p_21_PRIMA_VACACIONAL_(T, New CLS_PERIODO, C, Nothing)
+        ' 6 days at 700 and the captured 50%; then an amount in Cap3 and no days.
+        Assert.Equal(900.0, C.Item("20").Total)
+        Assert.Equal(2100.0, C.Item("21").Total, 6)
+        C.Item("21").Cap1 = 0
+        C.Item("21").Cap3 = 700
+        F.p_21_PRIMA_VACACIONAL_(T, New CLS_PERIODO, C, Nothing)
+        Assert.Equal(700.0, C.Item("21").Total)
+
+        Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DVIG DVAC DIASC DPEND SEPD DFXV DIASZ", "", "56")
+        I.Item("DVIG").Total = 16
+        F.d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.Clave = "1001", .TipoCredito = 2, .ValorCredito = 900, .FechaIniciaCredito = New Date(2024, 1, 21)},
+                                New CLS_PERIODO With {.FechaInicial = New Date(2024, 1, 16), .FechaFinal = New Date(2024, 1, 31), .Dias = 16, .Dias_Bim = 60}, I, Nothing, Nothing, Nothing)
+        ' 900 x 2 / 60 for the 10 days from the 21st.
+        Assert.Equal(300.0, I.Item("56").Total, 6)
+
+        Dim tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima", "dias_aguinaldo"}
+            tipos.Columns.Add(columna)
+        Next
+        tipos.Rows.Add("S", "1", "12", "25", "15")
+        tipos.Rows.Add("S", "2", "14", "25", "20")
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim antes As Object = campo.GetValue(Nothing)
+        campo.SetValue(Nothing, tipos)
+        Try
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("PVAC AGUI PROPV DNOM SEPD DPEND", "", "")
+            D.Item("DNOM").Total = 15
+            Dim Nuevo As New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoTrabajador = "S", .FechaIngreso = New Date(2023, 12, 15)}
+            Dim Enero As New CLS_PERIODO With {.FechaInicial = New Date(2024, 1, 1), .FechaFinal = New Date(2024, 1, 15)}
+            F.c_AGUI_PROVISION_AGUINALDO_(Nuevo, Enero, D)
+            F.c_PVAC_PROVISION_VACACIONES_(Nuevo, Enero, D)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(Nuevo, Enero, D)
+            ' Year 1: 15 and 12 days a year, by 15 days at 400, and 25% of the latter.
+            Assert.Equal(246.58, D.Item("AGUI").Total, 2)
+            Assert.Equal(197.26, D.Item("PVAC").Total, 2)
+            Assert.Equal(49.32, D.Item("PROPV").Total, 2)
+        Finally
+            campo.SetValue(Nothing, antes)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' VALRERO's settlement (CLS_VALRERO_fin, #70): the aguinaldo runs from 1 January of the leave year and one equal to
+    ''' the exempt cap (30 minimum wages of 100) is wholly exempt; an indemnity given in months pays 30 days a month; the
+    ''' savings box pays the balance of 64; a premium captured as a percentage is paid
+    ''' on the vacations; and vouchers not captured are paid at the daily wage's factor.
+    ''' </summary>
+    <Fact>
+    Public Sub ValreroSettlementPaysTheLeaveYearsAguinaldoIndemnitiesSavingsBoxPremiumAndVouchers()
+        gPARAMS02.SalarioMinimoDf = 100
+        ConTablas(
+            Sub()
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .TipoTrabajador = "A",
+                                                   .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
+                Dim Fin As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja,
+                                                              .IndemnizacionMeses = 3}
+                Dim F As New CLS_VALRERO_fin
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 30 EX30 32 32A PGR3 49Y 45 49 EX49 DVIG DFXV DPEND DIASC DINCAP DIASF DIASJ DIASM DIAST DIASP DIASR DIASS DIASX",
+                                                              "20 20A 21 30 32 32A 49Y 45", "")
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Fin)
+                ' 73 days of 15 / 365 = 3 days at 400.
+                Assert.Equal(1200.0, C.Item("30").Total, 6)
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+                A.Item("30").Capturado = True
+                A.Item("30").Cap2 = 3000
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), Fin)
+                Assert.Equal(3000.0, A.Item("30").Exento)
+
+                F.p_32_Indemnizacion(T, New CLS_PERIODO, C, Fin)
+                Assert.Equal(36000.0, C.Item("32").Total)
+
+                Dim S As New CLS_SALDOS_COLLECTION
+                S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+                F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Nothing, S)
+                Assert.Equal(1500.0, C.Item("49Y").Total)
+
+                C.Item("20").Total = 2000
+                C.Item("20A").Total = 400
+                C.Item("21").Capturado = True
+                C.Item("21").Cap2 = 50
+                F.p_21_PRIMA_VACACIONAL_FIN_(T, New CLS_PERIODO, C, Nothing, Fin)
+                Assert.Equal(1200.0, C.Item("21").Total, 6)
+
+                Dim factor As Double = gPARAMS02.ValesDespensaCp
+                gPARAMS02.ValesDespensaCp = 0.1
+                C.Item("DVIG").Total = 10
+                F.p_45_ValesDespensa_FIN(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+                gPARAMS02.ValesDespensaCp = factor
+                ' 10 days at 400 x 0.1, under 30.4 minimum wages over January's 31 days x 10.
+                Assert.Equal(400.0, C.Item("45").Total)
+                Assert.Equal(400.0, C.Item("45").Exento)
+            End Sub)
+    End Sub
 End Class
