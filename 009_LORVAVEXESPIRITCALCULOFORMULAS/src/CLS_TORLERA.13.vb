@@ -366,7 +366,7 @@ Partial Public Class CLS_TORLERA
                     ' InStr returns a position, not a Boolean. The And chain still works as a test
                     ' because True converts to -1: a found position survives the bitwise And, and
                     ' any 0 or False makes the result 0.
-                    If InStr(gPARAMS02.Conceptos2pSn, strClave) And Concepto.TipoConcepto.Trim = "P" And Not Concepto.Total = 0 And Concepto.Totaliza Then
+                    If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & strClave) And Concepto.TipoConcepto.Trim = "P" And Not Concepto.Total = 0 And Concepto.Totaliza Then
                         ' The factor is applied as it stands, without the division by 100 used for
                         ' FactorSubcidio. A factor of 0.02 on 10000 adds 200.
                         .Item("2%SN").Total += Concepto.Total * gPARAMS02._2PorcientoSobreNomina
