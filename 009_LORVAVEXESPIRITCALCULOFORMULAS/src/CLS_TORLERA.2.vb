@@ -373,6 +373,7 @@ Partial Public Class CLS_TORLERA
 						If (AcumEx + ArrRet(3)) > tgrav Then
 							ArrRet(1) = tgrav - AcumEx
 							If ArrRet(1) < 0 Then ArrRet(1) = 0
+							ArrRet(2) = ArrRet(0) - ArrRet(1)
 							ArrRet(3) = tgrav
 						Else
 							ArrRet(3) = AcumEx + ArrRet(3)
@@ -446,6 +447,7 @@ Partial Public Class CLS_TORLERA
 					If (AcumEx + ArrRet(3)) > T Then
 						ArrRet(1) = T - AcumEx
 						If ArrRet(1) < 0 Then ArrRet(1) = 0
+						ArrRet(2) = ArrRet(0) - ArrRet(1)
 						ArrRet(3) = T
 					Else
 						ArrRet(3) = AcumEx + ArrRet(3)
