@@ -353,8 +353,8 @@ Partial Public Class CLS_TORLERA
                         .Item("21").Exento = .Item("21").Total
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     Else
-                        .Item("EX21").Total = EXENTO
-                        .Item("21").Exento = EXENTO
+                        .Item("EX21").Total = Min(EXENTO, .Item("21").Total)
+                        .Item("21").Exento = .Item("EX21").Total
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 End If
