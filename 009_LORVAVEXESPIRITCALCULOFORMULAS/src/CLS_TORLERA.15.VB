@@ -233,6 +233,7 @@ Partial Public Class CLS_TORLERA
 
         Catch ex As Exception
             MessageBox.Show("CLS_TORLERA.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
@@ -280,6 +281,7 @@ Partial Public Class CLS_TORLERA
 
         Catch ex As Exception
             MessageBox.Show("CLS_TORLERA.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
@@ -304,6 +306,7 @@ Partial Public Class CLS_TORLERA
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_TORLERA.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 End Class
