@@ -3835,4 +3835,149 @@ Public Class Part009FormulasTests
                 Assert.Equal(400.0, C.Item("45").Exento)
             End Sub)
     End Sub
+
+    ''' <summary>
+    ''' TORLERA (#70): captured paid-leave days are paid, not charged; tardiness rows in the period count as days of DIASR
+    ''' (PagoVigencia NO); and a weekly tax in the month's second week projects the month from the month's pay over the
+    ''' month's days, so a week paid at the same rate as the week before is taxed as that week alone.
+    ''' </summary>
+    <Fact>
+    Public Sub TorleraPaysCapturedLeaveCountsTardinessAndProjectsTheMonthOverItsDays()
+        Dim F As New CLS_TORLERA
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveTipoNomina = "2"}
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC DIASR", "02I", "")
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(800.0, L.Item("02I").Total)
+
+        Dim Campo As Reflection.FieldInfo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("gdtFALTAS")
+        Dim Antes As Object = Campo.GetValue(Nothing)
+        Dim Faltas As New DataTable
+        For Each columna As String In {"cve146", "fha194", "tipo"}
+            Faltas.Columns.Add(columna)
+        Next
+        Faltas.Rows.Add("1001", "10/01/2024", "R")
+        Faltas.Rows.Add("1001", "11/01/2024", "R")
+        Faltas.Rows.Add("1001", "12/01/2024", "F")
+        Dim vigencia As String = gPARAMS02.PagoVigencia
+        Try
+            Campo.SetValue(Nothing, Faltas)
+            gPARAMS02.PagoVigencia = "NO"
+            Dim Inicio As New Date(2024, 1, 1), Fin As New Date(2024, 1, 15)
+            F.c_DIASR_DiasRetardo(T, New CLS_PERIODO With {.FechaInicial = Inicio, .FechaFinal = Fin, .FechaCorteInicial = Inicio, .FechaCorteFinal = Fin}, L)
+        Finally
+            Campo.SetValue(Nothing, Antes)
+            gPARAMS02.PagoVigencia = vigencia
+        End Try
+        Assert.Equal(2.0, L.Item("DIASR").Total)
+
+        Dim dias As Double = gPARAMS02.DiasProyecta
+        gPARAMS02.DiasProyecta = 30.4
+        Dim Impuesto As New List(Of Double)
+        For Each acumulado As Double In {0, 2800}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS PGR1 PSGR IMP1 SUBS CRED 51 51A PERC", "", "")
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS PGR1 PSGR IMP1 CRED", "", "")
+            C.Item("DVIG").Total = 7
+            C.Item("PGR1").Total = 2800
+            A.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+            A.Item("PGR1").AcumuladoMensual = acumulado
+            F.d_51_ISPT_(T, New CLS_PERIODO, C, A)
+            Impuesto.Add(C.Item("IMP1").Total)
+        Next
+        gPARAMS02.DiasProyecta = dias
+        Assert.NotEqual(0.0, Impuesto(0))
+        Assert.Equal(Impuesto(0), Impuesto(1), 6)
+    End Sub
+
+    ''' <summary>
+    ''' TORLERA (#70): overtime skips a week marked truncated and pays a week given in two rows once (6 hours at 400 / 8
+    ''' x 2, half exempt under 5 minimum wages of 100); fixed overtime exempts only what the week's budget leaves after
+    ''' 10, 17 and 18, and nothing below zero once they have used it up.
+    ''' </summary>
+    <Fact>
+    Public Sub TorleraOvertimePaysEachWeekOnceAndKeepsFixedHoursWithinTheExemptBudget()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_TORLERA
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("10").Exento)
+
+        ' 7 fixed hours at 400 / 7 x 2 = 800, half exempt, but only 500 - 300 is left; then 18 takes the rest.
+        C.Item("10C").Capturado = True
+        C.Item("10C").Cap1 = 7
+        F.p_10C_HORAS_EXTRAS_FIJAS_(T, New CLS_PERIODO, C, H)
+        Assert.Equal(200.0, C.Item("10C").Exento, 6)
+        Assert.Equal(600.0, C.Item("10C").Gravado, 6)
+        C.Item("18").Exento = 300
+        F.p_10C_HORAS_EXTRAS_FIJAS_(T, New CLS_PERIODO, C, H)
+        Assert.Equal(0.0, C.Item("10C").Exento)
+        Assert.Equal(800.0, C.Item("10C").Gravado, 6)
+    End Sub
+
+    ''' <summary>
+    ''' TORLERA (#70): the provisions of a worker hired in December take year 1 the next January; the 2% payroll tax and
+    ''' IETU lists, typed with spaces, take concept 01 but not concept 1; and a settlement's savings fund, cleared on a
+    ''' settlement payroll, leaves no taxable part in PSGR.
+    ''' </summary>
+    <Fact>
+    Public Sub TorleraProvisionsTakeTheYearOfServiceListsMatchWholeKeysAndASettlementsFundLeavesNothingTaxable()
+        Dim Campo As Reflection.FieldInfo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim Antes As Object = Campo.GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("S", "1", 15, 12, 25)
+        Tipos.Rows.Add("S", "2", 20, 14, 50)
+        Dim listas As String() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU}
+        Dim F As New CLS_TORLERA
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "S", .FechaIngreso = New Date(2023, 12, 15)}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI PVAC PROPV 1 01 2%SN B2%N BIETU", "1 01", "")
+        C.Item("DNOM").Total = 15
+        C.Item("1").Total = 1000
+        C.Item("01").Total = 500
+        Try
+            Campo.SetValue(Nothing, Tipos)
+            gPARAMS02.Conceptos2pSn = "10, 01,"
+            gPARAMS02.ConceptosIETU = "10, 01"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim P As New CLS_PERIODO With {.FechaInicial = New Date(2024, 1, 1), .FechaFinal = New Date(2024, 1, 15), .Categoria = "QUINCENAL"}
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+            F.c_DOS_POR_CIENTO_SN_(T, P, C)
+        Finally
+            Campo.SetValue(Nothing, Antes)
+            gPARAMS02.Conceptos2pSn = listas(0)
+            gPARAMS02.ConceptosIETU = listas(1)
+            gPARAMS02._2PorcientoSobreNomina = 0
+        End Try
+        ' 15 and 12 days a year by 15 days at 365; 25% of the vacation days.
+        Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+        Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+        Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Assert.Equal(500.0, C.Item("B2%N").Total)
+        Assert.Equal(10.0, C.Item("2%SN").Total, 6)
+        Assert.Equal(500.0, C.Item("BIETU").Total)
+
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 PSGR DVAC DNOM SEPD DPEND DIASO", "42", "")
+        D.Item("42").Capturado = True
+        D.Item("42").IsFiniquito = True
+        D.Item("42").Cap1 = 5000
+        F.p_42_FondoAhorro(T, New CLS_PERIODO With {.TipoNomina = enuTipoNomina.Finiquitos}, D, Conceptos("EX42", "", ""), Nothing, Nothing, "F")
+        ' 5000 over the 3900 exempt cap, then cleared: nothing of it stays taxable.
+        Assert.Equal(0.0, D.Item("42").Total)
+        Assert.Equal(0.0, D.Item("PSGR").Total)
+    End Sub
 End Class
