@@ -223,10 +223,9 @@ Public Class CLS_TORVAVEX_fin
                     Dim vPrimaExenta As Double
 
 
-                    ' The window starts on 1 January of the current calendar year, taken from the
-                    ' system clock and not from the termination date. "01/01/" parses the same
-                    ' whether the culture reads the day or the month first.
-                    vFechaInicio = "01/01/" & Now.Date.Year.ToString
+                    ' The window starts on 1 January of the termination year. "01/01/" parses the
+                    ' same whether the culture reads the day or the month first.
+                    vFechaInicio = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                     ' Workers hired during the year count from their hire date.
                     If mFINIQUITO.FechaIngreso >= vFechaInicio Then
                         vFechaInicio = mFINIQUITO.FechaIngreso
@@ -336,7 +335,7 @@ Public Class CLS_TORVAVEX_fin
                                     .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (mTRABAJADOR.f_pvaca / 100)
                                     .Item("21").Cap2 = mTRABAJADOR.f_pvaca
                                 ElseIf .Item("21").Cap2 <> 0 Then
-                                    .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (.Item("21").Cap2 / 100)
+                                    .Item("21").Total = (.Item("20").Total + .Item("20A").Total) * (.Item("21").Cap2 / 100)
                                 ElseIf .Item("21").Cap3 <> 0 Then
                                     .Item("21").Total = .Item("21").Cap3
                                 End If
@@ -1631,9 +1630,9 @@ Public Class CLS_TORVAVEX_fin
                 Else
                     vSUELDO_INTEGRADO_FIJO_DIARIO = vTRABAJADOR.SueldoIntegrado
 
-                    ' The newest rate row dated at or before now is used. If no row matches, every
-                    ' rate stays 0 and every quota computed below is 0.
-                    mPORCIMSSs = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' The newest rate row dated at or before the period's final date is used. If no
+                    ' row matches, every rate stays 0 and every quota computed below is 0.
+                    mPORCIMSSs = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If mPORCIMSSs.Length > 0 Then
                         mPORCIMSS = mPORCIMSSs(0)
 
@@ -2485,6 +2484,7 @@ Public Class CLS_TORVAVEX_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
 
     End Sub
