@@ -294,7 +294,7 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             Dim cvp As Double
             Dim APINF As Double
             'obteniendo los datos de la tabla de procentajes 
-            registros = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            registros = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If registros.Length > 0 Then
                 registro = registros(0)
                 cfp = CDbl(registro("cfp"))
@@ -479,7 +479,7 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             Dim registro As DataRow
             Dim provAguinaldo As Double
             Dim antiguedad As Integer
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             registros = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
             If registros.Length > 0 Then
                 registro = registros(0)
@@ -510,7 +510,7 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             Dim registro As DataRow
             Dim provAguinaldo As Double
             Dim antiguedad As Integer
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             registros = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
             If registros.Length > 0 Then
                 registro = registros(0)
@@ -534,7 +534,7 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             Dim registro As DataRow
             Dim provAguinaldo As Double
             Dim antiguedad As Integer
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             registros = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
             If registros.Length > 0 Then
                 registro = registros(0)
