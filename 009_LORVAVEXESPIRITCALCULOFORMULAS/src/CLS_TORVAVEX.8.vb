@@ -606,9 +606,9 @@ Partial Public Class CLS_TORVAVEX
                 Dim sbc As Double = mT_TMP.SueldoIntegrado
 
                 'Tabla de impuestos
-                Dim dr() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
-                ' The rate row is the latest one dated on or before the current clock, not the
-                ' period date. With no row, all rates and caps stay 0.
+                Dim dr() As DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
+                ' The rate row is the latest one dated on or before the period's final date. With
+                ' no row, all rates and caps stay 0.
                 If dr.Length > 0 Then
                     Dim dr3 As DataRow = dr(0)
                     prestacionesInf = IIf(IsDBNull(dr3("cpt")) = False, dr3("cpt"), 0)
