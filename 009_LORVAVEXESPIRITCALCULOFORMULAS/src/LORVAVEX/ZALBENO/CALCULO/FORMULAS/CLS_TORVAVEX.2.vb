@@ -164,19 +164,19 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
 
             Dim mCONCEPTO As CLS_CONCEPTO
             For Each mCONCEPTO In mCONCEPTOS
-                ' The trailing comma stops a key from matching a longer key that starts with it,
-                ' so "1," is not found in "10,". Every key in the list needs its own comma, the
-                ' last one included.
+                ' The commas stop a key from matching inside a longer key, so "1," is not found
+                ' in "10," or "51,". Every key in the list needs its own comma, the last one
+                ' included.
                 Dim mCVE As String = mCONCEPTO.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, mCVE) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & mCVE) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
                     ' This rate is multiplied as it stands, while FactorSubcidio is divided by 100
                     ' first.
                     mCONCEPTOS("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += mCONCEPTO.Total
                 End If
-                ' This search adds no comma, so the key matches wherever its text appears in the
-                ' list, and it counts concepts of any type.
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                ' The IETU list matches the whole key between commas, and it counts concepts of
+                ' any type.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") Then
                     mCONCEPTOS("BIETU").Total += mCONCEPTO.Total
                 End If
 
