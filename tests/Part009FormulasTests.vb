@@ -3980,4 +3980,161 @@ Public Class Part009FormulasTests
         Assert.Equal(0.0, D.Item("42").Total)
         Assert.Equal(0.0, D.Item("PSGR").Total)
     End Sub
+
+    ''' <summary>
+    ''' TORVAVEX (#70): overtime skips a week marked truncated, each week judged by its own flag, and pays a week given
+    ''' in two rows once; fixed hours get no exemption once the week's budget (5 UMA of 100) is spent, though their own
+    ''' cap (5 minimum wages of 200) has room; a premium captured as a percent alone is that percent of the vacation
+    ''' pay; a fixed-quota INFONAVIT credit starting inside the period charges its days from the start once.
+    ''' </summary>
+    <Fact>
+    Public Sub TorvavexPaysEachOvertimeWeekOnceKeepsTheWeeksBudgetAndChargesAStartingCreditOnce()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_TORVAVEX
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .f_pvaca = 25}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN 20 20A 21 EX21 DPVA", "10 10C 11 17 18 20 20A 21", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+        ' Week 2 alone: 4 hours at 400 / 8 x 2 = 400, half of it exempt.
+        Assert.Equal(4.0, C.Item("10").Cap1)
+        Assert.Equal(400.0, C.Item("10").Total)
+        Assert.Equal(200.0, C.Item("10").Exento)
+
+        C.Item("20").Total = 2000
+        C.Item("21").Capturado = True
+        C.Item("21").Cap2 = 25
+        F.p_21_PRIMA_VACACIONAL_(T, New CLS_PERIODO, C, Nothing)
+        Assert.Equal(500.0, C.Item("21").Total)
+
+        gPARAMS02.SalarioMinimoDf = 200
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        K.Item("10").Exento_UMA = True
+        Dim W As New CLS_TIEMPoEXTRA_COLLECTION
+        W.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 9, .HorasExtra_fijas = 7})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 1000}, New CLS_PERIODO, K, W)
+        gPARAMS02.SalarioMinimoDf = 100
+        ' The 9 double hours take the whole budget of 500; the 7 fixed hours (1000 / 7 x 2 x 7) are all taxable.
+        Assert.Equal(500.0, K.Item("EX10").Total)
+        Assert.Equal(2000.0, K.Item("10C").Total)
+        Assert.Equal(0.0, K.Item("10C").Exento)
+        Assert.Equal(2000.0, K.Item("10C").Gravado)
+
+        Dim P As New CLS_PERIODO With {.FechaInicial = New Date(2024, 1, 1), .FechaFinal = New Date(2024, 1, 15), .Dias = 15, .Dias_Bim = 60}
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DVIG DVAC DIASC DPEND SEPD DFXV DIASZ", "", "56")
+        D.Item("DVIG").Total = 15
+        F.d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.Clave = "1001", .TipoCredito = 2, .ValorCredito = 900, .FechaIniciaCredito = New Date(2024, 1, 5)}, P, D, Nothing, Nothing, Nothing)
+        ' 900 x 2 / 60 x 10 days from the 5th to the 15th.
+        Assert.Equal(300.0, D.Item("56").Total, 2)
+    End Sub
+
+    ''' <summary>
+    ''' TORVAVEX (#70): the social-welfare, 2% payroll tax and IETU lists, typed with spaces, name whole keys (10 is not
+    ''' in "110,", 1 not in "51,"), and the exempt social welfare stops at the UMA of the payroll days (10 x 100); the
+    ''' provisions take the table row of the year of service in progress (hired June 2019, fifth year at the end of
+    ''' March 2024).
+    ''' </summary>
+    <Fact>
+    Public Sub TorvavexMatchesWholeKeysCapsSocialWelfareAndTakesTheYearOfService()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Antes As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "5", 15, 12, 25)
+        tabla.Rows.Add("A", "6", 30, 24, 50)
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.ConceptosPrevisionSocial = "110, 45A,"
+        gPARAMS02.Conceptos2pSn = "110, 51,"
+        gPARAMS02.ConceptosIETU = "10, 01"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+            Dim F As New CLS_TORVAVEX
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("1 01 10 51 110 45A 45 49 EX49 DNOM DPEND SEPD 2%SN B2%N BIETU AGUI PROPV", "1 01 10 51 110 45A", "")
+            C.Item("49").AplicaUma = "SI"
+            C.Item("DNOM").Total = 10
+            For Each Par As String() In {({"1", "100"}), ({"01", "500"}), ({"10", "500"}), ({"51", "1000"}), ({"110", "700"}), ({"45A", "600"})}
+                C.Item(Par(0)).Total = CDbl(Par(1))
+            Next
+            F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+            Assert.Equal(1300.0, C.Item("49").Total)
+            Assert.Equal(1000.0, C.Item("EX49").Total)
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+            ' 110 and 51 at 2%; 10 and 01 for the IETU.
+            Assert.Equal(34.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+
+            C.Item("DNOM").Total = 15
+            Dim A As New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #6/1/2019#}
+            Dim P As New CLS_PERIODO With {.FechaFinal = #3/31/2024#}
+            F.c_AGUI_PROVISION_AGUINALDO_(A, P, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, P, C)
+            ' 15 days x 15 / 365 x 365; 12 days x 15 / 365 x 365 x 25%.
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Antes)
+            gPARAMS02.ConceptosPrevisionSocial = ""
+            gPARAMS02.Conceptos2pSn = ""
+            gPARAMS02.ConceptosIETU = ""
+            gPARAMS02._2PorcientoSobreNomina = 0
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' TORVAVEX's settlement (CLS_TORVAVEX_fin, #70): run in a later year than the leave, the aguinaldo is that of the
+    ''' leave year (20 October to 31 December, 73 days of 15 / 365 at 400); an indemnity given in months pays those
+    ''' months of 30 days; the savings box pays the balance
+    '''  of its deduction 64; vouchers not captured are computed (400 x 10 days x 10%); a premium under the
+    ''' 15-wage cap is wholly exempt, and one captured as a percent alone is that percent of the vacation pay.
+    ''' </summary>
+    <Fact>
+    Public Sub TorvavexSettlementPaysTheLeaveYearsAguinaldoIndemnityMonthsSavingsBoxVouchersAndPremium()
+        ConTablas(
+            Sub()
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim Vales As Double = gPARAMS02.ValesDespensaCp
+                gPARAMS02.ValesDespensaCp = 0.1
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1",
+                                                   .f_pvaca = 25, .TipoTrabajador = "A", .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
+                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .IndemnizacionMeses = 3, .AntiguedadMeses = 60,
+                                                            .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja}
+                Dim F As New CLS_TORVAVEX_fin
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 30 EX30 32 32A PGR1 PGR3 EXEN 49Y 45 49 EX49 DVIG DFXV DPEND DIASC DINCAP DIASF DIASJ DIASM DIAST DIASP DIASR DIASS DIASX",
+                                                              "20 20A 21 30 32 32A 49Y 45 49", "")
+                Dim S As New CLS_SALDOS_COLLECTION
+                S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+                Try
+                    F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q)
+                    F.p_32_Indemnizacion(T, New CLS_PERIODO, C, Q)
+                    F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Conceptos("49Y", "", ""), S)
+                    C.Item("DVIG").Total = 10
+                    F.p_45_ValesDespensa_FIN(T, New CLS_PERIODO, C, Nothing, S, Nothing)
+                    C.Item("20A").Cap1 = 2
+                    F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_FIN_(T, New CLS_PERIODO, C, Nothing)
+                    Assert.Equal(1200.0, C.Item("30").Total, 6)
+                    Assert.Equal(36000.0, C.Item("32").Total)
+                    Assert.Equal(1500.0, C.Item("49Y").Total)
+                    Assert.Equal(400.0, C.Item("45").Total)
+                    ' 2 days x 400 x 25%.
+                    Assert.Equal(200.0, C.Item("21").Exento)
+                    Assert.Equal(0.0, C.Item("21").Gravado)
+
+                    C.Item("20A").Total = 2000
+                    C.Item("21").Capturado = True
+                    C.Item("21").Cap1 = 0
+                    C.Item("21").Cap2 = 25
+                    F.p_21_PRIMA_VACACIONAL_FIN_(T, New CLS_PERIODO, C, Nothing, Q)
+                    Assert.Equal(500.0, C.Item("21").Total)
+                Finally
+                    gPARAMS02.ValesDespensaCp = Vales
+                End Try
+            End Sub)
+    End Sub
 End Class
