@@ -431,10 +431,10 @@ Partial Public Class CLS_VELNENEX_CV
                                                     gPARAMS02.PremioPuntualidadCp
                             End If
                         End If
-                        ' The premium is prorated by days paid whenever either fixed-amount
-                        ' parameter is nonzero. For example, a fixed 300 over a 15-day period with
-                        ' DVIG 12, DVAC 2 and DPXP 0 gives 300 / 15 * 14 = 280.
-                        If gPARAMS02.PremioPuntualidadSc <> 0 Or gPARAMS02.PremioPuntualidadCc <> 0 Then
+                        ' A fixed amount of the worker's type is prorated by days paid. For
+                        ' example, a fixed 300 over a 15-day period with DVIG 12, DVAC 2 and DPXP
+                        ' 0 gives 300 / 15 * 14 = 280. A rate already follows the days' pay.
+                        If (Mid(eTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "S" And gPARAMS02.PremioPuntualidadSc <> 0) Or (Mid(eTRABAJADOR.TipoTrabajador.Trim, 1, 1) <> "S" And gPARAMS02.PremioPuntualidadCc <> 0) Then
                             .Item("40").Total = (.Item("40").Total / ePERIODO.Dias) * (.Item("DVIG").Total + _
                                                                                        .Item("DVAC").Total + _
                                                                                        .Item("DPXP").Total)
@@ -501,7 +501,7 @@ Partial Public Class CLS_VELNENEX_CV
                             End If
                         End If
                         ' The same proration as the punctuality premium, e.g. 300 / 15 * 14 = 280.
-                        If gPARAMS02.PremioAsistenciaSc <> 0 Or gPARAMS02.PremioAsistenciaCc <> 0 Then
+                        If (Mid(eTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "S" And gPARAMS02.PremioAsistenciaSc <> 0) Or (Mid(eTRABAJADOR.TipoTrabajador.Trim, 1, 1) <> "S" And gPARAMS02.PremioAsistenciaCc <> 0) Then
                             .Item("41").Total = (.Item("41").Total / ePERIODO.Dias) * (.Item("DVIG").Total + _
                                                                                        .Item("DVAC").Total + _
                                                                                        .Item("DPXP").Total)
