@@ -776,11 +776,11 @@ Partial Public Class CLS_VELNENEX
                 Dim rTOTAL_ISR_ As Double
                 rTOTAL_ISR_ = .Item("IMP1").Total - .Item("CRED").Total
 
-                ' A net of exactly zero leaves 51 and 51A as they were.
+                ' A net of exactly zero leaves 51 and 51A at 0.
                 If (rTOTAL_ISR_ > 0) Then
                     .Item("51").Total = rTOTAL_ISR_
                     .Item("51A").Total = 0
-                ElseIf (rTOTAL_ISR_ < 0) Then
+                Else
                     .Item("51").Total = 0
                     .Item("51A").Total = rTOTAL_ISR_
                 End If
