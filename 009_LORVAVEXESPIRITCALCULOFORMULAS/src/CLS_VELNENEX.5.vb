@@ -362,11 +362,11 @@ Partial Public Class CLS_VELNENEX
                     Dim valesdespensa As Double = (.Item("10").Total + .Item("19").Total + .Item("18").Total + .Item("17").Total + .Item("45").Total) / mTRABAJADOR.DiasTrabajados
 
                     Dim salarioantesdelmov As Double = mTRABAJADOR.SalarioIntegradoAnterior
-                    ' The rate row is the latest one with FECHA up to the current clock, not
-                    ' up to the period dates. If no row matches, the rates keep their previous
+                    ' The rate row is the latest one with FECHA up to the period's final date.
+                    ' If no row matches, the rates keep their previous
                     ' values: zero in the first segment, and the first segment's values in the
                     ' second.
-                    Dim drDato() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    Dim drDato() As DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If drDato.Length > 0 Then
                         Dim drHayTasa As DataRow = drDato(0)
                         tasacp = IIf(Not IsDBNull(drHayTasa.Item("cpt")), drHayTasa.Item("cpt"), 0)
@@ -414,7 +414,7 @@ Partial Public Class CLS_VELNENEX
 
                     Dim salariodespuesdelmov As Double = mTRABAJADOR.SueldoIntegrado
 
-                    drDato = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    drDato = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If drDato.Length > 0 Then
                         Dim drHayTasa As DataRow = drDato(0)
                         tasacp = IIf(Not IsDBNull(drHayTasa.Item("cpt")), drHayTasa.Item("cpt"), 0)
@@ -457,7 +457,7 @@ Partial Public Class CLS_VELNENEX
 
                     Dim salariodespuesdelmov As Double = mTRABAJADOR.SueldoIntegrado
 
-                    Dim drDato() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    Dim drDato() As DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If drDato.Length > 0 Then
                         Dim drHayTasa As DataRow = drDato(0)
                         tasacp = IIf(Not IsDBNull(drHayTasa.Item("cpt")), drHayTasa.Item("cpt"), 0)
