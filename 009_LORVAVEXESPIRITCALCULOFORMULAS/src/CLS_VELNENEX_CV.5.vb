@@ -442,7 +442,8 @@ Partial Public Class CLS_VELNENEX_CV
                         Dim mDiasVacaciones2 As Integer
                         Dim mPRIMA_DOMINICAL_2 As Integer
 
-                        mDiasVacaciones2 = CInt(.Item("DAUS").Total)
+                        ' The absence days were charged in the first half already.
+                        mDiasVacaciones2 = 0
                         mPRIMA_DOMINICAL_2 = CInt(.Item("DINCAP").Total)
 
                         mIV_Trabajador_Cant = (mAguinaldoUpdatedBaseMensual - (mUMARef * 3)) * (mCIV_Patronal_Porc / 100) * (mDiasCotizados1 + mDiasVacaciones2)
