@@ -51,10 +51,10 @@ Partial Public Class CLS_VELNENEX_CV
             LimiteCuotaPat_excedente = CotiMxSalarioMinimo * 25
             LimiteCuotaPat_PrestDinero = CotiMxSalarioMinimo * 3
 
-            ' The newest rate row dated on or before the run time is used, not the period's
-            ' dates. If no row qualifies, every rate stays 0 and all components except the
+            ' The newest rate row dated on or before the period's final date is used. If no
+            ' row qualifies, every rate stays 0 and all components except the
             ' worker's risk come out 0.
-            dbRegPatronal = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")  'POR UN BUG EN EL IMSS
+            dbRegPatronal = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")  'POR UN BUG EN EL IMSS
             If dbRegPatronal.Length > 0 Then
                 dbRow = dbRegPatronal(0)
                 CotiMxSalarioMinimo_Excedente = dbRow.Item("cfp")
@@ -185,9 +185,9 @@ Partial Public Class CLS_VELNENEX_CV
             vConceptos = mCONCEPTOS
 
             PROAG = 0
-            ' DateDiff by year counts calendar-year boundaries, not anniversaries. Someone
-            ' hired in December, with a period ending the next January, gets 1 + 1 = 2.
-            ANIO_COMP = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPeriodoActivo.FechaFinal) + 1
+            ' Completed years count, so someone hired in December, with a period ending the
+            ' next January, gets 0 + 1 = 1.
+            ANIO_COMP = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPeriodoActivo.FechaFinal) + 1
             ' The seniority is compared as quoted text and the type key is trimmed. With no
             ' matching row the provision is 0.
             dbROW = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & ANIO_COMP & "'")
@@ -229,7 +229,7 @@ Partial Public Class CLS_VELNENEX_CV
             vConceptos = mCONCEPTOS
 
             aguinal = 0
-            ANIO_COMP = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPeriodoActivo.FechaFinal) + 1
+            ANIO_COMP = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPeriodoActivo.FechaFinal) + 1
             dbROW = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & ANIO_COMP & "'")
 
             If dbROW.Length > 0 Then
@@ -264,7 +264,7 @@ Partial Public Class CLS_VELNENEX_CV
             vConceptos = mCONCEPTOS
 
             PROV = 0
-            ANIO_COMP = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPeriodoActivo.FechaFinal) + 1
+            ANIO_COMP = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPeriodoActivo.FechaFinal) + 1
             dbROW = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & ANIO_COMP & "'")
 
             If dbROW.Length > 0 Then
@@ -301,7 +301,7 @@ Partial Public Class CLS_VELNENEX_CV
             vConceptos = mCONCEPTOS
 
             PROPV = 0
-            ANIO_COMP = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPeriodoActivo.FechaFinal) + 1
+            ANIO_COMP = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPeriodoActivo.FechaFinal) + 1
             dbROW = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & ANIO_COMP & "'")
 
             If dbROW.Length > 0 Then
@@ -601,7 +601,7 @@ Partial Public Class CLS_VELNENEX_CV
                 ' Each key is searched as "key," inside Conceptos2pSn, so the list needs a
                 ' comma after every key, the last one included. Any non-zero position counts
                 ' as found.
-                If InStr(gPARAMS02.Conceptos2pSn, cadena) And mConcepto.TipoConcepto.Trim() = "P" And mConcepto.Total <> 0 And mConcepto.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & cadena) And mConcepto.TipoConcepto.Trim() = "P" And mConcepto.Total <> 0 And mConcepto.Totaliza Then
                     ' The parameter is applied as a direct multiplier, not divided by 100 like
                     ' the percentage fields elsewhere.
                     mCONCEPTOS.Item("2%SN").Total += (mConcepto.Total * gPARAMS02._2PorcientoSobreNomina)
