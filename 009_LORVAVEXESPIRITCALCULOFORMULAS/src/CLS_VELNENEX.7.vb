@@ -610,9 +610,9 @@ Partial Public Class CLS_VELNENEX
 
 
                     ' Unlike DPXP, this ignores TipoCorteAusentismo. The start is the last
-                    ' movement when it falls inside the pay period; otherwise it is the cutoff
-                    ' start. The end is always the cutoff end.
-                    If mTRABAJADOR.FechaUltimoMov >= mPERIODO.FechaInicial And mTRABAJADOR.FechaUltimoMov <= mPERIODO.FechaFinal Then
+                    ' movement when it falls inside the pay period and not before the cutoff
+                    ' start; otherwise it is the cutoff start. The end is always the cutoff end.
+                    If mTRABAJADOR.FechaUltimoMov >= mPERIODO.FechaInicial And mTRABAJADOR.FechaUltimoMov >= mPERIODO.FechaCorteInicial And mTRABAJADOR.FechaUltimoMov <= mPERIODO.FechaFinal Then
                         mFechaInicial = mTRABAJADOR.FechaUltimoMov
                     Else
                         mFechaInicial = mPERIODO.FechaCorteInicial
