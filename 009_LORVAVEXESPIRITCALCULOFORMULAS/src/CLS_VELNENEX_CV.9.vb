@@ -296,9 +296,10 @@ Partial Public Class CLS_VELNENEX_CV
 
         Catch ex As Exception
             ' Any exception ends the run. Steps already done keep their values, later steps are
-            ' skipped, and the caller is not told: the only trace is the message box. The other
-            ' Process methods behave the same way.
+            ' skipped, and the error is raised again after the message, so the caller can tell.
+            ' The other Process methods behave the same way.
             MessageBox.Show("CLS_VELNENEX_CV.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -336,6 +337,7 @@ Partial Public Class CLS_VELNENEX_CV
             c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
             MessageBox.Show("CLS_VELNENEX_CV.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -368,6 +370,7 @@ Partial Public Class CLS_VELNENEX_CV
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -401,6 +404,7 @@ Partial Public Class CLS_VELNENEX_CV
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_HYATTcc.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -427,6 +431,7 @@ Partial Public Class CLS_VELNENEX_CV
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
