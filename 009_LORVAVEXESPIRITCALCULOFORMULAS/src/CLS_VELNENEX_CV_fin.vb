@@ -1373,8 +1373,10 @@ Partial Public Class CLS_VELNENEX_CV_fin
 
         Catch ex As Exception
             ' Each step in this file catches and shows its own errors, so the sequence continues
-            ' after them. An error that escapes a step ends the rest of the calculation here.
+            ' after them. An error that escapes a step ends the rest of the calculation here,
+            ' and it is raised again after the message, so the caller can tell.
             MessageBox.Show("CLS_VELNENEX_CV_fin.ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
