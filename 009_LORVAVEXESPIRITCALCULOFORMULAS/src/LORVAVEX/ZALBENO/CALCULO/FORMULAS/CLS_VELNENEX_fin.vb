@@ -1454,6 +1454,7 @@ Public Class CLS_VELNENEX_fin
 
 		Catch ex As Exception
 			MessageBox.Show("CLS_VELNENEX_fin.ProcesarCalculoFiniquito : " & ex.Message)
+			Throw
 		End Try
 	End Sub
 
