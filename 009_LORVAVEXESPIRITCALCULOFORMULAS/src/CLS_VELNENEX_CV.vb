@@ -230,6 +230,7 @@ Partial Public Class CLS_VELNENEX_CV
                     .Item("10").Cap1 = 0
                     .Item("10").Total = 0
                     .Item("EX10").Total = 0
+                    Dim nTriplesCapturadas As Double = .Item("11").Cap1
                     .Item("11").Cap1 = 0
                     .Item("11").Total = 0
                     .Item("BIMS").Total = 0
@@ -261,9 +262,9 @@ Partial Public Class CLS_VELNENEX_CV
                     ' Up to 18 hours are paid double and the rest triple. For example, 22
                     ' hours give 18 double hours and 4 triple hours.
                     TotalHorasSem1 = 18
-                    ' A week change anywhere doubles the weekly exempt cap in the helpers. For
+                    ' More than one week doubles the weekly exempt cap in the helpers. For
                     ' example, records from two different weeks give nExentos = 2.
-                    nExentos = IIf(mHorasExtra.Total > 0, 2, 1)
+                    nExentos = IIf(mHorasExtra.Total > 1, 2, 1)
                     ' Cleared so the counter value does not linger in the aggregate.
                     mHorasExtra.Total = 0
 
@@ -283,7 +284,7 @@ Partial Public Class CLS_VELNENEX_CV
                             .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
 
                             Horas = mHorasExtra.HorasExtraActuales - TotalHorasSem1
-                            If .Item("11").Cap1 <> 0 Then Horas = .Item("11").Cap1
+                            If nTriplesCapturadas <> 0 Then Horas = nTriplesCapturadas
                             ' Triple hours are fully taxable: SUB_HORAS_EXTRAS_TRIPLES_01_
                             ' leaves index 1 at 0, and Exento is forced to 0 below.
                             MontosTriples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, Horas)
@@ -302,8 +303,8 @@ Partial Public Class CLS_VELNENEX_CV
                             .Item("10").Exento = .Item("10").Exento + MontosDobles(1)
                             .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
 
-                            If .Item("11").Cap1 <> 0 Then
-                                Horas = .Item("11").Cap1
+                            If nTriplesCapturadas <> 0 Then
+                                Horas = nTriplesCapturadas
                                 MontosTriples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, Horas)
                                 .Item("11").Cap1 = .Item("11").Cap1 + Horas
                                 .Item("11").Total = .Item("11").Total + MontosTriples(0)
