@@ -4137,4 +4137,140 @@ Public Class Part009FormulasTests
                 End Try
             End Sub)
     End Sub
+
+    ''' <summary>
+    ''' VELNENEX and VELNENEX_CV (#70): triple hours captured in 11 are paid (2 at 800 / 8 x 3), and a single week of
+    ''' overtime keeps one week's exempt cap (9 double hours pay 1800, half of it over 5 minimum wages of 100: 500 exempt).
+    ''' </summary>
+    <Fact>
+    Public Sub VelnenexAndVelnenexCvPayCapturedTripleHoursAndGiveOneOvertimeWeekOneExemptCap()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        For Each F As Object In New Object() {New CLS_VELNENEX, New CLS_VELNENEX_CV}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 BIMS PGR1 EXEN", "10 11 17 18", "")
+            C.Item("11").Capturado = True
+            C.Item("11").Cap1 = 2
+            Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 9})
+
+            F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 800}, New CLS_PERIODO, C, H)
+
+            Assert.Equal(1800.0, C.Item("10").Total)
+            Assert.Equal(500.0, C.Item("10").Exento)
+            Assert.Equal(1300.0, C.Item("10").Gravado)
+            Assert.Equal(600.0, C.Item("11").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' VELNENEX and VELNENEX_CV (#70): a January 2024 run takes the IMSS rates in force at the period's end, not today's;
+    ''' with a salary change on the 11th the quota charges the two absences once (1% of 400 for 10 + 2 days, of 500 for
+    ''' 5 days); a worker hired in December 2023 takes the aguinaldo provision of his first year (15 days of 15 at 365
+    ''' over 365); and the 2% payroll tax list, typed with spaces, takes 11 and not 1.
+    ''' </summary>
+    <Fact>
+    Public Sub VelnenexAndVelnenexCvTakeThePeriodsImssRatesChargeAbsencesOnceAndTheYearOfService()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Campos As Reflection.FieldInfo() = {Tablas.GetField("dbPORCIMSS"), Tablas.GetField("dbTIPOSINTEGRACION")}
+        Dim Antes As Object() = Campos.Select(Function(c) c.GetValue(Nothing)).ToArray()
+        Dim Lista As String = gPARAMS02.Conceptos2pSn
+        Dim Tasas As New DataTable
+        Tasas.Columns.Add("FECHA", GetType(Date))
+        For Each columna As String In "cpt pdt crpt ivt cvt cvst ivst".Split(" "c)
+            Tasas.Columns.Add(columna, GetType(Double))
+        Next
+        Tasas.Rows.Add(#1/1/2024#, 0, 1, 0, 0, 0, 0, 0)
+        Tasas.Rows.Add(#6/1/2025#, 0, 3, 0, 0, 0, 0, 0)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", "15")
+        Tipos.Rows.Add("A", "2", "30")
+        Dim Kardex As New DataTable
+        Kardex.Columns.Add("fecha_movimiento", GetType(Date))
+        For Each columna As String In {"tipo_movimiento", "salario_diario", "salario_integrado", "salario_variable"}
+            Kardex.Columns.Add(columna)
+        Next
+        Kardex.Rows.Add(#1/1/2023#, "A", 300, 400, 0)
+        Kardex.Rows.Add(#1/11/2024#, "M", 365, 500, 0)
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Conceptos2pSn = "5, 11,"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Campos(0).SetValue(Nothing, Tasas)
+        Campos(1).SetValue(Nothing, Tipos)
+        Try
+            Dim P As New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#}
+            For Each F As Object In New Object() {New CLS_VELNENEX, New CLS_VELNENEX_CV}
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .SueldoIntegrado = 500, .DiasTrabajados = 15, .TipoTrabajador = "A", .FechaIngreso = #12/15/2023#}
+                GetType(CLS_TRABAJADOR).GetField("_kardex", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(T, Kardex)
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("52 52A 50 DVIG DVAC DPXP DPEND DAUS DINCAP 10 17 18 19 21 30 45 AGUI 1 11 2%SN", "1 11", "52 52A")
+                C.Item("DVIG").Total = 15
+                C.Item("DAUS").Total = 2
+                C.Item("1").Total = 1000
+                C.Item("11").Total = 500
+
+                F.d_52_IMSS_(T, P, C)
+                F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+                F.c_DOS_POR_CIENTO_SN_(T, P, C)
+
+                Assert.Equal(73.0, C.Item("52").Total, 2)
+                Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+                Assert.Equal(10.0, C.Item("2%SN").Total, 6)
+            Next
+        Finally
+            gPARAMS02.Conceptos2pSn = Lista
+            For i As Integer = 0 To 1
+                Campos(i).SetValue(Nothing, Antes(i))
+            Next
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' VELNENEX and VELNENEX_CV (#70): a worker of type S paid the punctuality premium at 10% of his pay keeps it whole
+    ''' (400 of 4000, not prorated by 12 of 15 days) though the other type's fixed amount is set; a projection with no
+    ''' taxable pay leaves no earlier tax balance in 51A; and with the last movement on the 18th, before the cutoff's
+    ''' start on the 20th, absences are counted from the 20th, so the 19th's, of the previous cutoff, is not counted again.
+    ''' </summary>
+    <Fact>
+    Public Sub VelnenexAndVelnenexCvKeepARatePremiumClearAZeroTaxAndCountAbsencesFromTheCutoff()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Campo As Reflection.FieldInfo = Tablas.GetField("gdtFALTAS")
+        Dim Antes As Object = Campo.GetValue(Nothing)
+        Dim Premios As Double() = {gPARAMS02.PremioPuntualidadSc, gPARAMS02.PremioPuntualidadSp, gPARAMS02.PremioPuntualidadCc, gPARAMS02.PremioPuntualidadCp}
+        Dim Faltas As New DataTable
+        For Each columna As String In {"cve146", "fha194", "tipo"}
+            Faltas.Columns.Add(columna)
+        Next
+        Faltas.Rows.Add("1001", "19/01/2024", "F")
+        Faltas.Rows.Add("1001", "22/01/2024", "F")
+        Campo.SetValue(Nothing, Faltas)
+        gPARAMS02.PremioPuntualidadSc = 0
+        gPARAMS02.PremioPuntualidadSp = 0.1
+        gPARAMS02.PremioPuntualidadCc = 300
+        gPARAMS02.PremioPuntualidadCp = 0
+        Try
+            Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .FechaCorteInicial = #1/20/2024#, .FechaCorteFinal = #1/31/2024#, .Dias = 15}
+            For Each F As Object In New Object() {New CLS_VELNENEX, New CLS_VELNENEX_CV}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("40 01 02P 05 20 DVIG DVAC DPXP DAUS PGR1 PERC IMP1 CRED SUBS 51 51A", "40 01", "51")
+                C.Item("01").Total = 4000
+                C.Item("DVIG").Total = 12
+                C.Item("51A").Total = -50
+
+                F.d_51_ISPT_Proyecta(New CLS_TRABAJADORc With {.Clave = "1002"}, P, C, Conceptos("PGR1 IMP1 CRED", "", ""))
+                F.p_40_PREMIO_PUNTUALIDAD_(New CLS_TRABAJADORc With {.Clave = "1002", .TipoTrabajador = "S"}, P, C)
+                F.c_DAUS_DIAS_AUSENTISMO_(New CLS_TRABAJADORc With {.Clave = "1001", .FechaUltimoMov = #1/18/2024#}, P, C)
+
+                Assert.Equal(400.0, C.Item("40").Total, 6)
+                Assert.Equal(0.0, C.Item("51A").Total)
+                Assert.Equal(1.0, C.Item("DAUS").Total)
+            Next
+        Finally
+            Campo.SetValue(Nothing, Antes)
+            gPARAMS02.PremioPuntualidadSc = Premios(0)
+            gPARAMS02.PremioPuntualidadSp = Premios(1)
+            gPARAMS02.PremioPuntualidadCc = Premios(2)
+            gPARAMS02.PremioPuntualidadCp = Premios(3)
+        End Try
+    End Sub
 End Class
