@@ -164,6 +164,7 @@ Partial Public Class CLS_TORMEVIO
                     DespensaMensualUma = CDbl(IIf(mCONCEPTOS.Item("08B").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 16
                     If .Item("31").Total <> 0 Then
                         .Item("08B").Total = DespensaMensualUma - .Item("31").Total
+                        If .Item("08B").Total < 0 Then .Item("08B").Total = 0
                     End If
                 End If
                 .Item("PGR1").Total += .Item("08B").Total
@@ -301,7 +302,7 @@ Partial Public Class CLS_TORMEVIO
 
                                 .Item("17").Cap1 += DH.FestivoActual
                                 .Item("17").Total += ResultFest(0)
-                                AcumExento += ResultFest(3)
+                                AcumExento = Math.Max(AcumExento, ResultFest(3))
                                 vcxvxcvxv = ResultFest(1)
                                 ' And binds tighter than Or here. Once holiday pay exists and some
                                 ' cap remains, the exempt part up to what is left of the cap is
@@ -333,7 +334,7 @@ Partial Public Class CLS_TORMEVIO
                                 ResultDesc = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, DH.DescansoActuales, 0, xSem, AcumExento, .Item("18").Exento_UMA)
                                 .Item("18").Cap1 += DH.DescansoActuales
                                 .Item("18").Total += ResultDesc(0)
-                                AcumExento += ResultDesc(3)
+                                AcumExento = Math.Max(AcumExento, ResultDesc(3))
                                 vcxvxcvxv = ResultDesc(3)
                                 If vcxvxcvxv >= ExentoHra And ExentoHra > 0 Then
                                     .Item("EX18").Total += ExentoHra
