@@ -38,9 +38,9 @@ Partial Public Class CLS_TORMEVIO
                 adicional_quincena = 1
 
             End If
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years. A
-            ' worker hired in December with a period ending the next January gets 1 + 1 = 2.
-            ANT = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service, plus 1. A worker hired in December with a period
+            ' ending the next January gets 0 + 1 = 1.
+            ANT = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' Looks up the integration row by worker type and seniority year. The bonus, vacation
             ' and premium provisions use the same lookup.
@@ -91,7 +91,7 @@ Partial Public Class CLS_TORMEVIO
                 adicional_quincena = 1
 
             End If
-            ANT = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ANT = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim dataRows() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANT & "'")
 
@@ -123,7 +123,7 @@ Partial Public Class CLS_TORMEVIO
             Dim ANT As Integer
             Dim PROPV As Double = 0
 
-            ANT = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ANT = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim dataRows() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANT & "'")
 
