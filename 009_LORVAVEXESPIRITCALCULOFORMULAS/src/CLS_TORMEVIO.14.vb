@@ -25,9 +25,9 @@ Partial Public Class CLS_TORMEVIO
                 c_CHEQ_NOMINA_ELECTRONICA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The exception is not rethrown, so concepts calculated before the failing step
-            ' keep their values and the later steps are skipped.
+            ' The exception is shown and rethrown. The later steps are skipped.
             MessageBox.Show("CLS_LORROREN.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -65,6 +65,7 @@ Partial Public Class CLS_TORMEVIO
 
         Catch ex As Exception
             MessageBox.Show("CLS_LORROREN.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -93,6 +94,7 @@ Partial Public Class CLS_TORMEVIO
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
