@@ -383,10 +383,10 @@ Partial Public Class CLS_TORMEVIO
             Dim nPorIV As Double, nPorGuard As Double, nPorIVST As Double, nPorEXD As Double
             Dim cerovacio As Integer = 0
 
-            ' This takes the newest rate row dated no later than now. If no row matches, every
-            ' rate stays 0 and only the risk premium can add to the total. Retiro, cvp and APINF
-            ' may be null (read as 0), the other columns may not.
-            dtPeriodos = dbPORCIMSS.Select("FECHA<='" & Now() & "'", "FECHA DESC")
+            ' This takes the newest rate row dated no later than the period start. If no row
+            ' matches, every rate stays 0 and only the risk premium can add to the total. Retiro,
+            ' cvp and APINF may be null (read as 0), the other columns may not.
+            dtPeriodos = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaInicial & "'", "FECHA DESC")
             If dtPeriodos.Length > 0 Then
                 dRow = dtPeriodos
                 nPorCIMSS = dRow(0)("cfp")
