@@ -4273,4 +4273,138 @@ Public Class Part009FormulasTests
             gPARAMS02.PremioPuntualidadCp = Premios(3)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' TORMEVIO (#70): a week of overtime marked truncated is not paid, each week judged by its own flag, and a week
+    ''' given in two rows is paid once, its holidays exempt only up to what the doubles left of the week's cap; paid-leave
+    ''' days are paid, captured or taken from DIASC; and the voucher top-up is 0, not negative, once 31 passes 16 wages.
+    ''' </summary>
+    <Fact>
+    Public Sub TormevioPaysEachOvertimeWeekOnceWithinItsCapPaysLeaveAndTopsUpNothingNegative()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_TORMEVIO
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9070", .SueldoDiario = 400, .Activo = True, .CategoriaFactor = "S"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .FestivoActual = 2})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        ' Week 2 alone: 6 hours at 400 / 8 x 2 = 600, half of it exempt; 2 holidays at 400 x 2 = 1600, exempt only the
+        ' 200 left of the week's 5 x 100.
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+        Assert.Equal(1600.0, C.Item("17").Total)
+        Assert.Equal(200.0, C.Item("17").Exento)
+
+        For Each capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = capturado
+            L.Item("02I").Cap1 = If(capturado, 2, 0)
+            L.Item("DIASC").Total = If(capturado, 0, 2)
+            F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, L.Item("02I").Total)
+        Next
+
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("08A 31 PGR2", "08A 31", "")
+        V.Item("31").Total = 2000
+        F.p_08A_CompensacionCCT(T, New CLS_PERIODO, V, Nothing, Nothing, Nothing)
+        Assert.Equal(0.0, V.Item("08A").Total)
+        Assert.Equal(0.0, V.Item("PGR2").Total)
+    End Sub
+
+    ''' <summary>
+    ''' TORMEVIO (#70): the weekly payroll's proportional vacation takes the table row of the year of service in progress
+    ''' (hired June 2019, fifth year at the end of March 2024) and its premium is the premium percent of those days, as
+    ''' do the aguinaldo, vacation and premium provisions; a proportional premium of 0 takes no exemption; and an
+    ''' anniversary premium under the 15-wage cap is wholly exempt.
+    ''' </summary>
+    <Fact>
+    Public Sub TormevioPremiumsAndProvisionsTakeTheYearOfServiceAndExemptNoMoreThanThePremium()
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "5", 15, 12, 25)
+        tabla.Rows.Add("A", "6", 30, 24, 50)
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim antes As Object = campo.GetValue(Nothing), frecuencia As String = gPARAMS02.Frecuencia_PrimaVac
+        campo.SetValue(Nothing, tabla)
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Try
+            Dim F As New CLS_TORMEVIO
+            Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #6/1/2019#, .f_pvaca = 25}
+            Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #3/16/2024#, .FechaFinal = #3/31/2024#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 20A 21 EX21 PGR1 EXEN AGUI PVAC PROPV", "20A 21", "")
+            C.Item("DNOM").Total = 15
+            F.p_20A_VacacionesProporcionNom(T, P, C)
+            F.p_21_PRIMA_VACACIONAL_(T, P, C, Nothing)
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+            ' 12 days / 365 x 15 days x 365, and 25% of those 0.49 days (kept to two decimals) at 365; 15 days x 15 / 365 x
+            ' 365; 12 days; 12 days x 25%.
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
+            Assert.Equal(44.71, C.Item("21").Total, 2)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+
+            Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+            F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(T, P, Z, Nothing)
+            Assert.Equal(0.0, Z.Item("21").Exento)
+            Assert.Equal(0.0, Z.Item("21").Gravado)
+
+            ' Hired 3 March 2019: 12 days at 400 and 25% in the anniversary's period, under 15 x 100.
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(New CLS_TRABAJADORc With {.ClaveCompania = "01", .SueldoDiario = 400, .FechaIngreso = #3/3/2019#, .f_vaca = 12, .f_pvaca = 25},
+                                                 New CLS_PERIODO With {.Ejercicio = 2024, .FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#}, A, Nothing)
+            Assert.Equal(1200.0, A.Item("21").Total)
+            Assert.Equal(1200.0, A.Item("21").Exento)
+            Assert.Equal(0.0, A.Item("21").Gravado)
+        Finally
+            campo.SetValue(Nothing, antes)
+            gPARAMS02.Frecuencia_PrimaVac = frecuencia
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' TORMEVIO's settlement (#70): the proportional aguinaldo runs over the leave year (all of 2023 gives the 15 days,
+    ''' 3000 of them exempt) and one just at the allowance is wholly exempt; an indemnity given in months pays 30 days a
+    ''' month, at the daily wage or, for F05, at the rate in Cap3; the savings box pays balance 64.
+    ''' </summary>
+    <Fact>
+    Public Sub TormevioSettlementPaysTheLeaveYearsAguinaldoIndemnityMonthsAndTheSavingsBox()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_TORMEVIO_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9066", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim Baja As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(15.0, A.Item("30").Cap1, 6)
+        Assert.Equal(5475.0, A.Item("30").Total, 6)
+        Assert.Equal(3000.0, A.Item("30").Exento)
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(3000.0, B.Item("30").Exento)
+
+        For Each clave As String In {"F01", "F05"}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+            C.Item("32").Cap3 = 400
+            F.p_32_Indemnizacion(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C,
+                                 New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 40})
+            Assert.Equal(90.0, C.Item("32").Cap1)
+            Assert.Equal(36000.0, C.Item("32").Total)
+        Next
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        Dim Y As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y", "49Y", "")
+        F.p_49Y_LiquidacionCajaAhorro(New CLS_TRABAJADORc, New CLS_PERIODO, Y, Nothing, S)
+        Assert.Equal(1500.0, Y.Item("49Y").Total)
+    End Sub
 End Class
