@@ -365,7 +365,7 @@ Public Class CLS_VALVOVIA_fin
 
                             Dim anos As Integer
                             anos = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                            anos = anos / 365
+                            anos = anos \ 365
                             anos = Convert.ToInt32(Decimal.Truncate(anos))
                             anos = IIf(anos <= 0, 1, anos)
                             decV = 0
@@ -518,7 +518,7 @@ Public Class CLS_VALVOVIA_fin
 
                             Dim anos As Integer
                             anos = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                            anos = anos / 365
+                            anos = anos \ 365
                             anos = Convert.ToInt32(Decimal.Truncate(anos))
                             anos = IIf(anos <= 0, 1, anos)
                             Proporcion = 0
@@ -598,7 +598,7 @@ Public Class CLS_VALVOVIA_fin
                         If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
 
 
-                            FechaInicioProcesoCalculo = CDate("01/01/" & Date.Now.Year.ToString)
+                            FechaInicioProcesoCalculo = CDate("01/01/" & mTRABAJADOR.FechaBaja.Year.ToString)
 
                             If mTRABAJADOR.FechaIngreso >= FechaInicioProcesoCalculo Then
                                 FechaInicioProcesoCalculo = mTRABAJADOR.FechaIngreso
@@ -636,7 +636,7 @@ Public Class CLS_VALVOVIA_fin
 
                             Dim anos As Integer
                             anos = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                            anos = anos / 365
+                            anos = anos \ 365
                             anos = Convert.ToInt32(Decimal.Truncate(anos))
                             anos = IIf(anos <= 0, 1, anos)
                             Proporcion = 0
