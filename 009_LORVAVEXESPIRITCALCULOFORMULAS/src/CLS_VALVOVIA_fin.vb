@@ -1731,6 +1731,7 @@ Public Class CLS_VALVOVIA_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
