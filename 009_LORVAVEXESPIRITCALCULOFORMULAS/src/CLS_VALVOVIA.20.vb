@@ -122,6 +122,7 @@ Partial Public Class CLS_VALVOVIA
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
