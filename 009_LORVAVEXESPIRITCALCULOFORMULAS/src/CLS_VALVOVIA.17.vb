@@ -169,7 +169,7 @@ Partial Public Class CLS_VALVOVIA
                 ' The rate is multiplied as stored, so it must be a fraction. For example, 0.02 on
                 ' a total of 10000 adds 200 to 2%SN and 10000 to B2%N. The concept must also be a
                 ' perception with a nonzero total and Totaliza set.
-                If InStr(gPARAMS02.Conceptos2pSn, CADENA) And CONCEPTO.TipoConcepto.Trim = "P" And CONCEPTO.Total <> 0 And CONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & CADENA) And CONCEPTO.TipoConcepto.Trim = "P" And CONCEPTO.Total <> 0 And CONCEPTO.Totaliza Then
                     mCONCEPTOS.Item("2%SN").Total += CONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS.Item("B2%N").Total += CONCEPTO.Total
                 End If
@@ -192,12 +192,12 @@ Partial Public Class CLS_VALVOVIA
             Dim CADENA As String
             For Each CONCEPTO In mCONCEPTOS
                 CADENA = CONCEPTO.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, CADENA) And CONCEPTO.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & CADENA) And CONCEPTO.TipoConcepto.Trim = "P" Then
                     mCONCEPTOS.Item("2%SNR").Total += CONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS.Item("B2%NR").Total += CONCEPTO.Total
                 End If
                 'IETU
-                If InStr(gPARAMS02.ConceptosIETU, CONCEPTO.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & CONCEPTO.Clave.Trim & ",") > 0 Then
                     mCONCEPTOS.Item("BIETUR").Total += CONCEPTO.Total
                 End If
             Next
