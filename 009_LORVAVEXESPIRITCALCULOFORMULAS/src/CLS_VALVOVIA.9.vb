@@ -363,10 +363,10 @@ Partial Public Class CLS_VALVOVIA
 
                         Dim mSueldoIMSS As Double
                         mSueldoIMSS = mTRABAJADORc.SueldoIntegrado
-                        ' Rates come from the newest dbPORCIMSS row dated on or before the current
-                        ' clock time, not the period dates. Rows are sorted FECHA DESC and the
-                        ' first is taken. With no row, every rate and cap stays 0.
-                        mreturnRows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                        ' Rates come from the newest dbPORCIMSS row dated on or before the period's
+                        ' final date. Rows are sorted FECHA DESC and the first is taken. With no
+                        ' row, every rate and cap stays 0.
+                        mreturnRows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                         If mreturnRows.Length > 0 Then
                             mreturnRow = mreturnRows(0)
                             ' A DBNull column is read as 0, which removes that part from the total
@@ -583,7 +583,7 @@ Partial Public Class CLS_VALVOVIA
 
                         Dim mSueldoIMSS As Double
                         mSueldoIMSS = mTRABAJADORc.SueldoIntegrado
-                        mreturnRows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                        mreturnRows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                         If mreturnRows.Length > 0 Then
                             mreturnRow = mreturnRows(0)
                             mCUOTA_PATRONAL = IIf(Not IsDBNull(mreturnRow.Item("cpt")), mreturnRow.Item("cpt"), 0)
