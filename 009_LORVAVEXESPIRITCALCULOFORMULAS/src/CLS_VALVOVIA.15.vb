@@ -247,10 +247,10 @@ Partial Public Class CLS_VALVOVIA
                     Dim INVALIDEZ_VIDA_TRABAJADOR As Double
                     Dim CESANTIA_VEJEZ_PATRONAL As Double
                     Dim APO_INFONAV As Double
-                    ' The newest rate row dated no later than the current clock is used, not one
-                    ' chosen by the period dates, so recalculating an old period takes today's
-                    ' rates. With no row, every rate stays 0.
-                    drl = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' The newest rate row dated no later than the period's final date is used, so
+                    ' recalculating an old period takes the rates of that period. With no row,
+                    ' every rate stays 0.
+                    drl = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If drl.Length > 0 Then
                         dr = drl(0)
                         ' These seven columns are assigned without a DBNull check, so a null in
@@ -373,7 +373,7 @@ Partial Public Class CLS_VALVOVIA
                     Dim INVALIDEZ_VIDA_TRABAJADOR As Double
                     Dim CESANTIA_VEJEZ_PATRONAL As Double
                     Dim APO_INFONAV As Double
-                    drl = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    drl = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If drl.Length > 0 Then
                         dr = drl(0)
                         CUOTA_FIJA_PATRONAL = dr("cfp")
