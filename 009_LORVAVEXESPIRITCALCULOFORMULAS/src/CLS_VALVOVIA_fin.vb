@@ -1002,8 +1002,8 @@ Public Class CLS_VALVOVIA_fin
                             .Item("EXEN").Total += .Item("EX49").Total
                             .Item("PGR1").Total += (.Item("45").Total - .Item("EX49").Total)
 
-                            .Item("49").Exento = ImporteAuxiliar
-                            .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                            .Item("45").Exento = ImporteAuxiliar
+                            .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
                         End If
 
                     Catch ex As Exception
