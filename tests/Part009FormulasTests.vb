@@ -4407,4 +4407,157 @@ Public Class Part009FormulasTests
         F.p_49Y_LiquidacionCajaAhorro(New CLS_TRABAJADORc, New CLS_PERIODO, Y, Nothing, S)
         Assert.Equal(1500.0, Y.Item("49Y").Total)
     End Sub
+
+    ''' <summary>
+    ''' VALVOVIA (#70): a premium under the 15 minimum wages (1500 of 100) is exempt only for what it pays, the 21R
+    ''' anniversary premium is paid in a period of an earlier year than today's (12 days at 400 and 25%), the IMSS
+    ''' provision takes the rates in force at the period's end (pdp 2% of 500 for 15 days), and a December hire is in his
+    ''' first year of service in January for the aguinaldo and premium provisions (15 and 12 days at 25% over 365).
+    ''' </summary>
+    <Fact>
+    Public Sub ValvoviaPremiumsAndProvisionsTakeThePeriodsYearAndRatesAndExemptNoMoreThanTheyPay()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Campos As Reflection.FieldInfo() = {Tablas.GetField("dbPORCIMSS"), Tablas.GetField("gdtREgPATRONALES"), Tablas.GetField("dbTIPOSINTEGRACION")}
+        Dim Antes As Object() = Campos.Select(Function(c) c.GetValue(Nothing)).ToArray()
+        Dim Tasas As New DataTable
+        Tasas.Columns.Add("FECHA", GetType(Date))
+        For Each columna As String In "cfp cpp pdp crpp ivp guard ivst retiro cvp APINF".Split(" "c)
+            Tasas.Columns.Add(columna, GetType(Double))
+        Next
+        Tasas.Rows.Add(#1/1/2024#, 0, 0, 2, 0, 0, 0, 0, 0, 0, 0)
+        Tasas.Rows.Add(#6/1/2025#, 0, 0, 4, 0, 0, 0, 0, 0, 0, 0)
+        Dim Registros As New DataTable
+        Registros.Columns.Add("CLAVE_TRABAJADOR")
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", "15", "12", "25")
+        Tipos.Rows.Add("A", "2", "30", "24", "50")
+        ConTablas(
+            Sub()
+                Campos(0).SetValue(Nothing, Tasas)
+                Campos(1).SetValue(Nothing, Registros)
+                Campos(2).SetValue(Nothing, Tipos)
+                Try
+                    Dim F As New CLS_VALVOVIA
+                    Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .SueldoIntegrado = 500, .ClaveSucursal = "1", .TipoTrabajador = "A",
+                                                       .f_vaca = 12, .f_pvaca = 25, .FechaIngreso = #3/20/2019#}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 EXEN PGR1 21R DNOM DPEND DAUS DINCAP PROIV PROCV PIMSP AGUI PROPV", "20 20A 21 21R", "")
+                    C.Item("20").Total = 4000
+                    F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(T, New CLS_PERIODO, C, Nothing)
+                    F.p_21_R_PRIMA_VACACIONAL_ANIVERSARIO_(T, New CLS_PERIODO With {.Ejercicio = 2024, .FechaInicial = #3/16/2024#, .FechaFinal = #3/31/2024#}, C, Nothing)
+                    Assert.Equal(1000.0, C.Item("21").Exento)
+                    Assert.Equal(0.0, C.Item("21").Gravado)
+                    Assert.Equal(1200.0, C.Item("21R").Total)
+                    Assert.Equal(1200.0, C.Item("21R").Exento)
+
+                    T.SueldoDiario = 365
+                    T.FechaIngreso = #12/15/2023#
+                    C.Item("DNOM").Total = 15
+                    Dim P As New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#, .Dias = 15}
+                    F.c_PIMSP_PROVISION_IMSS_(T, P, C)
+                    F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+                    F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+                    Assert.Equal(150.0, C.Item("PIMSP").Total, 2)
+                    Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+                    Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+                Finally
+                    For i As Integer = 0 To 2
+                        Campos(i).SetValue(Nothing, Antes(i))
+                    Next
+                End Try
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' VALVOVIA (#70): key 1 is not in the social-welfare, 2% payroll tax and IETU lists "101"; paid leave captured as
+    ''' 3 days is paid (1200 at 400); captured vouchers keep their exempt split on 45; other deductions (65) never go
+    ''' below zero when deductions leave less than the remainder; and food aid over the gross limit is at least 250.
+    ''' </summary>
+    <Fact>
+    Public Sub ValvoviaMatchesWholeKeysPaysCapturedLeaveSplitsTheVouchersAndChargesNoNegativeDeduction()
+        Dim Antes As Object() = {gPARAMS02.ConceptosPrevisionSocial, gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02._2PorcientoSobreNomina}
+        gPARAMS02.ConceptosPrevisionSocial = "101,"
+        gPARAMS02.Conceptos2pSn = "101,"
+        gPARAMS02.ConceptosIETU = "101"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.SalarioMinimoZona = 100
+        Dim F As New CLS_VALVOVIA
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("1 101 49 EX49 2%SN B2%N BIETU DVIG DVAC DIASC DAUS 02I 45 EXEN PGR1 PERC DEDU REMA 65 39", "1 101 02I 45 39", "65")
+        C.Item("1").Total = 100
+        C.Item("101").Total = 200
+        C.Item("DVIG").Total = 15
+        C.Item("02I").Capturado = True
+        C.Item("02I").Cap1 = 3
+        C.Item("45").Capturado = True
+        C.Item("45").Cap1 = 1000
+        C.Item("REMA").Capturado = True
+        C.Item("REMA").Cap1 = 300
+        C.Item("PERC").Total = 5000
+        C.Item("DEDU").Total = 4900
+        Try
+            F.c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, C)
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, C)
+            F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+            F.p_45_ValesDespensa(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+            F.d_65_OTRAS_DEDUCCIONES_(T, New CLS_PERIODO, C)
+        Finally
+            gPARAMS02.ConceptosPrevisionSocial = Antes(0)
+            gPARAMS02.Conceptos2pSn = Antes(1)
+            gPARAMS02.ConceptosIETU = Antes(2)
+            gPARAMS02._2PorcientoSobreNomina = Antes(3)
+        End Try
+
+        Assert.Equal(200.0, C.Item("49").Total)
+        Assert.Equal(4.0, C.Item("2%SN").Total, 6)
+        Assert.Equal(200.0, C.Item("BIETU").Total)
+        Assert.Equal(1200.0, C.Item("02I").Total)
+        Assert.Equal(1000.0, C.Item("45").Exento)
+        Assert.Equal(0.0, C.Item("45").Gravado)
+        Assert.Equal(0.0, C.Item("65").Total)
+
+        C.Item("REMA").Cap1 = 7000
+        C.Item("PERC").Total = 7000
+        C.Item("DEDU").Total = 0
+        F.p_39_AYUDA_ALIMENTOS_(T, New CLS_PERIODO, C)
+        Assert.Equal(250.0, C.Item("39").Total)
+    End Sub
+
+    ''' <summary>
+    ''' VALVOVIA's settlement (CLS_VALVOVIA_fin, #70): the aguinaldo of a 2023 leave runs from 1 January 2023 (15 days at
+    ''' 365, 3000 of them exempt); an indemnity given in months pays 30 days a month, for F05 at the rate in Cap3; the savings
+    ''' box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub ValvoviaSettlementPaysTheLeaveYearsAguinaldoIndemnityMonthsAndTheSavingsBox()
+        Dim Fin As New CLS_VALVOVIA_fin
+        ConTablas(
+            Sub()
+                Dim T As New CLS_TRABAJADORc With {.Clave = "9070", .SueldoDiario = 365, .ClaveSucursal = "1", .PrestacionAguinaldo = 15,
+                                                   .FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#}
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2 32A PGR3", "30 32A", "")
+                Fin.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01"})
+                Assert.Equal(15.0, A.Item("30").Cap1, 6)
+                Assert.Equal(5475.0, A.Item("30").Total, 6)
+                Assert.Equal(3000.0, A.Item("30").Exento)
+            End Sub)
+
+        For Each clave As String In {"F01", "F05"}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+            C.Item("32").Cap3 = 400
+            Fin.p_32_Indemnizacion(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C,
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 40})
+            Assert.Equal(90.0, C.Item("32").Cap1)
+            Assert.Equal(36000.0, C.Item("32").Total)
+        Next
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        Dim Y As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y", "49Y", "")
+        Fin.p_49Y_LiquidacionCajaAhorro(New CLS_TRABAJADORc, New CLS_PERIODO, Y, Nothing, S)
+        Assert.Equal(1500.0, Y.Item("49Y").Total)
+    End Sub
 End Class
