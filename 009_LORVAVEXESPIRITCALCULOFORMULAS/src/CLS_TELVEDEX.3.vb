@@ -481,7 +481,7 @@ Partial Public Class CLS_TELVEDEX
                 End If
 
                 ' This list is checked after the 750 list, so a position in both gets 500.
-                If InStr("001002,02303.06302,14202,14802,20206,06003,03102,04511,", nTrabajador.ClavePuesto.Trim) <> 0 Then
+                If InStr(",001002,02303,06302,14202,14802,20206,06003,03102,04511,", "," & nTrabajador.ClavePuesto.Trim & ",") <> 0 Then
                     Compensaciones = 500 / nPeriodo.Dias
                     Compensaciones *= Sueldo
                 End If
