@@ -244,9 +244,8 @@ Partial Public Class CLS_TELVEDEX
 
                 Dim tV() As DataRow
                 Dim mRenglon As DataRow
-                ' Takes the newest rate row dated on or before the current clock, not the period
-                ' dates, so recalculating an earlier period uses today's rates.
-                tV = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                ' Takes the newest rate row dated on or before the period's final date.
+                tV = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                 Dim tCFP As Double = Nothing  'Cuotas fijas patronales
                 Dim tCPP As Double = Nothing  'Cuotas  patronales Excedentes
@@ -401,16 +400,15 @@ Partial Public Class CLS_TELVEDEX
     End Function
 
     ''' <summary>
-    ''' Seniority is the number of calendar-year boundaries crossed plus one, not full years. A hire
-    ''' in the last month with a period ending in the next year's first month already gives 2. The
-    ''' week arguments do not affect the Year interval.
+    ''' Seniority is the number of full years served plus one. A hire in the last month with a
+    ''' period ending in the next year's first month gives 1.
     ''' </summary>
     Public Function c_PROAG_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 
         Try
             With mCONCEPTOS
                 Dim tANTIG As Integer
-                tANTIG = DateDiff(Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, Sunday, Jan1) + 1
+                tANTIG = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim mFilas As DataRow()
                 ' The factor table is matched on worker type and seniority. When nothing matches,
                 ' the provision is written as 0. For example, 15 bonus days × 7 days (DNOM + DPEND
@@ -441,7 +439,7 @@ Partial Public Class CLS_TELVEDEX
         Try
             With mCONCEPTOS
                 Dim tANTIG As Integer
-                tANTIG = DateDiff(Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, Sunday, Jan1) + 1
+                tANTIG = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim mFilas As DataRow()
                 mFilas = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & tANTIG & "'")
 
@@ -470,7 +468,7 @@ Partial Public Class CLS_TELVEDEX
         Try
             With mCONCEPTOS
                 Dim tANTIG As Integer
-                tANTIG = DateDiff(Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, Sunday, Jan1) + 1
+                tANTIG = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim mFilas As DataRow()
                 mFilas = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & tANTIG & "'")
 
@@ -495,7 +493,7 @@ Partial Public Class CLS_TELVEDEX
         Try
             With mCONCEPTOS
                 Dim tANTIG As Integer
-                tANTIG = DateDiff(Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, Sunday, Jan1) + 1
+                tANTIG = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim mFilas As DataRow()
                 mFilas = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & tANTIG & "'")
 
