@@ -433,9 +433,9 @@ Partial Public Class CLS_TELVEDEX
 
                         Dim mFILAS() As System.Data.DataRow
                         ' Rates come from the newest dbPORCIMSS row dated on or before the
-                        ' current clock, not the period date. With no row, every rate stays 0
-                        ' and every branch below comes to 0.
-                        mFILAS = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                        ' period's final date. With no row, every rate stays 0 and every branch
+                        ' below comes to 0.
+                        mFILAS = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                         Dim FIL As System.Data.DataRow
                         If mFILAS.Length > 0 Then
                             FIL = mFILAS(0)
