@@ -905,8 +905,8 @@ Public Class CLS_TELVEDEX_fin
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                             'se capturo la indemnizacion por meses
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = (mFINIQUITO.AntiguedadMeses * 30) * (.Cap3)
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = (mFINIQUITO.IndemnizacionMeses * 30) * (.Cap3)
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             'se captura la indemnizacion por dias 
                             .Cap1 = mFINIQUITO.IndeminizacionDias
@@ -948,8 +948,7 @@ Public Class CLS_TELVEDEX_fin
                         mCONCEPTOS.Item("32A").Total = 0
                     End If
                 Else
-                    ' AntiguedadDias / 365 × Antiguedad × 365 comes to AntiguedadDias ×
-                    ' Antiguedad. Twenty days a year over 3 years gives 60 days, or 24000 at
+                    ' AntiguedadDias / 365 × 20: 1095 days are 3 years, so 60 days, or 24000 at
                     ' 400.
                     mCONCEPTOS.Item("32A").Cap1 = (mFINIQUITO.AntiguedadDias / 365) * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * (mFINIQUITO.AntiguedadDias / 365) * (mTRABAJADOR.Antiguedad * 365)
@@ -1422,7 +1421,7 @@ Public Class CLS_TELVEDEX_fin
     End Function
     ''' <summary>
     ''' Savings-box payout (49Y). If captured, the first nonzero Cap is used. Otherwise it is
-    ''' taken from saldo 64 when mSALDOS holds a 49Y entry.
+    ''' taken from saldo 64 when mSALDOS holds it.
     ''' </summary>
     Public Function p_49Y_LiquidacionCajaAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                                          ByVal mPERIODO As CLS_PERIODO,
@@ -1445,7 +1444,7 @@ Public Class CLS_TELVEDEX_fin
 
                 Else
                     'Es el saldo excento 64= Caja de ahorro 
-                    If (Not mSALDOS.Item("49Y") Is Nothing) Then
+                    If (Not mSALDOS.Item("64") Is Nothing) Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
 
@@ -1770,8 +1769,8 @@ Public Class CLS_TELVEDEX_fin
                     Else
                         SDI_TRABAJADOR = .SueldoIntegrado
 
-                        ' Picks the latest rate row dated up to now, taking the newest first.
-                        Dim rowsf() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                        ' Picks the latest rate row dated up to the period's end, taking the newest first.
+                        Dim rowsf() As DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                         If (rowsf.Length > 0) Then
                             Dim rowf As DataRow = rowsf(0)
@@ -2585,6 +2584,7 @@ Public Class CLS_TELVEDEX_fin
             c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)    'Sin Nomina Fonacot Dos por Ciento Quincenal 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
