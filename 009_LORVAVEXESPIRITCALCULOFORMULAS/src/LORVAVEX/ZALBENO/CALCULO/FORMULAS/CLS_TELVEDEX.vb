@@ -187,16 +187,16 @@ Partial Public Class CLS_TELVEDEX
             mCONCEPTOS.Item("BIETU").Total = 0
 
             For Each cONCEPTO In mCONCEPTOS
-                ' The trailing comma means a key must be followed by a comma in Conceptos2pSn. So
-                ' a key that is only the start of a longer one, like 5 against 51, does not count.
-                CLAVE = cONCEPTO.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, CLAVE) And cONCEPTO.TipoConcepto.Trim = "P" And cONCEPTO.Total <> 0 And cONCEPTO.Totaliza = True Then
+                ' The key is looked up between commas, so it matches only a whole entry of
+                ' Conceptos2pSn: 5 counts neither against 51 nor against 15.
+                CLAVE = "," & cONCEPTO.Clave.Trim & ","
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), CLAVE) And cONCEPTO.TipoConcepto.Trim = "P" And cONCEPTO.Total <> 0 And cONCEPTO.Totaliza = True Then
                     ' The rate is multiplied as stored, not divided by 100 as FactorSubcidio is.
                     ' B2%N keeps the untaxed base alongside.
                     mCONCEPTOS.Item("2%SN").Total = mCONCEPTOS.Item("2%SN").Total + (cONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS.Item("B2%N").Total = mCONCEPTOS.Item("B2%N").Total + cONCEPTO.Total
                 End If
-                If InStr(gPARAMS02.ConceptosIETU, cONCEPTO.Clave.Trim) <> 0 Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & cONCEPTO.Clave.Trim & ",") <> 0 Then
                     mCONCEPTOS.Item("BIETU").Total = mCONCEPTOS.Item("BIETU").Total + cONCEPTO.Total
                 End If
             Next
