@@ -4560,4 +4560,170 @@ Public Class Part009FormulasTests
         Fin.p_49Y_LiquidacionCajaAhorro(New CLS_TRABAJADORc, New CLS_PERIODO, Y, Nothing, S)
         Assert.Equal(1500.0, Y.Item("49Y").Total)
     End Sub
+
+    ''' <summary>
+    ''' TELVEDEX (#70): a week given in two rows is paid once (9 double hours at 800 / 8 x 2, 500 of them exempt, the
+    ''' week's cap of 5 minimum wages of 100), a truncated week is not paid, and fixed double hours get no exemption once
+    ''' the week's cap is used up.
+    ''' </summary>
+    <Fact>
+    Public Sub TelvedexOvertimePaysAWeekInTwoRowsOnceSkipsTheTruncatedWeekAndExemptsNoFixedHoursPastTheCap()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 5, .HorasExtra_fijas = 7})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2, .IsSemanaTrunca = True})
+        Call New CLS_TELVEDEX().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 800}, New CLS_PERIODO, C, H)
+
+        Assert.Equal(9.0, C.Item("10").Cap1)
+        Assert.Equal(1800.0, C.Item("10").Total, 6)
+        Assert.Equal(500.0, C.Item("10").Exento, 6)
+        Assert.Equal(500.0, C.Item("EX10").Total, 6)
+        ' 7 fixed hours at 800 / 7 x 2, all taxable.
+        Assert.Equal(1600.0, C.Item("10C").Total, 6)
+        Assert.Equal(0.0, C.Item("10C").Exento)
+        Assert.Equal(1600.0, C.Item("10C").Gravado, 6)
+    End Sub
+
+    ''' <summary>
+    ''' TELVEDEX (#70): a January 2024 run takes the IMSS rates in force at the period's end, not today's (worker's pdt 1%
+    ''' of 500 for 15 days, employer's pdp 2%), and a worker hired in December 2023 is in his first year of service for the
+    ''' aguinaldo, vacation and premium provisions (15 days of 15, 12 and 12 at 25% over 365, at 365).
+    ''' </summary>
+    <Fact>
+    Public Sub TelvedexTakesTheImssRatesOfThePeriodAndTheYearOfService()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Campos As Reflection.FieldInfo() = {Tablas.GetField("dbPORCIMSS"), Tablas.GetField("gdtREgPATRONALES"), Tablas.GetField("dbTIPOSINTEGRACION")}
+        Dim Antes As Object() = Campos.Select(Function(c) c.GetValue(Nothing)).ToArray()
+        Dim Tasas As New DataTable
+        Tasas.Columns.Add("FECHA", GetType(Date))
+        For Each columna As String In "cpt pdt crpt ivt cvt cvst ivst cfp cpp pdp crpp ivp guard retiro cvp APINF".Split(" "c)
+            Tasas.Columns.Add(columna, GetType(Double))
+        Next
+        Tasas.Rows.Add(#1/1/2024#, 0, 1, 0, 0, 0, 0, 0, 0, 0, 2, 0, 0, 0, 0, 0, 0)
+        Tasas.Rows.Add(#6/1/2025#, 0, 3, 0, 0, 0, 0, 0, 0, 0, 4, 0, 0, 0, 0, 0, 0)
+        Dim Registros As New DataTable
+        Registros.Columns.Add("CLAVE_TRABAJADOR")
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", "15", "12", "25")
+        Tipos.Rows.Add("A", "2", "30", "24", "50")
+        gPARAMS02.SalarioMinimoDf = 100
+        Campos(0).SetValue(Nothing, Tasas)
+        Campos(1).SetValue(Nothing, Registros)
+        Campos(2).SetValue(Nothing, Tipos)
+        Try
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .SueldoIntegrado = 500, .TipoTrabajador = "A", .FechaIngreso = #12/15/2023#}
+            Dim P As New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("52 52A PCOSM DNOM DVAC DPEND DIASC SEPD DFXV DPXP DIASZ DINCAP DIASM DIAST DAUS PIMSP PROIV PROCV AGUI PVAC PROPV", "", "52 52A")
+            C.Item("DNOM").Total = 15
+            Dim F As New CLS_TELVEDEX
+            F.d_52_Imss(T, P, C, Conceptos("DAUS DIASP DIASM DIAST", "", ""), Nothing, Nothing)
+            F.c_PIMSP_PROVISION_IMSS_(T, P, C)
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+
+            Assert.Equal(75.0, C.Item("52").Total, 2)
+            Assert.Equal(150.0, C.Item("PIMSP").Total, 2)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            For i As Integer = 0 To 2
+                Campos(i).SetValue(Nothing, Antes(i))
+            Next
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' TELVEDEX (#70): the position gratuity counts pending days once (148.5 / 15 x (10 + 2)); 02302 takes the 750
+    ''' compensation and 06302 the 500 one over the same 12 days, a blank position key neither; key 1 is not in the
+    ''' social welfare, 2% payroll tax or IETU list "21,"; and a fixed-amount credit starting on the 10th is charged
+    ''' for its 5 days (1000 x 2 / 61 x 5), prorated once.
+    ''' </summary>
+    <Fact>
+    Public Sub TelvedexMatchesWholeKeysPaysTheGratuityOnPendingDaysOnceAndChargesALateCreditOnce()
+        Dim F As New CLS_TELVEDEX
+        Dim P As New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#, .Dias = 15, .Dias_Bim = 61}
+        Dim Pagos As New List(Of Double)
+        For Each puesto As String In {"02302", "", "06302"}
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClavePuesto = puesto}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND DIASC DIASZ SEPD DIASF DIASS 13 16 PGR1", "13 16", "")
+            C.Item("DVIG").Total = 10
+            C.Item("DPEND").Total = 2
+            F.p_13_GRATIFICACIONES_(T, P, C)
+            F.p_16_COMPENSACIONES_(T, P, C)
+            Pagos.AddRange({C.Item("13").Total, C.Item("16").Total})
+        Next
+        Assert.Equal({118.8, 600.0, 0.0, 0.0, 118.8, 400.0}, Pagos.Select(Function(x) Math.Round(x, 2)).ToArray())
+
+        Dim prevision As String = gPARAMS02.ConceptosPrevisionSocial, dosPorCiento As String = gPARAMS02.Conceptos2pSn, ietu As String = gPARAMS02.ConceptosIETU
+        gPARAMS02.ConceptosPrevisionSocial = "21,"
+        gPARAMS02.Conceptos2pSn = "21,"
+        gPARAMS02.ConceptosIETU = "21,"
+        Try
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("1 DNOM DPEND 45 49 EX49 2%SN B2%N BIETU", "1", "")
+            L.Item("1").Total = 100
+            F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, P, L)
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, P, L)
+            Assert.Equal(0.0, L.Item("49").Total)
+            Assert.Equal(0.0, L.Item("B2%N").Total)
+            Assert.Equal(0.0, L.Item("BIETU").Total)
+        Finally
+            gPARAMS02.ConceptosPrevisionSocial = prevision
+            gPARAMS02.Conceptos2pSn = dosPorCiento
+            gPARAMS02.ConceptosIETU = ietu
+        End Try
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DVIG DVAC DIASC DPEND SEPD DFXV DIASZ", "", "56")
+        D.Item("DVIG").Total = 15
+        F.d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.Clave = "1001", .TipoCredito = 2, .ValorCredito = 1000, .FechaIniciaCredito = #1/10/2024#}, P, D, Nothing, Nothing, Nothing)
+        Assert.Equal(163.93, D.Item("56").Total, 2)
+    End Sub
+
+    ''' <summary>
+    ''' TELVEDEX's settlement (#70): the proportional aguinaldo runs over the leave year (all of 2023 gives the 15 days at
+    ''' 200, 3000, exactly the cap of 30 minimum wages, so all exempt); an indemnity given in months pays 30 days a month,
+    ''' at the daily wage or, for F05, at the rate in Cap3; a premium
+    ''' captured as 25% alone takes it of the vacation pay (2000); and the savings box pays the balance of deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub TelvedexSettlementPaysTheLeaveYearsAguinaldoIndemnityMonthsThePremiumAndTheSavingsBox()
+        Dim F As New CLS_TELVEDEX_fin
+        ConTablas(
+            Sub()
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+                F.p_30_AguinaldoProporcion(New CLS_TRABAJADORc With {.Clave = "9066", .SueldoDiario = 200, .ClaveSucursal = "1", .PrestacionAguinaldo = 15}, New CLS_PERIODO, A,
+                                           Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#})
+                Assert.Equal(15.0, A.Item("30").Cap1, 6)
+                Assert.Equal(3000.0, A.Item("30").Total, 6)
+                Assert.Equal(3000.0, A.Item("30").Exento, 6)
+            End Sub)
+
+        Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400}
+        For Each clave As String In {"F01", "F05"}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32 32A PGR3", "32 32A", "")
+            C.Item("32").Cap3 = 400
+            Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 40}
+            F.p_32_Indemnizacion(T, New CLS_PERIODO, C, Q)
+            Assert.Equal(90.0, C.Item("32").Cap1)
+            Assert.Equal(36000.0, C.Item("32").Total)
+        Next
+
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 49Y", "20 20A 21 49Y", "")
+        V.Item("20A").Total = 2000
+        V.Item("21").Capturado = True
+        V.Item("21").Cap2 = 25
+        F.p_21_PRIMA_VACACIONAL_FIN_(T, New CLS_PERIODO, V, Nothing, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01"})
+        Assert.Equal(500.0, V.Item("21").Total)
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, V, Nothing, S)
+        Assert.Equal(1500.0, V.Item("49Y").Total)
+    End Sub
 End Class
