@@ -10,8 +10,7 @@ Partial Public Class CLS_VALMEVEL
                                                    ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
                                                    ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
         ' Any exception stops the remaining steps for this employee. Steps that already ran are
-        ' not undone here. The error only reaches a message box and the sub returns normally, so
-        ' the caller carries on with the next employee.
+        ' not undone here. The error is shown and rethrown to the caller.
         Try
 
             ' Employees flagged not to calculate skip every step and only get the not-calculated
@@ -188,6 +187,7 @@ Partial Public Class CLS_VALMEVEL
         Catch ex As Exception
             ' The message names ProcesarCalculo for the regular payroll run.
             MessageBox.Show("CLS_VALMEVEL.ProcesarCalculo : " + ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -278,6 +278,7 @@ Partial Public Class CLS_VALMEVEL
 
         Catch ex As Exception
             MessageBox.Show("CLS_VALMEVEL.ProcesarCalculoFondoAhorro : " + ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -308,6 +309,7 @@ Partial Public Class CLS_VALMEVEL
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_VALMEVEL.ProcesarCalculoPTU : " + ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -329,6 +331,7 @@ Partial Public Class CLS_VALMEVEL
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " + ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoContingencia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, _
