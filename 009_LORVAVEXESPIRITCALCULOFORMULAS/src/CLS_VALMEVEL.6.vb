@@ -302,10 +302,9 @@ Partial Public Class CLS_VALMEVEL
                         'obtener porcentajes de IMSS
                         sueldo_base = oTrabajador.SueldoIntegrado
 
-                        ' Rates come from the newest row dated on or before the current date, not
-                        ' the period dates. With no matching row every rate stays zero, and so
-                        ' does the whole quota.
-                        aRows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                        ' Rates come from the newest row dated on or before the period's end.
+                        ' With no matching row every rate stays zero, and so does the whole quota.
+                        aRows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                         If aRows.Length > 0 Then
                             oRow = aRows(0)
                             ' A null column is read as zero.
