@@ -154,9 +154,9 @@ Partial Public Class CLS_VALMEVEL
                     Dim rp As Double = 0
                     Dim pctCvp As Double = 0
                     Dim apinf As Double = 0
-                    ' Rates come from the newest row dated on or before the current clock
-                    ' time, not the period dates. With no such row every rate stays 0.
-                    Dim rows() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' Rates come from the newest row dated on or before the period's end.
+                    ' With no such row every rate stays 0.
+                    Dim rows() As DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If rows.Length > 0 Then
                         row = rows(0)
                         pctCfp = row("cfp")
@@ -272,9 +272,9 @@ Partial Public Class CLS_VALMEVEL
 
             With mCONCEPTOS
                 Dim antiguedad As Integer
-                ' DateDiff by year counts calendar-year boundaries, plus one. Hired in
-                ' December with the period ending the next January gives 2.
-                antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' The completed years, + 1. Hired in December with the period ending the
+                ' next January gives 1.
+                antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim AGUI As Double
                 ' With no matching row AGUI stays 0 and 0 is written, replacing any earlier
                 ' provision.
@@ -302,7 +302,7 @@ Partial Public Class CLS_VALMEVEL
         Try
             With mCONCEPTOS
                 Dim AGUI As Double
-                Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim rows() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
                 If rows.Length > 0 Then
                     Dim AG As Integer = rows(0)("dias_aguinaldo") 'Aguinaldo salario - ene - almacen
@@ -321,7 +321,7 @@ Partial Public Class CLS_VALMEVEL
         Try
             With mCONCEPTOS
                 Dim VACACIONES As Double
-                Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim rows() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
                 If rows.Length > 0 Then
                     Dim DV As Integer = rows(0)("dias_vacaciones")   'DiasVacaciones
@@ -340,7 +340,7 @@ Partial Public Class CLS_VALMEVEL
         Try
             With mCONCEPTOS
                 Dim VACACIONES As Double
-                Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim rows() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
                 If rows.Length > 0 Then
                     Dim DV As Integer = rows(0)("dias_vacaciones")   'DiasVacaciones
