@@ -103,20 +103,19 @@ Partial Public Class CLS_VALMEVEL
             mCONCEPTOS.Item("BIETU").Total = 0
 
             For Each mCONCEPTO In mCONCEPTOS
-                ' The trailing comma keeps key "5" from matching inside an entry such as "51," in
+                ' The commas keep key "5" from matching inside an entry such as "51," or "15," in
                 ' the comma-separated parameter list.
                 strConceptosSN = mCONCEPTO.Clave.Trim & ","
 
-                If InStr(gPARAMS02.Conceptos2pSn, strConceptosSN) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza = True Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & strConceptosSN) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza = True Then
                     ' Example: with a rate of 0.02, a perception of 1,000 adds 20 to 2%SN and
                     ' 1,000 to the base B2%N.
                     mCONCEPTOS.Item("2%SN").Total += (mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS.Item("B2%N").Total += (mCONCEPTO.Total)
                 End If
 
-                ' This match uses the bare key with no comma, so it is a plain substring test on
-                ' the list.
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                ' The IETU list matches the whole key between commas.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += mCONCEPTO.Total
                 End If
 
