@@ -1266,8 +1266,9 @@ Public Class CLS_VALMEVEL_fin
 
         Catch ex As Exception
             ' A step that does not catch its own errors lands here, and every step after it is
-            ' skipped.
+            ' skipped. The error is shown and rethrown.
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
