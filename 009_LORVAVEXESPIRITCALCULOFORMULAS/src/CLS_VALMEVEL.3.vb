@@ -318,7 +318,10 @@ Partial Public Class CLS_VALMEVEL
                         i_porcentajes = mTRABAJADOR.f_pvaca
                         '--------------------------------------------------------------------------------------------
 
-                        If fechaIngreso < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= fechaIngreso.Day.ToString & "/" & fechaIngreso.Month.ToString & "/" & CStr(DateTime.Now.Year) And mPERIODO.FechaFinal >= fechaIngreso.Day.ToString & "/" & fechaIngreso.Month.ToString & "/" & CStr(DateTime.Now.Year) Then
+                        ' The anniversary takes the period's year and must fall inside the period.
+                        Dim vAniversario As Date = fechaIngreso.AddYears(mPERIODO.FechaInicial.Year - fechaIngreso.Year)
+                        If vAniversario < mPERIODO.FechaInicial Then vAniversario = fechaIngreso.AddYears(mPERIODO.FechaFinal.Year - fechaIngreso.Year)
+                        If fechaIngreso < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= vAniversario And mPERIODO.FechaFinal >= vAniversario Then
 
                             ' Pays the full yearly entitlement at once on the anniversary. For
                             ' example, 12 days * 300 * 25 / 100 = 900.
