@@ -170,6 +170,10 @@ Partial Public Class CLS_VALMEVEL
                     xConceptos("01A").Total = (xConceptos("01A").Cap1 * gPARAMS02.TipoCambio)
                     pTOTA01A_BASE = (xConceptos("01A").Total / 2)
 
+                ElseIf Not xConceptos("01A").Cap2 = 0 Then
+                    xConceptos("01A").Total = (xConceptos("01A").Cap2 * gPARAMS02.TipoCambio)
+                    pTOTA01A_BASE = (xConceptos("01A").Total / 2)
+
                 ElseIf Not xConceptos("01A").Cap3 = 0 Then
                     xConceptos("01A").Total = xConceptos("01A").Cap3
                     pTOTA01A_BASE = (xConceptos("01A").Total / 2)
