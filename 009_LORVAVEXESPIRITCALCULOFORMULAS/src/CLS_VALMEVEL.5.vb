@@ -182,12 +182,11 @@ Partial Public Class CLS_VALMEVEL : Implements I_FORMULARIO
 
                'CALCULA NETO EN IMPUESTO 
                mISPT_NETO = mCON.Item("IMP1").Total - mCON.Item("CRED").Total
-               ' A net of exactly 0 matches neither branch, so 51 and 51A keep the values they
-               ' came in with.
+               ' A net of exactly 0 clears both 51 and 51A.
                If mISPT_NETO > 0.0 Then
                    mCON.Item("51").Total = mISPT_NETO
                    mCON.Item("51A").Total = 0.0
-               ElseIf mISPT_NETO < 0.0 Then
+               Else
                    mCON.Item("51").Total = 0.0
                    mCON.Item("51A").Total = mISPT_NETO
                End If
@@ -346,12 +345,11 @@ Partial Public Class CLS_VALMEVEL : Implements I_FORMULARIO
                'CALCULA NETO EN IMPUESTO 
                Dim mDiferencia As Double
                mDiferencia = (mCON.Item("IMP1").Total) - (mCON.Item("SUBS").Total + mCON.Item("CRED").Total)
-               ' A net of exactly 0 matches neither branch, so 51 and 51A keep the values they
-               ' came in with.
+               ' A net of exactly 0 clears both 51 and 51A.
                If mDiferencia > 0.0 Then
                    mCON.Item("51").Total = mDiferencia
                    mCON.Item("51A").Total = 0.0
-               ElseIf mDiferencia < 0.0 Then
+               Else
                    mCON.Item("51").Total = 0.0
                    mCON.Item("51A").Total = mDiferencia
                End If
@@ -494,7 +492,7 @@ Partial Public Class CLS_VALMEVEL : Implements I_FORMULARIO
                If mISPT_NETO > 0.0 Then
                    mCON.Item("51").Total = mISPT_NETO
                    mCON.Item("51A").Total = 0.0
-               ElseIf mISPT_NETO < 0.0 Then
+               Else
                    mCON.Item("51").Total = 0.0
                    mCON.Item("51A").Total = mISPT_NETO
                End If
@@ -705,7 +703,7 @@ Partial Public Class CLS_VALMEVEL : Implements I_FORMULARIO
                If mISPT_NETO > 0.0 Then
                    mCON.Item("51").Total = mISPT_NETO
                    mCON.Item("51A").Total = 0.0
-               ElseIf mISPT_NETO < 0.0 Then
+               Else
                    mCON.Item("51").Total = 0.0
                    mCON.Item("51A").Total = mISPT_NETO
                End If
