@@ -428,12 +428,11 @@ Partial Public Class CLS_TELBEREN
                     .Item("IMP1").Total = vImpuestoDeTablaAntes
                     .Item("CRED").Total = vSubsidio
                     vISPT = (.Item("IMP1").Total - .Item("CRED").Total)
-                    ' When tax exactly equals subsidy, neither branch runs, so 51 and 51A keep
-                    ' whatever values they already had.
+                    ' When tax exactly equals subsidy, both 51 and 51A end at 0.
                     If vISPT > 0 Then
                         .Item("51").Total = vISPT
                         .Item("51A").Total = 0
-                    ElseIf vISPT < 0 Then
+                    Else
                         .Item("51").Total = 0
                         .Item("51A").Total = vISPT
                     End If
