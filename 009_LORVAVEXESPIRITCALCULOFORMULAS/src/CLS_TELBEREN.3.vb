@@ -299,13 +299,13 @@ Partial Public Class CLS_TELBEREN
                     ' this period's days only, ignoring the month-to-date accumulation used above.
                     If .Item("PGR1").Cap1 <> 0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap1
-                        vImpuestoDeTablaAntes = .Item("PGR1").Total / vDiasBase * 30.4166
+                        vImpuestoDeTablaAntes = IIf(vDiasBase > 0, .Item("PGR1").Total / vDiasBase * 30.4166, 0)
                     ElseIf .Item("PGR1").Cap2 <> 0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap2
-                        vImpuestoDeTablaAntes = .Item("PGR1").Total / vDiasBase * 30.4166
+                        vImpuestoDeTablaAntes = IIf(vDiasBase > 0, .Item("PGR1").Total / vDiasBase * 30.4166, 0)
                     ElseIf .Item("PGR1").Cap3 <> 0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap3
-                        vImpuestoDeTablaAntes = .Item("PGR1").Total / vDiasBase * 30.4166
+                        vImpuestoDeTablaAntes = IIf(vDiasBase > 0, .Item("PGR1").Total / vDiasBase * 30.4166, 0)
                     End If
                     '---------------------OBTIENE TABLA---------------------------
                     vListaTablaImpuestosPeriodo = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(vImpuestoDeTablaAntes)
