@@ -4726,4 +4726,183 @@ Public Class Part009FormulasTests
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, V, Nothing, S)
         Assert.Equal(1500.0, V.Item("49Y").Total)
     End Sub
+
+    ''' <summary>
+    ''' TELBEREN (#70): overtime of one week has one week's exempt ceiling (5 minimum wages of 100, not 10), the rest
+    ''' day gets only what the double hours left of it, and captured triple hours stay as captured.
+    ''' </summary>
+    <Fact>
+    Public Sub TelberenOvertimeTakesOneWeeksCeilingSharesItWithTheRestDayAndKeepsCapturedTripleHours()
+        ConTablas(
+            Sub()
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 BIMS 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+                C.Item("11").Cap1 = 3
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 5, .HorasExtraActuales = 20, .DescansoActuales = 1})
+                Call New CLS_TELBEREN().p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+                ' 18 double hours 1800, 500 exempt; the rest day 800, nothing left exempt; 3 triple hours 450.
+                Assert.Equal(500.0, C.Item("EX10").Total)
+                Assert.Equal(0.0, C.Item("EX18").Total)
+                Assert.Equal(800.0, C.Item("18").Gravado)
+                Assert.Equal(3.0, C.Item("11").Cap1)
+                Assert.Equal(450.0, C.Item("11").Total)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' TELBEREN's and VALMEVEL's provisions (#70): a worker hired in December is in his first year of service in the
+    ''' next January, so the aguinaldo, vacation and premium provisions read the factor row of year 1.
+    ''' </summary>
+    <Fact>
+    Public Sub TelberenAndValmevelProvisionsTakeTheYearOfServiceInProgress()
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "1", 15, 12, 25)
+        tabla.Rows.Add("A", "2", 30, 14, 50)
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim antes As Object = campo.GetValue(Nothing)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+        Try
+            campo.SetValue(Nothing, tabla)
+            For Each F As Object In New Object() {New CLS_TELBEREN, New CLS_VALMEVEL}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND DNOM AGUI PVAC PROPV", "", "")
+                C.Item("DVIG").Total = 15
+                C.Item("DNOM").Total = 15
+                F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+                F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+                F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+                ' 15, 12 and 12 x 25% days a year over 15 days at 365.
+                Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+                Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+                Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+            Next
+        Finally
+            campo.SetValue(Nothing, antes)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' VALMEVEL (#70): overtime of a week given in two rows is priced once, a truncated week is not priced, and the
+    ''' exempt ceiling (5 minimum wages of 100) is shared once: 200 and 100 to the double hours of two weeks leave 200 to
+    ''' the rest day.
+    ''' </summary>
+    <Fact>
+    Public Sub ValmevelOvertimePaysAWeekOnceSkipsATruncatedWeekAndSharesTheCeilingOnce()
+        ConTablas(
+            Sub()
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 2})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 2})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2, .DescansoActuales = 1})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .HorasExtraActuales = 4, .IsSemanaTrunca = True})
+                Call New CLS_VALMEVEL().p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+                ' 6 double hours at 100 an hour, half exempt; the rest day 800.
+                Assert.Equal(6.0, C.Item("10").Cap1)
+                Assert.Equal(600.0, C.Item("10").Total)
+                Assert.Equal(300.0, C.Item("EX10").Total)
+                Assert.Equal(800.0, C.Item("18").Total)
+                Assert.Equal(200.0, C.Item("EX18").Total)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' VALMEVEL (#70): captured paid leave is paid; a weekly worker absent 6 days works none; the anniversary premium is
+    ''' paid when the anniversary of the period's year falls in it (12 days at 400 and 25%); the vouchers' split sits on
+    ''' 45; the 2% and IETU lists take whole keys (1 is not in "21,"); and a zero projected tax clears 51 and 51A.
+    ''' </summary>
+    <Fact>
+    Public Sub ValmevelPaysLeaveAndTheAnniversaryPremiumChargesAnAbsentWeekMatchesWholeKeysAndClearsAZeroTax()
+        ConTablas(
+            Sub()
+                Dim vigencia As String = gPARAMS02.PagoVigencia, dosPorCiento As String = gPARAMS02.Conceptos2pSn
+                Dim ietu As String = gPARAMS02.ConceptosIETU, factor As Double = gPARAMS02._2PorcientoSobreNomina
+                Dim F As New CLS_VALMEVEL
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1", .ClaveTipoNomina = "1",
+                                                   .DiasTrabajados = 7, .FechaIngreso = #3/20/2019#, .f_vaca = 12, .f_pvaca = 25}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC DVAC DDESC DIASF DINCAP DIASM DIAST DIASO DIASP DIASR DIASS DVIG 21 EX21 45 49 EX49 PGR1 EXEN 1 2%SN B2%N BIETU IMP1 CRED SUBS 51 51A",
+                                                              "02I 21 45 49 1", "51")
+                C.Item("02I").Capturado = True
+                C.Item("02I").Cap1 = 2
+                C.Item("DIASF").Total = 6
+                C.Item("45").Capturado = True
+                C.Item("45").Cap1 = 500
+                C.Item("1").Total = 100
+                C.Item("51").Total = 100
+                C.Item("51A").Total = -50
+                Try
+                    gPARAMS02.PagoVigencia = "NO"
+                    gPARAMS02.Conceptos2pSn = "21,"
+                    gPARAMS02.ConceptosIETU = "21"
+                    gPARAMS02._2PorcientoSobreNomina = 0.02
+                    F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+                    F.c_DVIG_DiasTrabajados(T, New CLS_PERIODO, C)
+                    F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, New CLS_PERIODO With {.FechaInicial = #3/16/2024#, .FechaFinal = #3/31/2024#}, C, Nothing)
+                    F.p_45_ValesDespensa(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+                    F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, C)
+                    C.Item("PGR1").Total = 0
+                    F.d_51_ISPT_Proyecta(T, New CLS_PERIODO, C, Conceptos("PGR1", "", ""))
+                Finally
+                    gPARAMS02.PagoVigencia = vigencia
+                    gPARAMS02.Conceptos2pSn = dosPorCiento
+                    gPARAMS02.ConceptosIETU = ietu
+                    gPARAMS02._2PorcientoSobreNomina = factor
+                End Try
+
+                Assert.Equal(800.0, C.Item("02I").Total)
+                Assert.Equal(0.0, C.Item("DVIG").Total)
+                Assert.Equal(1200.0, C.Item("21").Total)
+                Assert.Equal(500.0, C.Item("45").Exento)
+                Assert.Equal(0.0, C.Item("45").Gravado)
+                Assert.Equal(24.0, C.Item("2%SN").Total, 6)
+                Assert.Equal(1200.0, C.Item("BIETU").Total)
+                Assert.Equal(0.0, C.Item("51").Total)
+                Assert.Equal(0.0, C.Item("51A").Total)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' VALMEVEL's settlement (#70): the proportional aguinaldo runs over the leave year (all of 2023 gives the 15 days,
+    ''' 3000 of them exempt); an indemnity given in months pays 30 days a month, at the daily wage or, for F05, at the
+    ''' rate in Cap3; the vouchers' split sits on 45; and the savings box pays the balance of deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub ValmevelSettlementPaysTheLeaveYearsAguinaldoIndemnityMonthsAndTheSavingsBox()
+        ConTablas(
+            Sub()
+                Dim F As New CLS_VALMEVEL_fin
+                Dim T As New CLS_TRABAJADORc With {.Clave = "9066", .SueldoDiario = 365, .ClaveSucursal = "1", .PrestacionAguinaldo = 15,
+                                                   .FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#}
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2", "30", "")
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""))
+                Assert.Equal(15.0, A.Item("30").Cap1, 6)
+                Assert.Equal(5475.0, A.Item("30").Total, 6)
+                Assert.Equal(3000.0, A.Item("30").Exento)
+
+                T.SueldoDiario = 400
+                For Each clave As String In {"F01", "F05"}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+                    C.Item("32").Cap3 = 400
+                    F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 40})
+                    Assert.Equal(90.0, C.Item("32").Cap1)
+                    Assert.Equal(36000.0, C.Item("32").Total)
+                Next
+                Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("32A PGR3 DVIG DVAC 45 49 EX49 EXEN PGR1 49Y", "32A 45 49 49Y", "")
+                D.Item("DVIG").Total = 15
+                D.Item("45").Capturado = True
+                D.Item("45").Cap1 = 500
+                F.p_45_ValesDespensa_FIN(T, New CLS_PERIODO, D, Nothing, Nothing, Nothing)
+                Assert.Equal(500.0, D.Item("45").Exento)
+                Assert.Equal(0.0, D.Item("45").Gravado)
+                Dim S As New CLS_SALDOS_COLLECTION
+                S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+                F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, D, Nothing, S)
+                Assert.Equal(1500.0, D.Item("49Y").Total)
+            End Sub)
+    End Sub
 End Class
