@@ -193,8 +193,8 @@ Partial Public Class CLS_VELNENEX_CV_fin
                     .Item("20A").Gravado = .Item("20A").Total - .Item("20A").Exento
                 Else
 
-                    ' The anniversary is computed against today's date, not against the
-                    ' termination date.
+                    ' The anniversary is first computed against today's date and then moved to
+                    ' the last one on or before the termination date.
                     Dim mFechaAniversario As Date = fnUltimoAniversario(mFINIQUITO.FechaIngreso)
 
                     'Valido si la fecha de baja es menor a la fecha del ultimo aniversario
@@ -203,6 +203,9 @@ Partial Public Class CLS_VELNENEX_CV_fin
                         ' from the one before it.
                         mFechaAniversario = DateAdd(DateInterval.Year, -1, mFechaAniversario)
                     End If
+                    Do While DateAdd(DateInterval.Year, 1, mFechaAniversario) <= mFINIQUITO.FechaBaja
+                        mFechaAniversario = DateAdd(DateInterval.Year, 1, mFechaAniversario)
+                    Loop
 
                     ' The +1 counts both the anniversary day and the termination day.
                     Dim dias As Integer = DateDiff(DateInterval.Day, mFechaAniversario, mFINIQUITO.FechaBaja) + 1
@@ -276,12 +279,12 @@ Partial Public Class CLS_VELNENEX_CV_fin
                 Dim mTRABA As CLS_TRABAJADORc = mTRABAJADOR
                 Dim mFIN As CLS_FINIQUITO = mFINIQUITO
                 Dim vacSaldos() As DataRow
-                Dim mSaldoVac As Integer = 0
+                Dim mSaldoVac As Double = 0
                 Dim mVacPrestaciones As Integer = 0
                 Dim mVacDuracion As Integer = 0
                 If .Item("20B").Capturado Then
-                    ' The Integer locals round any fractional days captured or read, and Cap2 and
-                    ' Cap3 go back to 0 below.
+                    ' The Integer locals round any fractional benefit or duration read, and Cap2
+                    ' and Cap3 go back to 0 below.
                     mSaldoVac = .Item("20B").Cap1
                 Else
                     If mFIN.PagaVac = "SI" Then
@@ -338,8 +341,8 @@ Partial Public Class CLS_VELNENEX_CV_fin
 
                 Else
                     ' Day and month are both 01, so this parses the same whatever the date order.
-                    ' The year comes from the system clock, not from the termination date.
-                    Dim fecha_calendario As Date = CDate("01/01/" & DateTime.Now.Year().ToString)
+                    ' The year comes from the termination date.
+                    Dim fecha_calendario As Date = CDate("01/01/" & mFINIQUITO.FechaBaja.Year().ToString)
                     Dim fecha_con_base As Date = mFINIQUITO.FechaIngreso
 
                     If fecha_con_base >= fecha_calendario Then
@@ -403,13 +406,12 @@ Partial Public Class CLS_VELNENEX_CV_fin
                 LimiteExento -= mANUALES.Item("EX30").AcumuladoAnual
                 LimiteExento = IIf(LimiteExento <= 0, 0, LimiteExento)
 
-                ' When Total exactly equals a positive limit, none of these branches runs. EX30,
-                ' Exento and Gravado then keep whatever values they already had.
+                ' When Total exactly equals a positive limit, the whole amount is exempt.
                 If .Item("30").Total > LimiteExento And LimiteExento > 0 Then
                     .Item("EX30").Total = LimiteExento
                     .Item("30").Exento = LimiteExento
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < LimiteExento And LimiteExento > 0 Then
+                ElseIf .Item("30").Total <= LimiteExento And LimiteExento > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -725,6 +727,16 @@ Partial Public Class CLS_VELNENEX_CV_fin
                         ' projection covers the whole month to date.
                         Dim DiasAcum As Double = mANUALES.Item("DVIG").AcumuladoMensual + mANUALES.Item("DPEND").AcumuladoMensual + mANUALES.Item("DVAC").AcumuladoMensual
 
+                        ' A captured PGR1 replaces the taxable income. The base below is then
+                        ' computed from it like any other taxable income.
+                        If .Item("PGR1").Cap1 <> 0 Then
+                            .Item("PGR1").Total = .Item("PGR1").Cap1
+                        ElseIf .Item("PGR1").Cap2 <> 0 Then
+                            .Item("PGR1").Total = .Item("PGR1").Cap2
+                        ElseIf .Item("PGR1").Cap3 <> 0 Then
+                            .Item("PGR1").Total = .Item("PGR1").Cap3
+                        End If
+
                         If mPERIODO.IsMesInicio Then
                             If Dias > 0 Then
                                 ' Example: PGR1 of 6000 over 15 days gives 6000 / 15 * 30.4166 ≈
@@ -737,19 +749,6 @@ Partial Public Class CLS_VELNENEX_CV_fin
                             BaseMensual = (.Item("PGR1").Total + mANUALES.Item("PGR1").AcumuladoMensual) / (Dias + DiasAcum) * 30.4166
                         Else
                             BaseMensual = .Item("PGR1").Total + mANUALES.Item("PGR1").AcumuladoMensual
-                        End If
-
-                        ' A captured PGR1 replaces the taxable income. The base is then recomputed
-                        ' from the current period's days only.
-                        If .Item("PGR1").Cap1 <> 0 Then
-                            .Item("PGR1").Total = .Item("PGR1").Cap1
-                            BaseMensual = .Item("PGR1").Total / Dias * 30.4166
-                        ElseIf .Item("PGR1").Cap2 <> 0 Then
-                            .Item("PGR1").Total = .Item("PGR1").Cap2
-                            BaseMensual = .Item("PGR1").Total / Dias * 30.4166
-                        ElseIf .Item("PGR1").Cap3 <> 0 Then
-                            .Item("PGR1").Total = .Item("PGR1").Cap3
-                            BaseMensual = .Item("PGR1").Total / Dias * 30.4166
                         End If
 
                         ' Table 115 is looked up with the same monthly base to get the subsidy.
