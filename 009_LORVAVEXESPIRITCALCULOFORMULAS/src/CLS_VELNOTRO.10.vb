@@ -374,7 +374,7 @@ Partial Public Class CLS_VELNOTRO
                 mConceptoCal = mCONCEPTO.Clave.Trim + ","
                 ' InStr returns a position, and And with the Boolean tests (True is -1) keeps it
                 ' nonzero only when the key is listed and every other test holds.
-                If (InStr(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.Conceptos2pSn, mConceptoCal) And (mCONCEPTO.TipoConcepto.Trim = "P") And (mCONCEPTO.Total <> 0) And (mCONCEPTO.Totaliza = True)) <> 0 Then
+                If (InStr("," + Replace(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.Conceptos2pSn, " ", ""), "," + mConceptoCal) And (mCONCEPTO.TipoConcepto.Trim = "P") And (mCONCEPTO.Total <> 0) And (mCONCEPTO.Totaliza = True)) <> 0 Then
                     ' The rate is multiplied as it stands, not divided by 100, unlike
                     ' FactorSubcidio.
                     mCONCEPTOS("2%SN").Total += (mCONCEPTO.Total * LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02._2PorcientoSobreNomina)
@@ -382,7 +382,7 @@ Partial Public Class CLS_VELNOTRO
                 End If
 
                 'CALCULO DEL IETU
-                If InStr(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) <> 0 Then
+                If InStr("," + Replace(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.ConceptosIETU, " ", "") + ",", "," + mCONCEPTO.Clave.Trim + ",") <> 0 Then
                     mCONCEPTOS("BIETU").Total += (mCONCEPTO.Total)
                 End If
 
