@@ -200,9 +200,8 @@ Partial Public Class CLS_VELNOTRO : Implements I_FORMULARIO
             strFECHA = CStr(Dia) & "/" & CStr(Mes) & "/" & Date.Now.Year.ToString
         End If
 
-        ' The string is built as day/month/year, so parsing relies on the current culture reading
-        ' that order.
-        fechaactual = Convert.ToDateTime(strFECHA)
+        ' The string is built as day/month/year, so it is parsed with that exact format.
+        fechaactual = Date.ParseExact(strFECHA, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' Only a date strictly before today counts; on the anniversary day itself the difference
         ' is 0 and the previous year's date is returned.
@@ -221,7 +220,7 @@ Partial Public Class CLS_VELNOTRO : Implements I_FORMULARIO
                 strFECHA = CStr(Dia) & "/" & CStr(Mes) & "/" & CStr(Date.Now.Year - 1)
             End If
 
-            Return Convert.ToDateTime(strFECHA)
+            Return Date.ParseExact(strFECHA, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
     End Function
 
