@@ -13,8 +13,8 @@ Partial Public Class CLS_VELNOTRO
                                  mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
                                  mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
         ' Any exception shows a message box and ends the calculation for this worker. Concepts
-        ' already written keep their values, the totals are not recomputed, and the caller is not
-        ' told.
+        ' already written keep their values, the totals are not recomputed, and the exception is
+        ' passed on to the caller.
         Try
             If mTRABAJADOR.CalcularNomina = True Then
                 ' Day counts are filled before any earning step. Each absence type is counted
@@ -256,6 +256,7 @@ Partial Public Class CLS_VELNOTRO
             ' The message names the method "ProcesarCalculo", which is how this payroll is told
             ' apart from the bonus and savings fund ones.
             MessageBox.Show("CLS_VELNOTRO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
     '----------------------------------------
@@ -320,6 +321,7 @@ Partial Public Class CLS_VELNOTRO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_VELNOTRO.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
