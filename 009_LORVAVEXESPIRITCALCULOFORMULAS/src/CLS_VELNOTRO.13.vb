@@ -32,8 +32,9 @@ Partial Public Class CLS_VELNOTRO
 
         Catch ex As Exception
             ' An error stops the remaining steps for this worker only. Steps already run keep
-            ' their results, and the caller is not told.
+            ' their results, and the error is passed on to the caller.
             MessageBox.Show("CLS_VELNOTRO.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -82,6 +83,7 @@ Partial Public Class CLS_VELNOTRO
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
 
     End Sub
