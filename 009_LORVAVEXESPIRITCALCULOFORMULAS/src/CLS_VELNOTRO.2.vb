@@ -281,8 +281,9 @@ Partial Public Class CLS_VELNOTRO
 
                         .ClavePeriodo = mTIEMPoEXTRA_H.ClavePeriodo
                         .Semana = mTIEMPoEXTRA_H.Semana
+                        .IsSemanaTrunca = .IsSemanaTrunca Or mTIEMPoEXTRA_H.IsSemanaTrunca
 
-                        mTIEMPoEXTRA_C.Add(mTIEMPoEXTRA_)
+                        If mTIEMPoEXTRA_H.Semana <> Semana Then mTIEMPoEXTRA_C.Add(mTIEMPoEXTRA_)
                     End With
 
                     Semana = mTIEMPoEXTRA_H.Semana
@@ -324,10 +325,9 @@ Partial Public Class CLS_VELNOTRO
                         mTIEMPoEXTRA_H.HorasExtraDobles += IIf(mTIEMPoEXTRA_H.HorasExtraActuales >= nHorasDobles, nHorasDobles, mTIEMPoEXTRA_H.HorasExtraActuales)
                         mTIEMPoEXTRA_H.HorasExtraTriples += IIf(mTIEMPoEXTRA_H.HorasExtraActuales >= nHorasDobles, mTIEMPoEXTRA_H.HorasExtraActuales - nHorasDobles, 0)
 
-                        ' This tests mTIEMPoEXTRA_, the group left over from the first loop,
-                        ' not the current group mTIEMPoEXTRA_H, so one truncated-week flag
-                        ' skips or keeps every group alike.
-                        If mTIEMPoEXTRA_.IsSemanaTrunca Then
+                        ' This tests the current group mTIEMPoEXTRA_H, so each group's own
+                        ' truncated-week flag decides whether it is skipped.
+                        If mTIEMPoEXTRA_H.IsSemanaTrunca Then
                         Else
 
                             vrResultado = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO1, mTIEMPoEXTRA_H.HorasExtraDobles, 0, nExentos, AcumEx, mCONCEPTOS1.Item("10").Exento_UMA)
@@ -427,7 +427,7 @@ Partial Public Class CLS_VELNOTRO
                             vrResultadoDESC = SUB_DESCANSO_(mTRABAJADOR, mPERIODO1, mTIEMPoEXTRA_H.DescansoActuales, 0, nExentos, AcumEx, mCONCEPTOS1.Item("18").Exento_UMA)
                             .Item("18").Cap1 = .Item("18").Cap1 + mTIEMPoEXTRA_H.DescansoActuales
                             .Item("18").Total = .Item("18").Total + vrResultadoDESC(0)
-                            AcumEx = AcumEx + vrResultadoDESC(3)
+                            If mTIEMPoEXTRA_H.DescansoActuales > 0 Then AcumEx = vrResultadoDESC(3)
 
                             IMSS = vrResultadoDESC(1)
 
@@ -446,15 +446,15 @@ Partial Public Class CLS_VELNOTRO
                                 TOPE = IIf(TOPE <= 0, 0, TOPE)
 
                             ' With TOPE still above zero, a descanso amount with no exempt
-                            ' part reaches this branch and sets TOPE to 0, which leaves
-                            ' nothing exempt for 10C in this group.
+                            ' part reaches this branch and leaves TOPE as it is, so the
+                            ' remainder stays available for 10C in this group.
                             ElseIf .Item("18").Total <> 0 And IMSS >= 0 Then
 
                                 .Item("EX18").Total = .Item("EX18").Total + 0
 
                                 .Item("18").Exento = .Item("18").Exento + 0
                                 .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
-                                TOPE = 0
+                                TOPE = IIf(TOPE <= 0, 0, TOPE)
                             End If
 
                             '--------------------- 9 ( FIN )-------------------------------------------
