@@ -120,8 +120,9 @@ Partial Public Class CLS_VELNOTRO
                                 ' and 18, so those must be calculated for this period before
                                 ' this runs.
                                 acum = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
-                                If acum > mMontoExcentoTotal Then
-                                    .Item("10C").Exento = mMontoExcentoTotal - acum
+                                If acum + .Item("10C").Exento > mMontoExcentoTotal Then
+                                    .Item("10C").Exento = Math.Max(0, mMontoExcentoTotal - acum)
+                                    .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                                 End If
 
                             End If
@@ -520,10 +521,9 @@ sigue:
                         i_Vac_Prop = 1
                     End If
 
-                    ' DateDiff by year counts calendar-year changes, not anniversaries. A
-                    ' start in December and a period end the next January give 1, so
-                    ' antiguedad is 2.
-                    antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed anniversaries are counted up to the period end. A start in
+                    ' December and a period end the next January give 0, so antiguedad is 1.
+                    antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     ' Single quotes are doubled so the worker type cannot break the filter
                     ' expression. antiguedad is compared as a quoted string.
                     dtpercepcion = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & antiguedad & "'")
