@@ -137,7 +137,7 @@ Partial Public Class CLS_VELNOTRO
                     Conceptos("21").Gravado = Conceptos("21").Total - Conceptos("21").Exento
                 End If
             Else
-                If miMontoUMAS > Conceptos("21").Total And Conceptos("21").Total > 0 Then
+                If miMontoUMAS > Conceptos("21").Total And Conceptos("21").Total >= 0 Then
                     Conceptos("EX21").Total = Conceptos("21").Total
                     Conceptos("PGR1").Total += (Conceptos("21").Total - miMontoUMAS)
                     Conceptos("21").Exento = Conceptos("21").Total
@@ -250,7 +250,7 @@ Partial Public Class CLS_VELNOTRO
                             Conceptos("21").Gravado = Conceptos("21").Total - Conceptos("21").Exento
                         End If
                     Else
-                        If miMontoUMAS > Conceptos("21").Total And Conceptos("21").Total > 0 Then
+                        If miMontoUMAS > Conceptos("21").Total And Conceptos("21").Total >= 0 Then
                             Conceptos("EX21").Total = Conceptos("21").Total
                             Conceptos("21").Exento = Conceptos("21").Total
                             Conceptos("21").Gravado = Conceptos("21").Total - Conceptos("21").Exento
@@ -317,7 +317,7 @@ Partial Public Class CLS_VELNOTRO
                     Conceptos("21").Gravado = Conceptos("21").Total - Conceptos("21").Exento
                 End If
             Else
-                If miMontoUMAS > Conceptos("21").Total And Conceptos("21").Total > 0 Then
+                If miMontoUMAS > Conceptos("21").Total And Conceptos("21").Total >= 0 Then
                     Conceptos("EX21").Total = Conceptos("21").Total
                     Conceptos("PGR1").Total += (Conceptos("21").Total - miMontoUMAS)
                     Conceptos("21").Exento = Conceptos("21").Total
