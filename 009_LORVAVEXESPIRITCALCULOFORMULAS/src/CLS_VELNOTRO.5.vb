@@ -115,6 +115,8 @@ Partial Public Class CLS_VELNOTRO
 			With mCONCEPTOS
 				'**** Determina el Importe Exento ****'
 				Dim mEXENTO As Double = CDbl(IIf(.Item("30").Exento_UMA, MOD_GLOBAL.gPARAMS02.UMA_Diario, MOD_GLOBAL.gPARAMS02.SalarioMinimoDf)) * 30
+				mEXENTO = mEXENTO - mANUALES.Item("EX30").AcumuladoAnual
+				mEXENTO = IIf(mEXENTO < 0, 0, mEXENTO)
 
 				Dim mDIASMES As Integer = DateTime.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
 
@@ -142,10 +144,10 @@ Partial Public Class CLS_VELNOTRO
 						mBONO = 1
 					End If
 
-					' DateDiff by year counts calendar-year boundaries crossed, not full years
-					' worked, and the + 1 makes the first year 1; joining in December with a
-					' period ending the next January gives 1 + 1 = 2.
-					Dim mANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+					' Full years worked, counted up to the hiring anniversary, plus 1 so the
+					' first year is 1; joining in December with a period ending the next
+					' January gives 0 + 1 = 1.
+					Dim mANTIGUEDAD As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 					Dim mTIPOSDE As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIGUEDAD & "'")
 					Dim mDIASXANTI As Double
 					If mTIPOSDE.Length > 0 Then
