@@ -272,9 +272,10 @@ Partial Public Class CLS_VELNOTRO : Implements I_FORMULARIO
                             mPercepcionGravable = IIf(DiasOperacion > 0, mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total, 0)
                         Else
                             ' Before month end the summed income is turned into a monthly figure:
-                            ' divided by DiasOperacion and multiplied by DiasProyecta. Example:
+                            ' divided by the month's days so far (mAcumDiasOperacion plus
+                            ' DiasOperacion) and multiplied by DiasProyecta. Example:
                             ' 6000 over 15 days with DiasProyecta 30.4 gives 12160.
-                            mPercepcionGravable = IIf(DiasOperacion > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / DiasOperacion * mDIASPAGO, 0)
+                            mPercepcionGravable = IIf(DiasOperacion > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / (DiasOperacion + mAcumDiasOperacion) * mDIASPAGO, 0)
                         End If
 
                         ' A captured PGR1 (first nonzero of Cap1, Cap2, Cap3) replaces the base
