@@ -133,9 +133,9 @@ Partial Public Class CLS_VELNOTRO
                 ' A non-zero Cap1 sets the total directly.
                 If .Item("51E").Cap1 <> 0 Then
                     .Item("51E").Total = .Item("51E").Cap1
-                ElseIf mCONCEPTOS("56C").Cap2 <> 0 Then
+                ElseIf .Item("51E").Cap2 <> 0 Then
                     .Item("51E").Total = .Item("51E").Cap2
-                ElseIf mCONCEPTOS("56C").Cap3 <> 0 Then
+                ElseIf .Item("51E").Cap3 <> 0 Then
                     .Item("51E").Total = .Item("51E").Cap3
                 End If
             End With
