@@ -337,7 +337,7 @@ Partial Public Class CLS_VELNOTRO
 
                                 dtCantidad = gdtFALTAS.Select(strFiltro)
 
-                                intCantidad = 0
+                                intCantidad = dtCantidad.Length
 
                                 If mTRABAJADOR.ClaveTipoNomina.Trim = "1" And intCantidad > 6 Then
                                     intCantidad = 6
