@@ -424,8 +424,8 @@ Partial Public Class CLS_VELNOTRO : Implements I_FORMULARIO
     End Function
 
     ''' <summary>
-    ''' Permit with pay. The captured Cap1 path deducts. The uncaptured path computes from DIASC
-    ''' with a positive sign, so it adds pay.
+    ''' Permit with pay. Both paths pay the days with a positive sign, as c_DVIG_DiasTrabajados
+    ''' leaves the DIASC days out of the days in force.
     ''' </summary>
     Public Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
@@ -433,7 +433,7 @@ Partial Public Class CLS_VELNOTRO : Implements I_FORMULARIO
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
