@@ -324,10 +324,9 @@ Public Class CLS_VELNOTRO_fin
                     Dim DiasVac As Double = 0
 
                     AntigTotal = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                    ' Assigning the quotient to an Integer rounds to nearest, with halves to even,
-                    ' before the truncate runs. For example, 548 days give 2 years. Results of
-                    ' zero or less become 1.
-                    AntigTotal = AntigTotal / 365
+                    ' Integer division drops the fraction of a year before the truncate runs.
+                    ' For example, 548 days give 1 year. Results of zero or less become 1.
+                    AntigTotal = AntigTotal \ 365
                     AntigTotal = Convert.ToInt32(Decimal.Truncate(AntigTotal))
 
                     If AntigTotal <= 0 Then
@@ -468,9 +467,8 @@ Public Class CLS_VELNOTRO_fin
 
                     If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
                         ' Day and month are both 1, so the string parses to the same date whether
-                        ' the culture reads day or month first. The year comes from the current
-                        ' clock, not from FechaBaja.
-                        FechaInicio = "01/01/" & DateTime.Now.Year.ToString
+                        ' the culture reads day or month first. The year comes from FechaBaja.
+                        FechaInicio = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
 
                         'Dias de aguinaldo
                         If mFINIQUITO.FechaIngreso >= FechaInicio Then
@@ -518,7 +516,7 @@ Public Class CLS_VELNOTRO_fin
                         Dim DiasAgui As Integer = 0
 
                         AntigTotal = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                        AntigTotal = AntigTotal / 365
+                        AntigTotal = AntigTotal \ 365
                         AntigTotal = Convert.ToInt32(Decimal.Truncate(AntigTotal))
 
                         If AntigTotal <= 0 Then
@@ -611,8 +609,8 @@ Public Class CLS_VELNOTRO_fin
                             Ind.Total = mFINIQUITO.AntiguedadMonto
 
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            Ind.Cap1 = (mFINIQUITO.AntiguedadMeses * 30)
-                            Ind.Total = ((mFINIQUITO.AntiguedadMeses * 30) * Ind.Cap3)
+                            Ind.Cap1 = (mFINIQUITO.IndemnizacionMeses * 30)
+                            Ind.Total = ((mFINIQUITO.IndemnizacionMeses * 30) * Ind.Cap3)
 
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             Ind.Cap1 = mFINIQUITO.IndeminizacionDias
@@ -632,8 +630,8 @@ Public Class CLS_VELNOTRO_fin
                                 Ind.Total = mFINIQUITO.AntiguedadMonto
 
                             ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                                Ind.Cap1 = ((mFINIQUITO.AntiguedadMeses * 30))
-                                Ind.Total = ((mFINIQUITO.AntiguedadMeses * 30))
+                                Ind.Cap1 = ((mFINIQUITO.IndemnizacionMeses * 30))
+                                Ind.Total = ((mFINIQUITO.IndemnizacionMeses * 30))
                                 Ind.Total *= mTRABAJADOR.SueldoDiario
 
                             ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
@@ -1060,7 +1058,7 @@ Public Class CLS_VELNOTRO_fin
                 'Obtener monto de Vales si no esta capturado
                 If .Item("45").Capturado = True Then
                     Monto = .Item("45").Cap1
-                    Monto = .Item("45").Cap2
+                    If .Item("45").Cap2 <> 0 Then Monto = .Item("45").Cap2
                 Else
                     Dim fac As Double
                     'Valor de un factor distinto de 1
@@ -1187,7 +1185,7 @@ Public Class CLS_VELNOTRO_fin
                         .Total = 0
                     End If
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -1889,7 +1887,9 @@ Public Class CLS_VELNOTRO_fin
                         If mTRABAJADOR.FechaUltimoMov >= FechaI And mTRABAJADOR.FechaUltimoMov <= FechaF Then
                             FechaI = mTRABAJADOR.FechaUltimoMov
                         End If
-                        filtro = "(cve146='" + mTRABAJADOR.Clave.Trim + "')"
+                        filtro = "(cve146='" + mTRABAJADOR.Clave.Trim + "') and (fha194>='" &
+                            Format(FechaI, "dd/MM/yyyy") + "' and fha194<='" &
+                            Format(FechaF, "dd/MM/yyyy") + "')"
                         NoDias = gdtFALTAS.Select(filtro).Length
                         ' Payroll type key 1 is capped at 6 days.
                         If mTRABAJADOR.ClaveTipoNomina.Trim = "1" And NoDias > 6 Then
