@@ -300,6 +300,7 @@ Partial Public Class CLS_WELDETEC
                 ' accumulated this year. Example: a reference of 100 gives 1500, and with 600
                 ' accumulated, 900 remains.
                 mExentoPrimaVacacional -= mCONCEPTOSANUALES.Item("EX21").AcumuladoAnual
+                If mExentoPrimaVacacional < 0 Then mExentoPrimaVacacional = 0
 
                 If .Item("21").Capturado Then
 
