@@ -121,7 +121,7 @@ Partial Public Class CLS_WELDETEC : Implements I_FORMULARIO
                             mTempConc.Item("56").Total = (mV * (mDV + mTempConc.Item("DPEND").Total + mTempConc.Item("DVAC").Total + mTempConc.Item("DPXP").Total))
                         Else
                             Dim mSalMin As Double = IIf(mTempConc.Item("56").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
-                            mTempConc.Item("56").Total = (mFactor * mTempTrab.ValorCredito * 2 / mPERIODO.Dias_Bim * (mDV + mTempConc.Item("DPEND").Total + mTempConc.Item("DVAC").Total + mTempConc.Item("DPXP").Total))
+                            mTempConc.Item("56").Total = (mSalMin * mTempTrab.ValorCredito * 2 / mPERIODO.Dias_Bim * (mDV + mTempConc.Item("DPEND").Total + mTempConc.Item("DVAC").Total + mTempConc.Item("DPXP").Total))
                         End If
                     Else
                         ' The fallback credit type charges only in the period where
