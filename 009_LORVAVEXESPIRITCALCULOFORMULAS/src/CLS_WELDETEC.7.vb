@@ -317,9 +317,9 @@ Partial Public Class CLS_WELDETEC
             Dim rw() As System.Data.DataRow
             Dim fPROVAGUI As Double
 
-            ' DateDiff by year counts calendar-year boundaries, not full years. A hire in December
-            ' and a period ending the next January give 1 + 1 = 2.
-            Dim iANTIG As Integer = (DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            ' Seniority counts completed years up to the period end, plus 1. A hire in December
+            ' and a period ending the next January give 0 + 1 = 1.
+            Dim iANTIG As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             'Dias de aguinaldo del trabajador
             rw = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & iANTIG & "'")
@@ -360,7 +360,7 @@ Partial Public Class CLS_WELDETEC
             iDAGUI = rw.Length
 
             'CALCULO DE AGUINALDO
-            Dim iANTIG As Integer = (DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            Dim iANTIG As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             'Dias de aguinaldo del trabajador
             rw = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & iANTIG & "'")
             If rw.Length > 0 Then
@@ -385,7 +385,7 @@ Partial Public Class CLS_WELDETEC
             Dim fPROVVAC As Double
 
             'CALCULO DE VACACIONES
-            Dim iANTIG As Integer = (DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            Dim iANTIG As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             rw = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & iANTIG & "'")
             If rw.Length > 0 Then
@@ -413,7 +413,7 @@ Partial Public Class CLS_WELDETEC
             Dim fPROVVAC As Double
 
             'CALCULO DE VACACIONES
-            Dim iANTIG As Integer = (DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            Dim iANTIG As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             rw = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & iANTIG & "'")
             If rw.Length > 0 Then
@@ -553,27 +553,30 @@ Partial Public Class CLS_WELDETEC
                         Dim CONN As New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
                         Dim CMD As New SqlClient.SqlCommand
                         Dim dt As New DataTable
-                        CONN.Open()
-
-                        With CMD
-                            .Connection = CONN
-                            .CommandTimeout = 180
-                            .CommandType = CommandType.Text
-                            .CommandText = sSQL
-                            .Parameters.AddWithValue("@clave", mTRABAJADOR.Clave.Trim)
-                        End With
                         Dim da As New SqlClient.SqlDataAdapter(CMD)
-                        da.Fill(dt)
-                        If dt.Rows.Count = 1 Then
-                            oCONCEPTOS.Item("TOTA").Total = oCONCEPTOS.Item("PERC").Total - oCONCEPTOS.Item("DEDU").Total
-                        Else
-                            oCONCEPTOS.Item("CHEQ").Total = oCONCEPTOS.Item("PERC").Total - oCONCEPTOS.Item("DEDU").Total
-                        End If
-                        CONN.Close()
-                        CMD.Dispose()
-                        dt.Dispose()
-                        da.Dispose()
-                        CONN.Dispose()
+                        Try
+                            CONN.Open()
+
+                            With CMD
+                                .Connection = CONN
+                                .CommandTimeout = 180
+                                .CommandType = CommandType.Text
+                                .CommandText = sSQL
+                                .Parameters.AddWithValue("@clave", mTRABAJADOR.Clave.Trim)
+                            End With
+                            da.Fill(dt)
+                            If dt.Rows.Count = 1 Then
+                                oCONCEPTOS.Item("TOTA").Total = oCONCEPTOS.Item("PERC").Total - oCONCEPTOS.Item("DEDU").Total
+                            Else
+                                oCONCEPTOS.Item("CHEQ").Total = oCONCEPTOS.Item("PERC").Total - oCONCEPTOS.Item("DEDU").Total
+                            End If
+                        Finally
+                            CONN.Close()
+                            CMD.Dispose()
+                            dt.Dispose()
+                            da.Dispose()
+                            CONN.Dispose()
+                        End Try
                     Else
                         oCONCEPTOS.Item("CHEQ").Total = oCONCEPTOS.Item("PERC").Total - oCONCEPTOS.Item("DEDU").Total
                     End If 'End IsPTU
