@@ -143,11 +143,11 @@ Partial Public Class CLS_WELDETEC
                 For Each oCONCEPTO In mCONCEPTOS
                     With oCONCEPTO
                         varCONCEPTO = .Clave.Trim & ","
-                        ' A key counts only when Conceptos2pSn contains it followed by a comma, so
-                        ' the list must be comma-terminated. Only perceptions ("P") with a
+                        ' A key counts only as a whole entry of Conceptos2pSn followed by a comma,
+                        ' so the list must be comma-terminated. Only perceptions ("P") with a
                         ' non-zero total and Totaliza set contribute. The parameter is multiplied
                         ' directly, so it must be a fraction: a total of 1000 × 0.02 adds 20.
-                        If InStr(gPARAMS02.Conceptos2pSn, varCONCEPTO) And .TipoConcepto.Trim = "P" And .Total <> 0 And .Totaliza = True Then
+                        If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & varCONCEPTO) And .TipoConcepto.Trim = "P" And .Total <> 0 And .Totaliza = True Then
                             mCONCEPTOS.Item("2%SN").Total += (.Total * gPARAMS02._2PorcientoSobreNomina)
 
                         End If
@@ -170,10 +170,11 @@ Partial Public Class CLS_WELDETEC
                 .Item("DINCAP").Total = mTRABAJADOR.DiasIncapacidad
                 .Item("DVAC").Total = mTRABAJADOR.DiasVacaciones
                 .Item("DAUS").Total = mTRABAJADOR.DiasAusentismo
-                ' Card and cheque workers get CHEQ zeroed. Any other payment type gets TOTA
+                ' Card and cheque workers get CHEQ and TARJ zeroed. Any other payment type gets TOTA
                 ' zeroed.
                 If UCase(mTRABAJADOR.TipoPago.Trim) = "TARJETA" Or UCase(mTRABAJADOR.TipoPago.Trim) = "CHEQUE" Then
                     .Item("CHEQ").Total = 0
+                    .Item("TARJ").Total = 0
                 Else
                     .Item("TOTA").Total = 0 ' ES 100 % INCAPACITADO
                 End If
@@ -208,9 +209,12 @@ Partial Public Class CLS_WELDETEC
                 If .Item("01A").Cap1 <> 0 Or .Item("01A").Cap2 <> 0 Or .Item("01A").Cap3 <> 0 Then
 
                     If .Item("01A").Cap1 <> 0 Then
-                        ' Cap1 is a foreign amount converted with TipoCambio: 100 × 20 gives 2000,
-                        ' and the half is 1000. Cap3 is taken as already converted.
+                        ' Cap1 (or Cap2) is a foreign amount converted with TipoCambio: 100 × 20
+                        ' gives 2000, and the half is 1000. Cap3 is taken as already converted.
                         .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                        varMITAD = .Item("01A").Total / 2
+                    ElseIf .Item("01A").Cap2 <> 0 Then
+                        .Item("01A").Total = .Item("01A").Cap2 * gPARAMS02.TipoCambio
                         varMITAD = .Item("01A").Total / 2
                     ElseIf .Item("01A").Cap3 <> 0 Then
                         .Item("01A").Total = .Item("01A").Cap3
@@ -392,7 +396,7 @@ Partial Public Class CLS_WELDETEC
 #End Region
 
     Function Get_No_Primas_(ByVal clave_trabajador As String)
-        Dim cnn_sist As SqlClient.SqlConnection
+        Dim cnn_sist As SqlClient.SqlConnection = Nothing
         Dim CMD_sist As SqlClient.SqlCommand
         Dim dt_prima As New DataTable
         Dim no_prima As Double
@@ -422,6 +426,8 @@ Partial Public Class CLS_WELDETEC
 
         Catch ex As Exception
             MessageBox.Show("Get_No_Primas_: " & ex.Message)
+        Finally
+            If cnn_sist IsNot Nothing Then cnn_sist.Dispose()
         End Try
 
     End Function
