@@ -231,13 +231,25 @@ Partial Public Class CLS_WELDETEC
             Dim HEXTRAS As CLS_TIEMPoEXTRA
             With mCONCEPTOS
                 ' These values restart from zero because the loop adds with +=. Without this, a
-                ' second run would double them. Exento and Gravado of 10, 17 and 18, and the 17
-                ' and 18 totals, are not reset here.
+                ' second run would double them. Captured triple hours of concept 11 are set
+                ' aside first and paid once, in the first week.
                 .Item("10").Cap1 = 0
                 .Item("10").Total = 0
+                .Item("10").Exento = 0
+                .Item("10").Gravado = 0
                 .Item("EX10").Total = 0
+                Dim TRIPLES_CAPTURADAS As Double = IIf(.Item("11").Capturado = True, .Item("11").Cap1, 0)
                 .Item("11").Cap1 = 0
                 .Item("11").Total = 0
+                .Item("11").Gravado = 0
+                .Item("17").Total = 0
+                .Item("17").Exento = 0
+                .Item("17").Gravado = 0
+                .Item("EX17").Total = 0
+                .Item("18").Total = 0
+                .Item("18").Exento = 0
+                .Item("18").Gravado = 0
+                .Item("EX18").Total = 0
                 .Item("BIMS").Total = 0
                 HEXTRAS = New CLS_TIEMPoEXTRA
                 For Each CAP1 As CLS_TIEMPoEXTRA In mCONCEPTOSHrs
@@ -260,7 +272,7 @@ Partial Public Class CLS_WELDETEC
                     CAP1 = Nothing
                     Dim WELDETECHE_DOBLES As Double = 0
                     Dim HE_DOBLES() As Double
-                    Dim FESTIVO_WELDETEC() As Double
+                    Dim FESTIVO_WELDETEC(3) As Double
                     Dim PRIMERAS_DOBLES As Double = 0
                     Dim WELDETEC_EXEN As Double = 0
                     ' In each record the first 9 actual overtime hours are paid double and only
@@ -292,10 +304,11 @@ Partial Public Class CLS_WELDETEC
                             WELDETECHE_DOBLES = HEXTRAS.HorasExtraActuales - LIMITE_H_EXTRAS
                             '-----------TRIPLES ---------
 
-                            If .Item("11").Cap1 <> 0 And .Item("11").Capturado = True Then
+                            If TRIPLES_CAPTURADAS <> 0 Then
                                 ' Captured triple hours take the place of the computed excess over
-                                ' 9.
-                                WELDETECHE_DOBLES = .Item("11").Cap1
+                                ' 9, once.
+                                WELDETECHE_DOBLES = TRIPLES_CAPTURADAS
+                                TRIPLES_CAPTURADAS = 0
                             End If
                             HE_TRIPLES = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, WELDETECHE_DOBLES)
 
@@ -316,8 +329,9 @@ Partial Public Class CLS_WELDETEC
 
                             ' Within the 9-hour limit, triple hours are paid only when they are
                             ' captured.
-                            If .Item("11").Cap1 <> 0 And .Item("11").Capturado = True Then
-                                WELDETECHE_DOBLES = .Item("11").Cap1
+                            If TRIPLES_CAPTURADAS <> 0 Then
+                                WELDETECHE_DOBLES = TRIPLES_CAPTURADAS
+                                TRIPLES_CAPTURADAS = 0
                                 HE_TRIPLES = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, WELDETECHE_DOBLES)
 
                                 .Item("11").Cap1 += WELDETECHE_DOBLES
@@ -339,7 +353,7 @@ Partial Public Class CLS_WELDETEC
                             .Item("17").Total = .Item("17").Cap2
                             .Item("EX17").Total += FESTIVO_WELDETEC(1)
                             .Item("17").Exento += FESTIVO_WELDETEC(1)
-                            .Item("17").Gravado += (.Item("17").Total - .Item("17").Exento)
+                            .Item("17").Gravado = (.Item("17").Total - .Item("17").Exento)
                         Else
                             WELDETECHE_DOBLES = HEXTRAS.FestivoActual
                             FESTIVO_WELDETEC = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, WELDETECHE_DOBLES, HE_DOBLES(1), RANGO_EXEPTO, mCONCEPTOS.Item("17").Exento_UMA)
@@ -374,6 +388,8 @@ Partial Public Class CLS_WELDETEC
                             .Item("EX10").Total += HE_DOBLES(1)
                             WELDETECHE_DOBLES = (HEXTRAS.HorasExtraAnteriores - LIMITE_H_EXTRAS)
                             HE_TRIPLES = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, WELDETECHE_DOBLES)
+                            .Item("11").Cap1 += WELDETECHE_DOBLES
+                            .Item("11").Total += HE_TRIPLES(0)
                             WELDETEC_EXEN = HE_TRIPLES(0)
                             WELDETEC_EXEN = HE_TRIPLES(1)
                             WELDETEC_EXEN = HE_TRIPLES(2)
