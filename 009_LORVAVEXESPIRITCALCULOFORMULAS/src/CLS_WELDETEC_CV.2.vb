@@ -422,13 +422,13 @@ Partial Public Class CLS_WELDETEC_CV
                             mCONCEPTOS.Item("41").Exento = 0
                             mCONCEPTOS.Item("41").Gravado = mCONCEPTOS.Item("41").Total - mCONCEPTOS.Item("41").Exento
                         ElseIf mCONCEPTOS.Item("41").Cap2 <> 0 Then
-                            mCONCEPTOS.Item("41").Total = mCONCEPTOS.Item("41").Cap1
+                            mCONCEPTOS.Item("41").Total = mCONCEPTOS.Item("41").Cap2
                             mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("41").Total
                             mCONCEPTOS.Item("PERC").Total += mCONCEPTOS.Item("41").Total
                             mCONCEPTOS.Item("41").Exento = 0
                             mCONCEPTOS.Item("41").Gravado = mCONCEPTOS.Item("41").Total - mCONCEPTOS.Item("41").Exento
                         ElseIf mCONCEPTOS.Item("41").Cap3 <> 0 Then
-                            mCONCEPTOS.Item("41").Total = mCONCEPTOS.Item("41").Cap1
+                            mCONCEPTOS.Item("41").Total = mCONCEPTOS.Item("41").Cap3
                             mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("41").Total
                             mCONCEPTOS.Item("PERC").Total += mCONCEPTOS.Item("41").Total
                             mCONCEPTOS.Item("41").Exento = 0
