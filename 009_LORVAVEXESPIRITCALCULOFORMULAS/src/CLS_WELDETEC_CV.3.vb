@@ -501,13 +501,13 @@ ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
                     ' outside month start. PSGR is not added on this path.
                     If .Item("PGR1").Cap1 <> Nothing Then
                         .Item("PGR1").Total = .Item("PGR1").Cap1
-                        mSalarios = .Item("PGR1").Total / mDiasReales * 30.4166
+                        mSalarios = IIf(mDiasReales > 0, .Item("PGR1").Total / mDiasReales * 30.4166, 0)
                     ElseIf .Item("PGR1").Cap2 <> Nothing Then
                         .Item("PGR1").Total = .Item("PGR1").Cap2
-                        mSalarios = .Item("PGR1").Total / mDiasReales * 30.4166
+                        mSalarios = IIf(mDiasReales > 0, .Item("PGR1").Total / mDiasReales * 30.4166, 0)
                     ElseIf .Item("PGR1").Cap3 <> Nothing Then
                         .Item("PGR1").Total = .Item("PGR1").Cap3
-                        mSalarios = .Item("PGR1").Total / mDiasReales * 30.4166
+                        mSalarios = IIf(mDiasReales > 0, .Item("PGR1").Total / mDiasReales * 30.4166, 0)
                     End If
 
                     Dim InfoTablaMensual As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mSalarios)
