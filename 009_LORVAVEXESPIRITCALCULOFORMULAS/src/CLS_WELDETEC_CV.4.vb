@@ -116,7 +116,9 @@ Partial Public Class CLS_WELDETEC_CV
                 DIAS_ = System.DateTime.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
                 SUELDO = mTRABAJADOR.SueldoDiario * DIAS_
                 ISPT.CalculoReglamento113_(SUELDO)
-                PORCENTAJE = ISPT.ISPT / SUELDO
+                If SUELDO <> 0 Then
+                    PORCENTAJE = ISPT.ISPT / SUELDO
+                End If
                 '-----------------------------
                 IMPUESTO = .Item("PGR3").Total * PORCENTAJE
                 .Item("51C").Total = IMPUESTO
