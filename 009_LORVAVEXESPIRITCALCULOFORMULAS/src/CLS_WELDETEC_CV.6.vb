@@ -404,6 +404,7 @@ Partial Public Class CLS_WELDETEC_CV
 
         Catch ex As Exception
             MessageBox.Show("d_REDO_REDONDEO_ : " & ex.Message)
+            Throw
         End Try
 
     End Function
@@ -479,6 +480,7 @@ Partial Public Class CLS_WELDETEC_CV
 
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
+            Throw
         End Try
     End Function
     Public Function c_DVAC_DIAS_VACACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
