@@ -236,11 +236,10 @@ Partial Public Class CLS_WELDETEC_CV
         Dim dblImporte As Double
         Try
             oConceptos = mCONCEPTOS
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed
-            ' anniversaries. Someone hired in December whose period ends the next January gets a
-            ' difference of 1, so seniority 2. The table lookup is an exact match on this value.
+            ' Completed years count, so someone hired in December whose period ends the next
+            ' January gets seniority 0 + 1 = 1. The table lookup is an exact match on this value.
             ' No matching row leaves the amount at 0.
-            Dim intAntiguedad As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            Dim intAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             drFilas = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & CStr(intAntiguedad) & "'")
             If drFilas.Length > 0 Then
                 ' Worked example: 15 bonus days, 15 paid days, daily wage 300 gives 15 / 365 × 15
@@ -389,7 +388,7 @@ Partial Public Class CLS_WELDETEC_CV
                                         mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Dim oConceptos As CLS_COLLECTION_CONCEPTOS
         Dim strSQL As String
-        Dim cnn As SqlConnection
+        Dim cnn As SqlConnection = Nothing
         Dim cmd As SqlCommand
         Dim dt As New DataTable
         Try
@@ -439,6 +438,8 @@ Partial Public Class CLS_WELDETEC_CV
             End If
         Catch ex As Exception
             MessageBox.Show("c_CHEQ_NOMINA_ELECTRONICA_ : " & ex.Message)
+        Finally
+            If cnn IsNot Nothing Then cnn.Dispose()
         End Try
     End Function
     Public Function c_CHEQ1_MONEDA_EXTRANJERA_(mTRABAJADOR As CLS_TRABAJADORc,
