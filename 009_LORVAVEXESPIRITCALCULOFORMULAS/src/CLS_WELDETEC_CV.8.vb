@@ -127,10 +127,10 @@ Partial Public Class CLS_WELDETEC_CV
 
             For Each concepto In mCONCEPTOS
                 With concepto
-                    ' The trailing comma matches entries in the comma-separated list, so a key
-                    ' such as 1 does not match an entry 12.
+                    ' The commas around the key match whole entries in the comma-separated list,
+                    ' so a key such as 1 does not match an entry 11 or 21.
                     IDConcepto = .Clave.Trim & ","
-                    If InStr(gPARAMS02.Conceptos2pSn, IDConcepto) And .TipoConcepto.Trim = "P" And .Total <> 0 And .Totaliza Then
+                    If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & IDConcepto) And .TipoConcepto.Trim = "P" And .Total <> 0 And .Totaliza Then
                         ' The parameter is used as a multiplier, so a total of 1000 with a
                         ' factor of 0.02 adds 20.
                         mCONCEPTOS.Item("2%SN").Total = mCONCEPTOS.Item("2%SN").Total + (.Total * gPARAMS02._2PorcientoSobreNomina)
@@ -342,7 +342,7 @@ Partial Public Class CLS_WELDETEC_CV
     End Sub
 
     Public Function Get_No_Primas_(ByVal clave_trabajador As String)
-        Dim conn As SqlConnection
+        Dim conn As SqlConnection = Nothing
         Dim cmd As SqlCommand
         Dim dtPrimas As New DataTable
         Dim dblNoPrimas As Double
@@ -366,6 +366,10 @@ Partial Public Class CLS_WELDETEC_CV
             Get_No_Primas_ = dblNoPrimas
         Catch Error1 As Exception
             MessageBox.Show("Get_No_Primas_: " & Error1.Message)
+        Finally
+            If conn IsNot Nothing Then
+                conn.Dispose()
+            End If
         End Try
     End Function
 
