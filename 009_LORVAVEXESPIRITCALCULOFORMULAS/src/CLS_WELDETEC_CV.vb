@@ -329,9 +329,14 @@ SIGUIENTE:
                 Dim EXENTO_21 As Double = IIf(.Item("21").Exento_UMA = True, gPARAMS02.UMA_Diario * 15, gPARAMS02.SalarioMinimoDf * 15)
                 ' This subtracts the year-to-date exempt amount from the yearly limit of 15 days
                 ' of UMA or minimum wage. For example, 15 × 100 = 1,500 minus 1,000 already used
-                ' leaves 500. mCONCEPTOSANUALES is read here before any branch, so Nothing ends in
-                ' the message box.
-                EXENTO_21 -= mCONCEPTOSANUALES.Item("EX21").AcumuladoAnual
+                ' leaves 500. When mCONCEPTOSANUALES is Nothing the whole limit is kept, and a
+                ' used amount above the limit leaves 0.
+                If mCONCEPTOSANUALES IsNot Nothing Then
+                    EXENTO_21 -= mCONCEPTOSANUALES.Item("EX21").AcumuladoAnual
+                End If
+                If EXENTO_21 < 0 Then
+                    EXENTO_21 = 0
+                End If
                 ' In the captured branch only Cap2 counts, and nothing is added to EXEN here.
                 ' Unless TipoPrimaVacacional is "P" or "A", the not-captured case leaves concept
                 ' 21 as it was.
@@ -429,13 +434,13 @@ SIGUIENTE:
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If EXENTO_21 > .Item("21").Total And .Item("21").Total > 0 Then
-                        .Item("EX21").Total = EXENTO_21
-                        .Item("21").Exento = EXENTO_21
-                        .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
-                    Else
+                    If EXENTO_21 > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("21").Exento = .Item("21").Total
+                        .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
+                    Else
+                        .Item("EX21").Total = EXENTO_21
+                        .Item("21").Exento = EXENTO_21
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 End If
@@ -549,13 +554,13 @@ SIGUIENTE:
 
                     Else
 
-                        If EXENTO_21 > .Item("21").Total And .Item("21").Total > 0 Then
-                            .Item("EX21").Total = EXENTO_21
-                            .Item("21").Exento = EXENTO_21
-                            .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
-                        Else
+                        If EXENTO_21 > .Item("21").Total Then
                             .Item("EX21").Total = .Item("21").Total
                             .Item("21").Exento = .Item("21").Total
+                            .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
+                        Else
+                            .Item("EX21").Total = EXENTO_21
+                            .Item("21").Exento = EXENTO_21
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
                     End If
