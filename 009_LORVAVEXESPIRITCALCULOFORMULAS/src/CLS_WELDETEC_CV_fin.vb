@@ -138,9 +138,9 @@ Public Class CLS_WELDETEC_CV_fin
                             .Item("18").Exento = (.Item("18").Total / 2)
                             .Item("18").Gravado = (.Item("18").Total - .Item("18").Exento)
                         Else
-                            .Item("EX18").Total = Importe - .Item("EX10").Total - .Item("EX17").Total
+                            .Item("EX18").Total = Math.Max(0, Importe - .Item("EX10").Total - .Item("EX17").Total)
                             .Item("PGR1").Total += (.Item("18").Total - .Item("EX18").Total)
-                            .Item("18").Exento = (Importe - .Item("EX10").Total - .Item("EX17").Total)
+                            .Item("18").Exento = .Item("EX18").Total
                             .Item("18").Gravado = (.Item("18").Total - .Item("18").Exento)
                         End If
                         ' The remainder can go negative once 10 and 17 have used the cap, so EX18
@@ -194,20 +194,20 @@ Public Class CLS_WELDETEC_CV_fin
                         End If
                     ElseIf .Item("19").Cap1 <> 0 Then
 
-                        ' InStr does a substring search, so each exclusion list matches any code
-                        ' that appears inside the list text. An excluded worker gets Capturado set
-                        ' to False and Total left as it was.
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, mTRABAJADOR.TipoTrabajador.Trim) <> 0 Then
+                        ' Each exclusion list matches a whole code between commas, as in
+                        ' p_19_PRIMA_DOMINICAL_. An excluded worker gets Capturado set to False and
+                        ' Total left as it was.
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & mTRABAJADOR.TipoTrabajador.Trim & ",") <> 0 Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
 
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, mTRABAJADOR.ClaveDepartamento.Trim) <> 0 Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
 
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, mTRABAJADOR.ClavePuesto.Trim) <> 0 Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
@@ -302,7 +302,7 @@ Public Class CLS_WELDETEC_CV_fin
         Try
             With mCONCEPTOS
                 Dim dRows() As DataRow
-                Dim SaldoVacaciones As Integer = 0
+                Dim SaldoVacaciones As Double = 0
                 Dim Prestacion As Integer = 0
                 Dim Duracion As Integer = 0
                 If .Item("20B").Capturado Then
@@ -311,7 +311,7 @@ Public Class CLS_WELDETEC_CV_fin
                     If mFINIQUITO.PagaVac = "SI" Then
                         dRows = gdtVACACIONESSALDOS.Select("CLAVE_TRABAJADOR = '" & mFINIQUITO.ClaveTrabajador & "'")
                         If dRows.Length > 0 Then
-                            SaldoVacaciones = CInt(dRows(0)("SALDO"))
+                            SaldoVacaciones = CDbl(dRows(0)("SALDO"))
                             Prestacion = CInt(dRows(0)("PRESTACION"))
                             Duracion = CInt(dRows(0)("DURACION"))
                             .Item("20B").Cap1 = SaldoVacaciones
@@ -337,7 +337,7 @@ Public Class CLS_WELDETEC_CV_fin
     End Function
 
     ''' <summary>
-    ''' Proportional year-end bonus. Days run from 1 January of the current calendar year, or from
+    ''' Proportional year-end bonus. Days run from 1 January of the leaving date's year, or from
     ''' the hire date if later, to the leaving date, less absences and incapacities.
     ''' </summary>
     Public Overloads Function p_30_AGUINALDO_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As CLS_FINIQUITO)
@@ -356,8 +356,8 @@ Public Class CLS_WELDETEC_CV_fin
                         .Item("30").Total = 0
                     End If
                 Else
-                    ' The year comes from the system clock, not from the leaving date.
-                    FechaInicio = CDate("01/01/" & Date.Now.Year.ToString)
+                    ' The year comes from the leaving date.
+                    FechaInicio = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                     If mFINIQUITO.FechaIngreso >= FechaInicio Then
                         FechaInicio = mFINIQUITO.FechaIngreso
                     End If
@@ -400,7 +400,7 @@ Public Class CLS_WELDETEC_CV_fin
                     .Item("EX30").Total = Exento
                     .Item("30").Exento = Exento
                     .Item("30").Gravado = (.Item("30").Total - .Item("30").Exento)
-                ElseIf .Item("30").Total < Exento And Exento > 0 Then
+                ElseIf .Item("30").Total <= Exento And Exento > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = (.Item("30").Total - .Item("30").Exento)
@@ -624,8 +624,8 @@ Public Class CLS_WELDETEC_CV_fin
                 End If
                 .Item("45").Total = VSDiario
                 ' If this period plus what was already paid this month stays within the limit, all
-                ' of it is exempt. Otherwise the exempt part is the full limit.
-                iMonto = IIf(.Item("45").Total + mAnuales.Item("45").AcumuladoMensual <= Exento, .Item("45").Total, Exento)
+                ' of it is exempt. Otherwise the exempt part is what remains of the limit.
+                iMonto = IIf(.Item("45").Total + mAnuales.Item("45").AcumuladoMensual <= Exento, .Item("45").Total, Math.Max(0, Exento - mAnuales.Item("45").AcumuladoMensual))
                 .Item("EX49").Total = iMonto
                 .Item("EXEN").Total = .Item("EX49").Total
                 .Item("PGR1").Total = .Item("45").Total - .Item("EX49").Total
@@ -1283,7 +1283,7 @@ Public Class CLS_WELDETEC_CV_fin
             p_14_RETROACTIVO_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             p_15_TURNOS_DOBLES_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             p_16_COMPENSACIONES_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
-            p_19_PRIMA_DOMINICAL_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
+            p_19_PRIMA_DOMINICAL_FIN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             p_20A_VACACIONES_prop_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mFINIQUITO)
             p_20B_LiqSaldoVacaciones(mTRABAJADOR, mPERIODO, mCONCEPTOS, mFINIQUITO)
             p_21_PRIMA_VACACIONAL_PROPORCIONAL_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
