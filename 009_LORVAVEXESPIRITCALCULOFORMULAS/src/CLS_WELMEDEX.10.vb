@@ -156,7 +156,7 @@ Partial Public Class CLS_WELMEDEX
                     mCONCEPTOS.Item("2%SN").Total += mCONCEPTO.Total * LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS.Item("B2%N").Total += mCONCEPTO.Total
                 End If
-                If InStr(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim()) Then
+                If InStr("," & Replace(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim() & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += mCONCEPTO.Total
                 End If
             Next
