@@ -186,10 +186,11 @@ Partial Public Class CLS_WELMEDEX
             End If
 
         Catch ex As Exception
-            ' A failing step stops every step after it for this worker. The exception is not
-            ' rethrown, so the caller goes on to the next worker once the message box is
-            ' closed.
+            ' A failing step stops every step after it for this worker. The exception is
+            ' rethrown once the message box is closed, so the caller does not keep a partial
+            ' payroll for this worker.
             MessageBox.Show("CLS_ZENRANOR.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -242,6 +243,7 @@ Partial Public Class CLS_WELMEDEX
 
         Catch ex As Exception
             MessageBox.Show("CLS_ZENRANOR.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -271,6 +273,7 @@ Partial Public Class CLS_WELMEDEX
 
         Catch ex As Exception
             MessageBox.Show("CLS_ZENRANOR.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -301,6 +304,7 @@ Partial Public Class CLS_WELMEDEX
 
         Catch ex As Exception
             MessageBox.Show("CLS_ZENRANOR.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -322,6 +326,7 @@ Partial Public Class CLS_WELMEDEX
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -336,6 +341,7 @@ Partial Public Class CLS_WELMEDEX
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoContingencia : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -350,6 +356,7 @@ Partial Public Class CLS_WELMEDEX
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoEspecial2 : " & ex.Message)
+            Throw
         End Try
     End Sub
 
