@@ -56,8 +56,9 @@ Partial Public Class CLS_WELMEDEX
                         mHorasSemNew.HorasExtraAnteriores = mHorasSemNew.HorasExtraAnteriores + mHorasSem.HorasExtraAnteriores
                         mHorasSemNew.HorasExtraTotales = mHorasSemNew.HorasExtraTotales + mHorasSem.HorasExtraTotales
                         mHorasSemNew.ClavePeriodo = mHorasSem.ClavePeriodo
+                        mHorasSemNew.IsSemanaTrunca = mHorasSemNew.IsSemanaTrunca Or mHorasSem.IsSemanaTrunca
                         mHorasSemNew.Semana = mHorasSem.Semana
-                        NewHorasExtras.Add(mHorasSemNew)
+                        If mHorasSem.Semana <> SemanaAnterior Then NewHorasExtras.Add(mHorasSemNew)
                         SemanaAnterior = mHorasSem.Semana
                     Next
 
@@ -69,7 +70,7 @@ Partial Public Class CLS_WELMEDEX
                         ' hours. 7 hours give 7 double hours and 0 triple hours.
                         mHorasSem.HorasExtraDobles += IIf(mHorasSem.HorasExtraActuales >= nExentos, nExentos, mHorasSem.HorasExtraActuales)
                         mHorasSem.HorasExtraTriples += IIf(mHorasSem.HorasExtraActuales >= nExentos, mHorasSem.HorasExtraActuales - nExentos, 0) 'ojo con las horas triples se iban alas dobles
-                        If Not mHorasSemNew.IsSemanaTrunca Then
+                        If Not mHorasSem.IsSemanaTrunca Then
                             Dim HEDobles() As Double = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mHorasSem.HorasExtraDobles, 0, salarioDiario, AcumEx)
                             mCONCEPTOS.Item("10").Cap1 += mHorasSem.HorasExtraDobles
                             mCONCEPTOS.Item("10").Total += HEDobles(0)
