@@ -730,8 +730,8 @@ Partial Public Class CLS_WELMEDEX
                         .Item("EX49").Total = mEXENTO
                         .Item("EXEN").Total += .Item("EX49").Total
                         .Item("PGR1").Total += .Item("45").Total - .Item("EX49").Total
-                        .Item("49").Exento = mEXENTO
-                        .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                        .Item("45").Exento = mEXENTO
+                        .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
 
                     End With
                 End With
