@@ -264,8 +264,8 @@ Partial Public Class CLS_WELMEDEX
                        + .Item("SEPD").Total
                 Dias -= .Item("DAUS").Total
 
-                ' These are days accumulated earlier in the month, used with Dias only in the
-                ' month-end proration.
+                ' These are days accumulated earlier in the month, used with Dias in the
+                ' projection and in the month-end proration.
                 DiasAnuales = oC_Manuales.Item("DVIG").AcumuladoMensual + oC_Manuales.Item("DPEND").AcumuladoMensual _
                             + oC_Manuales.Item("DVAC").AcumuladoMensual
 
@@ -283,7 +283,7 @@ Partial Public Class CLS_WELMEDEX
                         ' Example: nothing accumulated, 7000 this period over 15 days and
                         ' DiasProyecta 30.4 give 7000 / 15 * 30.4 = 14186.67. Dias of 0 or
                         ' less gives 0 and avoids the division.
-                        PGR1 = IIf(Dias > 0, (oC_Manuales.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total) / Dias * DiasProyecta, 0)
+                        PGR1 = IIf(Dias > 0, (oC_Manuales.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total) / DiasTotales * DiasProyecta, 0)
                     End If
 
 
