@@ -569,7 +569,7 @@ Partial Public Class CLS_WELMEDEX
                             ' wages. The lower bound is exclusive and the upper inclusive.
                             ' Example: 600 / 200 = 3 matches a row with Rango_inferior < 3 and
                             ' Rango_superior >= 3.
-                            If mTRABAJADOR.FechaOtorgamiento <= CDate("30/1/1998") Then
+                            If mTRABAJADOR.FechaOtorgamiento <= New DateTime(1998, 1, 30) Then
                                 GbSalarioMinimo = GetSalarioMinimo_(mTRABAJADORES, mPERIODOS)
                                 sbimss = mTRABAJADOR.SueldoIntegrado / GbSalarioMinimo
                                 rDESCUENTOsINFONAVIT = gdtDESCUENTOsINFONAVIT.Select("Rango_inferior < " & sbimss & " AND " & "Rango_superior >= " & sbimss)
