@@ -37,9 +37,9 @@ Partial Public Class CLS_WELMEDEX
                 End If
                 If gPARAMS02.PagoVigencia = "NO" Then
                     If T.ClaveTipoNomina.Trim = "1" And faltasA >= 6 Then
-                        C("DVIG").Total = 6
+                        C("DVIG").Total = 0
                     ElseIf T.ClaveTipoNomina.Trim = "2" And faltasA >= 15 Then
-                        C("DVIG").Total = 15
+                        C("DVIG").Total = 0
                     Else
                         ' Below 6 absences for type "1", or below 15 for type "2", those
                         ' absences are subtracted one for one.
