@@ -225,9 +225,9 @@ Public Class CLS_WELMEDEX_fin
                         End If
                     Else
                         ' The day and month are both 01, so the string gives January 1 of the
-                        ' current calendar year under either day-first or month-first culture. The
-                        ' year comes from the clock, not from the period.
-                        Dim vinicioLaboral As Date = "01/01/" & Now.Year.ToString
+                        ' leave year under either day-first or month-first culture. The
+                        ' year comes from the leave date.
+                        Dim vinicioLaboral As Date = "01/01/" & mTRABAJADOR.FechaBaja.Year.ToString
                         If mTRABAJADOR.FechaIngreso >= vinicioLaboral Then
                             vinicioLaboral = mTRABAJADOR.FechaIngreso
                         End If
@@ -307,10 +307,9 @@ Public Class CLS_WELMEDEX_fin
                         .Cap1 = (mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario)
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf (mFINIQUITO.IndemnizacionMeses <> 0) Then
-                        ' The check is on IndemnizacionMeses, but the days come from
-                        ' AntiguedadMeses × 30.
-                        .Cap1 = ((mFINIQUITO.AntiguedadMeses) * 30)
-                        .Total = ((mFINIQUITO.AntiguedadMeses) * 30) * mTRABAJADOR.SueldoDiario
+                        ' The days come from IndemnizacionMeses × 30.
+                        .Cap1 = ((mFINIQUITO.IndemnizacionMeses) * 30)
+                        .Total = ((mFINIQUITO.IndemnizacionMeses) * 30) * mTRABAJADOR.SueldoDiario
                     ElseIf (mFINIQUITO.IndeminizacionDias <> 0) Then
                         .Cap1 = (mFINIQUITO.IndeminizacionDias)
                         .Total = (mFINIQUITO.IndeminizacionDias) * mTRABAJADOR.SueldoDiario
@@ -323,8 +322,8 @@ Public Class CLS_WELMEDEX_fin
                         .Cap1 = (mFINIQUITO.AntiguedadMonto / .Cap3)
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf (mFINIQUITO.IndemnizacionMeses <> 0) Then
-                        .Cap1 = ((mFINIQUITO.AntiguedadMeses) * 30)
-                        .Total = ((mFINIQUITO.AntiguedadMeses) * 30) * .Cap3
+                        .Cap1 = ((mFINIQUITO.IndemnizacionMeses) * 30)
+                        .Total = ((mFINIQUITO.IndemnizacionMeses) * 30) * .Cap3
                     ElseIf (mFINIQUITO.IndeminizacionDias <> 0) Then
                         .Cap1 = (mFINIQUITO.IndeminizacionDias)
                         .Total = (mFINIQUITO.IndeminizacionDias) * .Cap3
@@ -579,9 +578,8 @@ Public Class CLS_WELMEDEX_fin
                         End If
                     End If
                 Else
-                    ' The presence check is on balance 49Y, but the amount is read from balance
-                    ' 64.
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    ' The amount is read from balance 64.
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Item("49Y").Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
