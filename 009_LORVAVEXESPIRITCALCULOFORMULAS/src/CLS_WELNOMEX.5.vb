@@ -56,7 +56,6 @@ Partial Public Class CLS_WELNOMEX
                 If mCONCEPTO_.Cap1 <> 0 Then
 
                     mCONCEPTO_.Total = mCONCEPTO_.Cap1
-                    mCONCEPTOS.Item("DVIG").Total += mCONCEPTO_.Cap1
 
                 ElseIf mCONCEPTO_.Cap2 <> 0 Then
                     mCONCEPTO_.Total = mCONCEPTO_.Cap2
@@ -626,7 +625,7 @@ Partial Public Class CLS_WELNOMEX
     )
         Try
             If mCONCEPTOS.Item("62").Cap1 <> 0 Then
-                mCONCEPTOS.Item("62").Total = mCONCEPTOS.Item("63").Cap1
+                mCONCEPTOS.Item("62").Total = mCONCEPTOS.Item("62").Cap1
             Else
                 mCONCEPTOS.Item("62").Total = 0
             End If
