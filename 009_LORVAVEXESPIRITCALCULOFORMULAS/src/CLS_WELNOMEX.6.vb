@@ -509,7 +509,7 @@ Partial Public Class CLS_WELNOMEX
             With mTRABAJADOR
                 With mCONCEPTOS
                     With mPERIODO
-                        System.Windows.Forms.MessageBox.Show("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal)
+                        System.Diagnostics.Debug.WriteLine("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal)
                         Dim ds As DataTable
                         Dim fil As String
                         Dim cantidad As Integer
@@ -527,7 +527,7 @@ Partial Public Class CLS_WELNOMEX
                             cantidad = ds.Select(fil).Length
                         End If
 
-                        System.Windows.Forms.MessageBox.Show("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal & "  total: " & cantidad)
+                        System.Diagnostics.Debug.WriteLine("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal & "  total: " & cantidad)
                         mCONCEPTOS.Item("DPE").Total = cantidad
                     End With
                 End With
