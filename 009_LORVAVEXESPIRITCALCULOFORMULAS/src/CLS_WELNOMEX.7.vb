@@ -530,10 +530,10 @@ Partial Public Class CLS_WELNOMEX
 
             mCONCEPTOS.Item("2%SN").Total = 0
             For Each CONCEPTO In mCONCEPTOS
-                ' A key matches only when it is followed by a comma in Conceptos2pSn, so the last
+                ' A key matches only as a whole entry of Conceptos2pSn (spaces ignored), so the last
                 ' entry in that list needs a trailing comma. The nonzero position InStr returns
                 ' counts as True.
-                If InStr(gPARAMS02.Conceptos2pSn, CONCEPTO.Clave.Trim + ",") And CONCEPTO.TipoConcepto.Trim = "P" And CONCEPTO.Total <> 0 And CONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & CONCEPTO.Clave.Trim + ",") And CONCEPTO.TipoConcepto.Trim = "P" And CONCEPTO.Total <> 0 And CONCEPTO.Totaliza Then
                     ' _2PorcientoSobreNomina is applied as stored, without the /100 used for the
                     ' other rates in this class.
                     mCONCEPTOS.Item("2%SN").Total += CONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
