@@ -73,7 +73,7 @@ Partial Public Class CLS_WELNOMEX
             With mCONCEPTOS.Item("02")
                 If .Capturado Then
                     If Not .Cap1 = Nothing Then
-                        .Total = .Cap1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                         mCONCEPTOS.Item("DVIG").Total += .Cap1
                     ElseIf Not .Cap2 = Nothing Then
                         .Total = .Cap2
@@ -386,7 +386,7 @@ Partial Public Class CLS_WELNOMEX
                             .Semana = regHrs.Semana
 
                         End With
-                        colHrs.Add(reghrsF)
+                        If regHrs.Semana <> nSemana Then colHrs.Add(reghrsF)
                         nSemana = regHrs.Semana
                     Next
 
