@@ -303,7 +303,7 @@ Public Class CLS_WELNOMEX_fin
                           "(tipo_ausentismo IN ('F','P','X','S'))"
                         iDiasAusFaltas = dtAus.Select(strCriterioAus).Length
                     End If
-                    Dim iDiasAusentismos As Integer = DateDiff(DateInterval.Day, iFechaInicialAguinaldo, mFINIQUITO.FechaBaja) + 1
+                    Dim iDiasAusentismos As Integer = DateDiff(DateInterval.Day, iFechaInicialAguinaldo, mFINIQUITO.FechaBaja)
                     iDiasAusentismos = iDiasAusentismos - iDiasAusFaltas
                     ' A FechaBaja before the start date gives zero days instead of a negative
                     ' count.
@@ -379,8 +379,8 @@ Public Class CLS_WELNOMEX_fin
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                         ' Months are converted at 30 days each.
-                        .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        .Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                        .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        .Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
