@@ -29,13 +29,13 @@ Partial Public Class CLS_WELREVO
                                 mCONCEPTOS("41").Exento = 0.0
                                 mCONCEPTOS("41").Gravado = mCONCEPTOS("41").Total - mCONCEPTOS("41").Exento
                             ElseIf mCONCEPTOS("41").Cap2 <> 0 Then
-                                mCONCEPTOS("41").Total = mCONCEPTOS("41").Cap1
+                                mCONCEPTOS("41").Total = mCONCEPTOS("41").Cap2
                                 mCONCEPTOS("PGR1").Total += mCONCEPTOS("41").Total
                                 mCONCEPTOS("PERC").Total += mCONCEPTOS("41").Total
                                 mCONCEPTOS("41").Exento = 0.0
                                 mCONCEPTOS("41").Gravado = mCONCEPTOS("41").Total - mCONCEPTOS("41").Exento
                             ElseIf mCONCEPTOS("41").Cap3 <> 0 Then
-                                mCONCEPTOS("41").Total = mCONCEPTOS("41").Cap1
+                                mCONCEPTOS("41").Total = mCONCEPTOS("41").Cap3
                                 mCONCEPTOS("PGR1").Total += mCONCEPTOS("41").Total
                                 mCONCEPTOS("PERC").Total += mCONCEPTOS("41").Total
                                 mCONCEPTOS("41").Exento = 0.0
