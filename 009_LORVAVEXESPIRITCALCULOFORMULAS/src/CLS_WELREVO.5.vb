@@ -72,14 +72,14 @@ Partial Public Class CLS_WELREVO
                 ' from days alone, so the month-to-date income is not added in this case.
                 If gCONCEPTOS.Item("PGR1").Cap1 <> 0 Then
                     gCONCEPTOS.Item("PGR1").Total = gCONCEPTOS.Item("PGR1").Cap1
-                    Percepcion_Monto = gCONCEPTOS.Item("PGR1").Total / TOTAL_DIAS * 30.4166
+                    Percepcion_Monto = If(TOTAL_DIAS > 0, gCONCEPTOS.Item("PGR1").Total / TOTAL_DIAS * 30.4166, 0)
                 ElseIf gCONCEPTOS.Item("PGR1").Cap2 <> 0 Then
                     gCONCEPTOS.Item("PGR1").Total = gCONCEPTOS.Item("PGR1").Cap2
-                    Percepcion_Monto = gCONCEPTOS.Item("PGR1").Total / TOTAL_DIAS * 30.4166
+                    Percepcion_Monto = If(TOTAL_DIAS > 0, gCONCEPTOS.Item("PGR1").Total / TOTAL_DIAS * 30.4166, 0)
 
                 ElseIf gCONCEPTOS.Item("PGR1").Cap3 <> 0 Then
                     gCONCEPTOS.Item("PGR1").Total = gCONCEPTOS.Item("PGR1").Cap3
-                    Percepcion_Monto = gCONCEPTOS.Item("PGR1").Total / TOTAL_DIAS * 30.4166
+                    Percepcion_Monto = If(TOTAL_DIAS > 0, gCONCEPTOS.Item("PGR1").Total / TOTAL_DIAS * 30.4166, 0)
 
                 End If
                 'obtenemos cada una de las tablas 
