@@ -99,9 +99,9 @@ Partial Public Class CLS_WELREVO
 
                                     ' Only credits granted on or before this date go through
                                     ' the reduction table. Later credits apply ValorCredito as
-                                    ' a plain percentage. CDate reads this text using the
-                                    ' current culture's date order.
-                                    If mTRABAJADOR.FechaOtorgamiento <= CDate("30/1/1998") Then
+                                    ' a plain percentage. The date is built from its parts,
+                                    ' so it does not depend on the current culture.
+                                    If mTRABAJADOR.FechaOtorgamiento <= New Date(1998, 1, 30) Then
                                         SD_UMA = IIf(mCONCEPTOS("56").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                                         ' This is the integrated salary as a multiple of the
                                         ' daily UMA or minimum wage. The parameter must be
