@@ -475,7 +475,7 @@ Partial Public Class CLS_WELREVO
                 mMONTO_EXE = Decimal.Truncate(CDec(mMONTO_EXE)) ' trunca el monto
 
                 ' OBTIENE EL TOTAL DE LOS CONCEPTOS DE PREVISION SOCIAL  '
-                For Each mCONCEPTO In CStr(gPARAMS02.ConceptosPrevisionSocial)
+                For Each mCONCEPTO In Replace(gPARAMS02.ConceptosPrevisionSocial, " ", "").Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
                     ' This adds onto whatever 49 already holds, because its total is not reset
                     ' first. Running this formula twice on the same collection counts the listed
                     ' concepts twice and also adds the exempt part to EXEN twice.
