@@ -286,8 +286,9 @@ Partial Public Class CLS_WELREVO
      ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim cCONCEPTOS As CLS_COLLECTION_CONCEPTOS
         Dim strSQL As String
-        Dim conn As SqlConnection
-        Dim cmd As SqlCommand
+        Dim conn As SqlConnection = Nothing
+        Dim cmd As SqlCommand = Nothing
+        Dim da As SqlDataAdapter = Nothing
         Dim dt As New DataTable
         Try
             cCONCEPTOS = mCONCEPTOS
@@ -316,7 +317,7 @@ Partial Public Class CLS_WELREVO
                     cmd.CommandType = CommandType.Text
                     cmd.CommandText = strSQL
                     cmd.Parameters.AddWithValue("@clave", mTRABAJADOR.Clave.Trim)
-                    Dim da As New SqlDataAdapter(cmd)
+                    da = New SqlDataAdapter(cmd)
                     da.Fill(dt)
                     If dt.Rows.Count = 1 Then
                         cCONCEPTOS("TOTA").Total = cCONCEPTOS("PERC").Total - cCONCEPTOS("DEDU").Total
@@ -334,6 +335,11 @@ Partial Public Class CLS_WELREVO
             End If
         Catch ex As Exception
             MessageBox.Show("c_CHEQ_NOMINA_ELECTRONICA_ : " & ex.Message)
+        Finally
+            If da IsNot Nothing Then da.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
+            If conn IsNot Nothing Then conn.Dispose()
+            dt.Dispose()
         End Try
     End Function
 
@@ -442,7 +448,7 @@ Partial Public Class CLS_WELREVO
                 ' Keys are matched by looking for the key plus a comma in the Conceptos2pSn list,
                 ' so every key in that list, the last one included, must be followed by a comma.
                 clave = concepto.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, clave) And concepto.TipoConcepto.Trim = "P" And Not concepto.Total = 0 And concepto.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & clave) And concepto.TipoConcepto.Trim = "P" And Not concepto.Total = 0 And concepto.Totaliza Then
                     ' The rate is applied as stored, without dividing by 100, so 2% must be held
                     ' as 0.02.
                     mCONCEPTOS("2%SN").Total += concepto.Total * gPARAMS02._2PorcientoSobreNomina
