@@ -45,9 +45,10 @@ Partial Public Class CLS_WELREVO
                 c_CHEQ_NOMINA_ELECTRONICA2_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' A failure stops the remaining steps for this worker. It is only shown to the user,
-            ' not rethrown, so later totals may be left uncomputed.
+            ' A failure stops the remaining steps for this worker. It is shown to the user
+            ' and rethrown so the caller does not continue with uncomputed totals.
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
