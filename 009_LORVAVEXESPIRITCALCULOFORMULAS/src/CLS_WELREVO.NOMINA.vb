@@ -43,10 +43,13 @@ Partial Public Class CLS_WELREVO
                     ' Otherwise concepts 61 and 50 keep whatever totals they already had.
                     If (.Item("01A").Cap1 <> 0) Or (.Item("01A").Cap2 <> 0) Or (.Item("01A").Cap3 <> 0) Then
                         ' Cap1 is taken as a foreign amount and converted with
-                        ' gPARAMS02.TipoCambio. Cap3 is taken as already converted. Cap1 wins
-                        ' when both are set.
+                        ' gPARAMS02.TipoCambio, and so is Cap2. Cap3 is taken as already
+                        ' converted. Cap1 wins when more than one is set.
                         If .Item("01A").Cap1 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                            mMontoIngles = .Item("01A").Total / 2
+                        ElseIf .Item("01A").Cap2 <> 0 Then
+                            .Item("01A").Total = .Item("01A").Cap2 * gPARAMS02.TipoCambio
                             mMontoIngles = .Item("01A").Total / 2
                         ElseIf .Item("01A").Cap3 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap3
