@@ -212,7 +212,7 @@ Partial Public Class CLS_WELREVO
                 .Item("10").Cap1 = 0
                 .Item("10").Total = 0
                 .Item("EX10").Total = 0
-                .Item("11").Cap1 = 0
+                If Not .Item("11").Capturado Then .Item("11").Cap1 = 0
                 .Item("11").Total = 0
                 .Item("BIMS").Total = 0
                 'Agrego Generalizado por Bim 
@@ -269,7 +269,7 @@ Partial Public Class CLS_WELREVO
                         ' A captured Cap1 on concept 11 replaces the computed triple hours.
                         If .Item("11").Cap1 <> 0 Then HorasPag = .Item("11").Cap1
                         Triples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, HorasPag)
-                        .Item("11").Cap1 += HorasPag
+                        .Item("11").Cap1 = HorasPag
 
                         .Item("11").Total += Triples(0)
                         .Item("PGR1").Total += Triples(2)
@@ -289,7 +289,7 @@ Partial Public Class CLS_WELREVO
                         If .Item("11").Cap1 <> 0 Then
                             HorasPag = .Item("11").Cap1
                             Triples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, HorasPag)
-                            .Item("11").Cap1 += HorasPag
+                            .Item("11").Cap1 = HorasPag
                             .Item("11").Total += Triples(0)
                             .Item("PGR1").Total += Triples(2)
                             .Item("11").Exento = 0
@@ -340,12 +340,19 @@ Partial Public Class CLS_WELREVO
                         .Item("10").Total += Horas(0)
                         .Item("EX10").Total += Horas(1)
                         .Item("PGR1").Total += Horas(2)
+                        .Item("10").Exento += Horas(1)
+                        .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
 
-                        ' Triple pay for a truncated week is computed here but is not posted to
-                        ' concept 11 or PGR1.
+                        ' Triple pay for a truncated week is computed here and posted to
+                        ' concept 11 and PGR1.
                         HorasPag = mHrsTECALC.HorasExtraAnteriores - LimiteHoras
 
                         Triples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, HorasPag)
+                        .Item("11").Cap1 = HorasPag
+                        .Item("11").Total += Triples(0)
+                        .Item("PGR1").Total += Triples(2)
+                        .Item("11").Exento = 0
+                        .Item("11").Gravado = .Item("11").Total - .Item("11").Exento
 
                     Else
 
@@ -361,6 +368,8 @@ Partial Public Class CLS_WELREVO
                         .Item("10").Total += Horas(0)
                         .Item("EX10").Total += Horas(1)
                         .Item("PGR1").Total += Horas(2)
+                        .Item("10").Exento += Horas(1)
+                        .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
 
                     End If
 
@@ -377,6 +386,8 @@ Partial Public Class CLS_WELREVO
                     .Item("17").Total += Festivos(0)
                     .Item("EX17").Total += Festivos(1)
                     .Item("PGR1").Total += Festivos(2)
+                    .Item("17").Exento += Festivos(1)
+                    .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
 
                     HorasPag = mHrsTECALC.DescansoAnteriores
                     Descansos = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, HorasPag, Horas(1) + Festivos(1), NumExtras, .Item("18").Exento_UMA)
@@ -391,6 +402,8 @@ Partial Public Class CLS_WELREVO
                     .Item("18").Total += Descansos(0)
                     .Item("EX18").Total += Descansos(1)
                     .Item("PGR1").Total += Descansos(2)
+                    .Item("18").Exento += Descansos(1)
+                    .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
 
                 End If
                 ' EXEN adds up the exempt parts of overtime, holidays and rest days.
