@@ -215,7 +215,7 @@ Partial Public Class CLS_WELREVO_fin
     Public Function p_20B_LiqSaldoVacaciones(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As CLS_FINIQUITO) As Object
         Try
             With mCONCEPTOS
-                Dim DiasProporcionales As Integer = 0
+                Dim DiasProporcionales As Double = 0
                 Dim PorcPrima As Integer = 0
                 Dim DiasPrima As Integer = 0
                 Dim dr_VACACIONES() As DataRow
@@ -239,8 +239,8 @@ Partial Public Class CLS_WELREVO_fin
                     End If
                 End If
                 ' These writes always run, so a captured 20B ends with Cap2 and Cap3 reset to 0.
-                ' DiasProporcionales is an Integer, so fractional captured days are rounded on
-                ' assignment, and 2.5 becomes 2.
+                ' DiasProporcionales is a Double, so fractional captured days are kept as they
+                ' are.
                 .Item("20B").Cap1 = DiasProporcionales
                 .Item("20B").Cap2 = PorcPrima
                 .Item("20B").Cap3 = DiasPrima
@@ -287,9 +287,9 @@ Partial Public Class CLS_WELREVO_fin
                         mCONCEPTOS.Item("30").Total = 0
                     End If
                 Else 'AGUINALDO DE REINGRESO
-                    ' The start is 1 January of the current system year. It moves to the hire date
+                    ' The start is 1 January of the termination year. It moves to the hire date
                     ' when the employee joined later that year.
-                    Dim FechaInicio As Date = "01/01/" & Date.Now.Year.ToString
+                    Dim FechaInicio As Date = New Date(mFINIQUITO.FechaBaja.Year, 1, 1)
                     If mFINIQUITO.FechaIngreso >= FechaInicio Then
                         FechaInicio = mFINIQUITO.FechaIngreso
                     End If
@@ -342,7 +342,7 @@ Partial Public Class CLS_WELREVO_fin
                     mCONCEPTOS.Item("EX30").Total = TopeExento
                     mCONCEPTOS.Item("30").Exento = TopeExento
                     mCONCEPTOS.Item("30").Gravado = mCONCEPTOS.Item("30").Total - mCONCEPTOS.Item("30").Exento
-                ElseIf mCONCEPTOS.Item("30").Total < TopeExento And TopeExento > 0 Then
+                ElseIf mCONCEPTOS.Item("30").Total <= TopeExento And TopeExento > 0 Then
                     mCONCEPTOS.Item("EX30").Total = mCONCEPTOS.Item("30").Total
                     mCONCEPTOS.Item("30").Exento = mCONCEPTOS.Item("30").Total
                     mCONCEPTOS.Item("30").Gravado = mCONCEPTOS.Item("30").Total - mCONCEPTOS.Item("30").Exento
@@ -431,11 +431,11 @@ Partial Public Class CLS_WELREVO_fin
                         mCONCEPTOS.Item("32A").Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                         mCONCEPTOS.Item("32A").Total = mFINIQUITO.AntiguedadMonto
                     Else
-                        If mFINIQUITO.IndemnizacionMeses <> 0 Then
+                        If mFINIQUITO.AntiguedadMeses <> 0 Then
                             mCONCEPTOS.Item("32A").Cap1 = mFINIQUITO.AntiguedadMeses * 30
                             mCONCEPTOS.Item("32A").Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
                         Else
-                            If mFINIQUITO.IndeminizacionDias <> 0 Then
+                            If mFINIQUITO.AntiguedadDias <> 0 Then
                                 mCONCEPTOS.Item("32A").Cap1 = mFINIQUITO.AntiguedadDias
                                 'EL CALCULO DE INDEMNIZACION DEBE INCLUIR LA ANTIGUEDAD
                                 mCONCEPTOS.Item("32A").Total = mFINIQUITO.AntiguedadDias * mTRABAJADOR.Antiguedad * mTRABAJADOR.SueldoDiario
@@ -633,13 +633,13 @@ Partial Public Class CLS_WELREVO_fin
                         .Item("41").Gravado = .Item("41").Total - .Item("41").Exento
 
                     ElseIf .Item("41").Cap2 <> 0 Then
-                        .Item("41").Total = .Item("41").Cap1
+                        .Item("41").Total = .Item("41").Cap2
                         .Item("PGR1").Total += .Item("41").Total
                         .Item("PERC").Total += .Item("41").Total
                         .Item("41").Exento = 0
                         .Item("41").Gravado = .Item("41").Total - .Item("41").Exento
                     ElseIf .Item("41").Cap3 <> 0 Then
-                        .Item("41").Total = .Item("41").Cap1
+                        .Item("41").Total = .Item("41").Cap3
                         .Item("PGR1").Total += .Item("41").Total
                         .Item("PERC").Total += .Item("41").Total
                         .Item("41").Exento = 0
@@ -793,8 +793,9 @@ Partial Public Class CLS_WELREVO_fin
                 .Item("45").Total = ImporteVales
 
                 ' The whole voucher is exempt when it fits, together with this month's
-                ' accumulation, under the cap. Otherwise exactly the cap is exempt.
-                ValesDesp = IIf(.Item("45").Total + mAnuales.Item("45").AcumuladoMensual <= TopeExcento, .Item("45").Total, TopeExcento)
+                ' accumulation, under the cap. Otherwise only what is left of the cap after this
+                ' month's accumulation is exempt, never below zero.
+                ValesDesp = IIf(.Item("45").Total + mAnuales.Item("45").AcumuladoMensual <= TopeExcento, .Item("45").Total, Math.Max(0.0, TopeExcento - mAnuales.Item("45").AcumuladoMensual))
                 .Item("EX49").Total = ValesDesp
                 .Item("EXEN").Total = .Item("EX49").Total
                 .Item("PGR1").Total = .Item("45").Total - .Item("EX49").Total
@@ -1216,9 +1217,9 @@ Partial Public Class CLS_WELREVO_fin
             sFecha = (dia) & "/" & mes & "/" & Date.Now.Year.ToString
         End If
 
-        ' The string is built as day/month/year and parsed with the current culture, so the result
-        ' is only correct under a day-first culture setting.
-        fechaUltimoAniversario = Convert.ToDateTime(sFecha)
+        ' The string is built as day/month/year and parsed with that exact pattern, so the result
+        ' does not depend on the culture setting.
+        fechaUltimoAniversario = DateTime.ParseExact(sFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' Date.Now carries a time of day, but DateDiff with DateInterval.Day counts calendar-day
         ' boundaries, so any time on the same date gives 0.
@@ -1238,7 +1239,7 @@ Partial Public Class CLS_WELREVO_fin
                 sFecha = (dia) & "/" & mes & "/" & Date.Now.Year - 1
             End If
 
-            fechaUltimoAniversarioAnterior = Convert.ToDateTime(sFecha)
+            fechaUltimoAniversarioAnterior = DateTime.ParseExact(sFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             Return fechaUltimoAniversarioAnterior
         End If
 
