@@ -12,10 +12,10 @@ Partial Public Class CLS_ZENRANOR
                                                  ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
-                ' DateDiff with DateInterval.Year counts calendar-year boundaries crossed, not
-                ' completed years, and the +1 makes the first year 1. A worker hired in
-                ' December whose period ends the next January gets a seniority of 2.
-                Dim lintAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' Seniority is the number of completed years up to the period end, plus 1,
+                ' so the first year is 1. A worker hired in December whose period ends the
+                ' next January gets a seniority of 1.
+                Dim lintAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 ' Doubling single quotes keeps the worker type a valid literal in the
                 ' DataTable.Select filter. Seniority is compared as a quoted value. If no row
                 ' matches, the provision stays 0.
@@ -45,7 +45,7 @@ Partial Public Class CLS_ZENRANOR
                                                  ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
-                Dim lintAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim lintAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim lrowVacac() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & lintAntiguedad & "'")
                 Dim ldblVacac As Double
                 If lrowVacac.Length > 0 Then
@@ -63,7 +63,7 @@ Partial Public Class CLS_ZENRANOR
                                                         ByVal mCONCEPTOS As LORVAVEX.ESPIRIT.CALCULO.CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
-                Dim lintAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim lintAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim lrowVacac() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & lintAntiguedad & "'")
                 Dim ldblVacac As Double, lintvacden As Integer, ldblporcentaje As Double
                 If lrowVacac.Length > 0 Then
@@ -356,13 +356,14 @@ Partial Public Class CLS_ZENRANOR
             For Each unConcepto In mCONCEPTOS
                 ' With the comma appended, a key must be followed by a comma in Conceptos2pSn
                 ' to match, so the last key in that list needs a trailing comma too. This also
-                ' keeps key "5" from matching at the start of "50,".
+                ' keeps key "5" from matching at the start of "50,". The leading comma keeps
+                ' a key from matching the end of a longer one.
                 unaCadena = unConcepto.Clave.Trim & ","
                 ' InStr returns the match position and each True converts to -1, whose bits
                 ' are all set, so a bitwise And of a position with three True values gives
                 ' that position (for example 5 And -1 And -1 And -1 = 5). Any False gives 0
                 ' and skips the concept. All four parts are always evaluated.
-                If (InStr(gPARAMS02.Conceptos2pSn, unaCadena) And (unConcepto.TipoConcepto.Trim = "P") And (unConcepto.Total <> 0) And unConcepto.Totaliza) <> 0 Then
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & unaCadena) And (unConcepto.TipoConcepto.Trim = "P") And (unConcepto.Total <> 0) And unConcepto.Totaliza) <> 0 Then
                     ' The rate is applied as stored, with no division by 100, unlike
                     ' FactorSubcidio. For example, a Total of 1000 and a rate of 0.02 add 20
                     ' to 2%SN and 1000 to B2%N.
@@ -370,9 +371,9 @@ Partial Public Class CLS_ZENRANOR
                     mCONCEPTOS("B2%N").Total += unConcepto.Total
                 End If
 
-                ' This matches the bare key anywhere inside ConceptosIETU, with no delimiter,
-                ' so a short key can match part of a longer one.
-                If InStr(gPARAMS02.ConceptosIETU, unConcepto.Clave.Trim) <> 0 Then
+                ' This matches the key only as a whole comma-separated entry of
+                ' ConceptosIETU, so a short key cannot match part of a longer one.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & unConcepto.Clave.Trim & ",") <> 0 Then
                     mCONCEPTOS("BIETU").Total += unConcepto.Total
                 End If
 
