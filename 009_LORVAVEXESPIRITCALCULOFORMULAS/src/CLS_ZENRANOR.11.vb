@@ -28,14 +28,14 @@ Partial Public Class CLS_ZENRANOR
                 mFechString = mDia & "/" & mMes & "/" & Date.Now.Year.ToString
             End If
         Else
-            ' The string is built day/month/year with no zero padding and parsed by
-            ' Convert.ToDateTime with the current culture. The result is only the intended
-            ' date where that culture reads the day first.
+            ' The string is built day/month/year with no zero padding and parsed with that
+            ' exact pattern under the invariant culture, so the machine's culture does not
+            ' change the result.
             mFechString = mDia & "/" & mMes & "/" & Date.Now.Year.ToString
         End If
 
         Dim mFechaAniversario As Date
-        mFechaAniversario = Convert.ToDateTime(mFechString)
+        mFechaAniversario = Date.ParseExact(mFechString, "d/M/yyyy", Globalization.CultureInfo.InvariantCulture)
 
         ' DateDiff by day truncates whole days from midnight of the anniversary to now. An
         ' anniversary falling today gives 0, not 1, so today's anniversary is not returned and
@@ -58,7 +58,7 @@ Partial Public Class CLS_ZENRANOR
             Else
                 mFechString = mDia & "/" & mMes & "/" & (Date.Now.Year - 1)
             End If
-            mFechaReturn = Convert.ToDateTime(mFechString)
+            mFechaReturn = Date.ParseExact(mFechString, "d/M/yyyy", Globalization.CultureInfo.InvariantCulture)
         End If
         Return mFechaReturn
 
@@ -79,8 +79,8 @@ Partial Public Class CLS_ZENRANOR
                                      ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
                                      ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) _
                                      Implements I_FORMULARIO.ProcesarCalculoNomina
-        ' Any exception stops the remaining steps for this worker and only shows a message box
-        ' with ex.Message. Nothing is rethrown, so the caller sees a normal return.
+        ' Any exception stops the remaining steps for this worker and shows a message box
+        ' with ex.Message. It is then rethrown, so the caller does not see a normal return.
         Try
 
             'ESTOS ES LO NECESARIO PARA OBTENER INFORMACION NECESARIA PARA 
@@ -753,6 +753,7 @@ Partial Public Class CLS_ZENRANOR
         Catch ex As Exception
             ' The step that failed is not named, only the method and the exception message.
             MessageBox.Show("CLS_ZENRANOR.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -767,8 +768,8 @@ Partial Public Class CLS_ZENRANOR
                           ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
                           ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
 
-        ' As in the regular run, an exception stops the remaining steps and only shows a
-        ' message box.
+        ' As in the regular run, an exception stops the remaining steps, shows a message box
+        ' and is rethrown.
         Try
 
             'ESTOS ES LO NECESARIO PARA OBTENER INFORMACION NECESARIA PARA 
@@ -906,9 +907,10 @@ Partial Public Class CLS_ZENRANOR
             End If
 
         Catch ex As Exception
-            ' An error in any step skips the rest for this worker. The run still returns
-            ' normally.
+            ' An error in any step skips the rest for this worker. The error is passed on to
+            ' the caller.
             MessageBox.Show("CLS_ZENRANOR.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -997,6 +999,7 @@ Partial Public Class CLS_ZENRANOR
             ' worker with CalcularNomina False gets no step at all here, not
             ' c_NO_CALCULADO_INCAPACITADO.
             MessageBox.Show("CLS_ZENRANOR.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -1075,6 +1078,7 @@ Partial Public Class CLS_ZENRANOR
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_ZENRANOR.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -1126,6 +1130,7 @@ Partial Public Class CLS_ZENRANOR
         Catch ex As Exception
             ' Unlike the other runs, this message does not carry the class name.
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
