@@ -41,6 +41,7 @@ Partial Public Class CLS_ZENRANOR
                     If Not mHEMP.Semana = SEMANA Then
                         mHORAEXTRA = New CLS_TIEMPoEXTRA
                         mHORAEXTRA.ClaveConcepto = mHEMP.Semana.ToString
+                        mHORASEXTRAS.Add(mHORAEXTRA)
                     Else
                         mHORAEXTRA = mHORASEXTRAS.Item(mHEMP.Semana.ToString)
                     End If
@@ -59,8 +60,7 @@ Partial Public Class CLS_ZENRANOR
                         .HorasExtraTotales += mHEMP.HorasExtraTotales
                         .ClavePeriodo = mHEMP.ClavePeriodo
                         .Semana = mHEMP.Semana
-
-                    mHORASEXTRAS.Add(mHORAEXTRA)
+                        .IsSemanaTrunca = .IsSemanaTrunca Or mHEMP.IsSemanaTrunca
 
                     SEMANA = mHEMP.Semana
 
@@ -78,7 +78,7 @@ Partial Public Class CLS_ZENRANOR
                         .HorasExtraDobles += IIf(mHEMP.HorasExtraActuales >= nEx, nEx, mHEMP.HorasExtraActuales)
                         .HorasExtraTriples += IIf(mHEMP.HorasExtraActuales >= nEx, mHEMP.HorasExtraActuales - nEx, 0)
 
-                        If Not mHORAEXTRA.IsSemanaTrunca Then
+                        If Not mHEMP.IsSemanaTrunca Then
                             ' If a helper fails, it shows a message and returns Nothing.
                             ' Indexing the result then throws into the outer handler, leaving
                             ' the totals partly updated.
@@ -90,13 +90,13 @@ Partial Public Class CLS_ZENRANOR
 
                             ' When the cap is used up, 0.01 is still booked as exempt, so
                             ' Gravado ends 0.01 below Total.
-                            CONCEPTOS("10").Exento += IIf(Resultado1(1) = 0, 0.01, Resultado1(1))
+                            CONCEPTOS("10").Exento += IIf(Resultado1(0) = 0, 0, IIf(Resultado1(1) = 0, 0.01, Resultado1(1)))
                             CONCEPTOS("10").Gravado = CONCEPTOS("10").Total - CONCEPTOS("10").Exento
                             ' ACUMHOR holds the exempt amount already granted. Double hours,
                             ' holidays and rest days share it across all weeks, so each later
                             ' call only gets what is left under its own cap. The order of the
                             ' three calls decides which one uses up the exemption first.
-                            ACUMHOR += Resultado1(3)
+                            ACUMHOR = IIf(Resultado1(0) = 0, ACUMHOR, Resultado1(3))
 
                             Resultado2 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, mHEMP.HorasExtraTriples)
                             CONCEPTOS("11").Cap1 += mHEMP.HorasExtraTriples
@@ -115,7 +115,7 @@ Partial Public Class CLS_ZENRANOR
                                 ' EX17 takes the accumulated Exento, 0.01 entries included.
                                 ' EX18 below adds only the capped exempt amounts.
                                 CONCEPTOS("EX17").Total = CONCEPTOS("17").Exento
-                                ACUMHOR += Resultado3(3)
+                                ACUMHOR = IIf(Resultado3(0) = 0, ACUMHOR, Resultado3(3))
                             End If
 
                             Resultado3 = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, .DescansoActuales, 0, HORASDIARIAS, ACUMHOR)
@@ -125,7 +125,7 @@ Partial Public Class CLS_ZENRANOR
                                 CONCEPTOS("18").Exento += IIf(Resultado3(1) = 0, 0.01, Resultado3(1))
                                 CONCEPTOS("18").Gravado = CONCEPTOS("18").Total - CONCEPTOS("18").Exento
                                 CONCEPTOS("EX18").Total += Resultado3(1)
-                                ACUMHOR += Resultado3(3)
+                                ACUMHOR = IIf(Resultado3(0) = 0, ACUMHOR, Resultado3(3))
                             End If
                         End If
                     End With
