@@ -275,7 +275,7 @@ mSALDOS As CLS_SALDOS_COLLECTION, mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
                         mExento = mExento / 30
                         mExento = mExento * 14
 
-                        .Item("42").Cap1 = 0
+                        If Not mCONCEPTOS.Item("42").Capturado Then .Item("42").Cap1 = 0
                         .Item("42").Total = 0
                         If mCONCEPTOS.Item("42").Capturado Then
                             If mCONCEPTOS.Item("42").Cap1 <> 0 Then
@@ -293,16 +293,15 @@ mSALDOS As CLS_SALDOS_COLLECTION, mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
                         Else
 
-                            ' InStr does a substring search, so a key that appears anywhere inside
-                            ' the parameter list counts as a match. A nonzero position converts to
-                            ' True.
-                            If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) Then
+                            ' A key counts as a match only when it equals a whole entry of the
+                            ' parameter list. An empty key never matches.
+                            If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") Then
                                 ' These exits leave 42 with Cap1 and Total at zero from the lines
                                 ' above. Exento and Gravado keep their earlier values, and EX42
                                 ' and EXEN are not updated.
                                 Exit Function
                             End If
-                            If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) Then
+                            If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") Then
                                 Exit Function
                             End If
 
