@@ -707,7 +707,7 @@ Partial Public Class CLS_ZENRANOR
 							If (mNumMes + DiasAcumulados) = 0 Then
 								mCONCEPTOS_TMP.Item("IMP1").Total = 0
 							Else
-								mCONCEPTOS_TMP.Item("IMP1").Total = (mISPT / INGRESOPROYECTADO) * DiasAcumulados
+								mCONCEPTOS_TMP.Item("IMP1").Total = ((mISPT - mANUALES_TMP.Item("IMP1").AcumuladoMensual) / INGRESOPROYECTADO) * DiasAcumulados
 							End If
 						End If
 					End If
@@ -749,7 +749,7 @@ Partial Public Class CLS_ZENRANOR
 								If (mNumMes + DiasAcumulados) = 0 Then
 									mCONCEPTOS_TMP.Item("CRED").Total = 0
 								Else
-									mCONCEPTOS_TMP.Item("CRED").Total = mCredito / INGRESOPROYECTADO * DiasAcumulados
+									mCONCEPTOS_TMP.Item("CRED").Total = (mCredito - mANUALES_TMP.Item("CRED").AcumuladoMensual) / INGRESOPROYECTADO * DiasAcumulados
 								End If
 							End If
 						End If
@@ -883,6 +883,9 @@ Partial Public Class CLS_ZENRANOR
 				mCONCEPTOS_TMP.Item("PGR1").Total = mCONCEPTOS_TMP.Item("PGR1").Cap3
 
 				mGravadoProyectado = (mCONCEPTOS_TMP.Item("PGR1").Total / mDiasNomina * mDiasProyeccion)
+			End If
+			If mDiasNomina = 0 Then
+				mGravadoProyectado = 0
 			End If
 
 
