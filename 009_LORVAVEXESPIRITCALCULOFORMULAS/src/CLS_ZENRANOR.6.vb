@@ -206,10 +206,9 @@ Partial Public Class CLS_ZENRANOR
                             ' deducts 200 and leaves 300. Saldo 150 with Descuento 200 deducts 150
                             ' and leaves 0.
                             tSALDOANT = tSALDO.Saldo - tSALDO.Descuento
-                            ' Total accumulates across all 51C balances, while Saldo keeps only
-                            ' the remainder of the last one.
+                            ' Total and Saldo both accumulate across all 51C balances.
                             mCONCEPTOS.Item("51C").Total += IIf(tSALDOANT > 0, tSALDO.Descuento, tSALDO.Saldo)
-                            mCONCEPTOS.Item("51C").Saldo = IIf(tSALDOANT > 0, tSALDOANT, 0)
+                            mCONCEPTOS.Item("51C").Saldo += IIf(tSALDOANT > 0, tSALDOANT, 0)
                         End If
                     Next
                 End If
@@ -226,9 +225,9 @@ Partial Public Class CLS_ZENRANOR
                 ' When no branch matches, Total keeps its previous value.
                 If .Item("51E").Cap1 <> 0 Then
                     .Item("51E").Total = .Item("51E").Cap1
-                ElseIf .Item("56C").Cap2 <> 0 Then
+                ElseIf .Item("51E").Cap2 <> 0 Then
                     .Item("51E").Total = .Item("51E").Cap2
-                ElseIf .Item("56C").Cap3 <> 0 Then
+                ElseIf .Item("51E").Cap3 <> 0 Then
                     .Item("51E").Total = .Item("51E").Cap3
                 End If
             End With
@@ -271,6 +270,7 @@ Partial Public Class CLS_ZENRANOR
 
                 Dim tDiasAusMes As Integer = mANUALES.Item("DAUS").AcumuladoMensual
                 tDiasAusMes = tDiasAusMes - (mANUALES.Item("DINCAP").AcumuladoMensual + mANUALES.Item("DIASM").AcumuladoMensual + mANUALES.Item("DIAST").AcumuladoMensual)
+                tDiasSeptimo = tDiasAusMes
                 If tDiasSeptimo >= 7 Then
                     tDiasAusMes -= 7
                 Else
@@ -327,10 +327,9 @@ Partial Public Class CLS_ZENRANOR
 
                     tSDI = mTRABAJADOR.SueldoIntegrado
 
-                    ' The rate row is chosen by the current clock, not the period dates, and the
-                    ' filter string is formatted by the current culture. With no row, every rate
-                    ' stays 0 and 52 comes out 0.
-                    tRowsCuotas = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' The rate row is chosen by the period start date, not the current clock. With
+                    ' no row, every rate stays 0 and 52 comes out 0.
+                    tRowsCuotas = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaInicial & "'", "FECHA DESC")
                     If tRowsCuotas.Length > 0 Then
                         tRowSeleccion = tRowsCuotas(0)
                         tCPT = IIf(Not IsDBNull(tRowSeleccion.Item("cpt")), tRowSeleccion.Item("cpt"), 0)
@@ -350,7 +349,13 @@ Partial Public Class CLS_ZENRANOR
                     ' days. This is an exact match here, unlike the first-letter test above.
                     If mPERIODO.Categoria = "QUINCENAL" And tDiasIncapacidadesD52 >= 15 Then
                         tDIAS_IMSS_V2 -= tDiasQuincenales
+                        tDiasQuincenales = 0
                     End If
+                    tDIASP_CYV += tDiasQuincenales
+                    tDIASP_IYV += tDiasQuincenales
+                    tDIASP_CEAP += tDiasQuincenales
+                    tDIAS_IMSS_V4 += tDiasQuincenales
+                    tDIAS_IMSS_V5 += tDiasQuincenales
 
                     tDIAS_IMSS_V3 = (.Item("DAUS").Total - tDiasIncapacidadesD52)
                     tDIAS_IMSS_V2 = IIf(tDIAS_IMSS_V2 <= 0, 0, tDIAS_IMSS_V2)
