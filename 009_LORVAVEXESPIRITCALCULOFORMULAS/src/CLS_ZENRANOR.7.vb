@@ -108,7 +108,7 @@ Partial Public Class CLS_ZENRANOR
                         If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 4 Then
                             ' PORCENTAJE
 
-                            If t.FechaOtorgamiento <= "30/1/1998" Then
+                            If t.FechaOtorgamiento <= New DateTime(1998, 1, 30) Then
 
                                 SM = MOD_FUNCIONES.GetSalarioMinimo_(t, p)
 
