@@ -299,7 +299,7 @@ Partial Public Class CLS_ZENRANOR
             Dim dias As Integer = 0
             Dim condicion As String
             Dim tablaaus As DataTable
-            MessageBox.Show("FechaInicial : " & PERIODO.FechaInicial & "   FechaFinal : " & PERIODO.FechaFinal)
+            System.Diagnostics.Debug.WriteLine("FechaInicial : " & PERIODO.FechaInicial & "   FechaFinal : " & PERIODO.FechaFinal)
 
             tablaaus = TRABAJADOR.GetAusentismos()
 
@@ -314,7 +314,7 @@ Partial Public Class CLS_ZENRANOR
 
             End If
 
-            MessageBox.Show("FechaInicial : " & PERIODO.FechaInicial & "   FechaFinal : " & PERIODO.FechaFinal & "  total: " & dias)
+            System.Diagnostics.Debug.WriteLine("FechaInicial : " & PERIODO.FechaInicial & "   FechaFinal : " & PERIODO.FechaFinal & "  total: " & dias)
             CONCEPTOS("DPE").Total = dias
 
         Catch ex As Exception
@@ -355,8 +355,8 @@ Partial Public Class CLS_ZENRANOR
             Dim salario_minimo_x_25 As Double = salario_minimo * 25
             Dim salario_minimo_x_3 As Double = salario_minimo * 3
             ' Rows are sorted by FECHA descending, so datos(0) is the newest rate set not
-            ' later than now. With no row every rate stays 0.
-            datos = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' later than the period end. With no row every rate stays 0.
+            datos = dbPORCIMSS.Select("FECHA<='" & PERIODO.FechaFinal & "'", "FECHA DESC")
             Dim CUOTA_FIJA_PATRONAL As Double
             Dim EXCEDENTE_PATRONAL As Double
             Dim PRESTACIONES_DINERO_PATRONAL As Double
@@ -456,10 +456,9 @@ Partial Public Class CLS_ZENRANOR
         Try
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim datos As DataRow()
-            ' DateDiff by year counts calendar-year boundaries crossed, not full
-            ' anniversaries. Someone hired in December whose period ends the next January gets
-            ' 1 + 1 = 2.
-            Dim AntDiasTotal As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Full anniversaries reached by the period end, plus one. Someone hired in
+            ' December whose period ends the next January gets 0 + 1 = 1.
+            Dim AntDiasTotal As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' With no factor row matching the type and seniority, provAgui stays 0.
             datos = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & AntDiasTotal & "'")
             Dim provAgui As Double
