@@ -390,9 +390,9 @@ Partial Public Class CLS_ZENRANOR
             With mCONCEPTOS.Item("02I")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
-                        ' Captured days are stored in DIASC and charged as a negative amount.
+                        ' Captured days are stored in DIASC and paid, as c_DVIG leaves them out.
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
