@@ -30,7 +30,7 @@ Public Class CLS_ZENRANOR_fin
 
                 'H.EXTRAS  0 A 9 = 1 
                 'H.EXTRAS 10 A 18 = 2
-                Dim Horas As Integer = IIf(.Item("10").Cap1 < 9, 1, 2)
+                Dim Horas As Integer = IIf(.Item("10").Cap1 <= 9, 1, 2)
 
                 Dim UMA As Double
                 Dim D_Base As Double
@@ -360,7 +360,7 @@ Public Class CLS_ZENRANOR_fin
                             .Item("30").Cap1 = 0
                             .Item("30").Total = FltDiasProporcion - mANUALES("30").AcumuladoAnual
                             If .Item("30").Total > 0 Then
-                                .Item("30").Cap1 = .Item("30").Cap1 / .Item("30").Total
+                                .Item("30").Cap1 = .Item("30").Total / mTRABAJADOR.SueldoDiario
                             End If
                         End If
                     ElseIf (mFINIQUITO.ClaveFiniquito.Trim = "F09") Then
@@ -451,10 +451,10 @@ Public Class CLS_ZENRANOR_fin
                         cp.Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                         cp.Total = mFINIQUITO.AntiguedadMonto
                     ElseIf (mFINIQUITO.IndemnizacionMeses <> 0) Then
-                        ' 30 days per month of AntiguedadMeses. Example: 3 months gives 90
+                        ' 30 days per month of IndemnizacionMeses. Example: 3 months gives 90
                         ' days, which at a wage of 400 is 36000.
-                        cp.Cap1 = (mFINIQUITO.AntiguedadMeses * 30)
-                        cp.Total = ((mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario)
+                        cp.Cap1 = (mFINIQUITO.IndemnizacionMeses * 30)
+                        cp.Total = ((mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario)
                     ElseIf (mFINIQUITO.IndeminizacionDias <> 0) Then
                         cp.Cap1 = mFINIQUITO.IndeminizacionDias
                         cp.Total = (mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario)
@@ -467,8 +467,8 @@ Public Class CLS_ZENRANOR_fin
                         cp.Cap1 = mFINIQUITO.AntiguedadMonto / cp.Cap3
                         cp.Total = mFINIQUITO.AntiguedadMonto
                     ElseIf (mFINIQUITO.IndemnizacionMeses <> 0) Then
-                        cp.Cap1 = (mFINIQUITO.AntiguedadMeses * 30)
-                        cp.Total = ((mFINIQUITO.AntiguedadMeses * 30) * cp.Cap3)
+                        cp.Cap1 = (mFINIQUITO.IndemnizacionMeses * 30)
+                        cp.Total = ((mFINIQUITO.IndemnizacionMeses * 30) * cp.Cap3)
                     ElseIf (mFINIQUITO.IndeminizacionDias <> 0) Then
                         cp.Cap1 = mFINIQUITO.IndeminizacionDias
                         cp.Total = (mFINIQUITO.IndeminizacionDias * cp.Cap3)
@@ -742,7 +742,7 @@ Public Class CLS_ZENRANOR_fin
                         .Total = 0
                     End If
                 Else
-                    If mSALDOS("49Y") IsNot Nothing Then
+                    If mSALDOS("64") IsNot Nothing Then
                         .Total = mSALDOS("64").Saldo
                     End If
                 End If
@@ -925,7 +925,7 @@ Public Class CLS_ZENRANOR_fin
                     End If
                 Else
                     If mSALDOS("54") IsNot Nothing Then
-                        CP.Total = mSALDOS("54").Saldo + mSALDOS("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - ACCUM54
+                        CP.Total = mSALDOS("54").Saldo + If(mSALDOS("54A") IsNot Nothing, mSALDOS("54A").Saldo, 0) + (mCONCEPTOS.Item("42").Total * 2) - ACCUM54
                     End If
                 End If
             End With
