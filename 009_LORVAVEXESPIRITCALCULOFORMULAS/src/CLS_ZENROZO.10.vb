@@ -12,8 +12,8 @@ Partial Public Class CLS_ZENROZO
                            ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
                            ByVal mANUALES As CLS_COLLECTION_CONCEPTOS
                            ) Implements I_FORMULARIO.ProcesarCalculoNomina
-        ' Any exception stops the remaining steps for this worker and shows a message box. It does
-        ' not reach the caller. Concepts already set by earlier steps are not undone.
+        ' Any exception stops the remaining steps for this worker and shows a message box. It is
+        ' then rethrown to the caller. Concepts already set by earlier steps are not undone.
         Try
 
             If mTRABAJADOR.CalcularNomina = True Then
@@ -220,6 +220,7 @@ Partial Public Class CLS_ZENROZO
 
         Catch ex As Exception
             MessageBox.Show("CLS_ZENROZO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
     '=========================================================================================================
@@ -290,6 +291,7 @@ Partial Public Class CLS_ZENROZO
 
         Catch ex As Exception
             MessageBox.Show("CLS_ZENROZO.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
     '=========================================================================================================
@@ -333,6 +335,7 @@ Partial Public Class CLS_ZENROZO
 
         Catch ex As Exception
             MessageBox.Show("CLS_ZENROZO.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
     '=========================================================================================================
@@ -375,6 +378,7 @@ Partial Public Class CLS_ZENROZO
 
         Catch ex As Exception
             MessageBox.Show("CLS_ZENROZO.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
     '==============================================================================================
@@ -440,6 +444,7 @@ Partial Public Class CLS_ZENROZO
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
     '==============================================================================================
@@ -459,6 +464,7 @@ Partial Public Class CLS_ZENROZO
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoContingencia : " & ex.Message)
+            Throw
         End Try
     End Sub
     '==============================================================================================
@@ -478,6 +484,7 @@ Partial Public Class CLS_ZENROZO
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoEspecial2 : " & ex.Message)
+            Throw
         End Try
     End Sub
 
