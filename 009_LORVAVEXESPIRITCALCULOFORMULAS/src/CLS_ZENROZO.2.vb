@@ -132,7 +132,7 @@ Partial Public Class CLS_ZENROZO
                             lMontosFestivo = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, IE.FestivoActual, 0, Semanas, SalarioAcumEx, .Item("17").Exento_UMA)
                             mCONCEPTOS.Item("17").Cap1 += IE.FestivoActual
                             mCONCEPTOS.Item("17").Total += lMontosFestivo(0)
-                            SalarioAcumEx += lMontosFestivo(3)
+                            SalarioAcumEx = lMontosFestivo(3)
                             Dim aux7 = lMontosFestivo(1)
                             If aux7 >= SumTop Then
                                 If SumTop > 0 Then
