@@ -274,7 +274,7 @@ Partial Public Class CLS_ZENROZO
                     CONCEPTOS("21").Gravado = CONCEPTOS("21").Total - CONCEPTOS("21").Exento
                 End If
             Else
-                If mTOPE > CONCEPTOS("21").Total And CONCEPTOS("21").Total > 0 Then
+                If mTOPE > CONCEPTOS("21").Total And CONCEPTOS("21").Total >= 0 Then
                     CONCEPTOS("EX21").Total = CONCEPTOS("21").Total
                     CONCEPTOS("PGR1").Total += CONCEPTOS("21").Total - mTOPE
                     CONCEPTOS("21").Exento = CONCEPTOS("21").Total
@@ -422,14 +422,14 @@ Partial Public Class CLS_ZENROZO
                         CONCEPTOS("21").Gravado = CONCEPTOS("21").Total - CONCEPTOS("21").Exento
                     End If
                 Else
-                    If mTopeExento > CONCEPTOS("21").Total And CONCEPTOS("21").Total > 0 Then
+                    If mTopeExento > CONCEPTOS("21").Total And CONCEPTOS("21").Total >= 0 Then
+                        CONCEPTOS("EX21").Total = CONCEPTOS("21").Total
+                        CONCEPTOS("21").Exento = CONCEPTOS("21").Total
+                        CONCEPTOS("21").Gravado = CONCEPTOS("21").Total - CONCEPTOS("21").Exento
+                    Else
                         CONCEPTOS("EX21").Total = mTopeExento
                         CONCEPTOS("PGR1").Total += CONCEPTOS("21").Total - mTopeExento
                         CONCEPTOS("21").Exento = mTopeExento
-                        CONCEPTOS("21").Gravado = CONCEPTOS("21").Total - CONCEPTOS("21").Exento
-                    Else
-                        CONCEPTOS("EX21").Total = CONCEPTOS("21").Total
-                        CONCEPTOS("21").Exento = CONCEPTOS("21").Total
                         CONCEPTOS("21").Gravado = CONCEPTOS("21").Total - CONCEPTOS("21").Exento
                     End If
                 End If
