@@ -146,6 +146,8 @@ Partial Public Class CLS_ZENROZO
                         mNUMERO_DIAS = 15
                     ElseIf Mid(mPERIODO1.Categoria, 1, 1) = "S" Then
                         mNUMERO_DIAS = 7
+                    Else
+                        mNUMERO_DIAS = mPERIODO1.Dias
                     End If
                     'CALCULO DE PREMIO DE PUNTUALIDA POR DIAS CONTRATADO
                     If mTRABAJADOR.CategoriaFactor.Trim = "C" Then
@@ -238,6 +240,8 @@ Partial Public Class CLS_ZENROZO
                         mNUMERO_DIAS = 15
                     ElseIf Mid(mPERIODO.Categoria, 1, 1) = "S" Then
                         mNUMERO_DIAS = 7
+                    Else
+                        mNUMERO_DIAS = mPERIODO.Dias
                     End If
                     ' Total is reset first. Any DAUS, DVAC, DINCAP, DIASM or DIAST day therefore
                     ' leaves the attendance bonus at 0.
@@ -370,6 +374,7 @@ Partial Public Class CLS_ZENROZO
                             ' not captured. The Total written below then becomes 0.
                             If MOD_CALCULO = "F" And mCONCEPTOS.Item("42").IsFiniquito = False Then
                                 mGravable = 0
+                                .Item("42").Exento = mGravable
                                 mCONCEPTOS.Item("42").Cap1 = mGravable
                                 mCONCEPTOS.Item("42").Cap2 = mGravable
                                 mCONCEPTOS.Item("42").Cap3 = mGravable
