@@ -212,14 +212,14 @@ Partial Public Class CLS_ZENROZO
 							Dim DiasPropncCF As Double
 							DiasPropncCF = DiasTrab + DiasTrabAcum
 							'************************************************************************************************************************
-							If .Item("PGR1").Total + .Item("PSGR").Total > 0.0 Then
+							If .Item("PGR1").Total + .Item("PSGR").Total > 0.0 Or .Item("PGR1").Capturado Then
 								'SE PAGARON COMISIONES Y CALCULA ISR = EXCEDENTE*% + CUOTA FIJA Y LUEGO SE RESTA EL ISR CALCULADO POR REALIZAR ESTE CALCULO
 								SaldoProPercep = mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total
 								' Month-to-date perceptions are projected to DiasProyecta days.
 								' Example: 6000 over 15 days with DiasProyecta 30.4 gives 6000 /
-								' 15 x 30.4 = 12160. Both divisions are Double, so a zero day
-								' count gives Infinity or NaN, not an exception.
-								SaldoProPercep = SaldoProPercep / DiasPropncCF * mDiasProyectados
+								' 15 x 30.4 = 12160. With a zero day count the sum is not
+								' projected and is used as it is.
+								If DiasPropncCF <> 0.0 Then SaldoProPercep = SaldoProPercep / DiasPropncCF * mDiasProyectados
 
 								' A captured PGR1 replaces the projection with Cap1 as it stands.
 								' It is not projected and PSGR is left out.
