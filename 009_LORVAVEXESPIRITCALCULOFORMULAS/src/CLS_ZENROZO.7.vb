@@ -219,9 +219,10 @@ Partial Public Class CLS_ZENROZO
                 ' routine, so the two rates are not interchangeable.
                 lISR.CalculoReglamento113_(TOTALSUELDO)
                 ' If ISPT for 15500 is 1550, FACTOR is 0.1 and 51C is PGR3 * 0.1. A zero daily
-                ' salary makes the divisor zero. Double division does not raise then, so the
-                ' result reaches Total without passing through the catch.
-                FACTOR = lISR.ISPT / TOTALSUELDO
+                ' salary makes the divisor zero, so FACTOR stays 0 and 51C is stored as 0.
+                If TOTALSUELDO <> 0 Then
+                    FACTOR = lISR.ISPT / TOTALSUELDO
+                End If
 
                 Dim total As Double
                 total = mCONCEPTOS.Item("PGR3").Total * FACTOR
