@@ -340,10 +340,10 @@ Partial Public Class CLS_ZENROZO
         Try
             With mCONCEPTOS
                 For Each lCONCEPTO In mCONCEPTOS ' enumera los movimientos
-                    ' The configured list holds keys each followed by a comma. Adding the comma
-                    ' stops a key like "4" from matching "49,".
-                    lCLAVE = lCONCEPTO.Clave.Trim & ","
-                    If InStr(gPARAMS02.ConceptosPrevisionSocial, lCLAVE) > 0 And lCONCEPTO.TipoConcepto.Trim = "P" Then
+                    ' The configured list holds keys each followed by a comma. Commas on both
+                    ' sides stop a key like "9" from matching "49,".
+                    lCLAVE = "," & lCONCEPTO.Clave.Trim & ","
+                    If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), lCLAVE) > 0 And lCONCEPTO.TipoConcepto.Trim = "P" Then
                         ' This adds to the existing total of 49 rather than replacing it, so 49
                         ' must start at zero or the sum builds on the earlier value.
                         .Item("49").Total += lCONCEPTO.Total 'suma el total
