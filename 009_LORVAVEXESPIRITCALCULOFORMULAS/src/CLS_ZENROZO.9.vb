@@ -59,9 +59,9 @@ Partial Public Class CLS_ZENROZO
                         If dc_dias = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then
                             pagoXConf = 1
                         End If
-                        ' Counts calendar-year boundaries crossed, not full years served, plus
-                        ' one. Example: hired 31/12/2020 with period end 01/01/2021 gives 2.
-                        xANIOs = DateAndTime.DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Counts full years served, plus one. Example: hired 31/12/2020 with
+                        ' period end 01/01/2021 gives 1.
+                        xANIOs = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' Seniority is compared as text. With no matching row the provision stays
                         ' 0 and AGUI is written as 0.
                         xDr = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & xANIOs & "'")
@@ -95,7 +95,7 @@ Partial Public Class CLS_ZENROZO
                         If dc_dias = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then
                             pagoXConf = 1
                         End If
-                        xANIOs = DateAndTime.DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        xANIOs = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         xDr = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & xANIOs & "'")
                         If xDr.Length > 0 Then DiasVacaciones = (CInt(xDr(0).Item("dias_vacaciones")) / 365) * (mCONCEPTOS!DNOM.Total + mCONCEPTOS!SEPD.Total + (mCONCEPTOS!DPEND.Total) + pagoXConf) * mTRABAJADOR.SueldoDiario
                         mCONCEPTOS!PVAC.Total = DiasVacaciones
@@ -146,7 +146,7 @@ Partial Public Class CLS_ZENROZO
             Dim xDr() As DataRow
             With mCONCEPTOS
                 Dim intSemanaCompleta As Integer = IIf(Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0)
-                Dim xANIOs As Integer = DateAndTime.DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim xANIOs As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 xDr = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & xANIOs & "'")
                 Dim DiasVacaciones As Double = 0
                 Dim PorcentajePrima As Double = 0
@@ -181,9 +181,9 @@ Partial Public Class CLS_ZENROZO
                     mCONCEPTOS.Item("2%SN").Total += cpto.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS.Item("B2%N").Total += cpto.Total
                 End If
-                ' This test uses the key without a comma, so any occurrence of the key inside
-                ' ConceptosIETU matches.
-                If InStr(gPARAMS02.ConceptosIETU, cpto.Clave.Trim) Then
+                ' This test matches the key only as a whole comma-separated entry of
+                ' ConceptosIETU.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & cpto.Clave.Trim & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += cpto.Total
                 End If
             Next
@@ -330,9 +330,8 @@ Partial Public Class CLS_ZENROZO
                             End If
                         End If
                         .Exento = 0
-                        ' ClaseCon is compared untrimmed here, unlike the trimmed comparisons in
-                        ' the totals.
-                        .Gravado = IIf(.ClaseCon = "NORMAL", .Total, 0)
+                        ' ClaseCon is compared trimmed, as in the totals.
+                        .Gravado = IIf(.ClaseCon.Trim = "NORMAL", .Total, 0)
                     End If
                 End With
             Next
@@ -403,9 +402,9 @@ Partial Public Class CLS_ZENROZO
         Else
             sFechaAniv = DIAfechaIngr & "/" & MESfechaIngr & "/" & Date.Now.Year.ToString
         End If
-        ' The string is built day first, so this parse is only right when the current culture
-        ' reads dates as day/month/year.
-        FECHA_DE_CULQUIER_MANERA_ANIVERSARIO = Convert.ToDateTime(sFechaAniv)
+        ' The string is built day first and parsed with that exact pattern, whatever the
+        ' current culture.
+        FECHA_DE_CULQUIER_MANERA_ANIVERSARIO = DateTime.ParseExact(sFechaAniv, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         fFechNow = Date.Now
         If DateDiff(DateInterval.Day, FECHA_DE_CULQUIER_MANERA_ANIVERSARIO, fFechNow) > 0 Then
             fnUltimoAniversario = FECHA_DE_CULQUIER_MANERA_ANIVERSARIO
@@ -419,7 +418,7 @@ Partial Public Class CLS_ZENROZO
             Else
                 sFechaAniv = DIAfechaIngr & "/" & MESfechaIngr & "/" & (Date.Now.Year - 1).ToString
             End If
-            fnUltimoAniversario = Convert.ToDateTime(sFechaAniv)
+            fnUltimoAniversario = DateTime.ParseExact(sFechaAniv, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
     End Function
 
