@@ -260,11 +260,10 @@ Partial Public Class CLS_ZENROZO_fin
                     Dim drFiniquitosFactores As DataRow
 
                     Dias = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    ' Dias is an Integer, so assigning the quotient rounds to the nearest
-                    ' whole number instead of truncating. 550 inclusive days give 1.51 and
-                    ' store 2, while 540 give 1.48 and store 1. The Truncate below then always
+                    ' Integer division drops the fraction, so 550 inclusive days (1.51
+                    ' years) and 540 (1.48) both store 1. The Truncate below then always
                     ' sees a whole number.
-                    Dias = Dias / 365
+                    Dias = Dias \ 365
                     Dias = Decimal.Truncate(Dias)
                     ' Under one year, including a FechaBaja before FechaIngreso, still looks
                     ' up the one-year factor.
@@ -446,10 +445,8 @@ Partial Public Class CLS_ZENROZO_fin
                     DiasTrab = DiasTrab - dias
 
                     If mFINIQUITO.FechaBaja >= FechaInicialAgui Then
-                        ' One more day is added on top of the inclusive count, so a FechaBaja
-                        ' equal to the start gives 2 days before absences. A FechaBaja before
-                        ' the start gives 0.
-                        DiasTrab = DiasTrab + 1
+                        ' The inclusive count stands, so a FechaBaja equal to the start gives
+                        ' 1 day before absences. A FechaBaja before the start gives 0.
                     Else
                         DiasTrab = 0
                     End If
@@ -468,9 +465,9 @@ Partial Public Class CLS_ZENROZO_fin
                     Dim drFiniquitosFactores As DataRow
 
                     Dias = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    ' Same Integer rounding as in p_20A: 550 inclusive days become 2 years
+                    ' Same integer division as in p_20A: 550 inclusive days become 1 year
                     ' before Truncate runs.
-                    Dias = Dias / 365
+                    Dias = Dias \ 365
                     Dias = Decimal.Truncate(Dias)
                     Dias = IIf(Dias <= 0, 1, Dias)
 
@@ -495,13 +492,12 @@ Partial Public Class CLS_ZENROZO_fin
             tope = tope - mANUALES.Item("EX30").AcumuladoAnual
             tope = IIf(tope < 0, 0, tope)
 
-            ' When Total equals a positive tope exactly, none of these branches runs, and
-            ' EX30, Exento and Gravado keep whatever they held before.
+            ' When Total equals a positive tope exactly, the whole Total is exempt.
             If mCONC.Item("30").Total > tope And tope > 0 Then
                 mCONC.Item("EX30").Total = tope
                 mCONC.Item("30").Exento = tope
                 mCONC.Item("30").Gravado = mCONC.Item("30").Total - mCONC.Item("30").Exento
-            ElseIf mCONC.Item("30").Total < tope And tope > 0 Then
+            ElseIf mCONC.Item("30").Total <= tope And tope > 0 Then
                 mCONC.Item("EX30").Total = mCONC.Item("30").Total
                 mCONC.Item("30").Exento = mCONC.Item("30").Total
                 mCONC.Item("30").Gravado = mCONC.Item("30").Total - mCONC.Item("30").Exento
@@ -543,8 +539,8 @@ Partial Public Class CLS_ZENROZO_fin
                     mCONC.Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                     mCONC.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                    mCONC.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    mCONC.Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                    mCONC.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    mCONC.Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     mCONC.Cap1 = mFINIQUITO.IndeminizacionDias
                     mCONC.Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -557,8 +553,8 @@ Partial Public Class CLS_ZENROZO_fin
                     mCONC.Cap1 = mFINIQUITO.AntiguedadMonto / mCONC.Cap3
                     mCONC.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                    mCONC.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    mCONC.Total = mFINIQUITO.AntiguedadMeses * 30 * mCONC.Cap3
+                    mCONC.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    mCONC.Total = mFINIQUITO.IndemnizacionMeses * 30 * mCONC.Cap3
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     mCONC.Cap1 = mFINIQUITO.IndeminizacionDias
                     mCONC.Total = mFINIQUITO.IndeminizacionDias * mCONC.Cap3
@@ -951,6 +947,7 @@ Partial Public Class CLS_ZENROZO_fin
                 Else
                     iTotalADepositar = Decimal.Truncate(iTotalADepositar)
                 End If
+                mCONC.Item("45").Total = iTotalADepositar
 
                 ' The whole 45 Total is exempt while it plus the month's accumulation fits in
                 ' the cap; otherwise the full cap is exempt. Example: cap 1500 and Total 600
