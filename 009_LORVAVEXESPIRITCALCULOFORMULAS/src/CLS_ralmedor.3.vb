@@ -160,10 +160,10 @@ Partial Public Class CLS_RALMEDOR
                             mCONCEPTOS.Item("30").Total = 0
                         End If
                     Else
-                        ' The year start is 1 January of the current calendar year, not of the
-                        ' period. It is moved to the hire date when hiring was later that
+                        ' The year start is 1 January of the year of the termination date. It
+                        ' is moved to the hire date when hiring was later that
                         ' year.
-                        Dim lIniciaEjer As Date = "01/01/" & Date.Now.Year.ToString
+                        Dim lIniciaEjer As Date = "01/01/" & .FechaBaja.Year.ToString
                         If .FechaIngreso >= lIniciaEjer Then lIniciaEjer = .FechaIngreso
 
                         Dim dtAUSEN As DataTable = .GetAusentismos
