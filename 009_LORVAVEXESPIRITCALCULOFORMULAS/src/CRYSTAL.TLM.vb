@@ -134,6 +134,7 @@ Partial Public Class CLS_RENVOTIX
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " + ex.Message)
+            Throw
         End Try
     End Sub
 
