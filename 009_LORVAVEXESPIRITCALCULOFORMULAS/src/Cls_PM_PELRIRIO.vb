@@ -397,19 +397,18 @@ Partial Public Class CLS_PM_PELRIRIO
         '      Permiso con sueldo
         '********************************************************************************************
         Try
-            ' With a capture the result is negative. Without a capture, DIASC days times the
-            ' daily salary is kept positive.
+            ' The days are paid, captured or taken from DIASC, as c_DVIG_DiasTrabajados leaves
+            ' the DIASC days out.
             With mCONCEPTOS.Item("02I")
                 If .Capturado = True Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     Else
                         .Total = 0
                     End If
-                    If .Total > 0 Then .Total = .Total * -1
                 Else
                     .Cap1 = mCONCEPTOS.Item("DIASC").Total
                     .Total = mCONCEPTOS.Item("DIASC").Total * mTRABAJADOR.SueldoDiario
