@@ -33,7 +33,7 @@ Partial Public Class CLS_RENVOTIX
             ' the period starts in, so a 31-day month gives 31.
             diasBimestre = CDbl(IIf(infonavitTrabajador.CategoriaFactor.Trim() = "C", 30, DateTime.DaysInMonth(infonavitPeriodo.FechaInicial.Year, infonavitPeriodo.FechaInicial.Month)))
             PagoConfianza = 0
-            If diasBimestre = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin _
+            If DateTime.DaysInMonth(infonavitPeriodo.FechaInicial.Year, infonavitPeriodo.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin _
             And infonavitTrabajador.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True Then
                 PagoConfianza = 1
             End If
@@ -300,6 +300,8 @@ Partial Public Class CLS_RENVOTIX
                                     ' remainder. Example: 34.5 already accumulated gives 34.5.
                                     If mPERIODO.IsMesFin And mANUALES.Item("58A").AcumuladoMensual < 69 Then
                                         mCONCEPTOS.Item("58A").Total = 69 - mANUALES.Item("58A").AcumuladoMensual
+                                    ElseIf mPERIODO.IsMesFin Then
+                                        mCONCEPTOS.Item("58A").Total = 0
                                     Else
                                         mCONCEPTOS.Item("58A").Total = 69 / 2
                                     End If
