@@ -38,23 +38,23 @@ Partial Public Class CLS_WELDETEC_CV
                 mCONCEPTOStemp("56").Total = mCONCEPTOStemp("56").Cap1
             ElseIf Not mTRABAJADOR.Tipo_mov_infonavit = 1 Then
                 ' Quotes in the key are doubled so the DataTable filter expression stays valid.
-                ' Dates are compared as dd/MM/yyyy text.
-                Dim Filtros_Faltas = "(cve146='" & Replace(mTrabtemp.Clave, "'", "''") & "') and (fha194>='" & Format(mperiodotemp.FechaCorteInicial, "dd/MM/yyyy") _
-                                    & "' and fha194<='" & Format(mperiodotemp.FechaCorteFinal, "dd/MM/yyyy") _
+                ' Dates are written as yyyy-MM-dd so the filter reads them the same on any culture.
+                Dim Filtros_Faltas = "(cve146='" & Replace(mTrabtemp.Clave, "'", "''") & "') and (fha194>='" & Format(mperiodotemp.FechaCorteInicial, "yyyy-MM-dd") _
+                                    & "' and fha194<='" & Format(mperiodotemp.FechaCorteFinal, "yyyy-MM-dd") _
                                     & "') and (tipo='F' or tipo='S' or tipo='P' or tipo='X')"
                 ' Each row counts as one absence. Only types F, S, P and X are counted.
                 Dim FaltasSellected = gdtFALTAS.Select(Filtros_Faltas)
                 Dim Numero_Faltas_Sin_Sueldo = FaltasSellected.Length
 
-                Filtros_Faltas = "(CLAVE_TRABAJADOR = '" & Replace(mTrabtemp.Clave, "'", "''") & "') and (fecha>='" & Format(mperiodotemp.FechaCorteInicial, "dd/MM/yyyy") _
-                        & "' and fecha<='" & Format(mperiodotemp.FechaCorteFinal, "dd/MM/yyyy") & "')"
+                Filtros_Faltas = "(CLAVE_TRABAJADOR = '" & Replace(mTrabtemp.Clave, "'", "''") & "') and (fecha>='" & Format(mperiodotemp.FechaCorteInicial, "yyyy-MM-dd") _
+                        & "' and fecha<='" & Format(mperiodotemp.FechaCorteFinal, "yyyy-MM-dd") & "')"
                 FaltasSellected = gdtINCAPACIDADES.Select(Filtros_Faltas)
                 Dim Numero_Incapacidades = FaltasSellected.Length
 
                 Dim Periodoaplicable = (mTrabtemp.UltimoMovimiento = "A" Or mTrabtemp.UltimoMovimiento = "R") And (mTrabtemp.FechaUltimoMov >= mperiodotemp.FechaInicial And mTrabtemp.FechaUltimoMov <= mperiodotemp.FechaFinal)
                 If mTrabtemp.TipoCredito = 1 Or mTrabtemp.TipoCredito = 4 Then '30 de enero de 1998
 
-                    If mTrabtemp.FechaOtorgamiento <= "30/1/1998" Then  'FORMULA DEL VSM
+                    If mTrabtemp.FechaOtorgamiento <= #1/30/1998# Then  'FORMULA DEL VSM
 
                         ' IIf evaluates both arguments. The concept's AplicaUma flag chooses
                         ' between the UMA and the minimum wage.
@@ -470,6 +470,7 @@ Partial Public Class CLS_WELDETEC_CV
                 End If
             Else
                 mCONCEPTOS("63").Total = 0
+                mCONCEPTOS("63").Saldo = 0
                 If mSALDOS IsNot Nothing Then
                     For Each saldo As CLS_SALDOS In mSALDOS
                         If saldo.ClaveConcepto = "63" Then
@@ -477,9 +478,9 @@ Partial Public Class CLS_WELDETEC_CV
                             ' 200. Balance 80 with instalment 100 charges 80 and leaves 0.
                             Dim LiquidarElSaldo = saldo.Saldo - saldo.Descuento
                             mCONCEPTOS("63").Total += IIf(LiquidarElSaldo > 0, saldo.Descuento, saldo.Saldo)
-                            ' Saldo is overwritten on each match, so with several entries it holds
-                            ' the last one's remainder.
-                            mCONCEPTOS("63").Saldo = IIf(LiquidarElSaldo > 0, LiquidarElSaldo, 0)
+                            ' Saldo adds each match's remainder, so with several entries it holds
+                            ' the sum of all remainders.
+                            mCONCEPTOS("63").Saldo += IIf(LiquidarElSaldo > 0, LiquidarElSaldo, 0)
                         End If
                     Next
                 End If
