@@ -167,9 +167,9 @@ Partial Public Class CLS_ZENRANOR
                             If Not mCONCEPTOSANUALES Is Nothing Then
                                 With mCONCEPTOSANUALES.Item("EX21")
                                     If mPERIODO.IsAnioInicio Then
-                                        EXENTO_DISPONIBLE = EXENTO_DISPONIBLE
+                                        EXENTO_DISPONIBLE = GetSalarioMinimo_(mTRABAJADOR, mPERIODO) * 15
                                     Else
-                                        EXENTO_DISPONIBLE = EXENTO_DISPONIBLE - .AcumuladoAnual
+                                        EXENTO_DISPONIBLE = GetSalarioMinimo_(mTRABAJADOR, mPERIODO) * 15 - .AcumuladoAnual
                                     End If
                                 End With
                                 ' si sale negativo el exento, poner cero
@@ -339,8 +339,10 @@ Partial Public Class CLS_ZENRANOR
                         FormulaDiasProporcional = mTRABAJADOR.f_pvaca
                         ' The premium is paid only when the worker joined before the period starts
                         ' and this year's anniversary falls between FechaInicial and FechaFinal.
-                        ' The year comes from the system clock, not from the period.
-                        If FechaAniversario < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= CDate(FechaAniversario.Day.ToString + "/" + FechaAniversario.Month.ToString + "/" + CStr(Date.Now.Year)) And mPERIODO.FechaFinal >= CDate(FechaAniversario.Day.ToString + "/" + FechaAniversario.Month.ToString + "/" + CStr(Date.Now.Year)) Then
+                        ' The year comes from the period, not from the system clock.
+                        Dim AniversarioPeriodo As Date = DateSerial(mPERIODO.FechaInicial.Year, FechaAniversario.Month, FechaAniversario.Day)
+                        If AniversarioPeriodo < mPERIODO.FechaInicial Then AniversarioPeriodo = DateSerial(mPERIODO.FechaInicial.Year + 1, FechaAniversario.Month, FechaAniversario.Day)
+                        If FechaAniversario < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= AniversarioPeriodo And mPERIODO.FechaFinal >= AniversarioPeriodo Then
                             DiasProporcional = Decimal.Truncate(DateDiff(DateInterval.Day, FechaAniversario, mPERIODO.FechaInicial.AddMonths(-2)) / 365)
                             ' calcular el conceoto capturado
                             .Item("21").Total = DiasProporcional_Vaca * mTRABAJADOR.SueldoDiario * (FormulaDiasProporcional / 100)
