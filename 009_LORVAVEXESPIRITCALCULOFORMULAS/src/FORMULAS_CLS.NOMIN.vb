@@ -531,7 +531,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
 
     ''' <summary>
     ''' Adds into concept 49 the Total of every concept of type "P" whose key, followed by a comma,
-    ''' appears in ConceptosPrevisionSocial. The list must therefore end each key with a comma.
+    ''' appears as a whole entry in ConceptosPrevisionSocial. The list must therefore end each key with a comma.
     ''' </summary>
     Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim mCONCEPTOS1 As CLS_COLLECTION_CONCEPTOS
@@ -548,14 +548,15 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
 
             For Each mCONCEPTO In mCONCEPTOS
                 mCONCEPTO_1 = mCONCEPTO.Clave.Trim & ","
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, mCONCEPTO_1) And mCONCEPTO.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & mCONCEPTO_1) And mCONCEPTO.TipoConcepto.Trim = "P" Then
                     ' This adds onto whatever 49.Total already holds, because nothing resets it
-                    ' here. EX49 then receives the same amount.
+                    ' here. EX49 then receives that amount, limited to TopePrevision.
                     mCONCEPTOS1.Item("49").Total += mCONCEPTO.Total
                 End If
             Next
 
             mCONCEPTOS1("EX49").Total = mCONCEPTOS1.Item("49").Total
+            If mCONCEPTOS1("EX49").Total > TopePrevision Then mCONCEPTOS1("EX49").Total = TopePrevision
 
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
