@@ -10,8 +10,7 @@ Partial Public Class CLS_ELLAVO
     ''' <summary>
     ''' Computes concept 01 (base salary) into mCONCEPTOS and adds it to PGR1. Like every method
     ''' here, it always returns Nothing, so results exist only in the concept collection. An
-    ''' exception is shown in a message box and swallowed, and the caller keeps whatever was written
-    ''' before the failure.
+    ''' exception is shown in a message box and then passed on to the caller.
     ''' </summary>
     Public Function p_01_Sueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                 ByVal mPERIODO As CLS_PERIODO, _
@@ -86,6 +85,7 @@ Partial Public Class CLS_ELLAVO
             End With
         Catch ex As Exception
             MessageBox.Show("p_01_SUELDO_ : " & ex.Message)
+            Throw
         End Try
     End Function
 
