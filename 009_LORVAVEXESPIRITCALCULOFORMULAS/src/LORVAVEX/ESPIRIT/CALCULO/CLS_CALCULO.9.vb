@@ -392,8 +392,6 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO
                 Comm_Execute.Parameters.Add("@COSTO", Costo)
                 Comm_Execute.Parameters.Add("@FORMULARIO", Formulario.Trim)
 
-                Comm_Execute.ExecuteNonQuery()
-
                 Dim da As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter(Comm_Execute)
                 da.Fill(dtResultado)
 
@@ -438,8 +436,6 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO
                 Comm_Execute.Parameters.Add("@CVETRA", CveTrabajador.Trim)
                 Comm_Execute.Parameters.Add("@IMPORTE", Importe)
                 Comm_Execute.Parameters.Add("@OPERACION", Operacion)
-
-                Comm_Execute.ExecuteNonQuery()
 
                 Dim da As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter(Comm_Execute)
                 da.Fill(dtResultado)
