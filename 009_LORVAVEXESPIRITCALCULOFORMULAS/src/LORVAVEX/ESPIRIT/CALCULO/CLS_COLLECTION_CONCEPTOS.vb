@@ -99,9 +99,10 @@ Public Class CLS_COLLECTION_CONCEPTOS : Implements ICollection, IList
         End Get
         Set(ByVal Value As CLS_CONCEPTO)
             Dim mITEM As CLS_CONCEPTO
-            For Each mITEM In _ITEMS
+            For i As Integer = 0 To _ITEMS.Count - 1
+                mITEM = CType(_ITEMS(i), CLS_CONCEPTO)
                 If (clave.ToUpper.Trim = mITEM.Clave.ToUpper.Trim) Then
-                    mITEM = Value
+                    _ITEMS(i) = Value
                 End If
             Next
         End Set
