@@ -547,7 +547,7 @@ Partial Public Class CLS_CONCEPTO
             MessageBox.Show("InsertIncidencia : " & ex.Message)
         Finally
             dba.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dba.Dispose()
         End Try
     End Function
@@ -589,7 +589,7 @@ Partial Public Class CLS_CONCEPTO
             MessageBox.Show("CLS_CONCEPTOS.UpdateIncidencia - " & ClaveTrabajador & " -  " & _CLAVE_CONCEPTO & " Total: " & _total & "  : " & ex.Message)
         Finally
             dba.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dba.Dispose()
         End Try
     End Function
@@ -621,7 +621,7 @@ Partial Public Class CLS_CONCEPTO
             MessageBox.Show("CLS_CONCEPTOS.NetosEnCeros : " & ex.Message)
         Finally
             dba.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dba.Dispose()
         End Try
     End Function
@@ -651,7 +651,7 @@ Partial Public Class CLS_CONCEPTO
             MessageBox.Show("CLS_CONCEPTOS.NetosEnCeros : " & ex.Message)
         Finally
             dba.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dba.Dispose()
         End Try
     End Function
@@ -672,12 +672,12 @@ Partial Public Class CLS_CONCEPTO
             cmd.CommandText = "sp_CLS_CONCEPTOS_DeleteIncidencia_"
             cmd.Parameters.Add("@ID_INCIDENCIA", IdIncidencia)
             cmd.Parameters.Add("@USUARIO", gUSUARIO.Iniciales)
-            cmd.ExecuteNonQuery()
+            Return cmd.ExecuteNonQuery()
         Catch ex As Exception
             MessageBox.Show("DeleteIncidencia : " & ex.Message)
         Finally
             dba.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dba.Dispose()
         End Try
     End Function
@@ -716,7 +716,7 @@ Partial Public Class CLS_CONCEPTO
             MessageBox.Show("CLS_CONCEPTO.GetConceptoOtroPeriodo : " & ex.Message)
         Finally
             dba.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dba.Dispose()
         End Try
     End Function
@@ -767,7 +767,7 @@ Partial Public Class CLS_CONCEPTO
             MessageBox.Show("CLS_CONCEPTO.sp_CAL_CalculaPensionesAlimenticias_ : " & ex.Message)
         Finally
             dba.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dba.Dispose()
 
         End Try
@@ -798,7 +798,7 @@ Partial Public Class CLS_CONCEPTO
             MessageBox.Show("CLS_CONCEPTO.CreaSobreGiro : " & ex.Message)
         Finally
             dba.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dba.Dispose()
         End Try
     End Function
@@ -828,7 +828,7 @@ Partial Public Class CLS_CONCEPTO
             MessageBox.Show("CLS_CONCEPTO.GetSobreGiro : " & ex.Message)
         Finally
             dba.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dba.Dispose()
         End Try
     End Function
@@ -900,9 +900,9 @@ Partial Public Class CLS_CONCEPTO
             MessageBox.Show("CLS_CONCEPTO.GetCatalogoConceptosToCalculo : " & ex.Message)
         Finally
             dba.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             ds.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             dba.Dispose()
         End Try
     End Function
@@ -984,9 +984,9 @@ Partial Public Class CLS_CONCEPTO
             MessageBox.Show("CLS_CONCEPTO.GetCatalogoConceptosToCalculo2 : " & ex.Message)
         Finally
             dba.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             ds.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             dba.Dispose()
         End Try
     End Function
