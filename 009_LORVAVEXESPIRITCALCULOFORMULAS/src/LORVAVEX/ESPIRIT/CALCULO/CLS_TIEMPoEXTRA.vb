@@ -220,7 +220,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO
                   ' A linear scan of the weeks built so far, so the cost grows with rows times
                   ' weeks.
                   For Each objTiempoExtra As CLS_TIEMPoEXTRA In tiempoExtraColl
-                     If objTiempoExtra.Semana = oRowTiempoExtra("SEMANA") Then
+                     If objTiempoExtra.Semana = IIf(Not IsDBNull(oRowTiempoExtra("SEMANA")), oRowTiempoExtra("SEMANA"), 0) Then
                         existe = True
                         indiceExistente = indice
                         Exit For
