@@ -1011,6 +1011,13 @@ Module MOD_TABLAS
             DA.Fill(gdtDATOsANTERIORES)
         Catch ex As Exception
             MessageBox.Show("MOD_TABLAS.SetDATOsANTERIORES2 : " & ex.Message)
+        Finally
+            If DA IsNot Nothing Then DA.Dispose()
+            If SQLCMD IsNot Nothing Then SQLCMD.Dispose()
+            If CONN IsNot Nothing Then
+                CONN.Close()
+                CONN.Dispose()
+            End If
         End Try
     End Function
     ''' <summary>
@@ -1018,6 +1025,7 @@ Module MOD_TABLAS
     ''' arguments and the rows are limited to one company. It fills gdtDATOsANTERIORES2.
     ''' </summary>
     Public Function SetDATOsANTERIORES3(MES_ACUMULA As Integer, Ejercicio As Integer, CveEmpresa As String)
+        Dim CONN As SqlConnection = New SqlConnection(gCONFIG.CONN_STRING_SIST)
         Try
             Dim MES As String
             Dim SELECTCMD As String
@@ -1048,7 +1056,6 @@ Module MOD_TABLAS
                         "A.CLAVE_CONCEPTO = 'AJUS' OR A.CLAVE_CONCEPTO = '51A' OR A.CLAVE_CONCEPTO = 'DIAS' OR A.CLAVE_CONCEPTO = 'DVAC' OR " & _
                         "A.CLAVE_CONCEPTO = 'DPEND' OR A.CLAVE_CONCEPTO = 'CRED' OR A.CLAVE_CONCEPTO = 'SUPE' OR " & _
                         "A.CLAVE_CONCEPTO = 'DINC' OR A.CLAVE_CONCEPTO = 'DAUS'  OR A.CLAVE_CONCEPTO = 'DICG')"
-            Dim CONN As SqlConnection = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             CONN.Open()
             Dim SQLCMD As SqlCommand = New SqlCommand
             SQLCMD.Connection = CONN
@@ -1063,6 +1070,9 @@ Module MOD_TABLAS
 
         Catch ex As Exception
             MessageBox.Show("MOD_TABLAS.SetDATOsANTERIORES3 : " & ex.Message)
+        Finally
+            CONN.Close()
+            CONN.Dispose()
         End Try
     End Function
     ''' <summary>
@@ -1070,6 +1080,7 @@ Module MOD_TABLAS
     ''' DIASP, DIASS and DIASO concepts to the list used by the other month loads.
     ''' </summary>
     Public Function SetDATOsMEsANTERIOR(MES_ACUMULA As Integer, Ejercicio As Integer, CveEmpresa As String)
+        Dim CONN As SqlConnection = New SqlConnection(gCONFIG.CONN_STRING_SIST)
         Try
             Dim MES As String
             Dim SELECTCMD As String
@@ -1104,7 +1115,6 @@ Module MOD_TABLAS
                         "A.CLAVE_CONCEPTO = 'DPEND' OR A.CLAVE_CONCEPTO = 'CRED' OR A.CLAVE_CONCEPTO = 'SUPE' OR " & _
                         "A.CLAVE_CONCEPTO = 'DINC' OR A.CLAVE_CONCEPTO = 'DAUS'  OR A.CLAVE_CONCEPTO = 'DICG' OR A.CLAVE_CONCEPTO = 'DIASF' OR " & _
                         "A.CLAVE_CONCEPTO = 'DIASP' OR A.CLAVE_CONCEPTO = 'DIASS' OR A.CLAVE_CONCEPTO = 'DIASO')"
-            Dim CONN As SqlConnection = New SqlConnection(gCONFIG.CONN_STRING_SIST)
             CONN.Open()
             Dim SQLCMD As SqlCommand = New SqlCommand
             SQLCMD.Connection = CONN
@@ -1119,6 +1129,9 @@ Module MOD_TABLAS
 
         Catch ex As Exception
             MessageBox.Show("MOD_TABLAS.SetDATOsMEsANTERIOR : " & ex.Message)
+        Finally
+            CONN.Close()
+            CONN.Dispose()
         End Try
     End Function
     Public Function SetVACACIONES(FechaI As Date, FechaF As Date, TipoNomina As String, CveEmpresa As String)
@@ -1716,12 +1729,13 @@ Module MOD_TABLAS
         Try
             ' COLLATE puts both sides of each join into one collation, since SQL Server raises an
             ' error when it compares columns with different collations. The company key goes in as
-            ' a literal, with single quotes doubled so one in the key cannot end the string.
+            ' a literal, with single quotes doubled so one in the key cannot end the string. An
+            ' empty key loads every company.
             gdtREgPATRONALES = SqlHelper.ExecuteDatatable("select t.cve107 as CLAVE_TRABAJADOR, t.cve340 AS CLAVE_EMPRESA, t.cve111 as CLAVE_SUCURSAL, s.txt163 as REGISTRO_PATRONAL, rp.cve14 as ZONA, rp.num156 as RIESGO_TRABAJO " & _
                                                         "from dbENC77 t inner join dbENC7 s ON t.cve111 COLLATE SQL_Latin1_General_CP1_CI_AS = s.cve16 AND " & _
                                                         "                                      t.cve340 COLLATE SQL_Latin1_General_CP1_CI_AS = s.cve349 " & _
                                                         "               inner join dbENC128 rp ON s.txt163 COLLATE SQL_Latin1_General_CP1_CI_AS = rp.cve13 " & _
-                                                        "where (t.cve340 = '" & CveEmpresa.Trim.Replace("'", "''") & "')", gCONFIG.CONN_STRING_BOOK)
+                                                        IIf(CveEmpresa.Trim = "", "", "where (t.cve340 = '" & CveEmpresa.Trim.Replace("'", "''") & "')"), gCONFIG.CONN_STRING_BOOK)
         Catch ex As Exception
             MessageBox.Show("MOD_TABLAS.SetREGISTROsPATRONALES : " & ex.Message)
         End Try
@@ -1943,11 +1957,11 @@ Module MOD_TABLAS
         Catch ex As Exception
             MessageBox.Show("ExisteMaestroHrs : " & ex.Message)
         Finally
-            CONN.Close()
-            SQLCMD.Dispose()
+            If CONN IsNot Nothing Then CONN.Close()
+            If SQLCMD IsNot Nothing Then SQLCMD.Dispose()
             DT.Dispose()
-            DA.Dispose()
-            CONN.Dispose()
+            If DA IsNot Nothing Then DA.Dispose()
+            If CONN IsNot Nothing Then CONN.Dispose()
         End Try
     End Function
     ''' <summary>
