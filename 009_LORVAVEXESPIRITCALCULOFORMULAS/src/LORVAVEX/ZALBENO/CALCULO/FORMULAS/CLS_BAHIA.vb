@@ -254,10 +254,10 @@ Partial Public Class CLS_BAHIA
                     Else
                         .Item("EX21").Total = 0.01
                         .Item("21").Exento = 0.01
-                        .Item("21").Gravado = .Item("21").Total
+                        .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If mSALARIO_MINIMO > .Item("21").Total And .Item("21").Total > 0 Then
+                    If .Item("21").Total > mSALARIO_MINIMO Then
                         .Item("EX21").Total = mSALARIO_MINIMO
                         .Item("21").Exento = mSALARIO_MINIMO
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
@@ -392,7 +392,7 @@ Partial Public Class CLS_BAHIA
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
                     Else
-                        If mSALARIO_MINIMO > .Item("21").Total And .Item("21").Total > 0 Then
+                        If .Item("21").Total > mSALARIO_MINIMO Then
                             .Item("EX21").Total = mSALARIO_MINIMO
                             .Item("21").Exento = mSALARIO_MINIMO
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
