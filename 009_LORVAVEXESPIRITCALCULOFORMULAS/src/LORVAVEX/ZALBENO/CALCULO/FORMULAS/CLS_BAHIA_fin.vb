@@ -347,10 +347,10 @@ Public Class CLS_BAHIA_fin
                         .Item("30").Total = 0
                     End If
                 Else
-                    ' The start of the bonus year comes from the system clock, not from the
-                    ' period. Day and month are both 1, so the string reads the same under any
+                    ' The start of the bonus year comes from the year of FechaBaja, not from the
+                    ' system clock. Day and month are both 1, so the string reads the same under any
                     ' culture. If FechaBaja falls before it, the day count becomes zero.
-                    Dim mFECHA_INICIAL As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                    Dim mFECHA_INICIAL As Date = CDate("01/01/" & mTRABAJADOR.FechaBaja.Year.ToString)
                     If mTRABAJADOR.FechaIngreso >= mFECHA_INICIAL Then
                         mFECHA_INICIAL = mTRABAJADOR.FechaIngreso
                     End If
@@ -443,10 +443,10 @@ Public Class CLS_BAHIA_fin
                     mCONCEPTO.Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                     mCONCEPTO.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                    ' Days come from AntiguedadMeses at 30 per month. Example: 3 months give 90
+                    ' Days come from IndemnizacionMeses at 30 per month. Example: 3 months give 90
                     ' days, × SueldoDiario 500 = 45000.
-                    mCONCEPTO.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    mCONCEPTO.Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                    mCONCEPTO.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    mCONCEPTO.Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     mCONCEPTO.Cap1 = mFINIQUITO.IndeminizacionDias
                     mCONCEPTO.Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -461,8 +461,8 @@ Public Class CLS_BAHIA_fin
                     mCONCEPTO.Cap1 = mFINIQUITO.AntiguedadMonto / mCONCEPTO.Cap3
                     mCONCEPTO.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                    mCONCEPTO.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    mCONCEPTO.Total = mFINIQUITO.AntiguedadMeses * 30 * mCONCEPTO.Cap3
+                    mCONCEPTO.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    mCONCEPTO.Total = mFINIQUITO.IndemnizacionMeses * 30 * mCONCEPTO.Cap3
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     mCONCEPTO.Cap1 = mFINIQUITO.IndeminizacionDias
                     mCONCEPTO.Total = mFINIQUITO.IndeminizacionDias * mCONCEPTO.Cap3
@@ -927,7 +927,7 @@ Public Class CLS_BAHIA_fin
                         ' The refund is both fund balances, plus twice this period's 42, less the
                         ' 54B already paid this year. Example: 3000 + 3000 + 2 × 200 − 1000 =
                         ' 5400.
-                        mCONCEPTO.Total = mSALDOS("54").Saldo + mSALDOS("54A").Saldo + (.Item("42").Total * 2) - mEXENTOS
+                        mCONCEPTO.Total = mSALDOS("54").Saldo + If(mSALDOS("54A") IsNot Nothing, mSALDOS("54A").Saldo, 0) + (.Item("42").Total * 2) - mEXENTOS
                     End If
                 End If
             End With
@@ -994,8 +994,8 @@ Public Class CLS_BAHIA_fin
                         mMES_X = 12
                         mANIO_X -= 1
                     End If
-                    Dim mFECHA_Inicial As Date = "23/" & mMES_X & "/" & mANIO_X
-                    Dim mFECHA_Final As Date = "22/" & .FechaCorteFinal.Month.ToString & "/" & .FechaCorteFinal.Year.ToString
+                    Dim mFECHA_Inicial As Date = New Date(mANIO_X, mMES_X, 23)
+                    Dim mFECHA_Final As Date = New Date(.FechaCorteFinal.Year, .FechaCorteFinal.Month, 22)
                 End With
                 With mTRABAJADOR
                     Dim mFALTASINJU As Integer = 0
