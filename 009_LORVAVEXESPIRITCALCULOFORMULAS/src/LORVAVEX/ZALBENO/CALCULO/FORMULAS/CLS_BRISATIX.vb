@@ -287,6 +287,9 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                     mcConceptos("PGR1").Total = mcConceptos("PGR1").Cap3
                     mBaseGrabada = mcConceptos("PGR1").Total / mDiasTrabajados * mDiasDelMes
                 End If
+                If mDiasTrabajados = 0 Then
+                    mBaseGrabada = 0.0#
+                End If
 
                 mrREGLAMENTO113 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mBaseGrabada)
                 mrREGLAMENTO114 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(mBaseGrabada)
