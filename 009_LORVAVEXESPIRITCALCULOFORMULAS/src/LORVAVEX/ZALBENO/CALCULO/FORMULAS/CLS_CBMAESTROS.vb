@@ -126,6 +126,9 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                     If IsGravadoUma < 0 Then
                         IsGravadoUma = 0
                     End If
+                    CONCEPTOS.Item("21").Exento = IIf(CONCEPTOS.Item("21").Total > IsGravadoUma, IsGravadoUma, CONCEPTOS.Item("21").Total)
+                    CONCEPTOS.Item("21").Gravado = (CONCEPTOS.Item("21").Total - CONCEPTOS.Item("21").Exento)
+                    CONCEPTOS.Item("EX21").Total = CONCEPTOS.Item("21").Exento
                     '********************************************
                 End If
                 '******************************************************************
@@ -227,6 +230,9 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                         If GravadoUma < 0 Then
                             GravadoUma = 0
                         End If
+                        CONCEPTOS.Item("21").Exento = IIf(CONCEPTOS.Item("21").Total > GravadoUma, GravadoUma, CONCEPTOS.Item("21").Total)
+                        CONCEPTOS.Item("21").Gravado = (CONCEPTOS.Item("21").Total - CONCEPTOS.Item("21").Exento)
+                        CONCEPTOS.Item("EX21").Total = CONCEPTOS.Item("21").Exento
                     End If
                 End If
                 '******************************************************************
@@ -272,6 +278,9 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                     If GravadoUma < 0 Then
                         GravadoUma = 0
                     End If
+                    CONCEPTOS.Item("21").Exento = IIf(CONCEPTOS.Item("21").Total > GravadoUma, GravadoUma, CONCEPTOS.Item("21").Total)
+                    CONCEPTOS.Item("21").Gravado = (CONCEPTOS.Item("21").Total - CONCEPTOS.Item("21").Exento)
+                    CONCEPTOS.Item("EX21").Total = CONCEPTOS.Item("21").Exento
                 End If
                 '******************************************************************
                 CONCEPTOS.Item("EXEN").Total += CONCEPTOS.Item("EX21").Total
@@ -350,6 +359,9 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                 If Dias = 0 Then
                     Dias = 0
                 End If
+                mCONCEPTOS.Item("30").Exento = IIf(mCONCEPTOS.Item("30").Total > Dias, Dias, mCONCEPTOS.Item("30").Total)
+                mCONCEPTOS.Item("30").Gravado = (mCONCEPTOS.Item("30").Total - mCONCEPTOS.Item("30").Exento)
+                mCONCEPTOS.Item("EX30").Total = mCONCEPTOS.Item("30").Exento
                 '**************************************************************
             Catch ex As Exception
                 MessageBox.Show("p_30_AGUINALDO_ : " & ex.Message)
