@@ -335,12 +335,12 @@ Public Class Part009FormulasTests
 
         F.p_32_Indemnizacion(T, New CLS_PERIODO, C, Q)
         Q.ClaveFiniquito = "F03"
-        Q.AntiguedadDias = 730
+        Q.AntiguedadDias = 20
         F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, Q)
 
         Assert.Equal(90.0, C.Item("32").Cap1)
         Assert.Equal(36000.0, C.Item("32").Total)
-        ' 730 days are 2 years, at 20 days each.
+        ' The type's 20 days a year, for 2 years.
         Assert.Equal(40.0, C.Item("32A").Cap1)
         Assert.Equal(16000.0, C.Item("32A").Total)
     End Sub
@@ -378,7 +378,7 @@ Public Class Part009FormulasTests
         C.Item("30").Cap1 = 3000
         Dim F As New CLS_TORLERA_fin
 
-        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 1825})
+        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 20})
         F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .IndemnizacionMeses = 3})
         F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01"})
 
@@ -536,7 +536,7 @@ Public Class Part009FormulasTests
             Dim S As New CLS_SALDOS_COLLECTION
             S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
 
-            Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 1825}
+            Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 20}
             If TypeOf F Is CLS_NASAF_fin Then CType(F, CLS_NASAF_fin).p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, Q) Else CType(F, CLS_NOMINA_BASE_fin).p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, Q)
             F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01"})
             F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Conceptos("49Y", "", ""), S)
@@ -936,7 +936,7 @@ Public Class Part009FormulasTests
         S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 2500})
         Dim F As New CLS_OBMEVAN_fin
 
-        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 1825})
+        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 20})
         F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01"})
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Nothing, S)
 
@@ -1228,11 +1228,11 @@ Public Class Part009FormulasTests
 
         Dim T As New CLS_TRABAJADORc With {.Clave = "9064", .SueldoDiario = 365, .Antiguedad = 2, .PrestacionAguinaldo = 15}
         Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32A", "30 32A", "")
-        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, A, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 730})
+        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, A, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 20})
         F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
                                    New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#})
 
-        ' 730 days are 2 years at 20 days; the whole of 2023 gives the 15 bonus days, 3000 of them exempt.
+        ' The type's 20 days a year for 2 years; the whole of 2023 gives the 15 bonus days, 3000 of them exempt.
         Assert.Equal(40.0, A.Item("32A").Cap1)
         Assert.Equal(14600.0, A.Item("32A").Total)
         Assert.Equal(15.0, A.Item("30").Cap1, 6)
@@ -1637,7 +1637,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PM_BAQ's and PELRIRIO's settlements (#66): the F03 indemnity pays 20 days a year (730 days are 2 years), the
+    ''' PM_BAQ's and PELRIRIO's settlements (#66): the F03 indemnity pays the type's 20 days a year for 2 years, the
     ''' savings box pays the balance of its deduction 64, and vouchers are exempt only for what the month's accumulated
     ''' vouchers leave of the cap (100 a day for 15 days); PM_BAQ's aguinaldo equal to the year's cap (30 minimum
     ''' wages) is wholly exempt and a rest day's exempt part takes no stale holiday exemption.
@@ -1656,7 +1656,7 @@ Public Class Part009FormulasTests
             C.Item("DVIG").Total = 15
             C.Item("45").Capturado = True
             C.Item("45").Cap1 = 1000
-            Dim Finiquito As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 730}
+            Dim Finiquito As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 20}
             If baq Then
                 Dim F As New CLS_PM_BAQ_fin
                 F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, Finiquito)
@@ -1817,8 +1817,8 @@ Public Class Part009FormulasTests
             Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32A 49Y", "30 32A 49Y", "")
             C.Item("30").Capturado = True
             C.Item("30").Cap1 = 3000
-            Dim F03 As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 1825}
-            Dim F01 As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .AntiguedadDias = 5475}
+            Dim F03 As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 20}
+            Dim F01 As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .AntiguedadDias = 20}
             Dim Cinco As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .Antiguedad = 5}
             Dim Quince As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .Antiguedad = 15}
             Dim Indemnizacion(1) As Double
@@ -2238,7 +2238,7 @@ Public Class Part009FormulasTests
                 Assert.Equal(90.0, C.Item("32").Cap1)
                 Assert.Equal(36000.0, C.Item("32").Total)
 
-                F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 1825})
+                F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 20})
                 Assert.Equal(100.0, C.Item("32A").Cap1)
                 Assert.Equal(40000.0, C.Item("32A").Total)
 
@@ -2335,7 +2335,7 @@ Public Class Part009FormulasTests
         Next
 
         Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32A 49Y", "32A 49Y", "")
-        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 3650})
+        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 20})
         ' 10 years by 20 days at 400.
         Assert.Equal(200.0, C.Item("32A").Cap1)
         Assert.Equal(80000.0, C.Item("32A").Total)
@@ -2371,7 +2371,7 @@ Public Class Part009FormulasTests
                 Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
                 Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1", .Antiguedad = 5,
                                                    .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
-                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .IndemnizacionMeses = 3, .AntiguedadDias = 1825, .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja}
+                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .IndemnizacionMeses = 3, .AntiguedadDias = 20, .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja}
                 For Each F As Object In New Object() {New CLS_RENVOTIX_fin, New CLS_RESIDENCIAL_fin}
                     Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2 32 32A PGR3 49Y", "30 32 32A 49Y", "")
                     Dim S As New CLS_SALDOS_COLLECTION
@@ -2511,14 +2511,14 @@ Public Class Part009FormulasTests
 
         Dim T As New CLS_TRABAJADORc With {.Clave = "9066", .SueldoDiario = 365, .Antiguedad = 2, .PrestacionAguinaldo = 15}
         Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32A 49Y", "30 32A 49Y", "")
-        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, A, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 730})
+        F.p_32A_INDEMNIZACION_20_DIAS_AÑO_(T, New CLS_PERIODO, A, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 20})
         F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
                                    New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#})
         Dim S As New CLS_SALDOS_COLLECTION
         S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
 
-        ' 730 days are 2 years at 20 days; the whole of 2023 gives the 15 bonus days, 3000 of them exempt.
+        ' The type's 20 days a year for 2 years; the whole of 2023 gives the 15 bonus days, 3000 of them exempt.
         Assert.Equal(40.0, A.Item("32A").Cap1)
         Assert.Equal(14600.0, A.Item("32A").Total)
         Assert.Equal(15.0, A.Item("30").Cap1, 6)
@@ -3204,7 +3204,7 @@ Public Class Part009FormulasTests
                 Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
                 Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1", .Antiguedad = 5,
                                                    .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
-                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 1825, .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja}
+                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .AntiguedadDias = 20, .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja}
                 Dim F As New CLS_TALVITIA_fin
                 Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32A 49Y", "30 32A 49Y", "")
                 Dim S As New CLS_SALDOS_COLLECTION
@@ -3501,7 +3501,7 @@ Public Class Part009FormulasTests
                 Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
                 Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1", .Antiguedad = 5,
                                                    .f_pvaca = 25, .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
-                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .IndemnizacionMeses = 3, .AntiguedadDias = 1825, .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja}
+                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F03", .IndemnizacionMeses = 3, .AntiguedadDias = 20, .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja}
                 Dim F As New CLS_SOLTANEX_fin
                 Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 30 EX30 32 32A PGR3 49Y", "20 20A 21 30 32 32A 49Y", "")
                 Dim S As New CLS_SALDOS_COLLECTION

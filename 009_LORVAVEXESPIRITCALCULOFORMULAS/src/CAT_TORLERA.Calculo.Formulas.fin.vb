@@ -576,7 +576,7 @@ Public Class CLS_TORLERA_fin : Inherits CLS_TORLERA
                             DiasIndemn = mFINIQUITO.AntiguedadDias / 365
                         End If
 
-                        .Item("32A").Cap1 = DiasIndemn * 20
+                        .Item("32A").Cap1 = DiasIndemn * (mTRABAJADOR.Antiguedad * 365)
                         .Item("32A").Total = mTRABAJADOR.SueldoDiario * .Item("32A").Cap1
                     End If
 
@@ -593,7 +593,7 @@ Public Class CLS_TORLERA_fin : Inherits CLS_TORLERA
                             DiasIndemn = mFINIQUITO.AntiguedadDias / 365
                         End If
 
-                        .Item("32A").Cap1 = DiasIndemn * 20
+                        .Item("32A").Cap1 = DiasIndemn * (mTRABAJADOR.Antiguedad * 365)
                         .Item("32A").Total = mTRABAJADOR.SueldoDiario * .Item("32A").Cap1
 
                     End If

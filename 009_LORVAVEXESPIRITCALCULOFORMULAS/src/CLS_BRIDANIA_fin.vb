@@ -566,7 +566,7 @@ Public Class CLS_BRIDANIA_fin
                     Else
                         VeintePivot = mFINIQUITO.AntiguedadDias / 365
                     End If
-                    mCONCEPTOS("32A").Cap1 = (VeintePivot) * 20
+                    mCONCEPTOS("32A").Cap1 = (VeintePivot) * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS("32A").Cap1
                 End If
                 ' This runs after the F03 block and computes the same values, so for an F03 worker
@@ -580,7 +580,7 @@ Public Class CLS_BRIDANIA_fin
                     Else
                         VeintePivot = mFINIQUITO.AntiguedadDias / 365
                     End If
-                    mCONCEPTOS("32A").Cap1 = (VeintePivot) * 20
+                    mCONCEPTOS("32A").Cap1 = (VeintePivot) * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS("32A").Cap1
                 End If
             End If

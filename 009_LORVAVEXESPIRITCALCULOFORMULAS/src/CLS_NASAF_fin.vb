@@ -625,7 +625,7 @@ Public Class CLS_NASAF_fin
                     Else
                         mDias = mFINIQUITO.AntiguedadDias / 365
                     End If
-                    mCONCEPTOS.Item("32A").Cap1 = mDias * 20
+                    mCONCEPTOS.Item("32A").Cap1 = mDias * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
                 ' Recomputes the same values as the F03 block, so a worker who meets both
@@ -638,7 +638,7 @@ Public Class CLS_NASAF_fin
                     Else
                         mDias = mFINIQUITO.AntiguedadDias / 365
                     End If
-                    mCONCEPTOS.Item("32A").Cap1 = mDias * 20
+                    mCONCEPTOS.Item("32A").Cap1 = mDias * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
             End If

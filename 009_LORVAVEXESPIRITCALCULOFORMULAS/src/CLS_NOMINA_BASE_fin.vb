@@ -470,7 +470,7 @@ Public Class CLS_NOMINA_BASE_fin
                     Else
                         multiplicador = mFINIQUITO.AntiguedadDias / 365
                     End If
-                    mCONCEPTOS.Item("32A").Cap1 = multiplicador * 20
+                    mCONCEPTOS.Item("32A").Cap1 = multiplicador * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
                 ' This check is independent of the F03 check. When both hold, this block
@@ -483,7 +483,7 @@ Public Class CLS_NOMINA_BASE_fin
                     Else
                         multiplicador = mFINIQUITO.AntiguedadDias / 365
                     End If
-                    mCONCEPTOS.Item("32A").Cap1 = multiplicador * 20
+                    mCONCEPTOS.Item("32A").Cap1 = multiplicador * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
             End If

@@ -656,7 +656,7 @@ Public Class CLS_OBMEVAN_fin
                         Else
                             Antiguedad = (mFINIQUITO.AntiguedadDias / 365)
                         End If
-                        mCONCEPTOS.Item("32A").Cap1 = (Antiguedad * 20)
+                        mCONCEPTOS.Item("32A").Cap1 = (Antiguedad * (mTRABAJADOR.Antiguedad * 365))
                         mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                     End If
                     '4) Con 15 años o más de antigüedad
@@ -668,7 +668,7 @@ Public Class CLS_OBMEVAN_fin
                         Else
                             Antiguedad = (mFINIQUITO.AntiguedadDias / 365)
                         End If
-                        mCONCEPTOS.Item("32A").Cap1 = (Antiguedad * 20)
+                        mCONCEPTOS.Item("32A").Cap1 = (Antiguedad * (mTRABAJADOR.Antiguedad * 365))
 
                         mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                     End If

@@ -600,7 +600,7 @@ SALIR:
                     'FINIQUITO X MUTUO ACUERDO
                     'SE PAGA POR TODOS LOS DIAS TRABAJADOS
 
-                    mCONCEPTOS.Item("32A").Cap1 = aux * 20
+                    mCONCEPTOS.Item("32A").Cap1 = aux * (mTRABAJADOR.Antiguedad * 365)
                     ' Overwrites the Total set from Cap2 on the captured path whenever aux > 0
                     ' and this condition holds.
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
@@ -609,7 +609,7 @@ SALIR:
                 ' Seniority here is the worker's, not the settlement's. When F03 also applies,
                 ' the same values are simply computed again.
                 If mTRABAJADOR.Antiguedad >= 15 Then
-                    mCONCEPTOS.Item("32A").Cap1 = aux * 20
+                    mCONCEPTOS.Item("32A").Cap1 = aux * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
 

@@ -519,7 +519,7 @@ Public Class CLS_PELRIRIO_fin
                         DiasIndemnizacion = mFINIQUITO.AntiguedadDias / 365
                     End If
 
-                    mCONCEPTOS.Item("32A").Cap1 = DiasIndemnizacion * 20
+                    mCONCEPTOS.Item("32A").Cap1 = DiasIndemnizacion * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
                 If mTRABAJADOR.Antiguedad >= 15 Then
@@ -533,7 +533,7 @@ Public Class CLS_PELRIRIO_fin
                         DiasIndemnizacion = mFINIQUITO.AntiguedadDias / 365
                     End If
 
-                    mCONCEPTOS.Item("32A").Cap1 = DiasIndemnizacion * 20
+                    mCONCEPTOS.Item("32A").Cap1 = DiasIndemnizacion * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
 
                 End If

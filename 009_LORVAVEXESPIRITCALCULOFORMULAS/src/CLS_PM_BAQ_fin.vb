@@ -556,7 +556,7 @@ Public Class CLS_PM_BAQ_fin
                         Else
                             Dias_ = (mFINIQUITO.AntiguedadDias / 365)
                         End If
-                        .Item("32A").Cap1 = Dias_ * 20
+                        .Item("32A").Cap1 = Dias_ * (mTRABAJADOR.Antiguedad * 365)
                         .Item("32A").Total = (mTRABAJADOR.SueldoDiario * .Item("32A").Cap1)
                     End If
                     ' This runs after the F03 block and with the same formula. When both
@@ -572,7 +572,7 @@ Public Class CLS_PM_BAQ_fin
                         Else
                             Dias_ = (mFINIQUITO.AntiguedadDias / 365)
                         End If
-                        .Item("32A").Cap1 = Dias_ * 20
+                        .Item("32A").Cap1 = Dias_ * (mTRABAJADOR.Antiguedad * 365)
                         .Item("32A").Total = (mTRABAJADOR.SueldoDiario * .Item("32A").Cap1)
                     End If
 

@@ -608,7 +608,7 @@ Public Class CLS_PM_PELRIRIO_fin
                             ' years, so 11. 3700 days stays 10.137.
                             AniosTrabajados = If(AniosTrabajados - (System.Decimal.Truncate(AniosTrabajados)) >= 0.49, (System.Decimal.Truncate(AniosTrabajados) + 1), (mFINIQUITO.AntiguedadDias / 365))
 
-                            .Item("32A").Cap1 = AniosTrabajados * 20
+                            .Item("32A").Cap1 = AniosTrabajados * (mTRABAJADOR.Antiguedad * 365)
                             .Item("32A").Total = mTRABAJADOR.SueldoDiario * .Item("32A").Cap1
                         End If
 
@@ -618,7 +618,7 @@ Public Class CLS_PM_PELRIRIO_fin
                             AniosTrabajados = AniosTrabajados / 365
                             AniosTrabajados = If(AniosTrabajados - (System.Decimal.Truncate(AniosTrabajados)) >= 0.49, (System.Decimal.Truncate(AniosTrabajados) + 1), (mFINIQUITO.AntiguedadDias / 365))
 
-                            .Item("32A").Cap1 = AniosTrabajados * 20
+                            .Item("32A").Cap1 = AniosTrabajados * (mTRABAJADOR.Antiguedad * 365)
                             .Item("32A").Total = mTRABAJADOR.SueldoDiario * .Item("32A").Cap1
 
                         End If

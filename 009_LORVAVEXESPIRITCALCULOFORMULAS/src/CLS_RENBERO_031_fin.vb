@@ -600,7 +600,7 @@ Partial Public Class CLS_RENBERO_031_fin
     End Function
 
     ''' <summary>
-    ''' Cap1 = years × 20, and Total = daily salary × Cap1. This applies only for F03
+    ''' Cap1 = years × Antiguedad × 365, and Total = daily salary × Cap1. This applies only for F03
     ''' or an Antiguedad of 15 or more, and it then replaces even a captured Total. Nothing is
     ''' exempt.
     ''' </summary>
@@ -629,11 +629,11 @@ Partial Public Class CLS_RENBERO_031_fin
                 End If
                 If iDiasAño > 0 Then
                     If mFINIQUITO.ClaveFiniquito = "F03" Then
-                        mCONCEPTOS.Item("32A").Cap1 = iDiasAño * 20
+                        mCONCEPTOS.Item("32A").Cap1 = iDiasAño * (mTRABAJADOR.Antiguedad * 365)
                         mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                     End If
                     If mTRABAJADOR.Antiguedad >= 15 Then
-                        mCONCEPTOS.Item("32A").Cap1 = iDiasAño * 20
+                        mCONCEPTOS.Item("32A").Cap1 = iDiasAño * (mTRABAJADOR.Antiguedad * 365)
                         mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                     End If
                 End If

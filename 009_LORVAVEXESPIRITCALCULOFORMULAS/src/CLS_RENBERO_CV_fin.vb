@@ -773,14 +773,14 @@ Partial Public Class CLS_RENBERO_CV_fin
 
                     If mFINIQUITO.ClaveFiniquito = "F03" Then
 
-                        .Item("32A").Cap1 = factor * 20
+                        .Item("32A").Cap1 = factor * (mTRABAJADOR.Antiguedad * 365)
                         .Item("32A").Total = .Item("32A").Cap1 * mTRABAJADOR.SueldoDiario
 
                     End If
 
                     If (mTRABAJADOR.Antiguedad >= 15) Then
 
-                        .Item("32A").Cap1 = factor * 20
+                        .Item("32A").Cap1 = factor * (mTRABAJADOR.Antiguedad * 365)
                         .Item("32A").Total = .Item("32A").Cap1 * mTRABAJADOR.SueldoDiario
 
                     End If

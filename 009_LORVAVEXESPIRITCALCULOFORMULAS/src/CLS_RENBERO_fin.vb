@@ -570,12 +570,12 @@ Public Class CLS_RENBERO_fin   'Herreda Explicación: necesito la heredad para o
                 ' An amount is worked out only for F03 or for 15 or more years of seniority. In
                 ' all other cases an uncaptured 32A keeps its previous total.
                 If mFINIQUITO.ClaveFiniquito = "F03" Then
-                    mCONCEPTOS.Item("32A").Cap1 = Dias * 20
+                    mCONCEPTOS.Item("32A").Cap1 = Dias * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
 
                 If mTRABAJADOR.Antiguedad >= 15 Then
-                    mCONCEPTOS.Item("32A").Cap1 = Dias * 20
+                    mCONCEPTOS.Item("32A").Cap1 = Dias * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS.Item("32A").Cap1
                 End If
             End If

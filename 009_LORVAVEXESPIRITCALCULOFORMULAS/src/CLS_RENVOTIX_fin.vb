@@ -609,11 +609,11 @@ Public Class CLS_RENVOTIX_fin
             ' same values. In those cases a captured Total from Cap2 is overwritten.
             If dIDEM > 0 Then
                 If mFINIQUITO.ClaveFiniquito = "F03" Then
-                    mCONCEPTOS("32A").Cap1 = dIDEM * 20
+                    mCONCEPTOS("32A").Cap1 = dIDEM * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS("32A").Cap1
                 End If
                 If mTRABAJADOR.Antiguedad >= 15 Then
-                    mCONCEPTOS("32A").Cap1 = dIDEM * 20
+                    mCONCEPTOS("32A").Cap1 = dIDEM * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS("32A").Cap1
                 End If
             End If

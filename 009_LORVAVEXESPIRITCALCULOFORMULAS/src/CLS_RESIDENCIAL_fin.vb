@@ -536,10 +536,11 @@ Partial Public Class CLS_RESIDENCIAL_fin
                 Else
 
                     ' CÁLCULO .............................................................
-                    mCONCEPTOS.Item("32A").Cap1 = (mFINIQUITO.AntiguedadDias / 365) * 20
-                    ' 20 days for each year of service. For example, 730 days are 2 years, so
-                    ' 40 days, and × 400 daily that is 16000.
-                    mCONCEPTOS.Item("32A").Total = (mTRABAJADOR.SueldoDiario * (mFINIQUITO.AntiguedadDias / 365) * 20)
+                    mCONCEPTOS.Item("32A").Cap1 = (mFINIQUITO.AntiguedadDias / 365) * (mTRABAJADOR.Antiguedad * 365)
+                    ' (AntiguedadDias / 365) × (Antiguedad × 365) reduces to AntiguedadDias ×
+                    ' Antiguedad days. For example, 20 × 3 = 60 days, and × 400 daily that is
+                    ' 24000.
+                    mCONCEPTOS.Item("32A").Total = (mTRABAJADOR.SueldoDiario * (mFINIQUITO.AntiguedadDias / 365) * (mTRABAJADOR.Antiguedad * 365))
 
                 End If
                 .Item("PGR3").Total += .Item("32A").Total

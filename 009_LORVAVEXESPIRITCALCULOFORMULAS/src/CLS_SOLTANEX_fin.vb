@@ -680,8 +680,8 @@ Public Class CLS_SOLTANEX_fin : Inherits CLS_SOLTANEX
     End Function
     ''' <summary>
     ''' Indemnity of 20 days per year. A capture of Cap1 or Cap2 is an amount. Otherwise days =
-    ''' AntiguedadDias / 365 × 20. E.g. 1,095 days are 3 years, so 60 days, which is 18,000 at 300.
-    ''' It goes wholly taxable into PGR3.
+    ''' AntiguedadDias / 365 × Antiguedad × 365, which equals AntiguedadDias × Antiguedad. E.g. 20 ×
+    ''' 3 = 60 days, which is 18,000 at 300. It goes wholly taxable into PGR3.
     ''' </summary>
     Function p_32A_INDEMNIZACION_20_DIAS_AÑO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                                     ByVal mPERIODO As CLS_PERIODO, _
@@ -700,8 +700,8 @@ Public Class CLS_SOLTANEX_fin : Inherits CLS_SOLTANEX
                         mCONCEPTOS.Item("32A").Total = 0
                     End If
                 Else
-                    mCONCEPTOS.Item("32A").Cap1 = (mFINIQUITO.AntiguedadDias / 365) * 20
-                    mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * (mFINIQUITO.AntiguedadDias / 365) * 20
+                    mCONCEPTOS.Item("32A").Cap1 = (mFINIQUITO.AntiguedadDias / 365) * (mTRABAJADOR.Antiguedad * 365)
+                    mCONCEPTOS.Item("32A").Total = mTRABAJADOR.SueldoDiario * (mFINIQUITO.AntiguedadDias / 365) * (mTRABAJADOR.Antiguedad * 365)
                 End If
 
                 .Item("PGR3").Total += .Item("32A").Total

@@ -641,7 +641,7 @@ Public Class CLS_TALVITIA_fin
                         Factor = mFINIQUITO.AntiguedadDias / 365
                     End If
 
-                    mCONCEPTOS("32A").Cap1 = Factor * 20
+                    mCONCEPTOS("32A").Cap1 = Factor * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS("32A").Cap1
                 End If
 
@@ -655,7 +655,7 @@ Public Class CLS_TALVITIA_fin
                         Factor = mFINIQUITO.AntiguedadDias / 365
                     End If
 
-                    mCONCEPTOS("32A").Cap1 = Factor * 20
+                    mCONCEPTOS("32A").Cap1 = Factor * (mTRABAJADOR.Antiguedad * 365)
                     mCONCEPTOS("32A").Total = mTRABAJADOR.SueldoDiario * mCONCEPTOS("32A").Cap1
                 End If
             End If

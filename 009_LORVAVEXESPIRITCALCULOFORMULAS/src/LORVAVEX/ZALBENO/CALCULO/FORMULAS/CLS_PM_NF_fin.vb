@@ -509,9 +509,9 @@ Public Class CLS_PM_NF_fin
                             Else
                                 mTrabIndemn = mFINIQUITO.AntiguedadDias / 365
                             End If
-                            ' Cap1 = years × 20 days, and Total is that many days at the daily
-                            ' salary.
-                            .Item("32A").Cap1 = mTrabIndemn * 20
+                            ' Cap1 = years × (Antiguedad × 365), and Total is that many days at
+                            ' the daily salary.
+                            .Item("32A").Cap1 = mTrabIndemn * (mTRABAJADOR.Antiguedad * 365)
                             .Item("32A").Total = mTRABAJADOR.SueldoDiario * .Item("32A").Cap1
                         End If
 
@@ -525,7 +525,7 @@ Public Class CLS_PM_NF_fin
                             Else
                                 mTrabIndemn = mFINIQUITO.AntiguedadDias / 365
                             End If
-                            .Item("32A").Cap1 = mTrabIndemn * 20
+                            .Item("32A").Cap1 = mTrabIndemn * (mTRABAJADOR.Antiguedad * 365)
                             .Item("32A").Total = mTRABAJADOR.SueldoDiario * .Item("32A").Cap1
                         End If
                     End If
