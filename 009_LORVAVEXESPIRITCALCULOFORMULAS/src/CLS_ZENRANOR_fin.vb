@@ -327,10 +327,10 @@ Public Class CLS_ZENRANOR_fin
                         Dim dtAusentismos As DataTable, sFilter As String, iTotal As Integer
 
 
-                        ' The start is January 1 of the machine's current year, not of the
-                        ' period's year. "01/01" reads the same whether the culture puts day
+                        ' The start is January 1 of the year of FechaBaja, not of the machine's
+                        ' current year. "01/01" reads the same whether the culture puts day
                         ' or month first. A later hire date moves the start.
-                        Dim dtmInicio As Date = CType("01/01/" & Date.Now.Year.ToString, Date)
+                        Dim dtmInicio As Date = CType("01/01/" & mTRABAJADOR.FechaBaja.Year.ToString, Date)
                         If mTRABAJADOR.FechaIngreso >= dtmInicio Then dtmInicio = mTRABAJADOR.FechaIngreso
                         dtAusentismos = mTRABAJADOR.GetAusentismos
                         If dtAusentismos IsNot Nothing Then
