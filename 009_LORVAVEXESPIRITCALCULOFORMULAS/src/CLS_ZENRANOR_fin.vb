@@ -1214,6 +1214,7 @@ Public Class CLS_ZENRANOR_fin
 
         Catch mExcept As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & mExcept.Message)
+            Throw
         End Try
 
     End Sub
