@@ -475,7 +475,7 @@ Partial Public Class CLS_BAHIA
                             ' DSM is the day count for the full-month amount Prop1.
                             DSM = mTRABAJADOR.DiasTopeInfonavit
                             If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 4 Then
-                                If mTRABAJADOR.FechaOtorgamiento <= CDate("30/1/1998") Then
+                                If mTRABAJADOR.FechaOtorgamiento <= New DateTime(1998, 1, 30) Then
                                     'usar las tablas... determinar la cantidad, pero si es menor al porcentaje, usar porcentaje
                                     '--------------------------------------------
                                     Dim SMINF As Double = IIf(mCONCEPTOS("56").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
