@@ -295,12 +295,12 @@ Partial Public Class CLS_ZENRANOR
                         Else
                             ' Without annual concepts nothing is accumulated, so every period may
                             ' use the whole yearly ceiling. This branch adds nothing to PGR1.
-                            If EXENTO_ANUAL > .Item("21").Total And .Item("21").Total > 0 Then
+                            If EXENTO_ANUAL > .Item("21").Total Then
                                 .Item("EX21").Total = .Item("21").Total
                                 .Item("21").Exento = .Item("21").Total
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             Else
-                                .Item("EX21").Total = .Item("21").Total
+                                .Item("EX21").Total = EXENTO_ANUAL
                                 .Item("21").Exento = EXENTO_ANUAL
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             End If
@@ -374,12 +374,12 @@ Partial Public Class CLS_ZENRANOR
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 End If
                             Else
-                                If EXENTO_ANUAL > .Item("21").Total And .Item("21").Total > 0 Then
+                                If EXENTO_ANUAL > .Item("21").Total Then
                                     .Item("EX21").Total = .Item("21").Total
                                     .Item("21").Exento = .Item("21").Total
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 Else
-                                    .Item("EX21").Total = .Item("21").Total
+                                    .Item("EX21").Total = EXENTO_ANUAL
                                     .Item("21").Exento = EXENTO_ANUAL
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 End If
@@ -443,12 +443,12 @@ Partial Public Class CLS_ZENRANOR
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             End If
                         Else
-                            If EXENTO_ANUAL > .Item("21").Total And .Item("21").Total > 0 Then
+                            If EXENTO_ANUAL > .Item("21").Total Then
                                 .Item("EX21").Total = .Item("21").Total
                                 .Item("21").Exento = .Item("21").Total
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             Else
-                                .Item("EX21").Total = .Item("21").Total
+                                .Item("EX21").Total = EXENTO_ANUAL
                                 .Item("21").Exento = EXENTO_ANUAL
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             End If
