@@ -4905,4 +4905,153 @@ Public Class Part009FormulasTests
                 Assert.Equal(1500.0, D.Item("49Y").Total)
             End Sub)
     End Sub
+    ''' <summary>
+    ''' ZENRANOR (#72): overtime of a week given in two rows is priced once, a truncated week is not priced, and the
+    ''' exempt ceiling (5 minimum wages of 100) is shared once: 150 and 150 to the double hours of two weeks leave 200
+    ''' to the rest day.
+    ''' </summary>
+    <Fact>
+    Public Sub ZenranorOvertimePaysAWeekOnceSkipsATruncatedWeekAndSharesTheCeilingOnce()
+        ConTablas(
+            Sub()
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1.5})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1.5})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 1})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .HorasExtraActuales = 3})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 4, .DescansoActuales = 1})
+                Call New CLS_ZENRANOR().p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+                ' Weeks 1 and 3: 6 double hours at 100 an hour, half exempt; the rest day 800 gets the 200 left.
+                Assert.Equal(6.0, C.Item("10").Cap1)
+                Assert.Equal(600.0, C.Item("10").Total)
+                Assert.Equal(300.0, C.Item("10").Exento)
+                Assert.Equal(800.0, C.Item("18").Total)
+                Assert.Equal(200.0, C.Item("EX18").Total)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' ZENRANOR (#72): paid leave is paid whether captured or taken from DIASC; a worker hired in December is in his
+    ''' first year of service in the next January, so the provisions read the factor row of year 1; the 2% and IETU
+    ''' lists take whole keys (1 is not in "21,"); and the savings fund keeps a captured amount and pays a worker whose
+    ''' department (1) is only part of an excluded one (10).
+    ''' </summary>
+    <Fact>
+    Public Sub ZenranorPaysLeaveTakesTheYearOfServiceMatchesWholeKeysAndKeepsACapturedFund()
+        ConTablas(
+            Sub()
+                Dim F As New CLS_ZENRANOR
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .ClaveSucursal = "1", .TipoTrabajador = "A",
+                                                   .FechaIngreso = #12/1/2023#, .ClaveDepartamento = "1", .ClavePuesto = "7", .CategoriaFactor = "S"}
+                Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+                For Each capturado As Boolean In {True, False}
+                    Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+                    L.Item("02I").Capturado = capturado
+                    L.Item("02I").Cap1 = If(capturado, 2, 0)
+                    L.Item("DIASC").Total = If(capturado, 0, 2)
+                    F.p_02I_PermisoCSueldo(T, P, L, Nothing, Nothing, Nothing)
+                    Assert.Equal(730.0, L.Item("02I").Total)
+                Next
+
+                Dim tabla As New DataTable
+                For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+                    tabla.Columns.Add(columna)
+                Next
+                tabla.Rows.Add("A", "1", 15, 12, 25)
+                tabla.Rows.Add("A", "2", 30, 14, 50)
+                Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+                Dim antes As Object = campo.GetValue(Nothing)
+                Dim dosPorCiento As String = gPARAMS02.Conceptos2pSn, ietu As String = gPARAMS02.ConceptosIETU
+                Dim factor As Double = gPARAMS02._2PorcientoSobreNomina, depto As String = gPARAMS02.NoPagaFondoDepto
+                Dim fondo As Double = gPARAMS02.FondoAhorroSp
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND DNOM AGUI PVAC PROPV 1 21 2%SN B2%N BIETU", "1 21", "")
+                C.Item("DNOM").Total = 15
+                C.Item("1").Total = 100
+                C.Item("21").Total = 1200
+                Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 EXEN DVIG DVAC SEPD DIASC DPEND DAUS DNOM 14", "42", "")
+                N.Item("42").Capturado = True
+                N.Item("42").Cap1 = 500
+                Dim G As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 EXEN DVIG DVAC SEPD DIASC DPEND DAUS DNOM 14", "42", "")
+                G.Item("DNOM").Total = 10
+                Try
+                    campo.SetValue(Nothing, tabla)
+                    gPARAMS02.Conceptos2pSn = "21,"
+                    gPARAMS02.ConceptosIETU = "21"
+                    gPARAMS02._2PorcientoSobreNomina = 0.02
+                    gPARAMS02.NoPagaFondoDepto = "10,"
+                    gPARAMS02.FondoAhorroSp = 0.1
+                    F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+                    F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+                    F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+                    F.c_DOS_POR_CIENTO_SN_(T, P, C)
+                    F.p_42_FondoAhorro(T, P, N, Nothing, Nothing, Nothing, "N")
+                    F.p_42_FondoAhorro(T, P, G, Nothing, Nothing, Nothing, "N")
+                Finally
+                    campo.SetValue(Nothing, antes)
+                    gPARAMS02.Conceptos2pSn = dosPorCiento
+                    gPARAMS02.ConceptosIETU = ietu
+                    gPARAMS02._2PorcientoSobreNomina = factor
+                    gPARAMS02.NoPagaFondoDepto = depto
+                    gPARAMS02.FondoAhorroSp = fondo
+                End Try
+                ' 15, 12 and 12 x 25% days a year over 15 days at 365.
+                Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+                Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+                Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+                Assert.Equal(24.0, C.Item("2%SN").Total, 6)
+                Assert.Equal(1200.0, C.Item("BIETU").Total)
+                Assert.Equal(500.0, N.Item("42").Total)
+                ' 10 days at 365, at 10%.
+                Assert.Equal(365.0, G.Item("42").Total, 6)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' ZENRANOR's and BAHIA's settlements (#72): the proportional aguinaldo runs over the leave year (all of 2023 gives
+    ''' the 15 days, 3000 of them exempt), and after a bonus already paid this year Cap1 keeps the days still due; an
+    ''' indemnity given in months pays 30 days a month, at the daily wage or, for F05, at the rate in Cap3; and the
+    ''' savings box pays the balance of deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub ZenranorAndBahiaSettlementsPayTheLeaveYearsAguinaldoIndemnityMonthsAndTheSavingsBox()
+        ConTablas(
+            Sub()
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim Z As New CLS_ZENRANOR_fin, B As New CLS_BAHIA_fin
+                Dim T As New CLS_TRABAJADORc With {.Clave = "9066", .SueldoDiario = 365, .ClaveSucursal = "1", .PrestacionAguinaldo = 15,
+                                                   .FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#}
+                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#}
+                For Each pagado As Double In {0, 1825}
+                    Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2", "30", "")
+                    Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "", "")
+                    U.Item("30").AcumuladoAnual = pagado
+                    Z.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, U, Q)
+                    Assert.Equal((5475.0 - pagado) / 365, A.Item("30").Cap1, 6)
+                    Assert.Equal(5475.0 - pagado, A.Item("30").Total, 6)
+                    Assert.Equal(3000.0, A.Item("30").Exento, 6)
+                Next
+                Dim BA As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2", "30", "")
+                B.p_30_AguinaldoProporcion(T, New CLS_PERIODO, BA, Conceptos("EX30", "", ""))
+                Assert.Equal(5475.0, BA.Item("30").Total, 6)
+
+                T.SueldoDiario = 400
+                For Each clave As String In {"F01", "F05"}
+                    For Each F As Object In New Object() {Z, B}
+                        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+                        C.Item("32").Cap3 = 400
+                        F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 40})
+                        Assert.Equal(90.0, C.Item("32").Cap1)
+                        Assert.Equal(36000.0, C.Item("32").Total)
+                    Next
+                Next
+                Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y", "49Y", "")
+                Dim S As New CLS_SALDOS_COLLECTION
+                S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+                Z.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, D, Nothing, S)
+                Assert.Equal(1500.0, D.Item("49Y").Total)
+            End Sub)
+    End Sub
 End Class
