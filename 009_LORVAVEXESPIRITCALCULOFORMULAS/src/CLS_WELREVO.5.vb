@@ -740,9 +740,9 @@ Partial Public Class CLS_WELREVO
                     Dim SueldoDiario As Double = gTRABAJADOR.SueldoIntegrado + 0
                     Dim tablaStts As DataRow()
                     Dim tablaSt As DataRow
-                    ' The newest rate row dated on or before now is used. With no row, every rate
-                    ' and cap is zero.
-                    tablaStts = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' The newest rate row dated on or before the period's end is used. With no
+                    ' row, every rate and cap is zero.
+                    tablaStts = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                     Dim POBRERO_DEDUCIBLE As Double
                     Dim ENFERMEDAD_PD3_CUOTAFIJA As Double
