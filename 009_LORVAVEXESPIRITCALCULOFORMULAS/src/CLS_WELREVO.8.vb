@@ -25,9 +25,9 @@ Partial Public Class CLS_WELREVO
             Dim SueldoBaseCotizacionCPP As Double = SueldoBaseCotizacion * 25
             Dim SueldoBaseCotizacionGV As Double = SueldoBaseCotizacion * 3
 
-            ' The newest rate row dated on or before now wins. With no such row every rate stays
-            ' 0, and the provision comes out as 0.
-            dr = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' The newest rate row dated on or before the period's end wins. With no such row
+            ' every rate stays 0, and the provision comes out as 0.
+            dr = dbPORCIMSS.Select("FECHA<='" & cPERIODO.FechaFinal & "'", "FECHA DESC")
             Dim PorcentajeCF As Double
             Dim PorcentajeCP As Double
             Dim PorcentajePD As Double
