@@ -237,9 +237,9 @@ Namespace FORMULAS
 
                 dias_mes = Date.DaysInMonth(Year(vPERIODO.FechaInicial), Month(vPERIODO.FechaInicial))
                 i = 0
-                ' Takes the most recent row dated no later than now. With no row every rate stays
-                ' 0, so only the work-risk term can be non-zero.
-                dtRows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                ' Takes the most recent row dated no later than the period's end. With no row
+                ' every rate stays 0, so only the work-risk term can be non-zero.
+                dtRows = dbPORCIMSS.Select("FECHA<='" & vPERIODO.FechaFinal & "'", "FECHA DESC")
                 If dtRows.Length > 0 Then
                     dtrow = dtRows(0)
 
