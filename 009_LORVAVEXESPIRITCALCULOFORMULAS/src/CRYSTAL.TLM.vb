@@ -36,9 +36,10 @@ Partial Public Class CLS_RENVOTIX
             End If
 
         Catch ex As Exception
-            ' A failing step stops the steps after it for this worker. The error is shown and not
-            ' rethrown, so the caller goes on.
+            ' A failing step stops the steps after it for this worker. The error is shown and
+            ' rethrown, so the caller does not go on with uncomputed totals.
             MessageBox.Show("CLS_RENVOTIX.ProcesarCalculoFondoAhorro : " + ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -76,6 +77,7 @@ Partial Public Class CLS_RENVOTIX
 
         Catch ex As Exception
             MessageBox.Show("CLS_RENVOTIX.ProcesarCalculoPTU : " + ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
