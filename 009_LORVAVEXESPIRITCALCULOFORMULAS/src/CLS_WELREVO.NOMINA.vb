@@ -352,6 +352,7 @@ Partial Public Class CLS_WELREVO
             ' An exception raised directly in this sequence skips every later step, leaving
             ' the concept collection partially computed.
             System.Windows.Forms.MessageBox.Show("CLS_WELREVO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -384,6 +385,7 @@ Partial Public Class CLS_WELREVO
             End If
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("CLS_WELREVO.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -407,6 +409,7 @@ Partial Public Class CLS_WELREVO
             End If
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -433,6 +436,7 @@ Partial Public Class CLS_WELREVO
             End If
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("CLS_HYATTcc.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
