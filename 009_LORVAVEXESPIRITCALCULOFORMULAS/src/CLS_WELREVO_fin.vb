@@ -1354,6 +1354,7 @@ Partial Public Class CLS_WELREVO_fin
             c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
             MessageBox.Show("CLS_WELREVO_fin.ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
 
         End Try
     End Sub
