@@ -181,7 +181,7 @@ Partial Public Class CLS_WELREVO
             Dim cCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim DiasAguinaldo As DataRow()
             Dim cantidadBimestres As Integer
-            Dim antiguedadTrabajador As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim antiguedadTrabajador As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             DiasAguinaldo = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedadTrabajador & "'")
             If DiasAguinaldo.Length > 0 Then
                 ProvisionAguinaldo = CInt(DiasAguinaldo(0)("dias_aguinaldo")) / 365 * (cCONCEPTOS("DVIG").Total + cCONCEPTOS("DIAS").Total + cCONCEPTOS("DPEND").Total) * mTRABAJADOR.SueldoDiario
@@ -197,7 +197,7 @@ Partial Public Class CLS_WELREVO
             Dim ProvisionVacaciones As Double
             Dim cCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim DiasVacaciones As DataRow()
-            Dim antiguedadTrabajador As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim antiguedadTrabajador As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             DiasVacaciones = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedadTrabajador & "'")
             If DiasVacaciones.Length > 0 Then
                 ' Example: 12 vacation days, 30 days, wage 200: 12 / 365 * 30 * 200 = 197.26.
@@ -215,7 +215,7 @@ Partial Public Class CLS_WELREVO
             Dim ProvisionVacaciones As Double
             Dim cCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim DiasPrimaVacaciones As DataRow()
-            Dim antiguedadTrabajador As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim antiguedadTrabajador As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             DiasPrimaVacaciones = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedadTrabajador & "'")
             If DiasPrimaVacaciones.Length > 0 Then
                 Dim numeroDiasVacaciones As Integer = CInt(DiasPrimaVacaciones(0)("dias_vacaciones"))
