@@ -413,7 +413,7 @@ Namespace FORMULAS
                     tantic = 1
                 End If
 
-                antig = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                antig = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 dtRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antig & "'")
                 If dtRows.Length > 0 Then
                     dtrow = dtRows(0)
@@ -449,7 +449,7 @@ Namespace FORMULAS
                     tantic = 1
                 End If
 
-                antig = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                antig = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 dtRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antig & "'")
                 If dtRows.Length > 0 Then
                     dtrow = dtRows(0)
@@ -478,7 +478,7 @@ Namespace FORMULAS
                 Dim vTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
                 Dim vPERIODO As CLS_PERIODO = mPERIODO
 
-                Dim antig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim antig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 dtRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antig & "'")
                 If dtRows.Length > 0 Then
                     dtrow = dtRows(0)
