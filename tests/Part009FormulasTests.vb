@@ -5054,4 +5054,91 @@ Public Class Part009FormulasTests
                 Assert.Equal(1500.0, D.Item("49Y").Total)
             End Sub)
     End Sub
+
+    ''' <summary>
+    ''' WELREVO's settlement (CLS_WELREVO_fin, #72): a dismissal whose type gives 3 indemnity months and 20 days a year
+    ''' of seniority pays 32A the 20 days a year (3 years at 400); a settlement run in a later year pays the aguinaldo of
+    ''' the leave year (20 October to 31 December, 73 days of 15 / 365 at 400); captured vacation days keep their
+    ''' fraction; and the vouchers exempt only what this month's earlier 2500 left of the cap (30 minimum wages of 100).
+    ''' </summary>
+    <Fact>
+    Public Sub WelrevoSettlementPaysTheSeniorityIndemnityTheLeaveYearsAguinaldoVacationDaysAndTheVouchersCap()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_WELREVO_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .Antiguedad = 3, .PrestacionAguinaldo = 15, .ClaveSucursal = "1"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32A 30 EX30 20B 45 EX49 EXEN PGR1 DVIG DIAS DPEND", "32A 30 20B 45", "")
+        F.p_32A_INDEMNIZACION_(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.IndemnizacionMeses = 3, .AntiguedadDias = 20})
+        Assert.Equal(20.0, C.Item("32A").Cap1)
+        Assert.Equal(24000.0, C.Item("32A").Total)
+        ConTablas(
+            Sub()
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                F.p_30_AGUINALDO_(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO With {.FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja})
+            End Sub)
+        Assert.Equal(1200.0, C.Item("30").Total, 6)
+
+        C.Item("20B").Capturado = True
+        C.Item("20B").Cap1 = 2.5
+        F.p_20B_LiqSaldoVacaciones(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO)
+        Assert.Equal(1000.0, C.Item("20B").Total)
+
+        C.Item("45").Capturado = True
+        C.Item("45").Cap1 = 1000
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("45", "", "")
+        A.Item("45").AcumuladoMensual = 2500
+        F.p_45_VALES_DESPENSA_fin_(T, New CLS_PERIODO, C, A)
+        Assert.Equal(500.0, C.Item("45").Exento)
+        Assert.Equal(500.0, C.Item("45").Gravado)
+    End Sub
+
+    ''' <summary>
+    ''' WELREVO (#72): triple hours captured on 11 are paid as captured (2 hours at 400 / 8 x 3); an attendance premium
+    ''' captured in its second field alone is paid; and key 1 is not in the 2% payroll tax list "21,".
+    ''' </summary>
+    <Fact>
+    Public Sub WelrevoPaysCapturedTripleHoursAndAttendancePremiumAndMatchesWholeKeys()
+        Dim F As New CLS_WELREVO
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveDepartamento = "0100"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 BIMS 17 EX17 18 EX18 PGR1 EXEN 41 PERC 1 21 2%SN", "10 11 17 18 41 1 21", "")
+        C.Item("11").Capturado = True
+        C.Item("11").Cap1 = 2
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, New CLS_TIEMPoEXTRA_COLLECTION)
+        Assert.Equal(2.0, C.Item("11").Cap1)
+        Assert.Equal(300.0, C.Item("11").Total)
+
+        C.Item("41").Cap2 = 250
+        F.p_41_PREMIO_ASISTENCIA_(T, New CLS_PERIODO, C)
+        Assert.Equal(250.0, C.Item("41").Total)
+
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02._2PorcientoSobreNomina}
+        C.Item("1").Total = 100
+        C.Item("21").Total = 50
+        Try
+            gPARAMS02.Conceptos2pSn = "21,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, C)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02._2PorcientoSobreNomina = Antes(1)
+        End Try
+        Assert.Equal(1.0, C.Item("2%SN").Total, 6)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SFO_504 (#72): paid-leave days, left out of the days in force, are paid by 02I at the daily wage, counted
+    ''' (3 days) or captured (2 days), as 02P pays the paternity leave.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfo504PaysPaidLeaveDaysCountedOrCaptured()
+        Dim F As New CLS_CRYSTAL_SFO_504
+        Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        C.Item("DIASC").Total = 3
+        F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+        Assert.Equal(1200.0, C.Item("02I").Total)
+        C.Item("02I").Capturado = True
+        C.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+        Assert.Equal(800.0, C.Item("02I").Total)
+    End Sub
 End Class
