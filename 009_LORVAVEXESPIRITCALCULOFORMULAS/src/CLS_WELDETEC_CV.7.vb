@@ -264,7 +264,7 @@ Partial Public Class CLS_WELDETEC_CV
             strFiltro = "(cve146='" & mTRABAJADOR.Clave & "') and (fha194>='" & Format(mPERIODO.FechaInicial, "dd/MM/yyyy") & "' and fha194<='" & Format(mPERIODO.FechaFinal, "dd/MM/yyyy") & "') and (tipo='O')"
             drFilas = MOD_TABLAS.gdtFALTAS.Select(strFiltro)
             intPermisos = drFilas.Length
-            Dim intAntiguedad As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            Dim intAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             drFilas = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & CStr(intAntiguedad) & "'")
             If drFilas.Length > 0 Then
                 ' Unlike PROAG, this also counts leave days of type 'O'. They are taken over the
@@ -285,7 +285,7 @@ Partial Public Class CLS_WELDETEC_CV
         Dim dblImporte As Double
         Try
             oConceptos = mCONCEPTOS
-            Dim intAntiguedad As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            Dim intAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             drFilas = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & CStr(intAntiguedad) & "'")
             If drFilas.Length > 0 Then
                 dblImporte = CInt(drFilas(0)("dias_vacaciones")) / 365 * (oConceptos("DVIG").Total + oConceptos("DVAC").Total + oConceptos("DPEND").Total) * mTRABAJADOR.SueldoDiario
@@ -303,7 +303,7 @@ Partial Public Class CLS_WELDETEC_CV
         Dim dblImporte As Double
         Try
             oConceptos = mCONCEPTOS
-            Dim intAntiguedad As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            Dim intAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             drFilas = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & CStr(intAntiguedad) & "'")
             If drFilas.Length > 0 Then
                 Dim intDiasVacaciones As Integer = CInt(drFilas(0)("dias_vacaciones"))
