@@ -5141,4 +5141,132 @@ Public Class Part009FormulasTests
         F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
         Assert.Equal(800.0, C.Item("02I").Total)
     End Sub
+
+    ''' <summary>
+    ''' WELDETEC_CV (#72): a captured vacation premium of 1000 with more than the year's 15 UMA of 100 already exempt is
+    ''' all taxable, not exempt below zero; in its settlement, vouchers of 500 with 2800 paid this month exempt only the 200
+    ''' left of the month's 30 minimum wages, and the proportional aguinaldo of a leave on 31 December 2023 runs over 2023
+    ''' (15 days at 200, 3000, exactly the cap of 30 minimum wages, so all exempt).
+    ''' </summary>
+    <Fact>
+    Public Sub WeldetecCvExemptsNoMoreThanTheCapsLeaveAndPaysTheLeaveYearsAguinaldo()
+        ConTablas(
+            Sub()
+                gPARAMS02.UMA_Diario = 100
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim F As New CLS_WELDETEC_CV_fin
+                Dim T As New CLS_TRABAJADORc With {.Clave = "9072", .SueldoDiario = 200, .ClaveSucursal = "1", .PrestacionAguinaldo = 15}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 45 EX49 EXEN PGR1 DVIG DVAC DPEND 30 EX30", "21 45 30", "")
+                C.Item("21").Capturado = True
+                C.Item("21").Cap2 = 1000
+                C.Item("21").Exento_UMA = True
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("EX21 45 EX30", "", "")
+                A.Item("EX21").AcumuladoAnual = 2000
+                A.Item("45").AcumuladoMensual = 2800
+                F.p_21_PRIMA_VACACIONAL_(T, New CLS_PERIODO, C, A)
+                Assert.Equal(0.0, C.Item("EX21").Total)
+                Assert.Equal(1000.0, C.Item("21").Gravado)
+
+                C.Item("45").Capturado = True
+                C.Item("45").Cap1 = 499
+                F.p_45_VALES_DESPENSA_(T, New CLS_PERIODO, C, A)
+                Assert.Equal(500.0, C.Item("45").Total)
+                Assert.Equal(200.0, C.Item("45").Exento)
+
+                F.p_30_AGUINALDO_(T, New CLS_PERIODO, C, A, New FINIQUITOS.CLS_FINIQUITO With {.FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#})
+                Assert.Equal(3000.0, C.Item("30").Total)
+                Assert.Equal(3000.0, C.Item("30").Exento)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' WELDETEC_CV (#72): a worker hired in December is in his first year of service in the next January, so the
+    ''' aguinaldo, vacation and premium provisions read the factor row of year 1; and the 2% payroll tax list, typed with
+    ''' spaces, takes 11 and not 1.
+    ''' </summary>
+    <Fact>
+    Public Sub WeldetecCvProvisionsTakeTheYearOfServiceInProgressAndTheTwoPercentListWholeKeys()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Campos As Reflection.FieldInfo() = {Tablas.GetField("dbTIPOSINTEGRACION"), Tablas.GetField("gdtFALTAS")}
+        Dim Antes As Object() = Campos.Select(Function(c) c.GetValue(Nothing)).ToArray()
+        Dim Lista As String = gPARAMS02.Conceptos2pSn, factor As Double = gPARAMS02._2PorcientoSobreNomina
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim Faltas As New DataTable
+        For Each columna As String In {"cve146", "fha194", "tipo"}
+            Faltas.Columns.Add(columna)
+        Next
+        Campos(0).SetValue(Nothing, Tipos)
+        Campos(1).SetValue(Nothing, Faltas)
+        gPARAMS02.Conceptos2pSn = "5, 11,"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Try
+            Dim F As New CLS_WELDETEC_CV
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND PROAG AGUI PVAC PROPV 1 11 2%SN", "1 11", "")
+            C.Item("DVIG").Total = 15
+            C.Item("1").Total = 1000
+            C.Item("11").Total = 500
+            F.c_PROAG_PROVISION_AGUINALDO_(T, P, C)
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+            F.c_DOS_POR_CIENTO_SN_(T, P, C)
+            ' 15, 12 and 12 x 25% days a year over 15 days at 365; 2% of 500.
+            Assert.Equal(225.0, C.Item("PROAG").Total, 2)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+            Assert.Equal(10.0, C.Item("2%SN").Total, 6)
+        Finally
+            gPARAMS02.Conceptos2pSn = Lista
+            gPARAMS02._2PorcientoSobreNomina = factor
+            For i As Integer = 0 To 1
+                Campos(i).SetValue(Nothing, Antes(i))
+            Next
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' RENVOTIX (#72): at the end of January a trust worker (category C) of a fortnightly payroll, with the trust payment
+    ''' on, is charged his fixed Infonavit credit for the month's 31st day too (3000 / 30 x 16), and life insurance 58A
+    ''' charges nothing at month end once the month's 69 is reached; PM_PELRIRIO (#72) pays paid-leave days positive,
+    ''' captured or counted in DIASC (2 days at 400).
+    ''' </summary>
+    <Fact>
+    Public Sub RenvotixChargesTheTrustDayAndNoInsurancePastTheMonthAndPmPelririoPaysLeaveCapturedOrNot()
+        Dim confianza As Boolean = gPARAMS02.PagoConfianza
+        gPARAMS02.PagoConfianza = True
+        Try
+            Dim F As New CLS_RENVOTIX
+            Dim T As New CLS_TRABAJADORc With {.Clave = "9072", .CategoriaFactor = "C", .TipoCredito = 2, .ValorCredito = 3000, .ClaveCompania = "009"}
+            Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "QUINCENAL", .MesFin = True}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DNOM DVAC DIASC DPEND SEPD 58A", "", "56 58A")
+            C.Item("DNOM").Total = 15
+            F.d_56_CreditoInfonavit(T, P, C, Nothing, Nothing, Nothing)
+            Assert.Equal(1600.0, C.Item("56").Total, 6)
+
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("58A", "", "")
+            A.Item("58A").AcumuladoMensual = 69
+            T.CategoriaFactor = "S"
+            F.d_58A_SEGURO_VIDA_CROC_(T, P, C, A)
+            Assert.Equal(0.0, C.Item("58A").Total)
+        Finally
+            gPARAMS02.PagoConfianza = confianza
+        End Try
+
+        For Each capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = capturado
+            L.Item("02I").Cap1 = If(capturado, 2, 0)
+            L.Item("DIASC").Total = If(capturado, 0, 2)
+            Call New CLS_PM_PELRIRIO().p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, L.Item("02I").Total)
+        Next
+    End Sub
 End Class
