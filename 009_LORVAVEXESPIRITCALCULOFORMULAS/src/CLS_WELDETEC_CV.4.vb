@@ -262,10 +262,9 @@ Partial Public Class CLS_WELDETEC_CV
 
                             SBC = cTRABAJADOR.SueldoIntegrado
 
-                            ' Takes the newest rate row dated on or before the current clock
-                            ' time, not the period dates. If no row matches, every rate stays
-                            ' zero and 52 comes out as zero.
-                            Dim PORCENTAJES() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                            ' Takes the newest rate row dated on or before the period's end. If no row
+                            ' matches, every rate stays zero and 52 comes out as zero.
+                            Dim PORCENTAJES() As DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                             If PORCENTAJES.Length > 0 Then
                                 Dim PORCENTAJE As DataRow = PORCENTAJES(0)
 

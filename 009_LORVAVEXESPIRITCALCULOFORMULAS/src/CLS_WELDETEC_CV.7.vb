@@ -143,9 +143,9 @@ Partial Public Class CLS_WELDETEC_CV
             dblSalarioBase = CDbl(IIf(oConceptos("PIMSP").AplicaUma = "SI", LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.UMA_Diario, LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.SalarioMinimoDf))
             dblTope25 = dblSalarioBase * 25
             dblTope3 = dblSalarioBase * 3
-            ' The rates come from the newest dated row not later than now. If no row qualifies,
-            ' every rate stays 0 and all IMSS amounts are 0.
-            drFilas = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & CStr(Now) & "'", "FECHA DESC")
+            ' The rates come from the newest dated row not later than the period's end. If no
+            ' row qualifies, every rate stays 0 and all IMSS amounts are 0.
+            drFilas = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & CStr(mPERIODO.FechaFinal) & "'", "FECHA DESC")
             If drFilas.Length > 0 Then
                 drFila = drFilas(0)
                 dblCuotaFija = CDbl(drFila("cfp"))
