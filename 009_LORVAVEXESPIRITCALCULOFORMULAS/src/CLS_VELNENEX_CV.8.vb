@@ -598,9 +598,9 @@ Partial Public Class CLS_VELNENEX_CV
                 Dim cadena As String
                 cadena = mConcepto.Clave.Trim() & ","
 
-                ' Each key is searched as "key," inside Conceptos2pSn, so the list needs a
-                ' comma after every key, the last one included. Any non-zero position counts
-                ' as found.
+                ' Each key is searched as ",key," inside Conceptos2pSn with a leading comma
+                ' added and spaces taken out, so the list needs a comma after every key, the
+                ' last one included. Any non-zero position counts as found.
                 If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & cadena) And mConcepto.TipoConcepto.Trim() = "P" And mConcepto.Total <> 0 And mConcepto.Totaliza Then
                     ' The parameter is applied as a direct multiplier, not divided by 100 like
                     ' the percentage fields elsewhere.
