@@ -377,7 +377,7 @@ Partial Public Class CLS_VELNOTRO
                             vrResultadoFES = SUB_FESTIVO_(mTRABAJADOR, mPERIODO1, mTIEMPoEXTRA_H.FestivoActual, 0, nExentos, AcumEx, mCONCEPTOS1.Item("17").Exento_UMA)
                             .Item("17").Cap1 = .Item("17").Cap1 + mTIEMPoEXTRA_H.FestivoActual
                             .Item("17").Total = .Item("17").Total + vrResultadoFES(0)
-                            AcumEx = AcumEx + vrResultadoFES(3)
+                            AcumEx = AcumEx + vrResultadoFES(1)
 
 
                             IMSS = vrResultadoFES(1)
