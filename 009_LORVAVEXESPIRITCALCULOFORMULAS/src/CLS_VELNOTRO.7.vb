@@ -513,19 +513,19 @@ Partial Public Class CLS_VELNOTRO
                     'SUELDO INTEGRADO
 
                     'TABLA PERSONA FÍSICA VARIABLES (PORCENTAJE DE CUOTAS)
-                    Dim rv() = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    Dim rv() = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     Dim rw As DataRow
 
-                    Dim Cpt As Double 'Varable que guarda el porcentaje cuota patronal tomado en la fecha del sistema
-                    Dim Pdt As Double 'Varable que guarda el porcentaje IV tomado en la fecha del sistema
-                    Dim Crpt As Double 'Varable que guarda el porcentaje Cuota rename patronal tomado en la fecha del sistema
-                    Dim Ivt As Double 'Varable que guarda el porcentaje Rename tomado en la fecha del sistema
-                    Dim Cvt As Double 'Varable que guarda el porcentaje CV tomado en la fecha del sistema
+                    Dim Cpt As Double 'Varable que guarda el porcentaje cuota patronal tomado en la fecha final del periodo
+                    Dim Pdt As Double 'Varable que guarda el porcentaje IV tomado en la fecha final del periodo
+                    Dim Crpt As Double 'Varable que guarda el porcentaje Cuota rename patronal tomado en la fecha final del periodo
+                    Dim Ivt As Double 'Varable que guarda el porcentaje Rename tomado en la fecha final del periodo
+                    Dim Cvt As Double 'Varable que guarda el porcentaje CV tomado en la fecha final del periodo
 
                     ' Cvst and Ivst are Integer, so table values are rounded to whole
                     ' multiples of SMD when read, and the caps below use the rounded value.
-                    Dim Cvst As Integer 'Variable que guarda el porcetaje CV ST tomado en la fecha del sistema
-                    Dim Ivst As Integer 'Variable que guarda el porcentaje IV ST tomado en la fecha del sistema
+                    Dim Cvst As Integer 'Variable que guarda el porcetaje CV ST tomado en la fecha final del periodo
+                    Dim Ivst As Integer 'Variable que guarda el porcentaje IV ST tomado en la fecha final del periodo
 
                     If rv.Length > 0 Then 'obtenemos el registro de porcentajes
                         rw = rv(0)
