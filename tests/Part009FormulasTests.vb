@@ -5269,4 +5269,149 @@ Public Class Part009FormulasTests
             Assert.Equal(800.0, L.Item("02I").Total)
         Next
     End Sub
+
+    ''' <summary>
+    ''' VELNOTRO (#72): on a fortnight (5 minimum wages of 100 a week, 10 a fortnight) overtime skips a week marked
+    ''' truncated and pays a week given in two rows once (4 hours at 400 / 8 x 2, half exempt); the holiday's exemption
+    ''' (300 of its 500 cap, after the hours' 200) counts once in the week's budget, so the rest day keeps 400 exempt.
+    ''' </summary>
+    <Fact>
+    Public Sub VelnotroOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndCountsTheHolidaysExemptionOnce()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim P As New CLS_PERIODO With {.Categoria = "Q"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 10C 17 EX17 18 EX18 PGR1 EXEN", "10 11 10C 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 4, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4, .FestivoActual = 1, .DescansoActuales = 1})
+        Call New CLS_VELNOTRO().p_10_HORAS_EXTRAS_(T, P, C, H)
+        Assert.Equal(4.0, C.Item("10").Cap1)
+        Assert.Equal(400.0, C.Item("10").Total)
+        Assert.Equal(200.0, C.Item("EX10").Total)
+        Assert.Equal(300.0, C.Item("EX17").Total)
+        Assert.Equal(800.0, C.Item("18").Total)
+        Assert.Equal(400.0, C.Item("EX18").Total)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 10C 17 EX17 18 EX18 PGR1 EXEN", "10 11 10C 17 18", "")
+        Dim W As New CLS_TIEMPoEXTRA_COLLECTION
+        W.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 2})
+        W.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 2})
+        Call New CLS_VELNOTRO().p_10_HORAS_EXTRAS_(T, P, D, W)
+        Assert.Equal(4.0, D.Item("10").Cap1)
+        Assert.Equal(400.0, D.Item("10").Total)
+    End Sub
+
+    ''' <summary>
+    ''' VELNOTRO (#72): lateness rows of the period are counted (2 R rows); a subsidy complement captured in its second
+    ''' field is paid; fixed hours exempt only what 10, 17 and 18 leave of the week's 500 (100 after 400, none after
+    ''' 600); and a week paid at the rate of the week before is taxed as that week alone (the month over its days).
+    ''' </summary>
+    <Fact>
+    Public Sub VelnotroCountsLatenessPaysACapturedSubsidyCapsFixedHoursAndProjectsTheMonthOverItsDays()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_VELNOTRO
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 700, .ClaveTipoNomina = "2"}
+        Dim Campo As Reflection.FieldInfo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("gdtFALTAS")
+        Dim Antes As Object = Campo.GetValue(Nothing)
+        Dim Faltas As New DataTable
+        For Each columna As String In {"cve146", "fha194", "tipo"}
+            Faltas.Columns.Add(columna)
+        Next
+        Faltas.Rows.Add("1001", "10/01/2024", "R")
+        Faltas.Rows.Add("1001", "11/01/2024", "R")
+        Faltas.Rows.Add("1001", "12/01/2024", "F")
+        Dim vigencia As String = gPARAMS02.PagoVigencia
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("DIASR 51E 56C", "", "51E")
+        Try
+            Campo.SetValue(Nothing, Faltas)
+            gPARAMS02.PagoVigencia = "NO"
+            Dim Inicio As New Date(2024, 1, 1), Fin As New Date(2024, 1, 15)
+            F.c_DIASR_DiasRetardo(T, New CLS_PERIODO With {.FechaInicial = Inicio, .FechaFinal = Fin, .FechaCorteInicial = Inicio, .FechaCorteFinal = Fin}, L)
+        Finally
+            Campo.SetValue(Nothing, Antes)
+            gPARAMS02.PagoVigencia = vigencia
+        End Try
+        Assert.Equal(2.0, L.Item("DIASR").Total)
+        L.Item("51E").Cap2 = 50
+        F.d_51E_ComplementoSubsidioEmpleo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(50.0, L.Item("51E").Total)
+
+        For Each usado As Double In {400, 600}
+            Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+            X.Item("10").Exento = usado
+            X.Item("10C").Capturado = True
+            X.Item("10C").Cap1 = 3
+            F.p_10C_HORAS_EXTRAS_FIJAS_(T, New CLS_PERIODO, X, Nothing)
+            ' 3 hours at 700 / 7 x 2 = 600, half of it exempt before the week's budget.
+            Assert.Equal(600.0, X.Item("10C").Total)
+            Assert.Equal(If(usado = 400, 100.0, 0.0), X.Item("10C").Exento)
+            Assert.Equal(If(usado = 400, 500.0, 600.0), X.Item("10C").Gravado)
+        Next
+
+        Dim dias As Double = gPARAMS02.DiasProyecta
+        gPARAMS02.DiasProyecta = 30.4
+        Dim Impuesto As New List(Of Double)
+        For Each acumulado As Double In {0, 2800}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 SUBS CRED 51 51A PERC 800", "", "")
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 CRED", "", "")
+            C.Item("DVIG").Total = 7
+            C.Item("PGR1").Total = 2800
+            A.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+            A.Item("PGR1").AcumuladoMensual = acumulado
+            F.d_51_ISPT_(T, New CLS_PERIODO, C, A)
+            Impuesto.Add(C.Item("IMP1").Total)
+        Next
+        gPARAMS02.DiasProyecta = dias
+        Assert.NotEqual(0.0, Impuesto(0))
+        Assert.Equal(Impuesto(0), Impuesto(1), 6)
+    End Sub
+
+    ''' <summary>
+    ''' VELNENEX_CV's settlement (#72): a settlement run in a later year pays the aguinaldo of the leave year (all of 2023
+    ''' gives the 15 days, 3000 of them exempt); an aguinaldo equal to the year's cap (30 minimum wages of 100) is wholly
+    ''' exempt; a captured balance of four and a half vacation days pays them all; and a captured taxable income is taxed
+    ''' as the same income worked out, over the month's days.
+    ''' </summary>
+    <Fact>
+    Public Sub VelnenexCvSettlementPaysTheLeaveYearsAguinaldoExemptsItUpToTheCapAndPaysHalfDaysOfVacation()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_VELNENEX_CV_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9066", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 20B PGR1", "30 20B", "")
+        ConTablas(Sub() F.p_30_AGUINALDO_(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q))
+        Assert.Equal(15.0, C.Item("30").Cap1, 6)
+        Assert.Equal(5475.0, C.Item("30").Total, 6)
+        Assert.Equal(3000.0, C.Item("30").Exento)
+
+        Dim E As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        E.Item("30").Capturado = True
+        E.Item("30").Cap1 = 3000
+        F.p_30_AGUINALDO_(T, New CLS_PERIODO, E, Conceptos("EX30", "", ""), Q)
+        Assert.Equal(3000.0, E.Item("EX30").Total)
+        Assert.Equal(3000.0, E.Item("30").Exento)
+        Assert.Equal(0.0, E.Item("30").Gravado)
+
+        T.SueldoDiario = 400
+        C.Item("20B").Capturado = True
+        C.Item("20B").Cap1 = 4.5
+        F.p_20B_LiqSaldoVacaciones(T, New CLS_PERIODO, C, Q)
+        Assert.Equal(1800.0, C.Item("20B").Total)
+
+        Dim Impuesto As New List(Of Double)
+        For Each capturado As Boolean In {False, True}
+            Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND PGR1 IMP1 CRED 51 51A", "", "51")
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND PGR1 IMP1 CRED", "", "")
+            I.Item("DVIG").Total = 15
+            A.Item("DVIG").AcumuladoMensual = 15
+            A.Item("PGR1").AcumuladoMensual = 3000
+            If capturado Then I.Item("PGR1").Cap1 = 6000 Else I.Item("PGR1").Total = 6000
+            F.d_51_ISPT_(T, New CLS_PERIODO, I, A)
+            Impuesto.Add(I.Item("IMP1").Total)
+        Next
+        Assert.NotEqual(0.0, Impuesto(0))
+        Assert.Equal(Impuesto(0), Impuesto(1), 6)
+    End Sub
 End Class
