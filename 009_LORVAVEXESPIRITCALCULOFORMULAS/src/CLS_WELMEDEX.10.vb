@@ -143,13 +143,13 @@ Partial Public Class CLS_WELMEDEX
             mCONCEPTOS.Item("BIETU").Total = 0
 
             For Each mCONCEPTO In mCONCEPTOS
-                ' Appending the comma keeps a key from matching the start of a longer key in the
-                ' list, e.g. "01," is not found inside "010,".
+                ' The commas on both sides keep a key from matching part of a longer key in the
+                ' list, e.g. ",01," is found inside neither ",010," nor ",101,".
                 Tem = mCONCEPTO.Clave.Trim() & ","
                 ' Under Option Strict Off the Booleans become -1 or 0 and And works bitwise, so
                 ' RespRPT keeps the InStr position only when all three conditions hold and is 0
                 ' otherwise.
-                RespRPT = (InStr(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.Conceptos2pSn, Tem) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza)
+                RespRPT = (InStr("," & Replace(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.Conceptos2pSn, " ", ""), "," & Tem) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza)
                 If RespRPT <> 0 Then
                     ' If the parameter holds 0.02, a concept of 5000 adds 100 to the tax and 5000
                     ' to its base.
