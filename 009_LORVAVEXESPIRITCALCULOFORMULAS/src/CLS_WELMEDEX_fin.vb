@@ -548,9 +548,8 @@ Public Class CLS_WELMEDEX_fin
                             .Item("EX49").Total = vExentoVales
                             .Item("EXEN").Total += .Item("EX49").Total
                             .Item("PGR1").Total += .Item("45").Total - .Item("EX49").Total
-                            ' The exempt and taxed split is written on concept 49, not on 45.
-                            .Item("49").Exento = vExentoVales
-                            .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                            .Item("45").Exento = vExentoVales
+                            .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
                         End If
                     Catch ex As Exception
                         MessageBox.Show("p_45_ValesDespensa_FIN (" & mTRABAJADOR.Clave.Trim & "): " & ex.Message)
