@@ -665,7 +665,7 @@ Partial Public Class CLS_SOLTANEX : Implements I_FORMULARIO
 
             For Each mCONCEPTO In mCONCEPTOS
                 mCONCEPTOS_PREVISION_SOCIAL = mCONCEPTO.Clave.Trim & ","
-                ' A concept counts when its key followed by a comma appears in
+                ' A concept counts when its key appears as a whole entry in
                 ' ConceptosPrevisionSocial and its type is "P". InStr gives 0 when absent, which
                 ' makes the test false, so the list needs a comma after every key, the last one
                 ' included.
@@ -675,8 +675,9 @@ Partial Public Class CLS_SOLTANEX : Implements I_FORMULARIO
                     mCONC("49").Total += mCONCEPTO.Total
                 End If
             Next
-            ' The exempt part EX49 is the concept 49 total plus the exempt amount of concept 45.
-            mCONC("EX49").Total = mCONC("49").Total + mCONC("45").Exento
+            ' The exempt part EX49 is the concept 49 total, limited to mSalarioDiario, plus the
+            ' exempt amount of concept 45.
+            mCONC("EX49").Total = IIf(mCONC("49").Total > mSalarioDiario, mSalarioDiario, mCONC("49").Total) + mCONC("45").Exento
 
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
