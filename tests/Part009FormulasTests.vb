@@ -5414,4 +5414,146 @@ Public Class Part009FormulasTests
         Assert.NotEqual(0.0, Impuesto(0))
         Assert.Equal(Impuesto(0), Impuesto(1), 6)
     End Sub
+
+    ''' <summary>
+    ''' WELMEDEX (#72): a week of overtime given in two rows is paid once (6 hours at 400 / 8 x 2, half exempt under 5
+    ''' minimum wages of 100), and a week with a row marked truncated is not paid, whichever of its rows comes last.
+    ''' </summary>
+    <Fact>
+    Public Sub WelmedexOvertimePaysAWeekInTwoRowsOnceAndSkipsATruncatedWeek()
+        ConTablas(
+            Sub()
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2, .IsSemanaTrunca = True})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+
+                Call New CLS_WELMEDEX().p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+
+                Assert.Equal(6.0, C.Item("10").Cap1)
+                Assert.Equal(600.0, C.Item("10").Total)
+                Assert.Equal(300.0, C.Item("EX10").Total)
+                Assert.Equal(300.0, C.Item("10").Exento)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' WELMEDEX (#72): paid leave captured as days is paid positive (2 x 400); the vouchers' exempt split sits on 45,
+    ''' not on 49; a second period whose month already holds the same pay over the same days projects the same month,
+    ''' so it withholds the same tax; and the 2% payroll tax and IETU lists, typed with spaces, take 01 and 10 but not
+    ''' concept 1. SOLTANEX (#72): the social welfare exemption EX49 stops at the minimum wage by the days (7 x 100).
+    ''' </summary>
+    <Fact>
+    Public Sub WelmedexAndSoltanexPayLeavePositiveSplitTheVouchersProjectTheMonthMatchWholeKeysAndCapSocialWelfare()
+        ConTablas(
+            Sub()
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim F As New CLS_WELMEDEX
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC DVIG DVAC DAUS 45 49 EX49 EXEN PGR1", "02I 45 49", "")
+                C.Item("02I").Capturado = True
+                C.Item("02I").Cap1 = 2
+                F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+                Assert.Equal(800.0, C.Item("02I").Total)
+
+                C.Item("DIASC").Total = 0
+                C.Item("DVIG").Total = 15
+                C.Item("45").Capturado = True
+                C.Item("45").Cap1 = 500
+                F.p_45_ValesDespensa(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+                Assert.Equal(500.0, C.Item("45").Exento)
+                Assert.Equal(0.0, C.Item("45").Gravado)
+                Assert.Equal(0.0, C.Item("49").Gravado)
+
+                Dim dias As Double = gPARAMS02.DiasProyecta
+                Dim dosPorCiento As String = gPARAMS02.Conceptos2pSn
+                Dim ietu As String = gPARAMS02.ConceptosIETU
+                Dim factor As Double = gPARAMS02._2PorcientoSobreNomina
+                Dim prevision As String = gPARAMS02.ConceptosPrevisionSocial
+                Dim Impuesto As New List(Of Double)
+                Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("01 1 10 2%SN B2%N BIETU", "01 1 10", "")
+                Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 40 45 49 EX49", "40 45 49", "")
+                Try
+                    gPARAMS02.DiasProyecta = 30.4
+                    For Each acumulado As Double In {0, 2800}
+                        Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS PGR1 IMP1 SUBS CRED 51 51A 800", "", "")
+                        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DPEND DVAC PGR1 IMP1 CRED", "", "")
+                        M.Item("DVIG").Total = 7
+                        M.Item("PGR1").Total = 2800
+                        A.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+                        A.Item("PGR1").AcumuladoMensual = acumulado
+                        F.d_51_ISPT_(T, New CLS_PERIODO, M, A)
+                        Impuesto.Add(M.Item("IMP1").Total)
+                    Next
+
+                    gPARAMS02.Conceptos2pSn = "01, 10,"
+                    gPARAMS02.ConceptosIETU = "01, 10"
+                    gPARAMS02._2PorcientoSobreNomina = 0.02
+                    K.Item("01").Total = 1000
+                    K.Item("1").Total = 50
+                    K.Item("10").Total = 200
+                    F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, K)
+
+                    gPARAMS02.ConceptosPrevisionSocial = "40,"
+                    S.Item("DNOM").Total = 7
+                    S.Item("40").Total = 1000
+                    Call New CLS_SOLTANEX().c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, S)
+                Finally
+                    gPARAMS02.DiasProyecta = dias
+                    gPARAMS02.Conceptos2pSn = dosPorCiento
+                    gPARAMS02.ConceptosIETU = ietu
+                    gPARAMS02._2PorcientoSobreNomina = factor
+                    gPARAMS02.ConceptosPrevisionSocial = prevision
+                End Try
+
+                Assert.NotEqual(0.0, Impuesto(0))
+                Assert.Equal(Impuesto(0), Impuesto(1), 6)
+                Assert.Equal(24.0, K.Item("2%SN").Total, 6)
+                Assert.Equal(1200.0, K.Item("B2%N").Total)
+                Assert.Equal(1200.0, K.Item("BIETU").Total)
+                Assert.Equal(1000.0, S.Item("49").Total)
+                Assert.Equal(700.0, S.Item("EX49").Total)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' WELMEDEX's settlement and RALMEDOR's (#72): run in a later year than the leave, the proportional aguinaldo is that
+    ''' of the leave year (20 October to 31 December, 73 days of 15 / 365 at 400); an indemnity given in months pays 30
+    ''' days a month, at the daily wage or, for F05, at the rate in Cap3; and the savings box pays the balance of 64.
+    ''' </summary>
+    <Fact>
+    Public Sub WelmedexAndRalmedorSettlementsPayTheLeaveYearsAguinaldoIndemnityMonthsAndTheSavingsBox()
+        ConTablas(
+            Sub()
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1",
+                                                   .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja}
+                Dim F As New CLS_WELMEDEX_fin
+                For Each Aguinaldo As Action(Of CLS_COLLECTION_CONCEPTOS) In New Action(Of CLS_COLLECTION_CONCEPTOS)() {
+                        Sub(X) F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, X, Conceptos("EX30", "", "")),
+                        Sub(X) Call New CLS_RALMEDOR().p_30_AguinaldoProporcion(T, New CLS_PERIODO, X, Conceptos("EX30", "", ""))}
+                    Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2", "30", "")
+                    Aguinaldo(A)
+                    Assert.Equal(3.0, A.Item("30").Cap1, 6)
+                    Assert.Equal(1200.0, A.Item("30").Total, 6)
+                Next
+
+                For Each clave As String In {"F01", "F05"}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+                    C.Item("32").Cap3 = 400
+                    F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 40})
+                    Assert.Equal(90.0, C.Item("32").Cap1)
+                    Assert.Equal(36000.0, C.Item("32").Total)
+                Next
+
+                Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y", "49Y", "")
+                Dim S As New CLS_SALDOS_COLLECTION
+                S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+                F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, D, Nothing, S)
+                Assert.Equal(1500.0, D.Item("49Y").Total)
+            End Sub)
+    End Sub
 End Class
