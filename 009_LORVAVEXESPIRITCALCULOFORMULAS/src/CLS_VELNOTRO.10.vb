@@ -396,11 +396,12 @@ Partial Public Class CLS_VELNOTRO
     Public Function c_NO_CALCULADO_INCAPACITADO(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             ' Loads incapacity and absence days, which later formulas such as SAR read. Cheque or
-            ' card workers get CHEQ cleared, everyone else TOTA.
+            ' card workers get CHEQ and TARJ cleared, everyone else TOTA.
             mCONCEPTOS("DINCAP").Total = mTRABAJADOR.DiasIncapacidad
             mCONCEPTOS("DAUS").Total = mTRABAJADOR.DiasAusentismo
             If UCase(mTRABAJADOR.TipoPago.Trim) = "TARJETA" Or UCase(mTRABAJADOR.TipoPago.Trim) = "CHEQUE" Then
                 mCONCEPTOS("CHEQ").Total = 0
+                mCONCEPTOS("TARJ").Total = 0
             Else
                 mCONCEPTOS("TOTA").Total = 0
             End If
