@@ -352,6 +352,7 @@ Partial Public Class CLS_VELNOTRO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_VELNOTRO.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 End Class
