@@ -2217,8 +2217,10 @@ Public Class CLS_VELNOTRO_fin
 
         Catch ex As Exception
             ' The methods in this file catch their own errors, so a failing concept shows a
-            ' message and the sequence continues. Only errors that escape them end the run here.
+            ' message and the sequence continues. Errors that escape them end the run here and
+            ' are passed on, so the half-computed settlement is not stored.
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
 
     End Sub
