@@ -30,10 +30,9 @@ Partial Public Class CLS_VELNOTRO
                             _dia_extra = 1
                         End If
 
-                        ' DateDiff by year counts calendar-year boundaries, not full
-                        ' anniversaries, so a December hire with a period ending the next January
-                        ' gets 2.
-                        Dim _antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Completed years up to the period end, plus one, so a December hire with
+                        ' a period ending the next January gets 1.
+                        Dim _antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' Quotes in the worker type are doubled to keep the filter expression
                         ' valid, and antiguedad is compared as a quoted literal.
                         Dim columnas() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & _antiguedad & "'")
@@ -74,7 +73,7 @@ Partial Public Class CLS_VELNOTRO
                             _dia_extra = 1
                         End If
 
-                        Dim _antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        Dim _antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         Dim columnas() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & _antiguedad & "'")
 
                         Dim _total As Double
@@ -101,7 +100,7 @@ Partial Public Class CLS_VELNOTRO
             With mCONCEPTOS
                 Dim _mes_ As Integer = IIf(Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0)
 
-                Dim _antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim _antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim columnas() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & _antiguedad & "'")
 
                 Dim _total As Double
