@@ -193,22 +193,21 @@ Public Class CLS_VELNOTRO_fin
                         End If
                     ElseIf .Item("19").Cap1 <> 0 Then
 
-                        ' InStr finds the trimmed key anywhere in the parameter string. A key that
-                        ' is a substring of a listed key also matches. An empty key makes InStr
-                        ' return 1, so it counts as listed.
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, mTRABAJADOR.TipoTrabajador.Trim) <> 0 Then
+                        ' As in the payroll, a key matches only as a whole comma-wrapped entry of
+                        ' the list.
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & mTRABAJADOR.TipoTrabajador.Trim & ",") <> 0 Then
                             .Item("19").Capturado = False
                             ' Leaving here keeps the 19 totals as they were and clears Capturado.
                             ' The remaining exclusion checks are skipped.
                             Exit Function
                         End If
 
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, mTRABAJADOR.ClaveDepartamento.Trim) <> 0 Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
 
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, mTRABAJADOR.ClavePuesto.Trim) <> 0 Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
