@@ -176,9 +176,9 @@ Partial Public Class CLS_WELDETEC
             Dim iCVP As Double
             Dim IAPINF As Double
 
-            ' Takes the newest rate row dated on or before the current clock, not the period date.
-            ' With no row, every rate stays 0 and the provision is 0.
-            Dim Filas() As System.Data.DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' Takes the newest rate row dated on or before the period's end. With no row, every
+            ' rate stays 0 and the provision is 0.
+            Dim Filas() As System.Data.DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If Filas.Length > 0 Then
                 Dim Fila As System.Data.DataRow
                 Fila = Filas(0)
