@@ -273,10 +273,10 @@ Partial Public Class CLS_WELDETEC : Implements FORMULAS.I_FORMULARIO
                                 Dim SUELDO_BASE As Double = mTRAB.SueldoIntegrado
 
 
-                                ' FECHA DESC puts the most recent row dated no later than now
-                                ' first. If there is no such row, every rate stays 0 and 52
-                                ' comes out 0.
-                                Dim mPORCENTAJES As DataRow() = dbPORCIMSS.Select("FECHA<='" & CStr(Now) & "'", "FECHA DESC")
+                                ' FECHA DESC puts the most recent row dated no later than the
+                                ' period's end first. If there is no such row, every rate stays 0
+                                ' and 52 comes out 0.
+                                Dim mPORCENTAJES As DataRow() = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                                 Dim mROW As DataRow
 
                                 Dim P_CUOTA_FIJA As Double
