@@ -5556,4 +5556,159 @@ Public Class Part009FormulasTests
                 Assert.Equal(1500.0, D.Item("49Y").Total)
             End Sub)
     End Sub
+
+    ''' <summary>
+    ''' VELNOTRO's settlement (#72): the proportional aguinaldo runs over the leave year (all of 2023 gives the 15 days,
+    ''' 3000 of them exempt); an indemnity given in months pays 30 days a month, at the daily wage or, for F05, at the
+    ''' rate in Cap3; and the savings box pays the balance of deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub VelnotroSettlementPaysTheLeaveYearsAguinaldoIndemnityMonthsAndTheSavingsBox()
+        ConTablas(
+            Sub()
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim F As New CLS_VELNOTRO_fin
+                Dim T As New CLS_TRABAJADORc With {.Clave = "9066", .SueldoDiario = 365, .ClaveSucursal = "1", .PrestacionAguinaldo = 15}
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                           New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#})
+                Assert.Equal(15.0, A.Item("30").Cap1, 6)
+                Assert.Equal(5475.0, A.Item("30").Total, 6)
+                Assert.Equal(3000.0, A.Item("30").Exento)
+
+                T.SueldoDiario = 400
+                For Each clave As String In {"F01", "F05"}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+                    C.Item("32").Cap3 = 400
+                    F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 40})
+                    Assert.Equal(90.0, C.Item("32").Cap1)
+                    Assert.Equal(36000.0, C.Item("32").Total)
+                Next
+
+                Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y", "49Y", "")
+                Dim S As New CLS_SALDOS_COLLECTION
+                S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+                F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, D, Nothing, S)
+                Assert.Equal(1500.0, D.Item("49Y").Total)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' WELDETEC (#72): triple hours captured as 3 are paid once (3 x 150) over two weekly rows; a holiday captured as an
+    ''' amount (1000) keeps its taxable part at the amount less the exempt part of its one worked day (400); and a credit
+    ''' in times the minimum wage (type 3) with no subsidy factor charges the base by the credit (100 x 3 x 2 / 60 x 15).
+    ''' </summary>
+    <Fact>
+    Public Sub WeldetecPaysCapturedTripleHoursOnceSplitsACapturedHolidayAndChargesATypeThreeCredit()
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.FactorSubcidio = 0
+        Dim F As New CLS_WELDETEC
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .TipoCredito = 3, .ValorCredito = 3}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 BIMS", "10 11 17 18", "")
+        C.Item("11").Capturado = True
+        C.Item("11").Cap1 = 3
+        C.Item("17").Cap2 = 1000
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 2, .FestivoActual = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+        Assert.Equal(400.0, C.Item("10").Total)
+        Assert.Equal(200.0, C.Item("10").Exento)
+        Assert.Equal(3.0, C.Item("11").Cap1)
+        Assert.Equal(450.0, C.Item("11").Total)
+        Assert.Equal(1000.0, C.Item("17").Total)
+        Assert.Equal(400.0, C.Item("17").Exento)
+        Assert.Equal(600.0, C.Item("17").Gravado)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Antes As Object() = {Tablas.GetField("gdtFALTAS").GetValue(Nothing), Tablas.GetField("gdtINCAPACIDADES").GetValue(Nothing)}
+        Dim Faltas As New DataTable
+        For Each columna As String In {"cve146", "fha194", "tipo"}
+            Faltas.Columns.Add(columna)
+        Next
+        Dim Incapacidades As New DataTable
+        Incapacidades.Columns.Add("CLAVE_TRABAJADOR")
+        Incapacidades.Columns.Add("fecha")
+        Try
+            Tablas.GetField("gdtFALTAS").SetValue(Nothing, Faltas)
+            Tablas.GetField("gdtINCAPACIDADES").SetValue(Nothing, Incapacidades)
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DVIG DPEND DVAC DPXP", "", "56")
+            D.Item("56").AplicaUma = "SI"
+            D.Item("DVIG").Total = 15
+            F.d_56_CREDITO_INFONAVIT_(T, New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#, .Dias = 15, .Dias_Bim = 60}, D)
+            Assert.Equal(150.0, D.Item("56").Total, 6)
+        Finally
+            Tablas.GetField("gdtFALTAS").SetValue(Nothing, Antes(0))
+            Tablas.GetField("gdtINCAPACIDADES").SetValue(Nothing, Antes(1))
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' VELNOTRO and WELDETEC (#72): a worker hired in December is in his first year of service in the next January, so
+    ''' both classes' aguinaldo, vacation and premium provisions read the factor row of year 1; VELNOTRO pays paid leave
+    ''' positive whether its days are captured or counted (2 days at 400), and its 2% payroll tax and IETU lists take a
+    ''' key only as a whole entry (1 is not in "21,").
+    ''' </summary>
+    <Fact>
+    Public Sub VelnotroAndWeldetecProvisionsTakeTheYearOfServiceAndVelnotroPaysLeaveAndMatchesWholeKeys()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Campos As String() = {"gdtFALTAS", "dbTIPOSINTEGRACION"}
+        Dim Antes As Object() = Array.ConvertAll(Campos, Function(c) Tablas.GetField(c).GetValue(Nothing))
+        Dim Faltas As New DataTable
+        For Each columna As String In {"cve146", "fha194", "tipo"}
+            Faltas.Columns.Add(columna)
+        Next
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim dosPorCiento As String = gPARAMS02.Conceptos2pSn, ietu As String = gPARAMS02.ConceptosIETU
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "Q"}
+        Try
+            Tablas.GetField("gdtFALTAS").SetValue(Nothing, Faltas)
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            For Each F As Object In New Object() {New CLS_VELNOTRO, New CLS_WELDETEC}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND DNOM SEPD AGUI PVAC PROPV", "", "")
+                C.Item("DVIG").Total = 15
+                C.Item("DNOM").Total = 15
+                F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+                F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+                F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+                ' 15, 12 and 12 x 25% days a year over 15 days at 365.
+                Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+                Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+                Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+            Next
+
+            Dim V As New CLS_VELNOTRO
+            T.SueldoDiario = 400
+            Dim Capturado As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            Capturado.Item("02I").Capturado = True
+            Capturado.Item("02I").Cap1 = 2
+            V.p_02I_PermisoCSueldo(T, P, Capturado, Nothing, Nothing, Nothing)
+            Dim Contado As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            Contado.Item("DIASC").Total = 2
+            V.p_02I_PermisoCSueldo(T, P, Contado, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, Capturado.Item("02I").Total)
+            Assert.Equal(800.0, Contado.Item("02I").Total)
+
+            gPARAMS02.Conceptos2pSn = "21,"
+            gPARAMS02.ConceptosIETU = "21,"
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("1 2%SN B2%N BIETU", "1", "")
+            L.Item("1").Total = 100
+            V.c_DOS_POR_CIENTO_SN_(T, P, L)
+            Assert.Equal(0.0, L.Item("B2%N").Total)
+            Assert.Equal(0.0, L.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = dosPorCiento
+            gPARAMS02.ConceptosIETU = ietu
+            For i As Integer = 0 To Campos.Length - 1
+                Tablas.GetField(Campos(i)).SetValue(Nothing, Antes(i))
+            Next
+        End Try
+    End Sub
 End Class
