@@ -103,7 +103,7 @@ Partial Public Class CLS_ZENROZO
                             lMontos_1 = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, IE.HorasExtraDobles, 0, Semanas, SalarioAcumEx, .Item("10").Exento_UMA)
                             mCONCEPTOS.Item("10").Cap1 += IE.HorasExtraDobles
                             mCONCEPTOS.Item("10").Total += lMontos_1(0)
-                            SalarioAcumEx += lMontos_1(3)
+                            SalarioAcumEx = lMontos_1(3)
                             Dim TOTALHORASEXTRAS = lMontos_1(1)
                             ' If the exempt part reaches the weekly allowance, only the allowance
                             ' is exempt and nothing is left for holidays or rest days.
@@ -172,7 +172,7 @@ Partial Public Class CLS_ZENROZO
                             lMontosDesc = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, IE.DescansoActuales, 0, Semanas, SalarioAcumEx, .Item("18").Exento_UMA)
                             mCONCEPTOS.Item("18").Cap1 += IE.DescansoActuales
                             mCONCEPTOS.Item("18").Total += lMontosDesc(0)
-                            SalarioAcumEx += lMontosDesc(3)
+                            SalarioAcumEx = lMontosDesc(3)
                             Dim aux8 = lMontosDesc(1)
                             If aux8 >= SumTop Then
                                 mCONCEPTOS.Item("EX18").Total += SumTop
