@@ -491,7 +491,7 @@ Partial Public Class CLS_ZENROZO
                     CONCEPTOS("21").Gravado = CONCEPTOS("21").Total - CONCEPTOS("21").Exento
                 End If
             Else
-                If mTOPE > CONCEPTOS("21").Total And CONCEPTOS("21").Total > 0 Then
+                If mTOPE > CONCEPTOS("21").Total And CONCEPTOS("21").Total >= 0 Then
                     CONCEPTOS("EX21").Total = CONCEPTOS("21").Total
                     CONCEPTOS("21").Exento = CONCEPTOS("21").Total
                     CONCEPTOS("21").Gravado = CONCEPTOS("21").Total - CONCEPTOS("21").Exento
