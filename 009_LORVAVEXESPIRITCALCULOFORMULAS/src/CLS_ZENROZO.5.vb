@@ -272,13 +272,12 @@ Partial Public Class CLS_ZENROZO
 							End If
 
 							' A positive net goes to 51 and a negative net to 51A, keeping its
-							' minus sign. At exactly zero neither is written, so both keep their
-							' earlier values.
+							' minus sign. A net of exactly 0 clears both.
 							DifMrIng = .Item("IMP1").Total - .Item("CRED").Total
 							If DifMrIng > 0.0 Then
 								.Item("51").Total = DifMrIng
 								.Item("51A").Total = 0.0
-							ElseIf DifMrIng < 0.0 Then
+							Else
 								.Item("51").Total = 0.0
 								.Item("51A").Total = DifMrIng
 							End If
@@ -420,13 +419,13 @@ Partial Public Class CLS_ZENROZO
 							End If
 
 
-							' A positive net goes to 51 and a negative net to 51A. At exactly zero
-							' both keep their earlier values.
+							' A positive net goes to 51 and a negative net to 51A. A net of exactly 0
+							' clears both.
 							DifMrIng = .Item("IMP1").Total - .Item("CRED").Total
 							If DifMrIng > 0.0 Then
 								.Item("51").Total = DifMrIng
 								.Item("51A").Total = 0.0
-							ElseIf DifMrIng < 0.0 Then
+							Else
 								.Item("51").Total = 0.0
 								.Item("51A").Total = DifMrIng
 							End If
