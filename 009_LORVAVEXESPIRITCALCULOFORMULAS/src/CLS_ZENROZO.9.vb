@@ -177,7 +177,7 @@ Partial Public Class CLS_ZENROZO
                 sConcepto = cpto.Clave.Trim & ","
                 ' The trailing comma means every key in Conceptos2pSn must be followed by a comma,
                 ' the last one included. Only perceptions that are non-zero and totalized count.
-                If InStr(gPARAMS02.Conceptos2pSn, sConcepto) And (cpto.TipoConcepto.Trim = "P") And (cpto.Total <> 0) And (cpto.Totaliza = True) Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & sConcepto) And (cpto.TipoConcepto.Trim = "P") And (cpto.Total <> 0) And (cpto.Totaliza = True) Then
                     mCONCEPTOS.Item("2%SN").Total += cpto.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS.Item("B2%N").Total += cpto.Total
                 End If
