@@ -1809,6 +1809,7 @@ Partial Public Class CLS_ZENROZO_fin
             ' An exception escaping a step stops every later step. Most steps catch their own
             ' errors and let the run go on.
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
