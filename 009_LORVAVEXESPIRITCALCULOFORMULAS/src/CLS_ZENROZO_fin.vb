@@ -421,10 +421,9 @@ Partial Public Class CLS_ZENROZO_fin
             Else
                 If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
 
-                    ' January 1 of the year the calculation runs, taken from the system clock.
-                    ' 01/01 reads the same in day-first and month-first cultures. A
-                    ' FechaIngreso later in that year moves the start to it.
-                    FechaInicialAgui = CDate("01/01/" & Date.Now.Year.ToString)
+                    ' January 1 of the year of FechaBaja. 01/01 reads the same in day-first and
+                    ' month-first cultures. A FechaIngreso later in that year moves the start to it.
+                    FechaInicialAgui = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                     If mFINIQUITO.FechaIngreso >= FechaInicialAgui Then
                         FechaInicialAgui = mFINIQUITO.FechaIngreso
                     End If
