@@ -163,12 +163,11 @@ Partial Public Class CLS_ZENROZO_fin
                     mCONC.Item("19").Gravado = mCONC.Item("19").Total - mCONC.Item("19").Exento
                 End If
             ElseIf (mCONC.Item("19").Cap1 <> 0) Then 'NO se captura en precuantas
-                ' InStr tests a substring, so a code found anywhere in the parameter string
-                ' excludes the worker. An excluded worker gets Capturado = False, and 19 Total
-                ' is not touched.
-                If InStr(gPARAMS02.NoPagaPrimaDominicalTT, mTRABAJ.TipoTrabajador.Trim) <> 0 Then mCONC.Item("19").Capturado = False : Exit Function
-                If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, mTRABAJ.ClaveDepartamento.Trim) <> 0 Then mCONC.Item("19").Capturado = False : Exit Function
-                If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, mTRABAJ.ClavePuesto.Trim) <> 0 Then mCONC.Item("19").Capturado = False : Exit Function
+                ' Each code is searched between commas, as the payroll's p_19 does. An excluded
+                ' worker gets Capturado = False, and 19 Total is not touched.
+                If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & mTRABAJ.TipoTrabajador.Trim & ",") <> 0 Then mCONC.Item("19").Capturado = False : Exit Function
+                If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & mTRABAJ.ClaveDepartamento.Trim & ",") <> 0 Then mCONC.Item("19").Capturado = False : Exit Function
+                If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & mTRABAJ.ClavePuesto.Trim & ",") <> 0 Then mCONC.Item("19").Capturado = False : Exit Function
                 ' Workers resting on Sunday get no premium.
                 If mTRABAJ.Descanso1.Trim = "DOMINGO" Or mTRABAJ.Descanso2.Trim = "DOMINGO" Then mCONC.Item("19").Capturado = False : Exit Function
 
