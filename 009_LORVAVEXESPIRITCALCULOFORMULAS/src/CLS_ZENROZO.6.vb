@@ -6,7 +6,7 @@ Partial Public Class CLS_ZENROZO
     Implements I_FORMULARIO
 
     ''' <summary>
-    ''' Computes deduction "52" as the sum of five parts, each a rate from the newest dbPORCIMSS
+    ''' Computes deduction "52" as the sum of five parts, each a rate from the period's dbPORCIMSS
     ''' row times a daily base times a day count. It also writes "52A" with the last two parts
     ''' only. Results go into the concepts; the function itself returns nothing.
     ''' </summary>
@@ -134,7 +134,7 @@ Partial Public Class CLS_ZENROZO
             SalarioDiarioIntegrado = TRABAJADOR.SueldoIntegrado
 
             'obtener porcetajes de cotizacion
-            drTopesIMSS = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            drTopesIMSS = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If drTopesIMSS.Length > 0 Then
                 drTopIMSSend = drTopesIMSS(0)
                 ' A DBNull column counts as rate 0 for its part.
