@@ -404,7 +404,7 @@ Partial Public Class CLS_ZENROZO
                     Dim dias_hombre_del_mes As Integer = Date.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
                     Dim dtPORCIMSS As DataRow()
                     Dim drPORCIMSS As DataRow
-                    Dim lQUERY As String = "FECHA<='" & Now & "'"
+                    Dim lQUERY As String = "FECHA<='" & mPERIODO.FechaFinal & "'"
                     ' The rows are sorted newest first and only the first row is used. If no row
                     ' matches, every rate stays 0 and all amounts come out 0.
                     dtPORCIMSS = dbPORCIMSS.Select(lQUERY, "FECHA DESC")
