@@ -5711,4 +5711,166 @@ Public Class Part009FormulasTests
             Next
         End Try
     End Sub
+
+    ''' <summary>
+    ''' ZENROZO's settlement (CLS_ZENROZO_fin, #72): run in a later year than the leave, the aguinaldo is that of the
+    ''' leave year with no day added (all of it: 15 days at 200, 3000, exactly the cap of 30 minimum wages, so all
+    ''' exempt); vouchers over the cap of their days (400 x 10 days x 50% against 100 x 10) pay the cap; and an
+    ''' indemnity given in months pays those months of 30 days, at the daily wage or, for F05, at the rate in Cap3.
+    ''' </summary>
+    <Fact>
+    Public Sub ZenrozoSettlementPaysTheLeaveYearsAguinaldoTheVouchersCapAndIndemnityMonths()
+        Dim F As New CLS_ZENROZO_fin
+        ConTablas(
+            Sub()
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                F.p_30_AguinaldoProporcion(New CLS_TRABAJADORc With {.Clave = "9072", .SueldoDiario = 200, .ClaveSucursal = "1", .PrestacionAguinaldo = 15}, New CLS_PERIODO, A,
+                                           Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2020#, .FechaBaja = Baja})
+                Assert.Equal(15.0, A.Item("30").Cap1, 6)
+                Assert.Equal(3000.0, A.Item("30").Total, 6)
+                Assert.Equal(3000.0, A.Item("30").Exento, 6)
+
+                Dim Vales As Double = gPARAMS02.ValesDespensaCp
+                gPARAMS02.ValesDespensaCp = 0.5
+                Try
+                    Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("45 49 EX49 EXEN PGR1 DVIG DNOM SEPD DPEND", "45 49", "")
+                    V.Item("DVIG").Total = 10
+                    F.p_45_ValesDespensa_FIN(New CLS_TRABAJADORc With {.Clave = "9072", .SueldoDiario = 400, .TipoTrabajador = "A"}, New CLS_PERIODO, V, Conceptos("45", "", ""), Nothing, Nothing)
+                    Assert.Equal(1000.0, V.Item("45").Total)
+                Finally
+                    gPARAMS02.ValesDespensaCp = Vales
+                End Try
+            End Sub)
+
+        Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400}
+        For Each clave As String In {"F01", "F05"}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32 32A", "32 32A", "")
+            C.Item("32").Cap3 = 400
+            F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 40})
+            Assert.Equal(90.0, C.Item("32").Cap1)
+            Assert.Equal(36000.0, C.Item("32").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' ZENROZO (#72): the social welfare, 2% payroll tax and IETU lists, typed with spaces, name whole keys (9 is not in
+    ''' "19,"); paid leave is paid, captured or not (2 days at 400); a fixed attendance bonus in a 14-day period is
+    ''' prorated over its own days (280 / 14 x 14); and the premium provision of a worker hired in December reads the
+    ''' row of his first year in January (12 days x 15 / 365 x 365 x 25%).
+    ''' </summary>
+    <Fact>
+    Public Sub ZenrozoMatchesWholeKeysPaysPaidLeaveProratesAFixedBonusAndTakesTheYearOfService()
+        Dim F As New CLS_ZENROZO
+        Dim prevision As String = gPARAMS02.ConceptosPrevisionSocial, dosPorCiento As String = gPARAMS02.Conceptos2pSn, ietu As String = gPARAMS02.ConceptosIETU
+        Dim asistencia As Double = gPARAMS02.PremioAsistenciaCc
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Antes As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        gPARAMS02.ConceptosPrevisionSocial = "19, 45A,"
+        gPARAMS02.Conceptos2pSn = "19, 45A,"
+        gPARAMS02.ConceptosIETU = "19, 45A"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Try
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("9 19 45A 49 EX49 2%SN B2%N BIETU", "9 19 45A", "")
+            L.Item("9").Total = 100
+            L.Item("19").Total = 200
+            L.Item("45A").Total = 300
+            F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, L)
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, L)
+            Assert.Equal(500.0, L.Item("49").Total)
+            Assert.Equal(500.0, L.Item("B2%N").Total)
+            Assert.Equal(500.0, L.Item("BIETU").Total)
+
+            For Each capturado As Boolean In {False, True}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+                C.Item("DIASC").Total = 2
+                C.Item("02I").Capturado = capturado
+                C.Item("02I").Cap1 = 2
+                F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+                Assert.Equal(800.0, C.Item("02I").Total)
+            Next
+
+            gPARAMS02.UMA_Diario = 100
+            gPARAMS02.PremioAsistenciaCc = 280
+            Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("41 DNOM DVIG SEPD DPEND DAUS DVAC DINCAP DIASM DIAST", "41", "")
+            B.Item("41").AplicaUma = "SI"
+            B.Item("DNOM").Total = 14
+            B.Item("DVIG").Total = 14
+            F.p_41_PremioAsistencia(New CLS_TRABAJADORc With {.Clave = "9072", .CategoriaFactor = "C"}, New CLS_PERIODO With {.Categoria = "CATORCENAL", .Dias = 14}, B, Nothing, Nothing, Nothing)
+            Assert.Equal(280.0, B.Item("41").Total, 6)
+
+            Dim tabla As New DataTable
+            For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+                tabla.Columns.Add(columna)
+            Next
+            tabla.Rows.Add("A", "1", 15, 12, 25)
+            tabla.Rows.Add("A", "2", 30, 24, 50)
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+            Dim P As CLS_COLLECTION_CONCEPTOS = Conceptos("PROPV DNOM SEPD DPEND", "", "")
+            P.Item("DNOM").Total = 15
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/15/2023#},
+                                                  New CLS_PERIODO With {.Categoria = "QUINCENAL", .FechaFinal = #1/31/2024#}, P)
+            Assert.Equal(45.0, P.Item("PROPV").Total, 6)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Antes)
+            gPARAMS02.ConceptosPrevisionSocial = prevision
+            gPARAMS02.Conceptos2pSn = dosPorCiento
+            gPARAMS02.ConceptosIETU = ietu
+            gPARAMS02._2PorcientoSobreNomina = 0
+            gPARAMS02.PremioAsistenciaCc = asistencia
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' ZENROZO and CBMAESTROS (#72), the exempt parts of the vacation premium and the aguinaldo: ZENROZO's anniversary
+    ''' premium over the 15-wage cap (20 days x 400 x 25%, 2000) is exempt up to the cap, and a proportional premium of
+    ''' zero books no exempt; CBMAESTROS exempts a premium under the cap wholly (500) and an aguinaldo up to the 30
+    ''' wages left (6000, 3000 exempt, kept in EX30).
+    ''' </summary>
+    <Fact>
+    Public Sub ZenrozoAndCbmaestrosExemptThePremiumAndTheAguinaldoUpToTheirCaps()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Frecuencia As String = gPARAMS02.Frecuencia_PrimaVac
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Antes As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "9", 20, 25)
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+            Dim Z As New CLS_ZENROZO
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+            Z.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoTrabajador = "A", .ClaveCompania = "001", .FechaIngreso = #5/5/2015#},
+                                                 New CLS_PERIODO With {.FechaInicial = #5/1/2024#, .FechaFinal = #5/15/2024#, .Ejercicio = 2024}, C, Nothing)
+            Assert.Equal(2000.0, C.Item("21").Total)
+            Assert.Equal(1500.0, C.Item("21").Exento)
+            Assert.Equal(500.0, C.Item("21").Gravado)
+            Dim Cero As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+            Z.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, New CLS_PERIODO, Cero, Nothing)
+            Assert.Equal(0.0, Cero.Item("EX21").Total)
+            Assert.Equal(0.0, Cero.Item("21").Gravado)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Antes)
+            gPARAMS02.Frecuencia_PrimaVac = Frecuencia
+        End Try
+
+        Dim M As New CLS_CBMAESTROS
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 EXEN 30 EX30", "20 20A 21 30", "")
+        V.Item("20").Total = 2000
+        M.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, New CLS_PERIODO, V, Conceptos("EX21", "", ""))
+        Assert.Equal(500.0, V.Item("21").Exento)
+        Assert.Equal(0.0, V.Item("21").Gravado)
+        Assert.Equal(500.0, V.Item("EX21").Total)
+        V.Item("30").Cap1 = 15
+        M.p_30_AGUINALDO_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, V, Conceptos("EX30", "", ""))
+        Assert.Equal(6000.0, V.Item("30").Total)
+        Assert.Equal(3000.0, V.Item("30").Exento)
+        Assert.Equal(3000.0, V.Item("30").Gravado)
+        Assert.Equal(3000.0, V.Item("EX30").Total)
+    End Sub
 End Class
