@@ -365,7 +365,7 @@ Partial Public Class CLS_VELNOTRO
       STMX = 0
       Dim _365 As Integer = 0
 
-      DT = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+      DT = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
       If DT.Length > 0 Then
         DR = DT(0)
         IMSS_SDI = DR("cfp")
