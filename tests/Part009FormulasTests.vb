@@ -5873,4 +5873,26 @@ Public Class Part009FormulasTests
         Assert.Equal(3000.0, V.Item("30").Gravado)
         Assert.Equal(3000.0, V.Item("EX30").Total)
     End Sub
+    ''' <summary>
+    ''' ZENROZO (#72): a week of overtime given in two rows is paid once (6 hours at 400 / 8 x 2), and a week with a
+    ''' row marked truncated is not paid, whichever of its rows comes last.
+    ''' </summary>
+    <Fact>
+    Public Sub ZenrozoOvertimePaysAWeekInTwoRowsOnceAndSkipsATruncatedWeek()
+        ConTablas(
+            Sub()
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2, .IsSemanaTrunca = True})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+
+                Call New CLS_ZENROZO().p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+
+                Assert.Equal(6.0, C.Item("10").Cap1)
+                Assert.Equal(600.0, C.Item("10").Total)
+            End Sub)
+    End Sub
 End Class

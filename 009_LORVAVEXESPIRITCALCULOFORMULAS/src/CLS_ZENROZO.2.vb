@@ -62,8 +62,9 @@ Partial Public Class CLS_ZENROZO
                             .HorasExtra_fijas += IE.HorasExtra_fijas
                             .ClavePeriodo = IE.ClavePeriodo
                             .Semana = IE.Semana
+                            .IsSemanaTrunca = .IsSemanaTrunca Or IE.IsSemanaTrunca
                         End With
-                        Cc.Add(aux)
+                        If IE.Semana <> SEMANAX Then Cc.Add(aux)
                         SEMANAX = IE.Semana
                     Next
 
@@ -94,9 +95,8 @@ Partial Public Class CLS_ZENROZO
                         Dim XX As Integer = 9
                         IE.HorasExtraDobles += IIf(IE.HorasExtraActuales >= XX, XX, IE.HorasExtraActuales)
                         IE.HorasExtraTriples += IIf(IE.HorasExtraActuales >= XX, IE.HorasExtraActuales - XX, 0)
-                        ' This tests aux, the last aggregate built in the grouping loop, not IE.
-                        ' The same answer therefore applies to every week.
-                        If aux.IsSemanaTrunca = False Then
+                        ' A week with any row marked truncated is not priced.
+                        If IE.IsSemanaTrunca = False Then
                             Dim lMontos_1() As Double
                             ' Returned indices are: 0 total pay, 1 exempt part, 2 taxable part, 3
                             ' running exempt amount capped at the routine's own limit.
