@@ -249,7 +249,7 @@ Public Class CLS_WELNOMEX_fin
     End Function
 
     ''' <summary>
-    ''' Year-end bonus proportional to days in the current calendar year, less absences. The exempt
+    ''' Year-end bonus proportional to days in the leave's calendar year, less absences. The exempt
     ''' part is capped at 30 minimum wages, less what was already exempted this year.
     ''' </summary>
     Public Function p_30_AguinaldoProporcion( _
@@ -282,10 +282,9 @@ Public Class CLS_WELNOMEX_fin
                     End If
                 Else
                     Dim iFechaInicialAguinaldo As Date
-                    ' The year comes from the system clock, not from FechaBaja, so a FechaBaja in
-                    ' an earlier year than the current one yields zero days. Day and month are
-                    ' both 01, so culture date order does not matter.
-                    iFechaInicialAguinaldo = "01/01/" & Date.Now.Year.ToString
+                    ' The year is FechaBaja's. Day and month are both 01, so culture date order
+                    ' does not matter.
+                    iFechaInicialAguinaldo = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
 
                     ' A worker hired this year counts from the hire date instead of 1 January.
                     If mFINIQUITO.FechaIngreso >= iFechaInicialAguinaldo Then
