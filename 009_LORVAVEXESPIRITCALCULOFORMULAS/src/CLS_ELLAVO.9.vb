@@ -67,9 +67,8 @@ Partial Public Class CLS_ELLAVO : Implements I_FORMULARIO
                                       ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                       ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
                                       ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
-        ' An exception in any step stops the remaining steps for this worker. The catch only shows
-        ' a message box and does not rethrow, so the caller carries on as if the call had returned
-        ' normally.
+        ' An exception in any step stops the remaining steps for this worker. The catch shows a
+        ' message box and passes the exception on to the caller.
         Try
 
 
@@ -370,6 +369,7 @@ Partial Public Class CLS_ELLAVO : Implements I_FORMULARIO
 
         Catch ex As Exception
             Windows.Forms.MessageBox.Show("CLS_ELLAVO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
