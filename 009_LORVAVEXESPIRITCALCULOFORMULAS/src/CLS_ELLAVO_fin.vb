@@ -1059,7 +1059,8 @@ Public Class CLS_ELLAVO_fin
     ''' <summary>
     ''' Runs the settlement in a fixed order: day counters, perceptions, sums, balances, tax,
     ''' deductions, provisions, totals. Each step catches its own errors, so a failing step is
-    ''' reported and the run continues with whatever it left. Dependencies in this order include
+    ''' reported and the run continues with whatever it left; an error that p_01_Sueldo passes on
+    ''' is shown and passed on to the caller. Dependencies in this order include
     ''' 20A before 21, 42 before 44 and 44A, 44 before 44A, and 45 before 53.
     ''' </summary>
     Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As CLS_TRABAJADORc _
@@ -1307,6 +1308,7 @@ Public Class CLS_ELLAVO_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " + ex.Message())
+            Throw
         End Try
     End Sub
 
