@@ -5895,4 +5895,72 @@ Public Class Part009FormulasTests
                 Assert.Equal(600.0, C.Item("10").Total)
             End Sub)
     End Sub
+
+    ''' <summary>
+    ''' WELNOMEX (#72): overtime of a week given in two rows is priced once (4 double hours at 100 an hour, half exempt),
+    ''' and the 2% payroll tax takes the whole keys of its list, written with spaces (1 is not in "21, 45,").
+    ''' </summary>
+    <Fact>
+    Public Sub WelnomexPaysAWeekInTwoRowsOnceAndTheTwoPercentTakesWholeListedKeys()
+        ConTablas(
+            Sub()
+                Dim dosPorCiento As String = gPARAMS02.Conceptos2pSn, factor As Double = gPARAMS02._2PorcientoSobreNomina
+                Dim F As New CLS_WELNOMEX
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN 1 21 45 2%SN", "10 11 17 18 1 21 45", "")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 2})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 2})
+                F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+                Assert.Equal(4.0, C.Item("10").Cap1)
+                Assert.Equal(400.0, C.Item("10").Total)
+                Assert.Equal(200.0, C.Item("EX10").Total)
+
+                C.Item("1").Total = 100
+                C.Item("21").Total = 1000
+                C.Item("45").Total = 500
+                Try
+                    gPARAMS02.Conceptos2pSn = "21, 45,"
+                    gPARAMS02._2PorcientoSobreNomina = 0.02
+                    F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, C)
+                Finally
+                    gPARAMS02.Conceptos2pSn = dosPorCiento
+                    gPARAMS02._2PorcientoSobreNomina = factor
+                End Try
+                ' 2% of 21 and 45.
+                Assert.Equal(30.0, C.Item("2%SN").Total, 6)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' WELNOMEX's settlement (#72): the proportional aguinaldo runs over the leave year with each day counted once (all of
+    ''' 2023 gives the 15 days, 3000 of them exempt); an indemnity given in months pays 30 days a month; and a captured
+    ''' IMSS amount leaves the days in force as they are.
+    ''' </summary>
+    <Fact>
+    Public Sub WelnomexSettlementPaysTheLeaveYearsAguinaldoOnceTheIndemnityMonthsAndKeepsACapturedImssOutOfTheDays()
+        ConTablas(
+            Sub()
+                Dim F As New CLS_WELNOMEX_fin
+                Dim T As New CLS_TRABAJADORc With {.Clave = "9066", .SueldoDiario = 365, .ClaveSucursal = "1", .PrestacionAguinaldo = 15}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2 32 52 52A DVIG", "30 32", "52")
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""),
+                                           New FINIQUITOS.CLS_FINIQUITO With {.FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#})
+                Assert.Equal(15.0, C.Item("30").Cap1, 6)
+                Assert.Equal(5475.0, C.Item("30").Total, 6)
+                Assert.Equal(3000.0, C.Item("30").Exento)
+
+                T.SueldoDiario = 400
+                F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.IndemnizacionMeses = 3, .AntiguedadMeses = 40})
+                Assert.Equal(90.0, C.Item("32").Cap1)
+                Assert.Equal(36000.0, C.Item("32").Total)
+
+                C.Item("DVIG").Total = 15
+                C.Item("52").Capturado = True
+                C.Item("52").Cap1 = 250
+                F.d_52_Imss(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+                Assert.Equal(250.0, C.Item("52").Total)
+                Assert.Equal(15.0, C.Item("DVIG").Total)
+            End Sub)
+    End Sub
 End Class

@@ -273,4 +273,20 @@ Public Class Part009Tests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' CLS_CALCULO.AfectaRemanenteExtras (#72): an amount applied to a worker's remainder of extras changes it once, and the
+    ''' remainder it gives back is the one kept.
+    ''' </summary>
+    <Fact>
+    Public Sub CalculoAppliesAnAmountToTheExtrasRemainderOnce()
+        SqlHelper.ExecuteNonQuery("INSERT INTO dbREMANENTE_EXTRAS (CLAVE_EMPRESA, CLAVE_TRABAJADOR, REMANENTE) VALUES ('01', '1001', 500)", gCONFIG.SystemConnectionString)
+        Try
+            Dim R As DataTable = CLS_CALCULO.AfectaRemanenteExtras("01", "1001", 200, "A")
+            Assert.Equal(700.0, CDbl(R.Rows(0)("REMANENTE")))
+            Assert.Equal(700.0, CDbl(SqlHelper.ExecuteScalar("SELECT REMANENTE FROM dbREMANENTE_EXTRAS WHERE CLAVE_TRABAJADOR = '1001'", gCONFIG.SystemConnectionString)))
+        Finally
+            SqlHelper.ExecuteNonQuery("DELETE FROM dbREMANENTE_EXTRAS WHERE CLAVE_TRABAJADOR = '1001'", gCONFIG.SystemConnectionString)
+        End Try
+    End Sub
+
 End Class
