@@ -52,6 +52,7 @@ Partial Public Class CLS_CRYSTAL_B2B_513
                 If AcumEx + Montos(3) > TOTEX Then
                     Montos(1) = TOTEX - AcumEx
                     If Montos(1) < 0 Then Montos(1) = 0
+                    Montos(2) = Montos(0) - Montos(1)
                     Montos(3) = TOTEX
                 Else
                     Montos(3) = AcumEx + Montos(3)
@@ -99,6 +100,7 @@ Partial Public Class CLS_CRYSTAL_B2B_513
                 If AcumEx + Montos(3) > TOTEX Then
                     Montos(1) = TOTEX - AcumEx
                     If Montos(1) < 0 Then Montos(1) = 0
+                    Montos(2) = Montos(0) - Montos(1)
                     Montos(3) = TOTEX
                 Else
                     Montos(3) = AcumEx + Montos(3)
@@ -161,6 +163,8 @@ Partial Public Class CLS_CRYSTAL_B2B_513
                             EXENTOS = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If EXENTOS > HEXENTA Then
                                 .Item("10C").Exento = HEXENTA - EXENTOS
+                                If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
                         End If
                         ' These are added with +=, so EX10 and EXEN grow on every call within the
