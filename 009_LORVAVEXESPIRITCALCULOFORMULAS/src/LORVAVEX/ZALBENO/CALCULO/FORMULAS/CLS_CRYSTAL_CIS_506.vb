@@ -32,20 +32,20 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                     DiasTrabajados = .Item("DNOM").Total + .Item("DPEND").Total
                     ' The period's taxable pay is scaled to a monthly equivalent. Example: 7,500
                     ' over 15 days is 500 a day × 30.4166 = 15,208.30.
-                    TotalGravado = (.Item("PGR1").Total / DiasTrabajados) * VDiasDelPeriodo
+                    TotalGravado = If(DiasTrabajados <> 0, (.Item("PGR1").Total / DiasTrabajados) * VDiasDelPeriodo, 0)
 
                     ' A captured amount replaces PGR1's Total in the collection itself, so later
                     ' steps see it too. Cap1, Cap2 and Cap3 are tried in order and the first
                     ' nonzero one wins, so a typed zero never forces zero.
                     If .Item("PGR1").Cap1 <> 0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap1
-                        TotalGravado = (.Item("PGR1").Total / DiasTrabajados) * VDiasDelPeriodo
+                        TotalGravado = If(DiasTrabajados <> 0, (.Item("PGR1").Total / DiasTrabajados) * VDiasDelPeriodo, 0)
                     ElseIf .Item("PGR1").Cap2 <> 0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap2
-                        TotalGravado = (.Item("PGR1").Total / DiasTrabajados) * VDiasDelPeriodo
+                        TotalGravado = If(DiasTrabajados <> 0, (.Item("PGR1").Total / DiasTrabajados) * VDiasDelPeriodo, 0)
                     ElseIf .Item("PGR1").Cap3 <> 0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap3
-                        TotalGravado = (.Item("PGR1").Total / DiasTrabajados) * VDiasDelPeriodo
+                        TotalGravado = If(DiasTrabajados <> 0, (.Item("PGR1").Total / DiasTrabajados) * VDiasDelPeriodo, 0)
                     End If
 
                     TablaImpuestos = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(TotalGravado)
