@@ -90,10 +90,9 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                         ' Se especifica si es tipo Confianza (C)
                         dExento_Vac_Doble = 1
                     End If
-                    ' DateDiff by year counts calendar-year boundaries, not completed years. The
-                    ' +1 gives the year of service being worked. Example: hired December 2020 with
-                    ' a period ending January 2021 gives 1 + 1 = 2.
-                    Dim qAntiguedad As Integer = DateDiff(Microsoft.VisualBasic.DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years of service plus 1 give the year of service being worked.
+                    ' Example: hired December 2020 with a period ending January 2021 gives 0 + 1 = 1.
+                    Dim qAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim rPeriodo As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & qAntiguedad & "'")
 
                     Dim dias_vac As Integer
@@ -440,7 +439,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                                 End If
 
                             Else
-                                If vExento_UMA > .Item("21").Total() And .Item("21").Total() > 0 Then
+                                If vExento_UMA < .Item("21").Total() Then
                                     .Item("EX21").Total = vExento_UMA
                                     .Item("PGR1").Total += (.Item("21").Total() - vExento_UMA)
                                     .Item("21").Exento = vExento_UMA
