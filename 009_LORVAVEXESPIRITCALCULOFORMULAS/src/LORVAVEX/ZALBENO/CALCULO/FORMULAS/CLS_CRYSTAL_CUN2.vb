@@ -20,8 +20,8 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 
             ' Runs the whole payroll for one worker in a fixed order: day counts, earnings,
             ' totals, tax and deductions, provisions, then net pay. Any exception stops the
-            ' remaining steps for this worker. It is shown in a message box and not rethrown, so
-            ' the caller carries on as if the worker finished.
+            ' remaining steps for this worker. It is shown in a message box and then rethrown, so
+            ' the caller does not take the partial totals as complete.
             Try
                 '************    CALCULO NOMINA - PROCESADOR LORVAVEX    *************
 
@@ -335,6 +335,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 
             Catch ex As Exception
                 MessageBox.Show("CLS_CRYSTAL_CUN2.ProcesarCalculo : " & ex.Message)
+                Throw
             End Try
 
         End Sub
@@ -344,7 +345,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
         '------------------------------------------------------------------------------------------------------------------------
         Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
             ' Runs the year-end bonus payroll for one worker. Exceptions are handled the same way
-            ' as in the regular payroll: shown in a message box and not rethrown.
+            ' as in the regular payroll: shown in a message box and rethrown.
             Try
                 'Calculo Aguinaldo - Procesador Tercero
 
@@ -406,6 +407,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
 
             Catch ex As Exception
                 MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+                Throw
             End Try
         End Sub
 
