@@ -63,7 +63,7 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
         Try
             With mCONCEPTOS
                 'Era por año, Ahora es por mes
-                If mTRABAJADOR.ClaveCompania.Trim() = "009" Or mTRABAJADOR.ClaveCompania.Trim() = "012" AndAlso mTRABAJADOR.CategoriaFactor.Trim() = "S" Then
+                If (mTRABAJADOR.ClaveCompania.Trim() = "009" Or mTRABAJADOR.ClaveCompania.Trim() = "012") AndAlso mTRABAJADOR.CategoriaFactor.Trim() = "S" Then
                     If .Item("58A").Capturado = True Then
                         .Item("58A").Total = .Item("58A").Cap1
                     Else
@@ -87,7 +87,7 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
         Try
             With mCONCEPTOS
                 'Era por año, Ahora es por mes
-                If mTRABAJADOR.ClaveCompania.Trim() = "009" Or mTRABAJADOR.ClaveCompania.Trim() = "012" AndAlso mTRABAJADOR.CategoriaFactor.Trim() = "S" Then
+                If (mTRABAJADOR.ClaveCompania.Trim() = "009" Or mTRABAJADOR.ClaveCompania.Trim() = "012") AndAlso mTRABAJADOR.CategoriaFactor.Trim() = "S" Then
                     If .Item("58B").Capturado = True Then
                         .Item("58B").Total = .Item("58B").Cap1
                     Else
