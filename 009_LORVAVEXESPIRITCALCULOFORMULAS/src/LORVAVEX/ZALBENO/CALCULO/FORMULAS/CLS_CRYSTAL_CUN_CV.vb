@@ -239,12 +239,13 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                                 .HorasExtraAnteriores += myOBJ.HorasExtraAnteriores
                                 .HorasExtraTotales += myOBJ.HorasExtraTotales
                                 .HorasExtra_fijas += myOBJ.HorasExtra_fijas
+                                .IsSemanaTrunca = .IsSemanaTrunca Or myOBJ.IsSemanaTrunca
 
                                 .ClavePeriodo = myOBJ.ClavePeriodo
                                 .Semana = myOBJ.Semana
                             End With
 
-                            myTIEMPOS.Add(myOBJNew)
+                            If myOBJ.Semana <> SemanaAnt Then myTIEMPOS.Add(myOBJNew)
                         End With
 
 
@@ -287,7 +288,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         myOBJ.HorasExtraTriples += IIf(myOBJ.HorasExtraActuales >= nHorasPagDobl, myOBJ.HorasExtraActuales - nHorasPagDobl, 0)
 
                         'ES SEMANA TRUNCA?
-                        If Not myOBJNew.IsSemanaTrunca Then
+                        If Not myOBJ.IsSemanaTrunca Then
 
                             'HORAS DOBLES ACUMULATIVO
                             ResuDobl = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, myOBJ.HorasExtraDobles, 0, nExentos, AcumEx, .Item("10").Exento_UMA)
