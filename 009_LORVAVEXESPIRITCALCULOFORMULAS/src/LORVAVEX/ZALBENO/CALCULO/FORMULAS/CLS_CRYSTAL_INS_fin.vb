@@ -344,9 +344,8 @@ Public Class CLS_CRYSTAL_INS_fin
                         Dim vVacaciones_DiferentesxAnio As Double = 0
                         Dim vFinDiferentes As DataTable = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", vAños)
                         Dim vFila As DataRow
-                        ' Only the first row is read. An empty table makes Rows(0) throw, and the
-                        ' handler below shows the message.
-                        If Not vFinDiferentes Is Nothing Then
+                        ' Only the first row is read. An empty table leaves the days at zero.
+                        If Not vFinDiferentes Is Nothing AndAlso vFinDiferentes.Rows.Count > 0 Then
                             vFila = vFinDiferentes.Rows(0)
                             vVacaciones_DiferentesxAnio = IIf(Not IsDBNull(vFila("VACACIONES_DIF")), vFila("VACACIONES_DIF"), 0)
 
@@ -501,9 +500,9 @@ Public Class CLS_CRYSTAL_INS_fin
                         'y por el sueldo diario
 
                         Dim vFechaAniversario As Date
-                        ' Uses January 1 of the current clock year, not of FechaBaja. "01/01"
+                        ' Uses January 1 of the year of FechaBaja. "01/01"
                         ' reads the same under either day-month order.
-                        vFechaAniversario = CDate("01/01/" & Date.Now.Year.ToString)   ' el 1ero de enero
+                        vFechaAniversario = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)   ' el 1ero de enero
                         ' Hires after January 1 count from the hire date.
                         If mFINIQUITO.FechaIngreso >= vFechaAniversario Then
                             ' la fecha de ingreso es mayor a 1ero de enero
@@ -549,7 +548,7 @@ Public Class CLS_CRYSTAL_INS_fin
                         Dim vVacaciones_DiferentesxAnio As Integer = 0
                         Dim vFinDiferentes As DataTable = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", vAños)
                         Dim vFila As DataRow
-                        If Not vFinDiferentes Is Nothing Then
+                        If Not vFinDiferentes Is Nothing AndAlso vFinDiferentes.Rows.Count > 0 Then
                             vFila = vFinDiferentes.Rows(0)
                             vVacaciones_DiferentesxAnio = IIf(Not IsDBNull(vFila("AGUINALDO_DIF")), vFila("AGUINALDO_DIF"), 0)
 
@@ -577,7 +576,7 @@ Public Class CLS_CRYSTAL_INS_fin
                     .Item("EX30").Total = EXENTO_AGUINALDO1
                     .Item("30").Exento = EXENTO_AGUINALDO1
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf (.Item("30").Total < EXENTO_AGUINALDO1) And EXENTO_AGUINALDO1 > 0 Then
+                ElseIf (.Item("30").Total <= EXENTO_AGUINALDO1) And EXENTO_AGUINALDO1 > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -629,8 +628,8 @@ Public Class CLS_CRYSTAL_INS_fin
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                         ' Months count as 30 days each, so 3 months gives Cap1 = 90.
-                        .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        .Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                        .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        .Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
 
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
@@ -650,8 +649,8 @@ Public Class CLS_CRYSTAL_INS_fin
                         .Total = mFINIQUITO.AntiguedadMonto
 
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        .Total = mFINIQUITO.AntiguedadMeses * 30 * .Cap3
+                        .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        .Total = mFINIQUITO.IndemnizacionMeses * 30 * .Cap3
 
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
@@ -1207,7 +1206,7 @@ Public Class CLS_CRYSTAL_INS_fin
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
 
@@ -1327,7 +1326,10 @@ Public Class CLS_CRYSTAL_INS_fin
                         ' Payout = worker balance + company balance + twice concept 42 − what 54B
                         ' has accumulated this year. For example, 10,000 + 10,000 + 1,000 − 0 =
                         ' 21,000.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (cols.Item("42").Total * 2) - vProyectadoAnual
+                        .Total = mSALDOS.Item("54").Saldo + (cols.Item("42").Total * 2) - vProyectadoAnual
+                        If Not mSALDOS.Item("54A") Is Nothing Then
+                            .Total += mSALDOS.Item("54A").Saldo
+                        End If
                     End If
                 End If
             End With
