@@ -40,7 +40,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
             mSubtotal1 = c.Item("DNOM").Total + c.Item("DPEND").Total
             ' The period amount is projected to a month. For example, PGR1 = 3000 over 15 days
             ' gives 3000 / 15 * 30.4166 = 6083.32 monthly, which picks the table rows. If DNOM +
-            ' DPEND is 0, the Double division gives Infinity or NaN, not an exception.
+            ' DPEND is 0, the projection is set to 0 below, so the period totals come out as 0.
             mSueldoBruto = c.Item("PGR1").Total / mSubtotal1 * mDias
             ' Captured values win in the order Cap1, Cap2, Cap3, and a zero means not captured.
             ' The Capturado flag is not checked here. The override also replaces PGR1.Total in the
@@ -54,6 +54,9 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
             ElseIf c.Item("PGR1").Cap3 <> 0 Then
                 c.Item("PGR1").Total = c.Item("PGR1").Cap3
                 mSueldoBruto = c.Item("PGR1").Total / mSubtotal1 * mDias
+            End If
+            If mSubtotal1 = 0 Then
+                mSueldoBruto = 0
             End If
 
 
