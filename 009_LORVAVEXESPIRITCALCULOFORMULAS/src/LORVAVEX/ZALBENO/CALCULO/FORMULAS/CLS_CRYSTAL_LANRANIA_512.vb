@@ -442,10 +442,10 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
                         mPercepcionInsistente = IIf(mDiasPeriodoAcum > 0, A.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + A.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total, 0)
                     Else
                         ' Outside month end the income is projected: month-to-date plus current
-                        ' PGR1 and PSGR, divided by the current period's days, times DiasProyecta.
+                        ' PGR1 and PSGR, divided by month-to-date plus current days, times DiasProyecta.
                         ' For example, 6000 over 15 days with DiasProyecta 30.4 gives 12160. With
                         ' zero or negative days the base is 0, which avoids dividing by zero.
-                        mPercepcionInsistente = IIf(mDiasPeriodoAcum > 0, (A.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + A.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / mDiasPeriodoAcum * mDiasProyecta, 0)
+                        mPercepcionInsistente = IIf(mDiasPeriodoAcum > 0, (A.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + A.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / (mDiasPeriodoAcum + mDiasPeriodoAcumAnual) * mDiasProyecta, 0)
                     End If
 
                     ' A captured PGR1 replaces both the period total and the tax base directly,
