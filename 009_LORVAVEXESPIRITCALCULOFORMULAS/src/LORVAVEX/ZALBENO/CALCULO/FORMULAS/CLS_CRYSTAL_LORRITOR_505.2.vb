@@ -436,9 +436,10 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
             End If
 
         Catch ex As Exception
-            ' The exception is shown and not rethrown. Concepts set before the failing step keep
-            ' their values, and the caller gets no other signal.
+            ' The exception is shown and then rethrown. Concepts set before the failing step keep
+            ' their values, so the caller must treat them as incomplete.
             MessageBox.Show("CLS_CRYSTAL_LORRITOR_505DRANORO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -534,8 +535,9 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
             End If
 
         Catch ex As Exception
-            ' As in the regular run, the error is shown and swallowed, and partial results remain.
+            ' As in the regular run, the error is shown and rethrown, and partial results remain.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
