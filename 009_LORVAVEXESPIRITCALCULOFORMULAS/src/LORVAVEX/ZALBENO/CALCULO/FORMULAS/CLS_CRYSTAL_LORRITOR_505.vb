@@ -215,7 +215,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If Exento > .Item("21").Total And .Item("21").Total > 0 Then
+                    If Exento > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += (.Item("21").Total - Exento)
                         .Item("21").Exento = .Item("21").Total
@@ -299,8 +299,8 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
 
                     If mTRABAJADOR.ClaveCompania.Trim = "009" Then
                         .Item("21").Cap3 = .Item("21").Total / 365
-                        Dim vAniosACalcularReal As Integer = DateAndTime.DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(vdFechaAniversario.Day.ToString + "/" + vdFechaAniversario.Month.ToString + "/" & Date.Now.Year), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-                        Dim vPeriodReinicioAniversario As Integer = (mPERIODO.FechaFinal >= CDate(vdFechaAniversario.Day.ToString + "/" + vdFechaAniversario.Month.ToString + "/" & Date.Now.Year))
+                        Dim vAniosACalcularReal As Integer = DateAndTime.DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(vdFechaAniversario.Day.ToString + "/" + vdFechaAniversario.Month.ToString + "/" & mPERIODO.Ejercicio.ToString.Trim), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                        Dim vPeriodReinicioAniversario As Integer = (mPERIODO.FechaFinal >= CDate(vdFechaAniversario.Day.ToString + "/" + vdFechaAniversario.Month.ToString + "/" & mPERIODO.Ejercicio.ToString.Trim))
                         .Item("21").Total = .Item("21").Cap3 * (vAniosACalcularReal And vPeriodReinicioAniversario)
 
                     End If
@@ -332,14 +332,14 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
                     Else
-                        If Exento > .Item("21").Total And .Item("21").Total > 0 Then
+                        If Exento > .Item("21").Total Then
+                            .Item("EX21").Total = .Item("21").Total
+                            .Item("21").Exento = .Item("21").Total
+                            .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
+                        Else
                             .Item("EX21").Total = Exento
                             .Item("PGR1").Total += (.Item("21").Total - Exento)
                             .Item("21").Exento = Exento
-                            .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
-                        Else
-                            .Item("EX21").Total = .Item("21").Total
-                            .Item("21").Exento = .Item("21").Total
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
                     End If
@@ -389,7 +389,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If Exento > .Item("21").Total And .Item("21").Total > 0 Then
+                    If Exento > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += (.Item("21").Total - Exento)
                         .Item("21").Exento = .Item("21").Total
