@@ -334,7 +334,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                 Dim whereDay As String
                 Dim resultRows() As DataRow
                 Dim DiasFaltas As Integer
-                If SalarioMinimoDiario = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And Trabajador.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+                If Date.DaysInMonth(Periodo.FechaInicial.Year, Periodo.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And Trabajador.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                     DomingoDia = 1
                 End If
 
