@@ -188,9 +188,10 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
         Dim mIMSS_PAG As Integer
         Try
             With mCONCEPTOS
-                ' This limit is 30 days of UMA or minimum wage and is not reduced by any annual
-                ' accumulation. PGR2 is not updated in this method.
-                LIMITE_AGUINALDO = CDbl(IIf(.Item("30").Exento_UMA = True, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30
+                ' This limit is 30 days of UMA or minimum wage, less what EX30 has already
+                ' exempted this year, floored at zero. PGR2 is not updated in this method.
+                LIMITE_AGUINALDO = CDbl(IIf(.Item("30").Exento_UMA = True, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30 - mANUALES.Item("EX30").AcumuladoAnual
+                If LIMITE_AGUINALDO < 0 Then LIMITE_AGUINALDO = 0
                 DIAS_MES = System.DateTime.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
                 'CONCEPTO 30
                 If .Item("30").Capturado = True Then
