@@ -583,20 +583,20 @@ Partial Public Class CLS_CRYSTAL_PELTENO
             MontoMensualDF = Int(IIf(xCONCEPTOS("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * DiasPrevision)
             ' Only perception concepts ("P") whose key, followed by a comma, appears in
             ' ConceptosPrevisionSocial are summed. Every key in that list therefore needs a
-            ' trailing comma, the last one included. The test is a substring search, so "1," also
-            ' matches inside "21,".
+            ' trailing comma, the last one included. The key is searched with a leading comma
+            ' too, so "1," does not match inside "21,".
             For Each xConc In mCONCEPTOS
-                CadenaP = xConc.Clave.Trim & ","
+                CadenaP = "," & xConc.Clave.Trim & ","
                 ' InStr yields the 1-based position or 0. And with the Boolean works bitwise on -1
                 ' or 0, so any nonzero position combined with a "P" type counts as true.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, CadenaP) And xConc.TipoConcepto.Trim = "P" Then
+                If InStr("," & gPARAMS02.ConceptosPrevisionSocial.Replace(" ", ""), CadenaP) And xConc.TipoConcepto.Trim = "P" Then
                     ' This adds onto whatever 49 already holds, and nothing here resets it.
                     ' Calling this twice for the same period counts every listed concept twice.
                     xCONCEPTOS("49").Total += xConc.Total
                 End If
             Next
-            ' EX49 is left equal to the full 49 total.
-            xCONCEPTOS("EX49").Total = xCONCEPTOS("49").Total
+            ' EX49 is the 49 total, capped at the monthly limit.
+            xCONCEPTOS("EX49").Total = IIf(xCONCEPTOS("49").Total > MontoMensualDF, MontoMensualDF, xCONCEPTOS("49").Total)
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " + ex.Message)
         End Try
