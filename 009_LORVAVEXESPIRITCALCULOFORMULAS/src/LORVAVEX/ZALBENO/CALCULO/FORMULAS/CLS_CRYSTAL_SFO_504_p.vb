@@ -650,11 +650,11 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                             If mPERIODO.IsMesFin Then
                                 ' At month end the real monthly taxable amount is used. Otherwise
                                 ' it is projected to DiasProyecta days, dividing by this period's
-                                ' days only and not by xDiasTrabAcu. Example: 6000 / 15 * 30.4 =
-                                ' 12160. No worked days gives a zero base.
+                                ' days plus the days accrued this month in xDiasTrabAcu. Example:
+                                ' 6000 / 15 * 30.4 = 12160. No worked days gives a zero base.
                                 ImporteIsr = IIf(xDiasTrab > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total), 0)
                             Else
-                                ImporteIsr = IIf(xDiasTrab > 0, ((mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / xDiasTrab) * xDiasPago, 0)
+                                ImporteIsr = IIf(xDiasTrab > 0, ((mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / (xDiasTrab + xDiasTrabAcu)) * xDiasPago, 0)
                             End If
 
                             ' A captured PGR1 replaces both the period total and the tax base
