@@ -391,7 +391,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                     Dim DiasPagados As Double
                     Dim valor As Double = 0
                     Dim DomingoPagado As Integer = 0
-                If (DMPR = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And mTRABAJADOR_.CategoriaFactor = "C" And gPARAMS02.PagoConfianza) Then
+                If (Date.DaysInMonth(.FechaInicial.Year, .FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And mTRABAJADOR_.CategoriaFactor = "C" And gPARAMS02.PagoConfianza) Then
                     DomingoPagado = 1
                     End If
                     mCONCEPTO = mCONCEPTOS("56")
