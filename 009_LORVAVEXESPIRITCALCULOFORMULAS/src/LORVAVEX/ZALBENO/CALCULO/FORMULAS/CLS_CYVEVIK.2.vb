@@ -29,10 +29,10 @@ Partial Public Class CLS_CYVEVIK
             ' short-circuit, so every operand is evaluated.
             If DiasMes = 31 And Mid(PERIODO.Categoria, 1, 1) = "Q" And PERIODO.IsMesFin And Mid(TRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then DiasMesSFin = 1
 
-            Dim AntigueadAnios As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
-            ' DateDiff by year counts calendar-year changes, not completed years, and +1 gives the
-            ' year being worked. Someone hired in December with a period ending the next January
-            ' gets 1 + 1 = 2. The value is matched against antiguedad as a quoted string.
+            Dim AntigueadAnios As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years up to the period end, plus one, give the year being worked. Someone
+            ' hired in December with a period ending the next January is in year 1. The value is
+            ' matched against antiguedad as a quoted string.
             RegistrosTIPOSINTEGRACION = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & AntigueadAnios & "'")
 
             If RegistrosTIPOSINTEGRACION.Length > 0 Then
@@ -88,7 +88,7 @@ Partial Public Class CLS_CYVEVIK
         Try
             Dim inPeriodoCatorcenal As Integer = IIf(Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0)
 
-            Dim AntigueadAnios As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            Dim AntigueadAnios As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             RegistrosTIPOSINTEGRACION = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & AntigueadAnios & "'")
             If RegistrosTIPOSINTEGRACION.Length > 0 Then
                 Dim DiasVacaciones As Integer = RegistrosTIPOSINTEGRACION(0)("dias_vacaciones")
@@ -403,9 +403,9 @@ Partial Public Class CLS_CYVEVIK
             strDate = InDay & "/" & InMonth & "/" & Date.Now.Year.ToString
         End If
 
-        ' The string is day/month/year, and Convert.ToDateTime reads it in the current culture's
-        ' date order.
-        FechaAniversario2 = Convert.ToDateTime(strDate)
+        ' The string is day/month/year, and it is read in that order whatever the current
+        ' culture.
+        FechaAniversario2 = DateTime.ParseExact(strDate, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' A positive day difference means this year's anniversary has already passed. Otherwise
         ' the previous year's anniversary is returned.
@@ -423,7 +423,7 @@ Partial Public Class CLS_CYVEVIK
         Else
             strDate = InDay & "/" & InMonth & "/" & (Date.Now.Year - 1)
         End If
-        FechaAniversario1 = Convert.ToDateTime(strDate)
+        FechaAniversario1 = DateTime.ParseExact(strDate, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         fnUltimoAniversario = FechaAniversario1
     End Function
