@@ -26,7 +26,7 @@ Partial Public Class CLS_DRATAVO
                     mDescansos(0) = .SueldoDiario * 2 * Dias
 
                     ' This test always uses the minimum wage, even when ExentoUMA selects the UMA
-                    ' cap. At or below that wage the whole gross is exempt and slot 2 stays 0.
+                    ' cap. At or below that wage the whole gross starts as exempt, with slot 2 at 0.
                     If .SueldoDiario <= gPARAMS02.SalarioMinimoDf Then
                         mDescansos(1) = mDescansos(0)
                         mDescansos(3) = mDescansos(0)
@@ -46,6 +46,7 @@ Partial Public Class CLS_DRATAVO
                     If AcumEx + mDescansos(3) > MontoMaximoDia Then
                         mDescansos(1) = MontoMaximoDia - AcumEx
                         If mDescansos(1) < 0 Then mDescansos(1) = 0
+                        mDescansos(2) = mDescansos(0) - mDescansos(1)
                         mDescansos(3) = MontoMaximoDia
                     Else
                         mDescansos(3) = AcumEx + mDescansos(3)
@@ -91,6 +92,7 @@ Partial Public Class CLS_DRATAVO
                     If AcumEx + mDescansos(3) > MontoMaximoDia Then
                         mDescansos(1) = MontoMaximoDia - AcumEx
                         If mDescansos(1) < 0 Then mDescansos(1) = 0
+                        mDescansos(2) = mDescansos(0) - mDescansos(1)
                         mDescansos(3) = MontoMaximoDia
                     Else
                         mDescansos(3) = AcumEx + mDescansos(3)
@@ -151,7 +153,10 @@ Partial Public Class CLS_DRATAVO
                             ' Reads exempt amounts already set on 10, 17 and 18. Those must be
                             ' calculated before this concept to be counted.
                             mExentoSumaPER = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
-                            If mExentoSumaPER > mExentoMaxPER Then .Item("10C").Exento = mExentoMaxPER - mExentoSumaPER
+                            If mExentoSumaPER > mExentoMaxPER Then
+                                .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total
+                            End If
                         End If
                         ' Only a nonzero total reaches the EX10 and EXEN accumulators.
                         .Item("EX10").Total += .Item("10C").Exento
