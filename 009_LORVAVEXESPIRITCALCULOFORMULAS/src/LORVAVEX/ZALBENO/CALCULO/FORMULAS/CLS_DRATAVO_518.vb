@@ -204,7 +204,7 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
             Dim Q_Dias_SAlario As Integer = 0
 
             ''PARA PAGO A CONFIANZA
-            If dias_mes = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin = True And qCredito.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True Then
+            If DateTime.DaysInMonth(qPeriodo.FechaInicial.Year, qPeriodo.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin = True And qCredito.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True Then
                 Q_Dias_SAlario = 1
             End If
             With mCONCEPTOS
