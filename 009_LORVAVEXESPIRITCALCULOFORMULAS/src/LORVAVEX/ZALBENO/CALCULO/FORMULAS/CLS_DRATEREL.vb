@@ -80,6 +80,8 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                                     ' deducts 69 - 34.5 = 34.5.
                                     If mPERIODO.IsMesFin And (.Item("58A").AcumuladoMensual < 69) Then
                                         mCONCEPTOS.Item("58A").Total = 69 - (.Item("58A").AcumuladoMensual)
+                                    ElseIf mPERIODO.IsMesFin Then
+                                        mCONCEPTOS.Item("58A").Total = 0
                                     Else
                                         mCONCEPTOS.Item("58A").Total = 34.5
                                     End If
@@ -110,6 +112,8 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                                     ' = 2.5.
                                     If mPERIODO.IsMesFin And (.Item("58B").AcumuladoMensual < 5) Then
                                         mCONCEPTOS.Item("58B").Total = 5 - (.Item("58B").AcumuladoMensual)
+                                    ElseIf mPERIODO.IsMesFin Then
+                                        mCONCEPTOS.Item("58B").Total = 0
                                     Else
                                         mCONCEPTOS.Item("58B").Total = 2.5
                                     End If
