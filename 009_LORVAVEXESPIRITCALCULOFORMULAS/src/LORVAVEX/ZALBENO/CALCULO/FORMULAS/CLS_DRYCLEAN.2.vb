@@ -172,9 +172,9 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                                 ' Here .CategoriaFactor belongs to mTRABAJADOR, the innermost
                                 ' With.
                                 If Mid(.CategoriaFactor, 1, 1) = "C" Then
-                                    mCONCEPTOS.Item("59").Total = 0.05
+                                    mCONCEPTOS.Item("59").Total = mCursoArraySueldoMinimo * 0.05
                                 Else
-                                    mCONCEPTOS.Item("59").Total = 0.01
+                                    mCONCEPTOS.Item("59").Total = mCursoArraySueldoMinimo * 0.01
                                 End If
                             End If
 
