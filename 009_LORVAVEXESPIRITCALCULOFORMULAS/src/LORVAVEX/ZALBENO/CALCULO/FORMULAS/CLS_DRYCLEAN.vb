@@ -244,6 +244,7 @@ Partial Public Class CLS_DRYCLEAN : Implements I_FORMULARIO
 
         Catch ex As Exception
             MessageBox.Show("d_51_ISPT_ProyectaSUBSMen (" & MyTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
     End Function
 
@@ -382,6 +383,7 @@ Partial Public Class CLS_DRYCLEAN : Implements I_FORMULARIO
 
         Catch ex As Exception
             MessageBox.Show("d_51_ISPT_ProyectaDiasFijos (" & MyTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
     End Function
 
@@ -625,6 +627,7 @@ Partial Public Class CLS_DRYCLEAN : Implements I_FORMULARIO
 
         Catch ex As Exception
             MessageBox.Show("d_51_ISPT_ProporcionInversa (" & MyTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
     End Function
 
@@ -760,6 +763,7 @@ Partial Public Class CLS_DRYCLEAN : Implements I_FORMULARIO
 
         Catch ex As Exception
             MessageBox.Show("d_51_ISPT_SA_ (" & MyTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
 
     End Function
