@@ -413,13 +413,19 @@ Partial Public Class CLS_ELLAVO
                             mCONCEPTOS("42").Gravado = mCONCEPTOS("42").Total - mCONCEPTOS("42").Exento
                         Else
 
-                            ' InStr matches the key anywhere inside the list text, not as a whole
-                            ' list item. Leaving here skips the ceiling and the EXEN total, so
-                            ' concept 42 keeps whatever Total it had.
-                            If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) Then
+                            ' The key must match a whole list item; an empty key never matches.
+                            ' Leaving here skips the ceiling and the EXEN total, and concept 42
+                            ' is set to 0.
+                            If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") Then
+                                mCONCEPTOS("42").Total = 0
+                                mCONCEPTOS("42").Exento = 0
+                                mCONCEPTOS("42").Gravado = 0
                                 Exit Function
                             End If
-                            If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) Then
+                            If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") Then
+                                mCONCEPTOS("42").Total = 0
+                                mCONCEPTOS("42").Exento = 0
+                                mCONCEPTOS("42").Gravado = 0
                                 Exit Function
                             End If
 
@@ -628,7 +634,7 @@ Partial Public Class CLS_ELLAVO
                         .Total = 0
                     End If
                 Else
-                    .Total = mCONCEPTOS("54").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
+                    .Total = mCONCEPTOS("54A").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
 
                 End If
 
