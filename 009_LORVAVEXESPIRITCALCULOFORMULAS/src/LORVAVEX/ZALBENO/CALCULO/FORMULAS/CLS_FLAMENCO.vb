@@ -590,7 +590,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                     If .Item("21").Reglamento = 86 Then      'Entre 15
                         'Se agrega condicion si tiene captura anterior, entonces no se vuelve a calcular 06072017
                         If .Item("51B").Cap1 <> 0 Then
-                            .Item("5B").Total = .Item("5B").Cap1
+                            .Item("51B").Total = .Item("51B").Cap1
                         Else
                             IF1 = .Item("21").Total - .Item("EX21").Total
                             SD1 = IF1 / 365 * DIAS_MES
@@ -608,7 +608,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                     If .Item("03").Reglamento = 86 Then      'GRATIFICACIONES EXTRAORDINARIAS
                         'Se agrega condicion si tiene captura anterior, entonces no se vuelve a calcular 06072017
                         If .Item("51B").Cap1 <> 0 Then
-                            .Item("5B").Total = .Item("5B").Cap1
+                            .Item("51B").Total = .Item("51B").Cap1
                         Else
                             IF1 = .Item("03").Total
                             SD1 = IF1 / 365 * DIAS_MES
