@@ -95,8 +95,8 @@ Partial Public Class CLS_IXRALIO
             dTOPE_PREVISION_SOCIAL = CDbl(Decimal.Truncate(CDec(dTOPE_PREVISION_SOCIAL)))
             Dim LISTA As String
             LISTA = gPARAMS02.ConceptosPrevisionSocial
-            For Each item In LISTA
-                oCONCEPTOS.Item("49").Total += oCONCEPTOS.Item(item).Total
+            For Each item In LISTA.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
+                oCONCEPTOS.Item("49").Total += oCONCEPTOS.Item(CStr(item).Trim()).Total
             Next
             ' The exempt part is the smaller of the total and the cap. With 900 against 703, 703
             ' is exempt and 197 is taxed.
@@ -405,9 +405,9 @@ Partial Public Class CLS_IXRALIO
             Dim antiguedad As Integer
             Dim sSQL As String
 
-            ' DateDiff by year counts calendar-year boundaries, not completed years: hired in
-            ' December with a period ending the next January gives 1 + 1 = 2.
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service plus 1: hired in December with a period ending the next
+            ' January gives 0 + 1 = 1.
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim dDiasAguinaldo As Double
             sSQL = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & antiguedad & "'"
             drConfiguracion = dbTIPOSINTEGRACION.Select(sSQL)
