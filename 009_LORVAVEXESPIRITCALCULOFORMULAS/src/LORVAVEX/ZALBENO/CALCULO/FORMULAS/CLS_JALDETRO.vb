@@ -363,8 +363,12 @@ Partial Public Class CLS_JALDETRO
                         oCONCEPTOS.Item("51A").Total = v_IMPCAL
                     Else
                         ' Type "6" prorates by the current days minus absences. A dias1 of zero
-                        ' gives a non-finite amount.
-                        oCONCEPTOS.Item("51A").Total = (v_IMPCAL / dias1) * (dias1 - oCONCEPTOS.Item("DAUS").Total)
+                        ' keeps the net unprorated.
+                        If dias1 <> 0 Then
+                            oCONCEPTOS.Item("51A").Total = (v_IMPCAL / dias1) * (dias1 - oCONCEPTOS.Item("DAUS").Total)
+                        Else
+                            oCONCEPTOS.Item("51A").Total = v_IMPCAL
+                        End If
                     End If
                 Else
                     oCONCEPTOS.Item("51A").Total = (v_IMPCAL / diasper) * (dias2 - oCONCEPTOS.Item("DAUS").Total)
@@ -780,11 +784,11 @@ Partial Public Class CLS_JALDETRO
             End If
 
             ' Asignar el ISR Calculado, Retencion ISR Capturada en caso de que exista
-            If oCONCEPTOS.Item("IMP1").Capturado Then
+            If oCONCEPTOS.Item("IMP1").Capturado And oCONCEPTOS.Item("IMP1").Cap1 <> 0 Then
                 oCONCEPTOS.Item("IMP1").Total = oCONCEPTOS.Item("IMP1").Cap1
             End If
             ' Asignar el CREDITO AL SALARIO CALCULADO Capturado en caso de que exista
-            If oCONCEPTOS.Item("CRED").Capturado Then
+            If oCONCEPTOS.Item("CRED").Capturado And oCONCEPTOS.Item("CRED").Cap1 <> 0 Then
                 oCONCEPTOS.Item("CRED").Total = oCONCEPTOS.Item("CRED").Cap1
             End If
 
