@@ -306,10 +306,9 @@ Public Class CLS_LORROREN_fin
                         .Item("21").Capturado = False
                         Dim diferenciaAnios As Integer
                         diferenciaAnios = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday) + 1
-                        ' Storing the quotient in an Integer rounds it to the nearest whole
-                        ' number, ties to even, before Truncate runs. So 547 inclusive days gives
-                        ' 1.499 and stores 1, while 548 days gives 1.501 and stores 2.
-                        diferenciaAnios = diferenciaAnios / 365
+                        ' Integer division keeps whole years only, so 547 and 548 inclusive days
+                        ' both give 1.
+                        diferenciaAnios = diferenciaAnios \ 365
                         diferenciaAnios = Convert.ToInt32(Decimal.Truncate(diferenciaAnios))
                         ' At least one year is used for the lookup, even for very short service.
                         diferenciaAnios = IIf(diferenciaAnios <= 0, 1, diferenciaAnios)
@@ -451,7 +450,7 @@ Public Class CLS_LORROREN_fin
                     If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then 'Finiquito normal
 
                         'Obtenemos el primer día del año.
-                        Dim primerDia As Date = CDate("01/01/" + Now.Year.ToString)
+                        Dim primerDia As Date = CDate("01/01/" + mFINIQUITO.FechaBaja.Year.ToString)
 
                         'Verificaciones
                         'Si la fecha del primer dia es mayor o igual que la fecha de ingreso 
@@ -485,8 +484,8 @@ Public Class CLS_LORROREN_fin
 
 
 
-                        ' Counts inclusive days from the first day of the current year by the
-                        ' system clock, or from the hire date if that is later, up to the end
+                        ' Counts inclusive days from the first day of the end date's year, or
+                        ' from the hire date if that is later, up to the end
                         ' date, minus the absences. Example: a 90-day span with 2 absences gives
                         ' 88. With 15 days a year and a daily pay of 400 that is 15 / 365 * 88 =
                         ' 3.62 days, or 1446.58.
@@ -505,10 +504,9 @@ Public Class CLS_LORROREN_fin
 
                         Dim diferenciaAnios As Integer
                         diferenciaAnios = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday) + 1
-                        ' Same rounding as in p_20A_VacacionesProporcion: the Integer keeps the
-                        ' quotient rounded, not truncated, so 548 inclusive days counts as 2
-                        ' years.
-                        diferenciaAnios = diferenciaAnios / 365
+                        ' Same as in p_20A_VacacionesProporcion: whole years only, so 548
+                        ' inclusive days counts as 1 year.
+                        diferenciaAnios = diferenciaAnios \ 365
                         diferenciaAnios = Convert.ToInt32(Decimal.Truncate(diferenciaAnios))
                         diferenciaAnios = IIf(diferenciaAnios <= 0, 1, diferenciaAnios)
 
@@ -594,8 +592,8 @@ Public Class CLS_LORROREN_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario 'Si esta capturado el factor
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario 'Si esta capturado el Total
@@ -610,8 +608,8 @@ Public Class CLS_LORROREN_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / CDbl(.Cap3)
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * CDbl(.Cap3)
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * CDbl(.Cap3)
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * CDbl(.Cap3) 'Si esta capturado el Total
@@ -1083,7 +1081,7 @@ Public Class CLS_LORROREN_fin
                     'L_DEPC
                     'L_RETC
                     'L_PREC
-                    If mSALDOS("49Y") IsNot Nothing Then
+                    If mSALDOS("64") IsNot Nothing Then
                         .Total = mSALDOS("64").Saldo
                     End If
                 End If
