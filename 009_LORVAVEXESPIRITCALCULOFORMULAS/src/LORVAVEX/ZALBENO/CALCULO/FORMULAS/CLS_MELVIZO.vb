@@ -455,7 +455,7 @@ Partial Public Class CLS_MELVIZO
                             End If
 
                             prjdi_a = Math.Round(mDiasTI2, 0)
-                            prjdincapa = Math.Round(mCONCEPTOS.Item("DAUS").Total, 0)
+                            prjdincapa = 0
                             prjdAusentismos = Math.Round(mCONCEPTOS.Item("DINCAP").Total, 0)
 
                             mImss_RiesTrab = ((mSBC_Anterior - (mUMA_Act * 3)) * (mPESOS_1 / 100)) * (prjdi_a + prjdincapa)
