@@ -173,10 +173,10 @@ Partial Public Class CLS_NOMINA_BASE
             Dim VP As Double
 
             Dim Antiguedad As Integer
-            ' Seniority counts calendar-year boundaries crossed, plus one, not completed years. A
-            ' worker hired in December with a period ending the next January gets 2. The other
-            ' provisions compute it the same way.
-            Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Seniority counts completed years of service, plus one. A worker hired in December
+            ' with a period ending the next January gets 1. The other provisions compute it the
+            ' same way.
+            Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' Antiguedad is compared as text. With no matching row VP stays 0 and AGUI is set to
             ' 0.
@@ -212,7 +212,7 @@ Partial Public Class CLS_NOMINA_BASE
             Dim VP As Double
 
             Dim Antiguedad As Integer
-            Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             R = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antiguedad & "'")
 
@@ -258,7 +258,7 @@ Partial Public Class CLS_NOMINA_BASE
             Dim VP As Double
             Dim VPPB As Double
             Dim Antiguedad As Integer
-            Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             R = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antiguedad & "'")
 
@@ -291,8 +291,9 @@ Partial Public Class CLS_NOMINA_BASE
                     mCONCEPTOS.Item("2%SN").Total += (mItem.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS.Item("B2%N").Total += mItem.Total
                 End If
-                ' This is a plain substring match, with no type, Totaliza or zero filter.
-                If InStr(gPARAMS02.ConceptosIETU, mItem.Clave.Trim) Then
+                ' Codes are matched whole against the comma-separated list, with no type, Totaliza
+                ' or zero filter.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mItem.Clave.Trim & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += mItem.Total
                 End If
             Next
