@@ -22,8 +22,9 @@ Partial Public Class CLS_OBMEVAN
                 .Item("04").Gravado = .Item("04").Total - .Item("04").Exento
             End With
         Catch ex As Exception
-            ' Errors are shown and swallowed, never rethrown.
+            ' Errors are shown and then rethrown to the caller.
             MessageBox.Show("p_04_CUARTOS_EXTRAS_() : " & ex.Message)
+            Throw
         End Try
     End Function
     Function p_05_DiasPendientes(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
@@ -44,6 +45,7 @@ Partial Public Class CLS_OBMEVAN
             End With
         Catch ex As Exception
             MessageBox.Show("p_05_DIAS_PENDIENTES_() : " & ex.Message)
+            Throw
         End Try
     End Function
     Function p_06_RembolsoInfonavit(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
@@ -56,6 +58,7 @@ Partial Public Class CLS_OBMEVAN
             End With
         Catch ex As Exception
             MessageBox.Show("p_06_RembolsoInfonavit : " & ex.Message)
+            Throw
         End Try
     End Function
 
