@@ -519,14 +519,14 @@ Partial Public Class CLS_PM_NF : Implements I_FORMULARIO
                             End If
                         End If
                     Else
-                        If vImporteExento > .Item("21").Total And .Item("21").Total > 0 Then
-                            .Item("EX21").Total = vImporteExento
+                        If vImporteExento > .Item("21").Total Then
+                            .Item("EX21").Total = .Item("21").Total
                             .Item("PGR1").Total += (.Item("21").Total - vImporteExento)
-                            .Item("21").Exento = vImporteExento
+                            .Item("21").Exento = .Item("21").Total
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         Else
-                            .Item("EX21").Total = .Item("21").Total
-                            .Item("21").Exento = .Item("21").Total
+                            .Item("EX21").Total = vImporteExento
+                            .Item("21").Exento = vImporteExento
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
                     End If
