@@ -289,6 +289,7 @@ Partial Public Class CLS_RENBERO
                                 .HorasExtra_fijas += CONCEPTOHrs.HorasExtra_fijas
                                 .ClavePeriodo = CONCEPTOHrs.ClavePeriodo
                                 .Semana = CONCEPTOHrs.Semana
+                                .IsSemanaTrunca = .IsSemanaTrunca Or CONCEPTOHrs.IsSemanaTrunca
                             End With
                             ColeccionHrs.Add(tmpHrs)
                             PrevSem = CONCEPTOHrs.Semana
@@ -320,7 +321,7 @@ Partial Public Class CLS_RENBERO
                             CONCEPTOHrs.HorasExtraDobles += IIf(CONCEPTOHrs.HorasExtraActuales >= LIMITE1, LIMITE1, CONCEPTOHrs.HorasExtraActuales)
                             CONCEPTOHrs.HorasExtraTriples += IIf(CONCEPTOHrs.HorasExtraActuales >= LIMITE1, CONCEPTOHrs.HorasExtraActuales - LIMITE1, 0)
                             '******************************************************
-                            If Not tmpHrs.IsSemanaTrunca Then
+                            If Not CONCEPTOHrs.IsSemanaTrunca Then
 
                                 Calculo_HrsDP = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, CONCEPTOHrs.HorasExtraDobles, 0, i_ExentosA, AcumEx, .Item("10").Exento_UMA)
                                 ' Cap1 adds up hours over all weeks, while Total adds up money.
@@ -427,7 +428,7 @@ Partial Public Class CLS_RENBERO
                                     ImpHEX -= Calculo_Dscs(1)
                                     ImpHEX = IIf(ImpHEX <= 0, 0, ImpHEX)
                                 Else
-                                    If .Item("18").Total <> 0 And LIMITE2 >= 0 Then
+                                    If Calculo_Dscs(0) <> 0 And LIMITE2 >= 0 Then
                                         .Item("EX18").Total += 0
                                         .Item("18").Exento += 0
 
@@ -457,7 +458,7 @@ Partial Public Class CLS_RENBERO
 
                                     .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
 
-                                    ImpHEX -= Calculo_Dscs(1)
+                                    ImpHEX -= Calculo_Estimulo(1)
                                     ImpHEX = IIf(ImpHEX <= 0, 0, ImpHEX)
                                 Else
                                     If .Item("10C").Total <> 0 And LIMITE2 >= 0 Then
