@@ -52,7 +52,7 @@ Partial Public Class CLS_RENBERO_031
 
 
                 ' With Double division, a TotalG of zero does not throw. It yields Infinity or
-                ' NaN, which carries into the table lookups.
+                ' NaN, so the monthly figure is set to zero before the table lookups.
                 TotalG = .Item("DNOM").Total + .Item("DPEND").Total
 
                 ' For example, 3000 over 15 days gives 3000 / 15 * 30.4166 = 6083.32 monthly.
@@ -72,6 +72,9 @@ Partial Public Class CLS_RENBERO_031
                     .Item("PGR1").Total = .Item("PGR1").Cap3
                     TotalGMen = .Item("PGR1").Total / TotalG * DiasProyeccionMensual
 
+                End If
+                If TotalG = 0 Then
+                    TotalGMen = 0
                 End If
                 ' The lookups must follow the PGR1 override so that they use the final monthly
                 ' figure.
@@ -182,6 +185,7 @@ Partial Public Class CLS_RENBERO_031
 
         Catch ex As Exception
             MessageBox.Show("d_51_ISPT_SA_ (" & oTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
 
         End Try
     End Function
