@@ -50,8 +50,8 @@ Implements I_FORMULARIO
             SaldoAcumuladoVales = SalarioMensualUMAExento - objAnualesMan.Item("EX49").AcumuladoMensual
             SaldoAcumuladoVales = IIf(SaldoAcumuladoVales <= 0, 0, SaldoAcumuladoVales)
 
-            ' In the captured branch only CapturaVales is set. The Total, Exento and PSGR writes
-            ' sit in the Else branch and run only for calculated vouchers.
+            ' Each branch sets ImporteVales and CapturaVales. The Total, Exento and PSGR writes
+            ' after the If run for both captured and calculated vouchers.
             If objConceptos.Item("45").Capturado Then
 
                 ImporteVales = objConceptos.Item("45").Cap1
@@ -86,6 +86,7 @@ Implements I_FORMULARIO
 
                 End If
 
+            End If
 
                 If ImporteVales > 0 Then
 
@@ -102,7 +103,6 @@ Implements I_FORMULARIO
                     ' twice. Example: 700 with 500 exempt adds 200.
                     objConceptos.Item("PSGR").Total += objConceptos.Item("45").Total - objConceptos.Item("45").Exento
                 End If
-            End If
 
 
         Catch ex As Exception
@@ -556,7 +556,7 @@ Implements I_FORMULARIO
                     ' With Dias at zero or below the base is 0, which also avoids dividing by
                     ' zero.
                     BaseGrv = IIf(Dias > 0,
-                          (objAnualesMan.Item("PGR1").AcumuladoMensual + objConceptos.Item("PGR1").Total + objAnualesMan.Item("PSGR").AcumuladoMensual + objConceptos.Item("PSGR").Total) / Dias * DiasProyectaInt, 0)
+                          (objAnualesMan.Item("PGR1").AcumuladoMensual + objConceptos.Item("PGR1").Total + objAnualesMan.Item("PSGR").AcumuladoMensual + objConceptos.Item("PSGR").Total) / (Dias + DiasAcum) * DiasProyectaInt, 0)
                 End If
 
 
