@@ -298,13 +298,12 @@ Partial Public Class CLS_SOLTANEX
                                     'FASE 2
                                 ElseIf .TipoCredito = 2 Then
                                     umaMes = .ValorCredito
-                                    ' When the credit starts inside this period, the monthly
-                                    ' amount is first scaled by the days from the start date to
-                                    ' the period end. DateDiff does not count the start day
-                                    ' itself.
+                                    ' When the credit starts inside this period, only the days
+                                    ' from the start date to the period end are deducted.
+                                    ' DateDiff does not count the start day itself.
                                     If (.FechaIniciaCredito >= mPERIODO.FechaInicial) And (.FechaIniciaCredito <= mPERIODO.FechaFinal) Then
                                         DiasMes = DateDiff(DateInterval.Day, .FechaIniciaCredito, mPERIODO.FechaFinal)
-                                        umaMes = umaMes * 2 / mPERIODO.Dias_Bim * DiasMes
+                                        d2 = DiasMes
                                     End If
 
                                     ' ValorCredito is a monthly amount. It is doubled to a
