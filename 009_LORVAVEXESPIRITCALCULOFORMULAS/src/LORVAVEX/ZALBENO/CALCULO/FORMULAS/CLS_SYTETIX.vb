@@ -288,11 +288,11 @@ Partial Public Class CLS_SYTETIX
     Public Function d_73_SUELDOPAGADODEMAS(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
-                If mCONCEPTOS("72").Capturado Then
-                    If .Item("72").Cap1 <> 0.0# Then
-                        .Item("72").Total = .Item("72").Cap1 * mTRABAJADOR.SueldoDiario
-                    ElseIf .Item("72").Cap2 <> 0.0# Then
-                        .Item("72").Total = .Item("72").Cap2
+                If mCONCEPTOS("73").Capturado Then
+                    If .Item("73").Cap1 <> 0.0# Then
+                        .Item("73").Total = .Item("73").Cap1 * mTRABAJADOR.SueldoDiario
+                    ElseIf .Item("73").Cap2 <> 0.0# Then
+                        .Item("73").Total = .Item("73").Cap2
                     End If
                 End If
             End With
