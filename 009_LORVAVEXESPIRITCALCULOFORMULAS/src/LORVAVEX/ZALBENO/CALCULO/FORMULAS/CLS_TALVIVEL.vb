@@ -93,8 +93,9 @@ Partial Public Class CLS_TALVIVEL
                             .HorasExtraTotales += mTEXTRA.HorasExtraTotales
                             .ClavePeriodo = mTEXTRA.ClavePeriodo
                             .Semana = mTEXTRA.Semana
+                            .IsSemanaTrunca = .IsSemanaTrunca Or mTEXTRA.IsSemanaTrunca
                         End With
-                        mTIEMPoEXTRA.Add(mTEX_WEEK)
+                        If mTEXTRA.Semana <> mWeek Then mTIEMPoEXTRA.Add(mTEX_WEEK)
                         mWeek = mTEXTRA.Semana
                     Next
 
@@ -112,7 +113,7 @@ Partial Public Class CLS_TALVIVEL
                             .HorasExtraDobles += IIf(mTEXTRA.HorasExtraActuales >= mCX, mCX, mTEXTRA.HorasExtraActuales)
                             .HorasExtraTriples += IIf(mTEXTRA.HorasExtraActuales >= mCX, mTEXTRA.HorasExtraActuales - mCX, 0)
                         End With
-                        If mTEX_WEEK.IsSemanaTrunca = False Then 'Si la semana no es tu
+                        If mTEXTRA.IsSemanaTrunca = False Then 'Si la semana no es tu
 
                             mHEX = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mTEXTRA.HorasExtraDobles _
                                                             , 0, mFACTORx, WAcumEx) 'días
@@ -126,7 +127,7 @@ Partial Public Class CLS_TALVIVEL
                                 ' it stays consistent after each week is added.
                                 .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
                             End With
-                            WAcumEx += mHEX(3)
+                            WAcumEx = Math.Max(WAcumEx, mHEX(3))
                             mTRIPLES = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, mTEXTRA.HorasExtraTriples)
                             With mCONCEPTOS
                                 .Item("11").Cap1 += mTEXTRA.HorasExtraTriples
@@ -149,7 +150,7 @@ Partial Public Class CLS_TALVIVEL
                                 .Item("17").Exento += mFEST(1)
                                 .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                             End With
-                            WAcumEx += mFEST(3)
+                            WAcumEx = Math.Max(WAcumEx, mFEST(3))
 
 
                             '*********************************************************
@@ -165,7 +166,7 @@ Partial Public Class CLS_TALVIVEL
                                 .Item("18").Exento += mDESC(1)
                                 .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                             End With
-                            WAcumEx += mDESC(3)
+                            WAcumEx = Math.Max(WAcumEx, mDESC(3))
 
 
                         End If
@@ -250,6 +251,7 @@ Partial Public Class CLS_TALVIVEL
                             'Significa que ya hay horas que se acumularon
                             mHEX(1) = TopeExento - AcumEx
                             If mHEX(1) < 0 Then mHEX(1) = 0
+                            mHEX(2) = mHEX(0) - mHEX(1)
                             mHEX(3) = TopeExento
                         Else
                             mHEX(3) = AcumEx + mHEX(3)
@@ -298,6 +300,7 @@ Partial Public Class CLS_TALVIVEL
                             'Significa que ya hay horas que se acumularon
                             mDESC(1) = TopeExento - AcumEx
                             If mDESC(1) < 0 Then mDESC(1) = 0
+                            mDESC(2) = mDESC(0) - mDESC(1)
                             mDESC(3) = TopeExento
                         Else
                             mDESC(3) = AcumEx + mDESC(3)
@@ -346,6 +349,7 @@ Partial Public Class CLS_TALVIVEL
                             'Significa que ya hay horas que se acumularon
                             mDESC(1) = TopeExento - AcumEx
                             If mDESC(1) < 0 Then mDESC(1) = 0
+                            mDESC(2) = mDESC(0) - mDESC(1)
                             mDESC(3) = TopeExento
                         Else
                             mDESC(3) = AcumEx + mDESC(3)
