@@ -133,7 +133,7 @@ Partial Public Class CLS_TORMEVIO : Implements I_FORMULARIO
         Else
             mTexto = CStr(dMes) + "/" + CStr(dDia) + "/" + Date.Now.Year.ToString
         End If
-        mFECHA = Convert.ToDateTime(mTexto)
+        mFECHA = DateTime.ParseExact(mTexto, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         Dim Ultimo As Integer
         Ultimo = DateDiff(DateInterval.Day, mFECHA, Date.Now)
         ' When this year's date has not yet passed, meaning the difference is zero or negative,
@@ -150,7 +150,7 @@ Partial Public Class CLS_TORMEVIO : Implements I_FORMULARIO
             Else
                 vTexto = CStr(dMes) + "/" + CStr(dDia) + "/" + CStr(Date.Now.Year - 1)
             End If
-            Return Convert.ToDateTime(vTexto)
+            Return DateTime.ParseExact(vTexto, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
     End Function
 
