@@ -164,9 +164,9 @@ Partial Public Class CLS_TORMEVIO
                 Dim x As String = mCT.Clave.Trim & ","
                 ' InStr returns a position, and a True comparison is -1 in VB, so the bitwise And
                 ' keeps that position. The test is nonzero only when the key is in the list and
-                ' the concept type is "P". Keys are matched with a trailing comma, so every entry
+                ' the concept type is "P". Keys are matched between commas, so every entry
                 ' in ConceptosPrevisionSocial, including the last, must end with a comma.
-                If ((InStr(gPARAMS02.ConceptosPrevisionSocial, x) And mCT.TipoConcepto.Trim = "P") <> 0) Then
+                If ((InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & x) And mCT.TipoConcepto.Trim = "P") <> 0) Then
                     ' This adds onto 49's current Total without resetting it first, so 49 must
                     ' start at zero for the period.
                     mCONCEPT.Item("49").Total += mCT.Total
@@ -483,9 +483,9 @@ Partial Public Class CLS_TORMEVIO
         'Aguinaldo o ProvisionAguinaldo
         Try
             Dim mCONCEPS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year changes, not anniversaries. Someone hired in
-            ' December whose period ends the next January gets antiguedad 2.
-            nAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Seniority counts anniversaries, not calendar-year changes. Someone hired in
+            ' December whose period ends the next January gets antiguedad 1.
+            nAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' antiguedad is compared as text. If there is no row for the factor and seniority, the
             ' provision is 0.
             Dim muestrAguinaldos() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & nAntiguedad & "'")
