@@ -470,7 +470,7 @@ Partial Public Class CLS_TORVAVEX
                         .Total = 0
                     End If
                 Else
-                    .Total = mCONCEPTOS("54").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
+                    .Total = mCONCEPTOS("54A").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
                 End If
             End With
         Catch ex As Exception
