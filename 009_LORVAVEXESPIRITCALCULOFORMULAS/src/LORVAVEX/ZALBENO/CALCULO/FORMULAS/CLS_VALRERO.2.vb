@@ -308,10 +308,11 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                     c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 End If
             Catch ex As Exception
-                ' Any exception stops the run at the failing routine and is only shown to the
-                ' user, not rethrown. Concepts set before the failure keep their values, later
-                ' ones are not computed, and the caller sees no error.
+                ' Any exception stops the run at the failing routine, is shown to the user and
+                ' rethrown. Concepts set before the failure keep their values, later ones are
+                ' not computed, and the caller receives the error.
                 MessageBox.Show("CLS_VALRERO.ProcesarCalculo : " & ex.Message)
+                Throw
             End Try
         End Sub
 
@@ -373,6 +374,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                 End If
             Catch ex As Exception
                 MessageBox.Show("CLS_VALRERO.ProcesarCalculoAguinaldo : " & ex.Message)
+                Throw
             End Try
 
         End Sub
@@ -409,6 +411,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                 End If
             Catch ex As Exception
                 MessageBox.Show("CLS_VALRERO.ProcesarCalculoFondoAhorro : " & ex.Message)
+                Throw
             End Try
 
         End Sub
