@@ -72,8 +72,9 @@ Partial Public Class CLS_VALVOVIA
 
                 mHORtmp.ClavePeriodo = mHOR.ClavePeriodo
                 mHORtmp.Semana = mHOR.Semana
+                mHORtmp.IsSemanaTrunca = mHORtmp.IsSemanaTrunca Or mHOR.IsSemanaTrunca
 
-                NewConcHrs.Add(mHORtmp)
+                If mHOR.Semana <> nSemanaTmp Then NewConcHrs.Add(mHORtmp)
 
                 nSemanaTmp = mHOR.Semana
             Next
@@ -89,7 +90,7 @@ Partial Public Class CLS_VALVOVIA
 
                 Dim Values() As Double
 
-                If mHORtmp.IsSemanaTrunca = False Then
+                If mHOR.IsSemanaTrunca = False Then
                     ' The layout of Values is: 0 is the total, 1 the exempt part, 2 the taxable
                     ' part, and 3 the running exempt amount.
                     Values = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mHOR.HorasExtraDobles, 0, nDIAS_SEMANAS, nAcumExentas)
@@ -105,7 +106,7 @@ Partial Public Class CLS_VALVOVIA
                     mConcepto("10").Gravado = mConcepto("10").Total - mConcepto("10").Exento
                     ' nAcumExentas is passed to each later call, which limits that call's exempt
                     ' part to the cap minus this value.
-                    nAcumExentas += Values(3)
+                    nAcumExentas = Max(nAcumExentas, Values(3))
 
 
                     ' Triple hours are fully taxable, so concept 11 gets no exempt part and its
@@ -130,7 +131,7 @@ Partial Public Class CLS_VALVOVIA
                     mConcepto("PGR1").Total += Values(2)
                     mConcepto("17").Exento += Values(1)
                     mConcepto("17").Gravado = mConcepto("17").Total - mConcepto("17").Exento
-                    nAcumExentas += Values(3)
+                    nAcumExentas = Max(nAcumExentas, Values(3))
 
                     Values = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, mHOR.DescansoActuales, 0, nDIAS_SEMANAS, nAcumExentas)
 
@@ -141,7 +142,7 @@ Partial Public Class CLS_VALVOVIA
                     mConcepto("PGR1").Total += Values(2)
                     mConcepto("18").Exento += Values(1)
                     mConcepto("18").Gravado = mConcepto("18").Total - mConcepto("18").Exento
-                    nAcumExentas += Values(3)
+                    nAcumExentas = Max(nAcumExentas, Values(3))
                 End If
 
             Next
@@ -215,8 +216,9 @@ Partial Public Class CLS_VALVOVIA
 
                 mHORtmp.ClavePeriodo = mHOR.ClavePeriodo
                 mHORtmp.Semana = mHOR.Semana
+                mHORtmp.IsSemanaTrunca = mHORtmp.IsSemanaTrunca Or mHOR.IsSemanaTrunca
 
-                NewConcHrs.Add(mHORtmp)
+                If mHOR.Semana <> nSemanaTmp Then NewConcHrs.Add(mHORtmp)
 
                 nSemanaTmp = mHOR.Semana
             Next
@@ -230,7 +232,7 @@ Partial Public Class CLS_VALVOVIA
 
                 Dim Values() As Double
 
-                If mHORtmp.IsSemanaTrunca = False Then
+                If mHOR.IsSemanaTrunca = False Then
                     Values = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mHOR.HorasExtraDobles, 0, nDIAS_SEMANAS, nAcumExentas)
 
                     mConcepto("10R").Cap1 += mHOR.HorasExtraDobles
@@ -239,7 +241,7 @@ Partial Public Class CLS_VALVOVIA
                     mConcepto("10R").Exento += Values(1)
                     mConcepto("10R").Gravado = mConcepto("10R").Total - mConcepto("10R").Exento
 
-                    nAcumExentas += Values(3)
+                    nAcumExentas = Max(nAcumExentas, Values(3))
 
 
                     Values = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, mHOR.HorasExtraTriples)
@@ -257,7 +259,7 @@ Partial Public Class CLS_VALVOVIA
 
                     mConcepto("17R").Exento += Values(1)
                     mConcepto("17R").Gravado = mConcepto("17R").Total - mConcepto("17R").Exento
-                    nAcumExentas += Values(3)
+                    nAcumExentas = Max(nAcumExentas, Values(3))
 
                     Values = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, mHOR.DescansoActuales, 0, nDIAS_SEMANAS, nAcumExentas)
 
@@ -266,7 +268,7 @@ Partial Public Class CLS_VALVOVIA
 
                     mConcepto("18R").Exento += Values(1)
                     mConcepto("18R").Gravado = mConcepto("18R").Total - mConcepto("18R").Exento
-                    nAcumExentas += Values(3)
+                    nAcumExentas = Max(nAcumExentas, Values(3))
                 End If
 
             Next
@@ -603,7 +605,8 @@ Partial Public Class CLS_VALVOVIA
                                     Dim nTotalExentas As Double = .Item("10R").Exento + .Item("17R").Exento + .Item("18R").Exento
 
                                     If nTotalExentas > nSalarioAcumExentos Then
-                                        .Item("10CR").Exento = nSalarioAcumExentos - nTotalExentas
+                                        .Item("10CR").Exento = Max(0, nSalarioAcumExentos - nTotalExentas)
+                                        .Item("10CR").Gravado = .Item("10CR").Total - .Item("10CR").Exento
                                     End If
                                 End If
                             End If
