@@ -280,7 +280,7 @@ Public Class CLS_VELNENEX_fin
 		Try
 			With mCONCEPTOS
 				Dim rtvac() As DataRow
-				Dim CAP1vac As Integer = 0
+				Dim CAP1vac As Double = 0
 				Dim CAP2prs As Integer = 0
 				Dim CAP3drc As Integer = 0
 
@@ -357,9 +357,9 @@ Public Class CLS_VELNENEX_fin
 				Else
 
 					Dim Inicio_Año As Date
-					' The year is today's year, not the year of the leaving date. Day and month
+					' The year is the year of the leaving date. Day and month
 					' are both 1, so the text parses the same in any date order.
-					Inicio_Año = "01/01/" & Date.Now.Year.ToString()
+					Inicio_Año = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString()
 
 					' Someone hired this year accrues only from the hire date.
 					If mFINIQUITO.FechaIngreso >= Inicio_Año Then
@@ -403,7 +403,7 @@ Public Class CLS_VELNENEX_fin
 					.Item("EX30").Total = XEXENTO_
 					.Item("30").Exento = XEXENTO_
 					.Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-				ElseIf .Item("30").Total < XEXENTO_ And XEXENTO_ > 0 Then
+				ElseIf .Item("30").Total <= XEXENTO_ And XEXENTO_ > 0 Then
 					.Item("EX30").Total = .Item("30").Total
 					.Item("30").Exento = .Item("30").Total
 					.Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -776,13 +776,13 @@ Public Class CLS_VELNENEX_fin
 					' days only.
 					If .Item("PGR1").Cap1 <> 0 Then
 						.Item("PGR1").Total = .Item("PGR1").Cap1
-						i5 = (.Item("PGR1").Total / i1) * 30.4166
+						i5 = IIf(i1 > 0, (.Item("PGR1").Total / i1) * 30.4166, .Item("PGR1").Total)
 					ElseIf .Item("PGR1").Cap2 <> 0 Then
 						.Item("PGR1").Total = .Item("PGR1").Cap2
-						i5 = (.Item("PGR1").Total / i1) * 30.4166
+						i5 = IIf(i1 > 0, (.Item("PGR1").Total / i1) * 30.4166, .Item("PGR1").Total)
 					ElseIf .Item("PGR1").Cap3 <> 0 Then
 						.Item("PGR1").Total = .Item("PGR1").Cap3
-						i5 = (.Item("PGR1").Total / i1) * 30.4166
+						i5 = IIf(i1 > 0, (.Item("PGR1").Total / i1) * 30.4166, .Item("PGR1").Total)
 					End If
 
 					'	BUSCA TABLA ISR
