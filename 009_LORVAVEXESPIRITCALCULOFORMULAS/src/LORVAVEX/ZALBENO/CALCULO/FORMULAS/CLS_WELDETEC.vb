@@ -492,13 +492,13 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                     'Por si se usa alguna Captura de ISPT
                     If CONCEPTOS.Item("PGR1").Cap1 <> 0 Then
                         CONCEPTOS.Item("PGR1").Total = CONCEPTOS.Item("PGR1").Cap1
-                        mISPTPagos = CONCEPTOS.Item("PGR1").Total / mDIASPAGADOS * 30.4166 'DIAS DEL MES
+                        mISPTPagos = If(mDIASPAGADOS > 0, CONCEPTOS.Item("PGR1").Total / mDIASPAGADOS * 30.4166, 0) 'DIAS DEL MES
                     ElseIf CONCEPTOS.Item("PGR1").Cap2 <> 0 Then
                         CONCEPTOS.Item("PGR1").Total = CONCEPTOS.Item("PGR1").Cap2
-                        mISPTPagos = CONCEPTOS.Item("PGR1").Total / mDIASPAGADOS * 30.4166 'DIAS DEL MES
+                        mISPTPagos = If(mDIASPAGADOS > 0, CONCEPTOS.Item("PGR1").Total / mDIASPAGADOS * 30.4166, 0) 'DIAS DEL MES
                     ElseIf CONCEPTOS.Item("PGR1").Cap3 <> 0 Then
                         CONCEPTOS.Item("PGR1").Total = CONCEPTOS.Item("PGR1").Cap3
-                        mISPTPagos = CONCEPTOS.Item("PGR1").Total / mDIASPAGADOS * 30.4166 'DIAS DEL MES
+                        mISPTPagos = If(mDIASPAGADOS > 0, CONCEPTOS.Item("PGR1").Total / mDIASPAGADOS * 30.4166, 0) 'DIAS DEL MES
                     End If
                     Dim MTARIFA As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mISPTPagos)
 
