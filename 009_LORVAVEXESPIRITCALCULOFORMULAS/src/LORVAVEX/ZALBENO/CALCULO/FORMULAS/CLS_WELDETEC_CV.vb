@@ -240,6 +240,7 @@ Partial Public Class CLS_WELDETEC_CV
                     .Item("10").Cap1 = 0
                     .Item("10").Total = 0
                     .Item("EX10").Total = 0
+                    Dim HorasTriplesCapturadas As Double = .Item("11").Cap1
                     .Item("11").Cap1 = 0
                     .Item("11").Total = 0
                     .Item("BIMS").Total = 0  ' BONO POR ISSS
@@ -310,9 +311,10 @@ Partial Public Class CLS_WELDETEC_CV
 
                                 HorasExtraActuales = mTIEMPoEXTRAx.HorasExtraActuales - Factor
                                 ' A captured, nonzero hour count on concept 11 replaces the hours
-                                ' left over above 9.
-                                If .Item("11").Cap1 <> 0 And .Item("11").Capturado = True Then
-                                    HorasExtraActuales = .Item("11").Cap1
+                                ' left over above 9, once a run.
+                                If HorasTriplesCapturadas <> 0 And .Item("11").Capturado = True Then
+                                    HorasExtraActuales = HorasTriplesCapturadas
+                                    HorasTriplesCapturadas = 0
                                 End If
 
                                 MontoHorasTriples = Me.SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, HorasExtraActuales)
@@ -329,8 +331,9 @@ Partial Public Class CLS_WELDETEC_CV
                                 .Item("10").Exento += MontoHorasSimples(1)
                                 .Item("10").Gravado += MontoHorasSimples(0) - MontoHorasSimples(1)
 
-                                If .Item("11").Cap1 <> 0 And .Item("11").Capturado = True Then  'si ya no son simples porque ya paso un dia, es toda la lista de dobles que le corresponden
-                                    HorasExtraActuales = .Item("11").Cap1
+                                If HorasTriplesCapturadas <> 0 And .Item("11").Capturado = True Then  'si ya no son simples porque ya paso un dia, es toda la lista de dobles que le corresponden
+                                    HorasExtraActuales = HorasTriplesCapturadas
+                                    HorasTriplesCapturadas = 0
 
                                     MontoHorasTriples = Me.SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, HorasExtraActuales)
                                     .Item("11").Cap1 += HorasExtraActuales
@@ -352,7 +355,7 @@ Partial Public Class CLS_WELDETEC_CV
                                 .Item("17").Total = .Item("17").Cap2
                                 .Item("EX17").Total += MontoFestivo(1)
                                 .Item("17").Exento += MontoFestivo(1)
-                                .Item("17").Gravado += (.Item("17").Total - .Item("17").Exento)
+                                .Item("17").Gravado = (.Item("17").Total - .Item("17").Exento)
                             Else
                                 Dias = mTIEMPoEXTRAx.FestivoActual
                                 MontoFestivo = Me.SUB_FESTIVO_(mTRABAJADOR, mPERIODO, Dias, MontoHorasSimples(1), nExentos, .Item("17").Exento_UMA)
@@ -394,6 +397,8 @@ Partial Public Class CLS_WELDETEC_CV
                                 MontoAnterior = MontoHorasTriples(0)
                                 MontoAnteriorEx = MontoHorasTriples(1)
                                 MontoAnteriorEx = MontoHorasTriples(2)
+                                .Item("11").Cap1 += HorasExtraActuales
+                                .Item("11").Total += MontoHorasTriples(0)
 
                             Else
                                 HorasExtraActuales = mTIEMPoEXTRAx.HorasExtraAnteriores
@@ -410,6 +415,7 @@ Partial Public Class CLS_WELDETEC_CV
 
                             If .Item("17").Cap2 <> 0 Then
                                 .Item("17").Total = .Item("17").Cap2
+                                MontoFestivo = New Double(3) {}
                             Else
                                 Dias = mTIEMPoEXTRAx.FestivoAnteriores
                                 MontoFestivo = Me.SUB_FESTIVO_(mTRABAJADOR, mPERIODO, Dias, MontoHorasSimples(1), nExentos, .Item("17").Exento_UMA)
