@@ -693,8 +693,8 @@ Public Class CLS_WELDETEC_fin
                     Dim mExentosDespensaAcum As Double
                     mExentosDespensaAcum = mAnuales("45").AcumuladoMensual
                     ' If this period plus the month-to-date stays within the cap, it is all
-                    ' exempt. Otherwise the exempt part is set to mExentoTope itself.
-                    mExento = IIf(.Item("45").Total + mExentosDespensaAcum <= mExentoTope, .Item("45").Total, mExentoTope)
+                    ' exempt. Otherwise the exempt part is the room the month has left in the cap.
+                    mExento = IIf(.Item("45").Total + mExentosDespensaAcum <= mExentoTope, .Item("45").Total, Math.Max(0, mExentoTope - mExentosDespensaAcum))
                     .Item("EX49").Total = mExento
                     ' These are plain assignments, not additions. EXEN and PGR1 are replaced here,
                     ' so whatever earlier steps in ProcesarCalculoFiniquito added to them
@@ -801,13 +801,13 @@ Public Class CLS_WELDETEC_fin
                             End If
                             If .Item("PGR1").Cap1 <> 0 Then
                                 .Item("PGR1").Total = .Item("PGR1").Cap1
-                                mDiasISR = .Item("PGR1").Total / mDiasTrabajados * 30.4166
+                                mDiasISR = IIf(mDiasTrabajados > 0, .Item("PGR1").Total / mDiasTrabajados * 30.4166, .Item("PGR1").Total)
                             ElseIf .Item("PGR1").Cap2 <> 0 Then
                                 .Item("PGR1").Total = .Item("PGR1").Cap2
-                                mDiasISR = .Item("PGR1").Total / mDiasTrabajados * 30.4166
+                                mDiasISR = IIf(mDiasTrabajados > 0, .Item("PGR1").Total / mDiasTrabajados * 30.4166, .Item("PGR1").Total)
                             ElseIf .Item("PGR1").Cap3 <> 0 Then
                                 .Item("PGR1").Total = .Item("PGR1").Cap3
-                                mDiasISR = .Item("PGR1").Total / mDiasTrabajados * 30.4166
+                                mDiasISR = IIf(mDiasTrabajados > 0, .Item("PGR1").Total / mDiasTrabajados * 30.4166, .Item("PGR1").Total)
                             End If
 
                             Dim TablaImpuesto As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mDiasISR)
@@ -1172,7 +1172,7 @@ Public Class CLS_WELDETEC_fin
                         .Total = .Cap3
                     Else
 
-                        .Total = mACUMULADOS("54").AcumuladoAnual * 2 + mACUMULADOS("71").AcumuladoAnual
+                        .Total = mACUMULADOS("54").AcumuladoAnual * 2 - mACUMULADOS("71").AcumuladoAnual
                         .Total += mCONCEPTOS.Item("54").Total * 2
                         .Total += mACUMULADOS("44").AcumuladoAnual + mACUMULADOS("44A").AcumuladoAnual
 
