@@ -519,11 +519,11 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
             Try
                 With mCONCEPTOS.Item("02I") ' 08/02/2018 se quitó que se multiplicara por -1
                     If .Capturado = True Then
-                        ' Captured days give a negative total, while days taken from DIASC give a
-                        ' positive one.
+                        ' Captured days and days taken from DIASC both give a positive
+                        ' total.
                         If .Cap1 <> 0 Then
                             mCONCEPTOS.Item("DIASC").Total = .Cap1
-                            .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                            .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                         ElseIf .Cap2 <> 0 Then
                             .Total = .Cap2
                         ElseIf .Cap3 <> 0 Then
