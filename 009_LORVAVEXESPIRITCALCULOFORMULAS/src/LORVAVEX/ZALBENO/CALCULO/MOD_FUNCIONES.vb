@@ -26,7 +26,7 @@ Public Module MOD_FUNCIONES
             If mRETORNO <= 7 Then
                 mRETORNO = DAUS_Per
             Else
-                If DAUS_Per < DAUS_Mes Then
+                If mRETORNO > 7 Then
                     mCalculo = 7 - DAUS_Mes
                     If DAUS_Per > mCalculo Then
                         mRETORNO = mCalculo
@@ -40,7 +40,7 @@ Public Module MOD_FUNCIONES
         End If
 
         ' E.g. month 3 and pay 10 give 7 − 3 = 4.
-        If DAUS_Mes < 7 And DAUS_Per > 7 Then
+        If DAUS_Mes < 7 And DAUS_Per >= 7 Then
             mRETORNO = DAUS_Per - DAUS_Mes
             If mRETORNO + DAUS_Mes > 7 Then
                 mCalculo = mRETORNO + DAUS_Mes - 7
@@ -258,6 +258,8 @@ Public Module MOD_FUNCIONES
             mCommand.ExecuteNonQuery()
         Catch ex As Exception
             MessageBox.Show("SetProcesoEnCalculo_ : " & ex.Message)
+        Finally
+            mConnNew.Close()
         End Try
     End Sub
     Public Function GetProcesoEnCalculo_() As Boolean
@@ -279,6 +281,8 @@ Public Module MOD_FUNCIONES
             mRETORNO = mCommand.ExecuteScalar()
         Catch ex As Exception
             MessageBox.Show("GetProcesoEnCalculo_ : " & ex.Message)
+        Finally
+            mConnNew.Close()
         End Try
 
         Return mRETORNO
@@ -628,6 +632,8 @@ Public Module MOD_FUNCIONES
             mCommand.ExecuteNonQuery()
         Catch ex As Exception
             MessageBox.Show("DesgloceISRPaso1: " & ex.Message)
+        Finally
+            mConnNew.Close()
         End Try
     End Sub
     Public Sub CreaBitacoraISR(ByVal Estado As Boolean)
@@ -647,6 +653,8 @@ Public Module MOD_FUNCIONES
             mCommand.ExecuteNonQuery()
         Catch ex As Exception
             MessageBox.Show("DesgloceISRPaso1: " & ex.Message)
+        Finally
+            mConnNew.Close()
         End Try
     End Sub
     ''' <summary>
@@ -1199,7 +1207,7 @@ Public Module MOD_FUNCIONES
             ' InStr returns the position of the form key inside the comma list, and any position
             ' above zero counts as True. For these keys absences and incapacities are never
             ' deducted.
-            If InStr("VALRERO,TORVAVEX,JALDETRO,TELVEDEX,SOLTANEX,BRISATIX,PELBENEX,IXBEFEN,", gPARAMS02.ClaveFormulario.ToUpper.Trim) Then
+            If InStr(",VALRERO,TORVAVEX,JALDETRO,TELVEDEX,SOLTANEX,BRISATIX,PELBENEX,IXBEFEN,", "," & gPARAMS02.ClaveFormulario.ToUpper.Trim & ",") > 0 Then
                 mDIAS_FALT40 = 0
                 mDIAS_FALT40_MENSUAL = 0
             End If
@@ -1924,7 +1932,7 @@ Public Module MOD_FUNCIONES
 
             ' At or above 25 UMAs the base becomes UMA × ivst instead of the integrated salary.
             If mTRABAJADOR.SueldoIntegrado >= m25UMAs Then
-                mPActInvAux_Topado = (mUMA) * mDatoIVST * (P.Dias - (mDIAS_INCAP + mDIAS_FALT40)) * (mDatoIVP / 100)
+                mPActInvAux_Topado = (mUMA) * mDatoIVST * (P.Dias + mDiasProv - (mDIAS_INCAP + mDIAS_FALT40)) * (mDatoIVP / 100)
             Else
                 mPActInvAux_Topado = (mTRABAJADOR.SueldoIntegrado) * (P.Dias + mDiasProv - (mDIAS_INCAP + mDIAS_FALT40)) * (mDatoIVP / 100)
             End If
