@@ -24,6 +24,7 @@ Partial Public Class CLS_PM_BAQ
 
             DU = mA("DAUS").AcumuladoMensual
             DU = DU - (mA("DINCAP").AcumuladoMensual + mA("DIASM").AcumuladoMensual + mA("DIAST").AcumuladoMensual)
+            daysIMSS = DU
             If daysIMSS >= 7 Then
                 DU = DU - 7
             Else
