@@ -195,9 +195,10 @@ Public Class CLS_AUSENTISMO
             cmdComm.Parameters.Add("@PERIODO", _periodo.Trim())
             cmdComm.ExecuteNonQuery()
         Catch ex As Exception
-            ' Failures are shown in a message box and not rethrown, so the caller cannot tell
+            ' Failures are shown in a message box and then rethrown, so the caller can tell
             ' whether the insert ran.
             MessageBox.Show("CLS_AUSENTISMO.InsertIncapacidad : " & ex.Message)
+            Throw
         Finally
             ' The null-conditional calls cover a failure in Open or earlier, when the command was
             ' never created.
@@ -222,8 +223,9 @@ Public Class CLS_AUSENTISMO
             cmdComm.Parameters.Add("@CLAVE_EMPRESA", _CLAVE_EMPRESA.Trim())
             cmdComm.ExecuteNonQuery()
         Catch ex As Exception
-            ' As with the insert, the caller cannot tell whether the delete succeeded.
+            ' As with the insert, the failure is rethrown so the caller can tell whether the delete succeeded.
             MessageBox.Show("CLS_AUSENTISMO.DeleteIncapacidad : " & ex.Message)
+            Throw
         Finally
             dbConn?.Close()
             cmdComm?.Dispose()
@@ -255,11 +257,11 @@ Public Class CLS_AUSENTISMO
             ' The adapter works on the already open connection and does not close it, so the
             ' Finally block closes it.
             daAdapt.Fill(dtResult)
-            ' If anything in the Try fails, this Return is skipped and the function yields
-            ' Nothing, so callers must check for Nothing before using the table.
+            ' If anything in the Try fails, the error is shown and rethrown to the caller.
             Return dtResult
         Catch ex As Exception
             MessageBox.Show("GetAusentismosByTipoAndFecha : " & ex.Message)
+            Throw
         Finally
             dbConn?.Close()
             cmdComm?.Dispose()
@@ -287,6 +289,7 @@ Public Class CLS_AUSENTISMO
             Return dtResult
         Catch ex As Exception
             MessageBox.Show("GetIncapacidadesByTrabajador : " & ex.Message)
+            Throw
         Finally
             dbConn?.Close()
             cmdComm?.Dispose()
@@ -317,6 +320,7 @@ Public Class CLS_AUSENTISMO
             Return dtResult
         Catch ex As Exception
             MessageBox.Show("GetIncapacidadesByTrabajadorEmpresa : " & ex.Message)
+            Throw
         Finally
             dbConn?.Close()
             cmdComm?.Dispose()
@@ -347,6 +351,7 @@ Public Class CLS_AUSENTISMO
             Return dtResult
         Catch ex As Exception
             MessageBox.Show("GetIncapacidadesByID : " & ex.Message)
+            Throw
         Finally
             dbConn?.Close()
             cmdComm?.Dispose()
