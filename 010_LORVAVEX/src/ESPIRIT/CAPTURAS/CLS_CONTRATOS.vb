@@ -196,7 +196,7 @@ Public Class CLS_CONTRATOS
 
 
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Conn.Dispose()
 
 
@@ -240,7 +240,7 @@ Public Class CLS_CONTRATOS
         Finally
 
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Conn.Dispose()
 
         End Try
@@ -276,7 +276,7 @@ Public Class CLS_CONTRATOS
         Finally
 
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Conn.Dispose()
 
         End Try
@@ -312,7 +312,7 @@ Public Class CLS_CONTRATOS
         Finally
 
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Conn.Dispose()
 
         End Try
@@ -350,7 +350,7 @@ Public Class CLS_CONTRATOS
         Finally
 
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Conn.Dispose()
 
         End Try
@@ -398,9 +398,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("GetCatalogoDeContratos : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -445,9 +445,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("GetCatalogoDeContratosByEmpresa : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -490,9 +490,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("GetCatalogoContratosByTrabajador : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -539,9 +539,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("GetContratosByTrabajadorByEmpresa : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -584,9 +584,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("GetCatalogoContratosByTrabajador : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -631,9 +631,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("GetVencimientosContratos : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -681,9 +681,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("GetVencimientosContratos2 : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -736,9 +736,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("GetVencimientosContratos3 : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -784,9 +784,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("GetHistoricoVencimientos : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -833,9 +833,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("GetHistoricoVencimientos : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -885,9 +885,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("GetHistoricoVencimientos3 : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -938,9 +938,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("GetHistoricoConsultaContratos : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -988,9 +988,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("ActualizaEstatusContratos : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -1037,9 +1037,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("ActualizaEstatusContratos : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -1089,9 +1089,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("ActualizaDuracionVencimientos : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -1138,9 +1138,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("ActualizaImprimeVencimientos : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
@@ -1183,6 +1183,9 @@ Public Class CLS_CONTRATOS
         Catch ex As Exception
             MessageBox.Show("TomaArchivoDocumento : " & ex.Message)
 
+        Finally
+            If Cmd IsNot Nothing Then Cmd.Dispose()
+            If Conn IsNot Nothing Then Conn.Dispose()
         End Try
 
         Return Resultado
@@ -1222,6 +1225,9 @@ Public Class CLS_CONTRATOS
         Catch ex As Exception
             MessageBox.Show("TomaArchivoDocumento : " & ex.Message)
 
+        Finally
+            If Cmd IsNot Nothing Then Cmd.Dispose()
+            If Conn IsNot Nothing Then Conn.Dispose()
         End Try
 
         Return Resultado
@@ -1271,6 +1277,9 @@ Public Class CLS_CONTRATOS
         Catch ex As Exception
             MessageBox.Show("TomaPropiedadDocumento : " & ex.Message)
 
+        Finally
+            If Cmd IsNot Nothing Then Cmd.Dispose()
+            If Conn IsNot Nothing Then Conn.Dispose()
         End Try
 
         Return Resultado
@@ -1317,9 +1326,9 @@ Public Class CLS_CONTRATOS
             MessageBox.Show("ActualizaDuracionVencimientos : " & ex.Message)
         Finally
             Conn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
+            If Da IsNot Nothing Then Da.Dispose()
             Conn.Dispose()
 
         End Try
