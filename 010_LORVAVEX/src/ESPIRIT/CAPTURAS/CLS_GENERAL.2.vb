@@ -87,8 +87,7 @@ Partial Public Class CLS_GENERAL
 
     ''' <summary>
     ''' This sends the fields of this instance, not arguments, which is why it is an instance
-    ''' method. It returns 0 after success and also after a failure that was shown, so the result
-    ''' cannot tell the two apart.
+    ''' method. It returns 0 after success. A failure is shown and then rethrown to the caller.
     ''' </summary>
     Public Function ActualizaEntidades() As Integer
 
@@ -125,6 +124,7 @@ Partial Public Class CLS_GENERAL
 
         Catch ex As Exception
             MessageBox.Show("CLS_GENERAL.ActualizaEntidades : " & ex.Message)
+            Throw
         Finally
             conn?.Close()
             cmd?.Dispose()
@@ -187,8 +187,8 @@ Partial Public Class CLS_GENERAL
 
 
     ''' <summary>
-    ''' With no As clause this returns Object, and it always returns Nothing. Errors are only shown,
-    ''' not reported to the caller.
+    ''' With no As clause this returns Object, and it always returns Nothing. Errors are shown and
+    ''' then rethrown to the caller.
     ''' </summary>
     Public Function InsertCatalogosEscolaridad(ByVal ClaveEscolaridad As String, ByVal NombreEscolaridad As String)
         Dim conn As SqlConnection
@@ -218,6 +218,7 @@ Partial Public Class CLS_GENERAL
 
         Catch ex As Exception
             MessageBox.Show("InsertCatalogosEscolaridad : " & ex.Message)
+            Throw
         Finally
             conn?.Close()
             cmd?.Dispose()
@@ -255,6 +256,7 @@ Partial Public Class CLS_GENERAL
 
         Catch ex As Exception
             MessageBox.Show("UpdateCatalogosEscolaridad : " & ex.Message)
+            Throw
         Finally
             conn?.Close()
             cmd?.Dispose()
@@ -335,6 +337,7 @@ Partial Public Class CLS_GENERAL
 
         Catch ex As Exception
             MessageBox.Show("InsertCatalogosEscolaridad : " & ex.Message)
+            Throw
         Finally
             conn?.Close()
             cmd?.Dispose()
@@ -371,6 +374,7 @@ Partial Public Class CLS_GENERAL
 
         Catch ex As Exception
             MessageBox.Show("UpdateCatalogosCarreras : " & ex.Message)
+            Throw
         Finally
             conn?.Close()
             cmd?.Dispose()
@@ -418,7 +422,7 @@ Partial Public Class CLS_GENERAL
 
     ''' <summary>
     ''' Both keys are trimmed, so neither may be Nothing. A Nothing key throws, the error is shown,
-    ''' and 0 is still returned.
+    ''' and the exception is rethrown.
     ''' </summary>
     Public Shared Function BorraTrabajadorDatosExtras(ByVal CveEmp As String, ByVal CveTrab As String) As Integer
 
@@ -450,6 +454,7 @@ Partial Public Class CLS_GENERAL
 
         Catch ex As Exception
             MessageBox.Show("BorraTrabajadorDatosExtras : " & ex.Message)
+            Throw
         Finally
             conn?.Close()
             cmd?.Dispose()
