@@ -50,9 +50,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("GetPropiedadesDocumentoByEmpresa : " & ex.Message)
         Finally
             Connection.Close()
-            Comando.Dispose()
+            If Comando IsNot Nothing Then Comando.Dispose()
             Tabla.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             Connection.Dispose()
         End Try
 
@@ -87,9 +87,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatalogoDocumentosVarios_ : " & ex.Message)
         Finally
             Connection.Close()
-            Command.Dispose()
+            If Command IsNot Nothing Then Command.Dispose()
             Tabla.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             Connection.Dispose()
         End Try
     End Function
@@ -124,9 +124,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("GetCatalogoDocumentosVariosByEmpresa : " & ex.Message)
         Finally
             Connection.Close()
-            Comando.Dispose()
+            If Comando IsNot Nothing Then Comando.Dispose()
             Tabla.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             Connection.Dispose()
         End Try
 
@@ -161,9 +161,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("GetTrabajadoresTodos : " + ex.Message)
         Finally
             Connection.Close()
-            Command.Dispose()
+            If Command IsNot Nothing Then Command.Dispose()
             Tabla.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             Connection.Dispose()
         End Try
 
@@ -206,8 +206,8 @@ Partial Public Class CLS_GENERAL
         Finally
             Connection.Close()
             Tabla.Dispose()
-            da.Dispose()
-            cmd.Dispose()
+            If da IsNot Nothing Then da.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             Connection.Dispose()
         End Try
 
@@ -269,8 +269,8 @@ Partial Public Class CLS_GENERAL
         Finally
             Connection.Close()
             Tabla.Dispose()
-            da.Dispose()
-            cmd.Dispose()
+            If da IsNot Nothing Then da.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             Connection.Dispose()
         End Try
 
@@ -291,10 +291,9 @@ Partial Public Class CLS_GENERAL
             If System.IO.File.Exists(FileName) Then
                 Dim chunk() As Byte
                 fs = New IO.FileStream(FileName, IO.FileMode.Open, IO.FileAccess.Read)
-                ' ReDim takes an upper bound, not a length, so chunk holds fs.Length + 1 bytes. A
-                ' 1,000-byte file gives a 1,001-element array whose last byte stays zero and is
-                ' sent with the logo.
-                ReDim chunk(fs.Length)
+                ' ReDim takes an upper bound, not a length, so the bound is fs.Length - 1 and
+                ' chunk holds exactly the bytes of the file.
+                ReDim chunk(fs.Length - 1)
                 fs.Read(chunk, 0, chunk.Length)
                 fs.Close()
 
@@ -365,7 +364,7 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("UpdateMensajeRecibo : " & ex.Message)
         Finally
             Connection.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             Connection.Dispose()
         End Try
 
@@ -399,9 +398,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("GetCatalogoMensajeRecibos : " & ex.Message)
         Finally
             Connection.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             Tabla.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             Connection.Dispose()
         End Try
 
@@ -438,9 +437,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("GetCatalogoCuotasIMSS : " & ex.Message)
         Finally
             Connection.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             Tabla.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             Connection.Dispose()
         End Try
 
@@ -485,7 +484,7 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("UpdateAcumuladoAnualTrabajador : " & ex.Message)
         Finally
             Connection.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             Connection.Dispose()
         End Try
 
@@ -521,7 +520,7 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("DeleteAcumuladoAnualTrabajador : " & ex.Message)
         Finally
             Connection.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             Connection.Dispose()
         End Try
 
@@ -562,7 +561,7 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("InsertAcumuladoAnualTrabajador : " & ex.Message)
         Finally
             Connection.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             Connection.Dispose()
         End Try
 
@@ -608,7 +607,7 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("UpdateAcumuladoBimestralTrabajador : " & ex.Message)
         Finally
             Connection.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             Connection.Dispose()
         End Try
 
@@ -649,7 +648,7 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("InsertAcumuladoBimestralTrabajador : " & ex.Message)
         Finally
             Connection.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             Connection.Dispose()
         End Try
 
@@ -683,7 +682,7 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("DeleteAcumuladoBimestralTrabajador : " & ex.Message)
         Finally
             Connection.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             Connection.Dispose()
         End Try
 
@@ -739,7 +738,7 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("UpdateAcumuladoMensualTrabajador : " & ex.Message)
         Finally
             Connection.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             Connection.Dispose()
         End Try
 
