@@ -48,7 +48,7 @@ Partial Public Class CLS_GENERAL
       MessageBox.Show("UpdateAcumuladoMensualTrabajador : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       cn.Dispose()
     End Try
   End Function
@@ -77,7 +77,7 @@ Partial Public Class CLS_GENERAL
       MessageBox.Show("DeleteAcumuladoMensualTrabajador : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       cn.Dispose()
     End Try
   End Function
@@ -109,9 +109,9 @@ Partial Public Class CLS_GENERAL
       MessageBox.Show("CLS_GENERAL.GetCatGrupos : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If da IsNot Nothing Then da.Dispose()
       cn.Dispose()
     End Try
   End Function
@@ -146,9 +146,9 @@ Partial Public Class CLS_GENERAL
       MessageBox.Show("CLS_GENERAL.ActualizaGrupos : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If da IsNot Nothing Then da.Dispose()
       cn.Dispose()
     End Try
   End Function
@@ -177,9 +177,9 @@ Partial Public Class CLS_GENERAL
       MessageBox.Show("CLS_GENERAL.GetCatCategoriaDepto : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If da IsNot Nothing Then da.Dispose()
       cn.Dispose()
     End Try
   End Function
@@ -206,9 +206,9 @@ Partial Public Class CLS_GENERAL
       MessageBox.Show("CLS_GENERAL.ActualizaCategoriaDepto : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If da IsNot Nothing Then da.Dispose()
       cn.Dispose()
     End Try
   End Function
@@ -240,9 +240,9 @@ Partial Public Class CLS_GENERAL
       MessageBox.Show("CLS_GENERAL.GetCatEmpresas : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If da IsNot Nothing Then da.Dispose()
       cn.Dispose()
     End Try
   End Function
@@ -275,9 +275,9 @@ Partial Public Class CLS_GENERAL
       MessageBox.Show("CLS_GENERAL.GetCatEmpresasByGrupo : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If da IsNot Nothing Then da.Dispose()
       cn.Dispose()
     End Try
   End Function
@@ -381,9 +381,9 @@ Partial Public Class CLS_GENERAL
       MessageBox.Show("CLS_GENERAL.ActualizaEmpresas : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If da IsNot Nothing Then da.Dispose()
       cn.Dispose()
     End Try
   End Function
@@ -411,9 +411,9 @@ Partial Public Class CLS_GENERAL
       MessageBox.Show("CLS_GENERAL.GetCatBancos : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If da IsNot Nothing Then da.Dispose()
       cn.Dispose()
     End Try
   End Function
@@ -442,9 +442,9 @@ Partial Public Class CLS_GENERAL
       MessageBox.Show("CLS_GENERAL.GetReferenciaBancosSAT : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If da IsNot Nothing Then da.Dispose()
       cn.Dispose()
     End Try
   End Function
@@ -488,9 +488,9 @@ Partial Public Class CLS_GENERAL
       MessageBox.Show("CLS_GENERAL.ActualizaBancos : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If da IsNot Nothing Then da.Dispose()
       cn.Dispose()
     End Try
   End Function
@@ -518,9 +518,9 @@ Partial Public Class CLS_GENERAL
       MessageBox.Show("CLS_GENERAL.GetCatRegPatronal : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If da IsNot Nothing Then da.Dispose()
       cn.Dispose()
     End Try
   End Function
@@ -568,9 +568,9 @@ Partial Public Class CLS_GENERAL
       MessageBox.Show("CLS_GENERAL.ActualizaRegPatronal : " & ex.Message)
     Finally
       cn.Close()
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       dt.Dispose()
-      da.Dispose()
+      If da IsNot Nothing Then da.Dispose()
       cn.Dispose()
     End Try
   End Function
