@@ -50,9 +50,9 @@ Partial Public Class CLS_GENERAL
         Finally
             ' Finally runs on the success path as well as the error path.
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -86,9 +86,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatRegPatronal : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -161,9 +161,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.ActualizaSucursales : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -204,9 +204,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.BorraSucursales : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -243,9 +243,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("GetEjercicioParamsProy : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -281,9 +281,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatParametrosSuc : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -323,9 +323,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetSucursalesPrm : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -363,9 +363,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatCentroCosto : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -404,9 +404,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.ActualizaCentroCosto : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -446,9 +446,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.BorraCentroCosto : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -487,9 +487,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatDepartamentos : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -523,9 +523,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.ActualizaDepartamentos : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -563,9 +563,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatDivisiones : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -601,9 +601,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.ActualizaDivisiones : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -641,9 +641,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.BorraDivisiones : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -682,9 +682,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatDepartamentos : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -719,9 +719,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatDeptosCCostos : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
@@ -755,9 +755,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetTrabSupervisores : " & ex.Message)
         Finally
             oSqlConn.Close()
-            oSqlce.Dispose()
+            If oSqlce IsNot Nothing Then oSqlce.Dispose()
             oDT.Dispose()
-            oSqlDa.Dispose()
+            If oSqlDa IsNot Nothing Then oSqlDa.Dispose()
             oSqlConn.Dispose()
         End Try
     End Function
