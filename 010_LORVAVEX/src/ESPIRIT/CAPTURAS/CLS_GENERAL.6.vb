@@ -46,18 +46,18 @@ Partial Public Class CLS_GENERAL
             ' Fill runs here although this procedure saves data. Any rows it returns land in tbTmp
             ' and are not read.
             adpTmp.Fill(tbTmp)
-            ' Errors are only shown in the message box and never rethrown. On that path the
-            ' Integer result keeps its default of 0, so the return value is 0 whether or not the
-            ' procedure ran.
+            ' Errors are shown in the message box and then rethrown, so a return value of 0
+            ' means the procedure ran.
             Return 0
         Catch ex As Exception
             ' The class and method prefix in the message tells the user which call failed.
             MessageBox.Show("CLS_GENERAL.ActualizaDepartamentos : " & ex.Message)
+            Throw
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
     End Function
@@ -88,18 +88,19 @@ Partial Public Class CLS_GENERAL
             adpTmp.Fill(tbTmp)
 
             If Not tbTmp Is Nothing AndAlso tbTmp.Rows.Count > 0 Then
-                ' The result is True only when the first row's EXISTE_REGISTRO is "SI". No rows,
-                ' another value or an error leaves the Boolean default of False.
+                ' The result is True only when the first row's EXISTE_REGISTRO is "SI". No rows or
+                ' another value leaves the Boolean default of False; an error is rethrown.
                 BorraDepartamentos = IIf(tbTmp.Rows(0)("EXISTE_REGISTRO") = "SI", True, False)
             End If
 
         Catch ex As Exception
             MessageBox.Show("CLS_GENERAL.BorraDepartamentos : " & ex.Message)
+            Throw
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
     End Function
@@ -128,18 +129,19 @@ Partial Public Class CLS_GENERAL
             adpTmp.Fill(tbTmp)
 
             If Not tbTmp Is Nothing AndAlso tbTmp.Rows.Count > 0 Then
-                ' The result is True only when the first row's EXISTE is "SI". No rows or an error
-                ' gives False, so a failed check returns the same value as "not found".
+                ' The result is True only when the first row's EXISTE is "SI". No rows gives
+                ' False; a failed check is shown and rethrown.
                 ValidaExisteTrabReplica = IIf(tbTmp.Rows(0)("EXISTE") = "SI", True, False)
             End If
 
         Catch ex As Exception
             MessageBox.Show("CLS_GENERAL.ValidaExisteTrabReplica : " & ex.Message)
+            Throw
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
     End Function
@@ -168,18 +170,19 @@ Partial Public Class CLS_GENERAL
             adpTmp.Fill(tbTmp)
 
             If Not tbTmp Is Nothing AndAlso tbTmp.Rows.Count > 0 Then
-                ' The result is True only when the first row's EXISTE is "SI". No rows or an error
-                ' leaves the default of False.
+                ' The result is True only when the first row's EXISTE is "SI". No rows leaves the
+                ' default of False; an error is shown and rethrown.
                 ValidaExisteCatPuestoReplica_ = IIf(tbTmp.Rows(0)("EXISTE") = "SI", True, False)
             End If
 
         Catch ex As Exception
             MessageBox.Show("CLS_GENERAL.ValidaExisteCatPuestoReplica_ : " & ex.Message)
+            Throw
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
 
@@ -220,9 +223,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.ActualizaCatPuestoReplica_ : " & ex.Message)
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
 
@@ -262,9 +265,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.ActualizaRelReplica_ : " & ex.Message)
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
     End Function
@@ -294,9 +297,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatPuestosUnico : " & ex.Message)
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
     End Function
@@ -326,9 +329,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetRelMarcaReplica : " & ex.Message)
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
     End Function
@@ -364,9 +367,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatPuestos : " & ex.Message)
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
     End Function
@@ -399,9 +402,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatPuestosBuscaReferencias : " & ex.Message)
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
     End Function
@@ -433,9 +436,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatTipoFactor : " & ex.Message)
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
     End Function
@@ -493,11 +496,12 @@ Partial Public Class CLS_GENERAL
             Return 0
         Catch ex As Exception
             MessageBox.Show("CLS_GENERAL.ActualizaPuestos : " & ex.Message)
+            Throw
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
     End Function
@@ -552,9 +556,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.ActualizaPuestosUnico : " & ex.Message)
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
     End Function
@@ -595,9 +599,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.ActualizaGrupoPuestos : " & ex.Message)
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
     End Function
@@ -637,9 +641,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.BuscaDeptoPuestosByEmpresa : " & ex.Message)
         Finally
             Cnn.Close()
-            cmdTmp.Dispose()
+            If cmdTmp IsNot Nothing Then cmdTmp.Dispose()
             tbTmp.Dispose()
-            adpTmp.Dispose()
+            If adpTmp IsNot Nothing Then adpTmp.Dispose()
             Cnn.Dispose()
         End Try
     End Function
