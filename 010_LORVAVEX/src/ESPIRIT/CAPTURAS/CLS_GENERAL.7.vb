@@ -56,9 +56,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.IntegraStaffingGral : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
 
@@ -95,9 +95,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.IntegraReplicaStaffingGral : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
 
@@ -144,9 +144,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.BorraPuestos : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
     End Function
@@ -190,9 +190,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.BorraPuestosUnico : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
     End Function
@@ -230,9 +230,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatPerfiles : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
 
@@ -270,9 +270,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.ActualizaPerfiles : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
 
@@ -312,9 +312,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.ActualizaBloqueoPantalla : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
 
@@ -351,9 +351,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.LlenaPerfiles : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
 
@@ -394,9 +394,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.ActualizaPerfilesGral : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
 
@@ -465,7 +465,7 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("InsertDataAccess2 : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             SQLcn.Dispose()
         End Try
     End Sub
@@ -508,7 +508,7 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_ESTUDER.InsertDataAccess : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             SQLcn.Dispose()
         End Try
     End Sub
@@ -547,9 +547,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatPerfilesUsuario : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
 
@@ -593,9 +593,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.ActualizaPerfilesUsuario : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
 
@@ -632,9 +632,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatalogoConceptosReferenciasSAT : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
     End Function
@@ -669,9 +669,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetCatalogoRenglonesDEM : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
     End Function
@@ -705,9 +705,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetSucursalesMasivos : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
 
@@ -756,9 +756,9 @@ Partial Public Class CLS_GENERAL
             MessageBox.Show("CLS_GENERAL.GetTrabajadoresMovsMasivos : " & ex.Message)
         Finally
             SQLcn.Close()
-            SQLcm.Dispose()
+            If SQLcm IsNot Nothing Then SQLcm.Dispose()
             DtTemp.Dispose()
-            SQLdt.Dispose()
+            If SQLdt IsNot Nothing Then SQLdt.Dispose()
             SQLcn.Dispose()
         End Try
 
