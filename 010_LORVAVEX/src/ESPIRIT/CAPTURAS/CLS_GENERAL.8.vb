@@ -83,8 +83,7 @@ Partial Public Class CLS_GENERAL
 #Region "Valid Trabajadores"
     ''' <summary>
     ''' Writes the time-clock settings of one worker from the instance fields. It returns 0 on
-    ''' success and, after the message box, also 0 on failure. The message box is the only sign that
-    ''' the write did not happen.
+    ''' success; a failure is shown in the message box and rethrown.
     ''' </summary>
     Public Function UpdateRelojKardexTrabajadorABC() As Integer
         Dim __Conn As SqlConnection
@@ -120,6 +119,7 @@ Partial Public Class CLS_GENERAL
             Return 0
         Catch ex As Exception
             MessageBox.Show("UpdateRelojKardexTrabajadorABC : " & ex.Message)
+            Throw
         Finally
             __Conn?.Close()
             __Command?.Dispose()
@@ -271,7 +271,7 @@ Partial Public Class CLS_GENERAL
     End Function
     ''' <summary>
     ''' Saves one absence type from the instance fields. The rows that Fill collects are dropped and
-    ''' the method only reports 0, which is also what it returns after a failure.
+    ''' the method reports 0; a failure is shown and rethrown.
     ''' </summary>
     Public Function ActualizaTiposAusen() As Integer
         Dim __Conn As SqlConnection
@@ -301,6 +301,7 @@ Partial Public Class CLS_GENERAL
             Return 0
         Catch ex As Exception
             MessageBox.Show("CLS_GENERAL.ActualizaTiposAusen : " & ex.Message)
+            Throw
         Finally
             __Conn?.Close()
             __Command?.Dispose()
@@ -342,7 +343,7 @@ Partial Public Class CLS_GENERAL
     End Function
     ''' <summary>
     ''' Saves one change reason using _CveEmpresa, _CveMotivo, _Descripcion and _Usuario, all of
-    ''' which must be set. It returns 0 whether or not the save succeeded.
+    ''' which must be set. It returns 0 on success; a failure is shown and rethrown.
     ''' </summary>
     Public Function ActualizaMotivosCambio() As Integer
         Dim __Conn As SqlConnection
@@ -367,6 +368,7 @@ Partial Public Class CLS_GENERAL
             Return 0
         Catch ex As Exception
             MessageBox.Show("CLS_GENERAL.ActualizaMotivosCambio : " & ex.Message)
+            Throw
         Finally
             __Conn?.Close()
             __Command?.Dispose()
@@ -408,7 +410,7 @@ Partial Public Class CLS_GENERAL
     End Function
     ''' <summary>
     ''' Saves one termination type. Besides the usual key, description and user, _CausaIMSS must
-    ''' also be set, because it is trimmed. It returns 0 on success and after a failure.
+    ''' also be set, because it is trimmed. It returns 0 on success; a failure is shown and rethrown.
     ''' </summary>
     Public Function ActualizaTiposBaja() As Integer
         Dim __Conn As SqlConnection
@@ -433,6 +435,7 @@ Partial Public Class CLS_GENERAL
             Return 0
         Catch ex As Exception
             MessageBox.Show("CLS_GENERAL.ActualizaTiposBaja : " & ex.Message)
+            Throw
         Finally
             __Conn?.Close()
             __Command?.Dispose()
@@ -476,8 +479,8 @@ Partial Public Class CLS_GENERAL
         End Try
     End Function
     ''' <summary>
-    ''' Saves one termination classification under its type and company. It returns 0 on success and
-    ''' after a failure.
+    ''' Saves one termination classification under its type and company. It returns 0 on success; a
+    ''' failure is shown and rethrown.
     ''' </summary>
     Public Function ActualizaClasificacionBaja() As Integer
         Dim __Conn As SqlConnection
@@ -503,6 +506,7 @@ Partial Public Class CLS_GENERAL
             Return 0
         Catch ex As Exception
             MessageBox.Show("CLS_GENERAL.ActualizaClasificacionBaja : " & ex.Message)
+            Throw
         Finally
             __Conn?.Close()
             __Command?.Dispose()
