@@ -49,12 +49,13 @@ Namespace ESPIRIT.CAPTURAS
 
             Catch ex As Exception
                 MessageBox.Show("CLS_GENERAL.ABCBorraNomina : " & ex.Message)
+                Throw
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
 
         End Function
@@ -96,11 +97,11 @@ Namespace ESPIRIT.CAPTURAS
             Catch ex As Exception
                 MessageBox.Show("CLS_GENERAL.ABCBuscaNomina : " & ex.Message)
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
 
         End Function
@@ -136,11 +137,11 @@ Namespace ESPIRIT.CAPTURAS
             Catch ex As Exception
                 MessageBox.Show("CLS_GENERAL.GetCatGradoAcademico : " & ex.Message)
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
 
         End Function
@@ -172,11 +173,11 @@ Namespace ESPIRIT.CAPTURAS
             Catch ex As Exception
                 MessageBox.Show("CLS_GENERAL.GetCatNivelAcademico : " & ex.Message)
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
 
         End Function
@@ -213,12 +214,13 @@ Namespace ESPIRIT.CAPTURAS
 
             Catch ex As Exception
                 MessageBox.Show("CLS_GENERAL.ActualizaNivelAcademico : " & ex.Message)
+                Throw
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
 
         End Function
@@ -253,12 +255,13 @@ Namespace ESPIRIT.CAPTURAS
 
             Catch ex As Exception
                 MessageBox.Show("CLS_GENERAL.ActualizaGradoAcademico : " & ex.Message)
+                Throw
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
 
         End Function
@@ -290,11 +293,11 @@ Namespace ESPIRIT.CAPTURAS
             Catch ex As Exception
                 MessageBox.Show("CLS_GENERAL.GetCatInstituciones : " & ex.Message)
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
 
         End Function
@@ -329,12 +332,13 @@ Namespace ESPIRIT.CAPTURAS
 
             Catch ex As Exception
                 MessageBox.Show("CLS_GENERAL.ActualizaInstituciones : " & ex.Message)
+                Throw
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
 
         End Function
@@ -367,11 +371,11 @@ Namespace ESPIRIT.CAPTURAS
             Catch ex As Exception
                 MessageBox.Show("GetCatFideicomisos : " & ex.Message)
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
         End Function
 
@@ -407,12 +411,13 @@ Namespace ESPIRIT.CAPTURAS
                 Return 0
             Catch ex As Exception
                 MessageBox.Show("ActualizaFideicomisos : " & ex.Message)
+                Throw
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
         End Function
 
@@ -455,11 +460,11 @@ Namespace ESPIRIT.CAPTURAS
             Catch ex As Exception
                 MessageBox.Show("CLS_GENERAL.BorraFactorIntegracion : " & ex.Message)
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
         End Function
         Public Function BorraFrecuenciaPago(ByVal CveEmp As String, ByVal CveNom As String) As Boolean
@@ -496,11 +501,11 @@ Namespace ESPIRIT.CAPTURAS
             Catch ex As Exception
                 MessageBox.Show("CLS_GENERAL.BorraFactorIntegracion : " & ex.Message)
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
         End Function
 
@@ -534,11 +539,11 @@ Namespace ESPIRIT.CAPTURAS
             Catch ex As Exception
                 MessageBox.Show("GetPeriodosByTipoNominaEmpresa : " & ex.Message)
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
         End Function
 
@@ -573,11 +578,11 @@ Namespace ESPIRIT.CAPTURAS
             Catch ex As Exception
                 MessageBox.Show("GetCapturasMaestros : " & ex.Message)
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
         End Function
 
@@ -610,11 +615,11 @@ Namespace ESPIRIT.CAPTURAS
             Catch ex As Exception
                 MessageBox.Show("BorrarCapturasMaestros : " & ex.Message)
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
         End Function
 
@@ -647,11 +652,11 @@ Namespace ESPIRIT.CAPTURAS
             Catch ex As Exception
                 MessageBox.Show("GetClasesCapturasMaestros : " & ex.Message)
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
         End Function
 
@@ -693,11 +698,11 @@ Namespace ESPIRIT.CAPTURAS
             Catch ex As Exception
                 MessageBox.Show("ActualizaCapturasMaestros : " & ex.Message)
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
         End Function
 
@@ -729,11 +734,11 @@ Namespace ESPIRIT.CAPTURAS
             Catch ex As Exception
                 MessageBox.Show("GetMovimientosMaestrosID : " & ex.Message)
             Finally
-                cn.Close()
-                cmd.Dispose()
+                If cn IsNot Nothing Then cn.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 dt.Dispose()
-                da.Dispose()
-                cn.Dispose()
+                If da IsNot Nothing Then da.Dispose()
+                If cn IsNot Nothing Then cn.Dispose()
             End Try
         End Function
 
