@@ -288,6 +288,7 @@ Public Class CLS_PRESTAMOS
 
       Catch ex As Exception
          MessageBox.Show("LoadPrestamo : " & ex.Message)
+         Throw
       Finally
          drLector?.Close()
          objConexion?.Close()
@@ -389,6 +390,7 @@ Public Class CLS_PRESTAMOS
 
       Catch ex As Exception
          MessageBox.Show("LoadAbono : " & ex.Message)
+         Throw
       Finally
          drLector?.Close()
          objConexion?.Close()
@@ -600,7 +602,7 @@ Public Class CLS_PRESTAMOS
    ''' they cannot be changed through this call.
    ''' </summary>
    Public Function UpdateTrabajadorPrestamo()
-      UpdateTrabajadorPrestamo(_id_prestamo, _clave_trabajador, _clave_concepto, _fecha, _estado, _importe, _tipo_interes, _interes, _descuento, _saldo, _numero_cheque, _descripcion)
+      Return UpdateTrabajadorPrestamo(_id_prestamo, _clave_trabajador, _clave_concepto, _fecha, _estado, _importe, _tipo_interes, _interes, _descuento, _saldo, _numero_cheque, _descripcion)
    End Function
 
    Private Function UpdateTrabajadorPrestamo(ByVal ID_Prestamo As Integer,
@@ -647,9 +649,11 @@ Public Class CLS_PRESTAMOS
 
          'Se ejecuta la consulta
          objComando.ExecuteNonQuery()
+         Return True
 
       Catch ex As Exception
          MessageBox.Show("UpdateTrabajadorPrestamo : " & ex.Message)
+         Return False
       Finally
          objConexion?.Close()
          objComando?.Dispose()
