@@ -119,6 +119,7 @@ Public Class CR_VISOR
             ' When checked, no file dialog is shown and the helper chooses where the file goes.
             If chkAbrirExportacion.Checked = True Then
                 CLS_CrystalReports.ExportReportToExcelAndOpenIt(Reporte)
+                MessageBox.Show("Exportacion Realizada Satisfactoriamente.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
                 ' With AddExtension and DefaultExt, a name typed without an extension gets one, so
                 ' "informe" is saved as "informe.xls".
@@ -130,12 +131,11 @@ Public Class CR_VISOR
                 If exportFile.ShowDialog = DialogResult.OK Then
                     rutaArchivo = exportFile.FileName
                     CLS_CrystalReports.ExportReportToExcel(Reporte, rutaArchivo)
+                    MessageBox.Show("Exportacion Realizada Satisfactoriamente.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
             End If
         Catch ex As Exception
             MessageBox.Show("Exportar Excel : " & ex.Message)
-        Finally
-            MessageBox.Show("Exportacion Realizada Satisfactoriamente.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
 
@@ -149,6 +149,7 @@ Public Class CR_VISOR
 
             If chkAbrirExportacion.Checked = True Then
                 Call CLS_CrystalReports.ExportReportToWordAndOpenIt(Reporte)
+                MessageBox.Show("Exportacion Realizada Satisfactoriamente.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
                 ' Same flow as the Excel export, with the Word extension.
                 exportFile.AddExtension = True
@@ -158,12 +159,11 @@ Public Class CR_VISOR
                 If exportFile.ShowDialog = DialogResult.OK Then
                     rutaArchivo = exportFile.FileName
                     CLS_CrystalReports.ExportReportToWord(Reporte, rutaArchivo)
+                    MessageBox.Show("Exportacion Realizada Satisfactoriamente.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
             End If
         Catch ex As Exception
             MessageBox.Show("Exportar Word : " & ex.Message)
-        Finally
-            MessageBox.Show("Exportacion Realizada Satisfactoriamente.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
 
@@ -177,6 +177,7 @@ Public Class CR_VISOR
 
             If chkAbrirExportacion.Checked = True Then
                 Call CLS_CrystalReports.ExportReportToPdfAndOpenIt(Reporte)
+                MessageBox.Show("Exportacion Realizada Satisfactoriamente.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
                 ' Same flow as the Excel export, with the PDF extension.
                 exportFile.AddExtension = True
@@ -186,12 +187,11 @@ Public Class CR_VISOR
                 If exportFile.ShowDialog = DialogResult.OK Then
                     rutaArchivo = exportFile.FileName
                     CLS_CrystalReports.ExportReportToPdf(Reporte, rutaArchivo)
+                    MessageBox.Show("Exportacion Realizada Satisfactoriamente.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
             End If
         Catch ex As Exception
             MessageBox.Show("Exportar Pdf : " & ex.Message)
-        Finally
-            MessageBox.Show("Exportacion Realizada Satisfactoriamente.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
 
