@@ -294,7 +294,7 @@ Public Class CTRL_AFILIATORIOS
                         ' Double.Parse throws on text such as "-" or "." that the key filter lets
                         ' through. The catch below then shows the message before the audit entry
                         ' is written and with the panel still open.
-                        mTRABAJADOR.UpdateMovimientoAfiliatorio(ID, dtpFecha.Value, dtpImss.Value, lblTipo.Text, Double.Parse(txtDiario.Text), Double.Parse(txtVariable.Text), Double.Parse(txtIntegrado.Text), Double.Parse(txtInfonavit.Text), "", "")
+                        mTRABAJADOR.UpdateMovimientoAfiliatorio(ID, dtpFecha.Value, dtpImss.Value, cmbTipo.Text, Double.Parse(txtDiario.Text), Double.Parse(txtVariable.Text), Double.Parse(txtIntegrado.Text), Double.Parse(txtInfonavit.Text), "", "")
                         'CREA BITACORA ---
                         _tipo = IIf(cmbTipo.Enabled, cmbTipo.Text.Trim, lblTipo.Text.Trim)
                         _descripcion = "ABC TRABAJADORES, Opcion: CORRECCION AFILIATORIOS, Trabajador : " & mTRABAJADOR.Clave.Trim
@@ -302,12 +302,14 @@ Public Class CTRL_AFILIATORIOS
                         _descripcion &= ", Fecha : " & dtpFecha.Value.ToShortDateString.Trim & ", Fecha IMSS : " & dtpImss.Value.ToShortDateString.Trim
                         _descripcion &= ", Sueldo Diario : " & txtDiario.Text.Trim & ", Sueldo Variable : " & txtVariable.Text.Trim
                         _descripcion &= ", Sueldo Integrado : " & txtIntegrado.Text.Trim & ", Sueldo Infonavit : " & txtInfonavit.Text.Trim
-                        _descripcion &= ", Tipo : " & _tipo & ", ID Editado : " & lblTipo.Tag
+                        _descripcion &= ", Tipo : " & _tipo & ", ID Editado : " & ID
                         _descripcion &= ", Reemplazo : SI"
                         CreaBitacora()
                         '------------------
                         MessageBox.Show("Movimiento reemplazado.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         LoadMovimientosTrabajador()
+                    Else
+                        Return
                     End If
                 Else
                     'Inserta el movimiento nuevo
@@ -345,7 +347,8 @@ Public Class CTRL_AFILIATORIOS
                 ' row 12 in place.
                 If (IDAnterior <> ID) And ID > 0 Then
                     If MessageBox.Show("Ya existe REGISTRO con fecha " & Format(dtpFecha.Value, "dd/MM/yyyy") & " . ¿Desea remplazar el registro?", "Seleccione una opción", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
-                        mTRABAJADOR.UpdateMovimientoAfiliatorio(ID, dtpFecha.Value, dtpImss.Value, lblTipo.Text, Double.Parse(txtDiario.Text), Double.Parse(txtVariable.Text), Double.Parse(txtIntegrado.Text), Double.Parse(txtInfonavit.Text), "", "")
+                        mTRABAJADOR.DeleteMovimientoAfiliatorio(ID, dtpFecha.Value)
+                        mTRABAJADOR.UpdateMovimientoAfiliatorio(IDAnterior, dtpFecha.Value, dtpImss.Value, lblTipo.Text, Double.Parse(txtDiario.Text), Double.Parse(txtVariable.Text), Double.Parse(txtIntegrado.Text), Double.Parse(txtInfonavit.Text), "", "")
                         'CREA BITACORA ---
                         _tipo = IIf(cmbTipo.Enabled, cmbTipo.Text.Trim, lblTipo.Text.Trim)
                         _descripcion = "ABC TRABAJADORES, Opcion: CORRECCION AFILIATORIOS, Trabajador : " & mTRABAJADOR.Clave.Trim
@@ -359,6 +362,8 @@ Public Class CTRL_AFILIATORIOS
                         '------------------
                         MessageBox.Show("Movimiento reemplazado.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         LoadMovimientosTrabajador()
+                    Else
+                        Return
                     End If
                 Else
                     'UPDATE
