@@ -39,6 +39,8 @@ Public Class CTRL_BAJAS
     Dim _ABCusuario As String
     Dim _ABCopcion As String
     Dim _ABCenLinea As Boolean
+    Dim _ClaveEnLinea As String = ""
+    Dim _EmpresaEnLinea As String = ""
 
 #Region "propiedades"
 
@@ -168,6 +170,8 @@ Public Class CTRL_BAJAS
 
         Try
 
+            If txtClave.Text.Trim <> _ClaveEnLinea Then LiberaTrabajadorenLinea()
+
             If txtClave.Text.Trim <> "" Then
 
                 If dtTRABAJADORES.Select("CLAVE_TRABAJADOR='" & txtClave.Text.Trim & "'").Length > 0 Then
@@ -187,6 +191,8 @@ Public Class CTRL_BAJAS
                         LimpiaCampos()
                         Exit Sub
                     End If
+                    _ClaveEnLinea = txtClave.Text.Trim
+                    _EmpresaEnLinea = FiltroEmpresa.Trim
                     mTRABAJADOR.Clave = txtClave.Text.Trim
                     mTRABAJADOR.LoadKardexBasico()
 
@@ -232,16 +238,16 @@ Public Class CTRL_BAJAS
 
 			If MessageBox.Show("A seleccionado la opcion de " & vbCrLf & " " & vbCrLf & cmbOperacionNomina.Text.Trim & vbCrLf & " " & vbCrLf & "Desea continuar con la baja ...", "Afectar Nomina en Baja", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.Yes Then
 
-				' And evaluates both sides. validaUltimoMovimiento_ runs its query and can show
-				' its own warning even when validaDatos_ has already failed.
-				If validaDatos_() And validaUltimoMovimiento_() Then
+				' AndAlso stops at the first failure, so validaUltimoMovimiento_ runs its query
+				' only when validaDatos_ has passed.
+				If validaDatos_() AndAlso validaUltimoMovimiento_() Then
 					dtAFECTADA = SqlHelper.ExecuteDatatable("SELECT * FROM dbENC89 WHERE cve139 = '" & txtClave.Text.Replace("'", "''") & "'", gCONFIG.CONN_STRING_BOOK)
 					dtPERIODOACTUAL = SqlHelper.ExecuteDatatable("SELECT txt61 AS PERIODO FROM dbENC46 WHERE NUM_DOC = 1", gCONFIG.CONN_STRING_BOOK)
 
 					rCurrTRABAJADOR = dtTRABAJADORES.Select("CLAVE_TRABAJADOR='" & txtClave.Text & "'")
 					' The termination runs only when the employee has a row in dbENC89 and is
-					' still in the loaded active list. CreaBitacora and the success message run in
-					' either case.
+					' still in the loaded active list. CreaBitacora and the success message run
+					' only then.
 					If (Not dtAFECTADA Is Nothing AndAlso dtAFECTADA.Rows.Count > 0) And rCurrTRABAJADOR.Length > 0 Then
 						' When the reason has no classifications, an empty classification is
 						' saved.
@@ -269,14 +275,15 @@ Public Class CTRL_BAJAS
 						' The date carries the time of day, because the picker is set from
 						' Date.Now.
 						CLS_GENERAL.AfectaNominaBaja(txtClave.Text.Trim, cmbOperacionNomina.SelectedIndex, dtpFechaBaja.Value)
+
+                        CreaBitacora()
+
+                        MessageBox.Show("Movimiento de BAJA actualizado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 					End If
-
-                    CreaBitacora()
-
-                    MessageBox.Show("Movimiento de BAJA actualizado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
                     ' Releases the in-use mark taken when the employee was loaded.
                     CLS_TRABAJADOR.ExitTrabajadorenLinea(FiltroEmpresa.Trim, txtClave.Text.Trim, gUSUARIO.Login.Trim, "BAJAS")
+                    _ClaveEnLinea = ""
 
                     FiltraPorEmpresa()
 					LimpiaCampos()
@@ -536,6 +543,13 @@ Public Class CTRL_BAJAS
         End If
         ' Releases the in-use mark only when a key was typed, then disposes the control.
         Dispose(True)
+    End Sub
+
+    Private Sub LiberaTrabajadorenLinea()
+        If _ClaveEnLinea <> "" Then
+            CLS_TRABAJADOR.ExitTrabajadorenLinea(_EmpresaEnLinea, _ClaveEnLinea, gUSUARIO.Login.Trim, "BAJAS")
+            _ClaveEnLinea = ""
+        End If
     End Sub
 
     Private _Cerrar As Boolean = False
