@@ -277,6 +277,7 @@ Partial Public Class CTRL_CALENDARIO
                 dia.Fecha = Nothing
                 dia.Insidencia = ""
                 dia.Enabled = False
+                dia.Bloqueado = False
             Next
             Dim numeroDias, dayWeek As Integer
             Dim objFecha As Date
@@ -574,10 +575,12 @@ Partial Public Class CTRL_CALENDARIO
                     RaiseEvent InsidenciaSelected(sender, New System.EventArgs())
                 Else
 
-                    Dim sMsgFaltas As String = dia.Insidencia
+                    Dim sMsgFaltas As String = CType(row("CLAVE_AUSENTISMO"), String)
                     Dim sTipo2 As String = CType(IIf(sMsgFaltas.Trim() = "I", "INCAPACIDADES", "VACACIONES"), String)
                     Dim Datos_Inserta As String = "No es posible insertar " + sTipo2 + " desde esta opción."
+                    Dim lTeniaClave As Boolean = dia.Insidencia.Trim() <> ""
                     dia.Insidencia = ""
+                    If lTeniaClave Then RaiseEvent InsidenciaRemoved(sender, New System.EventArgs())
                     MessageBox.Show(Datos_Inserta.Trim(), "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
                 End If
