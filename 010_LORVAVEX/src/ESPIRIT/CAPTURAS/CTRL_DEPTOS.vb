@@ -444,12 +444,10 @@ Public Class CTRL_DEPTOS
     Private Sub InsertHitoricoDeptos()
         Try
 
-            Dim _Conexion As Data.SqlClient.SqlConnection
-            _Conexion = New Data.SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Using _Conexion As New Data.SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
             _Conexion.Open()
 
-            Dim _Comando As Data.SqlClient.SqlCommand
-            _Comando = New Data.SqlClient.SqlCommand
+            Using _Comando As New Data.SqlClient.SqlCommand
             _Comando.Connection = _Conexion
             _Comando.CommandTimeout = 30000
             _Comando.CommandType = CommandType.StoredProcedure
@@ -469,9 +467,12 @@ Public Class CTRL_DEPTOS
             _Comando.Parameters.Add(New SqlClient.SqlParameter("@RCA", ""))
 
             _Comando.ExecuteNonQuery()
+            End Using
+            End Using
 
         Catch ex As Exception
             MessageBox.Show("InsertHitoricoPuestos : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
