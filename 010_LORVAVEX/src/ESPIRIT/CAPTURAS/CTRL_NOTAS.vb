@@ -97,6 +97,7 @@ Public Class CTRL_NOTAS
         dtpFecha.Enabled = True
         ' Restores the date picker that editing hides, since a new note takes its date from it.
         dtpFecha.Visible = True
+        lblFecha.Visible = False
 
         btnGrabar.Enabled = True
         ' Index 0 is "BAJO", the default level for a new note.
