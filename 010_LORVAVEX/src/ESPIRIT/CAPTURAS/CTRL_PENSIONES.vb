@@ -78,6 +78,8 @@ Public Class CTRL_PENSIONES
 
     Private Sub btnEditar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnEditar.Click
         Try
+            Dim dtActual As DataTable = CType(dgDatos.DataSource, DataTable)
+            If dtActual Is Nothing OrElse dtActual.Rows.Count = 0 Then Exit Sub
             Call TomaValores()
             _Operacion = "E"
 
@@ -124,6 +126,8 @@ Public Class CTRL_PENSIONES
 
     Private Sub btnBorrar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnBorrar.Click
         Try
+            Dim dtActual As DataTable = CType(dgDatos.DataSource, DataTable)
+            If dtActual Is Nothing OrElse dtActual.Rows.Count = 0 Then Exit Sub
             Call TomaValores()
             _Operacion = "B"
             ' Delete skips ValidaCampos and sends the values TomaValores just read, with operation
@@ -328,11 +332,12 @@ Public Class CTRL_PENSIONES
     End Sub
 
     Private Function ValidaCampos() As Boolean
+        Dim valor As Double
         If txtNumOficio.Text.Trim = String.Empty Then
             MessageBox.Show("Indique Numero de Credito", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             txtNumOficio.Focus()
             Return False
-        ElseIf txtValor.Text.Trim().Trim() = String.Empty Or txtValor.Text.Trim().Trim() = 0 Then
+        ElseIf Not Double.TryParse(txtValor.Text.Trim(), valor) OrElse valor = 0 Then
             MessageBox.Show("Indique Valor de la Pension", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             txtValor.Focus()
             Return False
