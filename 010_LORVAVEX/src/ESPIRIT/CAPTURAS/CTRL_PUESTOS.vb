@@ -512,9 +512,9 @@ Public Class CTRL_PUESTOS
 
     Private Sub InsertHitoricoPuestos()
         Try
-            Dim Conn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Using Conn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
             Conn.Open()
-            Dim SqlCmd As New SqlCommand
+            Using SqlCmd As New SqlCommand
             With SqlCmd
 
                 'SP 
@@ -534,8 +534,11 @@ Public Class CTRL_PUESTOS
                 .Parameters.Add("@RCA", "")
                 .ExecuteNonQuery()
             End With
+            End Using
+            End Using
         Catch ex As Exception
             MessageBox.Show("InsertHitoricoPuestos : " & ex.Message)
+            Throw
         End Try
     End Sub
 
