@@ -11,8 +11,8 @@ Partial Public Class CLS_CRYSTAL_CUN2
     Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, _
                               ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                               ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
-        ' Any exception ends the remaining steps for this worker and is only shown, not
-        ' rethrown. Totals already written by earlier steps stay as they are.
+        ' Any exception ends the remaining steps for this worker. It is shown and rethrown, so
+        ' the caller does not save the totals written by earlier steps.
         Try
 
             ' When CalcularNomina is false, this run writes nothing for the worker.
@@ -39,6 +39,7 @@ Partial Public Class CLS_CRYSTAL_CUN2
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CUN2.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -82,6 +83,7 @@ Partial Public Class CLS_CRYSTAL_CUN2
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CUN2.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -163,6 +165,7 @@ Partial Public Class CLS_CRYSTAL_CUN2
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
