@@ -667,8 +667,8 @@ Salir:
                     mCto32.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                     ' Months count as 30 days each, so 3 months give 90 days.
-                    mCto32.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    mCto32.Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                    mCto32.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    mCto32.Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                     'ojo si alguna vez se llega a usar antigüedad en meses, no valida el exento
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     mCto32.Cap1 = mFINIQUITO.IndeminizacionDias
@@ -684,8 +684,8 @@ Salir:
                     mCto32.Cap1 = mFINIQUITO.AntiguedadMonto / mCto32.Cap3
                     mCto32.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                    mCto32.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    mCto32.Total = mFINIQUITO.AntiguedadMeses * 30 * mCto32.Cap3 'el objetivo de esta parte es pr si en un futuro se pone en algun finiquito antiguedad en meses
+                    mCto32.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    mCto32.Total = mFINIQUITO.IndemnizacionMeses * 30 * mCto32.Cap3 'el objetivo de esta parte es pr si en un futuro se pone en algun finiquito antiguedad en meses
                     'sin validar exento
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     mCto32.Cap1 = mFINIQUITO.IndeminizacionDias
