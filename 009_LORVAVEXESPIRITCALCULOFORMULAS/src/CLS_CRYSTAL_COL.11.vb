@@ -280,7 +280,7 @@ Partial Public Class CLS_CRYSTAL_COL
                     intPrestaDiasMes = 1
                 End If
 
-                Dim intDiasAguinaldo As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim intDiasAguinaldo As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                 Dim drTI() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & intDiasAguinaldo & "'")
                 Dim dblAGUI As Double
@@ -309,7 +309,7 @@ Partial Public Class CLS_CRYSTAL_COL
                     intPrestaDiasMes = 1
                 End If
 
-                Dim intDiasAguinaldo As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim intDiasAguinaldo As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim dblPVAC As Double
                 Dim drTI() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & intDiasAguinaldo & "'")
                 If drTI.Length > 0 Then
@@ -330,7 +330,7 @@ Partial Public Class CLS_CRYSTAL_COL
         Try
             With mCONCEPTOS
 
-                Dim intDiasAguinaldo As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim intDiasAguinaldo As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim dblPROPV As Double
                 Dim drTI() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & intDiasAguinaldo & "'")
                 If drTI.Length > 0 Then
