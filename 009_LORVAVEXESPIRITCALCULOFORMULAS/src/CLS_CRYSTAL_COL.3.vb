@@ -225,10 +225,9 @@ Partial Public Class CLS_CRYSTAL_COL : Implements I_FORMULARIO
                     If (lDiasdelMes = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin = True) And (Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza) Then
                         lCont = 1
                     End If
-                    ' DateDiff by year counts calendar-year boundaries, not anniversaries. A hire
-                    ' in the last month of one year with a period ending early the next year gives
-                    ' 1 + 1 = 2.
-                    lAco = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years plus one: a hire in the last month of one year with a period
+                    ' ending early the next year gives 0 + 1 = 1.
+                    lAco = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     ' Single quotes in the worker type are doubled to keep the filter valid. The
                     ' seniority is compared as text, and if no row matches the factor stays 0 and
                     ' so does the total.
