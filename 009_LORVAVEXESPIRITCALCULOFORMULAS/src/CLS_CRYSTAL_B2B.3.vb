@@ -235,6 +235,8 @@ Partial Public Class CLS_CRYSTAL_B2B : Implements I_FORMULARIO
                                 ' the check to see their amounts.
                                 If TotalExento > UMA_3dobles Then
                                     mCONCEPTOS.Item("10C").Exento = UMA_3dobles - TotalExento
+                                    If mCONCEPTOS.Item("10C").Exento < 0 Then mCONCEPTOS.Item("10C").Exento = 0
+                                    mCONCEPTOS.Item("10C").Gravado = mCONCEPTOS.Item("10C").Total - mCONCEPTOS.Item("10C").Exento
                                 End If
 
                             End If
