@@ -165,6 +165,8 @@ Partial Public Class CLS_CRYSTAL_CIS_506 : Implements I_FORMULARIO
                                 Dim ExentoExistente As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                                 If ExentoExistente > ExentoPeriodo Then
                                     .Item("10C").Exento = ExentoPeriodo - ExentoExistente
+                                    If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                    .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                                 End If
                             End If
                             ' Both EX10 and EXEN accumulate with +=, so calling this twice for
