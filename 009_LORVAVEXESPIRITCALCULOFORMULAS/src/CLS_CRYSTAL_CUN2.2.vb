@@ -158,6 +158,8 @@ Partial Public Class CLS_CRYSTAL_CUN2
                             AcumEx = (.Item("10").Exento + .Item("17").Exento + .Item("18").Exento)
                             If AcumEx > llExentos Then
                                 .Item("10C").Exento = llExentos - AcumEx
+                                If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
                         End If
 
