@@ -170,6 +170,8 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
                                     ' this worker are already set. Those items must be calculated
                                     ' before 10C.
                                     .Item("10C").Exento = montoExento - sumExentos
+                                    If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                    .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                                 End If
                             End If
 
