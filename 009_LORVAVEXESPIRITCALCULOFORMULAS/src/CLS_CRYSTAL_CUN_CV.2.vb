@@ -204,6 +204,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
 							If sTotEx > sVar Then
 								.Item("10C").Exento = sVar - sTotEx
+								If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+								.Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
 							End If
 						End If
 						' EX10 and EXEN accumulate with +=, unlike EX17 and EX18, which are
