@@ -175,6 +175,8 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550 : Implements I_FORMULARIO
                             Dim exe = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If exe > exento Then
                                 .Item("10C").Exento = exento - exe
+                                If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
                         End If
                         ' EX10 and EXEN are running totals, added to only when the item is
