@@ -200,6 +200,8 @@ Partial Public Class CLS_CRYSTAL_INS
                             Dim mEX = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If mEX > mExento Then
                                 .Item("10C").Exento = mExento - mEX
+                                If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
 
                         End If
