@@ -995,7 +995,7 @@ Public Class CLS_CRYSTAL_B2B_513_fin
                         .Total = 0
                     End If
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
 
                     End If
