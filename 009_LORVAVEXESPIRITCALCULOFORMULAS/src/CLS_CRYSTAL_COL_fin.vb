@@ -1045,7 +1045,7 @@ Partial Public Class CLS_CRYSTAL_COL_fin
                     End If
 
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
