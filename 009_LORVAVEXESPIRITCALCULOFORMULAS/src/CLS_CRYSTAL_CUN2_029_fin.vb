@@ -1006,7 +1006,7 @@ Public Class CLS_CRYSTAL_CUN2_029_fin : Inherits CLS_CRYSTAL_CUN2_029
                     Else
                         .Total = 0
                     End If
-                ElseIf Not mSALDOS.Item("49Y") Is Nothing Then
+                ElseIf Not mSALDOS.Item("64") Is Nothing Then
                     .Total = mSALDOS.Item("64").Saldo
                 End If
             End With
