@@ -1030,7 +1030,7 @@ Public Class CLS_CRYSTAL_CUN2_fin
                         .Item("49Y").Total = 0
                     End If
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         .Item("49Y").Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
