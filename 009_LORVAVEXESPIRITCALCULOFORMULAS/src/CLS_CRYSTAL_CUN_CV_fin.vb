@@ -1247,9 +1247,9 @@ Salir:
                     mCto49Y.Total = 0
                 End If
             Else
-                ' When not captured, Total is taken from the balance keyed "64", but only when a
-                ' "49Y" balance entry exists; otherwise it keeps its value.
-                If Not mSALDOS.Item("49Y") Is Nothing Then
+                ' When not captured, Total is taken from the balance keyed "64" when it exists;
+                ' otherwise it keeps its value.
+                If Not mSALDOS.Item("64") Is Nothing Then
                     mCto49Y.Total = mSALDOS.Item("64").Saldo
                 End If
 
