@@ -5963,4 +5963,120 @@ Public Class Part009FormulasTests
                 Assert.Equal(15.0, C.Item("DVIG").Total)
             End Sub)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_INS's settlement (CLS_CRYSTAL_INS_fin, #74): an indemnity given in months pays 30 days a month, at the
+    ''' daily wage or, for F05, at the rate in Cap3; the aguinaldo runs from 1 January of the leave year; a bonus equal to
+    ''' the exempt left is wholly exempt; the savings box pays the balance of its deduction 64, and the fund refund is paid
+    ''' when the worker has no company balance 54A.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalInsSettlementPaysIndemnityMonthsTheLeaveYearsAguinaldoAndTheFunds()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_INS_fin
+        For Each clave As String In {"F01", "F05"}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+            C.Item("32").Cap3 = 400
+            F.p_32_Indemnizacion(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3})
+            Assert.Equal(90.0, C.Item("32").Cap1)
+            Assert.Equal(36000.0, C.Item("32").Total)
+        Next
+
+        Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9074", .SueldoDiario = 400, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y 54B 42", "30 49Y 54B", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2020#, .FechaBaja = Baja})
+        ' The whole leave year: 15 days at 400, 3000 of it exempt.
+        Assert.Equal(6000.0, A.Item("30").Total, 6)
+        Assert.Equal(3000.0, A.Item("30").Exento)
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO)
+        Assert.Equal(3000.0, B.Item("30").Exento)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 2000})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+        Assert.Equal(2000.0, A.Item("54B").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN_CV (#74): two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCunCvOvertimePaysAWeekInTwoRowsOnceAndSkipsTheTruncatedWeek()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+
+        Call New CLS_CRYSTAL_CUN_CV().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_B2B_513 and CRYSTAL_COL (#74): fixed overtime takes no negative exemption when concepts 10, 17 and 18
+    ''' already spent the five-day cap; COL's proportional vacations look up the completed years plus one (a December
+    ''' hire is in year 1 the next January: 6 days, not 8).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalB2b513FixedOvertimeNeverExemptsBelowZeroAndColCountsCompletedYears()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        C.Item("10").Exento = 600
+        C.Item("10C").Capturado = True
+        C.Item("10C").Cap1 = 7
+        Call New CLS_CRYSTAL_B2B_513().p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C, Nothing)
+        ' 7 units of 400 / 7 x 2, all taxable.
+        Assert.Equal(800.0, C.Item("10C").Total, 6)
+        Assert.Equal(0.0, C.Item("10C").Exento)
+        Assert.Equal(800.0, C.Item("10C").Gravado, 6)
+        Assert.Equal(0.0, C.Item("EX10").Total)
+
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "1", 6, 25)
+        tabla.Rows.Add("A", "2", 8, 25)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 20A 21", "20A 21", "")
+        V.Item("DNOM").Total = 15
+        Call New CLS_CRYSTAL_COL().p_20A_VacacionesProporcionNom(New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2020#},
+                                                                  New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/1/2021#, .FechaFinal = #1/15/2021#}, V)
+        ' 6 / 365 x 15 days x 365.
+        Assert.Equal(90.0, V.Item("20A").Total, 6)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN2_029 (#74): the union life insurance (58A) and other union charges (58B) of companies 009 and 012 are
+    ''' charged to union workers (category S) alone.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCun2029ChargesTheUnionLifeInsuranceToUnionWorkersAlone()
+        Dim F As New CLS_CRYSTAL_CUN2_029
+        For Each categoria As String In {"C", "S"}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "58A 58B")
+            Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "009", .CategoriaFactor = categoria}
+            F.d_58A_SEGURO_VIDA_CROC_(T, New CLS_PERIODO, C, Conceptos("58A 58B", "", ""))
+            F.d_58B_OTROS_DESCUENTOS_SINDICAL_(T, New CLS_PERIODO, C, Conceptos("58A 58B", "", ""))
+            Assert.Equal(If(categoria = "S", 34.5, 0.0), C.Item("58A").Total)
+            Assert.Equal(If(categoria = "S", 2.5, 0.0), C.Item("58B").Total)
+        Next
+    End Sub
 End Class
