@@ -420,9 +420,10 @@ Partial Public Class CLS_DRYCLEAN : Implements I_FORMULARIO
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' Any exception stops the rest of the chain after the message. Concepts computed
-            ' before the failure keep their values, and the steps after it do not run.
+            ' Any exception stops the rest of the chain after the message, and is passed on to the
+            ' caller, so the worker is not saved half computed.
             MessageBox.Show("CLS_DRYCLEAN.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
