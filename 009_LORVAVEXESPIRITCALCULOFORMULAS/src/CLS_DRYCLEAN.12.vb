@@ -54,10 +54,10 @@ Partial Public Class CLS_DRYCLEAN : Implements I_FORMULARIO
                 Call c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' Any failure stops the remaining steps for this worker. It is only shown in a
-            ' message box and never rethrown, so totals computed before the failure stay as
-            ' they were.
+            ' Any failure stops the remaining steps for this worker. It is shown in a message
+            ' box and passed on to the caller.
             MessageBox.Show("CLS_DRYCLEAN.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
     'Fondo Ahorro
