@@ -322,6 +322,7 @@ Partial Public Class CLS_DRYCLEAN
             End With
         Catch ex As Exception
             MessageBox.Show("d_51_ISPT_SegunTabla (" & mTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -510,6 +511,7 @@ Partial Public Class CLS_DRYCLEAN
             End If
         Catch ex As Exception
             MessageBox.Show("d_51_ISR_ (" & mTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -663,6 +665,7 @@ Partial Public Class CLS_DRYCLEAN
 
         Catch ex As Exception
             MessageBox.Show("d_51_ISPT_Proyecta (" & mTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
 
     End Function
