@@ -20,10 +20,9 @@ Partial Public Class CLS_IXRALIO
         Dim hDiasAguinaldo As Double
         Try
             hCONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years, and
-            ' the +1 makes the first year seniority 1. Hired in December with the period ending
-            ' the next January gives 1, so seniority 2.
-            hANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+            ' Completed years of service plus 1: hired in December with the period ending the
+            ' next January gives 0 + 1 = 1.
+            hANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' Seniority is compared as text and quotes in the worker type are doubled for the
             ' Select expression. When no row matches, the provision is 0.
             hROWS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & CStr(hANTIGUEDAD) & "'")
@@ -52,7 +51,7 @@ Partial Public Class CLS_IXRALIO
         Dim hDiasVacaciones As Double
         Try
             hCONCEPTOS = mCONCEPTOS
-            hANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+            hANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             hROWS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & CStr(hANTIGUEDAD) & "'")
             hDiasVacaciones = 0
             If hROWS.Length > 0 Then
@@ -76,7 +75,7 @@ Partial Public Class CLS_IXRALIO
         Dim hProvisionPrimaVacaciones As Double
         Try
             hCONCEPTOS = mCONCEPTOS
-            hANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+            hANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             hROWS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & CStr(hANTIGUEDAD) & "'")
             hProvisionPrimaVacaciones = 0
             If hROWS.Length > 0 Then
