@@ -657,9 +657,8 @@ Partial Public Class CLS_CYVEVIK
                 factor_1 = 1
             End If
 
-            ' DateDiff by year counts year-number changes, not whole years, so seniority rises
-            ' at each new calendar year. The + 1 makes the first year 1.
-            ANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service; the + 1 makes the first year 1.
+            ANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             SqlStr = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANTIGUEDAD & "'"
             DR = dbTIPOSINTEGRACION.Select(SqlStr)
