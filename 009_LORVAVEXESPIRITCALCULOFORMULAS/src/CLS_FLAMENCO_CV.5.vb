@@ -688,9 +688,9 @@ Partial Public Class CLS_FLAMENCO_CV
                 'CONCEPTO 21 A
                 If .Item("21").Reglamento = 86 Then
                     ' When 51B has a Cap1, concept 21 is not computed and vTot21 stays 0. Only
-                    ' 5B.Total is set, from its own Cap1.
+                    ' 51B.Total is set, from its own Cap1.
                     If .Item("51B").Cap1 <> 0 Then
-                        .Item("5B").Total = .Item("5B").Cap1
+                        .Item("51B").Total = .Item("51B").Cap1
                     Else
                         vGravado21 = .Item("21").Total - .Item("EX21").Total
                         vIncrementoMensual21 = vGravado21 / 365 * vDiasMes
@@ -712,7 +712,7 @@ Partial Public Class CLS_FLAMENCO_CV
                 'CONCEPTO 03
                 If .Item("03").Reglamento = 86 Then
                     If .Item("51B").Cap1 <> 0 Then
-                        .Item("5B").Total = .Item("5B").Cap1
+                        .Item("51B").Total = .Item("51B").Cap1
                     Else
                         vGravado03 = .Item("03").Total
                         vIncrementoMensual03 = vGravado03 / 365 * vDiasMes
