@@ -476,10 +476,12 @@ Partial Public Class CLS_DRATAVO
                                     ' Month end tops the month up to 69 from what was already
                                     ' accumulated; every other period charges half. Example:
                                     ' 34.5 already charged gives 34.5 more, nothing charged
-                                    ' gives 69. Month end with 69 or more accumulated falls to
-                                    ' the else branch and charges 34.5.
+                                    ' gives 69. Month end with 69 or more accumulated charges
+                                    ' nothing.
                                     If mPERIODO.IsMesFin And mANUALES.Item("58A").AcumuladoMensual < 69 Then
                                         mCONCEPTOS.Item("58A").Total = 69.0 - mANUALES.Item("58A").AcumuladoMensual
+                                    ElseIf mPERIODO.IsMesFin Then
+                                        mCONCEPTOS.Item("58A").Total = 0
                                     Else
                                         mCONCEPTOS.Item("58A").Total = 34.5
                                     End If
@@ -523,6 +525,8 @@ Partial Public Class CLS_DRATAVO
                                     ' accumulated gives 5.
                                     If mPERIODO.IsMesFin And mANUALES.Item("58B").AcumuladoMensual < 5 Then
                                         mCONCEPTOS.Item("58B").Total = 5.0 - mANUALES.Item("58B").AcumuladoMensual
+                                    ElseIf mPERIODO.IsMesFin Then
+                                        mCONCEPTOS.Item("58B").Total = 0
                                     Else
                                         mCONCEPTOS.Item("58B").Total = 2.5
                                     End If
