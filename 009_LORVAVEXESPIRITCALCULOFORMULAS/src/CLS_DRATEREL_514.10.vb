@@ -100,6 +100,8 @@ Partial Public Class CLS_DRATEREL_514
                                     Else
                                         If mPERIODO.IsMesFin = True And mANUALES.Item("58A").AcumuladoMensual < 69 Then
                                             mCONCEPTOS.Item("58A").Total = 69 - mANUALES.Item("58A").AcumuladoMensual
+                                        ElseIf mPERIODO.IsMesFin Then
+                                            mCONCEPTOS.Item("58A").Total = 0
                                         Else
                                             mCONCEPTOS.Item("58A").Total = 34.5
                                         End If
@@ -140,6 +142,8 @@ Partial Public Class CLS_DRATEREL_514
                                     Else
                                         If mPERIODO.IsMesFin = True And mANUALES.Item("58B").AcumuladoMensual < 5 Then
                                             mCONCEPTOS.Item("58B").Total = 5 - mANUALES.Item("58B").AcumuladoMensual
+                                        ElseIf mPERIODO.IsMesFin Then
+                                            mCONCEPTOS.Item("58B").Total = 0
                                         Else
                                             mCONCEPTOS.Item("58B").Total = 2.5
                                         End If
