@@ -117,9 +117,9 @@ Partial Public Class CLS_IXRALIO
             mCadena = mDia & "/" & mMes & "/" & DateTime.Now.Year.ToString()
         End If
 
-        ' The string is in day/month/year order, and Convert.ToDateTime parses it with the current
-        ' culture. It only gives the intended date where that culture reads the day first.
-        mFecha = Convert.ToDateTime(mCadena)
+        ' The string is in day/month/year order, and it is read in that order whatever the
+        ' current culture.
+        mFecha = DateTime.ParseExact(mCadena, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         Dim dias As Integer
         ' DateDiff counts day boundaries. If the anniversary is today, dias is 0 and the previous
         ' year's date is returned. Example: for a hire on 15 March, a run on 10 June returns 15
@@ -142,7 +142,7 @@ Partial Public Class CLS_IXRALIO
             Else
                 mCadena = mDia & "/" & mMes & "/" & DateTime.Now.Year - 1
             End If
-            mFechaCorte = Convert.ToDateTime(mCadena)
+            mFechaCorte = DateTime.ParseExact(mCadena, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         End If
 
