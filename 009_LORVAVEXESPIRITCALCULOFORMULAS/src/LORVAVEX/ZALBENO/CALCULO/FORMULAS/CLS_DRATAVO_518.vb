@@ -463,6 +463,8 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
                                 ElseIf mPERIODO.IsMesFin And mANUALES.Item("58A").AcumuladoMensual < 69 Then
 
                                     mCONCEPTOS.Item("58A").Total = 69 - mANUALES.Item("58A").AcumuladoMensual
+                                ElseIf mPERIODO.IsMesFin Then
+                                    mCONCEPTOS.Item("58A").Total = 0
                                 Else
                                     ' Every other period charges half of 69, that is 34.5.
                                     mCONCEPTOS.Item("58A").Total = 69 * (50 / 100)
@@ -499,6 +501,8 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
                                     mCONCEPTOS.Item("58B").Total = mCONCEPTOS.Item("58B").Cap1
                                 ElseIf mPERIODO.IsMesFin And mANUALES.Item("58B").AcumuladoMensual < 5 Then
                                     mCONCEPTOS.Item("58B").Total = 5 - mANUALES.Item("58B").AcumuladoMensual
+                                ElseIf mPERIODO.IsMesFin Then
+                                    mCONCEPTOS.Item("58B").Total = 0
                                 Else
                                     ' Every other period charges half of 5, that is 2.5.
                                     mCONCEPTOS.Item("58B").Total = 5 * (50 / 100)
