@@ -6079,4 +6079,139 @@ Public Class Part009FormulasTests
             Assert.Equal(If(categoria = "S", 2.5, 0.0), C.Item("58B").Total)
         Next
     End Sub
+
+    ''' <summary>
+    ''' CYVEVIK and IXRALIO (#74): a worker hired in December, in a period ending the next January, is in his first year
+    ''' of service, so the aguinaldo, vacation and premium provisions take the first row of his factor.
+    ''' </summary>
+    <Fact>
+    Public Sub CyvevikAndIxralioProvisionsTakeTheYearOfService()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Antes As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "Q"}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            For Each F As Object In New Object() {New CLS_CYVEVIK, New CLS_IXRALIO}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI PVAC PROPV", "", "")
+                C.Item("DNOM").Total = 15
+                F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+                F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+                F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+                ' 15, 12 and 12 x 25% days a year over 15 days at 365.
+                Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+                Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+                Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+            Next
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Antes)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' DRATAVO and ELLAVO (#74): fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed, never a
+    ''' negative exempt; the savings fund leaves out only a department or position that is a whole entry of its list
+    ''' ("100, 200" holds 200 but not 10), and a worker left out pays no fund.
+    ''' </summary>
+    <Fact>
+    Public Sub DratavoTaxesOvertimePastTheExemptCapAndEllavoLeavesOutWholeListedKeysOnly()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim H As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        H.Item("10").Exento = 300
+        H.Item("17").Exento = 200
+        H.Item("18").Exento = 100
+        H.Item("10C").Capturado = True
+        H.Item("10C").Cap1 = 7
+        Call New CLS_DRATAVO().p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.SueldoDiario = 350}, New CLS_PERIODO, H, New CLS_TIEMPoEXTRA_COLLECTION)
+        ' 7 hours at 350 / 7 x 2 = 700; 600 already exempt against a cap of 5 x 100.
+        Assert.Equal(700.0, H.Item("10C").Total)
+        Assert.Equal(0.0, H.Item("10C").Exento)
+        Assert.Equal(700.0, H.Item("10C").Gravado)
+        Assert.Equal(0.0, H.Item("EX10").Total)
+
+        ConTablas(
+            Sub()
+                Dim depto As String = gPARAMS02.NoPagaFondoDepto
+                gPARAMS02.NoPagaFondoDepto = "100, 200"
+                gPARAMS02.FondoAhorroSp = 0.13
+                Try
+                    For Each clave As String In {"10", "200"}
+                        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 100, .ClaveSucursal = "1", .TipoTrabajador = "S",
+                                                           .ClaveDepartamento = clave, .ClavePuesto = "7"}
+                        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 EXEN DVIG DVAC SEPD DIASC DPEND DDESC DAUS DNOM 14", "42 14", "")
+                        C.Item("DNOM").Total = 15
+                        C.Item("42").Total = 500
+                        Call New CLS_ELLAVO().p_42_FondoAhorro(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing, "N")
+                        ' 15 days at 100 by 13%; department 200 is left out.
+                        Assert.Equal(If(clave = "10", 195.0, 0.0), C.Item("42").Total, 6)
+                        Assert.Equal(If(clave = "10", 195.0, 0.0), C.Item("42").Exento, 6)
+                    Next
+                Finally
+                    gPARAMS02.NoPagaFondoDepto = depto
+                End Try
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Deductions (#74): at month end DRATEREL, DRATAVO and DRATAVO_518 charge the union's 58A and 58B only up to their
+    ''' monthly 69 and 5, nothing once the month holds them; DRYCLEAN's cafeteria charge is 5% (category C) or 1% of
+    ''' the minimum wage; and DRATAVO_518's fixed monthly Infonavit credit takes the 31st day of a confidence worker's
+    ''' month.
+    ''' </summary>
+    <Fact>
+    Public Sub DeductionsStopAtTheMonthlyDuesChargeTheCafeteriaOnTheMinimumWageAndTheThirtyFirstDay()
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "009", .CategoriaFactor = "S", .SueldoDiario = 300}
+        Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "Q", .MesFin = True}
+        For Each F As Object In New Object() {New CLS_DRATEREL, New CLS_DRATAVO, New CLS_DRATAVO_518}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "58A 58B")
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "")
+            A.Item("58A").AcumuladoMensual = 69
+            A.Item("58B").AcumuladoMensual = 5
+            F.d_58A_SEGURO_VIDA_CROC_(T, P, C, A)
+            F.d_58B_OTROS_DESCUENTOS_SINDICAL_(T, P, C, A)
+            Assert.Equal(0.0, C.Item("58A").Total)
+            Assert.Equal(0.0, C.Item("58B").Total)
+        Next
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Antes As Object = Tablas.GetField("gdtDATOsEXTRAS").GetValue(Nothing)
+        Dim Extras As New DataTable
+        Extras.Columns.Add("CLAVE_TRABAJADOR")
+        Extras.Columns.Add("uso_comedor")
+        Dim comedor As Boolean = gPARAMS02.DescuentoComedor
+        gPARAMS02.DescuentoComedor = True
+        gPARAMS02.SalarioMinimoDf = 100
+        Try
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, Extras)
+            For Each categoria As String In {"C", "S"}
+                T.CategoriaFactor = categoria
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("59 46A 46B 46C 46D", "", "59")
+                Call New CLS_DRYCLEAN().d_59_COMEDOREMPLEADOS_(T, P, C)
+                Assert.Equal(If(categoria = "C", 5.0, 1.0), C.Item("59").Total, 6)
+            Next
+        Finally
+            gPARAMS02.DescuentoComedor = comedor
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, Antes)
+        End Try
+
+        Dim confianza As Boolean = gPARAMS02.PagoConfianza
+        gPARAMS02.PagoConfianza = True
+        Try
+            Dim K As New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "C", .TipoCredito = 2, .ValorCredito = 3000}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DNOM DVAC DIASC DPEND SEPD", "", "56")
+            C.Item("DNOM").Total = 15
+            Call New CLS_DRATAVO_518().d_56_CreditoInfonavit(K, P, C, Nothing, Nothing, Nothing)
+            ' 3000 a month of 30 days, for 15 days and the 31st.
+            Assert.Equal(1600.0, C.Item("56").Total, 6)
+        Finally
+            gPARAMS02.PagoConfianza = confianza
+        End Try
+    End Sub
 End Class
