@@ -284,10 +284,10 @@ Partial Public Class CLS_NOMINA_BASE
 
             Dim mItem As CLS_CONCEPTO
             For Each mItem In mCONCEPTOS
-                ' Appending a comma means a code matches only where it is followed by a comma in
-                ' Conceptos2pSn.
+                ' Each code is matched whole, as ",key," in Conceptos2pSn with a leading comma and
+                ' spaces stripped.
                 Dim Clave As String = mItem.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, Clave) And mItem.TipoConcepto.Trim = "P" And mItem.Total <> 0 And mItem.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & Clave) And mItem.TipoConcepto.Trim = "P" And mItem.Total <> 0 And mItem.Totaliza Then
                     mCONCEPTOS.Item("2%SN").Total += (mItem.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS.Item("B2%N").Total += mItem.Total
                 End If
