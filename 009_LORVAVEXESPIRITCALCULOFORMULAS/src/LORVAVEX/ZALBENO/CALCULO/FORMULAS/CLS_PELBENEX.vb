@@ -203,22 +203,21 @@ Partial Public Class CLS_PELBENEX
                             ' A negative total, for example from a negative DPEND adjustment, is
                             ' floored at zero so the compensation never goes below zero.
                             DiasPagados = CDbl(IIf(DiasPagados < 0, 0, DiasPagados))
-                            ' The trailing comma means a match must be followed by a comma in the
-                            ' list. This keeps a code from matching a list entry that only starts
-                            ' with it.
-                            Dim Factor1 As String = mTRABAJADOR.ClavePuesto.Trim & ","
+                            ' The code is looked up between commas, so it matches a whole list
+                            ' entry only, and a blank code matches none.
+                            Dim Factor1 As String = "," & mTRABAJADOR.ClavePuesto.Trim & ","
 
                             ' Each later list that matches overwrites Comp, so a code found in
                             ' several lists takes the amount of the last one. For example, 01306
                             ' appears in a 750 list and nowhere later, so it gets 750 prorated,
                             ' while 01308 gets 250 from both lists that hold it.
-                            If InStr("00205,20207,00602,04509,00207,01308,01403,", Factor1.Trim) Then Comp = 250 / mPERIODO.Dias : Comp = Comp * DiasPagados
-                            If InStr("01308,02814,06907,07609,07708,00205,00404,03103,04512,06004,06303,14203,14208,14803,01866,018611,2012,", Factor1.Trim) Then Comp = 250 / mPERIODO.Dias : Comp = Comp * DiasPagados
+                            If InStr(",00205,20207,00602,04509,00207,01308,01403,", Factor1.Trim) Then Comp = 250 / mPERIODO.Dias : Comp = Comp * DiasPagados
+                            If InStr(",01308,02814,06907,07609,07708,00205,00404,03103,04512,06004,06303,14203,14208,14803,01866,018611,2012,", Factor1.Trim) Then Comp = 250 / mPERIODO.Dias : Comp = Comp * DiasPagados
                             ' A 500 monthly amount prorated by paid days. With Dias = 15 and 10
                             ' days paid, 500 / 15 * 10 = 333.33.
-                            If InStr("00204,20206,00604,02211,10101,01307,01402,", Factor1.Trim) Then Comp = 500 / mPERIODO.Dias : Comp = Comp * DiasPagados
-                            If InStr("01307,02813,02212,06906,07608,07707,00204,00403,03102,04511,06003,06302,14202,14207,14802,01867,018610,10105,", Factor1.Trim) Then Comp = 500 / mPERIODO.Dias : Comp = Comp * DiasPagados
-                            If InStr("20203,00206,00203,14314,01306,02812,06905,07607,07706,00203,00402,00406,00411,03101,04510,06002,06301,14201,14801,14204,01868,01869,06641,2010,01501,01502,01503,04701,19803,06701,06702,018614,018615,018616,018617,01501,01502,01503,01505,01506,01306,01401,", Factor1.Trim) Then Comp = 750 / mPERIODO.Dias : Comp = Comp * DiasPagados
+                            If InStr(",00204,20206,00604,02211,10101,01307,01402,", Factor1.Trim) Then Comp = 500 / mPERIODO.Dias : Comp = Comp * DiasPagados
+                            If InStr(",01307,02813,02212,06906,07608,07707,00204,00403,03102,04511,06003,06302,14202,14207,14802,01867,018610,10105,", Factor1.Trim) Then Comp = 500 / mPERIODO.Dias : Comp = Comp * DiasPagados
+                            If InStr(",20203,00206,00203,14314,01306,02812,06905,07607,07706,00203,00402,00406,00411,03101,04510,06002,06301,14201,14801,14204,01868,01869,06641,2010,01501,01502,01503,04701,19803,06701,06702,018614,018615,018616,018617,01501,01502,01503,01505,01506,01306,01401,", Factor1.Trim) Then Comp = 750 / mPERIODO.Dias : Comp = Comp * DiasPagados
                             ' Any DIASF or DIASS day cancels the whole non-captured compensation,
                             ' not just a prorated part. The captured path above is not affected.
                             If mCONCEPTOS.Item("DIASF").Total + mCONCEPTOS.Item("DIASS").Total <> 0 Then Comp = 0
