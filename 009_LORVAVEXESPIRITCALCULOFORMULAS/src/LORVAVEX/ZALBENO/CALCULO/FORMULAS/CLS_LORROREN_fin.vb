@@ -188,21 +188,21 @@ Public Class CLS_LORROREN_fin
                     ElseIf CDbl(.Item("19").Cap1) <> 0 Then
 
 
-                        ' InStr matches substrings, so a code is excluded if it appears anywhere
-                        ' in the parameter text, including inside a longer code. On exclusion only
+                        ' A code is excluded only where it stands whole between commas in the
+                        ' parameter text, so a blank code is never excluded. On exclusion only
                         ' Capturado is cleared; Total, EX19, Exento and Gravado keep their prior
                         ' values.
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, TRABAJADOR.TipoTrabajador.Trim) Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & TRABAJADOR.TipoTrabajador.Trim & ",") Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
 
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, TRABAJADOR.ClaveDepartamento.Trim) Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & TRABAJADOR.ClaveDepartamento.Trim & ",") Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
 
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, TRABAJADOR.ClavePuesto.Trim) Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & TRABAJADOR.ClavePuesto.Trim & ",") Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
