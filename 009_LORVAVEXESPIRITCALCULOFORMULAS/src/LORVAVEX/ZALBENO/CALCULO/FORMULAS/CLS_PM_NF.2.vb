@@ -4,6 +4,7 @@ Imports LORVAVEX.ZALBENO.MOD_FUNCIONES
 Imports LORVAVEX.ZALBENO.CALCULO.FORMULAS
 
 Imports System.Data.SqlClient
+Imports System.Globalization
 Imports System.Windows.Forms
 
 Imports MINETRA.INVERT.CALCULO
@@ -119,8 +120,9 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
             Catch ex As Exception
 
                 ' An error ends the loop here too, leaving later deductions without their captured
-                ' amount or balance.
+                ' amount or balance, so it is passed on to the caller.
                 MessageBox.Show("fnAplicaSaldoSyDeducciones : " & ex.Message)
+                Throw
 
             End Try
 
@@ -139,8 +141,8 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
             Dim Mes As Integer = FechaIngreso.Month
             Dim Dia As Integer = FechaIngreso.Day
 
-            ' The date is built as day/month/year text and read back with Convert.ToDateTime, so
-            ' the current culture must read day before month. A 29 February hire date becomes 28
+            ' The date is built as day/month/year text and read back with that exact pattern in the
+            ' invariant culture, whatever the current culture. A 29 February hire date becomes 28
             ' February in a non-leap year, because that text would not parse.
             If Mes = 2 And Dia = 29 And Not Date.IsLeapYear(Date.Now.Year) Then
                 FechaStr = (Dia - 1) & "/" & Mes & "/" & Date.Now.Year.ToString
@@ -148,7 +150,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                 FechaStr = Dia & "/" & Mes & "/" & Date.Now.Year.ToString
             End If
 
-            Dim Fecha As Date = Convert.ToDateTime(FechaStr)
+            Dim Fecha As Date = Date.ParseExact(FechaStr, "d/M/yyyy", CultureInfo.InvariantCulture)
 
             Dim Dias As Integer = DateDiff(DateInterval.Day, Fecha, Date.Now)
             ' Dias counts from this year's anniversary to now. An anniversary falling today gives
@@ -164,7 +166,7 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                 Else
                     FechaStr = Dia & "/" & Mes & "/" & (Date.Now.Year - 1)
                 End If
-                Aniversario = Convert.ToDateTime(FechaStr)
+                Aniversario = Date.ParseExact(FechaStr, "d/M/yyyy", CultureInfo.InvariantCulture)
             End If
 
             Return Aniversario
