@@ -355,7 +355,7 @@ Public Class CLS_PM_NF_fin
 
     ''' <summary>
     ''' Proportional year-end bonus (30). A captured Cap1, else Cap2, is an amount. Otherwise the
-    ''' days run from January 1 of the current year, or from the hire date if later, up to the leave
+    ''' days run from January 1 of the leave year, or from the hire date if later, up to the leave
     ''' date, minus absence and incapacity days.
     ''' </summary>
     Public Function p_30_AguinaldoProporcion(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As CLS_FINIQUITO)
@@ -823,9 +823,9 @@ Public Class CLS_PM_NF_fin
                     mImporte = Int(mImporte)
                 End If
                 ' If Total plus what was already accumulated this month fits under the cap, all of
-                ' Total is exempt, otherwise the cap is. Example: 1200 + 200 ≤ 1500, so 1200 is
+                ' Total is exempt, otherwise what is left of the cap is. Example: 1200 + 200 ≤ 1500, so 1200 is
                 ' exempt and 0 goes to PGR1.
-                Dim mIExtra = IIf((mConceptosC.Item("45").Total + mANUALESc.Item("45").AcumuladoMensual) <= mTope, mConceptosC.Item("45").Total, mTope)
+                Dim mIExtra = IIf((mConceptosC.Item("45").Total + mANUALESc.Item("45").AcumuladoMensual) <= mTope, mConceptosC.Item("45").Total, Math.Max(0, mTope - mANUALESc.Item("45").AcumuladoMensual))
                 mConceptosC.Item("EX49").Total = mIExtra
                 mConceptosC.Item("EXEN").Total = mConceptosC.Item("EXEN").Total + mConceptosC.Item("EX49").Total
                 mConceptosC.Item("PGR1").Total = mConceptosC.Item("PGR1").Total + (mConceptosC.Item("45").Total - mConceptosC.Item("EX49").Total)
