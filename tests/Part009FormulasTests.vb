@@ -6214,4 +6214,140 @@ Public Class Part009FormulasTests
             gPARAMS02.PagoConfianza = confianza
         End Try
     End Sub
+
+    ''' <summary>
+    ''' LORROREN's settlement (CLS_LORROREN_fin, #74): a settlement run in a later year than the leave pays the aguinaldo
+    ''' of the leave year (20 October to 31 December, 73 days of 15 / 365 at 400); an indemnity given in months pays 30
+    ''' days a month, at the daily wage or, for F05, at the rate in Cap3; and the savings box pays the balance of its
+    ''' deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub LorrorenSettlementPaysTheLeaveYearsAguinaldoTheIndemnityMonthsAndTheSavingsBox()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .FechaIngreso = New Date(Baja.Year, 10, 20)}
+        Dim F As New CLS_LORROREN_fin
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja})
+        Assert.Equal(1200.0, C.Item("30").Total, 6)
+
+        For Each clave As String In {"F01", "F05"}
+            Dim C32 As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+            C32.Item("32").Cap3 = 400
+            F.p_32_Indemnizacion(T, New CLS_PERIODO, C32, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 40})
+            Assert.Equal(90.0, C32.Item("32").Cap1)
+            Assert.Equal(36000.0, C32.Item("32").Total)
+        Next
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Nothing, S)
+        Assert.Equal(1500.0, C.Item("49Y").Total)
+    End Sub
+
+    ''' <summary>
+    ''' PM_NF (#74): with no annual totals, an anniversary premium under its exempt cap (15 minimum wages) is wholly exempt,
+    ''' one above it exempts the cap only, and a premium of zero exempts nothing; the settlement's vouchers above the
+    ''' month's cap exempt only what the month left of it (1500 less 600 already paid).
+    ''' </summary>
+    <Fact>
+    Public Sub PmNfExemptsTheAnniversaryPremiumUpToItsCapAndTheSettlementsVouchersUpToWhatIsLeft()
+        Dim frecuencia As String = gPARAMS02.Frecuencia_PrimaVac
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim factores As New DataTable
+        factores.Columns.Add("CLAVE_FACTOR")
+        For Each columna As String In {"antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            factores.Columns.Add(columna, GetType(Integer))
+        Next
+        factores.Rows.Add("SA", 4, 15, 12, 25)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, factores)
+        Dim P As New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#, .Ejercicio = 2024}
+        ' 12 days at 400 and 25% is 1200, against caps of 15 minimum wages of 100 and of 50; type SX has no row, so no premium.
+        For Each caso As Object() In {New Object() {100.0, "SA", 1200.0, 0.0}, New Object() {50.0, "SA", 750.0, 450.0}, New Object() {100.0, "SX", 0.0, 0.0}}
+            gPARAMS02.SalarioMinimoDf = caso(0)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoTrabajador = caso(1), .FechaIngreso = #1/1/2020#}
+            Call New CLS_PM_NF().p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, C, Nothing)
+            Assert.Equal(CDbl(caso(2)), C.Item("EX21").Total)
+            Assert.Equal(CDbl(caso(2)), C.Item("21").Exento)
+            Assert.Equal(CDbl(caso(3)), C.Item("21").Gravado)
+        Next
+        gPARAMS02.Frecuencia_PrimaVac = frecuencia
+
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DNOM SEPD DPEND 45 49 EX49 EXEN PGR1", "45 49", "")
+        V.Item("DVIG").Total = 15
+        V.Item("45").Capturado = True
+        V.Item("45").Cap1 = 1200
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("45", "", "")
+        A.Item("45").AcumuladoMensual = 600
+        Call New CLS_PM_NF_fin().p_45_ValesDespensa_FIN(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}, New CLS_PERIODO, V, A, Nothing, Nothing)
+        Assert.Equal(900.0, V.Item("EX49").Total)
+        Assert.Equal(900.0, V.Item("49").Exento)
+    End Sub
+
+    ''' <summary>
+    ''' JALDETRO (#74): a payroll of type 6 with no days in the period refunds its negative net tax whole, not a
+    ''' non-finite amount (income 1000: tax 30.57 less a credit of 407.02); and an ISR captured in Cap2 stays as the
+    ''' period's ISR.
+    ''' </summary>
+    <Fact>
+    Public Sub JaldetroRefundsANegativeTaxWithNoDaysAndKeepsAnIsrCapturedInCap2()
+        Dim F As New CLS_JALDETRO
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("PGR1 IMP1 CRED SUBS 51 51A DVIG SEPD DVAC DAUS", "", "51")
+        C.Item("PGR1").Total = 1000
+        F.d_51_ISPT_Proyecta(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO With {.TipoNomina = 6}, C, Conceptos("PGR1 IMP1 CRED 51A DVIG SEPD DVAC", "", ""))
+        Assert.Equal(-376.45, C.Item("51A").Total, 2)
+
+        Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("PGR1 IMP1 CRED SUBS 51 51A DVIG SEPD DVAC", "", "51")
+        I.Item("PGR1").Total = 1000
+        I.Item("DVIG").Total = 7
+        I.Item("IMP1").Capturado = True
+        I.Item("IMP1").Cap2 = 250
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("PGR1 IMP1 CRED 51 51A DVIG SEPD DVAC", "", "")
+        A.Item("DVIG").AcumuladoMensual = 7
+        F.d_51_ISPT_ProporcionInversa(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, I, A)
+        Assert.Equal(250.0, I.Item("IMP1").Total)
+    End Sub
+
+    ''' <summary>
+    ''' NOMINA_BASE and PELBENEX (#74): NOMINA_BASE's aguinaldo provision takes the seniority row of the completed years (a
+    ''' worker hired in December is in his first year in the next January), and a concept 01 is in neither the 2% payroll
+    ''' tax nor the IETU base when only 101 is listed; PELBENEX's compensation pays a position 1308 nothing from lists
+    ''' that hold 01308.
+    ''' </summary>
+    <Fact>
+    Public Sub NominaBaseAndPelbenexTakeTheYearOfServiceAndMatchWholeKeysAndCodes()
+        Dim factores As New DataTable
+        factores.Columns.Add("CLAVE_FACTOR")
+        For Each columna As String In {"antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            factores.Columns.Add(columna, GetType(Integer))
+        Next
+        factores.Rows.Add("SA", 1, 15, 12, 25)
+        factores.Rows.Add("SA", 2, 30, 14, 25)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, factores)
+        Dim F As New CLS_NOMINA_BASE
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("AGUI DNOM SEPD DPEND 01 2%SN B2%N BIETU", "01", "")
+        C.Item("DNOM").Total = 365
+        C.Item("01").Total = 100
+        F.c_AGUI_PROVISION_AGUINALDO_(New CLS_TRABAJADORc With {.SueldoDiario = 1, .TipoTrabajador = "SA", .FechaIngreso = #12/15/2023#},
+                                      New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#}, C)
+        Assert.Equal(15.0, C.Item("AGUI").Total, 6)
+
+        ' Both lists have no row in the sample's parameters, so they are put back for the runs that load them.
+        Dim dosPorCiento As String = gPARAMS02.Conceptos2pSn, ietu As String = gPARAMS02.ConceptosIETU
+        gPARAMS02.Conceptos2pSn = "101,"
+        gPARAMS02.ConceptosIETU = "101"
+        F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+        gPARAMS02.Conceptos2pSn = dosPorCiento
+        gPARAMS02.ConceptosIETU = ietu
+        Assert.Equal(0.0, C.Item("B2%N").Total)
+        Assert.Equal(0.0, C.Item("BIETU").Total)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("16 DVIG DVAC DIASC DPEND DIASF DIASS", "16", "")
+        D.Item("DVIG").Total = 15
+        Call New CLS_PELBENEX().p_16_COMPENSACIONES_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .ClavePuesto = "1308"}, New CLS_PERIODO With {.Dias = 15}, D)
+        Assert.Equal(0.0, D.Item("16").Total)
+    End Sub
 End Class
