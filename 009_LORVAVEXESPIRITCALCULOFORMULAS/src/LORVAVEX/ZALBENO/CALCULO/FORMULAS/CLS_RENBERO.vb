@@ -291,7 +291,7 @@ Partial Public Class CLS_RENBERO
                                 .Semana = CONCEPTOHrs.Semana
                                 .IsSemanaTrunca = .IsSemanaTrunca Or CONCEPTOHrs.IsSemanaTrunca
                             End With
-                            ColeccionHrs.Add(tmpHrs)
+                            If CONCEPTOHrs.Semana <> PrevSem Then ColeccionHrs.Add(tmpHrs)
                             PrevSem = CONCEPTOHrs.Semana
 
                         Next
