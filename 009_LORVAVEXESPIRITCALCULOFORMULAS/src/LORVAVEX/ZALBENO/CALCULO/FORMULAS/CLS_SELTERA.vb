@@ -47,9 +47,6 @@ Namespace Global.LORVAVEX.ESPIRIT.CALCULO.FORMULAS
                 If CONCEPTO_52.Capturado Then
                     If CONCEPTO_52.Cap1 <> 0 Then
                         CONCEPTO_52.Total = CONCEPTO_52.Cap1
-                        ' Only Cap1 is also added to the DVIG day count. Concepts that read DVIG
-                        ' later in the same run, such as 56 and 59, see the increased total.
-                        mCONCEPTOS("DVIG").Total += CONCEPTO_52.Cap1
                     Else
                         If CONCEPTO_52.Cap2 <> 0 Then
                             CONCEPTO_52.Total = CONCEPTO_52.Cap2
