@@ -444,7 +444,7 @@ Partial Public Class CLS_TELVEDEX
             strUltimoAniversario = CStr(dia) & "/" & CStr(mes) & "/" & Date.Now.Year.ToString
         End If
 
-        UltimoAniversario = Convert.ToDateTime(strUltimoAniversario)
+        UltimoAniversario = DateTime.ParseExact(strUltimoAniversario, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' This year's anniversary counts only if it is at least one whole day before today. On the
         ' anniversary itself or later in the year, the previous year's date is used.
@@ -461,7 +461,7 @@ Partial Public Class CLS_TELVEDEX
                 strUltimoAniversario = CStr(dia) & "/" & CStr(mes) & "/" & CStr(Date.Now.Year - 1)
             End If
 
-            fnUltimoAniversario = Convert.ToDateTime(strUltimoAniversario)
+            fnUltimoAniversario = DateTime.ParseExact(strUltimoAniversario, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
 
     End Function
