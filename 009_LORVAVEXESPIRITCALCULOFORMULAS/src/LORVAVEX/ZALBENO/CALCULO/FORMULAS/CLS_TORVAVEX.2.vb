@@ -400,9 +400,8 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
             mCadena = mDia & "/" & mMes & "/" & Date.Now.Year.ToString
         End If
 
-        ' The d/m/yyyy string is parsed under the current culture. A culture that reads month
-        ' first gives a different date or fails.
-        mFecha1 = Convert.ToDateTime(mCadena)
+        ' The d/m/yyyy string is parsed with that exact layout, whatever the current culture.
+        mFecha1 = DateTime.ParseExact(mCadena, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         mDias = DateAndTime.DateDiff(DateInterval.Day, mFecha1, Date.Now)
 
@@ -421,7 +420,7 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
                 mCadena = mDia & "/" & mMes & "/" & Date.Now.Year - 1
             End If
 
-            mFecha2 = Convert.ToDateTime(mCadena)
+            mFecha2 = DateTime.ParseExact(mCadena, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
             fnUltimoAniversario = mFecha2
         End If
