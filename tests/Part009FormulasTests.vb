@@ -6350,4 +6350,132 @@ Public Class Part009FormulasTests
         Call New CLS_PELBENEX().p_16_COMPENSACIONES_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .ClavePuesto = "1308"}, New CLS_PERIODO With {.Dias = 15}, D)
         Assert.Equal(0.0, D.Item("16").Total)
     End Sub
+
+    ''' <summary>
+    ''' RENBERO (#74): overtime judges each week by its own truncated flag and pays a week given in two rows once (4
+    ''' hours at 400 / 8 x 2, 200 of them exempt); a rest day paid in an earlier week leaves this week's cap (5 minimum
+    ''' wages of 100) open, so the fixed hours (7 at 400 / 7 x 2) take the 300 the double hours left.
+    ''' </summary>
+    <Fact>
+    Public Sub RenberoOvertimeJudgesEachWeekByItsOwnFlagPaysAWeekInTwoRowsOnceAndKeepsTheWeeksCapOpen()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .DescansoActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2, .HorasExtra_fijas = 7})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        Call New CLS_RENBERO().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        Assert.Equal(4.0, C.Item("10").Cap1)
+        Assert.Equal(400.0, C.Item("10").Total)
+        Assert.Equal(200.0, C.Item("10").Exento)
+        Assert.Equal(800.0, C.Item("10C").Total, 6)
+        Assert.Equal(300.0, C.Item("10C").Exento, 6)
+    End Sub
+
+    ''' <summary>
+    ''' TALVIVEL (#74): overtime judges each week by its own truncated flag and pays a week given in two rows once (4
+    ''' hours at 400 / 8 x 2, half exempt); in one week, 4 double hours and half a holiday exempt 200 each of the cap of
+    ''' 5 minimum wages of 100, counted once, so a rest day (800) takes the last 100 and the rest is taxable.
+    ''' </summary>
+    <Fact>
+    Public Sub TalvivelOvertimeJudgesEachWeekByItsOwnFlagPaysAWeekInTwoRowsOnceAndCountsTheExemptOnce()
+        ConTablas(
+            Sub()
+                Dim F As New CLS_TALVIVEL
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+                F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+                Assert.Equal(4.0, C.Item("10").Cap1)
+                Assert.Equal(400.0, C.Item("10").Total)
+                Assert.Equal(200.0, C.Item("10").Exento)
+
+                Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+                Dim W As New CLS_TIEMPoEXTRA_COLLECTION
+                W.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 4, .FestivoActual = 0.5, .DescansoActuales = 1})
+                F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, K, W)
+                Assert.Equal(200.0, K.Item("17").Exento)
+                Assert.Equal(800.0, K.Item("18").Total)
+                Assert.Equal(100.0, K.Item("18").Exento)
+                Assert.Equal(700.0, K.Item("18").Gravado)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' RENBERO_CV, SELTERA, SOLTANEX, SYTETIX and TORVAVEX (#74): captured vouchers of 1000 are paid, exempt up to the
+    ''' month's room (30 minimum wages of 100 less 2500 already exempt); a captured IMSS amount leaves the days in force
+    ''' as they are; a fixed-amount credit starting on the 5th charges its 10 days once (900 x 2 / 60 x 10); a captured
+    ''' overpaid salary goes to 73 (2 days at 400) and leaves the transport 72 alone; and the company's savings fund
+    ''' pays from the company's balance 54A, less half of 71.
+    ''' </summary>
+    <Fact>
+    Public Sub CapturedVouchersImssAndOverpaidSalaryAStartingCreditAndTheCompanysFundKeepToTheirOwnConcepts()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("45 49 EX49 PSGR", "45 49", "")
+        V.Item("45").Capturado = True
+        V.Item("45").Cap1 = 1000
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("EX49", "", "")
+        A.Item("EX49").AcumuladoMensual = 2500
+        Call New CLS_RENBERO_CV().p_45_ValesDespensa(T, New CLS_PERIODO, V, A, Nothing, Nothing)
+        Assert.Equal(1000.0, V.Item("45").Total)
+        Assert.Equal(500.0, V.Item("45").Exento)
+        Assert.Equal(500.0, V.Item("EX49").Total)
+        Assert.Equal(500.0, V.Item("PSGR").Total)
+
+        Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("52 DVIG DPXP", "", "52")
+        I.Item("DVIG").Total = 15
+        I.Item("52").Capturado = True
+        I.Item("52").Cap1 = 250
+        Call New CLS_SELTERA().d_52_Imss(T, New CLS_PERIODO, I, Nothing, Nothing, Nothing)
+        Assert.Equal(250.0, I.Item("52").Total)
+        Assert.Equal(15.0, I.Item("DVIG").Total)
+
+        Dim P As New CLS_PERIODO With {.FechaInicial = New Date(2024, 1, 1), .FechaFinal = New Date(2024, 1, 15), .Dias = 15, .Dias_Bim = 60}
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DVIG DVAC DIASC DPEND SEPD DFXV DIASZ", "", "56")
+        D.Item("DVIG").Total = 15
+        Call New CLS_SOLTANEX().d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.Clave = "1001", .TipoCredito = 2, .ValorCredito = 900, .FechaIniciaCredito = New Date(2024, 1, 5)}, P, D, Nothing, Nothing, Nothing)
+        Assert.Equal(300.0, D.Item("56").Total, 2)
+
+        Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("72 73 43A 54 54A 71", "43A", "72 73 71")
+        S.Item("72").Total = 50
+        S.Item("73").Capturado = True
+        S.Item("73").Cap1 = 2
+        Call New CLS_SYTETIX().d_73_SUELDOPAGADODEMAS(T, New CLS_PERIODO, S, Nothing)
+        Assert.Equal(800.0, S.Item("73").Total)
+        Assert.Equal(50.0, S.Item("72").Total)
+
+        S.Item("54").AcumuladoAnual = 10000
+        S.Item("54A").AcumuladoAnual = 8000
+        S.Item("71").Total = 2000
+        Call New CLS_TORVAVEX().p_43A_LiquidacionFondoAhorroEmpresa(T, New CLS_PERIODO, S, Nothing, Nothing, Nothing)
+        Assert.Equal(7000.0, S.Item("43A").Total)
+    End Sub
+
+    ''' <summary>
+    ''' TELVEDEX, TORMEVIO and TORVAVEX (#74): the last anniversary of a 25 March hire is a 25 March under a culture that
+    ''' reads the month first.
+    ''' </summary>
+    <Fact>
+    Public Sub TelvedexTormevioAndTorvavexReadTheAnniversaryDayFirst()
+        Dim Antes As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            For Each Aniversario As Date In {New CLS_TELVEDEX().fnUltimoAniversario(New Date(2000, 3, 25)),
+                                             New CLS_TORMEVIO().fnUltimoAniversario(New Date(2000, 3, 25)),
+                                             New CLS_TORVAVEX().fnUltimoAniversario(New Date(2000, 3, 25))}
+                Assert.Equal(25, Aniversario.Day)
+                Assert.Equal(3, Aniversario.Month)
+            Next
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Antes
+        End Try
+    End Sub
 End Class
