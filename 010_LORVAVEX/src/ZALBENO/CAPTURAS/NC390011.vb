@@ -341,7 +341,7 @@ Public Class NC390011
                     .Saldo = Me.lblSaldo.Text.Trim
                     .NumeroCheque = Me.txtCheque.Text.Trim
                     .Descripcion = Me.txtDescripcion.Text.Trim
-                    .UpdateTrabajadorPrestamo()
+                    If Not .UpdateTrabajadorPrestamo() Then Exit Sub
                 End With
 
                 MessageBox.Show("Los datos se han actualizado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
