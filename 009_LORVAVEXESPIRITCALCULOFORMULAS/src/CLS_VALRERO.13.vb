@@ -35,9 +35,10 @@ Partial Public Class CLS_VALRERO
 				c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
 			End If
 		Catch ex As Exception
-			' An exception in any step skips the remaining steps for this worker and is shown,
-			' not rethrown, so the caller moves on.
+			' An exception in any step skips the remaining steps for this worker, is shown and
+			' rethrown, so the caller does not keep the partial run.
 			MessageBox.Show("CLS_VALRERO.ProcesarCalculoPTU : " + ex.Message)
+			Throw
 		End Try
 	End Sub
 
@@ -60,6 +61,7 @@ Partial Public Class CLS_VALRERO
 			End If
 		Catch ex As Exception
 			MessageBox.Show("ProcesarCalculoPeriodoEspecial : " + ex.Message)
+			Throw
 		End Try
 	End Sub
 
