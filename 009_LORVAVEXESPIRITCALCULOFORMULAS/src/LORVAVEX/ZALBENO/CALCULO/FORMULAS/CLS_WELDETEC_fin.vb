@@ -1498,6 +1498,7 @@ Public Class CLS_WELDETEC_fin
         Catch ex As Exception
 
             MessageBox.Show("CLS_WELDETEC_fin.ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
 
         End Try
     End Sub
