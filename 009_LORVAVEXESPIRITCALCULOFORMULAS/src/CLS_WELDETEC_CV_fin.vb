@@ -1077,7 +1077,7 @@ Public Class CLS_WELDETEC_CV_fin
                 ElseIf .Item("71").Cap3 <> 0 Then
                     .Item("71").Total = .Item("71").Cap3
                 Else
-                    .Item("71").Total = (mACUMULADOS.Item("54").AcumuladoAnual * 2) + mACUMULADOS.Item("71").AcumuladoAnual
+                    .Item("71").Total = (mACUMULADOS.Item("54").AcumuladoAnual * 2) - mACUMULADOS.Item("71").AcumuladoAnual
                     .Item("71").Total += (.Item("54").Total * 2)
                     .Item("71").Total += (mACUMULADOS.Item("44").AcumuladoAnual + mACUMULADOS.Item("44A").AcumuladoAnual)
                 End If
