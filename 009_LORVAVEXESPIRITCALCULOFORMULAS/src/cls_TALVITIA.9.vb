@@ -62,9 +62,9 @@ Partial Public Class CLS_TALVITIA
             Dim cvp As Double
             Dim SEPD_VIE As Double
 
-            ' Takes the newest rate row dated no later than the current clock, not the period
-            ' date. With no row, every rate stays 0 and each term below is 0.
-            drs = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' Takes the newest rate row dated no later than the period's final date. With no
+            ' row, every rate stays 0 and each term below is 0.
+            drs = dbPORCIMSS.Select("FECHA<='" & mPERIODOTrabajado.FechaFinal & "'", "FECHA DESC")
 
             If drs.Length > 0 Then
                 dr = drs(0)
