@@ -118,9 +118,9 @@ Partial Public Class CLS_TALVITIA
 
           Dim rows() As DataRow
           Dim _ROW As DataRow
-          ' Takes the newest rate row dated on or before now. With no rows, every rate stays 0,
-          ' so every component and the total come out 0.
-          rows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+          ' Takes the newest rate row dated on or before the period's end. With no rows, every
+          ' rate stays 0, so every component and the total come out 0.
+          rows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
           If (rows.Length > 0) Then
             _ROW = rows(0)
             PORCENTAJE_CUOTA_FIJA_El_SBC_ = IIf(Not IsDBNull(_ROW("cpt")), _ROW("cpt"), 0)
