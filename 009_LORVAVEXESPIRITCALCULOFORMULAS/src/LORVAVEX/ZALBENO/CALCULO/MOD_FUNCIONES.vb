@@ -1869,8 +1869,8 @@ Public Module MOD_FUNCIONES
             mDatoAPINF = 0
 
             'SE OBTIENEN EL PORCENTAJE ACTUAL DE DESCUENTO Y DE DATOS PATRONALES
-            mFILAS = dbPORCIMSS.Select("FECHA<='" & CStr(Now) & "'", "FECHA DESC")
-            ' Rates come from the most recent row dated no later than now. With no row every rate
+            mFILAS = dbPORCIMSS.Select("FECHA<='" & P.FechaFinal & "'", "FECHA DESC")
+            ' Rates come from the most recent row dated no later than the period's end. With no row every rate
             ' stays 0, and so do the provisions. A null retiro, cvp or APINF counts as 0.
             If mFILAS.Length > 0 Then
                 mFILA = mFILAS(0)
