@@ -358,8 +358,8 @@ Public Class CLS_WELDETEC_fin
                             Dim mTotalDias As Double
                             Dim mTotalAguin As Double
 
-                            'Selecciona a partir del 01 de Enero del año en cuersso o a partir de IngresoReingreso
-                            Dim mFecha As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                            'Selecciona a partir del 01 de Enero del año de la baja o a partir de IngresoReingreso
+                            Dim mFecha As Date = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                             If mFINIQUITO.FechaIngreso >= mFecha Then
                                 mFecha = mFINIQUITO.FechaIngreso
                             End If
