@@ -6478,4 +6478,122 @@ Public Class Part009FormulasTests
             Threading.Thread.CurrentThread.CurrentCulture = Antes
         End Try
     End Sub
+
+    ''' <summary>
+    ''' VALVOVIA (#74): a week given in two rows is paid once and a week with a row marked truncated is not paid,
+    ''' whichever of its rows comes last; the week's exempt budget (5 minimum wages of 100) counts each helper's share
+    ''' once, also past a helper with nothing to pay; and fixed overtime never gets a negative exempt part.
+    ''' </summary>
+    <Fact>
+    Public Sub ValvoviaOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndCountsEachExemptionOnce()
+        ConTablas(
+            Sub()
+                Dim F As New CLS_VALVOVIA
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 EXEN PGR1", "10 11 17 18", "")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1, .FestivoActual = 0.5, .DescansoActuales = 1})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+                F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+                ' Week 1 alone: 2 hours (200, 100 exempt), half a holiday (400, 200 exempt), then the rest day (800) finds 200 left.
+                Assert.Equal(2.0, C.Item("10").Cap1)
+                Assert.Equal(200.0, C.Item("10").Total)
+                Assert.Equal(200.0, C.Item("17").Exento)
+                Assert.Equal(800.0, C.Item("18").Total)
+                Assert.Equal(200.0, C.Item("18").Exento)
+
+                Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 EXEN PGR1", "10 11 17 18", "")
+                Dim W As New CLS_TIEMPoEXTRA_COLLECTION
+                W.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 4, .DescansoActuales = 1})
+                F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, D, W)
+                ' 4 hours take 200 of the 500; no holiday takes nothing; the rest day's half (400) gets the 300 left.
+                Assert.Equal(300.0, D.Item("18").Exento)
+
+                Dim R As CLS_COLLECTION_CONCEPTOS = Conceptos("10R 17R 18R 10CR", "10R 17R 18R 10CR", "")
+                For Each clave As String In {"10R", "17R", "18R"}
+                    R.Item(clave).Exento = 200
+                Next
+                R.Item("10CR").Capturado = True
+                R.Item("10CR").Cap1 = 7
+                F.p_10C_R_HORAS_EXTRAS_FIJAS_(T, New CLS_PERIODO, R, Nothing)
+                Assert.Equal(800.0, R.Item("10CR").Total)
+                Assert.Equal(0.0, R.Item("10CR").Exento)
+                Assert.Equal(800.0, R.Item("10CR").Gravado)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' VELNENEX's and WELDETEC's settlements (#74): a settlement run in a later year pays the aguinaldo of the leave year
+    ''' (all of 2023 gives the 15 days, 3000 of them exempt); an aguinaldo equal to the year's cap is wholly exempt; and a
+    ''' captured balance of four and a half vacation days pays them all.
+    ''' </summary>
+    <Fact>
+    Public Sub VelnenexAndWeldetecSettlementsPayTheLeaveYearsAguinaldoExemptItUpToTheCapAndPayHalfDaysOfVacation()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_VELNENEX_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9066", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.FechaIngreso = #1/1/2020#, .FechaBaja = #12/31/2023#}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 20B", "30 20B", "")
+        ConTablas(Sub() F.p_30_AGUINALDO_(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q))
+        Assert.Equal(15.0, C.Item("30").Cap1, 6)
+        Assert.Equal(5475.0, C.Item("30").Total, 6)
+        Assert.Equal(3000.0, C.Item("30").Exento)
+        Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        ConTablas(Sub() Call New CLS_WELDETEC_fin().p_30_AGUINALDO_(T, New CLS_PERIODO, W, Conceptos("EX30", "", ""), Q))
+        Assert.Equal(15.0, W.Item("30").Cap1, 6)
+        Assert.Equal(5475.0, W.Item("30").Total, 6)
+
+        Dim E As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        E.Item("30").Capturado = True
+        E.Item("30").Cap1 = 3000
+        F.p_30_AGUINALDO_(T, New CLS_PERIODO, E, Conceptos("EX30", "", ""), Q)
+        Assert.Equal(3000.0, E.Item("EX30").Total)
+        Assert.Equal(3000.0, E.Item("30").Exento)
+        Assert.Equal(0.0, E.Item("30").Gravado)
+
+        T.SueldoDiario = 400
+        C.Item("20B").Capturado = True
+        C.Item("20B").Cap1 = 4.5
+        F.p_20B_LiqSaldoVacaciones(T, New CLS_PERIODO, C, Q)
+        Assert.Equal(1800.0, C.Item("20B").Total)
+    End Sub
+
+    ''' <summary>
+    ''' WELDETEC_CV (#74): captured triple hours are paid once in a run of two weeks, and a holiday captured as an amount
+    ''' is taxed on what its exempt part leaves, once.
+    ''' </summary>
+    <Fact>
+    Public Sub WeldetecCvPaysCapturedTripleHoursOnceAndTaxesACapturedHolidayOnce()
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.UMA_Diario = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 BIMS", "10 11 17 18", "")
+        C.Item("11").Capturado = True
+        C.Item("11").Cap1 = 3
+        C.Item("17").Cap2 = 1000
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 2, .FestivoActual = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+        Call New CLS_WELDETEC_CV().p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+        ' 3 captured hours at 400 / 8 x 3; the holiday's 1000 less its exempt half of 800.
+        Assert.Equal(3.0, C.Item("11").Cap1)
+        Assert.Equal(450.0, C.Item("11").Total)
+        Assert.Equal(1000.0, C.Item("17").Total)
+        Assert.Equal(400.0, C.Item("17").Exento)
+        Assert.Equal(600.0, C.Item("17").Gravado)
+    End Sub
+
+    ''' <summary>
+    ''' The provisions' absence days (#74): a pay never takes the month past 7, and with none before, a pay of exactly 7
+    ''' takes all 7.
+    ''' </summary>
+    <Fact>
+    Public Sub ProvisionsTakeAbsenceDaysUpToSevenInTheMonth()
+        Assert.Equal(4.0, CalDiasProvisiones(3, 5))
+        Assert.Equal(7.0, CalDiasProvisiones(0, 7))
+        Assert.Equal(2.0, CalDiasProvisiones(5, 4))
+    End Sub
 End Class
