@@ -26,9 +26,10 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505 : Implements I_FORMULARIO
                 End If
             End With
         Catch ex As Exception
-            ' The exception is shown and swallowed, so the steps after the failing one are skipped
-            ' for this worker and the caller gets no error.
+            ' The exception is shown and rethrown, so the steps after the failing one are skipped
+            ' for this worker and the caller gets the error.
             MessageBox.Show("CLS_CRYSTAL_LORRITOR_505DRANORO.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -57,6 +58,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505 : Implements I_FORMULARIO
             End With
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_LORRITOR_505DRANORO.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -94,6 +96,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505 : Implements I_FORMULARIO
             End With
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoContingencia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoContingencia
