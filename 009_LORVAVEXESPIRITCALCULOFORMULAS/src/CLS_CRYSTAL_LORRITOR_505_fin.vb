@@ -2011,6 +2011,7 @@ mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Catch ex As Exception
             ' An exception that reaches here skips every remaining step.
             MessageBox.Show("ProcesarCalculoFiniquito : " + ex.Message)
+            Throw
         End Try
 
     End Sub
