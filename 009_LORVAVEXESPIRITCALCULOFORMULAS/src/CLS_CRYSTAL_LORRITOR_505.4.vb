@@ -251,8 +251,10 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
                 Dim mTrabajadorCalc = mTRABAJADOR
                 Dim mPeriodoCalc = mPERIODO
 
-                ' The 30-day limit here is not reduced by the exemption already taken this year.
-                Dim mLimit As Double = CDbl(IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30
+                ' The 30-day limit here is reduced by the exemption already taken this year,
+                ' floored at zero.
+                Dim mLimit As Double = CDbl(IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30 - mANUALES.Item("EX30").AcumuladoAnual
+                If mLimit < 0 Then mLimit = 0
                 Dim mDIASMES As Integer = DateTime.DaysInMonth(Year(mPeriodoCalc.FechaInicial), Month(mPeriodoCalc.FechaInicial))
                 If .Item("30").Capturado Then
                     .Item("30").Total = .Item("30").Cap1
