@@ -200,9 +200,10 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
 
             Dim mPAGACON As Integer
             Dim mPAGA30 As Integer
-            ' This cap is 30 days of UMA or minimum wage, checked against this payment alone. The
-            ' annual EX30 accumulation is not subtracted here, and PGR2 is not updated.
-            mSalarioEx = IIf(mCONCEPTOS_C.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30
+            ' This cap is 30 days of UMA or minimum wage, less what EX30 has already exempted
+            ' this year, floored at zero. PGR2 is not updated.
+            mSalarioEx = IIf(mCONCEPTOS_C.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30 - mANUALES.Item("EX30").AcumuladoAnual
+            If mSalarioEx < 0 Then mSalarioEx = 0
             mPAGA30 = DateTime.DaysInMonth(Year(mPERIODO_C.FechaInicial), Month(mPERIODO_C.FechaInicial))
             If mCONCEPTOS_C.Item("30").Capturado Then
 
