@@ -309,9 +309,10 @@ Partial Public Class CLS_CRYSTAL_PELTENO
 
             With mCONCEPTOS
 
-                ' The 30-day exempt limit here is not reduced by any annual accumulation, and
-                ' nothing is added to PGR2.
-                Dim _EXENTO As Double = IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30
+                ' The 30-day exempt limit here is reduced by what EX30 has already exempted this
+                ' year, floored at zero, and nothing is added to PGR2.
+                Dim _EXENTO As Double = IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30 - mANUALES.Item("EX30").AcumuladoAnual
+                If _EXENTO < 0 Then _EXENTO = 0
 
 
                 Dim __ANTIGUEDAD As Integer
