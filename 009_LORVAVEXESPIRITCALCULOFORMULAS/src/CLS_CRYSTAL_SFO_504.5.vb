@@ -221,9 +221,10 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                     With mPERIODO
                         Dim exceso As Integer
                         Dim diasagui As Double
-                        ' This cap is the full 30 days and is not reduced by the annual EX30
-                        ' accumulation, unlike p_30_AGUINALDO_.
-                        Dim mexento As Double = IIf(mCONCEPTOS.Item("30").Exento_UMA = True, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30
+                        ' This cap is 30 days less the annual EX30 accumulation, floored at
+                        ' zero.
+                        Dim mexento As Double = IIf(mCONCEPTOS.Item("30").Exento_UMA = True, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30 - mANUALES.Item("EX30").AcumuladoAnual
+                        If mexento < 0 Then mexento = 0
                         Dim numDays As Integer = Date.DaysInMonth(Year(.FechaInicial), Month(.FechaInicial))
                         If mCONCEPTOS.Item("30").Capturado Then
                             mCONCEPTOS.Item("30").Total = mCONCEPTOS.Item("30").Cap1
