@@ -227,9 +227,10 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
         Try
             With mCONCEPTOS
                 ' The exempt cap is 30 daily reference wages, either UMA or the minimum wage
-                ' depending on Exento_UMA. Unlike p_30_AGUINALDO_, this method does not subtract
-                ' the annual EX30 accumulation and does not add the taxable part to PGR2.
-                Dim aMonto As Double = IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30
+                ' depending on Exento_UMA, less the annual EX30 accumulation, floored at zero. It
+                ' does not add the taxable part to PGR2.
+                Dim aMonto As Double = IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30 - mANUALES.Item("EX30").AcumuladoAnual
+                If aMonto < 0 Then aMonto = 0
                 Dim aDIAS_MES As Integer = DateTime.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
 
                 '**PROCEDIMIENTO para la captura
