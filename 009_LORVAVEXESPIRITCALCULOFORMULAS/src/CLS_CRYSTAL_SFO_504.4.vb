@@ -356,7 +356,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                         ' For company "009", Cap3 holds the premium's daily share, total / 365.
                         .Item("21").Cap3 = .Item("21").Total / 365
                         Dim x As Integer
-                        x = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(_FECHA_ALTA.Day.ToString & "/" & _FECHA_ALTA.Month.ToString & "/" & DateTime.Now.Year)) And (mPERIODO.FechaFinal >= CDate(_FECHA_ALTA.Day.ToString & "/" & _FECHA_ALTA.Month.ToString & "/" & DateTime.Now.Year))
+                        x = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(_FECHA_ALTA.Day.ToString & "/" & _FECHA_ALTA.Month.ToString & "/" & mPERIODO.Ejercicio)) And (mPERIODO.FechaFinal >= CDate(_FECHA_ALTA.Day.ToString & "/" & _FECHA_ALTA.Month.ToString & "/" & mPERIODO.Ejercicio))
                         .Item("21").Total = .Item("21").Cap3 * x
                     End If
 
