@@ -330,7 +330,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
 
                         If mTRABAJADOR.ClaveCompania.Trim = "009" Then
                             .Item("21").Cap3 = .Item("21").Total / 365
-                            Dim DVaca As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(FVacaciones.Day.ToString + "/" + FVacaciones.Month.ToString + "/" & Date.Now.Year), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) And (mPERIODO.FechaFinal >= CDate(FVacaciones.Day.ToString + "/" + FVacaciones.Month.ToString + "/" & Date.Now.Year))
+                            Dim DVaca As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(FVacaciones.Day.ToString + "/" + FVacaciones.Month.ToString + "/" & mPERIODO.Ejercicio), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) And (mPERIODO.FechaFinal >= CDate(FVacaciones.Day.ToString + "/" + FVacaciones.Month.ToString + "/" & mPERIODO.Ejercicio))
                             .Item("21").Total = (CDbl(.Item("21").Cap3)) * DVaca
                         End If
 
