@@ -406,7 +406,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
                                 .Item("21").Cap1 = mDiasVac
                                 If mTRABAJADOR.ClaveCompania.Trim = "009" Then
                                     .Item("21").Cap3 = .Item("21").Total / 365
-                                    .Item("21").Total = .Item("21").Cap3 * CInt(DateDiff(DateInterval.Day, CType("16/01/2014", Date), CType((mIngreso.Day.ToString) & "/" & (mIngreso.Month.ToString) & "/" & Date.Now.Year, Date)) And (mPERIODO.FechaFinal >= (CType((mIngreso.Day.ToString) & "/" & (mIngreso.Month.ToString) & "/" & Date.Now.Year, Date))))
+                                    .Item("21").Total = .Item("21").Cap3 * CInt(DateDiff(DateInterval.Day, CType("16/01/2014", Date), CType((mIngreso.Day.ToString) & "/" & (mIngreso.Month.ToString) & "/" & mPERIODO.Ejercicio, Date)) And (mPERIODO.FechaFinal >= (CType((mIngreso.Day.ToString) & "/" & (mIngreso.Month.ToString) & "/" & mPERIODO.Ejercicio, Date))))
                                 End If
 
                                 ' Same year-to-date cap sharing as the proportional method.
