@@ -386,7 +386,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                                 If mTRABAJADOR.ClaveCompania.Trim = "009" Then
 
                                     .Item("21").Cap3 = .Item("21").Total / 365
-                                    Dim mNum_dias As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(mFECHA_INGRESO.Day.ToString & "/" & mFECHA_INGRESO.Month.ToString & "/" & System.DateTime.Now.Year)) And (mPERIODO.FechaFinal >= CDate(mFECHA_INGRESO.Day.ToString & "/" & mFECHA_INGRESO.Month.ToString & "/" & System.DateTime.Now.Year))
+                                    Dim mNum_dias As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(mFECHA_INGRESO.Day.ToString & "/" & mFECHA_INGRESO.Month.ToString & "/" & mPERIODO.Ejercicio)) And (mPERIODO.FechaFinal >= CDate(mFECHA_INGRESO.Day.ToString & "/" & mFECHA_INGRESO.Month.ToString & "/" & mPERIODO.Ejercicio))
                                     .Item("21").Total = .Item("21").Cap3 * mNum_dias
 
                                 End If
