@@ -34,7 +34,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
             ' the month in which the period starts, e.g. 28 or 29 for February.
             BaseLiquidacion = IIf(gTRABAJADOR.CategoriaFactor.Trim = "C", 30, Date.DaysInMonth(gPERIODO.FechaInicial.Year, gPERIODO.FechaInicial.Month)) 'Se calcula como mes comercial
 
-            If BaseLiquidacion = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And gTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True Then
+            If Date.DaysInMonth(gPERIODO.FechaInicial.Year, gPERIODO.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And gTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True Then
                 ' The extra day is added to the paid-day count only in the non-proportional
                 ' branch; the proportional count ignores it.
                 AGUINALDO60 = 1
