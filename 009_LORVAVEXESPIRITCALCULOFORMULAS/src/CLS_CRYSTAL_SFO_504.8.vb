@@ -447,7 +447,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
             Dim tiene_ndom As Integer
 
             tiene_ndom = 0
-            If Salario_Minimo = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And vTrabajador.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+            If DateTime.DaysInMonth(T.FechaInicial.Year, T.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And vTrabajador.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                 tiene_ndom = 1
             End If
 
