@@ -461,7 +461,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505 : Implements I_FORMULARIO
 
             Dim pagoconfianza As Integer
             pagoconfianza = 0
-            If DiasMes = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And
+            If DateTime.DaysInMonth(mPER.FechaInicial.Year, mPER.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And
           mPERIODO.IsMesFin And mTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                 pagoconfianza = 1
             End If
