@@ -505,7 +505,7 @@ Public Class CLS_CRYSTAL_LANRANIA_512_fin
     End Function
 
     ''' <summary>
-    ''' Proportional Christmas bonus (30) for the current calendar year, or table days for F09. It
+    ''' Proportional Christmas bonus (30) for the leave's calendar year, or table days for F09. It
     ''' is then split against the yearly exempt cap.
     ''' </summary>
     Function p_30_AguinaldoProporcion(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As CLS_FINIQUITO)
@@ -530,9 +530,9 @@ Public Class CLS_CRYSTAL_LANRANIA_512_fin
                 If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
                     'AGUINALDO
                     Dim FechaInicio As Date
-                    ' The year comes from the system clock, not from FechaBaja. The string 01/01
-                    ' parses the same under day-first and month-first cultures.
-                    FechaInicio = CDate("01/01/" & Date.Now.Year.ToString)
+                    ' The year is FechaBaja's. The string 01/01 parses the same under day-first
+                    ' and month-first cultures.
+                    FechaInicio = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
 
                     'antiguedad
                     If mFINIQUITO.FechaIngreso >= FechaInicio Then
