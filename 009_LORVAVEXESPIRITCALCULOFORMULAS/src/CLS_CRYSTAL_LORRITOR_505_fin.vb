@@ -493,9 +493,9 @@ mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
                 If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
 
                     Dim mFechaUltimoAUsado As Date
-                    ' The year is taken from the system clock, not from the period. A worker hired
-                    ' this year counts from the hiring date instead.
-                    mFechaUltimoAUsado = CDate("01/01/" & Now.Year.ToString)
+                    ' The year is FechaBaja's. A worker hired that year counts from the hiring date
+                    ' instead.
+                    mFechaUltimoAUsado = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
 
                     If mFINIQUITO.FechaIngreso >= mFechaUltimoAUsado Then
                         mFechaUltimoAUsado = mFINIQUITO.FechaIngreso
