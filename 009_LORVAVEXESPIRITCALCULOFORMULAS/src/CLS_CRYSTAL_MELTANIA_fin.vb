@@ -461,9 +461,9 @@ salir:
                 End If
             Else
                 If Not mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
-                    ' The year comes from the system clock, not from the leaving date. A
-                    ' first-of-January date reads the same as day/month or month/day.
-                    FechaInicioAnio = "01/01/" & DateTime.Now.Year.ToString
+                    ' The year is the leaving date's. A first-of-January date reads the same as
+                    ' day/month or month/day.
+                    FechaInicioAnio = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                     ' Workers hired this year accrue from their hire date.
                     If mFINIQUITO.FechaIngreso >= FechaInicioAnio Then
                         FechaInicioAnio = mFINIQUITO.FechaIngreso
