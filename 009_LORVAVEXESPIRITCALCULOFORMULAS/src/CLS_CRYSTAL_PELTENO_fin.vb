@@ -497,10 +497,9 @@ Public Class CLS_CRYSTAL_PELTENO_fin
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
                         Dim Dias As Integer
                         Dim FiniCalculoAguinaldo As Date
-                        ' The period starts on 1 January of the year the calculation runs,
-                        ' taken from Date.Now, not of the termination year. "01/01" reads the
-                        ' same under day-first and month-first cultures.
-                        FiniCalculoAguinaldo = "01/01/" & Date.Now.Year.ToString
+                        ' The period starts on 1 January of the termination year. "01/01" reads
+                        ' the same under day-first and month-first cultures.
+                        FiniCalculoAguinaldo = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                         ' Someone hired this year starts counting from the hire date instead.
                         If mFINIQUITO.FechaIngreso >= FiniCalculoAguinaldo Then
                             FiniCalculoAguinaldo = mFINIQUITO.FechaIngreso
