@@ -545,10 +545,9 @@ Inherits CLS_CRYSTAL_SFO_504
                     End If
                 Else
                     If (mFINIQUITO.ClaveFiniquito.Trim <> "F09") Then
-                        ' The start is January 1 of the current system year, not the payroll
-                        ' period's year. "01/01" reads the same in day-first and month-first
-                        ' cultures.
-                        Dim FechaVal As Date = "01/01/" & Date.Now.Year.ToString
+                        ' The start is January 1 of the leaving year. "01/01" reads the same in
+                        ' day-first and month-first cultures.
+                        Dim FechaVal As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                         If (mFINIQUITO.FechaIngreso >= FechaVal) Then
                             FechaVal = mFINIQUITO.FechaIngreso
                         End If
