@@ -414,8 +414,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030_fin
                 Else
                     If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
                         ' Day and month are both 01, so the string converts the same under
-                        ' day-first and month-first cultures. The year comes from Date.Now.
-                        Dim LocFechaInicial As Date = "01/01/" & Date.Now.Year.ToString
+                        ' day-first and month-first cultures. The year is FechaBaja's.
+                        Dim LocFechaInicial As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                         Dim dias As Integer
                         ' Someone hired during the year is counted from the hire date.
                         If mFINIQUITO.FechaIngreso >= LocFechaInicial Then
