@@ -191,18 +191,18 @@ Partial Public Class CLS_CRYSTAL_PELTENO
             mCONCEPTOS("BIETU").Total = 0
 
             For Each mCONCEPTO As CLS_CONCEPTO In mCONCEPTOS
-                ' The trailing comma matches the key against the comma-separated list in
+                ' The key, between commas, matches a whole entry of the comma-separated list in
                 ' Conceptos2pSn.
                 Dim Clave As String = mCONCEPTO.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, Clave) And (mCONCEPTO.TipoConcepto.Trim = "P") And (mCONCEPTO.Total <> 0) And mCONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & Clave) And (mCONCEPTO.TipoConcepto.Trim = "P") And (mCONCEPTO.Total <> 0) And mCONCEPTO.Totaliza Then
                     ' The rate is multiplied directly, so it is stored as a fraction; for example,
                     ' 0.02 on 1000 adds 20. B2%N keeps the untaxed base.
                     mCONCEPTOS("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += mCONCEPTO.Total
                 End If
-                ' BIETU takes any concept type, including zero totals, and has no comma appended
-                ' to the key.
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) <> 0 Then
+                ' BIETU takes any concept type, including zero totals, for a whole entry of the
+                ' list.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") <> 0 Then
                     mCONCEPTOS("BIETU").Total += mCONCEPTO.Total
                 End If
             Next
