@@ -500,12 +500,12 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
             If mCONCEPTOS1("PGR1").Total + mCONCEPTOS1("PSGR").Total > 0 Then
                 If mPERIODO1.IsMesFin Then
                     ' Month end taxes the real month total (earlier periods plus this one). Other
-                    ' periods project it: the sum is divided by this period's days and multiplied
-                    ' by the projection days. Example on a month's first period: 6000 / 15 x 30 =
-                    ' 12000. Zero days give a base of 0.
+                    ' periods project it: the sum is divided by this period's days plus the month's
+                    ' earlier days and multiplied by the projection days. Example on a month's first
+                    ' period: 6000 / 15 x 30 = 12000. Zero days give a base of 0.
                     mPERCEPCIONES = IIf(mDIAS_NORMAL > 0, mANUALES1("PGR1").AcumuladoMensual + mCONCEPTOS1("PGR1").Total + mANUALES1("PSGR").AcumuladoMensual + mCONCEPTOS1("PSGR").Total, 0)
                 Else
-                    mPERCEPCIONES = IIf(mDIAS_NORMAL > 0, ((mANUALES1("PGR1").AcumuladoMensual + mCONCEPTOS1("PGR1").Total + mANUALES1("PSGR").AcumuladoMensual + mCONCEPTOS1("PSGR").Total) / mDIAS_NORMAL) * mDIAS_PERIODO, 0)
+                    mPERCEPCIONES = IIf(mDIAS_NORMAL > 0, ((mANUALES1("PGR1").AcumuladoMensual + mCONCEPTOS1("PGR1").Total + mANUALES1("PSGR").AcumuladoMensual + mCONCEPTOS1("PSGR").Total) / (mDIAS_NORMAL + mDIAS_NORMAL_MENSUAL)) * mDIAS_PERIODO, 0)
                 End If
 
                 ' A captured PGR1 replaces both the concept and the tax base, with no projection.
