@@ -672,12 +672,13 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                     If PERIODO.IsMesFin Then
                         ' At month end Mensual is the month's real taxable income: accumulated
                         ' plus current PGR1 and PSGR. Otherwise that sum is turned into a daily
-                        ' rate over the current DiasCotizados and projected to Ejercicio days.
+                        ' rate over the current and accumulated quoted days and projected to
+                        ' Ejercicio days.
                         ' Example: accumulated 0, current 6000, 15 days, Ejercicio 30.4 gives 6000
                         ' / 15 * 30.4 = 12160. With no quoted days Mensual is 0.
                         Mensual = IIf(DiasCotizados > 0, ANUALES("PGR1").AcumuladoMensual + CONCEPTOS("PGR1").Total + ANUALES("PSGR").AcumuladoMensual + CONCEPTOS("PSGR").Total, 0)
                     Else
-                        Mensual = IIf(DiasCotizados > 0, (ANUALES("PGR1").AcumuladoMensual + CONCEPTOS("PGR1").Total + ANUALES("PSGR").AcumuladoMensual + CONCEPTOS("PSGR").Total) / DiasCotizados * Ejercicio, 0)
+                        Mensual = IIf(DiasCotizados > 0, (ANUALES("PGR1").AcumuladoMensual + CONCEPTOS("PGR1").Total + ANUALES("PSGR").AcumuladoMensual + CONCEPTOS("PSGR").Total) / (DiasCotizados + AcumDiasCotizados) * Ejercicio, 0)
                     End If
 
 
