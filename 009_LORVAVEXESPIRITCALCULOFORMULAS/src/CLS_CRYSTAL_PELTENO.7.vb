@@ -494,9 +494,9 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                     mTOTPERC = IIf(mDiasNomina > 0, mCONCEPTOSMES_("PGR1").AcumuladoMensual + mCONCEPTOS_("PGR1").Total + mCONCEPTOSMES_("PSGR").AcumuladoMensual + mCONCEPTOS_("PSGR").Total, 0)
                 Else
                     ' Outside month end, income is projected to a full month: (accumulated +
-                    ' current) / days worked × DiasProyecta. Earning 6,000 over 15 days with
+                    ' current) / the month's days × DiasProyecta. Earning 6,000 over 15 days with
                     ' DiasProyecta 30 gives 12,000. Zero days gives 0 and avoids dividing by zero.
-                    mTOTPERC = IIf(mDiasNomina > 0, (mCONCEPTOSMES_("PGR1").AcumuladoMensual + mCONCEPTOS_("PGR1").Total + mCONCEPTOSMES_("PSGR").AcumuladoMensual + mCONCEPTOS_("PSGR").Total) / mDiasNomina * mDias, 0)
+                    mTOTPERC = IIf(mDiasNomina > 0, (mCONCEPTOSMES_("PGR1").AcumuladoMensual + mCONCEPTOS_("PGR1").Total + mCONCEPTOSMES_("PSGR").AcumuladoMensual + mCONCEPTOS_("PSGR").Total) / (mDiasNomina + mDiasNominaMes) * mDias, 0)
                 End If
                 ' A captured PGR1 replaces both the concept and the tax base, so the projection is
                 ' skipped.
