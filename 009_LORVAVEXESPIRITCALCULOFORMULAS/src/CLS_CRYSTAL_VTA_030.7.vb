@@ -597,11 +597,11 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                     mTotalGravadoProyectado = IIf(mDiasDelPeriodo > 0, (mConceptos_Manuales.Item("PGR1").AcumuladoMensual + mConceptosCalc.Item("PGR1").Total + mConceptos_Manuales.Item("PSGR").AcumuladoMensual + mConceptosCalc.Item("PSGR").Total) _
                                                                  , 0)
                 Else
-                    ' Mid-month, the month-to-date total is spread over this period's days and
+                    ' Mid-month, the month-to-date total is spread over the month's days so far and
                     ' stretched to DiasProyecta days. For example, 6,000 over 15 days with
                     ' DiasProyecta 30 projects 12,000. With zero or negative days the base is 0.
                     mTotalGravadoProyectado = IIf(mDiasDelPeriodo > 0, ((mConceptos_Manuales.Item("PGR1").AcumuladoMensual + mConceptosCalc.Item("PGR1").Total + mConceptos_Manuales.Item("PSGR").AcumuladoMensual + mConceptosCalc.Item("PSGR").Total) _
-                                                                 / mDiasDelPeriodo) * mDiasPeriodo, 0)
+                                                                 / (mDiasDelPeriodo + mDiasDelPeriodoMen)) * mDiasPeriodo, 0)
                 End If
 
                 '***********************************************************************************************************
