@@ -6596,4 +6596,116 @@ Public Class Part009FormulasTests
         Assert.Equal(7.0, CalDiasProvisiones(0, 7))
         Assert.Equal(2.0, CalDiasProvisiones(5, 4))
     End Sub
+
+    ''' <summary>
+    ''' The CRYSTAL clients' monthly tax (#74): a weekly payroll in the month's second week projects the month's base from
+    ''' the month's pay over the month's days, so a week paid at the same daily rate as the week before is taxed as that
+    ''' week alone.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalTaxesProjectTheMonthFromItsPayAndDaysSoFar()
+        Dim dias As Double = gPARAMS02.DiasProyecta
+        gPARAMS02.DiasProyecta = 30.4
+        Try
+            For Each F As Object In {New CLS_CRYSTAL_LANRANIA_512, New CLS_CRYSTAL_SFO_504, New CLS_CRYSTAL_LORRITOR_505, New CLS_CRYSTAL_MELTANIA, New CLS_CRYSTAL_PELTENO, New CLS_CRYSTAL_VTA_030}
+                Dim Impuesto As New List(Of Double)
+                For Each acumulado As Double In {0, 2800}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 SUBS CRED 51 51A 800 PERC", "", "")
+                    Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 CRED", "", "")
+                    C.Item("DVIG").Total = 7
+                    C.Item("PGR1").Total = 2800
+                    A.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+                    A.Item("PGR1").AcumuladoMensual = acumulado
+                    F.d_51_ISPT_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C, A)
+                    Impuesto.Add(C.Item("IMP1").Total)
+                Next
+                Assert.NotEqual(0.0, Impuesto(0))
+                Assert.Equal(Impuesto(0), Impuesto(1), 6)
+            Next
+        Finally
+            gPARAMS02.DiasProyecta = dias
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The CRYSTAL housing credits (#74): a trust worker (category C) with a fixed credit of 3000 a month is charged the
+    ''' 31st day in the fortnight that closes a 31-day month when trust pay is on, 3000 / 30 x 16.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalHousingCreditsChargeATrustWorkersThirtyFirstDay()
+        Dim antes As Boolean = gPARAMS02.PagoConfianza
+        gPARAMS02.PagoConfianza = True
+        Try
+            For Each F As Object In {New CLS_CRYSTAL_MELTANIA, New CLS_CRYSTAL_VTA_030, New CLS_CRYSTAL_LANRANIA_512, New CLS_CRYSTAL_SFO_504, New CLS_CRYSTAL_LORRITOR_505}
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "C", .TipoCredito = 2, .ValorCredito = 3000}
+                Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "QUINCENAL", .MesFin = True}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DNOM DVAC DIASC DPEND SEPD", "", "56")
+                C.Item("DNOM").Total = 15
+                F.d_56_CreditoInfonavit(T, P, C, Conceptos("56", "", ""), New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION)
+                Assert.Equal(1600.0, C.Item("56").Total, 6)
+            Next
+        Finally
+            gPARAMS02.PagoConfianza = antes
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The CRYSTAL aguinaldo (#74): paid in each payroll, with 2500 of the year's 30 UMA of 100 already exempt, a captured
+    ''' 1000 is exempt only for the 500 left, and the rest is taxable; in a settlement it runs over the leave's own year.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalAguinaldoExemptsOnlyWhatTheYearLeavesAndSettlementsTakeTheLeaveYear()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        For Each F As Object In {New CLS_CRYSTAL_MELTANIA, New CLS_CRYSTAL_LORRITOR_505, New CLS_CRYSTAL_LANRANIA_512, New CLS_CRYSTAL_PELTENO, New CLS_CRYSTAL_SFO_504, New CLS_CRYSTAL_VTA_030}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 DNOM DPEND", "30", "")
+            C.Item("30").Capturado = True
+            C.Item("30").Cap1 = 1000
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "", "")
+            A.Item("EX30").AcumuladoAnual = 2500
+            F.p_30_AGUINALDONOM_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}, New CLS_PERIODO, C, A)
+            Assert.Equal(500.0, C.Item("30").Exento)
+            Assert.Equal(500.0, C.Item("30").Gravado)
+            Assert.Equal(500.0, C.Item("EX30").Total)
+        Next
+        ' Their settlements pay a leave of 31 January 2024 the aguinaldo of its own year's 31 days, 15 / 365 x 31 at 365.
+        For Each F As Object In {New CLS_CRYSTAL_MELTANIA_fin, New CLS_CRYSTAL_LORRITOR_505_fin, New CLS_CRYSTAL_LANRANIA_512_fin, New CLS_CRYSTAL_PELTENO_fin, New CLS_CRYSTAL_SFO_504_fin, New CLS_CRYSTAL_VTA_030_fin}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+            F.p_30_AguinaldoProporcion(New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 365, .PrestacionAguinaldo = 15}, New CLS_PERIODO, C, Conceptos("EX30", "", ""),
+                                       New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+            Assert.Equal(465.0, C.Item("30").Total, 6)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_LORRITOR_505 (#74): without the year's accumulations, an anniversary premium under its cap (15 UMA of 100)
+    ''' is exempt as it is and one above it only up to the cap; no premium exempts nothing; and company 009's premium is
+    ''' its daily share by the days from 16 January 2014 to the anniversary in the period's own year.
+    ''' </summary>
+    <Fact>
+    Public Sub Lorritor505ExemptsNoMoreThanThePremiumAndTakesThePeriodsYear()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_CRYSTAL_LORRITOR_505
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = 25}
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+            Assert.Equal(Caso(1), V.Item("21").Total)
+            Assert.Equal(Caso(2), V.Item("21").Exento)
+            Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+        Next
+
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(New CLS_TRABAJADORc With {.ClaveCompania = "009", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = 400, .f_vaca = 12, .f_pvaca = 25}, P, D, Nothing)
+        ' 1200 / 365 a day, 3.29 as Cap3 keeps it, by the 3699 days to 3 March 2024.
+        Assert.Equal(12169.71, D.Item("21").Total, 2)
+    End Sub
 End Class
