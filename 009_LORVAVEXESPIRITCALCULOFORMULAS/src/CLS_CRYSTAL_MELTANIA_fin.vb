@@ -570,8 +570,8 @@ salir:
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                     ' Months count as 30 days each: 3 months at 400 a day is 90 days and
                     ' 36000.
-                    mDeduccionLocal.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    mDeduccionLocal.Total = ((mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario)
+                    mDeduccionLocal.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    mDeduccionLocal.Total = ((mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario)
 
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     mDeduccionLocal.Cap1 = mFINIQUITO.IndeminizacionDias
@@ -587,8 +587,8 @@ salir:
                     mDeduccionLocal.Cap1 = mFINIQUITO.AntiguedadMonto / mDeduccionLocal.Cap3
                     mDeduccionLocal.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                    mDeduccionLocal.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    mDeduccionLocal.Total = (mFINIQUITO.AntiguedadMeses * 30) * mDeduccionLocal.Cap3
+                    mDeduccionLocal.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    mDeduccionLocal.Total = (mFINIQUITO.IndemnizacionMeses * 30) * mDeduccionLocal.Cap3
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     mDeduccionLocal.Cap1 = mFINIQUITO.IndeminizacionDias
                     mDeduccionLocal.Total = mFINIQUITO.IndeminizacionDias * mDeduccionLocal.Cap3
