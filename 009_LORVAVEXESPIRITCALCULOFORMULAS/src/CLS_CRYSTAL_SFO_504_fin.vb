@@ -679,8 +679,8 @@ Inherits CLS_CRYSTAL_SFO_504
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                         ' Months are turned into days at 30 days each. Example: 3 months give
                         ' 90 days, and at 400 a day that is 36000.
-                        _ctCONCEPTO.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        _ctCONCEPTO.Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                        _ctCONCEPTO.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        _ctCONCEPTO.Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         _ctCONCEPTO.Cap1 = mFINIQUITO.IndeminizacionDias
                         _ctCONCEPTO.Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -695,8 +695,8 @@ Inherits CLS_CRYSTAL_SFO_504
                         _ctCONCEPTO.Cap1 = mFINIQUITO.AntiguedadMonto / _ctCONCEPTO.Cap3
                         _ctCONCEPTO.Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        _ctCONCEPTO.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        _ctCONCEPTO.Total = ((mFINIQUITO.AntiguedadMeses * 30) * _ctCONCEPTO.Cap3)
+                        _ctCONCEPTO.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        _ctCONCEPTO.Total = ((mFINIQUITO.IndemnizacionMeses * 30) * _ctCONCEPTO.Cap3)
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         _ctCONCEPTO.Cap1 = mFINIQUITO.IndeminizacionDias
                         _ctCONCEPTO.Total = mFINIQUITO.IndeminizacionDias * _ctCONCEPTO.Cap3
