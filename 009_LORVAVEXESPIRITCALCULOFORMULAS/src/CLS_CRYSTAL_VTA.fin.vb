@@ -551,8 +551,8 @@ TRADICIONAL:
                     CONCEPTO.Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                     CONCEPTO.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                    CONCEPTO.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    CONCEPTO.Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                    CONCEPTO.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    CONCEPTO.Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     CONCEPTO.Cap1 = mFINIQUITO.IndeminizacionDias
                     CONCEPTO.Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -565,8 +565,8 @@ TRADICIONAL:
                     CONCEPTO.Cap1 = mFINIQUITO.AntiguedadMonto / CONCEPTO.Cap3
                     CONCEPTO.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                    CONCEPTO.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    CONCEPTO.Total = mFINIQUITO.AntiguedadMeses * 30 * CONCEPTO.Cap3
+                    CONCEPTO.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    CONCEPTO.Total = mFINIQUITO.IndemnizacionMeses * 30 * CONCEPTO.Cap3
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     CONCEPTO.Cap1 = mFINIQUITO.IndeminizacionDias
                     CONCEPTO.Total = mFINIQUITO.IndeminizacionDias * CONCEPTO.Cap3
