@@ -526,8 +526,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030_fin
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                         ' Months count as 30 days each. For example, 3 months at 400 gives 90
                         ' days and 36000.
-                        .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        .Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                        .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        .Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -542,8 +542,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030_fin
                         .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        .Total = mFINIQUITO.AntiguedadMeses * 30 * .Cap3
+                        .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        .Total = mFINIQUITO.IndemnizacionMeses * 30 * .Cap3
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = mFINIQUITO.IndeminizacionDias * .Cap3
