@@ -502,8 +502,8 @@ Public Class CLS_CRYSTAL_fin
                         cpto.Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                         cpto.Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        cpto.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        cpto.Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                        cpto.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        cpto.Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         cpto.Cap1 = mFINIQUITO.IndeminizacionDias
                         cpto.Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -518,8 +518,8 @@ Public Class CLS_CRYSTAL_fin
                         cpto.Cap1 = mFINIQUITO.AntiguedadMonto / cpto.Cap3
                         cpto.Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        cpto.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                        cpto.Total = mFINIQUITO.AntiguedadMeses * 30 * cpto.Cap3
+                        cpto.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                        cpto.Total = mFINIQUITO.IndemnizacionMeses * 30 * cpto.Cap3
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         cpto.Cap1 = mFINIQUITO.IndeminizacionDias
                         cpto.Total = mFINIQUITO.IndeminizacionDias * cpto.Cap3
