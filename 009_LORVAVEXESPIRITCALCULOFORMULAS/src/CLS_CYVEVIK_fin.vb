@@ -628,8 +628,8 @@ Public Class CLS_CYVEVIK_fin
                        ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
 
                            ' Months count as 30 days each: 3 months give 90 days, × 400 = 36000.
-                           .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                           .Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                           .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                           .Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
 
                        ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
 
@@ -653,8 +653,8 @@ Public Class CLS_CYVEVIK_fin
 
                        ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
 
-                           .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                           .Total = (mFINIQUITO.AntiguedadMeses * 30) * .Cap3
+                           .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                           .Total = (mFINIQUITO.IndemnizacionMeses * 30) * .Cap3
 
                        ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
 
