@@ -424,8 +424,8 @@ Public Class CLS_FLAMENCO_fin
                            mCONCEPTOS("32A").Cap1 = mFINIQUITO.AntiguedadMonto / SueldoDiario
                            mCONCEPTOS("32A").Total = mFINIQUITO.AntiguedadMonto
                        ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                           mCONCEPTOS("32A").Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                           mCONCEPTOS("32A").Total = mFINIQUITO.AntiguedadMeses * 30 * SueldoDiario
+                           mCONCEPTOS("32A").Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                           mCONCEPTOS("32A").Total = mFINIQUITO.IndemnizacionMeses * 30 * SueldoDiario
                        ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                            mCONCEPTOS("32A").Cap1 = mFINIQUITO.AntiguedadDias
                            mCONCEPTOS("32A").Total = mFINIQUITO.AntiguedadDias * SueldoDiario
@@ -438,8 +438,8 @@ Public Class CLS_FLAMENCO_fin
                        mCONCEPTOS("32A").Cap1 = mFINIQUITO.AntiguedadMonto / SueldoDiario
                        mCONCEPTOS("32A").Total = mFINIQUITO.AntiguedadMonto
                    ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                       mCONCEPTOS("32A").Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                       mCONCEPTOS("32A").Total = mFINIQUITO.AntiguedadMeses * 30 * SueldoDiario
+                       mCONCEPTOS("32A").Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                       mCONCEPTOS("32A").Total = mFINIQUITO.IndemnizacionMeses * 30 * SueldoDiario
                    ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                        mCONCEPTOS("32A").Cap1 = mFINIQUITO.AntiguedadDias
                        mCONCEPTOS("32A").Total = mFINIQUITO.AntiguedadDias * SueldoDiario
