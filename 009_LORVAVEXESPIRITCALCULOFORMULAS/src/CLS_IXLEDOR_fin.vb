@@ -564,8 +564,8 @@ Public Class CLS_IXLEDOR_fin
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                         ' Months count 30 days each, so 3 months give 90 days.
-                        .Cap1 = (mFINIQUITO.AntiguedadMeses * 30)
-                        .Total = ((mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario)
+                        .Cap1 = (mFINIQUITO.IndemnizacionMeses * 30)
+                        .Total = ((mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario)
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -582,8 +582,8 @@ Public Class CLS_IXLEDOR_fin
                         .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        .Cap1 = (mFINIQUITO.AntiguedadMeses * 30)
-                        .Total = ((mFINIQUITO.AntiguedadMeses * 30) * .Cap3)
+                        .Cap1 = (mFINIQUITO.IndemnizacionMeses * 30)
+                        .Total = ((mFINIQUITO.IndemnizacionMeses * 30) * .Cap3)
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = mFINIQUITO.IndeminizacionDias * .Cap3
