@@ -610,8 +610,8 @@ Public Class CLS_LORVAVEX_fin
                     c_CONC.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                     ' Months count as 30 days each: 3 months gives 90 days times the daily wage.
-                    c_CONC.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    c_CONC.Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                    c_CONC.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    c_CONC.Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     c_CONC.Cap1 = mFINIQUITO.IndeminizacionDias
                     c_CONC.Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -626,8 +626,8 @@ Public Class CLS_LORVAVEX_fin
                     c_CONC.Cap1 = mFINIQUITO.AntiguedadMonto / c_CONC.Cap3
                     c_CONC.Total = mFINIQUITO.AntiguedadMonto
                 ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                    c_CONC.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                    c_CONC.Total = (mFINIQUITO.AntiguedadMeses * 30) * c_CONC.Cap3
+                    c_CONC.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                    c_CONC.Total = (mFINIQUITO.IndemnizacionMeses * 30) * c_CONC.Cap3
                 ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                     c_CONC.Cap1 = mFINIQUITO.IndeminizacionDias
                     c_CONC.Total = mFINIQUITO.IndeminizacionDias * c_CONC.Cap3
