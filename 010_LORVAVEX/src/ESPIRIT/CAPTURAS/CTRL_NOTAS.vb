@@ -225,7 +225,11 @@ Public Class CTRL_NOTAS
                     drow.Item("fecha") = dtpFecha.Value
                     drow.Item("nota") = txtNota.Text.Trim()
                     drow.Item("NIVEL") = Me.cmbNivelGravedad.Text.Trim()
+                    ' Mono's grid makes no row for the first one added to a table that shows none; unbound
+                    ' while the note is added, so that it takes the rows anew.
+                    dgNotas.DataSource = Nothing
                     dtNOTAS.Rows.Add(drow)
+                    dgNotas.DataSource = dtNOTAS
 
                 End If
 
