@@ -486,10 +486,10 @@ Public Class CTRL_SUCURSALES
     End Sub
     Private Sub InsertHitoricoSucursal()
         Try
-            Dim conn As New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Using conn As New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
             conn.Open()
 
-            Dim cmd As New SqlClient.SqlCommand
+            Using cmd As New SqlClient.SqlCommand
             With cmd
                 .Connection = conn
                 ' CommandTimeout is in seconds.
@@ -507,8 +507,11 @@ Public Class CTRL_SUCURSALES
                 .Parameters.Add("@RCA", "")
                 .ExecuteNonQuery()
             End With
+            End Using
+            End Using
         Catch ex As Exception
             MessageBox.Show("InsertHitoricoPuestos : " + ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
