@@ -163,7 +163,7 @@ Public Class CTRL_TRABAJADORES
                 cmbReFiltro.SelectedIndex = 0
                 Label5.Visible = True
             Else
-                cmbReFiltro.SelectedIndex = _filtro
+                cmbReFiltro.SelectedIndex = Math.Min(_filtro, cmbReFiltro.Items.Count - 1)
             End If
             ' GetTrabajadores_ sends cmbReFiltro.Text as the status to the query, so the combo
             ' must be set before this call.
@@ -213,7 +213,7 @@ Public Class CTRL_TRABAJADORES
             lContinua = True
             If Not lCancelar Then
                 ' F4 and double-click open the search by name and then act as Aceptar unless the
-                ' search set lCancelar. lCancelar changes only when the search returns normally.
+                ' search set lCancelar. The search sets lCancelar when it is cancelled or fails.
                 btnAceptar_Click(sender, New System.EventArgs)
             End If
         End If
@@ -247,7 +247,7 @@ Public Class CTRL_TRABAJADORES
             ' (vigente='SI' OR vigente='Si')".
             lcFiltro = "" + lcFiltro
         Else
-            lcFiltro = "(CLAVE_TRABAJADOR LIKE '%" + txtClave.Text + "%') " + IIf(lcFiltro.Trim = String.Empty, lcFiltro, " and " + lcFiltro)
+            lcFiltro = "(CLAVE_TRABAJADOR LIKE '%" + txtClave.Text.Replace("'", "''") + "%') " + IIf(lcFiltro.Trim = String.Empty, lcFiltro, " and " + lcFiltro)
         End If
 
 
@@ -437,6 +437,7 @@ Public Class CTRL_TRABAJADORES
             If Not rowX Is Nothing Then
                 lCancelar = False
                 conx = New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
+                Try
                 conx.Open()
                 cmdx = New SqlClient.SqlCommand
                 cmdx.Connection = conx
@@ -445,7 +446,10 @@ Public Class CTRL_TRABAJADORES
                 cmdx.Parameters.AddWithValue("@cve107", Trim(rowX.Item("CLAVE_TRABAJADOR")))
                 cmdx.Parameters.AddWithValue("@cve340", Trim(rowX.Item("CLAVE_COMPANIA")))
                 lcResultado = CStr(cmdx.ExecuteScalar)
-                conx.Close()
+                Finally
+                    conx.Close()
+                    conx.Dispose()
+                End Try
 
                 ' Setting the text raises txtClave_TextChanged, which narrows the grid to keys
                 ' containing this value before Aceptar reads the current row.
@@ -457,6 +461,7 @@ Public Class CTRL_TRABAJADORES
 
 
         Catch ex As Exception
+            lCancelar = True
             MessageBox.Show("ayudaTrabajadoresByNombre_ : " + ex.Message)
 
         End Try
@@ -672,7 +677,7 @@ Public Class CTRL_TRABAJADORES
 
         contadore = MiContar
 
-        Dim palabras() As String = Split(Me.txtnomcomp.Text, " ")
+        Dim palabras() As String = Split(Me.txtnomcomp.Text.Replace("'", "''"), " ")
         Dim Split1 As String = palabras(0)
 
         ' Consecutive or trailing spaces produce empty words, which become LIKE '**' and match
