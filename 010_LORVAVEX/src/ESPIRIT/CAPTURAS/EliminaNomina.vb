@@ -174,9 +174,10 @@ Public Class EliminaNomina
         ' Baja Nomina del Trabajador
 
         Dim connection As New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
-        connection.Open()
-
         Dim cdmSP As New SqlClient.SqlCommand
+
+        Try
+        connection.Open()
 
         Dim strSql As String
 
@@ -190,9 +191,11 @@ Public Class EliminaNomina
         cdmSP.Parameters.AddWithValue("@CLAVE_TRABAJADOR", txtClave.Text.Trim)
         Dim sResultado As String = cdmSP.ExecuteScalar()
 
+        Finally
         connection.Close()
         cdmSP.Dispose()
         connection.Dispose()
+        End Try
 
     End Sub
 
