@@ -161,6 +161,8 @@ Module MOD_FOTOS
             vImagenPequeComprimida.Dispose()
 
             grafico_uno.Dispose()
+            vImagenPeque.Dispose()
+            vImagenComprimidaChico.Dispose()
 
             Return Application.StartupPath & "\tmp\" & FileName
 
@@ -220,6 +222,8 @@ Module MOD_FOTOS
             vImagenPequeComprimida.Dispose()
 
             grafico_uno.Dispose()
+            vImagenPeque.Dispose()
+            vImagenComprimidaChico.Dispose()
 
             Return Application.StartupPath & "\tmpDocs\" & FileName
 
@@ -241,9 +245,9 @@ Module MOD_FOTOS
         Try
             imagen.Save(archivo, infoCodificador, parametrosCompresion)
         Catch ex As Exception
-            ' Save errors are only shown here, and the caller goes on as if the file had been
-            ' written.
+            ' Save errors are shown here and then passed on to the caller.
             MessageBox.Show("SaveJPGComprimida : " & ex.Message)
+            Throw
         End Try
 
     End Function
