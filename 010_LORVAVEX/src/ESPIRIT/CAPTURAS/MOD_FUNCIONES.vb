@@ -19,6 +19,7 @@ Module MOD_FUNCIONES
         Dim vT(99) As String
         Dim vC(99) As String
         Dim vCount As Integer
+        Dim vCultura As System.Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
         Try
             ' DataSource must be a DataTable. Any other source fails at the CType below, and only
@@ -48,8 +49,8 @@ Module MOD_FUNCIONES
             'Obtener la aplicacion de Excel
             oExcel = CreateObject("Excel.Application")
 
-            ' Excel COM calls are made under the en-US culture. The thread keeps this culture
-            ' after the export returns.
+            ' Excel COM calls are made under the en-US culture. The previous culture is restored
+            ' when the export ends.
             Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
             'Establecer la cantidad de libros de trabajo
@@ -84,6 +85,8 @@ Module MOD_FUNCIONES
 
         Catch ex As Exception
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = vCultura
         End Try
     End Sub
 
@@ -99,6 +102,7 @@ Module MOD_FUNCIONES
         Dim vC(20) As String
         Dim vCount As Integer
         Dim vCol As DataColumn
+        Dim vCultura As System.Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
         Try
             If Tabla Is Nothing Then
@@ -160,8 +164,15 @@ Module MOD_FUNCIONES
 
         Catch ex As Exception
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = vCultura
         End Try
     End Sub
+
+    Private Function RFCQuitaPalabra(ByVal strTexto As String, ByVal strPalabra As String) As String
+        If Right(strPalabra, 1) <> " " Then Return Replace(strTexto, strPalabra, "")
+        Return Mid(Replace(" " & strTexto, " " & strPalabra, " "), 2)
+    End Function
 
     Private Function RFCFiltraAcentos(ByVal strTexto As String) As String
         strTexto = Replace(strTexto, "á", "a")
@@ -224,9 +235,9 @@ Module MOD_FUNCIONES
         Palabras = {".", ",", "DE ", "DEL ", "LA ", "LOS ", "LAS ", "Y ", "MC ", "MAC ", "VON ", "VAN ", _
                     "JOSE ", "MARIA ", "MA. "}
         For i = LBound(Palabras) To UBound(Palabras)
-            strNombre = Replace(strNombre, Palabras(i), "")
-            strPaterno = Replace(strPaterno, Palabras(i), "")
-            strMaterno = Replace(strMaterno, Palabras(i), "")
+            strNombre = RFCQuitaPalabra(strNombre, Palabras(i))
+            strPaterno = RFCQuitaPalabra(strPaterno, Palabras(i))
+            strMaterno = RFCQuitaPalabra(strMaterno, Palabras(i))
         Next
         ' Periods were already stripped above, so an abbreviated "MA. " arrives here as "MA ".
         ' This list applies only while the name still has a space, so a lone given name is kept.
