@@ -37,8 +37,9 @@ Partial Public Class NC100010
 
     Private Sub TomaCodigoPostal()
         Dim dt1 As DataTable
-        If (txtCP.Text.Trim <> String.Empty) Then
-            dt1 = mTRABAJADOR.GetCodigosPostales(CInt(txtCP.Text.Trim))
+        Dim cp As Integer
+        If (txtCP.Text.Trim <> String.Empty) AndAlso Integer.TryParse(txtCP.Text.Trim, cp) Then
+            dt1 = mTRABAJADOR.GetCodigosPostales(cp)
             ' Only the first matching row is used. If there is no match, state and municipality
             ' keep their current values.
             If ((Not dt1 Is Nothing) AndAlso (dt1.Rows.Count > 0)) Then
@@ -70,6 +71,7 @@ Partial Public Class NC100010
         ' Seniority factor is whole years elapsed plus one. For example, 400 days gives 400 \ 365
         ' + 1 = 2, and any date less than a year back gives 1. A date more than two years in the
         ' future would give a negative count, which is raised to 0.
+        If Not IsDate(mskFechaAntiguedad.Text.Trim) Then Exit Sub
         dias = DateDiff(DateInterval.Day, CDate(mskFechaAntiguedad.Text.Trim), Date.Now())
         dias = CLng(dias) \ 365 + 1
         dias = IIf(dias >= 0, dias, 0)
@@ -190,6 +192,9 @@ Partial Public Class NC100010
         Rpt.SetParameterValue("@DESCRIPCION", descripcion.Trim)
         frm.crvVisor.ReportSource = Rpt
         frm.ShowDialog()
+        frm.Dispose()
+        Rpt.Close()
+        Rpt.Dispose()
 
     End Sub
 
