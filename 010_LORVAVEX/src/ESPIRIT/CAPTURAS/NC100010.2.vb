@@ -352,8 +352,8 @@ Partial Public Class NC100010
                             Exit Sub
                         End If
                         If Not ValidaFechaMovimientoModificacion(mskFechaModificacion.Text) Then
-                            mskFechaIngreso.SelectAll()
-                            mskFechaIngreso.Focus()
+                            mskFechaModificacion.SelectAll()
+                            mskFechaModificacion.Focus()
                             _CamioSueldo = False
                             Exit Sub
                         End If
@@ -516,7 +516,7 @@ Partial Public Class NC100010
         lContinua = True
     End Sub
     Private Sub txtCompania_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtCompania.LostFocus
-        CompaniaLostFocus()
+        If lContinua Then CompaniaLostFocus()
     End Sub
     Private Sub CompaniaLostFocus()
 
