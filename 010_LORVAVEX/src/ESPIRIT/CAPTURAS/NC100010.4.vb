@@ -37,9 +37,8 @@ Partial Public Class NC100010
 
                 _Paso = "3"
                 ' The ingreso mask is left at its empty pattern when FechaIngreso is the default
-                ' (year 1). It is also left empty whenever FechaAlta is unset, even if
-                ' FechaIngreso holds a date.
-                If .FechaAlta = #12:00:00 AM# Or .FechaIngreso.Year = 1 Then
+                ' (year 1).
+                If .FechaIngreso = #12:00:00 AM# Or .FechaIngreso.Year = 1 Then
                     mskFechaIngreso.Text = "__/__/____"
                 Else
                     mskFechaIngreso.Text = .FechaIngreso.ToShortDateString
@@ -135,19 +134,25 @@ Partial Public Class NC100010
                         lblContratoDias.Text = DateDiff(DateInterval.Day, CDate(lblContratoInicio.Text), Date.Now) + 1
                     Else
                         _Paso = "14"
-                        ' An empty end date leaves the label blank, and CDate of that blank text
-                        ' on the next line raises an error reported as step 14.
-                        lblContratoFin.Text = IIf(drContrato("fecha_final") = Nothing, "", drContrato("fecha_final"))
-                        ' The duration is also inclusive: 01/01 to 31/12 gives 364 + 1 = 365 days.
-                        lblConratoDuracion.Text = DateDiff(DateInterval.Day, CDate(lblContratoInicio.Text), CDate(lblContratoFin.Text)) + 1
-                        ' For a running contract the elapsed days are shown. For an expired one
-                        ' the count is blanked and picContrato is shown. This method never hides
-                        ' picContrato again.
-                        If drContrato("fecha_final") >= Date.Now Then
+                        ' A null or empty end date leaves the end and duration labels blank and
+                        ' shows the elapsed days.
+                        If IsDBNull(drContrato("fecha_final")) OrElse drContrato("fecha_final").ToString.Trim = "" Then
+                            lblContratoFin.Text = ""
+                            lblConratoDuracion.Text = ""
                             lblContratoDias.Text = DateDiff(DateInterval.Day, CDate(lblContratoInicio.Text), Date.Now) + 1
                         Else
-                            lblContratoDias.Text = ""
-                            picContrato.Visible = True
+                            lblContratoFin.Text = IIf(drContrato("fecha_final") = Nothing, "", drContrato("fecha_final"))
+                            ' The duration is also inclusive: 01/01 to 31/12 gives 364 + 1 = 365 days.
+                            lblConratoDuracion.Text = DateDiff(DateInterval.Day, CDate(lblContratoInicio.Text), CDate(lblContratoFin.Text)) + 1
+                            ' For a running contract the elapsed days are shown. For an expired one
+                            ' the count is blanked and picContrato is shown. This method never hides
+                            ' picContrato again.
+                            If drContrato("fecha_final") >= Date.Now Then
+                                lblContratoDias.Text = DateDiff(DateInterval.Day, CDate(lblContratoInicio.Text), Date.Now) + 1
+                            Else
+                                lblContratoDias.Text = ""
+                                picContrato.Visible = True
+                            End If
                         End If
                         _Paso = "15"
                     End If
