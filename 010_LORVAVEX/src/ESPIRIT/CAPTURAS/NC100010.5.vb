@@ -55,13 +55,13 @@ Partial Public Class NC100010
 
                 .TipoFactor = lblClaveFactor.Text.Trim
 
-                'Los valores vacios se toman como 0: "IIf(Propiedad <> String.Empty, CDbl(Propiedad), 0)"
-                .SueldoDiario = IIf(txtSueldoDiario.Text.Trim <> String.Empty, CDbl(txtSueldoDiario.Text.Trim), 0)
-                .SueldoVariable = IIf(txtSueldoVariable.Text.Trim <> String.Empty, CDbl(txtSueldoVariable.Text.Trim), 0)
-                .SueldoIntegrado = IIf(txtSueldoIntegrado.Text.Trim <> String.Empty, CDbl(txtSueldoIntegrado.Text.Trim), 0)
-                .SueldoInfonavit = IIf(txtSueldoInfonavit.Text.Trim <> String.Empty, CDbl(txtSueldoInfonavit.Text.Trim), 0)
-                .SueldoMensual = IIf(txtSueldoMensual.Text.Trim <> String.Empty, CDbl(txtSueldoMensual.Text.Trim), 0)
-                .FactorIntegracion = IIf(lblFactor.Text.Trim <> String.Empty, CDbl(lblFactor.Text.Trim), 0)
+                'Los valores vacios se toman como 0: "If(Propiedad <> String.Empty, CDbl(Propiedad), 0)"
+                .SueldoDiario = If(txtSueldoDiario.Text.Trim <> String.Empty, CDbl(txtSueldoDiario.Text.Trim), 0)
+                .SueldoVariable = If(txtSueldoVariable.Text.Trim <> String.Empty, CDbl(txtSueldoVariable.Text.Trim), 0)
+                .SueldoIntegrado = If(txtSueldoIntegrado.Text.Trim <> String.Empty, CDbl(txtSueldoIntegrado.Text.Trim), 0)
+                .SueldoInfonavit = If(txtSueldoInfonavit.Text.Trim <> String.Empty, CDbl(txtSueldoInfonavit.Text.Trim), 0)
+                .SueldoMensual = If(txtSueldoMensual.Text.Trim <> String.Empty, CDbl(txtSueldoMensual.Text.Trim), 0)
+                .FactorIntegracion = If(lblFactor.Text.Trim <> String.Empty, CDbl(lblFactor.Text.Trim), 0)
 
                 paso = "Paso 4"
                 .TipoTrabajador = lblTipoTrabajador.Text.Trim
