@@ -365,10 +365,10 @@ Partial Public Class NC100010 : Inherits System.Windows.Forms.Form
             ' selects index 1.
             Me.cmbCuotaSindical.SelectedIndex = IIf(InStr(mPARAMETROS.SINDICALIZADOS, Me.lblClaveFactor.Text.Trim) > 0, 1, 0)
 
-            ' And does not short-circuit, so CDbl on the salary text runs even when lContinua is
-            ' False. Empty or non-numeric salary text throws and ends up in the Catch below,
-            ' skipping the recalculation.
-            If lContinua And Me.txtPuesto.Text.Trim <> String.Empty And CDbl(txtSueldoDiario.Text) > 0 Then CalculaSalarioDiarioIntegrado()
+            ' AndAlso short-circuits, so CDbl on the salary text runs only when lContinua is True
+            ' and a position is set. Empty or non-numeric salary text then throws and ends up in
+            ' the Catch below, skipping the recalculation.
+            If lContinua AndAlso Me.txtPuesto.Text.Trim <> String.Empty AndAlso CDbl(txtSueldoDiario.Text) > 0 Then CalculaSalarioDiarioIntegrado()
 
         Catch ex As Exception
             MessageBox.Show("lblClaveFactor_TextChanged : " & ex.Message)
