@@ -40,8 +40,17 @@ Partial Public Class NC100010
         If lValidando Then Exit Sub
         lValidando = True
         dt = dtPUESTOS.Select("CLAVE_PUESTO='" & Me.txtPuesto.Text.Trim & "' AND clave_depto = '" & Me.txtDepto.Text.Trim & "'")
+        If dt.Length = 0 Then
+            lValidando = False
+            Exit Sub
+        End If
         _SueldoBase = Double.Parse(IIf(Not IsDBNull(dt(0)("sueldo_base")), dt(0)("sueldo_base"), 0))
-        If Double.Parse(Me.txtSueldoDiario.Text.Trim) > _SueldoBase Then
+        Dim sueldoDiario As Double
+        If Not Double.TryParse(Me.txtSueldoDiario.Text.Trim, sueldoDiario) Then
+            lValidando = False
+            Exit Sub
+        End If
+        If sueldoDiario > _SueldoBase Then
             MessageBox.Show("Sueldo diario no puede ser mayor a sueldo base" + ControlChars.CrLf + " " + ControlChars.CrLf + "Revice el catalogo de puestos.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Me.txtSueldoDiario.Text = Me.txtSueldoDiario.Tag
             Me.txtSueldoIntegrado.Text = Me.txtSueldoIntegrado.Tag
