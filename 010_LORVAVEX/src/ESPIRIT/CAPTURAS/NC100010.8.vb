@@ -55,7 +55,7 @@ Partial Public Class NC100010
             If mL1 = 0 Then mL1 = mL
             mShortName = RTrim(Microsoft.VisualBasic.Left(mNombres, mL1))
             mLongName = LTrim(Microsoft.VisualBasic.Right(mNombres, mL - mL1))
-            If InStr(mNamesList2, mShortName) <> 0 And Len(mLongName) <> 0 Then
+            If InStr("," + mNamesList2 + ",", "," + mShortName + ",") <> 0 And Len(mLongName) <> 0 Then
                 mNombres = mLongName
             Else
                 mff = 1
@@ -339,7 +339,11 @@ Partial Public Class NC100010
         ''----------------------------------------------------------------------------
         Dim fDatosComp As LORVAVEX.ZALBENO.CAPTURAS.NC120010
         fDatosComp = New NC120010(mTRABAJADOR)
-        fDatosComp.ShowDialog(Me)
+        Try
+            fDatosComp.ShowDialog(Me)
+        Finally
+            fDatosComp.Dispose()
+        End Try
     End Sub
 
     Private Sub btnInventarioRh_Click(sender As Object, e As EventArgs) Handles btnInventarioRh.Click
