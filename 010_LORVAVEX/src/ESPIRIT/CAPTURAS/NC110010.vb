@@ -3,6 +3,7 @@ Public Class NC110010
     Private mTRABAJADOR As CLS_TRABAJADOR
     Private _CLAVE_TRABAJADOR As String
     Private _activa_controles_movs, _activa_controles_ause As Boolean
+    Private _kardex_cargado As Boolean
 
     Private WithEvents usrNOTAS As CTRL_NOTAS
     Private WithEvents usrAFILIATORIOS As CTRL_AFILIATORIOS
@@ -38,7 +39,7 @@ Public Class NC110010
                 ' Must run after LoadKardexTrabajador, because both tab controls are built from
                 ' mTRABAJADOR. CLAVE_EMPRESA must be set before the form loads, or the Trim fails
                 ' and only a message box is shown.
-                SetControlesAuxiliares()
+                If _kardex_cargado Then SetControlesAuxiliares()
                 DeshabilitaCampos()
             End If
         Catch ex As Exception
@@ -84,6 +85,7 @@ Public Class NC110010
 
                 picFoto.Image = .GetFotografia()
             End With
+            _kardex_cargado = mTRABAJADOR IsNot Nothing
         Catch ex As Exception
             MessageBox.Show("LoadKardexTrabajador : " & ex.Message)
         End Try
