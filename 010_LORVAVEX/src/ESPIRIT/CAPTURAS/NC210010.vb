@@ -108,9 +108,16 @@ Namespace ESPIRIT.CAPTURAS
         Private Sub btnBajas_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBajas.Click
             lblEncabezado.Text = "BAJA DE TRABAJADORES"
             Operacion = "BAJAS"
-            ' The field is cleared on every Bajas click, so the check below is always true and
-            ' each click builds a new CTRL_BAJAS.
-            usrBAJAS = Nothing
+            ' The current panel is released and disposed on every Bajas click, so the check below
+            ' is always true and each click builds a new CTRL_BAJAS.
+            If usrBAJAS IsNot Nothing Then
+                If usrBAJAS.txtClave.Text.Trim <> String.Empty Then
+                    CLS_TRABAJADOR.ExitTrabajadorenLinea(usrBAJAS.cmbEmpresa.SelectedValue, usrBAJAS.txtClave.Text.Trim, gUSUARIO.Login.Trim, "BAJAS")
+                End If
+
+                usrBAJAS.Dispose()
+                usrBAJAS = Nothing
+            End If
             If usrMODIFICACION IsNot Nothing Then
                 usrMODIFICACION.Dispose()
                 usrMODIFICACION = Nothing
