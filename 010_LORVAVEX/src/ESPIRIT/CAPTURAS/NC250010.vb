@@ -391,6 +391,7 @@ Public Class NC250010
             Visor.crvVisor.ReportSource = mREPORTE
 
             Visor.ShowDialog()
+            Visor.Dispose()
         Catch ex As Exception
             MessageBox.Show("btnImprimir_Click : " + ex.Message)
         Finally
@@ -830,6 +831,9 @@ Public Class NC250010
     Private Sub cmbPeriodos_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbPeriodos.SelectedIndexChanged
         If lContinua Then
             Call MostrarDatos()
+            If _Cargado And lblNombre.Text.Trim <> String.Empty Then
+                Call ValidaFechaBloqueo()
+            End If
         End If
     End Sub
 
@@ -973,11 +977,11 @@ Public Class NC250010
         ' The lock is looked up by company and this form's name.
         bloqueo = CLS_CATALOGOS.GetBloqueoByPantalla(FiltroEmpresa.Trim, "NC250010")
         txtConcepto.Enabled = Not bloqueo
-        txtClave.Enabled = Not bloqueo
-        txtCap1.Enabled = Not bloqueo
-        txtCap2.Enabled = Not bloqueo
-        txtCap3.Enabled = Not bloqueo
-        btnAceptar.Enabled = Not bloqueo
+        txtClave.Enabled = txtClave.Enabled And Not bloqueo
+        txtCap1.Enabled = txtCap1.Enabled And Not bloqueo
+        txtCap2.Enabled = txtCap2.Enabled And Not bloqueo
+        txtCap3.Enabled = txtCap3.Enabled And Not bloqueo
+        btnAceptar.Enabled = btnAceptar.Enabled And Not bloqueo
         btnGrabar.Enabled = Not bloqueo
         btnImprimir.Enabled = Not bloqueo
         btnExportar.Enabled = Not bloqueo
