@@ -118,6 +118,7 @@ Public Class NC260010
                     txtCap2.Visible = False
                     txtCap3.Visible = False
                     lblConcepto.Text = ""
+                    btnAceptar.Enabled = False
 
                     If txtConcepto.Text.Trim <> String.Empty Then
                         ' The loan-type catalog is checked first. A key found there is rejected
@@ -391,6 +392,7 @@ Public Class NC260010
             frm.ReporteLogon(oReport)
             frm.crvVisor.ReportSource = oReport
             frm.ShowDialog()
+            frm.Dispose()
         Catch ex As Exception
             MessageBox.Show("btnImprimir_Click : " & ex.Message)
         Finally
@@ -778,8 +780,7 @@ Public Class NC260010
         FiltroEmpresa = cmbEmpresa.SelectedValue
         dtTIPONOMINA = CLS_CATALOGOS.GetCatalogoTiposNominaPfl(gUSUARIO.Login, FiltroEmpresa.Trim)
 
-        If Not dtTIPONOMINA Is Nothing Then
-            If dtTIPONOMINA.Rows.Count > 0 Then
+        If Not dtTIPONOMINA Is Nothing AndAlso dtTIPONOMINA.Rows.Count > 0 Then
                 cmbTipoNomina.DataSource = dtTIPONOMINA
                 cmbTipoNomina.DisplayMember = "descripcion"
                 cmbTipoNomina.ValueMember = "CLAVE_NOMINA"
@@ -789,9 +790,17 @@ Public Class NC260010
                 filtraPeriodos()
                 ' Runs after the combos are filled, so a screen lock overrides everything
                 ' limpiacampos and the bindings just enabled. If the company has no payroll types,
-                ' periods and the lock are not refreshed.
+                ' its periods are cleared and only the company selector stays enabled.
                 TomaBloqueos()
-            End If
+        Else
+            Dim bSigue As Boolean = lContinua
+            lContinua = False
+            cmbTipoNomina.DataSource = Nothing
+            cmbPeriodos.DataSource = Nothing
+            lContinua = bSigue
+            dtTRABAYUDA = Nothing
+            HabilitaDesa(False)
+            cmbEmpresa.Enabled = True
         End If
 
     End Sub
@@ -863,6 +872,7 @@ Public Class NC260010
     Private Sub cmbPeriodos_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbPeriodos.SelectedIndexChanged
         If lContinua Then
             MostrarDatos()
+            If _Cargado Then ValidaFechaBloqueo()
         End If
     End Sub
 
