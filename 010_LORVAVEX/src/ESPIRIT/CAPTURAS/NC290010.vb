@@ -190,12 +190,13 @@ Public Class NC290010
                 ' 05/03 and 01/03 <= 07/03. Ranges that only touch end to start with a one-day gap
                 ' do not match.
                 FiltroEmpleado = "(fecha_final>='" & FechaInicial & "') AND (fecha_inicial<='" & FechaFinal & "')"
+                If _operacion = "EDITAR" Then FiltroEmpleado &= " AND (ID <> " & CInt(dgDatos.Item(dgDatos.CurrentRowIndex, 0)) & ")"
                 aryINCAPACIDADES = dtINCAPACIDADES.Select(FiltroEmpleado)
                 '........................................................
                 Dim cADENAvac As String = "(fecha_ausentismo >= '" & FechaInicial & "') AND (fecha_ausentismo <='" & FechaFinal & "') AND (tipo_ausentismo = 'V')"
                 aryVACACIONES = dtVACACIONES.Select(cADENAvac)
                 '.........................................................
-                If (aryINCAPACIDADES.Length > 0 Or aryVACACIONES.Length > 0) And _operacion <> "EDITAR" Then
+                If aryINCAPACIDADES.Length > 0 Or aryVACACIONES.Length > 0 Then
                     ' Only the first conflicting leave is reported. Leave overlaps are checked and
                     ' shown before vacation overlaps.
                     If aryINCAPACIDADES.Length > 0 Then
@@ -271,7 +272,6 @@ Public Class NC290010
     Private Sub btnNuevo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNuevo.Click
         Me.pnlGrid.Visible = False
         Me.pnlBotones1.Visible = False
-        ' NUEVO mode keeps the overlap and vacation checks active in btnGrabar.
         _operacion = "NUEVO"
         txtNumero.Enabled = True
         txtNumero.Focus()
@@ -291,7 +291,7 @@ Public Class NC290010
                 Try
                     _operacion = "BORRAR"
                     NumeroId = dgDatos.Item(dgDatos.CurrentRowIndex, 0)
-                    Dim drINCAPACIDAD As DataRow = dtINCAPACIDADES.Rows.Item(dgDatos.CurrentRowIndex)
+                    Dim drINCAPACIDAD As DataRow = dtINCAPACIDADES.DefaultView.Item(dgDatos.CurrentRowIndex).Row
                     '--------------------------------------------------------------------------------------------------------------------------
                     _descripcion = "INCAPACIDADES Operacion : Borrar"
                     _descripcion &= ", Trabajador: " & txtClave.Text.Trim
@@ -612,6 +612,7 @@ Public Class NC290010
             f.ReporteLogon(rpt)
             f.crvVisor.ReportSource = rpt
             f.ShowDialog()
+            f.Dispose()
             '.........................................
         Catch ex As Exception
             MessageBox.Show("btnImprimir_Click : " + ex.Message)
@@ -715,7 +716,9 @@ Public Class NC290010
                 chkAnticipadas.Checked = CBool(IIf(drROW.Item("anticipadas") = "SI", True, False))
                 cmbPeriodos.SelectedValue = drROW.Item("periodo")
                 cmbRiesgo.SelectedValue = drROW.Item("CLAVE_RIESGO")
-                cmbControl.SelectedValue = drROW.Item("clasificacion")
+                ' The classification is stored upper-cased, so the item is found ignoring case.
+                Dim iControl As Integer = cmbControl.FindStringExact(Convert.ToString(drROW.Item("clasificacion")))
+                If iControl >= 0 Then cmbControl.SelectedIndex = iControl
                 '
                 pnlGrid.Visible = False
                 pnlBotones1.Visible = False
