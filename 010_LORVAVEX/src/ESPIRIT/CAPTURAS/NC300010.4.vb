@@ -152,10 +152,10 @@ Partial Public Class NC300010
 
     Private Sub btnGrabar_Click(ByVal sender As System.Object,
                                 ByVal e As System.EventArgs) Handles btnGrabar.Click
-        ' Only an empty string counts as blank. A value containing only '-' or '.' passes this
-        ' check and reaches CDbl.
-        If txtEditarAnual.Text = "" Or txtEditarAguinaldo.Text = "" Or txtEditarPTU.Text = "" _
-           Or txtEditarFiniquito.Text = "" Then
+        ' A blank concept key, or an amount that is not a number, is rejected here before it
+        ' reaches CDbl.
+        If txtEditarClave.Text.Trim() = "" Or Not IsNumeric(txtEditarAnual.Text) Or Not IsNumeric(txtEditarAguinaldo.Text) _
+           Or Not IsNumeric(txtEditarPTU.Text) Or Not IsNumeric(txtEditarFiniquito.Text) Then
             MessageBox.Show("No se Aceptan Campos en Blanco",
                             "Presione el botón para continuar",
                             MessageBoxButtons.OK,
@@ -214,6 +214,7 @@ Partial Public Class NC300010
     Private Sub btnBorrarAnual_Click(ByVal sender As System.Object,
                                      ByVal e As System.EventArgs) Handles btnBorrarAnual.Click
         Dim drFilas As DataRow
+        If Me.dgAnual.DataSource Is Nothing OrElse Me.dgAnual.BindingContext(Me.dgAnual.DataSource, Me.dgAnual.DataMember).Count = 0 Then Exit Sub
         ' The concept key for the delete comes from the selected grid row, not from
         ' txtEditarClave. Year and worker come from the header boxes.
         drFilas = CType(Me.dgAnual.BindingContext(Me.dgAnual.DataSource, Me.dgAnual.DataMember).Current, DataRowView).Row
@@ -388,8 +389,8 @@ Partial Public Class NC300010
 
     Private Sub btnAceptarBimestral_Click(ByVal sender As System.Object,
                                           ByVal e As System.EventArgs) Handles btnAceptarBimestral.Click
-        If txtBimestre1.Text = "" Or txtBimestre2.Text = "" Or txtBimestre3.Text = "" _
-           Or txtBimestre4.Text = "" Or txtBimestre5.Text = "" Or txtBimestre6.Text = "" Then
+        If Not IsNumeric(txtBimestre1.Text) Or Not IsNumeric(txtBimestre2.Text) Or Not IsNumeric(txtBimestre3.Text) _
+           Or Not IsNumeric(txtBimestre4.Text) Or Not IsNumeric(txtBimestre5.Text) Or Not IsNumeric(txtBimestre6.Text) Then
             MessageBox.Show("No se Aceptan Campos en Blanco",
                             "Presione el botón para continuar",
                             MessageBoxButtons.OK,
@@ -450,6 +451,7 @@ Partial Public Class NC300010
     Private Sub btnBorrarBimiestral_Click(ByVal sender As System.Object,
                                           ByVal e As System.EventArgs) Handles btnBorrarBimiestral.Click
         Dim drFilas As DataRow
+        If Me.dgBimestral.DataSource Is Nothing OrElse Me.dgBimestral.BindingContext(Me.dgBimestral.DataSource, Me.dgBimestral.DataMember).Count = 0 Then Exit Sub
         ' As in the annual delete, the key comes from the selected bimestral row and the year and
         ' worker come from the header boxes.
         drFilas = CType(Me.dgBimestral.BindingContext(Me.dgBimestral.DataSource, Me.dgBimestral.DataMember).Current, DataRowView).Row
