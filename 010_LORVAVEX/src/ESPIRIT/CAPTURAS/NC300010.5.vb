@@ -68,7 +68,7 @@ Namespace ESPIRIT.CAPTURAS
 		End Sub
 
 		Private Sub btnGrabarMensual_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGrabarMensual.Click
-			If Me.txtEnero.Text = "" Or Me.txtFebrero.Text = "" Or Me.txtMarzo.Text = "" Or Me.txtAbril.Text = "" Or
+			If Me.txtClaveMensual.Text.Trim = "" Or Me.txtEnero.Text = "" Or Me.txtFebrero.Text = "" Or Me.txtMarzo.Text = "" Or Me.txtAbril.Text = "" Or
 			Me.txtMayo.Text = "" Or Me.txtJunio.Text = "" Or Me.txtJulio.Text = "" Or Me.txtAgosto.Text = "" Or
 			Me.txtSeptiembre.Text = "" Or Me.txtOctubre.Text = "" Or Me.txtNoviembre.Text = "" Or Me.txtDiciembre.Text = "" Then
 
@@ -77,8 +77,9 @@ Namespace ESPIRIT.CAPTURAS
 			End If
 
 			' A disabled key means edit mode, which updates the row. An enabled key comes from
-			' btnAgregarMensual_Click and inserts a new row. The blank check above only rejects
-			' empty fields. CDbl still throws on text that is not a number.
+			' btnAgregarMensual_Click and inserts a new row. Text that is not a number is shown as
+			' an error and nothing is saved.
+			Try
 			If Me.txtClaveMensual.Enabled = False Then
 				mGENERAL.UpdateAcumuladoMensualTrabajador(Me.txtAnio.Text, Me.txtClave.Text, Me.txtClaveMensual.Text,
 															CDbl(Me.txtEnero.Text), CDbl(Me.txtFebrero.Text), CDbl(Me.txtMarzo.Text),
@@ -111,6 +112,9 @@ Namespace ESPIRIT.CAPTURAS
 				Me.txtClave.Enabled = True
 				Me.txtAnio.Enabled = True
 			End If
+			Catch ex As Exception
+				MessageBox.Show("btnGrabarMensual_Click : " + ex.Message)
+			End Try
 		End Sub
 
 		''' <summary>
@@ -212,6 +216,7 @@ Namespace ESPIRIT.CAPTURAS
 		End Sub
 
 		Private Sub btnBorrarMensual_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBorrarMensual.Click
+			Try
 			Dim DataRow1 As DataRow
 			DataRow1 = CType(Me.dgMensual.BindingContext(Me.dgMensual.DataSource, Me.dgMensual.DataMember).Current, DataRowView).Row
 			' The default button is Yes, so pressing Enter confirms the delete.
@@ -222,6 +227,9 @@ Namespace ESPIRIT.CAPTURAS
 				MessageBox.Show("Acumulado Eliminado Satisfactoriamente.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
 				GetAcumuladosMensual_(Me.txtClave.Text, Me.cmbOperacion.SelectedIndex)
 			End If
+			Catch ex As Exception
+				MessageBox.Show("btnBorrarMensual_Click : " + ex.Message)
+			End Try
 		End Sub
 
 		Private Sub btnImprimir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnImprimir.Click
@@ -241,6 +249,9 @@ Namespace ESPIRIT.CAPTURAS
 			reportes.ReporteLogon(reporte)
 			reportes.crvVisor.ReportSource = reporte
 			reportes.ShowDialog()
+			reportes.Dispose()
+			reporte.Close()
+			reporte.Dispose()
 		End Sub
 
 		Private Sub btnExportar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExportar.Click
