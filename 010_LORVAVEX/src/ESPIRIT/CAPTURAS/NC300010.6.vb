@@ -19,7 +19,7 @@ Partial Public Class NC300010
         Dim r As Integer = 1
         Dim c As Integer = 0
         Dim Fila As DataRow
-        Dim xlApp As Object 'Tipo Excel
+        Dim xlApp As Object = Nothing 'Tipo Excel
         Dim ColTabla As DataGridTableStyle
         Dim ColIRep As DataGridColumnStyle
         ' Each grid can export at most 100 columns (indexes 0 to 99); more would overflow these
@@ -31,6 +31,7 @@ Partial Public Class NC300010
         Dim Encabezados2(99) As String
         Dim Columnas2(99) As String
         Dim i, i1, i2 As Integer
+        Dim culturaAnterior As CultureInfo = Thread.CurrentThread.CurrentCulture
 
         'Se declara una instancia de Excel
         Try
@@ -80,8 +81,8 @@ Partial Public Class NC300010
             End If
 
             xlApp = CreateObject("Excel.Application")
-            ' The thread culture is switched before any workbook call and is never restored, so it
-            ' stays en-US on this thread after the export.
+            ' The thread culture is switched before any workbook call and is restored when the
+            ' export ends.
             Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
             'Se da de alta un libro nuevo en Excel
             With xlApp
@@ -161,7 +162,17 @@ Partial Public Class NC300010
             ' This drops only the .NET reference; the visible Excel process keeps running.
             If Marshal.IsComObject(xlApp) Then Marshal.ReleaseComObject(xlApp)
         Catch ex As Exception
+            If xlApp IsNot Nothing Then
+                Try
+                    xlApp.Quit()
+                    Marshal.ReleaseComObject(xlApp)
+                Catch
+                End Try
+                xlApp = Nothing
+            End If
             MessageBox.Show("ExportaAcumuladosToExcel : " & ex.Message)
+        Finally
+            Thread.CurrentThread.CurrentCulture = culturaAnterior
         End Try
 
     End Sub
