@@ -126,7 +126,7 @@ Public Class NC300011
             ' message.
             rptACUMTrab.SetParameterValue("@EJERCICIO", CInt(cmbEjercicio.Text.Trim))
             rptACUMTrab.SetParameterValue("@FILTRO_TRAB", FilAdcTrab.Trim)
-            rptACUMTrab.SetParameterValue("@MES", cmbMeses.Text.ToUpper.Trim)
+            rptACUMTrab.SetParameterValue("@MES", _MesSelect)
             rptACUMTrab.SetParameterValue("@TABACUM", _TabAcum.Trim)
 
             'SE PASS LOS PARAMETROS A LAS TABLAS QUE ESTAN CONFIGURADAS CON QUERY EN EL OBJETO REPORTE DE CR
@@ -134,7 +134,7 @@ Public Class NC300011
             ' These values must match the main report's values.
             rptACUMTrab.SetParameterValue("@EJERCICIO", CInt(cmbEjercicio.Text.Trim), "detalles_acumulados")
             rptACUMTrab.SetParameterValue("@FILTRO_TRAB", FilAdcTrab.Trim, "detalles_acumulados")
-            rptACUMTrab.SetParameterValue("@MES", cmbMeses.Text.ToUpper.Trim, "detalles_acumulados")
+            rptACUMTrab.SetParameterValue("@MES", _MesSelect, "detalles_acumulados")
             rptACUMTrab.SetParameterValue("@TABACUM", _TabAcum.Trim, "detalles_acumulados")
 
             objReporte = New CR_VISOR
@@ -145,6 +145,8 @@ Public Class NC300011
         Catch ex As Exception
             MessageBox.Show("btnAceptar_Click  : " & ex.Message)
         Finally
+            If Not objReporte Is Nothing Then objReporte.Dispose()
+            If Not rptACUMTrab Is Nothing Then rptACUMTrab.Dispose()
             Cursor.Current = Cursors.Default
             btnAceptar.Enabled = True
             btnCancelar.Enabled = True
