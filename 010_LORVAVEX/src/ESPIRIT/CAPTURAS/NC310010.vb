@@ -100,11 +100,11 @@ Public Class NC310010
             Dim seFecha2 As String
             Dim filtro As String
             seFecha = CDate(dtpFechaInicial.Value).ToShortDateString
-            seFecha2 = CDate(CDate(dtpFechaInicial.Value).AddDays(Val(txtDuracion.Text))).ToShortDateString
+            seFecha2 = CDate(CDate(dtpFechaInicial.Value).AddDays(Val(txtDuracion.Text) - 1)).ToShortDateString
             oTrabajador.Clave = txtClaveTrabajador.Text.Trim
             dtINCAPACIDADES = oTrabajador.GetAusentismosReloj(FiltroEmpresa.Trim)
             ' Only sick leave (tipo 'I') blocks the save. The range runs from the start date to
-            ' start plus duration. That is one day past the final date shown in lblFechaFinal.
+            ' the final date shown in lblFechaFinal.
             filtro = "(fecha_ausentismo >= '" & seFecha & "') AND (fecha_ausentismo <='" & seFecha2 & "') AND (tipo_ausentismo = 'I')"
             If dtINCAPACIDADES.Select(filtro).Length > 0 Then
                 MessageBox.Show("Vacaciones se empalma con Incapacidades en fechas del " & seFecha & " al " & seFecha2, "Presiona el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -179,7 +179,7 @@ Public Class NC310010
                 _descripcion = "VACACIONES Operacion : Borrar"
                 _descripcion += ", Trabajador: " & txtClaveTrabajador.Text.Trim
                 _descripcion &= ", FInicio : " & dgDatos.Item(dgDatos.CurrentRowIndex, 2)
-                _descripcion &= ", Duracion : " & dgDatos.Item(dgDatos.CurrentRowIndex, 3)
+                _descripcion &= ", Duracion : " & dgDatos.Item(dgDatos.CurrentRowIndex, 4)
                 CreaBitacora()
 
                 ' Grid columns follow the table style: 0 is ID and 2 is Inicio.
@@ -812,7 +812,10 @@ Public Class NC310010
             dt = Me.ActualizaSaldosNegativos(dt)
         Else
             If proporcion_dias = 0 Then
-                dt.Rows(sp_antiguedad).Item("saldo_dias") = 0
+                foundrow = dt.Select("anio = " & (sp_antiguedad + 1))
+                For Each datarow In foundrow
+                    datarow("saldo_dias") = 0
+                Next
             Else
                 If dt.Rows(dt.Rows.Count - 1).Item("anio") > sp_antiguedad Then
                     foundrow = dt.Select("anio = " & (sp_antiguedad + 1))
@@ -941,6 +944,9 @@ Public Class NC310010
         oRpt.SetParameterValue("@idvac", v_id_vacacion)
         visor.crvVisor.ReportSource = oRpt
         visor.ShowDialog()
+        visor.Dispose()
+        oRpt.Close()
+        oRpt.Dispose()
     End Sub
 
     Private Sub Button2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button2.Click
@@ -954,6 +960,9 @@ Public Class NC310010
         oRpt.SetParameterValue("@idvac", v_id_vacacion)
         visor.crvVisor.ReportSource = oRpt
         visor.ShowDialog()
+        visor.Dispose()
+        oRpt.Close()
+        oRpt.Dispose()
     End Sub
 
 #End Region
