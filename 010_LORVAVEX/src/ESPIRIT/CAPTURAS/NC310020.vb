@@ -60,9 +60,9 @@ Public Class NC310020
         lblClave.Text = clave_empleado
         lblNombre.Text = nombre_empleado
 
-        dtINTEGRACION.Select("antiguedad <=" & antiguedad.ToString)
+        Dim dvINTEGRACION As New DataView(dtINTEGRACION, "antiguedad <=" & antiguedad.ToString(System.Globalization.CultureInfo.InvariantCulture), "", DataViewRowState.CurrentRows)
 
-        dgFactores.DataSource = dtINTEGRACION
+        dgFactores.DataSource = dvINTEGRACION
 
         dgFactores.Select(0)
 
