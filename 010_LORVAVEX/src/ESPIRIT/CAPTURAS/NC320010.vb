@@ -15,7 +15,7 @@ Public Class NC320010
     Private lContinua2 As Boolean = False
     Private bCambio As Boolean = False
     ''' <summary>
-    ''' True only between loading a worker and pressing btnGrabar; dtBLOQUEOFECHAS is filled at that
+    ''' True only between loading a worker and pressing btnGrabar or btnAceptar, or entering an unknown key; dtBLOQUEOFECHAS is filled at that
     ''' point, so date changes are checked against locked dates only when it holds data.
     ''' </summary>
     Private _Cargado As Boolean = False
@@ -96,6 +96,7 @@ Public Class NC320010
                         txtClave.Enabled = True
                         lblNombre.Text = ""
                         btnAceptar.Enabled = False
+                        _Cargado = False
                         txtClave.Focus()
                     End If
 
@@ -176,6 +177,7 @@ Public Class NC320010
             txtClave.Text = ""
             lblNombre.Text = ""
             btnAceptar.Enabled = False
+            _Cargado = False
 
             txtClave.Focus()
         Catch ex As Exception
