@@ -201,6 +201,7 @@ Public Class NC330012
             End If
         End If
         txtDuracion.Text = "1"
+        lblFechaFinal.Text = DateAdd(DateInterval.Day, IIf(Val(txtDuracion.Text) > 0, Val(txtDuracion.Text) - 1, 0), dtpFechaInicial.Value).ToShortDateString()
         pnlCaptura.Visible = True
         pnlCaptura.BringToFront()
     End Sub
@@ -443,6 +444,7 @@ Public Class NC330012
                 lblClavePuesto.Text = .ClavePuesto.Trim
                 ' When FechaAlta is empty, the ingreso date is shown as the alta date and the
                 ' ingreso label is left blank. Elsewhere, a blank ingreso label means "use alta".
+                lblFechaIngreso.Text = ""
                 If .FechaIngreso <> Nothing Then
                     lblFechaIngreso.Text = Format(.FechaIngreso, "dd/MM/yyyy")
                 End If
@@ -850,7 +852,7 @@ Public Class NC330012
     End Sub
 
     Private Sub cmbTipoDoc_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbTipoDoc.SelectedIndexChanged
-        If lCargado Then
+        If lCargado AndAlso lblFechaAlta.Text <> String.Empty Then
             ' Types whose text starts with "I" or "O" start on the reingreso/alta date itself. All
             ' other types start the next day.
             If Mid(cmbTipoDoc.Text.Trim, 1, 1) = "I" Or Mid(cmbTipoDoc.Text.Trim, 1, 1) = "O" Then
