@@ -58,7 +58,7 @@ Public Class NC340011
         Else
             ' This is a prefix match on the department key. For example, "10" keeps 10, 100 and
             ' 105. An empty box clears the filter and shows every department.
-            s = "CLAVE_DEPTO LIKE '" & txtDepto.Text & "*'"
+            s = "CLAVE_DEPTO LIKE '" & System.Text.RegularExpressions.Regex.Replace(txtDepto.Text, "[\[\]]", "[$0]").Replace("'", "''") & "*'"
         End If
 
         dtDEPTOS.DefaultView.RowFilter = s
