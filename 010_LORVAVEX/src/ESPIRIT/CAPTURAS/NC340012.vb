@@ -104,7 +104,7 @@ Public Class NC340012
                 End If
                 ' Matches the typed key against the cve10 column of whichever positions catalogue
                 ' was loaded last.
-                ddRow = dtPUESTOS.Select("cve10='" + txtPuesto.Text.Trim + "'")
+                ddRow = dtPUESTOS.Select("cve10='" + txtPuesto.Text.Trim.Replace("'", "''") + "'")
                 If ddRow.Length > 0 Then
                     ' The key is rewritten in the form stored in the catalogue, and the read-only
                     ' name box is filled from txt6.
@@ -139,6 +139,7 @@ Public Class NC340012
 
     Private Sub btnGrabar_Click(sender As Object, e As EventArgs) Handles btnGrabar.Click
         Dim objStaffing As CLS_STAFFING
+        Dim cOperacion As String
         ' The company key is kept here and written back to the combo after the Try, so it runs
         ' even when the save fails. If the combo is on a different value, SelectedIndexChanged
         ' reloads everything through FiltraSDP.
@@ -180,11 +181,13 @@ Public Class NC340012
             ' already has figures, so they are updated; no match means a new record is inserted.
             If dtSTAFFING.Select("CLAVE_SUCURSAL='" + m_CLAVE_SUCURSAL.Trim + "' AND CLAVE_DEPTO='" + m_CLAVE_DEPTO.Trim + "' AND CLAVE_PUESTO='" + m_CLAVE_PUESTO.Trim + "' AND clave_empresa = '" + CveEmpresa.Trim + "'").Length > 0 Then
                 objStaffing.UpdateRegistro()
+                cOperacion = "EDITAR "
             Else
                 objStaffing.InsertRegistro()
+                cOperacion = "NUEVO "
             End If
 
-            _descripcionBITA = "STAFFING, GRABA Operacion: " + "EDITAR "
+            _descripcionBITA = "STAFFING, GRABA Operacion: " + cOperacion
             _descripcionBITA += ", Empresa: " + CveEmpresa.Trim
             _descripcionBITA += ", Sucursal: " + m_CLAVE_SUCURSAL.Trim
             _descripcionBITA += ", Departamento: " + m_CLAVE_DEPTO.Trim
@@ -271,6 +274,8 @@ Public Class NC340012
                             ' After a delete, the last visible row is selected so a current row
                             ' still exists.
                             dgStaffing.Select(dtStaffView.DefaultView.Count - 1)
+                        Else
+                            BtnEditar.Enabled = False
                         End If
                     End If
                 End If
@@ -297,14 +302,19 @@ Public Class NC340012
         dgSucursales.Select(uCell.RowNumber)
 
         Dim dCell As DataGridCell
-        dCell.RowNumber = dgDeptos.CurrentRowIndex
-        dCell.ColumnNumber = 0
-        ' The department grid is also pinned to column 0, because its key is read the same way.
-        dgDeptos.CurrentCell = dCell
-        dgDeptos.Select(dCell.RowNumber)
+        cDepto = ""
+        If dtDEPTOS.Rows.Count > 0 Then
+            dCell.RowNumber = dgDeptos.CurrentRowIndex
+            dCell.ColumnNumber = 0
+            ' The department grid is also pinned to column 0, because its key is read the same way.
+            dgDeptos.CurrentCell = dCell
+            dgDeptos.Select(dCell.RowNumber)
+        End If
 
         Dim cSucursal As String = dgSucursales.Item(dgSucursales.CurrentRowIndex, 0)
-        cDepto = dgDeptos.Item(dgDeptos.CurrentRowIndex, 0)
+        If dtDEPTOS.Rows.Count > 0 Then
+            cDepto = dgDeptos.Item(dgDeptos.CurrentRowIndex, 0)
+        End If
 
         ' The positions catalogue depends on the department. It must be reloaded before the
         ' staffing view, since F4 help and key validation read dtPUESTOS.
@@ -848,7 +858,7 @@ Public Class NC340012
             CveEmpresa = cmbEmpresa.SelectedValue
             Call SetStaffing_()
 
-            cSucursal = "" : cDepto = ""
+            cSucursal = "" : cDepto = "" : Pdepto = ""
             dtSUCURSALES = CLS_CATALOGOS.GetCatalogoSucursalesPfl(gUSUARIO.Login.Trim, CveEmpresa.Trim)
             dtSUCURSALES.TableName = "SUCURSALES"
             dtSUCURSALES.DefaultView.AllowNew = False
