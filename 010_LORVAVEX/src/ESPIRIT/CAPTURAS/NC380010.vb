@@ -231,7 +231,8 @@ Public Class NC380010
     End Sub
     Private Sub TextBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtTiempoExtra.KeyPress, txtDescanso.KeyPress, _
                                                                                                                     txtFestivo.KeyPress, txtPeriodo.KeyPress, _
-                                                                                                                    txtExtraFijo.KeyPress, txtNumSemana.KeyPress
+                                                                                                                    txtExtraFijo.KeyPress, txtNumSemana.KeyPress, _
+                                                                                                                    txtCuartosExtras.KeyPress
         Dim txtCap As TextBox
 
         txtCap = CType(sender, TextBox)
@@ -477,7 +478,7 @@ Public Class NC380010
                     ' An inactive worker can still receive entries only when the current period's
                     ' Incluye_Bajas is exactly "SI". Any other value, including a different letter
                     ' case, locks the capture panel.
-                    If mPERIODO.Incluye_Bajas = "SI" Then
+                    If Not mPERIODO Is Nothing AndAlso mPERIODO.Incluye_Bajas = "SI" Then
                         picEstatusActivo.Visible = False
                         picEstatusInactivo.Visible = True
                         Me.Panel3.Enabled = True
@@ -582,10 +583,10 @@ Public Class NC380010
 
     End Function
     Private Function GetNumeroSemana2(ByVal inDate As Date) As Integer
-        ' Counts the Sunday boundaries crossed since January 1 of today's year, not of inDate's
-        ' year. Example: if January 1 is a Wednesday, January 1 to 4 give 0, Sunday the 5th gives
+        ' Counts the Sunday boundaries crossed since January 1 of inDate's year.
+        ' Example: if January 1 is a Wednesday, January 1 to 4 give 0, Sunday the 5th gives
         ' 1 and Sunday the 12th gives 2.
-        GetNumeroSemana2 = CInt(DateDiff(DateInterval.WeekOfYear, New DateTime(DateTime.Now.Year, 1, 1), inDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
+        GetNumeroSemana2 = CInt(DateDiff(DateInterval.WeekOfYear, New DateTime(inDate.Year, 1, 1), inDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
     End Function
     Private Function GetNumeroSemana(ByVal inDate As Date) As Integer
         Dim lngNumeroSemana As Integer
@@ -659,7 +660,11 @@ Public Class NC380010
         dsCATALOGOS.Tables.Add(dt)
     End Sub
     Private Sub cmbEmpresa_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbEmpresa.SelectedIndexChanged
-        If Me.lContinua2 Then FiltraPorEmpresa()
+        If Me.lContinua2 Then
+            FiltraPorEmpresa()
+            LimpiaCampos_()
+            habilita(False)
+        End If
     End Sub
     ''' <summary>
     ''' Writes _descripcion, as built by the caller, to the user log. The entry records the date,
