@@ -109,10 +109,10 @@ Public Class NC390010
                     sbpMensaje.Text = ""
                     ' Only keys in the active-worker table loaded at form load are accepted, so a
                     ' worker added afterwards is not found until the form is opened again.
-                    If dtTRABAJADORES.Select("CLAVE_TRABAJADOR='" & txtClaveTrabajador.Text.Trim() & "'").Length > 0 Then
+                    If dtTRABAJADORES.Select("CLAVE_TRABAJADOR='" & txtClaveTrabajador.Text.Trim().Replace("'", "''") & "'").Length > 0 Then
                         ' This must be set before LoadTrabajador_ runs, because the photo path
                         ' there is built from this field, not from the argument.
-                        _CLAVE_TRABAJADOR = txtClaveTrabajador.Text
+                        _CLAVE_TRABAJADOR = txtClaveTrabajador.Text.Trim()
                         LoadTrabajador_(txtClaveTrabajador.Text.Trim())
                     Else
                         MessageBox.Show("Clave del Trabajador no existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -146,11 +146,13 @@ Public Class NC390010
                 ' For example, key 00012345 gives StartupPath\FOTO00012345.bmp. If no such file
                 ' exists, the picture is cleared instead of keeping the previous worker's photo.
                 sRuta = Application.StartupPath & "\" & sRuta & "FOTO" & _CLAVE_TRABAJADOR & ".bmp"
+                Dim imgAnterior As Image = picFoto.Image
                 If System.IO.File.Exists(sRuta) Then
                     picFoto.Image = Image.FromFile(sRuta)
                 Else
                     picFoto.Image = Nothing
                 End If
+                If imgAnterior IsNot Nothing Then imgAnterior.Dispose()
             End With
             mTRABAJADOR = Nothing
         Catch ex As Exception
