@@ -585,6 +585,12 @@ Partial Public Class NC390012
             txtAbono.Focus()
             Return False
 
+        ElseIf (Not IsNumeric(txtAbono.Text.Trim)) Then
+
+            MessageBox.Show("El Abono se encuentra mal capturado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            txtAbono.Focus()
+            Return False
+
         ElseIf (CDbl(txtAbono.Text.Trim) = 0) Then
 
             MessageBox.Show("El Abono debe ser diferente que 0.00", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
