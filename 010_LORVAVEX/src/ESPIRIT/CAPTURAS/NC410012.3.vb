@@ -204,7 +204,7 @@ Partial Public Class NC410012
             _descripcionBITA += ", Sindicalizados: " & txtClaveSindicalizado.Text.Trim
             _descripcionBITA += ", Modo Operacion: " & cmbModoOperacion.Text.Trim
             _descripcionBITA += ", CuotaSindicalMonto: " & txtCuotaSindicalC.Text.Trim
-            _descripcionBITA += ", CuotaSindicalPorcentaje: 0"
+            _descripcionBITA += ", CuotaSindicalPorcentaje: " & txtCuotaSindicalP.Text.Trim
             _descripcionBITA += ", InscripcionSindical: " & txtInscripcionSindical.Text.Trim
             _descripcionBITA += ", SeguroVidaSindicato: " & txtSeguroVidaSindicato.Text.Trim
             _descripcionBITA += ", ValesDespensaSc: " & txtValesDespensaCs.Text.Trim
@@ -263,7 +263,7 @@ Partial Public Class NC410012
             _descripcionBITA += ", TipoTrabajador: " & txtTipoTrabajador.Text.Trim()
             _descripcionBITA += ", PagoVigencia: " & cmbPagoVigencia.Text.Trim()
             _descripcionBITA += ", ISPTProyectaPeriodo: " & cmbISPTproy.SelectedValue
-            _descripcionBITA += ", PagoComplementoPTU: " & cmbComplementoPTU.SelectedValue
+            _descripcionBITA += ", PagoComplementoPTU: " & cmbComplementoPTU.SelectedIndex
             _descripcionBITA += ", ImporteComplementoPTU: " & txtComplementoImporte.Text.Trim()
             _descripcionBITA += ", Trab_p_punt: " & txtPremioPunt.Text.Trim()
             _descripcionBITA += ", Trab_p_asis: " & txtPremioAsis.Text.Trim()
