@@ -130,7 +130,7 @@ Partial Public Class NC410012
             ' each control accepted, not the raw record values.
             Me._descripcionBITA &= ", Sindicalizados: " & Me.txtClaveSindicalizado.Text.Trim
             Me._descripcionBITA &= ", CuotaSindicalMonto: " & Me.txtCuotaSindicalC.Text.Trim
-            Me._descripcionBITA &= ", CuotaSindicalPorcentaje: 0"
+            Me._descripcionBITA &= ", CuotaSindicalPorcentaje: " & Me.txtCuotaSindicalP.Text.Trim
             Me._descripcionBITA &= ", InscripcionSindical: " & Me.txtInscripcionSindical.Text.Trim
             Me._descripcionBITA &= ", SeguroVidaSindicato: " & Me.txtSeguroVidaSindicato.Text.Trim
             Me._descripcionBITA &= ", ValesDespensaSc: " & Me.txtValesDespensaCs.Text.Trim
