@@ -518,15 +518,22 @@ Public Class NC420010
         cmbNomina.DisplayMember = "descripcion"
         cmbNomina.ValueMember = "CLAVE_NOMINA"
         ' Selects the first payroll type of the company and then loads its workers.
-        cmbNomina.SelectedIndex = 0
+        If cmbNomina.Items.Count > 0 Then
+            cmbNomina.SelectedIndex = 0
 
-        FiltraPorTrabajadores()
+            FiltraPorTrabajadores()
+        Else
+            Me.txtClaveTrabajador.Enabled = False
+            Me.btnAceptar.Enabled = False
+        End If
 
     End Sub
 
     Private Sub FiltraPorTrabajadores()
 
         FiltroNomina = cmbNomina.SelectedValue
+        ' The grid of a new company or payroll type must be reloaded even for the same key.
+        txtClaveTrabajador.Tag = ""
 
         dtTRABAJADORES =
                 CLS_TRABAJADOR.GetTrabajadoresCalculoNominaPorEmpresa(gUSUARIO.Login, FiltroEmpresa.Trim, FiltroNomina.Trim)
@@ -563,7 +570,7 @@ Public Class NC420010
     End Sub
 
     Private Sub cmbNomina_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbNomina.SelectedIndexChanged
-        If lContinua2 Then
+        If lContinua2 AndAlso cmbNomina.SelectedIndex >= 0 Then
             FiltraPorTrabajadores()
         End If
     End Sub
