@@ -1160,6 +1160,8 @@ Public Class NC430012
         Dim cSwInsert As String = "S"
         Dim Row As DataRow
 
+        If dgHistoricos.DataSource Is Nothing Then Exit Function
+
         For Each Row In CType(dgHistoricos.DataSource, DataTable).Rows
 
             ' Only rows marked SI are loaded. The "S" flag goes with the first marked row and "N"
