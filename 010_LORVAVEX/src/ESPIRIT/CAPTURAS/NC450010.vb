@@ -139,7 +139,7 @@ Public Class NC450010
                 ' The form stays disabled while the calendar dialog is open. The Finally block
                 ' re-enables it on every path, including failed checks and exceptions.
                 Me.Enabled = False
-                Dim M460010 As New NC460011
+                Using M460010 As New NC460011
                 With M460010
                     .tiponomina = CInt(txtTipoNomina.Text)
                     .fechainicial = dtpFechaInicial.Value
@@ -151,6 +151,7 @@ Public Class NC450010
                     .usuario = gUSUARIO.Login
                     .ShowDialog()
                 End With
+                End Using
             End If
         Catch ex As Exception
             MessageBox.Show("btnGenerar_Click : " & ex.Message)
@@ -174,7 +175,6 @@ Public Class NC450010
         ' text.
         If txtTipoNomina.Text = "2" And dtpFechaInicial.Value.Day <> 1 Then
             If dtpFechaInicial.Value.Day = 16 Then
-                Return True
             Else
                 MessageBox.Show("EN NOMINA QUINCENAL la FECHA de INICIO el DIA debe ser 1 'o' 16", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 dtpFechaInicial.Focus()
