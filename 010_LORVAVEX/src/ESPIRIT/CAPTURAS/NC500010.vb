@@ -160,10 +160,10 @@ Public Class NC500010
             ' Values are copied by column position, so they follow the order in SetTableStyle_:
             ' key, abbreviation, name, tax. Reordering those columns changes which text box
             ' receives which field.
-            txtTipoNomina.Text = dgDatos.Item(dgDatos.CurrentRowIndex, 0)
-            txtPeriodoNomina.Text = dgDatos.Item(dgDatos.CurrentRowIndex, 1)
-            txtPeriodoActual.Text = dgDatos.Item(dgDatos.CurrentRowIndex, 2)
-            txtPeriodosMes.Text = dgDatos.Item(dgDatos.CurrentRowIndex, 3)
+            txtTipoNomina.Text = Convert.ToString(dgDatos.Item(dgDatos.CurrentRowIndex, 0))
+            txtPeriodoNomina.Text = Convert.ToString(dgDatos.Item(dgDatos.CurrentRowIndex, 1))
+            txtPeriodoActual.Text = Convert.ToString(dgDatos.Item(dgDatos.CurrentRowIndex, 2))
+            txtPeriodosMes.Text = Convert.ToString(dgDatos.Item(dgDatos.CurrentRowIndex, 3))
         Catch ex As Exception : MessageBox.Show("Editar_Click : " & ex.Message)
         End Try
     End Sub
