@@ -174,7 +174,7 @@ Public Class NC520011
 
         ' With no stored table, "99" is selected. If no item has that value, the selection is not
         ' set to it.
-        cmbTablaISPT.SelectedValue = IIf(Not IsDBNull(dr("tabla_ispt")), Trim(dr("tabla_ispt")), "99")
+        cmbTablaISPT.SelectedValue = If(Not IsDBNull(dr("tabla_ispt")), Trim(dr("tabla_ispt")), "99")
 
         _periodoActualSeleccionado = cmbPeriodos.Text
 
@@ -197,9 +197,9 @@ Public Class NC520011
         End If
 
         ' Missing lock settings default to NO, P (pay-period dates), and NO.
-        Dim Bloquea As String = IIf(Not IsDBNull(dr("BLOQUEACAL")), Trim(dr("BLOQUEACAL")), "NO")
-        Dim BloqueaTipo As String = IIf(Not IsDBNull(dr("BLOQUEATIPO")), Trim(dr("BLOQUEATIPO")), "P")
-        Dim BloqueaAN As String = IIf(Not IsDBNull(dr("BLOQUEAAANT")), Trim(dr("BLOQUEAAANT")), "NO")
+        Dim Bloquea As String = If(Not IsDBNull(dr("BLOQUEACAL")), Trim(dr("BLOQUEACAL")), "NO")
+        Dim BloqueaTipo As String = If(Not IsDBNull(dr("BLOQUEATIPO")), Trim(dr("BLOQUEATIPO")), "P")
+        Dim BloqueaAN As String = If(Not IsDBNull(dr("BLOQUEAAANT")), Trim(dr("BLOQUEAAANT")), "NO")
 
         chkBloquea.Checked = IIf(Bloquea = "SI", True, False)
         chkBloqueaAnteriores.Checked = IIf(BloqueaAN = "SI", True, False)
@@ -272,7 +272,7 @@ Public Class NC520011
 
                 ' KeyPress admits only digits and backspace, and MaxLength is 2, so typed input
                 ' gives 0 to 99. For example, "07" becomes 7. Empty is stored as 0.
-                Dim ltope_ause As Integer = IIf(txtTopeAuse.Text.Trim = String.Empty, 0, CDbl(txtTopeAuse.Text))
+                Dim ltope_ause As Integer = If(txtTopeAuse.Text.Trim = String.Empty, 0, CDbl(txtTopeAuse.Text))
                 ' The limit is saved even when the notice checkbox is unchecked. Checkboxes hidden
                 ' by category are saved with whatever value they hold.
                 CLS_PERIODO.ActualizaFrecuenciasPago(_CveEmpresa.Trim, txtFrecuencia.Text.Trim, txtDescripcion.Text.Trim, _PeriodoActual.Trim,
@@ -405,6 +405,7 @@ Public Class NC520011
             _DiasPeriodo = 30
             chkAplicaDiasN.Visible = True
         End If
+        Call ValidachkAplicaAviso()
 
 
     End Sub
