@@ -93,7 +93,7 @@ Public Class NC52A011
             Close()
             If Not Modal Then Dispose(True)
         Catch ex As Exception
-            MessageBox.Show("Registro Actualizado", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("btnAceptar_Click : " & ex.Message)
         End Try
 
     End Sub
