@@ -170,8 +170,8 @@ Public Class NC530010
                     drFilaSelec = CType(dgDatos.BindingContext(dgDatos.DataSource, dgDatos.DataMember).Current, DataRowView).Row
 
                     FacInt = drFilaSelec("CLAVE_FACTOR")
-                    DesInt = drFilaSelec("Descripcion")
-                    IntInt = drFilaSelec("INTEGRA")
+                    DesInt = drFilaSelec("Descripcion").ToString()
+                    IntInt = drFilaSelec("INTEGRA").ToString()
                 End If
             End If
         Catch ex As Exception
@@ -198,6 +198,8 @@ Public Class NC530010
     End Sub
 
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
+
+        If Not btnEditar.Enabled Then Exit Sub
 
         ' Cargar Los Datos para ser Actualizados
         TomaValor()
