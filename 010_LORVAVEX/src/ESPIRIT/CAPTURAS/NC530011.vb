@@ -112,13 +112,13 @@ Public Class NC530011
         Dim lrDatos As DataRow = dtFACTORES.Select("clave = '" & _ClaveFactor.ToUpper.Trim.Replace("'", "''") & "'")(0)
         txtClave.Text = IIf(Not IsDBNull(lrDatos("clave")), Trim(lrDatos("clave")), "")
         txtDescripcion.Text = IIf(Not IsDBNull(lrDatos("descripcion")), Trim(lrDatos("descripcion")), "")
-        Dim lsIntegra As String = lrDatos("INTEGRA")
+        Dim lsIntegra As String = lrDatos("INTEGRA").ToString
         ' FindStringExact returns -1 when the stored value is neither "SI" nor "NO", which leaves
         ' the list with no selection.
         cmbIntegra.SelectedIndex = cmbIntegra.FindStringExact(lsIntegra.Trim)
 
         ' Any value other than "CONFIANZA" selects "SINDICAL" (index 1).
-        If Trim(lrDatos("categoria")) = "CONFIANZA" Then
+        If lrDatos("categoria").ToString.Trim = "CONFIANZA" Then
             cmbCategoria.SelectedIndex = 0
         Else
             cmbCategoria.SelectedIndex = 1
