@@ -239,6 +239,9 @@ Public Class NC550010
                     REPORTES.ReporteLogon(report)
                     REPORTES.crvVisor.ReportSource = report
                     REPORTES.ShowDialog()
+                    REPORTES.Dispose()
+                    report.Close()
+                    report.Dispose()
                 End If
                 ' FORMATO documents load no employees. The only parameter passed is the company
                 ' key.
@@ -256,6 +259,9 @@ Public Class NC550010
                     REPORTES.ReporteLogon(report)
                     REPORTES.crvVisor.ReportSource = report
                     REPORTES.ShowDialog()
+                    REPORTES.Dispose()
+                    report.Close()
+                    report.Dispose()
                 End If
             Else
                 System.Windows.Forms.MessageBox.Show("No existe documento : " & Archivo.Trim, "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
