@@ -198,6 +198,7 @@ Public Class NC560010
     ''' </summary>
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles dgDatos.DoubleClick, btnEditar.Click
         Call Me.TomaValor()
+        If dgDatos.DataSource Is Nothing OrElse CveEmpresa Is Nothing Then Exit Sub
         Operacion = "E"
         _ValorSelec = CveGrupo.Trim
         Dim frm As New NC560011()
