@@ -123,15 +123,15 @@ Partial Public Class NC560011
                     _descripcionBITA += ", Representante : " & Me.txtRepresentante.Text.Trim & _
                                         ", Ocupacion : " + Me.txtOcupacion.Text.Trim
 
-                    ' Trim on SelectedValue fails when the combo has no selection. Because this
-                    ' runs after the save, that case loses only the log entry.
-                    _descripcionBITA += ", Perfil : " & Me.cmbPerfiles.SelectedValue.Trim & _
+                    ' SelectedValue is read through Convert.ToString, so a combo with no
+                    ' selection is logged with an empty key.
+                    _descripcionBITA += ", Perfil : " & Convert.ToString(Me.cmbPerfiles.SelectedValue).Trim & _
                                         "-" & Me.cmbPerfiles.Text.Trim
 
-                    _descripcionBITA += ", Banco : " & Me.cmbBanco.SelectedValue.Trim & _
+                    _descripcionBITA += ", Banco : " & Convert.ToString(Me.cmbBanco.SelectedValue).Trim & _
                                         "-" & Me.cmbBanco.Text.Trim
 
-                    _descripcionBITA += ", Grupo Empresa : " & Me.cmbGrupos.SelectedValue.Trim & _
+                    _descripcionBITA += ", Grupo Empresa : " & Convert.ToString(Me.cmbGrupos.SelectedValue).Trim & _
                                         "-" & Me.cmbGrupos.Text.Trim
 
                     _descripcionBITA += ", Clave Banco : " & Me.txtClaveBanco.Text.Trim & _
@@ -229,7 +229,7 @@ Partial Public Class NC560011
 
         ' cve153 is the catalogue column compared against the typed key. The compare is exact on
         ' the trimmed text.
-        If dtEMPRESAS2.Select("cve153='" + Me.txtCveEmpresa.Text.Trim + "'").Length > 0 Then
+        If dtEMPRESAS2.Select("cve153='" + Me.txtCveEmpresa.Text.Trim.Replace("'", "''") + "'").Length > 0 Then
 
             MessageBox.Show("Clave de empresa ya Existe.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
