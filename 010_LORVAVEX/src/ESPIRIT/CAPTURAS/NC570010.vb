@@ -143,7 +143,7 @@ Public Class NC570010
                 dr = CType(dgDatos.BindingContext(dgDatos.DataSource, dgDatos.DataMember).Current, DataRowView).Row
 
                 CveRegPat = dr("cve13")
-                _desRegPat = dr("txt8")
+                _desRegPat = dr("txt8").ToString()
 
             End If
 
@@ -175,6 +175,9 @@ Public Class NC570010
     ''' Double-clicking the grid opens the same editor as the Edit button.
     ''' </summary>
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
+
+        Dim dtActual As DataTable = dgDatos.DataSource
+        If (dtActual Is Nothing) OrElse (dtActual.Rows.Count() = 0) Then Exit Sub
 
         TomaValor()
 
@@ -367,13 +370,20 @@ Public Class NC570010
                     Next
                     Renglon += 1
                 Next
-                ' Excel is shown only after every cell is written; Quit is never called, so
+                ' Excel is shown only after every cell is written; Quit is not called on success, so
                 ' releasing the COM reference leaves the workbook open for the user.
                 App.Visible = True
             End With
 
         Catch ex As Exception
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
+            If App IsNot Nothing Then
+                Try
+                    App.DisplayAlerts = False
+                    App.Quit()
+                Catch
+                End Try
+            End If
         Finally
             If App IsNot Nothing Then
                 If System.Runtime.InteropServices.Marshal.IsComObject(App) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(App)
