@@ -81,24 +81,24 @@ Public Class NC570011
         ' (0) throws if no row matches; the error surfaces through the Try in the Load handler.
         dr = dtREGPATRONAL.Select("cve13 = '" + _CveRegPat.ToUpper.Trim.Replace("'", "''") + "'")(0)
 
-        txtRegistro.Text = IIf(Not IsDBNull(dr("cve13")), Trim(dr("cve13")), "") '//Nombre Catalogo
-        txtDescripcion.Text = IIf(Not IsDBNull(dr("txt8")), Trim(dr("txt8")), "") '//Nombre Catalogo
-        txtActividad.Text = IIf(Not IsDBNull(dr("txt10")), Trim(dr("txt10")), "") '//Nombre Catalogo
-        txtCalle.Text = IIf(Not IsDBNull(dr("txt323")), Trim(dr("txt323")), "") '//Nombre Catalogo
-        txtColonia.Text = IIf(Not IsDBNull(dr("txt324")), Trim(dr("txt324")), "") '//Nombre Catalogo
-        txtPoblacion.Text = IIf(Not IsDBNull(dr("txt320")), Trim(dr("txt320")), "") '//Nombre Catalogo
-        txtMunicipio.Text = IIf(Not IsDBNull(dr("txt321")), Trim(dr("txt321")), "") '//Nombre Catalogo
-        txtEstado.Text = IIf(Not IsDBNull(dr("txt322")), Trim(dr("txt322")), "") '//Nombre Catalogo
-        txtCp.Text = IIf(Not IsDBNull(dr("num154")), Trim(dr("num154")), "") '//Nombre Catalogo
-        txtTelefono1.Text = IIf(Not IsDBNull(dr("txt330")), Trim(dr("txt330")), "") '//Nombre Catalogo
-        txtTelefono2.Text = IIf(Not IsDBNull(dr("txt331")), Trim(dr("txt331")), "") '//Nombre Catalogo
-        txtTelefono3.Text = IIf(Not IsDBNull(dr("txt332")), Trim(dr("txt332")), "") '//Nombre Catalogo
-        txtRepresentante.Text = IIf(Not IsDBNull(dr("txt11")), Trim(dr("txt11")), "") '//Nombre Catalogo
-        txtOcupacion.Text = IIf(Not IsDBNull(dr("txt319")), Trim(dr("txt319")), "") '//Nombre Catalogo
-        txtGuiaMagnetica.Text = IIf(Not IsDBNull(dr("txt9")), Trim(dr("txt9")), "") '//Nombre Catalogo
-        txtRiesgoTrab.Text = IIf(Not IsDBNull(dr("num156")), Trim(dr("num156")), "") '//Nombre Catalogo
+        txtRegistro.Text = If(Not IsDBNull(dr("cve13")), Trim(dr("cve13")), "") '//Nombre Catalogo
+        txtDescripcion.Text = If(Not IsDBNull(dr("txt8")), Trim(dr("txt8")), "") '//Nombre Catalogo
+        txtActividad.Text = If(Not IsDBNull(dr("txt10")), Trim(dr("txt10")), "") '//Nombre Catalogo
+        txtCalle.Text = If(Not IsDBNull(dr("txt323")), Trim(dr("txt323")), "") '//Nombre Catalogo
+        txtColonia.Text = If(Not IsDBNull(dr("txt324")), Trim(dr("txt324")), "") '//Nombre Catalogo
+        txtPoblacion.Text = If(Not IsDBNull(dr("txt320")), Trim(dr("txt320")), "") '//Nombre Catalogo
+        txtMunicipio.Text = If(Not IsDBNull(dr("txt321")), Trim(dr("txt321")), "") '//Nombre Catalogo
+        txtEstado.Text = If(Not IsDBNull(dr("txt322")), Trim(dr("txt322")), "") '//Nombre Catalogo
+        txtCp.Text = If(Not IsDBNull(dr("num154")), Trim(dr("num154")), "") '//Nombre Catalogo
+        txtTelefono1.Text = If(Not IsDBNull(dr("txt330")), Trim(dr("txt330")), "") '//Nombre Catalogo
+        txtTelefono2.Text = If(Not IsDBNull(dr("txt331")), Trim(dr("txt331")), "") '//Nombre Catalogo
+        txtTelefono3.Text = If(Not IsDBNull(dr("txt332")), Trim(dr("txt332")), "") '//Nombre Catalogo
+        txtRepresentante.Text = If(Not IsDBNull(dr("txt11")), Trim(dr("txt11")), "") '//Nombre Catalogo
+        txtOcupacion.Text = If(Not IsDBNull(dr("txt319")), Trim(dr("txt319")), "") '//Nombre Catalogo
+        txtGuiaMagnetica.Text = If(Not IsDBNull(dr("txt9")), Trim(dr("txt9")), "") '//Nombre Catalogo
+        txtRiesgoTrab.Text = If(Not IsDBNull(dr("num156")), Trim(dr("num156")), "") '//Nombre Catalogo
 
-        Dim strValor As String = IIf(Not IsDBNull(dr("cve14")), Trim(dr("cve14")), "")
+        Dim strValor As String = If(Not IsDBNull(dr("cve14")), Trim(dr("cve14")), "")
         If strValor.Trim = "A" Then
             cmbZona.SelectedIndex = 0
         ElseIf strValor.Trim = "B" Then
@@ -109,7 +109,7 @@ Public Class NC570011
             cmbZona.SelectedIndex = 0
         End If
 
-        strValor = IIf(Not IsDBNull(dr("txt329")), Trim(dr("txt329")), "")
+        strValor = If(Not IsDBNull(dr("txt329")), Trim(dr("txt329")), "")
         If strValor.Trim = "I" Then
             cmbClase.SelectedIndex = 0
         ElseIf strValor.Trim = "II" Then
