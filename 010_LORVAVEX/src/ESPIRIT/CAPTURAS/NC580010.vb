@@ -143,7 +143,7 @@ Public Class NC580010
                 drv = CType(Me.dgDatos.BindingContext(dgDatos.DataSource, dgDatos.DataMember).Current, DataRowView)
                 dr = drv.Row
                 CveSucursal = dr("cve16")
-                _desSucursal = dr("txt12")
+                _desSucursal = dr("txt12").ToString()
             End If
         Catch ex As Exception
             MessageBox.Show("TomaValor : " & ex.Message)
@@ -175,6 +175,7 @@ Public Class NC580010
     ''' </summary>
     Private Sub btnEditar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
         Dim ShowFrm As NC580011
+        If dgDatos.DataSource Is Nothing Then Exit Sub
         TomaValor()
         _ValorSelec = CveEmpresa.Trim
         ' "E" opens NC580011 on the branch read by TomaValor.
@@ -279,6 +280,10 @@ Public Class NC580010
             End If
         Catch ex As Exception
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
+            If ExcelApp IsNot Nothing Then
+                ExcelApp.DisplayAlerts = False
+                ExcelApp.Quit()
+            End If
         Finally
             If ExcelApp IsNot Nothing Then
                 ' Releases only this process's COM reference; the visible Excel instance stays
