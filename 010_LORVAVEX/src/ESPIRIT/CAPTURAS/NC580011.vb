@@ -223,7 +223,7 @@ Public Class NC580011
         Dim mCveSucursal As String = txtCveSucursal.Text.Trim
 
         dtSUCURSALES2 = CLS_GENERAL.GetCatSucursales(_cveempresa.ToUpper.Trim, txtCveSucursal.Text.Trim)
-        If dtSUCURSALES2.Select("cve16='" & txtCveSucursal.Text.Trim & "'").Length > 0 Then
+        If dtSUCURSALES2.Select("cve16='" & txtCveSucursal.Text.Trim.Replace("'", "''") & "'").Length > 0 Then
             MessageBox.Show("La sucursal ya Existe.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtCveSucursal.Text = ""
             txtCveSucursal.Focus()
@@ -337,7 +337,7 @@ Public Class NC580011
         ' valid range is 0 to 100 inclusive. A value such as 150 only raises a warning; it stays
         ' in the box and ValidaCapturas does not check it.
         If txtComMan.Text.Trim = String.Empty Then txtComMan.Text = "0"
-        If (txtComMan.Text.Trim) < 0 Or (txtComMan.Text.Trim) > 100 Then
+        If Not IsNumeric(txtComMan.Text.Trim) OrElse CDbl(txtComMan.Text.Trim) < 0 OrElse CDbl(txtComMan.Text.Trim) > 100 Then
             MessageBox.Show("Comision fuera de rango.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
     End Sub
