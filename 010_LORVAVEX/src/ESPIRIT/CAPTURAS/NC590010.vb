@@ -167,6 +167,7 @@ Public Class NC590010
     End Sub
 
     Private Sub btnEditar_Click(sender As System.Object, e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
+        If Not Me.btnEditar.Enabled Then Exit Sub
         TomaValor()
         Operacion = "E"
         _ValorSelec = CveEmpresa.Trim
@@ -186,8 +187,9 @@ Public Class NC590010
 
     Private Sub btnBorrar_Click(sender As System.Object, e As System.EventArgs) Handles btnBorrar.Click
         Dim vsql As String
-        Dim cn As SqlClient.SqlConnection
-        Dim cmd As SqlClient.SqlCommand
+        Dim cn As SqlClient.SqlConnection = Nothing
+        Dim cmd As SqlClient.SqlCommand = Nothing
+        Dim daConceptos As SqlClient.SqlDataAdapter = Nothing
         Dim dt As New DataTable
 
         TomaValor()
@@ -215,7 +217,7 @@ Public Class NC590010
                 cmd.Parameters.AddWithValue("@CLAVE_SUCURSAL", CveSucursal.Trim)
                 ' The DELETE returns no result set, so dt stays empty; the number of rows removed
                 ' is not read, and the log entry and message follow whether or not a row matched.
-                Dim daConceptos As New SqlClient.SqlDataAdapter(cmd)
+                daConceptos = New SqlClient.SqlDataAdapter(cmd)
                 daConceptos.Fill(dt)
                 cn.Close()
                 cmd.Dispose()
@@ -234,6 +236,10 @@ Public Class NC590010
             End If
         Catch ex As Exception
             MessageBox.Show("btnBorrar_Click  : " & ex.Message)
+        Finally
+            If daConceptos IsNot Nothing Then daConceptos.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
+            If cn IsNot Nothing Then cn.Dispose()
         End Try
         ' Runs on No, on success and after an error alike, so the combo always returns to the
         ' starting company.
