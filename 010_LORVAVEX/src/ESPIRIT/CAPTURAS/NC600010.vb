@@ -197,6 +197,7 @@ Public Class NC600010
     Private Sub btnEditar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
         Dim f As NC600011
 
+        If dgDatos.DataSource Is Nothing Then Exit Sub
         TomaValor()
         Operacion = "E" 'Edicion
         _ValorSelec = CveEmpresa.Trim
