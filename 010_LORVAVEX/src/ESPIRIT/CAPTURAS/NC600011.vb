@@ -127,6 +127,9 @@ Public Class NC600011
         ' This runs before ValidaCapturas, so the database is queried even when validation then
         ' stops the save.
         consulta = "select replica_cat from dbENC102 where (cve153 = @cve153)"
+        ' ReplicaDB stays "NO" when the company has no row in dbENC102.
+        Dim ReplicaDB As String = "NO"
+        Try
         sqlConn = New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
         sqlConn.Open()
         sqlCmd = New SqlClient.SqlCommand
@@ -138,8 +141,6 @@ Public Class NC600011
         sqlCmd.Parameters.AddWithValue("@cve153", CveEmpresa.Trim)
         Dim da As New SqlDataAdapter(sqlCmd)
         da.Fill(dtEmpresa)
-        ' ReplicaDB stays "NO" when the company has no row in dbENC102.
-        Dim ReplicaDB As String = "NO"
         If Not dtEmpresa Is Nothing Then
             If dtEmpresa.Rows.Count > 0 Then
                 ReplicaDB = dtEmpresa.Rows(0)("replica_cat")
@@ -150,6 +151,11 @@ Public Class NC600011
         dtEmpresa.Dispose()
         da.Dispose()
         sqlConn.Dispose()
+        Catch ex As Exception
+            If sqlConn IsNot Nothing Then sqlConn.Dispose()
+            MessageBox.Show("btnAceptar_Click : " + ex.Message)
+            Exit Sub
+        End Try
 
         mCENTROCOSTO = New CLS_GENERAL
 
@@ -192,7 +198,7 @@ Public Class NC600011
         dtCENTROCOSTOS2 = CLS_GENERAL.GetCatCentroCosto(_cveempresa.ToUpper.Trim, txtcveCcosto.Text.Trim)
         ' Any returned row with the same cve1 counts as a duplicate. The key is cleared so it
         ' cannot be saved unchanged.
-        If dtCENTROCOSTOS2.Select("cve1='" & txtcveCcosto.Text.Trim & "'").Length > 0 Then
+        If dtCENTROCOSTOS2.Select("cve1='" & txtcveCcosto.Text.Trim.Replace("'", "''") & "'").Length > 0 Then
             MessageBox.Show("El Centro de Costo ya Existe.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtcveCcosto.Text = ""
             txtcveCcosto.Focus()
