@@ -159,18 +159,18 @@ Public Class NC610011
         Dim row As DataRow = dtDEPARTAMENTOS.Select("cve3 = '" + _cveDepto.ToUpper.Trim.Replace("'", "''") + "'")(0)
         Dim Jefe As String
 
-        txtcveDepto.Text = IIf(Not IsDBNull(row("cve3")), Trim(row.Item("cve3")), "")
-        txtDescripcion.Text = IIf(Not IsDBNull(row("txt2")), Trim(row.Item("txt2")), "")
-        txtCuenta.Text = IIf(Not IsDBNull(row("txt3")), Trim(row.Item("txt3")), "")
-        cmbCentroCosto.SelectedValue = IIf(Not IsDBNull(row("cve4")), Trim(row.Item("cve4")), "")
-        cmbDivision.SelectedValue = IIf(Not IsDBNull(row("cve_division")), Trim(row.Item("cve_division")), "")
-        Jefe = IIf(Not IsDBNull(row("clave_supervisor")), Trim(row.Item("clave_supervisor")), "")
+        txtcveDepto.Text = If(Not IsDBNull(row("cve3")), Trim(row.Item("cve3")), "")
+        txtDescripcion.Text = If(Not IsDBNull(row("txt2")), Trim(row.Item("txt2")), "")
+        txtCuenta.Text = If(Not IsDBNull(row("txt3")), Trim(row.Item("txt3")), "")
+        cmbCentroCosto.SelectedValue = If(Not IsDBNull(row("cve4")), Trim(row.Item("cve4")), "")
+        cmbDivision.SelectedValue = If(Not IsDBNull(row("cve_division")), Trim(row.Item("cve_division")), "")
+        Jefe = If(Not IsDBNull(row("clave_supervisor")), Trim(row.Item("clave_supervisor")), "")
         ' Keeps the supervisor as loaded so the save can send both the old and the new supervisor.
         _JefeAnterior = Jefe.Trim
         cmbSupervisores.SelectedValue = Jefe
-        txtConceptos.Text = IIf(Not IsDBNull(row("conceptos")), Trim(row.Item("conceptos")), "")
-        txtFactorSd.Text = IIf(Not IsDBNull(row("FACTOR_SD")), Trim(row.Item("FACTOR_SD")), "0")
-        CmbCategoriaDepto.SelectedValue = IIf(Not IsDBNull(row("CVE_CATEGORIADEPTO")), Trim(row.Item("CVE_CATEGORIADEPTO")), "00")
+        txtConceptos.Text = If(Not IsDBNull(row("conceptos")), Trim(row.Item("conceptos")), "")
+        txtFactorSd.Text = If(Not IsDBNull(row("FACTOR_SD")), Trim(row.Item("FACTOR_SD")), "0")
+        CmbCategoriaDepto.SelectedValue = If(Not IsDBNull(row("CVE_CATEGORIADEPTO")), Trim(row.Item("CVE_CATEGORIADEPTO")), "00")
 
 
         ' TomaDatos only runs for "E", so viewing a record writes an EDITAR entry to the audit
@@ -182,11 +182,11 @@ Public Class NC610011
         _descripcionBITA &= ", Departamento: " & txtcveDepto.Text.Trim & "-" & txtDescripcion.Text.Trim
         _descripcionBITA &= ", Cuenta : " & txtCuenta.Text.Trim
 
-        ' Each combo must have a selected value here. A Nothing SelectedValue makes Trim throw.
+        ' The cost center and division combos must have a selected value here. A Nothing SelectedValue makes Trim throw.
         _descripcionBITA &= ", Centro de Costo : " & cmbCentroCosto.SelectedValue.Trim & "-" & cmbCentroCosto.Text.Trim
         _descripcionBITA &= ", Division : " & cmbDivision.SelectedValue.Trim & "-" & cmbDivision.Text.Trim
 
-        _descripcionBITA &= ", Supervisor : " & cmbSupervisores.SelectedValue.Trim & "-" & cmbSupervisores.Text.Trim
+        _descripcionBITA &= ", Supervisor : " & Trim(CStr(cmbSupervisores.SelectedValue)) & "-" & cmbSupervisores.Text.Trim
 
         _descripcionBITA &= ", Conceptos : " & txtConceptos.Text.Trim
         _descripcionBITA &= ", Factor SD : " & Me.txtFactorSd.Text.Trim
@@ -231,7 +231,7 @@ Public Class NC610011
                     _descripcionBITA &= ", Centro de Costo : " & cmbCentroCosto.SelectedValue.Trim & "-" & cmbCentroCosto.Text.Trim
                     _descripcionBITA &= ", Division : " & cmbDivision.SelectedValue.Trim & "-" & cmbDivision.Text.Trim
 
-                    _descripcionBITA &= ", Supervisor : " & cmbSupervisores.SelectedValue.Trim & "-" & cmbSupervisores.Text.Trim
+                    _descripcionBITA &= ", Supervisor : " & Trim(CStr(cmbSupervisores.SelectedValue)) & "-" & cmbSupervisores.Text.Trim
 
                     _descripcionBITA &= ", Integrar : " & IIf(chkAplicaRel.Checked, "SI", "NO")
                     _descripcionBITA &= ", Conceptos : " & txtConceptos.Text.Trim
