@@ -357,7 +357,7 @@ Public Class NC620011
         ' it when already present.
         dtPUESTOS2 = CLS_GENERAL.GetCatPuestos(Me.CveEmpresa.Trim(), Me.cveDepto.Trim(), Me.cvePuesto.Trim())
 
-        If dtPUESTOS2.Select("cve10" + "='" + txtcvePuesto.Text.Trim + "'").Length > 0 Then
+        If dtPUESTOS2.Select("cve10" + "='" + txtcvePuesto.Text.Trim.Replace("'", "''") + "'").Length > 0 Then
             MessageBox.Show("El puesto ya Existe.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtcvePuesto.Text = ""
             txtcvePuesto.Focus()
@@ -379,7 +379,7 @@ Public Class NC620011
             MessageBox.Show("Debe capturar : Descripcion", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Me.txtDescripcion.Focus()
         End If
-        If txtSueldo.Text.Trim = String.Empty Or CDbl(txtSueldo.Text.Trim) = 0 Then
+        If txtSueldo.Text.Trim = String.Empty OrElse Not IsNumeric(txtSueldo.Text.Trim) OrElse CDbl(txtSueldo.Text.Trim) = 0 Then
             lValida = False
             MessageBox.Show("Debe capturar : Sueldo", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Me.txtSueldo.Focus()
