@@ -74,8 +74,8 @@ Public Class NC630011
         Dim aRow As System.Data.DataRow = dtPERFILES.Select("clave = '" & _cvePerfil.Trim.Replace("'", "''") & "'")(0)
 
 
-        txtcvePerfil.Text = IIf(Not IsDBNull(aRow("clave")), Trim(aRow("clave")), "")
-        txtDescripcion.Text = IIf(Not IsDBNull(aRow("descripcion")), Trim(aRow("descripcion")), "")
+        txtcvePerfil.Text = If(Not IsDBNull(aRow("clave")), Trim(aRow("clave")), "")
+        txtDescripcion.Text = If(Not IsDBNull(aRow("descripcion")), Trim(aRow("descripcion")), "")
 
 
         txtcvePerfil.Enabled = False
