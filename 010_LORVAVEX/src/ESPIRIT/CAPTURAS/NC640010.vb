@@ -152,7 +152,7 @@ Partial Public Class NC640010
                 _drow = CType(Me.dgDatos.BindingContext(dgDatos.DataSource, dgDatos.DataMember).Current, DataRowView).Row
 
                 _cveLogin = CType(_drow("clave_usuario"), String)
-                _desLogin = CType(_drow("nombre"), String)
+                _desLogin = _drow("nombre").ToString()
 
             End If
         Catch ex As Exception
@@ -176,6 +176,8 @@ Partial Public Class NC640010
     End Sub
 
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
+
+        If dgDatos.DataSource Is Nothing Then Exit Sub
 
         TomaValor()
 
