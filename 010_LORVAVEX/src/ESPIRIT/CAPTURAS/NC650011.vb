@@ -216,9 +216,9 @@ Public Class NC650011
                 dgDatos.Select(0)
                 btnAfectar.Enabled = True
                 chkAplica.Enabled = True
-                ' Marks every row only when the box was unchecked before; if it was already
-                ' checked, CheckedChanged does not fire and rows keep the aplica values the query
-                ' returned.
+                ' Cleared first so that CheckedChanged always fires and marks every row, even
+                ' when the box was already checked from an earlier search.
+                chkAplica.Checked = False
                 chkAplica.Checked = True
             Else
                 Label9.Text = "Empleados : 0"
