@@ -181,11 +181,10 @@ Namespace ESPIRIT.CAPTURAS
                 If Not dtDatos Is Nothing Then
                     If dtDatos.Rows.Count > 0 Then
                         ' The current row comes from the grid's binding position. If descripcion
-                        ' is DBNull, the assignment below throws and _desAusen keeps its previous
-                        ' value.
+                        ' is DBNull, _desAusen becomes an empty string.
                         Dim dRow As DataRow = CType(dgDatos.BindingContext(dgDatos.DataSource, dgDatos.DataMember).Current, DataRowView).Row
                         CveAusen = dRow("clave")
-                        _desAusen = dRow("descripcion")
+                        _desAusen = dRow("descripcion").ToString()
                     End If
                 End If
             Catch ex As Exception
@@ -218,6 +217,7 @@ Namespace ESPIRIT.CAPTURAS
         ''' Edit also runs on a double-click in the grid.
         ''' </summary>
         Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
+            If Not btnEditar.Enabled Then Exit Sub
             TomaValor()
             Operacion = "E"
             Dim oForm As New NC660011
