@@ -172,6 +172,7 @@ Public Class NC670010
     ''' </summary>
     Private Sub btnEditar_Click(sender As Object, e As EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
         Call TomaValor()
+        If CveMotivo Is Nothing Then Exit Sub
         Dim fMotive As NC670011
         Operacion = "E"
         fMotive = New NC670011
