@@ -187,6 +187,7 @@ Public Class NC680010
     ''' A double-click on the grid also opens the edit dialog for the current row.
     ''' </summary>
     Private Sub btnEditar_Click(sender As Object, e As EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
+        If dgDatos.DataSource Is Nothing Then Exit Sub
         TomaValor()
         Operacion = "E"
 
@@ -381,6 +382,10 @@ Public Class NC680010
 
         Catch ex As Exception
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
+            If exApp IsNot Nothing AndAlso Not exApp.Visible Then
+                exApp.DisplayAlerts = False
+                exApp.Quit()
+            End If
         Finally
             If exApp IsNot Nothing Then
                 ' Only this reference is released. The visible Excel instance stays open for the
