@@ -125,7 +125,7 @@ Public Class NC680011
             mTIPOSBAJA.ActualizaTiposBaja()
 
             '****  Bitácora de inserciones.
-            _descripcionBITA = "CATALOGO TIPOS DE BAJA, GRABAR Operacion: " & IIf(Operacion.Trim = "A", "ALTA", "EDITAR")
+            _descripcionBITA = "CATALOGO TIPOS DE BAJA, GRABAR Operacion: " & IIf(Operacion.Trim = "E", "EDITAR", "ALTA")
             _descripcionBITA += ", Empresa: " & CveEmpresa.Trim
             _descripcionBITA += ", Tipo de Baja: " + txtcveTipo.Text.Trim + "-" + txtDescripcion.Text.Trim
             _descripcionBITA += ", Causa IMSS: " + cmbCausaImss.Text.Trim
