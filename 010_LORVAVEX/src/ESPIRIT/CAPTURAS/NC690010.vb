@@ -78,8 +78,10 @@ Partial Public Class NC690010
                 ' Order matters here. FiltraTiposBaja reads CveEmpresa, so that must be set first.
                 ' CveTipoBaja can only be read once the type combo has been bound.
                 FiltraTiposBaja()
-                CveTipoBaja = cmbTiposBajas.SelectedValue
-                FiltraClasificacionBaja()
+                If Not dtTIPOSDEBAJA Is Nothing AndAlso dtTIPOSDEBAJA.Rows.Count > 0 Then
+                    CveTipoBaja = cmbTiposBajas.SelectedValue
+                    FiltraClasificacionBaja()
+                End If
             Else
                 ' With no companies for this login, every action stays disabled.
                 cmbTiposBajas.Enabled = False
