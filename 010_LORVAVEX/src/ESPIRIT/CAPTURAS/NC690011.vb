@@ -90,8 +90,8 @@ Public Class NC690011
         ' Expects at least one matching row. With none, indexing throws, and the Load handler's
         ' catch shows the message.
         With rowCCP(0)
-            Me.txtcveTipo.Text = IIf(Not IsDBNull(.Item("clave")), Trim(.Item("clave")), "")
-            Me.txtDescripcion.Text = IIf(Not IsDBNull(.Item("descripcion")), Trim(.Item("descripcion")), "")
+            Me.txtcveTipo.Text = If(Not IsDBNull(.Item("clave")), Trim(.Item("clave")), "")
+            Me.txtDescripcion.Text = If(Not IsDBNull(.Item("descripcion")), Trim(.Item("descripcion")), "")
             _descripcionBITA = "CATALOGO CLASIFICACION DE BAJAS, Operacion: " & IIf(Operacion.Trim = "A", "ALTA", "EDITAR")
             _descripcionBITA += ", Empresa: " + Me.CveEmpresa.Trim()
             _descripcionBITA += ", Tipo de Baja: " + Me.CveTipoBaja.Trim()
