@@ -263,6 +263,7 @@ Public Class NC700010
     ''' </summary>
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
         TomaValor()
+        If CveBancos Is Nothing Then Exit Sub
         ' "E" passes the selected key to NC700011 for editing.
         Operacion = "E"
         Dim oeditBCO As New NC700011
@@ -345,11 +346,11 @@ Public Class NC700010
         Catch ex As Exception
             MessageBox.Show("btnBorrar_Click  : " & ex.Message)
         Finally
-            conn.Close()
-            cmd.Dispose()
+            If conn IsNot Nothing Then conn.Close()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
-            conn.Dispose()
+            If da IsNot Nothing Then da.Dispose()
+            If conn IsNot Nothing Then conn.Dispose()
         End Try
     End Sub
 
