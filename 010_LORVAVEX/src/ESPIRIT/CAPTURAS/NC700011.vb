@@ -87,19 +87,19 @@ Public Class NC700011
         ' A row with this clave must exist. If none does, indexing (0) throws, and the Try in
         ' NC700011_Load turns that into a message box.
         Dim dr As DataRow = dtBANCOS.Select("clave = '" + _CveBancos.ToUpper.Trim + "'")(0)
-        txtClave.Text = IIf(Not (IsDBNull(dr("clave"))), Trim(dr("clave")), "")
-        txtNombre.Text = IIf(Not (IsDBNull(dr("nombre"))), Trim(dr("nombre")), "")
-        txtClaveBanco.Text = IIf(Not (IsDBNull(dr("clave_banco"))), Trim(dr("clave_banco")), "")
-        txtClaveSucursal.Text = IIf(Not (IsDBNull(dr("clave_sucursal"))), Trim(dr("clave_sucursal")), "")
-        txtNumContrato.Text = IIf(Not (IsDBNull(dr("numero_contrato"))), Trim(dr("numero_contrato")), "")
-        txtNumCliente.Text = IIf(Not (IsDBNull(dr("numero_cliente"))), Trim(dr("numero_cliente")), "")
-        txtCuentaCargo.Text = IIf(Not (IsDBNull(dr("cuenta_cargo"))), Trim(dr("cuenta_cargo")), "")
-        txtOficinaGestora.Text = IIf(Not (IsDBNull(dr("clave_gestora"))), Trim(dr("clave_gestora")), "")
-        txtProdVales.Text = IIf(Not (IsDBNull(dr("clave_prod_vales"))), Trim(dr("clave_prod_vales")), "")
-        txtProdNomina.Text = IIf(Not (IsDBNull(dr("clave_prod_nomina"))), Trim(dr("clave_prod_nomina")), "")
-        txtSucursalKit.Text = IIf(Not (IsDBNull(dr("sucursal_kit"))), Trim(dr("sucursal_kit")), "")
+        txtClave.Text = If(Not (IsDBNull(dr("clave"))), Trim(dr("clave")), "")
+        txtNombre.Text = If(Not (IsDBNull(dr("nombre"))), Trim(dr("nombre")), "")
+        txtClaveBanco.Text = If(Not (IsDBNull(dr("clave_banco"))), Trim(dr("clave_banco")), "")
+        txtClaveSucursal.Text = If(Not (IsDBNull(dr("clave_sucursal"))), Trim(dr("clave_sucursal")), "")
+        txtNumContrato.Text = If(Not (IsDBNull(dr("numero_contrato"))), Trim(dr("numero_contrato")), "")
+        txtNumCliente.Text = If(Not (IsDBNull(dr("numero_cliente"))), Trim(dr("numero_cliente")), "")
+        txtCuentaCargo.Text = If(Not (IsDBNull(dr("cuenta_cargo"))), Trim(dr("cuenta_cargo")), "")
+        txtOficinaGestora.Text = If(Not (IsDBNull(dr("clave_gestora"))), Trim(dr("clave_gestora")), "")
+        txtProdVales.Text = If(Not (IsDBNull(dr("clave_prod_vales"))), Trim(dr("clave_prod_vales")), "")
+        txtProdNomina.Text = If(Not (IsDBNull(dr("clave_prod_nomina"))), Trim(dr("clave_prod_nomina")), "")
+        txtSucursalKit.Text = If(Not (IsDBNull(dr("sucursal_kit"))), Trim(dr("sucursal_kit")), "")
         ' A null CLAVE_SAT is treated as "000" when choosing the combo entry.
-        Dim refSAT As String = IIf(Not (IsDBNull(dr("CLAVE_SAT"))), Trim(dr("CLAVE_SAT")), "000")
+        Dim refSAT As String = If(Not (IsDBNull(dr("CLAVE_SAT"))), Trim(dr("CLAVE_SAT")), "000")
         cmbReferenciaSAT.SelectedValue = refSAT
 
         ' This runs only when Operacion is "E", so this entry always records EDITAR.
@@ -176,7 +176,7 @@ Public Class NC700011
         clave = txtClave.Text.Trim
 
         dtBANCOS2 = CLS_GENERAL.GetCatBancos("")
-        If dtBANCOS2.Select("clave='" & txtClave.Text.Trim & "'").Length > 0 Then
+        If dtBANCOS2.Select("clave='" & txtClave.Text.Trim.Replace("'", "''") & "'").Length > 0 Then
             MessageBox.Show("La clave de banco ya Existe.", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
             ' Clearing the key makes ValidaCapturas reject a save until a new key is typed.
             txtClave.Text = ""
