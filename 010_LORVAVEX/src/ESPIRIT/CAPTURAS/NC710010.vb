@@ -201,6 +201,7 @@ Public Class NC710010
 
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
         Dim frmMaterial As NC710011
+        If dgDatos.DataSource Is Nothing Then Exit Sub
         TomaValor()
         Operacion = "E"
         frmMaterial = New NC710011
