@@ -125,11 +125,10 @@ Partial Public Class NC720010
                 ' the grid is sorted by a header click. Indexing dt.Rows by CurrentRowIndex would
                 ' not.
                 row = CType(dgDatos.BindingContext.Item(dgDatos.DataSource, dgDatos.DataMember).Current, DataRowView).Row
-                ' A DBNull in any of these columns makes the String assignment throw. The message
-                ' is shown and the later fields keep their old values.
-                CveEntidad = row("clave")
-                CveAbreviacion = row("abreviacion")
-                _desEntidad = row("descripcion")
+                ' A DBNull in any of these columns is read as an empty string.
+                CveEntidad = row("clave").ToString()
+                CveAbreviacion = row("abreviacion").ToString()
+                _desEntidad = row("descripcion").ToString()
             End If
         Catch ex As Exception
             MessageBox.Show("TomaValor : " & ex.Message)
@@ -154,6 +153,7 @@ Partial Public Class NC720010
     ''' Double-clicking the grid opens the same edit dialog.
     ''' </summary>
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
+        If Not btnEditar.Enabled Then Exit Sub
         TomaValor()
         Operacion = "E"
         Dim NC720011F As New NC720011
