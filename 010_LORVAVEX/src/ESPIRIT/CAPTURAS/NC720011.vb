@@ -87,10 +87,10 @@ Partial Public Class NC720011
         ' handler shows the message.
         Dim row As DataRow = dtENTIDADES.Select("clave = '" & _cveEntidad.ToUpper.Trim.Replace("'", "''") & "'")(0)
 
-        txtCveEntidad.Text = IIf(IsDBNull(row("clave")) = False, Trim(row("clave")), "")
-        txtDescripcion.Text = IIf(IsDBNull(row("descripcion")) = False, Trim(row("descripcion")), "")
-        txtAbreviacion.Text = IIf(IsDBNull(row("abreviacion")) = False, Trim(row("abreviacion")), "")
-        txtPorcentaje.Text = IIf(IsDBNull(row("porcentaje")) = False, Trim(row("porcentaje")), "")
+        txtCveEntidad.Text = IIf(IsDBNull(row("clave")) = False, Trim(row("clave").ToString), "")
+        txtDescripcion.Text = IIf(IsDBNull(row("descripcion")) = False, Trim(row("descripcion").ToString), "")
+        txtAbreviacion.Text = IIf(IsDBNull(row("abreviacion")) = False, Trim(row("abreviacion").ToString), "")
+        txtPorcentaje.Text = IIf(IsDBNull(row("porcentaje")) = False, Trim(row("porcentaje").ToString), "")
         ' TomaDatos runs only when Operacion is "E", so this IIf yields "EDITAR" here.
         _descripcionBITA = "CATALOGO ENTIDADES, Operacion: " & IIf(Operacion.Trim = "A", "ALTA", "EDITAR")
         _descripcionBITA &= ", Entidad : " & txtCveEntidad.Text.Trim & "-" & txtDescripcion.Text.Trim
