@@ -130,7 +130,7 @@ Partial Public Class NC730010
                     ' On a missing or empty table, the key and description keep their previous
                     ' values.
                     CveNivelEsco = drRow.Item("clave")
-                    _desNivelEsco = drRow.Item("descripcion")
+                    _desNivelEsco = drRow.Item("descripcion").ToString()
                 End If
             End If
         Catch ex As Exception
@@ -157,6 +157,7 @@ Partial Public Class NC730010
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
         Dim objNC730011 As NC730011
         TomaValor()
+        If CveNivelEsco Is Nothing Then Return
         Operacion = "E"
         objNC730011 = New NC730011
         objNC730011.Operacion = Operacion.Trim()
@@ -232,11 +233,11 @@ Partial Public Class NC730010
         Catch ex As Exception
             MessageBox.Show("btnBorrar_Click  : " & ex.Message)
         Finally
-            cnn.Close()
-            cmd.Dispose()
+            If cnn IsNot Nothing Then cnn.Close()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dtTable.Dispose()
-            da.Dispose()
-            cnn.Dispose()
+            If da IsNot Nothing Then da.Dispose()
+            If cnn IsNot Nothing Then cnn.Dispose()
         End Try
     End Sub
 
