@@ -126,8 +126,8 @@ Public Class NC740011
         ' Single quotes are doubled so the key stays a literal inside the DataTable filter. If no
         ' row matches, indexing (0) throws, and the Load handler shows the message.
         Fila = dtGRADOS.Select("clave = '" & _cveGradoEsco.ToUpper.Trim.Replace("'", "''") & "'")(0)
-        txtCveNivelEsco.Text = IIf(Not IsDBNull(Fila("clave")), Trim(Fila("clave")), "")
-        txtDescripcion.Text = IIf(Not IsDBNull(Fila("descripcion")), Trim(Fila("descripcion")), "")
+        txtCveNivelEsco.Text = If(Not IsDBNull(Fila("clave")), Trim(Fila("clave")), "")
+        txtDescripcion.Text = If(Not IsDBNull(Fila("descripcion")), Trim(Fila("descripcion")), "")
 
         ' TomaDatos runs only for "E", so this entry always reads EDITAR.
         Me._descripcionBITA = "CATALOGO GRADO ACADEMICO, Operacion: " & IIf(Operacion.Trim = "A", "ALTA", "EDITAR")
