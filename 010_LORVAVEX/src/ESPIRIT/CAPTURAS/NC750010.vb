@@ -166,6 +166,8 @@ Public Class NC750010
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
         Dim frmESTADOS As NC750011
 
+        If Not btnEditar.Enabled Then Exit Sub
+
         TomaValor()
 
         Operacion = "E"
