@@ -170,10 +170,10 @@ Public Class NC760010
                 Dim row As DataRow = DirectCast(DirectCast(dgDatos.BindingContext(dgDatos.DataSource, dgDatos.DataMember), _
                                     CurrencyManager).Current, DataRowView).Row
 
-                ' NOMBRE's NullText only affects display. A DBNull value here makes CStr throw,
-                ' and the catch below reports it.
+                ' NOMBRE's NullText only affects display. A DBNull name is read as empty text, as
+                ' the grid shows it.
                 CveGrupo = CStr(row("CLAVE"))
-                _desGrupo = CStr(row("NOMBRE"))
+                _desGrupo = If(IsDBNull(row("NOMBRE")), "", CStr(row("NOMBRE")))
 
             End If
 
@@ -208,6 +208,7 @@ Public Class NC760010
     ''' </summary>
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
 
+        If Not btnEditar.Enabled Then Exit Sub
         TomaValor()
         Operacion = "E"   'Edicion
         Dim catGrupos As NC760011 = New NC760011()
@@ -308,11 +309,11 @@ Public Class NC760010
             MessageBox.Show("btnBorrar_Click  : " + ex.Message)
         Finally
             'Libera objetos
-            Conn.Close()
-            Cmd.Dispose()
+            If Not Conn Is Nothing Then Conn.Close()
+            If Not Cmd Is Nothing Then Cmd.Dispose()
             Dt.Dispose()
-            Da.Dispose()
-            Conn.Dispose()
+            If Not Da Is Nothing Then Da.Dispose()
+            If Not Conn Is Nothing Then Conn.Dispose()
 
         End Try
 
