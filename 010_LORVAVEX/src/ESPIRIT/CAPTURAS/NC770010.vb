@@ -105,6 +105,8 @@ Partial Public Class NC770010
 
         sNombre = txtArchivo.Text.Trim
 
+        Dim anterior As Image = picDocumento.Image
+
         Try
 
             ' Presetting the current path opens the dialog on the file already chosen.
@@ -123,11 +125,15 @@ Partial Public Class NC770010
 
                 txtArchivo.Text = sNombre
                 ' On cancel the previous path is reloaded and kept as Tag. With an empty path
-                ' FromFile throws and the catch reports it.
-                picDocumento.Image = Image.FromFile(txtArchivo.Text)
-                picDocumento.Tag = txtArchivo.Text
+                ' nothing is reloaded.
+                If sNombre <> "" Then
+                    picDocumento.Image = Image.FromFile(txtArchivo.Text)
+                    picDocumento.Tag = txtArchivo.Text
+                End If
 
             End If
+
+            If anterior IsNot Nothing AndAlso anterior IsNot picDocumento.Image Then anterior.Dispose()
 
         Catch ex As Exception
 
@@ -161,14 +167,14 @@ Partial Public Class NC770010
         Try
 
             ' Tag is set only when a file is chosen in btnArchivo. After load it stays Nothing, so
-            ' saving without choosing a file deletes the stored document.
+            ' the stored document is deleted only when the path box is empty.
             If Not (picDocumento.Tag = Nothing) Then
 
                 'Si el documento esta asignado
 
                 mTRABAJADOR.InsertDocumentoRequisitos(_Numcampo, _cvetrab, _cveempresa, CStr(Me.picDocumento.Tag))
 
-            Else
+            ElseIf txtArchivo.Text.Trim = "" Then
 
                 'Si el documento esta vacio
 
