@@ -263,6 +263,8 @@ Public Class NC780010
     ''' </summary>
     Private Sub btnEditar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
 
+        If dgDatos.DataSource Is Nothing Then Exit Sub
+
         Call TomaValor()
 
         Operacion = "E"
@@ -351,6 +353,7 @@ Public Class NC780010
         Dim Col, Ren, MX, Fila As Integer
         Dim X As String
         Dim oExcel, oHoja As Object
+        Dim CulturaOriginal As CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
 
         Try
 
@@ -380,7 +383,7 @@ Public Class NC780010
 
             oExcel = CreateObject("Excel.Application")
 
-            ' The thread keeps the en-US culture after the export finishes.
+            ' The thread uses the en-US culture while the export runs.
             System.Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
 
             'Creo Libro
@@ -416,6 +419,8 @@ Public Class NC780010
             MessageBox.Show("ExportaDataGridToExcel : " + ex.Message)
 
         Finally
+
+            System.Threading.Thread.CurrentThread.CurrentCulture = CulturaOriginal
 
             If oExcel IsNot Nothing Then
                 ' This releases only this process's reference. The workbook stays open in the
