@@ -88,9 +88,9 @@ Public Class NC780011
         ' message. Quotes are doubled so a key containing an apostrophe still forms a valid
         ' filter.
         drDIVISIONES = dtDIVISIONES.Select("CLAVE = '" & Me._cveDivision.ToUpper.Trim().Replace("'", "''") & "'")(0)
-        txtcveDivision.Text = IIf(Not IsDBNull(drDIVISIONES("CLAVE")), Trim(drDIVISIONES("CLAVE")), "")
-        txtDescripcion.Text = IIf(Not IsDBNull(drDIVISIONES("DESCRIPCION")), Trim(drDIVISIONES("DESCRIPCION")), "")
-        txtCuenta.Text = IIf(Not IsDBNull(drDIVISIONES("CUENTA")), Trim(drDIVISIONES("CUENTA")), "")
+        txtcveDivision.Text = IIf(Not IsDBNull(drDIVISIONES("CLAVE")), Trim(drDIVISIONES("CLAVE").ToString()), "")
+        txtDescripcion.Text = IIf(Not IsDBNull(drDIVISIONES("DESCRIPCION")), Trim(drDIVISIONES("DESCRIPCION").ToString()), "")
+        txtCuenta.Text = IIf(Not IsDBNull(drDIVISIONES("CUENTA")), Trim(drDIVISIONES("CUENTA").ToString()), "")
 
         ' TomaDatos only runs when Operacion is "E", so this always logs "EDITAR".
         _descripcionBITA = "CATALOGO DIVISIONES, Operacion: " & IIf(Operacion.Trim = "A", "ALTA", "EDITAR")
