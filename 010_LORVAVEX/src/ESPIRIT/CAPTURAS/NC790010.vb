@@ -167,6 +167,7 @@ Public Class NC790010
 
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
         Dim TipoSupuestos As NC790011
+        If dgDatos.DataSource Is Nothing Then Exit Sub
         TomaValor()
         Operacion = "E"
         _ValorSelec = CveEmpresa.Trim()
