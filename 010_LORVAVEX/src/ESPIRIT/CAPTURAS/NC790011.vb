@@ -90,8 +90,8 @@ Public Class NC790011
         ' Select returns no rows if the key is not in the catalog, and (0) then throws; the Try in
         ' Load catches it. Quotes are doubled so the key stays one literal in the filter.
         foundRow = dtFIDEICOMISOS.Select("CLAVE = '" & _cveFideicomiso.ToUpper.Trim.Replace("'", "''") & "'")(0)
-        txtcveFideicomiso.Text = IIf(Not IsDBNull(foundRow("CLAVE")), Trim(foundRow("CLAVE")), "")
-        txtDescripcion.Text = IIf(Not IsDBNull(foundRow("DESCRIPCION")), Trim(foundRow("DESCRIPCION")), "")
+        txtcveFideicomiso.Text = If(Not IsDBNull(foundRow("CLAVE")), Trim(foundRow("CLAVE")), "")
+        txtDescripcion.Text = If(Not IsDBNull(foundRow("DESCRIPCION")), Trim(foundRow("DESCRIPCION")), "")
         ' Only reached when Operacion is "E", so this always reads EDITAR.
         _descripcionBITA = "CATALOGO FIDEICOMISOS, Operacion: " & IIf(Operacion.Trim = "A", "ALTA", "EDITAR")
         _descripcionBITA &= ", Empresa: " & CveEmpresa.Trim
