@@ -99,7 +99,7 @@ Public Class NC830010
         btnExportar.Enabled = bAcceso
         ' The count is grouped by thousands, e.g. 1234 rows shows "1,234" under a culture that
         ' groups with commas.
-        Label11.Text = "Registros : " + Format(dtv.Rows.Count, "#,##0")
+        Label11.Text = "Registros : " + Format(If(dtv IsNot Nothing, dtv.Rows.Count, 0), "#,##0")
     End Sub
 
     ''' <summary>
