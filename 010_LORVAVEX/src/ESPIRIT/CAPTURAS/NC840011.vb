@@ -75,9 +75,10 @@ Public Class NC840011
 
     Private Sub btnAceptar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAceptar.Click
         Try
-            ' The entry is saved only when no record exists for the chosen date. Otherwise nothing
+            ' The entry is saved only when no record exists for the chosen date, or when an edited
+            ' entry keeps its original date. Otherwise nothing
             ' is written and the user sees the duplicate message.
-            If Not CLS_GENERAL.ValidaExisteUMA(dtpFecha.Value) Then
+            If (Me.Operacion = "E" AndAlso dtUMA.Rows.Count > 0 AndAlso Not IsDBNull(dtUMA.Rows(0)("FECHA")) AndAlso CDate(dtUMA.Rows(0)("FECHA")).Date = dtpFecha.Value.Date) OrElse Not CLS_GENERAL.ValidaExisteUMA(dtpFecha.Value) Then
                 ' Text that cannot be converted to Double throws here. The catch below reports it,
                 ' and no save or log record happens.
                 CLS_GENERAL.ActualizaCatUMA(_RegID, dtpFecha.Value, CType(txtDiario.Text.Trim, Double), CType(txtMensual.Text.Trim, Double), CType(txtAnual.Text.Trim, Double))
@@ -157,7 +158,9 @@ Public Class NC840011
 
         ' The monthly cap is 25 times the daily value, and the annual value is 12 times that
         ' monthly figure. For example, a daily value of 100 gives 2500 monthly and 30000 annual.
-        dblImporteMensual = CDbl(txtDiario.Text.Trim) * 25
+        Dim dblImporteDiario As Double
+        If Not Double.TryParse(txtDiario.Text.Trim, dblImporteDiario) Then Exit Sub
+        dblImporteMensual = dblImporteDiario * 25
         dblImporteAnual = dblImporteMensual * 12
 
         txtMensual.Text = dblImporteMensual.ToString
@@ -170,7 +173,9 @@ Public Class NC840011
 
         ' Only the annual value is recalculated here, so a monthly value typed by hand overrides
         ' the 25-times rule but still sets annual to monthly times 12.
-        dblImporteAnual = CDbl(txtMensual.Text.Trim) * 12
+        Dim dblImporteMensual As Double
+        If Not Double.TryParse(txtMensual.Text.Trim, dblImporteMensual) Then Exit Sub
+        dblImporteAnual = dblImporteMensual * 12
         txtAnual.Text = dblImporteAnual.ToString
     End Sub
 End Class
