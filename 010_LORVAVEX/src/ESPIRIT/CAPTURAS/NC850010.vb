@@ -81,7 +81,16 @@ Namespace ESPIRIT.CAPTURAS
                 cmbTipoNomina.ValueMember = "CLAVE_NOMINA"
                 cmbTipoNomina.SelectedIndex = 0
                 filtraPeriodos()
-                filtraMaestros()
+            Else
+                Dim lPrevio As Boolean = lContinua
+                lContinua = False
+                cmbTipoNomina.DataSource = Nothing
+                lContinua = lPrevio
+                cmbPeriodos.DataSource = Nothing
+                cmbMaestro.DataSource = Nothing
+                cmbPeriodos.Enabled = False
+                cmbMaestro.Enabled = False
+                btnConsultar.Enabled = False
             End If
         End Sub
         Private Sub filtraPeriodos()
