@@ -105,10 +105,10 @@ Public Class NC850011
         ' Takes the first row whose ID matches. If no row matches, indexing throws, and the Load
         ' handler reports it.
         Dim Registro As DataRow = dtREGISTRO.Select("ID = " & _idReg)(0)
-        Dim CveClase As String = IIf(Not IsDBNull(Registro.Item("CLAVE_CLASE")), Trim(Registro.Item("CLAVE_CLASE")), "")
-        Dim Costo As Double = IIf(Not IsDBNull(Registro.Item("COSTO")), Trim(Registro.Item("COSTO")), 0)
-        Dim Horas As Double = IIf(Not IsDBNull(Registro.Item("NUM_HORAS")), Trim(Registro.Item("NUM_HORAS")), 0)
-        Dim Total As Double = IIf(Not IsDBNull(Registro.Item("TOTAL")), Trim(Registro.Item("TOTAL")), 0)
+        Dim CveClase As String = If(Not IsDBNull(Registro.Item("CLAVE_CLASE")), Trim(Registro.Item("CLAVE_CLASE")), "")
+        Dim Costo As Double = If(Not IsDBNull(Registro.Item("COSTO")), CDbl(Registro.Item("COSTO")), 0.0)
+        Dim Horas As Double = If(Not IsDBNull(Registro.Item("NUM_HORAS")), CDbl(Registro.Item("NUM_HORAS")), 0.0)
+        Dim Total As Double = If(Not IsDBNull(Registro.Item("TOTAL")), CDbl(Registro.Item("TOTAL")), 0.0)
         cmbClases.SelectedValue = CveClase.Trim
         ' "###,##0.00" adds thousands separators, e.g. 1234.5 shows as "1,234.50". CDbl when
         ' saving reads it back in the current culture.
@@ -132,8 +132,8 @@ Public Class NC850011
     Private Sub btnAceptar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAceptar.Click
 
         Try
-            ' Saves the total as shown in txtTotal. It is recalculated only when txtHoras loses
-            ' focus.
+            ' Saves the total as shown in txtTotal. It is recalculated when txtHoras loses
+            ' focus or the class changes.
             CLS_GENERAL.ActualizaCapturasMaestros(CveEmpresa.Trim, _CveMaestro.Trim, txtPeriodo.Text.Trim, cmbClases.SelectedValue.ToString.Trim, CDbl(txtHoras.Text.Trim), CDbl(txtCosto.Text.Trim), CDbl(txtTotal.Text.Trim))
             _descripcionBITA = "CAPTURA MAESTROS - HORAS, GRABAR Operacion: " & IIf(Operacion.Trim = "A", "ALTA", "EDITAR")
             _descripcionBITA &= ", Empresa: " & CveEmpresa.Trim
@@ -176,6 +176,9 @@ Public Class NC850011
     Private Sub cmbClases_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbClases.SelectedIndexChanged
         If _lcontinua Then
             TomaCostoClase()
+            If txtHoras.Text.Trim <> String.Empty Then
+                CalculaTotal()
+            End If
         End If
     End Sub
 
@@ -191,7 +194,8 @@ Public Class NC850011
     Private Sub txtHoras_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtHoras.KeyPress
         Dim Keyascii As Short = CShort(Asc(e.KeyChar))
 
-        Keyascii = SoloNumeros(Keyascii, CType(sender, TextBox).Text)
+        ' The selected text is left out, since the key typed replaces it.
+        Keyascii = SoloNumeros(Keyascii, CType(sender, TextBox).Text.Remove(CType(sender, TextBox).SelectionStart, CType(sender, TextBox).SelectionLength))
         If Keyascii = 0 Then
             e.Handled = True
         Else
@@ -207,6 +211,8 @@ Public Class NC850011
         Else
             ' Any other key outside digits and "." is cancelled by returning 0.
             If InStr("1234567890.", Chr(Keyascii)) = 0 Then
+                Keyascii = 0
+            ElseIf Chr(Keyascii) = "." AndAlso InStr(texto, ".") > 0 Then
                 Keyascii = 0
             End If
             SoloNumeros = Keyascii
