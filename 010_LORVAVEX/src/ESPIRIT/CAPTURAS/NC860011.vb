@@ -164,7 +164,10 @@ Public Class NC860011
         txtSalarioC.Text = txtSalarioA.Text
         ' The ceiling is always 25 times Zone A, e.g. 100 gives 2500, replacing any ceiling typed
         ' before.
-        txtTope.Text = CStr(CDbl(txtSalarioA.Text.Trim) * 25)
+        Dim dSalarioA As Double
+        If Double.TryParse(txtSalarioA.Text.Trim, dSalarioA) Then
+            txtTope.Text = CStr(dSalarioA * 25)
+        End If
 
     End Sub
 End Class
