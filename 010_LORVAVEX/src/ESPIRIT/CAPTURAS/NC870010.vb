@@ -219,6 +219,10 @@ Public Class NC870010
 
     Private Sub btnEditar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
 
+        If Not btnEditar.Enabled Then
+            Exit Sub
+        End If
+
         TomaValor()
 
         Dim catGpos As NC870011
