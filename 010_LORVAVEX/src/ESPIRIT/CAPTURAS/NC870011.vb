@@ -182,6 +182,7 @@ Public Class NC870011
                 ' group was already unlocked in TomaDatos.
                 If Operacion.Trim = "A" Then
                     Habilita(True)
+                    txtClaveGpo.Enabled = False
                     FiltraDepartamentos()
                 End If
             Catch ex As Exception
