@@ -144,6 +144,8 @@ Public Class NC880010
     End Sub
 
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
+        Dim dtActual As DataTable = TryCast(dgDatos.DataSource, DataTable)
+        If dtActual Is Nothing OrElse dtActual.Rows.Count = 0 Then Exit Sub
         TomaValor()
         Operacion = "E"
         Dim oForm = New NC880011
