@@ -251,6 +251,7 @@ Public Class NC890010
     End Sub
 
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles dgDatos.DoubleClick, btnEditar.Click
+        If dgDatos.DataSource Is Nothing Then Exit Sub
         TomaValor()
         Operacion = "E"
 
