@@ -297,7 +297,7 @@ Public Class NC890011
         End If
         ' Salary must be non-zero and at least _SALARIO_MINIMO. With a minimum of 100, 99.5 is
         ' rejected and 100 is accepted.
-        If txtSueldo.Text.Trim = String.Empty Or CDbl(txtSueldo.Text.Trim) = 0 Then
+        If txtSueldo.Text.Trim = String.Empty OrElse Not IsNumeric(txtSueldo.Text.Trim) OrElse CDbl(txtSueldo.Text.Trim) = 0 Then
             ValidaCapturas = False
             MessageBox.Show("Debe capturar : Sueldo", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtSueldo.Focus()
@@ -309,7 +309,7 @@ Public Class NC890011
             End If
         End If
 
-        If txtPlazas.Text.Trim = String.Empty Or CDbl(txtPlazas.Text.Trim) <= 0 Then
+        If txtPlazas.Text.Trim = String.Empty OrElse Not IsNumeric(txtPlazas.Text.Trim) OrElse CDbl(txtPlazas.Text.Trim) <= 0 Then
             ValidaCapturas = False
             MessageBox.Show("El Numero de Plazas no puede ser menor o igual 0 (cero) : ", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtPlazas.Focus()
@@ -479,7 +479,7 @@ Public Class NC890011
 
                     ' The relation must be written before the position is marked and the staffing
                     ' integration runs, since those two calls follow it.
-                    CargaRelacionReplica()
+                    If Not CargaRelacionReplica() Then Exit Sub
                     CLS_GENERAL.ActualizaCatPuestoReplica_(_cveempresa.Trim, txtcvePuesto.Text.Trim)
                     CLS_GENERAL.IntegraReplicaStaffingGral()
                     lblReplicado.Text = "REPLICADO"
@@ -500,13 +500,13 @@ Public Class NC890011
 
     End Sub
 
-    Private Sub CargaRelacionReplica()
+    Private Function CargaRelacionReplica() As Boolean
         Dim _Cve_Departamento As String
         Dim x As Integer
 
         Try
             'SIEMPRE SE BORRA TODO,TRABAJAMOS CON LO QUE SE VAYA A REPLICAR SOLO
-            CLS_GENERAL.ActualizaRelReplica_(_cveempresa.Trim, txtcvePuesto.Text.Trim, "", "B")
+            If CLS_GENERAL.ActualizaRelReplica_(_cveempresa.Trim, txtcvePuesto.Text.Trim, "", "B") Is Nothing Then Return False
             ' The relation was just cleared with "B", so after this loop it holds exactly the
             ' categories now checked, and nothing if none are checked.
             With chlCatagoriasDepto.CheckedItems
@@ -518,14 +518,16 @@ Public Class NC890011
                         ' the list.
                         chlCatagoriasDepto.SelectedItem = .Item(x)
                         _Cve_Departamento = chlCatagoriasDepto.SelectedValue.ToString.Trim
-                        CLS_GENERAL.ActualizaRelReplica_(_cveempresa.Trim, txtcvePuesto.Text.Trim, _Cve_Departamento.Trim, "I")
+                        If CLS_GENERAL.ActualizaRelReplica_(_cveempresa.Trim, txtcvePuesto.Text.Trim, _Cve_Departamento.Trim, "I") Is Nothing Then Return False
                     Next
                 End If
             End With
+            Return True
         Catch ex As Exception
             MessageBox.Show("CargaRelacionReplica : " & ex.Message)
+            Return False
         End Try
-    End Sub
+    End Function
 
     Private Sub HabilitaReplica(ByVal valor As Boolean)
         chlCatagoriasDepto.Enabled = valor
