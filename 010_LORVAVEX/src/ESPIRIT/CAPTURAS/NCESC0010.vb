@@ -147,7 +147,7 @@ Public Class NCESC0010
         Dim dt As New DataTable
         Dim SQL_ As String
 
-        Dim Cn_RBD_Escuela As SqlClient.SqlConnection
+        Dim Cn_RBD_Escuela As SqlClient.SqlConnection = Nothing
         Dim cmd As SqlClient.SqlCommand
         Dim da As SqlClient.SqlDataAdapter
 
@@ -239,6 +239,8 @@ Public Class NCESC0010
 
         Catch ex As Exception
             MessageBox.Show("btnGrabar_ : " & ex.Message)
+        Finally
+            If Not Cn_RBD_Escuela Is Nothing Then Cn_RBD_Escuela.Dispose()
         End Try
 
     End Sub
@@ -283,7 +285,7 @@ Public Class NCESC0010
         Dim dt As DataTable
         Dim dr As DataRow
 
-        Dim Cn_RBD_Escuela As SqlClient.SqlConnection
+        Dim Cn_RBD_Escuela As SqlClient.SqlConnection = Nothing
         Dim cmd As SqlClient.SqlCommand
 
         Try
@@ -340,6 +342,8 @@ Public Class NCESC0010
 
         Catch ex As Exception
             MessageBox.Show("btnBorrar_Click : " & ex.Message)
+        Finally
+            If Not Cn_RBD_Escuela Is Nothing Then Cn_RBD_Escuela.Dispose()
         End Try
 
     End Sub
@@ -482,7 +486,7 @@ Public Class NCESC0010
         Dim dt As New DataTable
         Dim SQL_ As String
 
-        Dim Cn_RBD_Escuela As SqlClient.SqlConnection
+        Dim Cn_RBD_Escuela As SqlClient.SqlConnection = Nothing
         Dim cmd As SqlClient.SqlCommand
         Dim da As SqlClient.SqlDataAdapter
 
@@ -541,7 +545,7 @@ Public Class NCESC0010
 
                 ' A career key is checked against all of dtDET_ESCOLARIDAD, not only against the
                 ' level typed in txtligaesc. A key may therefore appear under one level only.
-                If dt.Rows.Count = 1 Then
+                If dt.Rows.Count >= 1 Then
 
                     MessageBox.Show("El Registro Ya Existe")
                     txtcvecarrera.Text = ""
@@ -589,6 +593,8 @@ Public Class NCESC0010
 
         Catch ex As Exception
             MessageBox.Show("btnGrabar2_ : " & ex.Message)
+        Finally
+            If Not Cn_RBD_Escuela Is Nothing Then Cn_RBD_Escuela.Dispose()
         End Try
 
     End Sub
@@ -645,7 +651,7 @@ Public Class NCESC0010
         Dim dt As DataTable
         Dim dr As DataRow
 
-        Dim Cn_RBD_Escuela As SqlClient.SqlConnection
+        Dim Cn_RBD_Escuela As SqlClient.SqlConnection = Nothing
         Dim cmd As SqlClient.SqlCommand
 
         Try
@@ -706,6 +712,8 @@ Public Class NCESC0010
 
         Catch ex As Exception
             MessageBox.Show("btnBorrar2_Click : " & ex.Message)
+        Finally
+            If Not Cn_RBD_Escuela Is Nothing Then Cn_RBD_Escuela.Dispose()
         End Try
 
     End Sub
