@@ -242,6 +242,8 @@ Public Class NP200010
         ' with the list half set.
         If lContinua2 Then
             Call filtraporempresa()
+            txtClave.Text = ""
+            lblNombre.Text = ""
         End If
     End Sub
     Private Sub HabilitaDesa(Valor As Boolean)
