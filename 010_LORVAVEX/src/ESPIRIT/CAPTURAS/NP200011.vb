@@ -75,6 +75,14 @@ Public Class NP200011
             End If
         Catch ex As Exception
             MessageBox.Show("btnGrabar_Click: " & ex.Message)
+            Me.Label2.Visible = False
+            Me.btnCerrar.Enabled = True
+            Try
+                Call Me.filtraporempresa()
+            Catch ex2 As Exception
+                MessageBox.Show("btnGrabar_Click: " & ex2.Message)
+            End Try
+            Call Me.ValidaReg()
 
         Finally
             Cursor.Current = Cursors.Default
@@ -114,9 +122,9 @@ Public Class NP200011
 
         dtSUCURSALES = CLS_CATALOGOS.GetCatalogoSucursalesOpcionalByGrupoPfl(gUSUARIO.Login, _filtroCveEmpresa.Trim, "S")
         If dtSUCURSALES IsNot Nothing AndAlso dtSUCURSALES.Rows.Count > 0 Then
-            Me.cmbSucursal.DataSource = dtSUCURSALES
             Me.cmbSucursal.DisplayMember = "CVEDES"
             Me.cmbSucursal.ValueMember = "CLAVE_SUCURSAL"
+            Me.cmbSucursal.DataSource = dtSUCURSALES
             Me.cmbSucursal.SelectedIndex = 0
         Else
             Me.cmbSucursal.DataSource = Nothing
@@ -131,7 +139,11 @@ Public Class NP200011
         Me.dgTrabajadores1.DataSource = Nothing
         Me.dgTrabajadores2.DataSource = Nothing
 
-        Me.dtTRABAJADORES = CLS_CATALOGOS.GetTrabajadoresTodosEmpresaSucursalByGrupoEstadoPflABC(_filtroCveEmpresa.Trim, _filtroCveSucursal.Trim, "TODOS")
+        If _filtroCveSucursal Is Nothing Then
+            Me.dtTRABAJADORES = Nothing
+        Else
+            Me.dtTRABAJADORES = CLS_CATALOGOS.GetTrabajadoresTodosEmpresaSucursalByGrupoEstadoPflABC(_filtroCveEmpresa.Trim, _filtroCveSucursal.Trim, "TODOS")
+        End If
         If dtTRABAJADORES IsNot Nothing AndAlso dtTRABAJADORES.Rows.Count > 0 Then
             dtTRABAJADORES.DefaultView.Sort = "CLAVE_TRABAJADOR"
             ' Hides the DataGrid's blank append row, so Rows.Count and Select(0) see only real
@@ -149,6 +161,7 @@ Public Class NP200011
         Else
             Me.dgTrabajadores1.DataSource = Nothing
             Me.dgTrabajadores2.DataSource = Nothing
+            dtTRABAJADORES2 = Nothing
         End If
         Call ValidaReg()
     End Sub
