@@ -234,7 +234,12 @@ Partial Public Class NP220010
         Dim _Origen As String = IIf(cmbOrigen.SelectedIndex = 0, "A", "F")
         ' This key is kept for the unlock and the audit text, so both use the company of the last
         ' reload.
+        txtClave.Text = ""
+        lblNombre.Text = ""
+        lblUltUsuario.Text = ""
+        btnGrabar.Enabled = False
         _filtroCveEmpresa = cmbEmpresa.SelectedValue
+        If _filtroCveEmpresa Is Nothing Then Exit Sub
         dtTRABAJADORES = CLS_TRABAJADOR.GetTrabajadoresDesbloqueo(_filtroCveEmpresa.Trim, _Origen.Trim)
     End Sub
 End Class
