@@ -191,6 +191,8 @@ Public Class NP230010
         chkPercdeduc.Checked = False
         chkTieExtra.Checked = False
 
+        If Me.FiltroEmpresa Is Nothing Then Exit Sub
+
         Dim mDtBloqueo As Object = CLS_CATALOGOS.GetBloqueoPantalla(Me.FiltroEmpresa.Trim)
 
         For Each renglon As DataRow In mDtBloqueo.Rows
@@ -218,7 +220,9 @@ Public Class NP230010
             End If
         Next
 
+        RemoveHandler chkMarcarTodo.CheckedChanged, AddressOf chkMarcarTodo_CheckedChanged
         chkMarcarTodo.Checked = IIf(total_checkeds_on = total_checkeds, True, False)
+        AddHandler chkMarcarTodo.CheckedChanged, AddressOf chkMarcarTodo_CheckedChanged
 
     End Sub
 
@@ -230,8 +234,8 @@ Public Class NP230010
     End Sub
 
     Private Sub chkMarcarTodo_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles chkMarcarTodo.CheckedChanged
-        ' Copies the master box to all five screen boxes, both when the user clicks it and when
-        ' TomaBloqueos sets it.
+        ' Copies the master box to all five screen boxes when the user clicks it; TomaBloqueos
+        ' sets it with this handler detached.
         chkCapCon.Checked = chkMarcarTodo.Checked
         chkCapTra.Checked = chkMarcarTodo.Checked
         chkIntRel.Checked = chkMarcarTodo.Checked
