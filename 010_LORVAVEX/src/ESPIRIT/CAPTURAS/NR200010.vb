@@ -98,7 +98,7 @@ Public Class NR200010
         cmbNomina.DisplayMember = "descripcion"
         cmbNomina.ValueMember = "CLAVE_NOMINA"
         '********************************************************
-        cmbNomina.SelectedIndex = 0
+        If cmbNomina.Items.Count > 0 Then cmbNomina.SelectedIndex = 0
         '********************************************************
         dtSUCURSALES = CLS_CATALOGOS.GetCatalogoSucursalesPfl(gUSUARIO.Login.Trim, _cveempresa.Trim)
 
@@ -111,7 +111,7 @@ Public Class NR200010
     End Sub
     Private Sub FiltraPeriodos()
         ' cmbPeriodos has no ValueMember, so its Text, the CLAVE_PERIODO, is what the query sends.
-        _cvetiponomina = CType(cmbNomina.SelectedValue, String)
+        _cvetiponomina = Convert.ToString(cmbNomina.SelectedValue)
         dtPERIODOS = CLS_GENERAL.GetPeriodosByTipoNominaEmpresa(_cvetiponomina.Trim, _cveempresa.Trim)
         cmbPeriodos.DataSource = dtPERIODOS
         cmbPeriodos.DisplayMember = "CLAVE_PERIODO"
@@ -233,11 +233,11 @@ Public Class NR200010
         Catch ex As Exception
             MessageBox.Show("ShowReporte_ : " & ex.Message)
         Finally
-            oConn.Close()
-            oCmdSel.Dispose()
+            If oConn IsNot Nothing Then oConn.Close()
+            If oCmdSel IsNot Nothing Then oCmdSel.Dispose()
             oDtsDatos.Dispose()
-            oDadSel.Dispose()
-            oConn.Dispose()
+            If oDadSel IsNot Nothing Then oDadSel.Dispose()
+            If oConn IsNot Nothing Then oConn.Dispose()
         End Try
 
     End Sub
@@ -277,11 +277,11 @@ Public Class NR200010
         Catch ex As Exception
             MessageBox.Show("GetTrabajadoresActivos : " & ex.Message)
         Finally
-            oConn.Close()
-            oCmdSel.Dispose()
+            If oConn IsNot Nothing Then oConn.Close()
+            If oCmdSel IsNot Nothing Then oCmdSel.Dispose()
             oDtsDatos.Dispose()
-            oDadSel.Dispose()
-            oConn.Dispose()
+            If oDadSel IsNot Nothing Then oDadSel.Dispose()
+            If oConn IsNot Nothing Then oConn.Dispose()
 
         End Try
 
