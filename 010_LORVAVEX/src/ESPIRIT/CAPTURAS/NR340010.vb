@@ -46,8 +46,8 @@ Partial Public Class NR340010
         Catch ex As Exception
             MessageBox.Show(" : " + ex.Message)
         Finally
-            rpt.Dispose()
-            crvVisor.Dispose()
+            If rpt IsNot Nothing Then rpt.Dispose()
+            If crvVisor IsNot Nothing Then crvVisor.Dispose()
         End Try
 
     End Sub
