@@ -40,6 +40,8 @@ Public Class RRReloj
         Catch ex As Exception
             MessageBox.Show("btnBorrar_Click : " + ex.Message)
         Finally
+            If cmd IsNot Nothing Then cmd.Dispose()
+            If conn IsNot Nothing Then conn.Close()
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
         End Try
     End Sub
