@@ -170,7 +170,7 @@ Public Class NC300011_R2
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
     Public ReadOnly Property Parameter_detalles_acumulados_TABACUM() As CrystalDecisions.Shared.IParameterField
         Get
-            Return Me.DataDefinition.ParameterFields(10)
+            Return Me.DataDefinition.ParameterFields(9)
         End Get
     End Property
 
