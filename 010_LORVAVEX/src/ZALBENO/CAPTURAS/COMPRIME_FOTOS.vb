@@ -50,8 +50,7 @@ Public Class COMPRIME_FOTOS
     End Sub
 
     Private Sub btnCopiar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCopiar.Click
-        LoadPicturesFromBD_()
-        MessageBox.Show("Las fotos se han guardado en el disco duro local", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        If LoadPicturesFromBD_() Then MessageBox.Show("Las fotos se han guardado en el disco duro local", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Me.lblMensaje.Text = ""
         Me.pbProgreso.Value = 0
     End Sub
@@ -121,7 +120,7 @@ Public Class COMPRIME_FOTOS
         str = "SELECT cve107 AS CLAVE_TRABAJADOR, foto FROM dbENC77 WHERE (foto IS NOT NULL)"
         dt = SqlHelper.ExecuteDatatable(str, gCONFIG.CONN_STRING_SIST)
     End Function
-    Private Sub LoadPicturesFromBD_()
+    Private Function LoadPicturesFromBD_() As Boolean
         Dim drFoto As DataRow
         Dim nombre As String
         Dim foto As Byte()
@@ -147,10 +146,12 @@ Public Class COMPRIME_FOTOS
                 ' form are also processed here.
                 Application.DoEvents()
             Next
+            Return True
         Catch exp As Exception
             MessageBox.Show("LoadPicture_ : " & exp.Message)
+            Return False
         End Try
-    End Sub
+    End Function
 
     Public Function CopiaImagen()
 
@@ -188,6 +189,7 @@ Public Class COMPRIME_FOTOS
                     ' Copying the pixels into SourceToImage and disposing bm lets ComprimirImagen
                     ' overwrite the same path.
                     Dim bm As New Bitmap(filename)
+                    If SourceToImage IsNot Nothing Then SourceToImage.Dispose()
                     SourceToImage = New System.Drawing.Bitmap(bm.Width, bm.Height)
                     Dim gr As Graphics = Graphics.FromImage(SourceToImage)
                     gr.DrawImage(bm, 0, 0, SourceToImage.Width, SourceToImage.Height)
@@ -259,6 +261,8 @@ Public Class COMPRIME_FOTOS
             gFromFile.Dispose()
             ImagenFromfile.Dispose()
             g.Dispose()
+            NuevoTamanoFromFile.Dispose()
+            NuevoTamano.Dispose()
 
         Catch exp As Exception
             MessageBox.Show("ComprimirImagen : " & exp.Message)
