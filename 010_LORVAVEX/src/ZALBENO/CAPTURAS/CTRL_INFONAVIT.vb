@@ -414,16 +414,18 @@ Public Class CTRL_INFONAVIT
                 dtpFechaOtor.Value = drowselect("FECHA_OTOR")
                 dtpInicio.Value = drowselect("FECHA_INICIO")
                 ' TIPO_CRED must lie within 0 to 4, the five credit types. Any other value throws
-                ' here, the remaining fields are left as they were, and only the message box
-                ' appears.
+                ' here; the message box appears and the error is passed on, so the edit or delete
+                ' does not go ahead.
                 cmbTipoCredito.SelectedIndex = drowselect("TIPO_CRED")
                 dtpMovimiento.Value = drowselect("FECHA_MOV")
-                cmbTipoMovimiento.SelectedIndex = drowselect("TIPO_MOV")
+                Dim nTipoMov As Integer = cmbTipoMovimiento.FindString(drowselect("TIPO_MOV").ToString() & "-")
+                If nTipoMov >= 0 Then cmbTipoMovimiento.SelectedIndex = nTipoMov
                 ' A null VALOR shows as "0.00".
                 txtValor.Text = IIf(Not IsDBNull(drowselect("VALOR")), drowselect("VALOR"), "0.00")
             End If
         Catch ex As Exception
             MessageBox.Show("btnEditar_Click : " & ex.Message)
+            Throw
         End Try
     End Sub
 
