@@ -95,9 +95,9 @@ Partial Public Class NC370010
             For Each drTRABAJ As DataRow In dtTrab.Rows
 
                 strClaveTrabajador = Trim(CStr(drTRABAJ("CLAVE_TRABAJADOR")))
-                ' The folder text is joined directly to the key, so it must end with a separator:
-                ' "C:\Fotos\" and key "00123" give "C:\Fotos\00123.jpg".
-                strArchivo = strDirectorioImagenes & strClaveTrabajador & ".jpg"
+                ' The folder text is combined with the key, with or without a trailing separator:
+                ' "C:\Fotos" and key "00123" give "C:\Fotos\00123.jpg".
+                strArchivo = Path.Combine(strDirectorioImagenes, strClaveTrabajador & ".jpg")
 
                 ' Workers without a matching file are skipped but still advance the bar.
                 If File.Exists(strArchivo) Then
@@ -127,9 +127,10 @@ Partial Public Class NC370010
 
         Catch ex As Exception
             MessageBox.Show("ActualizaImagenes_ : " & ex.Message)
+            Throw
         Finally
             cnCONN.Close()
-            cmcmd.Dispose()
+            If Not cmcmd Is Nothing Then cmcmd.Dispose()
             cnCONN.Dispose()
         End Try
     End Sub
