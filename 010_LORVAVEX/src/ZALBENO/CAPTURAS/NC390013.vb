@@ -327,7 +327,7 @@ Public Class NC390013
 
                 Dim mSQL As String
 
-                Dim mCNN As New SqlConnection(gCONFIG.CONN_STRING_SIST)
+                Using mCNN As New SqlConnection(gCONFIG.CONN_STRING_SIST)
 
                 mCNN.Open()
                 Dim mCMD As New SqlCommand
@@ -341,6 +341,7 @@ Public Class NC390013
                 mCMD.Parameters.AddWithValue("@cve107", Trim(p("CLAVE_TRABAJADOR")))
                 mCMD.Parameters.AddWithValue("@cve340", _CveSinEmpresa.Trim)
                 Dim swExisteTrab As String = mCMD.ExecuteScalar
+                End Using
                 ' Only the key is written here. The name and the loan list are filled by
                 ' txtCveTrab_LostFocus.
                 txtCveTrab.Text = Trim(p("CLAVE_TRABAJADOR"))
@@ -367,6 +368,7 @@ Public Class NC390013
 
                     Else
                         dgDatos.Enabled = False
+                        btnTransferir.Enabled = False
                         dgDatos.DataSource = Nothing
                         MessageBox.Show("Clave del Trabajador no existe", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
