@@ -161,10 +161,11 @@ Public Class NC430010
     Private Sub txts_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDuracion.TextChanged, txtEditarDuracion.TextChanged
         If lCargado Then
             If sender Is Me.txtDuracion Then
-                ' An empty duration becomes "1" so that CInt in GetCatalogoVencimientos never sees
-                ' "". Setting Text raises this event again, so that change triggers its own reload
-                ' as well.
-                If Me.txtDuracion.Text = String.Empty Then
+                ' An empty or non-numeric duration becomes "1" so that CInt in
+                ' GetCatalogoVencimientos never fails. Setting Text raises this event again, so
+                ' that change triggers its own reload as well.
+                Dim nDuracion As Integer
+                If Not Integer.TryParse(Me.txtDuracion.Text.Trim, nDuracion) Then
                     Me.txtDuracion.Text = "1"
                 End If
                 GetCatalogoVencimientos()
@@ -206,9 +207,11 @@ Public Class NC430010
 
     Private Sub btnEditar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnEditar.Click
         Try
-            ' The duration filter and Salir are locked while editing so the grid is not reloaded
-            ' under nID. LimpiaCampos_ unlocks them.
+            ' The duration and date filters and Salir are locked while editing so the grid is not
+            ' reloaded under nID. LimpiaCampos_ unlocks them.
             Me.txtDuracion.Enabled = False
+            Me.dtpFechaInicial.Enabled = False
+            Me.dtpFechaFinal.Enabled = False
             Me.btnSalir.Enabled = False
             lEditar = True
             Dim nFecha, nFechaFinal As Date,
@@ -267,6 +270,9 @@ Public Class NC430010
                         frm.ReporteLogon(RD)
                         frm.crvVisor.ReportSource = RD
                         frm.ShowDialog()
+                        frm.Dispose()
+                        RD.Close()
+                        RD.Dispose()
                     Else
                         ErrReport = "No existe el documento seleccionado ... el documento no se imprimira"
                         MessageBox.Show(ErrReport, "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -343,6 +349,9 @@ Public Class NC430010
             [FOR].SetParameterValue("@fecha_final", dtpFechaFinal.Value)
             CR.crvVisor.ReportSource = [FOR]
             CR.ShowDialog()
+            CR.Dispose()
+            [FOR].Close()
+            [FOR].Dispose()
         Catch ex As Exception
             MessageBox.Show("btnReporte_Click : " + ex.Message)
         Finally
@@ -619,6 +628,8 @@ Public Class NC430010
         Me.txtEditarDuracion.Text = "1"
         Me.lblFechaFinal.Text = ""
         Me.txtDuracion.Enabled = True
+        Me.dtpFechaInicial.Enabled = True
+        Me.dtpFechaFinal.Enabled = True
         Me.btnSalir.Enabled = True
     End Sub
 
