@@ -271,7 +271,7 @@ Public Class NC430013
 
         ' This one handler serves both pickers, so the start date never ends up after the end
         ' date, whichever picker closes.
-        If dtpFechaInicial.Value > dtpFechaFinal.Value Then
+        If sender Is dtpFechaInicial AndAlso dtpFechaInicial.Value > dtpFechaFinal.Value Then
             dtpFechaFinal.Value = dtpFechaInicial.Value
         End If
 
@@ -390,6 +390,7 @@ Public Class NC430013
 
         ' Index 0 is the ID column because it is the first style added in SetTableStyleHistorico_.
         ' Reordering those styles changes what this reads.
+        If dgHistoricos.CurrentRowIndex < 0 Then Exit Sub
         nID = dgHistoricos.Item(dgHistoricos.CurrentRowIndex, 0)
 
         Dim cImprime As String = dgHistoricos.Item(dgHistoricos.CurrentRowIndex, 8)
@@ -440,6 +441,9 @@ Public Class NC430013
                     'Se deben de incluir las lineas siguientes para visualizar el reporte
                     Visor.crvVisor.ReportSource = rReport
                     Visor.ShowDialog()
+                    Visor.Dispose()
+                    rReport.Close()
+                    rReport.Dispose()
 
                 Else
                     MessageBox.Show("No existe el documento seleccionado ... el documento no se imprimira", "Presione el botón para continuar", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -466,6 +470,7 @@ Public Class NC430013
         ' This local nID is separate from the field, so the ID chosen by Editar keeps its value.
         Dim nID As Integer
 
+        If dgHistoricos.DataSource Is Nothing Then Return 0
         For Each row As DataRow In CType(dgHistoricos.DataSource(), DataTable).Rows
             ' Rows whose IMPRIME is anything other than SI are not loaded.
             If CStr(row("IMPRIME")).Trim = "SI" Then
