@@ -203,12 +203,18 @@ Public Class NC460011
             If nTotal > Me.proBar.Maximum Then
                 nTotal = Me.proBar.Maximum - 30
             End If
-            Me.proBar.Value = nTotal
+            Me.BeginInvoke(New FijaProgresoDelegate(AddressOf FijaProgreso), New Object() {nTotal})
             Application.DoEvents()
 
             Thread.Sleep(1000)
 
         Loop
+    End Sub
+
+    Private Delegate Sub FijaProgresoDelegate(ByVal nValor As Integer)
+
+    Private Sub FijaProgreso(ByVal nValor As Integer)
+        proBar.Value = nValor
     End Sub
 
     Private Sub TimerProgragessFake(ByVal State As Object)
@@ -224,9 +230,9 @@ Public Class NC460011
 
         Try
             ' Feb 29 exists only in leap years, so the parse succeeds for 2024 ("SI") and throws
-            ' for 2023 ("NO"). The string is in day/month order, so this relies on CDate reading
-            ' dates that way.
-            Dim dt As DateTime = CDate("29/02/" & _ejercicio.ToString.Trim)
+            ' for 2023 ("NO"). The string is in day/month order, so it is parsed with that exact
+            ' format.
+            Dim dt As DateTime = DateTime.ParseExact("29/02/" & _ejercicio.ToString.Trim, "dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             Bisiesto = "SI"
         Catch ex As System.Exception
             Bisiesto = "NO"
@@ -262,17 +268,17 @@ Public Class NC460011
             ' that value.
             trdProgress.Abort()
 
-            proBar.Value = proBar.Maximum
+            Me.Invoke(New FijaProgresoDelegate(AddressOf FijaProgreso), New Object() {proBar.Maximum})
             Application.DoEvents()
 
             Thread.Sleep(300)
 
             ' The progress panel sits over the grid's area; sending it back uncovers the
             ' calendars.
-            pnlTimer.SendToBack()
+            Me.Invoke(New MethodInvoker(AddressOf pnlTimer.SendToBack))
 
 
-        Catch ex As System.Exception
+        Catch ex As System.Exception When Not TypeOf ex Is ThreadAbortException
             MessageBox.Show("CreaCalendarios : " & ex.Message)
         End Try
     End Sub
