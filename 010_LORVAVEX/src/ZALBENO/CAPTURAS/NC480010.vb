@@ -61,8 +61,8 @@ Public Class NC480010
             btnCancelar.Text = "      &Cerrar"
         Else
             ' Without a key, the family catalog and position history are built on the fixed key
-            ' "xxx". mFAMILIARES.ClaveTrabajador is set only here, so keys loaded later from the
-            ' text box do not reach it.
+            ' "xxx". mFAMILIARES.ClaveTrabajador is updated when a key is loaded later from the
+            ' text box.
             mTRABAJADOR.Clave = "xxx"
         End If
 
@@ -148,6 +148,7 @@ Public Class NC480010
                         ' when the key actually changes.
                         If txtClaveTrabajador.Text <> txtClaveTrabajador.Tag Then
                             mPUESTOsHISTRIAL.ShowDatos()
+                            mFAMILIARES.ClaveTrabajador = txtClaveTrabajador.Text.Trim
                         End If
                         txtClaveTrabajador.Tag = txtClaveTrabajador.Text.Trim
                     Else
