@@ -224,11 +224,11 @@ Public Class NC520010
                 ' dgDatos_CurrentCellChanged keeps that row highlighted. When the table is empty,
                 ' the three fields keep their earlier values.
                 row = CType(dgDatos.BindingContext(dgDatos.DataSource, dgDatos.DataMember).Current, DataRowView).Row
-                ' CStr on a DBNull value throws, and the catch below reports it. A null in any of
-                ' these three columns stops the read.
+                ' CStr on a DBNull value throws, and the catch below reports it. A null frecuencia
+                ' stops the read; a null Categoria or Descripcion is read as an empty string.
                 TipoNom = CStr(row.Item("frecuencia"))
-                Categoria = CStr(row.Item("Categoria"))
-                _desTipoNom = CStr(row.Item("Descripcion"))
+                Categoria = row.Item("Categoria").ToString()
+                _desTipoNom = row.Item("Descripcion").ToString()
             End If
         Catch exc As Exception
             MessageBox.Show("TomaValor : " & exc.Message)
@@ -262,6 +262,7 @@ Public Class NC520010
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
         Dim frm As NC520011
 
+        If dgDatos.DataSource Is Nothing Then Exit Sub
         TomaValor()
         Operacion = "E"
         _ValorSelec = CveEmpresa.Trim
