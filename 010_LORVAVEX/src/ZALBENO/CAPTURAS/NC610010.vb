@@ -269,6 +269,7 @@ Public Class NC610010
     ''' Double-clicking a grid row opens the same edit dialog as the button.
     ''' </summary>
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles dgDatos.DoubleClick, btnEditar.Click
+        If Not btnEditar.Enabled Then Return
         TomaValor()
 
         Operacion = "E" ' Editar
@@ -427,6 +428,13 @@ Public Class NC610010
 
         Catch ex As Exception
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
+            If xlApp IsNot Nothing Then
+                Try
+                    xlApp.DisplayAlerts = False
+                    xlApp.Quit()
+                Catch
+                End Try
+            End If
         Finally
 
             If xlApp IsNot Nothing Then
