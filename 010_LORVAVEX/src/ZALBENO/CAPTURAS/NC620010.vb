@@ -277,6 +277,7 @@ Partial Public Class NC620010
     ''' A double click on the grid also opens the edit dialog.
     ''' </summary>
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
+        If dgDatos.DataSource Is Nothing Then Exit Sub
         TomaValor()
         Operacion = "E"
         _ValorSelec = CveEmpresa.Trim
