@@ -126,8 +126,9 @@ Partial Public Class NC630010
         Try
             Dim dt As DataTable = dgDatos.DataSource
             Dim row As DataRow
+            _cveperfil = Nothing
 
-            ' On an empty table the fields keep whatever they held before.
+            ' On an empty table the key stays unset and the description keeps whatever it held before.
             If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
 
                 ' The current row comes from the binding manager, so with a search filter active
@@ -142,6 +143,7 @@ Partial Public Class NC630010
 
             End If
         Catch ex As Exception
+            _cveperfil = Nothing
             MessageBox.Show("TomaValor : " + ex.Message)
         End Try
     End Sub
@@ -170,6 +172,7 @@ Partial Public Class NC630010
                                        dgDatos.DoubleClick
 
         TomaValor()
+        If _cveperfil Is Nothing Then Exit Sub
         Operacion = "E"
 
         Dim frm__ As New NC630011
@@ -187,11 +190,13 @@ Partial Public Class NC630010
     Private Sub btnBorrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBorrar.Click
 
         TomaValor()
+        If _cveperfil Is Nothing Then Exit Sub
         Operacion = "B"
         Dim strsql__ As String
         Dim cnConn__ As SqlConnection
         Dim cmComand__ As SqlCommand
         Dim adsql__ As SqlDataAdapter
+        Dim trBorra__ As SqlTransaction
         Dim dtSql__ As New DataTable
 
         Try
@@ -223,14 +228,16 @@ Partial Public Class NC630010
                 dtSql__.Dispose()
                 adsql__.Dispose()
                 cnConn__.Dispose()
-                ' The header row is deleted before its detail rows. Each delete runs on its own
-                ' connection with no shared transaction, so each one commits on its own.
+                ' The header row and its detail rows are deleted in one transaction on one
+                ' connection, so a failure rolls back both when the connection closes.
                 strsql__ = "delete from dbPERFILES where (CLAVE = @CLAVE)"
 
                 cnConn__ = New SqlConnection(gCONFIG.CONN_STRING_SIST)
                 cnConn__.Open()
+                trBorra__ = cnConn__.BeginTransaction()
                 cmComand__ = New SqlCommand
                 cmComand__.Connection = cnConn__
+                cmComand__.Transaction = trBorra__
                 cmComand__.CommandTimeout = 180
                 cmComand__.CommandType = CommandType.Text
                 cmComand__.CommandText = strsql__
@@ -238,24 +245,22 @@ Partial Public Class NC630010
                 adsql__ = New SqlDataAdapter(cmComand__)
                 ' Fill is used only to execute the DELETE. It returns no rows into dtSql__.
                 adsql__.Fill(dtSql__)
-                cnConn__.Close()
                 cmComand__.Dispose()
                 dtSql__.Dispose()
                 adsql__.Dispose()
-                cnConn__.Dispose()
 
                 strsql__ = "delete from dbPERFILES_DET where (CLAVE_PERFIL = @CLAVE)"
 
-                cnConn__ = New SqlConnection(gCONFIG.CONN_STRING_SIST)
-                cnConn__.Open()
                 cmComand__ = New SqlCommand
                 cmComand__.Connection = cnConn__
+                cmComand__.Transaction = trBorra__
                 cmComand__.CommandTimeout = 180
                 cmComand__.CommandType = CommandType.Text
                 cmComand__.CommandText = strsql__
                 cmComand__.Parameters.AddWithValue("@CLAVE", _cveperfil.Trim)
                 adsql__ = New SqlDataAdapter(cmComand__)
                 adsql__.Fill(dtSql__)
+                trBorra__.Commit()
 
                 ' This log entry is written only after both deletes have run. An exception in
                 ' either delete skips it.
@@ -272,18 +277,20 @@ Partial Public Class NC630010
         Catch ex As Exception
             MessageBox.Show("btnBorrar_Click  : " + ex.Message)
         Finally
-            cnConn__.Close()
-            cmComand__.Dispose()
+            If cnConn__ IsNot Nothing Then cnConn__.Close()
+            If cmComand__ IsNot Nothing Then cmComand__.Dispose()
             dtSql__.Dispose()
-            adsql__.Dispose()
-            cnConn__.Dispose()
+            If adsql__ IsNot Nothing Then adsql__.Dispose()
+            If cnConn__ IsNot Nothing Then cnConn__.Dispose()
         End Try
 
     End Sub
 
     Private Sub btnExcel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnExcel.Click
-        ' The buttons are re-enabled unconditionally afterwards, not restored to the state the
-        ' search filter had left them in.
+        ' The edit and delete buttons are restored afterwards to the state the search filter
+        ' had left them in.
+        Dim bEditar As Boolean = btnEditar.Enabled
+        Dim bBorrar As Boolean = btnBorrar.Enabled
         btnNuevo.Enabled = False
         btnEditar.Enabled = False
         btnBorrar.Enabled = False
@@ -292,8 +299,8 @@ Partial Public Class NC630010
         ExportaDataGridToExcel(dgDatos)
 
         btnNuevo.Enabled = True
-        btnEditar.Enabled = True
-        btnBorrar.Enabled = True
+        btnEditar.Enabled = bEditar
+        btnBorrar.Enabled = bBorrar
         btnCerrar.Enabled = True
     End Sub
 
@@ -413,11 +420,11 @@ Partial Public Class NC630010
         Catch ex As Exception
             MessageBox.Show("Button1_Click : " + ex.Message)
         Finally
-            cnConn.Close()
-            cmComand.Dispose()
+            If cnConn IsNot Nothing Then cnConn.Close()
+            If cmComand IsNot Nothing Then cmComand.Dispose()
             dtSql.Dispose()
-            adsql.Dispose()
-            cnConn.Dispose()
+            If adsql IsNot Nothing Then adsql.Dispose()
+            If cnConn IsNot Nothing Then cnConn.Dispose()
             ' This message appears even when the procedure failed, after the error message.
             MessageBox.Show("Termino")
         End Try
