@@ -100,15 +100,15 @@ Public Class NC660011
             ' inside the literal. If no row matches, indexing (0) throws, the catch shows the
             ' message, and the fields keep their defaults.
             Dim dref As Data.DataRow = Me.dtTIPOSAUSENTISMOS.Select("clave = '" & Me._cveausen.ToUpper.Trim.Replace("'", "''") & "'")(0)
-            txtcveAusen.Text = IIf(Not IsDBNull(dref("clave")), Trim(dref("clave")), "")
-            txtDescripcion.Text = IIf(Not IsDBNull(dref("descripcion")), Trim(dref("descripcion")), "")
-            cmbGoceSueldo.SelectedIndex = cmbGoceSueldo.FindStringExact((Trim(dref("goce"))))
-            cmbModSupervisor.SelectedIndex = cmbModSupervisor.FindStringExact((Trim(dref("modificasup"))))
-            cmbAplicaVar.SelectedIndex = cmbAplicaVar.FindStringExact((Trim(dref("aplica_variable"))))
-            cmbAplicaPTU.SelectedIndex = cmbAplicaPTU.FindStringExact((Trim(dref("aplica_ptu"))))
+            txtcveAusen.Text = If(Not IsDBNull(dref("clave")), Trim(dref("clave")), "")
+            txtDescripcion.Text = If(Not IsDBNull(dref("descripcion")), Trim(dref("descripcion")), "")
+            cmbGoceSueldo.SelectedIndex = cmbGoceSueldo.FindStringExact((Trim(dref("goce").ToString)))
+            cmbModSupervisor.SelectedIndex = cmbModSupervisor.FindStringExact((Trim(dref("modificasup").ToString)))
+            cmbAplicaVar.SelectedIndex = cmbAplicaVar.FindStringExact((Trim(dref("aplica_variable").ToString)))
+            cmbAplicaPTU.SelectedIndex = cmbAplicaPTU.FindStringExact((Trim(dref("aplica_ptu").ToString)))
             ' The stored category is an index into cmbEstadistico's item list, so reordering or
             ' inserting items there changes what every saved value means.
-            RubroOriginal = IIf(Not IsDBNull(dref("rubroest")), Trim(dref("rubroest")), 0)
+            RubroOriginal = If(Not IsDBNull(dref("rubroest")), CInt(Trim(dref("rubroest"))), 0)
             ValidaEstadistico()
 
             ' TomaDatos only runs for "E", so the load entry always reads "EDITAR".
