@@ -38,6 +38,7 @@ Public Class NC820010
                 ' the message box shows the error.
                 frmRequisicionTrabajador.RequisicionInfo = BusinessObject.GetEntityObjects(DatosDataGridView.CurrentRow().Cells(0).Value)
                 frmRequisicionTrabajador.ShowDialog()
+                Me.RefreshGrid()
             End Using
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
