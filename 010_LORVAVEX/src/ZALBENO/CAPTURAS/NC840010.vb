@@ -130,11 +130,10 @@ Public Class NC840010
                 fila = filView.Row
                 _RegID = fila.Item("ID")
                 _fecha = fila.Item("FECHA")
-                ' These fields are strings. A DBNull in an amount column fails the conversion and
-                ' ends in the message below.
-                _ImporteDiario = fila.Item("IMPORTE_DIARIO")
-                _ImporteMensual = fila.Item("IMPORTE_MENSUAL")
-                _ImporteAnual = fila.Item("IMPORTE_ANUAL")
+                ' These fields are strings. A DBNull in an amount column is kept as empty text.
+                _ImporteDiario = fila.Item("IMPORTE_DIARIO").ToString()
+                _ImporteMensual = fila.Item("IMPORTE_MENSUAL").ToString()
+                _ImporteAnual = fila.Item("IMPORTE_ANUAL").ToString()
 
 
             End If
@@ -160,6 +159,7 @@ Public Class NC840010
     ''' Double-clicking the grid goes through the same edit path.
     ''' </summary>
     Private Sub btnEditar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditar.Click, dgDatos.DoubleClick
+        If dgDatos.DataSource Is Nothing Then Exit Sub
         TomaValor()
         Operacion = "E"
         Dim f = New NC840011 With {
@@ -259,6 +259,7 @@ Public Class NC840010
         Dim dc As System.Collections.IEnumerator
         Dim dr As System.Collections.IEnumerator
         Dim param As Object
+        Dim culturaPrevia As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
 
         Try
             'Si el datagrid está vacío ni empezamos ...
@@ -289,7 +290,7 @@ Public Class NC840010
             xlApp = CreateObject("Excel.Application")
 
             ' Excel automation through COM can reject calls when the thread culture is not en-US.
-            ' The culture stays en-US on this thread after the export returns.
+            ' The previous culture is put back on this thread when the export returns.
             System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
             'Creamos una hoja nueva
@@ -330,8 +331,16 @@ Public Class NC840010
             param = Nothing
 
         Catch ex As Exception
+            If Not xlApp Is Nothing Then
+                Try
+                    xlApp.DisplayAlerts = False
+                    xlApp.Quit()
+                Catch
+                End Try
+            End If
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
         Finally
+            System.Threading.Thread.CurrentThread.CurrentCulture = culturaPrevia
             'ReleaseComObject ....
             If Not xlApp Is Nothing Then
                 ' Only this reference is released. The Excel window shown to the user is left
