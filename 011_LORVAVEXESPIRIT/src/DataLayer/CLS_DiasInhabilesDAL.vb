@@ -44,6 +44,7 @@ Namespace DataLayer
                 ' Id is an Integer, so only digits are placed into the query text.
                 Dim dt As DataTable = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(String.Format("Select * from {0} where num_doc = {1}", NombreEncabezado, Id), Global.LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                 Dim result As New ESPIRIT.EntityObjects.CLS_DiasInhabilesInfo()
+                result.Id = Id
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
 
                     'Datos del encabezado:
