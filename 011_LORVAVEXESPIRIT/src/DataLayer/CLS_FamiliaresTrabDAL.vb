@@ -58,9 +58,9 @@ Namespace DataLayer
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                     For Each dr As DataRow In dt.Rows
                         ObjD = New CLS_FamiliaresTrabDETInfo
-                        ObjD.Nombre = IIf(IsDBNull(dr("txt364")), 0, dr("txt364"))
-                        ObjD.Parentesco = IIf(IsDBNull(dr("txt365")), 0, dr("txt365"))
-                        ObjD.Sexo = IIf(IsDBNull(dr("txt366")), 0, dr("txt366"))
+                        ObjD.Nombre = IIf(IsDBNull(dr("txt364")), "", dr("txt364"))
+                        ObjD.Parentesco = IIf(IsDBNull(dr("txt365")), "", dr("txt365"))
+                        ObjD.Sexo = IIf(IsDBNull(dr("txt366")), "", dr("txt366"))
                         ' A null birth date leaves FechaNacimiento at the default value of its
                         ' type.
                         ObjD.FechaNacimiento = IIf(IsDBNull(dr("fha367")), Nothing, dr("fha367"))
