@@ -226,8 +226,9 @@ Public Class CLS_ImportarXMLEspiritDAL
 
             RazonSocial = IIf(Not IsDBNull(Row("RazonSocial")), Row("RazonSocial"), "")
             RazonSocial = IIf(RazonSocial.Trim <> "", RazonSocial, CompanyInfo.RazonSocial.ToUpper.Trim)
-            ' A null RegistroPatronal becomes "RP". An empty one is kept as it is.
+            ' A null or blank RegistroPatronal becomes "RP".
             RegistroPatronal = IIf(Not IsDBNull(Row("RegistroPatronal")), Row("RegistroPatronal"), "RP")
+            RegistroPatronal = IIf(RegistroPatronal.Trim = String.Empty, "RP", RegistroPatronal.Trim)
 
             Dim data As DataTable
 
@@ -1878,7 +1879,7 @@ Public Class CLS_ImportarXMLEspiritDAL
     End Function
 
     Public Function GetEspiritClaveDeptoPuesto(ByVal ConnexionEspirit As String) As DataTable
-        Return SqlHelper.ExecuteDatatable(String.Format("select d.clave_empresa, e.txt205 as rfc, p.clave_depto, d.txt2 as nom_depto, p.cve10 as cve_pue, p.txt6 as nom_pue, d.cve4 as clave_centroc from dbENC5 p inner join dbENC2 d on p.clave_depto = d.cve3 inner join dbENC102 e on e.cve153 = d.clave_empresa order by d.clave_empresa, p.clave_depto, p.cve10"), ConnexionEspirit)
+        Return SqlHelper.ExecuteDatatable(String.Format("select d.clave_empresa, e.txt205 as rfc, p.clave_depto, d.txt2 as nom_depto, p.cve10 as cve_pue, p.txt6 as nom_pue, d.cve4 as clave_centroc from dbENC5 p inner join dbENC2 d on p.clave_depto = d.cve3 and p.clave_empresa = d.clave_empresa inner join dbENC102 e on e.cve153 = d.clave_empresa order by d.clave_empresa, p.clave_depto, p.cve10"), ConnexionEspirit)
     End Function
 
     ''' <summary>
