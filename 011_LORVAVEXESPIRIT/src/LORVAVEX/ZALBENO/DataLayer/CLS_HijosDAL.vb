@@ -51,7 +51,7 @@ Public Class CLS_HijosDAL
                     For Each Item As DataRow In dt.Rows
                         DetalleObject = New CLS_HijosDETInfo
 
-                        DetalleObject.Nombre = IIf(IsDBNull(Item("txt466")), 0, Item("txt466"))
+                        DetalleObject.Nombre = IIf(IsDBNull(Item("txt466")), "", Item("txt466"))
                         DetalleObject.Edad = IIf(IsDBNull(Item("num247")), 0, Item("num247"))
                         ' A null birth date becomes Nothing, the default value of the property's
                         ' type.
