@@ -23,11 +23,12 @@ Public Class CLS_HistorialMinimosDAL
             Dim strHEADERTABLENAME As String = GetHeaderTableName(BookName, CONFIG.SystemConnectionString)
             Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("Select * from {0} where num_doc = {1}", strHEADERTABLENAME, Num_Doc), CONFIG.SystemConnectionString)
 
-            ' With no matching row the object keeps all its defaults; Id is never read from the
-            ' row, so it stays at its default even when a row is found.
+            ' With no matching row the object keeps all its defaults; when a row is found, Id is
+            ' set from the requested document number.
             Dim _Object As New CLS_HistorialMinimosInfo
             If dt IsNot Nothing Then
                 If dt.Rows.Count > 0 Then
+                    _Object.Id = Num_Doc
                     ' A null date becomes Nothing, and null zone amounts and cap become 0, so a
                     ' stored 0 cannot be told apart from a missing value.
                     _Object.Fecha = IIf(IsDBNull(dt.Rows(0)("fha17")), Nothing, dt.Rows(0)("fha17"))
