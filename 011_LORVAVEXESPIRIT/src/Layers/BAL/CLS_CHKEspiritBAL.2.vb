@@ -475,6 +475,9 @@ Partial Public Class CLS_CHKEspiritBAL
 
         Catch oEx As Exception
 
+            'Cerrando.
+            SplashScreenManager.CloseForm()
+
             ' Each message has the form "CLS_CHKEspiritBAL.InsertProcessDefault: -- <step> --
             ' <message>". Only the original message text goes into the new exception.
             Dim sT_ErrorDesc As String = String.Format("CLS_CHKEspiritBAL.InsertProcessDefault: -- {0} -- {1}", sT_SPName, oEx.Message)
