@@ -477,7 +477,7 @@ Namespace InvertNomina.Classes
                     Dim processFile = m_ParameterList.Item(0)
                     Dim bal As New InvertNominaCore.BusinessLayer.ReglasConceptosVisor_BAL
                     bal.UpDateCatConceptVisorSAt(processFile)
-                    MessageBox.Show("Información", "Importación actualizada", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    MessageBox.Show("Importación actualizada", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
             End If
         End Sub
