@@ -126,13 +126,12 @@ Public Class xINC160010
         Try
             oDataTable = AcumuladosMesBAL.GetAniosProcesos(m_BusinessActive.Trim)
 
-            ' With no rows the year list is not cleared, so the years of the previously selected
-            ' company stay in place.
-            If oDataTable.Rows.Count > 0 Then
+            ' Cleared on each company change so that years from different companies do not
+            ' pile up. With no rows the year list stays empty.
+            Me.ComboBoxEditYear.Properties.Items.Clear()
+            Me.ComboBoxEditYear.EditValue = Nothing
 
-                ' Cleared on each company change so that years from different companies do not
-                ' pile up.
-                Me.ComboBoxEditYear.Properties.Items.Clear()
+            If oDataTable.Rows.Count > 0 Then
 
                 For Each row As DataRow In oDataTable.Rows
                     ComboBoxEditYear.Properties.Items.Add(row("anio"))
@@ -243,6 +242,7 @@ Public Class xINC160010
         TextEditJob.Text = String.Empty
         TextEditName.Text = String.Empty
         TextEditDepartament.Text = String.Empty
+        TrabTd = Nothing
 
         GridControlAcumData.DataSource = Nothing
 
@@ -267,7 +267,7 @@ Public Class xINC160010
                 TextEditDateInit.Text = IIf(String.IsNullOrWhiteSpace(TrabTd.Rows(0).Item("fha569").ToString),
                                             String.Empty,
                                             Convert.ToDateTime(TrabTd.Rows(0).Item("fha569")).ToString("yyyy-MM-dd"))
-                TextEditDateReset.Text = IIf(String.IsNullOrWhiteSpace(TrabTd.Rows(0).Item("fha90").ToString),
+                TextEditDateReset.Text = If(String.IsNullOrWhiteSpace(TrabTd.Rows(0).Item("fha90").ToString),
                                              String.Empty,
                                              Convert.ToDateTime(TrabTd.Rows(0).Item("fha90")).ToString("yyyy-MM-dd"))
 
@@ -369,6 +369,7 @@ Public Class xINC160010
                                                                                 ComboBoxEditType.Text)
                 Case 3
                     ComboBoxMes.Enabled = True
+                    ComboBoxMes.Visible = True
                     GridControlAcumData.MainView = GridViewConciliacionM
                     ' The month is sent as the selected item, which is the month name. Choosing
                     ' "Marzo" sends the text "Marzo", not 3, because LlenarMesesCombo adds only
