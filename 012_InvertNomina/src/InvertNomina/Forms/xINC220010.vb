@@ -31,6 +31,8 @@ Public Class xINC220010
 
     Dim DataTa As DataTable
     Dim Empresa As CLS_DatosEmpresasInfo
+    Dim RFCConsulta As String
+    Dim EjercicioConsulta As String
 #End Region
 
 #Region "Metodos"
@@ -71,6 +73,8 @@ Public Class xINC220010
             ' in LoadEmpresas.
             cve153 = ComboBoxEditBusiness.Text.Split("-")(0).Trim
             Empresa = EmpresaBall.GetEntity(cve153)
+            RFCConsulta = Empresa.RFC
+            EjercicioConsulta = ComboBoxEditYear.Text
             VisorNominaBLL = New CLS_VISORSATNOMINA_BAL
             ' This returns as soon as the thread is started. The grid is filled later, when the
             ' callback reports LOADDATA.
@@ -177,8 +181,8 @@ Public Class xINC220010
             ExportToXlsx(GridView1, Nombre)
 
         Catch ex As Exception
-            Throw New Exception(String.Format("ExportarDetallado: {0}",
-                                              ex.Message))
+            MessageBox.Show(String.Format("ExportarDetallado: {0}",
+                                          ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
     End Sub
@@ -191,11 +195,12 @@ Public Class xINC220010
                 Dim Dal As New CLS_VisorSatNomina_DAL
                 Dim Row As DataRow = Me.GridView1.GetDataRow(selection(0))
 
-                Dim xIFR As New xINC240010
-                xIFR.RFC = Empresa.RFC
-                xIFR.Proceso = ComboBoxEditYear.Text
-                xIFR.Clave = Row("Mes")
-                xIFR.ShowDialog()
+                Using xIFR As New xINC240010
+                    xIFR.RFC = RFCConsulta
+                    xIFR.Proceso = EjercicioConsulta
+                    xIFR.Clave = Row("Mes")
+                    xIFR.ShowDialog()
+                End Using
             End If
 
         Catch ex As Exception
