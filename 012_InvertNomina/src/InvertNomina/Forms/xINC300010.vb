@@ -393,7 +393,7 @@ Public Class xINC300010
             ' During a cancellation the real error still goes to the log file, but the user sees
             ' only a generic message.
             If CallBack.CancellationPending Then
-                GridViewImportAutomatic.RefreshData()
+                Me.BeginInvoke(New MethodInvoker(Sub() GridViewImportAutomatic.RefreshData()))
                 CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "ERROR", .MssgError = "Proceso Finalizando"})
             Else
                 CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "ERROR", .MssgError = ex.Message})
@@ -443,7 +443,8 @@ Public Class xINC300010
                 BitacoraINFO.Id = IdBitacora
                 BitacoraINFO.Estatus = "Proceso cancelado por el usuario"
                 BitacoraBAL.Save(BitacoraINFO)
-                GridControlImportAutomatic.DataSource = BitacoraBAL.GetBitacoraALL()
+                Dim bitacora = BitacoraBAL.GetBitacoraALL()
+                Me.BeginInvoke(New MethodInvoker(Sub() GridControlImportAutomatic.DataSource = bitacora))
             End If
 
         End If
@@ -469,7 +470,7 @@ Public Class xINC300010
                 If dr IsNot Nothing Then
                     dr.BeginEdit()
                     dr("Progreso") = percentageINT
-                    dr.BeginEdit()
+                    dr.EndEdit()
 
                 End If
                 BitacoraINFO.Id = IdBitacora
@@ -634,7 +635,9 @@ Public Class xINC300010
 
     Private Sub xINC300010_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         Try
-            ShowForm()
+            If NotifyIconImport.Visible Then
+                ShowForm()
+            End If
         Catch ex As Exception
             MessageBox.Show($"xINC300010_Activated:{ex.Message}")
         End Try
