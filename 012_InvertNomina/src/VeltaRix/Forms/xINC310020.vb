@@ -29,12 +29,6 @@ Public Class xINC310020
     Dim DataTa As DataTable
     Dim cONFIGBAL As New CLS_InvertConfig_BAL
     Dim CONFIGinfo As CLS_InvertConfig_INFO
-    ''' <summary>
-    ''' Shared fields used by the background export. DivisionNumber is reset to 0 at the start of
-    ''' each export and counts the parts written.
-    ''' </summary>
-    Private Shared DivisionNumber As Integer
-    Private Shared dtAux As DataTable
     Dim DtGrid As DataTable
 
 
@@ -51,6 +45,7 @@ Public Class xINC310020
                 Case "ERROR"
                     MessageBox.Show(String.Format("{0}", e.Response.MssgError))
                     Splash.Hide()
+                    bEnableEvents = True
                 Case "INIT" 'prepara el grid
                     ' Events stay disabled from INIT or LOADEXPORT until FINISHED turns them back
                     ' on.
@@ -127,6 +122,7 @@ Public Class xINC310020
             columnaCustonMensual()
 
         Catch ex As Exception
+            MessageBox.Show(String.Format("GetData: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
 
             bEnableEvents = True
@@ -230,7 +226,8 @@ Public Class xINC310020
             CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "LOADEXPORT", .MssgGral = "Procesando....", .MssgDet = "Iniciando Exportacion"})
 
             Dim nameFileSinExtension As String = Path.GetFileNameWithoutExtension(nameFile)
-            DivisionNumber = 0
+            Dim DivisionNumber As Integer = 0
+            Dim dtAux As DataTable
             ' Splits the export into blocks of maxRows. For example, 450,000 rows give blocks
             ' starting at 0, 200,000 and 400,000, written as name.xlsx, name-Parte1.xlsx and
             ' name-Parte2.xlsx. An empty table skips the loop, so no file is written, but FINISHED
@@ -264,7 +261,7 @@ Public Class xINC310020
             CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "FINISHED"})
 
         Catch ex As Exception
-            Throw New Exception(String.Format("GetAndSaveDataByLimit: {0}", ex.Message()))
+            CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "ERROR", .MssgError = String.Format("GetAndSaveDataByLimit: {0}", ex.Message())})
         Finally
             ' Sits in Finally, so the message appears after both success and failure.
             MessageBox.Show("Proceso finalizado")
@@ -277,9 +274,9 @@ Public Class xINC310020
             Using workbook As New Workbook()
 
                 Dim sheet As Worksheet = workbook.Worksheets(0)
-                ' The file name without extension becomes the sheet name, so it must be a valid
-                ' Excel sheet name (at most 31 characters).
-                sheet.Name = dt.TableName
+                ' The file name without extension becomes the sheet name, cut to the 31
+                ' characters an Excel sheet name allows.
+                sheet.Name = If(dt.TableName.Length > 31, dt.TableName.Substring(0, 31), dt.TableName)
                 ' Imports with a header row at A1, so the used range includes the header and the
                 ' table is created with headers.
                 sheet.Import(dt, True, 0, 0)
