@@ -264,7 +264,7 @@ Public Class xINC160010
                                                   TrabTd.Rows(0).Item("txt91"),
                                                   TrabTd.Rows(0).Item("txt92"))
 
-                TextEditDateInit.Text = IIf(String.IsNullOrWhiteSpace(TrabTd.Rows(0).Item("fha569").ToString),
+                TextEditDateInit.Text = If(String.IsNullOrWhiteSpace(TrabTd.Rows(0).Item("fha569").ToString),
                                             String.Empty,
                                             Convert.ToDateTime(TrabTd.Rows(0).Item("fha569")).ToString("yyyy-MM-dd"))
                 TextEditDateReset.Text = If(String.IsNullOrWhiteSpace(TrabTd.Rows(0).Item("fha90").ToString),
