@@ -316,4 +316,28 @@ Public Class Part012Tests
             Call New InvertNominaCore.DataLayer.CLS_ImportINomina_DAL().TrucateBooks()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The accumulations screen (xINC160010): a worker with no registration or reset date is looked up all the same,
+    ''' and the monthly reconciliation shows the month box, so that another month can be chosen.
+    ''' </summary>
+    <Fact>
+    Public Sub AWorkerWithNoDatesIsLookedUpAndTheReconciliationOffersTheMonth()
+        LORVAVEX.PROCNASA.GLOBAL.gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        SqlHelper.ExecuteNonQuery("UPDATE dbENC77 SET fha90 = NULL, fha569 = NULL WHERE cve107 = '1001'", [GLOBAL].CONFIG.SystemConnectionString)
+        Try
+            Using F As New InvertNomina.Forms.xINC160010
+                Assert.Empty(Part010ReportTests.Mensajes(Sub()
+                                                             F.Show()
+                                                             Part010ReportTests.Control(Of TextEdit)(F, "TextEdit1NumEmpleado").Text = "1001"
+                                                             F.GetType().GetMethod("TextEdit1NumEmpleado_Leave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(F, {Nothing, EventArgs.Empty})
+                                                             Part010ReportTests.Control(Of RadioGroup)(F, "RadioGroupType").SelectedIndex = 3
+                                                         End Sub, Pantalla:=F))
+                Assert.Equal({"JUAN PEREZ LOPEZ", "", ""}, {Part010ReportTests.Control(Of TextEdit)(F, "TextEditName").Text, Part010ReportTests.Control(Of TextEdit)(F, "TextEditDateInit").Text, Part010ReportTests.Control(Of TextEdit)(F, "TextEditDateReset").Text})
+                Assert.True(Part010ReportTests.Control(Of ComboBoxEdit)(F, "ComboBoxMes").Visible)
+            End Using
+        Finally
+            SqlHelper.ExecuteNonQuery("UPDATE dbENC77 SET fha90 = '2020-03-01 00:00:00', fha569 = '2020-03-01 00:00:00' WHERE cve107 = '1001'", [GLOBAL].CONFIG.SystemConnectionString)
+        End Try
+    End Sub
 End Class
