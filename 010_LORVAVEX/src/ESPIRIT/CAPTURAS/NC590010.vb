@@ -135,7 +135,7 @@ Public Class NC590010
                 ' highlighted row even after the grid is sorted.
                 Dim dr As DataRow = CType(Me.dgDatos.BindingContext(Me.dgDatos.DataSource, Me.dgDatos.DataMember).Current, DataRowView).Row
                 CveSucursal = CType(dr("cve16"), String)
-                _desSucursal = CType(dr("txt12"), String)
+                _desSucursal = dr("txt12").ToString()
             End If
         Catch ex As Exception
             MessageBox.Show("TomaValor : " & ex.Message)
