@@ -90,8 +90,8 @@ Public Class NC680011
         ' Select(...)(0) throws if no row has this key. Load catches the error and shows it in a
         ' message box. Single quotes are doubled so the key cannot break the filter expression.
         Dim row As DataRow = dtTIPOSDEBAJA.Select("clave = '" & _CveTipoBaja.ToUpper.Trim.Replace("'", "''") & "'")(0)
-        Me.txtcveTipo.Text = IIf(Not IsDBNull(row("clave")), Trim(CStr(row("clave"))), "")
-        Me.txtDescripcion.Text = IIf(Not IsDBNull(row("descripcion")), Trim(CStr(row("descripcion"))), "")
+        Me.txtcveTipo.Text = If(Not IsDBNull(row("clave")), Trim(CStr(row("clave"))), "")
+        Me.txtDescripcion.Text = If(Not IsDBNull(row("descripcion")), Trim(CStr(row("descripcion"))), "")
         ' This matches against the CLAVE column bound in SetCatalogosGenerales, so the combo must
         ' be bound before this line runs.
         Me.cmbCausaImss.SelectedValue = row("CAUSA_IMSS")
