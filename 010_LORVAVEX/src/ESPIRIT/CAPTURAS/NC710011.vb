@@ -88,9 +88,9 @@ Public Class NC710011
             ' the catch in NC710011_Load, and the fields stay empty. Quotes are doubled so a key
             ' containing ' still forms a valid filter.
             Dim row As DataRow = .Select("clave = '" & _cveMaterial.ToUpper.Trim.Replace("'", "''") & "'")(0)
-            txtcveMaterial.Text = IIf(Not IsDBNull(row.Item("clave")), Trim(row.Item("clave")), "")
-            txtDescripcion.Text = IIf(Not IsDBNull(row.Item("nombre")), Trim(row.Item("nombre")), "")
-            txtCosto.Text = IIf(Not IsDBNull(row.Item("costo")), Trim(row.Item("costo")), "")
+            txtcveMaterial.Text = If(Not IsDBNull(row.Item("clave")), Trim(row.Item("clave")), "")
+            txtDescripcion.Text = If(Not IsDBNull(row.Item("nombre")), Trim(row.Item("nombre")), "")
+            txtCosto.Text = If(Not IsDBNull(row.Item("costo")), Trim(row.Item("costo")), "")
             ' TomaDatos runs only for Operacion "E", so this label always reads EDITAR here.
             Me._descripcionBITA = "CATALOGO MATERIALES, Operacion: " & IIf(Operacion.Trim = "A", "ALTA", "EDITAR")
             Me._descripcionBITA += ", Empresa: " & CveEmpresa.Trim
