@@ -66,8 +66,8 @@ Public Class NC760011
         ' no row matches, indexing (0) throws and the Load handler shows the message.
         Dim dw As Data.DataRow = dtGRUPOS.Select("clave = '" & _cvegrupo.ToUpper.Trim.Replace("'", "''") & "'")(0)
 
-        txtcveGrupo.Text = IIf(Not IsDBNull(dw.Item("clave")), Trim(dw.Item("clave")), "")
-        txtDescripcion.Text = IIf(Not IsDBNull(dw.Item("nombre")), Trim(dw.Item("nombre")), "")
+        txtcveGrupo.Text = If(Not IsDBNull(dw.Item("clave")), Trim(dw.Item("clave")), "")
+        txtDescripcion.Text = If(Not IsDBNull(dw.Item("nombre")), Trim(dw.Item("nombre")), "")
 
 
         ' Any value other than "A" is logged as EDITAR. Here Operacion is always "E".
