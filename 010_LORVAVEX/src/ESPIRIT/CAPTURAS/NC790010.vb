@@ -293,6 +293,7 @@ Public Class NC790010
     End Sub
     Sub ExportaDataGridToExcel(ByVal Datos As DataGrid)
         Dim oExcel As Object = Nothing
+        Dim CulturaOriginal As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         Try
             If Datos.DataSource Is Nothing Then
                 ' DataSource is Nothing only when the chosen company has no trusts.
@@ -316,8 +317,7 @@ Public Class NC790010
                 Next
             End If
             oExcel = CreateObject("Excel.Application")
-            ' Excel calls run under en-US culture, and the setting stays on this thread after the
-            ' export.
+            ' Excel calls run under en-US culture while the export runs.
             System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
             With oExcel
                 .SheetsInNewWorkbook = 1
@@ -343,6 +343,7 @@ Public Class NC790010
         Catch ex As Exception
             MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
         Finally
+            System.Threading.Thread.CurrentThread.CurrentCulture = CulturaOriginal
             If oExcel IsNot Nothing Then
                 ' This only releases the COM reference; Excel stays open because it was made
                 ' visible.
