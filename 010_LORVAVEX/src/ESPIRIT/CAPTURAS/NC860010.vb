@@ -257,6 +257,7 @@ Partial Public Class NC860010
 
 	Public Sub ExportaDataGridToExcel(ByVal Datos As DataGrid)
 		Dim xlApp As Object = Nothing
+		Dim CulturaOriginal As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 		Dim pos_x As Integer = 1
 		Dim pos_y As Integer
 		Dim cols As Integer
@@ -284,8 +285,7 @@ Partial Public Class NC860010
 				Next
 			End If
 			xlApp = CreateObject("Excel.Application")
-			' From here on this thread formats and parses under en-US, and nothing sets the
-			' culture back after the export.
+			' This thread formats and parses under en-US while the export runs.
 			Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
 			With xlApp
 				.SheetsInNewWorkbook = 1
@@ -313,6 +313,7 @@ Partial Public Class NC860010
 		Catch ex As Exception
 			MessageBox.Show("ExportaDataGridToExcel : " & ex.Message)
 		Finally
+			Threading.Thread.CurrentThread.CurrentCulture = CulturaOriginal
 			If xlApp IsNot Nothing Then
 				' Only this reference is released. Excel stays open and visible for the user.
 				If System.Runtime.InteropServices.Marshal.IsComObject(xlApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
