@@ -86,7 +86,7 @@ Public Class NC700011
         dtBANCOS = CLS_GENERAL.GetCatBancos(_CveBancos.ToUpper.Trim)
         ' A row with this clave must exist. If none does, indexing (0) throws, and the Try in
         ' NC700011_Load turns that into a message box.
-        Dim dr As DataRow = dtBANCOS.Select("clave = '" + _CveBancos.ToUpper.Trim + "'")(0)
+        Dim dr As DataRow = dtBANCOS.Select("clave = '" + _CveBancos.ToUpper.Trim.Replace("'", "''") + "'")(0)
         txtClave.Text = If(Not (IsDBNull(dr("clave"))), Trim(dr("clave")), "")
         txtNombre.Text = If(Not (IsDBNull(dr("nombre"))), Trim(dr("nombre")), "")
         txtClaveBanco.Text = If(Not (IsDBNull(dr("clave_banco"))), Trim(dr("clave_banco")), "")
