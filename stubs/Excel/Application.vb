@@ -28,6 +28,14 @@ Namespace Excel
 
         Public ReadOnly Property Workbooks As Workbooks
         Public Property SheetsInNewWorkbook As Integer = 1
+        ''' <summary>The stand-in asks the user nothing, so this is only kept.</summary>
+        Public Property DisplayAlerts As Boolean = True
+
+        ''' <summary>Closes Excel: its workbooks go unsaved, and a shown one's file is written no more.</summary>
+        Public Sub Quit()
+            mVisible = False
+            Workbooks.Close()
+        End Sub
 
         ''' <summary>The workbook added last, or Nothing.</summary>
         Public ReadOnly Property ActiveWorkbook As Workbook
@@ -81,6 +89,10 @@ Namespace Excel
             If mApplication.Visible Then book.Show()
             Return book
         End Function
+
+        Friend Sub Close()
+            mBooks.Clear()
+        End Sub
 
         Public Function GetEnumerator() As IEnumerator(Of Workbook) Implements IEnumerable(Of Workbook).GetEnumerator
             Return mBooks.GetEnumerator()
