@@ -192,9 +192,7 @@ Partial Public Class NC410012
             ' items changes the audit text.
             Me._descripcionBITA &= ", PagoVigencia: " & Me.cmbPagoVigencia.Text.Trim
             Me._descripcionBITA &= ", ISPTProyectaPeriodo: " & Me.cmbISPTproy.SelectedValue
-            ' The combo is filled by index but logged by SelectedValue, so the logged value
-            ' depends on the combo's ValueMember.
-            Me._descripcionBITA &= ", PagoComplementoPTU: " & Me.cmbComplementoPTU.SelectedValue
+            Me._descripcionBITA &= ", PagoComplementoPTU: " & Me.cmbComplementoPTU.SelectedIndex
             Me._descripcionBITA &= ", ImporteComplementoPTU: " & Me.txtComplementoImporte.Text.Trim
             Me._descripcionBITA &= ", Trab_p_punt: " & Me.txtPremioPunt.Text.Trim
             Me._descripcionBITA &= ", Trab_p_asis: " & Me.txtPremioAsis.Text.Trim
