@@ -61,7 +61,14 @@ Public Class NC340011
             s = "CLAVE_DEPTO LIKE '" & System.Text.RegularExpressions.Regex.Replace(txtDepto.Text, "[\[\]]", "[$0]").Replace("'", "''") & "*'"
         End If
 
-        dtDEPTOS.DefaultView.RowFilter = s
+        ' Mono's grid throws on a selection after a filter that left no row: unbound while it is filtered, so that it
+        ' takes the rows anew, and bound again also when the filter refuses the key.
+        dgDeptos.DataSource = Nothing
+        Try
+            dtDEPTOS.DefaultView.RowFilter = s
+        Finally
+            dgDeptos.DataSource = dtDEPTOS
+        End Try
 
         ' The first match is selected so that the department row stays in step with the filter.
         ' When nothing matches, the selection is left unchanged.
