@@ -171,7 +171,7 @@ Public Class NC430010
                 GetCatalogoVencimientos()
             ElseIf sender Is Me.txtEditarDuracion Then
                 If lEditar Then
-                    If Me.txtEditarDuracion.Text = String.Empty Then
+                    If Not IsNumeric(Me.txtEditarDuracion.Text) Then
                         Me.txtEditarDuracion.Text = "1"
                     End If
                     ' The end date includes the start day: start 01/03, duration 28 gives 28/03.
