@@ -462,7 +462,14 @@ Partial Public Class NC630010
 
             ' Matches the text anywhere in either the description or the key; an empty search
             ' gives '%%'. Quotes are doubled for the filter expression.
-            dt.DefaultView.RowFilter = "((DESCRIPCION like '%" & strBuscar & "%') or (CLAVE like '%" & strBuscar & "%'))"
+            ' Mono's grid throws when a filter that left no row lists rows again: unbound while it is filtered, so that it
+            ' takes the rows anew.
+            dgDatos.DataSource = Nothing
+            Try
+                dt.DefaultView.RowFilter = "((DESCRIPCION like '%" & strBuscar & "%') or (CLAVE like '%" & strBuscar & "%'))"
+            Finally
+                dgDatos.DataSource = dt
+            End Try
             ' When nothing matches, edit and delete are disabled so they cannot act on a row that
             ' is no longer shown.
             If dt.DefaultView.Count > 0 Then
