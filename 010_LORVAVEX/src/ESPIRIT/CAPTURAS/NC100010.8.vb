@@ -74,7 +74,7 @@ Partial Public Class NC100010
             If mL1 = 0 Then mL1 = mL
             mShortPat = RTrim(Microsoft.VisualBasic.Left(aPaterno, mL1))
             mLongPat = LTrim(Microsoft.VisualBasic.Right(aPaterno, mL - mL1))
-            If InStr(mNamesLimit2, mShortPat) <> 0 And Len(mLongPat) <> 0 Then
+            If InStr("," + mNamesLimit2 + ",", "," + mShortPat + ",") <> 0 And Len(mLongPat) <> 0 Then
                 aPaterno = mLongPat
             Else
                 mff = 1
@@ -91,7 +91,7 @@ Partial Public Class NC100010
             If mL1 = 0 Then mL1 = mL
             mShortMat = RTrim(Microsoft.VisualBasic.Left(aMaterno, mL1))
             mLongMat = LTrim(Microsoft.VisualBasic.Right(aMaterno, mL - mL1))
-            If InStr(mNamesLimit2, mShortMat) <> 0 And Len(mLongMat) <> 0 Then
+            If InStr("," + mNamesLimit2 + ",", "," + mShortMat + ",") <> 0 And Len(mLongMat) <> 0 Then
                 aMaterno = mLongMat
             Else
                 mff = 1
