@@ -389,7 +389,7 @@ Partial Public Class NC300010
 
     Private Sub btnAceptarBimestral_Click(ByVal sender As System.Object,
                                           ByVal e As System.EventArgs) Handles btnAceptarBimestral.Click
-        If Not IsNumeric(txtBimestre1.Text) Or Not IsNumeric(txtBimestre2.Text) Or Not IsNumeric(txtBimestre3.Text) _
+        If txtClaveBimestre.Text.Trim() = "" Or Not IsNumeric(txtBimestre1.Text) Or Not IsNumeric(txtBimestre2.Text) Or Not IsNumeric(txtBimestre3.Text) _
            Or Not IsNumeric(txtBimestre4.Text) Or Not IsNumeric(txtBimestre5.Text) Or Not IsNumeric(txtBimestre6.Text) Then
             MessageBox.Show("No se Aceptan Campos en Blanco",
                             "Presione el botón para continuar",
