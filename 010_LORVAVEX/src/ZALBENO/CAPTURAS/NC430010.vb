@@ -160,18 +160,18 @@ Public Class NC430010
 
     Private Sub txts_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDuracion.TextChanged, txtEditarDuracion.TextChanged
         If lCargado Then
+            Dim nDuracion As Integer
             If sender Is Me.txtDuracion Then
                 ' An empty or non-numeric duration becomes "1" so that CInt in
                 ' GetCatalogoVencimientos never fails. Setting Text raises this event again, so
                 ' that change triggers its own reload as well.
-                Dim nDuracion As Integer
                 If Not Integer.TryParse(Me.txtDuracion.Text.Trim, nDuracion) Then
                     Me.txtDuracion.Text = "1"
                 End If
                 GetCatalogoVencimientos()
             ElseIf sender Is Me.txtEditarDuracion Then
                 If lEditar Then
-                    If Not IsNumeric(Me.txtEditarDuracion.Text) Then
+                    If Not Integer.TryParse(Me.txtEditarDuracion.Text.Trim, nDuracion) Then
                         Me.txtEditarDuracion.Text = "1"
                     End If
                     ' The end date includes the start day: start 01/03, duration 28 gives 28/03.
