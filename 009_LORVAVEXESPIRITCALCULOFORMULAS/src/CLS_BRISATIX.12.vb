@@ -12,9 +12,9 @@ Partial Public Class CLS_BRISATIX
         Try
             With mCONCEPTOS
 
-                ' DateDiff by year counts calendar-year changes, not completed years. Someone
-                ' hired in December, with a period ending the next January, gets 1 + 1 = 2.
-                Dim Antig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' Completed years of service plus 1. A hire in December with a period ending the
+                ' next January gives 0 + 1 = 1.
+                Dim Antig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim DiasVacas As Integer
                 Dim PorcentajePrima As Double
                 ' Antig is sent as a quoted string. With no matching row, Resultado stays 0 and
@@ -259,9 +259,9 @@ Partial Public Class CLS_BRISATIX
                     mCONCEPTOS.Item("B2%N").Total += wCONCEPTO.Total
                 End If
 
-                ' Here the clave is searched without a trailing comma and with no type, amount or
-                ' Totaliza filter. The nonzero InStr position counts as True.
-                If InStr(gPARAMS02.ConceptosIETU, wCONCEPTO.Clave.Trim) Then
+                ' Here the clave is matched as a whole entry of the comma-separated list, with no
+                ' type, amount or Totaliza filter.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & wCONCEPTO.Clave.Trim & ",") > 0 Then
                     mCONCEPTOS.Item("BIETU").Total += wCONCEPTO.Total
                 End If
 
@@ -490,9 +490,8 @@ Partial Public Class CLS_BRISATIX
         Else
             AnivTrabajador = mes & "/" & dia & "/" & Date.Now.Year.ToString
         End If
-        ' Convert.ToDateTime parses with the current culture, so this yields the intended date
-        ' only where that culture reads the day first.
-        wAniver = Convert.ToDateTime(AnivTrabajador)
+        ' The string is parsed as day/month/year whatever the current culture.
+        wAniver = Date.ParseExact(AnivTrabajador, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         ' A day difference of zero or less means this year's date is today or still ahead, so the
         ' previous year's anniversary is returned instead. The result depends on the clock, not on
         ' the payroll period.
@@ -508,7 +507,7 @@ Partial Public Class CLS_BRISATIX
             Else
                 AnivTrabajador = mes & "/" & dia & "/" & (Date.Now.Year - 1)
             End If
-            wAniver = Convert.ToDateTime(AnivTrabajador)
+            wAniver = Date.ParseExact(AnivTrabajador, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             fnUltimoAniversario = wAniver
         End If
     End Function
