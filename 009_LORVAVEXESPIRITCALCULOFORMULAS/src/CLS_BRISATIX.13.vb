@@ -10,9 +10,9 @@ Partial Public Class CLS_BRISATIX
     ''' stages changes what it sees.
     ''' </summary>
     Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
-        ' Any exception stops the remaining steps for this worker and is only shown in a
-        ' message box. The method then returns normally, and concepts set before the failing
-        ' step keep the values they had.
+        ' Any exception stops the remaining steps for this worker, is shown in a message box
+        ' and is then passed on to the caller. Concepts set before the failing step keep the
+        ' values they had.
         Try
 
             ' When CalcularNomina is off, no day, earning or deduction concept is computed.
@@ -290,6 +290,7 @@ Partial Public Class CLS_BRISATIX
 
         Catch ex As Exception
             MessageBox.Show("CLS_BRISATIX.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -359,6 +360,7 @@ Partial Public Class CLS_BRISATIX
 
         Catch ex As Exception
             MessageBox.Show("CLS_BRISATIX.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -395,6 +397,7 @@ Partial Public Class CLS_BRISATIX
 
         Catch ex As System.Exception
             MessageBox.Show("CLS_BRISATIX.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
