@@ -48,8 +48,9 @@ Partial Public Class CLS_BRISATIX
 
         Catch ex As Exception
             ' Any exception ends the remaining steps for this employee. It is shown in a
-            ' message box and not rethrown, so the caller carries on with its next call.
+            ' message box and rethrown, so the caller does not keep a partial payslip.
             MessageBox.Show("CLS_BRISATIX.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoPeriodoEspecial
@@ -80,9 +81,10 @@ Partial Public Class CLS_BRISATIX
 
 
         Catch ex As Exception
-            ' As in the PTU run, an exception skips the remaining steps here and is only
-            ' shown.
+            ' As in the PTU run, an exception skips the remaining steps here and is
+            ' shown and rethrown.
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
