@@ -163,7 +163,7 @@ Partial Public Class CLS_BRISATIX
                     .Item("06").Total = .Item("06").Cap1
 
                     'Permitir que asi se quede capturado
-                ElseIf pTRABAJADOR.TipoFactor.Trim = "SA" AndAlso InStr("00203, 00204, 00205, 00402, 00403, 00404, 01306, 01307, 01308, 02812, 02813, 02814, 03101, 03102, 03103, 04510, 04511, 04512, 06002, 06003, 06004, 06301, 06302, 06303, 06602, 06614, 06905, 06906, 06907, 07607, 07608, 07609, 07706, 07707, 07708, 14201, 14202, 14203, 14801, 14802, 14803, 01865, 01864, 01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403", pTRABAJADOR.ClavePuesto.Trim) <> 0 Then
+                ElseIf pTRABAJADOR.TipoFactor.Trim = "SA" AndAlso InStr("," & Replace("00203, 00204, 00205, 00402, 00403, 00404, 01306, 01307, 01308, 02812, 02813, 02814, 03101, 03102, 03103, 04510, 04511, 04512, 06002, 06003, 06004, 06301, 06302, 06303, 06602, 06614, 06905, 06906, 06907, 07607, 07608, 07609, 07706, 07707, 07708, 14201, 14202, 14203, 14801, 14802, 14803, 01865, 01864, 01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403", " ", "") & ",", "," & pTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
                     ' The incentive is 10% of pay for worked days. For example, 300 a day over 15
                     ' days is 4500, giving 450.
                     pTotal = pTRABAJADOR.SueldoDiario * diTrabajados
@@ -191,7 +191,7 @@ Partial Public Class CLS_BRISATIX
 
                 If .Item("07").Capturado Then
                     .Item("07").Total = .Item("07").Cap1
-                ElseIf pTRABAJADOR.TipoFactor.Trim = "SA" AndAlso InStr("00203,00204,00205,00402,00403,00404,00602,01306,01307,01308,02812,02813,02814,03101,03102,03103,04509,04510,04511,04512,06002,06003,06004,06301,06302,06303,06602,06614,06905,06906,06907,07607,07608,07609,07706,07707,07708,14201,14202,14203,14801,14802,14803,01865,01864,01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403", pTRABAJADOR.ClavePuesto.Trim) <> 0 Then
+                ElseIf pTRABAJADOR.TipoFactor.Trim = "SA" AndAlso InStr("," & "00203,00204,00205,00402,00403,00404,00602,01306,01307,01308,02812,02813,02814,03101,03102,03103,04509,04510,04511,04512,06002,06003,06004,06301,06302,06303,06602,06614,06905,06906,06907,07607,07608,07609,07706,07707,07708,14201,14202,14203,14801,14802,14803,01865,01864,01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403" & ",", "," & pTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
                     ' The premium is 133 prorated by worked days over period days. For example, 7
                     ' worked days in a 15-day period gives 133 / 15 * 7 = 62.07.
                     pTotal = 133 / pPERIODO.Dias
@@ -227,7 +227,7 @@ Partial Public Class CLS_BRISATIX
                 diTrabajados = IIf(diTrabajados < 0, 0, diTrabajados)
                 If .Item("07B").Capturado Then
                     .Item("07B").Total = .Item("07B").Cap1
-                ElseIf pTRABAJADOR.ClaveDepartamento.Trim = "045" AndAlso InStr("04509,04521", pTRABAJADOR.ClavePuesto.Trim) Then
+                ElseIf pTRABAJADOR.ClaveDepartamento.Trim = "045" AndAlso InStr("," & "04509,04521" & ",", "," & pTRABAJADOR.ClavePuesto.Trim & ",") Then
                     pTotal = 133 / pPERIODO.Dias
                     pTotal = pTotal * diTrabajados
                     .Item("07B").Total = pTotal
