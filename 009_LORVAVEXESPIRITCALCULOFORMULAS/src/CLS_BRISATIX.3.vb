@@ -58,9 +58,10 @@ Partial Public Class CLS_BRISATIX
                         ' kept.
                         .ClavePeriodo = mConcpetohrs.ClavePeriodo
                         .Semana = mConcpetohrs.Semana
+                        .IsSemanaTrunca = .IsSemanaTrunca Or mConcpetohrs.IsSemanaTrunca
                     End With
 
-                    ColConceptoshrsTemp.Add(mConcpetohrsTemp)
+                    If mConcpetohrs.Semana <> SemAnterior Then ColConceptoshrsTemp.Add(mConcpetohrsTemp)
                     SemAnterior = mConcpetohrs.Semana
                 Next
                 SemAnterior = 0
@@ -96,7 +97,7 @@ Partial Public Class CLS_BRISATIX
                     mConcpetohrs.HorasExtraDobles += IIf(mConcpetohrs.HorasExtraActuales >= limitDiarioHorasExtra, limitDiarioHorasExtra, mConcpetohrs.HorasExtraActuales)
                     mConcpetohrs.HorasExtraTriples += IIf(mConcpetohrs.HorasExtraActuales >= limitDiarioHorasExtra, mConcpetohrs.HorasExtraActuales - limitDiarioHorasExtra, 0)
 
-                    If mConcpetohrsTemp.IsSemanaTrunca = False Then
+                    If mConcpetohrs.IsSemanaTrunca = False Then
 
                         ' The returned array holds the total at index 0, the exempt part at 1, the
                         ' taxable part at 2 and the exempt part again at 3.
@@ -208,11 +209,11 @@ Partial Public Class CLS_BRISATIX
                             .Item("10C").Exento += CDbl(mSubTotalArr(1))
 
                             .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
-                            TopeEx -= mSubTotalArr3(1)
+                            TopeEx -= mSubTotalArr(1)
                             TopeEx = CDbl(IIf(TopeEx <= 0.0, 0, TopeEx))
                         ElseIf .Item("10C").Total <> 0 And MontoNoExento >= 0 Then
-                            .Item("EX10").Total += MontoNoExento
-                            .Item("10C").Exento += MontoNoExento
+                            .Item("EX10").Total += 0.0
+                            .Item("10C").Exento += 0.0
                             .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             TopeEx = 0
                         End If
