@@ -64,7 +64,7 @@ Partial Public Class CLS_BRISATIX
                                     ' A nonzero position from InStr is taken as True. Codes
                                     ' not matched here, or with another TipoFactor, leave
                                     ' mIMPORTE at 0.
-                                    If InStr("00203,00204,00205,00402,00403,00404,00405,00406,00410,01306,01307,01308,02812,02813,02814,03101,03102,03103,04510,04511,04512,06002,06003,06004,06301,06302,06303,06614,06905,06906,06907,07607,07608,07609,07706,07707,07708,14201,14202,14203,14204,14801,14802,14803,01865,01864,01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403", mTRABAJADOR.ClavePuesto.Trim) Then
+                                    If InStr(",00203,00204,00205,00402,00403,00404,00405,00406,00410,01306,01307,01308,02812,02813,02814,03101,03102,03103,04510,04511,04512,06002,06003,06004,06301,06302,06303,06614,06905,06906,06907,07607,07608,07609,07706,07707,07708,14201,14202,14203,14204,14801,14802,14803,01865,01864,01863,01866,01867,01868,01869,018610,018611,06641,2010,2011,2012,20203,20206,20207,01306,01307,01308,01401,01402,01403,", "," & mTRABAJADOR.ClavePuesto.Trim & ",") Then
                                         mIMPORTE = 148.5 / mPERIODO.Dias
                                         mIMPORTE = mIMPORTE * lKILOMETROS
                                     End If
@@ -171,37 +171,37 @@ Partial Public Class CLS_BRISATIX
                             Dias_trabajados = IIf(Dias_trabajados > Dias, Dias, Dias_trabajados)
                             Dias_trabajados += mCONCEPTOS.Item("DPEND").Total
                             Dias_trabajados = IIf(Dias_trabajados < 0.0, 0, Dias_trabajados)
-                            Dim mPUESTO As String = mTRABAJADOR.ClavePuesto.Trim & ","
-                            ' A code matches only as a full comma-terminated entry, since the
-                            ' trimmed code plus a comma is searched in lists whose entries all
-                            ' end in a comma. The blocks run in sequence and each match
+                            Dim mPUESTO As String = "," & mTRABAJADOR.ClavePuesto.Trim & ","
+                            ' A code matches only as a full comma-delimited entry, since the
+                            ' trimmed code between commas is searched in lists that start with
+                            ' a comma and whose entries all end in a comma. The blocks run in sequence and each match
                             ' overwrites mIMPORTE, so a code in several lists gets the last
                             ' matching rate. For example, 01307 appears in both 500 lists and
                             ' 01306 in the 750 list.
-                            If InStr("00205,20207,00602,04509,00207,01308,01403,", mPUESTO.Trim) Then
+                            If InStr(",00205,20207,00602,04509,00207,01308,01403,", mPUESTO.Trim) Then
                                 ' Monthly rate spread over the period and paid per counted
                                 ' day. For example, 500 over a 15-day period with 10 counted
                                 ' days gives 500 / 15 * 10 = 333.33.
                                 mIMPORTE = 250.0 / mPERIODO.Dias
                                 mIMPORTE = mIMPORTE * Dias_trabajados
                             End If
-                            If InStr("01308,02814,06907,07609,07708,00205,00404,03103,04512,06004,06303,14203,14208,14803,01866,018611,2012,", mPUESTO.Trim) Then
+                            If InStr(",01308,02814,06907,07609,07708,00205,00404,03103,04512,06004,06303,14203,14208,14803,01866,018611,2012,", mPUESTO.Trim) Then
                                 mIMPORTE = 250.0 / mPERIODO.Dias
                                 mIMPORTE = mIMPORTE * Dias_trabajados
                             End If
-                            If InStr("00204,20206,00604,02211,10101,01307,01402,", mPUESTO.Trim) Then
+                            If InStr(",00204,20206,00604,02211,10101,01307,01402,", mPUESTO.Trim) Then
                                 mIMPORTE = 500.0 / mPERIODO.Dias
                                 mIMPORTE = mIMPORTE * Dias_trabajados
                             End If
-                            If InStr("01307,02813,02212,06906,07608,07707,00204,00403,03102,04511,06003,06302,14202,14207,14802,01867,018610,10105,", mPUESTO.Trim) Then
+                            If InStr(",01307,02813,02212,06906,07608,07707,00204,00403,03102,04511,06003,06302,14202,14207,14802,01867,018610,10105,", mPUESTO.Trim) Then
                                 mIMPORTE = 500.0 / mPERIODO.Dias
                                 mIMPORTE = mIMPORTE * Dias_trabajados
                             End If
-                            If InStr("20203,00206,00203,14314,01306,02812,06905,07607,07706,00203,00402,00406,00411,03101,04510,06002,06301,14201,14801,14204,01868,01869,06641,2010,01501,01502,01503,04701,19803,06701,06702,018614,018615,018616,018617,01501,01502,01503,01505,01506,01306,01401,", mPUESTO.Trim) Then
+                            If InStr(",20203,00206,00203,14314,01306,02812,06905,07607,07706,00203,00402,00406,00411,03101,04510,06002,06301,14201,14801,14204,01868,01869,06641,2010,01501,01502,01503,04701,19803,06701,06702,018614,018615,018616,018617,01501,01502,01503,01505,01506,01306,01401,", mPUESTO.Trim) Then
                                 mIMPORTE = 750.0 / mPERIODO.Dias
                                 mIMPORTE = mIMPORTE * Dias_trabajados
                             End If
-                            If InStr("14218,", mPUESTO.Trim) Then
+                            If InStr(",14218,", mPUESTO.Trim) Then
                                 mIMPORTE = 1000.0 / mPERIODO.Dias
                                 mIMPORTE = mIMPORTE * Dias_trabajados
                             End If
