@@ -20,10 +20,10 @@ Partial Public Class CLS_BRISATIX
                     Dim lDiasVacaciones As Double = 0
                     Dim lSaldo As Double = 0
 
-                    ' A capture of zero days also clears DVAC, so formulas that read DVAC later
-                    ' see no vacation.
+                    ' A capture of zero days and no amount also clears DVAC, so formulas that read
+                    ' DVAC later see no vacation.
                     If .Item("20").Capturado Then
-                        If .Item("20").Cap1 = 0 Then
+                        If .Item("20").Cap1 = 0 And .Item("20").Cap2 = 0 Then
                             .Item("20").Total = 0
                             .Item("DVAC").Cap1 = 0
                             .Item("DVAC").Total = 0
@@ -208,13 +208,13 @@ Partial Public Class CLS_BRISATIX
                     Dim OBJCONCEPTO As CLS_CONCEPTO
                     Dim ImporteNoExento As Double
 
-                    If .Item("21").Cap1 = 0 Then
+                    If .Item("21").Cap1 = 0 And .Item("21").Cap3 = 0 Then
                         '-----------------------------------------------------------
                         .Item("21").Total = 0
-                    ElseIf Not .Item("21").Cap1 = 0 Then
+                    ElseIf Not .Item("21").Cap1 = 0 And .Item("21").Cap2 = 0 Then
                         '-----------------------------------------------------------
                         .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (mTRABAJADOR.f_pvaca / 100)
-                    ElseIf Not .Item("21").Cap2 = 0 Then
+                    ElseIf Not .Item("21").Cap1 = 0 Then
                         '-----------------------------------------------------------
                         .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (.Item("21").Cap2 / 100)
                     Else
