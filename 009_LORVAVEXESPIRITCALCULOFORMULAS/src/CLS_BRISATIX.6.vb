@@ -37,9 +37,10 @@ Partial Public Class CLS_BRISATIX : Implements I_FORMULARIO
 
 
         Catch ex As Exception
-            ' Errors are only shown and then swallowed. The item may be left half updated, and the
-            ' calculation carries on.
+            ' Errors are shown and then passed on to the caller, so the calculation does not
+            ' carry on with a half updated item.
             System.Windows.Forms.MessageBox.Show("p_26_RembolsoResponsabilidad : " & ex.Message)
+            Throw
         End Try
 
     End Function
