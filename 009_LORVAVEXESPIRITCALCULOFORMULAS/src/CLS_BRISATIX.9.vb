@@ -348,9 +348,9 @@ Partial Public Class CLS_BRISATIX : Implements I_FORMULARIO
 
                                 If mT.TipoCredito = 1 Or mT.TipoCredito = 4 Then
 
-                                    ' CDate parses this literal with the current culture, so it
-                                    ' reads as 30 January 1998 only where day/month order applies.
-                                    If mTRABAJADOR.FechaOtorgamiento <= CDate("30/1/1998") Then
+                                    ' The cutoff date is 30 January 1998, built without depending
+                                    ' on the current culture.
+                                    If mTRABAJADOR.FechaOtorgamiento <= New Date(1998, 1, 30) Then
 
                                         '08/07/2023 se creo un paramatro para buscar la Tabla de Infonavit que no existe por factores salariales
 
@@ -398,13 +398,13 @@ Partial Public Class CLS_BRISATIX : Implements I_FORMULARIO
 
                                     'DESCUENTO CUOTA FIJA
                                     mSaldoInfonavit = mT.ValorCredito
-                                    ' When the credit starts inside this period, the amount is
-                                    ' first scaled by the days from start to period end. DateDiff
+                                    ' When the credit starts inside this period, the credit days
+                                    ' are first limited to the days from start to period end. DateDiff
                                     ' does not count the start day, so a start on the 10th with
                                     ' the period ending on the 15th gives 5.
                                     If mT.FechaIniciaCredito >= mP.FechaInicial And mT.FechaIniciaCredito <= mP.FechaFinal Then
                                         mFechas = DateDiff(DateInterval.Day, mT.FechaIniciaCredito, mP.FechaFinal)
-                                        mSaldoInfonavit = mSaldoInfonavit * 2 / mP.Dias_Bim * mFechas
+                                        mDiasC = IIf(mFechas < mDiasC, mFechas, mDiasC)
                                     End If
                                     ' Fixed-quota credit. For example, 1000 × 2 / 61 × 15 ≈
                                     ' 491.80.
