@@ -673,6 +673,7 @@ Partial Public Class CLS_BRISATIX
             End If
         Catch ex As Exception
             MessageBox.Show("c_DNOM_DiasDeNomina(" & lTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
     End Function
 
@@ -685,24 +686,24 @@ Partial Public Class CLS_BRISATIX
             Dim lint_DIAS As Integer = CInt(lCONCEPTOS("DNOM").Total + lCONCEPTOS("DPEND").Total)
             Dim lFACTOR As String
 
-            ToDouble(Decimal.Truncate(CDec(CDbl(IIf(lCONCEPTOS("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * lint_DIAS)))
+            Dim lLIMITE As Double = ToDouble(Decimal.Truncate(CDec(CDbl(IIf(lCONCEPTOS("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * lint_DIAS)))
 
-            ' Every concept whose key followed by a comma appears in ConceptosPrevisionSocial,
-            ' and whose type is "P", adds its Total to concept 49. So the list must separate
-            ' keys with commas and end with one.
+            ' Every concept whose key appears as a whole entry in ConceptosPrevisionSocial, and
+            ' whose type is "P", adds its Total to concept 49. So the list must separate keys
+            ' with commas and end with one.
             For Each lCONCEPTO As CLS_CONCEPTO In mCONCEPTOS
-                lFACTOR = lCONCEPTO.Clave.Trim & ","
+                lFACTOR = "," & lCONCEPTO.Clave.Trim & ","
 
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, lFACTOR) And (lCONCEPTO.TipoConcepto.Trim = "P") Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), lFACTOR) And (lCONCEPTO.TipoConcepto.Trim = "P") Then
                     ' Adds to whatever 49.Total already holds, because it is not reset in this
                     ' method. The result depends on the value it had on entry.
                     lCONCEPTOS("49").Total += lCONCEPTO.Total
                 End If
             Next
 
-            ' EX49 is the welfare total plus the exempt part of concept 45, so concept 45 must
-            ' already be calculated.
-            lCONCEPTOS("EX49").Total = lCONCEPTOS("49").Total + lCONCEPTOS("45").Exento
+            ' EX49 is the welfare total, limited to lLIMITE, plus the exempt part of concept 45,
+            ' so concept 45 must already be calculated.
+            lCONCEPTOS("EX49").Total = IIf(lCONCEPTOS("49").Total > lLIMITE, lLIMITE, lCONCEPTOS("49").Total) + lCONCEPTOS("45").Exento
 
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
