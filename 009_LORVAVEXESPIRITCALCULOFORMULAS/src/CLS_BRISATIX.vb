@@ -580,7 +580,7 @@ Partial Public Class CLS_BRISATIX
 				With mCONCEPTOS.Item("02L")
 					If .Capturado Then
 						If .Cap1 <> 0 Then
-							mCONCEPTOS.Item("DIASL").Total = .Cap1
+							mCONCEPTOS.Item("DIASJ").Total = .Cap1
 							.Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
 
 						ElseIf .Cap2 <> 0 Then
