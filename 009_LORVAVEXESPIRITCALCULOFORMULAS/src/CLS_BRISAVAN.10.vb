@@ -30,10 +30,11 @@ Partial Public Class CLS_BRISAVAN : Implements I_FORMULARIO
             End If
 
         Catch ex As Exception
-            ' An error in any step skips every step after it and only shows a message. The
-            ' method then returns normally, so the caller gets no sign that this worker's
+            ' An error in any step skips every step after it and shows a message. The
+            ' error is then passed on, so the caller knows that this worker's
             ' result is partial.
             System.Windows.Forms.MessageBox.Show("CLS_HYATTcc.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -53,6 +54,7 @@ Partial Public Class CLS_BRISAVAN : Implements I_FORMULARIO
 
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
