@@ -354,11 +354,11 @@ Partial Public Class CLS_BRISAVAN
                     ' When FechaIngreso holds the default Date value, FechaAlta is used as the
                     ' start of seniority instead.
                     Dim mFechaEmpiezaAcumular As Date = IIf(mTRABAJADOR.FechaIngreso = CDate(Nothing), mTRABAJADOR.FechaAlta, mTRABAJADOR.FechaIngreso)
-                    ' DateDiff by year counts calendar-year boundaries crossed, not full years
-                    ' worked, and then adds 1. A start late in year Y with a period starting early
-                    ' in year Y+8 gives 8 + 1 = 9, even though fewer than eight full years have
+                    ' Seniority is the number of full years worked up to the day before the
+                    ' period starts, plus 1. A start late in year Y with a period starting early
+                    ' in year Y+8 gives 7 + 1 = 8, because fewer than eight full years have
                     ' passed.
-                    mAntiguedadAnios = DateDiff(DateInterval.Year, mFechaEmpiezaAcumular, mPERIODO.FechaInicial.AddDays(-1)) + 1
+                    mAntiguedadAnios = AniosCumplidos(mFechaEmpiezaAcumular, mPERIODO.FechaInicial.AddDays(-1)) + 1
 
                     ' Single quotes in the worker type are doubled so the DataTable.Select filter
                     ' stays valid. Seniority is compared as a quoted value, so it must match the
@@ -434,7 +434,7 @@ Partial Public Class CLS_BRISAVAN
 
                     Else
 
-                        If mSueldoMinimo > .Item("21").Total And .Item("21").Total > 0 Then
+                        If .Item("21").Total > mSueldoMinimo Then
 
                             .Item("EX21").Total = mSueldoMinimo
                             .Item("PGR1").Total += (.Item("21").Total - mSueldoMinimo)
@@ -480,8 +480,11 @@ Partial Public Class CLS_BRISAVAN
                     Dim mFechaEmpiezaAcumular As Date = IIf(mTRABAJADOR.FechaIngreso = CDate(Nothing), mTRABAJADOR.FechaAlta, mTRABAJADOR.FechaIngreso)
                     If .Item("21").Capturado Then
                         If .Item("21").Cap1 <> 0 Then
-                            ' PORCENTAJE_PRIMA is still 0 on this path because the table lookup
-                            ' happens only in the non-captured branch.
+                            ' PORCENTAJE_PRIMA is looked up here with the same seniority rule as
+                            ' the non-captured branch.
+                            Ant_ = Decimal.Truncate(CDec(DateDiff(DateInterval.Day, mFechaEmpiezaAcumular, mPERIODO.FechaInicial.AddMonths(-2)) / 365)) + 1
+                            Dim zc() As System.Data.DataRow = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' " & "AND antiguedad = '" & Ant_ & "'")
+                            If zc.Length > 0 Then PORCENTAJE_PRIMA = zc(0).Item("porcentaje_prima")
                             .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * PORCENTAJE_PRIMA / 100
                         ElseIf .Item("21").Cap2 <> 0 Then
                             .Item("21").Total = .Item("21").Cap2
@@ -492,7 +495,9 @@ Partial Public Class CLS_BRISAVAN
                         End If
                     Else
                         'Calculamos el fin de aniversario
-                        If mFechaEmpiezaAcumular < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= CDate(mFechaEmpiezaAcumular.Day.ToString & "/" & mFechaEmpiezaAcumular.Month.ToString & "/" & Date.Now.Year) And mPERIODO.FechaFinal >= CDate(mFechaEmpiezaAcumular.Day.ToString & "/" & mFechaEmpiezaAcumular.Month.ToString & "/" & Date.Now.Year) Then
+                        Dim mAniversario As Date = mFechaEmpiezaAcumular.AddYears(mPERIODO.FechaInicial.Year - mFechaEmpiezaAcumular.Year)
+                        If mAniversario < mPERIODO.FechaInicial Then mAniversario = mFechaEmpiezaAcumular.AddYears(mPERIODO.FechaInicial.Year - mFechaEmpiezaAcumular.Year + 1)
+                        If mFechaEmpiezaAcumular < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= mAniversario And mPERIODO.FechaFinal >= mAniversario Then
                             ' Seniority is taken from days between the start and two months before
                             ' the period start, divided by 365, truncated, plus 1. For example,
                             ' 3500 days gives 9.59, truncated to 9, so seniority is 10.
@@ -542,7 +547,7 @@ Partial Public Class CLS_BRISAVAN
 
                             Else
 
-                                If mSueldoMinimo > .Item("21").Total And .Item("21").Total > 0 Then
+                                If .Item("21").Total > mSueldoMinimo Then
 
                                     .Item("EX21").Total = mSueldoMinimo
                                     .Item("PGR1").Total += (.Item("21").Total - mSueldoMinimo)
@@ -631,7 +636,7 @@ Partial Public Class CLS_BRISAVAN
 
                         Else
 
-                            If mSueldoMinimo > .Item("21").Total And .Item("21").Total > 0 Then
+                            If .Item("21").Total > mSueldoMinimo Then
 
                                 .Item("EX21").Total = mSueldoMinimo
                                 .Item("PGR1").Total += (.Item("21").Total - mSueldoMinimo)
