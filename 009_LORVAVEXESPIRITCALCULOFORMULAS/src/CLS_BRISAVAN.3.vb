@@ -442,7 +442,7 @@ Partial Public Class CLS_BRISAVAN
                                     ' sick-leave row. With wage 100, nPremio 7.5, 15 days, 2
                                     ' reposition absences and 1 sick leave: 375 / 15 * 12 =
                                     ' 300.
-                                    .Item("40").Total = nSALMINGENdf * nPremio / 2 / 15 * (nDIASTRAB - (nFLTSREP + nINCAPS))
+                                    .Item("40").Total = nSALMINGENdf * nPremio / 2 / 15 * Math.Max(0, nDIASTRAB - (nFLTSREP + nINCAPS))
 
                                 Else
 
