@@ -160,7 +160,7 @@ Partial Public Class CLS_BRISAVAN
 
                 Select Case mTra.TipoTrabajador.Trim
 
-                    Case "CA", "CB", "CC", "CE", "CEA", "CEB", "CEC", "CAB" 'TRABAJADORES DE CONFIANZA
+                    Case "CA", "CB", "CC", "CE", "CEA", "CEB", "CEC", "CAA", "CAB" 'TRABAJADORES DE CONFIANZA
 
                         If ((mTra.UltimoMovimiento = "A") Or (mTra.UltimoMovimiento = "R")) And (mTra.FechaUltimoMov >= mPer.FechaInicial And mTra.FechaUltimoMov <= mPer.FechaFinal) Then
                             DiasIncorporado = mCon("DVIG").Total + mCon("DIAS").Total + mCon("DPEND").Total
@@ -720,10 +720,10 @@ Partial Public Class CLS_BRISAVAN
 
 
             mCon("PGR1").Total += (mCon("45").Total - mCon("EX49").Total)
-            ' The exempt and taxable split is written to concept 49, and Gravado uses concept 49's
+            ' The exempt and taxable split is written to concept 45, and Gravado uses concept 45's
             ' own Total.
-            mCon("49").Exento = mImpoExe45
-            mCon("49").Gravado = mCon("49").Total - mCon("49").Exento
+            mCon("45").Exento = mImpoExe45
+            mCon("45").Gravado = mCon("45").Total - mCon("45").Exento
         Catch ex As Exception
             MessageBox.Show("p_45_VALES_DESPENSA_ (" & mTRABAJADOR.Clave.Trim & "): " & ex.Message)
         End Try
