@@ -136,6 +136,7 @@ Partial Public Class CLS_BRISAVAN
             End With
         Catch ex As Exception
             MessageBox.Show("d_51_ISPT_SegunTabla (" & mTRAB.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
     End Function
     ' versiones Febrero 2008.
@@ -202,7 +203,11 @@ Partial Public Class CLS_BRISAVAN
                             .Item("PGR1").Total = .Item("PGR1").Cap3
                         End If
 
-                        mBASE_CALCULO = (.Item("PGR1").Total / mDIAS_CALCULO) * 30
+                        If mDIAS_CALCULO > 0 Then
+                            mBASE_CALCULO = (.Item("PGR1").Total / mDIAS_CALCULO) * 30
+                        Else
+                            mBASE_CALCULO = 0
+                        End If
                     End If
 
                     ' Busqueda en tabla.
@@ -317,6 +322,7 @@ Partial Public Class CLS_BRISAVAN
             End With
         Catch ex As Exception
             MessageBox.Show("d_51_ISR_ (" & mTRAB.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
     End Function
     ' versión Noviembre/2010.
@@ -741,6 +747,7 @@ Partial Public Class CLS_BRISAVAN
             End If
         Catch ex As Exception
             MessageBox.Show("d_52_IMSS_ : " & ex.Message)
+            Throw
         End Try
     End Function
     '****************************
