@@ -224,9 +224,9 @@ Partial Public Class CLS_BRISAVAN : Implements I_FORMULARIO
 
         Try
             With mCONCEPTOS
-                ' DateDiff by year counts calendar-year boundaries, not anniversaries. A hire
-                ' in December followed by a period ending the next January gives seniority 2.
-                Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' Seniority counts completed anniversaries plus one. A hire in December
+                ' followed by a period ending the next January gives seniority 1.
+                Dim Antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim Aguinaldo As Double
                 Dim FACTOR() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & Antiguedad & "'")
 
@@ -252,7 +252,7 @@ Partial Public Class CLS_BRISAVAN : Implements I_FORMULARIO
 
         Try
             With mCONCEPTOS
-                Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim Antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim Vacaciones As Double
                 Dim FACTOR() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & Antiguedad & "'")
 
@@ -456,11 +456,12 @@ Partial Public Class CLS_BRISAVAN : Implements I_FORMULARIO
 
                     With oCONCEPTO
 
-                        val = .Clave.Trim & ","
+                        val = "," & .Clave.Trim & ","
 
-                        ' Matches the key followed by a comma, so each key in Conceptos2pSn
+                        ' Matches the whole key between commas in the list with its spaces
+                        ' removed, so each key in Conceptos2pSn
                         ' must be followed by a comma, including the last one.
-                        If InStr(gPARAMS02.Conceptos2pSn, val) And .TipoConcepto.Trim = "P" And .Total <> 0 And .Totaliza Then
+                        If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), val) And .TipoConcepto.Trim = "P" And .Total <> 0 And .Totaliza Then
 
                             ' The parameter is used as a plain multiplier. A rate stored as
                             ' 0.02 turns 10000 into 200.
