@@ -186,10 +186,9 @@ Partial Public Class CLS_BRISAVAN
             Dim diasperiodo As Double
 
             mCON = mCONCEPTOS
-            ' DateDiff with DateInterval.Year counts calendar-year boundaries crossed between the
-            ' two dates, not completed anniversaries, and the +1 makes the first year 1. A hire in
-            ' December with a period ending the next January already counts as 2.
-            mANOS = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Seniority counts completed anniversaries up to the period end, and the +1 makes the
+            ' first year 1. A hire in December with a period ending the next January counts as 1.
+            mANOS = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' With no factor row for this worker type and seniority, maguia stays 0 and PROAG is
             ' set to 0.
             dbFACTOR = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANOS & "'")
@@ -227,7 +226,7 @@ Partial Public Class CLS_BRISAVAN
             mCON = mCONCEPTOS
             ' Same seniority count and factor lookup as the bonus provision, so a worker finds the
             ' same row in both.
-            mANOS = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            mANOS = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             dbFACTOR = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANOS & "'")
             If dbFACTOR.Length > 0 Then
                 mfact = dbFACTOR(0)
@@ -262,7 +261,7 @@ Partial Public Class CLS_BRISAVAN
             Dim diasperiodo As Double
 
             mCON = mCONCEPTOS
-            mANOS = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            mANOS = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             dbFACTOR = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANOS & "'")
             If dbFACTOR.Length > 0 Then
                 mfact = dbFACTOR(0)
@@ -343,7 +342,7 @@ Partial Public Class CLS_BRISAVAN
         Dim dtTRIESGOS As New DataTable
         Dim mNoPrimas As Double
         Try
-            Dim cnnSIST As New SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Using cnnSIST As New SqlConnection(gCONFIG.CONN_STRING_SIST)
             cnnSIST.Open()
             Dim cmdSIST As New SqlCommand
             cmdSIST.Connection = cnnSIST
@@ -359,6 +358,7 @@ Partial Public Class CLS_BRISAVAN
                 mNoPrimas = dtTRIESGOS.Rows(0)("cap1")
             End If
             Get_No_Primas_ = mNoPrimas
+            End Using
         Catch ex As Exception
             MessageBox.Show("Get_No_Primas_: " + ex.Message)
         End Try
