@@ -63,9 +63,9 @@ Partial Public Class CLS_BRISAVAN
             End With
 
         Catch ex As Exception
-            ' Errors are only shown. The calculation continues with whatever concepts were
-            ' updated before the failure.
+            ' Errors are shown and then passed on to the caller.
             MessageBox.Show("p_01_SUELDO_ : " + ex.Message)
+            Throw
         End Try
     End Function
 
@@ -157,6 +157,7 @@ Partial Public Class CLS_BRISAVAN
                 .Item("11").Total = Nothing
                 Dim mTIEMPOEXTRATOTAL As New CLS_TIEMPoEXTRA()
                 Dim mTiempoExtra As CLS_TIEMPoEXTRA
+                Dim mPrimeraSemana As Boolean = True
                 ' Sums every row. ClavePeriodo and Semana keep the last row's values.
                 For Each mTiempoExtra In mCONCEPTOSHrs
                     mTIEMPOEXTRATOTAL.DescansoActuales += mTiempoExtra.DescansoActuales
@@ -172,8 +173,9 @@ Partial Public Class CLS_BRISAVAN
                     ' Total is used as a counter here. It goes up by one each time a row's
                     ' Semana differs from the one before, so it counts week changes across the
                     ' rows.
-                    mTIEMPOEXTRATOTAL.Total += IIf(Not mTIEMPOEXTRATOTAL.Semana = mTiempoExtra.Semana, 1, 0)
+                    mTIEMPOEXTRATOTAL.Total += IIf(Not mPrimeraSemana AndAlso Not mTIEMPOEXTRATOTAL.Semana = mTiempoExtra.Semana, 1, 0)
                     mTIEMPOEXTRATOTAL.Semana = mTiempoExtra.Semana
+                    mPrimeraSemana = False
                 Next
 
                 'se calculan las horas extras del 1 al 3 y (dominical en todo el dia)
@@ -211,7 +213,7 @@ Partial Public Class CLS_BRISAVAN
                             mHorasExtras_01_03 = .Item("11").Cap1
                         End If
                         mHorasExtras_04_325A0 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, mHorasExtras_01_03)
-                        .Item("11").Cap1 += mHorasExtras_01_03
+                        .Item("11").Cap1 = mHorasExtras_01_03
                         .Item("11").Total += mHorasExtras_04_325A0(0)
                         .Item("PGR1").Total += mHorasExtras_04_325A0(2)
                         .Item("11").Exento = 0
@@ -231,7 +233,7 @@ Partial Public Class CLS_BRISAVAN
                         If .Item("11").Cap1 <> 0 Then
                             mHorasExtras_01_03 = .Item("11").Cap1
                             mHorasExtras_04_325A0 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, mHorasExtras_01_03)
-                            .Item("11").Cap1 += mHorasExtras_01_03
+                            .Item("11").Cap1 = mHorasExtras_01_03
                             .Item("11").Total += mHorasExtras_04_325A0(0)
                             .Item("PGR1").Total += mHorasExtras_04_325A0(2)
                             .Item("11").Exento = 0
@@ -260,8 +262,8 @@ Partial Public Class CLS_BRISAVAN
                     .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                 Else
                     ' In a truncated week the Anteriores counts are used instead of the
-                    ' Actuales ones. This branch posts only Cap1, Total, the EX concept and
-                    ' PGR1; Exento and Gravado of 10, 17 and 18 are left as they were.
+                    ' Actuales ones. This branch posts Cap1, Total, the EX concept, PGR1,
+                    ' Exento and Gravado.
                     If mTIEMPOEXTRATOTAL.HorasExtraAnteriores > mHorasExtrasLimite Then
                         mHorasExtras_01_03 = mHorasExtrasLimite 'Horas extras de 1 al 3
 
@@ -278,6 +280,8 @@ Partial Public Class CLS_BRISAVAN
                         .Item("10").Total += mHorasExtras_01_A0(0)
                         .Item("EX10").Total += mHorasExtras_01_A0(1)
                         .Item("PGR1").Total += mHorasExtras_01_A0(2)
+                        .Item("10").Exento += mHorasExtras_01_A0(1)
+                        .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
                         'Horas extras de 4 al 8.33
                         'se determina el total de horas de n al 3
                         mHorasExtras_01_03 = mTIEMPOEXTRATOTAL.HorasExtraAnteriores - mHorasExtrasLimite
@@ -285,6 +289,11 @@ Partial Public Class CLS_BRISAVAN
                         mVerano_Monto = mHorasExtras_04_325A0(0)
                         mVerano_MontoExento = mHorasExtras_04_325A0(1)
                         mHorasExtras_04_325 = mHorasExtras_04_325A0(2)
+                        .Item("11").Cap1 += mHorasExtras_01_03
+                        .Item("11").Total += mHorasExtras_04_325A0(0)
+                        .Item("PGR1").Total += mHorasExtras_04_325A0(2)
+                        .Item("11").Exento = 0
+                        .Item("11").Gravado = .Item("11").Total - .Item("11").Exento
                     Else
                         mHorasExtras_01_03 = mTIEMPOEXTRATOTAL.HorasExtraAnteriores
                         mHorasExtras_01_A0 = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mHorasExtras_01_03, 0, nExentos)
@@ -298,6 +307,8 @@ Partial Public Class CLS_BRISAVAN
                         .Item("10").Total += mHorasExtras_01_A0(0)
                         .Item("EX10").Total += mHorasExtras_01_A0(1)
                         .Item("PGR1").Total += mHorasExtras_01_A0(2)
+                        .Item("10").Exento += mHorasExtras_01_A0(1)
+                        .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
                     End If
                     'festivo
                     mHorasExtras_01_03 = mTIEMPOEXTRATOTAL.FestivoAnteriores
@@ -312,6 +323,8 @@ Partial Public Class CLS_BRISAVAN
                     .Item("17").Total += mFestivoA0(0)
                     .Item("EX17").Total += mFestivoA0(1)
                     .Item("PGR1").Total += mFestivoA0(2)
+                    .Item("17").Exento += mFestivoA0(1)
+                    .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                     'Dias de descanso
                     mHorasExtras_01_03 = mTIEMPOEXTRATOTAL.DescansoAnteriores
                     mDescansoA0 = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, mHorasExtras_01_03, (mHorasExtras_01_A0(1) + mFestivoA0(1)), nExentos)
@@ -324,6 +337,8 @@ Partial Public Class CLS_BRISAVAN
                     .Item("18").Total += mDescansoA0(0)
                     .Item("EX18").Total += mDescansoA0(1)
                     .Item("PGR1").Total += mDescansoA0(2)
+                    .Item("18").Exento += mDescansoA0(1)
+                    .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
 
                 End If
                 'Se suman los conceptos que estan exentos que pueden ser mas de uno
@@ -484,15 +499,18 @@ Partial Public Class CLS_BRISAVAN
                         'para saber que salario se utilizara para pago de festivos dominicales,
                         'si el anterior o el actual.
                         If mTRABAJADOR.MovimientoEnPeriodoActual(mTRABAJADOR, .FechaInicial, .FechaFinal) AndAlso gdtFESTIVOS IsNot Nothing AndAlso gdtFESTIVOS.Rows.Count > 0 Then
-                            mWhere = "(mes = " + CStr(mPERIODO.FechaCorteInicial.Month) + " AND dia >= " + CStr(mPERIODO.FechaCorteInicial.Day) + ") OR (mes = " + CStr(mPERIODO.FechaCorteFinal.Month) + " AND dia <= " + CStr(mPERIODO.FechaCorteFinal.Day) + ")"
+                            If mPERIODO.FechaCorteInicial.Month = mPERIODO.FechaCorteFinal.Month Then
+                                mWhere = "mes = " + CStr(mPERIODO.FechaCorteInicial.Month) + " AND dia >= " + CStr(mPERIODO.FechaCorteInicial.Day) + " AND dia <= " + CStr(mPERIODO.FechaCorteFinal.Day)
+                            Else
+                                mWhere = "(mes = " + CStr(mPERIODO.FechaCorteInicial.Month) + " AND dia >= " + CStr(mPERIODO.FechaCorteInicial.Day) + ") OR (mes = " + CStr(mPERIODO.FechaCorteFinal.Month) + " AND dia <= " + CStr(mPERIODO.FechaCorteFinal.Day) + ")"
+                            End If
                             mRow = gdtFESTIVOS.Select(mWhere)
                             If (mRow.Length > 0) Then
-                                ' Only the first matching holiday row is checked. The string
-                                ' is built as day/month/year and CDate reads it under the
-                                ' current culture, so a month-first culture reads another date
-                                ' or fails. If that holiday falls on or before
+                                ' Only the first matching holiday row is checked. The date
+                                ' is built from its day and month, in the year of the period
+                                ' cut that holds that month. If that holiday falls on or before
                                 ' FechaModificacion, it is paid at SalarioAnterior.
-                                If CDate(mRow(0)("dia").ToString() + "/" + mRow(0)("mes").ToString() + "/" + CStr(mPERIODO.FechaCorteInicial.Year)) <= mTRABAJADOR.FechaModificacion Then
+                                If New Date(If(CInt(mRow(0)("mes")) < mPERIODO.FechaCorteInicial.Month, mPERIODO.FechaCorteFinal.Year, mPERIODO.FechaCorteInicial.Year), CInt(mRow(0)("mes")), CInt(mRow(0)("dia"))) <= mTRABAJADOR.FechaModificacion Then
                                     cSueldoDiario = mTRABAJADOR.SalarioAnterior
                                 End If
                             End If
