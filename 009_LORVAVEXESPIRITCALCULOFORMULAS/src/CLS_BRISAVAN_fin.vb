@@ -376,7 +376,7 @@ Public Class CLS_BRISAVAN_fin
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If mLimiteExePTU15 > .Item("21").Total And .Item("21").Total > 0 Then
+                    If .Item("21").Total > mLimiteExePTU15 Then
                         .Item("EX21").Total = mLimiteExePTU15
                         .Item("PGR1").Total += (.Item("21").Total - mLimiteExePTU15)
                         .Item("21").Exento = mLimiteExePTU15
@@ -400,7 +400,7 @@ Public Class CLS_BRISAVAN_fin
 
 #Region "30 AGUINALDO"
     ''' <summary>
-    ''' Year-end bonus proportional to days since the start of the current calendar year, or since
+    ''' Year-end bonus proportional to days since the start of the exit's calendar year, or since
     ''' hiring if later, up to FechaBaja, less absences. The taxable part goes to PGR2, not PGR1.
     ''' </summary>
     Public Overrides Function p_30_AGUINALDO_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS)
@@ -428,9 +428,9 @@ Public Class CLS_BRISAVAN_fin
 
             Else
 
-                ' The year comes from the system clock, not from the period or the exit date. Day
-                ' and month are both 01, so the parse does not depend on date order.
-                mFechaIngresoAnual = CDate("01/01/" & Date.Now.Year.ToString)
+                ' The year comes from the exit date. Day and month are both 01, so the parse does
+                ' not depend on date order.
+                mFechaIngresoAnual = CDate("01/01/" & mTRABAJADOR.FechaBaja.Year.ToString)
 
                 If mTRABAJADOR.FechaIngreso >= mFechaIngresoAnual Then
                     mFechaIngresoAnual = mTRABAJADOR.FechaIngreso
@@ -564,12 +564,12 @@ Public Class CLS_BRISAVAN_fin
                         If mFINIQUITO.AntiguedadMonto <> 0 Then
                             .Item("32A").Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                             .Item("32A").Total = mFINIQUITO.AntiguedadMonto
-                        ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
+                        ElseIf mFINIQUITO.AntiguedadMeses <> 0 Then
 
-                            .Item("32A").Cap1 = mFINIQUITO.AntiguedadMonto * 30
-                            .Item("32A").Total = mFINIQUITO.AntiguedadMonto * 30 * mTRABAJADOR.SueldoDiario
+                            .Item("32A").Cap1 = mFINIQUITO.AntiguedadMeses * 30
+                            .Item("32A").Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
 
-                        ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
+                        ElseIf mFINIQUITO.AntiguedadDias <> 0 Then
                             .Item("32A").Cap1 = mFINIQUITO.AntiguedadDias
                             ' Days per year × daily wage × years of seniority. Example: 20 × 300 ×
                             ' 5 = 30000.
@@ -645,6 +645,9 @@ Public Class CLS_BRISAVAN_fin
 
                     Dim mDias As Double
                     Dim mFECHA_ANIVERSARIO = fnUltimoAniversario(mTRABAJADOR.FechaIngreso)
+                    If mFINIQUITO.FechaBaja.Date < mFECHA_ANIVERSARIO.Date Then
+                        mFECHA_ANIVERSARIO = DateAdd(DateInterval.Year, -1, mFECHA_ANIVERSARIO)
+                    End If
 
                     If mTRABAJADOR.FechaIngreso.Date < mFECHA_ANIVERSARIO.Date Then
                         ' Counts from the last anniversary, inclusive, when hiring was before it;
@@ -1131,7 +1134,7 @@ Public Class CLS_BRISAVAN_fin
                             End If
 
                             If mTRABAJADOR.TipoTrabajador.Trim <> "SA" And mTRABAJADOR.TipoTrabajador.Trim <> "SAA" And mTRABAJADOR.TipoTrabajador.Trim <> "SAB" And mTRABAJADOR.TipoTrabajador.Trim <> "SB" And mTRABAJADOR.TipoTrabajador.Trim <> "SBA" _
-                            And mTRABAJADOR.TipoTrabajador.Trim <> "SBB" And mTRABAJADOR.TipoTrabajador.Trim <> "SBD" And mTRABAJADOR.TipoTrabajador.Trim <> "SBE" And mTRABAJADOR.TipoTrabajador.Trim <> "SBF" And mTRABAJADOR.TipoTrabajador.Trim <> "SBG" And mTRABAJADOR.TipoTrabajador.Trim <> "CB" Then
+                            And mTRABAJADOR.TipoTrabajador.Trim <> "SBB" And mTRABAJADOR.TipoTrabajador.Trim <> "SBD" And mTRABAJADOR.TipoTrabajador.Trim <> "SBE" And mTRABAJADOR.TipoTrabajador.Trim <> "SBF" And mTRABAJADOR.TipoTrabajador.Trim <> "SBG" And mTRABAJADOR.TipoTrabajador.Trim <> "CB" And mTRABAJADOR.TipoTrabajador.Trim <> "CE" Then
 
                                 ' BUSCANDO EL PROCENTAJE QUE LE CORRESPONDE AL TRABAJADOR 
 
