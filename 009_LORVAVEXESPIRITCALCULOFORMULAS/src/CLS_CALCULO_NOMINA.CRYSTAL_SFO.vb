@@ -566,9 +566,9 @@ Partial Public Class CLS_CRYSTAL_SFO
                     End If
 
                 Else
-                    ' This uses the same formula as the employee liquidation, based on concept
-                    ' 54 rather than a company-side concept.
-                    .Total = mCONCEPTOS("54").AcumuladoAnual - mCONCEPTOS("71").Total / 2
+                    ' This uses the same formula as the employee liquidation, based on the
+                    ' company-side concept 54A.
+                    .Total = mCONCEPTOS("54A").AcumuladoAnual - mCONCEPTOS("71").Total / 2
                 End If
 
             End With
