@@ -25,6 +25,7 @@ Partial Public Class CLS_CBMAESTROS
                     ' Totals of 17 and 18 are not reset here, and the loop below adds to whatever
                     ' they already hold.
                     .Item("10").Total = 0
+                    .Item("10").Exento = 0
                     ' EX10 is reset here, and p_10C_HORAS_EXTRAS_FIJAS_ adds into EX10, so that
                     ' method has to run after this one or its amount is lost from EX10.
                     .Item("EX10").Total = 0
@@ -34,8 +35,9 @@ Partial Public Class CLS_CBMAESTROS
                     HorasSemanas = New CLS_TIEMPoEXTRA_COLLECTION
 
                     ' Entries are merged into one weekly record only when they come one after
-                    ' another with the same Semana, so mCONCEPTOSHrs is expected ordered by week.
-                    ' numSemana counts entries, not distinct weeks.
+                    ' another with the same Semana, so mCONCEPTOSHrs is expected ordered by week;
+                    ' a week with any row marked truncated is truncated. numSemana counts entries,
+                    ' not distinct weeks.
                     numSemana = 0 : For Each Horas In mCONCEPTOSHrs
                         numSemana += 1
                         If Horas.Semana <> ClaveMaxs Then
@@ -57,7 +59,8 @@ Partial Public Class CLS_CBMAESTROS
 
                         Horas_totales.ClavePeriodo = Horas.ClavePeriodo
                         Horas_totales.Semana = Horas.Semana
-                        HorasSemanas.Add(Horas_totales)
+                        Horas_totales.IsSemanaTrunca = Horas_totales.IsSemanaTrunca Or Horas.IsSemanaTrunca
+                        If Horas.Semana <> ClaveMaxs Then HorasSemanas.Add(Horas_totales)
                         ClaveMaxs = Horas.Semana
                     Next : ClaveMaxs = 0
 
@@ -77,9 +80,9 @@ Partial Public Class CLS_CBMAESTROS
                         ' AcumXd carries the exempt amount already granted within the same week
                         ' across the three calls below. It restarts at zero when the week changes.
                         If Horas.Semana <> ClaveMaxs Then AcumXd = 0
-                        ' SUB_DESCANSO_ multiplies its cap by this count of entries. SUB_FESTIVO_
+                        ' SUB_DESCANSO_ multiplies its cap by this value, one per week. SUB_FESTIVO_
                         ' replaces it with its own day count.
-                        cont_Nrexentos = numSemana
+                        cont_Nrexentos = 1
                         Dim limite As Integer = IIf(Mid$(mPERIODO.Categoria, 1, 1) = "Q", 18, 9)
                         ' The split always uses 9 hours, whatever the category. For example, 12
                         ' hours in a week give 9 double hours and 3 triple hours.
@@ -89,11 +92,14 @@ Partial Public Class CLS_CBMAESTROS
                         Horas.HorasExtraDobles += IIf(Horas.HorasExtraActuales >= limite, limite, Horas.HorasExtraActuales)
                         Horas.HorasExtraTriples += IIf(Horas.HorasExtraActuales >= limite, Horas.HorasExtraActuales - limite, 0)
                         '===============================================================================================
-                        If Not Horas_totales.IsSemanaTrunca Then
+                        If Not Horas.IsSemanaTrunca Then
                             resXd = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, Horas.HorasExtraDobles, 0, cont_Nrexentos, AcumXd, .Item("10").Exento_UMA)
                             .Item("10").Cap1 += Horas.HorasExtraDobles
                             .Item("10").Total += resXd(0)
-                            AcumXd += resXd(3)
+                            .Item("10").Exento += resXd(1)
+                            .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
+                            .Item("EX10").Total += resXd(1)
+                            If resXd(3) <> 0 Then AcumXd = resXd(3)
                             Dim exen = resXd(1)
                             ' mMontoMaxUma holds the week's remaining exempt room and never goes
                             ' below zero.
@@ -112,7 +118,10 @@ Partial Public Class CLS_CBMAESTROS
                             resD = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, Horas.FestivoActual, 0, cont_Nrexentos, AcumXd, .Item("17").Exento_UMA)
                             .Item("17").Cap1 += Horas.FestivoActual
                             .Item("17").Total += resD(0)
-                            AcumXd += resD(3)
+                            .Item("17").Exento += resD(1)
+                            .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
+                            .Item("EX17").Total += resD(1)
+                            If resD(3) <> 0 Then AcumXd = resD(3)
                             exen = resD(1)
                             ' If holiday pay exists but no exemption was granted, the remaining
                             ' room is closed as well.
@@ -132,7 +141,10 @@ Partial Public Class CLS_CBMAESTROS
                             resDes = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, Horas.DescansoActuales, 0, cont_Nrexentos, AcumXd, .Item("18").Exento_UMA)
                             .Item("18").Cap1 += Horas.DescansoActuales
                             .Item("18").Total += resDes(0)
-                            AcumXd += resDes(3)
+                            .Item("18").Exento += resDes(1)
+                            .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
+                            .Item("EX18").Total += resDes(1)
+                            If resDes(3) <> 0 Then AcumXd = resDes(3)
                             exen = resDes(1)
                             If exen >= mMontoMaxUma Then
                                 mMontoMaxUma = 0
@@ -146,7 +158,7 @@ Partial Public Class CLS_CBMAESTROS
                         End If
                     Next
 
-                    ' EX17 and EX18 are added as they stand; this method never sets them. EXEN is
+                    ' EX17 and EX18 are added as they stand, including what the loop added. EXEN is
                     ' not reset, so it collects exempt amounts from several concepts.
                     .Item("EXEN").Total += .Item("EX10").Total
                     .Item("EXEN").Total += .Item("EX17").Total
@@ -276,8 +288,8 @@ Partial Public Class CLS_CBMAESTROS
         Try
             With mTRABAJADOR
                 If Dias > 0 Then
-                    ' The cap is 5 daily bases times nExentos, which comes from the caller as a
-                    ' count of entries.
+                    ' The cap is 5 daily bases times nExentos, which comes from the caller as
+                    ' one per week.
                     mMontoMaxUma = (IIf(ExentoUMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 5) * nExentos
                     Montos(0) = .SueldoDiario * 2 * Dias
                     If .SueldoDiario <= gPARAMS02.SalarioMinimoDf Then
@@ -366,7 +378,7 @@ Partial Public Class CLS_CBMAESTROS
                                     .Item("10C").Gravado = .Item("10C").Total - mMontoMaxUma
                                 End If
                                 Dim exen = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
-                                If exen > mMontoMaxUma Then .Item("10C").Exento = mMontoMaxUma - exen
+                                If exen > mMontoMaxUma Then .Item("10C").Exento = 0 : .Item("10C").Gravado = .Item("10C").Total
                             End If
                             ' The exempt part goes into both EX10 and EXEN directly.
                             .Item("EX10").Total += .Item("10C").Exento
