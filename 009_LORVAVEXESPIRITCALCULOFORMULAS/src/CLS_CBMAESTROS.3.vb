@@ -70,9 +70,9 @@ Partial Public Class CLS_CBMAESTROS : Implements I_FORMULARIO
                         End If
                         '20200127 aunq es capturado, hay que eliminar la captura si es finiquito, ya que la prestación si ocupa pagarse en ambas por paterno pero el ahorro NO (Empleado y empresa)
                         If MOD_CALCULO = "F" And mCONCEPTOS("42").IsFiniquito = False Then
-                            ' This follows the same "F" rule on the captured path: Cap1–Cap3 and
-                            ' Total go to 0 and Capturado becomes False.
-                            PorcFondoAhorro1 = 0.0 : mCONCEPTOS("42").Cap1 = PorcFondoAhorro1 : mCONCEPTOS("42").Cap2 = PorcFondoAhorro1 : mCONCEPTOS("42").Cap3 = PorcFondoAhorro1 : mCONCEPTOS("42").Total = PorcFondoAhorro1 : mCONCEPTOS("42").Capturado = False
+                            ' This follows the same "F" rule on the captured path: Cap1–Cap3,
+                            ' Total and Exento go to 0 and Capturado becomes False.
+                            PorcFondoAhorro1 = 0.0 : mCONCEPTOS("42").Cap1 = PorcFondoAhorro1 : mCONCEPTOS("42").Cap2 = PorcFondoAhorro1 : mCONCEPTOS("42").Cap3 = PorcFondoAhorro1 : mCONCEPTOS("42").Total = PorcFondoAhorro1 : mCONCEPTOS("42").Capturado = False : mCONCEPTOS("42").Exento = PorcFondoAhorro1
                         End If
                         '
                     Else
@@ -523,7 +523,7 @@ L0:
 
                         Else ' si es primer quincena
                             'el impuesto mensual proyectado lo formamos tomando el ispt de la quincena y consideramos que asi o mas se respeta por el mes quedando como pagos anticipados de impuestos sobre sueldos del resto del mes
-                            ISPT_MensualProyecta = IIf(Dias_Mensual_Proyecta > 0, ((mA("PGR1").AcumuladoMensual + mC("PGR1").Total) / Dias_Mensual_Proyecta * DiasProyecta), 0)
+                            ISPT_MensualProyecta = IIf(Dias_Mensual_Proyecta > 0, ((mA("PGR1").AcumuladoMensual + mC("PGR1").Total) / (Dias_Mensual_Acumulados + Dias_Mensual_Proyecta) * DiasProyecta), 0)
 
                         End If
 #End Region
