@@ -202,7 +202,7 @@ Partial Public Class CLS_CBMAESTROS : Implements I_FORMULARIO
                         End If
 
                         If mColManuales("CRED").AcumuladoMensual + mColConceptos("CRED").Total > TopeCredito Then
-                            mColConceptos("CRED").Total = (mColManuales("CRED").AcumuladoMensual + mColConceptos("CRED").Total) - TopeCredito
+                            mColConceptos("CRED").Total = TopeCredito - mColManuales("CRED").AcumuladoMensual
                         End If
                     Else
                         ' Asignaciones cuando no se justifica el subsidio
