@@ -188,10 +188,10 @@ Partial Public Class CLS_CBMAESTROS : Implements I_FORMULARIO
             Else
                 aux = aC.Item("DVIG").Total / 6
             End If
-            ' One seventh day per six days. For example, DNOM 12 gives Cap1 2 and DVIG 9 gives
-            ' Total 1.5.
+            ' One seventh day per six days. For example, DNOM 12 gives Cap1 2, and a base of 9
+            ' (DNOM or DVIG per PagoVigencia) gives Total 1.5.
             aC.Item("SEPD").Cap1 = (aC.Item("DNOM").Total / 6)
-            aC.Item("SEPD").Total = (aC.Item("DVIG").Total / 6)
+            aC.Item("SEPD").Total = aux
             ' A 7-day period already includes its rest day, so it gets no seventh-day days.
             If aP.Dias = 7 Then
                 aC.Item("SEPD").Cap1 = 0
@@ -234,7 +234,7 @@ Partial Public Class CLS_CBMAESTROS : Implements I_FORMULARIO
                         .Item("49").Total += mc.Total
                     End If
                 Next
-                .Item("EX49").Total = .Item("49").Total
+                .Item("EX49").Total = Math.Min(.Item("49").Total, auxTotal)
             End With
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " + ex.Message)
@@ -442,9 +442,9 @@ Partial Public Class CLS_CBMAESTROS : Implements I_FORMULARIO
             End If
             Dim planaguinaldo, planvacaciones As Double
             Dim Antiguedad, FactorAguinaldo As Integer
-            ' DateDiff by year counts calendar-year boundaries crossed, not full years. Hiring
-            ' late in one year with the period ending early in the next gives 2.
-            Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Counts full years of service from the hire date to the period end, plus one. Hiring
+            ' late in one year with the period ending early in the next gives 1.
+            Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' Antiguedad is compared as text. With no matching row, planaguinaldo stays 0 and AGUI
             ' is set to 0.
             rowsEsquema = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antiguedad & "'")
@@ -481,9 +481,9 @@ Partial Public Class CLS_CBMAESTROS : Implements I_FORMULARIO
                 fin_mes = 1
             End If
             Dim FactorVacaciones, Antiguedad As Integer
-            ' The same calendar-year count as the year-end bonus, so a boundary crossed moves the
+            ' The same full-year count as the year-end bonus, so an anniversary reached moves the
             ' worker to the next seniority row.
-            Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             rowsEsquema = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antiguedad & "'")
             If rowsEsquema.Length > 0 Then
                 FactorVacaciones = CInt(rowsEsquema(0).Item("dias_vacaciones"))
