@@ -56,9 +56,9 @@ Partial Public Class CLS_CBMAESTROS
             Dim Multiplica As Integer
             Multiplica = IIf(Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0)
 
-            ' DateDiff by year counts calendar-year boundaries, not completed years. A December
-            ' hire in a period ending the next January gets 1 + 1 = 2.
-            Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years, plus one: the last year is not counted until its anniversary is
+            ' reached. A December hire in a period ending the next January gets 0 + 1 = 1.
+            Dim Antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim DiasVacaciones As Integer
             Dim PorcPrima As Double
@@ -100,12 +100,12 @@ Partial Public Class CLS_CBMAESTROS
             mCONCEPTOS("B2%N").Total = 0
             mCONCEPTOS("BIETU").Total = 0
             For Each CONCEPTO In mCONCEPTOS
-                ' The trailing comma means a key matches only where it is followed by a comma in
+                ' The commas mean a key matches only where it is preceded and followed by a comma in
                 ' Conceptos2pSn, so every key in that list, including the last, needs one.
                 Clave = CONCEPTO.Clave.Trim & ","
                 ' InStr returns a position. With Option Strict Off this And is bitwise, and True
                 ' (-1) keeps any nonzero position, so the test holds whenever the key is found.
-                If InStr(gPARAMS02.Conceptos2pSn, Clave) And (CONCEPTO.TipoConcepto.Trim = "P") And (CONCEPTO.Total <> 0) And CONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & Clave) And (CONCEPTO.TipoConcepto.Trim = "P") And (CONCEPTO.Total <> 0) And CONCEPTO.Totaliza Then
                     Dato = mCONCEPTOS("2%SN")
                     ' The parameter is applied as a plain multiplier: a rate of 0.02 turns a base
                     ' of 10,000 into 200.
@@ -113,9 +113,9 @@ Partial Public Class CLS_CBMAESTROS
                     Dato = mCONCEPTOS("B2%N")
                     Dato.Total = Dato.Total + (CONCEPTO.Total)
                 End If
-                ' No comma is appended here, so any key that appears inside ConceptosIETU as a
-                ' substring also matches.
-                If InStr(gPARAMS02.ConceptosIETU, CONCEPTO.Clave.Trim) Then
+                ' Commas are put around the key and the list, so a key matches only as a whole
+                ' entry of ConceptosIETU.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & CONCEPTO.Clave.Trim & ",") Then
                     Dato = mCONCEPTOS("BIETU")
                     Dato.Total = Dato.Total + (CONCEPTO.Total)
                 End If
@@ -324,7 +324,7 @@ Partial Public Class CLS_CBMAESTROS
             strDate = day & "/" & month & "/" & Date.Now.Year.ToString
         End If
 
-        dt = Convert.ToDateTime(strDate)
+        dt = Date.ParseExact(strDate, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         Dim Fecha As Date
         Dim difDias As Integer = DateDiff(DateInterval.Day, dt, Date.Now)
@@ -344,7 +344,7 @@ Partial Public Class CLS_CBMAESTROS
                 strDate = day & "/" & month & "/" & (Date.Now.Year - 1)
             End If
 
-            Fecha = Convert.ToDateTime(strDate)
+            Fecha = Date.ParseExact(strDate, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
 
         Return Fecha
