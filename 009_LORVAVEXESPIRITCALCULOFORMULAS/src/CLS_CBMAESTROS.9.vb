@@ -172,9 +172,10 @@ Partial Public Class CLS_CBMAESTROS
             End If
 
         Catch ex As Exception
-            ' Any exception ends the run for this worker at the failing step and shows a message.
-            ' Concepts computed before that step keep their values.
+            ' Any exception ends the run for this worker at the failing step, shows a message and
+            ' is passed on to the caller. Concepts computed before that step keep their values.
             MessageBox.Show("CLS_CBMAESTROS.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -238,6 +239,7 @@ Partial Public Class CLS_CBMAESTROS
 
         Catch ex As Exception
             MessageBox.Show("CLS_CBMAESTROS.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -270,6 +272,7 @@ Partial Public Class CLS_CBMAESTROS
 
         Catch ex As Exception
             MessageBox.Show("CLS_CBMAESTROS.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -301,6 +304,7 @@ Partial Public Class CLS_CBMAESTROS
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CBMAESTROS.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -350,6 +354,7 @@ Partial Public Class CLS_CBMAESTROS
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
