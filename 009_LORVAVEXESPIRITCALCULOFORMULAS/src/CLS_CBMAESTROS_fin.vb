@@ -265,7 +265,7 @@ Partial Class CLS_CBMAESTROS_fin
                     ' F09 takes the vacation days from a factor table keyed by years of service,
                     ' which is never less than 1.
                     Dim DiasFaltantes As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    DiasFaltantes = DiasFaltantes / 365
+                    DiasFaltantes = DiasFaltantes \ 365
                     DiasFaltantes = Convert.ToInt32(Decimal.Truncate(DiasFaltantes))
                     DiasFaltantes = IIf(DiasFaltantes <= 0, 1, DiasFaltantes)
 
@@ -386,9 +386,9 @@ Partial Class CLS_CBMAESTROS_fin
             Else
                 If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
                     Dim mFechaInicial As Date
-                    ' The year comes from the system clock, not from FechaBaja; 01/01 reads the
+                    ' The year comes from FechaBaja; 01/01 reads the
                     ' same in day-first and month-first cultures.
-                    mFechaInicial = "01/01/" + Date.Now.Year.ToString
+                    mFechaInicial = "01/01/" + mFINIQUITO.FechaBaja.Year.ToString
                     ' Workers hired this year count from the hire date.
                     If mFINIQUITO.FechaIngreso >= mFechaInicial Then mFechaInicial = mFINIQUITO.FechaIngreso
 
@@ -404,9 +404,9 @@ Partial Class CLS_CBMAESTROS_fin
                     End If
 
                     Dim DiasCapturados As Double = 0
-                    ' Example: 1 Jan to 31 Jan with 2 counted absences gives 31 - 2, then +1
-                    ' below, so 30 days.
-                    Dim DiasFaltantes As Integer = DateDiff(DateInterval.Day, mFechaInicial, mFINIQUITO.FechaBaja) + 1
+                    ' Example: 1 Jan to 31 Jan with 2 counted absences gives 30 - 2, then +1
+                    ' below, so 29 days.
+                    Dim DiasFaltantes As Integer = DateDiff(DateInterval.Day, mFechaInicial, mFINIQUITO.FechaBaja)
                     DiasFaltantes = DiasFaltantes - Faltantes
                     If mFINIQUITO.FechaBaja >= mFechaInicial Then
                         DiasFaltantes = DiasFaltantes + 1
@@ -424,7 +424,7 @@ Partial Class CLS_CBMAESTROS_fin
                     Conceptos.Item("30").Total = AguinaldoMontoProporcional
                 ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                     Dim DiasFaltantes As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    DiasFaltantes = DiasFaltantes / 365
+                    DiasFaltantes = DiasFaltantes \ 365
                     DiasFaltantes = Convert.ToInt32(Decimal.Truncate(DiasFaltantes))
                     DiasFaltantes = IIf(DiasFaltantes <= 0, 1, DiasFaltantes)
 
@@ -498,8 +498,8 @@ Partial Class CLS_CBMAESTROS_fin
                         Concepto32.Total = mFINIQUITO.AntiguedadMonto
                     Else
                         If mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            Concepto32.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            Concepto32.Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                            Concepto32.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            Concepto32.Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
                         Else
                             If mFINIQUITO.IndeminizacionDias <> 0 Then
                                 Concepto32.Cap1 = mFINIQUITO.IndeminizacionDias
@@ -520,8 +520,8 @@ Partial Class CLS_CBMAESTROS_fin
                         Concepto32.Total = mFINIQUITO.AntiguedadMonto
                     Else
                         If mFINIQUITO.IndemnizacionMeses <> 0 Then
-                            Concepto32.Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            Concepto32.Total = (mFINIQUITO.AntiguedadMeses * 30) * Concepto32.Cap3
+                            Concepto32.Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            Concepto32.Total = (mFINIQUITO.IndemnizacionMeses * 30) * Concepto32.Cap3
                         Else
                             If mFINIQUITO.IndeminizacionDias <> 0 Then
                                 Concepto32.Cap1 = mFINIQUITO.IndeminizacionDias
@@ -847,9 +847,9 @@ Partial Class CLS_CBMAESTROS_fin
                     Variable = Decimal.Truncate(Variable)
                 End If
                 ' Exempt is the whole total while it and the month's accumulated vouchers fit the
-                ' cap, else the cap. Example: 600 with 500 accumulated and cap 1500 is fully
-                ' exempt.
-                Dim Exento49 As Double = IIf(Conceptos.Item("45").Total + Anuales.Item("45").AcumuladoMensual <= MontoMensual, Conceptos.Item("45").Total, MontoMensual)
+                ' cap, else what remains of the cap. Example: 600 with 500 accumulated and cap
+                ' 1500 is fully exempt.
+                Dim Exento49 As Double = IIf(Conceptos.Item("45").Total + Anuales.Item("45").AcumuladoMensual <= MontoMensual, Conceptos.Item("45").Total, Math.Max(0, MontoMensual - Anuales.Item("45").AcumuladoMensual))
                 Conceptos.Item("EX49").Total = Exento49
                 Conceptos.Item("EXEN").Total = Conceptos.Item("EXEN").Total + Conceptos.Item("EX49").Total
                 Conceptos.Item("PGR1").Total = Conceptos.Item("PGR1").Total + (Conceptos.Item("45").Total - Conceptos.Item("EX49").Total)
@@ -922,7 +922,7 @@ Partial Class CLS_CBMAESTROS_fin
                 End If
 
             Else
-                If mSALDOS.Item("49Y") IsNot Nothing Then
+                If mSALDOS.Item("64") IsNot Nothing Then
                     Concepto49Y.Total = mSALDOS.Item("64").Saldo
                 End If
             End If
@@ -997,7 +997,9 @@ Partial Class CLS_CBMAESTROS_fin
                 If mSALDOS.Item("54") IsNot Nothing Then
                     ' Both fund balances plus twice this period's 42, less what 54B already paid
                     ' this year. Example: 5000 + 5000 + 2 × 200 - 0 = 10400.
-                    Concepto54B.Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (Conceptos.Item("42").Total * 2) - exenTOpagADO
+                    Dim Saldo54A As Double = 0
+                    If mSALDOS.Item("54A") IsNot Nothing Then Saldo54A = mSALDOS.Item("54A").Saldo
+                    Concepto54B.Total = mSALDOS.Item("54").Saldo + Saldo54A + (Conceptos.Item("42").Total * 2) - exenTOpagADO
                 End If
             End If
         Catch ex As Exception
