@@ -90,7 +90,7 @@ Partial Public Class CLS_CRYSTAL : Implements I_FORMULARIO
           Dim mCLAVE As String = .Clave.Trim & ","
           ' Each key is matched with a trailing comma, so Conceptos2pSn must end every key with a
           ' comma, including the last one.
-          If InStr(MOD_GLOBAL.gPARAMS02.Conceptos2pSn, mCLAVE) And .TipoConcepto.Trim = "P" And .Total <> 0 And .Totaliza Then
+          If InStr("," & Replace(MOD_GLOBAL.gPARAMS02.Conceptos2pSn, " ", ""), "," & mCLAVE) And .TipoConcepto.Trim = "P" And .Total <> 0 And .Totaliza Then
             ' _2PorcientoSobreNomina is used as the multiplier as stored, unlike FactorSubcidio,
             ' which is divided by 100.
             mCONCEPTOS.Item("2%SN").Total += .Total * gPARAMS02._2PorcientoSobreNomina
