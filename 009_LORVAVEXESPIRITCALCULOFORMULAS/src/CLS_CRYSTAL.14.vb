@@ -14,7 +14,7 @@ Partial Public Class CLS_CRYSTAL
     ''' Builds one worker's regular payroll into mCONCEPTOS. The order of the calls matters. Day
     ''' counts come first, then earnings, then the earnings totals that the tax test reads, then tax
     ''' and deductions, then provisions, and the final totals come last. Any exception is shown in a
-    ''' message box and not rethrown, so the caller cannot tell a failed calculation from a finished
+    ''' message box and then rethrown, so the caller can tell a failed calculation from a finished
     ''' one.
     ''' </summary>
     Public Sub ProcesarCalculoNomina(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
@@ -340,6 +340,7 @@ Partial Public Class CLS_CRYSTAL
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
