@@ -30,9 +30,9 @@ Partial Public Class CLS_CRYSTAL
             End If
         Catch ex As Exception
             ' Any exception ends the run for this employee at the failing step. Later steps are
-            ' skipped and the message box is the only report, so the caller continues as if the
-            ' employee had finished.
+            ' skipped; after the message box the exception is passed on to the caller.
             Windows.Forms.MessageBox.Show("CLS_CRYSTAL.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -58,6 +58,7 @@ Partial Public Class CLS_CRYSTAL
             End If
         Catch ex As Exception
             Windows.Forms.MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
 
 
