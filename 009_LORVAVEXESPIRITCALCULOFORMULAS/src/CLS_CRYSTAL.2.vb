@@ -279,7 +279,8 @@ Partial Public Class CLS_CRYSTAL
                         .HorasExtra_fijas += CONCEPTO_HrsExtra.HorasExtra_fijas
                         .ClavePeriodo = CONCEPTO_HrsExtra.ClavePeriodo
                         .Semana = CONCEPTO_HrsExtra.Semana
-                        _coll.Add(detalleHE)
+                        .IsSemanaTrunca = .IsSemanaTrunca Or CONCEPTO_HrsExtra.IsSemanaTrunca
+                        If CONCEPTO_HrsExtra.Semana <> Semana Then _coll.Add(detalleHE)
                     End With
                     Semana = CONCEPTO_HrsExtra.Semana
                 Next
@@ -316,7 +317,7 @@ Partial Public Class CLS_CRYSTAL
                         .HorasExtraDobles += IIf(CONCEPTO_HrsExtra.HorasExtraActuales >= TopeHorasSem, TopeHorasSem, CONCEPTO_HrsExtra.HorasExtraActuales)
                         .HorasExtraTriples += IIf(CONCEPTO_HrsExtra.HorasExtraActuales >= TopeHorasSem, CONCEPTO_HrsExtra.HorasExtraActuales - TopeHorasSem, 0)
 
-                        If Not detalleHE.IsSemanaTrunca Then
+                        If Not CONCEPTO_HrsExtra.IsSemanaTrunca Then
 
                             'horas extras 2 veces la normal ---------------------------
                             exentos = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, CONCEPTO_HrsExtra.HorasExtraDobles, 0, Topesem, AcumEx)
@@ -362,7 +363,7 @@ Partial Public Class CLS_CRYSTAL
 
                             oCONCEPTOS.Item("17").Cap1 += CONCEPTO_HrsExtra.FestivoActual
                             oCONCEPTOS.Item("17").Total += exentos(0)
-                            AcumEx += exentos(3)
+                            AcumEx = Math.Max(AcumEx, exentos(3))
 
                             Dim Total17 As Double = exentos(1)
 
@@ -386,7 +387,7 @@ Partial Public Class CLS_CRYSTAL
                             exentos = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, CONCEPTO_HrsExtra.DescansoActuales, 0, Topesem, AcumEx)
                             oCONCEPTOS.Item("18").Cap1 += CONCEPTO_HrsExtra.DescansoActuales
                             oCONCEPTOS.Item("18").Total += exentos(0)
-                            AcumEx += exentos(3)
+                            AcumEx = Math.Max(AcumEx, exentos(3))
 
                             Dim Total18 As Double = exentos(1)
 
