@@ -80,7 +80,8 @@ Partial Public Class CLS_CRYSTAL
                             ' run for this worker.
                             dTOT = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If dTOT > SM_X_5 Then
-                                .Item("10C").Exento = SM_X_5 - dTOT
+                                .Item("10C").Exento = Math.Max(0, SM_X_5 - dTOT)
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
                         End If
 
@@ -636,9 +637,9 @@ Salir:
                     iVAC_MESFIN = 1
                 End If
 
-                ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                ' anniversaries. Adding 1 makes the first year of service row 1.
-                iANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' Completed years plus one, so the first year of service is row 1: hired in
+                ' December with the period ending the next January gives 0 + 1 = 1.
+                iANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                 ' The seniority is compared as text in the filter. When no row matches, the factor
                 ' stays 0 and both 20A and concept 21 get zero.
