@@ -32,12 +32,20 @@ Partial Public Class CLS_CRYSTAL
                     C.Item("21").Total = 0
                 End If
 
+                ' With annual totals only the part of the ceiling EX21 has not yet used stays exempt.
+                If PA IsNot Nothing AndAlso Not P.IsAnioInicio Then
+                    mSMGD = mSMGD - PA.Item("EX21").AcumuladoAnual
+                    If mSMGD < 0 Then
+                        mSMGD = 0
+                    End If
+                End If
+
                 ' A zero total leaves EX21, Exento and Gravado as they were.
                 If C.Item("21").Total <> 0 Then
                     If mSMGD > C.Item("21").Total Then
                         C.Item("EX21").Total = C.Item("21").Total
                         C.Item("PGR1").Total += (C.Item("21").Total - mSMGD)
-                        C.Item("21").Exento = mSMGD
+                        C.Item("21").Exento = C.Item("21").Total
                         C.Item("21").Gravado = C.Item("21").Total - C.Item("21").Exento
                     Else
                         ' At or above the ceiling only the ceiling is exempt. Example: a total of
@@ -161,6 +169,7 @@ Partial Public Class CLS_CRYSTAL
         Dim PA As CLS_COLLECTION_CONCEPTOS
         Dim EXA As CLS_CONCEPTO
         Dim mFechaIngreso As Date
+        Dim mAniversario As Date
         Dim mDiasVacaciones As Integer = 0
         Dim mPorcPrima As Integer = 0
         Try
@@ -184,8 +193,12 @@ Partial Public Class CLS_CRYSTAL
 
                 ' Pays only when the employee was hired before the period starts and this year's
                 ' anniversary falls between FechaInicial and FechaFinal. The anniversary year
-                ' comes from Now, not from the period.
-                If mFechaIngreso < P.FechaInicial And P.FechaInicial <= CDate(mFechaIngreso.Day.ToString & "/" & mFechaIngreso.Month.ToString & "/" & Now.Year) And P.FechaFinal >= CDate(mFechaIngreso.Day.ToString & "/" & mFechaIngreso.Month.ToString & "/" & Now.Year) Then
+                ' comes from the period.
+                mAniversario = DateSerial(P.FechaInicial.Year, mFechaIngreso.Month, mFechaIngreso.Day)
+                If mAniversario < P.FechaInicial Then
+                    mAniversario = DateSerial(P.FechaFinal.Year, mFechaIngreso.Month, mFechaIngreso.Day)
+                End If
+                If mFechaIngreso < P.FechaInicial And P.FechaInicial <= mAniversario And P.FechaFinal >= mAniversario Then
                     ' f_vaca days times the daily wage times f_pvaca percent. Example: 12 days at
                     ' 500 with 25 gives 1,500.
                     C.Item("21").Total = mDiasVacaciones * T.SueldoDiario * (mPorcPrima / 100)
@@ -218,7 +231,7 @@ Partial Public Class CLS_CRYSTAL
                             C.Item("21").Exento = mExento
                             C.Item("21").Gravado = C.Item("21").Total - C.Item("21").Exento
                         End If
-                    ElseIf mSMGD > C.Item("21").Total And C.Item("21").Total > 0 Then
+                    ElseIf C.Item("21").Total >= mSMGD Then
                         C.Item("EX21").Total = mSMGD
                         C.Item("PGR1").Total += (C.Item("21").Total - mSMGD)
                         C.Item("21").Exento = mSMGD
