@@ -300,13 +300,13 @@ Partial Public Class CLS_CRYSTAL
                         mCONCEPTOS.Item("40B").Total = 200
                     End If
 
-                    If .ClaveCompania.Trim = "001" And Mid(.ClavePuesto.Trim, 1, 3) = "0122187" Then
+                    If .ClaveCompania.Trim = "001" And Mid(.ClavePuesto.Trim, 1, 7) = "0122187" Then
                         mCONCEPTOS.Item("40B").Total = 200
                     End If
 
                     ' This must come after the amount assignments. It zeroes them when there
                     ' is any shortfall of days.
-                    If (.ClaveCompania.Trim = "001" And (Mid(.ClavePuesto.Trim, 1, 3) = "188" Or Mid(.ClavePuesto.Trim, 1, 2) = "32" Or Mid(.ClavePuesto.Trim, 1, 3) = "187" Or Mid(.ClavePuesto.Trim, 1, 3) = "0122187")) AndAlso (FALTANTE > 0) Then
+                    If (.ClaveCompania.Trim = "001" And (Mid(.ClavePuesto.Trim, 1, 3) = "188" Or Mid(.ClavePuesto.Trim, 1, 2) = "32" Or Mid(.ClavePuesto.Trim, 1, 3) = "187" Or Mid(.ClavePuesto.Trim, 1, 7) = "0122187")) AndAlso (FALTANTE > 0) Then
                         mCONCEPTOS.Item("40B").Total = 0
                     End If
 
