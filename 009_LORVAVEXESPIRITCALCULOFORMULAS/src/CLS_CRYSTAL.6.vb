@@ -149,11 +149,11 @@ Partial Public Class CLS_CRYSTAL
                             .Item("42").Exento = lvTOTAL
                             .Item("42").Gravado = .Item("42").Total - .Item("42").Exento
                         Else
-                            ' InStr does a substring match, so any department key contained
-                            ' anywhere in the list string skips the fund. Exiting here leaves
+                            ' A key skips the fund only when it is a whole entry of the list; an
+                            ' empty key never matches. Exiting here leaves
                             ' 42, EX42 and EXEN as they were.
-                            If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) Then Exit Function
-                            If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) Then Exit Function
+                            If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
+                            If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then Exit Function
 
                             lvDIASTRABAJADOS = .Item("DVIG").Total + lvDIASVACACIONES + .Item("SEPD").Total + .Item("DPEND").Total
                             lvDIASCALCULO = lvDIASVACACIONES + .Item("DIASC").Total + .Item("DPEND").Total + .Item("SEPD").Total
@@ -374,8 +374,7 @@ Partial Public Class CLS_CRYSTAL
                     End If
                 Else
                     ' Example: annual accumulation 12000 minus 2000/2 from concept 71 gives
-                    ' 11000. p_43A_LiquidacionFondoAhorroEmpresa uses the same source, concept
-                    ' 54.
+                    ' 11000. p_43A_LiquidacionFondoAhorroEmpresa uses concept 54A instead.
                     .Total = mCONCEPTOS.Item("54").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
                 End If
             End With
@@ -401,7 +400,7 @@ Partial Public Class CLS_CRYSTAL
                         .Total = 0
                     End If
                 Else
-                    .Total = mCONCEPTOS.Item("54").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
+                    .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
                 End If
             End With
 
@@ -518,10 +517,10 @@ Partial Public Class CLS_CRYSTAL
                                 End If
 
                                 If (mTRABAJADOR.ClaveCompania.Trim = "006") And (mPERIODO.IsMesFin = True) Then
-                                    ' Only the first term is prorated. The DIASO days are
-                                    ' added unscaled after it. Example: (250-100)/30*20 + 2 =
-                                    ' 102.
-                                    lvTOTAL = (250 - mANUALES.Item("45").AcumuladoMensual) / lvLIMITE_DIARIO_1 * (lvACUM_DIAS) + (.Item("DIASO").Total + mANUALES.Item("DIASO").AcumuladoMensual)
+                                    ' The DIASO days are prorated together with the
+                                    ' accumulated days. Example: (250-100)/30*(20 + 2) =
+                                    ' 110.
+                                    lvTOTAL = (250 - mANUALES.Item("45").AcumuladoMensual) / lvLIMITE_DIARIO_1 * (lvACUM_DIAS + .Item("DIASO").Total + mANUALES.Item("DIASO").AcumuladoMensual)
                                 End If
 
                                 ' SPA needs at least 21 accumulated days, while SNA below
@@ -572,10 +571,10 @@ Partial Public Class CLS_CRYSTAL
                     ' Only the taxable part of the voucher goes to PGR1.
                     .Item("PGR1").Total = .Item("PGR1").Total + (.Item("45").Total - .Item("EX49").Total)
 
-                    ' The exempt part is stored on concept 49. Gravado is taken from 49's own
-                    ' Total, which this method does not set.
-                    .Item("49").Exento = lvEXENTOS
-                    .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                    ' The exempt part is stored on concept 45. Gravado is taken from 45's own
+                    ' Total, set above.
+                    .Item("45").Exento = lvEXENTOS
+                    .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
                 End With
             End With
 
