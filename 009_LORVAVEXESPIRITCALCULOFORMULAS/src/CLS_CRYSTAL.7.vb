@@ -259,7 +259,7 @@ Partial Public Class CLS_CRYSTAL
                 'CALCULO DE EXTRAORDINARIA
                 If mCONCEPTOSx.Item("31").Reglamento = 86 Then
                     ' Only the part of 31 above the exempt amount in EX31 is taxed.
-                    PTU_GRAV_DE_LA_GRATIFICACION = mCONCEPTOSx.Item("31").Total - mCONCEPTOSx.Item("EX31").Total
+                    PTU_GRAV_DE_LA_GRATIFICACION = System.Math.Max(0, mCONCEPTOSx.Item("31").Total - mCONCEPTOSx.Item("EX31").Total)
                     PTU_DIAS_A_OBTENER = PTU_GRAV_DE_LA_GRATIFICACION / 365 * 30.4
                     SUELDO_NORMAL_MAS_PTU = sueldo_mensual + PTU_DIAS_A_OBTENER
                     oCalculoDibnConPTU_o_31_Grav_SUMADOS.CalculoReglamento113_(SUELDO_NORMAL_MAS_PTU)
@@ -298,8 +298,7 @@ Partial Public Class CLS_CRYSTAL
                 End If
 
                 mCONCEPTOSx.Item("51B").Total = iTotalGravadoExtraordinaria + iTotalGravadoPtu
-                ' The combined tax is floored at 0, because the share can be negative when 31 is
-                ' below EX31.
+                ' The combined tax is floored at 0, in case an item's share is negative.
                 If mCONCEPTOSx.Item("51B").Total < 0 Then
                     mCONCEPTOSx.Item("51B").Total = 0
                 End If
