@@ -183,7 +183,7 @@ Partial Public Class CLS_CRYSTAL
                             End If
                         End If
                         If (anuales("CRED").AcumuladoMensual + conceptos("CRED").Total) > LimiteCredito Then
-                            conceptos("CRED").Total = ((anuales("CRED").AcumuladoMensual + conceptos("CRED").Total) - LimiteCredito)
+                            conceptos("CRED").Total = (LimiteCredito - anuales("CRED").AcumuladoMensual)
                         End If
                     Else
                         ' When there is no credit for the base, any credit already given this
