@@ -84,10 +84,12 @@ Partial Public Class CLS_CRYSTAL_B2B
                                     ' The life insurance is 69 a month. Each period charges 34.5,
                                     ' and the month-end period charges only what is still missing.
                                     ' For example, 34.5 already accumulated gives 69 - 34.5 =
-                                    ' 34.5. At month end with 69 or more accumulated, the Else
-                                    ' still charges 34.5.
+                                    ' 34.5. At month end with 69 or more accumulated, nothing
+                                    ' more is charged.
                                     If mPERIODO.IsMesFin And mANUALES.Item("58A").AcumuladoMensual < 69 Then
                                         mCONCEPTOS.Item("58A").Total = 69 - mANUALES.Item("58A").AcumuladoMensual
+                                    ElseIf mPERIODO.IsMesFin Then
+                                        mCONCEPTOS.Item("58A").Total = 0
                                     Else
                                         mCONCEPTOS.Item("58A").Total = 34.5
                                     End If
@@ -121,6 +123,8 @@ Partial Public Class CLS_CRYSTAL_B2B
                                     ' at month end gives 5 - 2.5 = 2.5.
                                     If mPERIODO.IsMesFin And mANUALES.Item("58B").AcumuladoMensual < 5 Then
                                         mCONCEPTOS.Item("58B").Total = 5 - mANUALES.Item("58B").AcumuladoMensual
+                                    ElseIf mPERIODO.IsMesFin Then
+                                        mCONCEPTOS.Item("58B").Total = 0
                                     Else
                                         mCONCEPTOS.Item("58B").Total = 2.5
                                     End If
