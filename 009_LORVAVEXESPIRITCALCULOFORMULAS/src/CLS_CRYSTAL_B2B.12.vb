@@ -392,14 +392,15 @@ Partial Public Class CLS_CRYSTAL_B2B
                     ' Clave is matched with a trailing comma, so ConceptosPrevisionSocial must
                     ' list keys each followed by a comma. Only concepts of TipoConcepto "P" are
                     ' added.
-                    If InStr(gPARAMS02.ConceptosPrevisionSocial, Conc) > 0 And Con.TipoConcepto.Trim = "P" Then
+                    If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & Conc) > 0 And Con.TipoConcepto.Trim = "P" Then
                         ' This adds onto whatever 49.Total already holds, since nothing here
                         ' resets it first.
                         .Item("49").Total += Con.Total
                     End If
                 Next
-                ' EX49 receives the whole accumulated 49 total.
+                ' EX49 receives the accumulated 49 total, limited to the monthly cap.
                 .Item("EX49").Total = .Item("49").Total
+                If .Item("EX49").Total > TOPEMENSUAL Then .Item("EX49").Total = TOPEMENSUAL
 
             End With
 
