@@ -109,7 +109,7 @@ Partial Public Class CLS_CRYSTAL_B2B
                         .item("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                         .item("B2%N").Total += mCONCEPTO.Total
                     End If
-                    If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                    If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") Then
                         .item("BIETU").Total += mCONCEPTO.Total
                     End If
                 Next
@@ -335,9 +335,9 @@ Partial Public Class CLS_CRYSTAL_B2B
         End If
 
 
-        ' The string is built day first ("d/m/yyyy") and parsed with the current culture, so a
-        ' culture that reads month first would swap day and month or fail.
-        Dim FechaUltimo As DateTime = Convert.ToDateTime(FECHASTR)
+        ' The string is built day first ("d/m/yyyy") and parsed with that exact pattern, so the
+        ' current culture does not change how it is read.
+        Dim FechaUltimo As DateTime = DateTime.ParseExact(FECHASTR, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         ' This year's date counts only once at least one whole day has passed since it; on the
         ' anniversary day itself, or before it, the previous year's date is returned.
         If CInt(DateDiff(DateInterval.Day, FechaUltimo, Date.Now)) > 0 Then
@@ -356,7 +356,7 @@ Partial Public Class CLS_CRYSTAL_B2B
             Else
                 FECHASTRANT = CStr(dia) & "/" & mes & "/" & DateTime.Now.Year - 1
             End If
-            fnUltimoAniversario = Convert.ToDateTime(FECHASTRANT)
+            fnUltimoAniversario = DateTime.ParseExact(FECHASTRANT, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
     End Function
 
