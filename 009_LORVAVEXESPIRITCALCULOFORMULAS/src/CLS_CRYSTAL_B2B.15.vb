@@ -10,8 +10,8 @@ Partial Public Class CLS_CRYSTAL_B2B : Implements I_FORMULARIO
     ''' Order matters here. Day counters come first, then earnings, then their totals, then tax
     ''' and deductions, then provisions, and last the net totals. Each later step reads concept
     ''' totals written by an earlier one. Any exception stops the run partway, leaving whatever
-    ''' concepts were already written. The error is shown in a message box and is not rethrown,
-    ''' so the caller sees a normal return.
+    ''' concepts were already written. The error is shown in a message box and then rethrown,
+    ''' so the caller does not see a normal return.
     ''' </summary>
     Public Sub ProcesarCalculoNomina(mTRABAJADOR As CLS_TRABAJADORc, _
                                      mPERIODO As CLS_PERIODO, _
@@ -364,6 +364,7 @@ Partial Public Class CLS_CRYSTAL_B2B : Implements I_FORMULARIO
             ' The message text is fixed and does not name the worker, so the failing worker
             ' must be identified from the caller.
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -371,7 +372,7 @@ Partial Public Class CLS_CRYSTAL_B2B : Implements I_FORMULARIO
     ''' <summary>
     ''' This is the year-end bonus run, independent of the regular payroll. Days come first,
     ''' then the amount, then totals, tax, a few deductions and net. Like the regular run, it
-    ''' catches and shows errors without rethrowing.
+    ''' catches and shows errors, then rethrows them.
     ''' </summary>
     Public Sub ProcesarCalculoAguinaldo(mTRABAJADOR As CLS_TRABAJADORc, _
                                         mPERIODO As CLS_PERIODO, _
@@ -444,6 +445,7 @@ Partial Public Class CLS_CRYSTAL_B2B : Implements I_FORMULARIO
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
