@@ -317,10 +317,11 @@ Partial Public Class CLS_CRYSTAL_B2B
                                 .HorasExtraAnteriores = .HorasExtraAnteriores + HorasReportadas.HorasExtraAnteriores
                                 .HorasExtraTotales = .HorasExtraTotales + HorasReportadas.HorasExtraTotales
                                 .HorasExtra_fijas = .HorasExtra_fijas + HorasReportadas.HorasExtra_fijas
+                                .IsSemanaTrunca = .IsSemanaTrunca Or HorasReportadas.IsSemanaTrunca
                                 .ClavePeriodo = HorasReportadas.ClavePeriodo
                                 .Semana = HorasReportadas.Semana
                             End With
-                            mCOLLECTION.Add(mTIEMPoEXTRA)
+                            If HorasReportadas.Semana <> IndexAnterior Then mCOLLECTION.Add(mTIEMPoEXTRA)
                             IndexAnterior = HorasReportadas.Semana
                         Next
 
@@ -357,7 +358,7 @@ Partial Public Class CLS_CRYSTAL_B2B
                             HorasReportadas.HorasExtraTriples += IIf(HorasReportadas.HorasExtraActuales >= LimitExt, HorasReportadas.HorasExtraActuales - LimitExt, 0)
 
                             ' Trabajar las dobles
-                            If Not mTIEMPoEXTRA.IsSemanaTrunca Then
+                            If Not HorasReportadas.IsSemanaTrunca Then
                                 DatosTotal = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, _
                                                                         HorasReportadas.HorasExtraDobles, _
                                                                         0, _
