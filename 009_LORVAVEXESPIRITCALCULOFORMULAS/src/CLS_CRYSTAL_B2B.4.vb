@@ -59,10 +59,10 @@ Partial Public Class CLS_CRYSTAL_B2B
             If dias = 31 And VB.Mid(mPERIODO1.Categoria, 1, 1) = "Q" And mPERIODO1.IsMesFin And VB.Mid(mTRABAJADOR1.TipoTrabajador.Trim(), 1, 1) = "C" And MOD_GLOBAL.gPARAMS02.PagoConfianza = True Then
                 isBISIESTO = 1
             End If
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years,
-            ' and one is added. For example, entry 15/12/2020 and period end 10/01/2021 give 1
-            ' + 1 = 2.
-            Dim mAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1, mConacepto As Double = 0
+            ' Completed years of service plus one; a year counts only once its anniversary
+            ' has been reached. For example, entry 15/12/2020 and period end 10/01/2021 give 0
+            ' + 1 = 1.
+            Dim mAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1, mConacepto As Double = 0
             ' Single quotes are doubled so the worker type stays inside the DataTable.Select
             ' string literal.
             Dim dtfitrow() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & mAntiguedad & "'")
@@ -213,7 +213,7 @@ Partial Public Class CLS_CRYSTAL_B2B
                 End If
             Else
 
-                If mLIMITE > mConceptos1.Item("21").Total And mConceptos1.Item("21").Total > 0 Then
+                If mLIMITE > mConceptos1.Item("21").Total Then
                     mConceptos1.Item("EX21").Total = mConceptos1.Item("21").Total
                     mConceptos1.Item("PGR1").Total += (mConceptos1.Item("21").Total - mLIMITE)
                     mConceptos1.Item("21").Exento = mConceptos1.Item("21").Total
@@ -295,7 +295,7 @@ Partial Public Class CLS_CRYSTAL_B2B
                     '13/02/2024 
                     If mTRABAJADOR1.ClaveCompania.Trim = "009" Then
                         mConceptos1("21").Cap3 = mConceptos1("21").Total / 365
-                        Dim mDiasAntiguedad As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(mANTIGUEDAD.Day.ToString + "/" + mANTIGUEDAD.Month.ToString + "/" & DateTime.Now.Year)) And (mPERIODO.FechaFinal >= CDate(mANTIGUEDAD.Day.ToString + "/" + mANTIGUEDAD.Month.ToString + "/" & DateTime.Now.Year))
+                        Dim mDiasAntiguedad As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(mANTIGUEDAD.Day.ToString + "/" + mANTIGUEDAD.Month.ToString + "/" & mPERIODO1.Ejercicio.ToString.Trim)) And (mPERIODO.FechaFinal >= CDate(mANTIGUEDAD.Day.ToString + "/" + mANTIGUEDAD.Month.ToString + "/" & mPERIODO1.Ejercicio.ToString.Trim))
                         mConceptos1("21").Total = mConceptos1("21").Cap3 * mDiasAntiguedad
                     End If
 
@@ -323,7 +323,7 @@ Partial Public Class CLS_CRYSTAL_B2B
                             mConceptos1.Item("21").Gravado = mConceptos1.Item("21").Total - mConceptos1.Item("21").Exento
                         End If
                     Else
-                        If mLIMITE > mConceptos1.Item("21").Total And mConceptos1.Item("21").Total > 0 Then
+                        If mLIMITE <= mConceptos1.Item("21").Total Then
                             mConceptos1.Item("EX21").Total = mLIMITE
                             mConceptos1.Item("PGR1").Total += (mConceptos1.Item("21").Total - mLIMITE)
                             mConceptos1.Item("21").Exento = mLIMITE
@@ -391,7 +391,7 @@ Partial Public Class CLS_CRYSTAL_B2B
                     mConceptos1.Item("21").Gravado = mConceptos1.Item("21").Total - mConceptos1.Item("21").Exento
                 End If
             Else
-                If mLIMITE > mConceptos1.Item("21").Total And mConceptos1.Item("21").Total > 0 Then
+                If mLIMITE > mConceptos1.Item("21").Total Then
                     mConceptos1.Item("EX21").Total = mConceptos1.Item("21").Total
                     mConceptos1.Item("PGR1").Total += (mConceptos1.Item("21").Total - mLIMITE)
                     mConceptos1.Item("21").Exento = mConceptos1.Item("21").Total
