@@ -199,9 +199,10 @@ Partial Public Class CLS_CRYSTAL_B2B
         Try
             With mCONCEPTOS
                 Dim mNeto As Double
-                ' This cap is not reduced by the annual accumulated exempt, and no taxable part is
+                ' This cap is reduced by the annual accumulated exempt, and no taxable part is
                 ' added to PGR2.
-                mNeto = CDbl(IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30
+                mNeto = CDbl(IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30 - mANUALES.Item("EX30").AcumuladoAnual
+                mNeto = IIf(mNeto <= 0, 0, mNeto)
 
                 Dim mDiasMes As Integer
                 ' Days in month come from the period start date, not the end date.
@@ -241,10 +242,9 @@ Partial Public Class CLS_CRYSTAL_B2B
                     Dim mAntiguedad As Integer
                     Dim aDatos() As DataRow
                     Dim m_Integracion As Double
-                    ' DateDiff by Year counts calendar-year boundaries crossed, not completed
-                    ' years, so a hire in December and a period ending the next January give 1 + 1
-                    ' = 2.
-                    mAntiguedad = DateDiff(Microsoft.VisualBasic.DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years of service + 1; a year counts once its anniversary has
+                    ' been reached.
+                    mAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     aDatos = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & mAntiguedad & "'")
                     If aDatos.Length > 0 Then
                         ' When no row matches the worker type and seniority, m_Integracion stays 0
