@@ -693,8 +693,8 @@ Partial Public Class CLS_CRYSTAL_B2B : Implements I_FORMULARIO
                         End If
                     End If
                 Else
-                    ' Uses the same formula as the worker settlement, based on concept 54.
-                    .Total = mCONCEPTOS("54").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
+                    ' Uses the same formula as the worker settlement, based on concept 54A.
+                    .Total = mCONCEPTOS("54A").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
                 End If
             End With
 
