@@ -487,7 +487,7 @@ Partial Public Class CLS_CRYSTAL_B2B
                     ' Projects the month from the daily rate. For example, 6,000 over 15 days with
                     ' DiasProyecta 30.4 gives S30 = 12,160. With no days worked, S30 is 0, which
                     ' also keeps the division from using zero.
-                    S30 = IIf(DiasTrabajo > 0, ((ANUALES.Item("PGR1").AcumuladoMensual + CONCEPTOS.Item("PGR1").Total + ANUALES.Item("PSGR").AcumuladoMensual + CONCEPTOS.Item("PSGR").Total) / DiasTrabajo) * DiasAProyectar, 0)
+                    S30 = IIf(DiasTrabajo > 0, ((ANUALES.Item("PGR1").AcumuladoMensual + CONCEPTOS.Item("PGR1").Total + ANUALES.Item("PSGR").AcumuladoMensual + CONCEPTOS.Item("PSGR").Total) / (DiasAcumulados + DiasTrabajo)) * DiasAProyectar, 0)
                 End If
 
 
