@@ -27,8 +27,8 @@ Partial Public Class CLS_CRYSTAL_B2B : Implements I_FORMULARIO
                 Dim MontoGravadoPeriodo As Double
                 ' The taxable amount is scaled to a monthly base so the monthly tables apply.
                 ' For example, 1,000 over 15 days gives 1000 / 15 * 30.4166 ≈ 2,027.77. A day
-                ' total of zero does not throw with Double division; it yields Infinity or
-                ' NaN, which then reaches the table lookups.
+                ' total of zero gives a monthly base of zero before the table lookups, so the
+                ' period amounts come out as zero.
                 MontoGravadoPeriodo = .Item("PGR1").Total / DiasNomina * PeriodosPorEjercico
                 ' A captured PGR1 replaces the computed total even when Capturado is not set.
                 ' The monthly base is then rebuilt from the captured figure, so the tables see
@@ -43,6 +43,7 @@ Partial Public Class CLS_CRYSTAL_B2B : Implements I_FORMULARIO
                     .Item("PGR1").Total = .Item("PGR1").Cap3
                     MontoGravadoPeriodo = .Item("PGR1").Total / DiasNomina * PeriodosPorEjercico
                 End If
+                If DiasNomina = 0 Then MontoGravadoPeriodo = 0
 
                 Dim TABLAISR As CLS_TABLAS_IMPUESTOS
                 ' Each table row is picked by the monthly base, not by the period amount.
@@ -336,8 +337,8 @@ Partial Public Class CLS_CRYSTAL_B2B : Implements I_FORMULARIO
                 CpoImpuesto.CalculoReglamento113SinSubsEmp_(mSueldoMes)
 
                 ' The effective monthly rate is the tax on a full month of salary divided by
-                ' that salary. A daily salary of zero gives NaN here instead of an exception.
-                mTasaMes = CpoImpuesto.ISPT / mSueldoMes
+                ' that salary. A daily salary of zero leaves the rate at zero.
+                If mSueldoMes <> 0 Then mTasaMes = CpoImpuesto.ISPT / mSueldoMes
 
                 Dim mIsr As Double
                 mIsr = mCONCEPTOS.Item("PGR3").Total * mTasaMes
