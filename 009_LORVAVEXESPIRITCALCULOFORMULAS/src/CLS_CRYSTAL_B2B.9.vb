@@ -88,12 +88,10 @@ Partial Public Class CLS_CRYSTAL_B2B
             DTEC = IIf(DTEC < 0, 0, DTEC)
             DiasLab = IIf(DiasLab < 0, 0, DiasLab)
 
-            ' Captured amounts take precedence in the order Cap1, Cap2, Cap3. Only a Cap1
-            ' amount is also added to the DNOM total.
+            ' Captured amounts take precedence in the order Cap1, Cap2, Cap3.
             If mCONCEPTO.Capturado Then
                 If mCONCEPTO.Cap1 <> 0 Then
                     mCONCEPTO.Total = mCONCEPTO.Cap1
-                    mCONCEPTOS("DNOM").Total += mCONCEPTO.Cap1
                 ElseIf mCONCEPTO.Cap2 <> 0 Then
                     mCONCEPTO.Total = mCONCEPTO.Cap2
                 ElseIf mCONCEPTO.Cap3 <> 0 Then
@@ -111,8 +109,8 @@ Partial Public Class CLS_CRYSTAL_B2B
                 ImssPrimaDominicalDiaria = (mCONCEPTOSc("10").Total + mCONCEPTOSc("19").Total + mCONCEPTOSc("18").Total + mCONCEPTOSc("17").Total + mCONCEPTOSc("45").Total) / IBDC
                 SDMC = mTRABAJADORc.SueldoIntegrado
                 ' Rows are sorted newest first, so row 0 is the rate set in force at the
-                ' current clock time, not at the period's dates.
-                mrowPorcIMSS = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                ' period's closing date.
+                mrowPorcIMSS = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                 ' When no rate row exists, every rate and limit stays 0 and every part below
                 ' works out to 0, so 52 ends as 0 without an error.
