@@ -509,18 +509,18 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
             For Each Concepto As CLS_CONCEPTO In mCONCEPTOS
                 ' Each key in the list must be followed by a comma, the last one included,
-                ' e.g. "P01,P02,". Matching is by substring, so key "1," also matches inside
+                ' e.g. "P01,P02,". Matching is by whole key, so key "1," does not match inside
                 ' "11,".
-                Dim key As String = Concepto.Clave.Trim & ","
+                Dim key As String = "," & Concepto.Clave.Trim & ","
                 ' InStr returns 0 when the key is absent, and any other position converts to
                 ' True. Only concepts of type "P" are added.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, key) And Concepto.TipoConcepto.Trim = ("P") Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), key) And Concepto.TipoConcepto.Trim = ("P") Then
                     mC("49").Total += Concepto.Total
                 End If
             Next
 
-            ' EX49 is given the same value as 49.Total.
-            mC("EX49").Total = mC("49").Total
+            ' EX49 is 49.Total, limited to the daily amount times the paid days.
+            mC("EX49").Total = IIf(mC("49").Total > mMONTO, mMONTO, mC("49").Total)
 
 
         Catch ex As Exception
