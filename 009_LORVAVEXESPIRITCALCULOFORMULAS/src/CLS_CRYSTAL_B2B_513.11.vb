@@ -209,10 +209,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
         Try
             Dim mCON As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim iBuscaAntiguedad As Integer
-            ' DateDiff by Year counts calendar-year boundaries crossed, not completed
-            ' anniversaries, plus one. Someone hired in December gets 2 in the January that
-            ' follows.
-            iBuscaAntiguedad = CType(DateAndTime.DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1, Integer) 'fin
+            ' Seniority counts completed anniversaries up to the period end, plus one. Someone
+            ' hired in December gets 1 in the January that follows.
+            iBuscaAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 'fin
             Dim rwTIPOSIMTEGRACION() As DataRow
             ' Seniority is matched as a quoted string against the factor table. When no row
             ' matches, the provision is set to 0.
@@ -241,7 +240,7 @@ Partial Public Class CLS_CRYSTAL_B2B_513
                 SWA_MES_31APLICA = 1
             End If
             Dim iBuscaAntiguedad As Integer
-            iBuscaAntiguedad = CType(DateAndTime.DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1, Integer) 'fin
+            iBuscaAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 'fin
             Dim rwTIPOSIMTEGRACION() As DataRow
             Dim DIAS_AGUINALDO As Double
             rwTIPOSIMTEGRACION = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & iBuscaAntiguedad & "'")
@@ -267,7 +266,7 @@ Partial Public Class CLS_CRYSTAL_B2B_513
                 SWA_MES_31APLICA = 1
             End If
             Dim iBuscaAntiguedad As Integer
-            iBuscaAntiguedad = CType(DateAndTime.DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1, Integer) 'fin
+            iBuscaAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 'fin
             Dim rwTIPOSIMTEGRACION() As DataRow
             Dim PINVACA As Double
             rwTIPOSIMTEGRACION = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & iBuscaAntiguedad & "'")
@@ -285,7 +284,7 @@ Partial Public Class CLS_CRYSTAL_B2B_513
         Try
             Dim mCON As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim iBuscaAntiguedad As Integer
-            iBuscaAntiguedad = CType(DateAndTime.DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1, Integer) 'fin
+            iBuscaAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 'fin
             Dim rwTIPOSIMTEGRACION() As DataRow
             Dim mINVITO As Double
             rwTIPOSIMTEGRACION = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & iBuscaAntiguedad & "'")
