@@ -22,7 +22,7 @@ Partial Public Class CLS_CRYSTAL_B2B_513
     ''' </summary>
     Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
         ' An exception ends this employee's calculation at the failing call. Concepts set before
-        ' that call keep their values, and the caller receives no exception.
+        ' that call keep their values, and the exception is passed on to the caller.
         Try
             ' When CalcularNomina is off, everything below is skipped and only
             ' c_NO_CALCULADO_INCAPACITADO runs.
@@ -459,8 +459,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
             End If
         Catch ex As Exception
             ' MessageBox.Show is modal, so processing stops here until the user closes the box,
-            ' then resumes with nothing rethrown.
+            ' then the exception is rethrown to the caller.
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -471,7 +472,7 @@ Partial Public Class CLS_CRYSTAL_B2B_513
     ''' </summary>
     Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
         ' An exception ends this employee's bonus calculation at the failing call. Concepts set
-        ' before it keep their values, and the caller receives no exception.
+        ' before it keep their values, and the exception is passed on to the caller.
         Try
             'DIAS AUXLIARES
 
@@ -551,6 +552,7 @@ Partial Public Class CLS_CRYSTAL_B2B_513
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
