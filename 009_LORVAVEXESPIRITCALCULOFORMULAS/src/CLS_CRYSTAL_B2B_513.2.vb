@@ -139,10 +139,11 @@ Partial Public Class CLS_CRYSTAL_B2B_513 : Implements I_FORMULARIO
                     Dim SueldoDeclarado As Double = IIf(.Item("08A").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 16
 
                     ' Concept 31 must already be calculated, and 08A stays zero while 31 is zero.
-                    ' The difference is not clamped, so a 31 total above the declared wage gives a
-                    ' negative amount.
+                    ' A 31 total above the declared wage leaves the amount at zero rather than
+                    ' negative.
                     If .Item("31").Total <> 0 Then
                         .Item("08A").Total = SueldoDeclarado - .Item("31").Total
+                        If .Item("08A").Total < 0 Then .Item("08A").Total = 0
                     End If
                 End If
 
@@ -219,11 +220,12 @@ Partial Public Class CLS_CRYSTAL_B2B_513 : Implements I_FORMULARIO
                                 .HorasExtraTotales += mIDTX.HorasExtraTotales
 
                                 .HorasExtra_fijas += mIDTX.HorasExtra_fijas
+                                .IsSemanaTrunca = .IsSemanaTrunca Or mIDTX.IsSemanaTrunca
 
                                 .ClavePeriodo = mIDTX.ClavePeriodo
                                 .Semana = mIDTX.Semana
                             End With
-                            mHorasextras_AID.Add(mHorasextras)
+                            If mIDTX.Semana <> ClaveAuxSemana Then mHorasextras_AID.Add(mHorasextras)
                             ClaveAuxSemana = mIDTX.Semana
                         Next
 
@@ -265,7 +267,7 @@ Partial Public Class CLS_CRYSTAL_B2B_513 : Implements I_FORMULARIO
                             '' SEPARA HORAS EXTRAS TRIPLES -A
                             mIDTX.HorasExtraTriples += IIf(mIDTX.HorasExtraActuales >= sHorasNormales, mIDTX.HorasExtraActuales - sHorasNormales, 0)
 
-                            If Not mHorasextras.IsSemanaTrunca Then
+                            If Not mIDTX.IsSemanaTrunca Then
 
                                 '' CALCULA EXENTO DE HRS EXTRAS DOBLES
                                 Dim HrsExtras() As Double
@@ -327,8 +329,8 @@ Partial Public Class CLS_CRYSTAL_B2B_513 : Implements I_FORMULARIO
                                 If vExento17 >= vExento10Doble Or vExento10Doble > 0 And .Item("17").Total <> 0 And mIDTX.FestivoActual > 0 Then
 
                                     If vExento10Doble > 0 Then
-                                        .Item("EX17").Total += mConcepto17(1)
-                                        .Item("17").Exento += mConcepto17(1)
+                                        .Item("EX17").Total += Math.Min(mConcepto17(1), vExento10Doble)
+                                        .Item("17").Exento += Math.Min(mConcepto17(1), vExento10Doble)
                                         .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                         vExento10Doble = 0
                                     ' Adds zero exempt. It only refreshes Gravado and uses up the
