@@ -348,14 +348,14 @@ Partial Public Class CLS_CRYSTAL_B2B_513 : Implements I_FORMULARIO
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             End If
                         Else
-                            If EXENTOSMG > .Item("21").Total And .Item("21").Total > 0 Then
-                                .Item("EX21").Total = EXENTOSMG
+                            If EXENTOSMG > .Item("21").Total Then
+                                .Item("EX21").Total = .Item("21").Total
                                 .Item("PGR1").Total += (.Item("21").Total - EXENTOSMG)
-                                .Item("21").Exento = EXENTOSMG
+                                .Item("21").Exento = .Item("21").Total
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             Else
-                                .Item("EX21").Total = .Item("21").Total
-                                .Item("21").Exento = .Item("21").Total
+                                .Item("EX21").Total = EXENTOSMG
+                                .Item("21").Exento = EXENTOSMG
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             End If
                         End If
