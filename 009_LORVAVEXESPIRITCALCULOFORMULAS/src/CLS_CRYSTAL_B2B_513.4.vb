@@ -203,10 +203,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513
                     ' One extra day is paid only for a 31-day month closing a Q-category period,
                     ' for worker types starting with C, and only when PagoConfianza is on.
                     If d_mes = 31 And Mid(p.Categoria, 1, 1) = "Q" And p.IsMesFin = True And Mid(t.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then note = 1
-                    ' DateDiff by year counts calendar year boundaries crossed, not completed
-                    ' anniversaries. Adding 1 makes the first year 1, so a hire in December
-                    ' reaches 2 by the following January.
-                    Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday) + 1
+                    ' Completed years plus one: the first year is 1, and a hire in December stays
+                    ' at 1 until the next December.
+                    Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                     Dim ROWS_VACA() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antiguedad & "'")
                     ' When no row matches the worker type and seniority, d_vaca stays 0, so the
