@@ -546,8 +546,8 @@ Fin:
                         .Total = 0
                     End If
                 Else
-                    ' Same formula as 43: 54's annual accumulation less half of 71.
-                    mCONCEPTOS.Item("43A").Total = mCONCEPTOS.Item("54").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
+                    ' Same formula as 43, on the company balance: 54A's annual accumulation less half of 71.
+                    mCONCEPTOS.Item("43A").Total = mCONCEPTOS.Item("54A").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
 
                 End If
             End With
