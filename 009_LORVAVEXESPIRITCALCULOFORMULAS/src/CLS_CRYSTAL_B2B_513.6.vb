@@ -465,7 +465,7 @@ Partial Public Class CLS_CRYSTAL_B2B_513
                                         ' Projection example: 6000 taxed over 15 days with
                                         ' DiasProyecta 30.4 gives a base of 12160. Zero or
                                         ' negative days give a base of 0.
-                                        baseGravada = IIf(DiasLaborados > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / DiasLaborados * dbldiasmesProyecta, 0)
+                                        baseGravada = IIf(DiasLaborados > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / (DiasLaborados + DiasLaboradosAcumulados) * dbldiasmesProyecta, 0)
                                     End If
                                     ' A captured PGR1 replaces the base as-is, without
                                     ' accumulation or projection, and also overwrites PGR1.Total.
