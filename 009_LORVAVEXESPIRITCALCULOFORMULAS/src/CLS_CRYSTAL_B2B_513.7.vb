@@ -43,8 +43,8 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
             ' Projects the period's taxable PGR1 to a monthly base: divide by days paid (DNOM +
             ' DPEND), then multiply by 30.4166. Example: 5000 over 15 days gives 5000 / 15 *
-            ' 30.4166 ≈ 10138.87. If DNOM + DPEND is zero, Double division gives Infinity or NaN
-            ' without throwing, and that value goes into the table lookups.
+            ' 30.4166 ≈ 10138.87. If DNOM + DPEND is zero, the base is set to zero before the
+            ' table lookups.
             mBaseGravable_DiasPAGO = mC("PGR1").Total / mTOTALNOMINA * mDiasPeriodoAdicional
 
             ' The first nonzero of Cap1, Cap2, Cap3 replaces PGR1.Total itself, so anything
@@ -62,6 +62,10 @@ Partial Public Class CLS_CRYSTAL_B2B_513
                 mC("PGR1").Total = mC("PGR1").Cap3
                 mBaseGravable_DiasPAGO = mC("PGR1").Total / mTOTALNOMINA * mDiasPeriodoAdicional
 
+            End If
+
+            If mTOTALNOMINA = 0 Then
+                mBaseGravable_DiasPAGO = 0
             End If
 
             Dim mTablaEMPLEADO As CLS_TABLAS_IMPUESTOS
@@ -371,9 +375,10 @@ Partial Public Class CLS_CRYSTAL_B2B_513
                 mINGRESO_DIARIO = mTRABAJADOR.SueldoDiario * mDIAS_PERIODO_MENSUAL
 
                 mISPT_INGRESO_DIARIO.CalculoReglamento113SinSubsEmp_(mINGRESO_DIARIO)
-                ' When SueldoDiario is zero, this divides by zero and gives NaN or Infinity rather
-                ' than an exception.
-                mISPT_UMI_DIARIO = mISPT_INGRESO_DIARIO.ISPT / mINGRESO_DIARIO
+                ' When SueldoDiario is zero, the rate stays at zero.
+                If mINGRESO_DIARIO <> 0 Then
+                    mISPT_UMI_DIARIO = mISPT_INGRESO_DIARIO.ISPT / mINGRESO_DIARIO
+                End If
 
                 mBaseGravable_UMI = mCONCEPTOS("PGR3").Total
                 mISPT_UMI = mBaseGravable_UMI * mISPT_UMI_DIARIO
