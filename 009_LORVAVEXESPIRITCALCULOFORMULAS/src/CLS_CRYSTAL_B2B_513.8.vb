@@ -134,12 +134,10 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
 
             ' Captured amounts are checked in the order Cap1, Cap2, Cap3, and the first non-zero
-            ' one wins. Only a Cap1 amount is also added to the DNOM total. If all three are zero,
-            ' the total becomes 0.
+            ' one wins. If all three are zero, the total becomes 0.
             If mCONCEPTo.Capturado Then
                 If mCONCEPTo.Cap1 <> 0 Then
                     mCONCEPTo.Total = mCONCEPTo.Cap1
-                    mCONCEPTOS("DNOM").Total += mCONCEPTo.Cap1
                 ElseIf mCONCEPTo.Cap2 <> 0 Then
                     mCONCEPTo.Total = mCONCEPTo.Cap2
                 ElseIf mCONCEPTo.Cap3 <> 0 Then
@@ -451,7 +449,7 @@ Partial Public Class CLS_CRYSTAL_B2B_513
             '******************************************************************************************************************************
             Dim Aplica_Prima_ded = 0
 
-            If mDIAS_MES = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And (mTRABAJADOR2.CategoriaFactor = "C" And gPARAMS02.PagoConfianza) Then
+            If Date.DaysInMonth(mPERIODO2.FechaInicial.Year, mPERIODO2.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And (mTRABAJADOR2.CategoriaFactor = "C" And gPARAMS02.PagoConfianza) Then
                 Aplica_Prima_ded = 1
             Else
 
