@@ -383,8 +383,8 @@ Partial Public Class CLS_CRYSTAL_B2B_513
         End Try
     End Function
     ''' <summary>
-    ''' Paid permits use DIASC as the day counter. Captured days are negative, but the
-    ''' uncaptured branch multiplies without a sign change, so the result there is positive.
+    ''' Paid permits use DIASC as the day counter. Days are paid as a positive amount
+    ''' whether they are captured or read from DIASC, as c_DVIG takes them out of DVIG.
     ''' </summary>
     Public Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
@@ -392,7 +392,7 @@ Partial Public Class CLS_CRYSTAL_B2B_513
                 If .Capturado = True Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
