@@ -461,12 +461,12 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
             PREVISION_ = Decimal.Truncate(CDbl(IIf(mCONCEPTOS_("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * DiasLaborados)
             Dim CLS_CONCEPTO_ As CLS_CONCEPTO
             Dim Clave_ As String
-            ' Only perception concepts ("P") whose trimmed key followed by a comma appears in
+            ' Only perception concepts ("P") whose trimmed key is a whole comma-terminated entry of
             ' ConceptosPrevisionSocial are added. Each key in that list must therefore end with a
             ' comma, including the last one.
             For Each CLS_CONCEPTO_ In mCONCEPTOS
                 Clave_ = CLS_CONCEPTO_.Clave.Trim & ","
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, Clave_) _
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & Clave_) _
                         And CLS_CONCEPTO_.TipoConcepto.Trim = "P" Then
                     ' This adds onto whatever "49".Total already holds, because the total is not
                     ' reset here.
