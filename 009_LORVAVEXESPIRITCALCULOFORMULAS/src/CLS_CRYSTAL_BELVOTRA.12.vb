@@ -246,10 +246,9 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
             CONCEPTOS = mCONCEPTOS
             PRAG = 0
 
-            ' DateDiff by year counts calendar-year boundaries crossed, not full
-            ' anniversaries. Hired on the last day of one year with the period ending early in
-            ' the next gives 1, so ANT is 2.
-            ANT = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
+            ' ANT counts full anniversaries reached by the period's end, plus 1. Hired on the
+            ' last day of one year with the period ending early in the next gives ANT 1.
+            ANT = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' When no row matches this worker type and seniority, the provision stays 0.
             drANTIGUEDAD = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANT & "'")
 
