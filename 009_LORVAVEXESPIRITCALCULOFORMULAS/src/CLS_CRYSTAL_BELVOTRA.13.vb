@@ -114,9 +114,9 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA : Implements I_FORMULARIO
             For Each mCONCEPTO In mCONCEPTOS
                 xCveConcepto = mCONCEPTO.Clave.Trim + ","
 
-                ' The comma keeps the key matched as a list entry, e.g. key 5 is searched as "5,".
+                ' Commas on both sides keep the key matched as a whole list entry, e.g. key 5 is searched as ",5,".
                 ' A nonzero InStr position counts as found.
-                If InStr(gPARAMS02.Conceptos2pSn, xCveConcepto) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & xCveConcepto) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
                     With mCONCEPTOS.Item("2%SN")
                         .Total = .Total + (mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
                     End With
@@ -125,9 +125,9 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA : Implements I_FORMULARIO
                     End With
                 End If
 
-                ' Here the key is searched without a trailing comma, so any occurrence of its text
-                ' in ConceptosIETU counts.
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                ' Here the key is searched between commas, so only a whole entry in
+                ' ConceptosIETU counts.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") Then
                     With mCONCEPTOS.Item("BIETU")
                         .Total = .Total + (mCONCEPTO.Total)
                     End With
@@ -319,8 +319,8 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA : Implements I_FORMULARIO
     End Sub
 
     ''' <summary>
-    ''' The string is built day/month/year and parsed with the current culture, so a day-first date
-    ''' format is assumed.
+    ''' The string is built day/month/year and parsed in that exact format, whatever the current
+    ''' culture.
     ''' </summary>
     Function fnUltimoAniversario(ByVal FechaIngreso As DateTime) As DateTime
         '-----------------------------------------------------------------------------
@@ -342,7 +342,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA : Implements I_FORMULARIO
             xFrom = CStr(xDia) & "/" & CStr(xMes) & "/" & Date.Now.Year.ToString
         End If
 
-        LastAnniversary = System.Convert.ToDateTime(xFrom)
+        LastAnniversary = DateTime.ParseExact(xFrom, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' DateDiff counts day boundaries, so the anniversary date itself gives 0. For a 15/3 hire,
         ' on 20/6 this year's 15/3 is returned. On 15/3 itself, or earlier in the year, the
@@ -361,7 +361,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA : Implements I_FORMULARIO
             xFrom = CStr(xDia) & "/" & CStr(xMes) & "/" & CStr(Date.Now.Year - 1)
         End If
 
-        LastAnniversary = System.Convert.ToDateTime(xFrom)
+        LastAnniversary = DateTime.ParseExact(xFrom, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         Return LastAnniversary
 
