@@ -312,10 +312,11 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The Catch shows a message and returns normally, so the caller never sees the
-            ' exception. Steps after the failing call are skipped, and concepts already written
-            ' are not rolled back.
+            ' The Catch shows a message and rethrows, so the caller sees the exception. Steps
+            ' after the failing call are skipped, and concepts already written are not rolled
+            ' back.
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculo : " & ex.Message)
+            Throw
 
         End Try
     End Sub
@@ -380,9 +381,10 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' As in the payroll run, the error is shown and swallowed, and concepts written before
+            ' As in the payroll run, the error is shown and rethrown, and concepts written before
             ' the failure remain.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
