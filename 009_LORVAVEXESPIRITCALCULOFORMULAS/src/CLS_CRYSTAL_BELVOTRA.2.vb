@@ -37,6 +37,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                         Retorno(1) = xDescansoExento - AcumEx   'Entonces Asignamos a EX lo que falta para el limite 
                         'Revisamos si entonces no excede a cero
                         If Retorno(1) < 0 Then Retorno(1) = 0
+                        Retorno(2) = Retorno(0) - Retorno(1)
                         Retorno(3) = xDescansoExento
                     Else
                         Retorno(3) = AcumEx + Retorno(3) 'Vamos acumulando en EX.
@@ -88,6 +89,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                         Retorno(1) = xDescansoExento - AcumEx   'Entonces Asignamos a EX lo que falta para el limite 
                         'Revisamos si entonces no excede a cero
                         If Retorno(1) < 0 Then Retorno(1) = 0
+                        Retorno(2) = Retorno(0) - Retorno(1)
                         Retorno(3) = xDescansoExento
                     Else
                         Retorno(3) = AcumEx + Retorno(3) 'Vamos acumulando en EX.
@@ -150,8 +152,10 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                             End If
                             'Ahora Validamos contra el 10
                             Dim ExIYV As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
-                            If ExIYV > dblExento Then
+                            If ExIYV + .Item("10C").Exento > dblExento Then
                                 .Item("10C").Exento = dblExento - ExIYV
+                                If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
                         End If
 
