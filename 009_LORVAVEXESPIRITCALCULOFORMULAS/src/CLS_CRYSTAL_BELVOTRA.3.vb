@@ -309,7 +309,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                         .Item("21").Cap1 = cpto21
                         If mTrab.ClaveCompania.Trim = "009" Then
                             .Item("21").Cap3 = .Item("21").Total / 365
-                            diasAniversario = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(fechaInicio.Day.ToString & "/" & fechaInicio.Month.ToString & "/" & Date.Now.Year)) And (mPer.FechaFinal >= CDate(fechaInicio.Day.ToString & "/" & fechaInicio.Month.ToString & "/" & Date.Now.Year))
+                            diasAniversario = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(DiaBaseAnivers)) And (mPer.FechaFinal >= CDate(DiaBaseAnivers))
                             .Item("21").Total = .Item("21").Cap3 * diasAniversario
                         End If
                         If Not mConAnu Is Nothing Then
@@ -340,7 +340,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                                 End If
                             End If
                         Else
-                            If UMA > .Item("21").Total And .Item("21").Total > 0 Then
+                            If .Item("21").Total > UMA Then
                                 .Item("EX21").Total = UMA
                                 .Item("PGR1").Total += .Item("21").Total - UMA
                                 .Item("21").Exento = UMA
