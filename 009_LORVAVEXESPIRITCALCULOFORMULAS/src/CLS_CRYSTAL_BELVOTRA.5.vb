@@ -487,10 +487,12 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
             mCONCEPTOS_.Item("42").Total = mFAhorro
             mCONCEPTOS_.Item("EX42").Total = mCONCEPTOS_.Item("42").Exento
 
-            mCONCEPTOS_.Item("PSGR").Total += (mCONCEPTOS_.Item("42").Total - mCONCEPTOS_.Item("EX42").Total)
+            If mPERIODO_.TipoNomina <> 6 Then
+                mCONCEPTOS_.Item("PSGR").Total += (mCONCEPTOS_.Item("42").Total - mCONCEPTOS_.Item("EX42").Total)
+            End If
 
-            ' This zeroing runs after PSGR has been increased, so for pay type 6 the taxable
-            ' part stays in PSGR while 42 and EX42 are cleared.
+            ' For pay type 6 the taxable part is not added to PSGR, and 42 and EX42 are
+            ' cleared.
             If mPERIODO_.TipoNomina = 6 Then
 
                 mCONCEPTOS_.Item("42").Total = 0
