@@ -35,7 +35,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
             multiplicador = 30.4166
             ' This sum is both the divisor for the projection and the factor for scaling back.
             ' If it is zero, Double division gives Infinity or NaN instead of an exception, so
-            ' the Catch does not trap it and the totals carry NaN.
+            ' the projection is set to 0 below and the scaled totals come out 0.
             isaPercepciones = mCONCEPTOSLocal("DNOM").Total + mCONCEPTOSLocal("DPEND").Total
 
             Proporcional = (mCONCEPTOSLocal("PGR1").Total / isaPercepciones) * multiplicador
@@ -51,6 +51,10 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
             ElseIf mCONCEPTOSLocal("PGR1").Cap3 <> 0 Then
                 mCONCEPTOSLocal("PGR1").Total = mCONCEPTOSLocal("PGR1").Cap3
                 Proporcional = (mCONCEPTOSLocal("PGR1").Total / isaPercepciones) * multiplicador
+            End If
+
+            If isaPercepciones = 0 Then
+                Proporcional = 0
             End If
 
             ' The three lookups must follow the PGR1 override, because they are keyed by the
@@ -290,13 +294,15 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
             End If
 
             ' The day count is 28 to 31 and follows the month of FechaInicial, not a fixed 30.
-            ' A SueldoDiario of 0 makes the rate NaN.
+            ' A SueldoDiario of 0 leaves the rate at 0.
             Dim dias As Integer = System.DateTime.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
             Dim sueldoMensual As Double = mTRABAJADOR.SueldoDiario * dias
             Dim ISPT As Double
 
             impuesto02.CalculoReglamento113SinSubsEmp_(sueldoMensual)
-            factorISPT = impuesto02.ISPT / sueldoMensual
+            If sueldoMensual <> 0 Then
+                factorISPT = impuesto02.ISPT / sueldoMensual
+            End If
             ISPT = mCONCEPTOS("PGR3").Total * factorISPT
 
             ' A negative result moves to 800 as a positive amount and 51C is set to 0.
@@ -370,6 +376,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
     Public Function d_51C_AJUSTE_CREDITO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION)
         Try
             Dim valor As Double
+            Dim saldoRestante As Double = 0
             Dim saldo As CLS_SALDOS
 
             ' A captured 51C uses Cap1 only, and a zero Cap1 sets the total to 0 rather than
@@ -391,11 +398,12 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                         valor = (saldo.Saldo - saldo.Descuento)
 
                         ' The += adds to whatever 51C.Total held on entry. With several 51C
-                        ' rows the totals add up, but Saldo keeps only the last row's
-                        ' remainder.
+                        ' rows the totals add up, and Saldo holds the sum of the rows'
+                        ' remainders.
                         mCONCEPTOS("51C").Total += IIf(valor > 0, saldo.Descuento, saldo.Saldo)
 
-                        mCONCEPTOS("51C").Saldo = IIf(valor > 0, valor, 0)
+                        saldoRestante += IIf(valor > 0, valor, 0)
+                        mCONCEPTOS("51C").Saldo = saldoRestante
                     End If
                 Next
 
