@@ -335,7 +335,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
             ' Workers with CategoriaFactor "C" are prorated over a fixed 30-day month; everyone
             ' else uses the real month length.
             dias_mes = IIf(oTRABAJADOR.CategoriaFactor.Trim = "C", 30, DateTime.DaysInMonth(oPERIODO.FechaInicial.Year, oPERIODO.FechaInicial.Month))
-            If dias_mes = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin = True And oTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True Then
+            If DateTime.DaysInMonth(oPERIODO.FechaInicial.Year, oPERIODO.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin = True And oTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True Then
                 incTrabajadorPendiente = 1
             End If
 
