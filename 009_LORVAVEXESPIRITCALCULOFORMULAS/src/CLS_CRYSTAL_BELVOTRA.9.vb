@@ -76,8 +76,8 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                                         ' taken this month is charged. Example: 34.5 already taken
                                         ' gives 34.5 now. Nothing taken yet (for instance a new
                                         ' hire) gives the full 69.
-                                        If mPERIODO.IsMesFin And mANUALES.Item("58A").AcumuladoMensual < 69 Then
-                                            mCONCEPTOS.Item("58A").Total = 69 - mANUALES.Item("58A").AcumuladoMensual
+                                        If mPERIODO.IsMesFin Then
+                                            mCONCEPTOS.Item("58A").Total = Math.Max(0, 69 - mANUALES.Item("58A").AcumuladoMensual)
                                         Else
                                             mCONCEPTOS.Item("58A").Total = 34.5
                                         End If
@@ -106,8 +106,8 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                                         ' Same scheme as 58A with a monthly amount of 5, taken as
                                         ' 2.5 per period and topped up at month end. Example: 2.5
                                         ' taken gives 2.5 more at month end.
-                                        If mPERIODO.IsMesFin And mANUALES.Item("58B").AcumuladoMensual < 5 Then
-                                            mCONCEPTOS.Item("58B").Total = 5 - mANUALES.Item("58B").AcumuladoMensual
+                                        If mPERIODO.IsMesFin Then
+                                            mCONCEPTOS.Item("58B").Total = Math.Max(0, 5 - mANUALES.Item("58B").AcumuladoMensual)
                                         Else
                                             mCONCEPTOS.Item("58B").Total = 2.5
                                         End If
