@@ -74,10 +74,11 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                 End With
             End With
         Catch ex As Exception
-            ' Errors are only shown and then swallowed. Whatever was assigned before the
+            ' Errors are shown and then passed on to the caller. Whatever was assigned before the
             ' failure stays, so PGR1 can miss this amount. Like every method here, the
             ' function returns Nothing.
             MessageBox.Show("p_01_SUELDO_ : " + ex.Message)
+            Throw
         End Try
     End Function
 
