@@ -171,20 +171,19 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
                             .Item("19").Gravado = .Item("19").Total - .Item("19").Exento
                         End If
                     ElseIf .Item("19").Cap1 Then
-                        ' InStr returns a position, and any nonzero position counts as a match. A
-                        ' key that is a substring of a longer entry in the parameter list matches
-                        ' too: "1" is found in "10,20".
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, lTrabajador.TipoTrabajador.Trim) Then
+                        ' The key is matched whole, between commas, as p_19_PRIMA_DOMINICAL_ does:
+                        ' "1" is not found in ",10,20,".
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & lTrabajador.TipoTrabajador.Trim & ",") Then
                             ' Leaving early keeps whatever Total concept 19 already had; only the
                             ' Capturado flag is cleared.
                             .Item("19").Capturado = False
                             Exit Function
                         End If
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, lTrabajador.ClaveDepartamento.Trim) Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & lTrabajador.ClaveDepartamento.Trim & ",") Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
-                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, lTrabajador.ClavePuesto.Trim) Then
+                        If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & lTrabajador.ClavePuesto.Trim & ",") Then
                             .Item("19").Capturado = False
                             Exit Function
                         End If
@@ -275,7 +274,7 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
 
                         'Factores Diferentes
                         Dim mPeriodosLaborados As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                        mPeriodosLaborados /= 365
+                        mPeriodosLaborados \= 365
 
                         mPeriodosLaborados = Decimal.Truncate(mPeriodosLaborados)
                         ' At least one year is used for the lookup, so very short employment still
@@ -414,8 +413,8 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
                 Else
                     If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
                         ' Both day and month are 1, so the date reads the same in any culture. The
-                        ' year comes from the system clock, not from the period.
-                        mFechaIngAño = CDate("01/01/" & Now.Year.ToString)
+                        ' year comes from the termination date, not from the period.
+                        mFechaIngAño = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                         If mFINIQUITO.FechaIngreso >= mFechaIngAño Then mFechaIngAño = mFINIQUITO.FechaIngreso
                         Dim dtAusentismos = lTrabajador.GetAusentismos
                         Dim mDiasAusentimo As Integer
@@ -436,7 +435,7 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
                         .Item("30").Total = mMontoAguinaldo
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                         Dim mPeriodosLaborados As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                        mPeriodosLaborados /= 365
+                        mPeriodosLaborados \= 365
                         mPeriodosLaborados = Decimal.Truncate(mPeriodosLaborados)
                         mPeriodosLaborados = IIf(mPeriodosLaborados <= 0, 1, mPeriodosLaborados)
                         'Factores Diferentes
@@ -513,8 +512,8 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
                         ElseIf mFINIQUITO.IndemnizacionMeses Then
                             ' Months count as 30 days each: 3 months at a wage of 300 gives 90
                             ' days and 27000.
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                         ElseIf mFINIQUITO.IndeminizacionDias Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -528,8 +527,8 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * .Cap3
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * .Cap3
                         ElseIf mFINIQUITO.IndeminizacionDias Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * .Cap3
@@ -1005,7 +1004,7 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
                     End If
 
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -1116,7 +1115,7 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
                     If mSALDOS.Item("54") IsNot Nothing Then
                         ' Both balances plus twice this period's contribution, less refunds
                         ' already made this year: 5000 + 5000 + 2 × 200 - 1000 = 9400.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - mDevolucionAcumulado
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + (mCONCEPTOS.Item("42").Total * 2) - mDevolucionAcumulado
                     End If
                 End If
             End With
