@@ -63,7 +63,7 @@ Partial Public Class CLS_CRYSTAL_CIS
                 If .Item("58").Capturado Then
                     .Item("58").Total = .Item("58").Cap1
                 ElseIf mTRABAJADOR.CategoriaFactor.Trim = "S" And Not gPARAMS02.CuotaSindicalMonto = 0 And (mTRABAJADOR.ClaveCompania.Trim <> "001" And mTRABAJADOR.ClaveCompania.Trim <> "002" And _
-                       mTRABAJADOR.ClaveCompania.Trim <> "003" And mTRABAJADOR.ClaveCompania.Trim <> "004" And mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") _
+                       mTRABAJADOR.ClaveCompania.Trim <> "003" And mTRABAJADOR.ClaveCompania.Trim <> "004" And mTRABAJADOR.ClaveCompania.Trim <> "005" And mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") _
                        Or (mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005") Then
                     .Item("58").Total = gPARAMS02.CuotaSindicalMonto
                 ElseIf mTRABAJADOR.CategoriaFactor.Trim = "S" Then
@@ -126,8 +126,8 @@ Partial Public Class CLS_CRYSTAL_CIS
 
                     If .Item("58A").Capturado Then
                         .Item("58A").Total = .Item("58A").Cap1
-                    ElseIf mPERIODO.IsMesFin And mANUALES.Item("58A").AcumuladoMensual < 69.0 Then
-                        .Item("58A").Total = 69.0 - mANUALES.Item("58A").AcumuladoMensual
+                    ElseIf mPERIODO.IsMesFin Then
+                        .Item("58A").Total = Math.Max(0.0, 69.0 - mANUALES.Item("58A").AcumuladoMensual)
                     Else
                         .Item("58A").Total = 69.0 / 2
                     End If
@@ -154,8 +154,8 @@ Partial Public Class CLS_CRYSTAL_CIS
                 If (mTRABAJADOR.ClaveCompania.Trim = "009" Or mTRABAJADOR.ClaveCompania.Trim = "012") AndAlso mTRABAJADOR.CategoriaFactor.Trim = "S" Then
                     If .Item("58B").Capturado Then
                         .Item("58B").Total = .Item("58B").Cap1
-                    ElseIf mPERIODO.IsMesFin And mANUALES.Item("58B").AcumuladoMensual < 5 Then
-                        .Item("58B").Total = 5 - mANUALES.Item("58B").AcumuladoMensual
+                    ElseIf mPERIODO.IsMesFin Then
+                        .Item("58B").Total = Math.Max(0.0, 5 - mANUALES.Item("58B").AcumuladoMensual)
                     Else
                         .Item("58B").Total = 5 / 2
                     End If
