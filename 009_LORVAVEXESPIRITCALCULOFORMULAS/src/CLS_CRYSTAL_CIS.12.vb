@@ -477,12 +477,12 @@ Partial Public Class CLS_CRYSTAL_CIS
             SumaPrevision = Convert.ToDouble(Math.Truncate(CDec(CDbl(IIf(Conceptos("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * TotalPrevision)))
 
             For Each item In mCONCEPTOS
-                ' The trailing comma matches the comma-separated format of
+                ' The surrounding commas match a whole key in the comma-separated format of
                 ' ConceptosPrevisionSocial.
-                Cadena = item.Clave.Trim & ","
+                Cadena = "," & item.Clave.Trim & ","
                 ' Only perception concepts (TipoConcepto "P") whose key is listed in
                 ' ConceptosPrevisionSocial are added into concept 49.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, Cadena) And (item.TipoConcepto.Trim = "P") Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), Cadena) And (item.TipoConcepto.Trim = "P") Then
                     Conceptos("49").Total += item.Total
                 End If
             Next
