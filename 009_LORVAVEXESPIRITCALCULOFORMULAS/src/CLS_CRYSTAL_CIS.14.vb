@@ -1,6 +1,7 @@
 Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 Imports LORVAVEX.ESPIRIT.MOD_ENUMERACIONES
 Imports LORVAVEX.DATOS.CLS_DATOS
+Imports System.Globalization
 
 Partial Public Class CLS_CRYSTAL_CIS
 
@@ -208,17 +209,16 @@ Partial Public Class CLS_CRYSTAL_CIS
                 For Each mCONCEPTO In mCONCEPTOS
 
                     Dim mCLAVE As String = mCONCEPTO.Clave.Trim & ","
-                    ' The trailing comma keeps key 1 from matching the start of 10, in the
-                    ' comma-separated list. InStr returns a position, so any match counts as
-                    ' true.
-                    If InStr(gPARAMS02.Conceptos2pSn, mCLAVE) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza = True Then
+                    ' The key is looked up between commas, so it matches only a whole entry of
+                    ' the comma-separated list: key 1 matches neither 10 nor 21.
+                    If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & mCLAVE) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza = True Then
                         ' Each matching perception adds its amount times the parameter rate to
                         ' 2%SN and its full amount to B2%N.
                         .Item("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                         .Item("B2%N").Total += mCONCEPTO.Total
                     End If
 
-                    If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                    If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") Then
                         .Item("BIETU").Total += mCONCEPTO.Total
                     End If
 
@@ -511,10 +511,9 @@ Partial Public Class CLS_CRYSTAL_CIS
             Fecha = Dia & "/" & Mes & "/" & Date.Now.Year.ToString
         End If
 
-        ' The date is built as day/month/year text and parsed with Convert.ToDateTime, which
-        ' reads it in the current culture, so the parse is correct only where day-first order
-        ' is expected.
-        Dim Aniversario As Date = Convert.ToDateTime(Fecha)
+        ' The date is built as day/month/year text and parsed with that exact pattern,
+        ' whatever the current culture.
+        Dim Aniversario As Date = DateTime.ParseExact(Fecha, "d/M/yyyy", CultureInfo.InvariantCulture)
 
         ' This year's date is returned only once a positive day difference shows it has
         ' passed; otherwise the same date of the previous year is used. E.g. hired 15/3, today
@@ -532,7 +531,7 @@ Partial Public Class CLS_CRYSTAL_CIS
             Else
                 Fecha = Dia & "/" & Mes & "/" & (Date.Now.Year - 1)
             End If
-            Return Convert.ToDateTime(Fecha)
+            Return DateTime.ParseExact(Fecha, "d/M/yyyy", CultureInfo.InvariantCulture)
         End If
     End Function
 
