@@ -289,10 +289,11 @@ Partial Public Class CLS_CRYSTAL_CIS
 
 
         Catch ex As Exception
-            ' Any exception ends the calculation at that point and is only shown in a message box.
-            ' The sub then returns normally, so the caller is not told of the failure and the
-            ' concepts may be left half computed.
+            ' Any exception ends the calculation at that point and is shown in a message box.
+            ' It is then passed on to the caller, so the half computed concepts are not taken
+            ' as a finished result.
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -363,6 +364,7 @@ Partial Public Class CLS_CRYSTAL_CIS
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
