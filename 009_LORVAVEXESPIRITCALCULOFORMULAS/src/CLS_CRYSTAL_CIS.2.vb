@@ -218,9 +218,10 @@ ByVal mCONCEPTOSHrs As CLS_TIEMPoEXTRA_COLLECTION)
                             oItemNew.HorasExtraAnteriores += oItem.HorasExtraAnteriores
                             oItemNew.HorasExtraTotales += oItem.HorasExtraTotales
                             oItemNew.HorasExtra_fijas += oItem.HorasExtra_fijas
+                            oItemNew.IsSemanaTrunca = oItemNew.IsSemanaTrunca Or oItem.IsSemanaTrunca
                             oItemNew.ClavePeriodo = oItem.ClavePeriodo
                             oItemNew.Semana = oItem.Semana
-                            oCol.Add(oItemNew)
+                            If oItem.Semana <> nSem Then oCol.Add(oItemNew)
                             nSem = oItem.Semana
                         Next
 
@@ -252,7 +253,7 @@ ByVal mCONCEPTOSHrs As CLS_TIEMPoEXTRA_COLLECTION)
                             Dim NoFactor As Integer = IIf(Microsoft.VisualBasic.Mid(mPERIODO.Categoria, 1, 1) = "Q", 18, 9)
                             oItem.HorasExtraDobles += IIf(oItem.HorasExtraActuales >= NoFactor, NoFactor, oItem.HorasExtraActuales)
                             oItem.HorasExtraTriples += IIf(oItem.HorasExtraActuales >= NoFactor, oItem.HorasExtraActuales - NoFactor, 0)
-                            If oItemNew.IsSemanaTrunca = False Then
+                            If oItem.IsSemanaTrunca = False Then
                                 TmpArray1 = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, oItem.HorasExtraDobles, 0, Registro, RedimEXCRD, mCONCEPTOS.Item("10").Exento_UMA)
                                 .Item("10").Cap1 += oItem.HorasExtraDobles
                                 .Item("10").Total += TmpArray1(0)
