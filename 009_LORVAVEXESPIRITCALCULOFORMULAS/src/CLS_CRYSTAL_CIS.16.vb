@@ -41,8 +41,10 @@ Partial Public Class CLS_CRYSTAL_CIS
                 c_CHEQ_NOMINA_ELECTRONICA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The exception is not rethrown, so the caller gets nothing but this message box.
+            ' The exception is shown and rethrown, so the caller does not save the totals
+            ' written by earlier steps.
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -76,6 +78,7 @@ Partial Public Class CLS_CRYSTAL_CIS
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -121,6 +124,7 @@ Partial Public Class CLS_CRYSTAL_CIS
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
