@@ -467,8 +467,8 @@ Salir:
                         .Total = 0
                     End If
                 Else
-                    ' Same formula as for concept 43, also based on concept 54.
-                    .Total = mCONCEPTOS.Item("54").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
+                    ' Same formula as for concept 43, based on the company-side concept 54A.
+                    .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
                 End If
             End With
         Catch ex As Exception
