@@ -6708,4 +6708,81 @@ Public Class Part009FormulasTests
         ' 1200 / 365 a day, 3.29 as Cap3 keeps it, by the 3699 days to 3 March 2024.
         Assert.Equal(12169.71, D.Item("21").Total, 2)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CIS (#78): two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCisOvertimePaysAWeekInTwoRowsOnceAndSkipsTheTruncatedWeek()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+
+        Call New CLS_CRYSTAL_CIS().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CIS (#78): company 005's branch 005 takes its category S union dues once a month, in the period that
+    ''' closes it, while its other branches take them every period; and a month end charges no union life insurance
+    ''' (58A, 69 a month) nor other union charges (58B, 5 a month) once the month already holds them.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCisChargesUnionDuesOnceAMonthWhereMeantAndNothingPastTheMonthlyAmount()
+        Dim F As New CLS_CRYSTAL_CIS
+        gPARAMS02.CuotaSindicalMonto = 100
+        Try
+            For Each Caso As Object() In New Object() {New Object() {"005", False, 0.0}, New Object() {"005", True, 100.0}, New Object() {"001", False, 100.0}}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM DVAC DPEND", "", "58")
+                Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "005", .ClaveSucursal = Caso(0), .CategoriaFactor = "S", .TipoTrabajador = ""}
+                F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = Caso(1)}, C, Conceptos("58", "", "58"))
+                Assert.Equal(CDbl(Caso(2)), C.Item("58").Total)
+            Next
+        Finally
+            gPARAMS02.CuotaSindicalMonto = 0
+        End Try
+
+        Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "58A 58B")
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "58A 58B")
+        A.Item("58A").AcumuladoMensual = 69
+        A.Item("58B").AcumuladoMensual = 5
+        Dim S As New CLS_TRABAJADORc With {.ClaveCompania = "009", .CategoriaFactor = "S"}
+        F.d_58A_SEGURO_VIDA_CROC_(S, New CLS_PERIODO With {.MesFin = True}, U, A)
+        F.d_58B_OTROS_DESCUENTOS_SINDICAL_(S, New CLS_PERIODO With {.MesFin = True}, U, A)
+        Assert.Equal(0.0, U.Item("58A").Total)
+        Assert.Equal(0.0, U.Item("58B").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CIS (#78): the concept lists of social welfare, the 2% payroll tax and IETU take a key only as a whole
+    ''' entry (key 1 is not in "21, 27,").
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCisConceptListsMatchWholeKeys()
+        gPARAMS02.ConceptosPrevisionSocial = "21, 27,"
+        gPARAMS02.Conceptos2pSn = "21, 27,"
+        gPARAMS02.ConceptosIETU = "21, 27"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("1 21 27 49 EX49 DNOM DPEND 2%SN B2%N BIETU", "1 21 27", "")
+        C.Item("1").Total = 100
+        C.Item("21").Total = 1000
+        C.Item("27").Total = 800
+        Dim F As New CLS_CRYSTAL_CIS
+
+        F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+        F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+
+        Assert.Equal(1800.0, C.Item("49").Total)
+        Assert.Equal(1800.0, C.Item("B2%N").Total)
+        Assert.Equal(36.0, C.Item("2%SN").Total, 6)
+        Assert.Equal(1800.0, C.Item("BIETU").Total)
+    End Sub
 End Class
