@@ -222,12 +222,12 @@ Partial Public Class CLS_CBMAESTROS : Implements I_FORMULARIO
                 cxc_Dias = CInt(.Item("DNOM").Total + .Item("DPEND").Total)
                 auxTotal = Decimal.Truncate(CDec(CDbl(IIf(.Item("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * cxc_Dias))
                 For Each mc As CLS_CONCEPTO In mCONCEPTOS
-                    ' The trailing comma matches whole keys in the comma-separated list, so "4"
-                    ' does not match "49,".
+                    ' The commas around the key match whole keys in the comma-separated list, so
+                    ' neither "4" nor "9" matches "49,".
                     auxClave = mc.Clave.Trim + ","
                     ' InStr returns 0 when the key is absent, and the And then treats that as
                     ' False.
-                    If InStr(gPARAMS02.ConceptosPrevisionSocial, auxClave) And _
+                    If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & auxClave) And _
                        mc.TipoConcepto.Trim = "P" Then
                         ' Adds onto whatever 49.Total already holds, so running this twice for the
                         ' same employee doubles the sum.
