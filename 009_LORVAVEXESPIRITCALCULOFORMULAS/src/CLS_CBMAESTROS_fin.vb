@@ -1419,8 +1419,10 @@ Partial Class CLS_CBMAESTROS_fin
             c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
             ' The steps shown catch their own errors, so a failing step shows a message and the
-            ' sequence goes on with partial totals.
+            ' sequence goes on with partial totals. An error that reaches here is shown and passed
+            ' on to the caller, which then stores nothing of this run.
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 End Class
