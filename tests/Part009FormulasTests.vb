@@ -6785,4 +6785,167 @@ Public Class Part009FormulasTests
         Assert.Equal(36.0, C.Item("2%SN").Total, 6)
         Assert.Equal(1800.0, C.Item("BIETU").Total)
     End Sub
+    ''' <summary>
+    ''' CBMAESTROS (#78): overtime pays a week given in two rows once and skips a week with a truncated row; each week's
+    ''' double hours (1 at 400 / 8 x 2), holiday (a quarter day) and rest day (one) share one weekly cap of 5 wages of 100,
+    ''' taken once by each (50, then 100, then the 350 left), and keep their exempt and taxable parts.
+    ''' </summary>
+    <Fact>
+    Public Sub CbmaestrosOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndSharesTheWeeksCap()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 EXEN", "10 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 0.5, .FestivoActual = 0.25})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 0.5, .DescansoActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+
+        Call New CLS_CBMAESTROS().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        Assert.Equal(1.0, C.Item("10").Cap1)
+        Assert.Equal(100.0, C.Item("10").Total)
+        Assert.Equal(50.0, C.Item("10").Exento)
+        Assert.Equal(50.0, C.Item("10").Gravado)
+        Assert.Equal(100.0, C.Item("17").Exento)
+        Assert.Equal(100.0, C.Item("17").Gravado)
+        Assert.Equal(350.0, C.Item("18").Exento)
+        Assert.Equal(450.0, C.Item("18").Gravado)
+        Assert.Equal(350.0, C.Item("EX18").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CBMAESTROS (#78), the settlement: a leave on 31 December settled the next year pays the aguinaldo of the leave
+    ''' year from the hire date (20 October), both days counted once (73 days, 1200); indemnity months pay 30 days a
+    ''' month; the savings box pays balance 64; vouchers above the month's cap exempt what the month left (1500 less 600).
+    ''' </summary>
+    <Fact>
+    Public Sub CbmaestrosSettlementPaysTheLeaveYearsAguinaldoOnceTheIndemnityMonthsTheSavingsBoxAndTheVouchersLeft()
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .FechaIngreso = New Date(Baja.Year, 10, 20)}
+        ' The settlement class is Friend: made as CLS_FINIQUITO makes it, by its name.
+        Dim F As Object = Activator.CreateInstance(GetType(CLS_CBMAESTROS).Assembly.GetType("LORVAVEX.ESPIRIT.CALCULO.FORMULAS.CLS_CBMAESTROS_fin"))
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = T.FechaIngreso, .FechaBaja = Baja})
+        Assert.Equal(1200.0, C.Item("30").Total, 6)
+
+        For Each clave As String In {"F01", "F05"}
+            Dim C32 As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+            C32.Item("32").Cap3 = 400
+            F.p_32_Indemnizacion(T, New CLS_PERIODO, C32, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3, .AntiguedadMeses = 40})
+            Assert.Equal(36000.0, C32.Item("32").Total)
+        Next
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Nothing, S)
+        Assert.Equal(1500.0, C.Item("49Y").Total)
+
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DNOM SEPD DPEND 45 49 EX49 EXEN PGR1", "45 49", "")
+        V.Item("DVIG").Total = 15
+        V.Item("45").Capturado = True
+        V.Item("45").Cap1 = 1200
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("45", "", "")
+        A.Item("45").AcumuladoMensual = 600
+        F.p_45_ValesDespensa_FIN(T, New CLS_PERIODO, V, A, Nothing, Nothing)
+        Assert.Equal(900.0, V.Item("EX49").Total)
+        Assert.Equal(900.0, V.Item("49").Exento)
+    End Sub
+
+    ''' <summary>
+    ''' CBMAESTROS (#78): two days of paid leave pay 800 whether captured or counted; and a week paid at the same daily
+    ''' rate as the week before it in the month is taxed as that week alone (the month projected over its days so far).
+    ''' </summary>
+    <Fact>
+    Public Sub CbmaestrosPaysPaidLeaveCapturedOrNotAndProjectsTheMonthOverItsDaysSoFar()
+        Dim M As New CLS_CBMAESTROS
+        For Each capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("DIASC").Total = 2
+            L.Item("02I").Capturado = capturado
+            L.Item("02I").Cap1 = If(capturado, 2, 0)
+            M.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, L.Item("02I").Total)
+        Next
+
+        Dim dias As Double = gPARAMS02.DiasProyecta
+        gPARAMS02.DiasProyecta = 30.4
+        Try
+            Dim Impuesto As New List(Of Double)
+            For Each acumulado As Double In {0, 2800}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS PGR1 IMP1 SUBS CRED 51 51A", "", "")
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS PGR1 IMP1 CRED", "", "")
+                C.Item("DVIG").Total = 7
+                C.Item("PGR1").Total = 2800
+                A.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+                A.Item("PGR1").AcumuladoMensual = acumulado
+                M.d_51_ISPT_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C, A)
+                Impuesto.Add(C.Item("IMP1").Total)
+            Next
+            Assert.NotEqual(0.0, Impuesto(0))
+            Assert.Equal(Impuesto(0), Impuesto(1), 6)
+        Finally
+            gPARAMS02.DiasProyecta = dias
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CBMAESTROS (#78): the 2%, IETU and social welfare lists take whole keys, typed with spaces or not, so 9 is not
+    ''' 49 or 19; social welfare is exempt up to a wage of 100 a day; and the provisions of a worker hired on 20 December
+    ''' take his first year in a period ending on 15 January (aguinaldo 15 days, vacations 6 and their 25% premium).
+    ''' </summary>
+    <Fact>
+    Public Sub CbmaestrosListsMatchWholeKeysCapSocialWelfareAndProvisionsTakeTheYearOfService()
+        Dim Antes As String() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.ConceptosPrevisionSocial}
+        Dim porciento As Double = gPARAMS02._2PorcientoSobreNomina
+        Dim Tablas As Reflection.FieldInfo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim Factores As Object = Tablas.GetValue(Nothing)
+        Dim M As New CLS_CBMAESTROS
+        Try
+            gPARAMS02.Conceptos2pSn = "49, 01,"
+            gPARAMS02.ConceptosIETU = "49, 01"
+            gPARAMS02.ConceptosPrevisionSocial = "19,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            gPARAMS02.SalarioMinimoDf = 100
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("9 01 19 49 EX49 DNOM DPEND 2%SN B2%N BIETU", "9 01 19 49", "")
+            C.Item("9").Total = 100
+            C.Item("01").Total = 1000
+            C.Item("19").Total = 200
+            C.Item("DNOM").Total = 1
+            M.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+            M.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+            Assert.Equal(200.0, C.Item("49").Total)
+            Assert.Equal(100.0, C.Item("EX49").Total)
+
+            Dim tabla As New DataTable
+            tabla.Columns.Add("CLAVE_FACTOR")
+            For Each columna As String In {"antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+                tabla.Columns.Add(columna, GetType(Integer))
+            Next
+            tabla.Rows.Add("A", 1, 15, 6, 25)
+            tabla.Rows.Add("A", 2, 18, 8, 25)
+            Tablas.SetValue(Nothing, tabla)
+            Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/20/2023#}
+            Dim P As New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#, .Categoria = "QUINCENAL"}
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI PVAC PROPV", "", "")
+            D.Item("DNOM").Total = 15
+            M.c_AGUI_PROVISION_AGUINALDO_(T, P, D)
+            M.c_PVAC_PROVISION_VACACIONES_(T, P, D)
+            M.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, D)
+            Assert.Equal(225.0, D.Item("AGUI").Total, 6)
+            Assert.Equal(90.0, D.Item("PVAC").Total, 6)
+            Assert.Equal(22.5, D.Item("PROPV").Total, 6)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02.ConceptosPrevisionSocial = Antes(2)
+            gPARAMS02._2PorcientoSobreNomina = porciento
+            Tablas.SetValue(Nothing, Factores)
+        End Try
+    End Sub
 End Class
