@@ -251,10 +251,10 @@ Partial Public Class CLS_BRISATIX
             mCONCEPTOS.Item("BIETU").Total = 0
             For Each wCONCEPTO In mCONCEPTOS
                 wCADENA = wCONCEPTO.Clave.Trim & ","
-                ' The trailing comma keeps clave 5 from matching 50. Every clave in Conceptos2pSn
-                ' must be followed by a comma, the last one included. _2PorcientoSobreNomina is
-                ' applied as a fraction and is not divided by 100.
-                If InStr(gPARAMS02.Conceptos2pSn, wCADENA) > 0 And wCONCEPTO.TipoConcepto.Trim = "P" And wCONCEPTO.Total <> 0 And wCONCEPTO.Totaliza Then
+                ' The commas around the clave keep 5 from matching 50 or 15. Every clave in
+                ' Conceptos2pSn must be followed by a comma, the last one included.
+                ' _2PorcientoSobreNomina is applied as a fraction and is not divided by 100.
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & wCADENA) > 0 And wCONCEPTO.TipoConcepto.Trim = "P" And wCONCEPTO.Total <> 0 And wCONCEPTO.Totaliza Then
                     mCONCEPTOS.Item("2%SN").Total += wCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS.Item("B2%N").Total += wCONCEPTO.Total
                 End If
