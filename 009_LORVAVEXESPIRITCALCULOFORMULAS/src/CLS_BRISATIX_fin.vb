@@ -396,7 +396,7 @@ Public Class CLS_BRISATIX_fin
                             .Item("20A").Gravado = .Item("20A").Total - .Item("20A").Exento
 
                             ' A captured premium uses Cap1 days at f_pvaca first, then Cap2 as
-                            ' the percentage, then Cap3 as a fixed amount.
+                            ' the percentage of the vacation pay, then Cap3 as a fixed amount.
                             If .Item("21").Capturado Then
 
                                 If .Item("21").Cap1 <> 0 Then
@@ -407,7 +407,7 @@ Public Class CLS_BRISATIX_fin
 
                                 ElseIf .Item("21").Cap2 <> 0 Then
 
-                                    .Item("21").Total = (.Item("21").Cap1 * mTRABAJADOR.SueldoDiario) * (.Item("21").Cap2 / 100)
+                                    .Item("21").Total = (.Item("20").Total + .Item("20A").Total) * (.Item("21").Cap2 / 100)
 
 
                                 ElseIf .Item("21").Cap3 <> 0 Then
@@ -594,7 +594,7 @@ Public Class CLS_BRISATIX_fin
                         .Item("21").Total = (.Item("21").Cap1 * mTRABAJADOR.SueldoDiario) * (mTRABAJADOR.f_pvaca / 100)
                         .Item("21").Cap2 = mTRABAJADOR.f_pvaca
                     ElseIf .Item("21").Cap2 <> 0 Then
-                        .Item("21").Total = (.Item("21").Cap1 * mTRABAJADOR.SueldoDiario) * (.Item("21").Cap2 / 100)
+                        .Item("21").Total = (.Item("20").Total + .Item("20A").Total) * (.Item("21").Cap2 / 100)
                     End If
 
                     ' Exempt up to 15 days of UMA or minimum wage. Example: reference 100
