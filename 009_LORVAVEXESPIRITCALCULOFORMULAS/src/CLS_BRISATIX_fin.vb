@@ -711,7 +711,7 @@ Public Class CLS_BRISATIX_fin
 
                 Else
 
-                    If MontoMenor > .Item("21").Total And .Item("21").Total > 0 Then
+                    If .Item("21").Total > MontoMenor Then
                         .Item("EX21").Total = MontoMenor
                         .Item("21").Exento = MontoMenor
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
