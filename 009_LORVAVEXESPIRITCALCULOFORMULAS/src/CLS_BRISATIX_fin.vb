@@ -761,7 +761,7 @@ Public Class CLS_BRISATIX_fin
 
                         If mFINIQUITO.ClaveFiniquito.Trim <> "EXTRA" Then
 
-                            Dim FechaAntiguedad As Date = "01/01/" & DateTime.Now.Year.ToString
+                            Dim FechaAntiguedad As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                             If mFINIQUITO.FechaIngreso >= FechaAntiguedad Then FechaAntiguedad = mFINIQUITO.FechaIngreso
 
                             Dim nAusentismos As Integer = 0
