@@ -280,10 +280,10 @@ Public Class CLS_BRISATIX_fin
                     Dim AusentismoI As Integer
 
                     ' The string is converted using the current culture. Day and month are
-                    ' both 01, so it gives January 1 of the system clock's year under
+                    ' both 01, so it gives January 1 of the termination year under
                     ' day-first or month-first settings. The hire date replaces it when it is
                     ' later.
-                    FechaAntiguedad = "01/01/" & DateTime.Now.Year.ToString
+                    FechaAntiguedad = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                     If mFINIQUITO.FechaIngreso >= FechaAntiguedad Then FechaAntiguedad = mFINIQUITO.FechaIngreso
 
                     Dim dtAUSENTISMOS As DataTable = mTRABAJADOR.GetAusentismos
