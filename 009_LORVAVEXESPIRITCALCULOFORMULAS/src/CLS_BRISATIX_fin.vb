@@ -1312,7 +1312,7 @@ Public Class CLS_BRISATIX_fin
                         TopeVales = Decimal.Truncate(TopeVales)
                     End If
 
-                    If .Item("45").Capturado Or .Item("45").Cap1 <> 0 Or .Item("45").Cap1 = 0 Then
+                    If .Item("45").Capturado Or .Item("45").Cap1 <> 0 Then
 
                         ' Total is the captured Cap1. The exempt part is capped at TopeVales,
                         ' and any excess is taxable. The exemption is also written to EX49 and
