@@ -9,7 +9,8 @@ Imports LORVAVEX.ESPIRIT.MOD_FUNCIONES
 ''' Gravado on entries of the concept collection, keyed by concept code. Many methods read
 ''' entries filled by earlier ones, so the call order in ProcesarCalculoFiniquito matters. Each
 ''' method catches its own exceptions and shows them in a message box, so a failing step leaves
-''' its concept as it was and the run goes on.
+''' its concept as it was and the run goes on; a step that passes its error on ends the run, and
+''' ProcesarCalculoFiniquito passes it to its caller.
 ''' </summary>
 Public Class CLS_BRISATIX_fin
     Inherits CLS_BRISATIX
@@ -2508,6 +2509,7 @@ Public Class CLS_BRISATIX_fin
         Catch ex As Exception
 
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
 
     End Sub
