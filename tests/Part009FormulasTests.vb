@@ -6948,4 +6948,160 @@ Public Class Part009FormulasTests
             Tablas.SetValue(Nothing, Factores)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' BRISATIX (#78): overtime pays a week given in two rows once (4 hours at 400 / 8 x 2) and skips a week marked
+    ''' truncated; a week whose rest day (2 days at 800) takes its whole cap (5 minimum wages of 100) exempts none of its
+    ''' fixed hours (3.5 at 400 / 7 x 2).
+    ''' </summary>
+    <Fact>
+    Public Sub BrisatixOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndExemptsNoFixedHoursPastTheCap()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 2})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 2})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .DescansoActuales = 2, .HorasExtra_fijas = 3.5})
+
+        Call New CLS_BRISATIX().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C, H)
+
+        Assert.Equal(400.0, C.Item("10").Total)
+        Assert.Equal(200.0, C.Item("10").Exento)
+        Assert.Equal(500.0, C.Item("18").Exento)
+        Assert.Equal(400.0, C.Item("10C").Total, 6)
+        Assert.Equal(0.0, C.Item("10C").Exento)
+    End Sub
+
+    ''' <summary>
+    ''' BRISATIX (#78): the 2% payroll tax, IETU and social welfare lists, typed with spaces, take a key only as a whole
+    ''' entry (5 is not in "15, 20,"), and social welfare is exempt only up to its cap (a minimum wage of 100 a day, one
+    ''' day); a blank position code earns neither the efficiency premium nor the compensation.
+    ''' </summary>
+    <Fact>
+    Public Sub BrisatixListsTakeWholeKeysAndCodesAndSocialWelfareIsExemptUpToItsCap()
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Dim F As New CLS_BRISATIX
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("5 15 2%SN B2%N BIETU 49 EX49 45 DNOM DPEND", "5 15", "")
+        C.Item("5").Total = 100
+        C.Item("15").Total = 200
+        C.Item("DNOM").Total = 1
+        ' The three lists have no row in the sample's parameters, so they are put back for the runs that load them.
+        Dim dosPorCiento As String = gPARAMS02.Conceptos2pSn, ietu As String = gPARAMS02.ConceptosIETU, prevision As String = gPARAMS02.ConceptosPrevisionSocial
+        gPARAMS02.Conceptos2pSn = "15, 20,"
+        gPARAMS02.ConceptosIETU = "15, 20"
+        gPARAMS02.ConceptosPrevisionSocial = "15, 20,"
+        Try
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+            F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+        Finally
+            gPARAMS02.Conceptos2pSn = dosPorCiento
+            gPARAMS02.ConceptosIETU = ietu
+            gPARAMS02.ConceptosPrevisionSocial = prevision
+        End Try
+        Assert.Equal(200.0, C.Item("B2%N").Total)
+        Assert.Equal(200.0, C.Item("BIETU").Total)
+        Assert.Equal(200.0, C.Item("49").Total)
+        Assert.Equal(100.0, C.Item("EX49").Total)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("07 16 PGR1 DVIG DVAC DPEND DIASC DIASF DIASS DIASP", "07 16", "")
+        D.Item("DVIG").Total = 15
+        Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoFactor = "SA", .ClavePuesto = "", .ClaveDepartamento = ""}
+        F.p_07_PremioEficiencia(T, New CLS_PERIODO With {.Dias = 15}, D, Nothing, Nothing, Nothing)
+        F.p_16_COMPENSACIONES_(T, New CLS_PERIODO With {.Dias = 15}, D)
+        Assert.Equal(0.0, D.Item("07").Total)
+        Assert.Equal(0.0, D.Item("16").Total)
+    End Sub
+
+    ''' <summary>
+    ''' BRISATIX (#78): a fixed credit of 900 that starts on the 5th is charged once for the 10 days left, 900 x 2 / 60 x
+    ''' 10; the premium provision of a worker hired in December 2020 takes his fourth year in January 2024 (16 days at
+    ''' 25%); and a vacation or premium captured as an amount alone is paid.
+    ''' </summary>
+    <Fact>
+    Public Sub BrisatixChargesAStartingCreditOnceTakesTheYearOfServiceAndPaysCapturedAmounts()
+        Dim F As New CLS_BRISATIX
+        Dim P As New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#, .Dias = 15, .Dias_Bim = 60}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DVIG DVAC DIASC DPEND SEPD DFXV DIASZ", "", "56")
+        C.Item("DVIG").Total = 15
+        F.d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.Clave = "1001", .TipoCredito = 2, .ValorCredito = 900, .FechaIniciaCredito = #1/5/2024#}, P, C, Nothing, Nothing, Nothing)
+        Assert.Equal(300.0, C.Item("56").Total, 6)
+
+        Dim tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima"}
+            tipos.Columns.Add(columna)
+        Next
+        tipos.Rows.Add("SA", "4", "16", "25")
+        tipos.Rows.Add("SA", "5", "18", "25")
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim antes As Object = campo.GetValue(Nothing)
+        campo.SetValue(Nothing, tipos)
+        Try
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("PROPV DNOM DPEND SEPD", "", "")
+            V.Item("DNOM").Total = 15
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "SA", .FechaIngreso = #12/15/2020#}, P, V)
+            ' 16 / 365 x 15 days x 365 x 25%.
+            Assert.Equal(60.0, V.Item("PROPV").Total, 6)
+        Finally
+            campo.SetValue(Nothing, antes)
+        End Try
+
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 21 EX21 DVAC PGR1 DPVA EXEN", "20 21", "")
+        Z.Item("20").Capturado = True
+        Z.Item("20").Cap2 = 1500
+        Z.Item("21").Capturado = True
+        Z.Item("21").Cap3 = 375
+        F.p_20_VACACIONES_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, P, Z)
+        F.p_21_PRIMA_VACACIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, P, Z, Nothing)
+        Assert.Equal(1500.0, Z.Item("20").Total)
+        Assert.Equal(375.0, Z.Item("21").Total)
+    End Sub
+
+    ''' <summary>
+    ''' BRISATIX's settlement (#78): a leave of 31 January 2024 pays the aguinaldo of its own year's 31 days (15 / 365 x 31
+    ''' at 365); a premium captured as 25% alone is that share of the vacation pay (1000 + 600); with no yearly totals a
+    ''' premium under the cap (15 minimum wages of 100) is exempt as it is; and uncaptured vouchers are paid at 10% of the
+    ''' wage for the days (400 x 15 x 0.1).
+    ''' </summary>
+    <Fact>
+    Public Sub BrisatixSettlementPaysTheLeaveYearsAguinaldoAPercentagePremiumAndVouchersAndExemptsThePremiumUpToTheCap()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_BRISATIX_fin
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        F.p_30_AguinaldoProporcion(New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 365, .PrestacionAguinaldo = 15}, New CLS_PERIODO, C, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+        Assert.Equal(465.0, C.Item("30").Total, 6)
+
+        Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25, .TipoTrabajador = ""}
+        For Each capturada As Boolean In {True, False}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21", "20 20A 21", "")
+            V.Item("20").Total = 1000
+            V.Item("20A").Total = 600
+            V.Item("21").Capturado = capturada
+            V.Item("21").Cap2 = 25
+            If capturada Then
+                F.p_21_PRIMA_VACACIONAL_FIN_(T, New CLS_PERIODO, V, Nothing, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01"})
+            Else
+                F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_FIN_(T, New CLS_PERIODO, V, Nothing)
+            End If
+            Assert.Equal(400.0, V.Item("21").Total, 6)
+            Assert.Equal(400.0, V.Item("21").Exento, 6)
+            Assert.Equal(0.0, V.Item("21").Gravado, 6)
+        Next
+
+        Dim factor As Double = gPARAMS02.ValesDespensaCp
+        gPARAMS02.ValesDespensaCp = 0.1
+        Try
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DFXV DPEND DIASC DINCAP DIASF DIASJ DIASM DIAST DIASP DIASR DIASS DIASX 45 EX49 49", "45", "")
+            D.Item("DVIG").Total = 15
+            F.p_45_ValesDespensa_FIN(T, New CLS_PERIODO With {.FechaInicial = #1/16/2024#}, D, Nothing, Nothing, Nothing)
+            Assert.Equal(600.0, D.Item("45").Total, 6)
+            Assert.Equal(600.0, D.Item("45").Exento, 6)
+        Finally
+            gPARAMS02.ValesDespensaCp = factor
+        End Try
+    End Sub
 End Class
