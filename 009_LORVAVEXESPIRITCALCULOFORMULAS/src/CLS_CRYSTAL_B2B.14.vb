@@ -100,10 +100,10 @@ Partial Public Class CLS_CRYSTAL_B2B
                 .item("B2%N").Total = 0
                 .item("BIETU").Total = 0
                 For Each mCONCEPTO In mCONCEPTOS
-                    ' The trailing comma makes the key match an entry of the comma-separated
-                    ' Conceptos2pSn list, so the list must end each key with a comma.
+                    ' The key is matched as a whole entry of the comma-separated Conceptos2pSn
+                    ' list, so the list must end each key with a comma.
                     mCLAVE = mCONCEPTO.Clave.Trim + ","
-                    If InStr(gPARAMS02.Conceptos2pSn, mCLAVE) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza = True Then
+                    If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & mCLAVE) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza = True Then
                         ' The rate is applied as a plain factor and is not divided by 100. A rate
                         ' of 0.02 on 5000 gives 100.
                         .item("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
