@@ -34,9 +34,10 @@ Partial Public Class CLS_CRYSTAL_B2B
             ' <<recibo electronico>> NOMINA ELECTRONICA
 
         Catch ex As Exception
-            ' Any error stops the remaining steps for this worker. It is only shown in a message
-            ' box and is not rethrown.
+            ' Any error stops the remaining steps for this worker. It is shown in a message box
+            ' and rethrown, so the caller does not save the totals written by earlier steps.
             Call MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -73,6 +74,7 @@ Partial Public Class CLS_CRYSTAL_B2B
 
         Catch ex As Exception
             Call MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -131,6 +133,7 @@ Partial Public Class CLS_CRYSTAL_B2B
 
         Catch ex As Exception
             Call MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
