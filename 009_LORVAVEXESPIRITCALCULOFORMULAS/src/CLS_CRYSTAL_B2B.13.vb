@@ -258,8 +258,8 @@ Partial Public Class CLS_CRYSTAL_B2B
         End Try
     End Function
     ''' <summary>
-    ''' Same as PROAG, but the extra 31-day adjustment day is added to the paid days before the
-    ''' ratio is applied.
+    ''' Same as PROAG, but seniority counts completed years, and the extra 31-day adjustment day
+    ''' is added to the paid days before the ratio is applied.
     ''' </summary>
     Public Function c_AGUI_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                                 ByVal mPERIODO As CLS_PERIODO,
@@ -279,7 +279,7 @@ Partial Public Class CLS_CRYSTAL_B2B
                             mAjuste = 1
                         End If
 
-                        Dim mAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        Dim mAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         Dim mRows As DataRow()
                         Dim mRow As DataRow
                         Dim mVAG As Double
@@ -318,7 +318,7 @@ Partial Public Class CLS_CRYSTAL_B2B
                             gPARAMS02.PagoConfianza Then
                             mAjuste = 1
                         End If
-                        Dim mAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        Dim mAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         Dim mRows As DataRow()
                         Dim mRow As DataRow
                         Dim mVAC As Double
@@ -347,7 +347,7 @@ Partial Public Class CLS_CRYSTAL_B2B
                                                         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
             With mCONCEPTOS
-                Dim mAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim mAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim mRows As DataRow()
                 Dim mPV As Double
                 mRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mAntiguedad & "'")
