@@ -111,10 +111,9 @@ Partial Public Class CLS_CRYSTAL_B2B
                 Dim mAjuste As Integer = 0
                 Dim mRow As DataRow
                 Dim mRows As DataRow()
-                ' Takes the newest rate row with FECHA not after the current clock time, not the
-                ' period dates. If there is no row, every rate stays 0 and every part of the
-                ' provision is 0.
-                mRows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                ' Takes the newest rate row with FECHA not after the period's closing date. If
+                ' there is no row, every rate stays 0 and every part of the provision is 0.
+                mRows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                 If mRows.Length > 0 Then
                     mRow = mRows(0)
                     mCFP = mRow("cfp")
