@@ -539,7 +539,7 @@ Public Class CLS_CRYSTAL_B2B_fin
                         .Item("EX30").Total = _Exento
                         .Item("30").Exento = _Exento
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                    ElseIf .Item("30").Total < _Exento And _Exento > 0 Then
+                    ElseIf .Item("30").Total <= _Exento And _Exento > 0 Then
                         .Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = .Item("30").Total
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
