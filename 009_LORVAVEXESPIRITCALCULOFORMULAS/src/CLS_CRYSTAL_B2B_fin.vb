@@ -1057,7 +1057,7 @@ Public Class CLS_CRYSTAL_B2B_fin
                         .Total = 0
                     End If
                 Else
-                    If mSALDOS("49Y") IsNot Nothing Then
+                    If mSALDOS("64") IsNot Nothing Then
                         .Total = mSALDOS("64").Saldo
 
                     End If
