@@ -1150,10 +1150,11 @@ Public Class CLS_CRYSTAL_B2B_fin
 
                 Else
                     If mSALDOS("54") IsNot Nothing Then
-                        ' The returned fund is the worker and company balances, plus this
-                        ' run's 42 contribution counted twice, less what was already returned
-                        ' this year. For example, 5000 + 5000 + 2 × 200 − 0 = 10400.
-                        .Total = mSALDOS("54").Saldo + mSALDOS("54A").Saldo + _mCONCEPTOS.Item("42").Total * 2 - _devPrestamos
+                        ' The returned fund is the worker and company balances (0 with no
+                        ' company balance), plus this run's 42 contribution counted twice, less
+                        ' what was already returned this year. For example, 5000 + 5000 + 2 ×
+                        ' 200 − 0 = 10400.
+                        .Total = mSALDOS("54").Saldo + If(mSALDOS("54A") IsNot Nothing, mSALDOS("54A").Saldo, 0) + _mCONCEPTOS.Item("42").Total * 2 - _devPrestamos
                     End If
                 End If
 
