@@ -478,9 +478,9 @@ Public Class CLS_CRYSTAL_B2B_fin
                             Dim dtTabla As DataTable
                             Dim _strFiltro As String
 
-                            _strFecha1erEjercicio = ("01/01/" & Date.Now.Year.ToString)
-                            ' Accrual starts on January 1 of the current calendar year, or on
-                            ' the hire date when that is later.
+                            _strFecha1erEjercicio = ("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
+                            ' Accrual starts on January 1 of the termination year, or on the
+                            ' hire date when that is later.
                             If mFINIQUITO.FechaIngreso >= _strFecha1erEjercicio Then _strFecha1erEjercicio = mFINIQUITO.FechaIngreso
 
                             dtTabla = mTRABAJADOR.GetAusentismos
