@@ -7104,4 +7104,161 @@ Public Class Part009FormulasTests
             gPARAMS02.ValesDespensaCp = factor
         End Try
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_B2B's settlement (CLS_CRYSTAL_B2B_fin, #78): the aguinaldo runs from 1 January of the leave year, a bonus
+    ''' equal to the exempt left is wholly exempt, the savings box pays the balance of its deduction 64, and the fund refund
+    ''' is paid when the worker has no company balance 54A.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalB2bSettlementPaysTheLeaveYearsAguinaldoExemptsItAtTheCapAndPaysTheFunds()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_B2B_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y 54B 42", "30 49Y 54B", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+        ' The 31 days of 2024: 15 / 365 x 31 at 365.
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO)
+        Assert.Equal(3000.0, B.Item("30").Exento)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 2000})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+        Assert.Equal(2000.0, A.Item("54B").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_B2B (#78): two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalB2bOvertimePaysAWeekInTwoRowsOnceAndSkipsTheTruncatedWeek()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+
+        Call New CLS_CRYSTAL_B2B().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_B2B (#78): proportional vacations, the payroll aguinaldo and its provision look up the completed years plus
+    ''' one (a December hire is in year 1 the next January); the aguinaldo exempts only what the year has left; a vacation
+    ''' premium exempts no more than it pays and nothing when there is none; company 009's premium counts to the
+    ''' anniversary in the period's own year.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalB2bPremiumsAguinaldoAndProvisionsTakeTheYearOfServiceAndExemptNoMoreThanTheyPay()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima", "dias_aguinaldo"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "1", 6, 25, 15)
+        tabla.Rows.Add("A", "2", 8, 25, 20)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+        Dim F As New CLS_CRYSTAL_B2B
+        Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2020#}
+        Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/1/2021#, .FechaFinal = #1/15/2021#}
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 20A 21 30 EX30 AGUI", "20A 21 30", "")
+        V.Item("DNOM").Total = 15
+        F.p_20A_VacacionesProporcionNom(T, P, V)
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "", "")
+        A.Item("EX30").AcumuladoAnual = 2900
+        F.p_30_AGUINALDONOM_(T, P, V, A)
+        F.c_AGUI_PROVISION_AGUINALDO_(T, P, V)
+        ' 6 / 365 and 15 / 365 by 15 days at 365; 100 of the year's 3000 exempt is left.
+        Assert.Equal(90.0, V.Item("20A").Total, 6)
+        Assert.Equal(225.0, V.Item("30").Total, 6)
+        Assert.Equal(100.0, V.Item("30").Exento, 6)
+        Assert.Equal(225.0, V.Item("AGUI").Total, 6)
+
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+        Dim Q As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+            Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = 25}, Q, W, Nothing)
+            Assert.Equal(Caso(1), W.Item("21").Total)
+            Assert.Equal(Caso(2), W.Item("21").Exento)
+        Next
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(New CLS_TRABAJADORc With {.ClaveCompania = "009", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = 400, .f_vaca = 12, .f_pvaca = 25}, Q, D, Nothing)
+        ' 1200 / 365 a day by the 3699 days to 3 March 2024.
+        Assert.Equal(12169.71, D.Item("21").Total, 2)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_B2B (#78): the month-end period charges no union insurance (58A, 58B) past the month's amount; captured
+    ''' paid leave pays its days; the 2% and IETU lists take whole keys ("11" leaves concept 1 out); and a second week of
+    ''' the month at the same daily pay is taxed as the first.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalB2bChargesNoInsurancePastTheMonthPaysCapturedLeaveMatchesWholeKeysAndProjectsTheMonth()
+        Dim F As New CLS_CRYSTAL_B2B
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "009", .CategoriaFactor = "S", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B 02I DIASC", "02I", "58A 58B")
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "")
+        A.Item("58A").AcumuladoMensual = 69
+        A.Item("58B").AcumuladoMensual = 5
+        F.d_58A_SEGURO_VIDA_CROC_(T, New CLS_PERIODO With {.MesFin = True}, C, A)
+        F.d_58B_OTROS_DESCUENTOS_SINDICAL_(T, New CLS_PERIODO With {.MesFin = True}, C, A)
+        Assert.Equal(0.0, C.Item("58A").Total)
+        Assert.Equal(0.0, C.Item("58B").Total)
+        C.Item("02I").Capturado = True
+        C.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+        Assert.Equal(800.0, C.Item("02I").Total)
+
+        gPARAMS02.Conceptos2pSn = "11,"
+        gPARAMS02.ConceptosIETU = "11"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("1 11 2%SN B2%N BIETU", "1 11", "")
+        L.Item("1").Total = 1000
+        L.Item("11").Total = 500
+        F.c_DOS_POR_CIENTO_SN_(Nothing, Nothing, L)
+        Assert.Equal(10.0, L.Item("2%SN").Total, 2)
+        Assert.Equal(500.0, L.Item("BIETU").Total)
+
+        Dim dias As Double = gPARAMS02.DiasProyecta
+        gPARAMS02.DiasProyecta = 30.4
+        Try
+            Dim Impuesto As New List(Of Double)
+            For Each acumulado As Double In {0, 2800}
+                Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 SUBS CRED 51 51A 800 PERC", "", "")
+                Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 CRED", "", "")
+                M.Item("DVIG").Total = 7
+                M.Item("PGR1").Total = 2800
+                N.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+                N.Item("PGR1").AcumuladoMensual = acumulado
+                F.d_51_ISPT_(T, New CLS_PERIODO, M, N)
+                Impuesto.Add(M.Item("IMP1").Total)
+            Next
+            Assert.NotEqual(0.0, Impuesto(0))
+            Assert.Equal(Impuesto(0), Impuesto(1), 6)
+        Finally
+            gPARAMS02.DiasProyecta = dias
+        End Try
+    End Sub
 End Class
