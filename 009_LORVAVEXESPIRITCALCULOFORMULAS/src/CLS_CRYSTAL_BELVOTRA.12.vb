@@ -292,7 +292,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                 NUM_DIAS = 1
             End If
 
-            ANT = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
+            ANT = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             drANTIGUEDAD = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANT & "'")
 
             If drANTIGUEDAD.Length > 0 Then
@@ -332,7 +332,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                 And gPARAMS02.PagoConfianza Then
                 NUM_DIAS = 1
             End If
-            ANT = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
+            ANT = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             drANTIGUEDAD = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANT & "'")
 
             If drANTIGUEDAD.Length > 0 Then
@@ -358,7 +358,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
             Dim drANTIGUEDAD As DataRow()
             CONCEPTOS = mCONCEPTOS
 
-            ANT = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
+            ANT = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             drANTIGUEDAD = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANT & "'")
 
             If drANTIGUEDAD.Length > 0 Then
