@@ -59,10 +59,9 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                 End If
                 Dim aniosAntig As Integer
 
-                ' DateDiff by year counts calendar-year boundaries crossed, not completed years. A
-                ' hire in December and a period ending the next January give 1, so aniosAntig is
-                ' 2.
-                aniosAntig = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 'cambio 2023: Cambio fecha 01/01/2023
+                ' The completed years plus one: a hire in December and a period ending the next
+                ' January give aniosAntig 1.
+                aniosAntig = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 'cambio 2023: Cambio fecha 01/01/2023
                 ' Single quotes are doubled so the filter expression parses. antiguedad is
                 ' compared as text.
                 Dim diasVacaciones() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") + "' AND antiguedad = '" & aniosAntig & "'")
