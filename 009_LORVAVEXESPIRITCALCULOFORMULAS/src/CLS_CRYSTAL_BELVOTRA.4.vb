@@ -278,10 +278,10 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                         IsMesFin = 1
                     End If
 
-                    ' This counts calendar-year boundaries plus one, not full years of service:
-                    ' hired in one year and paid in the next gives 2. It must match the antiguedad
-                    ' values stored in the table.
-                    feNacido = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' The completed years of service plus one: hired in one year and paid in the
+                    ' next before the anniversary gives 1. It must match the antiguedad values stored
+                    ' in the table.
+                    feNacido = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                     ' Single quotes are doubled so a worker type containing one cannot break the
                     ' filter expression.
