@@ -2201,8 +2201,11 @@ Public Class CLS_CRYSTAL_BELVOTRA_fin
                                  mPERIODO,
                                  mCONCEPTOS)
         Catch ex As Exception
-            ' This catches only failures outside the steps that handle their own exceptions.
+            ' This catches failures outside the steps that handle their own exceptions, and those
+            ' the steps pass on (p_01_Sueldo); it passes them on to CLS_FINIQUITO, which saves
+            ' nothing of the run.
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
 
     End Sub
