@@ -27,6 +27,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA : Implements I_FORMULARIO
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -58,6 +59,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA : Implements I_FORMULARIO
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -96,6 +98,7 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA : Implements I_FORMULARIO
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
