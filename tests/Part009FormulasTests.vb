@@ -7261,4 +7261,193 @@ Public Class Part009FormulasTests
             gPARAMS02.DiasProyecta = dias
         End Try
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_BELVOTRA's settlement (#78): the indemnity months pay 30 days a month (F05 at its Cap3 rate), the
+    ''' aguinaldo runs over the leave's own year, the savings box pays balance 64 and the fund refund goes on without a
+    ''' company balance; a worker type that is part of a longer listed one still gets the Sunday premium.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalBelvotraSettlementPaysIndemnityMonthsTheLeaveYearsAguinaldoTheSavingsBoxAndTheSundayPremium()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_BELVOTRA_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9078", .SueldoDiario = 365, .PrestacionAguinaldo = 15, .TipoTrabajador = "1", .Descanso1 = "LUNES", .Descanso2 = ""}
+        Dim lista As String = gPARAMS02.NoPagaPrimaDominicalTT
+        Dim prima As Double = gPARAMS02.PrimaDominical
+        gPARAMS02.NoPagaPrimaDominicalTT = ",10,20,"
+        gPARAMS02.PrimaDominical = 0.25
+        Try
+            Assert.Empty(Part010ReportTests.Mensajes(
+                Sub()
+                    For Each clave As String In {"F01", "F05"}
+                        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32", "32", "")
+                        C.Item("32").Cap3 = 365
+                        F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = clave, .IndemnizacionMeses = 3})
+                        Assert.Equal(90.0, C.Item("32").Cap1)
+                        Assert.Equal(32850.0, C.Item("32").Total)
+                    Next
+
+                    Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y 54B 42 19 EX19 PGR1", "30 49Y 54B 19", "")
+                    F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                               New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+                    ' 15 / 365 x the 31 days of 2024 at 365.
+                    Assert.Equal(465.0, A.Item("30").Total, 6)
+
+                    Dim S As New CLS_SALDOS_COLLECTION
+                    S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+                    S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 2000})
+                    F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+                    F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
+                    Assert.Equal(1500.0, A.Item("49Y").Total)
+                    Assert.Equal(2000.0, A.Item("54B").Total)
+
+                    ' Type 1 is not type 10: two Sundays at 365 x 25%.
+                    A.Item("19").Cap1 = 2
+                    F.p_19_PRIMA_DOMINICAL_FIN_(T, New CLS_PERIODO, A)
+                    Assert.Equal(182.5, A.Item("19").Total, 6)
+                End Sub))
+        Finally
+            gPARAMS02.NoPagaPrimaDominicalTT = lista
+            gPARAMS02.PrimaDominical = prima
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_BELVOTRA (#78): fixed overtime exempts only what 10, 17 and 18 left of the five-day cap (5 x 100), never
+    ''' below zero; an anniversary premium without the year's accumulations is exempt up to its cap (15 x 100) and a zero
+    ''' one exempts nothing, and company 009's premium counts its days from 16 January 2014 to the anniversary in the
+    ''' period's own year; a type-6 payroll, which clears the savings fund, sends none of it to the taxed base PSGR.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalBelvotraExemptsNoMoreThanTheCapsLeaveAndTakesThePeriodsYear()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_CRYSTAL_BELVOTRA
+        For Each Caso As Double() In {New Double() {600, 0}, New Double() {400, 100}}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+            C.Item("10").Exento = Caso(0)
+            C.Item("10C").Capturado = True
+            C.Item("10C").Cap1 = 7
+            F.p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, C, Nothing)
+            ' 7 units of 400 / 7 x 2.
+            Assert.Equal(Caso(1), C.Item("10C").Exento)
+            Assert.Equal(800.0 - Caso(1), C.Item("10C").Gravado, 6)
+        Next
+
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        For Each Caso As Double() In {New Double() {400, 12, 1200, 1200}, New Double() {1000, 12, 3000, 1500}, New Double() {400, 0, 0, 0}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = Caso(1), .f_pvaca = 25}
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+            Assert.Equal(Caso(2), V.Item("21").Total)
+            Assert.Equal(Caso(3), V.Item("21").Exento)
+            Assert.Equal(Caso(2) - Caso(3), V.Item("21").Gravado)
+        Next
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(New CLS_TRABAJADORc With {.ClaveCompania = "009", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = 400, .f_vaca = 12, .f_pvaca = 25}, P, D, Nothing)
+        ' 1200 / 365 a day, 3.29 as Cap3 keeps it, by the 3699 days to 3 March 2024.
+        Assert.Equal(12169.71, D.Item("21").Total, 2)
+
+        Dim fondo As Double = gPARAMS02.FondoAhorroSp
+        gPARAMS02.FondoAhorroSp = 0.13
+        Try
+            For Each Caso As Integer() In {New Integer() {1, 680}, New Integer() {6, 0}}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 13 DVAC DNOM SEPD DPEND DIASO DVIG DIASC DAUS PSGR", "42 13", "")
+                C.Item("DNOM").Total = 15
+                C.Item("DVIG").Total = 15
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("EX42", "", "")
+                A.Item("EX42").AcumuladoMensual = 3800
+                F.p_42_FondoAhorro(New CLS_TRABAJADORc With {.ClaveCompania = "002", .TipoTrabajador = "S", .SueldoDiario = 400}, New CLS_PERIODO With {.TipoNomina = Caso(0)},
+                                   C, A, New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION, "N")
+                ' 400 x 15 x 13% = 780, of which 100 is left exempt this month.
+                Assert.Equal(CDbl(Caso(1)), C.Item("PSGR").Total, 6)
+            Next
+        Finally
+            gPARAMS02.FondoAhorroSp = fondo
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_BELVOTRA (#78): the social-welfare and 2% lists take a key whole (5 is not 15); at month end the union
+    ''' life insurance (69) and other union charges (5) already charged this month charge nothing more; and a 51C
+    ''' credit in two balances keeps what both have left.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalBelvotraMatchesWholeKeysStopsAtTheMonthsDuesAndKeepsEveryCreditsBalance()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_BELVOTRA
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9078", .ClaveCompania = "009", .CategoriaFactor = "S", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("5 15 49 EX49 DNOM DPEND 2%SN B2%N BIETU 58A 58B 51C", "5 15", "58A 58B 51C")
+        C.Item("5").Total = 100
+        C.Item("15").Total = 200
+        Dim listas As String() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosPrevisionSocial}
+        gPARAMS02.Conceptos2pSn = "15,"
+        gPARAMS02.ConceptosPrevisionSocial = "15,"
+        Try
+            F.c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, C)
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, C)
+        Finally
+            gPARAMS02.Conceptos2pSn = listas(0)
+            gPARAMS02.ConceptosPrevisionSocial = listas(1)
+        End Try
+        Assert.Equal(200.0, C.Item("49").Total)
+        Assert.Equal(200.0, C.Item("B2%N").Total)
+
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "")
+        A.Item("58A").AcumuladoMensual = 69
+        A.Item("58B").AcumuladoMensual = 5
+        F.d_58A_SEGURO_VIDA_CROC_(T, New CLS_PERIODO With {.MesFin = True}, C, A)
+        F.d_58B_OTROS_DESCUENTOS_SINDICAL_(T, New CLS_PERIODO With {.MesFin = True}, C, A)
+        Assert.Equal(0.0, C.Item("58A").Total)
+        Assert.Equal(0.0, C.Item("58B").Total)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "51C", .Saldo = 500, .Descuento = 200})
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "51C", .Saldo = 150, .Descuento = 200})
+        F.d_51C_AJUSTE_CREDITO_(T, New CLS_PERIODO, C, S)
+        ' 200 and the 150 left; 300 and nothing left.
+        Assert.Equal(350.0, C.Item("51C").Total)
+        Assert.Equal(300.0, C.Item("51C").Saldo)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_BELVOTRA (#78): a worker hired in March is in his first year of service the next January, so the
+    ''' provisions the run calls and the weekly accruals of type 6 take year 1's days (12 of vacation, 15 of aguinaldo),
+    ''' not year 2's.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalBelvotraProvisionsAndWeeklyAccrualsTakeTheYearOfService()
+        Dim tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima", "dias_aguinaldo"}
+            tipos.Columns.Add(columna)
+        Next
+        tipos.Rows.Add("S", "1", "12", "25", "15")
+        tipos.Rows.Add("S", "2", "14", "25", "20")
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim antes As Object = campo.GetValue(Nothing)
+        campo.SetValue(Nothing, tipos)
+        Try
+            Dim F As New CLS_CRYSTAL_BELVOTRA
+            Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoTrabajador = "S", .FechaIngreso = #3/15/2023#}
+            Dim P As New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#, .Categoria = "QUINCENAL"}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("AGUI PVAC PROPV DNOM DPEND 20A 21 30 EX30", "20A 21 30", "")
+            C.Item("DNOM").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+            F.p_20A_VacacionesProporcionNom(T, P, C)
+            F.p_30_AGUINALDONOM_(T, P, C, Conceptos("30 EX30", "", ""))
+            ' 15 and 12 days a year, by 15 days at 400; the premium 25% of the vacations.
+            Assert.Equal(246.58, C.Item("AGUI").Total, 2)
+            Assert.Equal(197.26, C.Item("PVAC").Total, 2)
+            Assert.Equal(49.32, C.Item("PROPV").Total, 2)
+            Assert.Equal(197.26, C.Item("20A").Total, 2)
+            Assert.Equal(246.58, C.Item("30").Total, 2)
+        Finally
+            campo.SetValue(Nothing, antes)
+        End Try
+    End Sub
 End Class
