@@ -32,9 +32,10 @@ Partial Public Class CLS_CRYSTAL_B2B_513
             End If
 
         Catch ex As Exception
-            ' The error is shown and not rethrown, so the steps after the failing one are skipped
-            ' for this worker only, and concepts already set stay as they are.
+            ' The error is shown and rethrown, so the steps after the failing one are skipped and
+            ' the caller does not save the concepts already set as if complete.
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -66,6 +67,7 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoPeriodoEspecial
@@ -112,6 +114,7 @@ Partial Public Class CLS_CRYSTAL_B2B_513
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
