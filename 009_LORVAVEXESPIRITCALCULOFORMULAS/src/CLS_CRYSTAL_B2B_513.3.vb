@@ -56,11 +56,10 @@ Partial Public Class CLS_CRYSTAL_B2B_513 : Implements I_FORMULARIO
                         lCompensaSab = 1
                     End If
                 End If
-                ' DateDiff with DateInterval.Year counts calendar-year boundaries crossed, not
-                ' completed years. The +1 makes this the service year in progress. A December
-                ' hire paid in the following January gets 1 + 1 = 2, which must match the
-                ' antiguedad values stored in dbTIPOSINTEGRACION.
-                Dim lAnios As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1) + 1
+                ' Completed years plus one, the service year in progress. A December hire paid in
+                ' the following January gets 0 + 1 = 1, matched against the antiguedad values
+                ' stored in dbTIPOSINTEGRACION.
+                Dim lAnios As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 ' Quotes in the worker type are doubled so the Select filter expression stays
                 ' valid. If no row matches, lPorc stays 0, so both 20A and the Cap1 of 21 end
                 ' up 0.
