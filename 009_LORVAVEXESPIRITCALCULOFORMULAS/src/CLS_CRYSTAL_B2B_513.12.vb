@@ -111,21 +111,21 @@ Partial Public Class CLS_CRYSTAL_B2B_513 : Implements I_FORMULARIO
             mCONCEPTOS("BIETU").Total = 0
             '
             For Each mCONCEPTO In mCONCEPTOS
-                ' Each key is tested with a trailing comma against the comma-separated list in
-                ' Conceptos2pSn.
+                ' Each key, between commas, is tested against a whole entry of the comma-separated
+                ' list in Conceptos2pSn.
                 mTEXTO = mCONCEPTO.Clave.Trim & ","
                 ' InStr gives the match position or 0. Mixed with Booleans, And works bitwise with
                 ' True as -1, so the result is nonzero only when the key is found and all three
                 ' tests hold. Every operand is evaluated; none is skipped.
-                If (InStr(gPARAMS02.Conceptos2pSn, mTEXTO) And (mCONCEPTO.TipoConcepto.Trim = "P") And (mCONCEPTO.Total <> 0) And (mCONCEPTO.Totaliza)) Then
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & mTEXTO) And (mCONCEPTO.TipoConcepto.Trim = "P") And (mCONCEPTO.Total <> 0) And (mCONCEPTO.Totaliza)) Then
                     ' The rate is applied as a fraction: with 0.02, a perception of 10,000 adds
                     ' 200 to 2%SN and 10,000 to B2%N.
                     mCONCEPTOS("2%SN").Total += (mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS("B2%N").Total += mCONCEPTO.Total
                 End If
-                ' BIETU takes any concept whose key appears in ConceptosIETU, with no check on
-                ' type, zero total or Totaliza.
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                ' BIETU takes any concept whose key is a whole entry of ConceptosIETU, with no
+                ' check on type, zero total or Totaliza.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") Then
                     mCONCEPTOS("BIETU").Total += mCONCEPTO.Total
                 End If
             Next
