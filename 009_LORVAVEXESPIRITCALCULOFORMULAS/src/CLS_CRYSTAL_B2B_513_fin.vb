@@ -295,7 +295,7 @@ Public Class CLS_CRYSTAL_B2B_513_fin
                         ' below with a minimum of 1. Example: 800 days give 2 years; 200 days
                         ' give 1.
                         DiasAC = (DateDiff("d", mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1) + 1)
-                        DiasAC = (DiasAC / 365)
+                        DiasAC = (DiasAC \ 365)
                         DiasAC = Convert.ToInt32(Decimal.Truncate(DiasAC))
                         DiasAC = IIf(DiasAC <= 0, 1, DiasAC)
                         DiasVac = 0
@@ -475,7 +475,7 @@ Public Class CLS_CRYSTAL_B2B_513_fin
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                         Dim DiasAC As Integer
                         DiasAC = (DateDiff("d", mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1) + 1)
-                        DiasAC = (DiasAC / 365)
+                        DiasAC = (DiasAC \ 365)
                         DiasAC = Convert.ToInt32(Decimal.Truncate(DiasAC))
                         DiasAC = IIf(DiasAC <= 0, 1, DiasAC)
                         DiasAguinaldo = 0
