@@ -440,9 +440,9 @@ Public Class CLS_CRYSTAL_B2B_513_fin
                 Else
                     If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
                         ' Both day-first and month-first parsing read "01/01" as January 1, so
-                        ' the result does not depend on the machine's culture. The year comes
-                        ' from the system clock, not from FechaBaja.
-                        Dim FechaIngreso As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                        ' the result does not depend on the machine's culture. The year is
+                        ' FechaBaja's.
+                        Dim FechaIngreso As Date = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                         ' Accrual starts on January 1, or on the hire date for a worker who
                         ' joined this year.
                         If mFINIQUITO.FechaIngreso >= FechaIngreso Then
