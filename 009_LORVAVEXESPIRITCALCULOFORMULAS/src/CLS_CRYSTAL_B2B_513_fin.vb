@@ -498,7 +498,7 @@ Public Class CLS_CRYSTAL_B2B_513_fin
                     .Item("EX30").Total = UMA
                     .Item("30").Exento = UMA
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < UMA And UMA > 0 Then
+                ElseIf .Item("30").Total <= UMA And UMA > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
