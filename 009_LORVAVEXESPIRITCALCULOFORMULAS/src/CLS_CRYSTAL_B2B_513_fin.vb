@@ -1085,7 +1085,7 @@ Public Class CLS_CRYSTAL_B2B_513_fin
                         ' Worker and employer balances, plus twice the current contribution,
                         ' minus this year's returns. Example: 10000 + 10000 + 2 × 200 − 400 =
                         ' 20000.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + mCONCEPTOS.Item("42").Total * 2 - AcuAnual
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + mCONCEPTOS.Item("42").Total * 2 - AcuAnual
 
                     End If
                 End If
