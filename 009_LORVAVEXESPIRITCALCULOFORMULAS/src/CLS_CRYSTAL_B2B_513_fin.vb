@@ -1374,8 +1374,8 @@ Public Class CLS_CRYSTAL_B2B_513_fin
                 MesAvo = 12
                 AñoAvo = AñoAvo - 1
             End If
-            FechaIni = CDate("23/" & MesAvo & "/" & AñoAvo)
-            FechaFin = CDate("22/" & PERIODO.FechaCorteFinal.Month.ToString() & "/" & PERIODO.FechaCorteFinal.Year.ToString())
+            FechaIni = New Date(AñoAvo, MesAvo, 23)
+            FechaFin = New Date(PERIODO.FechaCorteFinal.Year, PERIODO.FechaCorteFinal.Month, 22)
 
             Dim Filtro As String
             Dim cantidad As Integer = 0
