@@ -7450,4 +7450,139 @@ Public Class Part009FormulasTests
             campo.SetValue(Nothing, antes)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_B2B_513 (#78): a settlement's aguinaldo runs over the leave year (a leave on 31 December of last year pays
+    ''' the whole year, 15 days at 400, 3000 of it exempt), and an aguinaldo of exactly the 30-day cap is all exempt.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalB2b513SettlementPaysTheLeaveYearsAguinaldoAndExemptsOneAtTheCap()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_B2B_513_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9078", .SueldoDiario = 400, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2020#, .FechaBaja = New Date(Date.Today.Year - 1, 12, 31)})
+        Assert.Equal(6000.0, A.Item("30").Total, 6)
+        Assert.Equal(3000.0, A.Item("30").Exento)
+
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO)
+        Assert.Equal(3000.0, B.Item("30").Exento)
+        Assert.Equal(3000.0, B.Item("EX30").Total)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_B2B_513 (#78): overtime of a week given in two rows is paid once and a truncated week is not paid; the
+    ''' week's exempt budget (5 x 100) left after the double hours (400 of 800) is all a holiday gets (100, not 600).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalB2b513OvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndKeepsTheHolidayInTheBudget()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4, .FestivoActual = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4, .FestivoActual = 1})
+
+        Call New CLS_CRYSTAL_B2B_513().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone: 8 hours at 400 / 8 x 2 = 800, half exempt; 2 holidays at 400 x 2.
+        Assert.Equal(8.0, C.Item("10").Cap1)
+        Assert.Equal(800.0, C.Item("10").Total)
+        Assert.Equal(400.0, C.Item("EX10").Total)
+        Assert.Equal(1600.0, C.Item("17").Total)
+        Assert.Equal(100.0, C.Item("EX17").Total)
+        Assert.Equal(1500.0, C.Item("17").Gravado)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_B2B_513 (#78): paid leave pays its days positive, counted (3) or captured (2), as c_DVIG takes them out of
+    ''' the days in force; an anniversary premium below the 15-day cap (1500) is exempt as it is, one above it only up to
+    ''' the cap, and no premium exempts nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalB2b513PaysPaidLeaveAndExemptsTheAnniversaryPremiumUpToItsCap()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_CRYSTAL_B2B_513
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        L.Item("DIASC").Total = 3
+        F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(1200.0, L.Item("02I").Total)
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(800.0, L.Item("02I").Total)
+
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        For Each Caso As Double() In {New Double() {400, 12, 1200, 1200}, New Double() {1000, 12, 3000, 1500}, New Double() {400, 0, 0, 0}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = CInt(Caso(1)), .f_pvaca = 25}
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+            Assert.Equal(Caso(2), V.Item("21").Total)
+            Assert.Equal(Caso(3), V.Item("21").Exento)
+            Assert.Equal(Caso(2) - Caso(3), V.Item("21").Gravado)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_B2B_513 (#78): a worker hired in December, in a period ending the next January, is in his first year of
+    ''' service, so the provisions, the weekly aguinaldo and the weekly vacations take the first row of his factor (15,
+    ''' 12 and 12 x 25% days a year over 15 days at 365); the payroll-tax list "11," leaves concept 1 out.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalB2b513TakesTheYearOfServiceAndMatchesWholeKeysInThePayrollTaxList()
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "1", 15, 12, 25)
+        tabla.Rows.Add("A", "2", 30, 14, 50)
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim antes As Object = campo.GetValue(Nothing)
+        Dim F As New CLS_CRYSTAL_B2B_513
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+        Try
+            campo.SetValue(Nothing, tabla)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND DNOM AGUI PVAC PROPV 20A 21 30 EX30", "20A 21 30", "")
+            C.Item("DNOM").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+            F.p_30_AGUINALDONOM_(T, P, C, Conceptos("EX30", "", ""))
+            F.p_20A_VacacionesProporcionNom(T, P, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+            Assert.Equal(225.0, C.Item("30").Total, 2)
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
+        Finally
+            campo.SetValue(Nothing, antes)
+        End Try
+
+        gPARAMS02.Conceptos2pSn = "11,"
+        gPARAMS02.ConceptosIETU = "11,"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Try
+            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("1 11 2%SN B2%N BIETU", "1 11", "")
+            N.Item("1").Total = 1000
+            N.Item("11").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, N)
+            Assert.Equal(500.0, N.Item("B2%N").Total)
+            Assert.Equal(10.0, N.Item("2%SN").Total, 6)
+            Assert.Equal(500.0, N.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = ""
+            gPARAMS02.ConceptosIETU = ""
+            gPARAMS02._2PorcientoSobreNomina = 0
+        End Try
+    End Sub
 End Class
