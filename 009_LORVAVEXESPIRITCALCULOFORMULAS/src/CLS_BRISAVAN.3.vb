@@ -391,7 +391,7 @@ Partial Public Class CLS_BRISAVAN
                     End Select
 
                     Select Case mTRABAJADOR.TipoTrabajador.Trim
-                        Case "CA", "CB", "CC", "CE", "CEA", "CEB", "CEC", "CAB"
+                        Case "CA", "CB", "CC", "CE", "CEA", "CEB", "CEC", "CAA", "CAB"
 
                             If (mTRABAJADOR.UltimoMovimiento = "A" Or _
                                 mTRABAJADOR.UltimoMovimiento = "R") And _
