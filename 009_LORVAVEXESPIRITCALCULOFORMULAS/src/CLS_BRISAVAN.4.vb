@@ -204,7 +204,7 @@ Partial Public Class CLS_BRISAVAN
                             ' stands, not divided by 100. With a minimum wage of 100 and factor
                             ' 7.5 the half-month amount is 375. Over 15 days with 2 absence days
                             ' it becomes 375 / 15 * 13 = 325.
-                            mCon("41").Total = (mSalarioMinimo * mPorcentaje) / 2 / 15 * (DiasIncorporado - (mFaltas2 + mDiasIncapacidad))
+                            mCon("41").Total = (mSalarioMinimo * mPorcentaje) / 2 / 15 * Math.Max(0, DiasIncorporado - (mFaltas2 + mDiasIncapacidad))
 
                         Else
 
