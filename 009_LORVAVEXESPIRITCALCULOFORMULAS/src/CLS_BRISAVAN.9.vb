@@ -478,6 +478,7 @@ Partial Public Class CLS_BRISAVAN
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_FLAMENCO.ProcesarCalculo : " + ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -516,6 +517,7 @@ Partial Public Class CLS_BRISAVAN
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_BRISAVAN.ProcesarCalculoAguinaldo : " + ex.Message)
+            Throw
         End Try
     End Sub
 
