@@ -1196,14 +1196,14 @@ Public Class CLS_BRISAVAN_fin
                         mLimiteVales = (mSalarioMinimo * 30.4 / 2)
 
                         ' Exempt limit: 100 × 30.4 / 2 = 1520. Only the excess goes to PGR1, and
-                        ' the split is recorded on concept 49.
+                        ' the split is recorded on concept 45.
                         Dim mValesExentosCanasta As Double = IIf(.Item("45").Total <= mLimiteVales, .Item("45").Total, mLimiteVales)
                         .Item("EX49").Total = mValesExentosCanasta
 
                         .Item("EXEN").Total += .Item("EX49").Total
                         .Item("PGR1").Total += .Item("45").Total - .Item("EX49").Total
-                        .Item("49").Exento = mValesExentosCanasta
-                        .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                        .Item("45").Exento = mValesExentosCanasta
+                        .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
 
 
                     End With
