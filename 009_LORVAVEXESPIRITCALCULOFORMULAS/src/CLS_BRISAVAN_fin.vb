@@ -1689,7 +1689,7 @@ Public Class CLS_BRISAVAN_fin
     ''' Runs a settlement in a fixed order, and later steps read totals written by earlier ones.
     ''' Each step catches its own exceptions and only shows a message box. A failing step therefore
     ''' does not stop the run: later steps go on with that concept partly set or holding its
-    ''' previous values.
+    ''' previous values. An error that d_52_IMSS_ passes on is shown and passed on to the caller.
     ''' </summary>
     Public Sub ProcesarCalculoFiniquito(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As FINIQUITOS.CLS_FINIQUITO, LiqPrestamos As Boolean)
 
@@ -1823,6 +1823,7 @@ Public Class CLS_BRISAVAN_fin
         Catch ex As Exception
 
             MessageBox.Show("CLS_FLAMENCO_fin.ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
