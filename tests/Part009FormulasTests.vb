@@ -7585,4 +7585,113 @@ Public Class Part009FormulasTests
             gPARAMS02._2PorcientoSobreNomina = 0
         End Try
     End Sub
+
+    ''' <summary>
+    ''' BRISAVAN (#78): overtime of a single week is exempt under one week's cap (5 minimum wages of 100), so 18 double
+    ''' hours at 400 pay 1800 of which 500 is exempt; triple hours captured in 11 are paid once and kept as captured,
+    ''' at 18 hours and over them.
+    ''' </summary>
+    <Fact>
+    Public Sub BrisavanOvertimeGivesAWeekOneCapAndKeepsCapturedTripleHours()
+        ConTablas(
+            Sub()
+                For Each horas As Double In {18, 20}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 EXEN PGR1", "10 11 17 18", "")
+                    C.Item("11").Capturado = True
+                    C.Item("11").Cap1 = 2
+                    Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                    H.Add(New CLS_TIEMPoEXTRA With {.Semana = 5, .HorasExtraActuales = horas})
+                    Call New CLS_BRISAVAN().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .ClaveSucursal = "1"}, New CLS_PERIODO, C, H)
+                    ' 18 hours at 400 / 8 x 2, half exempt up to 500; 2 captured hours at 400 / 8 x 3.
+                    Assert.Equal(1800.0, C.Item("10").Total)
+                    Assert.Equal(500.0, C.Item("10").Exento)
+                    Assert.Equal(1300.0, C.Item("10").Gravado)
+                    Assert.Equal(2.0, C.Item("11").Cap1)
+                    Assert.Equal(300.0, C.Item("11").Total)
+                Next
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' BRISAVAN (#78): a worker hired on 15 December 2015 is in his 8th year on a period from 10 December 2023, whose
+    ''' table row (25%) prices the vacation premium; without the year's accumulations a premium under its cap (15
+    ''' minimum wages of 100) is exempt as it is. The anniversary premium is paid in the period that holds the
+    ''' anniversary of its own year, and a captured one at the table's percentage. The vouchers, the payroll's and the
+    ''' settlement's, keep their exempt part on 45.
+    ''' </summary>
+    <Fact>
+    Public Sub BrisavanPremiumsTakeTheYearInProgressAndThePeriodsAnniversaryAndExemptsStayOnTheirConcept()
+        Dim Campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim Antes As Object = Campo.GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("S", "8", "14", "25")
+        Tipos.Rows.Add("S", "9", "16", "50")
+        Try
+            Campo.SetValue(Nothing, Tipos)
+            ConTablas(
+                Sub()
+                    Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .ClaveSucursal = "1", .TipoTrabajador = "S", .FechaIngreso = #12/15/2015#}
+                    Dim P As New CLS_PERIODO With {.FechaInicial = #12/10/2023#, .FechaFinal = #12/24/2023#}
+                    Dim F As New CLS_BRISAVAN
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 EXEN PGR1", "20 20A 21", "")
+                    C.Item("20").Total = 3000
+                    F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(T, P, C, Nothing)
+                    Assert.Equal(750.0, C.Item("21").Total)
+                    Assert.Equal(750.0, C.Item("21").Exento)
+                    Assert.Equal(0.0, C.Item("21").Gravado)
+
+                    ' 14 days at 400 and 25%.
+                    Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 EXEN PGR1", "20 20A 21", "")
+                    F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, A, Nothing)
+                    Assert.Equal(1400.0, A.Item("21").Total)
+                    Assert.Equal(1400.0, A.Item("21").Exento)
+                    Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 EXEN PGR1", "20 20A 21", "")
+                    K.Item("21").Capturado = True
+                    K.Item("21").Cap1 = 6
+                    F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, K, Nothing)
+                    Assert.Equal(600.0, K.Item("21").Total)
+
+                    For Each V As CLS_BRISAVAN In {F, New CLS_BRISAVAN_fin}
+                        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DIAS 05 45 68 49 EX49 EXEN PGR1", "45 49", "")
+                        D.Item("DVIG").Total = 15
+                        D.Item("45").Capturado = True
+                        D.Item("45").Cap1 = 500
+                        V.p_45_VALES_DESPENSA_(T, P, D)
+                        Assert.Equal(500.0, D.Item("45").Exento)
+                        Assert.Equal(0.0, D.Item("45").Gravado)
+                        Assert.Equal(0.0, D.Item("49").Gravado)
+                    Next
+                End Sub)
+        Finally
+            Campo.SetValue(Nothing, Antes)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' BRISAVAN's settlement (#78): a dismissal of 3 fixed months and 20 days a year pays the 90 days as 32 and 20 days
+    ''' for each of the 5 years as 32A, and a settlement run in a later year pays the aguinaldo of the leave year's 31
+    ''' days.
+    ''' </summary>
+    <Fact>
+    Public Sub BrisavanSettlementPaysTheIndemnityMonthsTwentyDaysAYearAndTheLeaveYearsAguinaldo()
+        ConTablas(
+            Sub()
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .Antiguedad = 5, .PrestacionAguinaldo = 15, .ClaveSucursal = "1",
+                                                   .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2 32 32A", "30 32 32A", "")
+                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "02", .IndemnizacionMeses = 3, .AntiguedadDias = 20}
+                Dim F As New CLS_BRISAVAN_fin
+                F.p_32_INDEMNIZACION_90DIAS_(T, New CLS_PERIODO, C, Q)
+                F.p_32A_INDEMNIZACION_(T, New CLS_PERIODO, C, Q)
+                F.p_30_AGUINALDO_(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""))
+                Assert.Equal(36000.0, C.Item("32").Total)
+                Assert.Equal(20.0, C.Item("32A").Cap1)
+                Assert.Equal(40000.0, C.Item("32A").Total)
+                ' 15 / 365 x 31 days at 400.
+                Assert.Equal(509.59, C.Item("30").Total, 2)
+            End Sub)
+    End Sub
 End Class
