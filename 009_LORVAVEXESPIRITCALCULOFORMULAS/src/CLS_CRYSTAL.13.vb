@@ -96,8 +96,8 @@ Partial Public Class CLS_CRYSTAL : Implements I_FORMULARIO
             mCONCEPTOS.Item("2%SN").Total += .Total * gPARAMS02._2PorcientoSobreNomina
             mCONCEPTOS.Item("B2%N").Total += .Total
           End If
-          ' This is a plain substring test with no comma and no type or Totaliza filter.
-          If InStr(MOD_GLOBAL.gPARAMS02.ConceptosIETU, .Clave.Trim) Then mCONCEPTOS.Item("BIETU").Total += .Total
+          ' The key must be a whole entry of the list; there is no type or Totaliza filter.
+          If InStr("," & Replace(MOD_GLOBAL.gPARAMS02.ConceptosIETU, " ", "") & ",", "," & .Clave.Trim & ",") Then mCONCEPTOS.Item("BIETU").Total += .Total
         End With
       Next
 
