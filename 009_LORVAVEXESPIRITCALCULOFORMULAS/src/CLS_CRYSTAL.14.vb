@@ -348,7 +348,7 @@ Partial Public Class CLS_CRYSTAL
     ''' <summary>
     ''' Builds the year-end bonus payroll, which has only concept 30 as its earning. The totals at
     ''' 328-330 must run before the tax, because the tax routines follow them. Errors are shown in a
-    ''' message box and not rethrown.
+    ''' message box and then rethrown.
     ''' </summary>
     Public Sub ProcesarCalculoAguinaldo(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
 
@@ -412,6 +412,7 @@ Partial Public Class CLS_CRYSTAL
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -444,6 +445,7 @@ Partial Public Class CLS_CRYSTAL
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
 
     End Sub
