@@ -187,13 +187,13 @@ Partial Public Class CLS_CRYSTAL
                     If oByTipoPago.Length > 0 Then bTipoPago = IIf(Not IsDBNull(oByTipoPago(0)("COMP_EJECUTIVA")), oByTipoPago(0)("COMP_EJECUTIVA"), False)
 
                     If bTipoPago Then
-                        ' InStr matches substrings, so a key that appears anywhere inside the
-                        ' parameter list counts as a match. The GoTo jumps past the Exento and
-                        ' Gravado assignments, leaving Total at the 0 set above.
-                        If InStr(gPARAMS02.NoPagaFondoDepto, TRABAJADOR.ClaveDepartamento.Trim) <> 0 Then GoTo salir
+                        ' The key must match a whole list entry; an empty key never matches. The
+                        ' GoTo jumps past the Exento and Gravado assignments, leaving Total at the
+                        ' 0 set above.
+                        If TRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & TRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then GoTo salir
 
 
-                        If InStr(gPARAMS02.NoPagaFondoPuesto, TRABAJADOR.ClavePuesto.Trim) <> 0 Then GoTo salir
+                        If TRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & TRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then GoTo salir
 
                         DIAS_PERIODO = COLLECTION.Item("DVIG").Total + COLLECTION.Item("DVAC").Total + _
                     COLLECTION.Item("SEPD").Total
