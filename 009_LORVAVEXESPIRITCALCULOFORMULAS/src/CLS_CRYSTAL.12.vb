@@ -298,7 +298,7 @@ Partial Public Class CLS_CRYSTAL
                 iAumDias = 1
             End If
 
-            iANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            iANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             aRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & iANTIGUEDAD & "'")
             If aRows.Length > 0 Then
                 ' Same as PROAG, but the paid days include the 31st-day adjustment computed
@@ -342,7 +342,7 @@ Partial Public Class CLS_CRYSTAL
                 iAumDias = 1
             End If
 
-            iANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            iANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             aRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & iANTIGUEDAD & "'")
             If aRows.Length > 0 Then
                 ' Example: 12 vacation days, 15 paid days, extra day 1, daily wage 300 gives
@@ -370,7 +370,7 @@ Partial Public Class CLS_CRYSTAL
 
             vCONCEPTOS = mCONCEPTOS
 
-            iANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            iANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             aRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & iANTIGUEDAD & "'")
             If aRows.Length > 0 Then
                 Dim dtVacaciones As Integer = aRows(0).Item("dias_vacaciones")
