@@ -96,10 +96,9 @@ Partial Public Class CLS_CRYSTAL
                             mBONOFIN = 1
                         End If
 
-                        ' DateDiff by year counts calendar-year boundaries, not completed
-                        ' years. Entering in December with a period ending the next January
-                        ' gives 1 + 1 = 2.
-                        Dim mANTIG As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Completed years plus one. Entering in December with a period ending
+                        ' the next January gives 0 + 1 = 1.
+                        Dim mANTIG As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' Single quotes in the worker type are doubled so DataTable.Select
                         ' parses the filter. The seniority value is compared as a quoted
                         ' literal.
