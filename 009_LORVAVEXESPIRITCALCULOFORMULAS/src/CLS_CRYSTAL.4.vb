@@ -206,7 +206,7 @@ Partial Public Class CLS_CRYSTAL
 
                     If T.ClaveCompania.Trim = "009" Then
                         C.Item("21").Cap3 = C.Item("21").Total / 365
-                        mDias = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(mFechaIngreso.Day.ToString & "/" & mFechaIngreso.Month.ToString & "/" & Now.Year)) And (P.FechaFinal >= CDate(mFechaIngreso.Day.ToString & "/" & mFechaIngreso.Month.ToString & "/" & Now.Year))
+                        mDias = DateDiff(DateInterval.Day, CDate("16/01/2014"), mAniversario) And (P.FechaFinal >= mAniversario)
                         C.Item("21").Total = C.Item("21").Cap3 * mDias
                     End If
 
