@@ -875,8 +875,8 @@ Public Class CLS_CRYSTAL_fin
                 '02-07-2020: Se remueve el exento del PGR1
                 c.Item("PGR1").Total += c.Item("45").Total - c.Item("EX49").Total
 
-                c.Item("49").Exento = ImportePorAplicar
-                c.Item("49").Gravado = c.Item("49").Total - c.Item("49").Exento
+                c.Item("45").Exento = ImportePorAplicar
+                c.Item("45").Gravado = c.Item("45").Total - c.Item("45").Exento
             End If
 
 
