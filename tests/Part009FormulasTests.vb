@@ -7694,4 +7694,158 @@ Public Class Part009FormulasTests
                 Assert.Equal(509.59, C.Item("30").Total, 2)
             End Sub)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL (#78): a week given in two rows is paid once and a week with a row marked truncated is not paid, whichever
+    ''' of its rows comes last; and in a week of one row, 2 hours (200, 100 exempt) and half a holiday (400, 200 exempt)
+    ''' leave the rest day (800) the 200 of the week's 5 minimum wages of 100, counting each exemption once.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndCountsEachExemptionOnce()
+        ConTablas(
+            Sub()
+                Dim F As New CLS_CRYSTAL
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C EXEN PGR1", "10 11 17 18 10C", "")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1, .FestivoActual = 0.5, .DescansoActuales = 1})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+                F.p_10_HORAS_EXTRAS_(T, P, C, H)
+                Assert.Equal(2.0, C.Item("10").Cap1)
+                Assert.Equal(200.0, C.Item("10").Total)
+                Assert.Equal(400.0, C.Item("17").Total)
+                Assert.Equal(800.0, C.Item("18").Total)
+
+                Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C EXEN PGR1", "10 11 17 18 10C", "")
+                Dim W As New CLS_TIEMPoEXTRA_COLLECTION
+                W.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 2, .FestivoActual = 0.5, .DescansoActuales = 1})
+                F.p_10_HORAS_EXTRAS_(T, P, D, W)
+                Assert.Equal(100.0, D.Item("10").Exento)
+                Assert.Equal(200.0, D.Item("17").Exento)
+                Assert.Equal(200.0, D.Item("18").Exento)
+                Assert.Equal(600.0, D.Item("18").Gravado)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL (#78): a premium captured as 6 days at 400 and 25% (600) is exempt only for the 300 that the year's 15
+    ''' minimum wages of 100 leave after 1200, and wholly below the cap with no annual totals; the anniversary premium
+    ''' of a 3 March hire is paid in the period of the anniversary of its own year, exempt as it is under the cap and
+    ''' only up to it above; captured vouchers keep their exempt part (10 days at 50) on 45; company 006's month-end
+    ''' vouchers prorate the solidarity days with the month's days; and paid leave is paid, counted or captured.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalPremiumAndVouchersExemptNoMoreThanTheyPayAndPaidLeaveIsPaid()
+        ConTablas(
+            Sub()
+                Dim F As New CLS_CRYSTAL
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .CategoriaFactor = "S", .ClaveSucursal = "1", .SueldoDiario = 400, .f_pvaca = 25, .f_vaca = 12, .FechaIngreso = #3/3/2020#}
+                Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024}
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("EX21", "", "")
+                A.Item("EX21").AcumuladoAnual = 1200
+                For Each Anuales As CLS_COLLECTION_CONCEPTOS In {A, Nothing}
+                    Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                    V.Item("21").Capturado = True
+                    V.Item("21").Cap1 = 6
+                    F.p_21_PRIMA_VACACIONAL_(T, P, V, Anuales)
+                    Assert.Equal(600.0, V.Item("21").Total)
+                    Assert.Equal(If(Anuales Is Nothing, 600.0, 300.0), V.Item("21").Exento)
+                    Assert.Equal(If(Anuales Is Nothing, 0.0, 300.0), V.Item("21").Gravado)
+                Next
+                For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+                    Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                    T.SueldoDiario = Caso(0)
+                    F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+                    Assert.Equal(Caso(1), V.Item("21").Total)
+                    Assert.Equal(Caso(2), V.Item("21").Exento)
+                    Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+                Next
+
+                gPARAMS02.SalarioMinimoZona = 50
+                Dim Q As New CLS_PERIODO With {.FechaInicial = #4/16/2024#, .FechaFinal = #4/30/2024#, .MesFin = True}
+                Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC SEPD DPEND DAUS DIASO 45", "", "")
+                M.Item("DVIG").AcumuladoMensual = 10
+                M.Item("DIASO").AcumuladoMensual = 1
+                M.Item("45").AcumuladoMensual = 100
+                Dim G As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC SEPD DPEND DAUS DIASO 45 49 EX49 EXEN PGR1", "45 49", "")
+                G.Item("DVIG").Total = 10
+                G.Item("45").Capturado = True
+                G.Item("45").Cap1 = 1000
+                F.p_45_ValesDespensa(T, Q, G, M, Nothing, Nothing)
+                Assert.Equal(1000.0, G.Item("45").Total)
+                Assert.Equal(500.0, G.Item("45").Exento)
+                Assert.Equal(500.0, G.Item("45").Gravado)
+                Assert.Equal(0.0, G.Item("49").Exento)
+                ' (250 - 100) / 30 x (20 days + 2 of DIASO).
+                Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC SEPD DPEND DAUS DIASO 45 49 EX49 EXEN PGR1", "45 49", "")
+                S.Item("DVIG").Total = 10
+                S.Item("DIASO").Total = 1
+                F.p_45_ValesDespensa(New CLS_TRABAJADORc With {.Clave = "1006", .ClaveCompania = "006", .CategoriaFactor = "S", .TipoFactor = "", .TipoTrabajador = "S"}, Q, S, M, Nothing, Nothing)
+                Assert.Equal(110.0, S.Item("45").Total, 6)
+
+                T.SueldoDiario = 400
+                Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+                L.Item("DIASC").Total = 3
+                F.p_02I_PermisoCSueldo(T, P, L, Nothing, Nothing, Nothing)
+                Assert.Equal(1200.0, L.Item("02I").Total)
+                L.Item("02I").Capturado = True
+                L.Item("02I").Cap1 = 2
+                F.p_02I_PermisoCSueldo(T, P, L, Nothing, Nothing, Nothing)
+                Assert.Equal(800.0, L.Item("02I").Total)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL (#78): the 2% payroll tax and the IETU base take the listed keys whole, typed with spaces, so concept 2
+    ''' is not taken for 02; a worker hired on 1 December takes the first year's row in January for the weekly
+    ''' proportional vacations and the vacation provision (6 days a year, 15 days at 365); and the company's savings
+    ''' fund pays from the company's balance 54A, less half of 71.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalMatchesWholeKeysTakesCompletedYearsAndPaysTheCompanysFund()
+        Dim F As New CLS_CRYSTAL
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+        End Try
+
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima", "dias_aguinaldo"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "1", 6, 25, 15)
+        tabla.Rows.Add("A", "2", 8, 25, 15)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2020#}
+        Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/1/2021#, .FechaFinal = #1/15/2021#}
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 20A 21 PVAC", "20A 21", "")
+        V.Item("DNOM").Total = 15
+        F.p_20A_VacacionesProporcionNom(T, P, V)
+        F.c_PVAC_PROVISION_VACACIONES_(T, P, V)
+        ' 6 / 365 x 15 days x 365.
+        Assert.Equal(90.0, V.Item("20A").Total, 6)
+        Assert.Equal(90.0, V.Item("PVAC").Total, 6)
+
+        Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("43A 54 54A 71", "43A", "71")
+        S.Item("54").AcumuladoAnual = 10000
+        S.Item("54A").AcumuladoAnual = 8000
+        S.Item("71").Total = 2000
+        F.p_43A_LiquidacionFondoAhorroEmpresa(T, P, S, Nothing, Nothing, Nothing)
+        Assert.Equal(7000.0, S.Item("43A").Total)
+    End Sub
 End Class
