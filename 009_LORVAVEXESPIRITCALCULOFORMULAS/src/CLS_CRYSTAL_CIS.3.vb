@@ -173,7 +173,8 @@ Partial Public Class CLS_CRYSTAL_CIS : Implements I_FORMULARIO
                             ' exemptions to count against the five-times cap.
                             nEx = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If nEx > nSMt Then
-                                .Item("10C").Exento = nSMt - nEx
+                                .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total
                             End If
                         End If
                         ' EX10 and EXEN are running sums, so every call adds this exemption again.
@@ -272,11 +273,11 @@ Partial Public Class CLS_CRYSTAL_CIS : Implements I_FORMULARIO
 
                     If lCompEjec Then
 
-                        ' InStr matches the key anywhere in the parameter string, without comma
-                        ' delimiters. Leaving here skips the Exento/Gravado assignment below, but
-                        ' Total is already 0 from the reset above.
-                        If InStr(gPARAMS02.NoPagaFondoDepto, mtrab.ClaveDepartamento.Trim) <> 0 Then Exit Function
-                        If InStr(gPARAMS02.NoPagaFondoPuesto, mtrab.ClavePuesto.Trim) <> 0 Then Exit Function
+                        ' The key must match a whole list entry; an empty key never matches.
+                        ' Leaving here skips the Exento/Gravado assignment below, but Total is
+                        ' already 0 from the reset above.
+                        If mtrab.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mtrab.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
+                        If mtrab.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mtrab.ClavePuesto.Trim & ",") <> 0 Then Exit Function
 
                         AJ = mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("DVAC").Total + _
                                    mCONCEPTOS.Item("SEPD").Total
