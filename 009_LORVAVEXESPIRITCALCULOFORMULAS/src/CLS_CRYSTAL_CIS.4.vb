@@ -84,10 +84,9 @@ Partial Public Class CLS_CRYSTAL_CIS
             ' type starts with "C", and PagoConfianza is on.
             If mAniosBisiestos = 31 And Mid(mPER.Categoria, 1, 1) = "Q" And mPER.IsMesFin = True And Mid(mTRA.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then mAjustePersonal = 1
 
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years. The
-            ' +1 makes the first year 1. Example: hired in December 2020, period ending January
-            ' 2021 gives 1 + 1 = 2.
-            mMensualTrab = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years at the period end, and the +1 makes the first year 1. Example:
+            ' hired in December 2020, period ending January 2021 gives 0 + 1 = 1.
+            mMensualTrab = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' Seniority is matched as text against the antiguedad column. Only the first matching
             ' row is used. With no match the proportion stays 0, so 20A and the Cap1 of 21 both
@@ -276,7 +275,7 @@ Partial Public Class CLS_CRYSTAL_CIS
                 Else
                     ' Without annual concepts, the cap is applied per period and is not tracked
                     ' across the year.
-                    If mExencion > mCON.Item("21").Total And mCON.Item("21").Total > 0 Then
+                    If mExencion > mCON.Item("21").Total Then
                         mCON.Item("EX21").Total = mCON.Item("21").Total
                         mCON.Item("PGR1").Total += (mCON.Item("21").Total - mExencion)
                         mCON.Item("21").Exento = mCON.Item("21").Total
@@ -406,14 +405,14 @@ Partial Public Class CLS_CRYSTAL_CIS
                         End If
                     End With
                 Else
-                    If mExencion > mCON.Item("21").Total And mCON.Item("21").Total > 0 Then
+                    If mExencion > mCON.Item("21").Total Then
+                        mCON.Item("EX21").Total = mCON.Item("21").Total
+                        mCON.Item("21").Exento = mCON.Item("21").Total
+                        mCON.Item("21").Gravado = mCON.Item("21").Total - mCON.Item("21").Exento
+                    Else
                         mCON.Item("EX21").Total = mExencion
                         mCON.Item("PGR1").Total += (mCON.Item("21").Total - mExencion)
                         mCON.Item("21").Exento = mExencion
-                        mCON.Item("21").Gravado = mCON.Item("21").Total - mCON.Item("21").Exento
-                    Else
-                        mCON.Item("EX21").Total = mCON.Item("21").Total
-                        mCON.Item("21").Exento = mCON.Item("21").Total
                         mCON.Item("21").Gravado = mCON.Item("21").Total - mCON.Item("21").Exento
                     End If
                 End If
@@ -485,7 +484,7 @@ Partial Public Class CLS_CRYSTAL_CIS
                     End If
                 End With
             Else
-                If mExencion > mCON.Item("21").Total And mCON.Item("21").Total > 0 Then
+                If mExencion > mCON.Item("21").Total Then
                     mCON.Item("EX21").Total = mCON.Item("21").Total
                     mCON.Item("PGR1").Total += (mCON.Item("21").Total - mExencion)
                     mCON.Item("21").Exento = mCON.Item("21").Total
