@@ -279,10 +279,10 @@ Partial Public Class CLS_CRYSTAL_CIS
                     pago_confianza = 1
                 End If
 
-                ' DateDiff by year counts calendar-year boundaries, not completed years, and 1 is
-                ' added. A hire in December with a period ending the next January yields 2. The
+                ' Completed years of service are counted and 1 is added. A hire in December with
+                ' a period ending the next January yields 1. The
                 ' result must match the antiguedad values stored in dbTIPOSINTEGRACION.
-                Dim mIntAnios As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim mIntAnios As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim mDATAROW() As System.Data.DataRow
 
                 ' Single quotes are doubled so the worker type can sit inside a DataTable.Select
