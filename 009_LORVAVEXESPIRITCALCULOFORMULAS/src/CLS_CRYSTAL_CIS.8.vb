@@ -47,7 +47,7 @@ Partial Public Class CLS_CRYSTAL_CIS
                 wTABLA = 30.4166
 
                 ' Double division does not throw. Zero days gives Infinity, or NaN when PGR1
-                ' is also zero, and that value goes into the table lookups.
+                ' is also zero, so the base is set to zero before the table lookups.
                 wANTIGUEDAD_IMPUESTO = .Item("DNOM").Total + .Item("DPEND").Total
                 wSUELDO_IMPUESTO = .Item("PGR1").Total / wANTIGUEDAD_IMPUESTO * wTABLA
 
@@ -68,6 +68,7 @@ Partial Public Class CLS_CRYSTAL_CIS
                     wSUELDO_IMPUESTO = .Item("PGR1").Total / wANTIGUEDAD_IMPUESTO * wTABLA
 
                 End If
+                If wANTIGUEDAD_IMPUESTO = 0 Then wSUELDO_IMPUESTO = 0
 
                 'ENCONTRAR CAMPOS DE CALCULO DE LA TABLA DE IMPUESTO
                 Dim wDUSER As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(wSUELDO_IMPUESTO)
