@@ -121,11 +121,10 @@ Partial Public Class CLS_CRYSTAL_CIS
             dias_cesantia = IIf(dias_cesantia < 0, 0, dias_cesantia)
 
             ' A captured value overrides the calculation: the first nonzero of Cap1, Cap2 and Cap3
-            ' wins, and if all are zero the total is 0. Only a Cap1 value is also added to DNOM.
+            ' wins, and if all are zero the total is 0.
             If Concepto_52.Capturado = True Then
                 If Concepto_52.Cap1 <> 0 Then
                     Concepto_52.Total = Concepto_52.Cap1
-                    mCONCEPTOS.Item("DNOM").Total += Concepto_52.Cap1
                 ElseIf Concepto_52.Cap2 <> 0 Then
                     Concepto_52.Total = Concepto_52.Cap2
                 ElseIf Concepto_52.Cap3 <> 0 Then
@@ -427,7 +426,7 @@ Partial Public Class CLS_CRYSTAL_CIS
             dias_mes_credito = IIf(mTRA.CategoriaFactor.Trim = "C", 30, DateTime.DaysInMonth(mPER.FechaInicial.Year, mPER.FechaInicial.Month))
 
             ' This is the same extra-day rule as concept 52, except operacion is not checked.
-            If dias_mes_credito = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And mTRA.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+            If DateTime.DaysInMonth(mPER.FechaInicial.Year, mPER.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And mTRA.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                 DIAS_ADICIONA_QUINCENA_50 = 1
             End If
 
