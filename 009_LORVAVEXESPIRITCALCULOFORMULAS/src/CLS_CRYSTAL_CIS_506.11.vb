@@ -741,7 +741,7 @@ Partial Public Class CLS_CRYSTAL_CIS_506
 
     ''' <summary>
     ''' Adds up the Total of every perception whose key is listed in ConceptosPrevisionSocial
-    ''' into concept 49, then copies the sum into EX49.
+    ''' into concept 49, then copies the sum, limited to the computed wage amount, into EX49.
     ''' </summary>
     Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                            ByVal mPERIODO As CLS_PERIODO,
@@ -764,10 +764,10 @@ Partial Public Class CLS_CRYSTAL_CIS_506
                     ' InStr returns a position and the type test returns a Boolean. With
                     ' Option Strict Off, And turns True into -1 and False into 0, so the
                     ' result is the position when the type is "P" and 0 otherwise. A concept
-                    ' counts only if its key followed by a comma appears in
+                    ' counts only if its key appears as a whole comma-delimited entry of
                     ' ConceptosPrevisionSocial, so every key in that list, including the last,
                     ' must end with a comma.
-                    If (InStr(gPARAMS02.ConceptosPrevisionSocial, mCVE) And (mCONCEPT.TipoConcepto.Trim() = "P")) <> 0 Then
+                    If (InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & mCVE) And (mCONCEPT.TipoConcepto.Trim() = "P")) <> 0 Then
                         ' This adds onto whatever Total concept 49 already holds, because
                         ' nothing here resets it to zero first. Running this formula twice in
                         ' one pass adds the perceptions twice.
@@ -776,8 +776,8 @@ Partial Public Class CLS_CRYSTAL_CIS_506
 
                 Next
 
-                ' EX49 takes the whole accumulated total of 49, with no limit applied here.
-                .Item("EX49").Total = .Item("49").Total
+                ' EX49 takes the accumulated total of 49, limited to mMONTO_SUELDO.
+                .Item("EX49").Total = Math.Min(CDbl(.Item("49").Total), mMONTO_SUELDO)
 
             End With
 
