@@ -332,9 +332,9 @@ Partial Public Class CLS_CRYSTAL_CIS_506
                                      ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim Con As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year boundaries, not full years. A hire in December
-            ' with a period ending in January gets antiguedad 2 after a few weeks.
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Only full years of service count. A hire in December with a period ending in
+            ' January gets antiguedad 1 after a few weeks.
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' The row must match both the worker type and antiguedad exactly. With no match the
             ' provision stays 0.
