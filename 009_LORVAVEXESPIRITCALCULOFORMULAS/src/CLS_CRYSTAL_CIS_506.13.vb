@@ -1,5 +1,6 @@
 Imports LORVAVEX.ESPIRIT.MOD_FUNCIONES
 Imports LORVAVEX.ESPIRIT.MOD_RUTINAS
+Imports System.Globalization
 
 Partial Public Class CLS_CRYSTAL_CIS_506
     Implements I_FORMULARIO
@@ -194,7 +195,7 @@ Partial Public Class CLS_CRYSTAL_CIS_506
                 ' The trailing comma matches keys against a comma-terminated list. InStr returns a
                 ' position, and And with True (-1) keeps it nonzero, so any match counts.
                 CLAVE_CONCEPTO = Concepto.Clave.Trim + ","
-                If InStr(gPARAMS02.Conceptos2pSn, CLAVE_CONCEPTO) And _
+                If InStr("," & gPARAMS02.Conceptos2pSn.Replace(" ", ""), "," & CLAVE_CONCEPTO) And _
                    Concepto.TipoConcepto.Trim = "P" And _
                    Concepto.Total <> 0 And Concepto.Totaliza = True Then
                     ' The parameter is multiplied as is, so it must be a fraction (0.02 gives 1000
@@ -202,7 +203,7 @@ Partial Public Class CLS_CRYSTAL_CIS_506
                     mCONCEPTOS.Item("2%SN").Total += Concepto.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS.Item("B2%N").Total += Concepto.Total
                 End If
-                If InStr(gPARAMS02.ConceptosIETU, Concepto.Clave.Trim) Then
+                If InStr("," & gPARAMS02.ConceptosIETU.Replace(" ", "") & ",", "," & Concepto.Clave.Trim & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += Concepto.Total
                 End If
             Next
@@ -445,10 +446,10 @@ Partial Public Class CLS_CRYSTAL_CIS_506
             Codigo = dddfecha & "/" & mmfecha & "/" & Date.Now.Year.ToString
         End If
 
-        ' The string is built day first and parsed with the current culture, so this only reads as
-        ' day/month/year under a day-first culture. A Feb 29 hire date becomes Feb 28 in non-leap
+        ' The string is built day first and parsed as day/month/year whatever the current
+        ' culture. A Feb 29 hire date becomes Feb 28 in non-leap
         ' years.
-        Dim FechaComparativa As Date = Convert.ToDateTime(Codigo)
+        Dim FechaComparativa As Date = Date.ParseExact(Codigo, "d/M/yyyy", CultureInfo.InvariantCulture)
         ' Dif counts whole days from this year's anniversary to now. It is 0 on the anniversary
         ' itself, so that day falls through to last year's date. Only a strictly later day returns
         ' this year's.
@@ -470,7 +471,7 @@ Partial Public Class CLS_CRYSTAL_CIS_506
             Else
                 Codigo = dddfecha & "/" & mmfecha & "/" & Date.Now.Year - 1
             End If
-            Fecha = Convert.ToDateTime(Codigo)
+            Fecha = Date.ParseExact(Codigo, "d/M/yyyy", CultureInfo.InvariantCulture)
             Return Fecha
         End If
     End Function
