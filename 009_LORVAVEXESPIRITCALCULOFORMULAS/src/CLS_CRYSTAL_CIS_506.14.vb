@@ -247,6 +247,7 @@ Partial Public Class CLS_CRYSTAL_CIS_506
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CIS_506.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -310,6 +311,7 @@ Partial Public Class CLS_CRYSTAL_CIS_506
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
