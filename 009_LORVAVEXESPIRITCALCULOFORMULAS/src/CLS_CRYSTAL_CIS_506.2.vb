@@ -209,9 +209,10 @@ Partial Public Class CLS_CRYSTAL_CIS_506 : Implements I_FORMULARIO
                     rs.HorasExtraAnteriores += co.HorasExtraAnteriores
                     rs.HorasExtraTotales += co.HorasExtraTotales
                     rs.HorasExtra_fijas += co.HorasExtra_fijas
+                    rs.IsSemanaTrunca = rs.IsSemanaTrunca Or co.IsSemanaTrunca
                     rs.ClavePeriodo = co.ClavePeriodo
                     rs.Semana = co.Semana
-                    tr.Add(rs)
+                    If co.Semana <> Semana Then tr.Add(rs)
                     Semana = co.Semana
                 Next
                 Semana = 0
@@ -236,7 +237,7 @@ Partial Public Class CLS_CRYSTAL_CIS_506 : Implements I_FORMULARIO
                     co.HorasExtraDobles += IIf(co.HorasExtraActuales >= RealExento, RealExento, co.HorasExtraActuales)
                     co.HorasExtraTriples += IIf(co.HorasExtraActuales >= RealExento, co.HorasExtraActuales - RealExento, 0)
 
-                    If Not rs.IsSemanaTrunca Then
+                    If Not co.IsSemanaTrunca Then
 
                         Resul10 = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, co.HorasExtraDobles, 0, nExentos, AcumExentoSemanal, C.Item("10").Exento_UMA)
                         C.Item("10").Cap1 += co.HorasExtraDobles
@@ -275,8 +276,8 @@ Partial Public Class CLS_CRYSTAL_CIS_506 : Implements I_FORMULARIO
                         If MontoExento >= MontoHEsDiario Or MontoHEsDiario > 0 And C.Item("17").Total <> 0 And co.FestivoActual > 0 Then
 
                             If MontoHEsDiario > 0 Then
-                                C.Item("EX17").Total += ResulFes(1)
-                                C.Item("17").Exento += ResulFes(1)
+                                C.Item("EX17").Total += Math.Min(ResulFes(1), MontoHEsDiario)
+                                C.Item("17").Exento += Math.Min(ResulFes(1), MontoHEsDiario)
                                 C.Item("17").Gravado = C.Item("17").Total - C.Item("17").Exento
                                 MontoHEsDiario = 0
 
