@@ -253,8 +253,8 @@ Partial Public Class CLS_CRYSTAL_CIS_506 : Implements I_FORMULARIO
                                     ' The exits for an excluded department or position leave
                                     ' Total at zero and skip the Exento and Gravado
                                     ' assignments below.
-                                    If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) Then Exit Function
-                                    If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) Then Exit Function
+                                    If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
+                                    If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then Exit Function
                                     VIG = .Item("DVIG").Total + .Item("DVAC").Total + .Item("SEPD").Total
                                     ACU = .Item("DVAC").Total + .Item("DIASC").Total + .Item("DPEND").Total
                                     AUS = .Item("DAUS").Total
