@@ -479,9 +479,9 @@ salir:
           doc.Total = 0.0
         End If
       Else
-        ' This uses the same formula, also taken from concept 54, and likewise leaves Exento and
-        ' Gravado untouched.
-        doc.Total = mCONCEPTOS("54").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
+        ' This uses the same formula, taken from the company fund 54A, and likewise leaves Exento
+        ' and Gravado untouched.
+        doc.Total = mCONCEPTOS("54A").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
       End If
     Catch Err As Exception
       MessageBox.Show("p_43A_LiquidacionFondoAhorroEmpresa : " & Err.Message)
