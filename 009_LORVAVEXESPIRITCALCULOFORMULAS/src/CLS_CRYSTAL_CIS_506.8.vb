@@ -99,12 +99,10 @@ Partial Public Class CLS_CRYSTAL_CIS_506
             iF_PATRON_RCV = IIf(iF_PATRON_RCV < 0, 0, iF_PATRON_RCV)
             iF_INFONAVIT = IIf(iF_INFONAVIT < 0, 0, iF_INFONAVIT)
             iF_PONFONAVIT_LEY_REAL = IIf(iF_PONFONAVIT_LEY_REAL < 0, 0, iF_PONFONAVIT_LEY_REAL)
-            ' The first nonzero of Cap1, Cap2, Cap3 wins, and all zero gives 0. Only a Cap1 value
-            ' is also added to DNOM.
+            ' The first nonzero of Cap1, Cap2, Cap3 wins, and all zero gives 0.
             If CONC_52.Capturado Then
                 If CONC_52.Cap1 Then
                     CONC_52.Total = CONC_52.Cap1
-                    mCONCEPTOS("DNOM").Total += CONC_52.Cap1
                 ElseIf CONC_52.Cap2 Then
                     CONC_52.Total = CONC_52.Cap2
                 ElseIf CONC_52.Cap3 Then
@@ -410,7 +408,7 @@ Partial Public Class CLS_CRYSTAL_CIS_506
 
             Dim vald As Integer = 0
 
-            If bdDIAS_MES = 31 And _
+            If DateTime.DaysInMonth(clPERIODO.FechaInicial.Year, clPERIODO.FechaInicial.Month) = 31 And _
                     (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") _
                     And _
                     mPERIODO.IsMesFin And clTRABAJADOR.CategoriaFactor = "C" And _
