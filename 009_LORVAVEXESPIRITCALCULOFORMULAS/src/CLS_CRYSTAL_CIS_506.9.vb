@@ -114,6 +114,8 @@ Partial Public Class CLS_CRYSTAL_CIS_506
                             ' accumulated gives 34.5; nothing accumulated gives 69.
                             If mPERIODO.IsMesFin And mANUALES.Item("58A").AcumuladoMensual < 69 Then
                                 .Item("58A").Total = 69 - mANUALES.Item("58A").AcumuladoMensual
+                            ElseIf mPERIODO.IsMesFin Then
+                                .Item("58A").Total = 0
                             Else
                                 .Item("58A").Total = 34.5
                             End If
@@ -137,6 +139,8 @@ Partial Public Class CLS_CRYSTAL_CIS_506
                             ' Example: 2.5 accumulated at month end gives 2.5.
                             If mPERIODO.IsMesFin And mANUALES.Item("58B").AcumuladoMensual < 5 Then
                                 .Item("58B").Total = 5 - mANUALES.Item("58B").AcumuladoMensual
+                            ElseIf mPERIODO.IsMesFin Then
+                                .Item("58B").Total = 0
                             Else
                                 .Item("58B").Total = 2.5
                             End If
