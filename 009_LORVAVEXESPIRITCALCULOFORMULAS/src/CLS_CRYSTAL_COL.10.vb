@@ -561,15 +561,15 @@ Partial Public Class CLS_CRYSTAL_COL
 
             ' Adds onto the current total of 49 rather than replacing it, so that total must start
             ' at zero for each run or the amounts pile up. A concept counts only when it is a
-            ' perception ("P") and its trimmed key followed by a comma occurs in
-            ' ConceptosPrevisionSocial. For example, key "P01" is looked up as "P01,", so every
-            ' list entry, the last included, needs a trailing comma.
+            ' perception ("P") and its trimmed key, preceded by a comma or the list start and
+            ' followed by a comma, occurs in ConceptosPrevisionSocial. For example, key "P01" is
+            ' looked up as ",P01,", so every list entry, the last included, needs a trailing comma.
             For Each Concepto As CLS_CONCEPTO In mCONCEPTOS
                 Dim CodigoAux As String
                 CodigoAux = (Concepto.Clave.Trim & ",")
 
-                If InStr(ESPIRIT.MOD_GLOBAL.gPARAMS02.ConceptosPrevisionSocial, _
-                            CodigoAux) And _
+                If InStr("," & Replace(ESPIRIT.MOD_GLOBAL.gPARAMS02.ConceptosPrevisionSocial, " ", ""), _
+                            "," & CodigoAux) And _
                             Concepto.TipoConcepto.Trim = "P" Then
 
                     Codigos("49").Total += Concepto.Total
@@ -578,8 +578,8 @@ Partial Public Class CLS_CRYSTAL_COL
 
             Next
 
-            ' EX49 is set only after the loop, so it always equals the full sum of 49.
-            Codigos("EX49").Total = Codigos("49").Total
+            ' EX49 is set only after the loop, to the sum of 49 capped at Resultado.
+            Codigos("EX49").Total = Math.Min(Codigos("49").Total, Resultado)
 
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
@@ -708,10 +708,10 @@ Partial Public Class CLS_CRYSTAL_COL
                 Result = Codigos("DVIG").Total / 6
             End If
 
-            ' Cap1 holds DNOM / 6 and Total holds DVIG / 6 regardless of PagoVigencia. For
-            ' example, DNOM 12 gives Cap1 2, and DVIG 9 gives Total 1.5.
+            ' Cap1 holds DNOM / 6 and Total holds the PagoVigencia-chosen share. For
+            ' example, DNOM 12 gives Cap1 2, and DVIG 9 with PagoVigencia "SI" gives Total 1.5.
             Codigos("SEPD").Cap1 = (Codigos("DNOM").Total / 6)
-            Codigos("SEPD").Total = (Codigos("DVIG").Total / 6)
+            Codigos("SEPD").Total = Result
 
             ' A 7-day period gets no seventh-day share.
             If Periodo.Dias = 7 Then
