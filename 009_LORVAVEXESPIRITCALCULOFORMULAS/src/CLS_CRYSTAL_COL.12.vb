@@ -12,9 +12,8 @@ Partial Public Class CLS_CRYSTAL_COL
 
     ''' <summary>
     ''' Runs the regular period for one worker. Steps write into mCONCEPTOS in the order called,
-    ''' so a step can only read totals produced above it. Any exception shows a message box and
-    ''' skips every remaining step for this worker, so their concepts keep whatever was written
-    ''' before the failure.
+    ''' so a step can only read totals produced above it. Any exception shows a message box,
+    ''' skips every remaining step for this worker and is rethrown to the caller.
     ''' </summary>
     Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
 
@@ -310,6 +309,7 @@ Partial Public Class CLS_CRYSTAL_COL
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -384,6 +384,7 @@ Partial Public Class CLS_CRYSTAL_COL
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
