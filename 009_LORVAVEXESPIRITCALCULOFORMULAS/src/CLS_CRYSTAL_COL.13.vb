@@ -37,9 +37,10 @@ Partial Public Class CLS_CRYSTAL_COL
             End If
 
         Catch ex As Exception
-            ' The error is shown and not rethrown, so steps that already ran for this worker
-            ' keep their results.
+            ' The error is shown and then rethrown, so the caller knows this worker's
+            ' calculation did not complete.
             System.Windows.Forms.MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoFondoAhorro : " + ex.Message)
+            Throw
         End Try
 
     End Sub
