@@ -187,7 +187,8 @@ Partial Public Class CLS_CRYSTAL_COL
 
                             TiempoExtra.ClavePeriodo = tx.ClavePeriodo
                             TiempoExtra.Semana = tx.Semana
-                            r.Add(TiempoExtra)
+                            TiempoExtra.IsSemanaTrunca = TiempoExtra.IsSemanaTrunca Or tx.IsSemanaTrunca
+                            If Not tx.Semana = xS Then r.Add(TiempoExtra)
 
                             xS = tx.Semana
 
@@ -218,9 +219,9 @@ Partial Public Class CLS_CRYSTAL_COL
                             ' Pagadas
                             tx.HorasExtraDobles += IIf(tx.HorasExtraActuales >= nExentosEx1, nExentosEx1, tx.HorasExtraActuales)
                             tx.HorasExtraTriples += IIf(tx.HorasExtraActuales >= nExentosEx1, tx.HorasExtraActuales - nExentosEx1, 0)
-                            ' This reads TiempoExtra, the last weekly group built above, rather
-                            ' than tx, so one result decides for every week.
-                            If Not TiempoExtra.IsSemanaTrunca Then
+                            ' This reads tx, so each week's own truncation status decides for
+                            ' that week.
+                            If Not tx.IsSemanaTrunca Then
 
 
                                 Montos = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, tx.HorasExtraDobles, 0, nExentosEx, nExentos, .Item("10").Exento_UMA)
@@ -261,13 +262,13 @@ Partial Public Class CLS_CRYSTAL_COL
                                 .Item("17").Total += MontosFestivos(0)
                                 nExentos += MontosFestivos(3)
                                 Excento = MontosFestivos(1)
-                                ' Any positive remaining cap lets the whole exempt share of
-                                ' holiday pay through, even above the cap, and then closes the cap
-                                ' for the rest of the week.
+                                ' Any positive remaining cap lets the exempt share of holiday pay
+                                ' through, up to the cap, and then closes the cap for the rest of
+                                ' the week.
                                 If Excento >= SueldoVariableEx Or (SueldoVariableEx > 0 And .Item("17").Total <> 0 And tx.FestivoActual > 0) Then
                                     If SueldoVariableEx > 0 Then
-                                        .Item("EX17").Total += MontosFestivos(1)
-                                        .Item("17").Exento += MontosFestivos(1)
+                                        .Item("EX17").Total += Math.Min(MontosFestivos(1), SueldoVariableEx)
+                                        .Item("17").Exento += Math.Min(MontosFestivos(1), SueldoVariableEx)
                                         .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                         SueldoVariableEx = 0
                                     ElseIf .Item("17").Total <> 0 And Excento > 0 Then
