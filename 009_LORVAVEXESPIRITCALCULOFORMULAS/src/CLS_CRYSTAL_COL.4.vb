@@ -511,8 +511,8 @@ Salgo:
                         .Total = 0
                     End If
                 Else
-                    ' This is the same formula as concept 43, based on concept 54.
-                    .Total = mCONCEPTOS("54").AcumuladoAnual - mCONCEPTOS("71").Total / 2
+                    ' This is the same formula as concept 43, based on concept 54A.
+                    .Total = mCONCEPTOS("54A").AcumuladoAnual - mCONCEPTOS("71").Total / 2
                 End If
             End With
         Catch ex As Exception
