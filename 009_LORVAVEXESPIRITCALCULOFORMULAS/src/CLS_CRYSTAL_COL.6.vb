@@ -33,8 +33,8 @@ Partial Public Class CLS_CRYSTAL_COL
             mDiasProyecta = 30.4166
 
             ' If DNOM plus DPEND is zero, the Double divisions below give Infinity or NaN
-            ' rather than an exception, so the Catch does not fire and those values reach the
-            ' totals.
+            ' rather than an exception, so the factor is set to zero after the adjustments
+            ' and every prorated total comes out as zero.
             Dim tDiasPeriodo As Double = tCONCEPTOS("DNOM").Total + tCONCEPTOS("DPEND").Total
             ''Factor de ajuste
             tFactor = (tCONCEPTOS("PGR1").Total) / tDiasPeriodo * mDiasProyecta
@@ -53,6 +53,9 @@ Partial Public Class CLS_CRYSTAL_COL
             ElseIf tCONCEPTOS("PGR1").Cap3 <> 0.0 Then
                 tCONCEPTOS("PGR1").Total = tCONCEPTOS("PGR1").Cap3
                 tFactor = (tCONCEPTOS("PGR1").Total) / tDiasPeriodo * mDiasProyecta
+            End If
+            If tDiasPeriodo = 0 Then
+                tFactor = 0
             End If
 
             ' All three tables are looked up with the same projected monthly amount, so the
