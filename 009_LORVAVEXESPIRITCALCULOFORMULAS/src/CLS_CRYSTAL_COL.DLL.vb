@@ -2,6 +2,7 @@ Imports LORVAVEX.ESPIRIT.MOD_LICENCIA
 Imports LORVAVEX.ESPIRIT.MOD_GLOBAL
 Imports CLS_VARIABLES_ISPT_IMSS_200
 Imports LORVAVEX.ESPIRIT.CALCULO
+Imports System.Globalization
 Partial Public Class CLS_CRYSTAL_COL
     Implements LORVAVEX.ESPIRIT.CALCULO.FORMULAS.I_FORMULARIO
     Public Function c_CHEQ1_MONEDA_EXTRANJERA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
@@ -92,7 +93,7 @@ Partial Public Class CLS_CRYSTAL_COL
                         mCONCEPTOS.Item("2%SN").Total += .Total * gPARAMS02._2PorcientoSobreNomina
                         mCONCEPTOS.Item("B2%N").Total += +.Total
                     End If
-                    If InStr(gPARAMS02.ConceptosIETU, .Clave.Trim) <> 0 Then
+                    If InStr("," & gPARAMS02.ConceptosIETU.Replace(" ", "") & ",", "," & .Clave.Trim & ",") <> 0 Then
                         mCONCEPTOS.Item("BIETU").Total += .Total
                     End If
                 End With
@@ -311,9 +312,8 @@ Partial Public Class CLS_CRYSTAL_COL
             FechaIngresoString = DiaIngreso & "/" & MesIngreso & "/" & DateTime.Now.Year.ToString()
         End If
 
-        ' The string is built as day/month/year, so parsing relies on the current culture reading
-        ' dates in that order.
-        FechaAniversarioAnterior = Convert.ToDateTime(FechaIngresoString)
+        ' The string is built as day/month/year and is parsed with that same pattern.
+        FechaAniversarioAnterior = DateTime.ParseExact(FechaIngresoString, "d/M/yyyy", CultureInfo.InvariantCulture)
 
         ' DateDiff counts whole days from midnight, so on the anniversary day itself the result is
         ' 0 and the previous year's date is returned.
@@ -330,7 +330,7 @@ Partial Public Class CLS_CRYSTAL_COL
                 FechaIngresoString = DiaIngreso & "/" & MesIngreso & "/" & (DateTime.Now.Year - 1).ToString()
             End If
 
-            UltimoAniversario = Convert.ToDateTime(FechaIngresoString)
+            UltimoAniversario = DateTime.ParseExact(FechaIngresoString, "d/M/yyyy", CultureInfo.InvariantCulture)
         End If
         Return UltimoAniversario
     End Function
