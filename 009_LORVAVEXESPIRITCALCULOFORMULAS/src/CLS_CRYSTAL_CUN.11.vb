@@ -622,12 +622,11 @@ Partial Public Class CLS_CRYSTAL_CUN
 			' Adds to whatever Total "49" already holds; this method does not reset it before
 			' the loop.
 			For Each mConceptoPrevision In mCONCEPTOS
-				' The key gets a trailing comma before the search, so ConceptosPrevisionSocial
-				' must end every key, the last one included, with a comma.
+				' The key must be a whole entry of ConceptosPrevisionSocial, spaces ignored.
 				mClaveConceptoPrevision = mConceptoPrevision.Clave.Trim & ","
 				' InStr returns the 1-based position or 0, and any nonzero result counts as
 				' found. Only concepts of type "P" are added.
-				If InStr(gPARAMS02.ConceptosPrevisionSocial, mClaveConceptoPrevision) And
+				If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", "") & ",", "," & mClaveConceptoPrevision) And
 					(mConceptoPrevision.TipoConcepto.Trim = "P") Then
 
 					mCONCEPTO("49").Total += mConceptoPrevision.Total
@@ -635,8 +634,11 @@ Partial Public Class CLS_CRYSTAL_CUN
 				End If
 			Next
 
-			' EX49 mirrors the final "49" total.
+			' EX49 takes the final "49" total, up to the limit held in mValor.
 			mCONCEPTO("EX49").Total = mCONCEPTO("49").Total
+			If mCONCEPTO("EX49").Total > mValor Then
+				mCONCEPTO("EX49").Total = mValor
+			End If
 
 
 		Catch ex As System.Exception
