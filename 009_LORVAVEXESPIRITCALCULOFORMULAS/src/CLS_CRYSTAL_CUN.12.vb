@@ -84,7 +84,7 @@ Partial Public Class CLS_CRYSTAL_CUN
 
             ' Example: 12 days gives a seventh day of 12 / 6 = 2.
             CONCEPTOS("SEPD").Cap1 = CONCEPTOS("DNOM").Total / 6
-            CONCEPTOS("SEPD").Total = CONCEPTOS("DVIG").Total / 6
+            CONCEPTOS("SEPD").Total = SUBS
             ' A 7-day period gets no separate seventh day.
             If PERIODO.Dias = 7 Then
                 CONCEPTOS("SEPD").Cap1 = 0
