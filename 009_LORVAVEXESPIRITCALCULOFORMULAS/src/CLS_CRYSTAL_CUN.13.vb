@@ -164,7 +164,7 @@ Partial Public Class CLS_CRYSTAL_CUN : Implements I_FORMULARIO
                     mCONCEPTOS.Item("2%SN").Total = mCONCEPTOS.Item("2%SN").Total + (C.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS.Item("B2%N").Total = mCONCEPTOS.Item("B2%N").Total + C.Total
                 End If
-                If InStr(gPARAMS02.ConceptosIETU, C.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & cnp) Then
                     mCONCEPTOS.Item("BIETU").Total = mCONCEPTOS.Item("BIETU").Total + C.Total
                 End If
             Next
