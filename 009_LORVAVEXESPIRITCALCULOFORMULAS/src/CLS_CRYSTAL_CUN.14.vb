@@ -309,10 +309,11 @@ Partial Public Class CLS_CRYSTAL_CUN
             End If
 
         Catch ex As Exception
-            ' The exception is shown and not rethrown. The caller goes on, and mCONCEPTOS
-            ' keeps whatever was computed before the failure. The message box is modal, so
+            ' The exception is shown and then rethrown, so the caller does not take the
+            ' partial results in mCONCEPTOS as complete. The message box is modal, so
             ' each failing worker pauses the run until it is dismissed.
             MessageBox.Show("CLS_CRYSTAL_CUN.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -372,9 +373,10 @@ Partial Public Class CLS_CRYSTAL_CUN
             End If
 
         Catch ex As Exception
-            ' The exception is shown and not rethrown, as in the payroll routine. Concepts
+            ' The exception is shown and then rethrown, as in the payroll routine. Concepts
             ' already set stay in mCONCEPTOS.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
