@@ -194,6 +194,8 @@ Partial Public Class CLS_CRYSTAL_CUN
                             ' Items 10, 17 and 18 must already hold this run's Exento values,
                             ' because their sum is checked against the same five-times cap.
                             .Item("10C").Exento = Monto10xUMA - MontoAcumExento
+                            If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                            .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                         End If
 
                     End If
