@@ -81,9 +81,9 @@ Partial Public Class CLS_CRYSTAL_CUN
             End If
             Dim drArray_ As DataRow()
             Dim aniosant As Integer
-            ' DateDiff by year counts calendar-year boundaries, not full anniversaries. An ingress
-            ' in December and a period ending the next January gives 1, so aniosant is 2.
-            aniosant = DateDiff(DateInterval.Year, CType(mTRABAJADOR.FechaIngreso, Date), CType(mPERIODO.FechaFinal, Date)) + 1
+            ' Seniority counts full anniversaries reached by the end of the period. An ingress
+            ' in December and a period ending the next January gives 0, so aniosant is 1.
+            aniosant = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' Single quotes are doubled so a worker type containing an apostrophe cannot break the
             ' DataTable.Select filter. Seniority is matched as a quoted text value.
             drArray_ = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & aniosant & "'")
@@ -367,7 +367,7 @@ Partial Public Class CLS_CRYSTAL_CUN
                             lCONCEPTOS.Item("21").Gravado = lCONCEPTOS.Item("21").Total - lCONCEPTOS.Item("21").Exento
                         End If
                     Else
-                        If m15_dfsmin > lCONCEPTOS.Item("21").Total And lCONCEPTOS.Item("21").Total > 0 Then
+                        If lCONCEPTOS.Item("21").Total > m15_dfsmin Then
                             lCONCEPTOS.Item("EX21").Total = m15_dfsmin
                             lCONCEPTOS.Item("PGR1").Total += lCONCEPTOS.Item("21").Total - m15_dfsmin
                             lCONCEPTOS.Item("21").Exento = m15_dfsmin
