@@ -211,10 +211,9 @@ Partial Public Class CLS_CRYSTAL_CUN
                     If mDiasDelMesDelPeriodo = 31 And Mid(mPERIODO_.Categoria, 1, 1) = "Q" And mPERIODO_.IsMesFin = True And Mid(mTRABAJADOR_.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then
                         mPagoConfianza = 1
                     End If
-                    ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                    ' years. A hire in December and a period ending the next January gives 1 +
-                    ' 1 = 2.
-                    mYEAR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years at the period end, plus one. A hire in December and a
+                    ' period ending the next January gives 0 + 1 = 1.
+                    mYEAR = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     ' The seniority is compared as text against the integration table. If no
                     ' row matches, mDiasAguinaldoAdic stays 0 and the computed bonus is 0.
                     Dim drDias_aguinaldo() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mYEAR & "'")
