@@ -631,9 +631,9 @@ Partial Public Class CLS_CRYSTAL_CUN : Implements I_FORMULARIO
                         .Total = 0
                     End If
                 Else
-                    ' This uses the same formula from concept 54 as the worker settlement, but
-                    ' writes it to concept 43A.
-                    .Total = mCONCEPTOS("54").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
+                    ' This uses the same formula as the worker settlement, but from concept 54A,
+                    ' and writes it to concept 43A.
+                    .Total = mCONCEPTOS("54A").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
                 End If
             End With
         Catch ex As Exception
