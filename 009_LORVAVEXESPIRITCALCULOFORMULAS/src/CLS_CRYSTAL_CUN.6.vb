@@ -706,7 +706,7 @@ Partial Public Class CLS_CRYSTAL_CUN
                                     ' projected days gives 15200. IIf evaluates both branches,
                                     ' so the division also runs when total_dias is 0; the 0
                                     ' branch is what keeps percepciones finite.
-                                    percepciones = IIf(total_dias > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / total_dias * dias_mes, 0)
+                                    percepciones = IIf(total_dias > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / (mAcumulados01 + total_dias) * dias_mes, 0)
                                 End If
 
                                 ' The first nonzero captured value among Cap1, Cap2 and Cap3
