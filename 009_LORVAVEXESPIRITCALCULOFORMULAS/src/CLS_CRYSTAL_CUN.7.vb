@@ -212,8 +212,8 @@ Partial Public Class CLS_CRYSTAL_CUN
 
                     Ingreso = (.Item("DNOM").Total + .Item("DPEND").Total)
                     ' Example: PGR1 1,500 with Ingreso 15 gives 100 × 30.4166 = 3,041.66. An
-                    ' Ingreso of zero gives Infinity or NaN rather than an exception, so the Catch
-                    ' does not run.
+                    ' Ingreso of zero gives Infinity or NaN rather than an exception, so the base
+                    ' is set to zero before the tables are read.
                     cValorGravadoQuin = .Item("PGR1").Total / Ingreso * gDias
 
                     ' A nonzero Cap overrides PGR1 whether or not Capturado is set. Cap1 comes
@@ -228,6 +228,7 @@ Partial Public Class CLS_CRYSTAL_CUN
                         mCONCEPTOS("PGR1").Total = mCONCEPTOS("PGR1").Cap3
                         cValorGravadoQuin = .Item("PGR1").Total / Ingreso * gDias
                     End If
+                    If Ingreso = 0 Then cValorGravadoQuin = 0
 
                     Dim tImpuesto As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(cValorGravadoQuin)
                     Dim tImpuestosub As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(cValorGravadoQuin)
@@ -512,8 +513,8 @@ Partial Public Class CLS_CRYSTAL_CUN
 
                 CalculoSinCaidos.CalculoReglamento113SinSubsEmp_(IngresosMensuales)
                 ' Example: tax of 900 on 9,000 gives 0.1, so PGR3 of 2,000 gives 200. A daily wage
-                ' of zero makes this 0/0, which is NaN.
-                tasapromDias = CalculoSinCaidos.ISPT / IngresosMensuales
+                ' of zero leaves the rate at zero.
+                If IngresosMensuales <> 0 Then tasapromDias = CalculoSinCaidos.ISPT / IngresosMensuales
                 impManual3 = mCONCEPTOS("PGR3").Total * tasapromDias
 
                 If impManual3 < 0 Then
