@@ -85,13 +85,10 @@ Partial Public Class CLS_CRYSTAL_CUN
             DiasB3 = IIf(DiasB3 < 0, 0, DiasB3)
 
 
-            ' Captured amounts win in the order Cap1, Cap2, Cap3; only a Cap1 amount is also
-            ' added to DNOM.
+            ' Captured amounts win in the order Cap1, Cap2, Cap3.
             If mItem.Capturado Then
                 If mItem.Cap1 <> 0 Then
                     mItem.Total = mItem.Cap1
-
-                    mCONCEPTOS("DNOM").Total += mItem.Cap1
                 ElseIf mItem.Cap2 <> 0 Then
                     mItem.Total = mItem.Cap2
                 ElseIf mItem.Cap3 <> 0 Then
@@ -114,10 +111,10 @@ Partial Public Class CLS_CRYSTAL_CUN
                 ImpPre = (mCO("10").Total + mCO("19").Total + mCO("18").Total + mCO("17").Total + mCO("45").Total) / DiasB2
                 ImpRT = mT.SueldoIntegrado
 
-                ' Takes the newest rate row dated on or before the current clock time, not the
-                ' period dates. With no row every rate and cap stays 0, so all five parts come
+                ' Takes the newest rate row dated on or before the period's FechaFinal.
+                ' With no row every rate and cap stays 0, so all five parts come
                 ' out 0.
-                drC = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                drC = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                 If drC.Length > 0 Then
                     dr = DirectCast(drC(0), DataRow)
 
@@ -401,7 +398,7 @@ Partial Public Class CLS_CRYSTAL_CUN
 
             Dim mAplicoAguinaldo As Integer
             mAplicoAguinaldo = 0
-            If DiasPeriodoCot = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And mT.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+            If DateTime.DaysInMonth(mP.FechaInicial.Year, mP.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And mT.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                 mAplicoAguinaldo = 1
             End If
 
