@@ -100,6 +100,8 @@ Partial Public Class CLS_CRYSTAL_CUN
                             ' taken gives 34.5 now. In other periods half of 69 (34.5) is charged.
                             If mPERIODO.IsMesFin And mANUALES.Item("58A").AcumuladoMensual < 69 Then
                                 .Item("58A").Total = 69.0 - mANUALES.Item("58A").AcumuladoMensual
+                            ElseIf mPERIODO.IsMesFin Then
+                                .Item("58A").Total = 0
                             Else
                                 .Item("58A").Total = 69.0 / 2.0
                             End If
@@ -129,6 +131,8 @@ Partial Public Class CLS_CRYSTAL_CUN
                         Else
                             If mPERIODO.IsMesFin And mANUALES.Item("58B").AcumuladoMensual < 5 Then
                                 .Item("58B").Total = 5.0 - mANUALES.Item("58B").AcumuladoMensual
+                            ElseIf mPERIODO.IsMesFin Then
+                                .Item("58B").Total = 0
                             Else
                                 .Item("58B").Total = 5.0 / 2.0
                             End If
