@@ -213,8 +213,9 @@ Partial Public Class CLS_CRYSTAL_CUN
                             .HorasExtra_fijas += SemanasHrs.HorasExtra_fijas
                             .ClavePeriodo = SemanasHrs.ClavePeriodo
                             .Semana = SemanasHrs.Semana
+                            .IsSemanaTrunca = .IsSemanaTrunca Or SemanasHrs.IsSemanaTrunca
                         End With
-                        mCONCEPTOSHrsSem.Add(mTiempoExtraSem)
+                        If SemanasHrs.Semana <> SemSel0 Then mCONCEPTOSHrsSem.Add(mTiempoExtraSem)
                         SemSel0 = SemanasHrs.Semana
                     Next
                     SemSel0 = 0
@@ -253,7 +254,7 @@ Partial Public Class CLS_CRYSTAL_CUN
                         End With
                         ' On a truncated week, double, triple, holiday and rest-day pay are
                         ' all skipped. Fixed hours below are computed either way.
-                        If Not mTiempoExtraSem.IsSemanaTrunca Then
+                        If Not SemanasHrs.IsSemanaTrunca Then
 
                             ' Index 0 is the gross pay, 1 the exempt part, 2 the taxable part
                             ' and 3 the accumulated exempt amount for the week.
