@@ -558,12 +558,12 @@ Partial Public Class CLS_CRYSTAL_CUN2
                 mLimitePrevisionSocial = CDbl(Math.Truncate(CDec(CDbl(IIf(.Item("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * PrevSocial)))
 
                 For Each mCTO As CLS_CONCEPTO In mCONCEPTOS
-                    ' The trailing comma means every key in ConceptosPrevisionSocial must end with
-                    ' a comma, including the last one.
-                    nParte = mCTO.Clave.Trim & ","
+                    ' The surrounding commas match a whole key, so every key in
+                    ' ConceptosPrevisionSocial must end with a comma, including the last one.
+                    nParte = "," & mCTO.Clave.Trim & ","
                     ' InStr gives the position found, or 0 when there is none. The concept is
                     ' added only when its key is listed and it is a "P" concept.
-                    If InStr(gPARAMS02.ConceptosPrevisionSocial, nParte) And mCTO.TipoConcepto.Trim = "P" Then
+                    If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), nParte) And mCTO.TipoConcepto.Trim = "P" Then
                         ' This adds to whatever 49 already holds, and it is not reset here, so
                         ' this should run once per calculation.
                         .Item("49").Total += mCTO.Total
@@ -571,8 +571,8 @@ Partial Public Class CLS_CRYSTAL_CUN2
                 Next mCTO
 
 
-                ' EX49 takes the full 49 total.
-                .Item("EX49").Total = .Item("49").Total
+                ' EX49 takes the 49 total, up to the computed limit.
+                .Item("EX49").Total = Math.Min(.Item("49").Total, mLimitePrevisionSocial)
 
 
             End With
