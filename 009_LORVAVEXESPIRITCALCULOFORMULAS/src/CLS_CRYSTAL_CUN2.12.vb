@@ -223,10 +223,10 @@ Partial Public Class CLS_CRYSTAL_CUN2
            Dim mDiasMes As Integer = Date.DaysInMonth(Year(m_periodo.FechaInicial), Month(m_periodo.FechaInicial))
            Dim mES_31_QUINCENA As Integer = 0
 
-           ' Takes the newest rate row dated on or before the current moment, not the period date,
-           ' so recalculating an old period uses today's rates. If no row matches, every rate
+           ' Takes the newest rate row dated on or before the period's final date. If no row
+           ' matches, every rate
            ' stays 0 and only the work-risk part can be nonzero.
-           Sel = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+           Sel = dbPORCIMSS.Select("FECHA<=#" & Format(m_periodo.FechaFinal, "MM/dd/yyyy") & "#", "FECHA DESC")
 
            If Sel.Length > 0 Then
                Dim multidimensional As DataRow = Sel(0)
@@ -359,9 +359,9 @@ Partial Public Class CLS_CRYSTAL_CUN2
 
            With mCONCEPTOS
 
-               ' DateDiff by year counts calendar-year boundaries crossed, not full anniversaries.
-               ' A hire late in one year with a period ending early the next gives 2.
-               Dim m_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+               ' Seniority counts full anniversaries completed by the period's final date, plus 1.
+               ' A hire late in one year with a period ending early the next gives 1.
+               Dim m_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                ' The seniority value is compared as a string. No matching row leaves the result at
                ' 0, and the concept total is then set to 0.
                R = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & m_antiguedad & "'")
@@ -398,7 +398,7 @@ Partial Public Class CLS_CRYSTAL_CUN2
                Dim mES_31_QUINCENA As Integer = 0
                If mDiasMes = 31 And Mid$(m_periodo.Categoria, 1, 1) = "Q" And m_periodo.IsMesFin And Mid$(mTRABAJADOR_.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then mES_31_QUINCENA = 1
 
-               Dim m_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+               Dim m_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                R = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & m_antiguedad & "'")
 
                Dim mDiasAguinaldo As Double
@@ -430,7 +430,7 @@ Partial Public Class CLS_CRYSTAL_CUN2
                Dim mES_31_QUINCENA As Integer = 0
                If mDiasMes = 31 And Mid$(m_periodo.Categoria, 1, 1) = "Q" And m_periodo.IsMesFin And Mid$(mTRABAJADOR_.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then mES_31_QUINCENA = 1
 
-               Dim m_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+               Dim m_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                R = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & m_antiguedad & "'")
 
                Dim mDiasVacaciones As Double
@@ -454,7 +454,7 @@ Partial Public Class CLS_CRYSTAL_CUN2
 
            With mCONCEPTOS
 
-               Dim m_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+               Dim m_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                R = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & m_antiguedad & "'")
 
                Dim mDiasVacaciones As Integer
