@@ -229,7 +229,7 @@ Partial Public Class CLS_CRYSTAL_CUN2
                                 End If
                             Else
                                 'Si no hay calculos anuales la prima vacacional exenta se tiene que calcular aqui mismo.
-                                If LimiteExento_21 > .Item("21").Total And .Item("21").Total > 0 Then
+                                If LimiteExento_21 > .Item("21").Total And .Item("21").Total >= 0 Then
                                     .Item("EX21").Total = .Item("21").Total 'Se va todo a exento; Porque la prima Total es la que se calculo proporcional
                                     .Item("PGR1").Total += .Item("21").Total - LimiteExento_21 'PGR1
                                     .Item("21").Exento = .Item("21").Total
@@ -349,9 +349,9 @@ Partial Public Class CLS_CRYSTAL_CUN2
                                         .Item("21").Cap3 = .Item("21").Total / 365
                                         Dim FechaInicio As Date = CDate("16/01/2014")
                                         Dim FechaInicioC As Date
-                                        FechaInicioC = CDate(FechaIngreso.Day.ToString & "/" & FechaIngreso.Month.ToString & "/" & Date.Now.Year)
+                                        FechaInicioC = CDate(FechaIngreso.Day.ToString & "/" & FechaIngreso.Month.ToString & "/" & mPERIODO.Ejercicio)
                                         Dim AsignedDaysEnero2014 As Integer
-                                        AsignedDaysEnero2014 = DateDiff(DateInterval.Day, FechaInicio, FechaInicioC) And mPERIODO.FechaFinal >= CDate(FechaIngreso.Day.ToString & "/" & FechaIngreso.Month.ToString & "/" & Date.Now.Year)
+                                        AsignedDaysEnero2014 = DateDiff(DateInterval.Day, FechaInicio, FechaInicioC) And mPERIODO.FechaFinal >= CDate(FechaIngreso.Day.ToString & "/" & FechaIngreso.Month.ToString & "/" & mPERIODO.Ejercicio)
                                         .Item("21").Total = .Item("21").Cap3 * AsignedDaysEnero2014
                                     End If
 
@@ -384,14 +384,14 @@ Partial Public Class CLS_CRYSTAL_CUN2
 
                                     Else
                                         'Si no hay calculos anuales la prima vacacional exenta se tiene que calcular aqui mismo.
-                                        If LimiteExento_21 > .Item("21").Total And .Item("21").Total > 0 Then
-                                            .Item("EX21").Total = LimiteExento_21
+                                        If LimiteExento_21 > .Item("21").Total And .Item("21").Total >= 0 Then
+                                            .Item("EX21").Total = .Item("21").Total
                                             .Item("PGR1").Total += .Item("21").Total - LimiteExento_21 'PGR1
-                                            .Item("21").Exento = LimiteExento_21
+                                            .Item("21").Exento = .Item("21").Total
                                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                         Else
-                                            .Item("EX21").Total = .Item("21").Total
-                                            .Item("21").Exento = .Item("21").Total
+                                            .Item("EX21").Total = LimiteExento_21
+                                            .Item("21").Exento = LimiteExento_21
                                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                         End If
                                     End If
@@ -474,7 +474,7 @@ Partial Public Class CLS_CRYSTAL_CUN2
                                 End If
                             Else
                                 'Si no hay calculos anuales la prima vacacional exenta se tiene que calcular aqui mismo.
-                                If LimiteExento_21 > .Item("21").Total And .Item("21").Total > 0 Then
+                                If LimiteExento_21 > .Item("21").Total And .Item("21").Total >= 0 Then
                                     .Item("EX21").Total = .Item("21").Total 'Se va todo a exento; Porque la prima Total es la que se calculo proporcional
                                     .Item("PGR1").Total += .Item("21").Total - LimiteExento_21 'PGR1
                                     .Item("21").Exento = .Item("21").Total
