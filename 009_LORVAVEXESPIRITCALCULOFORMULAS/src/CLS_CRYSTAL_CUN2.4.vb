@@ -214,9 +214,11 @@ Partial Public Class CLS_CRYSTAL_CUN2
                     ' and .IsMesFin belong to mPERIODO, not to the worker.
                     With mPERIODO
 
-                        ' This 30-day limit is not reduced by the annual EX30 accumulation, unlike
+                        ' This 30-day limit is reduced by the annual EX30 accumulation, as in
                         ' p_30_AGUINALDO_.
                         Dim mEXENTO As Double = IIf(mCONCEPTOS.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30
+                        mEXENTO -= mANUALES.Item("EX30").AcumuladoAnual
+                        mEXENTO = IIf(mEXENTO <= 0, 0, mEXENTO)
                         Dim diasM As Integer = DateTime.DaysInMonth(Year(.FechaInicial), Month(.FechaInicial))
 
                         If mCONCEPTOS.Item("30").Capturado Then
@@ -243,10 +245,9 @@ Partial Public Class CLS_CRYSTAL_CUN2
                                 VACA1 = 1
                             End If
 
-                            ' DateDiff by year counts calendar-year boundaries, not full
-                            ' anniversaries. A December hire with a period ending in January
-                            ' already gets 2.
-                            Dim ANOS As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                            ' Completed years of service plus one. A December hire with a period
+                            ' ending in January still gets 1.
+                            Dim ANOS As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                             Dim rows() As DataRow
                             Dim FACTOR_AGUINALDO As Double
 
