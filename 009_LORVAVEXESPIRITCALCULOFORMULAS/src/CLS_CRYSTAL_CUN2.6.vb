@@ -447,10 +447,10 @@ Partial Public Class CLS_CRYSTAL_CUN2
 
                 Else
                     ' Outside month end, the month's taxable income is projected. Accumulated
-                    ' plus current income is divided by taxable days and multiplied by
-                    ' DiasProyecta. For example, (10000 + 5000) / 15 × 30.4 = 30400. With zero
-                    ' or negative days the base is 0.
-                    mPGR1 = IIf(DiasGrav > 0, ((mManuales.Item("PGR1").AcumuladoMensual + mConcepto.Item("PGR1").Total + mManuales.Item("PSGR").AcumuladoMensual + mConcepto.Item("PSGR").Total) / DiasGrav) * DiasProyecta, 0)
+                    ' plus current income is divided by accumulated plus current taxable days and
+                    ' multiplied by DiasProyecta. For example, (10000 + 5000) / 30 × 30.4 = 15200.
+                    ' With zero or negative days the base is 0.
+                    mPGR1 = IIf(DiasGrav > 0, ((mManuales.Item("PGR1").AcumuladoMensual + mConcepto.Item("PGR1").Total + mManuales.Item("PSGR").AcumuladoMensual + mConcepto.Item("PSGR").Total) / (DiasGrav + DiasGravAC)) * DiasProyecta, 0)
                 End If
                 ' A captured PGR1 replaces the computed base whole; it is not projected. The
                 ' first nonzero of Cap1, Cap2, Cap3 wins.
