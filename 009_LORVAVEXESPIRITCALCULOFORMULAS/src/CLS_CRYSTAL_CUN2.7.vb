@@ -31,8 +31,8 @@ Partial Public Class CLS_CRYSTAL_CUN2
                 SUELDO_MES = .Item("DNOM").Total + .Item("DPEND").Total
                 ' This turns the PGR1 total into a monthly figure for the table lookups: total /
                 ' (DNOM + DPEND) * DIAS. For example, 6000 over 15 gives 6000 / 15 * 30.4166 ≈
-                ' 12166.64. If DNOM plus DPEND is zero, this Double division gives Infinity or NaN
-                ' instead of throwing, and that value reaches the tables.
+                ' 12166.64. If DNOM plus DPEND is zero, the monthly figure is set to zero after the
+                ' captures below, so no Infinity or NaN reaches the tables.
                 SUELDO_GRAVADO_SEMANAL = .Item("PGR1").Total / SUELDO_MES * DIAS
 
                 ' The first nonzero of Cap1, Cap2, Cap3 replaces the PGR1 total, and the monthly
@@ -48,6 +48,7 @@ Partial Public Class CLS_CRYSTAL_CUN2
                     .Item("PGR1").Total = .Item("PGR1").Cap3
                     SUELDO_GRAVADO_SEMANAL = .Item("PGR1").Total / SUELDO_MES * DIAS
                 End If
+                If SUELDO_MES = 0 Then SUELDO_GRAVADO_SEMANAL = 0
 
 
                 'tabla 1.3 impuesto
@@ -361,8 +362,8 @@ Partial Public Class CLS_CRYSTAL_CUN2
 
                     ' TASA is the effective rate on the monthly gross. For example, tax 1500 on
                     ' 15000 gives 0.10, and a PGR3 of 4000 then yields 400. A zero daily salary
-                    ' makes this 0 / 0, which is NaN.
-                    TASA = IMPUESTO_BRUTO / SUELDO_BRUTO
+                    ' leaves TASA at 0.
+                    If SUELDO_BRUTO <> 0 Then TASA = IMPUESTO_BRUTO / SUELDO_BRUTO
 
                     IMPUESTO_PG3 = mCONCEPTOS.Item("PGR3").Total * TASA
 
