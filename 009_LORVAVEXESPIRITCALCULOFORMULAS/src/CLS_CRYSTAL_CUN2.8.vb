@@ -518,7 +518,7 @@ Partial Public Class CLS_CRYSTAL_CUN2
             Dim drr() As DataRow
             Dim dd As Integer = 0
             ' Same extra-day rule as in d_52_Imss, but without the operacion check.
-            If Uma = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or _
+            If DateTime.DaysInMonth(Periodo.FechaInicial.Year, Periodo.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or _
                                  Mid(mPERIODO.Categoria, 1, 1) = "M") And _
                                  mPERIODO.IsMesFin And _
                                  mTRABAJADOR.CategoriaFactor = "C" And _
