@@ -55,6 +55,7 @@ Partial Public Class CLS_CRYSTAL_CUN2 : Implements I_FORMULARIO
                             mTRABAJADOR.ClaveCompania.Trim = "002" Or _
                             mTRABAJADOR.ClaveCompania.Trim = "003" Or _
                             mTRABAJADOR.ClaveCompania.Trim = "004" Or _
+                            mTRABAJADOR.ClaveCompania.Trim = "005" Or _
                             mTRABAJADOR.ClaveCompania.Trim = "006" Or _
                             mTRABAJADOR.ClaveCompania.Trim = "012") Or _
                             (mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005") Then
@@ -90,7 +91,7 @@ Partial Public Class CLS_CRYSTAL_CUN2 : Implements I_FORMULARIO
 
                     '   TOPE	200.00 QUINCENAL	
                     '   "4"     y N 2003 y     SMA       y INICIO = 200
-                    If mTRABAJADOR.ClaveCompania.Trim = "004" And mTRABAJADOR.TipoTrabajador.Trim <> "SMA" And mPERIODO.IsMesInicio = True Then
+                    If mTRABAJADOR.ClaveCompania.Trim = "004" And mTRABAJADOR.TipoTrabajador.Trim = "SMA" And mPERIODO.IsMesInicio = True Then
                         .Item("58").Total = gPARAMS02.CuotaSindicalMonto
                     End If
                     '   "4"     y N 2003 y NO SMA       y FIN = 200
@@ -103,8 +104,8 @@ Partial Public Class CLS_CRYSTAL_CUN2 : Implements I_FORMULARIO
                         .Item("58").Total = gPARAMS02.CuotaSindicalMonto
                     End If
                     '   "6"     y N 2003 Y NO SM y (DNOM).POR 0.02
-                    If mTRABAJADOR.ClaveCompania.Trim = "006" Then
-                        ' Unlike 029 and 002, no worker type is excluded here, e.g. 300 * 0.02
+                    If mTRABAJADOR.ClaveCompania.Trim = "006" And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 2) <> "SM" Then
+                        ' As for 029 and 002, SM worker types are excluded here, e.g. 300 * 0.02
                         ' * 15 = 90.
                         .Item("58").Total = mTRABAJADOR.SueldoDiario * 0.02 * .Item("DNOM").Total
                     End If
