@@ -293,9 +293,10 @@ Partial Public Class CLS_CRYSTAL_CUN2
 
                         oHEtemp.HorasExtra_fijas += oHE.HorasExtra_fijas
 
+                        oHEtemp.IsSemanaTrunca = oHEtemp.IsSemanaTrunca Or oHE.IsSemanaTrunca
                         oHEtemp.ClavePeriodo = oHE.ClavePeriodo
                         oHEtemp.Semana = oHE.Semana
-                        ColTiempoExtra.Add(oHEtemp)
+                        If oHE.Semana <> Semana Then ColTiempoExtra.Add(oHEtemp)
 
                         Semana = oHE.Semana
                     Next oHE
@@ -329,7 +330,7 @@ Partial Public Class CLS_CRYSTAL_CUN2
                         oHE.HorasExtraDobles += IIf(oHE.HorasExtraActuales >= FactorHEDobles, FactorHEDobles, oHE.HorasExtraActuales)
                         oHE.HorasExtraTriples += IIf(oHE.HorasExtraActuales >= FactorHEDobles, oHE.HorasExtraActuales - FactorHEDobles, 0)
 
-                        If oHEtemp.IsSemanaTrunca = False Then
+                        If oHE.IsSemanaTrunca = False Then
                             DatosHe = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, oHE.HorasExtraDobles, 0, SemanaL, RemanenteL, .Item("10").Exento_UMA)
 
 
