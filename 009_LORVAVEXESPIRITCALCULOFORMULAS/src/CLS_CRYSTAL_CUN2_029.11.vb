@@ -434,7 +434,7 @@ Partial Public Class CLS_CRYSTAL_CUN2_029 : Implements I_FORMULARIO
 
     ''' <summary>
     ''' Adds the totals of every perception listed in ConceptosPrevisionSocial into concept 49, then
-    ''' mirrors the sum in EX49.
+    ''' sets EX49 to that sum, up to the computed limit.
     ''' </summary>
     Public Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS
@@ -451,18 +451,18 @@ Partial Public Class CLS_CRYSTAL_CUN2_029 : Implements I_FORMULARIO
             CP49 = Math.Truncate(CDec(CDbl(IIf(CONCEPTOS.Item("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * _Limite))
             For Each C In mCONCEPTOS
                 ' The trailing comma is part of the search key, so every key in the list, the last
-                ' one included, must be followed by a comma. The test is a substring search, so a
-                ' key also matches where it ends a longer listed key; e.g. "9," is found inside
-                ' "49,".
-                _C = C.Clave.Trim & ","
+                ' one included, must be followed by a comma. A leading comma is added to both the
+                ' key and the list, so a key matches only a whole listed key; e.g. ",9," is not
+                ' found inside ",49,".
+                _C = "," & C.Clave.Trim & ","
                 ' InStr gives the position, or zero when the key is absent. Combined with the
                 ' Boolean, only a nonzero position together with type "P" passes.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, _C) And C.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), _C) > 0 And C.TipoConcepto.Trim = "P" Then
                     ' Sums onto whatever concept 49 already holds; nothing here resets it first.
                     CONCEPTOS.Item("49").Total += C.Total
                 End If
             Next
-            CONCEPTOS.Item("EX49").Total = CONCEPTOS.Item("49").Total
+            CONCEPTOS.Item("EX49").Total = Math.Min(CONCEPTOS.Item("49").Total, CP49)
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
