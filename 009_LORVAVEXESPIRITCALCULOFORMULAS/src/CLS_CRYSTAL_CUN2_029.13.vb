@@ -256,8 +256,8 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
                 ' A trailing comma is added before searching, so every key in Conceptos2pSn,
                 ' the last one included, must be followed by a comma.
                 mCLAVE = mCONCEPTO.Clave.Trim + ","
-                If InStr(gPARAMS02.Conceptos2pSn, _
-                                mCLAVE) _
+                If InStr("," + Replace(gPARAMS02.Conceptos2pSn, " ", ""), _
+                                "," + mCLAVE) _
                                 And (mCONCEPTO.TipoConcepto.Trim = "P") _
                                 And (mCONCEPTO.Total <> 0) _
                                 And mCONCEPTO.Totaliza Then
@@ -267,9 +267,9 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
 
                 End If
 
-                ' The IETU base matches the key without a comma and ignores type and Totaliza,
-                ' so any listed concept adds to BIETU, including deductions.
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) <> 0 Then
+                ' The IETU base matches the whole key in the comma-separated list and ignores
+                ' type and Totaliza, so any listed concept adds to BIETU, including deductions.
+                If InStr("," + Replace(gPARAMS02.ConceptosIETU, " ", "") + ",", "," + mCONCEPTO.Clave.Trim + ",") <> 0 Then
 
                     mCONCEPTOS.Item("BIETU").Total += (mCONCEPTO.Total)
 
