@@ -308,9 +308,10 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
             End If
 
         Catch ex As Exception
-            ' The error is only shown in a message box and the Sub returns normally, so the caller
-            ' is not told of the failure. Every step after the one that threw is skipped.
+            ' The error is shown in a message box and then passed on to the caller. Every step
+            ' after the one that threw is skipped.
             Windows.Forms.MessageBox.Show("CLS_CRYSTAL_CUN2_029.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -367,9 +368,10 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
             End If
 
         Catch ex As Exception
-            ' As above, a failure only shows a message, and the bonus steps after the one that
-            ' threw do not run.
+            ' As above, a failure shows a message and is passed on to the caller, and the bonus
+            ' steps after the one that threw do not run.
             Windows.Forms.MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
