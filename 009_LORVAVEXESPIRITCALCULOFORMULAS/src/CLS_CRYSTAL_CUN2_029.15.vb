@@ -40,9 +40,10 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
                 c_CHEQ_NOMINA_ELECTRONICA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The error is shown and not rethrown, so the remaining steps for this worker are
-            ' skipped and the call returns normally.
+            ' The error is shown and rethrown, so the remaining steps for this worker are
+            ' skipped and the failure reaches the caller.
             MessageBox.Show("CLS_CRYSTAL_CUN2_029.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -81,6 +82,7 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CUN2_029.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
@@ -138,6 +140,7 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
