@@ -246,7 +246,7 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
                 ' This reads the 31 total as it stands at call time, so 31 has to be calculated
                 ' first. When 31 is 0, nothing is paid.
                 If MyConceptos.Item("31").Total <> 0 Then
-                    MyConceptos.Item("08A").Total = MyIntegradoMax - MyConceptos.Item("31").Total
+                    MyConceptos.Item("08A").Total = Math.Max(0, MyIntegradoMax - MyConceptos.Item("31").Total)
                 End If
             End If
 
@@ -338,9 +338,10 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
                     ridHorasExtra.HorasExtraAnteriores += row.HorasExtraAnteriores
                     ridHorasExtra.HorasExtraTotales += row.HorasExtraTotales
                     ridHorasExtra.HorasExtra_fijas += row.HorasExtra_fijas
+                    ridHorasExtra.IsSemanaTrunca = ridHorasExtra.IsSemanaTrunca Or row.IsSemanaTrunca
                     ridHorasExtra.ClavePeriodo = row.ClavePeriodo
                     ridHorasExtra.Semana = row.Semana
-                    rcolHorasExtra.Add(ridHorasExtra)
+                    If row.Semana <> MySemanaOld Then rcolHorasExtra.Add(ridHorasExtra)
 
                     MySemanaOld = row.Semana
 
@@ -385,7 +386,7 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
                     row.HorasExtraTriples += IIf(row.HorasExtraActuales >= MyFactor _
                                                  , (row.HorasExtraActuales - MyFactor), 0)
 
-                    If Not ridHorasExtra.IsSemanaTrunca Then
+                    If Not row.IsSemanaTrunca Then
 
                         MyHorasExtrasDobdes = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, row.HorasExtraDobles, 0, Process, MyMontoAcumAnterior, MyConceptos.Item("10").Exento_UMA)
                         MyConceptos.Item("10").Cap1 += row.HorasExtraDobles
