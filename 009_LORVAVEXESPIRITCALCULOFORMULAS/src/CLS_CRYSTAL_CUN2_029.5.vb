@@ -173,9 +173,8 @@ Partial Public Class CLS_CRYSTAL_CUN2_029 : Implements I_FORMULARIO
                     ' starting with "Q", a month-end period, a worker type starting with "C", and
                     ' PagoConfianza set.
                     If mDaysOfMonth = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q") And mPERIODO.IsMesFin And (Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C") And gPARAMS02.PagoConfianza Then mES_CONFINA = 1
-                    ' DateDiff by year counts calendar-year boundaries, not full years served, and
-                    ' the +1 turns that into the seniority row to look up.
-                    Dim mYEARS As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years served, and the +1 turns that into the seniority row to look up.
+                    Dim mYEARS As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     ' Single quotes in the worker type are doubled so the DataTable filter string
                     ' stays valid.
                     Dim mFILTRO As String = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & mYEARS & "'"
