@@ -381,8 +381,8 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
                 If .Capturado Then
                     If .Cap1 <> 0 Then .Total = .Cap1 Else If .Cap2 <> 0 Then .Total = .Cap2 Else If .Cap3 <> 0 Then .Total = .Cap3 Else .Total = 0
                 Else
-                    ' This reads concept 54 as well, the same source as the worker liquidation.
-                    .Total = mCONCEPTOS.Item("54").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
+                    ' This reads concept 54A, the company fund accumulation.
+                    .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
                 End If
             End With
         Catch ex As Exception
