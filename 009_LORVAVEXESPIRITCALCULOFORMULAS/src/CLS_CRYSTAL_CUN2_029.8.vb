@@ -31,7 +31,7 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
                 ' Base turns the period's taxable pay into a monthly equivalent so the monthly
                 ' tables apply to any period length. PeridosT is about 365/12 days. Example:
                 ' 3000 over 15 days gives 3000 / 15 * 30.4166 = 6083.32. If DNOM + DPEND is
-                ' zero, this Double division gives Infinity or NaN instead of throwing.
+                ' zero, Base is set to zero below, so the day-scaled amounts come out as zero.
                 Base = .Item("PGR1").Total / diaisr * PeridosT
 
                 ' PGR1 is overridden whenever any Cap is nonzero, without checking Capturado.
@@ -46,6 +46,9 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
                 ElseIf .Item("PGR1").Cap3 <> 0 Then
                     .Item("PGR1").Total = .Item("PGR1").Cap3
                     Base = .Item("PGR1").Total / diaisr * PeridosT
+                End If
+                If diaisr = 0 Then
+                    Base = 0
                 End If
                 ' The three tables are looked up with the final Base. They must stay after the
                 ' PGR1 override, or the brackets would match the computed pay instead of the
