@@ -393,7 +393,7 @@ salir:
 
             Dim quincenaEspecial = 0
             'INCREMENTO DE UN DIA PARA EL PERIODO
-            If l_DIAS_MES = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin = True And l_TRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True Then 'Se 30/30 pagar√° tambien el 31 de los meses de 31 d√≠as
+            If DateTime.DaysInMonth(l_PERIOD.FechaInicial.Year, l_PERIOD.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin = True And l_TRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True Then 'Se 30/30 pagar√° tambien el 31 de los meses de 31 d√≠as
                 quincenaEspecial = 1
             End If
 
