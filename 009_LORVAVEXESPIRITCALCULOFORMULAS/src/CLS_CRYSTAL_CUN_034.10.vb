@@ -34,7 +34,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             Dim xUMA As Double = IIf(mNOMINA("58").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             If mNOMINA("58").Capturado Then
                 mNOMINA("58").Total = mNOMINA("58").Cap1
-            ElseIf ((mTRAB.CategoriaFactor.Trim = "S" And gPARAMS02.CuotaSindicalMonto <> 0 And (mTRAB.ClaveCompania.Trim <> "001" And mTRAB.ClaveCompania.Trim <> "002" And mTRAB.ClaveCompania.Trim <> "003" And mTRAB.ClaveCompania.Trim <> "004" And mTRAB.ClaveCompania.Trim <> "006" And mTRAB.ClaveCompania.Trim <> "012")) Or (mTRAB.ClaveCompania.Trim = "005" And mTRAB.ClaveSucursal.Trim <> "005")) Then
+            ElseIf ((mTRAB.CategoriaFactor.Trim = "S" And gPARAMS02.CuotaSindicalMonto <> 0 And (mTRAB.ClaveCompania.Trim <> "001" And mTRAB.ClaveCompania.Trim <> "002" And mTRAB.ClaveCompania.Trim <> "003" And mTRAB.ClaveCompania.Trim <> "004" And mTRAB.ClaveCompania.Trim <> "005" And mTRAB.ClaveCompania.Trim <> "006" And mTRAB.ClaveCompania.Trim <> "012")) Or (mTRAB.ClaveCompania.Trim = "005" And mTRAB.ClaveSucursal.Trim <> "005")) Then
                 mNOMINA("58").Total = gPARAMS02.CuotaSindicalMonto
             ElseIf mTRAB.CategoriaFactor.Trim = "S" Then
                 ' Types starting with "SM" are skipped here, and concept 77 charges them
