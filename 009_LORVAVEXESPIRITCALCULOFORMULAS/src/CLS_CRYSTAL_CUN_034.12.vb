@@ -552,12 +552,12 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                 Dim Otro As String = CPTO.Clave.Trim & ","
                 ' InStr returns a position, and any non-zero position counts as a match. Only
                 ' perceptions, TipoConcepto "P", are added.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, Otro) And CPTO.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & Otro) And CPTO.TipoConcepto.Trim = "P" Then
                     C("49").Total += CPTO.Total
                 End If
             Next
-            ' EX49 mirrors the full 49 total after accumulation.
-            C("EX49").Total = C("49").Total
+            ' EX49 takes the 49 total after accumulation, capped at the daily-base amount.
+            C("EX49").Total = Math.Min(C("49").Total, Monto)
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
