@@ -268,10 +268,9 @@ Partial Public Class CLS_CRYSTAL_CUN_034
 
             Dim remanente As Integer = 0
 
-            ' The rate row is the latest one dated on or before the current clock, not the period
-            ' dates, so recalculating an earlier period uses today's rates. With no row, every
-            ' rate stays 0 and only the risk term can be nonzero.
-            rows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' The rate row is the latest one dated on or before the period's final date. With no
+            ' row, every rate stays 0 and only the risk term can be nonzero.
+            rows = dbPORCIMSS.Select("FECHA<='" & mPerd.FechaFinal & "'", "FECHA DESC")
 
             If rows.Length > 0 Then
                 nuevaFila = rows(0)
@@ -409,9 +408,9 @@ Partial Public Class CLS_CRYSTAL_CUN_034
 
             mCONCP = mCONCEPTOS
 
-            ' DateDiff by year counts calendar-year boundaries, not full anniversaries. Hired in
-            ' December with the period ending the next January gives 1, so AnHab is 2.
-            AnHab = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' AnHab is the current service year: the completed years plus one. Hired in
+            ' December with the period ending the next January gives 1.
+            AnHab = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' antiguedad is compared as text. With no matching row the provision is 0.
             rows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & AnHab & "'")
