@@ -12,9 +12,9 @@ Partial Public Class CLS_CRYSTAL_CUN_034
 
     ''' <summary>
     ''' Runs the whole payroll for one worker in one period. Any exception is caught at the end,
-    ''' shown in a message box and not rethrown. Steps that already ran keep their results in
-    ''' mCONCEPTOS, so a failure partway through leaves a partly calculated worker and the
-    ''' caller is not told.
+    ''' shown in a message box and rethrown. Steps that already ran keep their results in
+    ''' mCONCEPTOS, so a failure partway through leaves a partly calculated worker that the
+    ''' caller must treat as incomplete.
     ''' </summary>
     Public Sub ProcesarCalculoNomina(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                                      mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
@@ -271,6 +271,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             ' The prefix names the method, so a message from the regular run can be told apart
             ' from one raised in the year-end bonus run.
             MessageBox.Show("CLS_CRYSTAL_CUN_034.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -328,6 +329,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
