@@ -199,6 +199,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                             ' gives 200.
                             If mCONCEPTOS.Item("31").Total <> 0 Then
                                 mCONCEPTOS.Item("08A").Total = SALARIO_QUINCENAL - mCONCEPTOS.Item("31").Total
+                                If mCONCEPTOS.Item("08A").Total < 0 Then mCONCEPTOS.Item("08A").Total = 0
                             End If
                         End If
                     End If
@@ -275,10 +276,11 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                                 .HorasExtraAnteriores += mHORASEXTRA.HorasExtraAnteriores
                                 .HorasExtraTotales += mHORASEXTRA.HorasExtraTotales
                                 .HorasExtra_fijas += mHORASEXTRA.HorasExtra_fijas
+                                .IsSemanaTrunca = .IsSemanaTrunca Or mHORASEXTRA.IsSemanaTrunca
                                 .ClavePeriodo = mHORASEXTRA.ClavePeriodo
                                 .Semana = mHORASEXTRA.Semana
                             End With
-                            mNewColHorasExtras.Add(oHORAEXTRA)
+                            If mHORASEXTRA.Semana <> Semana Then mNewColHorasExtras.Add(oHORAEXTRA)
                             Semana = mHORASEXTRA.Semana
                         Next
                         Semana = 0
@@ -318,7 +320,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                             ' Doubles, triples, holiday and rest-day pay are computed only when
                             ' IsSemanaTrunca is False; the fixed hours below are paid in every
                             ' case.
-                            If oHORAEXTRA.IsSemanaTrunca = Not True Then
+                            If mHORASEXTRA.IsSemanaTrunca = Not True Then
                                 Exentas = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO,
                                                                                               mHORASEXTRA.HorasExtraDobles,
                                                                                               0,
