@@ -169,7 +169,10 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                             ' count here.
                             Dim AcumEx As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
 
-                            If AcumEx > Doble Then .Item("10C").Exento = Doble - AcumEx
+                            If AcumEx > Doble Then
+                                .Item("10C").Exento = Math.Max(Doble - AcumEx, 0)
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
+                            End If
 
                         End If
                         ' EX10 and EXEN are accumulated with +=, so running this twice in one
@@ -272,9 +275,9 @@ Partial Public Class CLS_CRYSTAL_CUN_034
 
                             ' These exits leave Total at zero and keep the concept's earlier
                             ' Exento and Gravado.
-                            If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) <> 0 Then
+                            If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then
                                 Exit Function
-                            ElseIf InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) <> 0 Then
+                            ElseIf mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
                                 Exit Function
 
 
