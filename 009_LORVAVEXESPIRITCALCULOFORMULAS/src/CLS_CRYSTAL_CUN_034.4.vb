@@ -250,7 +250,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034 : Implements I_FORMULARIO
                         End If
                     Else
                         ' At or above the cap, the exemption is the full cap.
-                        If prima_exe1 > (conceptos("21").Total) And conceptos("21").Total > 0 Then
+                        If prima_exe1 > (conceptos("21").Total) Then
                             conceptos("EX21").Total = conceptos("21").Total
                             conceptos("PGR1").Total += (conceptos("21").Total - prima_exe1)
                             conceptos("21").Exento = conceptos("21").Total
@@ -398,7 +398,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034 : Implements I_FORMULARIO
                     End If
 
                 Else
-                    If prima_exe1 > (conceptos("21").Total) And conceptos("21").Total > 0 Then
+                    If prima_exe1 > (conceptos("21").Total) Then
                         conceptos("EX21").Total = conceptos("21").Total
                         conceptos("PGR1").Total += (conceptos("21").Total - prima_exe1)
                         conceptos("21").Exento = conceptos("21").Total
@@ -471,7 +471,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034 : Implements I_FORMULARIO
                     End If
 
                 Else
-                    If prima_exe1 > (conceptos("21").Total) And conceptos("21").Total > 0 Then
+                    If prima_exe1 > (conceptos("21").Total) Then
                         conceptos("EX21").Total = conceptos("21").Total
                         conceptos("PGR1").Total += (conceptos("21").Total - prima_exe1)
                         conceptos("21").Exento = conceptos("21").Total
