@@ -383,6 +383,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
             If WmPERIODO.TipoNomina = 6 Then
                 WmCONCEPTOS.Item("42").Total = 0
                 WmCONCEPTOS.Item("EX42").Total = 0
+                WmCONCEPTOS.Item("PSGR").Total = 0
                 WmCONCEPTOS.Item("42").Exento = 0
                 WmCONCEPTOS.Item("42").Gravado = 0
             End If
