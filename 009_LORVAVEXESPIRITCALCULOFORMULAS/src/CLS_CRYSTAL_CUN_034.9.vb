@@ -379,7 +379,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034 : Implements I_FORMULARIO
             'Obtener los dias del mes
             Factorperiodo = IIf(mTra.CategoriaFactor.Trim() = "C", 30, DateTime.DaysInMonth(mPer.FechaInicial.Year, mPer.FechaInicial.Month))
             Dim valDiaDomingo As Integer = 0
-            If Factorperiodo = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or (Mid(mPERIODO.Categoria, 1, 1) = "M")) And mPERIODO.IsMesFin = True And mTra.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+            If DateTime.DaysInMonth(mPer.FechaInicial.Year, mPer.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or (Mid(mPERIODO.Categoria, 1, 1) = "M")) And mPERIODO.IsMesFin = True And mTra.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                 valDiaDomingo = 1
             End If
 
