@@ -439,11 +439,11 @@ Partial Public Class CLS_CRYSTAL_CUN_034
         Try
             With mCONCEPTOS.Item("02I")
                 If .Capturado = True Then
-                    ' Same rule as 02A, with DIASC as the day counter; only this captured path
-                    ' is negative.
+                    ' Same rule as 02A, with DIASC as the day counter, except that the day
+                    ' amount is positive.
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
@@ -454,7 +454,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                 Else
                     .Cap1 = mCONCEPTOS.Item("DIASC").Total
                     ' Uncaptured, this amount is positive (DIASC × SueldoDiario, e.g. 2 × 350
-                    ' = 700), while the captured Cap1 path is negated.
+                    ' = 700), as on the captured Cap1 path.
                     .Total = mCONCEPTOS.Item("DIASC").Total * mTRABAJADOR.SueldoDiario
                 End If
                 .Exento = 0
