@@ -451,7 +451,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV : Implements I_FORMULARIO
                 Dim myConcepto As String = Concepto.Clave.Trim + ","
                 ' Only concepts of type "P" are added; any other type is skipped even if listed.
                 If Concepto.TipoConcepto.Trim = "P" Then
-                    If (InStr(gPARAMS02.ConceptosPrevisionSocial, myConcepto)) Then
+                    If (InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & myConcepto)) Then
                         ' The sum is added to the existing Total without resetting it first, so
                         ' the value 49 held before this call stays in the result.
                         mC("49").Total += Concepto.Total
@@ -459,8 +459,9 @@ Partial Public Class CLS_CRYSTAL_CUN_CV : Implements I_FORMULARIO
                 End If
             Next
 
-            ' The exempt amount is set to the whole total, not to a capped part.
-            mC("EX49").Total = mC("49").Total
+            ' The exempt amount is the total, capped at the limit computed from the daily base
+            ' times the days.
+            mC("EX49").Total = Math.Min(mC("49").Total, PS)
 
 
         Catch ex As Exception
