@@ -209,9 +209,9 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                     mCONCEPTOS("B2%N").Total += (mCONCEPTO.Total)
                 End If
 
-                ' The IETU base matches the key without a comma and takes concepts of any type,
+                ' The IETU base matches whole comma-separated keys and takes concepts of any type,
                 ' whether or not they totalize.
-                If (InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim)) Then
+                If (InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",")) Then
                     mCONCEPTOS("BIETU").Total += mCONCEPTO.Total
                 End If
 
