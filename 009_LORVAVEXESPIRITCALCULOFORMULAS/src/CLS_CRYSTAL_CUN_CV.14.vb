@@ -272,10 +272,11 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                 Call c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' Any exception stops this worker's run at the failing step and is only shown in a
-            ' message box. The method returns normally, and the concepts already set stay in
-            ' mCONCEPTOS.
+            ' Any exception stops this worker's run at the failing step, is shown in a
+            ' message box and is then passed on to the caller, so the partial concepts in
+            ' mCONCEPTOS are not taken as a finished payroll.
             System.Windows.Forms.MessageBox.Show("CLS_CRYSTAL_CUN_CV.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -337,9 +338,10 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                 Call c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' Exceptions are shown in a message box and swallowed. Concepts set before the failure
-            ' stay in mCONCEPTOS.
+            ' Exceptions are shown in a message box and then passed on to the caller. Concepts set
+            ' before the failure stay in mCONCEPTOS.
             System.Windows.Forms.MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
