@@ -340,8 +340,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
                 Else
 
-                    A("EX21").Total = (EXEN_21)
-                    A("21").Exento = (EXEN_21)
+                    A("EX21").Total = Math.Min(EXEN_21, A("21").Total)
+                    A("21").Exento = Math.Min(EXEN_21, A("21").Total)
 
                     ' Gravados
                     A("21").Gravado = A("21").Total - A("21").Exento
@@ -455,8 +455,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         ' The And is bitwise: CInt(True) is -1, which keeps every bit, and
                         ' CInt(False) is 0. So the day count drops to zero when the period
                         ' ends before this year's anniversary. The anniversary year comes from
-                        ' the system clock, not from p.Ejercicio.
-                        DiasAniversario = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(IngresoUSD.Day.ToString & "/" & IngresoUSD.Month.ToString & "/" & DateTime.Now.Year)) And CInt(p.FechaFinal >= CDate(IngresoUSD.Day.ToString & "/" & IngresoUSD.Month.ToString & "/" & DateTime.Now.Year))
+                        ' p.Ejercicio.
+                        DiasAniversario = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(FechaValida)) And CInt(p.FechaFinal >= CDate(FechaValida))
                         A("21").Total = A("21").Cap3 * DiasAniversario
                     End If
 
@@ -512,15 +512,15 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
                     Else
                         If (EXEN_21 > A("21").Total) And (A("21").Total > 0) Then
-                            A("EX21").Total = EXEN_21
+                            A("EX21").Total = A("21").Total
                             A("PGR1").Total += (A("21").Total - EXEN_21)
-                            A("21").Exento = EXEN_21
+                            A("21").Exento = A("21").Total
 
                             ' Gravados
                             A("21").Gravado = A("21").Total - A("21").Exento
                         Else
-                            A("EX21").Total = A("21").Total
-                            A("21").Exento = A("21").Total
+                            A("EX21").Total = Math.Min(EXEN_21, A("21").Total)
+                            A("21").Exento = Math.Min(EXEN_21, A("21").Total)
 
                             'Gravados
                             A("21").Gravado = A("21").Total - A("21").Exento
@@ -637,8 +637,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
                 Else
 
-                    A("EX21").Total = (EXEN_21)
-                    A("21").Exento = (EXEN_21)
+                    A("EX21").Total = Math.Min(EXEN_21, A("21").Total)
+                    A("21").Exento = Math.Min(EXEN_21, A("21").Total)
 
                     ' Gravados
                     A("21").Gravado = A("21").Total - A("21").Exento
