@@ -221,9 +221,9 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         AguinaldoQuincena = 1
                     End If
 
-                    ' DateDiff by year counts calendar-year boundaries, not full anniversaries. A
-                    ' worker hired in December gets 2 on a period ending the next January.
-                    Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years of service, so the first year is 1: a worker hired in
+                    ' December still gets 1 on a period ending the next January.
+                    Dim Antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim DiasAg As Double
                     Dim DTipos As DataRow()
                     ' Single quotes in the worker type are doubled so the filter expression stays
