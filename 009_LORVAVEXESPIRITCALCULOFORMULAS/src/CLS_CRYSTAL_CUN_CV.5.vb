@@ -659,9 +659,9 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
                 Else
 
-                    ' Same formula as concept 43, also based on concept 54. Exento and Gravado
+                    ' Same formula as concept 43, but based on concept 54A. Exento and Gravado
                     ' are not touched here.
-                    .Total = mCONCEPTOS.item("54").AcumuladoAnual - mCONCEPTOS.item("71").Total / 2
+                    .Total = mCONCEPTOS.item("54A").AcumuladoAnual - mCONCEPTOS.item("71").Total / 2
 
                 End If
 
