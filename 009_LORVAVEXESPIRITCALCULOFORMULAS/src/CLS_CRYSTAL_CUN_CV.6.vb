@@ -95,7 +95,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV : Implements I_FORMULARIO
                         End If
 
                     End If
-                    If Importe > 0 Then
+                End If
+                If Importe > 0 Then
                         .Item("45").Total = Importe
                         .Item("45").Exento = ImporteExento
                         .Item("49").Total = ImporteExento
@@ -106,7 +107,6 @@ Partial Public Class CLS_CRYSTAL_CUN_CV : Implements I_FORMULARIO
                         .Item("PSGR").Total += .Item("45").Total - .Item("45").Exento
                     End If
 
-                End If
 
 
             End With
@@ -441,12 +441,12 @@ Partial Public Class CLS_CRYSTAL_CUN_CV : Implements I_FORMULARIO
                 ' Tests the current totals before a captured PGR1 can replace them.
                 If .Item("PGR1").Total + .Item("PSGR").Total > 0 Then
                     ' At month end perce is the actual monthly taxable income, accumulated plus
-                    ' current. Otherwise the combined amount is divided by DiasAcum and multiplied
-                    ' by Dias. A DiasAcum of zero or less gives 0 and avoids the division.
+                    ' current. Otherwise the combined amount is divided by DiasAcum plus
+                    ' DiasAcumAnterior and multiplied by Dias. A DiasAcum of zero or less gives 0.
                     If mCalendario.IsMesFin = True Then
                         perce = IIf(DiasAcum > 0, mANUAL.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUAL.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total, 0)
                     Else
-                        perce = IIf(DiasAcum > 0, ((mANUAL.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUAL.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / DiasAcum) * Dias, 0)
+                        perce = IIf(DiasAcum > 0, ((mANUAL.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUAL.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / (DiasAcum + DiasAcumAnterior)) * Dias, 0)
                     End If
                     ' A captured PGR1 replaces perce directly as the monthly base, with no
                     ' accumulation or projection.
