@@ -57,7 +57,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
                 SalBaseCotizacionDiario = .Item("DNOM").Total + .Item("DPEND").Total
                 ' A zero daily base does not throw, because Double division gives Infinity or NaN,
-                ' and those values go on into the table lookups and every later total.
+                ' so the factor is set to zero before the table lookups in that case.
                 factor = .Item("PGR1").Total / SalBaseCotizacionDiario * factor30
 
                 ' The first nonzero of Cap1, Cap2, Cap3 replaces the PGR1 total even when
@@ -77,6 +77,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         End If
                     End If
                 End If
+                If SalBaseCotizacionDiario = 0 Then factor = 0
                 ' All three tables are looked up with the same monthly-equivalent factor.
                 TablaMes = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(factor)
                 TablaSubs = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(factor)
@@ -366,8 +367,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                     SueldoMes = mTRABAJADOR.SueldoDiario * DiasMes
                     IMPUESTO.CalculoReglamento113SinSubsEmp_(SueldoMes)
                     ' The effective rate on a month's salary, for example 1500 ISR on 15000, is
-                    ' 0.1. A zero salary gives NaN and not an exception.
-                    tasaAfectacion = IMPUESTO.ISPT / SueldoMes
+                    ' 0.1. A zero salary leaves the rate at zero.
+                    If SueldoMes <> 0 Then tasaAfectacion = IMPUESTO.ISPT / SueldoMes
                     TotalAfectado = mCONCEPTOS.Item("PGR3").Total * tasaAfectacion
                     ' A negative affected amount goes to concept 800 as a positive value and
                     ' leaves 51C at zero.
