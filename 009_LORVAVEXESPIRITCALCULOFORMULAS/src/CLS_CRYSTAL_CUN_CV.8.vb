@@ -383,7 +383,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
             oldDIASCALC = IIf(Trabajador.CategoriaFactor.Trim() = "C", 30, Date.DaysInMonth(Periodo.FechaInicial.Year, Periodo.FechaInicial.Month))
             Dim difaust3 As Integer = 0
             ' Same extra-day rule as in d_52_Imss, without the operacion check.
-            If oldDIASCALC = 31 And (Mid(mPeriodo.Categoria, 1, 1) = "Q" Or Mid(mPeriodo.Categoria, 1, 1) = "M") And
+            If Date.DaysInMonth(Periodo.FechaInicial.Year, Periodo.FechaInicial.Month) = 31 And (Mid(mPeriodo.Categoria, 1, 1) = "Q" Or Mid(mPeriodo.Categoria, 1, 1) = "M") And
                 mPeriodo.IsMesFin And mTRABAJADOR.CategoriaFactor = "C" And gParams02.PagoConfianza Then
                 difaust3 = 1
             End If
