@@ -29,7 +29,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                         ' And binds tighter than Or, so this reads as (category S, a nonzero flat
                         ' amount and a company outside the listed ones) or (company 005 outside
                         ' branch 005); the second alternative does not check category S.
-                        If (.CategoriaFactor.Trim = "S") And (gPARAMS02.CuotaSindicalMonto <> 0 And (.ClaveCompania.Trim <> "001" And .ClaveCompania.Trim <> "002" And .ClaveCompania.Trim <> "003" And .ClaveCompania.Trim <> "004" And .ClaveCompania.Trim <> "006" And .ClaveCompania.Trim <> "012")) Or
+                        If (.CategoriaFactor.Trim = "S") And (gPARAMS02.CuotaSindicalMonto <> 0 And (.ClaveCompania.Trim <> "001" And .ClaveCompania.Trim <> "002" And .ClaveCompania.Trim <> "003" And .ClaveCompania.Trim <> "004" And .ClaveCompania.Trim <> "005" And .ClaveCompania.Trim <> "006" And .ClaveCompania.Trim <> "012")) Or
                         (.ClaveCompania.Trim = "005" And .ClaveSucursal.Trim <> "005") Then
 
                             mCONCEPTOS.Item("58").Total = gPARAMS02.CuotaSindicalMonto
