@@ -485,21 +485,21 @@ Partial Public Class CLS_CRYSTAL_DRANORO
             Dim gconcepto As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim dnom As Integer = gconcepto("DNOM").Total + gconcepto("DPEND").Total
 
-            Convert.ToDouble(Decimal.Truncate(CDec(CDbl(IIf(gconcepto("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * dnom)))
+            Dim limite As Double = Convert.ToDouble(Decimal.Truncate(CDec(CDbl(IIf(gconcepto("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * dnom)))
             ' The loop adds onto whatever 49 already holds. Running this twice for the same
             ' worker counts the perceptions twice.
             For Each gconceptoi As CLS_CONCEPTO In mCONCEPTOS
-                Dim gconcepto_b As String = gconceptoi.Clave.Trim & ","
-                ' Keys are matched by searching ConceptosPrevisionSocial for the key followed
-                ' by a comma. Every key in the list therefore needs a trailing comma, the last
-                ' one included. Only concepts of type "P" are summed.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, gconcepto_b) And gconceptoi.TipoConcepto.Trim = "P" Then
+                Dim gconcepto_b As String = "," & gconceptoi.Clave.Trim & ","
+                ' Keys are matched whole: the key, enclosed in commas, is searched for in
+                ' ConceptosPrevisionSocial with a comma put in front. Every key in the list therefore
+                ' needs a trailing comma, the last one included. Only concepts of type "P" are summed.
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), gconcepto_b) And gconceptoi.TipoConcepto.Trim = "P" Then
                     gconcepto("49").Total += gconceptoi.Total
                 End If
             Next
-            ' The whole accumulated amount is copied as exempt, with no separate limit applied
-            ' here.
-            gconcepto("EX49").Total = gconcepto("49").Total
+            ' The accumulated amount is copied as exempt, capped at the daily limit times
+            ' payroll days.
+            gconcepto("EX49").Total = Math.Min(CDbl(gconcepto("49").Total), limite)
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
