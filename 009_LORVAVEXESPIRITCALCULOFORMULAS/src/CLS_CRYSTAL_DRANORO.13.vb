@@ -229,11 +229,11 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 
             For Each mCps In mCONCEPTOS
 
-                ' The trailing comma lets a key be matched against a comma-separated list in
-                ' Conceptos2pSn.
+                ' The trailing comma, with a leading one added at the search, lets a key be
+                ' matched only as a whole item of the comma-separated list in Conceptos2pSn.
                 _Cadena = mCps.Clave.Trim() & ","
 
-                If InStr(gPARAMS02.Conceptos2pSn, _Cadena) And _
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & _Cadena) And _
                    mCps.TipoConcepto.Trim() = "P" And _
                    mCps.Total <> 0 And _
                    mCps.Totaliza Then
@@ -246,7 +246,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 
                 End If
 
-                If InStr(gPARAMS02.ConceptosIETU, mCps.Clave.Trim()) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCps.Clave.Trim() & ",") Then
 
                     mCONCEPTOS("BIETU").Total += mCps.Total
 
@@ -266,9 +266,10 @@ Partial Public Class CLS_CRYSTAL_DRANORO
             mCONCEPTOS("DINCAP").Total = mTRABAJADOR.DiasIncapacidad
             mCONCEPTOS("DAUS").Total = mTRABAJADOR.DiasAusentismo
 
-            ' Card and cheque share the CHEQ target. Any other pay type clears TOTA.
+            ' Card and cheque clear the CHEQ and TARJ targets. Any other pay type clears TOTA.
             If UCase(mTRABAJADOR.TipoPago.Trim()) = "TARJETA" Or UCase(mTRABAJADOR.TipoPago.Trim()) = "CHEQUE" Then
                 mCONCEPTOS("CHEQ").Total = 0
+                mCONCEPTOS("TARJ").Total = 0
             Else
                 mCONCEPTOS("TOTA").Total = 0
             End If
