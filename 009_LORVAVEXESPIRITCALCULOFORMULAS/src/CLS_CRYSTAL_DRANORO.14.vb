@@ -325,9 +325,10 @@ Partial Public Class CLS_CRYSTAL_DRANORO
             End If
 
         Catch ex As Exception
-            ' The exception is shown and not rethrown, so the caller continues, and mCONCEPTOS
-            ' keeps whatever values were set before the failure.
+            ' The exception is shown and then rethrown, so the caller does not continue with
+            ' the values set in mCONCEPTOS before the failure.
             MessageBox.Show("CLS_IXLEDOR.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
 
@@ -398,9 +399,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO
             End If
 
         Catch ex As Exception
-            ' As in the payroll, the error is only displayed, and the partially computed concepts
-            ' remain.
+            ' As in the payroll, the error is displayed and then rethrown to the caller.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
 
         End Try
 
