@@ -8,8 +8,8 @@ Partial Public Class CLS_CRYSTAL_DRANORO
     Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, _
                                                 ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                                                 ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
-        ' Any exception is shown in a message box and swallowed, so the steps after the failing
-        ' one are skipped for this employee and the caller is never told.
+        ' Any exception is shown in a message box and then passed on to the caller, so the steps
+        ' after the failing one are skipped for this employee.
         Try
             If mTRABAJADOR.CalcularNomina = True Then
                 ' The worker's share of the savings-fund refund is calculated before the company's
@@ -30,6 +30,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_IXLEDOR.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -61,6 +62,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_IXLEDOR.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -108,6 +110,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
