@@ -287,10 +287,11 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                         cHoras.HorasExtraTotales += cHoras1.HorasExtraTotales
 
                         cHoras.HorasExtra_fijas += cHoras1.HorasExtra_fijas
+                        cHoras.IsSemanaTrunca = cHoras.IsSemanaTrunca Or cHoras1.IsSemanaTrunca
 
                         cHoras.ClavePeriodo = cHoras1.ClavePeriodo
                         cHoras.Semana = cHoras1.Semana
-                        cHoras2.Add(cHoras)
+                        If cHoras1.Semana <> wSemanaAnterior Then cHoras2.Add(cHoras)
                         wSemanaAnterior = cHoras1.Semana
                     Next
 
@@ -322,7 +323,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                         cHoras1.HorasExtraTriples += IIf(cHoras1.HorasExtraActuales >= wNumVecesHrs, cHoras1.HorasExtraActuales - wNumVecesHrs, 0)
 
 
-                        If Not cHoras.IsSemanaTrunca Then
+                        If Not cHoras1.IsSemanaTrunca Then
 
                             '*** HORAS EXTRAS DOBLES ***
 
