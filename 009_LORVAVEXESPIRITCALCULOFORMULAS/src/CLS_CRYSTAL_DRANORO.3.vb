@@ -159,6 +159,8 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 							Dim TOTAL_EXE_17_18 = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
 							If TOTAL_EXE_17_18 > TopeExentoPorMes Then
 								.Item("10C").Exento = TopeExentoPorMes - TOTAL_EXE_17_18
+								If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+								.Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
 							End If
 
 						End If
