@@ -101,9 +101,9 @@ Implements I_FORMULARIO
 
             End If
 
-            ' DateDiff with DateInterval.Year counts year boundaries, not completed years. A hire
-            ' in December and a period ending the next January already give 1, so AnioServ is 2.
-            Dim AnioServ As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' AnioServ counts completed years of service plus one. A hire in December and a
+            ' period ending the next January give 1, since the anniversary is not yet reached.
+            Dim AnioServ As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             DrsTabVaca = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & AnioServ & "'")
             prpVACA = 0.0
             ' Only the first matching row is used. With no row, prpVACA stays 0, and both 20A and
@@ -484,7 +484,7 @@ Implements I_FORMULARIO
                         ' For company 009, Cap3 holds the premium per day, for example 900 / 365 ≈
                         ' 2.47.
                         CONCEPTOS("21").Cap3 = CONCEPTOS("21").Total / 365
-                        Dim dias2pay As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(vIngreso.Day.ToString & "/" & vIngreso.Month.ToString & "/" & Date.Now.Year)) And ((PERIODO.FechaFinal >= CDate(vIngreso.Day.ToString & "/" & vIngreso.Month.ToString & "/" & Date.Now.Year)))
+                        Dim dias2pay As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(FechaPago)) And ((PERIODO.FechaFinal >= CDate(FechaPago)))
 
                         CONCEPTOS("21").Total = CONCEPTOS("21").Cap3 * dias2pay
 
@@ -528,7 +528,7 @@ Implements I_FORMULARIO
                         End If
 
                     Else
-                        If lMaximoVacaEX > CONCEPTOS("21").Total And CONCEPTOS("21").Total > 0 Then
+                        If CONCEPTOS("21").Total > lMaximoVacaEX Then
 
                             CONCEPTOS("EX21").Total = lMaximoVacaEX
                             CONCEPTOS("PGR1").Total = CONCEPTOS("PGR1").Total + (CONCEPTOS("21").Total - lMaximoVacaEX)
