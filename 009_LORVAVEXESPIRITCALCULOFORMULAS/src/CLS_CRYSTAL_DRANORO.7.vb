@@ -74,7 +74,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                         ' Companies 006, 002 and 003 are paid only at month end, on the month's
                         ' combined days; in other periods the voucher stays 0. For 006 the 250 is
                         ' reduced by what concept 45 already paid this month.
-                        If Trabajador.ClaveCompania.Trim = "006" And mPERIODO.IsMesFin Then VP = (250 - mANUALES.Item("45").AcumuladoMensual) / DiasRang * x_DiasTrabAcum + (.Item("DIASO").Total + mANUALES.Item("DIASO").AcumuladoMensual)
+                        If Trabajador.ClaveCompania.Trim = "006" And mPERIODO.IsMesFin Then VP = (250 - mANUALES.Item("45").AcumuladoMensual) / DiasRang * (x_DiasTrabAcum + .Item("DIASO").Total + mANUALES.Item("DIASO").AcumuladoMensual)
                         If Trabajador.ClaveCompania.Trim = "002" And mPERIODO.IsMesFin And Trabajador.TipoFactor.Trim = "SPA" And x_DiasTrabAcum >= 21 Then VP = 440
                         If Trabajador.ClaveCompania.Trim = "002" And mPERIODO.IsMesFin And Trabajador.TipoFactor.Trim = "SNA" And x_DiasTrabAcum > 21 Then VP = 470
 
@@ -443,7 +443,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                         ' divided by the days worked, times DiasProyecta. 6,000 over 15 days with
                         ' 30.4 gives 12,160. Zero or negative days give a base of 0, which also
                         ' avoids dividing by zero.
-                        SD_Gravado_Numero_Proyectado = IIf(DiasTrab_Numero > 0, (((mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / DiasTrab_Numero) * dias), 0)
+                        SD_Gravado_Numero_Proyectado = IIf(DiasTrab_Numero > 0, (((mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / (DiasTrab_Numero + DiasTrabAcumulados)) * dias), 0)
                     End If
 
                     ' A captured PGR1 amount overwrites both the period total and the tax base,
