@@ -530,7 +530,7 @@ Partial Public Class CLS_CRYSTAL_CIS
                 AUSIND31 = 1
             End If
 
-            Ano = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Ano = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dt_TS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & Ano & "'")
             If Dt_TS.Length > 0 Then
                 DiasAguinaldoAnuales = CInt(Dt_TS(0)("dias_aguinaldo")) / 365
@@ -579,7 +579,7 @@ Partial Public Class CLS_CRYSTAL_CIS
                 AUSIND31 = 1
             End If
 
-            Ano = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Ano = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dt_TS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & Ano & "'")
             If Dt_TS.Length > 0 Then
                 ' The extra AUSIND31 day counts here but not in PROPV.
@@ -607,7 +607,7 @@ Partial Public Class CLS_CRYSTAL_CIS
         Try
             Collection_Conceptos = mCONCEPTOS
 
-            Ano = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Ano = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dt_TS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & Ano & "'")
             If Dt_TS.Length > 0 Then
                 DiasVacacionesAnuales = CInt(Dt_TS(0)("dias_vacaciones"))
