@@ -265,7 +265,7 @@ Public Class CLS_CRYSTAL_CIS_fin
                         mCONCEPTOS.Item("21").Capturado = False
 
                         mAnios = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday) + 1
-                        mAnios = mAnios / 365
+                        mAnios = mAnios \ 365
                         mAnios = Convert.ToInt32(Decimal.Truncate(mAnios))
                         ' At least one year is used, so a stay of less than a year still looks
                         ' up the first-year row.
@@ -403,9 +403,9 @@ Public Class CLS_CRYSTAL_CIS_fin
 
                         Dim mCountAusencias As Integer
 
-                        ' The start is January 1 of the year on the machine clock, not the
-                        ' year of FechaBaja, unless the worker was hired later than that.
-                        mFechaInicio = "01/01/" & Date.Now.Year.ToString
+                        ' The start is January 1 of the year of FechaBaja, unless the worker
+                        ' was hired later than that.
+                        mFechaInicio = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                         If mFINIQUITO.FechaIngreso >= mFechaInicio Then
                             mFechaInicio = mFINIQUITO.FechaIngreso
                         End If
@@ -442,7 +442,7 @@ Public Class CLS_CRYSTAL_CIS_fin
                         Dim mFila As DataRow
 
                         mAnios = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday) + 1
-                        mAnios = mAnios / 365
+                        mAnios = mAnios \ 365
                         mAnios = Convert.ToInt32(Decimal.Truncate(mAnios))
                         mAnios = IIf(mAnios <= 0, 1, mAnios)
                         mVacacionesExtra = 0
@@ -974,7 +974,7 @@ Public Class CLS_CRYSTAL_CIS_fin
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -1056,7 +1056,7 @@ Public Class CLS_CRYSTAL_CIS_fin
                     If Not mSALDOS.Item("54") Is Nothing Then
                         'este es el cambio realizado en el mes de agosto 2021, dado que pasamos del 10% al 13% se le adiciona el mismo 42
 
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + mCONCEPTOS.Item("42").Total * 2 - mTotalAcumulado
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + mCONCEPTOS.Item("42").Total * 2 - mTotalAcumulado
 
                     End If
                 End If
