@@ -241,10 +241,11 @@ Partial Public Class CLS_CRYSTAL_CIS
 
                 .Item("DINCAP").Total = mTRABAJADOR.DiasIncapacidad
                 .Item("DAUS").Total = mTRABAJADOR.DiasAusentismo
-                ' Only one pay line is cleared. Any type other than card or cheque clears
+                ' Card and cheque clear CHEQ and TARJ. Any type other than card or cheque clears
                 ' TOTA.
                 If UCase(mTRABAJADOR.TipoPago.Trim) = "TARJETA" Or UCase(mTRABAJADOR.TipoPago.Trim) = "CHEQUE" Then
                     .Item("CHEQ").Total = 0
+                    .Item("TARJ").Total = 0
                 Else
                     .Item("TOTA").Total = 0
                 End If
