@@ -514,7 +514,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO    : Implements I_FORMULARIO
 
             Dim PagoConf As Integer = 0
 
-            If mDiasBimestre = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And mTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True Then
+            If System.DateTime.DaysInMonth(mPERIODO01.FechaInicial.Year, mPERIODO01.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And mTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True Then
                 PagoConf = 1
             End If
 
