@@ -7848,4 +7848,126 @@ Public Class Part009FormulasTests
         F.p_43A_LiquidacionFondoAhorroEmpresa(T, P, S, Nothing, Nothing, Nothing)
         Assert.Equal(7000.0, S.Item("43A").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CIS (#80): a worker hired on 1 December takes the first year's row the next January for the proportional
+    ''' vacations, the payroll aguinaldo and the vacation provision (6 and 15 days a year at 365, 15 days); a company whose
+    ''' premium is captured exempts nothing when none is paid; and fixed overtime exempts nothing, not less than nothing,
+    ''' once 10, 17 and 18 have used the five wages of 100.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCisTakesCompletedYearsAndExemptsNoMoreThanItPays()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima", "dias_aguinaldo"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "1", 6, 25, 15)
+        tabla.Rows.Add("A", "2", 8, 25, 20)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+        Dim F As New CLS_CRYSTAL_CIS
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2020#}
+        Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/1/2021#, .FechaFinal = #1/15/2021#}
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 20A 21 30 EX30 PVAC", "20A 21 30", "")
+        V.Item("DNOM").Total = 15
+        F.p_20A_VacacionesProporcionNom(T, P, V)
+        F.p_30_AGUINALDONOM_(T, P, V, Nothing)
+        F.c_PVAC_PROVISION_VACACIONES_(T, P, V)
+        Assert.Equal(90.0, V.Item("20A").Total, 6)
+        Assert.Equal(225.0, V.Item("30").Total, 6)
+        Assert.Equal(90.0, V.Item("PVAC").Total, 6)
+
+        Dim antes As String = gPARAMS02.TipoPrimaVacacional
+        gPARAMS02.TipoPrimaVacacional = "C"
+        Try
+            Dim R As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            F.p_21_PRIMA_VACACIONAL_(T, P, R, Nothing)
+            Assert.Equal(0.0, R.Item("21").Exento)
+            Assert.Equal(0.0, R.Item("21").Gravado)
+            Assert.Equal(0.0, R.Item("EX21").Total)
+        Finally
+            gPARAMS02.TipoPrimaVacacional = antes
+        End Try
+
+        ' 3 at 350 / 7 x 2 = 300, half of it exempt under the cap, but 10, 17 and 18 already exempt 600.
+        Dim H As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        H.Item("10").Exento = 600
+        H.Item("10C").Capturado = True
+        H.Item("10C").Cap1 = 3
+        F.p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.SueldoDiario = 350}, P, H, Nothing)
+        Assert.Equal(300.0, H.Item("10C").Total, 6)
+        Assert.Equal(0.0, H.Item("10C").Exento)
+        Assert.Equal(300.0, H.Item("10C").Gravado, 6)
+        Assert.Equal(0.0, H.Item("EX10").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CIS and CRYSTAL_DRANORO (#80): a trust worker's fixed housing credit of 3000 a month is charged for the
+    ''' 31st day of January too (3000 / 30 x 16); a worker not calculated and paid by card keeps no net on TARJ; and
+    ''' DRANORO's 2% payroll tax and IETU base take the listed keys whole, so concept 1 is not taken for 21.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCisAndDranoroChargeTheTrustDayClearTheCardAndMatchWholeKeys()
+        Dim antes As Boolean = gPARAMS02.PagoConfianza
+        gPARAMS02.PagoConfianza = True
+        Try
+            For Each F As Object In {New CLS_CRYSTAL_CIS, New CLS_CRYSTAL_DRANORO}
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "C", .TipoCredito = 2, .ValorCredito = 3000, .TipoPago = "TARJETA"}
+                Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "QUINCENAL", .MesFin = True}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DNOM DVAC DIASC DPEND SEPD DINCAP DAUS CHEQ TARJ TOTA", "", "56")
+                C.Item("DNOM").Total = 15
+                F.d_56_CreditoInfonavit(T, P, C, Conceptos("56", "", ""), New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION)
+                Assert.Equal(1600.0, C.Item("56").Total, 6)
+                C.Item("TARJ").Total = 7000
+                F.c_NO_CALCULADO_INCAPACITADO(T, P, C)
+                Assert.Equal(0.0, C.Item("TARJ").Total)
+            Next
+        Finally
+            gPARAMS02.PagoConfianza = antes
+        End Try
+
+        Dim Listas As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU}
+        Try
+            gPARAMS02.Conceptos2pSn = "21, 27,"
+            gPARAMS02.ConceptosIETU = "21, 27"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("1 21 27 2%SN B2%N BIETU", "1 21 27", "")
+            D.Item("1").Total = 100
+            D.Item("21").Total = 1000
+            D.Item("27").Total = 800
+            Call New CLS_CRYSTAL_DRANORO().c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+            Assert.Equal(1800.0, D.Item("B2%N").Total)
+            Assert.Equal(36.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1800.0, D.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Listas(0)
+            gPARAMS02.ConceptosIETU = Listas(1)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CIS's settlement (CLS_CRYSTAL_CIS_fin, #80): the aguinaldo of a leave on 31 January 2024 runs from 1 January
+    ''' of the leave year (15 / 365 x 31 at 365), the savings box pays the balance of its deduction 64, and the fund refund
+    ''' is paid when the worker has no company balance 54A.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCisSettlementPaysTheLeaveYearsAguinaldoTheSavingsBoxAndTheFund()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_CIS_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y 54B 42", "30 49Y 54B", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 2000})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+        Assert.Equal(2000.0, A.Item("54B").Total)
+    End Sub
 End Class
