@@ -83,6 +83,7 @@ Partial Public Class CLS_CRYSTAL_COL
 
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoPTU : " + ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -139,6 +140,7 @@ Partial Public Class CLS_CRYSTAL_COL
 
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("ProcesarCalculoPeriodoEspecial : " + ex.Message)
+            Throw
         End Try
 
     End Sub
