@@ -84,10 +84,10 @@ Partial Public Class CLS_CRYSTAL_COL
             Dim vCONCEPTO As CLS_CONCEPTO
             For Each vCONCEPTO In mCONCEPTOS
                 With vCONCEPTO
-                    ' A comma is appended to the clave before searching, so Conceptos2pSn is
-                    ' matched as a list of comma-terminated claves.
+                    ' Commas around the clave match whole comma-terminated claves of
+                    ' Conceptos2pSn, its spaces left out.
                     Dim vCLAVE As String = .Clave.Trim & ","
-                    If (InStr(gPARAMS02.Conceptos2pSn, vCLAVE) <> 0) And .TipoConcepto.Trim = "P" And .Total <> 0 And .Totaliza Then
+                    If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & vCLAVE) <> 0) And .TipoConcepto.Trim = "P" And .Total <> 0 And .Totaliza Then
                         ' The rate is applied to each qualifying perception, e.g. 5000 at 0.02
                         ' adds 100, while B2%N collects the 5000 base.
                         mCONCEPTOS.Item("2%SN").Total += .Total * gPARAMS02._2PorcientoSobreNomina
