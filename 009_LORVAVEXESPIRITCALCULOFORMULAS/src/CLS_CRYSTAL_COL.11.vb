@@ -241,10 +241,9 @@ Partial Public Class CLS_CRYSTAL_COL
     Public Function c_PROAG_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
-                ' DateDiff by year counts calendar-year boundaries crossed, not full
-                ' anniversaries. Someone hired in December with a period ending the next
-                ' January gets 1 + 1 = 2.
-                Dim intDiasAguinaldo As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' Completed years plus one. Someone hired in December with a period ending the
+                ' next January gets 0 + 1 = 1.
+                Dim intDiasAguinaldo As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                 ' The seniority key is compared as text. With no matching row the provision
                 ' stays 0.
