@@ -317,10 +317,9 @@ Partial Public Class CLS_CRYSTAL_COL_fin
                             mCONCEPTOS.Item("21").Cap1 = 0
                             mCONCEPTOS.Item("21").Capturado = False
                             Dim nAnios As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                            ' nAnios is an Integer, so the quotient is rounded on assignment
-                            ' rather than cut: 547 days gives 1 year, 548 days gives 2 (548 / 365
-                            ' = 1.50). A result of 0 is raised to 1 before the factor lookup.
-                            nAnios /= 365
+                            ' Integer division cuts the quotient: 547 and 548 days both give 1
+                            ' year. A result of 0 is raised to 1 before the factor lookup.
+                            nAnios \= 365
                             nAnios = Convert.ToInt32(Decimal.Truncate(nAnios))
                             nAnios = IIf(nAnios <= 0, 1, nAnios)
 
@@ -460,8 +459,8 @@ Partial Public Class CLS_CRYSTAL_COL_fin
                     If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
                         Dim fInicioAniv As Date
 
-                        ' Uses the current year from the machine clock, not the year of FechaBaja.
-                        fInicioAniv = CDate("01/01/" & Date.Now.Year.ToString)
+                        ' Starts on 1 January of the year of FechaBaja.
+                        fInicioAniv = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
 
                         If mFINIQUITO.FechaIngreso >= fInicioAniv Then
                             fInicioAniv = mFINIQUITO.FechaIngreso
@@ -497,9 +496,9 @@ Partial Public Class CLS_CRYSTAL_COL_fin
                         .Item("30").Total = fAguinaldo
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                         Dim nAnios As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        ' Same rounding as in p_20A: the Integer assignment rounds the quotient,
-                        ' so 548 days gives 2 years. The year count never goes below 1.
-                        nAnios /= 365
+                        ' Same as in p_20A: integer division cuts the quotient, so 548 days gives
+                        ' 1 year. The year count never goes below 1.
+                        nAnios \= 365
                         nAnios = Convert.ToInt32(Decimal.Truncate(nAnios))
                         nAnios = IIf(nAnios <= 0, 1, nAnios)
 
