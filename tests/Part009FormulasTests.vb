@@ -7970,4 +7970,82 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, A.Item("49Y").Total)
         Assert.Equal(2000.0, A.Item("54B").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_COL (#80): a week given in two rows (4 and 5 hours, 2 holidays) is paid once, 9 double hours (900,
+    ''' 450 exempt); its holidays (1600) are exempt only for the 50 left of the week's 5 minimum wages of 100; and a
+    ''' week whose first row is truncated is not paid.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalColOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndCapsTheHolidaysExemption()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C EXEN PGR1", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 5, .FestivoActual = 2})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        Call New CLS_CRYSTAL_COL().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(9.0, C.Item("10").Cap1)
+        Assert.Equal(900.0, C.Item("10").Total)
+        Assert.Equal(450.0, C.Item("10").Exento)
+        Assert.Equal(1600.0, C.Item("17").Total)
+        Assert.Equal(50.0, C.Item("17").Exento)
+        Assert.Equal(1550.0, C.Item("17").Gravado)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_COL (#80): paid leave is paid, 3 counted days or 2 captured at 400 (the days in force leave them out);
+    ''' and the 2% payroll tax and the IETU base take the listed keys whole, typed with spaces, so concept 2 is not
+    ''' taken for 02.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalColPaysPaidLeaveAndMatchesWholeKeysInThePayrollTaxes()
+        Dim F As New CLS_CRYSTAL_COL
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        L.Item("DIASC").Total = 3
+        F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(1200.0, L.Item("02I").Total)
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(800.0, L.Item("02I").Total)
+
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_COL's settlement (#80): run in a later year than the leave, it pays the aguinaldo of the leave year, from
+    ''' the hire date (20 October) to the leave date (31 December): 73 days of 15 / 365 = 3 days at 400.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalColSettlementPaysTheLeaveYearsAguinaldo()
+        ConTablas(
+            Sub()
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+                Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                Call New CLS_CRYSTAL_COL_fin().p_30_AguinaldoProporcion(New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1"},
+                                                                       New CLS_PERIODO, C, Conceptos("EX30", "", ""),
+                                                                       New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja})
+                Assert.Equal(3.0, C.Item("30").Cap1, 6)
+                Assert.Equal(1200.0, C.Item("30").Total, 6)
+            End Sub)
+    End Sub
 End Class
