@@ -25,10 +25,9 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
                     lnPagoConfianzaMes = 1
                 End If
                 Dim lnAntiguedad As Integer
-                ' DateDiff by year counts calendar-year boundaries crossed, not completed years,
-                ' and +1 makes the first year 1. For example, joining in December and a period
-                ' ending the next January gives 1 + 1 = 2.
-                lnAntiguedad = CType(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1, Integer)
+                ' Completed years, and +1 makes the first year 1. For example, joining in December
+                ' and a period ending the next January gives 0 + 1 = 1.
+                lnAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 ' Single quotes in the worker type are doubled so the DataTable filter string
                 ' stays valid. With no matching row the rate stays 0, and so does the 20A total.
                 dr = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & lnAntiguedad & "'")
