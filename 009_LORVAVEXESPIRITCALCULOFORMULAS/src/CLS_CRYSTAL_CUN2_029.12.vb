@@ -376,7 +376,7 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
             Dim rows As DataRow()
             Dim vAguinaldo As Double
             Dim i As Integer
-            i = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            i = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             rows = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & i & "'")
             If rows.Length > 0 Then
                 ' Same rule as PROAG, plus the one extra day granted under the 31-day month-end
@@ -406,7 +406,7 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
             Dim rows As DataRow()
             Dim vVacaciones As Double
             Dim i As Integer
-            i = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            i = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             rows = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & i & "'")
             If rows.Length > 0 Then
                 ' Same shape as AGUI, but based on dias_vacaciones.
@@ -429,7 +429,7 @@ Partial Public Class CLS_CRYSTAL_CUN2_029
             Dim rows As DataRow()
             Dim vPRIMAVAC As Double
             Dim i As Integer
-            i = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            i = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             rows = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & i & "'")
             If rows.Length > 0 Then
                 Dim vDiasVAC As Int32 = rows(0)("dias_vacaciones")
