@@ -278,11 +278,10 @@ Public Class CLS_CRYSTAL_CUN2_029_fin : Inherits CLS_CRYSTAL_CUN2_029
                         mCONCEPTOS.Item("21").Capturado = False
 
                         Dim nYears As Integer = DateDiff(DateInterval.Day, uFINIQUITO.FechaIngreso, uFINIQUITO.FechaBaja) + 1
-                        ' Assigning the Double quotient to an Integer rounds to the nearest whole
-                        ' year, with ties to even, so the Truncate on the next line has nothing
-                        ' left to cut. For example, 550 days gives 1.507, which becomes 2; 500
-                        ' days gives 1.37, which becomes 1.
-                        nYears = nYears / 365
+                        ' Integer division drops the fraction, so only whole years count. For
+                        ' example, 550 days gives 1.507, which becomes 1; 500 days gives 1.37,
+                        ' which becomes 1.
+                        nYears = nYears \ 365
                         nYears = Convert.ToInt32(Decimal.Truncate(nYears))
                         ' At least one year is used for the factor lookup, even for short service.
                         nYears = IIf(nYears <= 0, 1, nYears)
@@ -330,9 +329,9 @@ Public Class CLS_CRYSTAL_CUN2_029_fin : Inherits CLS_CRYSTAL_CUN2_029
                 Dim uTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
                 Dim uFINIQUITO As CLS_FINIQUITO = mFINIQUITO
                 Dim drVacSaldos() As DataRow
-                ' Held as Integer, so a fractional SALDO, PRESTACION or DURACION from the table is
-                ' rounded on assignment.
-                Dim dbSaldoVacaciones As Integer = 0
+                ' The balance is held as Double; PRESTACION and DURACION are held as Integer, so a
+                ' fractional value in them is rounded on assignment.
+                Dim dbSaldoVacaciones As Double = 0
                 Dim dbPrestacion As Integer = 0
                 Dim dbDuracion As Integer = 0
                 If .Item("20B").Capturado = True Then
@@ -412,8 +411,8 @@ Public Class CLS_CRYSTAL_CUN2_029_fin : Inherits CLS_CRYSTAL_CUN2_029
                         Dim dtFechaInicio As Date
                         Dim nFaltas As Integer
                         ' Day and month are both 1, so parsing does not depend on date order. The
-                        ' year comes from the system clock, not from the termination date.
-                        dtFechaInicio = CDate("01/01/" & DateTime.Now.Year.ToString)
+                        ' year comes from the termination date.
+                        dtFechaInicio = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
 
                         ' A hire inside the current year starts the count at the hire date
                         ' instead.
@@ -460,9 +459,9 @@ Public Class CLS_CRYSTAL_CUN2_029_fin : Inherits CLS_CRYSTAL_CUN2_029
                         'Sacamos el tiempo y buscamos los días en factores SN
 
                         Dim nYears As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        ' As in the vacation F09 branch, the Integer assignment rounds days/365 to
-                        ' the nearest year (550 days becomes 2) before Truncate runs.
-                        nYears = nYears / 365
+                        ' As in the vacation F09 branch, Integer division keeps whole years only
+                        ' (550 days becomes 1).
+                        nYears = nYears \ 365
                         nYears = Convert.ToInt32(Decimal.Truncate(nYears))
                         nYears = IIf(nYears <= 0, 1, nYears)
 
@@ -492,7 +491,7 @@ Public Class CLS_CRYSTAL_CUN2_029_fin : Inherits CLS_CRYSTAL_CUN2_029
                     .Item("EX30").Total = CAUT
                     .Item("30").Exento = CAUT
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < CAUT And CAUT > 0 Then
+                ElseIf .Item("30").Total <= CAUT And CAUT > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -1100,7 +1099,7 @@ Public Class CLS_CRYSTAL_CUN2_029_fin : Inherits CLS_CRYSTAL_CUN2_029
                 ElseIf Not mSALDOS.Item("54") Is Nothing Then
                     ' Worker and company balances plus this period's contribution counted twice,
                     ' less prior returns. For example, 5000 + 5000 + 2 × 200 - 0 = 10400.
-                    .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - nSN
+                    .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + (mCONCEPTOS.Item("42").Total * 2) - nSN
                 End If
             End With
         Catch ex As Exception
@@ -1408,8 +1407,8 @@ Public Class CLS_CRYSTAL_CUN2_029_fin : Inherits CLS_CRYSTAL_CUN2_029
                 ano = ano - 1
             End If
 
-            Dim anterior As Date = "23/" & mes & "/" & ano
-            Dim actual As Date = "22/" & uPERIODO.FechaCorteFinal.Month.ToString & "/" & uPERIODO.FechaCorteFinal.Year.ToString
+            Dim anterior As Date = New Date(ano, mes, 23)
+            Dim actual As Date = New Date(uPERIODO.FechaCorteFinal.Year, uPERIODO.FechaCorteFinal.Month, 22)
 
             Dim dtAusentimos As DataTable = uTRABAJADOR.GetAusentismos
             Dim sFiltroA As String
