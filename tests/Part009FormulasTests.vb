@@ -8048,4 +8048,147 @@ Public Class Part009FormulasTests
                 Assert.Equal(1200.0, C.Item("30").Total, 6)
             End Sub)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN2_029 (#80): a week given in two rows is paid once (2 double hours at 400 / 8 x 2) and a week with a row
+    ''' marked truncated is not paid, whichever of its rows comes last.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCun2029OvertimePaysAWeekInTwoRowsOnceAndSkipsTheTruncatedWeek()
+        ConTablas(
+            Sub()
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C EXEN PGR1", "10 11 17 18 10C", "")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+                Call New CLS_CRYSTAL_CUN2_029().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"},
+                                                                 New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+                Assert.Equal(2.0, C.Item("10").Cap1)
+                Assert.Equal(200.0, C.Item("10").Total)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN2_029 (#80): paid leave is paid, counted or captured; the 2% payroll tax, the IETU base and the social
+    ''' welfare list take the listed keys whole, typed with spaces (2 is not 02, 9 is not 19), and the welfare's exempt
+    ''' part stops at 15 days of the minimum wage of 10; a worker hired on 1 December takes the first year's row in
+    ''' January for the weekly aguinaldo and vacations and the vacation provision (15 and 6 days a year, 15 days at 365);
+    ''' and the company's savings fund pays from the company's balance 54A, less half of 71.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCun2029PaysLeaveMatchesWholeKeysCapsWelfareAndTakesCompletedYears()
+        Dim F As New CLS_CRYSTAL_CUN2_029
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        L.Item("DIASC").Total = 3
+        F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(1200.0, L.Item("02I").Total)
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(800.0, L.Item("02I").Total)
+
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.ConceptosPrevisionSocial}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02.ConceptosPrevisionSocial = "01, 19,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            gPARAMS02.SalarioMinimoDf = 10
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2 DNOM DPEND 49 EX49 19 9", "02 2 19 9", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            C.Item("19").Total = 300
+            C.Item("9").Total = 200
+            C.Item("DNOM").Total = 15
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+            F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+            Assert.Equal(300.0, C.Item("49").Total)
+            Assert.Equal(150.0, C.Item("EX49").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02.ConceptosPrevisionSocial = Antes(2)
+        End Try
+
+        Dim Campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim Tabla As Object = Campo.GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima", "dias_aguinaldo"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 6, 25, 15)
+        Tipos.Rows.Add("A", "2", 8, 25, 30)
+        Try
+            Campo.SetValue(Nothing, Tipos)
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2020#}
+            Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/1/2021#, .FechaFinal = #1/15/2021#}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 20A 21 30 EX30 PVAC", "20A 21 30", "")
+            V.Item("DNOM").Total = 15
+            F.p_30_AGUINALDONOM_(T, P, V, Nothing)
+            F.p_20A_VacacionesProporcionNom(T, P, V)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, V)
+            ' 15 / 365 and 6 / 365 x 15 days x 365.
+            Assert.Equal(225.0, V.Item("30").Total, 6)
+            Assert.Equal(90.0, V.Item("20A").Total, 6)
+            Assert.Equal(90.0, V.Item("PVAC").Total, 6)
+        Finally
+            Campo.SetValue(Nothing, Tabla)
+        End Try
+
+        Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("43A 54 54A 71", "43A", "71")
+        S.Item("54").AcumuladoAnual = 10000
+        S.Item("54A").AcumuladoAnual = 8000
+        S.Item("71").Total = 2000
+        F.p_43A_LiquidacionFondoAhorroEmpresa(Nothing, Nothing, S, Nothing, Nothing, Nothing)
+        Assert.Equal(7000.0, S.Item("43A").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN2_029's settlement (#80): a settlement run in a later year pays the aguinaldo of the leave year's 31
+    ''' days; an aguinaldo equal to what the year's exempt cap (30 minimum wages of 100) leaves is all exempt; a captured
+    ''' vacation balance of seven and a half days is paid as such; and a worker with no company balance 54A gets his own
+    ''' balance back with twice this period's contribution.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCun2029SettlementPaysTheLeaveYearsAguinaldoExemptsItAtTheCapAndReturnsTheFundWithoutACompanyBalance()
+        ConTablas(
+            Sub()
+                gPARAMS02.SalarioMinimoDf = 100
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1"}
+                Dim Baja As New Date(Date.Today.Year - 1, 1, 31)
+                Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "02", .FechaIngreso = New Date(Baja.Year - 5, 1, 1), .FechaBaja = Baja}
+                Dim F As New CLS_CRYSTAL_CUN2_029_fin
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2 20B 42 54B", "30 20B", "54B")
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q)
+                ' 15 / 365 x 31 days at 400.
+                Assert.Equal(509.59, C.Item("30").Total, 2)
+
+                C.Item("30").Capturado = True
+                C.Item("30").Cap1 = 3000
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q)
+                Assert.Equal(3000.0, C.Item("30").Exento)
+                Assert.Equal(3000.0, C.Item("EX30").Total)
+                Assert.Equal(0.0, C.Item("30").Gravado)
+
+                C.Item("20B").Capturado = True
+                C.Item("20B").Cap1 = 7.5
+                F.p_20B_LiqSaldoVacaciones(T, New CLS_PERIODO, C, Q)
+                Assert.Equal(3000.0, C.Item("20B").Total)
+
+                Dim S As New CLS_SALDOS_COLLECTION
+                S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 5000})
+                C.Item("42").Total = 200
+                ' A failure's message is closed so that it shows as a wrong total.
+                Using Mensajes As New Timer With {.Interval = 200, .Enabled = True}
+                    AddHandler Mensajes.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList().ForEach(Sub(M) M.Close())
+                    F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, C, Conceptos("54B", "", ""), S)
+                End Using
+                Assert.Equal(5400.0, C.Item("54B").Total)
+            End Sub)
+    End Sub
 End Class
