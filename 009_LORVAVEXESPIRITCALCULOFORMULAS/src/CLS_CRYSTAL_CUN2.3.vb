@@ -27,10 +27,9 @@ Partial Public Class CLS_CRYSTAL_CUN2
                         ' must be enabled.
                         If Dias_mes = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin And (Mid(mTRABAJADOR.TipoTrabajador.Trim(), 1, 1) = "C") And gPARAMS02.PagoConfianza Then Q_PagoConfianza = 1
 
-                        ' DateDiff by year counts calendar-year boundaries crossed, not
-                        ' completed years, and one is added. For example, joining 31/12/2020
-                        ' with a period ending 15/01/2021 gives 1 + 1 = 2.
-                        Ante_Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Completed years of service, and one is added. For example, joining
+                        ' 31/12/2020 with a period ending 15/01/2021 gives 0 + 1 = 1.
+                        Ante_Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
 
                         ' This looks up the row for this worker type and seniority. When no
