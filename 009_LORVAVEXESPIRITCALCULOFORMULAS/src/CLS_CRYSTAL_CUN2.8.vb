@@ -155,9 +155,9 @@ Partial Public Class CLS_CRYSTAL_CUN2
 
                 Dim sd As Double
                 sd = Trabajador.SueldoIntegrado
-                ' Picks the latest rate row dated up to now, since rows are sorted by FECHA
-                ' descending. If no row qualifies, every rate stays 0 and every branch yields 0.
-                dw = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                ' Picks the latest rate row dated up to the period's end, since rows are sorted by
+                ' FECHA descending. If no row qualifies, every rate stays 0 and every branch yields 0.
+                dw = dbPORCIMSS.Select("FECHA<=#" & Format(mPERIODO.FechaFinal, "MM/dd/yyyy") & "#", "FECHA DESC")
                 If dw.Length > 0 Then
 
                     Dim d_ As DataRow
