@@ -156,7 +156,7 @@ Partial Public Class CLS_CRYSTAL_CUN2
                             ' concepts must already be computed for this worker when this
                             ' runs.
                             AcumEx = (.Item("10").Exento + .Item("17").Exento + .Item("18").Exento)
-                            If AcumEx > llExentos Then
+                            If AcumEx + .Item("10C").Exento > llExentos Then
                                 .Item("10C").Exento = llExentos - AcumEx
                                 If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
                                 .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
@@ -232,8 +232,8 @@ Partial Public Class CLS_CRYSTAL_CUN2
                     End If
                     If PagaCompensacion = True Then
                         'VERIFICAMOS SI PAGA EN EL DEPARTAMENTO Y PUESTO
-                        If InStr(gPARAMS02.NoPagaFondoDepto, Trabajador.ClaveDepartamento.Trim) Then Exit Function
-                        If InStr(gPARAMS02.NoPagaFondoPuesto, Trabajador.ClavePuesto.Trim) Then Exit Function
+                        If InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & Trabajador.ClaveDepartamento.Trim & ",") Then Exit Function
+                        If InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & Trabajador.ClavePuesto.Trim & ",") Then Exit Function
                         SueldoBase = Conceptos!DVIG.Total + Conceptos!DVAC.Total + Conceptos!SEPD.Total
                         VACAS = Conceptos!DVAC.Total + Conceptos!DIASC.Total + Conceptos!DPEND.Total
                         SEPD = Conceptos!DAUS.Total
