@@ -424,10 +424,9 @@ Public Class CLS_CRYSTAL_CUN2_fin
                         End If
                     Else
                         If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
-                            ' The year comes from the system clock, not from FechaBaja. The
-                            ' "01/01/" text reads the same under day-first and month-first
-                            ' cultures.
-                            Dim xFechaInicial As Date = "01/01/" & Date.Now.Year.ToString
+                            ' The year comes from FechaBaja. The "01/01/" text reads the same
+                            ' under day-first and month-first cultures.
+                            Dim xFechaInicial As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                             ' Hired this year, the count starts at the hire date instead.
                             If mFINIQUITO.FechaIngreso >= xFechaInicial Then
                                 xFechaInicial = mFINIQUITO.FechaIngreso
