@@ -8191,4 +8191,152 @@ Public Class Part009FormulasTests
                 Assert.Equal(5400.0, C.Item("54B").Total)
             End Sub)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN2 (#80): a week given in two rows is paid once and a week with a row marked truncated is not paid,
+    ''' whichever of its rows comes last; and 7 captured fixed hours (800, half 400) exempt only the 100 that the week's 5
+    ''' minimum wages of 100 leave after 400 already exempt on 10.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCun2OvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndKeepsFixedHoursInTheCap()
+        gPARAMS02.SalarioMinimoDf = 100
+        ConTablas(
+            Sub()
+                Dim F As New CLS_CRYSTAL_CUN2
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C EXEN PGR1", "10 11 17 18 10C", "")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+                F.p_10_HORAS_EXTRAS_(T, P, C, H)
+                Assert.Equal(2.0, C.Item("10").Cap1)
+                Assert.Equal(200.0, C.Item("10").Total)
+
+                Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+                D.Item("10").Exento = 400
+                D.Item("10C").Capturado = True
+                D.Item("10C").Cap1 = 7
+                F.p_10C_HORAS_EXTRAS_FIJAS_(T, P, D, Nothing)
+                Assert.Equal(800.0, D.Item("10C").Total)
+                Assert.Equal(100.0, D.Item("10C").Exento)
+                Assert.Equal(700.0, D.Item("10C").Gravado)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN2 (#80): union dues of 200 a month. Company 005's branch 005 pays them at month end only, company 004's
+    ''' SMA workers at month start and its other workers not then, and company 006's SM workers pay no 2%.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCun2ChargesUnionDuesWhereItsRulesSay()
+        Dim Antes As Double = gPARAMS02.CuotaSindicalMonto
+        Try
+            gPARAMS02.CuotaSindicalMonto = 200
+            For Each Caso As Object() In {New Object() {"005", "005", "S", False, False, 0.0}, New Object() {"005", "005", "S", False, True, 200.0},
+                                          New Object() {"004", "01", "SMA", True, False, 200.0}, New Object() {"004", "01", "SMB", True, False, 0.0},
+                                          New Object() {"006", "01", "SM1", False, False, 0.0}}
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "S", .SueldoDiario = 300, .ClaveCompania = Caso(0), .ClaveSucursal = Caso(1), .TipoTrabajador = Caso(2)}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM DVAC DPEND", "", "58")
+                C.Item("DNOM").Total = 15
+                Call New CLS_CRYSTAL_CUN2().d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesInicio = Caso(3), .MesFin = Caso(4)}, C, Conceptos("58", "", ""))
+                Assert.Equal(CDbl(Caso(5)), C.Item("58").Total)
+            Next
+        Finally
+            gPARAMS02.CuotaSindicalMonto = Antes
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN2 (#80): the anniversary premium (12 days at 25%) of a 3 March hire is exempt as it is under the cap
+    ''' of 15 minimum wages of 100 and only up to it above; a worker hired on 1 December takes the first year's row in
+    ''' January for the weekly aguinaldo and its provision (15 days a year), and the aguinaldo exempts only the 100 left of
+    ''' the year's 30 minimum wages.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCun2PremiumAndAguinaldoExemptNoMoreThanTheCapsLeaveAndTakeTheYearOfService()
+        Dim Antes As String = gPARAMS02.Frecuencia_PrimaVac
+        Dim Campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim Tipos As Object = Campo.GetValue(Nothing)
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima", "dias_aguinaldo"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "1", 6, 25, 15)
+        tabla.Rows.Add("A", "2", 8, 25, 30)
+        Try
+            gPARAMS02.Frecuencia_PrimaVac = "PA"
+            gPARAMS02.SalarioMinimoDf = 100
+            Campo.SetValue(Nothing, tabla)
+            ConTablas(
+                Sub()
+                    Dim F As New CLS_CRYSTAL_CUN2
+                    Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .CategoriaFactor = "S", .ClaveSucursal = "1", .f_pvaca = 25, .f_vaca = 12, .FechaIngreso = #3/3/2020#}
+                    Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/31/2024#, .Ejercicio = 2024}
+                    For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+                        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                        T.SueldoDiario = Caso(0)
+                        F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+                        Assert.Equal(Caso(1), V.Item("21").Total)
+                        Assert.Equal(Caso(2), V.Item("21").Exento)
+                        Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+                    Next
+
+                    Dim W As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2020#}
+                    Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/1/2021#, .FechaFinal = #1/15/2021#}
+                    Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("EX30", "", "")
+                    A.Item("EX30").AcumuladoAnual = 2900
+                    Dim G As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 30 EX30 AGUI", "30", "")
+                    G.Item("DNOM").Total = 15
+                    F.p_30_AGUINALDONOM_(W, S, G, A)
+                    F.c_AGUI_PROVISION_AGUINALDO_(W, S, G)
+                    ' 15 / 365 x 15 days x 365.
+                    Assert.Equal(225.0, G.Item("30").Total, 6)
+                    Assert.Equal(100.0, G.Item("30").Exento, 6)
+                    Assert.Equal(125.0, G.Item("30").Gravado, 6)
+                    Assert.Equal(225.0, G.Item("AGUI").Total, 6)
+                End Sub)
+        Finally
+            gPARAMS02.Frecuencia_PrimaVac = Antes
+            Campo.SetValue(Nothing, Tipos)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN2's settlement (#80): run in a later year than the leave, it pays the aguinaldo of the leave year from
+    ''' the hire date (20 October) to the leave date (31 December), 73 days; and the social welfare takes the listed
+    ''' keys whole, typed with spaces (41 and 42, not 1), and exempts no more than 15 days of 100.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCun2SettlementPaysTheLeaveYearsAguinaldoAndCapsTheSocialWelfare()
+        Dim Antes As String = gPARAMS02.ConceptosPrevisionSocial
+        Try
+            gPARAMS02.ConceptosPrevisionSocial = "41, 42,"
+            gPARAMS02.SalarioMinimoDf = 100
+            ConTablas(
+                Sub()
+                    Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15, .ClaveSucursal = "1"}
+                    Dim Baja As New Date(Date.Today.Year - 1, 12, 31)
+                    Dim F As New CLS_CRYSTAL_CUN2_fin
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 DNOM DPEND 41 42 1 49 EX49", "30 41 42 1 49", "")
+                    F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""),
+                                               New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = New Date(Baja.Year, 10, 20), .FechaBaja = Baja})
+                    Assert.Equal(73.0, C.Item("30").Cap3)
+                    ' 15 / 365 x 73 days at 400.
+                    Assert.Equal(1200.0, C.Item("30").Total, 6)
+
+                    C.Item("DNOM").Total = 15
+                    C.Item("41").Total = 2000
+                    C.Item("42").Total = 300
+                    C.Item("1").Total = 500
+                    F.c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, C)
+                    Assert.Equal(2300.0, C.Item("49").Total)
+                    Assert.Equal(1500.0, C.Item("EX49").Total)
+                End Sub)
+        Finally
+            gPARAMS02.ConceptosPrevisionSocial = Antes
+        End Try
+    End Sub
 End Class
