@@ -460,7 +460,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
 
             End If
 
-            AnHab = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            AnHab = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             rows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & AnHab & "'")
             If rows.Length > 0 Then
@@ -507,7 +507,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
 
             End If
 
-            AnHab = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            AnHab = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             rows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & AnHab & "'")
             If rows.Length > 0 Then
@@ -540,7 +540,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
 
             mCONCP = mCONCEPTOS
 
-            AnHab = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            AnHab = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             rows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & AnHab & "'")
 
