@@ -58,10 +58,9 @@ Partial Public Class CLS_CRYSTAL_CUN_034 : Implements I_FORMULARIO
             If dias_Mes = 31 And Mid$(p.Categoria, 1, 1) = "Q" And p.IsMesFin And Mid$(t.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
                 ajuste = 1
             End If
-            ' DateDiff by year counts calendar-year boundaries crossed, not full years. Adding 1
-            ' makes the first year 1. For example, a hire in December and a period ending the next
-            ' January give 2.
-            ant = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' The completed years plus one, so the first year is 1. For example, a hire in
+            ' December and a period ending the next January give 1.
+            ant = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             drTiposIntegracion = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ant & "'")
 
             dt_Pvaca = 0
