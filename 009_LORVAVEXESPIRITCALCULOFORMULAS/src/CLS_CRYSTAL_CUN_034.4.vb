@@ -355,7 +355,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034 : Implements I_FORMULARIO
                     ' Cap3 holds the daily share of the yearly premium. For example, 1200 / 365 ≈
                     ' 3.29.
                     conceptos("21").Cap3 = conceptos("21").Total / 365
-                    Dim diasf As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(fing_valor.Day.ToString + "/" + fing_valor.Month.ToString + "/" & System.DateTime.Now.Year)) And (p.FechaFinal >= CDate(fing_valor.Day.ToString + "/" + fing_valor.Month.ToString + "/" & System.DateTime.Now.Year))
+                    Dim diasf As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(fecha_aniv)) And (p.FechaFinal >= CDate(fecha_aniv))
                     conceptos("21").Total = conceptos("21").Cap3 * diasf
                 End If
 
