@@ -207,10 +207,9 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                     If mMESDIAS = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin = True And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then
                         ts = 1
                     End If
-                    ' DateDiff by year counts calendar year boundaries crossed, not completed
-                    ' years, plus one. A worker hired late in one year is already in seniority
-                    ' year 2 once the next year begins.
-                    mANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' The completed years plus one: a worker hired late in one year stays in
+                    ' seniority year 1 until the anniversary.
+                    mANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim mAFECTACIONES As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIGUEDAD & "'")
                     Dim mDIASaguinaldo As Double
                     ' When no row matches the worker type and seniority, the factor stays 0,
