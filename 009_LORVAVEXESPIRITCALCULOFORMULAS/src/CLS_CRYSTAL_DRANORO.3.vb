@@ -233,12 +233,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 						Dim CteTieneMarcaCompEjec As Boolean = False
 						If TieneMarcaCompEjec.Length > 0 Then CteTieneMarcaCompEjec = IIf(IsDBNull(TieneMarcaCompEjec(0)("COMP_EJECUTIVA")) = False, TieneMarcaCompEjec(0)("COMP_EJECUTIVA"), False)
 						If CteTieneMarcaCompEjec Then
-							If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) Then
+							If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then
 								' This jump leaves the Try and skips the Exento/Gravado
 								' assignment. Total keeps the 0 set above, and the function
 								' returns Nothing.
 								GoTo Continuar
-							ElseIf InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) Then
+							ElseIf mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
 								GoTo Continuar
 							Else
 
