@@ -354,7 +354,7 @@ Implements I_FORMULARIO
             Else
                 ' Without annual data, the cap is applied to this period alone, with nothing
                 ' deducted for earlier periods.
-                If lMaximoVacaEX > CONCEPTOS("21").Total And CONCEPTOS("21").Total > 0 Then
+                If lMaximoVacaEX > CONCEPTOS("21").Total Then
 
                     CONCEPTOS("EX21").Total = CONCEPTOS("21").Total
                     CONCEPTOS("PGR1").Total = CONCEPTOS("PGR1").Total + (CONCEPTOS("21").Total - lMaximoVacaEX)
@@ -639,7 +639,7 @@ Implements I_FORMULARIO
 
                 End If
             Else
-                If lMaximoVacaEX > CONCEPTOS("21").Total And CONCEPTOS("21").Total > 0 Then
+                If lMaximoVacaEX > CONCEPTOS("21").Total Then
 
                     CONCEPTOS("EX21").Total = CONCEPTOS("21").Total
                     CONCEPTOS("PGR1").Total = CONCEPTOS("PGR1").Total + (CONCEPTOS("21").Total - lMaximoVacaEX)
