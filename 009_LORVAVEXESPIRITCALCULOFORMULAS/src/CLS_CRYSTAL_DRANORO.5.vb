@@ -251,10 +251,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                     If vDiasMesDNOM = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
                         goza = 1
                     End If
-                    ' DateDiff by year counts calendar-year boundaries crossed, not full
-                    ' anniversaries. A worker hired in December with a period ending the next
-                    ' January gets 1 + 1 = 2.
-                    Dim vYEAR As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+                    ' The completed years plus one: a worker hired in December with a period
+                    ' ending the next January gets 0 + 1 = 1.
+                    Dim vYEAR As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     ' Apostrophes in the worker type are doubled so the DataTable filter literal
                     ' stays well formed. Seniority is matched as text.
                     Dim mTipoInt As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & vYEAR & "'")
