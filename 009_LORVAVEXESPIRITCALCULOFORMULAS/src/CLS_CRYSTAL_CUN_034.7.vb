@@ -555,7 +555,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                         ' amount is divided by the days counted so far and multiplied by
                         ' DiasProyecta. With 6,000 over 15 days and DiasProyecta 30.4, the
                         ' base is 12,160.
-                        dBase = IIf(pDiasDelMes > 0, (((pANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total) + (pANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total)) / pDiasDelMes * pDiasPerProyectado), 0)
+                        dBase = IIf(pDiasDelMes > 0, (((pANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total) + (pANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total)) / (pDiasDelMes + pDiasDelMesAcumulado) * pDiasPerProyectado), 0)
                     End If
 
 
