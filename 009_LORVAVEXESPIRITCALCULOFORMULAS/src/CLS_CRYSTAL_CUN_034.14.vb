@@ -156,15 +156,14 @@ Partial Public Class CLS_CRYSTAL_CUN_034
 				.Item("BIETU").Total = 0
 				For Each mCONCEPTO In mCONCEPTOS
 					CONCEPTO = mCONCEPTO.Clave.Trim & ","
-                    ' InStr gives the position of the key, or 0 when it is absent. The comma after
-                    ' the key means a key only matches where the list has it followed by a comma.
-                    If (InStr(gPARAMS02.Conceptos2pSn, CONCEPTO) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza) Then
+                    ' InStr gives the position of the key, or 0 when it is absent. The key is
+                    ' matched as a whole entry, so every key in the list ends with a comma.
+                    If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & CONCEPTO) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza) Then
                         .Item("2%SN").Total += (mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
                         .Item("B2%N").Total += (mCONCEPTO.Total)
                     End If
-                    ' This key is matched without a trailing comma, so it counts wherever its text
-                    ' appears inside the list.
-                    If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then   '// 2018-03-18 Reglas emitidas por el SAT
+                    ' This key is matched as a whole entry of the comma-separated list.
+                    If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") Then   '// 2018-03-18 Reglas emitidas por el SAT
                         .Item("BIETU").Total += (mCONCEPTO.Total)
                     End If
                 Next
