@@ -24,9 +24,9 @@ Partial Public Class CLS_CRYSTAL_CUN_034
 				c_CHEQ_NOMINA_ELECTRONICA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
 			End If
 		Catch ex As Exception
-			' Errors are shown and not rethrown, so the remaining steps for this employee are
-			' skipped and earlier results stay as left.
+			' Errors are shown and rethrown, so the caller does not keep a half-computed employee.
 			System.Windows.Forms.MessageBox.Show("CLS_CRYSTAL_CUN_034.ProcesarCalculoFondoAhorro : " & ex.Message)
+			Throw
 		End Try
 	End Sub
 
@@ -63,6 +63,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
 			End If
 		Catch ex As Exception
 			System.Windows.Forms.MessageBox.Show("CLS_CRYSTAL_CUN_034.ProcesarCalculoPTU : " & ex.Message)
+			Throw
 		End Try
 	End Sub
 
@@ -110,6 +111,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
 			End If
 		Catch ex As Exception
 			System.Windows.Forms.MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+			Throw
 		End Try
 	End Sub
 
