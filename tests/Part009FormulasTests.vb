@@ -8339,4 +8339,157 @@ Public Class Part009FormulasTests
             gPARAMS02.ConceptosPrevisionSocial = Antes
         End Try
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN_034 (#80): two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCun034OvertimePaysAWeekInTwoRowsOnceAndSkipsTheTruncatedWeek()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+
+        Call New CLS_CRYSTAL_CUN_034().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone, once for its two rows: 6 hours at 400 / 8 x 2 = 600, half of it exempt (under 5 x 100).
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+        Assert.Equal(300.0, C.Item("10").Gravado)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN_034 (#80): company 005's branch 005 takes its category S union dues only in the period that closes
+    ''' the month; the 2%, IETU and social welfare lists take their keys whole, so concept 2 is not taken for 02 nor 1
+    ''' for 21; the welfare exemption stops at the days' minimum wages (2 x 100); and captured paid leave is paid.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCun034ChargesBranch005AtMonthEndMatchesWholeKeysCapsWelfareAndPaysCapturedLeave()
+        Dim F As New CLS_CRYSTAL_CUN_034
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.ConceptosPrevisionSocial}
+        Try
+            gPARAMS02.CuotaSindicalMonto = 100
+            For Each Caso As Object() In New Object() {New Object() {"005", False, 0.0}, New Object() {"005", True, 100.0}, New Object() {"001", False, 100.0}}
+                Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM DVAC DPEND", "", "58")
+                Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "005", .ClaveSucursal = Caso(0), .CategoriaFactor = "S", .TipoTrabajador = ""}
+                F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = Caso(1)}, U, Conceptos("58", "", "58"))
+                Assert.Equal(CDbl(Caso(2)), U.Item("58").Total)
+            Next
+
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+
+            gPARAMS02.SalarioMinimoDf = 100
+            gPARAMS02.ConceptosPrevisionSocial = "21,"
+            Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 49 EX49 1 21", "1 21", "")
+            W.Item("DNOM").Total = 2
+            W.Item("1").Total = 100
+            W.Item("21").Total = 300
+            F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, W)
+            Assert.Equal(300.0, W.Item("49").Total)
+            Assert.Equal(200.0, W.Item("EX49").Total)
+        Finally
+            gPARAMS02.CuotaSindicalMonto = 0
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02.ConceptosPrevisionSocial = Antes(2)
+        End Try
+
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(800.0, L.Item("02I").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN_034 and CRYSTAL_DRANORO (#80): a worker hired on 1 December takes the first year's row in January
+    ''' (6 vacation days and 15 of aguinaldo a year, against 8 and 20 in the second) for the weekly proportional
+    ''' vacations and the aguinaldo and vacation provisions, 15 days at 365.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCun034AndDranoroTakeTheCompletedYearsOfService()
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima", "dias_aguinaldo"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "1", 6, 25, 15)
+        tabla.Rows.Add("A", "2", 8, 25, 20)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2020#}
+        Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/1/2021#, .FechaFinal = #1/15/2021#}
+        Dim F As New CLS_CRYSTAL_CUN_034
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 20A 21 PROAG AGUI PVAC", "20A 21", "")
+        V.Item("DNOM").Total = 15
+        F.p_20A_VacacionesProporcionNom(T, P, V)
+        F.c_PROAG_PROVISION_AGUINALDO_(T, P, V)
+        F.c_AGUI_PROVISION_AGUINALDO_(T, P, V)
+        F.c_PVAC_PROVISION_VACACIONES_(T, P, V)
+        Assert.Equal(90.0, V.Item("20A").Total, 6)
+        Assert.Equal(225.0, V.Item("PROAG").Total, 6)
+        Assert.Equal(225.0, V.Item("AGUI").Total, 6)
+        Assert.Equal(90.0, V.Item("PVAC").Total, 6)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 20A 21", "20A 21", "")
+        D.Item("DNOM").Total = 15
+        Call New CLS_CRYSTAL_DRANORO().p_20A_VacacionesProporcionNom(T, P, D)
+        Assert.Equal(90.0, D.Item("20A").Total, 6)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_DRANORO (#80): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
+    ''' 100) is exempt as it is and one above it only up to the cap, and no premium exempts nothing; company 009's premium
+    ''' is its daily share by the days from 16 January 2014 to the anniversary in the period's own year; and company 006's
+    ''' month-end vouchers prorate the days and the DIASO days with the month's days.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalDranoroExemptsNoMoreThanThePremiumTakesThePeriodsYearAndProratesTheVouchersDays()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_CRYSTAL_DRANORO
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = 25}
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+            Assert.Equal(Caso(1), V.Item("21").Total)
+            Assert.Equal(Caso(2), V.Item("21").Exento)
+            Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+        Next
+
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(New CLS_TRABAJADORc With {.ClaveCompania = "009", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = 400, .f_vaca = 12, .f_pvaca = 25}, P, D, Nothing)
+        ' 1200 / 365 a day, 3.29 as Cap3 keeps it, by the 3699 days to 3 March 2024.
+        Assert.Equal(12169.71, D.Item("21").Total, 2)
+
+        Dim Q As New CLS_PERIODO With {.FechaInicial = #4/16/2024#, .FechaFinal = #4/30/2024#, .MesFin = True}
+        Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC SEPD DPEND DAUS DIASO 45 EX49", "", "")
+        M.Item("DVIG").AcumuladoMensual = 10
+        M.Item("DIASO").AcumuladoMensual = 1
+        M.Item("45").AcumuladoMensual = 100
+        Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC SEPD DPEND DAUS DIASO 45 49 EX49 PSGR", "45 49", "")
+        S.Item("DVIG").Total = 10
+        S.Item("DIASO").Total = 1
+        F.p_45_ValesDespensa(New CLS_TRABAJADORc With {.Clave = "1006", .ClaveCompania = "006", .CategoriaFactor = "S", .TipoFactor = ""}, Q, S, M, Nothing, Nothing)
+        ' (250 - 100) / 30 x (22 days + 2 of DIASO).
+        Assert.Equal(120.0, S.Item("45").Total, 6)
+    End Sub
 End Class
