@@ -202,7 +202,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                 ' The trailing comma means each entry in Conceptos2pSn must end with a comma. A
                 ' nonzero InStr position counts as found.
                 Concepto = mCONCEPTO.Clave.Trim & ","
-                If (InStr(gPARAMS02.Conceptos2pSn, Concepto) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza) Then
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & Concepto) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza) Then
                     ' The rate multiplies directly, so it must be a fraction. A total of 10000 at
                     ' 0.02 adds 200.
                     mCONCEPTOS("2%SN").Total += (mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
