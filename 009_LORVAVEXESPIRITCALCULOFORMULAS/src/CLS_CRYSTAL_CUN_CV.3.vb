@@ -84,9 +84,9 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
 
 
             Dim Antiguedad As Integer
-            ' DateDiff by year counts calendar-year boundaries, not full years. Hired in
-            ' December and evaluated the next January gives 1, so Antiguedad is 2.
-            Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service, so the first year is 1: hired in December and
+            ' evaluated the next January still gives 1.
+            Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' Single quotes are doubled so the worker type cannot break the DataTable.Select
             ' filter. Antiguedad is compared as quoted text.
