@@ -342,7 +342,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                     vCASTIGO = 1
                 End If
             End If
-            vANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            vANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             vTABLA = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vANTIGUEDAD & "'")
             If vTABLA.Length > 0 Then
                 ' Same as PROAG, plus the extra day from vCASTIGO.
@@ -376,7 +376,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
                     vCASTIGO = 1
                 End If
             End If
-            vANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            vANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             vTABLA = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vANTIGUEDAD & "'")
             If vTABLA.Length > 0 Then
                 ' Same shape as AGUI, but with dias_vacaciones.
@@ -400,7 +400,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
             Dim vPORC_PRIMA As Double
 
             vCONCEPTOS = mCONCEPTOS
-            vANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            vANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             vTABLA = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vANTIGUEDAD & "'")
             If vTABLA.Length > 0 Then
                 vDIAS_VACACIONES = vTABLA(0).Item("dias_vacaciones")
