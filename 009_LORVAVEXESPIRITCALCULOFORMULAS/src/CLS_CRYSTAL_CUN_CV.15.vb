@@ -14,8 +14,8 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
     ''' </summary>
     Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
 
-        ' Any exception is shown in a message box and swallowed. Steps that already ran keep their
-        ' results, and the remaining steps for this worker are not run.
+        ' Any exception is shown in a message box and passed on to the caller, so the results of
+        ' the steps that already ran are not taken as a finished run.
         Try
             If mTRABAJADOR.CalcularNomina = True Then
                 p_44_DevolucionFondoAhorroTrabajador(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, mSALDOS, mHORAsEXTRAS)
@@ -29,6 +29,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CUN_CV.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -60,6 +61,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CUN_CV.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -105,6 +107,7 @@ Partial Public Class CLS_CRYSTAL_CUN_CV
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial: " & ex.Message)
+            Throw
         End Try
     End Sub
 
