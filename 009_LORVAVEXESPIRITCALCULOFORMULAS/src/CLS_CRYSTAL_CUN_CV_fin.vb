@@ -335,7 +335,7 @@ Salir:
                     ' VACACIONES_DIF counts as 0.
                     mDiasProp = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
 
-                    mDiasProp = mDiasProp / 365
+                    mDiasProp = mDiasProp \ 365
                     mDiasProp = Decimal.Truncate(mDiasProp)
                     mDiasProp = IIf(mDiasProp <= 0, 1, mDiasProp)
 
@@ -517,9 +517,9 @@ Salir:
                     'Aguinaldo proporcional
 
                     Dim mAñoActual As Date
-                    ' Counting starts on 1 January of the system clock's year, or on the hire date
+                    ' Counting starts on 1 January of the separation date's year, or on the hire date
                     ' if that is later.
-                    mAñoActual = "01/01/" & Now.Year.ToString
+                    mAñoActual = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                     If mFINIQUITO.FechaIngreso >= mAñoActual Then
                         mAñoActual = mFINIQUITO.FechaIngreso
                     End If
@@ -567,7 +567,7 @@ Salir:
                     ' AGUINALDO_DIF into an Integer.
                     mDiasProp = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
 
-                    mDiasProp = mDiasProp / 365
+                    mDiasProp = mDiasProp \ 365
                     mDiasProp = Decimal.Truncate(mDiasProp)
                     mDiasProp = IIf(mDiasProp <= 0, 1, mDiasProp)
 
@@ -612,7 +612,7 @@ Salir:
                 mCtos.Item("EX30").Total = mExentoAguinaldo
                 mCtos.Item("30").Exento = mExentoAguinaldo
                 mCtos.Item("30").Gravado = mCtos.Item("30").Total - mCtos.Item("30").Exento
-            ElseIf mCtos.Item("30").Total < mExentoAguinaldo And mExentoAguinaldo > 0 Then
+            ElseIf mCtos.Item("30").Total <= mExentoAguinaldo And mExentoAguinaldo > 0 Then
                 mCtos.Item("EX30").Total = mCtos.Item("30").Total
                 mCtos.Item("30").Exento = mCtos.Item("30").Total
                 mCtos.Item("30").Gravado = mCtos.Item("30").Total - mCtos.Item("30").Exento
@@ -1363,7 +1363,7 @@ Salir:
                     ' The return is balances 54 and 54A plus twice this run's concept 42, less
                     ' what 54B already returned this year: 5000 + 5000 + 2 * 200 - 0 = 10400. It
                     ' requires a balance entry for 54.
-                    mCto54B.Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + mCtos.Item("42").Total * 2 - mMontoAnualFOAHRO
+                    mCto54B.Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + mCtos.Item("42").Total * 2 - mMontoAnualFOAHRO
                 End If
 
             End If
