@@ -8492,4 +8492,169 @@ Public Class Part009FormulasTests
         ' (250 - 100) / 30 x (22 days + 2 of DIASO).
         Assert.Equal(120.0, S.Item("45").Total, 6)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN_CV (#80): without the year's accumulations, an anniversary premium under its cap (15 UMA of 100) is
+    ''' exempt as it is and one above it only up to the cap, and no premium exempts nothing; company 009's premium runs to
+    ''' the anniversary of the period's own year; and a worker hired in December, in a weekly period ending the next
+    ''' January, is in his first year, so the provisions, the weekly aguinaldo and the weekly vacations take the first row
+    ''' of his factor (15, 12 and 12 x 25% days a year, over 15 days at 365).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCunCvExemptsNoMoreThanThePremiumAndTakesThePeriodsYearAndTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_CRYSTAL_CUN_CV
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = 25}
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+            Assert.Equal(Caso(1), V.Item("21").Total)
+            Assert.Equal(Caso(2), V.Item("21").Exento)
+            Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+        Next
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(New CLS_TRABAJADORc With {.ClaveCompania = "009", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = 400, .f_vaca = 12, .f_pvaca = 25}, P, D, Nothing)
+        ' 1200 / 365 a day, 3.29 as Cap3 keeps it, by the 3699 days to 3 March 2024.
+        Assert.Equal(12169.71, D.Item("21").Total, 2)
+
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "1", 15, 12, 25)
+        tabla.Rows.Add("A", "2", 30, 14, 50)
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim antes As Object = campo.GetValue(Nothing)
+        Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+        Try
+            campo.SetValue(Nothing, tabla)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND DNOM AGUI PVAC PROPV 20A 21 30 EX30", "20A 21 30", "")
+            C.Item("DNOM").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            F.p_30_AGUINALDONOM_(A, S, C, Conceptos("EX30", "", ""))
+            F.p_20A_VacacionesProporcionNom(A, S, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+            Assert.Equal(225.0, C.Item("30").Total, 2)
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
+        Finally
+            campo.SetValue(Nothing, antes)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN_CV (#80): captured vouchers are paid, exempt only for the 500 that the month's cap (30 x 100) leaves
+    ''' after 2500, the rest taxed; the month's second week, paid at the rate of the first, is taxed as that week alone;
+    ''' the 2%, IETU and social-welfare lists take their keys whole, typed with spaces, and the welfare is exempt only up
+    ''' to 5 days of 100; and company 005's branch 005 pays its union dues at the month's end alone.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCunCvPaysCapturedVouchersProjectsTheMonthMatchesWholeKeysAndChargesDuesAtTheMonthsEnd()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_CUN_CV
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "005", .ClaveSucursal = "005", .CategoriaFactor = "S", .TipoTrabajador = "S", .SueldoDiario = 400}
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("45 49 EX49 PSGR", "45 49", "")
+        Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("EX49", "", "")
+        M.Item("EX49").AcumuladoMensual = 2500
+        V.Item("45").Capturado = True
+        V.Item("45").Cap1 = 1000
+        F.p_45_ValesDespensa(T, New CLS_PERIODO With {.Categoria = "QUINCENAL"}, V, M, Nothing, Nothing)
+        Assert.Equal(1000.0, V.Item("45").Total)
+        Assert.Equal(500.0, V.Item("45").Exento)
+        Assert.Equal(500.0, V.Item("PSGR").Total)
+
+        Dim dias As Double = gPARAMS02.DiasProyecta
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.ConceptosPrevisionSocial, gPARAMS02.CuotaSindicalMonto}
+        Try
+            gPARAMS02.DiasProyecta = 30.4
+            Dim Impuesto As New List(Of Double)
+            For Each acumulado As Double In {0, 2800}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 SUBS CRED 51 51A 800 PERC", "", "")
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 CRED", "", "")
+                C.Item("DVIG").Total = 7
+                C.Item("PGR1").Total = 2800
+                A.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+                A.Item("PGR1").AcumuladoMensual = acumulado
+                F.d_51_ISPT_(T, New CLS_PERIODO, C, A)
+                Impuesto.Add(C.Item("IMP1").Total)
+            Next
+            Assert.NotEqual(0.0, Impuesto(0))
+            Assert.Equal(Impuesto(0), Impuesto(1), 6)
+
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02.ConceptosPrevisionSocial = "27, 45,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2 45 5 DNOM DPEND 49 EX49", "02 2 45 5", "")
+            N.Item("02").Total = 1000
+            N.Item("2").Total = 500
+            N.Item("45").Total = 800
+            N.Item("5").Total = 300
+            N.Item("DNOM").Total = 5
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, N)
+            F.c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, N)
+            Assert.Equal(1000.0, N.Item("B2%N").Total)
+            Assert.Equal(20.0, N.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, N.Item("BIETU").Total)
+            Assert.Equal(800.0, N.Item("49").Total)
+            Assert.Equal(500.0, N.Item("EX49").Total)
+
+            gPARAMS02.CuotaSindicalMonto = 100
+            For Each MesFin As Boolean In {False, True}
+                Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM", "", "58")
+                F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = MesFin}, U, Conceptos("58", "", ""))
+                Assert.Equal(If(MesFin, 100.0, 0.0), U.Item("58").Total)
+            Next
+        Finally
+            gPARAMS02.DiasProyecta = dias
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02.ConceptosPrevisionSocial = Antes(2)
+            gPARAMS02.CuotaSindicalMonto = Antes(3)
+            gPARAMS02._2PorcientoSobreNomina = 0
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CUN_CV's settlement (#80): a settlement run in a later year than the leave pays the aguinaldo of the leave
+    ''' year (15 days at 400), exempt up to 30 x 100; an aguinaldo of just the cap is all exempt; and a worker with a
+    ''' savings balance 54 and no company balance 54A gets his own balance back.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCunCvSettlementPaysTheLeaveYearsAguinaldoExemptsItAtTheCapAndReturnsTheFundWithNoCompanyBalance()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_CUN_CV_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9080", .SueldoDiario = 400, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 54B 42", "30 54B", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2020#, .FechaBaja = New Date(Date.Today.Year - 1, 12, 31)})
+        Assert.Equal(6000.0, A.Item("30").Total, 6)
+        Assert.Equal(3000.0, A.Item("30").Exento)
+
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO)
+        Assert.Equal(3000.0, B.Item("30").Exento)
+        Assert.Equal(3000.0, B.Item("EX30").Total)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 2000})
+        F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
+        Assert.Equal(2000.0, A.Item("54B").Total)
+    End Sub
 End Class
