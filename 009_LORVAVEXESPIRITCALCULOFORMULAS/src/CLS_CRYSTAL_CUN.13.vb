@@ -157,10 +157,9 @@ Partial Public Class CLS_CRYSTAL_CUN : Implements I_FORMULARIO
             mCONCEPTOS.Item("B2%N").Total = 0
             mCONCEPTOS.Item("BIETU").Total = 0
             For Each C In mCONCEPTOS
-                ' The trailing comma makes the match whole-key. Every entry in Conceptos2pSn, the
-                ' last one included, must end with a comma.
+                ' The key must be a whole entry of the list, spaces ignored.
                 cnp = C.Clave.Trim + ","
-                If InStr(gPARAMS02.Conceptos2pSn, cnp) And (C.TipoConcepto.Trim = "P") And (C.Total <> 0) And C.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", "") & ",", "," & cnp) And (C.TipoConcepto.Trim = "P") And (C.Total <> 0) And C.Totaliza Then
                     mCONCEPTOS.Item("2%SN").Total = mCONCEPTOS.Item("2%SN").Total + (C.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS.Item("B2%N").Total = mCONCEPTOS.Item("B2%N").Total + C.Total
                 End If
