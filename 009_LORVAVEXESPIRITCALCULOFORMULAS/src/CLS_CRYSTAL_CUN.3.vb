@@ -251,7 +251,7 @@ Partial Public Class CLS_CRYSTAL_CUN
             Else
                 ' Without yearly accumulations, only the per-period limit applies and no earlier
                 ' exemption is subtracted.
-                If m15_dfsmin > lCONCEPTOS.Item("21").Total And lCONCEPTOS.Item("21").Total > 0 Then
+                If m15_dfsmin > lCONCEPTOS.Item("21").Total Then
                     lCONCEPTOS.Item("EX21").Total = lCONCEPTOS.Item("21").Total
                     lCONCEPTOS.Item("PGR1").Total += lCONCEPTOS.Item("21").Total - m15_dfsmin
                     lCONCEPTOS.Item("21").Exento = lCONCEPTOS.Item("21").Total
@@ -445,7 +445,7 @@ Partial Public Class CLS_CRYSTAL_CUN
                     lCONCEPTOS.Item("21").Gravado = lCONCEPTOS.Item("21").Total - lCONCEPTOS.Item("21").Exento
                 End If
             Else
-                If m15_dfsmin > lCONCEPTOS.Item("21").Total And lCONCEPTOS.Item("21").Total > 0 Then
+                If m15_dfsmin > lCONCEPTOS.Item("21").Total Then
                     lCONCEPTOS.Item("EX21").Total = lCONCEPTOS.Item("21").Total
                     lCONCEPTOS.Item("PGR1").Total += lCONCEPTOS.Item("21").Total - m15_dfsmin
                     lCONCEPTOS.Item("21").Exento = lCONCEPTOS.Item("21").Total
