@@ -441,7 +441,7 @@ Partial Public Class CLS_CRYSTAL_CUN
                 d = 1
             End If
 
-            Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             strSQL = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antiguedad & "'"
             rsINTEGRACION = dbTIPOSINTEGRACION.Select(strSQL)
             If rsINTEGRACION.Length > 0 Then
@@ -481,7 +481,7 @@ Partial Public Class CLS_CRYSTAL_CUN
                 d = 1
             End If
 
-            Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             strSQL = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antiguedad & "'"
             rsINTEGRACION = dbTIPOSINTEGRACION.Select(strSQL)
             If rsINTEGRACION.Length > 0 Then
@@ -512,7 +512,7 @@ Partial Public Class CLS_CRYSTAL_CUN
 
             CONCEPTOS = mCONCEPTOS
 
-            Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             strSQL = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antiguedad & "'"
             rsINTEGRACION = dbTIPOSINTEGRACION.Select(strSQL)
