@@ -299,10 +299,10 @@ Partial Public Class CLS_CRYSTAL_CUN
                         If MyRow.Length > 0 Then PagaSN = IIf(Not IsDBNull(MyRow(0).Item("COMP_EJECUTIVA")), MyRow(0).Item("COMP_EJECUTIVA"), False)
 
                         If PagaSN Then
-                            ' The exclusion lists are matched as substrings without delimiters. An
+                            ' The key must match a whole list entry; an empty key never matches. An
                             ' exit here leaves Exento and Gravado unset.
-                            If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) <> 0 Then Exit Function
-                            If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) <> 0 Then Exit Function
+                            If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
+                            If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then Exit Function
 
                             'PAGA
 
