@@ -25,7 +25,7 @@ Partial Public Class CLS_CRYSTAL_CUN
                                 mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
 
         ' An exception stops this employee's remaining steps and is shown in a message box,
-        ' not rethrown. Steps that already ran are not undone here.
+        ' then rethrown, so the caller does not save the totals of the steps that ran.
         Try
 
             If mTRABAJADOR.CalcularNomina Then
@@ -44,6 +44,7 @@ Partial Public Class CLS_CRYSTAL_CUN
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CUN.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -83,6 +84,7 @@ Partial Public Class CLS_CRYSTAL_CUN
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CUN.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -145,6 +147,7 @@ Partial Public Class CLS_CRYSTAL_CUN
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
