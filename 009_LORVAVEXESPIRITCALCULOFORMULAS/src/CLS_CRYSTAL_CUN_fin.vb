@@ -293,10 +293,10 @@ Public Class CLS_CRYSTAL_CUN_fin
 
                             A0_ = DateDiff(dateinterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
 
-                            ' Assigning A0_ / 365 to an Integer rounds to the nearest whole
-                            ' number, halves to even, before the Truncate below runs. So 400
-                            ' days (1.096) give 1 year and 548 days (1.501) give 2.
-                            A0_ = A0_ / 365
+                            ' Integer division drops the fraction before the Truncate below
+                            ' runs. So 400 days (1.096) give 1 year and 548 days (1.501)
+                            ' give 1.
+                            A0_ = A0_ \ 365
                             A0_ = Convert.ToInt32(Math.Truncate(A0_)) 'NOS DARIA LOS AÑOS A BUSCAR O BASE DE DIAS X PRESTACION
 
                             ' Less than a year of service still looks up the one-year row.
@@ -456,10 +456,9 @@ Public Class CLS_CRYSTAL_CUN_fin
                         'SI NO LIQUIDA MAS DE UN AÑO SE HACE EL AGUINALDO PROPORCIONAL
                         If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
 
-                            ' The year starts on January 1 of the current clock year, not of
-                            ' the FechaBaja year. The date text reads the same under day-first
-                            ' and month-first cultures.
-                            Dim FECHA_INICIAL_CALCULAR As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                            ' The year starts on January 1 of the FechaBaja year. The date
+                            ' text reads the same under day-first and month-first cultures.
+                            Dim FECHA_INICIAL_CALCULAR As Date = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                             If mFINIQUITO.FechaIngreso >= FECHA_INICIAL_CALCULAR Then
                                 FECHA_INICIAL_CALCULAR = mFINIQUITO.FechaIngreso
                             End If
@@ -495,9 +494,9 @@ Public Class CLS_CRYSTAL_CUN_fin
 
                             A0_ = DateDiff(dateinterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
 
-                            ' Same rounding as in the vacation path: the Integer assignment
-                            ' rounds the years, so 548 days give 2, not 1.
-                            A0_ = A0_ / 365
+                            ' Same as in the vacation path: integer division drops the
+                            ' fraction, so 548 days give 1.
+                            A0_ = A0_ \ 365
                             A0_ = Convert.ToInt32(Math.Truncate(A0_)) 'NOS DARIA LOS AÑOS A BUSCAR O BASE DE DIAS X PRESTACION
 
                             A0_ = IIf(A0_ <= 0, 1, A0_)
@@ -532,7 +531,7 @@ Public Class CLS_CRYSTAL_CUN_fin
                         .Item("EX30").Total = AGUIN_EXENTO
                         .Item("30").Exento = AGUIN_EXENTO
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                    ElseIf .Item("30").Total < AGUIN_EXENTO And AGUIN_EXENTO > 0 Then
+                    ElseIf .Item("30").Total <= AGUIN_EXENTO And AGUIN_EXENTO > 0 Then
                         .Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = .Item("30").Total
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -1057,7 +1056,7 @@ Public Class CLS_CRYSTAL_CUN_fin
                     Else
                         .Total = 0
                     End If
-                ElseIf mSALDOS.Item("49Y") IsNot Nothing Then
+                ElseIf mSALDOS.Item("64") IsNot Nothing Then
                     .Total = mSALDOS.Item("64").Saldo
                 End If
 
