@@ -1742,7 +1742,9 @@ Public Class CLS_CRYSTAL_CUN_fin
 
             c_49_PREVISION_SOCIAL_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch MsgE As Exception
+            ' Shown and passed on to CLS_FINIQUITO, which then saves nothing of the run.
             MessageBox.Show("ProcesarCalculoFiniquito : " & MsgE.Message)
+            Throw
         End Try
     End Sub
 
