@@ -337,7 +337,7 @@ Partial Public Class CLS_CRYSTAL_CUN
                     If lTRABAJADOR.ClaveCompania.Trim = "009" Then
                         Dim tot_dias_vac As Integer
                         lCONCEPTOS.Item("21").Cap3 = lCONCEPTOS.Item("21").Total / 365
-                        tot_dias_vac = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(f_ing.Day.ToString & "/" & f_ing.Month.ToString & "/" & DateTime.Now.Year)) And (lPERIODO.FechaFinal >= CType(f_ing.Day.ToString & "/" & f_ing.Month.ToString & "/" & DateTime.Now.Year, Date))
+                        tot_dias_vac = DateDiff(DateInterval.Day, CDate("16/01/2014"), CType(f_liq_mas, Date)) And (lPERIODO.FechaFinal >= CType(f_liq_mas, Date))
                         lCONCEPTOS.Item("21").Total = lCONCEPTOS.Item("21").Cap3 * tot_dias_vac
                     End If
 
