@@ -96,15 +96,15 @@ Partial Public Class CLS_CRYSTAL_CIS_506 : Implements I_FORMULARIO
             End If
 
             'ANTIGUEDAD DE TRABAJADOR
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             'sentencia select que busca la tabla dbTIPOSINTEGRACION donde coincida CLAVE_FACTOR y la antiguedad del trabajdo
             Dim sentencias() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "'" & " AND antiguedad = '" & antiguedad & "'")
 
             'PROPORION DEL CONCEPTO VACACIONES
             Dim proporcion As Double = 0.0
-            ' antiguedad counts year boundaries crossed, plus one, not completed years:
-            ' ingreso 31/12/2020 and FechaFinal 01/01/2021 give 2. With no matching row in
+            ' antiguedad counts completed years plus one: ingreso 31/12/2020 and FechaFinal
+            ' 01/01/2021 give 1. With no matching row in
             ' dbTIPOSINTEGRACION the proportion stays 0, so 20A totals 0.
             If (sentencias.Length > 0) Then
                 Dim dias_vacaciones As Integer = sentencias(0)("dias_vacaciones")
