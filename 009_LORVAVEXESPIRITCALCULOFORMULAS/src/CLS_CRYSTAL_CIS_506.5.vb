@@ -203,10 +203,9 @@ Partial Public Class CLS_CRYSTAL_CIS_506
                     If diasmes = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin = True And Mid((mTRABAJADOR.TipoTrabajador.Trim), 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then
                         mdias = 1
                     End If
-                    ' DateDiff with DateInterval.Year counts calendar-year boundaries, not
-                    ' completed years. Hired in December with a period ending the next January
-                    ' gives 1 + 1 = 2.
-                    Dim mdiferencia As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+                    ' Completed years plus one. Hired in December with a period ending the next
+                    ' January gives 0 + 1 = 1.
+                    Dim mdiferencia As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     ' en el fondo lo que se esta haciendo aqui es buscar los dias en la tabla de antiguedad
                     Dim Encontrado = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & mdiferencia & "'")
                     Dim AguinaldoDias As Double
