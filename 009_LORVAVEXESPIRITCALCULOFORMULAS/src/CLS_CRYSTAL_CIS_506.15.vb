@@ -43,9 +43,10 @@ Partial Public Class CLS_CRYSTAL_CIS_506
             End If
 
         Catch ex As Exception
-            ' The exception is swallowed here. Steps after the failing one are skipped for this
-            ' worker, and concepts already set keep their values.
+            ' The exception is shown and rethrown, so the caller does not save the totals
+            ' written by earlier steps.
             MessageBox.Show("CLS_CRYSTAL_CIS_506.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -78,6 +79,7 @@ Partial Public Class CLS_CRYSTAL_CIS_506
         Catch ex As Exception
 
             MessageBox.Show("CLS_CRYSTAL_CIS_506.ProcesarCalculoPTU : " & ex.Message)
+            Throw
 
         End Try
 
@@ -154,6 +156,7 @@ Partial Public Class CLS_CRYSTAL_CIS_506
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
 
     End Sub
