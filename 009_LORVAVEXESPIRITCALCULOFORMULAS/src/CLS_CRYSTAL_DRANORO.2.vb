@@ -376,14 +376,14 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                             wFestivoExento = hrsFestivo(1)
 
                             ' While any budget remains and there are festivo hours and pay,
-                            ' the whole festivo exempt amount is booked, not limited to the
-                            ' budget. The budget is then closed.
+                            ' the festivo exempt amount is booked up to the budget. The budget
+                            ' is then closed.
                             If wFestivoExento >= dtAcumGrav Or (dtAcumGrav > 0.0# And .Item("17").Total <> 0.0# And cHoras1.FestivoActual > 0.0#) Then
 
                                 If dtAcumGrav > 0.0# Then
 
-                                    .Item("EX17").Total += hrsFestivo(1)
-                                    .Item("17").Exento += hrsFestivo(1)
+                                    .Item("EX17").Total += Math.Min(hrsFestivo(1), dtAcumGrav)
+                                    .Item("17").Exento += Math.Min(hrsFestivo(1), dtAcumGrav)
                                     .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                     dtAcumGrav = 0.0#
 
