@@ -279,12 +279,10 @@ Public Class CLS_CRYSTAL_CIS_506_fin
                         mCONCEPTOS("21").Cap1 = 0
                         mCONCEPTOS("21").Capturado = False
                         Dim mDiasTranscurridos As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        ' Assigning the quotient back to an Integer rounds to the nearest
-                        ' whole number, ties to even, before Decimal.Truncate sees it. So 548
-                        ' days give 1.50 and become 2 years, while 500 days give 1.37 and
-                        ' become 1. A result of 0 becomes 1, so the factors table is always
-                        ' asked for at least the first year.
-                        mDiasTranscurridos /= 365
+                        ' Integer division keeps only completed years: 548 days and 500 days
+                        ' both give 1 year. A result of 0 becomes 1, so the factors table is
+                        ' always asked for at least the first year.
+                        mDiasTranscurridos \= 365
                         mDiasTranscurridos = Decimal.Truncate(mDiasTranscurridos)
                         mDiasTranscurridos = IIf(mDiasTranscurridos <= 0, 1, mDiasTranscurridos)
                         Dim mDiasXanioVacaciones As Double = 0
@@ -403,7 +401,7 @@ Public Class CLS_CRYSTAL_CIS_506_fin
                 Else
                     If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
                         '' Proporcional
-                        Dim mFechaIngreso As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                        Dim mFechaIngreso As Date = New Date(mFINIQUITO.FechaBaja.Year, 1, 1)
                         If mFINIQUITO.FechaIngreso >= mFechaIngreso Then
                             mFechaIngreso = mFINIQUITO.FechaIngreso
                         End If
@@ -427,9 +425,9 @@ Public Class CLS_CRYSTAL_CIS_506_fin
                         .Item("30").Total = mDiasXProporcionMonto
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                         Dim mDiasTranscurridos As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        ' Same Integer rounding as in the vacation step: 548 days give 2
-                        ' years, and under one year becomes 1.
-                        mDiasTranscurridos /= 365
+                        ' Same Integer division as in the vacation step: 548 days give 1
+                        ' year, and under one year becomes 1.
+                        mDiasTranscurridos \= 365
                         mDiasTranscurridos = Decimal.Truncate(mDiasTranscurridos)
                         mDiasTranscurridos = IIf(mDiasTranscurridos <= 0, 1, mDiasTranscurridos)
                         Dim mDIASXProporcionAguinaldo As Integer = 0
@@ -446,13 +444,12 @@ Public Class CLS_CRYSTAL_CIS_506_fin
                 Dim mEXENTO As Double = IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario * 30, gPARAMS02.SalarioMinimoDf * 30)
                 mEXENTO -= mANUALES("EX30").AcumuladoAnual
                 mEXENTO = IIf(mEXENTO < 0, 0, mEXENTO)
-                ' When Total equals the remaining ceiling exactly, no branch runs, and Exento,
-                ' Gravado and EX30 keep their previous values.
+                ' A Total equal to the remaining ceiling is wholly exempt.
                 If .Item("30").Total > mEXENTO And mEXENTO > 0 Then
                     .Item("EX30").Total = mEXENTO
                     .Item("30").Exento = mEXENTO
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < mEXENTO And mEXENTO > 0 Then
+                ElseIf .Item("30").Total <= mEXENTO And mEXENTO > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -937,7 +934,7 @@ Public Class CLS_CRYSTAL_CIS_506_fin
                     Else
                         .Total = 0
                     End If
-                ElseIf mSALDOS("49Y") IsNot Nothing Then
+                ElseIf mSALDOS("64") IsNot Nothing Then
                     .Total = mSALDOS("64").Saldo
                 End If
             End With
@@ -1024,7 +1021,7 @@ Public Class CLS_CRYSTAL_CIS_506_fin
                 ElseIf mSALDOS("54") IsNot Nothing Then
                     ' Example: 5,000 + 5,000 + 2 × 200 − 1,000 = 9,400. Item 42 counts twice
                     ' because 44 and 44A each add it once.
-                    .Total = mSALDOS("54").Saldo + mSALDOS("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - MPagadoFondoAhorroTrabajador
+                    .Total = mSALDOS("54").Saldo + If(mSALDOS("54A") IsNot Nothing, mSALDOS("54A").Saldo, 0) + (mCONCEPTOS.Item("42").Total * 2) - MPagadoFondoAhorroTrabajador
                 End If
             End With
         Catch ex As Exception
