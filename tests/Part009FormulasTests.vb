@@ -8837,4 +8837,176 @@ Public Class Part009FormulasTests
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CIS_506 and CRYSTAL_DRANORO (#80): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half
+    ''' of it exempt) and skips a week marked truncated; a week's holiday of 2 days at 400 (half of 1600 exempt) exempts no
+    ''' more than the week's cap of 5 wages of 100.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCis506AndDranoroOvertimePayAWeekInTwoRowsOnceSkipATruncatedWeekAndCapTheHoliday()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        For Each F As Object In New Object() {New CLS_CRYSTAL_CIS_506, New CLS_CRYSTAL_DRANORO}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+            Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .FestivoActual = 2})
+
+            F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+            Assert.Equal(6.0, C.Item("10").Cap1)
+            Assert.Equal(600.0, C.Item("10").Total)
+            Assert.Equal(300.0, C.Item("EX10").Total)
+            Assert.Equal(1600.0, C.Item("17").Total)
+            Assert.Equal(500.0, C.Item("EX17").Total)
+            Assert.Equal(1100.0, C.Item("17").Gravado)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CIS_506 (#80): paid leave pays its days, captured (1) or counted (2), at 400; a captured IMSS amount adds
+    ''' nothing to the payroll days; a category C worker's fixed Infonavit credit of 1500 a month takes the 31st day in
+    ''' the fortnight that closes a 31-day month (16 days at 1500 / 30); a month end charges no union insurance past the
+    ''' month's 69 and 5; and the company's savings fund pays from its balance 54A.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCis506PaysLeaveTheMonthsLastCreditDayAndNoUnionChargesPastTheMonth()
+        Dim F As New CLS_CRYSTAL_CIS_506
+        Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400, .ClaveCompania = "009", .CategoriaFactor = "S"}
+        For Each Capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = Capturado
+            L.Item("02I").Cap1 = 1
+            L.Item("DIASC").Total = 2
+            F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(If(Capturado, 400.0, 800.0), L.Item("02I").Total)
+        Next
+
+        Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("52 DAUS DINCAP DIASM DIAST DVIG DPEND DNOM", "", "52")
+        I.Item("52").Capturado = True
+        I.Item("52").Cap1 = 250
+        I.Item("DNOM").Total = 15
+        F.d_52_Imss(T, New CLS_PERIODO, I, Conceptos("DAUS DINCAP DIASM DIAST", "", ""), Nothing, Nothing, "N")
+        Assert.Equal(250.0, I.Item("52").Total)
+        Assert.Equal(15.0, I.Item("DNOM").Total)
+
+        Dim confianza As Boolean = gPARAMS02.PagoConfianza
+        Try
+            gPARAMS02.PagoConfianza = True
+            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DNOM DVAC DIASC DPEND SEPD", "", "56")
+            N.Item("DNOM").Total = 15
+            F.d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.CategoriaFactor = "C", .TipoCredito = 2, .ValorCredito = 1500},
+                                    New CLS_PERIODO With {.Categoria = "QUINCENAL", .FechaInicial = #1/16/2024#, .MesFin = True}, N, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, N.Item("56").Total, 6)
+        Finally
+            gPARAMS02.PagoConfianza = confianza
+        End Try
+
+        Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "58A 58B")
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "58A 58B")
+        A.Item("58A").AcumuladoMensual = 69
+        A.Item("58B").AcumuladoMensual = 5
+        F.d_58A_SEGURO_VIDA_CROC_(T, New CLS_PERIODO With {.MesFin = True}, U, A)
+        F.d_58B_OTROS_DESCUENTOS_SINDICAL_(T, New CLS_PERIODO With {.MesFin = True}, U, A)
+        Assert.Equal(0.0, U.Item("58A").Total)
+        Assert.Equal(0.0, U.Item("58B").Total)
+
+        Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("43A 54 54A 71", "43A", "71")
+        S.Item("54").AcumuladoAnual = 10000
+        S.Item("54A").AcumuladoAnual = 8000
+        S.Item("71").Total = 2000
+        F.p_43A_LiquidacionFondoAhorroEmpresa(T, New CLS_PERIODO, S, Nothing, Nothing, Nothing)
+        Assert.Equal(7000.0, S.Item("43A").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CIS_506 (#80): a worker hired on 20 December takes his first year's row in a period ending on 15 January,
+    ''' in the provisions (aguinaldo 15 days, vacations 6 and their 25% premium, 15 days at 365) and in the weekly
+    ''' aguinaldo; and the executive pay's excluded departments are taken whole, so department 1 is paid beside "10, 11".
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCis506ProvisionsAndTheWeeklyAguinaldoTakeTheYearOfServiceAndExecutivePayTakesWholeKeys()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Factores As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Extras As Object = Tablas.GetField("gdtDATOsEXTRAS").GetValue(Nothing)
+        Dim Antes As String() = {gPARAMS02.NoPagaFondoDepto, gPARAMS02.NoPagaFondoPuesto}
+        Dim F As New CLS_CRYSTAL_CIS_506
+        Try
+            Dim tabla As New DataTable
+            tabla.Columns.Add("CLAVE_FACTOR")
+            For Each columna As String In {"antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+                tabla.Columns.Add(columna, GetType(Integer))
+            Next
+            tabla.Rows.Add("A", 1, 15, 6, 25)
+            tabla.Rows.Add("A", 2, 18, 8, 25)
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/20/2023#,
+                                               .ClaveDepartamento = "1", .ClavePuesto = "1"}
+            Dim P As New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#, .Categoria = "QUINCENAL"}
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PVAC PROPV 30 EX30", "30", "")
+            D.Item("DNOM").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, D)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, D)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, D)
+            F.p_30_AGUINALDONOM_(T, P, D, Nothing)
+            Assert.Equal(225.0, D.Item("AGUI").Total, 6)
+            Assert.Equal(90.0, D.Item("PVAC").Total, 6)
+            Assert.Equal(22.5, D.Item("PROPV").Total, 6)
+            Assert.Equal(225.0, D.Item("30").Total, 6)
+
+            Dim extra As New DataTable
+            extra.Columns.Add("CLAVE_TRABAJADOR")
+            extra.Columns.Add("COMP_EJECUTIVA", GetType(Boolean))
+            extra.Rows.Add("1001", True)
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, extra)
+            gPARAMS02.NoPagaFondoDepto = "10, 11"
+            gPARAMS02.NoPagaFondoPuesto = "10, 11"
+            gPARAMS02.SalarioMinimoDf = 100
+            Dim E As CLS_COLLECTION_CONCEPTOS = Conceptos("13 DVIG DVAC SEPD DIASC DPEND DAUS DIASO", "13", "")
+            E.Item("DVIG").Total = 15
+            F.p_13_COMPENSACION_EJECUTIVA_(T, P, E, Nothing, Nothing, Nothing)
+            ' 365 x 0.13 x 15 days, under the cap of 1.3 wages of 100 a day (1950).
+            Assert.Equal(711.75, E.Item("13").Total, 6)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Factores)
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, Extras)
+            gPARAMS02.NoPagaFondoDepto = Antes(0)
+            gPARAMS02.NoPagaFondoPuesto = Antes(1)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_CIS_506's settlement (CLS_CRYSTAL_CIS_506_fin, #80): the aguinaldo runs from 1 January of the leave year, a
+    ''' bonus equal to the exempt left is wholly exempt, the savings box pays the balance of its deduction 64, and the fund
+    ''' refund is paid when the worker has no company balance 54A.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalCis506SettlementPaysTheLeaveYearsAguinaldoExemptsItAtTheCapAndPaysTheFunds()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_CIS_506_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y 54B 42", "30 49Y 54B", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+        ' The 31 days of 2024: 15 / 365 x 31 at 365.
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO)
+        Assert.Equal(3000.0, B.Item("30").Exento)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 2000})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+        Assert.Equal(2000.0, A.Item("54B").Total)
+    End Sub
 End Class
