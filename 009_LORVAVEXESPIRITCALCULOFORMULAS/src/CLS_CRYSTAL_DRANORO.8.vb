@@ -138,9 +138,10 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 
         Catch Ex As Exception
 
-            ' The error is shown and swallowed. Totals already written before the failure remain
-            ' in the collection.
+            ' The error is shown and passed on to the caller. Totals already written before the
+            ' failure remain in the collection.
             MessageBox.Show("d_51_ISPT_Proyecta (" & oTRABAJADOR.Clave.Trim() & "): " & Ex.Message)
+            Throw
         Finally
         End Try
 
@@ -190,7 +191,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
             ' value.
             Periodo = 30.4166
             ' Days worked. If both are zero, the Double divisions below give NaN or infinity
-            ' rather than raising an error.
+            ' rather than raising an error, so the monthly base is reset to zero after them.
             DiasTrab = oCONCEPTOS("DNOM").Total + oCONCEPTOS("DPEND").Total
 
             ' Scales the period's income to a month. For example, 5000 over 15 days gives 5000 /
@@ -211,6 +212,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                 PpGr1 = oCONCEPTOS("PGR1").Total / DiasTrab * Periodo
 
             End If
+            If DiasTrab = 0 Then PpGr1 = 0
 
 
             Dim Table113 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(PpGr1)
