@@ -598,7 +598,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
 
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
 
                     ElseIf .Cap2 <> 0 Then
 
