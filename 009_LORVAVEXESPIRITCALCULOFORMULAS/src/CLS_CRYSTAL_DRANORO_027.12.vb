@@ -585,14 +585,14 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
             cad2 = CInt(mCONCEPTOSx.Item("DNOM").Total + mCONCEPTOSx.Item("DPEND").Total)
             Dim Supera25De As Double = CDbl(Decimal.Truncate(CDbl(IIf(mCONCEPTOSx.Item("49").AplicaUma = "SI", LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.UMA_Diario, LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.SalarioMinimoDf)) * cad2))
             Dim Lprev As String
-            ' A concept counts when it is a perception ("P") and its key followed by a comma
-            ' appears in ConceptosPrevisionSocial. The list therefore needs a comma after every
+            ' A concept counts when it is a perception ("P") and its key appears as a whole
+            ' comma-terminated entry in ConceptosPrevisionSocial. The list therefore needs a comma after every
             ' key, including the last.
             For Each cto As CLS_CONCEPTO In mCONCEPTOS
-                Lprev = cto.Clave.Trim & ","
+                Lprev = "," & cto.Clave.Trim & ","
                 ' InStr gives 0 when the key is absent. And-ing it with the Boolean (-1 when True)
                 ' is nonzero only when both conditions hold.
-                If InStr(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.ConceptosPrevisionSocial, Lprev) And cto.TipoConcepto.Trim = "P" Then
+                If InStr("," & LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.ConceptosPrevisionSocial.Replace(" ", ""), Lprev) And cto.TipoConcepto.Trim = "P" Then
                     ' Adds onto the existing Total of 49, so that Total must be zero at the start
                     ' or an earlier amount is carried.
                     mCONCEPTOSx("49").Total += cto.Total
