@@ -67,9 +67,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
             If gPARAMS02.PagoVigencia = "NO" Then SDIA = l_CONCEPTOS("DNOM").Total / 6 Else SDIA = l_CONCEPTOS("DVIG").Total / 6
             ''' ================================================================================================
             l_CONCEPTOS("SEPD").Cap1 = l_CONCEPTOS("DNOM").Total / 6
-            ' Seventh-day pay is one day for every six in force, so 12 days in force give 2.
-            ' Cap1 keeps the same ratio over DNOM.
-            l_CONCEPTOS("SEPD").Total = l_CONCEPTOS("DVIG").Total / 6
+            ' Seventh-day pay is one day for every six counted (nominal days when PagoVigencia
+            ' is "NO", otherwise days in force). Cap1 keeps the same ratio over DNOM.
+            l_CONCEPTOS("SEPD").Total = SDIA
             ' Weekly periods get no seventh-day pay, so both values are zeroed after being
             ' computed.
             If l_PERIODO.Dias = 7 Then
@@ -306,9 +306,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
     Public Function c_PROAG_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim l_CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year changes, not completed years. A worker
-            ' hired in December with the period ending the next January gets 2.
-            Dim mANTIG As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Seniority counts completed years up to the period end. A worker hired in
+            ' December with the period ending the next January gets 1.
+            Dim mANTIG As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim mPAGOAGUI As Double
             ' antiguedad is compared as text. With no matching row, PROAG becomes 0.
             Dim idr() = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIG & "'")
@@ -334,7 +334,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
             Dim mPAGAGUI As Integer = 0
             If mDAYSIN = 31 And Mid(l_PERIODO.Categoria, 1, 1) = "Q" And l_PERIODO.IsMesFin = True And Mid(l_TRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then mPAGAGUI = 1
 
-            Dim mANTIG As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim mANTIG As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim mPAGOAGUI As Double
             Dim idr() = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIG & "'")
             If idr.Length > 0 Then
@@ -356,7 +356,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
             Dim mDAYSIN As Integer = Date.DaysInMonth(Year(l_PERIODO.FechaInicial), Month(l_PERIODO.FechaInicial))
             Dim mPAGAGUI As Integer = 0
             If mDAYSIN = 31 And Mid(l_PERIODO.Categoria, 1, 1) = "Q" And l_PERIODO.IsMesFin = True And Mid(l_TRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then mPAGAGUI = 1
-            Dim mANTIG As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim mANTIG As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim mPAGOVAC As Double
             Dim idr() = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIG & "'")
             If idr.Length > 0 Then
@@ -376,7 +376,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
         Try
 
             Dim l_CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim mANTIG As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim mANTIG As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim mPAGOAGUI As Double
             Dim idr() = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIG & "'")
             If idr.Length > 0 Then
