@@ -3,6 +3,7 @@ Option Explicit On
 
 Imports Microsoft.VisualBasic
 Imports System.Math
+Imports System.Globalization
 Imports MinetraCore.v5._2._5._2
 Imports MinetraLogic.v5._2._5._2
 Imports Procnasa.v5._2._5._2
@@ -174,19 +175,19 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
                 .Item("B2%N").Total = 0
                 .Item("BIETU").Total = 0
                 For Each mCONCEPTO In mCONCEPTOS
-                    ' A comma is appended so that a key does not match inside a longer key.
-                    ' For example "01," is not found in "010,". This relies on every key in
-                    ' Conceptos2pSn being followed by a comma.
+                    ' A comma is appended, and one is put before the key and the list, so that
+                    ' a key matches only a whole entry: ",1," is not found in ",01,". This
+                    ' relies on every key in Conceptos2pSn being followed by a comma.
                     CON_CLAVE = mCONCEPTO.Clave.Trim & ","
                     'CALCULA 2PORCIENTO
-                    If (InStr(gPARAMS02.Conceptos2pSn, CON_CLAVE) And (mCONCEPTO.TipoConcepto.Trim = "P") And (mCONCEPTO.Total <> 0) And (mCONCEPTO.Totaliza)) Then
+                    If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & CON_CLAVE) And (mCONCEPTO.TipoConcepto.Trim = "P") And (mCONCEPTO.Total <> 0) And (mCONCEPTO.Totaliza)) Then
                         ' The parameter is used as a multiplier. If it holds 0.02, a
                         ' perception of 10000 adds 200 to 2%SN and 10000 to B2%N.
                         .Item("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                         .Item("B2%N").Total += mCONCEPTO.Total
                     End If
                     'CALCULA IETU
-                    If (InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) <> 0) Then
+                    If (InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") <> 0) Then
                         .Item("BIETU").Total += mCONCEPTO.Total
                     End If
                 Next
@@ -202,8 +203,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
                 .Item("DINCAP").Total = mTRABAJADOR.DiasIncapacidad
                 .Item("DAUS").Total = mTRABAJADOR.DiasAusentismo
                 If UCase(mTRABAJADOR.TipoPago.Trim) = "TARJETA" Or UCase(mTRABAJADOR.TipoPago.Trim) = "CHEQUE" Then
-                    ' Only CHEQ is cleared for card or cheque; TARJ is left as it was.
+                    ' Both CHEQ and TARJ are cleared for card or cheque.
                     .Item("CHEQ").Total = 0
+                    .Item("TARJ").Total = 0
                 Else
                     .Item("TOTA").Total = 0
                 End If
@@ -228,9 +230,11 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
                     If .Item("01A").Cap1 <> 0 Then
                         ' Cap1 is taken as a foreign amount and converted. For example, Cap1
                         ' 1000 at TipoCambio 20 gives 20000, and the half-month salary is
-                        ' 10000. When only Cap2 is set, Total is untouched and
-                        ' SueldoQuincenalMM stays 0.
+                        ' 10000. Cap2 and Cap3 are taken as amounts directly.
                         .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                        SueldoQuincenalMM = .Item("01A").Total / 2
+                    ElseIf .Item("01A").Cap2 <> 0 Then
+                        .Item("01A").Total = .Item("01A").Cap2
                         SueldoQuincenalMM = .Item("01A").Total / 2
                     ElseIf .Item("01A").Cap3 <> 0 Then
                         .Item("01A").Total = .Item("01A").Cap3
@@ -387,11 +391,11 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
         Dim dia As Integer = FechaIngreso.Day
         Dim strDia As String
         ' A 29 February hiring date is moved to 28 February in a non-leap year, because
-        ' Convert.ToDateTime would reject the 29th there.
+        ' parsing would reject the 29th there.
         If mes = 2 And dia = 29 Then
             If Not Date.IsLeapYear(Date.Now.Year) Then
-                ' The string is built as day/month/year, so Convert.ToDateTime only reads it
-                ' correctly under a culture whose short date puts the day first.
+                ' The string is built as day/month/year and is parsed with that exact
+                ' pattern, whatever the machine culture.
                 strDia = (dia - 1) & "/" & mes & "/" & Date.Now.Year.ToString
             Else
                 strDia = dia & "/" & mes & "/" & Date.Now.Year.ToString
@@ -399,7 +403,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
         Else
             strDia = dia & "/" & mes & "/" & Date.Now.Year.ToString
         End If
-        Dim dtFechaDelAnoCurso As Date = Convert.ToDateTime(strDia)
+        Dim dtFechaDelAnoCurso As Date = DateTime.ParseExact(strDia, "d/M/yyyy", CultureInfo.InvariantCulture)
         Dim iDiasDesdeElAniv As Integer = DateDiff(DateInterval.Day, dtFechaDelAnoCurso, Date.Now)
         ' Only a strictly positive day count keeps this year's anniversary. Otherwise the
         ' anniversary has not yet passed and the previous year's date is built.
@@ -417,7 +421,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
             Else
                 strDia = dia & "/" & mes & "/" & Date.Now.Year - 1
             End If
-            fnUltimoAniversario = Convert.ToDateTime(strDia)
+            fnUltimoAniversario = DateTime.ParseExact(strDia, "d/M/yyyy", CultureInfo.InvariantCulture)
         End If
         Return fnUltimoAniversario
     End Function
