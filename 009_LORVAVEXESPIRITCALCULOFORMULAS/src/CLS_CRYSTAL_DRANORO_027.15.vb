@@ -253,10 +253,11 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
             End If
             '---------------------------------------------------
         Catch ex As Exception
-            ' The exception is shown and swallowed, so the caller never gets it. Concepts
+            ' The exception is shown and then rethrown to the caller. Concepts
             ' computed before the failing step stay in mCONCEPTOS, and the totals and net pay
             ' at the end are not reached.
             MessageBox.Show("CLS_IXLEDOR.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -311,9 +312,10 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' As with the regular payroll, the error is shown and not rethrown, so a failure
+            ' As with the regular payroll, the error is shown and then rethrown; a failure
             ' leaves this worker's bonus partly computed.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
