@@ -206,9 +206,11 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
                             ' Items 10, 17 and 18 must already be computed for the shared cap to
                             ' see their exempt amounts.
                             ExentoAcumulado = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
-                            If ExentoAcumulado > ValorDiaER Then
+                            If ExentoAcumulado + .Item("10C").Exento > ValorDiaER Then
 
                                 .Item("10C").Exento = ValorDiaER - ExentoAcumulado
+                                If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
 
                             End If
 
