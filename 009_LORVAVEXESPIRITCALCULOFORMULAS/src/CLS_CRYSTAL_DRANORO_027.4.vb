@@ -75,10 +75,10 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
                         If (mDias_mes = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza) Then
                             mAjuste_a_31_para_pago_de_confianza = 1
                         End If
-                        ' DateDiff by year counts calendar-year boundaries, not full years, and
-                        ' one is added. A worker hired in December, with the period ending in
-                        ' January of the next year, gets 1 + 1 = 2.
-                        Dim mantiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Completed years of service are counted, and one is added. A worker
+                        ' hired in December, with the period ending in January of the next year,
+                        ' gets 0 + 1 = 1.
+                        Dim mantiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' The worker type is placed inside quotes in the filter text, so it must
                         ' not contain a single quote. Only the first matching row is used.
                         Dim tipos() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mantiguedad & "'")
@@ -295,7 +295,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 End If
                             Else    'ORIGINAL
-                                If mUMA_QUINCENA > .Item("21").Total And .Item("21").Total > 0 Then
+                                If mUMA_QUINCENA > .Item("21").Total Then
                                     .Item("EX21").Total = .Item("21").Total
                                     .Item("PGR1").Total += (.Item("21").Total - mUMA_QUINCENA)
                                     .Item("21").Exento = .Item("21").Total
@@ -465,7 +465,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
 
                                 End If
                             Else
-                                If mUMA_QUINCENA > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                                If mCONCEPTOS.Item("21").Total > mUMA_QUINCENA Then
                                     mCONCEPTOS.Item("EX21").Total = mUMA_QUINCENA
                                     mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - mUMA_QUINCENA)
                                     mCONCEPTOS.Item("21").Exento = mUMA_QUINCENA
