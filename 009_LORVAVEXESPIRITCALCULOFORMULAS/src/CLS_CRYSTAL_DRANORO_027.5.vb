@@ -247,10 +247,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
                         vInt = 1
                     End If
 
-                    ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                    ' anniversaries. Someone hired in December with a period ending the following
-                    ' January gets 1, plus 1, so seniority 2.
-                    vAntiguedadAnos = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' The completed years plus one: someone hired in December with a period
+                    ' ending the following January gets seniority 0 + 1 = 1.
+                    vAntiguedadAnos = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                     ' Single quotes in the worker type are doubled so the DataTable filter stays
                     ' valid. Seniority is compared as quoted text. If no row matches, the factor
