@@ -197,9 +197,9 @@ SALIR:
             End If
 
         Catch EX As Exception
-            ' The exception is only shown and is not rethrown, so the payroll run continues with
-            ' whatever was already written.
+            ' The exception is shown and then rethrown to the caller.
             MessageBox.Show("p_45_VALES_DESPENSA_ (" & C_T.Clave.Trim & "): " & EX.Message)
+            Throw
         End Try
     End Function
     Public Function p_45A_ComplementoVales(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
@@ -594,7 +594,7 @@ SALIR:
                     ' Outside month end, the month-to-date taxable income is projected to
                     ' DiasProyecta days. For example, 7,500 over 15 days with 30.4 gives 15,200.
                     ' No days gives a base of 0.
-                    BaseGravableMensual = IIf(SUMAN25 > 0, (C_A("PGR1").AcumuladoMensual + C_C("PGR1").Total + C_A("PSGR").AcumuladoMensual + C_C("PSGR").Total) / SUMAN25 * DiasProyecta, 0)
+                    BaseGravableMensual = IIf(SUMAN25 > 0, (C_A("PGR1").AcumuladoMensual + C_C("PGR1").Total + C_A("PSGR").AcumuladoMensual + C_C("PSGR").Total) / (SUMAN25 + ACUM_MEN) * DiasProyecta, 0)
                 End If
 
                 ' A captured PGR1 becomes the monthly base directly, without projection, and
@@ -740,6 +740,7 @@ SALIR:
 
         Catch EX As Exception
             MessageBox.Show("d_51_ISR_ (" & C_T.Clave.Trim & "): " & EX.Message)
+            Throw
         End Try
 
     End Function
