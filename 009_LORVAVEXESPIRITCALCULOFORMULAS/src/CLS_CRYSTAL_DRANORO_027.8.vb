@@ -218,6 +218,8 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
                     BaseCalc = (mCONCEPTOS("PGR1").Total / TOTAL_DIAS_PERIODO) * DIAS_PROYECTAR
                 End If
 
+                If TOTAL_DIAS_PERIODO = 0 Then BaseCalc = 0
+
                 Dim tabla = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(BaseCalc)
                 Dim tabla_subsidio = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(BaseCalc)
                 Dim tabla_credito = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(BaseCalc)
@@ -512,8 +514,8 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
                     DIAS = Date.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
                     BASE = mTRABAJADOR.SueldoDiario * DIAS
                     mISPT.CalculoReglamento113SinSubsEmp_(BASE)
-                    ' If SueldoDiario is 0, BASE is 0 and the Double division gives NaN.
-                    TASA = mISPT.ISPT / BASE
+                    ' If SueldoDiario is 0, BASE is 0 and the rate stays 0.
+                    If BASE <> 0 Then TASA = mISPT.ISPT / BASE
                     ' Example: a tax of 900 on a base of 9000 is a rate of 0.10. A PGR3 of
                     ' 2000 then gives 200.
                     ISR_D37 = mCONCEPTOS("PGR3").Total * TASA
