@@ -108,12 +108,11 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
                 j_tot_fal_dsm_n = IIf(j_tot_fal_dsm_n < 0, 0, j_tot_fal_dsm_n)
                 j_tot_fal_cv = IIf(j_tot_fal_cv < 0, 0, j_tot_fal_cv)
 
-                ' The first nonzero of Cap1, Cap2, Cap3 wins, and all zero gives 0. Only Cap1
-                ' is also added to the DNOM total. On this path 52A is not written.
+                ' The first nonzero of Cap1, Cap2, Cap3 wins, and all zero gives 0. The DNOM
+                ' total is not touched. On this path 52A is not written.
                 If cpto_trab.Capturado Then
                     If cpto_trab.Cap1 <> 0 Then
                         cpto_trab.Total = cpto_trab.Cap1
-                        mCONCEPTOS.Item("DNOM").Total += cpto_trab.Cap1
                     ElseIf cpto_trab.Cap2 <> 0 Then
                         cpto_trab.Total = cpto_trab.Cap2
                     ElseIf cpto_trab.Cap3 <> 0 Then
@@ -497,7 +496,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
                 Dim j_filtro As String
 
                 Dim j_total_del_periodo2 As Integer = 0
-                If total_dias_trab = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And Trab.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+                If Date.DaysInMonth(Periodo.FechaInicial.Year, Periodo.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And Trab.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                     j_total_del_periodo2 = 1
                 End If
 
