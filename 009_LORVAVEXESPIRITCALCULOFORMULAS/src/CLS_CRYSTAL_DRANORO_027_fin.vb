@@ -369,7 +369,7 @@ Public Class CLS_CRYSTAL_DRANORO_027_fin
                         ' divided by 365, and never go below 1. The result is the key for the
                         ' factor table.
                         nAntiguedadAños = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        nAntiguedadAños = nAntiguedadAños / 365
+                        nAntiguedadAños = nAntiguedadAños \ 365
                         nAntiguedadAños = Convert.ToInt32(Decimal.Truncate(nAntiguedadAños))
                         nAntiguedadAños = CInt(IIf(nAntiguedadAños <= 0, 1, nAntiguedadAños))
 
@@ -528,9 +528,9 @@ Public Class CLS_CRYSTAL_DRANORO_027_fin
 
 
                         If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
-                            ' Counting starts on January 1 of the current year according to the
-                            ' system clock, or on the hire date when that is later.
-                            Dim dFechaInicial As Date = "01/01/" & Date.Now.Year.ToString
+                            ' Counting starts on January 1 of the separation year, or on the hire
+                            ' date when that is later.
+                            Dim dFechaInicial As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                             If mFINIQUITO.FechaIngreso >= dFechaInicial Then dFechaInicial = mFINIQUITO.FechaIngreso
 
                             Dim dtAusentismos As DataTable = mTRABAJADOR.GetAusentismos
@@ -568,7 +568,7 @@ Public Class CLS_CRYSTAL_DRANORO_027_fin
                             ' F09 uses the same service-year key as in p_20A, with a minimum of 1.
                             ' A null table or a DBNull AGUINALDO_DIF gives 0 days.
                             nAntiguedadAños = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                            nAntiguedadAños = nAntiguedadAños / 365
+                            nAntiguedadAños = nAntiguedadAños \ 365
                             nAntiguedadAños = Convert.ToInt32(Decimal.Truncate(nAntiguedadAños))
                             nAntiguedadAños = CInt(IIf(nAntiguedadAños <= 0, 1, nAntiguedadAños))
 
@@ -601,7 +601,7 @@ Public Class CLS_CRYSTAL_DRANORO_027_fin
                         .Item("30").Exento = mTOPE_AGUINALDO
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
 
-                    ElseIf .Item("30").Total < mTOPE_AGUINALDO And mTOPE_AGUINALDO > 0 Then
+                    ElseIf .Item("30").Total <= mTOPE_AGUINALDO And mTOPE_AGUINALDO > 0 Then
                         .Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = .Item("30").Total
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -911,10 +911,10 @@ Public Class CLS_CRYSTAL_DRANORO_027_fin
             With mTRABAJADOR
                 With mCONCEPTOS
                     If .Item("41C").Capturado = True Then
-                        ' Cap1 is days at the daily salary. The amount is also written to 40B as
+                        ' Cap1 is days at the daily salary. The amount is also added to 40B as
                         ' wholly taxable.
                         .Item("41C").Total = .Item("41C").Cap1 * mTRABAJADOR.SueldoDiario
-                        .Item("40B").Total = .Item("41C").Total
+                        .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
                         .Item("40B").Exento = 0
                         .Item("40B").Gravado = .Item("40B").Total - .Item("40B").Exento
                     End If
@@ -1255,7 +1255,7 @@ Public Class CLS_CRYSTAL_DRANORO_027_fin
                     End If
                 Else
                     'SALDO
-                    If Not mSALDOS("49Y") Is Nothing Then
+                    If Not mSALDOS("64") Is Nothing Then
                         .Total = mSALDOS("64").Saldo
                     End If
                 End If
@@ -1385,7 +1385,7 @@ Public Class CLS_CRYSTAL_DRANORO_027_fin
                     'SALDO
                     If Not mSALDOS("54") Is Nothing Then
                         'Total del 54B -- Se quita el ACUMULADO ANUAL de 54B
-                        .Total = mSALDOS("54").Saldo + mSALDOS("54A").Saldo + (mCONCEPTOS("42").Total * 2) - mANUALES_FONDO_AHORRO_ADEUDADO
+                        .Total = mSALDOS("54").Saldo + If(mSALDOS("54A") Is Nothing, 0, mSALDOS("54A").Saldo) + (mCONCEPTOS("42").Total * 2) - mANUALES_FONDO_AHORRO_ADEUDADO
                     End If
                 End If
             End With
