@@ -595,14 +595,15 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
             Dim _codigo_concepto As String
 
             For Each _CONCEPTO In mCONCEPTOS
-                ' The search text is the key followed by a comma, so every key in
+                ' The search text is the key between commas, matched against the list with a
+                ' leading comma added and spaces removed, so every key in
                 ' ConceptosPrevisionSocial, including the last, needs a trailing comma to be
                 ' found.
-                _codigo_concepto = _CONCEPTO.Clave.Trim + ","
+                _codigo_concepto = "," + _CONCEPTO.Clave.Trim + ","
                 ' InStr gives a position, or zero when the text is absent. And with the
                 ' Boolean (True is -1) leaves that position unchanged, so the test passes only
                 ' when the key is listed and the type is P.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, _codigo_concepto) And _CONCEPTO.TipoConcepto.Trim = "P" Then
+                If InStr("," + Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), _codigo_concepto) And _CONCEPTO.TipoConcepto.Trim = "P" Then
                     ' The amounts are added to whatever 49 already holds; nothing here resets
                     ' it first.
                     CONCEPTOS.Item("49").Total += _CONCEPTO.Total
