@@ -69,16 +69,17 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
             Dim vl_Periodo As CLS_PERIODO = mPERIODO
             Dim vl_Conceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
+            Dim vlDSD As Double
             If gPARAMS02.PagoVigencia = "NO" Then
-                Dim vlDSD = vl_Conceptos("DNOM").Total / 6
+                vlDSD = vl_Conceptos("DNOM").Total / 6
             Else
-                Dim vlDSD = vl_Conceptos("DVIG").Total / 6
+                vlDSD = vl_Conceptos("DVIG").Total / 6
             End If
 
-            ' Cap1 always holds DNOM/6 and Total holds DVIG/6, whatever PagoVigencia says.
-            ' DNOM and DVIG must be computed first. Example: DVIG 12 gives Total 2.
+            ' Cap1 always holds DNOM/6; Total holds DNOM/6 when PagoVigencia is "NO", else DVIG/6.
+            ' DNOM and DVIG must be computed first. Example: with PagoVigencia not "NO", DVIG 12 gives Total 2.
             vl_Conceptos("SEPD").Cap1 = vl_Conceptos("DNOM").Total / 6
-            vl_Conceptos("SEPD").Total = vl_Conceptos("DVIG").Total / 6
+            vl_Conceptos("SEPD").Total = vlDSD
 
             'Aplicar regla 2012 
             If vl_Periodo.Dias = 7 Then
