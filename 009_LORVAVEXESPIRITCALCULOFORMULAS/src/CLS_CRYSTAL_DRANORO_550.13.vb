@@ -2,6 +2,7 @@ Imports LORVAVEX.ESPIRIT
 Imports LORVAVEX.ESPIRIT.CLS_PROCESO
 Imports LORVAVEX.ESPIRIT.CLS_NOMINA
 Imports System.Data.SqlClient
+Imports System.Globalization
 
 Partial Public Class CLS_CRYSTAL_DRANORO_550
     Implements I_FORMULARIO
@@ -237,9 +238,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                     mCONCEPTOS("2%SN").Total += (oConcepto.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS("B2%N").Total += oConcepto.Total
                 End If
-                ' Plain substring test with no comma and no type or Totaliza filter: a key
-                ' also matches inside a longer key in the list.
-                If (InStr(gPARAMS02.ConceptosIETU, oConcepto.Clave.Trim)) <> 0 Then
+                ' Whole-key test against the comma-separated list, spaces ignored, with no
+                ' type or Totaliza filter.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & oConcepto.Clave.Trim & ",") <> 0 Then
                     mCONCEPTOS("BIETU").Total += oConcepto.Total
                 End If
             Next
@@ -288,6 +289,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                         If .Item("01A").Cap1 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
                             PAGADOS = .Item("01A").Total / 2
+                        ElseIf .Item("01A").Cap2 <> 0 Then
+                            .Item("01A").Total = .Item("01A").Cap2
+                            PAGADOS = .Item("01A").Total / 2
                         ElseIf .Item("01A").Cap3 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap3
                             PAGADOS = .Item("01A").Total / 2
@@ -303,8 +307,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                             .Item("61").Total = .Item("61").Cap3
                         Else
                             ' Example: Cap1 100 at TipoCambio 20 gives 01A = 2000 and PAGADOS
-                            ' = 1000. With 65A = 300, 61 = 700. If only Cap2 is set, neither
-                            ' branch above runs and PAGADOS stays 0.
+                            ' = 1000. With 65A = 300, 61 = 700.
                             .Item("61").Total = PAGADOS - .Item("65A").Total
                             ' The derived value is stored as a capture and an incidence is
                             ' recorded, so later runs take the Cap1 branch instead of deriving
@@ -469,9 +472,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
             estaFecha = historia_dia & "/" & historia_mes & "/" & Date.Now.Year.ToString
         End If
 
-        ' The string is built day first and parsed with the current culture, so this only
-        ' yields the intended date where that culture reads day/month/year.
-        Dim fecha As Date = Convert.ToDateTime(estaFecha)
+        ' The string is built day first and parsed with that same pattern, whatever the
+        ' current culture.
+        Dim fecha As Date = DateTime.ParseExact(estaFecha, "d/M/yyyy", CultureInfo.InvariantCulture)
 
         ' Date.Now carries the time of day while fecha is at midnight, and whole days are
         ' counted, so an anniversary falling today gives 0 and the previous year's date is
@@ -490,7 +493,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
             Else
                 estaFecha = historia_dia & "/" & historia_mes & "/" & (Date.Now.Year - 1).ToString
             End If
-            fecha = Convert.ToDateTime(estaFecha)
+            fecha = DateTime.ParseExact(estaFecha, "d/M/yyyy", CultureInfo.InvariantCulture)
             Return fecha
         End If
     End Function
