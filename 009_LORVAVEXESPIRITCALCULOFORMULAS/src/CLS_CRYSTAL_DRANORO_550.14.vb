@@ -21,8 +21,8 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
     ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
     ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, _
     ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
-        ' Any exception stops the remaining steps and is shown in a message box, not rethrown.
-        ' The caller gets no failure signal, and concepts computed before the failing step
+        ' Any exception stops the remaining steps, is shown in a message box and is rethrown.
+        ' The caller gets the exception, and concepts computed before the failing step
         ' keep their values.
         Try
 
@@ -316,6 +316,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
 
         Catch ex As Exception
             MessageBox.Show("CLS_IXLEDOR.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -399,6 +400,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
