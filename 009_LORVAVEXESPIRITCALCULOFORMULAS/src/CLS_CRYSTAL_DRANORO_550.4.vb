@@ -16,6 +16,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
     Public Function p_27B_AYUDA_GASOLINA_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
+                .Item("27B").Total = 0.0
                 'CAP1
                 If .Item("27B").Capturado Then .Item("27B").Total = .Item("27B").Cap1
 
@@ -259,10 +260,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                         mFalta = 1
                     End If
 
-                    ' DateDiff by year counts calendar-year boundaries, not completed years. Hired
-                    ' in December with a period ending the next January gives 1, plus 1, so
-                    ' seniority 2.
-                    mANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years of service plus one. Hired in December with a period ending
+                    ' the next January gives 0, plus 1, so seniority 1.
+                    mANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     dr = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIGUEDAD & "'")
                     ' With no matching row, AGUINALDO stays 0, so the computed bonus and its
                     ' exempt part are both 0.
