@@ -305,8 +305,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
 
                         'Si es Finiquito anula lo anterior
                         If mPERIODO.TipoNomina = eTipoPeriodo.Finiquito Then
-                            ' PSGR was already increased above and is not reduced here. Only the
-                            ' 42 and EX42 figures are cleared.
+                            ' The taxed part added to PSGR above is taken back out, and the 42 and
+                            ' EX42 figures are cleared.
+                            .Item("PSGR").Total -= (mCONCEPTOS("42").Total - mCONCEPTOS("EX42").Total)
                             mCONCEPTOS("42").Total = 0
                             mCONCEPTOS("EX42").Total = 0
                             mCONCEPTOS("42").Exento = 0
@@ -538,8 +539,8 @@ ALINEA_9640:
                         oConcepto.Total = 0
                     End If
                 Else
-                    ' For example, an annual 54 of 12000 with a 71 of 3000 gives 10500.
-                    oConcepto.Total = (mCONCEPTOS("54").AcumuladoAnual - (mCONCEPTOS("71").Total / 2))
+                    ' For example, an annual 54A of 12000 with a 71 of 3000 gives 10500.
+                    oConcepto.Total = (mCONCEPTOS("54A").AcumuladoAnual - (mCONCEPTOS("71").Total / 2))
 
                 End If
 
@@ -561,9 +562,10 @@ ALINEA_9640:
                     ElseIf mCONCEPTOS("44Z").Cap2 <> 0 Then
                         mCONCEPTOS("44Z").Total = mCONCEPTOS("44Z").Cap2
                     ElseIf mCONCEPTOS("44Z").Cap3 <> 0 Then
-                        ' When captured with all three captures at zero, Total keeps its incoming
-                        ' value instead of becoming zero.
+                        ' When captured with all three captures at zero, Total becomes zero.
                         mCONCEPTOS("44Z").Total = mCONCEPTOS("44Z").Cap3
+                    Else
+                        mCONCEPTOS("44Z").Total = 0
                     End If
                 Else
                     ' This reads the totals of 44, 44A and 28, so it must run after those are
