@@ -128,7 +128,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                         ' written.
                         If pTRABAJADOR.ClaveCompania.Trim = "006" And
                             pPERIODO.IsMesFin Then
-                            SalarioNeto = (250 - pCONCEPTOS_ANUALES("45").AcumuladoMensual) / DiasEnElPeriodoMensual * (pDIASPAGAR) + (pCONCEPTOS("DIASO").Total + pCONCEPTOS_ANUALES("DIASO").AcumuladoMensual)
+                            SalarioNeto = (250 - pCONCEPTOS_ANUALES("45").AcumuladoMensual) / DiasEnElPeriodoMensual * (pDIASPAGAR + pCONCEPTOS("DIASO").Total + pCONCEPTOS_ANUALES("DIASO").AcumuladoMensual)
                         End If
 
                         ' SPA needs at least 21 month days, while SNA below needs more than
