@@ -165,8 +165,8 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                     ' 30.4166 is 365/12 cut to four decimals.
                     fDiasProy = 30.4166
 
-                    ' Paid days plus pending days. If their sum is zero, Double division raises no
-                    ' error; it gives Infinity or NaN, which then goes into the table lookups.
+                    ' Paid days plus pending days. If their sum is zero, the monthly amount is taken
+                    ' as zero, so the table lookups get a number and the period amounts come out zero.
                     Dim fDivisor As Double = .Item("DNOM").Total + .Item("DPEND").Total
                     ' Example: 1,500 earned over 15 days gives 1,500 / 15 × 30.4166 = 3,041.66 a
                     ' month.
@@ -181,6 +181,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                     ElseIf .Item("PGR1").Cap3 <> 0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap3
                         fISR = .Item("PGR1").Total / fDivisor * fDiasProy
+                    End If
+                    If fDivisor = 0 Then
+                        fISR = 0
                     End If
 
                     Dim objTablaISPT As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(fISR)
