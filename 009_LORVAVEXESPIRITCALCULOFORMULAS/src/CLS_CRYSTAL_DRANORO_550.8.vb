@@ -76,11 +76,10 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550 : Implements I_FORMULARIO
             DiasImss5 = IIf(DiasImss5 < 0, 0, DiasImss5)
 
             ' A captured amount replaces the calculation, taken from Cap1, then Cap2, then Cap3.
-            ' Only Cap1 is also added to DNOM. 52A is not updated on this path.
+            ' 52A is not updated on this path.
             If lc52.Capturado Then ' Si se captura IMSS Obrero
                 If (lc52.Cap1 <> 0) Then
                     lc52.Total = lc52.Cap1
-                    mCONCEPTOS("DNOM").Total += lc52.Cap1
                 ElseIf (lc52.Cap2 <> 0) Then
                     lc52.Total = lc52.Cap2
                 ElseIf (lc52.Cap3 <> 0) Then
@@ -372,7 +371,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550 : Implements I_FORMULARIO
 
             'valida que sean dos quincenas completas 31 dias 
             Dim DiasPagosAdic As Integer = 0
-            If (diasMes = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin = True And lt.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True) Then
+            If (Date.DaysInMonth(lp.FechaInicial.Year, lp.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin = True And lt.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True) Then
                 DiasPagosAdic = 1
             End If
 
