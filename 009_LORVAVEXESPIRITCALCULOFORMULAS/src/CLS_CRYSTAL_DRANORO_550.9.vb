@@ -41,10 +41,10 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                     .Item("58").Total = .Item("58").Cap1
                 Else
                     ' And binds tighter than Or, so this reads as (category S, nonzero flat
-                    ' amount, company outside the listed six) Or (company 005 with a branch
+                    ' amount, company outside the listed seven) Or (company 005 with a branch
                     ' other than 005). The second group gets the flat amount whatever its
                     ' category, even when that amount is zero.
-                    If mTRABAJADOR.CategoriaFactor.Trim = "S" And gPARAMS02.CuotaSindicalMonto <> 0 And (mTRABAJADOR.ClaveCompania.Trim <> "001" And mTRABAJADOR.ClaveCompania.Trim <> "002" And mTRABAJADOR.ClaveCompania.Trim <> "003" And mTRABAJADOR.ClaveCompania.Trim <> "004" And mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") Or ((mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005")) Then
+                    If mTRABAJADOR.CategoriaFactor.Trim = "S" And gPARAMS02.CuotaSindicalMonto <> 0 And (mTRABAJADOR.ClaveCompania.Trim <> "001" And mTRABAJADOR.ClaveCompania.Trim <> "002" And mTRABAJADOR.ClaveCompania.Trim <> "003" And mTRABAJADOR.ClaveCompania.Trim <> "004" And mTRABAJADOR.ClaveCompania.Trim <> "005" And mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") Or ((mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005")) Then
                         .Item("58").Total = gPARAMS02.CuotaSindicalMonto
                     ElseIf mTRABAJADOR.CategoriaFactor.Trim = "S" Then
                         ' Mid(…, 1, 2) tests the two-character prefix, so any worker type
@@ -101,12 +101,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                     Else
                         ' The monthly cap is 69, charged as 34.5 per period, and the month-end
                         ' period tops it up. With 34.5 already taken it charges 34.5; with
-                        ' nothing taken it charges 69. At 69 or more the Else branch still
-                        ' charges 34.5.
+                        ' nothing taken it charges 69. Other periods charge at most what is
+                        ' left below 69, and nothing at 69 or more.
                         If mPERIODO.IsMesFin And mANUALES.Item("58A").AcumuladoMensual < 69 Then
                             .Item("58A").Total = 69 - (mANUALES.Item("58A").AcumuladoMensual)
                         Else
-                            .Item("58A").Total = 34.5
+                            .Item("58A").Total = Max(0, Min(34.5, 69 - mANUALES.Item("58A").AcumuladoMensual))
                         End If
                     End If
                 End If
@@ -128,7 +128,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                         If mPERIODO.IsMesFin And mANUALES.Item("58B").AcumuladoMensual < 5 Then
                             .Item("58B").Total = 5 - (mANUALES.Item("58B").AcumuladoMensual)
                         Else
-                            .Item("58B").Total = 2.5
+                            .Item("58B").Total = Max(0, Min(2.5, 5 - mANUALES.Item("58B").AcumuladoMensual))
                         End If
                     End If
                 End If
