@@ -217,11 +217,12 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                         mExtrasSemanal.HorasExtraTotales += mHExtra.HorasExtraTotales
 
                         mExtrasSemanal.HorasExtra_fijas += mHExtra.HorasExtra_fijas
+                        mExtrasSemanal.IsSemanaTrunca = mExtrasSemanal.IsSemanaTrunca Or mHExtra.IsSemanaTrunca
 
                         mExtrasSemanal.ClavePeriodo = mHExtra.ClavePeriodo
                         mExtrasSemanal.Semana = mHExtra.Semana
 
-                        mExtrasSemana.Add(mExtrasSemanal)
+                        If mHExtra.Semana <> Semana1 Then mExtrasSemana.Add(mExtrasSemanal)
                         Semana1 = mHExtra.Semana
                     Next
                     ' The reset makes the first weekly entry clear AcumEx.
@@ -261,7 +262,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                         mHExtra.HorasExtraTriples += IIf(mHExtra.HorasExtraActuales >= HorasSinExcenta, mHExtra.HorasExtraActuales - HorasSinExcenta, 0)
 
                         ' sin son horas de vacaciones
-                        If Not mExtrasSemanal.IsSemanaTrunca Then
+                        If Not mHExtra.IsSemanaTrunca Then
                             ' Dobles
                             mHorasEXT = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mHExtra.HorasExtraDobles, 0, NumSemanas, AcumEx, .ITEM("10").Exento_UMA)
                             .ITEM("10").Cap1 += mHExtra.HorasExtraDobles
@@ -306,13 +307,13 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
 
                             ImporteEXTRAS = mFestivo(1)
                             ' While exempt budget remains and the holiday has an amount with
-                            ' current hours, the whole exempt part mFestivo(1) is taken and the
+                            ' current hours, the exempt part mFestivo(1), up to that budget, is taken and the
                             ' budget drops to 0. After that, rest-day and fixed hours in the same
                             ' week get no exemption.
                             If ImporteEXTRAS >= MontoImporteEXTRAS Or (MontoImporteEXTRAS > 0 And .ITEM("17").Total <> 0 And mHExtra.FestivoActual > 0) Then
                                 If MontoImporteEXTRAS > 0 Then
-                                    .ITEM("EX17").Total += mFestivo(1)
-                                    .ITEM("17").Exento += mFestivo(1)
+                                    .ITEM("EX17").Total += Math.Min(mFestivo(1), MontoImporteEXTRAS)
+                                    .ITEM("17").Exento += Math.Min(mFestivo(1), MontoImporteEXTRAS)
                                     .ITEM("17").Gravado = .ITEM("17").Total - .ITEM("17").Exento
 
                                     MontoImporteEXTRAS = 0
@@ -350,7 +351,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                             .ITEM("18").Total += mDescanso(0)
                             AcumEx += mDescanso(3)
 
-                            ImporteEXTRAS = mDescanso(3)
+                            ImporteEXTRAS = mDescanso(1)
                             If ImporteEXTRAS >= MontoImporteEXTRAS And MontoImporteEXTRAS > 0 Then
                                 .ITEM("EX18").Total += MontoImporteEXTRAS
                                 .ITEM("18").Exento += MontoImporteEXTRAS
