@@ -547,7 +547,7 @@ Partial Public Class CLS_CRYSTAL_INS
     End Function
 
     ''' <summary>
-    ''' Adds up social-welfare earnings into concept 49 and copies the sum to EX49.
+    ''' Adds up social-welfare earnings into concept 49 and copies the sum, up to CP, to EX49.
     ''' </summary>
     Public Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS) As Object
         Try
@@ -560,13 +560,13 @@ Partial Public Class CLS_CRYSTAL_INS
             ' times the days, with decimals dropped. For example, 100.5 × 9 = 904.5 gives 904.
             Dim CP As Double = Decimal.Truncate(CDbl(IIf(CC("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * DIASN)
             For Each C As CLS_CONCEPTO In mCONCEPTOS
-                ' A comma is appended so a key matches only where it is followed by a comma in
+                ' Commas around the key make it match only a whole entry of
                 ' ConceptosPrevisionSocial. Every key in that list, including the last,
                 ' therefore needs a trailing comma.
                 Dim Clave As String = C.Clave.Trim & ","
                 ' Only perception concepts, type "P", are included. InStr returns a position,
                 ' and any non-zero position counts as a match.
-                If (InStr(gPARAMS02.ConceptosPrevisionSocial, Clave)) _
+                If (InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & Clave)) _
                    And (C.TipoConcepto.Trim = "P") _
                    Then
                     ' Totals are added onto 49's current Total. The sum equals just these
@@ -575,7 +575,7 @@ Partial Public Class CLS_CRYSTAL_INS
                 End If
             Next
 
-            CC("EX49").Total = CC("49").Total
+            CC("EX49").Total = Math.Min(CC("49").Total, CP)
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
