@@ -302,7 +302,7 @@ Partial Public Class CLS_CRYSTAL_INS
             Dim ROWS() As DataRow
             Dim AGUINALDO As Double
             CONCEPTOS = mCONCEPTOS
-            Dim ANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim ANTIGUEDAD As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ROWS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANTIGUEDAD & "'")
             If ROWS.Length > 0 Then
                 AGUINALDO = (CInt(ROWS(0).Item("dias_aguinaldo")) / 365) * (CONCEPTOS("DNOM").Total + CONCEPTOS("DPEND").Total) * mTRABAJADOR.SueldoDiario
