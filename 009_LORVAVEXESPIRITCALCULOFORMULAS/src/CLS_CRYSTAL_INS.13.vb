@@ -215,11 +215,12 @@ Partial Public Class CLS_CRYSTAL_INS
             mCONCEPTOS("BIETU").Total = 0
 
             For Each CONCEPTO In mCONCEPTOS
-                BUSCA = CONCEPTO.Clave.Trim & ","
-                ' The clave is searched with a trailing comma, so every entry in Conceptos2pSn,
-                ' including the last, must end with a comma. InStr returns a position, 0 when
-                ' absent. And-ing it with the True conditions keeps a found position nonzero.
-                If InStr(gPARAMS02.Conceptos2pSn, BUSCA) And _
+                BUSCA = "," & CONCEPTO.Clave.Trim & ","
+                ' The clave is searched between commas, with a comma put before the list, so every
+                ' entry in Conceptos2pSn, including the last, must end with a comma. InStr returns
+                ' a position, 0 when absent. And-ing it with the True conditions keeps a found
+                ' position nonzero.
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), BUSCA) And _
                     CONCEPTO.TipoConcepto.Trim = "P" And _
                     CONCEPTO.Total <> 0 And CONCEPTO.Totaliza Then
                     ' _2PorcientoSobreNomina is applied as a direct multiplier, not divided by 100
@@ -230,7 +231,7 @@ Partial Public Class CLS_CRYSTAL_INS
                 End If
 
                 'Asiganar IETU
-                If InStr(gPARAMS02.ConceptosIETU, CONCEPTO.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & CONCEPTO.Clave.Trim & ",") Then
                     mCONCEPTOS("BIETU").Total += CONCEPTO.Total
                 End If
             Next
@@ -293,6 +294,9 @@ Partial Public Class CLS_CRYSTAL_INS
                     ' converted. Example: Cap1 500 at rate 20 gives 10000, and ImporteDiarioTC
                     ' 5000.
                     OBJETO_CONCEPTOS("01A").Total = OBJETO_CONCEPTOS("01A").Cap1 * gPARAMS02.TipoCambio
+                    ImporteDiarioTC = OBJETO_CONCEPTOS("01A").Total / 2
+                ElseIf OBJETO_CONCEPTOS("01A").Cap2 <> 0 Then
+                    OBJETO_CONCEPTOS("01A").Total = OBJETO_CONCEPTOS("01A").Cap2
                     ImporteDiarioTC = OBJETO_CONCEPTOS("01A").Total / 2
                 ElseIf OBJETO_CONCEPTOS("01A").Cap3 <> 0 Then
                     OBJETO_CONCEPTOS("01A").Total = OBJETO_CONCEPTOS("01A").Cap3
