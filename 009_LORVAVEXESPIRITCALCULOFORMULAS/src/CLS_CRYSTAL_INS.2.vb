@@ -253,13 +253,14 @@ Partial Public Class CLS_CRYSTAL_INS
                                 .HorasExtraAnteriores += mTIEMPOEXTRA.HorasExtraAnteriores
                                 .HorasExtraTotales += mTIEMPOEXTRA.HorasExtraTotales
                                 .HorasExtra_fijas += mTIEMPOEXTRA.HorasExtra_fijas
+                                .IsSemanaTrunca = .IsSemanaTrunca Or mTIEMPOEXTRA.IsSemanaTrunca
 
                                 .ClavePeriodo = mTIEMPOEXTRA.ClavePeriodo
                                 .Semana = mTIEMPOEXTRA.Semana
 
                             End With
 
-                            mTiemposExtra.Add(HE_Semanas)
+                            If mTIEMPOEXTRA.Semana <> Semana_Aux Then mTiemposExtra.Add(HE_Semanas)
                             Semana_Aux = mTIEMPOEXTRA.Semana
 
                         Next
@@ -304,7 +305,7 @@ Partial Public Class CLS_CRYSTAL_INS
                             SumaSalDob = 0
 
 
-                            If HE_Semanas.IsSemanaTrunca = False Then
+                            If HorasExtra.IsSemanaTrunca = False Then
                                 Dim HEDobles() As Double = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, HorasExtra.HorasExtraDobles, 0, _iSemana, ExcedenteAnteriores, mCONCEPTOS.Item("10").Exento_UMA)
                                 .Item("10").Cap1 += HorasExtra.HorasExtraDobles
                                 .Item("10").Total += HEDobles(0)
