@@ -359,7 +359,7 @@ Partial Public Class CLS_CRYSTAL_INS
                     Else
 
 
-                        If ExentoMaximo > .Item("21").Total And .Item("21").Total > 0 Then
+                        If .Item("21").Total > ExentoMaximo Then
                             .Item("EX21").Total = ExentoMaximo
                             .Item("PGR1").Total += (.Item("21").Total - ExentoMaximo)
                             .Item("21").Exento = ExentoMaximo
