@@ -182,9 +182,10 @@ Partial Public Class CLS_CRYSTAL_INS
                 Dim ITP As CLS_PERIODO = mPERIODO
 
                 Dim FactorAguinaldo As Double
-                ' Unlike p_30_AGUINALDO_, this limit is not reduced by what was already exempt
-                ' this year, and no taxable part is added to PGR2.
-                Dim mEXENTO As Double = IIf(.item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30
+                ' As in p_30_AGUINALDO_, this limit is reduced by what was already exempt this
+                ' year, but no taxable part is added to PGR2.
+                Dim mEXENTO As Double = IIf(.item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30 - mANUALES.item("EX30").AcumuladoAnual
+                If mEXENTO < 0 Then mEXENTO = 0
                 Dim Anual As Integer
                 Dim Bono As Integer
                 Dim DiasMes As Integer = DateTime.DaysInMonth(Year(ITP.FechaInicial), Month(ITP.FechaInicial))
@@ -206,10 +207,9 @@ Partial Public Class CLS_CRYSTAL_INS
                     ' type starts with "C", and PagoConfianza is on.
                     If DiasMes = 31 And Mid(ITP.Categoria, 1, 1) = "Q" And ITP.IsMesFin = True And Mid(IT.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then Bono = 1
 
-                    ' DateDiff by year counts calendar-year boundaries, not completed
-                    ' anniversaries. A hire in the last month of one year, with a period ending in
-                    ' the next month, gives 1 + 1 = 2.
-                    Anual = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday) + 1
+                    ' Completed years of service plus one. A hire in the last month of one year, with
+                    ' a period ending in the next month, gives 0 + 1 = 1.
+                    Anual = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim DR() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Anual & "'")
                     ' When no row matches the worker type and seniority, the factor stays 0 and
                     ' the computed total is 0.
