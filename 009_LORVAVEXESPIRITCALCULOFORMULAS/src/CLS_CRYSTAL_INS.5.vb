@@ -248,9 +248,9 @@ Partial Public Class CLS_CRYSTAL_INS
                 .Item("42").Total = ImporteFondoEmpresa
                 .Item("EX42").Total = .Item("42").Exento
 
-                ' This runs before the TipoNomina 6 reset below, so PSGR keeps the taxable part
-                ' even when concept 42 is then zeroed.
-                .Item("PSGR").Total += .Item("42").Total - .Item("EX42").Total
+                ' This runs before the TipoNomina 6 reset below, so payroll type 6 adds nothing to
+                ' PSGR.
+                If mPERIODO.TipoNomina <> 6 Then .Item("PSGR").Total += .Item("42").Total - .Item("EX42").Total
 
                 ' Payroll type 6 pays no employer fund contribution.
                 If mPERIODO.TipoNomina = 6 Then
