@@ -484,10 +484,10 @@ Partial Public Class CLS_CRYSTAL_INS
 
                     Else
                         ' Other periods project to a full month: (accumulated + current) /
-                        ' period days * DiasProyecta. For example, 7,000 / 15 * 30.4 =
+                        ' (accumulated + current days) * DiasProyecta. For example, 7,000 / 15 * 30.4 =
                         ' 14,186.67.
                         mDiasLab = IIf(mTotalDias > 0, (mMan("PGR1").AcumuladoMensual + mCon("PGR1").Total +
-                                                    mMan("PSGR").AcumuladoMensual + mCon("PSGR").Total) / mTotalDias * mCtrlDiasMes, 0)
+                                                    mMan("PSGR").AcumuladoMensual + mCon("PSGR").Total) / (xTotalDiasAcum + mTotalDias) * mCtrlDiasMes, 0)
 
                     End If
 
