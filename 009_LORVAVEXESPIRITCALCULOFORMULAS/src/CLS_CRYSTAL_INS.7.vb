@@ -42,8 +42,8 @@ Partial Public Class CLS_CRYSTAL_INS
             Dim pgr1sem As Double
             ibase_semanal_total = col("DNOM").Total + col("DPEND").Total
             ' Projects the period's taxable income to a monthly amount. Example: PGR1 1000 over 7
-            ' paid days gives 1000 / 7 * 30.4166 ≈ 4345.23. With zero days the Double division
-            ' gives Infinity or NaN instead of raising an error.
+            ' paid days gives 1000 / 7 * 30.4166 ≈ 4345.23. With zero days the projection is set
+            ' to 0 once the captured amounts below have been applied.
             pgr1sem = col("PGR1").Total / ibase_semanal_total * _DIAS_PROYECTADOS
 
             ' For captured amounts, the first nonzero value among Cap1, Cap2 and Cap3 wins. It
@@ -58,6 +58,7 @@ Partial Public Class CLS_CRYSTAL_INS
                 col("PGR1").Total = col("PGR1").Cap3
                 pgr1sem = col("PGR1").Total / ibase_semanal_total * _DIAS_PROYECTADOS
             End If
+            If ibase_semanal_total = 0 Then pgr1sem = 0
 
             'CALCULO ISPT CON ART 113 DEL RLISR
             Dim mImpuestos As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(pgr1sem)
