@@ -427,7 +427,7 @@ Partial Public Class CLS_CRYSTAL_INS
                 Dim mes_santo As Integer = 0
 
                 ' This is the same extra-day rule as in d_52, but without the operacion check.
-                If dur = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") _
+                If DateTime.DaysInMonth(.FechaInicial.Year, .FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") _
                     And mPERIODO.IsMesFin And mTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                     mes_santo = 1
                 End If
