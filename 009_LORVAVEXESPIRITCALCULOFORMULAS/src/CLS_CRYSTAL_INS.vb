@@ -64,9 +64,10 @@ Partial Public Class CLS_CRYSTAL_INS : Implements I_FORMULARIO
                 End With
             End With
         Catch ex As Exception
-            ' Errors are shown and swallowed. Items already changed before the failure keep their
-            ' new values, and the run goes on.
+            ' Errors are shown and passed on to the caller. Items already changed before the failure
+            ' keep their new values, so the run must not go on with them.
             MessageBox.Show("p_01_SUELDO_ : " & ex.Message)
+            Throw
         End Try
     End Function
 
