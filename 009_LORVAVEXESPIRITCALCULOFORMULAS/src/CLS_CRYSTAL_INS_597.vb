@@ -180,9 +180,9 @@ Partial Public Class CLS_CRYSTAL_INS
                     Dim SMD = CDbl(IIf(mCONCEPTOS.Item("10C").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf))
                     Dim mExento = (SMD) * 5
                     If .Item("10C").Total <> 0 Then
-                        ' The comparison base follows AplicaUma, so it can be the UMA rather
-                        ' than the minimum wage.
-                        If l_TRABAJADOR.SueldoDiario <= SMD Then
+                        ' Full exemption is decided by the daily minimum wage, whichever
+                        ' base AplicaUma picks for the cap.
+                        If l_TRABAJADOR.SueldoDiario <= gPARAMS02.SalarioMinimoDf Then
                             .Item("10C").Exento = .Item("10C").Total
                             .Item("10C").Gravado = 0
                         Else
