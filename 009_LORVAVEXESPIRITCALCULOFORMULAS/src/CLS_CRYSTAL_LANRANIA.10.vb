@@ -191,9 +191,11 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
 
 
         Catch ex As Exception
-            ' Errors are shown and swallowed, so the concept keeps whatever Total it held
-            ' before the failure. The other formulas here behave the same way.
+            ' Errors are shown and then passed on to the caller, so the run does not go on
+            ' with whatever Total the concept held before the failure. The other formulas
+            ' here show and swallow their errors.
             MessageBox.Show("d_56_CREDITO_INFONAVIT_ : " & ex.Message)
+            Throw
         End Try
 
     End Function
