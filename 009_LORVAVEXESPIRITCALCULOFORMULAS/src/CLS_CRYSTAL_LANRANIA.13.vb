@@ -187,19 +187,19 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
             PROVISION = CDbl(Fix(UMAMULT))
 
             For Each CON In mCONCEPTOS
-                U = CON.Clave.Trim & ","
+                U = "," & CON.Clave.Trim & ","
 
                 ' Each key is searched with a trailing comma, so every entry in
                 ' ConceptosPrevisionSocial, including the last, must end in a comma. Only
                 ' perception concepts (type "P") are added.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, U) And CON.TipoConcepto.Trim = "P" Then
+                If InStr("," & gPARAMS02.ConceptosPrevisionSocial.Replace(" ", ""), U) And CON.TipoConcepto.Trim = "P" Then
                     ' Adds onto whatever 49.Total holds on entry; it is not reset here.
                     CONCEPTOS("49").Total += CON.Total
                 End If
             Next
 
-            ' EX49 mirrors the full 49 total.
-            CONCEPTOS("EX49").Total = CONCEPTOS("49").Total
+            ' EX49 is the 49 total capped at the UMA times days limit.
+            CONCEPTOS("EX49").Total = Math.Min(CDbl(CONCEPTOS("49").Total), PROVISION)
 
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
@@ -524,9 +524,9 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
 
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years. A
-            ' hire late in one year reaches 2 on the first day of the next year.
-            Dim ANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service plus one; a year counts only once its anniversary
+            ' is reached.
+            Dim ANTIGUEDAD As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim DR As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANTIGUEDAD & "'")
             Dim DROW As DataRow
