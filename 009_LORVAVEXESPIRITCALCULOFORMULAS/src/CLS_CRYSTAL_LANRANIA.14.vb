@@ -24,10 +24,9 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
                 AdicionQUIN = 1
             End If
 
-            ' DateDiff by year counts calendar-year boundaries crossed, not full years served,
-            ' and the +1 makes the first year 1. Someone hired in December with a period
-            ' ending the next January gets 1 + 1 = 2.
-            Dim mAntig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years at the period end, plus one, so the first year is 1. Someone
+            ' hired in December with a period ending the next January gets 0 + 1 = 1.
+            Dim mAntig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' The worker type has its single quotes doubled for the DataTable.Select filter.
             ' Antiguedad is compared as a quoted value. If no row matches, importe stays 0.
@@ -63,7 +62,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
                 AdicionQUIN = 1
             End If
 
-            Dim mAntig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim mAntig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim s = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & mAntig & "'")
             Dim importe As Double
@@ -82,7 +81,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
         Try
 
             Dim mc_dnom = mCONCEPTOS
-            Dim mAntig As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim mAntig As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim s = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & mAntig & "'")
             Dim importe As Double
@@ -359,14 +358,14 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
                 ' InStr returns a position. And-ing it with True (-1) keeps that position, so
                 ' any match counts as true. The appended comma marks the end of the key, so
                 ' entries in Conceptos2pSn are expected to end in a comma.
-                If InStr(gPARAMS02.Conceptos2pSn, cadena) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza = True Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & cadena) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza = True Then
                     ' The rate is applied directly as a fraction: 1000 at 0.02 adds 20.
                     mCONCEPTOS("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += mCONCEPTO.Total
                 End If
                 ' This has no type, Totaliza or zero-total check, so any listed concept adds
                 ' to BIETU.
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") Then
                     mCONCEPTOS("BIETU").Total += mCONCEPTO.Total
                 End If
             Next
@@ -411,11 +410,14 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
             Dim d As Double
 
             ' Nothing here runs unless some 01A capture is nonzero. Cap1 is converted at
-            ' TipoCambio: 100 at 20 gives 2000, so d is 1000. Cap3 is taken as is. If only
-            ' Cap2 is set, 01A keeps its total and d stays 0.
+            ' TipoCambio: 100 at 20 gives 2000, so d is 1000. Cap2 and Cap3 are taken as
+            ' is.
             If mc_dnom("01A").Cap1 <> 0 Or mc_dnom("01A").Cap2 <> 0 Or mc_dnom("01A").Cap3 <> 0 Then
                 If mc_dnom("01A").Cap1 <> 0 Then
                     mc_dnom("01A").Total = mc_dnom("01A").Cap1 * gPARAMS02.TipoCambio
+                    d = mc_dnom("01A").Total / 2
+                ElseIf mc_dnom("01A").Cap2 <> 0 Then
+                    mc_dnom("01A").Total = mc_dnom("01A").Cap2
                     d = mc_dnom("01A").Total / 2
                 ElseIf mc_dnom("01A").Cap3 <> 0 Then
                     mc_dnom("01A").Total = mc_dnom("01A").Cap3
