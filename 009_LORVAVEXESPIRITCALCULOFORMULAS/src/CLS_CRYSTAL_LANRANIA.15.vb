@@ -117,7 +117,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
         Else
             S = D & "/" & M & "/" & Now.Year.ToString
         End If
-        Fs = Convert.ToDateTime(S)
+        Fs = DateTime.ParseExact(S, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         ' DateDiff by day counts calendar-day boundaries, so an anniversary falling today gives 0
         ' and the previous year's date is returned. For example, a 15/3/2010 hiring checked on
         ' 15/3/2024 gives 15/3/2023.
@@ -129,7 +129,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
             Else
                 S = D & "/" & M & "/" & (Now.Year - 1)
             End If
-            Fs = Convert.ToDateTime(S)
+            Fs = DateTime.ParseExact(S, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             Return Fs
         End If
     End Function
