@@ -49,9 +49,10 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
 
 
         Catch ex As Exception
-            ' The exception is shown and not rethrown, so the method returns normally and
+            ' The exception is shown and then rethrown, so the caller sees the failure;
             ' nothing written by earlier steps is undone.
             MessageBox.Show("CLS_CRYSTAL_LANRANIA.ProcesarCalculoFondoAhorro : " + ex.Message)
+            Throw
         End Try
     End Sub
     '******05-03-2025******
@@ -111,6 +112,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_LANRANIA.ProcesarCalculoPTU : " + ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -185,6 +187,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " + ex.Message)
+            Throw
         End Try
 
     End Sub
