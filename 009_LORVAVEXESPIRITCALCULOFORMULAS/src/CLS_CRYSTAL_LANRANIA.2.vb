@@ -259,11 +259,12 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
                         hrsTmp.HorasExtraTotales += a.HorasExtraTotales
 
                         hrsTmp.HorasExtra_fijas += a.HorasExtra_fijas
+                        hrsTmp.IsSemanaTrunca = hrsTmp.IsSemanaTrunca Or a.IsSemanaTrunca
 
                         hrsTmp.ClavePeriodo = a.ClavePeriodo
                         hrsTmp.Semana = a.Semana
 
-                        tiempoExtraTmp.Add(hrsTmp)
+                        If a.Semana <> Semana Then tiempoExtraTmp.Add(hrsTmp)
                         Semana = a.Semana
                     Next
                     Semana = 0
@@ -293,7 +294,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
                         a.HorasExtraTriples += IIf(a.HorasExtraActuales >= nExentosAux, a.HorasExtraActuales - nExentosAux, 0)
                         ' primer quincena maximo 9, excepto en semanas truncas el limite de las 9 se hace acumulativo
 
-                        If Not hrsTmp.IsSemanaTrunca Then 'sin semanas truncas se calcula de inmediato
+                        If Not a.IsSemanaTrunca Then 'sin semanas truncas se calcula de inmediato
                             'SE LE AGREGO EL PARAMETRO EX-UMA
                             MontoHorasTDIS = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, a.HorasExtraDobles, 0, Exentos, AcumEx, .Item("10").Exento_UMA)
                             .Item("10").Cap1 += a.HorasExtraDobles
