@@ -147,7 +147,8 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
                                 ' must already be computed for this employee before this runs;
                                 ' otherwise it sees their earlier values.
                                 Dim pDias As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
-                                If pDias > MontoExento Then .Item("10C").Exento = MontoExento - pDias
+                                If pDias > MontoExento Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
                             ' Only the exempt part feeds EX10 and EXEN; the total is not added to
                             ' PGR1 here.
