@@ -216,9 +216,9 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
                     If mDiasMes = 31 And Mid(mPER.Categoria, 1, 1) = "Q" And mPER.IsMesFin And Mid(mTRAB.TipoTrabajador.Trim(), 1, 1) = "C" Then
                         If gPARAMS02.PagoConfianza Then bonoQ = 1
                     End If
-                    ' DateDiff by year counts calendar-year boundaries, not full years. A December
-                    ' hire with a period ending the next January gives 1 + 1 = 2.
-                    Dim mAntiguedad As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+                    ' Completed years at the period end, plus one. A December hire with a period
+                    ' ending the next January gives 0 + 1 = 1.
+                    Dim mAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     ' Single quotes are doubled so the worker type cannot break the filter
                     ' expression. Seniority is compared as text.
                     Dim row() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & CStr(mAntiguedad) & "'")
