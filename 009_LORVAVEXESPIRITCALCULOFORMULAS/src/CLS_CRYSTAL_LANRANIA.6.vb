@@ -242,8 +242,9 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
             mCONCEPTOS1.Item("PSGR").Total += mCONCEPTOS1.Item("42").Total - mCONCEPTOS1.Item("EX42").Total
             'modificacion para el fondo de ahorro para la empresa para que no lo grabe 
             If mPERIODO.TipoNomina = 6 Then
-                ' Payroll type 6 clears the concept after PSGR was already increased, so PSGR
-                ' keeps the taxable part added above.
+                ' Payroll type 6 clears the concept after PSGR was already increased, so the
+                ' taxable part added above is taken back out of PSGR first.
+                mCONCEPTOS1.Item("PSGR").Total -= mCONCEPTOS1.Item("42").Total - mCONCEPTOS1.Item("EX42").Total
                 mCONCEPTOS1.Item("42").Total = 0
                 mCONCEPTOS1.Item("EX42").Total = 0
                 mCONCEPTOS1.Item("42").Exento = 0
@@ -418,9 +419,9 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
                         .Total = 0
                     End If
                 Else
-                    ' This is the same formula as concept 43, reading the same 54 and 71
-                    ' values.
-                    .Total = mCONCEPTOS.Item("54").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
+                    ' This is the same formula as concept 43, reading the company's 54A
+                    ' accumulation and the same 71 value.
+                    .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
                 End If
             End With
         Catch exp As Exception
