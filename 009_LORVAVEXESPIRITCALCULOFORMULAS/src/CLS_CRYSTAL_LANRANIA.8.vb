@@ -31,7 +31,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
                 Dim vImporteGravadoMes = .Item("DNOM").Total + .Item("DPEND").Total
                 ' Example: PGR1 of 6000 over DNOM+DPEND of 15 gives 6000 / 15 * 30.4166 =
                 ' 12166.64, the amount looked up in the tables. If DNOM+DPEND is zero, Double
-                ' division yields Infinity or NaN here instead of throwing.
+                ' division yields Infinity or NaN here, and the amount is reset to zero below.
                 vImporteGravadoCal = (.Item("PGR1").Total / vImporteGravadoMes) * vDiasfrecuencia
 
                 '19 Barra Lateral.  El importe que resulte de restar a PG7 el concepto No detalle Pas.
@@ -53,6 +53,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
                     vImporteGravadoCal = (.Item("PGR1").Total / vImporteGravadoMes) * vDiasfrecuencia
                     'NO Resta nada...
                 End If
+                If vImporteGravadoMes = 0 Then vImporteGravadoCal = 0
 
                 ' The tables are picked after the PGR1 override, so a captured amount, not the
                 ' computed one, decides the bracket for tax, subsidy and credit alike.
