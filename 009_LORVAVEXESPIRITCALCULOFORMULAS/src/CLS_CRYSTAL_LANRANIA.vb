@@ -377,7 +377,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
             If V.Capturado Then
                 If V.Cap1 <> 0 Then    'si es dias 
                     mCONCEPTOS("DIASC").Total = V.Cap1
-                    V.Total = V.Cap1 * mTRABAJADOR.SueldoDiario * -1
+                    V.Total = V.Cap1 * mTRABAJADOR.SueldoDiario
                 ElseIf V.Cap2 <> 0 Then 'si es importe
                     V.Total = V.Cap2
                 ElseIf V.Cap3 <> 0 Then 'si es horas
