@@ -30,10 +30,9 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
             End If
 
 
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years. Hired
-            ' in December with the period ending the next January gives 1, plus 1 makes 2. The +1
-            ' makes the first year match antiguedad 1.
-            iAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service by FechaFinal: hired in December with the period ending
+            ' the next January gives 0. The +1 makes the first year match antiguedad 1.
+            iAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' Quotes in the worker type are doubled for the Select filter syntax. Antiguedad is
             ' compared as a quoted value.
@@ -287,8 +286,9 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
             Dim VP_PERIODO As CLS_PERIODO = mPERIODO
             Dim VP_DIFERENCIA As Double = VP_CONCEPTOS("PERC").Total - VP_CONCEPTOS("DEDU").Total
 
-            ' The overdraft step runs only when there are deductions. With DEDU at 0, SGIRO keeps
-            ' its previous value.
+            ' The overdraft step runs only when there are deductions. With DEDU at 0, SGIRO stays
+            ' at 0.
+            VP_CONCEPTOS("SGIRO").Total = 0
             If VP_CONCEPTOS("DEDU").Total <> 0 Then
                 ' CreaSobreGiro receives the signed difference, even when it is positive.
                 CLS_CONCEPTO.CreaSobreGiro(VP_TRABAJADOR.Clave.Trim, _
@@ -448,16 +448,16 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
                 ' (True is -1), so any nonzero position counts as found. The trailing comma means
                 ' the clave must be followed by a comma in Conceptos2pSn, including the last
                 ' entry.
-                If InStr(gPARAMS02.Conceptos2pSn, Conc) And mcto.TipoConcepto.Trim = "P" And mcto.Total <> 0 And mcto.Totaliza = True Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & Conc) And mcto.TipoConcepto.Trim = "P" And mcto.Total <> 0 And mcto.Totaliza = True Then
                     ' The rate is applied as a plain multiplier, so it has to be stored as a
                     ' fraction of the amount.
                     mCONCEPTOS("2%SN").Total += mcto.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += mcto.Total
                 End If
 
-                ' This test has no trailing comma and no type or Totaliza filter, so any concept
-                ' whose clave appears as text in ConceptosIETU is added.
-                If InStr(gPARAMS02.ConceptosIETU, mcto.Clave.Trim) Then
+                ' This test has no type or Totaliza filter, so any concept whose clave is listed
+                ' in ConceptosIETU is added.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mcto.Clave.Trim & ",") Then
                     mCONCEPTOS("BIETU").Total += mcto.Total
                 End If
 
