@@ -131,13 +131,13 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512 : Implements I_FORMULARIO
             str = dia & "/" & mes & "/" & Date.Now.Year.ToString
         End If
 
-        ' The string is built day/month/year, so parsing relies on the current culture reading the
-        ' day first.
-        DdatFecha = Convert.ToDateTime(str)
+        ' The string is built day/month/year, so it is parsed with that exact pattern whatever the
+        ' current culture.
+        DdatFecha = Date.ParseExact(str, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' DdatFecha is midnight and Now carries the time, so on the anniversary itself the
-        ' difference is under one whole day and the previous year's date is returned.
-        If CInt(DateDiff(DateInterval.Day, DdatFecha, Date.Now)) > 0 Then
+        ' difference is zero whole days and this year's date is returned.
+        If CInt(DateDiff(DateInterval.Day, DdatFecha, Date.Now)) >= 0 Then
             Return DdatFecha
         Else
             If mes = 2 And dia = 29 Then
@@ -149,7 +149,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512 : Implements I_FORMULARIO
             Else
                 str = dia & "/" & mes & "/" & (Date.Now.Year - 1).ToString
             End If
-            Return Convert.ToDateTime(str)
+            Return Date.ParseExact(str, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
 
     End Function
