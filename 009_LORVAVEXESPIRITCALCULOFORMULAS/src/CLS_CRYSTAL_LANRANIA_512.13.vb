@@ -291,6 +291,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
             End If
         Catch ex As System.Exception
             Windows.Forms.MessageBox.Show("CLS_CRYSTAL_LANRANIA_512.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
