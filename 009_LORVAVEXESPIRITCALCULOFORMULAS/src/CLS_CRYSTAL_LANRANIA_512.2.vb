@@ -291,10 +291,11 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
                             mAponteNuevo.HorasExtraTotales += mAponte.HorasExtraTotales
 
                             mAponteNuevo.HorasExtra_fijas += mAponte.HorasExtra_fijas
+                            mAponteNuevo.IsSemanaTrunca = mAponteNuevo.IsSemanaTrunca Or mAponte.IsSemanaTrunca
 
                             mAponteNuevo.ClavePeriodo = mAponte.ClavePeriodo
                             mAponteNuevo.Semana = mAponte.Semana
-                            Conceptos1.Add(mAponteNuevo)
+                            If mAponte.Semana <> SemanaActual Then Conceptos1.Add(mAponteNuevo)
 
                             SemanaActual = mAponte.Semana
                         Next
@@ -331,7 +332,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
                             mAponte.HorasExtraTriples += IIf(mAponte.HorasExtraActuales >= TopeExento, mAponte.HorasExtraActuales - TopeExento, 0)
 
 
-                            If Not mAponteNuevo.IsSemanaTrunca Then
+                            If Not mAponte.IsSemanaTrunca Then
 
 
                                 'TIPO 10	'HORAS EXTRAS
@@ -452,7 +453,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
                                 .Item("18").Cap1 += mAponte.DescansoActuales
                                 .Item("18").Total += n02_DESCANSO_(0)
                                 AcumEx += n02_DESCANSO_(3)
-                                Tope = n02_DESCANSO_(3)
+                                Tope = n02_DESCANSO_(1)
 
 
                                 ' Rest-day work takes the remaining budget when its exempt amount
