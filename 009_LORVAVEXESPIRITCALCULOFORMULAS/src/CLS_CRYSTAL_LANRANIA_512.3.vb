@@ -191,7 +191,10 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512 : Implements I_FORMULARIO
                             ' runs, so whether p_17 and p_18 have run first changes the
                             ' result.
                             Dim acum10 As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
-                            If acum10 > ExentoT Then .Item("10C").Exento = ExentoT - acum10
+                            If acum10 > ExentoT Then
+                                .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
+                            End If
                         End If
                         ' EX10 and EXEN accumulate with +=, so this must run once per
                         ' calculation.
