@@ -210,16 +210,17 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
                 lsClave = loCon.Clave.Trim & ","
                 ' InStr returns a position, and And with the Boolean works bitwise. Any
                 ' nonzero position combined with True (-1) stays nonzero. Each key in the list
-                ' must be followed by a comma, including the last one. The search is by
-                ' substring, so "1," is also found inside "11,".
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, lsClave) And loCon.TipoConcepto.Trim = "P" Then
+                ' must be followed by a comma, including the last one. A comma is put in
+                ' front of both the list and the key, so "1," is not found inside "11,".
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & lsClave) And loCon.TipoConcepto.Trim = "P" Then
                     ' This adds onto whatever 49 already holds. Nothing here resets it first,
                     ' so running the method twice in one calculation counts the items twice.
                     moCONCEPTOS("49").Total += loCon.Total
                 End If
             Next loCon
-            ' EX49 mirrors the full 49 amount.
+            ' EX49 mirrors the 49 amount, up to the cap in lTotal.
             moCONCEPTOS("EX49").Total = moCONCEPTOS("49").Total
+            If moCONCEPTOS("EX49").Total > lTotal Then moCONCEPTOS("EX49").Total = lTotal
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
@@ -577,9 +578,9 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
         Dim lTotal As Double = 0
         Try
             moCONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years.
-            ' Hired in December with a period ending the following January gives 1 + 1 = 2.
-            Dim lAntiguedad As Integer = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            ' Completed years of service plus one: hired in December with a period ending the
+            ' following January gives 1.
+            Dim lAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' antiguedad is compared as text. With no matching row, PROAG is set to 0.
             loRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & CStr(lAntiguedad) & "'")
             If loRows.Length > 0 Then
