@@ -59,7 +59,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                 ' of the amount being zero.
                 If mTRABAJADOR.CategoriaFactor.Trim = "S" And
                     gPARAMS02.CuotaSindicalMonto <> 0 And
-                    (mTRABAJADOR.ClaveCompania.Trim <> "001" And mTRABAJADOR.ClaveCompania.Trim <> "002" And mTRABAJADOR.ClaveCompania.Trim <> "003" And mTRABAJADOR.ClaveCompania.Trim <> "004" And mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") _
+                    (mTRABAJADOR.ClaveCompania.Trim <> "001" And mTRABAJADOR.ClaveCompania.Trim <> "002" And mTRABAJADOR.ClaveCompania.Trim <> "003" And mTRABAJADOR.ClaveCompania.Trim <> "004" And mTRABAJADOR.ClaveCompania.Trim <> "005" And mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") _
                     Or (mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005") Then
                     .Item("58").Total = gPARAMS02.CuotaSindicalMonto
                 ElseIf mTRABAJADOR.CategoriaFactor.Trim = "S" Then
@@ -128,6 +128,8 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                             .Item("58A").Total = .Item("58A").Cap1
                         ElseIf mPERIODO.IsMesFin And mANUALES.Item("58A").AcumuladoMensual < 69 Then
                             .Item("58A").Total = 69 - mANUALES.Item("58A").AcumuladoMensual
+                        ElseIf mPERIODO.IsMesFin Then
+                            .Item("58A").Total = 0
                         Else
                             .Item("58A").Total = 34.5
                         End If
@@ -154,6 +156,8 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                         ' that is below 5.
                         If mPERIODO.IsMesFin And mANUALES.Item("58B").AcumuladoMensual < 5 Then
                             .Item("58B").Total = 5 - mANUALES.Item("58B").AcumuladoMensual
+                        ElseIf mPERIODO.IsMesFin Then
+                            .Item("58B").Total = 0
                         Else
                             .Item("58B").Total = 2.5
                         End If
