@@ -731,7 +731,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
     End Function
     ''' <summary>
     ''' This adds into concept 49 the Total of every perception (TipoConcepto "P") whose key is
-    ''' listed in ConceptosPrevisionSocial, then copies the sum to EX49.
+    ''' listed in ConceptosPrevisionSocial, then copies the sum to EX49 up to the limit.
     ''' </summary>
     Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                 ByVal mPERIODO As CLS_PERIODO,
@@ -745,22 +745,22 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                 'Acumular conceptos al 49
                 '========================================================================================
                 For Each oConcepto As CLS_CONCEPTO In mCONCEPTOS
-                    ' The key is matched with a trailing comma, so every entry in
+                    ' The key is matched as a whole entry, so every entry in
                     ' ConceptosPrevisionSocial, the last one included, must end with a comma.
                     ' Example: "12,15," matches keys 12 and 15.
-                    Dim ClaveConcepto = oConcepto.Clave.Trim() & ","
+                    Dim ClaveConcepto = "," & oConcepto.Clave.Trim() & ","
                     ' InStr returns 0 when the key is not found. Combined with the Boolean
                     ' through And, it acts as a logical test here, and the match is
                     ' case-sensitive.
-                    If InStr(gPARAMS02.ConceptosPrevisionSocial, ClaveConcepto, CompareMethod.Binary) And oConcepto.TipoConcepto.Trim() = "P" Then
+                    If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), ClaveConcepto, CompareMethod.Binary) And oConcepto.TipoConcepto.Trim() = "P" Then
                         ' This adds onto whatever 49 already holds, so a second call in the
                         ' same run counts the concepts again.
                         .Item("49").Total += oConcepto.Total
                     End If
                 Next
 
-                ' EX49 gets the same amount as 49.
-                .Item("EX49").Total = .Item("49").Total
+                ' EX49 gets the amount of 49, up to Limite.
+                .Item("EX49").Total = Min(CDbl(.Item("49").Total), Limite)
 
 
             End With
