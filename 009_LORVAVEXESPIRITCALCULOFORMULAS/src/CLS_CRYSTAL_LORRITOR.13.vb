@@ -222,11 +222,10 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
 				Dim RegistroIMSS As DataRow
 				Dim aplicar31dias As Integer = 0
 
-				' Rates come from the newest dbPORCIMSS row dated no later than the current clock,
-				' not the period date, so recalculating an old period uses today's rates. With no
-				' row, every rate stays 0 and the provision is 0.
+				' Rates come from the newest dbPORCIMSS row dated no later than the period end
+				' date. With no row, every rate stays 0 and the provision is 0.
 				filasIMSS = dbPORCIMSS.Select("FECHA<='" &
-											  Now & "'",
+											  PERIODO.FechaFinal & "'",
 											  "FECHA DESC")
 
 				If filasIMSS.Length > 0 Then
@@ -369,9 +368,9 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
 			'
 			Dim filas() As Data.DataRow
 			Dim registro As DataRow
-			' DateDiff by year counts calendar-year boundaries crossed, not full years. A hire in
-			' December and a period end the next January give 1 + 1 = 2.
-			Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+			' Seniority counts completed years of service plus one. A hire in December and a
+			' period end the next January give 0 + 1 = 1.
+			Dim Antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 			'
 			filas = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" &
 											  mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & Antiguedad & "'")
@@ -402,7 +401,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
 			Dim bandera31 As Integer = 0
 			If curdiasmes = 31 And Mid(PERIODO.Categoria, 1, 1) = "Q" And PERIODO.IsMesFin = True And Mid(TRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then bandera31 = 1
 			'
-			Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+			Dim Antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 			'
 			Dim filas() As Data.DataRow
 			Dim registro As DataRow
@@ -438,7 +437,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
 			Dim bandera31 As Integer = 0
 			If curdiasmes = 31 And Mid(PERIODO.Categoria, 1, 1) = "Q" And PERIODO.IsMesFin = True And Mid(TRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then bandera31 = 1
 			'
-			Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+			Dim Antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 			'
 			Dim filas() As Data.DataRow
 			Dim registro As DataRow
@@ -472,7 +471,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
 			'
 			Dim Prima As Double
 			'
-			Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+			Dim Antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 			'
 			Dim filas() As Data.DataRow
 			Dim registro As DataRow
