@@ -197,16 +197,16 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                 .Item("BIETU").Total = 0
                 Dim mCONCEPTO As CLS_CONCEPTO
                 For Each mCONCEPTO In mCONCEPTOS
-                    ' The trailing comma matches the key against the comma-separated list in
+                    ' The surrounding commas match the key against the comma-separated list in
                     ' Conceptos2pSn.
-                    Dim Cadena As String = mCONCEPTO.Clave.Trim & ","
-                    If (InStr(gPARAMS02.Conceptos2pSn, Cadena) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza) Then
+                    Dim Cadena As String = "," & mCONCEPTO.Clave.Trim & ","
+                    If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", "") & ",", Cadena) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza) Then
                         ' The rate is applied as a multiplier. A concept of 5000 at a rate of
                         ' 0.02 adds 100, while its full 5000 goes to the base B2%N.
                         .Item("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                         .Item("B2%N").Total += mCONCEPTO.Total
                     End If
-                    If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                    If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", Cadena) Then
                         .Item("BIETU").Total += mCONCEPTO.Total
                     End If
                 Next
