@@ -305,9 +305,10 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
         Catch ex As Exception
 
             ' Any exception ends this employee's calculation at the failing step. Concepts already
-            ' set keep their values, later steps never run, and the Sub returns normally after the
-            ' message, so the caller gets no error back.
+            ' set keep their values, later steps never run, and the exception is passed on to the
+            ' caller after the message.
             MessageBox.Show("CLS_IXLEDOR.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -379,6 +380,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
