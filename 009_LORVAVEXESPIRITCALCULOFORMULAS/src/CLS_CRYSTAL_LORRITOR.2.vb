@@ -234,11 +234,14 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                             oHrxs.HorasExtraTotales += oHrx.HorasExtraTotales
 
                             oHrxs.HorasExtra_fijas += oHrx.HorasExtra_fijas
+                            oHrxs.IsSemanaTrunca = oHrxs.IsSemanaTrunca Or oHrx.IsSemanaTrunca
 
                             oHrxs.ClavePeriodo = oHrx.ClavePeriodo
                             oHrxs.Semana = oHrx.Semana
 
-                            oColHrx.Add(oHrxs)
+                            If oHrx.Semana <> Semana Then
+                                oColHrx.Add(oHrxs)
+                            End If
 
                             Semana = oHrx.Semana
                         Next
@@ -278,7 +281,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                             oHrx.HorasExtraDobles += IIf(oHrx.HorasExtraActuales >= iExentos, iExentos, oHrx.HorasExtraActuales)
                             oHrx.HorasExtraTriples += IIf(oHrx.HorasExtraActuales >= iExentos, (oHrx.HorasExtraActuales - iExentos), 0)
 
-                            If Not oHrxs.IsSemanaTrunca Then
+                            If Not oHrx.IsSemanaTrunca Then
 
                                 ' Helper slots: 0 pay, 1 exempt part, 2 taxable part, 3
                                 ' running exempt total after this amount.
@@ -326,13 +329,13 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                                 AcumEx += Resultado2(3)
 
                                 montoExento = Resultado2(1)
-                                ' Whenever budget remains and a holiday was paid, the whole
-                                ' exempt part of the holiday is taken and the budget closes
-                                ' for the week.
+                                ' Whenever budget remains and a holiday was paid, the exempt
+                                ' part of the holiday is taken up to the remaining budget and
+                                ' the budget closes for the week.
                                 If montoExento >= nExentos Or (nExentos > 0 And .Item("17").Total <> 0 And oHrx.FestivoActual > 0) Then
                                     If nExentos > 0 Then
-                                        .Item("EX17").Total += Resultado2(1)
-                                        .Item("17").Exento += Resultado2(1)
+                                        .Item("EX17").Total += Min(Resultado2(1), nExentos)
+                                        .Item("17").Exento += Min(Resultado2(1), nExentos)
                                         .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                         nExentos = 0
                                     ElseIf .Item("17").Total <> 0 And montoExento > 0 Then
