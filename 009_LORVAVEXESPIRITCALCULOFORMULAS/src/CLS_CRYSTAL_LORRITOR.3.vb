@@ -207,8 +207,10 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                                 ' current.
                                 Dim AcumExento As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
 
-                                If AcumExento > TopeExento Then
+                                If AcumExento + .Item("10C").Exento > TopeExento Then
                                     .Item("10C").Exento = TopeExento - AcumExento
+                                    If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                    .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                                 End If
                             End If
 
