@@ -63,10 +63,9 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                         ' period, the worker type starts with C, and PagoConfianza is set.
                         If diasMes = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin = True And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then mes31 = 1
 
-                        ' DateDiff by Year counts calendar-year boundaries, not completed
-                        ' anniversaries. A hire on 31/12/2020 with a period ending 2/1/2021
-                        ' gives 1 + 1 = 2.
-                        Dim aa As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Completed anniversaries are counted, plus one. A hire on 31/12/2020
+                        ' with a period ending 2/1/2021 gives 0 + 1 = 1.
+                        Dim aa As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         Dim FILAS As DataRow()
                         ' Antiguedad is matched as text. Only the first matching row is used,
                         ' and with no row the fraction stays 0.
@@ -80,12 +79,12 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                             p_vacaciones = (dias_vacaciones / 365)
                         End If
 
-                        ' Marking concept 21 as captured, with Cap1 holding the yearly
-                        ' fraction, makes a later p_21_PRIMA_VACACIONAL_ take its captured
-                        ' branch: Total = fraction × SueldoDiario × f_pvaca / 100. This method
+                        ' Marking concept 21 as captured, with Cap1 holding the proportional
+                        ' days of the period, makes a later p_21_PRIMA_VACACIONAL_ take its captured
+                        ' branch: Total = days × SueldoDiario × f_pvaca / 100. This method
                         ' must therefore run before concept 21. With no matching row the
                         ' fraction is 0, and concept 21 then falls through to Cap2.
-                        .Item("21").Cap1 = p_vacaciones
+                        .Item("21").Cap1 = p_vacaciones * (.Item("DNOM").Total + .Item("DPEND").Total + mes31)
                         .Item("21").Capturado = True
 
                         .Item("20A").Cap1 = p_vacaciones
@@ -254,7 +253,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                             Else
                                 ' Without an annual collection, the ceiling applies to this
                                 ' payment alone.
-                                If tUMA > .Item("21").Total And .Item("21").Total > 0 Then
+                                If tUMA > .Item("21").Total Then
                                     .Item("EX21").Total = .Item("21").Total  'SE OBTIENE EL TOTAL EXENTO DE LA PRIMA VACACIONAL
 
                                     .Item("PGR1").Total += (.Item("21").Total - tUMA)  'SE ALMACENA EL PAGADO EN EXCESO EN LA PERCEPCION PGR1
@@ -384,7 +383,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                                         End If
                                     End If
                                 Else
-                                    If tUMA > .Item("21").Total And .Item("21").Total > 0 Then
+                                    If .Item("21").Total > tUMA Then
                                         .Item("EX21").Total = tUMA  'SE OBTIENE EL TOTAL EXENTO DE LA PRIMA VACACIONAL
 
                                         .Item("PGR1").Total += (.Item("21").Total - tUMA)  'SE ALMACENA EL PAGADO EN EXCESO EN LA PERCEPCION PGR1
