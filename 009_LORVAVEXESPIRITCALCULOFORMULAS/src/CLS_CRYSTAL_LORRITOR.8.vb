@@ -156,9 +156,10 @@ Partial Public Class CLS_CRYSTAL_LORRITOR : Implements I_FORMULARIO
             End With
 
         Catch ex As Exception
-            ' Errors only show a message and are not rethrown. Any totals set before the
+            ' Errors show a message and are then rethrown. Any totals set before the
             ' failure stay as they are.
             MessageBox.Show("d_51_ISPT_Proyecta (" & mTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
     End Function
 
@@ -342,6 +343,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR : Implements I_FORMULARIO
 
         Catch ex As Exception
             MessageBox.Show("d_51_ISPT_SA_ (" & mTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
     End Function
 
