@@ -508,18 +508,18 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
             vVALOR = System.Convert.ToDouble(Decimal.Truncate(CDbl(IIf(vCONCEPTOS("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * vDIAS))
 
             ' Adds the totals of every perception-type ("P") concept listed in
-            ' ConceptosPrevisionSocial. Each key is matched with a trailing comma, so the list
-            ' needs a comma after every key, the last one included, e.g. "10,12,".
+            ' ConceptosPrevisionSocial. Each key is matched whole, spaces ignored, with a trailing
+            ' comma, so the list needs a comma after every key, the last one included, e.g. "10,12,".
             For Each vCONCEPTO In mCONCEPTOS
                 vCLAVE = vCONCEPTO.Clave.Trim + ","
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, vCLAVE) And vCONCEPTO.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & vCLAVE) And vCONCEPTO.TipoConcepto.Trim = "P" Then
                     ' Adds onto the current 49 total without resetting it, so running this formula
                     ' twice in one calculation counts every concept twice.
                     vCONCEPTOS("49").Total += vCONCEPTO.Total
                 End If
             Next vCONCEPTO
-            ' EX49 always equals the full 49 total.
-            vCONCEPTOS("EX49").Total = vCONCEPTOS("49").Total
+            ' EX49 equals the 49 total, capped at the daily reference value times the days.
+            vCONCEPTOS("EX49").Total = Math.Min(vCONCEPTOS("49").Total, vVALOR)
         Catch ex As Exception
 
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
