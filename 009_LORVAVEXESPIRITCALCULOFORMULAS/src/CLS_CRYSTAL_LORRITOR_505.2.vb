@@ -215,9 +215,10 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
                             Horas_Anterior.HorasExtraAnteriores += Horas.HorasExtraAnteriores
                             Horas_Anterior.HorasExtraTotales += Horas.HorasExtraTotales
                             Horas_Anterior.HorasExtra_fijas += Horas.HorasExtra_fijas
+                            Horas_Anterior.IsSemanaTrunca = Horas_Anterior.IsSemanaTrunca Or Horas.IsSemanaTrunca
                             Horas_Anterior.ClavePeriodo = Horas.ClavePeriodo
                             Horas_Anterior.Semana = Horas.Semana
-                            _tiemposExtra.Add(Horas_Anterior)
+                            If Horas.Semana <> Semana Then _tiemposExtra.Add(Horas_Anterior)
                             Semana = Horas.Semana
 
                         Next
@@ -251,11 +252,11 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
                             Horas.HorasExtraTriples += IIf(Horas.HorasExtraActuales >= MaxEx10, Horas.HorasExtraActuales - MaxEx10, 0)
 
 
-                            If Horas_Anterior.IsSemanaTrunca = False Then
+                            If Horas.IsSemanaTrunca = False Then
                                 Temp_Result_10 = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, Horas.HorasExtraDobles, 0, cambioSemAcumEx10, AcumEx10, .Item("10").Exento_UMA)
                                 .Item("10").Cap1 += Horas.HorasExtraDobles
                                 .Item("10").Total += Temp_Result_10(0)
-                                AcumEx10 += Temp_Result_10(3)
+                                AcumEx10 = Temp_Result_10(3)
                                 Exento = Temp_Result_10(1)
                                 ' When the doubles' exempt share reaches the remaining cap, only
                                 ' the cap is exempted and the cap is used up. Otherwise the exempt
@@ -288,14 +289,14 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
                                 .Item("17").Total += Temp_Result_17(0)
                                 AcumEx10 = AcumEx10 + Temp_Result_17(3)
                                 Exento = Temp_Result_17(1)
-                                ' While any cap remains, the holiday's whole exempt share is taken
-                                ' and the cap is then closed for rest days and fixed hours. The
+                                ' While any cap remains, the holiday's exempt share is taken up to
+                                ' that cap and the cap is then closed for rest days and fixed hours. The
                                 ' branches that add zero also close the cap when there is holiday
                                 ' pay.
                                 If Exento >= montoDiasSemana Or (montoDiasSemana > 0 And .Item("17").Total <> 0 And Horas.FestivoActual > 0) Then
                                     If montoDiasSemana > 0 Then
-                                        .Item("EX17").Total += Temp_Result_17(1)
-                                        .Item("17").Exento += Temp_Result_17(1)
+                                        .Item("EX17").Total += Min(Exento, montoDiasSemana)
+                                        .Item("17").Exento += Min(Exento, montoDiasSemana)
                                         .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                         montoDiasSemana = 0
                                     ElseIf .Item("17").Total <> 0 And Exento > 0 Then
@@ -327,7 +328,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
                                 .Item("18").Cap1 += Horas.DescansoActuales
                                 .Item("18").Total += Temp_Result_18(0)
                                 AcumEx10 = AcumEx10 + Temp_Result_18(3)
-                                Exento = Temp_Result_18(3)
+                                Exento = Temp_Result_18(1)
                                 If Exento >= montoDiasSemana And montoDiasSemana > 0 Then
                                     .Item("EX18").Total += montoDiasSemana
                                     .Item("18").Exento += montoDiasSemana
