@@ -177,7 +177,8 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
                             Dim TOTAL_10_17_18 As Double
                             TOTAL_10_17_18 = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If TOTAL_10_17_18 > UMA_SMDF5 Then
-                                .Item("10C").Exento = UMA_SMDF5 - TOTAL_10_17_18
+                                .Item("10C").Exento = Math.Max(UMA_SMDF5 - TOTAL_10_17_18, 0)
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
                         End If
 
