@@ -450,7 +450,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
                         .Total = 0
                     End If
                 Else
-                    .Total = mCONCEPTOS.Item("54").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
+                    .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
                 End If
             End With
 
