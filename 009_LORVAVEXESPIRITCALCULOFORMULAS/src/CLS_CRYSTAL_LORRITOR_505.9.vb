@@ -53,6 +53,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
                     mTRABAJADOR.ClaveCompania.Trim <> "002" And
                     mTRABAJADOR.ClaveCompania.Trim <> "003" And
                     mTRABAJADOR.ClaveCompania.Trim <> "004" And
+                    mTRABAJADOR.ClaveCompania.Trim <> "005" And
                     mTRABAJADOR.ClaveCompania.Trim <> "006" And
                     mTRABAJADOR.ClaveCompania.Trim <> "012") Or mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005" Then
 
