@@ -492,7 +492,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
 
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario) * -1
+                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario)
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
@@ -503,8 +503,6 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
 
                 Else
                     .Cap1 = mCONCEPTOS.Item("DIASC").Total
-                    ' Unlike the Cap1 path above, this amount is not multiplied by -1, so a
-                    ' counted day here comes out positive.
                     .Total = (mCONCEPTOS.Item("DIASC").Total * mTRABAJADOR.SueldoDiario)
                 End If
 
