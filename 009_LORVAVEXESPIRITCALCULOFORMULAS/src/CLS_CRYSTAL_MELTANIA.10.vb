@@ -531,11 +531,11 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
 
             Dim Strg As String
             For Each Ptr As CLS_CONCEPTO In mCONCEPTOS
-                Strg = Ptr.Clave.Trim & ","
+                Strg = "," & Ptr.Clave.Trim & ","
                 ' InStr gives the match position or 0, and And with the Boolean keeps it nonzero
                 ' only when the type is also P. Every key in ConceptosPrevisionSocial must be
                 ' followed by a comma, the last one included, or that key is never matched.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, Strg) And Ptr.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), Strg) And Ptr.TipoConcepto.Trim = "P" Then
                     ' Adds onto the current total, so 49 must start at zero for each employee and
                     ' period; running this again counts every listed perception a second time.
                     CONCEPTOS("49").Total += Ptr.Total
