@@ -366,9 +366,9 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                                                   ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim oConceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts year boundaries crossed, not full years. A hire in December
-            ' with a period ending the next January gives 1, so antiguedad is 2.
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' antiguedad is completed years of service plus one. A hire in December with a period
+            ' ending the next January gives 1.
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim monto As Double
             Dim rwTipoIntegracion As DataRow()
 
@@ -411,7 +411,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                 DiaExtraConfianza = 1
             End If
 
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim rwTipoIntegracion As DataRow()
             rwTipoIntegracion = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
 
@@ -446,7 +446,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                 DiaExtraConfianza = 1
             End If
 
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim rwTipoIntegracion As DataRow()
             rwTipoIntegracion = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
 
@@ -473,7 +473,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
         Try
             Dim oConceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim monto As Double
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim rwTipoIntegracion As DataRow()
             rwTipoIntegracion = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
             If rwTipoIntegracion.Length > 0 Then
