@@ -263,10 +263,11 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The exception is shown, not rethrown, so the caller carries on with whatever
-            ' concepts were set before the failing step. The message box blocks until it is
-            ' dismissed, so a run over many workers stops at each failure.
+            ' The exception is shown and then rethrown, so the caller does not keep the
+            ' concepts set before the failing step as a finished calculation. The message box
+            ' blocks until it is dismissed, so a run over many workers stops at each failure.
             MessageBox.Show("CLS_CRYSTAL_MELTANIA.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
