@@ -167,6 +167,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                     ' When concept 31 is zero, 08A stays zero.
                     If .Item("31").Total <> 0 Then
                         .Item("08A").Total = TOPE - .Item("31").Total
+                        If .Item("08A").Total < 0 Then .Item("08A").Total = 0
                     End If
                 End If
                 ' Adds to PGR2, not PGR1 as the other compensations do.
@@ -231,9 +232,10 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                                 .HorasExtraAnteriores += mHorasExtras.HorasExtraAnteriores
                                 .HorasExtraTotales += mHorasExtras.HorasExtraTotales
                                 .HorasExtra_fijas += mHorasExtras.HorasExtra_fijas
+                                .IsSemanaTrunca = .IsSemanaTrunca Or mHorasExtras.IsSemanaTrunca
                                 .ClavePeriodo = mHorasExtras.ClavePeriodo
                                 .Semana = mHorasExtras.Semana
-                                mHorasxSemanas.Add(mHorasSemana)
+                                If mHorasExtras.Semana <> CierreSemana Then mHorasxSemanas.Add(mHorasSemana)
                             End With
                             CierreSemana = mHorasExtras.Semana
                         Next
@@ -263,7 +265,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                             mHorasExtras.HorasExtraDobles += IIf(mHorasExtras.HorasExtraActuales >= nExentos, nExentos, mHorasExtras.HorasExtraActuales)
                             mHorasExtras.HorasExtraTriples += IIf(mHorasExtras.HorasExtraActuales >= nExentos, mHorasExtras.HorasExtraActuales - nExentos, 0)
 
-                            If Not mHorasSemana.IsSemanaTrunca Then
+                            If Not mHorasExtras.IsSemanaTrunca Then
                                 ' Result slots: (0) amount paid, (1) exempt part, (2) taxable
                                 ' part, (3) running exempt total for the week.
                                 KF_HorasExtras = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mHorasExtras.HorasExtraDobles, 0, CInt(IdxSemana), AcumuladoEx, .Item("10").Exento_UMA)
@@ -346,7 +348,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                                 .Item("18").Cap1 += mHorasExtras.DescansoActuales
                                 .Item("18").Total += KF_DESCANSO(0)
                                 AcumuladoEx += KF_DESCANSO(3)
-                                actexentos = KF_DESCANSO(3)
+                                actexentos = KF_DESCANSO(1)
 
                                 ' Rest day takes the remaining budget when its amount reaches it;
                                 ' a smaller amount is taken whole and subtracted.
@@ -417,6 +419,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                 End With
             Catch ex As Exception
                 MessageBox.Show("p_10_HORAS_EXTRAS_ : " & ex.Message)
+                Throw
             End Try
         End If
 
