@@ -183,6 +183,8 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                                 Dim TotalExenoPrevio As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                                 If TotalExenoPrevio > ExentoCalculado Then
                                     .Item("10C").Exento = ExentoCalculado - TotalExenoPrevio
+                                    If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                    .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                                 End If
                             End If
                             ' The exempt part goes into both EX10 and EXEN, and only when Total is
@@ -270,13 +272,13 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                                     CompEjectuva = IIf(Not IsDBNull(drs(0)("COMP_EJECUTIVA")), drs(0)("COMP_EJECUTIVA"), False)
                                 End If
                                 If CompEjectuva = True Then
-                                    ' These lists are searched as plain substrings, without commas
-                                    ' around the key. Leaving here keeps Total at 0 and skips
+                                    ' These lists are comma-separated and each entry is compared
+                                    ' whole with the key. Leaving here keeps Total at 0 and skips
                                     ' setting Exento and Gravado.
-                                    If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) <> 0 Then
+                                    If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then
                                         Exit Function
                                     End If
-                                    If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) <> 0 Then
+                                    If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
                                         Exit Function
                                     End If
                                     UltimoPrevio = .Item("DVIG").Total + .Item("DVAC").Total + .Item("SEPD").Total
