@@ -284,7 +284,7 @@ Public Class CLS_CRYSTAL_DRANORO_fin
                     ' Years of service, never less than 1, used as the key into the
                     ' differing-factors table.
                     Dim AplicaAniversario As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    AplicaAniversario = AplicaAniversario / 365
+                    AplicaAniversario = AplicaAniversario \ 365
                     AplicaAniversario = Decimal.Truncate(AplicaAniversario)
                     AplicaAniversario = IIf(AplicaAniversario <= 0, 1, AplicaAniversario)
                     Dim Dias As Double = 0
@@ -407,9 +407,9 @@ Public Class CLS_CRYSTAL_DRANORO_fin
                 Else
                     If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
                         ' "01/01" reads the same in day-first and month-first cultures. The year
-                        ' comes from the system clock, not from the period, so the count starts on
-                        ' 1 January of the year the calculation runs.
-                        Dim FIng As Date = "01/01/" & Date.Now.Year.ToString
+                        ' comes from the termination date, so the count starts on 1 January of the
+                        ' year of termination.
+                        Dim FIng As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
 
                         If mFINIQUITO.FechaIngreso >= FIng Then
                             FIng = mFINIQUITO.FechaIngreso
@@ -442,7 +442,7 @@ Public Class CLS_CRYSTAL_DRANORO_fin
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
 
                         Dim AplicaAniversario As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        AplicaAniversario = AplicaAniversario / 365
+                        AplicaAniversario = AplicaAniversario \ 365
                         AplicaAniversario = Decimal.Truncate(AplicaAniversario)
                         AplicaAniversario = IIf(AplicaAniversario <= 0, 1, AplicaAniversario)
                         Dias = 0
@@ -965,7 +965,7 @@ Public Class CLS_CRYSTAL_DRANORO_fin
                     Else
                         .Total = 0
                     End If
-                ElseIf mSALDOS("49Y") IsNot Nothing Then
+                ElseIf mSALDOS("64") IsNot Nothing Then
                     .Total = mSALDOS("64").Saldo
                 End If
             End With
@@ -1343,8 +1343,8 @@ Public Class CLS_CRYSTAL_DRANORO_fin
                     mes = 12
                     year = year - 1
                 End If
-                Dim FechaFinal As Date = "23/" & mes & "/" & year
-                FechaFinal = "22" & "/" & .FechaCorteFinal.Month.ToString & "/" & .FechaCorteFinal.Year.ToString
+                Dim FechaFinal As Date = New Date(year, mes, 23)
+                FechaFinal = New Date(.FechaCorteFinal.Year, .FechaCorteFinal.Month, 22)
                 Dim dtAusentismos As DataTable
                 Dim Where As String
                 Dim Faltas As Integer = 0
