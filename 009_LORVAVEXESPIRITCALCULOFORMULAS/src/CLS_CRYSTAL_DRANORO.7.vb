@@ -578,6 +578,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 
         Catch ex As Exception
             MessageBox.Show("d_51_ISR_ (" & mTRABAJADOR.Clave.Trim() & "): " & ex.Message)
+            Throw
         End Try
     End Function
 
