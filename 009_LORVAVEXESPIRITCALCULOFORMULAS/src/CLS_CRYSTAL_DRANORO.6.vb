@@ -539,8 +539,8 @@ Partial Public Class CLS_CRYSTAL_DRANORO
                             .Total = 0
                         End If
                     Else
-                        ' Same 54/71 formula as concept 43, stored in 43A.
-                        .Total = mCONCEPTOS.Item("54").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
+                        ' Same formula as for concept 43, based on the company-side concept 54A.
+                        .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
 
                     End If
                 End With
