@@ -9009,4 +9009,61 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, A.Item("49Y").Total)
         Assert.Equal(2000.0, A.Item("54B").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_DRANORO and CRYSTAL_DRANORO_027 (#82): paid leave pays its days at 400, captured (2) or counted in DIASC
+    ''' (2), for c_DVIG already takes the DIASC days out of the days in force; DRANORO_027's weekly aguinaldo gives a worker
+    ''' hired in December, in a period ending the next January, the first year's 15 days, not the second's 20.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalDranoroAndDranoro027PayPaidLeaveCapturedOrCountedAndTakeTheYearOfService()
+        For Each F As Object In New Object() {New CLS_CRYSTAL_DRANORO, New CLS_CRYSTAL_DRANORO_027}
+            For Each capturado As Boolean In {True, False}
+                Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+                L.Item("02I").Capturado = capturado
+                L.Item("02I").Cap1 = If(capturado, 2, 0)
+                L.Item("DIASC").Total = If(capturado, 0, 2)
+                F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+                Assert.Equal(800.0, L.Item("02I").Total)
+            Next
+        Next
+
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "1", 15)
+        tabla.Rows.Add("A", "2", 20)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 30 EX30", "30", "")
+        A.Item("DNOM").Total = 15
+        Call New CLS_CRYSTAL_DRANORO_027().p_30_AGUINALDONOM_(New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2020#},
+                                                          New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/1/2021#, .FechaFinal = #1/15/2021#}, A, Nothing)
+        ' 15 / 365 x 15 days at 365.
+        Assert.Equal(225.0, A.Item("30").Total, 6)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_DRANORO's settlement (CLS_CRYSTAL_DRANORO_fin, #82): the aguinaldo runs from 1 January of the leave year,
+    ''' and the savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalDranoroSettlementPaysTheLeaveYearsAguinaldoAndTheSavingsBox()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_DRANORO_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+        ' The 31 days of 2024: 15 / 365 x 31 at 365, all exempt.
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Assert.Equal(465.0, A.Item("30").Exento, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
 End Class
