@@ -322,9 +322,10 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
 
         Catch ex As System.Exception
             ' MessageBox.Show is modal, so a run over many employees pauses once for each one that
-            ' fails. The remaining steps for that employee are skipped, concepts already written
-            ' stay as they are, and the caller gets no exception.
+            ' fails. The remaining steps for that employee are skipped, and the exception is
+            ' rethrown, so the caller does not save the concepts already written.
             MessageBox.Show("CLS_CRYSTAL_LANRANIA.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -397,9 +398,9 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
             End If
 
         Catch ex As System.Exception
-            ' As in the regular payroll, a failure shows a modal message and leaves this
-            ' employee's concepts partly calculated.
+            ' As in the regular payroll, a failure shows a modal message and is rethrown.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
