@@ -46,7 +46,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
                             blnMesPrimaVac = 1
                         End If
 
-                        Antig = (DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
+                        Antig = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         R2 = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & Antig & "'")
                         Dim dias_vacas As Integer
                         Dim dblPrima As Double
