@@ -429,9 +429,9 @@ Public Class CLS_CRYSTAL_LANRANIA_fin
             Else
                 If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
                     Dim mFchAniversario As Date
-                    ' 1 January of the year taken from the system clock. This literal reads the
+                    ' 1 January of the exit year. This literal reads the
                     ' same whichever day/month order the culture uses.
-                    mFchAniversario = CDate("01/01/" & Date.Now.Year.ToString)
+                    mFchAniversario = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
 
                     ' A worker hired during that year counts from the hire date instead.
                     If mFINIQUITO.FechaIngreso >= mFchAniversario Then
@@ -501,7 +501,7 @@ Public Class CLS_CRYSTAL_LANRANIA_fin
                 mCONCEPTOSFIN.Item("30").Exento = mTope
                 mCONCEPTOSFIN.Item("30").Gravado = mCONCEPTOSFIN.Item("30").Total - mCONCEPTOSFIN.Item("30").Exento
 
-            ElseIf (mCONCEPTOSFIN.Item("30").Total < mTope) And (mTope > 0) Then
+            ElseIf (mCONCEPTOSFIN.Item("30").Total <= mTope) And (mTope > 0) Then
                 mCONCEPTOSFIN.Item("EX30").Total = mCONCEPTOSFIN.Item("30").Total
                 mCONCEPTOSFIN.Item("30").Exento = mCONCEPTOSFIN.Item("30").Total
                 mCONCEPTOSFIN.Item("30").Gravado = mCONCEPTOSFIN.Item("30").Total - mCONCEPTOSFIN.Item("30").Exento
@@ -968,7 +968,7 @@ Public Class CLS_CRYSTAL_LANRANIA_fin
                         .Total = 0
                     End If
                 Else
-                    If mSALDOS("49Y") Is Nothing = False Then
+                    If mSALDOS("64") Is Nothing = False Then
                         .Total = mSALDOS("64").Saldo
                     End If
                 End If
