@@ -1638,7 +1638,9 @@ Public Class CLS_CRYSTAL_LANRANIA_fin
             c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
 
         Catch ex As Exception
+            ' Shown and passed on to CLS_FINIQUITO, which then saves nothing of the run.
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
 
     End Sub
