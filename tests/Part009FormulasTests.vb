@@ -9066,4 +9066,126 @@ Public Class Part009FormulasTests
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_LANRANIA (#82): a week given in two rows is paid once and a week with a row marked truncated is not paid,
+    ''' and fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed, never a negative exempt.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalLanraniaOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndExemptsNoFixedHoursPastTheCap()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_LANRANIA
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        ' Week 1 alone, once for its two rows: 2 hours at 400 / 8 x 2, half of it exempt.
+        Assert.Equal(2.0, C.Item("10").Cap1)
+        Assert.Equal(200.0, C.Item("10").Total)
+        Assert.Equal(100.0, C.Item("EX10").Total)
+
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        X.Item("10").Exento = 600
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 7
+        F.p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, X, Nothing)
+        ' 7 units of 400 / 7 x 2, all taxable.
+        Assert.Equal(800.0, X.Item("10C").Total, 6)
+        Assert.Equal(0.0, X.Item("10C").Exento)
+        Assert.Equal(800.0, X.Item("10C").Gravado, 6)
+        Assert.Equal(0.0, X.Item("EX10").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_LANRANIA (#82): paid leave captured as 2 days is paid, as the counted one is; the 2% payroll tax and the
+    ''' IETU base take the listed keys whole, typed with spaces (2 is not 02); and a worker hired on 1 December takes the
+    ''' first year's row in January for the weekly vacation accrual, the payroll aguinaldo and the provisions (15 and 12
+    ''' days a year, 15 days at 365).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalLanraniaPaysCapturedLeaveMatchesWholeKeysAndTakesCompletedYears()
+        Dim F As New CLS_CRYSTAL_LANRANIA
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(800.0, L.Item("02I").Total)
+
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+        End Try
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "Q"}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND 20A 21 30 EX30 AGUI PVAC PROPV", "20A 21 30", "")
+            V.Item("DNOM").Total = 15
+            F.p_20A_VacacionesProporcionNom(T, P, V)
+            F.p_30_AGUINALDONOM_(T, P, V, Nothing)
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, V)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, V)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, V)
+            Assert.Equal(180.0, V.Item("20A").Total, 2)
+            Assert.Equal(225.0, V.Item("30").Total, 2)
+            Assert.Equal(225.0, V.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, V.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, V.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_LANRANIA's settlement (CLS_CRYSTAL_LANRANIA_fin, #82): the aguinaldo runs from 1 January of the leave
+    ''' year, a bonus equal to the exempt left is wholly exempt, and the savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalLanraniaSettlementPaysTheLeaveYearsAguinaldoExemptsItAtTheCapAndPaysTheSavingsBox()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_LANRANIA_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+        ' The 31 days of 2024: 15 / 365 x 31 at 365.
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO)
+        Assert.Equal(3000.0, B.Item("30").Exento)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
 End Class
