@@ -389,12 +389,11 @@ Public Class CLS_CRYSTAL_LANRANIA_512_fin
 
                     Dim dDiasAño As Integer
 
-                    ' F09 counts whole years of service. CInt rounds to the nearest number and
-                    ' does not truncate: 548 days gives 1.50, which becomes 2, while 547 days
-                    ' becomes 1.
+                    ' F09 counts whole years of service. The integer division truncates: 548 days
+                    ' gives 1, and 730 days gives 2.
                     dDiasAño = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1 'se incluye el ultimo dia
 
-                    dDiasAño = CInt(dDiasAño / 365)
+                    dDiasAño = dDiasAño \ 365
                     dDiasAño = Convert.ToInt32((Decimal.Truncate(dDiasAño)))
                     ' The minimum of one year means the factor lookup always has a key.
                     dDiasAño = IIf(dDiasAño <= 0, 1, dDiasAño)
@@ -573,7 +572,7 @@ Public Class CLS_CRYSTAL_LANRANIA_512_fin
                 ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                     Dim dDiasAño As Integer
                     dDiasAño = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1 'se incluye el ultimo dia
-                    dDiasAño = CInt(dDiasAño / 365)
+                    dDiasAño = dDiasAño \ 365
                     dDiasAño = Convert.ToInt32((Decimal.Truncate(dDiasAño)))
                     dDiasAño = IIf(dDiasAño <= 0, 1, dDiasAño)
 
@@ -608,7 +607,7 @@ Public Class CLS_CRYSTAL_LANRANIA_512_fin
                 mCONCEPTOSL.Item("EX30").Total = UMA_Aguinaldo
                 mCONCEPTOSL.Item("30").Exento = UMA_Aguinaldo
                 mCONCEPTOSL.Item("30").Gravado = mCONCEPTOSL.Item("30").Total - mCONCEPTOSL.Item("30").Exento
-            ElseIf (mCONCEPTOSL.Item("30").Total < UMA_Aguinaldo) And (UMA_Aguinaldo > 0) Then
+            ElseIf (mCONCEPTOSL.Item("30").Total <= UMA_Aguinaldo) And (UMA_Aguinaldo > 0) Then
                 mCONCEPTOSL.Item("EX30").Total = mCONCEPTOSL.Item("30").Total
                 mCONCEPTOSL.Item("30").Exento = mCONCEPTOSL.Item("30").Total
                 mCONCEPTOSL.Item("30").Gravado = mCONCEPTOSL.Item("30").Total - mCONCEPTOSL.Item("30").Exento
@@ -1250,7 +1249,7 @@ Public Class CLS_CRYSTAL_LANRANIA_512_fin
                         ' The result is both fund balances plus twice this period's 42, less the
                         ' 54B already accumulated this year. For example, 5,000 + 5,000 + 2 × 200
                         ' − 1,000 = 9,400.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - mACUMULADO
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + (mCONCEPTOS.Item("42").Total * 2) - mACUMULADO
                     End If
                 End If
             End With
