@@ -74,7 +74,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
                 smeq = 1
             End If
 
-            iAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            iAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim rows() As Data.DataRow = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & iAntiguedad & "'")
             If rows.Length > 0 Then
@@ -99,7 +99,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
             Dim iAntiguedad As Integer
             Dim dRESULTA As Double
 
-            iAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            iAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim rows() As Data.DataRow = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & Replace(mTRABAJADOR.TipoTrabajador.Trim, "'", "''") & "' AND antiguedad = '" & iAntiguedad & "'")
             If rows.Length > 0 Then
