@@ -79,11 +79,9 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
 
                         End If
 
-                        ' A Year interval counts calendar-year boundaries crossed, ignoring day
-                        ' and month, plus one. A hire in December with a period ending the next
-                        ' January gives 1 + 1 = 2.
-                        Dim mAntiguedad As Integer = DateDiff(DateInterval.Year,
-                                           mTRABAJADOR.FechaIngreso,
+                        ' Completed years of service plus one. A hire in December with a period
+                        ' ending the next January gives 0 + 1 = 1.
+                        Dim mAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso,
                                            mPERIODO.FechaFinal) + 1
                         ' Quotes in the worker type are doubled so the DataTable filter stays a
                         ' valid string literal. Seniority is matched against the antiguedad column
