@@ -229,9 +229,9 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
                     mPAGACON = 1
                 End If
 
-                ' DateDiff by year counts calendar-year boundaries crossed, not full years served.
-                ' A hire in December with a period ending the next January gives seniority 2.
-                mAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' Completed years of service plus one: a hire in December with a period ending the
+                ' next January gives seniority 1.
+                mAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 ' Single quotes in the worker type are doubled so the filter expression stays
                 ' valid.
                 mAntiguedadROW = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & mAntiguedad & "'")
