@@ -295,8 +295,8 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512 : Implements I_FORMULARIO
                         If bolCompeje Then
                             ' Leaving here skips the Exento and Gravado assignments below, so
                             ' they keep earlier values while Total stays 0.
-                            If InStr(gPARAMS02.NoPagaFondoDepto, Trabajador.ClaveDepartamento.Trim) Then Exit Function
-                            If InStr(gPARAMS02.NoPagaFondoPuesto, Trabajador.ClavePuesto.Trim) Then Exit Function
+                            If Trabajador.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & Trabajador.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
+                            If Trabajador.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & Trabajador.ClavePuesto.Trim & ",") <> 0 Then Exit Function
 
                             DiasBaseSueldo = MIS_CONCEPTOS.Item("DVIG").Total + MIS_CONCEPTOS.Item("DVAC").Total + MIS_CONCEPTOS.Item("SEPD").Total
                             DiasBaseVac = MIS_CONCEPTOS.Item("DVAC").Total + MIS_CONCEPTOS.Item("DIASC").Total + MIS_CONCEPTOS.Item("DPEND").Total
