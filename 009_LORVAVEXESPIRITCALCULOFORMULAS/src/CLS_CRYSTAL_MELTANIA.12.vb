@@ -241,19 +241,18 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
 
             For Each mCONCEPTO In mCONCEPTOS
 
-                ' The trailing comma stops "1" from matching inside "10,". Each key in
-                ' Conceptos2pSn must be followed by a comma, including the last one.
+                ' The commas around the key stop "1" from matching inside "10," or "11,". Each key
+                ' in Conceptos2pSn must be followed by a comma, including the last one.
                 mCLAVE_CONCEPTO = mCONCEPTO.Clave.Trim & ","
-                If (InStr(gPARAMS02.Conceptos2pSn, mCLAVE_CONCEPTO) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza = True) Then
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & mCLAVE_CONCEPTO) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza = True) Then
                     ' The rate is multiplied as stored, so it must be a fraction. For example,
                     ' 0.02 on 5000 adds 100.
                     mCONCEPTOS("2%SN").Total = mCONCEPTOS("2%SN").Total + (mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS("B2%N").Total = mCONCEPTOS("B2%N").Total + mCONCEPTO.Total
                 End If
 
-                ' This match has no separator check, so a key matches anywhere inside
-                ' ConceptosIETU. Any concept type is added.
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                ' The key is matched as a whole entry of ConceptosIETU. Any concept type is added.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") Then
                     mCONCEPTOS("BIETU").Total = mCONCEPTOS("BIETU").Total + mCONCEPTO.Total
                 End If
             Next
