@@ -353,6 +353,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
             End If
         Catch ex As System.Exception
             Windows.Forms.MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
 
