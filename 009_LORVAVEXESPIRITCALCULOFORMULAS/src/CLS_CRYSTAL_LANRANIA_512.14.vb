@@ -25,9 +25,10 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
                 c_CHEQ_NOMINA_ELECTRONICA_(mTRABAJADOR, mPERIODO, mCONCEPTOS) ' INCLUIDO
             End If
         Catch ex As Exception
-            ' Any exception stops the remaining steps for this worker only. It is shown, not
-            ' rethrown, so the caller goes on to the next worker.
+            ' Any exception stops the remaining steps for this worker. It is shown and then
+            ' rethrown, so the caller does not save the totals of the steps that ran.
             MessageBox.Show("CLS_CRYSTAL_LANRANIA_512.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -55,6 +56,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_LANRANIA_512.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -107,6 +109,7 @@ Public Sub ProcesarCalculoPeriodoEspecial(mTRABAJADOR As CLS_TRABAJADORc, mPERIO
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
