@@ -327,6 +327,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -362,6 +363,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_MELTANIA.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
