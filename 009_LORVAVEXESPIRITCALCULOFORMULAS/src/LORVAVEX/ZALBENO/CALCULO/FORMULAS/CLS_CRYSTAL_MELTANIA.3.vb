@@ -30,9 +30,10 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The error is shown, not rethrown, so the run goes on with the next worker. Concepts
-            ' set before the failing step stay as they were written.
+            ' The error is shown and then rethrown, so the caller does not save the concepts
+            ' set before the failing step as a finished calculation.
             MessageBox.Show("CLS_CRYSTAL_MELTANIA.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -79,6 +80,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
