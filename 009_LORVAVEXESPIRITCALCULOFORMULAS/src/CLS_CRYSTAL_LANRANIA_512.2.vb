@@ -205,9 +205,10 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
                         Dim Iva_DIF As Double = CDbl(IIf(.Item("08A").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 50
 
                         ' Concept 31 must already be calculated. When its total is 0, 08A stays 0.
-                        ' No floor is applied to the subtraction.
+                        ' A 31 above the limit leaves 08A at 0.
                         If .Item("31").Total <> 0 Then
                             .Item("08A").Total = Iva_DIF - .Item("31").Total
+                            If .Item("08A").Total < 0 Then .Item("08A").Total = 0
                         End If
 
                     End If
