@@ -9188,4 +9188,214 @@ Public Class Part009FormulasTests
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_LANRANIA_512 (#82): a week given in two rows is paid once and a week with a row marked truncated is not
+    ''' paid; fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed, never a negative exempt; and a
+    ''' concept 31 above the 50 daily bases leaves compensation 08A at 0, not negative.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalLanrania512OvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndPaysNoNegativeAmounts()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_LANRANIA_512
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9082", .SueldoDiario = 400, .Activo = True, .CategoriaFactor = "S"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        ' Week 1 alone, once for its two rows: 2 hours at 400 / 8 x 2, half of it exempt.
+        Assert.Equal(2.0, C.Item("10").Cap1)
+        Assert.Equal(200.0, C.Item("10").Total)
+        Assert.Equal(100.0, C.Item("EX10").Total)
+
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        X.Item("10").Exento = 600
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 7
+        F.p_10C_HORAS_EXTRAS_FIJAS_(T, New CLS_PERIODO, X, Nothing)
+        ' 7 units of 400 / 7 x 2, all taxable.
+        Assert.Equal(800.0, X.Item("10C").Total, 6)
+        Assert.Equal(0.0, X.Item("10C").Exento)
+        Assert.Equal(800.0, X.Item("10C").Gravado, 6)
+        Assert.Equal(0.0, X.Item("EX10").Total)
+
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("08A 31 PGR2", "08A 31", "")
+        V.Item("31").Total = 6000
+        F.p_08A_CompensacionCCT(T, New CLS_PERIODO, V, Nothing, Nothing, Nothing)
+        Assert.Equal(0.0, V.Item("08A").Total)
+        Assert.Equal(0.0, V.Item("PGR2").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_LANRANIA_512 (#82): paid leave of 2 days at 250 is paid, captured or counted; the 2% payroll tax and the
+    ''' IETU base take the listed keys whole, typed with spaces (2 is not 02); and a worker hired on 1 December takes the
+    ''' first year's row in January for the proportional vacations, the payroll aguinaldo and the provisions (15 and 12
+    ''' days a year, 15 days at 365).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalLanrania512PaysLeaveMatchesWholeKeysAndTakesCompletedYears()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_LANRANIA_512
+        For Each capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = capturado
+            L.Item("02I").Cap1 = If(capturado, 2, 0)
+            L.Item("DIASC").Total = If(capturado, 0, 2)
+            F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 250}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(500.0, L.Item("02I").Total)
+        Next
+
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+        End Try
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "Q"}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND 20A 21 30 EX30 AGUI PVAC PROPV", "20A 21 30", "")
+            V.Item("DNOM").Total = 15
+            F.p_20A_VacacionesProporcionNom(T, P, V)
+            F.p_30_AGUINALDONOM_(T, P, V, Conceptos("EX30", "", ""))
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, V)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, V)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, V)
+            Assert.Equal(180.0, V.Item("20A").Total, 2)
+            Assert.Equal(225.0, V.Item("30").Total, 2)
+            Assert.Equal(225.0, V.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, V.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, V.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_LANRANIA_512's settlement (#82): an aguinaldo of just the year's exempt cap (30 x 100) is all exempt; and
+    ''' a worker with a savings balance 54 and no company balance 54A gets his own balance back with twice this period's
+    ''' contribution.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalLanrania512SettlementExemptsTheAguinaldoAtTheCapAndReturnsTheFundWithNoCompanyBalance()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_LANRANIA_512_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9082", .SueldoDiario = 400, .PrestacionAguinaldo = 15}
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO)
+        Assert.Equal(3000.0, B.Item("30").Exento)
+        Assert.Equal(3000.0, B.Item("EX30").Total)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("42 54B", "", "54B")
+        A.Item("42").Total = 200
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 5000})
+        ' A failure's message is closed so that it shows as a wrong total.
+        Using Mensajes As New Timer With {.Interval = 200, .Enabled = True}
+            AddHandler Mensajes.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList().ForEach(Sub(M) M.Close())
+            F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
+        End Using
+        Assert.Equal(5400.0, A.Item("54B").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_MELTANIA (#82): a week given in two rows is paid once and a week with a row marked truncated is not paid;
+    ''' fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed; the 2% payroll tax and the IETU base
+    ''' take the listed keys whole; and a worker hired on 1 December takes the first year's row in January for the
+    ''' aguinaldo, vacation and premium provisions.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalMeltaniaOvertimePaysAWeekInTwoRowsOnceMatchesWholeKeysAndTakesCompletedYears()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_MELTANIA
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(2.0, C.Item("10").Cap1)
+        Assert.Equal(200.0, C.Item("10").Total)
+        Assert.Equal(100.0, C.Item("EX10").Total)
+
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        X.Item("10").Exento = 600
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 7
+        F.p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, X, Nothing)
+        Assert.Equal(0.0, X.Item("10C").Exento)
+        Assert.Equal(800.0, X.Item("10C").Gravado, 6)
+        Assert.Equal(0.0, X.Item("EX10").Total)
+
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            L.Item("02").Total = 1000
+            L.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, L)
+            Assert.Equal(1000.0, L.Item("B2%N").Total)
+            Assert.Equal(1000.0, L.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+        End Try
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "Q"}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PVAC PROPV", "", "")
+            V.Item("DNOM").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, V)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, V)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, V)
+            Assert.Equal(225.0, V.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, V.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, V.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
 End Class
