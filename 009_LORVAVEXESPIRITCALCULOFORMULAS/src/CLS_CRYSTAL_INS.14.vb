@@ -264,10 +264,10 @@ Partial Public Class CLS_CRYSTAL_INS
 
             End If
         Catch ex As Exception
-            ' The error is shown and swallowed, so the method returns normally. Steps after the
-            ' failing one are skipped, and concepts already posted for this worker stay as they
-            ' are.
+            ' The error is shown and passed on to the caller, so the concepts posted before the
+            ' failing step are not taken as a finished calculation.
             MessageBox.Show("CLS_CRYSTAL_INS.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -326,9 +326,9 @@ Partial Public Class CLS_CRYSTAL_INS
             End If
 
         Catch ex As Exception
-            ' As in the regular run, the error is shown and swallowed, and concepts posted before
-            ' the failure remain.
+            ' As in the regular run, the error is shown and passed on to the caller.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
