@@ -1835,7 +1835,9 @@ Public Class CLS_CRYSTAL_INS_fin
     ByVal mFINIQUITO As CLS_FINIQUITO, ByVal LiqPrestamos As Boolean)
 
         ' Each called step catches and shows its own exception. A failing step leaves its concepts
-        ' as they were and the sequence continues; this handler only sees what escapes them.
+        ' as they were and the sequence continues; this handler only sees what escapes them, or
+        ' what a step passes on (p_01_Sueldo), and passes it on to CLS_FINIQUITO, which then saves
+        ' nothing of the run.
         Try
             'Incluye Solo las Partes del Proceso de Calculo de Finiquitos
 
@@ -2166,6 +2168,7 @@ Public Class CLS_CRYSTAL_INS_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
 
     End Sub
