@@ -327,7 +327,7 @@ Partial Public Class CLS_CRYSTAL_INS
             Dim dias_pf_vacio As Integer = 0
             If dias_del_mes = 31 And Mid(PERIODO.Categoria, 1, 1) = "Q" And PERIODO.IsMesFin And Mid(TRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then dias_pf_vacio = 1
 
-            Dim ANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim ANTIGUEDAD As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ROWS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANTIGUEDAD & "'")
             If ROWS.Length > 0 Then
                 AGUINALDO = (CInt(ROWS(0).Item("dias_aguinaldo")) / 365) * (CONCEPTOS("DNOM").Total + CONCEPTOS("DPEND").Total + dias_pf_vacio) * mTRABAJADOR.SueldoDiario
@@ -353,7 +353,7 @@ Partial Public Class CLS_CRYSTAL_INS
             Dim dias_pf_vacio As Integer = 0
             If dias_del_mes = 31 And Mid(PERIODO.Categoria, 1, 1) = "Q" And PERIODO.IsMesFin And Mid(TRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then dias_pf_vacio = 1
 
-            Dim ANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim ANTIGUEDAD As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ROWS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANTIGUEDAD & "'")
             If ROWS.Length > 0 Then
                 VACACIONES = (CInt(ROWS(0).Item("dias_vacaciones")) / 365) * (CONCEPTOS("DNOM").Total + CONCEPTOS("DPEND").Total + dias_pf_vacio) * mTRABAJADOR.SueldoDiario
@@ -375,7 +375,7 @@ Partial Public Class CLS_CRYSTAL_INS
             Dim DIASVACA As Integer
             Dim DIASPRIMA As Double
             CONCEPTOS = mCONCEPTOS
-            Dim ANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim ANTIGUEDAD As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ROWS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANTIGUEDAD & "'")
             If ROWS.Length > 0 Then
                 DIASVACA = ROWS(0).Item("dias_vacaciones")
