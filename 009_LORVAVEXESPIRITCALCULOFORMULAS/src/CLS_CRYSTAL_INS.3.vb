@@ -62,9 +62,9 @@ Partial Public Class CLS_CRYSTAL_INS
                     Dias_FaCONFIANZA = 1
                 End If
 
-                ' DateDiff by year counts calendar-year boundaries, not full years. Hired
-                ' December 2020 with period end January 2021 gives 1 + 1 = 2.
-                Anos = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' Completed years of service plus one. Hired December 2020 with period end
+                ' January 2021 gives 0 + 1 = 1.
+                Anos = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 ' Single quotes are doubled so the Select filter stays valid. Seniority is
                 ' matched as text.
                 dr = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & _
