@@ -226,7 +226,7 @@ Partial Public Class CLS_CRYSTAL_INS
 
                     ' Without annual totals, the full cap is weighed against this period's
                     ' prima alone.
-                    If ExentoMaximo > .Item("21").Total And .Item("21").Total > 0 Then
+                    If ExentoMaximo > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += (.Item("21").Total - ExentoMaximo)
                         .Item("21").Exento = .Item("21").Total
@@ -423,7 +423,7 @@ Partial Public Class CLS_CRYSTAL_INS
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If ExentoMaximo > .Item("21").Total And .Item("21").Total > 0 Then
+                    If ExentoMaximo > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += (.Item("21").Total - ExentoMaximo)
                         .Item("21").Exento = .Item("21").Total
