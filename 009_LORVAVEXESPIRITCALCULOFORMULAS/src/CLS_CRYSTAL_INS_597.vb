@@ -310,13 +310,12 @@ Partial Public Class CLS_CRYSTAL_INS
 
                         If l_bEjecutivoLaboral Then
 
-                            ' InStr here is a plain substring test with no comma delimiters,
-                            ' unlike the lists in p_19_PRIMA_DOMINICAL_. Exiting skips the
-                            ' Exento and Gravado assignment below.
-                            If InStr(gPARAMS02.NoPagaFondoDepto, l_TRABAJADOR.ClaveDepartamento.Trim) <> 0 Then
+                            ' The key must match a whole list entry; an empty key never
+                            ' matches. Exiting skips the Exento and Gravado assignment below.
+                            If l_TRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & l_TRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then
                                 Exit Function
                             End If
-                            If InStr(gPARAMS02.NoPagaFondoPuesto, l_TRABAJADOR.ClavePuesto.Trim) <> 0 Then
+                            If l_TRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & l_TRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
                                 Exit Function
                             End If
 
