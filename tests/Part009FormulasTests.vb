@@ -9398,4 +9398,159 @@ Public Class Part009FormulasTests
             Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_INS (#82): overtime given as two rows of one week is paid once (2 hours at 400 / 8 x 2, half of it
+    ''' exempt), and a week with a truncated row is not paid.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalInsOvertimePaysAWeekInTwoRowsOnceAndSkipsTheTruncatedWeek()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        Call New CLS_CRYSTAL_INS().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(2.0, C.Item("10").Cap1)
+        Assert.Equal(200.0, C.Item("10").Total)
+        Assert.Equal(100.0, C.Item("EX10").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_INS (#82): with no annual totals, an anniversary premium of 1200 under the cap of 15 days of 100 is exempt
+    ''' as it is, and one of 2000 only up to the cap; a premium of nothing exempts nothing; a worker hired on 1 December
+    ''' takes the first year's row in January for the proportional vacations, the payroll aguinaldo and the provisions
+    ''' (15 and 12 days a year, 15 days at 365), and the aguinaldo is exempt only for the 100 the year has left.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalInsPremiumAndAguinaldoExemptNoMoreThanTheyPayAndTakeTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Antes As Object() = {gPARAMS02.Frecuencia_PrimaVac, gPARAMS02.TipoPrimaVacacional}
+        Dim F As New CLS_CRYSTAL_INS
+        Try
+            gPARAMS02.Frecuencia_PrimaVac = "PA"
+            For Each vacaciones As Integer In {12, 20}
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .CategoriaFactor = "S", .SueldoDiario = 400, .f_pvaca = 25, .f_vaca = vacaciones, .FechaIngreso = #3/3/2020#}
+                Dim R As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024}, R, Nothing)
+                Assert.Equal(vacaciones * 100.0, R.Item("21").Total)
+                Assert.Equal(Math.Min(vacaciones * 100.0, 1500.0), R.Item("21").Exento)
+                Assert.Equal(Math.Min(vacaciones * 100.0, 1500.0), R.Item("EX21").Total)
+            Next
+
+            gPARAMS02.TipoPrimaVacacional = "C"
+            Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            F.p_21_PRIMA_VACACIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, Z, Nothing)
+            Assert.Equal(0.0, Z.Item("21").Exento)
+            Assert.Equal(0.0, Z.Item("EX21").Total)
+            Assert.Equal(0.0, Z.Item("EXEN").Total)
+        Finally
+            gPARAMS02.Frecuencia_PrimaVac = Antes(0)
+            gPARAMS02.TipoPrimaVacacional = Antes(1)
+        End Try
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("EX30", "", "")
+        A.Item("EX30").AcumuladoAnual = 2900
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "Q"}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 20A 21 30 EX30 AGUI PVAC PROPV", "20A 21 30", "")
+            V.Item("DNOM").Total = 15
+            F.p_20A_VacacionesProporcionNom(T, P, V)
+            F.p_30_AGUINALDONOM_(T, P, V, A)
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, V)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, V)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, V)
+            Assert.Equal(180.0, V.Item("20A").Total, 2)
+            Assert.Equal(225.0, V.Item("30").Total, 2)
+            Assert.Equal(100.0, V.Item("30").Exento, 2)
+            Assert.Equal(125.0, V.Item("30").Gravado, 2)
+            Assert.Equal(225.0, V.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, V.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, V.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_INS (#82): the 2% payroll tax and the IETU base take the listed keys whole, typed with spaces (2 is not
+    ''' 02); a week paid at the same daily rate as the month's week before is taxed as that week alone; a trust worker's
+    ''' fixed housing credit of 3000 is charged the 31st day of January (3000 / 30 x 16); and payroll type 6, which pays
+    ''' no savings fund, taxes none of it.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalInsMatchesWholeKeysProjectsTheMonthChargesTheTrustDayAndTaxesNoUnpaidFund()
+        Dim F As New CLS_CRYSTAL_INS
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.DiasProyecta, gPARAMS02.PagoConfianza, gPARAMS02.FondoAhorroCp}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+
+            gPARAMS02.DiasProyecta = 30.4
+            Dim Impuesto As New List(Of Double)
+            For Each acumulado As Double In {0, 2800}
+                Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 SUBS CRED 51 51A 800 PERC", "", "")
+                Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 CRED", "", "")
+                I.Item("DVIG").Total = 7
+                I.Item("PGR1").Total = 2800
+                M.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+                M.Item("PGR1").AcumuladoMensual = acumulado
+                F.d_51_ISPT_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, I, M)
+                Impuesto.Add(I.Item("IMP1").Total)
+            Next
+            Assert.NotEqual(0.0, Impuesto(0))
+            Assert.Equal(Impuesto(0), Impuesto(1), 6)
+
+            gPARAMS02.PagoConfianza = True
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DNOM DVAC DIASC DPEND SEPD", "", "56")
+            D.Item("DNOM").Total = 15
+            F.d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "C", .TipoCredito = 2, .ValorCredito = 3000},
+                                    New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "QUINCENAL", .MesFin = True},
+                                    D, Conceptos("56", "", ""), New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION)
+            Assert.Equal(1600.0, D.Item("56").Total, 6)
+
+            gPARAMS02.SalarioMinimoDf = 100
+            gPARAMS02.FondoAhorroCp = 0.13
+            For Each tipo As Integer In {1, 6}
+                Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 PSGR DVIG DNOM DVAC SEPD DPEND DIASO DIASC DAUS 13", "42", "")
+                X.Item("DVIG").Total = 15
+                X.Item("DNOM").Total = 15
+                Dim Y As CLS_COLLECTION_CONCEPTOS = Conceptos("EX42", "", "")
+                Y.Item("EX42").AcumuladoMensual = 3900
+                F.p_42_FondoAhorro(New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "002", .SueldoDiario = 400, .TipoTrabajador = "A", .ClaveDepartamento = "D1", .ClavePuesto = "P1"},
+                                   New CLS_PERIODO With {.TipoNomina = tipo}, X, Y, New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION, "N")
+                ' 15 days at 400 and 13%, none of it left exempt this month.
+                Assert.Equal(If(tipo = 6, 0.0, 780.0), X.Item("42").Total, 6)
+                Assert.Equal(If(tipo = 6, 0.0, 780.0), X.Item("PSGR").Total, 6)
+            Next
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02.DiasProyecta = Antes(2)
+            gPARAMS02.PagoConfianza = Antes(3)
+            gPARAMS02.FondoAhorroCp = Antes(4)
+        End Try
+    End Sub
 End Class
