@@ -227,12 +227,13 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
             mCONCEPTOS("BIETU").Total = 0
             For Each oConcepto In mCONCEPTOS
                 ' The trailing comma stops a key from matching the start of a longer one: "5,"
-                ' is not found inside "50,".
+                ' is not found inside "50,". The leading comma put before the key and the list
+                ' (spaces removed) stops it matching the end of one: ",5," is not in ",15,".
                 Dim cString As String = oConcepto.Clave.Trim + ","
                 ' InStr returns a position and the Boolean operands become -1 or 0, so this
                 ' bitwise And is non-zero only when the key is found and every other test
                 ' holds. All operands are evaluated, with no short-circuit.
-                If (InStr(gPARAMS02.Conceptos2pSn, cString) And oConcepto.TipoConcepto.Trim = "P" And oConcepto.Total <> 0 And oConcepto.Totaliza) <> 0 Then
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & cString) And oConcepto.TipoConcepto.Trim = "P" And oConcepto.Total <> 0 And oConcepto.Totaliza) <> 0 Then
                     ' The parameter is used as a direct multiplier, unlike FactorSubcidio,
                     ' which is divided by 100.
                     mCONCEPTOS("2%SN").Total += (oConcepto.Total * gPARAMS02._2PorcientoSobreNomina)
