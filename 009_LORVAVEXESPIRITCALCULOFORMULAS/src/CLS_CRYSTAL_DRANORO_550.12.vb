@@ -415,7 +415,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                 vlSeptimoDia = 1
             End If
 
-            Dim vlAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim vlAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim vlTotal As Double
             Dim vlQuery1 As System.Data.DataRow()
             vlQuery1 = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vlAntiguedad & "'")
@@ -447,7 +447,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                 vlSeptimoDia = 1
             End If
 
-            Dim vlAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim vlAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim vlTotal As Double
             Dim vlQuery1 As System.Data.DataRow()
             vlQuery1 = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vlAntiguedad & "'")
@@ -468,7 +468,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
                                       ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim vlCOnceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim vlAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim vlAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim vlTotal As Double
             Dim vlQuery1 As System.Data.DataRow()
             vlQuery1 = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & vlAntiguedad & "'")
