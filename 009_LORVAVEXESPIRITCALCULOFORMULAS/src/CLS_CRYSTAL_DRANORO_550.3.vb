@@ -83,10 +83,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO_550
             'Buscaremos los dias de antiguedad del trabajador
             Dim Vacaciones() As DataRow
             Dim PorPrima, pvaca As Double
-            ' DateDiff by year counts calendar year boundaries crossed, not full anniversaries,
-            ' and 1 is added. A hire in December with a period ending the next January already
-            ' gives 2.
-            Dim Year_Ant As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service plus one. A hire in December with a period ending the
+            ' next January gives 1.
+            Dim Year_Ant As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Vacaciones = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & Year_Ant & "'")
             pvaca = 0
             ' Only the first matching row is read. With no row pvaca stays 0, so 20A totals 0 and
