@@ -284,18 +284,17 @@ Public Class CLS_CRYSTAL_DRANORO_550_fin
                             mCONCEPTOS.Item("21").Capturado = False
 
                             Dim _años As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                            _años = _años / 365
+                            _años = _años \ 365
                             _años = Convert.ToInt32(Decimal.Truncate(_años))
                             _años = IIf(_años <= 0, 1, _años)
                             Dim mFacDia As Double = 0
                             ' F09 uses the per-seniority VACACIONES_DIF factor instead of accrual.
-                            ' A Nothing table or a null column leaves the factor at 0. Seniority
-                            ' is at least 1 year.
+                            ' A Nothing or empty table or a null column leaves the factor at 0.
+                            ' Seniority is at least 1 year.
                             Dim mDifFactores As DataTable = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", _años)
                             Dim fRow As DataRow
-                            If Not (mDifFactores Is Nothing) Then
-                                ' An empty table fails here and ends in the message box below,
-                                ' leaving 20A as set before this call.
+                            If Not (mDifFactores Is Nothing) AndAlso mDifFactores.Rows.Count > 0 Then
+                                ' The first row holds the factor for this seniority.
                                 fRow = mDifFactores.Rows(0)
                                 mFacDia = IIf(Not IsDBNull(fRow.Item("VACACIONES_DIF")), fRow.Item("VACACIONES_DIF"), 0)
                             End If
@@ -430,9 +429,9 @@ Public Class CLS_CRYSTAL_DRANORO_550_fin
                     End If
                 Else
                     If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
-                        ' Accrual starts on January 1 of the year on the system clock, or on the
+                        ' Accrual starts on January 1 of the year of the leave date, or on the
                         ' hire date if that is later.
-                        Dim mAntiguedadFechaInicial As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                        Dim mAntiguedadFechaInicial As Date = New Date(mFINIQUITO.FechaBaja.Year, 1, 1)
                         If mFINIQUITO.FechaIngreso >= mAntiguedadFechaInicial Then
                             mAntiguedadFechaInicial = mFINIQUITO.FechaIngreso
                         End If
@@ -461,7 +460,7 @@ Public Class CLS_CRYSTAL_DRANORO_550_fin
                             'La parte del normal ya se calcula con la fórmula del sistema
 
                             Dim _años As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                            _años = _años / 365
+                            _años = _años \ 365
                             _años = Convert.ToInt32(Decimal.Truncate(_años))
                             _años = IIf(_años <= 0, 1, _años)
                             ' mFacDia is an Integer here, so a fractional AGUINALDO_DIF is rounded
@@ -469,7 +468,7 @@ Public Class CLS_CRYSTAL_DRANORO_550_fin
                             Dim mFacDia As Integer = 0
                             Dim mDifFactores As DataTable = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", _años)
                             Dim fRow As DataRow
-                            If Not (mDifFactores Is Nothing) Then
+                            If Not (mDifFactores Is Nothing) AndAlso mDifFactores.Rows.Count > 0 Then
                                 fRow = mDifFactores.Rows(0)
                                 mFacDia = IIf(Not IsDBNull(fRow.Item("AGUINALDO_DIF")), fRow.Item("AGUINALDO_DIF"), 0)
                             End If
@@ -1017,7 +1016,7 @@ Public Class CLS_CRYSTAL_DRANORO_550_fin
                         End If
                     End If
                 Else
-                    If Not mSALDOS("49Y") Is Nothing Then
+                    If Not mSALDOS("64") Is Nothing Then
                         .Total = mSALDOS("64").Saldo
                     End If
                 End If
