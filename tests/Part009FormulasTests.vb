@@ -9553,4 +9553,201 @@ Public Class Part009FormulasTests
             gPARAMS02.FondoAhorroCp = Antes(4)
         End Try
     End Sub
+    ''' <summary>
+    ''' CRYSTAL_DRANORO_550 (#82): overtime skips a week marked truncated and pays a week given in two rows once (6 hours
+    ''' at 400 / 8 x 2) beside a week of 4 hours; a week's holiday of 2 days at 400 (half of 1600) exempts no more than
+    ''' the week's 5 wages of 100; and a half rest day (400, 200 exempt) after 4 double hours (200 exempt) exempts its own
+    ''' 200, not the 300 left of the week's budget.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalDranoro550OvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndCapsTheHolidayAndRestDay()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .FestivoActual = 2})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 4, .HorasExtraActuales = 4, .DescansoActuales = 0.5})
+        Call New CLS_CRYSTAL_DRANORO_550().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(10.0, C.Item("10").Cap1)
+        Assert.Equal(1000.0, C.Item("10").Total)
+        Assert.Equal(1600.0, C.Item("17").Total)
+        Assert.Equal(500.0, C.Item("17").Exento)
+        Assert.Equal(400.0, C.Item("18").Total)
+        Assert.Equal(200.0, C.Item("18").Exento)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_DRANORO_550 (#82): a worker hired on 20 December takes his first year's row in a period ending on 15
+    ''' January (aguinaldo 15 days, vacations 6 and their 25% premium, 15 days at 365) in the provisions, the weekly
+    ''' aguinaldo and the weekly vacations; the 2% payroll tax and the IETU base take the listed keys whole, so 5 is not
+    ''' taken for 15; the executive pay's excluded departments are taken whole, so department 1 is paid beside "10, 11";
+    ''' and without pay by validity the seventh day follows the payroll days (12 / 6).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalDranoro550TakesCompletedYearsWholeKeysAndTheSeventhDayOfThePayrollDays()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Factores As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Extras As Object = Tablas.GetField("gdtDATOsEXTRAS").GetValue(Nothing)
+        Dim Antes As Object() = {gPARAMS02.NoPagaFondoDepto, gPARAMS02.NoPagaFondoPuesto, gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.PagoVigencia}
+        Dim F As New CLS_CRYSTAL_DRANORO_550
+        Try
+            Dim tabla As New DataTable
+            tabla.Columns.Add("CLAVE_FACTOR")
+            For Each columna As String In {"antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+                tabla.Columns.Add(columna, GetType(Integer))
+            Next
+            tabla.Rows.Add("A", 1, 15, 6, 25)
+            tabla.Rows.Add("A", 2, 18, 8, 25)
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/20/2023#,
+                                               .ClaveDepartamento = "1", .ClavePuesto = "1"}
+            Dim P As New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#, .Categoria = "QUINCENAL"}
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PVAC PROPV 30 EX30 20A 21", "30 20A 21", "")
+            D.Item("DNOM").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, D)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, D)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, D)
+            F.p_30_AGUINALDONOM_(T, P, D, Nothing)
+            F.p_20A_VacacionesProporcionNom(T, P, D)
+            Assert.Equal(225.0, D.Item("AGUI").Total, 6)
+            Assert.Equal(90.0, D.Item("PVAC").Total, 6)
+            Assert.Equal(22.5, D.Item("PROPV").Total, 6)
+            Assert.Equal(225.0, D.Item("30").Total, 6)
+            Assert.Equal(90.0, D.Item("20A").Total, 6)
+
+            gPARAMS02.Conceptos2pSn = "15, 27,"
+            gPARAMS02.ConceptosIETU = "15, 27"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("5 15 27 2%SN B2%N BIETU", "5 15 27", "")
+            L.Item("5").Total = 100
+            L.Item("15").Total = 1000
+            L.Item("27").Total = 800
+            F.c_DOS_POR_CIENTO_SN_(T, P, L)
+            Assert.Equal(1800.0, L.Item("B2%N").Total)
+            Assert.Equal(36.0, L.Item("2%SN").Total, 6)
+            Assert.Equal(1800.0, L.Item("BIETU").Total)
+
+            Dim extra As New DataTable
+            extra.Columns.Add("CLAVE_TRABAJADOR")
+            extra.Columns.Add("COMP_EJECUTIVA", GetType(Boolean))
+            extra.Rows.Add("1001", True)
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, extra)
+            gPARAMS02.NoPagaFondoDepto = "10, 11"
+            gPARAMS02.NoPagaFondoPuesto = "10, 11"
+            gPARAMS02.SalarioMinimoDf = 100
+            Dim E As CLS_COLLECTION_CONCEPTOS = Conceptos("13 DVIG DVAC SEPD DIASC DPEND DAUS DIASO", "13", "")
+            E.Item("DVIG").Total = 15
+            F.p_13_COMPENSACION_EJECUTIVA_(T, P, E, Nothing, Nothing, Nothing)
+            ' 365 x 0.13 x 15 days, under the cap of 1.3 wages of 100 a day (1950).
+            Assert.Equal(711.75, E.Item("13").Total, 6)
+
+            gPARAMS02.PagoVigencia = "NO"
+            Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("SEPD DNOM DVIG DAUS DIASF DINCAP DIASM DIAST DIASO DIASP DIASR DIASS", "", "")
+            S.Item("DNOM").Total = 12
+            S.Item("DVIG").Total = 6
+            F.c_SEPD_SeptimoDia(T, P, S)
+            Assert.Equal(2.0, S.Item("SEPD").Total)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Factores)
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, Extras)
+            gPARAMS02.NoPagaFondoDepto = Antes(0)
+            gPARAMS02.NoPagaFondoPuesto = Antes(1)
+            gPARAMS02.Conceptos2pSn = Antes(2)
+            gPARAMS02.ConceptosIETU = Antes(3)
+            gPARAMS02.PagoVigencia = Antes(4)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_DRANORO_550 (#82): company 005's branch 005 pays its union dues (200) at the month's end only; a period
+    ''' charges no union insurance past the month's 69 and 5; the company's savings fund pays from its balance 54A; a
+    ''' captured IMSS amount adds nothing to the payroll days; a category C worker's fixed Infonavit credit of 1500 a
+    ''' month takes the 31st day in the fortnight that closes January (16 days at 1500 / 30); and company 006's month-end
+    ''' vouchers prorate the DIASO days with the month's days ((250 - 100) / 30 x (22 + 2)).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalDranoro550ChargesDuesAtTheMonthsEndKeepsThePaidDaysAndPaysTheTrustDayAndTheFunds()
+        Dim Antes As Object() = {gPARAMS02.CuotaSindicalMonto, gPARAMS02.PagoConfianza}
+        Try
+            gPARAMS02.CuotaSindicalMonto = 200
+            Dim F As New CLS_CRYSTAL_DRANORO_550
+            Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "005", .ClaveSucursal = "005", .CategoriaFactor = "S", .TipoTrabajador = "S", .SueldoDiario = 400}
+            Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM DVAC DPEND", "", "58")
+            F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO, U, Conceptos("58", "", "58"))
+            Assert.Equal(0.0, U.Item("58").Total)
+            F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = True}, U, Conceptos("58", "", "58"))
+            Assert.Equal(200.0, U.Item("58").Total)
+
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "58A 58B")
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "58A 58B")
+            A.Item("58A").AcumuladoMensual = 69
+            A.Item("58B").AcumuladoMensual = 5
+            Dim T9 As New CLS_TRABAJADORc With {.ClaveCompania = "009", .CategoriaFactor = "S"}
+            F.d_58A_SEGURO_VIDA_CROC_(T9, New CLS_PERIODO, V, A)
+            F.d_58B_OTROS_DESCUENTOS_SINDICAL_(T9, New CLS_PERIODO, V, A)
+            Assert.Equal(0.0, V.Item("58A").Total)
+            Assert.Equal(0.0, V.Item("58B").Total)
+
+            Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("43A 54 54A 71", "43A", "71")
+            S.Item("54").AcumuladoAnual = 10000
+            S.Item("54A").AcumuladoAnual = 8000
+            S.Item("71").Total = 2000
+            F.p_43A_LiquidacionFondoAhorroEmpresa(T, New CLS_PERIODO, S, Nothing, Nothing, Nothing)
+            Assert.Equal(7000.0, S.Item("43A").Total)
+
+            Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("52 DAUS DINCAP DIASM DIAST DVIG DPEND DNOM", "", "52")
+            I.Item("52").Capturado = True
+            I.Item("52").Cap1 = 250
+            I.Item("DNOM").Total = 15
+            F.d_52_Imss(T, New CLS_PERIODO, I, Conceptos("DAUS DINCAP DIASM DIAST", "", ""), Nothing, Nothing, "N")
+            Assert.Equal(250.0, I.Item("52").Total)
+            Assert.Equal(15.0, I.Item("DNOM").Total)
+
+            gPARAMS02.PagoConfianza = True
+            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DNOM DVAC DIASC DPEND SEPD", "", "56")
+            N.Item("DNOM").Total = 15
+            F.d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.CategoriaFactor = "C", .TipoCredito = 2, .ValorCredito = 1500},
+                                    New CLS_PERIODO With {.Categoria = "QUINCENAL", .FechaInicial = #1/16/2024#, .MesFin = True}, N, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, N.Item("56").Total, 6)
+
+            Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC SEPD DPEND DAUS DIASO 45 EX49", "", "")
+            M.Item("DVIG").AcumuladoMensual = 10
+            M.Item("DIASO").AcumuladoMensual = 1
+            M.Item("45").AcumuladoMensual = 100
+            Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC SEPD DPEND DAUS DIASO 45 49 EX49 PSGR", "45 49", "")
+            W.Item("DVIG").Total = 10
+            W.Item("DIASO").Total = 1
+            F.p_45_ValesDespensa(New CLS_TRABAJADORc With {.Clave = "1006", .ClaveCompania = "006", .CategoriaFactor = "S", .TipoFactor = ""},
+                                 New CLS_PERIODO With {.FechaInicial = #4/16/2024#, .FechaFinal = #4/30/2024#, .MesFin = True}, W, M, Nothing, Nothing)
+            Assert.Equal(120.0, W.Item("45").Total, 6)
+        Finally
+            gPARAMS02.CuotaSindicalMonto = Antes(0)
+            gPARAMS02.PagoConfianza = Antes(1)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_DRANORO_550's settlement (CLS_CRYSTAL_DRANORO_550_fin, #82): the aguinaldo of a leave on 31 January 2024
+    ''' runs from 1 January of the leave year (15 / 365 x 31 at 365), and the savings box pays the balance of its
+    ''' deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalDranoro550SettlementPaysTheLeaveYearsAguinaldoAndTheSavingsBox()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_DRANORO_550_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
 End Class
