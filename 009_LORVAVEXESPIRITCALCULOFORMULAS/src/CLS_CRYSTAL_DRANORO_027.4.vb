@@ -558,7 +558,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 End If
                             Else    'ORIGINAL
-                                If mUMA_QUINCENA > .Item("21").Total And .Item("21").Total > 0 Then
+                                If mUMA_QUINCENA > .Item("21").Total Then
                                     .Item("EX21").Total = .Item("21").Total
                                     .Item("PGR1").Total += (.Item("21").Total - mUMA_QUINCENA)
                                     .Item("21").Exento = .Item("21").Total
