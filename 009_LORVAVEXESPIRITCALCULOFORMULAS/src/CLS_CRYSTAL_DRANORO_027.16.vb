@@ -29,9 +29,9 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
 
             End If
         Catch ex As Exception
-            ' The error is shown and not rethrown, so the caller never sees the failure and this
-            ' worker's concepts may be only partly computed.
+            ' The error is shown and rethrown, so the caller does not keep a half-computed worker.
             MessageBox.Show("CLS_IXLEDOR.ProcesarCalculoFondoAhorro : " + ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -64,6 +64,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_IXLEDOR.ProcesarCalculoPTU : " + ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -118,6 +119,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
