@@ -148,9 +148,10 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
             End With
 
         Catch ex As Exception
-            ' Errors are only shown, not rethrown. The concepts keep any values already
+            ' Errors are shown and rethrown. The concepts keep any values already
             ' written before the failure.
             MessageBox.Show("d_51_ISPT_Proyecta (" + mTRABAJADOR.Clave.Trim() + "): " & ex.Message)
+            Throw
         End Try
 
     End Function
@@ -167,6 +168,7 @@ Partial Public Class CLS_CRYSTAL_DRANORO_027
             Call CalculaISRNominaIncisoCMixto(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, Operacion)
         Catch ex As Exception
             MessageBox.Show("d_51_ISPT_ProyectaSUBSMen: " & ex.Message)
+            Throw
         End Try
 
     End Function
