@@ -555,6 +555,7 @@ SALIR:
 
         Catch EX As Exception
             MessageBox.Show("d_51_ISPT_SegunTabla : " & EX.Message)
+            Throw
         End Try
     End Function
     Public Overridable Function d_51_ISPT_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS)
