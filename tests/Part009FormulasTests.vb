@@ -9750,4 +9750,171 @@ Public Class Part009FormulasTests
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
+    ''' <summary>
+    ''' CRYSTAL_DRANORO_027 (#82): without the year's accumulations, an anniversary premium under its cap (15 minimum wages
+    ''' of 100) is exempt as it is and one above it only up to the cap, and no premium, proportional or of the captured
+    ''' mode, exempts nothing; and a worker hired in December, in a period ending the next January, is in his first year,
+    ''' so the weekly vacations and the provisions take the first row of his factor (12 and 15 days a year, 25%).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalDranoro027ExemptsNoMoreThanThePremiumAndTakesTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_CRYSTAL_DRANORO_027
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = 25}
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+            Assert.Equal(Caso(1), V.Item("21").Total)
+            Assert.Equal(Caso(2), V.Item("21").Exento)
+            Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+        Next
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "1", 15, 12, 25)
+        tabla.Rows.Add("A", "2", 30, 14, 50)
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim antes As Object = campo.GetValue(Nothing)
+        Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+        Try
+            campo.SetValue(Nothing, tabla)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND DNOM AGUI PVAC PROPV 20A 21", "20A 21", "")
+            C.Item("DNOM").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            F.p_20A_VacacionesProporcionNom(A, S, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
+        Finally
+            campo.SetValue(Nothing, antes)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_DRANORO_027 (#82): a trust worker's fixed housing credit of 3000 a month is charged for the 31st day of
+    ''' January too (3000 / 30 x 16); a captured social security amount adds no days; a worker not calculated and paid by
+    ''' card keeps no net on TARJ; the 2% payroll tax and IETU base take the listed keys whole, so concept 1 is not taken
+    ''' for 21; and the month's second week, paid at the rate of the first, is taxed as that week alone.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalDranoro027ChargesTheTrustDayKeepsTheDaysClearsTheCardMatchesWholeKeysAndProjectsTheMonth()
+        Dim F As New CLS_CRYSTAL_DRANORO_027
+        Dim antes As Boolean = gPARAMS02.PagoConfianza
+        gPARAMS02.PagoConfianza = True
+        Try
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "C", .TipoCredito = 2, .ValorCredito = 3000, .TipoPago = "TARJETA"}
+            Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "QUINCENAL", .MesFin = True}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("52 56 DNOM DVIG DVAC DIASC DPEND SEPD DINCAP DIASM DIAST DAUS CHEQ TARJ TOTA", "", "52 56")
+            C.Item("DNOM").Total = 15
+            C.Item("52").Capturado = True
+            C.Item("52").Cap1 = 500
+            F.d_52_Imss(T, P, C, Conceptos("DAUS DINCAP DIASM DIAST", "", ""), New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION, "N")
+            Assert.Equal(500.0, C.Item("52").Total)
+            Assert.Equal(15.0, C.Item("DNOM").Total)
+            F.d_56_CreditoInfonavit(T, P, C, Conceptos("56", "", ""), New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION)
+            Assert.Equal(1600.0, C.Item("56").Total, 6)
+            C.Item("TARJ").Total = 7000
+            F.c_NO_CALCULADO_INCAPACITADO(T, P, C)
+            Assert.Equal(0.0, C.Item("TARJ").Total)
+        Finally
+            gPARAMS02.PagoConfianza = antes
+        End Try
+
+        Dim Listas As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU}
+        Try
+            gPARAMS02.Conceptos2pSn = "21, 27,"
+            gPARAMS02.ConceptosIETU = "21, 27"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("1 21 27 2%SN B2%N BIETU", "1 21 27", "")
+            D.Item("1").Total = 100
+            D.Item("21").Total = 1000
+            D.Item("27").Total = 800
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+            Assert.Equal(1800.0, D.Item("B2%N").Total)
+            Assert.Equal(36.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1800.0, D.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Listas(0)
+            gPARAMS02.ConceptosIETU = Listas(1)
+        End Try
+
+        Dim dias As Double = gPARAMS02.DiasProyecta
+        gPARAMS02.DiasProyecta = 30.4
+        Try
+            Dim Impuesto As New List(Of Double)
+            For Each acumulado As Double In {0, 2800}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 SUBS CRED 51 51A 800 PERC", "", "")
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 CRED", "", "")
+                C.Item("DVIG").Total = 7
+                C.Item("PGR1").Total = 2800
+                A.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+                A.Item("PGR1").AcumuladoMensual = acumulado
+                F.d_51_ISPT_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C, A)
+                Impuesto.Add(C.Item("IMP1").Total)
+            Next
+            Assert.NotEqual(0.0, Impuesto(0))
+            Assert.Equal(Impuesto(0), Impuesto(1), 6)
+        Finally
+            gPARAMS02.DiasProyecta = dias
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_DRANORO_027's settlement (CLS_CRYSTAL_DRANORO_027_fin, #82): the aguinaldo of a leave on 31 January 2024 runs
+    ''' from 1 January of the leave year (15 / 365 x 31 at 365); an aguinaldo of just the cap (30 x 100) is all exempt; a
+    ''' captured punctuality premium is kept beside the attendance bonus written to it; the savings box pays the balance of
+    ''' its deduction 64; and the fund refund is paid when the worker has no company balance 54A.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalDranoro027SettlementPaysTheLeaveYearsAguinaldoThePremiumsTheSavingsBoxAndTheFund()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_DRANORO_027_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 40B 41C PGR1 49Y 54B 42", "30 40B 41C 49Y 54B", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO)
+        Assert.Equal(3000.0, B.Item("30").Exento)
+        Assert.Equal(3000.0, B.Item("EX30").Total)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        A.Item("40B").Capturado = True
+        A.Item("40B").Cap1 = 200
+        A.Item("41C").Capturado = True
+        A.Item("41C").Cap1 = 1
+        F.p_40B_PREMIO_PUNTUALIDAD_A_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+        F.p_41C_PREMIO_ASISTENCIA_CC_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+        Assert.Equal(565.0, A.Item("40B").Total)
+        Assert.Equal(565.0, A.Item("40B").Gravado)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 2000})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+        Assert.Equal(2000.0, A.Item("54B").Total)
+    End Sub
 End Class
