@@ -168,18 +168,18 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
                 .Item("B2%N").Total = 0
                 .Item("BIETU").Total = 0
                 For Each Cpt In mCONCEPTOS
-                    ' The trailing comma keeps a clave from matching as the start of a longer one
-                    ' in the comma list, so "1," does not match "10,".
+                    ' The commas keep a clave from matching part of a longer one in the comma
+                    ' list, so "1," does not match "10," nor "2," match "12,". Spaces are ignored.
                     StrClave = Cpt.Clave.Trim & ","
-                    If InStr(gPARAMS02.Conceptos2pSn, StrClave) And (Cpt.TipoConcepto.Trim = "P" And Cpt.Total <> 0 And Cpt.Totaliza) Then
+                    If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & StrClave) And (Cpt.TipoConcepto.Trim = "P" And Cpt.Total <> 0 And Cpt.Totaliza) Then
                         ' The rate is applied as stored, unlike FactorSubcidio, which is divided
                         ' by 100.
                         .Item("2%SN").Total += Cpt.Total * gPARAMS02._2PorcientoSobreNomina
                         .Item("B2%N").Total += Cpt.Total
                     End If
-                    ' Unlike the 2% check, this match has no comma and ignores type, Totaliza and
-                    ' zero totals. Any clave found as a substring counts.
-                    If InStr(gPARAMS02.ConceptosIETU, Cpt.Clave.Trim) Then
+                    ' Unlike the 2% check, this match needs no trailing comma in the list and
+                    ' ignores type, Totaliza and zero totals. The clave must be a whole entry.
+                    If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & Cpt.Clave.Trim & ",") Then
                         .Item("BIETU").Total += Cpt.Total
                     End If
                 Next
