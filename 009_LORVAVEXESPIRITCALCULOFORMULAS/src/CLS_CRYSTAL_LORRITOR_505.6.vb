@@ -110,8 +110,8 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
 
                         If mTRABAJADOR1.ClaveCompania.Trim = "006" And mPERIODO1.IsMesFin Then
                             ' Month-end only: what remains of 250 after concept 45 already paid
-                            ' this month, prorated by month-to-date days.
-                            mIMPORTE_VAL_DESP = ((250.0# - mANUALES1("45").AcumuladoMensual) / mDIAS_MES) * mDIAS_MES2 + (mCONCEPTOS1("DIASO").Total + mANUALES1("DIASO").AcumuladoMensual)
+                            ' this month, prorated by month-to-date days plus the month's DIASO days.
+                            mIMPORTE_VAL_DESP = ((250.0# - mANUALES1("45").AcumuladoMensual) / mDIAS_MES) * (mDIAS_MES2 + mCONCEPTOS1("DIASO").Total + mANUALES1("DIASO").AcumuladoMensual)
                         End If
 
                         ' Month-end only. The SPA branch pays at 21 or more month-to-date days;
