@@ -336,7 +336,7 @@ Salir:
                     ' Settlement type F09 takes its day counts from a factor table keyed by years
                     ' of service, with never less than 1 year.
                     _mDias2 = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    _mDias2 = _mDias2 / 365
+                    _mDias2 = _mDias2 \ 365
                     _mDias2 = Decimal.Truncate(_mDias2)
                     _mDias2 = IIf(_mDias2 <= 0, 1, _mDias2)
                     Dim _mCantidad20A As Double = 0
@@ -530,10 +530,10 @@ mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
                 ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                     Dim _mDias2 As Integer
                     _mDias2 = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    _mDias2 = _mDias2 / 365
+                    _mDias2 = _mDias2 \ 365
                     _mDias2 = Decimal.Truncate(_mDias2)
                     _mDias2 = IIf(_mDias2 <= 0, 1, _mDias2)
-                    Dim _mCantidad30 As Integer = 0
+                    Dim _mCantidad30 As Double = 0
                     Dim _mDtFact As DataTable = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", _mDias2)
                     If _mDtFact IsNot Nothing Then
                         Dim _mRow As DataRow = _mDtFact.Rows(0)
@@ -563,7 +563,7 @@ mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
                 cV.Item("EX30").Total = Exento30_SD
                 cV.Item("30").Exento = Exento30_SD
                 cV.Item("30").Gravado = (cV.Item("30").Total) - (cV.Item("30").Exento)
-            ElseIf cV.Item("30").Total < Exento30_SD And Exento30_SD > 0 Then
+            ElseIf cV.Item("30").Total <= Exento30_SD And Exento30_SD > 0 Then
                 cV.Item("EX30").Total = cV.Item("30").Total
                 cV.Item("30").Exento = cV.Item("30").Total
                 cV.Item("30").Gravado = (cV.Item("30").Total) - (cV.Item("30").Exento)
@@ -1208,7 +1208,7 @@ mSALDOS As CLS_SALDOS_COLLECTION)
 
                 Else
 
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
 
@@ -1345,7 +1345,7 @@ mSALDOS As CLS_SALDOS_COLLECTION)
                     ' Both fund balances are added, plus this period's 42 twice, because p_44 and
                     ' p_44A each add 42 to their side. What 54B already returned this year is then
                     ' subtracted. Example: 5000 + 5000 + 2 × 200 − 0 = 10400.
-                    c54B.Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (c.Item("42").Total * 2) - AcumuladoAnual54B
+                    c54B.Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + (c.Item("42").Total * 2) - AcumuladoAnual54B
 
                 End If
 
