@@ -9917,4 +9917,127 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, A.Item("49Y").Total)
         Assert.Equal(2000.0, A.Item("54B").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_LORRITOR_505 (#82): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it
+    ''' exempt) and skips a week marked truncated; a week's holiday of 2 days (half of 1600 exempt) exempts no more than
+    ''' the week's cap of 5 wages of 100; a rest day exempts its own half (200), not the week's running 400, within the
+    ''' 300 left after 200 on the doubles; and captured fixed hours exempt nothing, never less, once 10, 17 and 18 have
+    ''' used the cap.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalLorritor505OvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndCapsTheHolidayAndRestDays()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_LORRITOR_505
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .FestivoActual = 2})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 4, .HorasExtraActuales = 4, .DescansoActuales = 0.5})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(10.0, C.Item("10").Cap1)
+        Assert.Equal(1000.0, C.Item("10").Total)
+        Assert.Equal(500.0, C.Item("EX10").Total)
+        Assert.Equal(1600.0, C.Item("17").Total)
+        Assert.Equal(500.0, C.Item("EX17").Total)
+        Assert.Equal(1100.0, C.Item("17").Gravado)
+        Assert.Equal(400.0, C.Item("18").Total)
+        Assert.Equal(200.0, C.Item("EX18").Total)
+
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 10C 17 18 EX10 EXEN", "10 10C 17 18", "")
+        X.Item("10").Exento = 600
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 7
+        F.p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 700}, New CLS_PERIODO, X, Nothing)
+        Assert.Equal(1400.0, X.Item("10C").Total)
+        Assert.Equal(0.0, X.Item("10C").Exento)
+        Assert.Equal(1400.0, X.Item("10C").Gravado)
+        Assert.Equal(0.0, X.Item("EXEN").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_LORRITOR_505 (#82): paid leave pays its days, counted (3) or captured (2), at 400; the 2% payroll tax and
+    ''' the IETU base take the listed keys whole, typed with spaces, so concept 2 is not taken for 02; company 005's
+    ''' branch 005 pays its union dues at the month's end only; and company 006's month-end vouchers prorate the DIASO
+    ''' days among the days.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalLorritor505PaysLeaveMatchesWholeKeysAndChargesDuesAndVouchersAtTheMonthsEnd()
+        Dim F As New CLS_CRYSTAL_LORRITOR_505
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        L.Item("DIASC").Total = 3
+        F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(1200.0, L.Item("02I").Total)
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(800.0, L.Item("02I").Total)
+
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.CuotaSindicalMonto}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+
+            gPARAMS02.CuotaSindicalMonto = 200
+            For Each MesFin As Boolean In {False, True}
+                Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM DVAC DPEND", "", "58")
+                F.d_58_CUOTA_SINDICAL_(New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "S", .ClaveCompania = "005", .ClaveSucursal = "005", .TipoTrabajador = "S"},
+                                       New CLS_PERIODO With {.MesFin = MesFin}, D, Conceptos("58", "", ""))
+                Assert.Equal(If(MesFin, 200.0, 0.0), D.Item("58").Total)
+            Next
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02.CuotaSindicalMonto = Antes(2)
+        End Try
+
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC SEPD DPEND DAUS DIASO 45 EX49", "", "")
+        M.Item("DVIG").AcumuladoMensual = 10
+        M.Item("DIASO").AcumuladoMensual = 1
+        M.Item("45").AcumuladoMensual = 100
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC SEPD DPEND DAUS DIASO 45 49 EX49 PSGR", "45 49", "")
+        V.Item("DVIG").Total = 10
+        V.Item("DIASO").Total = 1
+        F.p_45_ValesDespensa(New CLS_TRABAJADORc With {.Clave = "1006", .ClaveCompania = "006", .CategoriaFactor = "S", .TipoFactor = ""},
+                             New CLS_PERIODO With {.FechaInicial = #4/16/2024#, .FechaFinal = #4/30/2024#, .MesFin = True}, V, M, Nothing, Nothing)
+        ' (250 - 100) / 30 x (22 days + 2 of DIASO).
+        Assert.Equal(120.0, V.Item("45").Total, 6)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_LORRITOR_505's settlement (CLS_CRYSTAL_LORRITOR_505_fin, #82): an aguinaldo equal to what the year's
+    ''' exempt cap (30 wages of 100) leaves is all exempt, and the savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalLorritor505SettlementExemptsTheAguinaldoAtTheCapAndPaysTheSavingsBox()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_LORRITOR_505_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO)
+        Assert.Equal(3000.0, B.Item("30").Exento)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y", "49Y", "")
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
 End Class
