@@ -461,7 +461,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                                     End If
                                 End If
                             Else
-                                If tUMA > .Item("21").Total And .Item("21").Total > 0 Then
+                                If tUMA > .Item("21").Total Then
                                     .Item("EX21").Total = .Item("21").Total  'SE OBTIENE EL TOTAL EXENTO DE LA PRIMA VACACIONAL
 
                                     .Item("PGR1").Total += (.Item("21").Total - tUMA)  'SE ALMACENA EL PAGADO EN EXCESO EN LA PERCEPCION PGR1
