@@ -39,6 +39,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_IXLEDOR.ProcesarCalculoFondoAhorro : " + ex.Message)
+            Throw
         End Try
     End Sub
 #End Region '2.0.26.8 12/NOV/2015,    FONDO de AHORRO,  DEVOLUCION
@@ -77,6 +78,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_IXLEDOR.ProcesarCalculoPTU : " + ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -129,6 +131,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " + ex.Message)
+            Throw
         End Try
     End Sub
 
