@@ -110,9 +110,9 @@ Partial Public Class CLS_CRYSTAL_LORRITOR : Implements I_FORMULARIO
                 Dim IVTSS As Double, CVTSS As Double
                 Dim CIVTSS As Integer, CCVTSS As Integer
                 Dim foundtb As DataRow()
-                ' Rows are sorted newest first, so element 0 is the table in force now. If no row
+                ' Rows are sorted newest first, so element 0 is the table in force at the period end. If no row
                 ' qualifies, every rate and cap stays 0 and the computed fee is 0.
-                foundtb = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                foundtb = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                 If foundtb.Length > 0 Then
                     Dim row As DataRow
                     row = foundtb(0)
