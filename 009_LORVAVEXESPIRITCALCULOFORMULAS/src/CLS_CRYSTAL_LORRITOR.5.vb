@@ -221,7 +221,7 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                         End If
 
                         '---  Antiguedad
-                        dias = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        dias = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         rows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & dias & "'")
                         ' With no matching row CantidadFactor stays 0, which makes the total 0.
                         ' Example: dias_aguinaldo 15 gives 15/365 ≈ 0.0411. With DNOM 15, DPEND 0
