@@ -325,13 +325,13 @@ Partial Public Class CLS_CRYSTAL_LORRITOR
                                 If valor Then
 
                                     Dim ValidaDeptoPuesto As String = mTRABAJADOR.ClaveDepartamento.Trim
-                                    ' InStr returns a position, so any nonzero match is True. It
-                                    ' matches any substring, without the comma delimiters used in
-                                    ' p_19_. An exit here leaves Total at the 0 set above and does
-                                    ' not touch Exento or Gravado.
-                                    If InStr(gPARAMS02.NoPagaFondoDepto, ValidaDeptoPuesto) Then GoTo S_SALIR
+                                    ' The key is matched as a whole entry of the comma-separated
+                                    ' list, as in p_19_; an empty key matches none. An exit here
+                                    ' leaves Total at the 0 set above and does not touch Exento or
+                                    ' Gravado.
+                                    If ValidaDeptoPuesto <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & ValidaDeptoPuesto & ",") <> 0 Then GoTo S_SALIR
                                     ValidaDeptoPuesto = mTRABAJADOR.ClavePuesto.Trim
-                                    If InStr(gPARAMS02.NoPagaFondoPuesto, ValidaDeptoPuesto) Then GoTo S_SALIR
+                                    If ValidaDeptoPuesto <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & ValidaDeptoPuesto & ",") <> 0 Then GoTo S_SALIR
 
                                     compefectiva = (.Item("DVIG").Total + .Item("DVAC").Total + .Item("SEPD").Total)
                                     compensacion = +.Item("DVAC").Total + .Item("DIASC").Total + .Item("DPEND").Total
