@@ -345,10 +345,9 @@ Public Class CLS_CRYSTAL_LORRITOR_fin
 
                         Dim ANTIGUEDAD As Integer
                         ANTIGUEDAD = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        ' ANTIGUEDAD is an Integer, so the quotient is rounded to a whole year
-                        ' when it is stored: 547 days gives 1 and 548 days gives 2. Anything under
-                        ' one year is raised to 1 two lines down.
-                        ANTIGUEDAD /= 365
+                        ' Integer division drops the fraction, so 547 days and 548 days both
+                        ' give 1. Anything under one year is raised to 1 two lines down.
+                        ANTIGUEDAD \= 365
                         ANTIGUEDAD = Convert.ToInt32(Decimal.Truncate(ANTIGUEDAD))
                         ANTIGUEDAD = IIf(ANTIGUEDAD <= 0, 1, ANTIGUEDAD)
 
@@ -514,10 +513,9 @@ Public Class CLS_CRYSTAL_LORRITOR_fin
 
                             Dim FechaAguinaldo As Date
 
-                            ' The year comes from the system clock when the calculation runs, not
-                            ' from FechaBaja. "01/01" reads the same whether the day or the month
-                            ' comes first.
-                            FechaAguinaldo = CDate("01/01/" & Date.Now.Year.ToString)
+                            ' The year comes from FechaBaja. "01/01" reads the same whether the day
+                            ' or the month comes first.
+                            FechaAguinaldo = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                             ' Workers hired this year count from their hire date.
                             If mFINIQUITO.FechaIngreso >= FechaAguinaldo Then
                                 FechaAguinaldo = mFINIQUITO.FechaIngreso
@@ -556,10 +554,9 @@ Public Class CLS_CRYSTAL_LORRITOR_fin
                             Dim FACTOR_DIFERENTE_AGUI As Integer = 0
                             Dim ANTIGUEDAD As Integer
                             ANTIGUEDAD = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                            ' Same as in p_20A: the quotient goes into an Integer and is rounded
-                            ' on assignment, so 548 days counts as 2 years. Zero or less becomes
-                            ' 1.
-                            ANTIGUEDAD /= 365
+                            ' Same as in p_20A: integer division drops the fraction, so 548 days
+                            ' counts as 1 year. Zero or less becomes 1.
+                            ANTIGUEDAD \= 365
                             ANTIGUEDAD = Convert.ToInt32(Decimal.Truncate(ANTIGUEDAD))
                             ANTIGUEDAD = IIf(ANTIGUEDAD <= 0, 1, ANTIGUEDAD)
 
@@ -1208,7 +1205,7 @@ Public Class CLS_CRYSTAL_LORRITOR_fin
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS("49Y") Is Nothing Then
+                    If Not mSALDOS("64") Is Nothing Then
                         .Total = mSALDOS("64").Saldo
                     End If
 
@@ -1320,7 +1317,7 @@ Public Class CLS_CRYSTAL_LORRITOR_fin
                             ' Concept 42 is counted twice, mirroring p_44 and p_44A, which each
                             ' add it once to their own balance. Example: balances 5,000 and 5,000,
                             ' concept 42 at 200 and 1,000 already returned this year give 9,400.
-                            .Total = mSALDOS("54").Saldo + mSALDOS("54A").Saldo + mCONCEPTOS.Item("42").Total * 2 - AcumuladoAnual54B
+                            .Total = mSALDOS("54").Saldo + If(mSALDOS("54A") Is Nothing, 0, mSALDOS("54A").Saldo) + mCONCEPTOS.Item("42").Total * 2 - AcumuladoAnual54B
 
                         End If
 
