@@ -10040,4 +10040,191 @@ Public Class Part009FormulasTests
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_LORRITOR (#82): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt)
+    ''' and skips a week whose first row is truncated; a week's holiday of 2 days at 400 exempts no more than the week's
+    ''' cap of 5 wages of 100; and captured fixed hours (7 at 350 / 7 x 2) exempt only what the 400 already exempt on
+    ''' 10 leaves of that cap.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalLorritorOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndCapsTheExemption()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_LORRITOR
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .FestivoActual = 2})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+        Assert.Equal(1600.0, C.Item("17").Total)
+        Assert.Equal(500.0, C.Item("EX17").Total)
+        Assert.Equal(1100.0, C.Item("17").Gravado)
+
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 10C 17 18 EX10 EXEN", "10 10C 17 18", "")
+        X.Item("10").Exento = 400
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 7
+        F.p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 350}, New CLS_PERIODO, X, Nothing)
+        Assert.Equal(700.0, X.Item("10C").Total)
+        Assert.Equal(100.0, X.Item("10C").Exento)
+        Assert.Equal(600.0, X.Item("10C").Gravado)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_LORRITOR (#82): paid leave pays its days, captured (1) or counted (2), at 400; company 005's branch 005
+    ''' pays its union dues at the month's end alone; a month end charges no union insurance past the month's 69 and 5; and the social-welfare, 2% and IETU
+    ''' lists take their keys whole, typed with spaces (5 is not 45, 2 is not 02), the welfare exempt up to 5 days of 100.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalLorritorPaysLeaveChargesDuesWhereItsRulesSayAndMatchesWholeKeys()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_LORRITOR
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveCompania = "005", .ClaveSucursal = "005", .CategoriaFactor = "S", .TipoTrabajador = "S"}
+        For Each Capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = Capturado
+            L.Item("02I").Cap1 = 1
+            L.Item("DIASC").Total = 2
+            F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(If(Capturado, 400.0, 800.0), L.Item("02I").Total)
+        Next
+
+        Dim Antes As Object() = {gPARAMS02.CuotaSindicalMonto, gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.ConceptosPrevisionSocial}
+        Try
+            gPARAMS02.CuotaSindicalMonto = 150
+            For Each MesFin As Boolean In {False, True}
+                Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM", "", "58")
+                F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = MesFin}, U, Conceptos("58", "", ""))
+                Assert.Equal(If(MesFin, 150.0, 0.0), U.Item("58").Total)
+            Next
+            Dim S As New CLS_TRABAJADORc With {.Clave = "1009", .ClaveCompania = "009", .CategoriaFactor = "S"}
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "58A 58B")
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "58A 58B")
+            A.Item("58A").AcumuladoMensual = 69
+            A.Item("58B").AcumuladoMensual = 5
+            F.d_58A_SEGURO_VIDA_CROC_(S, New CLS_PERIODO With {.MesFin = True}, D, A)
+            F.d_58B_OTROS_DESCUENTOS_SINDICAL_(S, New CLS_PERIODO With {.MesFin = True}, D, A)
+            Assert.Equal(0.0, D.Item("58A").Total)
+            Assert.Equal(0.0, D.Item("58B").Total)
+
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02.ConceptosPrevisionSocial = "27, 45,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+            Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 45 5 49 EX49", "45 5", "")
+            W.Item("DNOM").Total = 5
+            W.Item("45").Total = 1000
+            W.Item("5").Total = 300
+            F.c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, W)
+            Assert.Equal(1000.0, W.Item("49").Total)
+            Assert.Equal(500.0, W.Item("EX49").Total)
+        Finally
+            gPARAMS02.CuotaSindicalMonto = Antes(0)
+            gPARAMS02.Conceptos2pSn = Antes(1)
+            gPARAMS02.ConceptosIETU = Antes(2)
+            gPARAMS02.ConceptosPrevisionSocial = Antes(3)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_LORRITOR (#82): without the year's accumulations, an anniversary premium under its cap (15 minimum wages
+    ''' of 100) is exempt as it is and one above it only up to the cap, and no premium, proportional or captured, exempts
+    ''' nothing; and a worker hired on 1 December is in his first year in January, so the weekly vacations (12 days a year
+    ''' over 15 days at 365, with their 25% premium), the weekly aguinaldo and the provisions take his factor's first row.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalLorritorPremiumsExemptNoMoreThanTheyPayAndTheWeeklyAccrualsTakeTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_CRYSTAL_LORRITOR
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = 25}
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+            Assert.Equal(Caso(1), V.Item("21").Total)
+            Assert.Equal(Caso(2), V.Item("21").Exento)
+            Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+        Next
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, K, Nothing)
+        Assert.Equal(0.0, K.Item("EX21").Total)
+        Assert.Equal(0.0, K.Item("21").Gravado)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#, .f_pvaca = 25}
+        Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND DNOM SEPD AGUI PVAC PROPV 20 20A 21 EX21 30 EX30 PGR1 EXEN", "20 20A 21 30", "")
+            C.Item("DNOM").Total = 15
+            F.p_20A_VacacionesProporcionNom(A, S, C)
+            F.p_21_PRIMA_VACACIONAL_(A, S, C, Nothing)
+            F.p_30_AGUINALDONOM_(A, S, C, Conceptos("EX30", "", ""))
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
+            ' 0.49 days, as Cap1 keeps them, at 365 and 25%.
+            Assert.Equal(44.71, C.Item("21").Total, 2)
+            Assert.Equal(225.0, C.Item("30").Total, 2)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_LORRITOR's settlement (CLS_CRYSTAL_LORRITOR_fin, #82): the aguinaldo of a leave on 31 January 2024 runs from
+    ''' 1 January of the leave year (15 / 365 x 31 at 365), the savings box pays the balance of its deduction 64, and the
+    ''' fund refund is paid when the worker has no company balance 54A.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalLorritorSettlementPaysTheLeaveYearsAguinaldoTheSavingsBoxAndTheFund()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_LORRITOR_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y 54B 42", "30 49Y 54B", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 2000})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+        Assert.Equal(2000.0, A.Item("54B").Total)
+    End Sub
 End Class
