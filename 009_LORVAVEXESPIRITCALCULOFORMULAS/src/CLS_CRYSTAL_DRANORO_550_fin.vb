@@ -758,9 +758,9 @@ Public Class CLS_CRYSTAL_DRANORO_550_fin
             With mCONCEPTOS
                 If .Item("41C").Capturado Then
                     .Item("41C").Total = .Item("41C").Cap1 * mTRABAJADOR.SueldoDiario
-                    ' The captured 41C amount replaces 40B's Total, Exento and Gravado. Since 40B
-                    ' runs first, the 40B amount already added to PGR1 stays there.
-                    .Item("40B").Total = .Item("41C").Total
+                    ' The captured 41C amount is added to 40B, wholly taxable. Since 40B runs
+                    ' first, the 40B amount already added to PGR1 stays there.
+                    .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
                     .Item("40B").Exento = 0
                     .Item("40B").Gravado = .Item("40B").Total - .Item("40B").Exento
                 End If
