@@ -723,10 +723,9 @@ Public Class CLS_CRYSTAL_DRANORO_fin
             With mCONCEPTOS
                 If .Item("41C").Capturado = True Then
                     .Item("41C").Total = .Item("41C").Cap1 * mTRABAJADOR.SueldoDiario
-                    ' This copy into 40B happens after p_40B has already added 40B to PGR1,
-                    ' because the sequence runs 40B before 41C. The amount reaches PGR1 through
-                    ' 41C's own addition below, not through 40B.
-                    .Item("40B").Total = .Item("41C").Total
+                    ' The amount is added to 40B, which p_40B has already added to PGR1 (40B runs
+                    ' before 41C). The amount reaches PGR1 through 41C's own addition below.
+                    .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
                     .Item("40B").Exento = 0
                     .Item("40B").Gravado = .Item("40B").Total - .Item("40B").Exento
                 End If
