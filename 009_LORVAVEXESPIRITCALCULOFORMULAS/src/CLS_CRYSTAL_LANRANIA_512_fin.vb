@@ -889,8 +889,8 @@ Public Class CLS_CRYSTAL_LANRANIA_512_fin
                 '41C.- PREMIO ASISTENCIA (C)
                 If .Item("41C").Capturado Then
                     .Item("41C").Total = .Item("41C").Cap1 * mTRABAJADORL.SueldoDiario
-                    ' This overwrites 40B's Total and split with the 41C amount.
-                    .Item("40B").Total = .Item("41C").Total
+                    ' This adds the 41C amount to 40B's Total and resets its split.
+                    .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
                     .Item("40B").Exento = 0
                     .Item("40B").Gravado = .Item("40B").Total - .Item("40B").Exento
                 End If
