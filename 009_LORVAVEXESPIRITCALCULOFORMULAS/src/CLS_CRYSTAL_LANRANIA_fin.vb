@@ -752,10 +752,10 @@ Public Class CLS_CRYSTAL_LANRANIA_fin
                 Dim mTrabajadorCalc As CLS_TRABAJADORc = mTRABAJADOR
                 If .Item("41C").Capturado Then
                     .Item("41C").Total = .Item("41C").Cap1 * mTrabajadorCalc.SueldoDiario
-                    ' Overwrites 40B with this amount as fully taxable.
+                    ' Adds this amount to 40B as fully taxable.
                     ' p_40B_PREMIO_PUNTUALIDAD_A_FIN_ runs earlier and has already added its own
                     ' total to PGR1; that addition is not redone here.
-                    .Item("40B").Total = .Item("41C").Total
+                    .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
                     .Item("40B").Exento = 0
                     .Item("40B").Gravado = .Item("40B").Total - .Item("40B").Exento
                 End If
