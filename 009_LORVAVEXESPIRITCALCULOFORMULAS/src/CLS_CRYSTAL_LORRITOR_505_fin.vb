@@ -882,8 +882,8 @@ mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
             If cC.Item("41C").Capturado Then
                 cC.Item("41C").Total = cC.Item("41C").Cap1 * mT.SueldoDiario
-                ' This overwrites 40B's Total and resets its exempt and taxed split.
-                cC.Item("40B").Total = cC.Item("41C").Total
+                ' This adds the 41C amount to 40B's Total and resets its exempt and taxed split.
+                cC.Item("40B").Total = cC.Item("40B").Total + cC.Item("41C").Total
                 cC.Item("40B").Exento = 0
                 cC.Item("40B").Gravado = (cC.Item("40B").Total) - (cC.Item("40B").Exento)
             End If
