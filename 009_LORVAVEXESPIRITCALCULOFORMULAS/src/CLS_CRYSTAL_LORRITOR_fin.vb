@@ -900,7 +900,7 @@ Public Class CLS_CRYSTAL_LORRITOR_fin
                 With mCONCEPTOS
                     If .Item("41C").Capturado Then
                         .Item("41C").Total = .Item("41C").Cap1 * mTRABAJADOR.SueldoDiario
-                        .Item("40B").Total = .Item("41C").Total
+                        .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
                         .Item("40B").Exento = 0
                         .Item("40B").Gravado = .Item("40B").Total - .Item("40B").Exento
                     End If
