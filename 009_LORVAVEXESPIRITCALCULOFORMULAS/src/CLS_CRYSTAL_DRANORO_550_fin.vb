@@ -487,7 +487,7 @@ Public Class CLS_CRYSTAL_DRANORO_550_fin
                     .Item("30").Exento = _mExento
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
                 Else
-                    If .Item("30").Total < _mExento And _mExento > 0 Then
+                    If .Item("30").Total <= _mExento And _mExento > 0 Then
                         .Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = .Item("30").Total
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
