@@ -469,7 +469,7 @@ Public Class CLS_CRYSTAL_DRANORO_fin
                     .Item("EX30").Total = LimiteEx
                     .Item("30").Exento = LimiteEx
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < LimiteEx And LimiteEx > 0 Then
+                ElseIf .Item("30").Total <= LimiteEx And LimiteEx > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
