@@ -596,7 +596,7 @@ Public Class CLS_CRYSTAL_LORRITOR_fin
                         .Item("30").Exento = ExentoAgui
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
                         'Cuando el aguinaldo es menor al monto exento
-                    ElseIf .Item("30").Total < ExentoAgui And ExentoAgui > 0 Then
+                    ElseIf .Item("30").Total <= ExentoAgui And ExentoAgui > 0 Then
                         .Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = .Item("30").Total
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
