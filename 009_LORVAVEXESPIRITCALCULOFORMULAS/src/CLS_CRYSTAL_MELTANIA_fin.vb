@@ -524,7 +524,7 @@ salir:
                 mCONCEPTOSLocal.Item("EX30").Total = AguinaldoExento
                 mCONCEPTOSLocal.Item("30").Exento = AguinaldoExento
                 mCONCEPTOSLocal.Item("30").Gravado = mCONCEPTOSLocal.Item("30").Total - mCONCEPTOSLocal.Item("30").Exento
-            ElseIf mCONCEPTOSLocal.Item("30").Total < AguinaldoExento And AguinaldoExento > 0 Then
+            ElseIf mCONCEPTOSLocal.Item("30").Total <= AguinaldoExento And AguinaldoExento > 0 Then
                 mCONCEPTOSLocal.Item("EX30").Total = mCONCEPTOSLocal.Item("30").Total
                 mCONCEPTOSLocal.Item("30").Exento = mCONCEPTOSLocal.Item("30").Total
                 mCONCEPTOSLocal.Item("30").Gravado = mCONCEPTOSLocal.Item("30").Total - mCONCEPTOSLocal.Item("30").Exento
