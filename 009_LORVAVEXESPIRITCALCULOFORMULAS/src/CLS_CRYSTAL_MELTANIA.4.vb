@@ -67,10 +67,9 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                     QuincenaMes = 1
                 End If
 
-                ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                ' anniversaries, plus one. Someone hired in December, with a period ending the
-                ' next January, gets 1 + 1 = 2.
-                Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' Completed anniversaries up to the period end, plus one. Someone hired in
+                ' December, with a period ending the next January, gets 0 + 1 = 1.
+                Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                 Dim FilaCalculo() As DataRow
                 ' Looks up the row for this worker type and seniority year. With no matching
@@ -90,10 +89,10 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                     dPROPORCIONAL = DiasVacaciones / 365
                 End If
 
-                ' Marking 21 as captured with Cap1 set to this factor makes the later bonus
-                ' calculation take its captured branch. When the factor is 0, that branch
-                ' falls through to Cap2.
-                .Item("21").Cap1 = dPROPORCIONAL
+                ' Marking 21 as captured with Cap1 set to the proportional vacation days makes
+                ' the later bonus calculation take its captured branch. When those days are 0,
+                ' that branch falls through to Cap2.
+                .Item("21").Cap1 = dPROPORCIONAL * (.Item("DNOM").Total + .Item("DPEND").Total + QuincenaMes)
 
                 .Item("21").Capturado = True
 
@@ -120,8 +119,9 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
             With mCONCEPTOS
                 'Definirá la propiedad EXENTO_UMA en lugar de Salario minimo
                 Dim mExento20 As Double = IIf(.Item("21").Exento_UMA, gPARAMS02.UMA_Diario * 15, gPARAMS02.SalarioMinimoDf * 15)
-                ' This captured path checks only the per-period cap, ignores the yearly EX21
-                ' accumulation and does not add to EXEN, unlike the routines called below.
+                ' This captured path computes the amount here and splits it against the cap
+                ' left for the year, like the routines called below. EXEN and PGR1 are rebuilt
+                ' from Exento and Gravado after all perceptions.
                 If .Item("21").Capturado Then
                     'SI SE CAPTURO EN PERIODICO
                     If .Item("21").Cap1 <> 0 Then
@@ -135,6 +135,12 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                     End If
                     .Item("EX21").Total = 0
                     If .Item("21").Total <> 0 Then
+                        If Not (mCONCEPTOSANUALES Is Nothing) AndAlso Not mPERIODO.IsAnioInicio Then
+                            mExento20 -= mCONCEPTOSANUALES.Item("EX21").AcumuladoAnual
+                            If mExento20 < 0 Then
+                                mExento20 = 0
+                            End If
+                        End If
                         If mExento20 > .Item("21").Total Then
                             .Item("EX21").Total = .Item("21").Total
                             .Item("PGR1").Total += (.Item("21").Total - mExento20)
@@ -241,7 +247,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If (mExento20) > .Item("21").Total And .Item("21").Total > 0 Then
+                    If (mExento20) > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += (.Item("21").Total - mExento20)
                         .Item("21").Exento = .Item("21").Total
@@ -369,7 +375,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             End If
                         Else
-                            If (mExento20) > .Item("21").Total And .Item("21").Total > 0 Then
+                            If .Item("21").Total > (mExento20) Then
                                 .Item("EX21").Total = mExento20
                                 .Item("PGR1").Total += (.Item("21").Total - mExento20)
                                 .Item("21").Exento = mExento20
@@ -445,7 +451,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If (mExento20) > .Item("21").Total And .Item("21").Total > 0 Then
+                    If (mExento20) > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += (.Item("21").Total - mExento20)
                         .Item("21").Exento = .Item("21").Total
