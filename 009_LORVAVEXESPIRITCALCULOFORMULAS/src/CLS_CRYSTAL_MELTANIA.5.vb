@@ -448,9 +448,9 @@ Salir:
                         .Total = 0
                     End If
                 Else
-                    ' Division binds before subtraction, so this is accumulated 54 less half of
+                    ' Division binds before subtraction, so this is accumulated 54A less half of
                     ' concept 71. Exento and Gravado are not set here.
-                    .Total = mCONCEPTOS.Item("54").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
+                    .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
                 End If
             End With
         Catch ex As Exception
