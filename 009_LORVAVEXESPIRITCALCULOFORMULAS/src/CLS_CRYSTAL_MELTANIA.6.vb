@@ -120,10 +120,9 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
 
                             If TRABAJADOR.ClaveCompania.Trim = "006" And PERIODO.IsMesFin Then
                                 ' Pays what remains of 250 after what concept 45 already
-                                ' accumulated this month, prorated by DiasReales. Example: (250 -
-                                ' 100) / 31 * 31 = 150.
-                                Dtotal = (250 - ANUALES("45").AcumuladoMensual) / DiasRealesMes * DiasReales
-                                Dtotal = Dtotal + (CONCEPTOS("DIASO").Total + ANUALES("DIASO").AcumuladoMensual)
+                                ' accumulated this month, prorated by DiasReales plus the month's
+                                ' DIASO days. Example: (250 - 100) / 31 * 31 = 150.
+                                Dtotal = (250 - ANUALES("45").AcumuladoMensual) / DiasRealesMes * (DiasReales + CONCEPTOS("DIASO").Total + ANUALES("DIASO").AcumuladoMensual)
                             End If
 
                             ' SPA qualifies from 21 real days. SNA needs more than 21. Outside
