@@ -253,6 +253,8 @@ Partial Public Class CLS_CRYSTAL_MELTANIA : Implements I_FORMULARIO
                 mBaseGravadaACUMULADA = (_Conceptos("PGR1").Total / mDNOM_DPEND) * DiasDelPeriodo
             End If
 
+            If mDNOM_DPEND = 0 Then mBaseGravadaACUMULADA = 0
+
             mTablasImpuestos113 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mBaseGravadaACUMULADA)
             mTablasImpuestos114 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(mBaseGravadaACUMULADA)
             mTablasImpuestos115 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(mBaseGravadaACUMULADA)
