@@ -61,12 +61,11 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                     .Item("58").Total = .Item("58").Cap1
                 Else
                     ' In VB, And binds tighter than Or. The test is therefore (category S, a
-                    ' nonzero flat amount and a company outside the listed six) Or (company
+                    ' nonzero flat amount and a company outside the listed seven) Or (company
                     ' 005 at any branch other than 005). The second part applies whatever the
-                    ' category or the amount. Company 005 is not in the exclusion list. So 005
-                    ' at branch 005 also takes this path when the category is S and the amount
-                    ' is nonzero.
-                    If (mTRABAJADOR.CategoriaFactor.Trim() = "S") And (gPARAMS02.CuotaSindicalMonto <> 0) And (mTRABAJADOR.ClaveCompania.Trim <> "001" And mTRABAJADOR.ClaveCompania.Trim <> "002" And mTRABAJADOR.ClaveCompania.Trim <> "003" And mTRABAJADOR.ClaveCompania.Trim <> "004" And mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") Or (mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005") Then
+                    ' category or the amount. Company 005 at branch 005 falls through to the
+                    ' month-end block below.
+                    If (mTRABAJADOR.CategoriaFactor.Trim() = "S") And (gPARAMS02.CuotaSindicalMonto <> 0) And (mTRABAJADOR.ClaveCompania.Trim <> "001" And mTRABAJADOR.ClaveCompania.Trim <> "002" And mTRABAJADOR.ClaveCompania.Trim <> "003" And mTRABAJADOR.ClaveCompania.Trim <> "004" And mTRABAJADOR.ClaveCompania.Trim <> "005" And mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") Or (mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005") Then
                         .Item("58").Total = gPARAMS02.CuotaSindicalMonto
                     Else
                         ' Companies with no matching block below, and workers whose category
@@ -104,8 +103,8 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                                 .Item("58").Total = gPARAMS02.CuotaSindicalMonto
                             End If
 
-                            ' For 005 at branch 005 this is reached only when
-                            ' CuotaSindicalMonto is 0, so it assigns 0.
+                            ' Company 005 at branch 005 is charged the flat amount only
+                            ' at month end.
                             If (mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim = "005" And mPERIODO.IsMesFin) Then
                                 .Item("58").Total = gPARAMS02.CuotaSindicalMonto
                             End If
@@ -151,9 +150,11 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                                         ' charges 34.5, and month end tops up to 69. Example:
                                         ' 34.5 already accumulated gives 34.5, and nothing
                                         ' accumulated gives 69. At month end with 69 or more
-                                        ' accumulated, the Else branch still charges 34.5.
+                                        ' accumulated, nothing more is charged.
                                         If (mPERIODO.IsMesFin And mANUALES.Item("58A").AcumuladoMensual < 69) Then
                                             mCONCEPTOS.Item("58A").Total = 69 - mANUALES.Item("58A").AcumuladoMensual
+                                        ElseIf (mPERIODO.IsMesFin) Then
+                                            mCONCEPTOS.Item("58A").Total = 0
                                         Else
                                             mCONCEPTOS.Item("58A").Total = 34.5
                                         End If
@@ -190,6 +191,8 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                                         ' accumulated gives 2.5 at month end.
                                         If (mPERIODO.IsMesFin And mANUALES.Item("58B").AcumuladoMensual < 5) Then
                                             mCONCEPTOS.Item("58B").Total = 5 - mANUALES.Item("58B").AcumuladoMensual
+                                        ElseIf (mPERIODO.IsMesFin) Then
+                                            mCONCEPTOS.Item("58B").Total = 0
                                         Else
                                             mCONCEPTOS.Item("58B").Total = 2.5
                                         End If
