@@ -7,8 +7,9 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
 
     ''' <summary>
     ''' Each pay rule below works on one employee and one period, and writes its results into the
-    ''' concept collection it is given. Errors are caught and shown in a message box and are not
-    ''' raised again. The run then goes on with whatever values were already written. No function
+    ''' concept collection it is given. Errors are caught and shown in a message box and, except in
+    ''' p_01_Sueldo, are not raised again. There the run goes on with whatever values were already
+    ''' written. No function
     ''' assigns a return value, so each one returns Nothing.
     ''' </summary>
     Dim OPERACION As String
@@ -73,6 +74,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
             End With
         Catch ex As Exception
             MessageBox.Show("p_01_SUELDO_ : " + ex.Message)
+            Throw
         End Try
 
     End Function
@@ -618,10 +620,10 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                 If .Capturado = True Then
 
                     If .Cap1 <> 0 Then
-                        ' When captured, days are still negated, the same as the other absence
-                        ' lines.
+                        ' When captured, days are paid at the daily wage, the same as the
+                        ' non-captured branch.
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario) * -1
+                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario)
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
