@@ -167,6 +167,8 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
                                     ' 34.5. Other periods take the fixed half amount, 34.5.
                                     If mPERIODO.IsMesFin And mANUALES.Item("58A").AcumuladoMensual < 69 Then
                                         mCONCEPTOS.Item("58A").Total = 69 - mANUALES.Item("58A").AcumuladoMensual
+                                    ElseIf mPERIODO.IsMesFin Then
+                                        mCONCEPTOS.Item("58A").Total = 0
                                     Else
                                         mCONCEPTOS.Item("58A").Total = 34.5
                                     End If
