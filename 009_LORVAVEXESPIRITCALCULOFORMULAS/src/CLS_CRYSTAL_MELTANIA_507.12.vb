@@ -537,15 +537,19 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507 : Implements I_FORMULARIO
                 ' nonzero position only when the type is also "P". Because a comma is appended
                 ' to each key, every key in the list, the last included, must end with a
                 ' comma.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, KCONCEPTO) And (c.TipoConcepto.Trim = "P") Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & KCONCEPTO) And (c.TipoConcepto.Trim = "P") Then
                     PREV = Conceptos("49")
                     ' This adds onto whatever Total concept 49 already has. Nothing here
                     ' resets it, so running this twice counts each perception twice.
                     PREV.Total += c.Total
                 End If
             Next
-            ' EX49 takes the full accumulated 49 total.
-            Conceptos("EX49").Total = Conceptos("49").Total
+            ' EX49 takes the accumulated 49 total, up to the PREVISION limit.
+            If Conceptos("49").Total > PREVISION Then
+                Conceptos("EX49").Total = PREVISION
+            Else
+                Conceptos("EX49").Total = Conceptos("49").Total
+            End If
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
