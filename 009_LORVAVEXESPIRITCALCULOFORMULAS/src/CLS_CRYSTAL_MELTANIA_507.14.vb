@@ -160,9 +160,9 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
                     mCONCEPTOS.Item("2%SN").Total = mCONCEPTOS.Item("2%SN").Total + (mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS.Item("B2%N").Total = mCONCEPTOS.Item("B2%N").Total + mCONCEPTO.Total
                 End If
-                ' No type, Totaliza or comma check applies here: any concept whose key appears in
+                ' No type or Totaliza check applies here: any concept whose key is listed in
                 ' ConceptosIETU adds to BIETU.
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") Then
                     mCONCEPTOS.Item("BIETU").Total = mCONCEPTOS.Item("BIETU").Total + mCONCEPTO.Total
                 End If
             Next
