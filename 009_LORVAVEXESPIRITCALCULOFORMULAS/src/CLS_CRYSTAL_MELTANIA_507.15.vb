@@ -235,8 +235,9 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
             End If
         Catch ex As Exception
             ' Any exception stops the run at the failing step. Concepts already written stay in
-            ' mCONCEPTOS, and the caller gets no exception, only this message box.
+            ' mCONCEPTOS, and the exception is shown in this message box and then passed to the caller.
             MessageBox.Show("CLS_CRYSTAL_MELTANIA_507.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -294,6 +295,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
