@@ -33,9 +33,10 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
             Call c_DEDU_DEDUCCIONES_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             Call c_CHEQ_NOMINA_ELECTRONICA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
-            ' Errors are shown and swallowed, so the method returns normally and the caller gets
-            ' no sign that this employee failed.
+            ' Errors are shown and then passed on, so the caller learns that this employee
+            ' failed.
             MessageBox.Show("CLS_CRYSTAL_MELTANIA_507.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
