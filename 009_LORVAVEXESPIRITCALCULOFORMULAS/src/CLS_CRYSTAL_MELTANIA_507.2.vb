@@ -226,9 +226,10 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
                         mTiempoSemana.HorasExtraTotales += mTiempoExtra.HorasExtraTotales
 
                         mTiempoSemana.HorasExtra_fijas += mTiempoExtra.HorasExtra_fijas
+                        mTiempoSemana.IsSemanaTrunca = mTiempoSemana.IsSemanaTrunca Or mTiempoExtra.IsSemanaTrunca
                         mTiempoSemana.ClavePeriodo = mTiempoExtra.ClavePeriodo
                         mTiempoSemana.Semana = mTiempoExtra.Semana
-                        _coleccionH.Add(mTiempoSemana)
+                        If mTiempoExtra.Semana <> SemAnterior Then _coleccionH.Add(mTiempoSemana)
                         SemAnterior = mTiempoExtra.Semana
                     Next
                     SemAnterior = 0
@@ -254,7 +255,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
                         Dim TopeHrs As Integer = 36
                         mTiempoExtra.HorasExtraDobles += IIf(mTiempoExtra.HorasExtraActuales >= TopeHrs, TopeHrs, mTiempoExtra.HorasExtraActuales)
                         mTiempoExtra.HorasExtraTriples += IIf(mTiempoExtra.HorasExtraActuales >= TopeHrs, mTiempoExtra.HorasExtraActuales - TopeHrs, 0)
-                        If mTiempoSemana.IsSemanaTrunca = False Then
+                        If mTiempoExtra.IsSemanaTrunca = False Then
                             Dim HorasExtraDobles() As Double = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mTiempoExtra.HorasExtraDobles, 0, _ZM, i_PlazaAcumulada, .Item("10").Exento_UMA)
                             .Item("10").Cap1 += mTiempoExtra.HorasExtraDobles
                             .Item("10").Total += HorasExtraDobles(0)
@@ -295,13 +296,14 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
                             i_PlazaAcumulada += Festivo(3)
                             Dim ExentoF As Double = Festivo(1)
 
-                            ' While budget remains and a holiday amount exists, the helper's whole
-                            ' exempt amount is taken and the budget is used up.
+                            ' While budget remains and a holiday amount exists, the helper's
+                            ' exempt amount, up to what remains of the budget, is taken and the
+                            ' budget is used up.
                             If ExentoF >= _SueldoOExentoHE_Total Or (_SueldoOExentoHE_Total > 0 And Not .Item("17").Total = 0 And mTiempoExtra.FestivoActual > 0) Then
 
                                 If _SueldoOExentoHE_Total > 0 Then
-                                    .Item("EX17").Total += Festivo(1)
-                                    .Item("17").Exento += Festivo(1)
+                                    .Item("EX17").Total += Math.Min(ExentoF, _SueldoOExentoHE_Total)
+                                    .Item("17").Exento += Math.Min(ExentoF, _SueldoOExentoHE_Total)
                                     .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                     _SueldoOExentoHE_Total = 0
                                 ElseIf Not .Item("17").Total = 0 And ExentoF > 0 Then
