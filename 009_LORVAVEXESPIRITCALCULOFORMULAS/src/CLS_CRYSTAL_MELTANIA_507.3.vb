@@ -183,7 +183,8 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
                 ' before this method runs.
                 AyudasNoExentas = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                 If AyudasNoExentas > ExentoF Then
-                  .Item("10C").Exento = (ExentoF - AyudasNoExentas)
+                  .Item("10C").Exento = 0
+                  .Item("10C").Gravado = .Item("10C").Total
                 End If
               End If
 
@@ -277,12 +278,12 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
                   AplicaCOMPEJEC = CBool(IIf(Not IsDBNull(vDATOS(0).Item("COMP_EJECUTIVA")), vDATOS(0).Item("COMP_EJECUTIVA"), False))
                 End If
                 If AplicaCOMPEJEC Then
-                  If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) <> 0 Then
+                  If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then
                     ' An early exit here leaves Total at the zero set above and leaves Exento
                     ' and Gravado unchanged.
                     Exit Function
                   End If
-                  If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) <> 0 Then
+                  If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then
                     Exit Function
                   End If
 
