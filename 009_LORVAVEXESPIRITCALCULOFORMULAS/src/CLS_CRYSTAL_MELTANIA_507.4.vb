@@ -212,7 +212,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
 
                 Else
 
-                    If AussemExentoXAnio > .Item("21").Total And .Item("21").Total > 0 Then
+                    If AussemExentoXAnio > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += .Item("21").Total - AussemExentoXAnio
                         .Item("21").Exento = .Item("21").Total
@@ -354,7 +354,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
 
                     Else
 
-                        If AuxCalculoImssManual > .Item("21").Total And .Item("21").Total > 0 Then
+                        If .Item("21").Total > AuxCalculoImssManual Then
                             .Item("EX21").Total = AuxCalculoImssManual
                             .Item("PGR1").Total += .Item("21").Total - AuxCalculoImssManual
                             .Item("21").Exento = AuxCalculoImssManual
