@@ -227,8 +227,8 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
 		End Try
 	End Function
 	''' <summary>
-	''' Year-end bonus paid through the regular payroll. The full 30-day exemption applies on
-	''' each call, with no deduction for earlier payments. No PGR total is updated here.
+	''' Year-end bonus paid through the regular payroll. The 30-day exemption is reduced by
+	''' what EX30 has already accumulated this year. No PGR total is updated here.
 	''' </summary>
 	Public Overridable Function p_30_AGUINALDONOM_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
 										  ByVal mPERIODO As CLS_PERIODO,
@@ -242,7 +242,8 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
 
 				'-----------------------------CON EXENTO DE UMA A APLICAR
 				Dim ExentoAguinaldo As Double
-				ExentoAguinaldo = IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30
+				ExentoAguinaldo = IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30 - mANUALES.Item("EX30").AcumuladoAnual
+				If ExentoAguinaldo < 0 Then ExentoAguinaldo = 0
 				Dim MesSemanas As Integer
 				MesSemanas = Date.DaysInMonth(Year(mPeriodox.FechaInicial), Month(mPeriodox.FechaInicial))
 
@@ -273,10 +274,9 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
 					End If
 
 					Dim AntPeriodoFin As Integer
-					' DateDiff by year counts calendar-year boundaries crossed, not completed
-					' years. Hired in December with the period ending the next January gives 1
-					' + 1 = 2.
-					AntPeriodoFin = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+					' Completed years plus one, the service year in progress. Hired in
+					' December with the period ending the next January gives 0 + 1 = 1.
+					AntPeriodoFin = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
 					Dim fila_integracion As Data.DataRow()
 					' Single quotes in the worker type are doubled so the value stays inside
