@@ -101,8 +101,8 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
                                     If mTRABAJADOR.ClaveCompania.Trim = "006" And mPERIODO.IsMesFin Then
                                         ' Pays only what remains of 250 after the vouchers already
                                         ' paid this month, prorated over the month's days.
-                                        ValDesp = ((250 - mANUALES.Item("45").AcumuladoMensual) / DiasDelMes * DiasTotales) + _
-                                                                    (mCONCEPTOS.Item("DIASO").Total + mANUALES.Item("DIASO").AcumuladoMensual)
+                                        ValDesp = ((250 - mANUALES.Item("45").AcumuladoMensual) / DiasDelMes * (DiasTotales + _
+                                                                    (mCONCEPTOS.Item("DIASO").Total + mANUALES.Item("DIASO").AcumuladoMensual)))
                                     End If
                                     ' SPA qualifies from 21 days, SNA only above 21.
                                     If mTRABAJADOR.ClaveCompania.Trim = "002" And mPERIODO.IsMesFin And mTRABAJADOR.TipoFactor.Trim = "SPA" And DiasTotales >= 21 Then
@@ -544,7 +544,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
                                     ' DiasProyecta days. Example: 5,000 over 15 active days with
                                     ' DiasProyecta 30.4 gives 10,133.33. With no active days the
                                     ' base is 0.
-                                    Base_Q = IIf(DiasActiv > 0, ((.Item("PGR1").AcumuladoMensual + mCONCEPTOS.Item("PGR1").Total + .Item("PSGR").AcumuladoMensual + mCONCEPTOS.Item("PSGR").Total) / DiasActiv * DiasProyecta), 0)
+                                    Base_Q = IIf(DiasActiv > 0, ((.Item("PGR1").AcumuladoMensual + mCONCEPTOS.Item("PGR1").Total + .Item("PSGR").AcumuladoMensual + mCONCEPTOS.Item("PSGR").Total) / (DiasActiv + Dias) * DiasProyecta), 0)
                                 End If
                                 ' A captured PGR1 replaces the whole base, including the
                                 ' accumulated amounts and the projection. It also replaces PGR1's
