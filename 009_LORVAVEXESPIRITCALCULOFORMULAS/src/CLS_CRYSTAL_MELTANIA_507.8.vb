@@ -210,6 +210,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
                 mCOL_CONCEPTOS("PGR1").Total = mCOL_CONCEPTOS("PGR1").Cap3
                 BASE_PAM = mCOL_CONCEPTOS("PGR1").Total / QQ * DIASxMES
             End If
+            If QQ = 0 Then BASE_PAM = 0
 
             oTBI_01 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(BASE_PAM)
             Dim oTBI_112 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(BASE_PAM)
