@@ -448,12 +448,12 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
         Try
 
 
-            ' Captured days in Cap1 overwrite DIASC and are deducted at the daily salary.
+            ' Captured days in Cap1 overwrite DIASC and are paid at the daily salary.
             With mCONCEPTOS.Item("02I")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario) * (-1)
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     Else
                         If .Cap2 <> 0 Then
                             .Total = .Cap2
