@@ -50,6 +50,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
                                                                            And mTRABAJADOR.ClaveCompania.Trim <> "002" _
                                                                            And mTRABAJADOR.ClaveCompania.Trim <> "003" _
                                                                            And mTRABAJADOR.ClaveCompania.Trim <> "004" _
+                                                                           And mTRABAJADOR.ClaveCompania.Trim <> "005" _
                                                                            And mTRABAJADOR.ClaveCompania.Trim <> "006" _
                                                                            And mTRABAJADOR.ClaveCompania.Trim <> "012") _
                         Or (mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005") Then
