@@ -497,8 +497,8 @@ ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
                     lCONCEPTOS("49").Total += oConcepto.Total
                 End If
             Next
-            ' The whole social welfare total is copied to EX49 as its exempt part.
-            lCONCEPTOS("EX49").Total = lCONCEPTOS("49").Total
+            ' The social welfare total, up to lMaximoExento, is copied to EX49 as its exempt part.
+            lCONCEPTOS("EX49").Total = Math.Min(CDbl(lCONCEPTOS("49").Total), lMaximoExento)
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         Finally
