@@ -255,10 +255,11 @@ ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO _
                                 .HorasExtraTotales += mHrsEx1.HorasExtraTotales
 
                                 .HorasExtra_fijas += mHrsEx1.HorasExtra_fijas
+                                .IsSemanaTrunca = .IsSemanaTrunca Or mHrsEx1.IsSemanaTrunca
                                 .ClavePeriodo = mHrsEx1.ClavePeriodo
                                 .Semana = mHrsEx1.Semana
                             End With
-                            mHExtrasCol.Add(JObjHr)
+                            If mHrsEx1.Semana <> SemanaAnterior Then mHExtrasCol.Add(JObjHr)
 
                             SemanaAnterior = mHrsEx1.Semana
 
@@ -287,7 +288,7 @@ ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO _
 
                             mHr1.HorasExtraDobles = mHr1.HorasExtraDobles + IIf(mHr1.HorasExtraActuales >= nExentos, nExentos, mHr1.HorasExtraActuales)
                             mHr1.HorasExtraTriples = mHr1.HorasExtraTriples + IIf(mHr1.HorasExtraActuales >= nExentos, mHr1.HorasExtraActuales - nExentos, 0)
-                            If Not JObjHr.IsSemanaTrunca Then
+                            If Not mHr1.IsSemanaTrunca Then
                                 'Horas Extras dobles  
                                 mHorasExtras_PgoSemanal = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mHr1.HorasExtraDobles, 0, CInt(nRegistros), AcumExentos, .Item("10").Exento_UMA)
                                 .Item("10").Cap1 += mHr1.HorasExtraDobles
