@@ -52,10 +52,9 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
                 End If
 
                 Dim antig As Integer
-                ' DateDiff by year counts calendar-year boundaries, not full years. Adding 1
-                ' gives the seniority row to look up. Example: hired December 2020 and a
-                ' period ending January 2021 give 1 + 1 = 2.
-                antig = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' Completed years of service plus one give the seniority row to look up.
+                ' Example: hired December 2020 and a period ending January 2021 give 0 + 1 = 1.
+                antig = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 ' If no row matches the worker type and seniority, DiasV stays 0 and the
                 ' proportional vacation and premium proportion come out as zero.
                 Dim tipoi() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antig & "'")
@@ -211,7 +210,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If mExento21 > .Item("21").Total And .Item("21").Total > 0 Then
+                    If mExento21 > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += .Item("21").Total - mExento21
                         .Item("21").Exento = .Item("21").Total
@@ -316,7 +315,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             End If
                         Else
-                            If mExento21 > .Item("21").Total And .Item("21").Total > 0 Then
+                            If .Item("21").Total > mExento21 Then
                                 .Item("EX21").Total = mExento21
                                 .Item("PGR1").Total += .Item("21").Total - mExento21
                                 .Item("21").Exento = mExento21
@@ -379,7 +378,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If mExento21 > .Item("21").Total And .Item("21").Total > 0 Then
+                    If mExento21 > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += .Item("21").Total - mExento21
                         .Item("21").Exento = .Item("21").Total
