@@ -14,9 +14,10 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
     Public Function p_27B_AYUDA_GASOLINA_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
+                .Item("27B").Total = 0R
                 If .Item("27B").Capturado Then
-                    ' Total is not reset first. When not captured it keeps the value it already
-                    ' held and still adds to PGR1.
+                    ' Total is reset first. When not captured it stays 0 and adds nothing
+                    ' to PGR1.
                     .Item("27B").Total = .Item("27B").Cap1
                 End If
                 ' PGR1 accumulates the taxable amount of every concept. Each call adds to it
@@ -218,9 +219,9 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
             With mCONCEPTOS
                 Dim T = mTRABAJADOR
                 Dim P = mPERIODO
-                ' This version caps each payment at 30 days' worth on its own. It does not
-                ' subtract the yearly EX30 total and does not add to PGR2.
-                Dim LIM_EXENTO As Double = CDbl(IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30
+                ' This version caps each payment at 30 days' worth less the yearly EX30 total.
+                ' It does not add to PGR2.
+                Dim LIM_EXENTO As Double = Max(0R, CDbl(IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30 - mANUALES.Item("EX30").AcumuladoAnual)
                 Dim dias_mes As Integer = Date.DaysInMonth(Year(P.FechaInicial), Month(P.FechaInicial))
                 Dim Bankcero As Integer
                 Dim antiguedad As Integer
@@ -246,10 +247,9 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
                     If dias_mes = 31 And Mid(P.Categoria, 1, 1) = "Q" And P.IsMesFin And Mid(T.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then
                         Bankcero = 1
                     End If
-                    ' DateDiff by year counts calendar-year boundaries crossed, not full years
-                    ' served. Hiring late in one year with a period ending early in the next gives
-                    ' 1 + 1 = 2.
-                    antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+                    ' Completed years served up to the period end, plus one. Hiring late in one
+                    ' year with a period ending early in the next gives 0 + 1 = 1.
+                    antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     ' Quotes in the worker type are doubled so the DataTable filter stays well
                     ' formed. Seniority is matched as text.
                     factores = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") + "' AND antiguedad = '" + CStr(antiguedad) + "'")
@@ -448,6 +448,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
                     ' Absences beyond DIAST count. The result is floored at zero.
                     Dim auss As Double = .Item("DAUS").Total - .Item("DIAST").Total
                     auss = IIf(auss < 0, 0, auss)
+                    .Item("40B").Total = 0R
                     ' Later checks overwrite earlier ones, so their order decides the result.
                     If T.ClaveCompania.Trim = "001" And Mid(T.ClavePuesto.Trim, 1, 3) = "188" Then
                         .Item("40B").Total = 300
