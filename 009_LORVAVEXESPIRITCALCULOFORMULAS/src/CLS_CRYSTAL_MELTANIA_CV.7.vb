@@ -470,7 +470,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
                     ' Projects to a monthly base. For example, with nothing accumulated, 7000
                     ' over 7 days with DiasProyecta 30.4 gives 30400. When Dias is zero or
                     ' negative, the base is zero and the division is skipped.
-                    Base_Gravado = IIf(Dias > 0, (MAN.Item("PGR1").AcumuladoMensual + CON.Item("PGR1").Total + MAN.Item("PSGR").AcumuladoMensual + CON.Item("PSGR").Total) / Dias * mDias, 0)
+                    Base_Gravado = IIf(Dias > 0, (MAN.Item("PGR1").AcumuladoMensual + CON.Item("PGR1").Total + MAN.Item("PSGR").AcumuladoMensual + CON.Item("PSGR").Total) / (Dias + p_Dias) * mDias, 0)
                 End If
 
                 ' A captured PGR1 replaces both the period total and the whole base, bypassing
