@@ -21,7 +21,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
             Dim mSUELDOS As Double = mCOLECCION("DNOM").Total + mCOLECCION("DPEND").Total
             ' Scales the period amount up to a monthly figure. Example: PGR1 3000 and mSUELDOS 15
             ' give 3000 / 15 * 30.4166 = 6083.32. If mSUELDOS is 0, Double division gives Infinity
-            ' or NaN rather than an exception.
+            ' or NaN rather than an exception, and the monthly figure is set to 0 below.
             Dim mISRSDMENSUAL As Double = (mCOLECCION("PGR1").Total / mSUELDOS) * mDSDI
             ' The first non-zero of Cap1, Cap2, Cap3 replaces PGR1.Total itself, not just the
             ' local base, so later formulas reading PGR1 also see the entered amount. No Capturado
@@ -36,6 +36,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
                 mCOLECCION("PGR1").Total = mCOLECCION("PGR1").Cap3
                 mISRSDMENSUAL = (mCOLECCION("PGR1").Total / mSUELDOS) * mDSDI
             End If
+            If mSUELDOS = 0 Then mISRSDMENSUAL = 0
             ' All three tables are looked up by the monthly figure, so the override above must run
             ' before these lookups.
             Dim mTABLAImpuestos As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mISRSDMENSUAL)
@@ -267,8 +268,8 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
                 mISR1.CalculoReglamento113SinSubsEmp_(mBaseNormal)
                 ' Example: SueldoDiario 300 over 30 days gives a base of 9000. An ISPT of 900
                 ' gives a coefficient of 0.1, so PGR3 5000 gives 500. With SueldoDiario 0 the
-                ' coefficient is NaN (0/0), which fails the < 0 test and ends up in the total.
-                mCoeficienteISP = mISR1.ISPT / mBaseNormal
+                ' coefficient stays 0.
+                If mBaseNormal <> 0 Then mCoeficienteISP = mISR1.ISPT / mBaseNormal
                 mBaseCalculoISP = mCONCEPTOS("PGR3").Total * mCoeficienteISP
                 ' A negative result goes to 800 as a positive amount, and 51C gets 0.
                 If mBaseCalculoISP < 0 Then
