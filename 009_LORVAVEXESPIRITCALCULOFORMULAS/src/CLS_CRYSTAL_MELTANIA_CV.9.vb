@@ -433,7 +433,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
 
             aplicaParaDiasAnteriores = 0
             ' This is the same extra-day rule as in d_52, but without the operacion check.
-            If (ndias_mes = 31) And (Left(mPERIODO.Categoria, 1) = "Q" Or Left(mPERIODO.Categoria, 1) = "M") And mPERIODO.IsMesFin And cTRAB.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+            If (DateTime.DaysInMonth(cNOM.FechaInicial.Year, cNOM.FechaInicial.Month) = 31) And (Left(mPERIODO.Categoria, 1) = "Q" Or Left(mPERIODO.Categoria, 1) = "M") And mPERIODO.IsMesFin And cTRAB.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
 
                 aplicaParaDiasAnteriores = 1
             End If
