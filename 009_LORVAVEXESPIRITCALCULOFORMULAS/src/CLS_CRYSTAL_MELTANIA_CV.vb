@@ -19,7 +19,8 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
                                 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                                 ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION, ByVal modo As String) As Object
         ' The function returns nothing. Results are written into the mCONCEPTOS entries, and a
-        ' failure is only shown in a message box. Values written before the failure stay in place.
+        ' failure is shown in a message box and then raised to the caller. Values written before
+        ' the failure stay in place.
         Try
 
             With mTRABAJADOR
@@ -69,9 +70,10 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
 
             End With
         Catch ex As Exception
-            ' The exception is swallowed. The calculation run goes on with whatever totals were
-            ' already set.
+            ' The exception is shown and then raised again, so the caller knows the totals are
+            ' incomplete.
             MessageBox.Show("p_01_SUELDO_ : " & ex.Message)
+            Throw
         End Try
     End Function
     Public Function p_01A_Honorarios(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
@@ -430,7 +432,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
                     If .Cap1 <> 0 Then
                         ' Days for leave with pay use DIASC.
                         mCONCEPTOS("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
@@ -600,6 +602,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
 
         Catch ex As Exception
             MessageBox.Show("p_04_CUARTOS_EXTRAS_() : " & ex.Message)
+            Throw
         End Try
 
     End Function
