@@ -51,13 +51,13 @@ Partial Public Class CLS_CRYSTAL_MOS : Implements I_FORMULARIO
                     .Item("58").Total = .Item("58").Cap1
                 Else
                     ' And binds tighter than Or, so this reads as (category S, a non-zero
-                    ' CuotaSindicalMonto and a company outside 001, 002, 003, 004, 006 and
-                    ' 012) Or (company 005 outside branch 005). A company 005 worker outside
+                    ' CuotaSindicalMonto and a company outside 001, 002, 003, 004, 005, 006
+                    ' and 012) Or (company 005 outside branch 005). A company 005 worker outside
                     ' branch 005 therefore takes the flat amount whatever the category or the
-                    ' amount. And does not short-circuit, so every Trim runs, and a Nothing
-                    ' key throws into the Catch.
+                    ' amount; branch 005 falls to the month-end rule below. And does not
+                    ' short-circuit, so every Trim runs, and a Nothing key throws into the Catch.
                     If y.CategoriaFactor.Trim = "S" And gPARAMS02.CuotaSindicalMonto <> 0 And (y.ClaveCompania.Trim <> "001" And y.ClaveCompania.Trim <> "002" And y.ClaveCompania.Trim <> "003" And _
-                                                              y.ClaveCompania.Trim <> "004" And y.ClaveCompania.Trim <> "006" And y.ClaveCompania.Trim <> "012") Or (y.ClaveCompania.Trim = "005" And y.ClaveSucursal.Trim <> "005") Then
+                                                              y.ClaveCompania.Trim <> "004" And y.ClaveCompania.Trim <> "005" And y.ClaveCompania.Trim <> "006" And y.ClaveCompania.Trim <> "012") Or (y.ClaveCompania.Trim = "005" And y.ClaveSucursal.Trim <> "005") Then
                         .Item("58").Total = gPARAMS02.CuotaSindicalMonto
                     ElseIf y.CategoriaFactor.Trim = "S" Then
                         ' Mid(..., 1, 2) excludes every worker type that begins with "SM",
