@@ -589,7 +589,7 @@ Partial Public Class CLS_CRYSTAL_MOS
 
     ''' <summary>
     ''' Adds into concept 49 the Total of every "P" concept whose key is listed in
-    ''' ConceptosPrevisionSocial, then mirrors the result into EX49.
+    ''' ConceptosPrevisionSocial, then puts it into EX49 up to the days' legal limit.
     ''' </summary>
     Public Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                         ByVal mPERIODO As CLS_PERIODO,
@@ -617,15 +617,14 @@ Partial Public Class CLS_CRYSTAL_MOS
 
                 ' InStr gives the 1-based position, or 0 when absent, and with Option Strict
                 ' Off a nonzero position combined by And with the type test acts as True.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, lClave) And lCONCEPTO.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & lClave) And lCONCEPTO.TipoConcepto.Trim = "P" Then
 
                     lCONCEPTOS("49").Total += lCONCEPTO.Total
 
                 End If
             Next
-            ' EX49 always ends equal to 49's Total. Nothing is split between exempt and
-            ' taxable here.
-            lCONCEPTOS("EX49").Total = lCONCEPTOS("49").Total
+            ' EX49 ends equal to 49's Total, limited to the computed lPrevision amount.
+            lCONCEPTOS("EX49").Total = Math.Min(CDbl(lCONCEPTOS("49").Total), lPrevision)
 
         Catch EX As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & EX.Message)
