@@ -219,10 +219,10 @@ Partial Public Class CLS_CRYSTAL_MOS
             ' ********************************************************************************** 
             mDiasXMottCorr = 0
 
-            ' Takes the newest rate row dated on or before the current clock time, not the
-            ' period dates. If no row matches, every percentage stays 0 and the provision
+            ' Takes the newest rate row dated on or before the period's final date. If no row
+            ' matches, every percentage stays 0 and the provision
             ' comes out 0.
-            selPORC_IMSS_IVP = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            selPORC_IMSS_IVP = MOD_TABLAS.dbPORCIMSS.Select("FECHA<=#" & PERIODO.FechaFinal.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#", "FECHA DESC")
 
             If selPORC_IMSS_IVP.Length > 0 Then
                 rsPORC_IMSS_IVP = selPORC_IMSS_IVP(0)
@@ -360,10 +360,10 @@ Partial Public Class CLS_CRYSTAL_MOS
         Dim _Antiguedad As Integer
         Try
             CONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year boundaries, not anniversaries. A December
-            ' hire gets 1 in the January after, so 2 after the +1. A first-year worker looks
+            ' Completed years count by anniversary, so a December hire still gets 0 in the
+            ' January after, and 1 after the +1. A first-year worker looks
             ' up antiguedad 1.
-            _Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            _Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim selConAguinaldo() As DataRow
             selConAguinaldo = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & _Antiguedad & "'")
@@ -404,7 +404,7 @@ Partial Public Class CLS_CRYSTAL_MOS
                 AdicionaDiaMC = 1
             End If
 
-            _Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            _Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim selConAguinaldo() As DataRow = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & _Antiguedad & "'")
 
@@ -445,7 +445,7 @@ Partial Public Class CLS_CRYSTAL_MOS
                 AdicionaDiaMC = 1
             End If
 
-            _Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            _Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim selConVacaciones() As DataRow = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & _Antiguedad & "'")
             If selConVacaciones.Length > 0 Then
@@ -467,7 +467,7 @@ Partial Public Class CLS_CRYSTAL_MOS
             Dim _Antiguedad As Integer
             Dim selConPrimaVac() As DataRow
 
-            _Antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            _Antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             selConPrimaVac = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & _Antiguedad & "'")
 
