@@ -1,4 +1,5 @@
 Imports LORVAVEX.ESPIRIT
+Imports System.Globalization
 
 Partial Public Class CLS_CRYSTAL_MOS
     Implements I_FORMULARIO
@@ -220,7 +221,7 @@ Partial Public Class CLS_CRYSTAL_MOS
                 ' A trailing comma is added so the key matches a comma-separated entry in
                 ' Conceptos2pSn. Every entry in that list, the last included, needs its comma.
                 ClaveConcepto = Concepto.Clave.Trim + ","
-                If (InStr(gPARAMS02.Conceptos2pSn, ClaveConcepto) And _
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & ClaveConcepto) And _
                     Concepto.TipoConcepto.Trim = "P" And _
                     Concepto.Total <> 0 And _
                     Concepto.Totaliza) Then
@@ -229,9 +230,9 @@ Partial Public Class CLS_CRYSTAL_MOS
                     mCONCEPTOS.Item("2%SN").Total += Concepto.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS.Item("B2%N").Total += Concepto.Total
                 End If
-                ' The IETU base matches the key without a comma and ignores type, Totaliza and
-                ' zero totals.
-                If InStr(gPARAMS02.ConceptosIETU, Concepto.Clave.Trim) Then
+                ' The IETU base matches the whole key within the comma-separated list and
+                ' ignores type, Totaliza and zero totals.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & Concepto.Clave.Trim & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += Concepto.Total
                 End If
             Next
@@ -483,9 +484,8 @@ Partial Public Class CLS_CRYSTAL_MOS
 
         End If
 
-        ' The text is day/month/year, so parsing depends on the current culture reading dates
-        ' in that order.
-        AniversarioLargo = Convert.ToDateTime(Aniv)
+        ' The text is day/month/year and is parsed in that order whatever the current culture.
+        AniversarioLargo = DateTime.ParseExact(Aniv, "d/M/yyyy", CultureInfo.InvariantCulture)
         DiasTranscurridos = DateDiff(DateInterval.Day, AniversarioLargo, DateTime.Now)
 
         ' On the anniversary day itself the difference is not positive, so the previous year's
@@ -507,7 +507,7 @@ Partial Public Class CLS_CRYSTAL_MOS
                 Aniv = Dia & "/" & Mes & "/" & (DateTime.Now.Year - 1)
 
             End If
-            AniversarioCorto = Convert.ToDateTime(Aniv)
+            AniversarioCorto = DateTime.ParseExact(Aniv, "d/M/yyyy", CultureInfo.InvariantCulture)
         End If
 
         Return AniversarioCorto
