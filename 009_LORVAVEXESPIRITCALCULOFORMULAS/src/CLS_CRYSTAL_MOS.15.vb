@@ -14,7 +14,7 @@ Partial Public Class CLS_CRYSTAL_MOS
     ''' <summary>
     ''' Order matters throughout. Every day count runs before any pay item, pay items run before the
     ''' totals, and the totals run before deductions. Any exception ends the run early, leaving
-    ''' mCONCEPTOS partly filled, and the caller is never told.
+    ''' mCONCEPTOS partly filled, and is passed on to the caller.
     ''' </summary>
     Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
         Try
@@ -419,9 +419,10 @@ Partial Public Class CLS_CRYSTAL_MOS
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The error is shown in a message box and not rethrown. The steps after the failing
+            ' The error is shown in a message box and then rethrown. The steps after the failing
             ' one are skipped, and processing waits until the user closes the box.
             MessageBox.Show("CLS_CRYSTAL_MOS.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -499,6 +500,7 @@ Partial Public Class CLS_CRYSTAL_MOS
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
