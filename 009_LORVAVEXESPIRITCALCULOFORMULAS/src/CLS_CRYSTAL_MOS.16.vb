@@ -116,7 +116,7 @@ Partial Public Class CLS_CRYSTAL_MOS
             Exit Sub
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
-            Exit Sub
+            Throw
         End Try
     End Sub
 
