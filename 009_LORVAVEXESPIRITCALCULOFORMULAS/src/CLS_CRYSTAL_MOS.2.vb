@@ -194,11 +194,12 @@ Partial Public Class CLS_CRYSTAL_MOS
                             Horas10.HorasExtraTotales = Horas10.HorasExtraTotales + aux.HorasExtraTotales
 
                             Horas10.HorasExtra_fijas = Horas10.HorasExtra_fijas + aux.HorasExtra_fijas
+                            Horas10.IsSemanaTrunca = Horas10.IsSemanaTrunca Or aux.IsSemanaTrunca
 
                             Horas10.ClavePeriodo = aux.ClavePeriodo
                             Horas10.Semana = aux.Semana
 
-                            Horas10Collection.Add(Horas10)
+                            If aux.Semana <> SemanaAnt Then Horas10Collection.Add(Horas10)
 
                             SemanaAnt = aux.Semana
 
@@ -236,7 +237,7 @@ Partial Public Class CLS_CRYSTAL_MOS
                             ' these blocks changes which item gets the exempt part.
                             ' MontoAnterior goes in as AcumEx, the exempt amount already
                             ' counted this week.
-                            If Not Horas10.IsSemanaTrunca Then
+                            If Not aux.IsSemanaTrunca Then
                                 Dim Res10 As Double()
                                 Res10 = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, aux.HorasExtraDobles, 0, NumExentos, MontoAnterior, .Item("10").Exento_UMA)
                                 .Item("10").Cap1 = .Item("10").Cap1 + aux.HorasExtraDobles
