@@ -172,7 +172,8 @@ Partial Public Class CLS_CRYSTAL_MOS
                             ' concepts must already be calculated when this runs.
                             Extra = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If Extra > Exento Then
-                                .Item("10C").Exento = Exento - Extra
+                                .Item("10C").Exento = Math.Max(0, Exento - Extra)
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
                         End If
                         ' EX10 and EXEN are accumulated, so running this twice in one calculation
@@ -268,11 +269,11 @@ Partial Public Class CLS_CRYSTAL_MOS
                             Pagado = IIf(Not IsDBNull(dtCOMPSEMANAL(0)("COMP_EJECUTIVA")), dtCOMPSEMANAL(0)("COMP_EJECUTIVA"), False)
                         End If
                         If Pagado Then
-                            ' Lists are matched as plain substrings, without the comma delimiters
-                            ' used in p_19. Leaving here keeps Total at 0 and does not touch
-                            ' Exento or Gravado.
-                            If InStr(CL_PARAMETROS.gPARAMS02.NoPagaFondoDepto, TRABAJADOR_.ClaveDepartamento.Trim) <> 0 Then Exit Function
-                            If InStr(CL_PARAMETROS.gPARAMS02.NoPagaFondoPuesto, TRABAJADOR_.ClavePuesto.Trim) <> 0 Then Exit Function
+                            ' Lists are matched on whole keys between commas, spaces stripped, and a
+                            ' blank key matches none. Leaving here keeps Total at 0 and does not
+                            ' touch Exento or Gravado.
+                            If TRABAJADOR_.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(CL_PARAMETROS.gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & TRABAJADOR_.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
+                            If TRABAJADOR_.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(CL_PARAMETROS.gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & TRABAJADOR_.ClavePuesto.Trim & ",") <> 0 Then Exit Function
 
 
                             Dim IncapRiesgoTrabajo As Double
