@@ -62,10 +62,9 @@ Partial Public Class CLS_CRYSTAL_MOS
                         If Dias_Mes = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then Dia_Extra = 1
                         'obtiene los dias de vacaciones proporcionales
                         Dim anios As Integer
-                        ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                        ' anniversaries, so the lookup moves to the next seniority row at each new
-                        ' year, even before the hire anniversary. The +1 makes the first year 1.
-                        anios = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Completed anniversaries up to the period end select the seniority row.
+                        ' The +1 makes the first year 1.
+                        anios = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                         Dim RowTIPOSINTEGRACION() As DataRow
                         ' antiguedad is matched as text against the plain integer string and the
@@ -82,11 +81,11 @@ Partial Public Class CLS_CRYSTAL_MOS
                             ' Example: 12 / 365 = 0.032877.
                             vac = vac / 365
                         End If
-                        ' Marking 21 as captured, with this per-day fraction in Cap1, makes a
-                        ' later p_21_PRIMA_VACACIONAL_ call take its captured branch. Its total
-                        ' then becomes this fraction times the daily salary times f_pvaca percent,
-                        ' and the P, A and C routines are skipped.
-                        .Item("21").Cap1 = vac
+                        ' Marking 21 as captured, with the period's proportional vacation days in
+                        ' Cap1, makes a later p_21_PRIMA_VACACIONAL_ call take its captured branch.
+                        ' Its total then becomes those days times the daily salary times f_pvaca
+                        ' percent, and the P, A and C routines are skipped.
+                        .Item("21").Cap1 = vac * (.Item("DNOM").Total + .Item("DPEND").Total + Dia_Extra)
                         .Item("21").Capturado = True
 
                         .Item("20A").Cap1 = vac
@@ -116,8 +115,8 @@ Partial Public Class CLS_CRYSTAL_MOS
                             ' The exempt cap is 15 daily UMA or 15 daily minimum wages, chosen by
                             ' the flag on concept 21. Example: a daily value of 100 gives 1500.
                             Dim PRIMA_EX As Double = IIf(.Item("21").Exento_UMA, gPARAMS02.UMA_Diario * 15, gPARAMS02.SalarioMinimoDf * 15)
-                            ' The captured branch compares against the whole cap and does not use
-                            ' the annual accumulated exempt.
+                            ' The captured branch compares against the cap left after the annual
+                            ' accumulated exempt.
                             If .Item("21").Capturado Then
                                 If .Item("21").Cap1 <> 0 Then
                                     ' Example: 6 days * 500 daily * 25 / 100 = 750.
@@ -128,16 +127,19 @@ Partial Public Class CLS_CRYSTAL_MOS
                                     .Item("21").Total = 0
                                 End If
 
+                                Dim PRIMA_DISP As Double = PRIMA_EX
+                                If Not (mCONCEPTOSANUALES Is Nothing) AndAlso Not mPERIODO.IsAnioInicio Then PRIMA_DISP = PRIMA_EX - mCONCEPTOSANUALES.Item("EX21").AcumuladoAnual
+                                If PRIMA_DISP < 0 Then PRIMA_DISP = 0
                                 .Item("EX21").Total = 0
                                 If .Item("21").Total <> 0 Then
-                                    If PRIMA_EX > .Item("21").Total Then
+                                    If PRIMA_DISP > .Item("21").Total Then
                                         .Item("EX21").Total = .Item("21").Total
                                         .Item("PGR1").Total += (.Item("21").Total - PRIMA_EX)
                                         .Item("21").Exento = .Item("21").Total
                                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                     Else
-                                        .Item("EX21").Total = PRIMA_EX
-                                        .Item("21").Exento = PRIMA_EX
+                                        .Item("EX21").Total = PRIMA_DISP
+                                        .Item("21").Exento = PRIMA_DISP
                                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                     End If
                                 End If
@@ -237,7 +239,7 @@ Partial Public Class CLS_CRYSTAL_MOS
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             End If
                         Else
-                            If PRIMA_EX > .Item("21").Total And .Item("21").Total > 0 Then
+                            If PRIMA_EX > .Item("21").Total Then
                                 .Item("EX21").Total = .Item("21").Total
                                 .Item("PGR1").Total += (.Item("21").Total - PRIMA_EX)
                                 .Item("21").Exento = .Item("21").Total
@@ -334,8 +336,8 @@ Partial Public Class CLS_CRYSTAL_MOS
                                 'Para la compañía 009, el criterio que establecieron es que se obtiene, vacaciones que correpondería en el año, más aguimaldo y lo dividido entre 365 días y multiplicado por los días laborados.
                                 If mTRABAJADOR.ClaveCompania.Trim = "009" Then
                                     .Item("21").Cap3 = .Item("21").Total / 365
-                                    Dim DiasLaborados2013 As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(fecha_ingreso.Day.ToString & "/" & fecha_ingreso.Month.ToString & "/" & Date.Now.Year)) _
-                                                                        And (mPERIODO.FechaFinal >= (CDate(fecha_ingreso.Day.ToString & "/" & fecha_ingreso.Month.ToString & "/" & Date.Now.Year)))
+                                    Dim DiasLaborados2013 As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(fecha_aniversario)) _
+                                                                        And (mPERIODO.FechaFinal >= (CDate(fecha_aniversario)))
                                     .Item("21").Total = (.Item("21").Cap3) * DiasLaborados2013
                                 End If
 
@@ -366,7 +368,7 @@ Partial Public Class CLS_CRYSTAL_MOS
                                     End If
                                 Else
                                     'Si no puede accesar a los acumulados anuales por alguna razón
-                                    If PRIMA_EX > .Item("21").Total And .Item("21").Total > 0 Then
+                                    If .Item("21").Total > PRIMA_EX Then
                                         .Item("EX21").Total = PRIMA_EX
                                         .Item("PGR1").Total += (.Item("21").Total - PRIMA_EX)
                                         .Item("21").Exento = PRIMA_EX
