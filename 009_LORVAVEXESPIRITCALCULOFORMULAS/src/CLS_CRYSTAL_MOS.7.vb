@@ -131,7 +131,7 @@ Partial Public Class CLS_CRYSTAL_MOS
                             ' This rule runs only at month end. It subtracts what concept 45 has
                             ' already accumulated this year and prorates over the combined period
                             ' and annual days.
-                            Gravado = ((250 - ANUALES("45").AcumuladoMensual) / diasM) * DiasTrabajados_Total + (CONCEPTOS("DIASO").Total + ANUALES("DIASO").AcumuladoMensual)
+                            Gravado = ((250 - ANUALES("45").AcumuladoMensual) / diasM) * (DiasTrabajados_Total + CONCEPTOS("DIASO").Total + ANUALES("DIASO").AcumuladoMensual)
                         End If
 
                         ' SPA needs at least 21 combined days. SNA, below, needs more than 21.
