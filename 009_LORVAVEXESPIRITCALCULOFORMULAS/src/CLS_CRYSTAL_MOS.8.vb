@@ -174,8 +174,8 @@ Partial Public Class CLS_CRYSTAL_MOS
                     Dim limiteinferior As Double
                     Dim cuotaFija2 As Double
                     Dim porcientc2 As Double
-                    ' Paid days for the period. When both are zero, the Double divisions below
-                    ' give Infinity or NaN rather than an exception.
+                    ' Paid days for the period. When both are zero, the monthly base is taken as
+                    ' zero, so the amounts scaled back to paid days come out as zero.
                     Dim ProyectaDiasPago As Double = mCONCEPTOS("DNOM").Total + mCONCEPTOS("DPEND").Total
                     Dim NetoLimite As Double
                     ' Turns the period's taxable amount into a monthly base. Example: 1500 over 15
@@ -192,6 +192,9 @@ Partial Public Class CLS_CRYSTAL_MOS
                     ElseIf mCONCEPTOS("PGR1").Cap3 <> 0 Then
                         mCONCEPTOS("PGR1").Total = mCONCEPTOS("PGR1").Cap3
                         NetoLimite = (mCONCEPTOS("PGR1").Total / ProyectaDiasPago) * DiasProyecta
+                    End If
+                    If ProyectaDiasPago = 0 Then
+                        NetoLimite = 0
                     End If
 
                     '//////////////////////////////////////////////////////////////////////
