@@ -463,7 +463,7 @@ Implements I_FORMULARIO
             Dim fternmbmes As Integer = 0
 
             'revisar trabajadores quincenales pasan a mensual
-            If mDiasDelMes = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") _
+            If Date.DaysInMonth(mP.FechaInicial.Year, mP.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") _
                 And mPERIODO.IsMesFin And mT.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                 fternmbmes = 1
             End If
