@@ -495,8 +495,8 @@ Partial Public Class CLS_CRYSTAL_MOS
 #Region "POR/02-I Permiso con Goce de Sueldo"
 
     ''' <summary>
-    ''' The captured branch follows the 02A pattern with DIASC as the day counter. Without a
-    ''' capture, DIASC days are multiplied by the daily salary with no -1.
+    ''' The captured branch follows the 02A pattern with DIASC as the day counter, but pays the
+    ''' days. In both branches DIASC days are multiplied by the daily salary with no -1.
     ''' </summary>
     Public Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO _
                          , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS _
@@ -509,7 +509,7 @@ Partial Public Class CLS_CRYSTAL_MOS
                 If .Capturado = True Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
