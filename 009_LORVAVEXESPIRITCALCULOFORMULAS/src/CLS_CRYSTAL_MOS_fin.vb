@@ -510,9 +510,9 @@ Public Class CLS_CRYSTAL_MOS_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0.0# Then
-                            .Cap1 = (mFINIQUITO.AntiguedadMeses * 30.0)
+                            .Cap1 = (mFINIQUITO.IndemnizacionMeses * 30.0)
                             ' Months are turned into days at 30 a month, so 3 months is 90 days.
-                            .Total = (mFINIQUITO.AntiguedadMeses * 30.0) * mTRABAJADOR.SueldoDiario
+                            .Total = (mFINIQUITO.IndemnizacionMeses * 30.0) * mTRABAJADOR.SueldoDiario
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0.0# Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -525,8 +525,8 @@ Public Class CLS_CRYSTAL_MOS_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0.0# Then
-                            .Cap1 = (mFINIQUITO.AntiguedadMeses * 30.0)
-                            .Total = (mFINIQUITO.AntiguedadMeses * 30.0) * .Cap3
+                            .Cap1 = (mFINIQUITO.IndemnizacionMeses * 30.0)
+                            .Total = (mFINIQUITO.IndemnizacionMeses * 30.0) * .Cap3
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0.0# Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * .Cap3
@@ -918,7 +918,7 @@ Public Class CLS_CRYSTAL_MOS_fin
                     Else
                         .Total = 0.0#
                     End If
-                ElseIf mSALDOS.Item("49Y") IsNot Nothing Then
+                ElseIf mSALDOS.Item("64") IsNot Nothing Then
                     .Total = mSALDOS.Item("64").Saldo
                 End If
             End With
