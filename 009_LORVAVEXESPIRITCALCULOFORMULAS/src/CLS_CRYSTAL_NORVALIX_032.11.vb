@@ -541,13 +541,13 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
 
             'Totalizacion de Prevision Social
             For Each CONCEPTO In mCONCEPTOS
-                ' The trailing comma makes the key match a whole list entry. With a list such as
-                ' "12,15,", key 15 is found because "15," occurs in it. InStr is a plain substring
-                ' search, so every entry in ConceptosPrevisionSocial must end in a comma,
-                ' including the last one.
+                ' The leading and trailing commas make the key match a whole list entry. With a list
+                ' such as "12,15,", key 15 is found because ",15," occurs in ",12,15,". InStr is a
+                ' plain substring search, so every entry in ConceptosPrevisionSocial must end in a
+                ' comma, including the last one.
                 aClave = CONCEPTO.Clave.Trim() & ","
                 ' Only concepts of type "P" are counted, even when their key is in the list.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, aClave) > 0 And CONCEPTO.TipoConcepto.Trim() = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & aClave) > 0 And CONCEPTO.TipoConcepto.Trim() = "P" Then
                     CONCEPTOS("49").Total += CONCEPTO.Total
                 End If
             Next
