@@ -427,10 +427,10 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
             Dim _AGUINALDO As Double
 
             _CONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years.
+            ' Completed years of service are counted, not calendar-year boundaries crossed.
             ' Adding 1 makes the first year 1. A hire in December with a period ending the
-            ' next January gives 2.
-            _ANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' next January gives 1.
+            _ANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' The antiguedad value is compared as text. When no row matches this type and
             ' seniority, the provision stays 0.
             _TABLA_AGUINALDOS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & _ANTIGUEDAD & "'")
@@ -486,7 +486,7 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
             End If
 
 
-            _ANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            _ANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             _TABLA_AGUINALDOS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & _ANTIGUEDAD & "'")
 
             If _TABLA_AGUINALDOS.Length > 0 Then
@@ -534,7 +534,7 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
             End If
 
 
-            _ANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            _ANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             _TABLA_AGUINALDOS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & _ANTIGUEDAD & "'")
 
             If _TABLA_AGUINALDOS.Length > 0 Then
@@ -574,7 +574,7 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
             _CONCEPTOS = mCONCEPTOS
 
 
-            _ANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            _ANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             _TABLA_AGUINALDOS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & _ANTIGUEDAD & "'")
 
             If _TABLA_AGUINALDOS.Length > 0 Then
