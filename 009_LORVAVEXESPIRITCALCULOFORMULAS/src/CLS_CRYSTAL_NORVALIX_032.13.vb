@@ -176,7 +176,7 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032 : Implements I_FORMULARIO
                     mCONCEPTOS("B2%N").Total += mCONCEPTO.Total
                 End If
 
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") Then
                     ' The IETU base adds concepts of every type, not only perceptions.
                     mCONCEPTOS("BIETU").Total += mCONCEPTO.Total
                 End If
