@@ -18,8 +18,8 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
                                 ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                                 ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
 
-        ' Any exception only shows a message box and is not rethrown. Concepts already
-        ' computed for this worker keep their values, and the caller cannot tell that the run
+        ' Any exception shows a message box and is then rethrown. Concepts already
+        ' computed for this worker keep their values, and the caller can tell that the run
         ' stopped.
         Try
 
@@ -342,6 +342,7 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_NORVALIX_032.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -405,9 +406,10 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
             End If
 
         Catch ex As Exception
-            ' The message is shown and swallowed as in the regular run. Concepts already
-            ' computed for this worker are kept.
+            ' The message is shown and the exception rethrown as in the regular run. Concepts
+            ' already computed for this worker are kept.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
