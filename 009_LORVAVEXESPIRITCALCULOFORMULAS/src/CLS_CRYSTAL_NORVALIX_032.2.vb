@@ -286,9 +286,12 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
                             TIEMPOEXTRA_SUM.HorasExtraAnteriores += rcHrs.HorasExtraAnteriores
                             TIEMPOEXTRA_SUM.HorasExtraTotales += rcHrs.HorasExtraTotales
                             TIEMPOEXTRA_SUM.HorasExtra_fijas += rcHrs.HorasExtra_fijas
+                            TIEMPOEXTRA_SUM.IsSemanaTrunca = TIEMPOEXTRA_SUM.IsSemanaTrunca Or rcHrs.IsSemanaTrunca
                             TIEMPOEXTRA_SUM.ClavePeriodo = rcHrs.ClavePeriodo
                             TIEMPOEXTRA_SUM.Semana = rcHrs.Semana
-                            COL_HORAS_EXTRAS.Add(TIEMPOEXTRA_SUM)
+                            If rcHrs.Semana <> SEMANA_ Then
+                                COL_HORAS_EXTRAS.Add(TIEMPOEXTRA_SUM)
+                            End If
                             SEMANA_ = rcHrs.Semana
                         Next
 
@@ -321,7 +324,7 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
                             ' grouped row, so the values build on whatever the row already held.
                             rcHrs.HorasExtraDobles += IIf(rcHrs.HorasExtraActuales >= TopeHoras, TopeHoras, rcHrs.HorasExtraActuales)
                             rcHrs.HorasExtraTriples += IIf(rcHrs.HorasExtraActuales >= TopeHoras, (rcHrs.HorasExtraActuales - TopeHoras), 0)
-                            If Not TIEMPOEXTRA_SUM.IsSemanaTrunca Then
+                            If Not rcHrs.IsSemanaTrunca Then
                                 ' HORAS_EXTRAS layout: 0 full amount, 1 exempt part, 2 taxable
                                 ' part, 3 running exempt for the week.
                                 HORAS_EXTRAS = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, rcHrs.HorasExtraDobles, 0, CInt(EXEN), HORAS_EXTRAS_DOBLES_ACUM_EXENTO, .Item("10").Exento_UMA)
