@@ -168,7 +168,7 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
                             ' Those concepts have to be calculated before this one, or their
                             ' exempt amounts are not seen here.
                             pdtotal = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
-                            If pdtotal <= pdExento Then : Else : .Item("10C").Exento = pdExento - pdtotal : End If
+                            If pdtotal <= pdExento Then : Else : .Item("10C").Exento = Math.Max(pdExento - pdtotal, 0#) : .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento : End If
                         End If
                         ' The exempt part is added to both EX10 and EXEN on every call.
                         .Item("EX10").Total += .Item("10C").Exento
