@@ -67,10 +67,9 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
 
                         End If
 
-                        ' DateDiff by year counts calendar-year boundaries, not full years
-                        ' worked. Entry on 31/12/2019 with period end 15/01/2020 gives 1, plus
-                        ' 1 gives seniority 2.
-                        Dim xANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Seniority is the full years worked plus 1. Entry on 31/12/2019 with
+                        ' period end 15/01/2020 gives 0 full years, plus 1 gives seniority 1.
+                        Dim xANTIGUEDAD As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' Single quotes in the worker type are doubled so the DataTable filter
                         ' string stays valid.
                         Dim xSELECT As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & xANTIGUEDAD & "'")
@@ -271,7 +270,7 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
                                 ' Without annual accumulations the full 15-day cap applies to
                                 ' this payment alone, with no check against earlier payments
                                 ' in the year.
-                                If EX > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                                If EX > mCONCEPTOS.Item("21").Total Then
                                     mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
                                     mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - EX)
                                     mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
@@ -437,7 +436,7 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
                                             mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                                         End If
                                     Else
-                                        If EX > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                                        If mCONCEPTOS.Item("21").Total > EX Then
                                             mCONCEPTOS.Item("EX21").Total = EX
                                             mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - EX)
                                             mCONCEPTOS.Item("21").Exento = EX
@@ -519,7 +518,7 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
                                     mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                                 End If
                             Else
-                                If EX > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                                If EX > mCONCEPTOS.Item("21").Total Then
                                     mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
                                     mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - EX)
                                     mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
