@@ -530,7 +530,7 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
                     Else
                         ' Otherwise the accumulated taxable income is projected to
                         ' DiasProyecta days. Example: 6000 over 15 days with 30.4 gives 12160.
-                        HTasa = IIf(TotalGravado > 0, ((mANUALC.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALC.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / TotalGravado) * diasTotales, 0)
+                        HTasa = IIf(TotalGravado > 0, ((mANUALC.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALC.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / (TotalGravado + vTotDiasAcum)) * diasTotales, 0)
                     End If
 
                     ' A captured PGR1 replaces both the period total and the base, dropping
