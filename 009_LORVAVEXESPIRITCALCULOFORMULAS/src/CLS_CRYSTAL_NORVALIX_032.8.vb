@@ -95,10 +95,6 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
             If concepto_52.Capturado Then
                 If concepto_52.Cap1 <> 0 Then
                     concepto_52.Total = concepto_52.Cap1
-
-                    ' Only a Cap1 capture is added to DNOM. Running this twice in one period
-                    ' adds the amount twice.
-                    mCONCEPTOS("DNOM").Total += concepto_52.Cap1
                 ElseIf concepto_52.Cap2 <> 0 Then
                     concepto_52.Total = concepto_52.Cap2
                 ElseIf concepto_52.Cap3 <> 0 Then
