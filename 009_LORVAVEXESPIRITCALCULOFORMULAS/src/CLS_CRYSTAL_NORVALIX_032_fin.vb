@@ -435,10 +435,9 @@ Public Class CLS_CRYSTAL_NORVALIX_032_fin
                     End If
                 Else
                     If mFINIQUITO.ClaveFiniquito.Trim() <> "F09" Then
-                        ' The year comes from the system clock, not from the period or from
-                        ' FechaBaja. Day and month are both 01, so the parse does not depend on
-                        ' the culture's date order.
-                        Dim FechaEmpleado As Date = CDate("01/01/" + System.DateTime.Now.Year.ToString())
+                        ' The year comes from FechaBaja. Day and month are both 01, so the parse
+                        ' does not depend on the culture's date order.
+                        Dim FechaEmpleado As Date = CDate("01/01/" + mFINIQUITO.FechaBaja.Year.ToString())
 
                         If mFINIQUITO.FechaIngreso >= FechaEmpleado Then
                             FechaEmpleado = mFINIQUITO.FechaIngreso
@@ -549,8 +548,8 @@ Public Class CLS_CRYSTAL_NORVALIX_032_fin
                         .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf (mFINIQUITO.IndemnizacionMeses <> 0) Then
-                        .Cap1 = (mFINIQUITO.AntiguedadMeses * 30)
-                        .Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                        .Cap1 = (mFINIQUITO.IndemnizacionMeses * 30)
+                        .Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
                     ElseIf (mFINIQUITO.IndeminizacionDias <> 0) Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -563,8 +562,8 @@ Public Class CLS_CRYSTAL_NORVALIX_032_fin
                         .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf (mFINIQUITO.IndemnizacionMeses <> 0) Then
-                        .Cap1 = (mFINIQUITO.AntiguedadMeses * 30)
-                        .Total = (mFINIQUITO.AntiguedadMeses * 30) * .Cap3
+                        .Cap1 = (mFINIQUITO.IndemnizacionMeses * 30)
+                        .Total = (mFINIQUITO.IndemnizacionMeses * 30) * .Cap3
                     ElseIf (mFINIQUITO.IndeminizacionDias <> 0) Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = mFINIQUITO.IndeminizacionDias * .Cap3
@@ -1017,7 +1016,7 @@ Public Class CLS_CRYSTAL_NORVALIX_032_fin
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
