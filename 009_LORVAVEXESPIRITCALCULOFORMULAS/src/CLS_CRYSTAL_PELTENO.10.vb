@@ -68,6 +68,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO : Implements I_FORMULARIO
                                 mTRABAJADOR.ClaveCompania.Trim <> "002" And
                                 mTRABAJADOR.ClaveCompania.Trim <> "003" And
                                 mTRABAJADOR.ClaveCompania.Trim <> "004" And
+                                mTRABAJADOR.ClaveCompania.Trim <> "005" And
                                 mTRABAJADOR.ClaveCompania.Trim <> "006" And
                                 mTRABAJADOR.ClaveCompania.Trim <> "012") Or
                             (mTRABAJADOR.ClaveCompania.Trim = "005" And
@@ -133,8 +134,8 @@ Partial Public Class CLS_CRYSTAL_PELTENO : Implements I_FORMULARIO
                     If (.ClaveCompania.Trim = "009" Or .ClaveCompania.Trim = "012") AndAlso .CategoriaFactor.Trim = "S" Then
                         If mCONCEPTOS("58A").Capturado Then
                             mCONCEPTOS("58A").Total = mCONCEPTOS("58A").Cap1
-                        ElseIf mPERIODO.IsMesFin And mANUALES("58A").AcumuladoMensual < 69 Then
-                            mCONCEPTOS("58A").Total = 69 - mANUALES("58A").AcumuladoMensual
+                        ElseIf mPERIODO.IsMesFin Then
+                            mCONCEPTOS("58A").Total = Math.Max(0, 69 - mANUALES("58A").AcumuladoMensual)
                         Else
                             ' Every other period charges half of the monthly 69.
                             mCONCEPTOS("58A").Total = 34.5
@@ -156,8 +157,8 @@ Partial Public Class CLS_CRYSTAL_PELTENO : Implements I_FORMULARIO
                     If (.ClaveCompania.Trim = "009" Or .ClaveCompania.Trim = "012") AndAlso .CategoriaFactor.Trim = "S" Then
                         If mCONCEPTOS("58B").Capturado Then
                             mCONCEPTOS("58B").Total = mCONCEPTOS("58B").Cap1
-                        ElseIf mPERIODO.IsMesFin And mANUALES("58B").AcumuladoMensual < 5 Then
-                            mCONCEPTOS("58B").Total = 5 - mANUALES("58B").AcumuladoMensual
+                        ElseIf mPERIODO.IsMesFin Then
+                            mCONCEPTOS("58B").Total = Math.Max(0, 5 - mANUALES("58B").AcumuladoMensual)
                         Else
                             mCONCEPTOS("58B").Total = 2.5
                         End If
