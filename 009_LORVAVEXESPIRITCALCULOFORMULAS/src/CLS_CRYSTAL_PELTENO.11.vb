@@ -292,9 +292,9 @@ Partial Public Class CLS_CRYSTAL_PELTENO
             '**************************************************
             Dim DIAS_CORREGIDOS As Integer = 0
 
-            ' Rates come from the newest row dated on or before the current clock, not the pay
-            ' period. With no such row, every rate stays 0 and PIMSP ends at 0.
-            dtPORCENTAJES = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' Rates come from the newest row dated on or before the start of the pay period.
+            ' With no such row, every rate stays 0 and PIMSP ends at 0.
+            dtPORCENTAJES = dbPORCIMSS.Select("FECHA<=#" & PERIODO.FechaInicial.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture) & "#", "FECHA DESC")
 
             If dtPORCENTAJES.Length > 0 Then
 
@@ -481,9 +481,9 @@ Partial Public Class CLS_CRYSTAL_PELTENO
             'Inicializa variables
             CONCEPTOS = mCONCEPTOS
 
-            ' DateDiff counts calendar-year boundaries crossed, not full years. A hire in December
-            ' and a period end the next January already give 2.
-            antiguedadTRABAJADOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Seniority is the completed years plus one. A hire in December and a period end the
+            ' next January give 1.
+            antiguedadTRABAJADOR = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' The lookup needs an exact match on the trimmed worker type and that seniority. With
             ' no row, the provision stays 0.
@@ -539,7 +539,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                 aplica_periodo_confianza = 1
             End If
 
-            antiguedadTRABAJADOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedadTRABAJADOR = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             dtTIPOS_INTEGRACION_FILTRADO = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim() + "' AND antiguedad = '" & antiguedadTRABAJADOR & "'")
 
             If dtTIPOS_INTEGRACION_FILTRADO.Length > 0 Then
@@ -596,7 +596,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                 aplica_periodo_confianza = 1
             End If
 
-            antiguedadTRABAJADOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedadTRABAJADOR = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             dtTIPOS_INTEGRACION_FILTRADO = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim() + "' AND antiguedad = '" & antiguedadTRABAJADOR & "'")
 
             If dtTIPOS_INTEGRACION_FILTRADO.Length > 0 Then
@@ -636,7 +636,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
 
             'Inicializa variables
             CONCEPTOS = mCONCEPTOS
-            antiguedadTRABAJADOR = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedadTRABAJADOR = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             dtTIPOS_INTEGRACION_FILTRADO = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim() + "' AND antiguedad = '" & antiguedadTRABAJADOR & "'")
 
             If dtTIPOS_INTEGRACION_FILTRADO.Length > 0 Then
