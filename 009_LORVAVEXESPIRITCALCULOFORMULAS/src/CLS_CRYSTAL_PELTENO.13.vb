@@ -263,6 +263,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_PELTENO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
