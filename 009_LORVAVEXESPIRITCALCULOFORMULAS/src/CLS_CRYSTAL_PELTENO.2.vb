@@ -250,8 +250,9 @@ Partial Public Class CLS_CRYSTAL_PELTENO
 
                         mTiempoExtra.ClavePeriodo = TiempoExtra.ClavePeriodo
                         mTiempoExtra.Semana = TiempoExtra.Semana
+                        mTiempoExtra.IsSemanaTrunca = mTiempoExtra.IsSemanaTrunca Or TiempoExtra.IsSemanaTrunca
 
-                        ColHrsExt.Add(mTiempoExtra)
+                        If TiempoExtra.Semana <> Sem Then ColHrsExt.Add(mTiempoExtra)
                         Sem = TiempoExtra.Semana
                     Next
                     Sem = 0
@@ -283,7 +284,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                         TiempoExtra.HorasExtraDobles += IIf(TiempoExtra.HorasExtraActuales >= mTopeHrsDobLes, mTopeHrsDobLes, TiempoExtra.HorasExtraActuales)
                         TiempoExtra.HorasExtraTriples += IIf(TiempoExtra.HorasExtraActuales >= mTopeHrsDobLes, TiempoExtra.HorasExtraActuales - mTopeHrsDobLes, 0)
 
-                        If Not mTiempoExtra.IsSemanaTrunca Then
+                        If Not TiempoExtra.IsSemanaTrunca Then
 
                             ' The Desdobla slots are 0 = amount paid, 1 = exempt part, 2 =
                             ' taxable part, 3 = running exempt total capped at the weekly
@@ -371,10 +372,9 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                             .Item("18").Total += Desdobla3(0)
                             MontoAcum += Desdobla3(3)
 
-                            ' The rest-day test uses slot 3, the running exempt total, rather
-                            ' than slot 1. The exempt amount added in the middle branch is
-                            ' slot 1.
-                            Dim MontoDesc As Double = Desdobla3(3)
+                            ' The rest-day test uses slot 1, the exempt part. The exempt
+                            ' amount added in the middle branch is the same slot 1.
+                            Dim MontoDesc As Double = Desdobla3(1)
                             If MontoDesc >= mTopeDobLes And mTopeDobLes > 0 Then
                                 .Item("EX18").Total += mTopeDobLes
                                 .Item("18").Exento += mTopeDobLes
