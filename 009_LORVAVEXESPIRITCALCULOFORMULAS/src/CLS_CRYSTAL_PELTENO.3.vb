@@ -169,6 +169,8 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                             dExt = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If dExt > dblExento Then
                                 .Item("10C").Exento = dblExento - dExt
+                                If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
 
                         End If
