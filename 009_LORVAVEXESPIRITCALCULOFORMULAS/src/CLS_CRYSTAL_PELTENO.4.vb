@@ -282,7 +282,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                             End If
 
                         Else
-                            If mTOPE_EXENCION > .Item("21").Total And .Item("21").Total > 0 Then
+                            If mTOPE_EXENCION > .Item("21").Total Then
                                 .Item("EX21").Total = .Item("21").Total
                                 .Item("PGR1").Total += (.Item("21").Total - mTOPE_EXENCION)
                                 .Item("21").Exento = .Item("21").Total
@@ -504,7 +504,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                             End If
 
                         Else
-                            If mTOPE_EXENCION > .Item("21").Total And .Item("21").Total > 0 Then
+                            If mTOPE_EXENCION > .Item("21").Total Then
                                 .Item("EX21").Total = .Item("21").Total
                                 .Item("PGR1").Total += (.Item("21").Total - mTOPE_EXENCION)
                                 .Item("21").Exento = .Item("21").Total
