@@ -526,9 +526,9 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                         .Total = 0
                     End If
                 Else
-                    ' This uses the same formula as concept 43, also built from concepts 54
+                    ' This uses the same formula as concept 43, but built from concepts 54A
                     ' and 71.
-                    .Total = (mCONCEPTOS.Item("54").AcumuladoAnual) - (mCONCEPTOS.Item("71").Total / 2)
+                    .Total = (mCONCEPTOS.Item("54A").AcumuladoAnual) - (mCONCEPTOS.Item("71").Total / 2)
                 End If
             End With
         Catch ex As Exception
