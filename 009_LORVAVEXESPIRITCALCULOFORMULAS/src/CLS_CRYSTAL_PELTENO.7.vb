@@ -124,9 +124,9 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                         If mTRABAJADOR_.ClaveCompania.Trim() = "006" And mPERIODO_.IsMesFin Then
                             ' Paid only in the month-end period: whatever is left of 250 after
                             ' this month's earlier vouchers, prorated by days worked in the month.
-                            ' With 100 already paid, 150 / 30 × 20 = 100, before the DIASO days
-                            ' are added.
-                            mMonto = ((250 - mANUAL_("45").AcumuladoMensual) / mDiasMes) * mDiasNominaMes + (mCONCEPTOS_("DIASO").Total + mANUAL_("DIASO").AcumuladoMensual)
+                            ' With 100 already paid, 150 / 30 × 20 = 100 for 20 days, DIASO days
+                            ' included.
+                            mMonto = ((250 - mANUAL_("45").AcumuladoMensual) / mDiasMes) * (mDiasNominaMes + mCONCEPTOS_("DIASO").Total + mANUAL_("DIASO").AcumuladoMensual)
                         End If
                         '*** BONO DE PRODUCTIVIDAD BASICO, AL FIN DE MES, PERIODO ANTERIOR ***
                         If mTRABAJADOR_.ClaveCompania.Trim() = "002" And mPERIODO_.IsMesFin And mTRABAJADOR_.TipoFactor.Trim() = "SPA" And mDiasNominaMes >= 21 Then
