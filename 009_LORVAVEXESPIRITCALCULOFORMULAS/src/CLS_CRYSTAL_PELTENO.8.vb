@@ -46,13 +46,13 @@ Partial Public Class CLS_CRYSTAL_PELTENO
 
 
             ' GravadoMensual is the divisor of the base and also the multiplier that prorates
-            ' each result back. These are Double divisions, so a zero here yields Infinity or
-            ' NaN rather than an exception.
+            ' each result back. A zero here gives a base of 0, so every prorated result is
+            ' 0.
             GravadoMensual = mLista("DNOM").Total + mLista("DPEND").Total
 
             ' Projects PGR1 to a monthly base. Example: PGR1 = 7500 and GravadoMensual = 15
             ' give 7500 / 15 × 30.4166 = 15208.30.
-            BaseQuincenal = (mLista("PGR1").Total / GravadoMensual) * mDiasPP
+            BaseQuincenal = If(GravadoMensual <> 0, (mLista("PGR1").Total / GravadoMensual) * mDiasPP, 0)
 
             ' Validación de Captura manual de Columnas BASE1 BASE2 BASE3, Cap
             If mLista("PGR1").Cap1 <> 0 Then
@@ -60,13 +60,13 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                 ' recomputed from it, so a capture of zero cannot override. Unlike IMP1 below,
                 ' this does not check Capturado.
                 mLista("PGR1").Total = mLista("PGR1").Cap1
-                BaseQuincenal = (mLista("PGR1").Total / GravadoMensual) * mDiasPP
+                BaseQuincenal = If(GravadoMensual <> 0, (mLista("PGR1").Total / GravadoMensual) * mDiasPP, 0)
             ElseIf mLista("PGR1").Cap2 <> 0 Then
                 mLista("PGR1").Total = mLista("PGR1").Cap2
-                BaseQuincenal = (mLista("PGR1").Total / GravadoMensual) * mDiasPP
+                BaseQuincenal = If(GravadoMensual <> 0, (mLista("PGR1").Total / GravadoMensual) * mDiasPP, 0)
             ElseIf mLista("PGR1").Cap3 <> 0 Then
                 mLista("PGR1").Total = mLista("PGR1").Cap3
-                BaseQuincenal = (mLista("PGR1").Total / GravadoMensual) * mDiasPP
+                BaseQuincenal = If(GravadoMensual <> 0, (mLista("PGR1").Total / GravadoMensual) * mDiasPP, 0)
             End If
 
 
