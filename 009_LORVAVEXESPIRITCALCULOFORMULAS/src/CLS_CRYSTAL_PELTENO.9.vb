@@ -409,7 +409,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                                                                                         xPERIODO.FechaInicial.Month))
             Dim PagaConfianza As Integer = 0
 
-            If (DiasMes = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M")) And mPERIODO.IsMesFin And TRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+            If (Date.DaysInMonth(xPERIODO.FechaInicial.Year, xPERIODO.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M")) And mPERIODO.IsMesFin And TRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                 PagaConfianza = 1
             End If
             cINFONAVIT = mCONCEPTOS("56")
