@@ -433,7 +433,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
     End Function
 
     ''' <summary>
-    ''' Paid-permit concept, with its day count in DIASC. A captured Cap1 is charged as -Cap1 *
+    ''' Paid-permit concept, with its day count in DIASC. A captured Cap1 is paid as Cap1 *
     ''' SueldoDiario.
     ''' </summary>
     Public Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
@@ -443,7 +443,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                 If .Capturado = True Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario) * -1
+                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario)
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
