@@ -576,12 +576,13 @@ Partial Public Class CLS_CRYSTAL_SFO
 
             For Each moConcepto In mCONCEPTOS
 
-                lcClave = moConcepto.Clave.Trim & ","
+                lcClave = "," & moConcepto.Clave.Trim & ","
                 ' InStr gives the position of the key or 0, and And with the Boolean works bitwise
                 ' (True is -1), so the result is non-zero only when the key is in the list and the
-                ' concept type is "P". The key gets a trailing comma, so entries in
+                ' concept type is "P". The key is wrapped in commas and the list, spaces stripped, is
+                ' searched with a leading comma, so only whole entries match; entries in
                 ' ConceptosPrevisionSocial are expected to end with a comma.
-                If CInt(InStr(gPARAMS02.ConceptosPrevisionSocial, lcClave) And (moConcepto.TipoConcepto.Trim = "P")) Then
+                If CInt(InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), lcClave) And (moConcepto.TipoConcepto.Trim = "P")) Then
                     ' This adds onto the current total of concept 49 without resetting it first,
                     ' so the sum starts from whatever value 49 held on entry.
                     modCONCEPTOS.Item("49").Total += moConcepto.Total
