@@ -293,10 +293,10 @@ Partial Public Class CLS_CRYSTAL_SFO
             End If
 
         Catch ex As Exception
-            ' The exception is shown and not rethrown, so the caller carries on. Concepts set
-            ' before the failing step keep their values, and the closing totals for this employee
-            ' are not recomputed.
+            ' The exception is shown and then rethrown, so the caller does not treat this
+            ' employee's partial results as a completed calculation.
             MessageBox.Show("CLS_CRYSTAL_SFO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -361,9 +361,10 @@ Partial Public Class CLS_CRYSTAL_SFO
             End If
 
         Catch ex As Exception
-            ' Same handling as the regular payroll: the message is shown, the exception is not
-            ' rethrown, and any partial results remain.
+            ' Same handling as the regular payroll: the message is shown and the exception is
+            ' rethrown to the caller.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
 
         End Try
     End Sub
