@@ -28,8 +28,9 @@ Partial Public Class CLS_CRYSTAL_SFO
             End If
         Catch ex As Exception
             ' Any failure stops the remaining steps, and results from the steps already run stay
-            ' in the concepts. The caller gets no exception, only the message box.
+            ' in the concepts. The message box is shown and the exception goes on to the caller.
             MessageBox.Show("CLS_CRYSTAL_SFO.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -105,6 +106,7 @@ Partial Public Class CLS_CRYSTAL_SFO
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
