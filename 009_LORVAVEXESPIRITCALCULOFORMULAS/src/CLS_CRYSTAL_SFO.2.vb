@@ -194,10 +194,13 @@ Partial Public Class CLS_CRYSTAL_SFO
                     tmpHrsExtras.HorasExtraTotales += item.HorasExtraTotales
 
                     tmpHrsExtras.HorasExtra_fijas += item.HorasExtra_fijas
+                    tmpHrsExtras.IsSemanaTrunca = tmpHrsExtras.IsSemanaTrunca Or item.IsSemanaTrunca
 
                     tmpHrsExtras.ClavePeriodo = item.ClavePeriodo
                     tmpHrsExtras.Semana = item.Semana
-                    lHrsExtras.Add(tmpHrsExtras)
+                    If item.Semana <> Semana Then
+                        lHrsExtras.Add(tmpHrsExtras)
+                    End If
                     Semana = item.Semana
                 Next
 
@@ -224,9 +227,9 @@ Partial Public Class CLS_CRYSTAL_SFO
                     item.HorasExtraTriples += IIf(item.HorasExtraActuales >= nTopeExento, item.HorasExtraActuales - nTopeExento, 0)
 
 
-                    ' The flag read here belongs to tmpHrsExtras, the last group built by the
-                    ' merge loop, so every week gets the same result.
-                    If tmpHrsExtras.IsSemanaTrunca = False Then
+                    ' The flag read here belongs to the current week's group built by the
+                    ' merge loop.
+                    If item.IsSemanaTrunca = False Then
                         aHorasExtrasDobles = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, item.HorasExtraDobles, 0, nExentos, MontoAnteriorx, .Item("10").Exento_UMA)
                         .Item("10").Cap1 += item.HorasExtraDobles
                         .Item("10").Total += aHorasExtrasDobles(0)
@@ -269,8 +272,8 @@ Partial Public Class CLS_CRYSTAL_SFO
                         _MontoGravable = aFestivoTrab(1)
                         If _MontoGravable >= _montoExento Or (_montoExento > 0 And .Item("17").Total <> 0 And item.FestivoActual > 0) Then
                             If _montoExento > 0 Then
-                                .Item("EX17").Total += aFestivoTrab(1)
-                                .Item("17").Exento += aFestivoTrab(1)
+                                .Item("EX17").Total += Math.Min(aFestivoTrab(1), _montoExento)
+                                .Item("17").Exento += Math.Min(aFestivoTrab(1), _montoExento)
                                 .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                 _montoExento = 0
                             ElseIf (.Item("17").Total <> 0 And _MontoGravable > 0) Then
@@ -335,7 +338,7 @@ Partial Public Class CLS_CRYSTAL_SFO
                             .Item("EX10").Total += aHorasExFijas(1)
                             .Item("10C").Exento += aHorasExFijas(1)
                             .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
-                            _montoExento = _montoExento - aDescansoTrab(1)
+                            _montoExento = _montoExento - aHorasExFijas(1)
                             _montoExento = IIf(_montoExento <= 0, 0, _montoExento)
                         ElseIf .Item("10C").Total <> 0 And _MontoGravable >= 0 Then
                             .Item("EX10").Total += 0
