@@ -231,7 +231,7 @@ Partial Public Class CLS_CRYSTAL_SFO
                     Else
                         ' Without annual data, the cap is applied to this period alone, with
                         ' no yearly accumulation.
-                        If UMA_15 > .Item("21").Total And .Item("21").Total > 0 Then
+                        If UMA_15 > .Item("21").Total Then
                             .Item("EX21").Total = .Item("21").Total
                             .Item("PGR1").Total += .Item("21").Total - UMA_15 'pasa a gravable 23/11/2006
                             .Item("21").Exento = .Item("21").Total
@@ -367,7 +367,7 @@ Partial Public Class CLS_CRYSTAL_SFO
 
                             End If
                         Else
-                            If UMA_15 > .Item("21").Total And .Item("21").Total > 0 Then
+                            If .Item("21").Total > UMA_15 Then
                                 .Item("EX21").Total = UMA_15
                                 .Item("PGR1").Total += .Item("21").Total - UMA_15 'pasa a gravable 23/11/2006
                                 .Item("21").Exento = UMA_15
