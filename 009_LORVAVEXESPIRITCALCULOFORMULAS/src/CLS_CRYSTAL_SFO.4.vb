@@ -249,11 +249,11 @@ Partial Public Class CLS_CRYSTAL_SFO
 
                     End If
                     'AQUI SUMAMOS EL AGUINALDO
-                    Dim Year As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    Dim Year As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim AguinaldoIntegrado As Double
-                    ' DateDiff with a year interval counts year boundaries crossed, not completed
-                    ' years, and then 1 is added. Someone hired late in one year with a period
-                    ' ending early the next gets a difference of 1, so the seniority key is 2.
+                    ' The seniority key is the year of service in progress: the completed years
+                    ' to the period's end, plus 1. Someone hired late in one year with a period
+                    ' ending early the next is still in year 1.
                     Dim dFACTOR() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & Year & "'")
                     ' If no factor row matches, AguinaldoIntegrado stays 0 and the computed bonus
                     ' is 0. The days are divided by 365.0, which gives a daily accrual factor.
