@@ -119,7 +119,7 @@ Partial Public Class CLS_CRYSTAL_SFO
 
                         ' Pays what is left of the fixed monthly amount after what concept 45
                         ' already paid this month, prorated over the month's total days.
-                        ValeDeDespensa = ((250 - mManual.Item("45").AcumuladoMensual) / DiasMes) * (DiasTotales) + (mDatos.Item("DIASO").Total + mManual.Item("DIASO").AcumuladoMensual)
+                        ValeDeDespensa = ((250 - mManual.Item("45").AcumuladoMensual) / DiasMes) * (DiasTotales + mDatos.Item("DIASO").Total + mManual.Item("DIASO").AcumuladoMensual)
 
                     End If
 
