@@ -42,8 +42,8 @@ Partial Public Class CLS_CRYSTAL_SFO : Implements I_FORMULARIO
         Dim Impuesto As CLS_TABLAS_IMPUESTOS
         Nomina = mCONCEPTOS.Item("DNOM").Total + mCONCEPTOS.Item("DPEND").Total
         ' Projects the period amount to a month. For example, PGR1 1500 over Nomina 15 is 100 a
-        ' day, times 30.4166 gives 3041.66. If Nomina is zero, Double division does not throw:
-        ' ProySSCre becomes Infinity or NaN and goes to the table lookups.
+        ' day, times 30.4166 gives 3041.66. If Nomina is zero, Double division does not throw,
+        ' so ProySSCre is set to zero before the table lookups.
         ProySSCre = .Item("PGR1").Total / Nomina * Dias
 
         ' A PGR1 override needs no Capturado flag. The first nonzero of Cap1, Cap2 and Cap3
@@ -58,6 +58,7 @@ Partial Public Class CLS_CRYSTAL_SFO : Implements I_FORMULARIO
           .Item("PGR1").Total = .Item("PGR1").Cap3
           ProySSCre = .Item("PGR1").Total / Nomina * Dias
         End If
+        If Nomina = 0 Then ProySSCre = 0
         Dim iTablaImpuestos113 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(ProySSCre)
         Dim iTablaImpuestos114 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(ProySSCre)
         Dim iTablaImpuestos115 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(ProySSCre)
@@ -306,9 +307,8 @@ Partial Public Class CLS_CRYSTAL_SFO : Implements I_FORMULARIO
 
         IMP1.CalculoReglamento113SinSubsEmp_(SueldoMensual)
         ' This is the effective rate on one month of salary. For example, 300 a day over 31 days
-        ' is 9300; a tax of 930 gives 0.10. A zero daily salary makes this 0/0, which is NaN and
-        ' does not throw.
-        PorcentajeISPTReporte = (IMP1.ISPT / SueldoMensual)
+        ' is 9300; a tax of 930 gives 0.10. A zero daily salary leaves the rate at zero.
+        If SueldoMensual <> 0 Then PorcentajeISPTReporte = (IMP1.ISPT / SueldoMensual)
         ISPT_EXENTO = mCONCEPTOS.Item("PGR3").Total * PorcentajeISPTReporte
 
         ' A negative result goes to 800 as a positive amount, and 51C stays zero. For example,
