@@ -95,10 +95,9 @@ Partial Public Class CLS_CRYSTAL_SFO
                     Dim prima_riesgo_TGP_SMIG As Integer
                     Dim prima_riesgo_TGS_SMIG As Integer
                     Dim mRows() As DataRow
-                    ' The rate row is chosen by today's clock, not by the period dates, so
-                    ' recalculating an older period applies the latest row whose FECHA is not
-                    ' after now.
-                    mRows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' The rate row is chosen by the period start date, so recalculating an
+                    ' older period applies the latest row whose FECHA is not after that date.
+                    mRows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaInicial & "'", "FECHA DESC")
                     If (mRows.Length > 0) Then
                         Dim mROW As DataRow = mRows(0)
                         ' If no row qualifies, every rate and cap stays 0. All five parts then
@@ -390,10 +389,9 @@ Partial Public Class CLS_CRYSTAL_SFO
                             Dim SDI_3_UMA As Double
                             Dim arr_UMAS() As DataRow
                             Dim factor_UMAS As Double = 0
-                            ' The cutoff literal is converted with the current culture, so it
-                            ' needs a day-first date format. Otherwise the conversion throws and
-                            ' only the message box reports it.
-                            If mTRAB.FechaOtorgamiento <= CType("30/1/1998", Date) Then
+                            ' The cutoff date is built from its parts, independent of the
+                            ' current culture.
+                            If mTRAB.FechaOtorgamiento <= New Date(1998, 1, 30) Then
                                 tres_UMA = CType(IIf(mCONCEPTOS("56").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf), Double)
                                 SDI_3_UMA = mTRAB.SueldoIntegrado / tres_UMA
                                 ' The band is chosen where Rango_inferior < ratio ≤
