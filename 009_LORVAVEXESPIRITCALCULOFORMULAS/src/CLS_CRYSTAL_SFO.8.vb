@@ -42,10 +42,10 @@ Partial Public Class CLS_CRYSTAL_SFO
                 Else
                     With mTRABAJADOR
                         ' Charges the flat union fee to category S workers when the fee parameter
-                        ' is non-zero and the company is not 001, 002, 003, 004, 006 or 012.
+                        ' is non-zero and the company is not 001, 002, 003, 004, 005, 006 or 012.
                         ' Company 005 outside branch 005 also gets the flat fee, whatever its
                         ' category and even if the fee is zero.
-                        If (.CategoriaFactor.Trim = "S" And gPARAMS02.CuotaSindicalMonto <> 0 And (.ClaveCompania.Trim <> "001" And .ClaveCompania.Trim <> "002" And .ClaveCompania.Trim <> "003" And .ClaveCompania.Trim <> "004" And .ClaveCompania.Trim <> "006" And .ClaveCompania.Trim <> "012")) Or _
+                        If (.CategoriaFactor.Trim = "S" And gPARAMS02.CuotaSindicalMonto <> 0 And (.ClaveCompania.Trim <> "001" And .ClaveCompania.Trim <> "002" And .ClaveCompania.Trim <> "003" And .ClaveCompania.Trim <> "004" And .ClaveCompania.Trim <> "005" And .ClaveCompania.Trim <> "006" And .ClaveCompania.Trim <> "012")) Or _
                         (.ClaveCompania.Trim = "005" And .ClaveSucursal.Trim <> "005") Then
                             mCONCEPTOS.Item("58").Total = gPARAMS02.CuotaSindicalMonto
                         ' The company rules below apply only to category S workers. Total is not
