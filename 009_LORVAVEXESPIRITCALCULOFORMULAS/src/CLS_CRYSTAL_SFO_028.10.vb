@@ -27,7 +27,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028 : Implements I_FORMULARIO
     End Function
     ''' <summary>
     ''' And binds tighter than Or, so this branch fires for (category "S", a nonzero
-    ''' CuotaSindicalMonto and a company outside 001, 002, 003, 004, 006 and 012) or for any company
+    ''' CuotaSindicalMonto and a company outside 001, 002, 003, 004, 005, 006 and 012) or for any company
     ''' 005 worker whose branch is not "005". The second case ignores the category and the amount. A
     ''' captured value always wins over both.
     ''' </summary>
@@ -42,7 +42,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028 : Implements I_FORMULARIO
                 If .Item("58").Capturado Then
                     .Item("58").Total = .Item("58").Cap1
                 ElseIf (mTRABAJADOR.CategoriaFactor.Trim() = "S") And gPARAMS02.CuotaSindicalMonto <> 0 And
-                        (mTRABAJADOR.ClaveCompania.Trim() <> "001" And mTRABAJADOR.ClaveCompania.Trim() <> "002" And mTRABAJADOR.ClaveCompania.Trim() <> "003" And mTRABAJADOR.ClaveCompania.Trim() <> "004" And mTRABAJADOR.ClaveCompania.Trim() <> "006" And mTRABAJADOR.ClaveCompania.Trim() <> "012") Or
+                        (mTRABAJADOR.ClaveCompania.Trim() <> "001" And mTRABAJADOR.ClaveCompania.Trim() <> "002" And mTRABAJADOR.ClaveCompania.Trim() <> "003" And mTRABAJADOR.ClaveCompania.Trim() <> "004" And mTRABAJADOR.ClaveCompania.Trim() <> "005" And mTRABAJADOR.ClaveCompania.Trim() <> "006" And mTRABAJADOR.ClaveCompania.Trim() <> "012") Or
                             mTRABAJADOR.ClaveCompania.Trim() = "005" And
                                 mTRABAJADOR.ClaveSucursal.Trim() <> "005" Then
                     ' Company 005, branch "005" does not match here, so it reaches the per-company
