@@ -578,20 +578,20 @@ Partial Public Class CLS_CRYSTAL_SFO_028
             Dim vCONCEPTO As CLS_CONCEPTO
             Dim vCAMPO As String
             For Each vCONCEPTO In mCONCEPTOS
-                vCAMPO = vCONCEPTO.Clave.Trim & ","
+                vCAMPO = "," & vCONCEPTO.Clave.Trim & ","
                 ' InStr returns the 1-based position of the key or 0, and CInt of a Boolean is -1
                 ' or 0. Their bitwise And is nonzero only when the key is found and TipoConcepto
                 ' is "P". Every key in ConceptosPrevisionSocial, the last one included, must be
                 ' followed by a comma.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, vCAMPO) And (CInt(vCONCEPTO.TipoConcepto.Trim = "P")) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), vCAMPO) And (CInt(vCONCEPTO.TipoConcepto.Trim = "P")) Then
                     ' Adds onto whatever 49.Total already holds, since the total is not reset
                     ' before the loop.
                     vCONCEPTOS.Item("49").Total += vCONCEPTO.Total     'total de percepciones 
                 End If
             Next
 
-            ' The exempt amount EX49 is set to the full 49 total.
-            vCONCEPTOS.Item("EX49").Total = vCONCEPTOS.Item("49").Total
+            ' The exempt amount EX49 is the 49 total, up to ValorDiasPS.
+            vCONCEPTOS.Item("EX49").Total = Math.Min(CDbl(vCONCEPTOS.Item("49").Total), ValorDiasPS)
 
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
