@@ -207,7 +207,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                     ' The parameter lists are searched with InStr, and a nonzero position counts
                     ' as True. For the 2% list each key has to appear followed by a comma.
                     CC = C.Clave.Trim & ","
-                    If InStr(gPARAMS02.Conceptos2pSn, CC) And C.TipoConcepto.Trim = "P" And C.Total <> 0 And C.Totaliza Then
+                    If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & CC) And C.TipoConcepto.Trim = "P" And C.Total <> 0 And C.Totaliza Then
                         ' The parameter is used as a multiplier, so it holds a fraction. Example:
                         ' 5000 at 0.02 adds 100 to 2%SN and 5000 to B2%N.
                         mCONCEPTOS("2%SN").Total += (C.Total * gPARAMS02._2PorcientoSobreNomina)
@@ -215,7 +215,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                     End If
                     ' The IETU base takes any concept found in the list, regardless of type,
                     ' Totaliza or zero total.
-                    If InStr(gPARAMS02.ConceptosIETU, C.Clave.Trim) Then
+                    If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & C.Clave.Trim & ",") Then
                         mCONCEPTOS("BIETU").Total += C.Total
                     End If
                 Next
@@ -462,9 +462,9 @@ Partial Public Class CLS_CRYSTAL_SFO_028
             Ingreso = CStr(DIA) & "/" & CStr(MES) & "/" & System.DateTime.Now.Year.ToString
         End If
 
-        ' The string is built as day/month/year and parsed with the current culture, so this
-        ' relies on a day-first date format.
-        FIE = Convert.ToDateTime(Ingreso)
+        ' The string is built as day/month/year and parsed with that exact format, whatever the
+        ' current culture.
+        FIE = DateTime.ParseExact(Ingreso, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' DateDiff by day counts midnight boundaries, so on the anniversary date itself the result
         ' is 0 and the previous year's anniversary is returned. Example: hired 15/3/2010, run on
@@ -482,7 +482,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                 Ingreso = CStr(DIA) & "/" & CStr(MES) & "/" & CStr(System.DateTime.Now.Year - 1)
             End If
 
-            FAC = Convert.ToDateTime(Ingreso)
+            FAC = DateTime.ParseExact(Ingreso, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
 
         Return FAC
