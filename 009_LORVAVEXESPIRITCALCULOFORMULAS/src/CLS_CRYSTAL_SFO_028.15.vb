@@ -274,6 +274,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
 
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("CLS_CRYSTAL_SFO_028.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -344,9 +345,10 @@ Partial Public Class CLS_CRYSTAL_SFO_028
             End If
 
         Catch ex As Exception
-            ' As in the regular payroll, an exception leaves the bonus concepts partly
-            ' computed and is reported only through the message box.
+            ' As in the regular payroll, an exception is reported through the message box
+            ' and then passed on to the caller.
             System.Windows.Forms.MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
