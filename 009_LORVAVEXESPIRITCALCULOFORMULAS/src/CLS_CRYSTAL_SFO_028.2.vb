@@ -123,7 +123,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                     ' 1200, 08A is 1600 - 1200 = 400. It stays 0 when 31 is 0, so 31 must already
                     ' be calculated.
                     Mox = CDbl(IIf(.Item("08A").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 16
-                    If .Item("31").Total <> 0 Then
+                    If .Item("31").Total <> 0 AndAlso .Item("31").Total < Mox Then
                         .Item("08A").Total = Mox - .Item("31").Total
                     End If
                 End If
@@ -195,10 +195,11 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                             .HorasExtraAnteriores += TiempoExtra.HorasExtraAnteriores
                             .HorasExtraTotales += TiempoExtra.HorasExtraTotales
                             .HorasExtra_fijas += TiempoExtra.HorasExtra_fijas
+                            .IsSemanaTrunca = .IsSemanaTrunca Or TiempoExtra.IsSemanaTrunca
                             .ClavePeriodo = TiempoExtra.ClavePeriodo
                             .Semana = TiempoExtra.Semana
                         End With
-                        mSemanasHrs.Add(TiempoSemana)
+                        If TiempoExtra.Semana <> SemanaLeida Then mSemanasHrs.Add(TiempoSemana)
                         SemanaLeida = TiempoExtra.Semana
                     Next
 
@@ -228,7 +229,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                         TiempoExtra.HorasExtraDobles += IIf(TiempoExtra.HorasExtraActuales >= vExcenta, vExcenta, TiempoExtra.HorasExtraActuales)
                         TiempoExtra.HorasExtraTriples += IIf(TiempoExtra.HorasExtraActuales >= vExcenta, (TiempoExtra.HorasExtraActuales - vExcenta), 0)
 
-                        If TiempoSemana.IsSemanaTrunca = False Then
+                        If TiempoExtra.IsSemanaTrunca = False Then
                             ' Doubles, holiday, rest day and fixed hours all draw on the same
                             ' remaining MontoMinimas, in this order. Moving a block changes which
                             ' concept receives the exempt amount.
@@ -342,7 +343,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                                 .Item("EX10").Total += HorasFij(1)
                                 .Item("10C").Exento += HorasFij(1)
                                 .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
-                                MontoMinimas -= Descanso(1)
+                                MontoMinimas -= HorasFij(1)
                                 MontoMinimas = IIf(MontoMinimas <= 0, 0, MontoMinimas)
                             ElseIf .Item("10C").Total <> 0 And Exentas >= 0 Then
                                 .Item("EX10").Total += 0
