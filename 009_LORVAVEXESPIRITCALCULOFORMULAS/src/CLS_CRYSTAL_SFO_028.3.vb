@@ -223,7 +223,8 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                                 ' and EXEN but not PGR1.
                                 Dim TOTALDESCANSOS As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                                 If TOTALDESCANSOS > LiMITE Then
-                                    .Item("10C").Exento = LiMITE - TOTALDESCANSOS
+                                    .Item("10C").Exento = Math.Max(0, LiMITE - TOTALDESCANSOS)
+                                    .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                                 End If
 
                             End If
