@@ -70,9 +70,9 @@ Partial Public Class CLS_CRYSTAL_SFO_028 : Implements I_FORMULARIO
             End If
 
             Dim mANTIG As Integer
-            ' DateDiff by year counts calendar-year boundaries crossed, plus one. A hire in
-            ' December with a period ending the next January already gives 2.
-            mANTIG = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+            ' Completed years of service, plus one. A hire in December with a period ending the
+            ' next January gives 0 + 1 = 1.
+            mANTIG = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' Single quotes are doubled so the worker type cannot break the DataTable filter
             ' expression. Seniority is compared as quoted text.
@@ -252,7 +252,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028 : Implements I_FORMULARIO
             Else
                 ' With no annual collection there is no yearly tracking, and the full cap applies
                 ' to this payment alone.
-                If mEXENTO_21 > mCONC("21").Total And mCONC("21").Total > 0 Then
+                If mEXENTO_21 > mCONC("21").Total Then
                     mCONC("EX21").Total = mCONC("21").Total
                     mCONC("PGR1").Total += mCONC("21").Total - mEXENTO_21
                     mCONC("21").Exento = mCONC("21").Total
@@ -465,7 +465,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028 : Implements I_FORMULARIO
                     mCONC("21").Gravado = mCONC("21").Total - mCONC("21").Exento
                 End If
             Else
-                If mEXENTO_21 > mCONC("21").Total And mCONC("21").Total > 0 Then
+                If mEXENTO_21 > mCONC("21").Total Then
                     mCONC("EX21").Total = mCONC("21").Total
                     mCONC("PGR1").Total += mCONC("21").Total - mEXENTO_21
                     mCONC("21").Exento = mCONC("21").Total
