@@ -195,9 +195,12 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                 Dim mTrabajador1 As CLS_TRABAJADORc = mTRABAJADOR
                 Dim mPeriodo1 As CLS_PERIODO = mPERIODO
 
-                ' Cap of 30 days of UMA or minimum wage. Unlike p_30_AGUINALDO_, this cap is
-                ' not reduced by the year's accumulated EX30, and nothing is added to PGR2.
+                ' Cap of 30 days of UMA or minimum wage, reduced by the exempt amount already
+                ' accumulated this year in EX30, as in p_30_AGUINALDO_. Nothing is added to PGR2
+                ' here; c_PGR1_PERCEPCION_GRAVADA_ sums it from Gravado later in the run.
                 Dim EXENTO As Double = IIf(.Item("30").Exento_UMA = True, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30
+                EXENTO -= mANUALES("EX30").AcumuladoAnual
+                EXENTO = IIf(EXENTO <= 0, 0, EXENTO)
                 Dim Anos As Integer
 
                 Dim dias_aguinaldo As Double
@@ -223,10 +226,9 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                     If _days = 31 And Mid(mPeriodo1.Categoria, 1, 1) = "Q" And mPeriodo1.IsMesFin = True And Mid(mTrabajador1.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then
                         AGUINALDO_MES_31 = 1
                     End If
-                    ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                    ' years, and the +1 makes the first calendar year count as 1. Someone
-                    ' hired in December with a period ending the next January gets 1 + 1 = 2.
-                    Anos = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1) + 1)
+                    ' Completed years of service plus 1, so the first year counts as 1. Someone
+                    ' hired in December with a period ending the next January gets 0 + 1 = 1.
+                    Anos = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim oTipos As DataRow()
                     ' Single quotes in the worker type are doubled so the DataTable.Select
                     ' filter stays valid. antiguedad is matched as a quoted string.
