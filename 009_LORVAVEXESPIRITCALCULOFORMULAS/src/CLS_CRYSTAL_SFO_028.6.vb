@@ -297,15 +297,15 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                         .Item("42").Total = dvig
                         .Item("EX42").Total = .Item("42").Exento
 
-                        ' Only the taxable part, Total minus the exemption, is added to PSGR.
-                        .Item("PSGR").Total += .Item("42").Total - .Item("EX42").Total
-
                         If mPERIODO.TipoNomina = 6 Then
                             .Item("42").Total = 0
                             .Item("EX42").Total = 0
                             .Item("42").Exento = 0
                             .Item("42").Gravado = 0
                         End If
+
+                        ' Only the taxable part, Total minus the exemption, is added to PSGR.
+                        .Item("PSGR").Total += .Item("42").Total - .Item("EX42").Total
 
 
 
