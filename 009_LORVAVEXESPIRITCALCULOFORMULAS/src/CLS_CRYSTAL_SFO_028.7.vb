@@ -100,7 +100,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                                         ' This rule runs only at month end, uses days for the
                                         ' whole month (lDiasT) and subtracts what concept 45
                                         ' already paid this month.
-                                        lTotal = (250 - mANUALES.Item("45").AcumuladoMensual) / (lDiasMes) * (lDiasT) + (mCONCEPTOS.Item("DIASO").Total + mANUALES.Item("DIASO").AcumuladoMensual)
+                                        lTotal = (250 - mANUALES.Item("45").AcumuladoMensual) / (lDiasMes) * ((lDiasT) + (mCONCEPTOS.Item("DIASO").Total + mANUALES.Item("DIASO").AcumuladoMensual))
                                     End If
                                     ' SPA needs at least 21 month days and SNA needs more than 21.
                                     If mTRABAJADOR.ClaveCompania.Trim = "002" And mPERIODO.IsMesFin And mTRABAJADOR.TipoFactor.Trim = "SPA" And lDiasT >= 21 Then
