@@ -41,7 +41,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
             dias = 30.4166
 
             ' If this sum is zero, the Double divisions below yield Infinity or NaN instead of
-            ' throwing, so the catch never sees it.
+            ' throwing, so the base is set to zero before the tables are read.
             Dim sueldoDiario As Double = (mLista("DNOM").Total + mLista("DPEND").Total)
 
             ' With PGR1 = 3000, sueldoDiario = 200 and dias = 30.4166, the base is 3000 / 200 ×
@@ -59,6 +59,10 @@ Partial Public Class CLS_CRYSTAL_SFO_028
             ElseIf mLista("PGR1").Cap3 <> 0 Then
                 mLista.Item("PGR1").Total = (mLista("PGR1").Cap3)
                 baseISR_PGR1 = (((mLista("PGR1").Total / (sueldoDiario)) * dias))
+            End If
+
+            If sueldoDiario = 0 Then
+                baseISR_PGR1 = 0
             End If
 
             ' All three tables are looked up with the same monthly base, so they must stay in step
