@@ -131,12 +131,10 @@ Partial Public Class CLS_CRYSTAL_SFO_028
             diasValPat = IIf(diasValPat < 0, 0, diasValPat)
 
             ' A manual capture wins over the calculation. The first nonzero value of Cap1, Cap2
-            ' and Cap3 is used, and if all three are zero the total is 0. Only the Cap1 branch
-            ' also adds to DNOM.
+            ' and Cap3 is used, and if all three are zero the total is 0.
             If c52.Capturado = True Then
                 If c52.Cap1 <> 0 Then
                     c52.Total = c52.Cap1
-                    mCONCEPTOS.Item("DNOM").Total += c52.Cap1
                 ElseIf c52.Cap2 <> 0 Then
                     c52.Total = c52.Cap2
                 ElseIf c52.Cap3 <> 0 Then
@@ -515,7 +513,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
 
             Dim dias18 As Integer = 0
             ' This follows the same extra-day rule as d_52, but without the operation check.
-            If diasmes = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") _
+            If Date.DaysInMonth(mPERIODOx.FechaInicial.Year, mPERIODOx.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") _
             And mPERIODO.IsMesFin = True _
             And mTRABAJADORx.CategoriaFactor = "C" _
             And gPARAMS02.PagoConfianza = True Then
