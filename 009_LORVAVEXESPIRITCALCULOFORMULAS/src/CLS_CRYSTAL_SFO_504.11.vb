@@ -569,16 +569,20 @@ Implements I_FORMULARIO
             ImporteProyectado = Decimal.Truncate(Diario * vDiasDeNomina)
             Dim ConceptoPrevision As String
 
-            ' Adds the Total of every perception ("P") whose key followed by a comma appears in
-            ' ConceptosPrevisionSocial; a list "12,15," picks keys 12 and 15. The sum goes onto
-            ' the Total that 49 already holds, which is not reset first, so a second call adds
-            ' again.
+            ' Adds the Total of every perception ("P") whose whole key is an entry of
+            ' ConceptosPrevisionSocial, spaces stripped; a list "12, 15," picks keys 12 and 15.
+            ' The sum goes onto the Total that 49 already holds, which is not reset first, so a
+            ' second call adds again.
             For Each oItem As CLS_CONCEPTO In mCONCEPTOS
                 ConceptoPrevision = oItem.Clave.Trim & ","
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, ConceptoPrevision) And oItem.TipoConcepto.Trim = "P" Then iCONCEPTOS("49").Total += oItem.Total
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & ConceptoPrevision) > 0 And oItem.TipoConcepto.Trim = "P" Then iCONCEPTOS("49").Total += oItem.Total
             Next
-            ' EX49 receives the full amount of 49.
-            iCONCEPTOS("EX49").Total = iCONCEPTOS("49").Total
+            ' EX49 receives the amount of 49, up to the projected amount.
+            If iCONCEPTOS("49").Total > ImporteProyectado Then
+                iCONCEPTOS("EX49").Total = ImporteProyectado
+            Else
+                iCONCEPTOS("EX49").Total = iCONCEPTOS("49").Total
+            End If
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
