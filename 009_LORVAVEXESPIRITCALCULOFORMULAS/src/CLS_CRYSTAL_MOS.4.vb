@@ -452,7 +452,7 @@ Partial Public Class CLS_CRYSTAL_MOS
 
                         Else
                             'Si no puede accesar a los acumulados anuales por alguna razón
-                            If PRIMA_EX > .Item("21").Total And .Item("21").Total > 0 Then
+                            If PRIMA_EX > .Item("21").Total Then
                                 .Item("EX21").Total = .Item("21").Total
                                 .Item("PGR1").Total += (.Item("21").Total - PRIMA_EX)
                                 .Item("21").Exento = .Item("21").Total
