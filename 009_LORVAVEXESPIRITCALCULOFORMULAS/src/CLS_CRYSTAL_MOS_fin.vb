@@ -265,7 +265,7 @@ Public Class CLS_CRYSTAL_MOS_fin
                     Dim anio As Integer
                     '--------------------------------------------------------
                     dias = CInt(DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
-                    anio = Math.Round(dias / 365, 0)
+                    anio = dias \ 365
                     anio = Decimal.ToInt32(Decimal.Truncate(anio))
                     anio = IIf(anio <= 0, 1, anio)
                     '---------------
@@ -400,10 +400,10 @@ Public Class CLS_CRYSTAL_MOS_fin
                     Dim diasprporc As Double
                     Dim pproporc As Double
                     '-------------------------------------------------------
-                    aniversario = CDate("01/01/" & Date.Now.Year.ToString)
-                    ' The count starts on 1 January of the current system year, or on the hire
-                    ' date when that is later. With the day and month both 1, the CDate text reads
-                    ' the same in any culture.
+                    aniversario = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
+                    ' The count starts on 1 January of the leave year, or on the hire date when
+                    ' that is later. With the day and month both 1, the CDate text reads the same
+                    ' in any culture.
                     If mFINIQUITO.FechaIngreso >= aniversario Then aniversario = mFINIQUITO.FechaIngreso
                     '-----------------------------------------------------------------------
                     Dim mAUSENTISMOS As Data.DataTable
@@ -445,8 +445,8 @@ Public Class CLS_CRYSTAL_MOS_fin
                     Dim anio As Integer
                     '----------------------------------------------------
                     dias = CInt(DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)
-                    ' Same year rounding as for vacations: half to even, with a minimum of 1.
-                    anio = Math.Round(dias / 365, 0)
+                    ' Whole years, as for vacations, with a minimum of 1.
+                    anio = dias \ 365
                     anio = Decimal.ToInt32(Decimal.Truncate(anio))
                     anio = IIf(anio <= 0, 1, anio)
                     Dim tFact As Data.DataTable
@@ -710,10 +710,10 @@ Public Class CLS_CRYSTAL_MOS_fin
             With mCONCEPTOS
                 If .Item("41C").Capturado Then
                     .Item("41C").Total = .Item("41C").Cap1 * mTRABAJADOR.SueldoDiario
-                    ' Concept 40B is overwritten with the 41C amount after
-                    ' p_40B_PREMIO_PUNTUALIDAD_A_FIN_ has already added its own total to PGR1.
-                    ' PGR1 here gains only 41C.
-                    .Item("40B").Total = .Item("41C").Total
+                    ' The 41C amount is added to concept 40B, whose own total
+                    ' p_40B_PREMIO_PUNTUALIDAD_A_FIN_ has already added to PGR1. PGR1 here gains
+                    ' only 41C.
+                    .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
                     .Item("40B").Exento = 0.0#
                     .Item("40B").Gravado = .Item("40B").Total - .Item("40B").Exento
                 End If
@@ -1446,7 +1446,7 @@ Public Class CLS_CRYSTAL_MOS_fin
             Call p_41_PremioAsistencia(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, mSALDOS, mHORAsEXTRAS)
             Call p_41A_PREMIO_ASISTENCIA_A_FIN_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, mSALDOS, mHORAsEXTRAS)
             Call p_41B_ASISTENCIA_PERFECTA_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, mSALDOS, mHORAsEXTRAS)
-            ' This runs after p_40B_PREMIO_PUNTUALIDAD_A_FIN_ and overwrites 40B.
+            ' This runs after p_40B_PREMIO_PUNTUALIDAD_A_FIN_ and adds to 40B.
             Call p_41C_PREMIO_ASISTENCIA_CC_FIN_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, mSALDOS, mHORAsEXTRAS)
             Call p_41D_PREMIO_PRODUCTIVIDAD_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, mSALDOS, mHORAsEXTRAS)
             '--
