@@ -244,12 +244,12 @@ Partial Public Class CLS_CRYSTAL_MOS : Implements I_FORMULARIO
                     ' when PagoConfianza is on.
                     If mFINMES = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin = True And Mid(mTRABAJADOR.TipoTrabajador.Trim(), 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then mValm = 1
 
-                    mVal = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    mVal = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim Dias As Double
-                    ' The seniority value counts calendar-year boundaries between hire date
-                    ' and period end, plus one. It is not full years served, so someone hired
-                    ' in December is in row 2 by January. The worker type has quotes doubled
-                    ' so it cannot break the filter string.
+                    ' The seniority value counts the completed years between hire date and
+                    ' period end, plus one, so someone hired in December is still in row 1 by
+                    ' January. The worker type has quotes doubled so it cannot break the filter
+                    ' string.
                     Dim mWHERE = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & mVal & "'")
                     If mWHERE.Length > 0 Then
                         ' CInt rounds the table's days before dividing. The result is days of
