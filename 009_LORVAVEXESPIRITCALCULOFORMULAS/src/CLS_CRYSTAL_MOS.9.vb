@@ -154,10 +154,10 @@ Implements I_FORMULARIO
                     Sua = mT.SueldoIntegrado
 
                     Dim dr() As DataRow
-                    ' The newest rate row dated up to the current clock time supplies every
-                    ' percentage, not a row matched to the period dates. If no row qualifies, all
-                    ' rates stay zero and every part of the computed 52 comes out zero.
-                    dr = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' The newest rate row dated up to the period's final date supplies every
+                    ' percentage. If no row qualifies, all rates stay zero and every part of the
+                    ' computed 52 comes out zero.
+                    dr = dbPORCIMSS.Select("FECHA<=#" & mPERIODO.FechaFinal.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#", "FECHA DESC")
                     If dr.Length > 0 Then
                         Dim r As DataRow = dr(0)
                         cpt = IIf(Not IsDBNull(r("cpt")), r("cpt"), 0)
