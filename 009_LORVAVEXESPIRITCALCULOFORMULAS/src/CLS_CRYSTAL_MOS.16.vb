@@ -30,7 +30,7 @@ Partial Public Class CLS_CRYSTAL_MOS
             Exit Sub
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_MOS.ProcesarCalculoFondoAhorro : " & ex.Message)
-            Exit Sub
+            Throw
         End Try
 
 
@@ -61,7 +61,7 @@ Partial Public Class CLS_CRYSTAL_MOS
             Exit Sub
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_MOS.ProcesarCalculoPTU : " & ex.Message)
-            Exit Sub
+            Throw
         End Try
     End Sub
 
