@@ -10227,4 +10227,140 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, A.Item("49Y").Total)
         Assert.Equal(2000.0, A.Item("54B").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_MOS (#84): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2) and skips a week whose
+    ''' first row is truncated; captured paid leave pays its day at 400; company 005's branch 005 pays its union dues at
+    ''' the month's end alone; and the welfare list takes its keys whole, typed with spaces (5 is not 45).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalMosOvertimePaysAWeekInTwoRowsOncePaysLeaveAndChargesDuesAtTheMonthsEnd()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_MOS
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveCompania = "005", .ClaveSucursal = "005", .CategoriaFactor = "S", .TipoTrabajador = "S"}
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 1
+        F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(400.0, L.Item("02I").Total)
+
+        Dim Antes As Object() = {gPARAMS02.CuotaSindicalMonto, gPARAMS02.ConceptosPrevisionSocial}
+        Try
+            gPARAMS02.CuotaSindicalMonto = 150
+            For Each MesFin As Boolean In {False, True}
+                Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM", "", "58")
+                F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = MesFin}, U, Conceptos("58", "", ""))
+                Assert.Equal(If(MesFin, 150.0, 0.0), U.Item("58").Total)
+            Next
+            gPARAMS02.ConceptosPrevisionSocial = "27, 45,"
+            Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 45 5 49 EX49", "45 5", "")
+            W.Item("DNOM").Total = 5
+            W.Item("45").Total = 1000
+            W.Item("5").Total = 300
+            F.c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, W)
+            Assert.Equal(1000.0, W.Item("49").Total)
+            Assert.Equal(500.0, W.Item("EX49").Total)
+        Finally
+            gPARAMS02.CuotaSindicalMonto = Antes(0)
+            gPARAMS02.ConceptosPrevisionSocial = Antes(1)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_MOS (#84): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
+    ''' 100) is exempt as it is and one above it only up to the cap, and no captured premium exempts nothing; and a worker
+    ''' hired on 1 December is in his first year in January, so the weekly vacations (12 days a year over 15 days at 365),
+    ''' their 25% premium on those days, the weekly aguinaldo and the provisions take his first row.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalMosPremiumsExemptNoMoreThanTheyPayAndTheWeeklyAccrualsTakeTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_CRYSTAL_MOS
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = 25}
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+            Assert.Equal(Caso(1), V.Item("21").Total)
+            Assert.Equal(Caso(2), V.Item("21").Exento)
+            Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+        Next
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, K, Nothing)
+        Assert.Equal(0.0, K.Item("EX21").Total)
+        Assert.Equal(0.0, K.Item("21").Gravado)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#, .f_pvaca = 25}
+        Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND DNOM SEPD AGUI PVAC PROPV 20 20A 21 EX21 30 EX30 PGR1 EXEN", "20 20A 21 30", "")
+            C.Item("DNOM").Total = 15
+            F.p_20A_VacacionesProporcionNom(A, S, C)
+            F.p_21_PRIMA_VACACIONAL_(A, S, C, Nothing)
+            F.p_30_AGUINALDONOM_(A, S, C, Conceptos("EX30", "", ""))
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
+            ' 0.49 days, as Cap1 keeps them, at 365 and 25%.
+            Assert.Equal(44.71, C.Item("21").Total, 2)
+            Assert.Equal(225.0, C.Item("30").Total, 2)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_MOS's settlement (CLS_CRYSTAL_MOS_fin, #84): the aguinaldo of a leave on 31 January 2024 runs from 1 January
+    ''' of the leave year (15 / 365 x 31 at 365), indemnity months pay 30 days a month, a captured 41C adds to 40B, and the
+    ''' savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalMosSettlementPaysTheLeaveYearsAguinaldoTheIndemnityMonthsAndTheSavingsBox()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_MOS_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32 49Y 40B 41C PGR1", "30 32 49Y 40B 41C", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        F.p_32_Indemnizacion(T, New CLS_PERIODO, A, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .IndemnizacionMeses = 3})
+        Assert.Equal(90.0, A.Item("32").Cap1)
+        A.Item("40B").Total = 100
+        A.Item("41C").Capturado = True
+        A.Item("41C").Cap1 = 1
+        F.p_41C_PREMIO_ASISTENCIA_CC_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+        Assert.Equal(465.0, A.Item("40B").Total)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
 End Class
