@@ -1534,8 +1534,8 @@ salir:
                                         ByVal mANUALES As CLS_COLLECTION_CONCEPTOS,
                                         ByVal mFINIQUITO As FINIQUITOS.CLS_FINIQUITO, LiqPrestamos As Boolean)
 
-        ' Every step catches its own errors, so a failing step does not stop the chain; later
-        ' steps use whatever values it left.
+        ' Every step but p_01_Sueldo catches its own errors, so a failing step does not stop the
+        ' chain; later steps use whatever values it left. A failing salary stops the run.
         Try
             'Cálculos de Días 
             c_DIASF_DiasFaltaInjustificada_FIN(mTRABAJADOR, mPERIODO, mCONCEPTOS)
@@ -1686,7 +1686,9 @@ salir:
             c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
 
         Catch ex As Exception
+            ' Shown and passed on to CLS_FINIQUITO, which then saves nothing of the run.
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
 
     End Sub
