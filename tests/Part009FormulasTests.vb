@@ -10363,4 +10363,88 @@ Public Class Part009FormulasTests
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_MELTANIA (#84): a vacation premium captured for the period is exempt only by what the year's cap (15
+    ''' minimum wages of 100) leaves after the EX21 already exempted; an anniversary premium above the cap is exempt by
+    ''' the cap alone; and a captured premium of zero exempts nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalMeltaniaVacationPremiumExemptsWhatTheYearLeavesAndNoMoreThanItPays()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_CRYSTAL_MELTANIA
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        V.Item("21").Capturado = True
+        V.Item("21").Cap2 = 1000
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("EX21", "", "")
+        A.Item("EX21").AcumuladoAnual = 1200
+        F.p_21_PRIMA_VACACIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, New CLS_PERIODO, V, A)
+        Assert.Equal(300.0, V.Item("21").Exento)
+        Assert.Equal(700.0, V.Item("21").Gravado)
+
+        ' 12 days x 1000 x 25% = 3000 on the anniversary, 3 March.
+        Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = 1000, .f_vaca = 12, .f_pvaca = 25}
+        F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}, N, Nothing)
+        Assert.Equal(3000.0, N.Item("21").Total)
+        Assert.Equal(1500.0, N.Item("21").Exento)
+        Assert.Equal(1500.0, N.Item("21").Gravado)
+
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        Z.Item("21").Capturado = True
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, New CLS_PERIODO, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Exento)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_MELTANIA (#84): captured paid leave is paid, not deducted; company 005's branch 005 takes its union dues
+    ''' only in the period that closes the month, its other branches every period; the life insurance (58A) charges
+    ''' nothing at month end once the month's 69 is reached; and company 006's month-end vouchers prorate the rest of 250
+    ''' over the month's days with the DIASO days.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalMeltaniaPaysCapturedLeaveAndChargesDuesAndVouchersAtTheMonthsEnd()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_MELTANIA
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 350}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(700.0, L.Item("02I").Total)
+
+        gPARAMS02.CuotaSindicalMonto = 100
+        Try
+            For Each Caso As Object() In New Object() {New Object() {"005", False, 0.0}, New Object() {"005", True, 100.0}, New Object() {"001", False, 100.0}}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM DVAC DPEND", "", "58")
+                Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "005", .ClaveSucursal = Caso(0), .CategoriaFactor = "S", .TipoTrabajador = ""}
+                F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = Caso(1)}, C, Conceptos("58", "", "58"))
+                Assert.Equal(CDbl(Caso(2)), C.Item("58").Total)
+            Next
+        Finally
+            gPARAMS02.CuotaSindicalMonto = 0
+        End Try
+
+        Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("58A", "", "58A")
+        Dim SA As CLS_COLLECTION_CONCEPTOS = Conceptos("58A", "", "58A")
+        SA.Item("58A").AcumuladoMensual = 69
+        F.d_58A_SEGURO_VIDA_CROC_(New CLS_TRABAJADORc With {.ClaveCompania = "009", .CategoriaFactor = "S"}, New CLS_PERIODO With {.MesFin = True}, S, SA)
+        Assert.Equal(0.0, S.Item("58A").Total)
+
+        ' 16 days this period (1 absence given back by 1 DIASO day) and 15 before: (250 - 100) / 31 x (31 + 1) = 154.84.
+        Dim Claves As String = "DVIG DVAC SEPD DPEND DAUS DIASO 45 49 EX49 PSGR"
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos(Claves, "45", "")
+        V.Item("DVIG").Total = 16
+        V.Item("DAUS").Total = 1
+        V.Item("DIASO").Total = 1
+        Dim VA As CLS_COLLECTION_CONCEPTOS = Conceptos(Claves, "45", "")
+        VA.Item("DVIG").AcumuladoMensual = 15
+        VA.Item("45").AcumuladoMensual = 100
+        Dim W As New CLS_TRABAJADORc With {.ClaveCompania = "006", .CategoriaFactor = "S", .FechaIngreso = #1/1/2020#, .SueldoDiario = 400}
+        F.p_45_ValesDespensa(W, New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .MesFin = True}, V, VA, Nothing, Nothing)
+        Assert.Equal(154.84, V.Item("45").Total, 2)
+    End Sub
 End Class
