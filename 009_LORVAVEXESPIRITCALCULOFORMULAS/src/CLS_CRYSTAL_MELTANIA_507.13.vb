@@ -370,7 +370,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
 
             End If
 
-            Dim mAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim mAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim mDatosViejos As DataRow()
             Dim mDatoViejo As DataRow
             Dim mAguinaldoViejo As Double
@@ -419,7 +419,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
             End If
 
 
-            Dim mAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim mAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim mDatosViejos As DataRow()
             Dim mDatoViejo As DataRow
             Dim mVacacionesViejo As Double
@@ -456,7 +456,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
 
             CON = mCONCEPTOS
 
-            Dim mAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim mAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim mDatosViejos As DataRow()
             Dim mDatoViejo As DataRow
 
