@@ -202,6 +202,8 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
                                     ' 2.5.
                                     If mPERIODO.IsMesFin And mANUALES.Item("58B").AcumuladoMensual < 5 Then
                                         mCONCEPTOS.Item("58B").Total = 5 - mANUALES.Item("58B").AcumuladoMensual
+                                    ElseIf mPERIODO.IsMesFin Then
+                                        mCONCEPTOS.Item("58B").Total = 0
                                     Else
                                         mCONCEPTOS.Item("58B").Total = 2.5
                                     End If
