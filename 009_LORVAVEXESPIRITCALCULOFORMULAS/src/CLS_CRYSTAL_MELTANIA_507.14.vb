@@ -153,9 +153,9 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
 
             For Each mCONCEPTO In mCONCEPTOS
                 mCLAVE = mCONCEPTO.Clave.Trim & ","
-                ' The trailing comma means the key matches only where a comma follows it in
+                ' The commas around the key mean it matches only a whole entry of
                 ' Conceptos2pSn. Only totalling perceptions with a non-zero total count.
-                If InStr(gPARAMS02.Conceptos2pSn, mCLAVE) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & mCLAVE) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
                     ' The parameter is a multiplier, so 0.02 on a total of 1000 adds 20.
                     mCONCEPTOS.Item("2%SN").Total = mCONCEPTOS.Item("2%SN").Total + (mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS.Item("B2%N").Total = mCONCEPTOS.Item("B2%N").Total + mCONCEPTO.Total
