@@ -70,6 +70,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_MELTANIA_507.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 	
@@ -111,6 +112,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
