@@ -424,7 +424,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_507
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If AussemExentoXAnio > .Item("21").Total And .Item("21").Total > 0 Then
+                    If AussemExentoXAnio > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += .Item("21").Total - AussemExentoXAnio
                         .Item("21").Exento = .Item("21").Total
