@@ -431,10 +431,10 @@ Public Class CLS_CRYSTAL_MELTANIA_507_fin
 
                     Dim lDiasAus As Integer
                     Dim lAnos As Double
-                    ' The cut-off is 1 January of the current calendar year from the system clock,
-                    ' not from the period. Because day and month are both 1, the parse does not
-                    ' depend on the date order of the culture.
-                    Dim FECHA_CORTE As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                    ' The cut-off is 1 January of the year of the termination date. Because day
+                    ' and month are both 1, the parse does not depend on the date order of the
+                    ' culture.
+                    Dim FECHA_CORTE As Date = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                     ' For a hire later in the year, proportional days are counted from the hire
                     ' date instead of 1 January.
                     If mFINIQUITO.FechaIngreso >= FECHA_CORTE Then FECHA_CORTE = mFINIQUITO.FechaIngreso
@@ -501,7 +501,7 @@ Public Class CLS_CRYSTAL_MELTANIA_507_fin
                 oConceptos.Item("EX30").Total = mEXENTO
                 oConceptos.Item("30").Exento = mEXENTO
                 oConceptos.Item("30").Gravado = oConceptos.Item("30").Total - oConceptos.Item("30").Exento
-            ElseIf oConceptos.Item("30").Total < mEXENTO And mEXENTO > 0 Then
+            ElseIf oConceptos.Item("30").Total <= mEXENTO And mEXENTO > 0 Then
                 oConceptos.Item("EX30").Total = oConceptos.Item("30").Total
                 oConceptos.Item("30").Exento = oConceptos.Item("30").Total
                 oConceptos.Item("30").Gravado = oConceptos.Item("30").Total - oConceptos.Item("30").Exento
@@ -1038,7 +1038,7 @@ Public Class CLS_CRYSTAL_MELTANIA_507_fin
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
