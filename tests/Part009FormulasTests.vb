@@ -10447,4 +10447,146 @@ Public Class Part009FormulasTests
         F.p_45_ValesDespensa(W, New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .MesFin = True}, V, VA, Nothing, Nothing)
         Assert.Equal(154.84, V.Item("45").Total, 2)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_MELTANIA_507 (#84): a week given in two rows is paid once and a week with a row marked truncated is not
+    ''' paid; a holiday takes as exempt no more than the week's budget leaves (100 after 400 of double hours), not the
+    ''' helper's 600.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalMeltania507OvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndCapsTheHoliday()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_MELTANIA_507
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        ' Week 1 alone, once for its two rows: 2 hours at 400 / 8 x 2, half of it exempt.
+        Assert.Equal(2.0, C.Item("10").Cap1)
+        Assert.Equal(200.0, C.Item("10").Total)
+        Assert.Equal(100.0, C.Item("EX10").Total)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim W As New CLS_TIEMPoEXTRA_COLLECTION
+        W.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .HorasExtraActuales = 8, .FestivoActual = 2})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, D, W)
+        Assert.Equal(400.0, D.Item("EX10").Total)
+        Assert.Equal(1600.0, D.Item("17").Total)
+        Assert.Equal(100.0, D.Item("17").Exento)
+        Assert.Equal(100.0, D.Item("EX17").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_MELTANIA_507 (#84): paid leave is paid, captured or counted; the 2% payroll tax and the IETU base take the
+    ''' listed keys whole (2 is not 02); at the month's end the union's life insurance and other charges stop once the
+    ''' month has its 69 and 5; a zero proportional or captured premium books no exemption; and a worker hired on 1
+    ''' December takes the first year's row in January for the provisions (15 and 12 days a year, 15 days at 365).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalMeltania507PaysLeaveMatchesWholeKeysStopsTheDuesAtTheMonthAndTakesCompletedYears()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_MELTANIA_507
+        For Each capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = capturado
+            L.Item("02I").Cap1 = If(capturado, 2, 0)
+            L.Item("DIASC").Total = If(capturado, 0, 2)
+            F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, L.Item("02I").Total)
+        Next
+
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.TipoPrimaVacacional}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+
+            For Each tipo As String In {"P", "C"}
+                gPARAMS02.TipoPrimaVacacional = tipo
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+                F.p_21_PRIMA_VACACIONAL_(New CLS_TRABAJADORc With {.ClaveCompania = "001", .SueldoDiario = 400, .f_pvaca = 25}, New CLS_PERIODO, V, Nothing)
+                Assert.Equal(0.0, V.Item("EX21").Total)
+                Assert.Equal(0.0, V.Item("EXEN").Total)
+            Next
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02.TipoPrimaVacacional = Antes(2)
+        End Try
+
+        Dim Sindicato As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "58A 58B")
+        Dim Mes As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "")
+        Mes.Item("58A").AcumuladoMensual = 69
+        Mes.Item("58B").AcumuladoMensual = 5
+        Dim S As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "009", .CategoriaFactor = "S"}
+        Dim Fin As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "QUINCENAL", .MesFin = True}
+        F.d_58A_SEGURO_VIDA_CROC_(S, Fin, Sindicato, Mes)
+        F.d_58B_OTROS_DESCUENTOS_SINDICAL_(S, Fin, Sindicato, Mes)
+        Assert.Equal(0.0, Sindicato.Item("58A").Total)
+        Assert.Equal(0.0, Sindicato.Item("58B").Total)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "Q"}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PVAC PROPV", "", "")
+            V.Item("DNOM").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, V)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, V)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, V)
+            Assert.Equal(225.0, V.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, V.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, V.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_MELTANIA_507's settlement (#84): the aguinaldo runs from 1 January of the leave year, a bonus equal to
+    ''' the exempt left is wholly exempt, and the savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalMeltania507SettlementPaysTheLeaveYearsAguinaldoExemptsItAtTheCapAndPaysTheSavingsBox()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_MELTANIA_507_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+        ' The 31 days of 2024: 15 / 365 x 31 at 365.
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO)
+        Assert.Equal(3000.0, B.Item("30").Exento)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
 End Class
