@@ -58,6 +58,7 @@ Partial Public Class CLS_CRYSTAL_SFO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_SFO.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
