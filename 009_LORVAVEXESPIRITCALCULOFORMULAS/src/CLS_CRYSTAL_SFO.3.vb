@@ -63,10 +63,9 @@ Partial Public Class CLS_CRYSTAL_SFO
                         mesesDevengados = 1
                     End If
                     Dim antiguedad As Integer
-                    ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                    ' years, and then 1 is added. Example: hired December 2020, period ending
-                    ' January 2021, gives 1 + 1 = 2.
-                    antiguedad = CInt(Microsoft.VisualBasic.DateDiff(Microsoft.VisualBasic.DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+                    ' The year of service in progress: the completed years to the period's end,
+                    ' plus 1. Example: hired December 2020, period ending January 2021, gives 1.
+                    antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim dvacas As Double, vacaciones_prima() As DataRow
                     ' Apostrophes are doubled so the worker type cannot break the DataTable
                     ' filter. Seniority is matched as quoted text.
