@@ -368,7 +368,7 @@ Partial Public Class CLS_CRYSTAL_SFO
                 AjusteFiniquito = 1
             End If
 
-            Anio = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Anio = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim dr() As System.Data.DataRow
             Dim Aguinaldo As Double
@@ -401,7 +401,7 @@ Partial Public Class CLS_CRYSTAL_SFO
                 AjusteFiniquito = 1
             End If
 
-            Anio = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Anio = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim dr() As System.Data.DataRow
             Dim Aguinaldo As Double
@@ -422,7 +422,7 @@ Partial Public Class CLS_CRYSTAL_SFO
                                                 , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim lCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim Anio As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim Anio As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim dr() As System.Data.DataRow
 
             Dim Aguinaldo As Double
