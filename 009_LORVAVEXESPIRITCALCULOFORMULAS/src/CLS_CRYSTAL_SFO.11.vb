@@ -210,9 +210,9 @@ Partial Public Class CLS_CRYSTAL_SFO
             Dim APINF As Double
 
 
-            ' Only the newest rate row dated up to now is used. With no row, every rate stays
-            ' 0 and the whole provision is 0.
-            ldr = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' Only the newest rate row dated up to the period's start is used. With no row,
+            ' every rate stays 0 and the whole provision is 0.
+            ldr = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & lPERIODO.FechaInicial & "'", "FECHA DESC")
 
             Dim meh As Double
             Dim meh2 As Double
