@@ -195,10 +195,10 @@ Partial Public Class CLS_CRYSTAL_SFO
             mCONCEPTOS("BIETU").Total = 0
 
             For Each mConcepto In mCONCEPTOS
-                ' The trailing comma means a key matches only where the list has it followed
-                ' by a comma.
+                ' The key must be a whole entry of the list (spaces stripped), followed by a
+                ' comma.
                 mTXT = mConcepto.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, mTXT) _
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & mTXT) _
                 And mConcepto.TipoConcepto.Trim = "P" _
                 And mConcepto.Total <> 0 _
                 And mConcepto.Totaliza = True Then
@@ -208,9 +208,9 @@ Partial Public Class CLS_CRYSTAL_SFO
                     mCONCEPTOS("B2%N").Total += mConcepto.Total
                 End If
 
-                ' The IETU base takes every concept whose key appears anywhere in the list, of
+                ' The IETU base takes every concept whose key is a whole entry of the list, of
                 ' any type and with no Totaliza check.
-                If InStr(gPARAMS02.ConceptosIETU, mConcepto.Clave.Trim) <> 0 Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mConcepto.Clave.Trim & ",") <> 0 Then
                     mCONCEPTOS("BIETU").Total += mConcepto.Total
                 End If
             Next
