@@ -10589,4 +10589,136 @@ Public Class Part009FormulasTests
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SFO (#84): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt) and
+    ''' skips a week whose first row is truncated; and a week's holiday of 2 days at 400 exempts no more than the week's
+    ''' cap of 5 wages of 100.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfoOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndCapsTheHoliday()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .FestivoActual = 2})
+        Call New CLS_CRYSTAL_SFO().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+        Assert.Equal(1600.0, C.Item("17").Total)
+        Assert.Equal(500.0, C.Item("EX17").Total)
+        Assert.Equal(1100.0, C.Item("17").Gravado)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SFO (#84): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
+    ''' 100) is exempt as it is and one above it only up to the cap, and a proportional premium of nothing exempts
+    ''' nothing; and a worker hired on 1 December is in his first year in January, so the weekly vacations and aguinaldo
+    ''' and the provisions take his factor's first row (15 and 12 days a year over 15 days at 365, 25% premium).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfoPremiumsExemptNoMoreThanTheyPayAndTheAccrualsTakeTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Antes As Object = gPARAMS02.Frecuencia_PrimaVac
+        Dim F As New CLS_CRYSTAL_SFO
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        Try
+            gPARAMS02.Frecuencia_PrimaVac = "PA"
+            For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = 25}
+                F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+                Assert.Equal(Caso(1), V.Item("21").Total)
+                Assert.Equal(Caso(2), V.Item("21").Exento)
+                Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+            Next
+        Finally
+            gPARAMS02.Frecuencia_PrimaVac = Antes
+        End Try
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PVAC PROPV 20A 21 30 EX30", "20A 21 30", "")
+            C.Item("DNOM").Total = 15
+            F.p_20A_VacacionesProporcionNom(A, S, C)
+            F.p_30_AGUINALDONOM_(A, S, C, Conceptos("EX30", "", ""))
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
+            Assert.Equal(225.0, C.Item("30").Total, 2)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SFO (#84): the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02); company 005's
+    ''' branch 005 pays its union dues at the month's end alone; and company 006's month-end vouchers prorate what is
+    ''' left of 250 (150 after 100 paid) over the month's 30 days, the leave days DIASO among them.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfoMatchesWholeKeysChargesDuesAtTheMonthsEndAndProratesTheVouchers()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_SFO
+        Dim Antes As Object() = {gPARAMS02.CuotaSindicalMonto, gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+
+            gPARAMS02.CuotaSindicalMonto = 150
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveCompania = "005", .ClaveSucursal = "005", .CategoriaFactor = "S", .TipoTrabajador = "S"}
+            For Each MesFin As Boolean In {False, True}
+                Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM", "", "58")
+                F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = MesFin}, U, Conceptos("58", "", ""))
+                Assert.Equal(If(MesFin, 150.0, 0.0), U.Item("58").Total)
+            Next
+        Finally
+            gPARAMS02.CuotaSindicalMonto = Antes(0)
+            gPARAMS02.Conceptos2pSn = Antes(1)
+            gPARAMS02.ConceptosIETU = Antes(2)
+        End Try
+
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC SEPD DPEND DAUS DIASO 45 49 EX49 PSGR", "45", "")
+        V.Item("DVIG").Total = 15
+        V.Item("DIASO").Total = 2
+        Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC SEPD DPEND DAUS DIASO 45 EX49", "45", "")
+        M.Item("DVIG").AcumuladoMensual = 15
+        M.Item("45").AcumuladoMensual = 100
+        F.p_45_ValesDespensa(New CLS_TRABAJADORc With {.Clave = "1006", .ClaveCompania = "006", .CategoriaFactor = "S", .SueldoDiario = 400},
+                             New CLS_PERIODO With {.FechaInicial = #4/16/2024#, .FechaFinal = #4/30/2024#, .MesFin = True}, V, M, Nothing, Nothing)
+        Assert.Equal(150.0, V.Item("45").Total, 6)
+    End Sub
 End Class
