@@ -327,6 +327,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 End Class
