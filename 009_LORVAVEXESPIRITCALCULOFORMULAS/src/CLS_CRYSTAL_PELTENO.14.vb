@@ -38,6 +38,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_PELTENO.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -72,6 +73,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_PELTENO.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -143,6 +145,7 @@ Partial Public Class CLS_CRYSTAL_PELTENO
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
