@@ -73,10 +73,9 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                         If mDIaMes = 31 And Mid$(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin = True And (Mid$(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C") And gPARAMS02.PagoConfianza = True Then
                             mDiasSubsidioEmpleo = 1
                         End If
-                        ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                        ' years. The +1 makes the lookup use the year being worked. A hire in
-                        ' December with a period ending the next January gives 1 + 1 = 2.
-                        m_ANTIGUEDAD_AÑOS = Int(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+                        ' Completed years plus one, so the lookup uses the year being worked. A
+                        ' hire in December with a period ending the next January gives 0 + 1 = 1.
+                        m_ANTIGUEDAD_AÑOS = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' Quotes in the worker type are doubled so the DataTable.Select filter
                         ' stays valid. The seniority column is compared as text.
                         rowsINTEGRA = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & m_ANTIGUEDAD_AÑOS & "'")
