@@ -133,9 +133,10 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                     Dim cvst As Integer
                     Dim ivst As Integer
 
-                    ' Uses the rate row with the latest FECHA up to the current moment. If there
-                    ' is none, every rate stays 0 and the computed deduction is 0.
-                    xRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' Uses the rate row with the latest FECHA up to the start of the pay period,
+                    ' as the provision does. If there is none, every rate stays 0 and the
+                    ' computed deduction is 0.
+                    xRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaInicial & "'", "FECHA DESC")
                     If xRow.Length > 0 Then
                         With xRow(0)
                             cpt = IIf(Not IsDBNull(!cpt), !cpt, 0)
