@@ -352,7 +352,7 @@ Public Class CLS_CRYSTAL_PELTENO_fin
                             ' FactoresDiferentes. The day count is inclusive, like the non-F09
                             ' path.
                             Dim Dias As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                            Dias = Dias / 365
+                            Dias = Dias \ 365
                             Dias = Decimal.Truncate(Dias)
                             Dias = IIf(Dias <= 0, 1, Dias)
                             Dim mDiasA As Double = 0
@@ -533,7 +533,7 @@ Public Class CLS_CRYSTAL_PELTENO_fin
                         mCONCEPTOS.Item("30").Total = Importe
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                         Dim Dias As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        Dias = Dias / 365
+                        Dias = Dias \ 365
                         Dias = Decimal.Truncate(Dias)
                         Dias = IIf(Dias <= 0, 1, Dias)
                         ' mDiasA is an Integer here, so a fractional AGUINALDO_DIF is rounded
@@ -569,7 +569,7 @@ Public Class CLS_CRYSTAL_PELTENO_fin
                         mCONCEPTOS.Item("EX30").Total = HastaUMA
                         mCONCEPTOS.Item("30").Exento = HastaUMA
                         mCONCEPTOS.Item("30").Gravado = mCONCEPTOS.Item("30").Total - mCONCEPTOS.Item("30").Exento
-                    ElseIf mCONCEPTOS.Item("30").Total < HastaUMA And HastaUMA > 0 Then
+                    ElseIf mCONCEPTOS.Item("30").Total <= HastaUMA And HastaUMA > 0 Then
                         mCONCEPTOS.Item("EX30").Total = mCONCEPTOS.Item("30").Total
                         mCONCEPTOS.Item("30").Exento = mCONCEPTOS.Item("30").Total
                         mCONCEPTOS.Item("30").Gravado = mCONCEPTOS.Item("30").Total - mCONCEPTOS.Item("30").Exento
@@ -1176,7 +1176,7 @@ ByVal mSALDOS As CLS_SALDOS_COLLECTION)
                     End If
                 End If
             Else
-                If Not mSALDOS.Item("49Y") Is Nothing Then
+                If Not mSALDOS.Item("64") Is Nothing Then
                     con.Total = mSALDOS.Item("64").Saldo
                 End If
             End If
