@@ -875,9 +875,9 @@ ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
                 If .Item("41C").Capturado Then
                     With mTRABAJADOR
                         mCONCEPTOS.Item("41C").Total = mCONCEPTOS.Item("41C").Cap1 * .SueldoDiario
-                        ' 41C's amount, days times SueldoDiario, is copied into 40B as wholly
-                        ' taxable.
-                        mCONCEPTOS.Item("40B").Total = mCONCEPTOS.Item("41C").Total
+                        ' 41C's amount, days times SueldoDiario, is added to 40B, which is
+                        ' wholly taxable.
+                        mCONCEPTOS.Item("40B").Total = mCONCEPTOS.Item("40B").Total + mCONCEPTOS.Item("41C").Total
                         mCONCEPTOS.Item("40B").Exento = 0
                         mCONCEPTOS.Item("40B").Gravado = mCONCEPTOS.Item("40B").Total - mCONCEPTOS.Item("40B").Exento
                     End With
