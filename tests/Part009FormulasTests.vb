@@ -10721,4 +10721,135 @@ Public Class Part009FormulasTests
                              New CLS_PERIODO With {.FechaInicial = #4/16/2024#, .FechaFinal = #4/30/2024#, .MesFin = True}, V, M, Nothing, Nothing)
         Assert.Equal(150.0, V.Item("45").Total, 6)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_PELTENO (#84): overtime pays a week given in two rows once and skips the truncated week; in that week 8
+    ''' double hours at 200 exempt 200 of the 5 x 100 cap, and a rest day worked then exempts its own half, 200, not the
+    ''' 300 the cap has left.
+    ''' </summary>
+    <Fact>
+    Public Sub PeltenoOvertimePaysAWeekInTwoRowsOnceSkipsTheTruncatedWeekAndExemptsTheRestDaysOwnShare()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4, .DescansoActuales = 1})
+
+        Call New CLS_CRYSTAL_PELTENO().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 200}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone: 8 hours at 200 / 8 x 2 = 400, half exempt; the rest day 200 x 2 = 400, half exempt.
+        Assert.Equal(8.0, C.Item("10").Cap1)
+        Assert.Equal(400.0, C.Item("10").Total)
+        Assert.Equal(200.0, C.Item("EX10").Total)
+        Assert.Equal(400.0, C.Item("18").Total)
+        Assert.Equal(200.0, C.Item("18").Exento)
+        Assert.Equal(200.0, C.Item("EX18").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_PELTENO (#84): a worker hired in December, in a period ending the next January, is in his first year of
+    ''' service, so the aguinaldo provision, the weekly proportional vacations and the weekly aguinaldo take the first
+    ''' row of his factor (15 and 12 days a year, not 30 and 14).
+    ''' </summary>
+    <Fact>
+    Public Sub PeltenoProvisionsAndWeeklyAccrualsTakeTheYearOfServiceByCompletedYears()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Antes As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "SEMANAL"}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim F As New CLS_CRYSTAL_PELTENO
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND PROAG 20A 21 30 EX30", "20A 21 30", "")
+            C.Item("DNOM").Total = 15
+            F.c_PROAG_PROVISION_AGUINALDO_(T, P, C)
+            F.p_20A_VacacionesProporcionNom(T, P, C)
+            F.p_30_AGUINALDONOM_(T, P, C, Conceptos("EX30", "", ""))
+            ' 15 and 12 days a year over 15 days at 365.
+            Assert.Equal(225.0, C.Item("PROAG").Total, 2)
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
+            Assert.Equal(225.0, C.Item("30").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Antes)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_PELTENO (#84): paid leave (02I) is paid, 2 days at 400, whether captured or counted; branch 005 of company
+    ''' 005 pays its union dues at month end only; and the company's fund liquidation (43A) is its own balance 54A less
+    ''' half of 71.
+    ''' </summary>
+    <Fact>
+    Public Sub PeltenoPaysLeavePositiveChargesBranch005sDuesAtMonthEndAndLiquidatesTheCompanysFund()
+        Dim F As New CLS_CRYSTAL_PELTENO
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveCompania = "005", .ClaveSucursal = "005", .CategoriaFactor = "S", .TipoTrabajador = "S"}
+        For Each capturado As Boolean In {True, False}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            C.Item("02I").Capturado = capturado
+            C.Item("02I").Cap1 = 2
+            C.Item("DIASC").Total = 2
+            F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, C.Item("02I").Total)
+        Next
+
+        Dim cuota As Double = gPARAMS02.CuotaSindicalMonto
+        gPARAMS02.CuotaSindicalMonto = 50
+        Try
+            For Each fin As Boolean In {False, True}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM DVAC DPEND", "", "58")
+                F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.FechaInicial = #4/16/2024#, .FechaFinal = #4/30/2024#, .MesFin = fin}, C, Conceptos("58", "", ""))
+                Assert.Equal(If(fin, 50.0, 0.0), C.Item("58").Total)
+            Next
+        Finally
+            gPARAMS02.CuotaSindicalMonto = cuota
+        End Try
+
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("43A 54 54A 71", "43A", "")
+        K.Item("54").AcumuladoAnual = 3000
+        K.Item("54A").AcumuladoAnual = 1000
+        K.Item("71").Total = 200
+        F.p_43A_LiquidacionFondoAhorroEmpresa(T, New CLS_PERIODO, K, Nothing, Nothing, Nothing)
+        Assert.Equal(900.0, K.Item("43A").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_PELTENO's settlement (CLS_CRYSTAL_PELTENO_fin, #84): an aguinaldo equal to the year's exempt (30 UMA of
+    ''' 100) is wholly exempt, the savings box pays the balance of its deduction 64, and a captured 41C of 2 days at 400
+    ''' adds to the 100 already in 40B.
+    ''' </summary>
+    <Fact>
+    Public Sub PeltenoSettlementExemptsTheAguinaldoAtTheCapPaysTheSavingsBoxAndAddsA41CTo40B()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_PELTENO_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7779", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y 40B 41C PGR1", "30 49Y 40B 41C", "")
+        C.Item("30").Capturado = True
+        C.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO)
+        Assert.Equal(3000.0, C.Item("30").Exento)
+        Assert.Equal(0.0, C.Item("30").Gravado)
+        Assert.Equal(3000.0, C.Item("EX30").Total)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Nothing, S)
+        Assert.Equal(1500.0, C.Item("49Y").Total)
+
+        C.Item("40B").Total = 100
+        C.Item("41C").Capturado = True
+        C.Item("41C").Cap1 = 2
+        F.p_41C_PREMIO_ASISTENCIA_CC_FIN_(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+        Assert.Equal(900.0, C.Item("40B").Total)
+    End Sub
 End Class
