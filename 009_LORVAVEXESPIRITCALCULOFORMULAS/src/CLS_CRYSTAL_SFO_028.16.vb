@@ -15,8 +15,8 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                                           ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
                                           ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
 
-        ' Any exception is shown to the user and then swallowed. Steps before the failing one keep
-        ' their results, the steps after it do not run, and the caller is not told.
+        ' Any exception is shown to the user and then rethrown, so the caller does not keep a
+        ' half-computed worker.
         Try
             If mTRABAJADOR.CalcularNomina = True Then
 
@@ -40,6 +40,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_SFO_028.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPTU(ByVal mTRABAJADOR As CLS_TRABAJADORc,
@@ -79,6 +80,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_SFO_028.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc,
@@ -139,6 +141,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
