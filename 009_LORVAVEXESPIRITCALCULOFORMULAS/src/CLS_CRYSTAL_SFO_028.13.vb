@@ -430,7 +430,7 @@ Calc:
 
     ''' <summary>
     ''' Same as PROAG except for the extra 31st day under the same conditions as the housing
-    ''' provision.
+    ''' provision, and for the seniority, taken here in completed years plus one.
     ''' </summary>
     Public Function c_AGUI_PROVISION_AGUINALDO_( _
         ByVal mTRABAJADOR As CLS_TRABAJADORc _
@@ -458,7 +458,7 @@ Calc:
                 intDias31 = 1
             End If
 
-            mANTIGUEDAD = (DateAndTime.DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) + 1
+            mANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             mDataRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIGUEDAD & "'")
             If mDataRows.Length > 0 Then
@@ -499,7 +499,7 @@ Calc:
                 intDias31 = 1
             End If
 
-            mANTIGUEDAD = (DateAndTime.DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) + 1
+            mANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             mDataRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIGUEDAD & "'")
             If mDataRows.Length > 0 Then
@@ -530,7 +530,7 @@ Calc:
         Try
             mCON = mCONCEPTOS
 
-            mANTIGUEDAD = (DateAndTime.DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) + 1
+            mANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             mDataRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & mANTIGUEDAD & "'")
             If mDataRows.Length > 0 Then
