@@ -391,7 +391,7 @@ Partial Public Class CLS_CRYSTAL_SFO_028 : Implements I_FORMULARIO
 
                     Else
 
-                        If mEXENTO_21 > mCONC("21").Total And mCONC("21").Total > 0 Then
+                        If mEXENTO_21 > mCONC("21").Total Then
                             mCONC("EX21").Total = mCONC("21").Total
                             mCONC("PGR1").Total += mCONC("21").Total - mEXENTO_21
                             mCONC("21").Exento = mCONC("21").Total
