@@ -1213,7 +1213,7 @@ Public Class CLS_CRYSTAL_SFO_028_fin
                         .Total = 0
                     End If
                 Else
-                    If Not (mSALDOS.Item("49Y") Is Nothing) Then
+                    If Not (mSALDOS.Item("64") Is Nothing) Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
