@@ -338,7 +338,7 @@ Public Class CLS_CRYSTAL_SFO_028_fin
                         ' Year count with a one-year minimum. It selects the FactoresDiferentes
                         ' row for this seniority.
                         Antig = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, , ) + 1
-                        Antig = Antig / 365
+                        Antig = Antig \ 365
                         Antig = Convert.ToInt32(System.Decimal.Truncate(Antig))
                         Antig = IIf(Antig <= 0, 1, Antig)
 
@@ -495,10 +495,10 @@ Public Class CLS_CRYSTAL_SFO_028_fin
                     Else
                         If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
 
-                            ' The count starts on 1 January of the year of Date.Now, or on the
+                            ' The count starts on 1 January of the leave year (FechaBaja), or on the
                             ' hire date if that is later. Day and month are both 01, so the string
                             ' parses the same under any date order.
-                            PRIMERO_DE_INGRESO = CDate("01/01/" & Date.Now.Year.ToString)
+                            PRIMERO_DE_INGRESO = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                             If mFINIQUITO.FechaIngreso >= PRIMERO_DE_INGRESO Then
                                 PRIMERO_DE_INGRESO = mFINIQUITO.FechaIngreso
                             End If
@@ -531,7 +531,7 @@ Public Class CLS_CRYSTAL_SFO_028_fin
                             Dim Antig As Integer
 
                             Antig = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, , ) + 1
-                            Antig = Antig / 365
+                            Antig = Antig \ 365
                             Antig = Convert.ToInt32(System.Decimal.Truncate(Antig))
                             Antig = IIf(Antig <= 0, 1, Antig)
 
@@ -572,7 +572,7 @@ Public Class CLS_CRYSTAL_SFO_028_fin
                         .Item("EX30").Total = Aguinaldo_Uma
                         .Item("30").Exento = Aguinaldo_Uma
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                    ElseIf .Item("30").Total < Aguinaldo_Uma And Aguinaldo_Uma > 0 Then
+                    ElseIf .Item("30").Total <= Aguinaldo_Uma And Aguinaldo_Uma > 0 Then
                         .Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = .Item("30").Total
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
