@@ -892,9 +892,10 @@ Public Class CLS_CRYSTAL_SFO_028_fin
                     If .Item("41C").Capturado Then
                         ' Cap1 is days paid at the daily wage.
                         .Item("41C").Total = .Item("41C").Cap1 * mTRABAJADOR.SueldoDiario
-                        ' Copies 41C into 40B. In ProcesarCalculoFiniquito p_40B has already run
-                        ' by now, so this amount reaches PGR1 only through 41C below.
-                        .Item("40B").Total = .Item("41C").Total
+                        ' Adds 41C to 40B. In ProcesarCalculoFiniquito p_40B has already run by
+                        ' now, so a captured 40B is kept, and this amount reaches PGR1 only
+                        ' through 41C below.
+                        .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
                         .Item("40B").Exento = 0
                         .Item("40B").Gravado = .Item("40B").Total - .Item("40B").Exento
                     End If
