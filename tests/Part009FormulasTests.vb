@@ -10852,4 +10852,205 @@ Public Class Part009FormulasTests
         F.p_41C_PREMIO_ASISTENCIA_CC_FIN_(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
         Assert.Equal(900.0, C.Item("40B").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SFO_028 (#84): a week given in two rows is paid once and a week with a row marked truncated is not paid;
+    ''' fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed, never a negative exempt; and a concept
+    ''' 31 above the 16 daily bases leaves compensation 08A at 0, not negative.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfo028OvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndPaysNoNegativeAmounts()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_SFO_028
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9084", .SueldoDiario = 400, .Activo = True, .CategoriaFactor = "S"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        ' Week 1 alone, once for its two rows: 2 hours at 400 / 8 x 2, half of it exempt.
+        Assert.Equal(2.0, C.Item("10").Cap1)
+        Assert.Equal(200.0, C.Item("10").Total)
+        Assert.Equal(100.0, C.Item("EX10").Total)
+
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        X.Item("10").Exento = 600
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 7
+        F.p_10C_HORAS_EXTRAS_FIJAS_(T, New CLS_PERIODO, X, Nothing)
+        ' 7 units of 400 / 7 x 2, all taxable.
+        Assert.Equal(800.0, X.Item("10C").Total, 6)
+        Assert.Equal(0.0, X.Item("10C").Exento)
+        Assert.Equal(800.0, X.Item("10C").Gravado, 6)
+        Assert.Equal(0.0, X.Item("EX10").Total)
+
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("08A 31 PGR2", "08A 31", "")
+        V.Item("31").Total = 6000
+        F.p_08A_CompensacionCCT(T, New CLS_PERIODO, V, Nothing, Nothing, Nothing)
+        Assert.Equal(0.0, V.Item("08A").Total)
+        Assert.Equal(0.0, V.Item("PGR2").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SFO_028 (#84): without the year's accumulations, no premium, proportional or of the captured mode, exempts
+    ''' nothing; a worker hired on 1 December takes the first year's row in January for the weekly vacations, the payroll
+    ''' aguinaldo and the provisions (15 and 12 days a year, 25%, 15 days at 365); and the payroll aguinaldo exempts only
+    ''' what the year's cap of 30 x 100 has left after 2,900 already exempt.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfo028PremiumAndAguinaldoExemptNoMoreThanTheyPayAndTakeTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_SFO_028
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, New CLS_PERIODO, Z, Nothing)
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, New CLS_PERIODO, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("21").Total)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Exento)
+        Assert.Equal(0.0, Z.Item("EXEN").Total)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "Q"}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND 20A 21 30 EX30 AGUI PVAC PROPV PGR2", "20A 21 30", "")
+            V.Item("DNOM").Total = 15
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("EX30", "", "")
+            A.Item("EX30").AcumuladoAnual = 2900
+            F.p_20A_VacacionesProporcionNom(T, P, V)
+            F.p_30_AGUINALDONOM_(T, P, V, A)
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, V)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, V)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, V)
+            Assert.Equal(180.0, V.Item("20A").Total, 2)
+            Assert.Equal(225.0, V.Item("30").Total, 2)
+            Assert.Equal(100.0, V.Item("30").Exento, 2)
+            Assert.Equal(125.0, V.Item("30").Gravado, 2)
+            Assert.Equal(100.0, V.Item("EX30").Total, 2)
+            Assert.Equal(225.0, V.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, V.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, V.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SFO_028 (#84): company 005's branch 005 pays its union dues at the month's end only; a captured IMSS amount
+    ''' keeps out of the paid days; a trust worker's housing credit takes the 31st day (1500 / 30 x 16); company 006's
+    ''' month-end vouchers prorate the DIASO days within (150 / 30 x 24); and the 2% payroll tax and the IETU base take
+    ''' the listed keys whole, typed with spaces (2 is not 02).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfo028ChargesDuesAtTheMonthsEndKeepsThePaidDaysAndMatchesWholeKeys()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Antes As Object() = {gPARAMS02.CuotaSindicalMonto, gPARAMS02.PagoConfianza, gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU}
+        Try
+            gPARAMS02.CuotaSindicalMonto = 200
+            Dim F As New CLS_CRYSTAL_SFO_028
+            Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "005", .ClaveSucursal = "005", .CategoriaFactor = "S", .TipoTrabajador = "S", .SueldoDiario = 400}
+            Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM DVAC DPEND", "", "58")
+            F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO, U, Conceptos("58", "", "58"))
+            Assert.Equal(0.0, U.Item("58").Total)
+            F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = True}, U, Conceptos("58", "", "58"))
+            Assert.Equal(200.0, U.Item("58").Total)
+
+            Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("52 DAUS DINCAP DIASM DIAST DVIG DPEND DNOM", "", "52")
+            I.Item("52").Capturado = True
+            I.Item("52").Cap1 = 250
+            I.Item("DNOM").Total = 15
+            F.d_52_Imss(T, New CLS_PERIODO, I, Conceptos("DAUS DINCAP DIASM DIAST", "", ""), Nothing, Nothing, "N")
+            Assert.Equal(250.0, I.Item("52").Total)
+            Assert.Equal(15.0, I.Item("DNOM").Total)
+
+            gPARAMS02.PagoConfianza = True
+            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DNOM DVAC DIASC DPEND SEPD", "", "56")
+            N.Item("DNOM").Total = 15
+            F.d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.CategoriaFactor = "C", .TipoCredito = 2, .ValorCredito = 1500},
+                                    New CLS_PERIODO With {.Categoria = "QUINCENAL", .FechaInicial = #1/16/2024#, .MesFin = True}, N, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, N.Item("56").Total, 6)
+
+            Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC SEPD DPEND DAUS DIASO 45 EX49", "", "")
+            M.Item("DVIG").AcumuladoMensual = 10
+            M.Item("DIASO").AcumuladoMensual = 1
+            M.Item("45").AcumuladoMensual = 100
+            Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC SEPD DPEND DAUS DIASO 45 49 EX49 PSGR", "45 49", "")
+            W.Item("DVIG").Total = 10
+            W.Item("DIASO").Total = 1
+            F.p_45_ValesDespensa(New CLS_TRABAJADORc With {.Clave = "1006", .ClaveCompania = "006", .CategoriaFactor = "S", .TipoFactor = ""},
+                                 New CLS_PERIODO With {.FechaInicial = #4/16/2024#, .FechaFinal = #4/30/2024#, .MesFin = True}, W, M, Nothing, Nothing)
+            Assert.Equal(120.0, W.Item("45").Total, 6)
+
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+        Finally
+            gPARAMS02.CuotaSindicalMonto = Antes(0)
+            gPARAMS02.PagoConfianza = Antes(1)
+            gPARAMS02.Conceptos2pSn = Antes(2)
+            gPARAMS02.ConceptosIETU = Antes(3)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SFO_028's settlement (CLS_CRYSTAL_SFO_028_fin, #84): the aguinaldo of a leave on 31 January 2024 runs
+    ''' from 1 January of the leave year (15 / 365 x 31 at 365); one of just the year's cap (30 x 100) is all exempt; the
+    ''' savings box pays the balance of its deduction 64; and a captured attendance bonus 41C (2 days at 365) adds to a
+    ''' captured punctuality premium 40B of 300.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfo028SettlementPaysTheLeaveYearsAguinaldoTheSavingsBoxAndBothPremiums()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_SFO_028_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7784", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Assert.Equal(465.0, A.Item("30").Exento, 6)
+
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO)
+        Assert.Equal(3000.0, B.Item("30").Exento)
+        Assert.Equal(3000.0, B.Item("EX30").Total)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+
+        Dim P As CLS_COLLECTION_CONCEPTOS = Conceptos("40B 41C PGR1", "40B 41C", "")
+        P.Item("40B").Capturado = True
+        P.Item("40B").Cap1 = 300
+        P.Item("41C").Capturado = True
+        P.Item("41C").Cap1 = 2
+        F.p_40B_PREMIO_PUNTUALIDAD_A_FIN_(T, New CLS_PERIODO, P, Nothing, Nothing, Nothing)
+        F.p_41C_PREMIO_ASISTENCIA_CC_FIN_(T, New CLS_PERIODO, P, Nothing, Nothing, Nothing)
+        Assert.Equal(730.0, P.Item("41C").Total)
+        Assert.Equal(1030.0, P.Item("40B").Total)
+    End Sub
 End Class
