@@ -342,10 +342,11 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
 
 
         Catch ex As Exception
-            ' Any exception stops the remaining steps for this worker and is shown in a message
-            ' box. It is not rethrown. Concepts already computed keep their values, and the caller
-            ' goes on to the next call.
+            ' Any exception stops the remaining steps for this worker, is shown in a message box
+            ' and is passed on to the caller, so the concepts already computed are not taken as a
+            ' finished calculation.
             System.Windows.Forms.MessageBox.Show("CLS_CRYSTAL_MELTANIA_CV.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
