@@ -346,10 +346,9 @@ Fin:
                     .Item("21").Capturado = False
                     'Calculo de Años Trabajados
                     DiasVacaciones = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                    ' Storing the Double quotient in an Integer rounds to the nearest whole number
-                    ' (halves to even): 547 days gives 1 year and 548 days gives 2. The Truncate
-                    ' below works on that already whole value.
-                    AnosTrabajados = DiasVacaciones / 365
+                    ' Integer division drops the remainder: 547 and 548 days both give 1 year. The
+                    ' Truncate below works on that already whole value.
+                    AnosTrabajados = DiasVacaciones \ 365
                     AnosTrabajados = Convert.ToInt32(Decimal.Truncate(AnosTrabajados))
                     ' At least 1 year is passed to FactoresDiferentes, so a stay shorter than half
                     ' a year still looks up the first-year factors.
@@ -501,7 +500,7 @@ Fin:
                         Dim DiasProporcionales As Integer
 
                         'Determina Fecha Inicio Aguinaldo
-                        FechaInicioAguinaldo = CDate("01/01/" & Date.Now.Year.ToString)
+                        FechaInicioAguinaldo = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                         If mFINIQUITO.FechaIngreso >= FechaInicioAguinaldo Then FechaInicioAguinaldo = mFINIQUITO.FechaIngreso
 
 
@@ -546,7 +545,7 @@ Fin:
                         Dim Aguinaldo As Integer
 
                         DiasAguinaldo = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                        AnosTrabajados = DiasAguinaldo / 365
+                        AnosTrabajados = DiasAguinaldo \ 365
                         AnosTrabajados = Convert.ToInt32(Decimal.Truncate(AnosTrabajados))
                         AnosTrabajados = IIf(AnosTrabajados <= 0, 1, AnosTrabajados)
 
@@ -578,7 +577,7 @@ Fin:
 
                     .Item("30").Exento = mTopeExento
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < mTopeExento And mTopeExento > 0 Then
+                ElseIf .Item("30").Total <= mTopeExento And mTopeExento > 0 Then
                     .Item("EX30").Total = .Item("30").Total
 
                     .Item("30").Exento = .Item("30").Total
@@ -860,7 +859,7 @@ Fin:
     End Function
 
     ''' <summary>
-    ''' A captured 41C is paid as days × daily wage and copied into 40B.
+    ''' A captured 41C is paid as days × daily wage and added to 40B.
     ''' </summary>
     Public Function p_41C_PREMIO_ASISTENCIA_CC_FIN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, _
                                ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
@@ -869,10 +868,10 @@ Fin:
             With mCONCEPTOS
                 If .Item("41C").Capturado Then
                     .Item("41C").Total = .Item("41C").Cap1 * mTRABAJADOR.SueldoDiario
-                    ' This overwrites 40B after p_40B_PREMIO_PUNTUALIDAD_A_FIN_ has already added
-                    ' the old 40B Total to PGR1, because ProcesarCalculoFiniquito runs that method
+                    ' This adds to 40B after p_40B_PREMIO_PUNTUALIDAD_A_FIN_ has already added
+                    ' the 40B Total to PGR1, because ProcesarCalculoFiniquito runs that method
                     ' first. Only 41C's own amount is added to PGR1 below.
-                    .Item("40B").Total = .Item("41C").Total
+                    .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
 
                     'Neto
                     .Item("40B").Exento = 0
@@ -1131,7 +1130,7 @@ Fin:
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then .Total = mSALDOS.Item("64").Saldo
+                    If Not mSALDOS.Item("64") Is Nothing Then .Total = mSALDOS.Item("64").Saldo
                 End If
             End With
         Catch ex As Exception
@@ -1795,8 +1794,10 @@ Fin:
 
         Catch ex As Exception
             ' Each step catches its own errors and carries on. An error that reaches this point
-            ' stops all the steps that follow.
+            ' (or that a step passes on, as p_01_Sueldo does) stops all the steps that follow and
+            ' is passed on to CLS_FINIQUITO, which then saves nothing of the run.
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
