@@ -11053,4 +11053,92 @@ Public Class Part009FormulasTests
         Assert.Equal(730.0, P.Item("41C").Total)
         Assert.Equal(1030.0, P.Item("40B").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_MELTANIA_CV (#84): overtime given as two rows of one week is paid once (2 hours at 400 / 8 x 2, half of it
+    ''' exempt) and a week with a truncated row is not paid; paid leave of 2 days at 400 is paid positive whether captured
+    ''' or counted; a zero proportional premium exempts nothing; and company 005's branch 005 pays its union dues of 200
+    ''' at month end only.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalMeltaniaCvOvertimePaysAWeekInTwoRowsOncePaysLeaveExemptsNoPremiumAndChargesDuesAtTheMonthsEnd()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_MELTANIA_CV
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(2.0, C.Item("10").Cap1)
+        Assert.Equal(200.0, C.Item("10").Total)
+        Assert.Equal(100.0, C.Item("EX10").Total)
+
+        For Each Capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = Capturado
+            L.Item("02I").Cap1 = If(Capturado, 2, 0)
+            L.Item("DIASC").Total = If(Capturado, 0, 2)
+            F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, L.Item("02I").Total)
+        Next
+
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, New CLS_PERIODO, V, Nothing)
+        Assert.Equal(0.0, V.Item("EX21").Total)
+        Assert.Equal(0.0, V.Item("21").Gravado)
+
+        Dim Antes As Double = gPARAMS02.CuotaSindicalMonto
+        Try
+            gPARAMS02.CuotaSindicalMonto = 200
+            For Each MesFin As Boolean In {False, True}
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "S", .SueldoDiario = 300, .ClaveCompania = "005", .ClaveSucursal = "005", .TipoTrabajador = "S"}
+                Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM DVAC DPEND", "", "58")
+                D.Item("DNOM").Total = 15
+                F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = MesFin}, D, Conceptos("58", "", ""))
+                Assert.Equal(If(MesFin, 200.0, 0.0), D.Item("58").Total)
+            Next
+        Finally
+            gPARAMS02.CuotaSindicalMonto = Antes
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_MELTANIA_CV's settlement (CLS_CRYSTAL_MELTANIA_CV_fin, #84): the aguinaldo of a leave on 31 January 2024
+    ''' runs from 1 January of the leave year (15 / 365 x 31 at 365); an aguinaldo of exactly the 3,000 the cap leaves is
+    ''' wholly exempt; a captured 41C adds to a captured 40B; and the savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalMeltaniaCvSettlementPaysTheLeaveYearsAguinaldoExemptsItAtTheCapAndPaysTheSavingsBox()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_MELTANIA_CV_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim Baja As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y 40B 41C PGR1", "30 49Y 40B 41C", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(3000.0, B.Item("EX30").Total)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        A.Item("40B").Capturado = True
+        A.Item("40B").Cap1 = 100
+        A.Item("41C").Capturado = True
+        A.Item("41C").Cap1 = 1
+        F.p_40B_PREMIO_PUNTUALIDAD_A_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+        F.p_41C_PREMIO_ASISTENCIA_CC_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+        Assert.Equal(465.0, A.Item("40B").Total)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
 End Class
