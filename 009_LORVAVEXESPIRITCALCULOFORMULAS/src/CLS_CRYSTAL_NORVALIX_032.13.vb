@@ -165,8 +165,9 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032 : Implements I_FORMULARIO
             For Each mCONCEPTO In mCONCEPTOS
                 Dim ConceptoPe As String = mCONCEPTO.Clave.Trim & ","
                 ' Each key in Conceptos2pSn must be followed by a comma, including the last one,
-                ' for this search to find it. A nonzero InStr position counts as true.
-                If ((InStr(gPARAMS02.Conceptos2pSn, ConceptoPe)) And
+                ' for this search to find it; the leading comma makes it match a whole entry. A
+                ' nonzero InStr position counts as true.
+                If ((InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & ConceptoPe)) And
                     (mCONCEPTO.TipoConcepto.Trim = "P") And
                     (mCONCEPTO.Total <> 0) And
                     (mCONCEPTO.Totaliza)) Then
