@@ -27,9 +27,9 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
                 c_CHEQ_NOMINA_ELECTRONICA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The error is shown and not rethrown, so the remaining steps for this worker are
-            ' skipped and the caller moves on to the next one.
+            ' The error is shown and rethrown, so the caller does not keep a half-computed worker.
             MessageBox.Show("CLS_CRYSTAL_NORVALIX_032.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPTU(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoPTU
@@ -56,6 +56,7 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_NORVALIX_032.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPeriodoEspecial(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoPeriodoEspecial
@@ -101,6 +102,7 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoContingencia(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoContingencia
