@@ -248,10 +248,10 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
                                 End If
                                 If _compEjecutiva = True Then
                                     ' Exiting here leaves Total at 0 and skips setting Exento
-                                    ' and Gravado at the end. InStr matches the key anywhere
-                                    ' in the list string.
-                                    If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) <> 0 Then Exit Function ' trabajadores con fondo excluidos del pago No Se Aparta
-                                    If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) <> 0 Then Exit Function ' trabajadores con fondo excluidos del pago No Se Aparta
+                                    ' and Gravado at the end. The key is matched as a whole
+                                    ' entry of the comma-separated list; an empty key matches none.
+                                    If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function ' trabajadores con fondo excluidos del pago No Se Aparta
+                                    If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then Exit Function ' trabajadores con fondo excluidos del pago No Se Aparta
                                     ' The innermost With makes .Item refer to mCONCEPTOS.
                                     pdBase = .Item("DVIG").Total +
                                              .Item("DVAC").Total +
