@@ -720,7 +720,7 @@ Public Class CLS_CRYSTAL_NORVALIX_032_fin
                 End If
 
                 ' PGR1 takes 40B's Total whether or not it is captured.
-                ' p_41C_PREMIO_ASISTENCIA_CC_FIN_ runs later in the chain and overwrites 40B, and
+                ' p_41C_PREMIO_ASISTENCIA_CC_FIN_ runs later in the chain and adds to 40B, and
                 ' that later amount is not added to PGR1 through 40B.
                 .Item("PGR1").Total += .Item("40B").Total
                 .Item("40B").Exento = 0
@@ -769,11 +769,11 @@ Public Class CLS_CRYSTAL_NORVALIX_032_fin
             With mCONCEPTOS
                 Dim t As CLS_TRABAJADORc = mTRABAJADOR
 
-                ' Cap1 days are paid at the daily wage, and the amount is also written to 40B as
+                ' Cap1 days are paid at the daily wage, and the amount is also added to 40B as
                 ' fully taxable.
                 If .Item("41C").Capturado Then
                     .Item("41C").Total = .Item("41C").Cap1 * t.SueldoDiario
-                    .Item("40B").Total = .Item("41C").Total
+                    .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
                     .Item("40B").Exento = 0
                     .Item("40B").Gravado = .Item("40B").Total - .Item("40B").Exento
                 End If
