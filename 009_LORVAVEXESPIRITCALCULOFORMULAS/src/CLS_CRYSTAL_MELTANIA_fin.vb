@@ -318,13 +318,12 @@ salir:
                 mCONCEPTOSLocal.Item("21").Capturado = False
 
                 Dim Numer As Integer
-                ' Service years are inclusive days over 365, rounded by CInt to the nearest
-                ' whole with halves going to the even number. 548 days gives 1.501 and rounds
-                ' to 2; 400 days gives 1.10 and rounds to 1.
+                ' Service years are inclusive days over 365, in whole years: 548 days gives 1
+                ' and 400 days gives 1.
                 Numer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                Numer = CInt(Numer / 365)
+                Numer = Numer \ 365
                 Numer = Convert.ToInt32(Decimal.Truncate(Numer))
-                ' Less than half a year rounds to 0; the floor of 1 keeps the table lookup on
+                ' Less than a year gives 0; the floor of 1 keeps the table lookup on
                 ' the first year.
                 Numer = IIf(Numer <= 0, 1, Numer)
 
@@ -491,8 +490,8 @@ salir:
                 Else
                     Dim Numer As Integer
                     Numer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    ' Same service-year rounding and floor of 1 as in p_20A.
-                    Numer = CInt(Numer / 365)
+                    ' Same whole service years and floor of 1 as in p_20A.
+                    Numer = Numer \ 365
                     Numer = Convert.ToInt32(Decimal.Truncate(Numer))
                     Numer = IIf(Numer <= 0, 1, Numer)
                     I = 0
