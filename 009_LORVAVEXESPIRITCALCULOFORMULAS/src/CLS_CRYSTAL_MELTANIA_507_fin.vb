@@ -277,12 +277,11 @@ Public Class CLS_CRYSTAL_MELTANIA_507_fin
                     mCONCEPTOS.Item("21").Cap1 = 0
                     mCONCEPTOS.Item("21").Capturado = False
                     Dim lAntigüedad As Integer
-                    ' CInt rounds to the nearest whole year, with halves going to the even number.
-                    ' Example: 547 days is 1.499 years and gives 1; 548 days is 1.501 and gives 2.
+                    ' Whole years: 547 and 548 days both give 1.
                     lAntigüedad = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    lAntigüedad = CInt(lAntigüedad / 365)
+                    lAntigüedad = lAntigüedad \ 365
                     lAntigüedad = CInt(Decimal.Truncate(lAntigüedad))
-                    ' Anything under roughly half a year counts as one year, so the factor lookup
+                    ' Anything under a year counts as one year, so the factor lookup
                     ' never asks for year 0.
                     lAntigüedad = IIf(lAntigüedad <= 0, 1, lAntigüedad)
 
@@ -468,7 +467,7 @@ Public Class CLS_CRYSTAL_MELTANIA_507_fin
 
                     Dim lAntigüedad As Integer
                     lAntigüedad = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    lAntigüedad = CInt(lAntigüedad / 365)
+                    lAntigüedad = lAntigüedad \ 365
                     lAntigüedad = CInt(Decimal.Truncate(lAntigüedad))
                     lAntigüedad = IIf(lAntigüedad <= 0, 1, lAntigüedad)
 
@@ -781,10 +780,10 @@ Public Class CLS_CRYSTAL_MELTANIA_507_fin
                 With mCONCEPTOS
                     If .Item("41C").Capturado Then
                         .Item("41C").Total = .Item("41C").Cap1 * mTRABAJADOR.SueldoDiario
-                        ' 40B is overwritten here, but p_40B_PREMIO_PUNTUALIDAD_A_FIN_ has already
-                        ' added 40B to PGR1 earlier in ProcesarCalculoFiniquito. The value written
-                        ' here reaches PGR1 only through 41C below.
-                        .Item("40B").Total = .Item("41C").Total
+                        ' 41C is added to 40B, which p_40B_PREMIO_PUNTUALIDAD_A_FIN_ has already
+                        ' added to PGR1 earlier in ProcesarCalculoFiniquito. The value added here
+                        ' reaches PGR1 only through 41C below.
+                        .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
                         .Item("40B").Exento = 0
                         .Item("40B").Gravado = .Item("40B").Total - .Item("40B").Exento
                     End If
