@@ -295,11 +295,9 @@ Public Class CLS_CRYSTAL_NORVALIX_032_fin
                         mCONCEPTOS.Item("21").Capturado = False
 
                         DiasVac = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        ' DiasVac is an Integer, so the quotient is rounded to the nearest whole
-                        ' number (halves to even) when it is stored, before Truncate runs. For
-                        ' example 550 inclusive days gives 1.507, stored as 2, and 540 days gives
-                        ' 1.479, stored as 1. A result of 0 becomes 1 two lines down.
-                        DiasVac /= 365
+                        ' Whole years: 550 and 540 inclusive days both give 1. A result of 0
+                        ' becomes 1 two lines down.
+                        DiasVac \= 365
                         DiasVac = Convert.ToInt32(Decimal.Truncate(DiasVac))
                         DiasVac = IIf(DiasVac <= 0, 1, DiasVac)
 
@@ -469,10 +467,9 @@ Public Class CLS_CRYSTAL_NORVALIX_032_fin
                         Dim DiasAgui As Integer
 
                         DiasAgui = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        ' As with vacations, DiasAgui is an Integer, so the year count is rounded
-                        ' on assignment rather than truncated. 550 days becomes 2 years, and
-                        ' anything under half a year becomes 0 and then 1.
-                        DiasAgui /= 365
+                        ' Whole years, as with vacations: 550 days is 1 year, and anything under
+                        ' a year becomes 0 and then 1.
+                        DiasAgui \= 365
                         DiasAgui = Convert.ToInt32(Decimal.Truncate(DiasAgui))
                         DiasAgui = IIf(DiasAgui <= 0, 1, DiasAgui)
 
@@ -500,13 +497,11 @@ Public Class CLS_CRYSTAL_NORVALIX_032_fin
 
                 LimiteExento30 = IIf(LimiteExento30 < 0, 0, LimiteExento30)
 
-                ' A Total exactly equal to a nonzero limit matches none of the three branches, so
-                ' EX30, Exento and Gravado keep whatever values they already held.
                 If .Item("30").Total > LimiteExento30 And LimiteExento30 > 0 Then
                     .Item("EX30").Total = LimiteExento30
                     .Item("30").Exento = LimiteExento30
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < LimiteExento30 And LimiteExento30 > 0 Then
+                ElseIf .Item("30").Total <= LimiteExento30 And LimiteExento30 > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
