@@ -788,11 +788,11 @@ salir:
             Dim mCONCEPTOSLocal As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim mTRABAJADORLocal As CLS_TRABAJADOR = mTRABAJADOR
             If mCONCEPTOSLocal.Item("41C").Capturado Then
-                ' Cap1 is days at the daily wage. The result also overwrites 40B. In
-                ' ProcesarCalculoFiniquito p_40B has already run, so this 40B value is not
-                ' added to PGR1 by that method.
+                ' Cap1 is days at the daily wage. The result is also added to 40B. In
+                ' ProcesarCalculoFiniquito p_40B has already run, so the amount added here is
+                ' not added to PGR1 by that method.
                 mCONCEPTOSLocal.Item("41C").Total = mCONCEPTOSLocal.Item("41C").Cap1 * mTRABAJADORLocal.SueldoDiario
-                mCONCEPTOSLocal.Item("40B").Total = mCONCEPTOSLocal.Item("41C").Total
+                mCONCEPTOSLocal.Item("40B").Total = mCONCEPTOSLocal.Item("40B").Total + mCONCEPTOSLocal.Item("41C").Total
                 mCONCEPTOSLocal.Item("40B").Exento = 0
                 mCONCEPTOSLocal.Item("40B").Gravado = mCONCEPTOSLocal.Item("40B").Total - mCONCEPTOSLocal.Item("40B").Exento
             End If
