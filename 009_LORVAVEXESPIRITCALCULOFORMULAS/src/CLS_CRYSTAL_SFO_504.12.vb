@@ -232,10 +232,9 @@ Partial Public Class CLS_CRYSTAL_SFO_504
             Dim auxINF As Double = 0
             Dim auxDN As Double = 0
 
-            ' Takes the newest rate row whose FECHA is on or before the run's current clock, not
-            ' the period dates. With no row, every rate stays 0, so every component below is 0
-            ' except riesgo_trabajo.
-            Dim drs() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' Takes the newest rate row whose FECHA is on or before the period's final date. With
+            ' no row, every rate stays 0, so every component below is 0 except riesgo_trabajo.
+            Dim drs() As DataRow = dbPORCIMSS.Select("FECHA<='" & mPeriodo_PIMSP.FechaFinal & "'", "FECHA DESC")
             If drs.Length > 0 Then
                 dr = drs(0)
                 ' These columns are read without a DBNull check. A null in any of them throws, and
@@ -352,9 +351,9 @@ Partial Public Class CLS_CRYSTAL_SFO_504
         Try
             Dim mCONCEPTOS_PROAG As CLS_COLLECTION_CONCEPTOS
             mCONCEPTOS_PROAG = mCONCEPTOS
-            ' DateDiff by year counts calendar-year boundaries crossed. A hire in December and a
-            ' period ending the next January give 1 + 1 = 2.
-            Dim int_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Seniority counts completed years of service plus one. A hire in December and a
+            ' period ending the next January give 0 + 1 = 1.
+            Dim int_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim aguinaldo_valor As Double
             ' The row must match the worker type and seniority exactly. With no row the provision
             ' is written as 0.
@@ -386,7 +385,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                 domingo = 1
             End If
 
-            Dim int_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim int_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim aguinaldo_valor As Double
             Dim drs() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & int_antiguedad & "'")
             If drs.Length > 0 Then
@@ -418,7 +417,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                 domingo = 1
             End If
 
-            Dim int_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim int_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim vacaciones_valor As Double
             Dim drs() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & int_antiguedad & "'")
             If drs.Length > 0 Then
@@ -436,7 +435,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
         Try
             Dim mCONCEPTOS_PROPV As CLS_COLLECTION_CONCEPTOS
             mCONCEPTOS_PROPV = mCONCEPTOS
-            Dim int_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim int_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim int_vacaciones As Integer
             Dim dbl_porcentaje As Double
             Dim primavacaciones_valor As Double
