@@ -331,10 +331,11 @@ Partial Public Class CLS_CRYSTAL_SFO_504
             End If
 
         Catch ex As Exception
-            ' The exception is shown and swallowed, so the caller returns normally. Steps after
+            ' The exception is shown and then passed on to the caller. Steps after
             ' the failing one are skipped for this employee, and concepts already set keep their
             ' values, so totals and net pay may be missing.
             MessageBox.Show("CLS_CRYSTAL_SFO_504.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
 
