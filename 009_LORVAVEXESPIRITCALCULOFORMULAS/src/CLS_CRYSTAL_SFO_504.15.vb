@@ -55,6 +55,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
 			End If
 		Catch Exc As System.Exception
 			MessageBox.Show("CLS_CRYSTAL_SFO_504.ProcesarCalculoPTU : " & Exc.Message)
+			Throw
 		End Try
 	End Sub
 #End Region
