@@ -224,7 +224,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                     ' This depends on concept 31 already being computed. If 31 is zero, no
                     ' compensation is paid. With a minimum of 1600 and 31 at 1200, the result is
                     ' 400.
-                    If (.Item("31").Total <> 0) Then
+                    If (.Item("31").Total <> 0 And .Item("31").Total < AsignacionMinima) Then
                         .Item("08A").Total = AsignacionMinima - .Item("31").Total
                     End If
                 End If
@@ -319,11 +319,14 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                             mPERIODOHrs.HorasExtraAnteriores = mPERIODOHrs.HorasExtraAnteriores + mTiempoExtra.HorasExtraAnteriores
                             mPERIODOHrs.HorasExtraTotales = mPERIODOHrs.HorasExtraTotales + mTiempoExtra.HorasExtraTotales
                             mPERIODOHrs.HorasExtra_fijas = mPERIODOHrs.HorasExtra_fijas + mTiempoExtra.HorasExtra_fijas
+                            mPERIODOHrs.IsSemanaTrunca = mPERIODOHrs.IsSemanaTrunca Or mTiempoExtra.IsSemanaTrunca
 
                             mPERIODOHrs.ClavePeriodo = mTiempoExtra.ClavePeriodo
                             mPERIODOHrs.Semana = mTiempoExtra.Semana
 
-                            mTiempoExtraCOLL.Add(mPERIODOHrs)
+                            If mTiempoExtra.Semana <> Semana Then
+                                mTiempoExtraCOLL.Add(mPERIODOHrs)
+                            End If
 
                             Semana = mTiempoExtra.Semana
 
@@ -367,9 +370,9 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                                                                  mTiempoExtra.HorasExtraActuales >= HorasTope,
                                                                  mTiempoExtra.HorasExtraActuales - HorasTope, 0)
 
-                            ' While mPERIODOHrs is marked as a truncated week, nothing in this
-                            ' block is paid or exempted for the current group.
-                            If Not (mPERIODOHrs.IsSemanaTrunca) Then
+                            ' While the current group is marked as a truncated week, nothing in
+                            ' this block is paid or exempted for it.
+                            If Not (mTiempoExtra.IsSemanaTrunca) Then
 
                                 '********** HORAS EXTRAS DOBLES **********
                                 mHorasDobles = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO,
