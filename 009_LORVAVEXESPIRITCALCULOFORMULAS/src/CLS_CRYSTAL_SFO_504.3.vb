@@ -145,6 +145,8 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                             Dim EX_ As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If EX_ > nExento Then
                                 .Item("10C").Exento = nExento - EX_
+                                If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
                         End If
                         ' EX10 and EXEN accumulate with +=, so this method must run once per
