@@ -249,11 +249,10 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                                 pagoconfianza = 1
                             End If
 
-                            ' DateDiff by year counts changes of calendar year, not completed
-                            ' years. A hire in December with a period ending in January counts 1,
-                            ' and the +1 makes it 2. The +1 also makes the first year look up
-                            ' antiguedad 1.
-                            exceso = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                            ' The year of service in progress: the completed years to the
+                            ' period's end, plus 1. A hire in December with a period ending in
+                            ' January gives 1, and the first year looks up antiguedad 1.
+                            exceso = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                             ' Single quotes are doubled so the worker type cannot break the
                             ' DataTable.Select filter. The antiguedad value is compared as text.
                             Dim datosaguinaldo() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & CStr(exceso) & "'")
