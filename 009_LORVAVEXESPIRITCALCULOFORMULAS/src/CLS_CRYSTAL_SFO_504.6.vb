@@ -361,9 +361,10 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                     ' this method twice adds it twice.
                     .Item("PSGR").Total += (.Item("42").Total - .Item("EX42").Total)
                 End With
-                ' This runs after PSGR was already increased, so PSGR keeps that amount while the
-                ' concept is zeroed.
+                ' This runs after PSGR was already increased, so that amount is taken back out of
+                ' PSGR before the concept is zeroed.
                 If mPERIODO.TipoNomina = 6 Then
+                    mCONCEPTOS.Item("PSGR").Total -= (mCONCEPTOS.Item("42").Total - mCONCEPTOS.Item("EX42").Total)
                     mCONCEPTOS.Item("42").Total = 0
                     mCONCEPTOS.Item("EX42").Total = 0
                     mCONCEPTOS.Item("42").Exento = 0
