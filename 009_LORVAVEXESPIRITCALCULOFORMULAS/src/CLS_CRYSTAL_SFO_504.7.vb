@@ -44,8 +44,8 @@ Partial Public Class CLS_CRYSTAL_SFO_504
             ' The projection always uses a 30.4166-day month. For example, a PGR1 of 3000 over 15
             ' paid days projects to 3000 / 15 * 30.4166 = 6083.32.
             DiasProyecta = DiasMes
-            ' This is paid plus pending days. If both are zero, the Double divisions below give
-            ' Infinity or NaN instead of raising an error.
+            ' This is paid plus pending days. If both are zero, the projected salary is taken as
+            ' zero, so the prorated amounts below come out zero.
             DNOM = mCON("DNOM").Total + mCON("DPEND").Total
             SalarioTotal = mCON("PGR1").Total / DNOM * DiasProyecta
             ' A hand-entered amount replaces PGR1's Total in the collection itself, with Cap1
@@ -60,6 +60,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                 mCON("PGR1").Total = mCON("PGR1").Cap3
                 SalarioTotal = mCON("PGR1").Total / DNOM * DiasProyecta
             End If
+            If DNOM = 0 Then SalarioTotal = 0
             Dim TBL113 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(SalarioTotal)
             Dim TBL114 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(SalarioTotal)
             Dim TBL115 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(SalarioTotal)
