@@ -36,11 +36,12 @@ Partial Public Class CLS_CRYSTAL_SFO_504 : Implements I_FORMULARIO
                 If .Item("58").Capturado Then : .Item("58").Total = .Item("58").Cap1
                 ElseIf mTRABAJADOR.CategoriaFactor.Trim = "S" And gPARAMS02.CuotaSindicalMonto <> 0 And
                         (mTRABAJADOR.ClaveCompania.Trim <> "001" And mTRABAJADOR.ClaveCompania.Trim <> "002" And mTRABAJADOR.ClaveCompania.Trim <> "003" And
-                            mTRABAJADOR.ClaveCompania.Trim <> "004" And mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") Or mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005" Then
+                            mTRABAJADOR.ClaveCompania.Trim <> "004" And mTRABAJADOR.ClaveCompania.Trim <> "005" And mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") Or mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005" Then
                     ' VB's And binds tighter than Or, so this branch fires when (category S, a
-                    ' nonzero CuotaSindicalMonto and a company outside the listed six) or when
+                    ' nonzero CuotaSindicalMonto and a company outside the listed seven) or when
                     ' company 005 is paired with a branch other than 005. The second case
-                    ' needs neither category S nor a nonzero amount.
+                    ' needs neither category S nor a nonzero amount. Company 005's branch 005
+                    ' reaches the month-end rule below.
                     .Item("58").Total = gPARAMS02.CuotaSindicalMonto
                 ElseIf mTRABAJADOR.CategoriaFactor.Trim = "S" Then
                     ' These are separate Ifs, not ElseIf, so a later match overwrites an
