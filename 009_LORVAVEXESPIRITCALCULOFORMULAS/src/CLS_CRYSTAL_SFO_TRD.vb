@@ -255,6 +255,9 @@ Partial Public Class CLS_CRYSTAL_SFO
                     ' 1000.
                     mCONCEPTOSTMP.Item("01A").Total = mCONCEPTOSTMP.Item("01A").Cap1 * gPARAMS02.TipoCambio 'Esto es parte de la operacion de la divisa
                     mTMPSD = mCONCEPTOSTMP.Item("01A").Total / 2
+                ElseIf mCONCEPTOSTMP.Item("01A").Cap2 <> 0 Then
+                    mCONCEPTOSTMP.Item("01A").Total = mCONCEPTOSTMP.Item("01A").Cap2
+                    mTMPSD = mCONCEPTOSTMP.Item("01A").Total / 2
                 ElseIf mCONCEPTOSTMP.Item("01A").Cap3 <> 0 Then 'La cap3 representa el total
                     mCONCEPTOSTMP.Item("01A").Total = mCONCEPTOSTMP.Item("01A").Cap3
                     mTMPSD = mCONCEPTOSTMP.Item("01A").Total / 2
