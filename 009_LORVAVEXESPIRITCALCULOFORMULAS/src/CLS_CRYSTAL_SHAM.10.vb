@@ -75,11 +75,13 @@ Partial Public Class CLS_CRYSTAL_SHAM
                                     ' At the last period of the month the charge tops the
                                     ' month up to 69 instead of charging the usual amount;
                                     ' e.g. 20 already accumulated gives 49. Once the month has
-                                    ' reached 69, this falls through to the flat 34.5. And
+                                    ' reached 69, nothing more is charged. And
                                     ' evaluates both sides, so the annual entry for 58A is
                                     ' read even outside month end.
                                     If mPERIODO.IsMesFin And mANUALES.Item("58A").AcumuladoMensual < 69 Then
                                         mCONCEPTOS.Item("58A").Total = 69 - mANUALES.Item("58A").AcumuladoMensual
+                                    ElseIf mPERIODO.IsMesFin Then
+                                        mCONCEPTOS.Item("58A").Total = 0
                                     Else
                                         ' Regular per-period charge outside month end, half of
                                         ' the monthly 69.
@@ -108,9 +110,11 @@ Partial Public Class CLS_CRYSTAL_SHAM
                                 Else
                                     ' Same top-up scheme as 58A with a monthly target of 5:
                                     ' e.g. 1 accumulated at month end gives 4. When the month
-                                    ' has already reached 5, the flat 2.5 is charged.
+                                    ' has already reached 5, nothing more is charged.
                                     If mPERIODO.IsMesFin And mANUALES.Item("58B").AcumuladoMensual < 5 Then
                                         mCONCEPTOS.Item("58B").Total = 5 - mANUALES.Item("58B").AcumuladoMensual
+                                    ElseIf mPERIODO.IsMesFin Then
+                                        mCONCEPTOS.Item("58B").Total = 0
                                     Else
                                         ' Regular per-period charge outside month end, half of
                                         ' the monthly 5.
