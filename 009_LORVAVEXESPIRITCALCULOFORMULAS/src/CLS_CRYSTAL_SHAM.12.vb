@@ -475,12 +475,13 @@ Partial Public Class CLS_CRYSTAL_SHAM
 
                 SubClave = CONCEPTO.Clave.Trim & ","
 
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, SubClave) And CONCEPTO.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & SubClave) And CONCEPTO.TipoConcepto.Trim = "P" Then
                     gCONCEPTOS("49").Total += CONCEPTO.Total
                 End If
             Next
-            ' EX49 takes the whole social-welfare total.
+            ' EX49 takes the social-welfare total, up to the daily amount times the days.
             gCONCEPTOS("EX49").Total = gCONCEPTOS("49").Total
+            If gCONCEPTOS("EX49").Total > dblCantidad Then gCONCEPTOS("EX49").Total = dblCantidad
 
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
