@@ -97,9 +97,9 @@ Partial Public Class CLS_CRYSTAL_SHAM
             For Each Concepto In mCONCEPTOS
                 ' The trailing comma means each key in Conceptos2pSn must be followed by a comma,
                 ' the last one included.
-                vConceptoAComparar = Concepto.Clave.Trim & ","
+                vConceptoAComparar = "," & Concepto.Clave.Trim & ","
                 '--2% S/Nomina-------------------------------------------------------------------------------
-                If InStr(gPARAMS02.Conceptos2pSn, vConceptoAComparar) And Concepto.TipoConcepto.Trim = "P" And Concepto.Total <> 0 And Concepto.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), vConceptoAComparar) And Concepto.TipoConcepto.Trim = "P" And Concepto.Total <> 0 And Concepto.Totaliza Then
                     With mCONCEPTOS.Item("2%SN")
                         ' The factor is applied as it is, not divided by 100. At 0.02, a 5,000
                         ' perception adds 100 to 2%SN and 5,000 to B2%N.
@@ -110,7 +110,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
                     End With
                 End If
                 '--IETU--------------------------------------------------------------------------------------
-                If InStr(gPARAMS02.ConceptosIETU, Concepto.Clave.Trim) <> 0 Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", vConceptoAComparar) <> 0 Then
                     With mCONCEPTOS.Item("BIETU")
                         .Total += Concepto.Total
                     End With
@@ -307,7 +307,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
         Dim Fecha2 As DateTime
         Dim strFecha As String
         ' DiaIngresoLaboral holds the month and MesIngresoLaboral the day. The string is
-        ' day/month/year, read by Convert.ToDateTime in the current culture's date order.
+        ' day/month/year, read in that order whatever the current culture.
         Dim DiaIngresoLaboral As Integer = FechaIngreso.Month
         Dim MesIngresoLaboral As Integer = FechaIngreso.Day
 
@@ -322,7 +322,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
             strFecha = MesIngresoLaboral.ToString & "/" & DiaIngresoLaboral & "/" & System.DateTime.Now.Year.ToString
         End If
 
-        Fecha1 = System.Convert.ToDateTime(strFecha)
+        Fecha1 = System.DateTime.ParseExact(strFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' DateDiff counts whole days, so on the anniversary itself the result is 0 and the
         ' previous year is used. Hired 15 Mar 2010: on 20 Jun 2024 this gives 15 Mar 2024, and on
@@ -343,7 +343,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
                 strFecha = MesIngresoLaboral.ToString & "/" & DiaIngresoLaboral & "/" & (System.DateTime.Now.Year - 1).ToString
             End If
 
-            Fecha2 = System.Convert.ToDateTime(strFecha)
+            Fecha2 = System.DateTime.ParseExact(strFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
             'Esta Fecha es la q le Corresponde;
             fnUltimoAniversario = Fecha2
