@@ -266,9 +266,10 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
 
             End If
         Catch ex As Exception
-            ' The exception is not rethrown, so the caller only sees the message box. Any
+            ' The message is shown and the exception is rethrown to the caller. Any
             ' changes made by steps that already ran are not undone here.
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -325,8 +326,9 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' As in the regular run, the error is only shown and is not rethrown.
+            ' As in the regular run, the error is shown and then rethrown.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
