@@ -200,7 +200,7 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
                     SalarioMinimoMensual = CDbl(IIf(.Item("08A").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 16
                     ' Reads concept 31, so 31 must already be computed. If 31 is 0 the
                     ' compensation stays 0. E.g. 1600 - 1200 = 400.
-                    If .Item("31").Total <> 0 Then
+                    If .Item("31").Total <> 0 AndAlso .Item("31").Total < SalarioMinimoMensual Then
                         .Item("08A").Total = SalarioMinimoMensual - .Item("31").Total
                     End If
                 End If
@@ -273,12 +273,13 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
                                 .HorasExtraAnteriores += TiempoExtras.HorasExtraAnteriores
                                 .HorasExtraTotales += TiempoExtras.HorasExtraTotales
                                 .HorasExtra_fijas += TiempoExtras.HorasExtra_fijas
+                                .IsSemanaTrunca = .IsSemanaTrunca Or TiempoExtras.IsSemanaTrunca
 
                                 .ClavePeriodo = TiempoExtras.ClavePeriodo
                                 .Semana = TiempoExtras.Semana
                             End With
 
-                            TiempoExtraGrupo.Add(tmpSemana)
+                            If TiempoExtras.Semana <> Semana Then TiempoExtraGrupo.Add(tmpSemana)
                             Semana = TiempoExtras.Semana
                         Next
 
@@ -314,9 +315,8 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
                             Item.HorasExtraTriples += IIf(Item.HorasExtraActuales >= nCuantosexentos, Item.HorasExtraActuales - nCuantosexentos, 0)
 
 
-                            ' This tests tmpSemana, the group built last in the merge loop,
-                            ' not the current Item, so the same flag governs every group.
-                            If tmpSemana.IsSemanaTrunca = False Then
+                            ' This tests the current group's own flag.
+                            If Item.IsSemanaTrunca = False Then
                                 dblHorasDobles = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, _
                                                    Item.HorasExtraDobles, _
                                                     0, _
@@ -378,13 +378,13 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
 
                                 MontoExento_Festivo = dblFestivo(1)
 
-                                ' When this holds and the cap is open, the whole exempt amount
-                                ' from SUB_FESTIVO_ is taken without clipping it to the
-                                ' remaining cap, and the cap then closes.
+                                ' When this holds and the cap is open, the exempt amount from
+                                ' SUB_FESTIVO_ is taken up to the remaining cap, and the cap
+                                ' then closes.
                                 If (MontoExento_Festivo >= MontoAGravar) Or ((MontoAGravar > 0) And (.Item("17").Total <> 0) And (Item.FestivoActual > 0)) Then
                                     If MontoAGravar > 0 Then
-                                        .Item("EX17").Total += dblFestivo(1)
-                                        .Item("17").Exento += dblFestivo(1)
+                                        .Item("EX17").Total += Math.Min(dblFestivo(1), MontoAGravar)
+                                        .Item("17").Exento += Math.Min(dblFestivo(1), MontoAGravar)
                                         .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                         MontoAGravar = 0
                                     Else
@@ -503,6 +503,7 @@ Partial Public Class CLS_CRYSTAL_SHAM : Implements I_FORMULARIO
                 End With
             Catch ex As Exception
                 MessageBox.Show("p_10_HORAS_EXTRAS_ : " & ex.Message)
+                Throw
             End Try
 
         End If
