@@ -182,6 +182,8 @@ Partial Public Class CLS_CRYSTAL_SHAM
                             ' this method for the combined weekly limit to apply.
                             Exentos = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If Exentos > SalMiExeS Then .Item("10C").Exento = SalMiExeS - Exentos
+                            If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                            .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                         End If
 
                         'SUMA ACUMULADOS
