@@ -54,10 +54,9 @@ Partial Public Class CLS_CRYSTAL_SHAM
                         End If
 
 
-                        ' DateDiff by year counts calendar year boundaries crossed, not full years
-                        ' worked, and then 1 is added. Example: hired December 2020, period ending
-                        ' January 2021 gives 1 + 1 = 2.
-                        Dim aux_antigu As Integer = Microsoft.VisualBasic.DateAndTime.DateDiff(Microsoft.VisualBasic.DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+                        ' Completed years worked, plus 1. Example: hired December 2020, period
+                        ' ending January 2021 gives 0 + 1 = 1.
+                        Dim aux_antigu As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                         ' Single quotes in the worker type are doubled so the DataTable.Select
                         ' filter stays valid; antiguedad is matched as text.
@@ -343,14 +342,14 @@ Partial Public Class CLS_CRYSTAL_SHAM
                                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                     End If
                                 Else
-                                    If UMA_21 > .Item("21").Total And .Item("21").Total > 0 Then
-                                        .Item("EX21").Total = UMA_21
+                                    If UMA_21 > .Item("21").Total Then
+                                        .Item("EX21").Total = .Item("21").Total
                                         .Item("PGR1").Total += (.Item("21").Total - UMA_21)
-                                        .Item("21").Exento = UMA_21
+                                        .Item("21").Exento = .Item("21").Total
                                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                     Else
-                                        .Item("EX21").Total = .Item("21").Total
-                                        .Item("21").Exento = .Item("21").Total
+                                        .Item("EX21").Total = UMA_21
+                                        .Item("21").Exento = UMA_21
                                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                     End If
                                 End If
