@@ -252,9 +252,11 @@ Partial Public Class CLS_CRYSTAL_SHAM
 
                 '<RESPETA EXCENTO UMA
                 Dim AguinaldoU As Double
-                ' This cap is the full 30 days. Unlike p_30_AGUINALDO_, it does not subtract the
-                ' year's EX30 accumulation.
+                ' This cap is the full 30 days. Like p_30_AGUINALDO_, it subtracts the
+                ' year's EX30 accumulation and is floored at zero.
                 AguinaldoU = CDbl(IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30
+                AguinaldoU = AguinaldoU - mANUALES.Item("EX30").AcumuladoAnual
+                AguinaldoU = IIf(AguinaldoU <= 0, 0, AguinaldoU)
 
                 Dim mf0 As Integer = DateTime.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
 
@@ -283,11 +285,9 @@ Partial Public Class CLS_CRYSTAL_SHAM
                         If gPARAMS02.PagoConfianza = True Then ComplPrimaEnero = 1
                     End If
 
-                    ' DateDiff by year counts calendar-year boundaries, not completed
-                    ' anniversaries. Someone hired in December has a value of 2 in a period ending
-                    ' the next January, because of the +1.
-                    Dim inAño As Integer = DateDiff(DateInterval.Year, _
-                                                        mTRABAJADOR.FechaIngreso, _
+                    ' Completed years plus one. Someone hired in December has a value of 1 in a
+                    ' period ending the next January.
+                    Dim inAño As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, _
                                                         mPERIODO.FechaFinal) + 1
 
 
