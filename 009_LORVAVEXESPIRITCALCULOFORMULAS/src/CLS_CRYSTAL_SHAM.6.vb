@@ -401,6 +401,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
                     ' EX42 carries the exempt part. Its monthly accumulation is what reduces
                     ' FAhorroExento in later periods.
                     mCONCEPTOS("EX42").Total = mCONCEPTOS("42").Exento
+                    mCONCEPTOS("42").Gravado = mCONCEPTOS("42").Total - mCONCEPTOS("42").Exento
 
                     mCONCEPTOS("PSGR").Total += (mCONCEPTOS("42").Total - mCONCEPTOS("EX42").Total)
 
