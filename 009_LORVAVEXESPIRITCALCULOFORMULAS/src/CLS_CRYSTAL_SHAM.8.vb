@@ -29,7 +29,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
             ' 10138.87.
             Dias = 30.4166
             ' If DNOM plus DPEND is zero, Double division gives NaN or infinity instead of
-            ' raising, and that value flows into every table lookup below.
+            ' raising, so the projection is set to zero before the table lookups below.
             DiasPagados = vCONCEPTOS("DNOM").Total + vCONCEPTOS("DPEND").Total
             TotalPercepcionMensual = vCONCEPTOS("PGR1").Total / DiasPagados * Dias
             ' The first nonzero of Cap1, Cap2 and Cap3 overwrites PGR1.Total in the shared
@@ -44,6 +44,9 @@ Partial Public Class CLS_CRYSTAL_SHAM
             ElseIf vCONCEPTOS("PGR1").Cap3 <> 0 Then 'MENSUAL QUINCENAL 
                 vCONCEPTOS("PGR1").Total = vCONCEPTOS("PGR1").Cap3
                 TotalPercepcionMensual = vCONCEPTOS("PGR1").Total / DiasPagados * Dias
+            End If
+            If DiasPagados = 0 Then
+                TotalPercepcionMensual = 0
             End If
 
             ' These lookups must come after the PGR1 override so the brackets match the
