@@ -13,9 +13,9 @@ Partial Public Class CLS_CRYSTAL_SHAM
 
     Public Function p_01_Sueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION, ByVal modo As String) _
                           As Object
-        ' Any error, including a missing concept key or a Nothing ClaveCompania, is only shown
-        ' in a message box. Totals already changed keep their values and the function returns
-        ' Nothing.
+        ' Any error, including a missing concept key or a Nothing ClaveCompania, is shown
+        ' in a message box and then raised again to the caller. Totals already changed keep
+        ' their values.
         Try
 
 
@@ -76,6 +76,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
 
         Catch ex As Exception
             MessageBox.Show("p_01_SUELDO_ : " & ex.Message)
+            Throw
         End Try
     End Function
 
