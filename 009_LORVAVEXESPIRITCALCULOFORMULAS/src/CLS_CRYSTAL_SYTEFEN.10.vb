@@ -352,9 +352,10 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
             End If
 
         Catch ex As Exception
-            ' The exception is shown and not rethrown. The caller gets no signal, and any
+            ' The exception is shown and rethrown so the caller knows the run failed. Any
             ' concepts already set before the failing step stay as they are.
             MessageBox.Show("CLS_CRYSTAL_SYTEFEN.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -365,7 +366,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
     ''' loan and a second negative-net adjustment are deducted.
     ''' </summary>
     Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoAguinaldo
-        ' Any exception in the steps below is caught and shown. Concepts already set stay in
+        ' Any exception in the steps below is caught, shown and rethrown. Concepts already set stay in
         ' mCONCEPTOS.
         Try
 
@@ -447,6 +448,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
         Catch ex As Exception
             ' This message carries no class prefix, unlike the regular payroll one.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
