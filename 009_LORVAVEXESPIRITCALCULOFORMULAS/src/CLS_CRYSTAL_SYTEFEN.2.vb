@@ -58,10 +58,11 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                         mTIEMPOSs.HorasExtraTotales = mTIEMPOSs.HorasExtraTotales + mTIEMPOS.HorasExtraTotales
 
                         mTIEMPOSs.HorasExtra_fijas = mTIEMPOSs.HorasExtra_fijas + mTIEMPOS.HorasExtra_fijas
+                        mTIEMPOSs.IsSemanaTrunca = mTIEMPOSs.IsSemanaTrunca Or mTIEMPOS.IsSemanaTrunca
 
                         mTIEMPOSs.ClavePeriodo = mTIEMPOS.ClavePeriodo
                         mTIEMPOSs.Semana = mTIEMPOS.Semana
-                        mTotalTiempos.Add(mTIEMPOSs)
+                        If mTIEMPOS.Semana <> mSemanaAnterior Then mTotalTiempos.Add(mTIEMPOSs)
                         mSemanaAnterior = mTIEMPOS.Semana
                     Next
 
@@ -99,7 +100,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                         mTIEMPOS.HorasExtraDobles = mTIEMPOS.HorasExtraDobles + IIf(mTIEMPOS.HorasExtraActuales >= mLimiteHrExtra, mLimiteHrExtra, mTIEMPOS.HorasExtraActuales)
                         mTIEMPOS.HorasExtraTriples = mTIEMPOS.HorasExtraTriples + IIf(mTIEMPOS.HorasExtraActuales >= mLimiteHrExtra, mTIEMPOS.HorasExtraActuales - mLimiteHrExtra, 0)
 
-                        If mTIEMPOSs.IsSemanaTrunca = False Then
+                        If mTIEMPOS.IsSemanaTrunca = False Then
                             Dim mCalculo5() As Double
                             mCalculo5 = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mTIEMPOS.HorasExtraDobles, 0, mNumExentos, mTotalDiasAcumulados, .Item("10").Exento_UMA)
                             .Item("10").Cap1 = .Item("10").Cap1 + mTIEMPOS.HorasExtraDobles
@@ -189,7 +190,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                                 .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                                 mMontoUma = mMontoUma - mCalculo8(1)
                                 mMontoUma = IIf(mMontoUma <= 0, 0, mMontoUma)
-                            ElseIf .Item("18").Total <> 0 And mLimite >= 0 Then
+                            ElseIf .Item("18").Total <> 0 And mLimite > 0 Then
                                 .Item("EX18").Total = .Item("EX18").Total + 0
                                 .Item("18").Exento = .Item("18").Exento + 0
                                 .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
@@ -219,7 +220,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                                 .Item("EX10").Total = .Item("EX10").Total + mCalculo9(1)
                                 .Item("10C").Exento = .Item("10C").Exento + mCalculo9(1)
                                 .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
-                                mMontoUma = mMontoUma - mCalculo8(1)
+                                mMontoUma = mMontoUma - mCalculo9(1)
                                 mMontoUma = IIf(mMontoUma <= 0, 0, mMontoUma)
                             ElseIf .Item("10C").Total <> 0 And mLimite >= 0 Then
                                 .Item("EX10").Total = .Item("EX10").Total + 0
