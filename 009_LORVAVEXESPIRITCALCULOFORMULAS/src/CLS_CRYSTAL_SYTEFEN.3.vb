@@ -309,7 +309,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                             End If
                         End If
                     Else
-                        If (IMPORTE > .Item("21").Total) And (.Item("21").Total > 0) Then
+                        If IMPORTE > .Item("21").Total Then
                             .Item("EX21").Total = .Item("21").Total
                             .Item("PGR1").Total += .Item("21").Total - IMPORTE
                             .Item("21").Exento = .Item("21").Total
@@ -412,7 +412,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                                 End If
                             End If
                         Else
-                            If (IMPORTE > .Item("21").Total) And (.Item("21").Total > 0) Then
+                            If .Item("21").Total > IMPORTE Then
                                 .Item("EX21").Total = IMPORTE
                                 .Item("PGR1").Total += .Item("21").Total - IMPORTE
                                 .Item("21").Exento = IMPORTE
@@ -478,7 +478,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                             End If
                         End If
                     Else
-                        If (IMPORTE > .Item("21").Total) And (.Item("21").Total > 0) Then
+                        If IMPORTE > .Item("21").Total Then
                             .Item("EX21").Total = .Item("21").Total
                             .Item("21").Exento = .Item("21").Total
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
