@@ -86,11 +86,11 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                             vDivasAsis = 0
                             vDivasAsis = mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("SEPD").Total + mCONCEPTOS.Item("DPEND").Total
                         End If
-                        ' InStr does a substring search, so any TipoTrabajador contained in this
-                        ' text matches. The rate always uses the minimum wage, whatever AplicaUma
+                        ' TipoTrabajador is matched as ",type," against this list. The rate
+                        ' always uses the minimum wage, whatever AplicaUma
                         ' says. For other types Total is not computed here, but it is still capped
                         ' below.
-                        If InStr("CAR, CES, CJM", mTRABAJADOR.TipoTrabajador.Trim) Then
+                        If InStr(",CAR,CES,CJM,", "," + mTRABAJADOR.TipoTrabajador.Trim + ",") Then
                             ' Example: minimum wage 200 × 0.1 × 15 days = 300.
                             .Total = gPARAMS02.SalarioMinimoDf * 0.1 * vDivasAsis
                         End If
@@ -140,7 +140,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                             vDivasAsis = 0
                             vDivasAsis = mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("SEPD").Total + mCONCEPTOS.Item("DPEND").Total
                         End If
-                        If InStr("CAR, CES, CJM", mTRABAJADOR.TipoTrabajador.Trim) Then
+                        If InStr(",CAR,CES,CJM,", "," + mTRABAJADOR.TipoTrabajador.Trim + ",") Then
                             .Total = gPARAMS02.SalarioMinimoDf * 0.1 * vDivasAsis
                         End If
                         If .Total >= vpremio_limite Then
@@ -282,9 +282,10 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                             mCONCEPTOS.Item("EX42").Total = mCONCEPTOS.Item("42").Exento
                             mCONCEPTOS.Item("PSGR").Total += (mCONCEPTOS.Item("42").Total - mCONCEPTOS.Item("EX42").Total)
 
-                            ' Payroll type 6 zeroes concept 42 and EX42 only after PSGR has
-                            ' already been increased, so PSGR is not reduced here.
+                            ' Payroll type 6 zeroes concept 42 and EX42 after PSGR has
+                            ' been increased, so the taxable part is taken back out of PSGR first.
                             If mPERIODO.TipoNomina = 6 Then
+                                mCONCEPTOS.Item("PSGR").Total -= (mCONCEPTOS.Item("42").Total - mCONCEPTOS.Item("EX42").Total)
                                 mCONCEPTOS.Item("42").Total = 0
                                 mCONCEPTOS.Item("EX42").Total = 0
                                 mCONCEPTOS.Item("42").Exento = 0
@@ -312,6 +313,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
 
         Catch ex As Exception
             MessageBox.Show("p_42_FONDO_AHORRO_ : " & ex.Message)
+            Throw
         End Try
     End Function
     ''' <summary>
