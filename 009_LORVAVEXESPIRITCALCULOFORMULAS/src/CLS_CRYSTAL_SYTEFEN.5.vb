@@ -56,7 +56,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                         ' divided by the days counted so far, times the projection days. For
                         ' example, 6,000 over 15 days with 30 projection days gives 12,000. With
                         ' no days counted the base is 0.
-                        mRETENER = IIf(mDIASPROY > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / mDIASPROY * mDIASPROY_ProyectaIsr, 0)
+                        mRETENER = IIf(mDIASPROY > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / (mDIASPROY + mTOTAL_DIASPROY) * mDIASPROY_ProyectaIsr, 0)
                     End If
 
                     ' A captured PGR1 replaces the whole base, projection included, and also
@@ -273,7 +273,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                 If mMARGEN > 0 Then
                     .Item("51").Total = mMARGEN
                     .Item("51A").Total = 0
-                ElseIf mMARGEN < 0 Then
+                Else
                     .Item("51").Total = 0
                     .Item("51A").Total = mMARGEN
                 End If
