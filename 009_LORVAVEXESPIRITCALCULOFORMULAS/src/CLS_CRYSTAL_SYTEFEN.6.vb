@@ -246,7 +246,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN : Implements I_FORMULARIO
                         Else
                             .Item("59").Total = 0
                         End If
-                    ElseIf InStr("CAR, CES, CJM", mTRABAJADOR.TipoTrabajador.Trim) <> 0 Then
+                    ElseIf InStr(",CAR,CES,CJM,", "," & mTRABAJADOR.TipoTrabajador.Trim & ",") <> 0 Then
                         .Item("59").Total = .Item("40").Total + .Item("41").Total
                     End If
                 End With
