@@ -161,9 +161,8 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                 DIASLab = CONCEPTOS("DNOM").Total
                 CONCEPTOS("DNOM").Total = DIASLab - (DIASDesc + DIASAus) + mCONCEPTOS("SEPD").Total
             Else
-                ' DNOM reads SEPD here and c_SEPD reads DNOM, so each result depends on which one
-                ' runs first.
-                DIASLab = TMP.DiasTrabajados + mCONCEPTOS("SEPD").Total
+                ' c_SEPD reads DNOM, so the seventh day is not added to the days here.
+                DIASLab = TMP.DiasTrabajados
                 DIASDesc = CONCEPTOS("DVAC").Total + CONCEPTOS("DIASC").Total
                 DIASAus = CONCEPTOS("DIASF").Total + CONCEPTOS("DINCAP").Total + CONCEPTOS("DIASM").Total + CONCEPTOS("DIAST").Total + CONCEPTOS("DIASO").Total + CONCEPTOS("DIASP").Total + CONCEPTOS("DIASR").Total + CONCEPTOS("DIASS").Total
                 CONCEPTOS("DNOM").Total = DIASLab - DIASDesc 'Total en nómina
@@ -276,7 +275,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
 
                 ' Each key is matched with a comma after it, so every key in the parameter list
                 ' must end with a comma.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, cConceptos) And _CC.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & cConceptos) > 0 And _CC.TipoConcepto.Trim = "P" Then
                     ' This adds to whatever "49" already holds, so it must start at 0 for each
                     ' calculation.
                     TMP.Item("49").Total += _CC.Total
@@ -426,9 +425,9 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
 
             Dim DiasDelMes As Integer = Date.DaysInMonth((Year(PERIODO.FechaInicial)), Month(PERIODO.FechaInicial))
             DiasExtras = 0
-            ' Uses the newest rate row dated on or before the current clock time, not the period
-            ' date. If the table is empty, every rate stays 0.
-            wReg = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' Uses the newest rate row dated on or before the period's final date. If the table
+            ' is empty, every rate stays 0.
+            wReg = dbPORCIMSS.Select("FECHA<='" & PERIODO.FechaFinal & "'", "FECHA DESC")
             If wReg.Length > 0 Then
                 dtReg = wReg(0)
                 cfp_ = dtReg("cfp")
@@ -558,9 +557,8 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
             End If
 
             Dim _ANTIGUEDAD As Integer
-            ' DateDiff counts the year boundaries crossed, not full years, plus one. A worker
-            ' hired late in one year has 2 by early the next year.
-            _ANTIGUEDAD = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1)
+            ' Full years completed by the end of the period, plus one.
+            _ANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             wReg = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & _ANTIGUEDAD & "'")
 
             ' With no matching row, AGUINALDO stays 0 and the concept is posted as 0.
