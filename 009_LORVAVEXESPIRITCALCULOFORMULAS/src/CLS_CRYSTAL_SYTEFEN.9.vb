@@ -42,9 +42,9 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
             End If
 
             Dim nY As Integer
-            ' DateDiff by year counts calendar-year changes, not completed years. A December
-            ' hire with a period ending the next January gives 1 + 1 = 2.
-            nY = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years plus one. A December hire with a period ending the next January
+            ' gives 0 + 1 = 1.
+            nY = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim Rr() As DataRow
             Dim dVac As Double
@@ -127,7 +127,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
             nTIPO = IIf(Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0)
 
             Dim nY As Integer
-            nY = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            nY = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim Rr() As DataRow
             Dim dVac As Double
@@ -176,9 +176,9 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                     mCONCEPTOS("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += mCONCEPTO.Total
                 End If
-                ' IETU matching is a plain substring test with no type or Totaliza filter, so
-                ' any matching concept counts, deductions included.
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) <> 0 Then
+                ' IETU matching is a whole-key test on the comma-separated list with no type or
+                ' Totaliza filter, so any matching concept counts, deductions included.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") <> 0 Then
                     mCONCEPTOS("BIETU").Total += mCONCEPTO.Total
                 End If
             Next
@@ -400,9 +400,9 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
             sFechaCorta = CStr(iDia) & "/" & CStr(iMes) & "/" & System.DateTime.Now.Year.ToString
         End If
 
-        ' Convert.ToDateTime parses with the current culture, so the day/month/year string is
-        ' read correctly only where the culture puts the day first.
-        dFechaUltimoAniversario = Convert.ToDateTime(sFechaCorta)
+        ' The day/month/year string is parsed with an explicit day-first pattern, whatever
+        ' the current culture.
+        dFechaUltimoAniversario = DateTime.ParseExact(sFechaCorta, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' The anniversary counts for this year only if at least one day boundary has passed
         ' since it. On the anniversary day itself the difference is 0, so the previous year's
@@ -419,7 +419,7 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
             Else
                 sFechaCorta = CStr(iDia) & "/" & CStr(iMes) & "/" & CStr(System.DateTime.Now.Year - 1)
             End If
-            fnUltimoAniversario = Convert.ToDateTime(sFechaCorta)
+            fnUltimoAniversario = DateTime.ParseExact(sFechaCorta, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
     End Function
 
