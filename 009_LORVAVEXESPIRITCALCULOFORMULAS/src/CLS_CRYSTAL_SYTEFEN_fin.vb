@@ -404,7 +404,7 @@ eePrimaDominical:
                         'Calcula los dias proporcios
                         Dim mDiasAgregados As Integer
                         Dim mFechaInicioLaboral As Date
-                        mFechaInicioLaboral = CDate("01/01/" & Date.Now.Year.ToString) 'Siempre se pagan los dias proporcioneles del año actual
+                        mFechaInicioLaboral = New Date(mFINIQUITO.FechaBaja.Year, 1, 1) 'Siempre se pagan los dias proporcioneles del año de la baja
                         ' Someone hired during the counted year accrues only from the hire
                         ' date.
                         If mFINIQUITO.FechaIngreso >= mFechaInicioLaboral Then mFechaInicioLaboral = mFINIQUITO.FechaIngreso
@@ -468,13 +468,12 @@ eePrimaDominical:
                 ' Once the yearly limit has been used up, the remainder is clamped to zero and
                 ' the whole amount is taxed.
                 mIngresosAcumulados = IIf(mIngresosAcumulados < 0, 0, mIngresosAcumulados)
-                ' A total exactly equal to the remaining limit matches none of these branches,
-                ' so EX30, Exento and Gravado keep their previous values.
+                ' A total up to the remaining limit is fully exempt.
                 If .Item("30").Total > mIngresosAcumulados And mIngresosAcumulados > 0 Then
                     .Item("EX30").Total = mIngresosAcumulados
                     .Item("30").Exento = mIngresosAcumulados
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < mIngresosAcumulados And mIngresosAcumulados > 0 Then
+                ElseIf .Item("30").Total <= mIngresosAcumulados And mIngresosAcumulados > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -516,8 +515,8 @@ eePrimaDominical:
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
                         ' The months are counted as 30 days each. Example: 3 months at 400
                         ' give 90 days and 36,000.
-                        .Cap1 = (mFINIQUITO.AntiguedadMeses) * 30
-                        .Total = ((mFINIQUITO.AntiguedadMeses) * 30) * mTRABAJADOR.SueldoDiario
+                        .Cap1 = (mFINIQUITO.IndemnizacionMeses) * 30
+                        .Total = ((mFINIQUITO.IndemnizacionMeses) * 30) * mTRABAJADOR.SueldoDiario
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -532,8 +531,8 @@ eePrimaDominical:
                         .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                         .Total = mFINIQUITO.AntiguedadMonto
                     ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                        .Cap1 = (mFINIQUITO.AntiguedadMeses) * 30
-                        .Total = ((mFINIQUITO.AntiguedadMeses) * 30) * .Cap3
+                        .Cap1 = (mFINIQUITO.IndemnizacionMeses) * 30
+                        .Total = ((mFINIQUITO.IndemnizacionMeses) * 30) * .Cap3
                     ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
                         .Cap1 = mFINIQUITO.IndeminizacionDias
                         .Total = mFINIQUITO.IndeminizacionDias * .Cap3
@@ -906,7 +905,7 @@ eePrimaDominical:
                 If .Capturado Then
                     .Total = .Cap1
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -979,7 +978,7 @@ eePrimaDominical:
                         ' Both fund balances plus 42 counted twice, less the amount already
                         ' accumulated this year. Example: 5000 + 5000 + 2 × 200 - 300 =
                         ' 10,100.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (c.Item("42").Total * 2) - mInteresAcumuladoAnual
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") Is Nothing, 0, mSALDOS.Item("54A").Saldo) + (c.Item("42").Total * 2) - mInteresAcumuladoAnual
                     End If
 
                 End If
@@ -1250,8 +1249,8 @@ eePrimaDominical:
                     mMes = 12
                     mAño = mAño - 1
                 End If
-                mFecha = CDate("23/" & mMes & "/" & mAño)
-                mFecha2 = CDate("22/" & p.FechaCorteFinal.Month.ToString & "/" & p.FechaCorteFinal.Year.ToString)
+                mFecha = New Date(mAño, mMes, 23)
+                mFecha2 = New Date(p.FechaCorteFinal.Year, p.FechaCorteFinal.Month, 22)
                 mTablaAusentismo = t.GetAusentismos
 
                 If Not mTablaAusentismo Is Nothing Then
