@@ -377,9 +377,9 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
         Try
             wCONCEPTOS = mCONCEPTOS
 
-            ' DateDiff by year counts calendar-year boundaries crossed, not full years, and then 1
-            ' is added. A December hire already has seniority 2 in the following January.
-            Dim Antigue As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Seniority counts full years completed up to the period end, and then 1 is added. A
+            ' December hire still has seniority 1 in the following January.
+            Dim Antigue As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             wPorcAguin = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antigue & "'")
 
             ' With no matching row Porc stays 0, and PROAG is set to 0 rather than left unchanged.
@@ -431,7 +431,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                 _suma = 1
             End If
 
-            Dim Antigue As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim Antigue As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             wPorcAguin = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antigue & "'")
 
             If wPorcAguin.Length > 0 Then
@@ -478,7 +478,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                 _suma = 1
             End If
 
-            Dim Antigue As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim Antigue As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             wPORCENTAJES = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antigue & "'")
 
             If wPORCENTAJES.Length > 0 Then
@@ -516,7 +516,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
             wTRABAJADOR = mTRABAJADOR
             wPERIODO = mPERIODO
 
-            Dim Antigue As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim Antigue As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             wPORCENTAJES = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antigue & "'")
 
             If wPORCENTAJES.Length > 0 Then
