@@ -175,20 +175,20 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
             mCONCEPTOS("BIETU").Total = 0
 
             For Each mMCONCEPTOS In mCONCEPTOS
-                ' Appending a comma means a key matches only where it is followed by a comma, so
-                ' Conceptos2pSn is expected as comma-terminated keys. InStr returns 0 when the key
-                ' is absent, which acts as False.
+                ' Enclosing the key in commas means a key matches only as a whole entry of the
+                ' list, spaces stripped, so Conceptos2pSn is expected as comma-terminated keys.
+                ' InStr returns 0 when the key is absent, which acts as False.
                 Conceptos = mMCONCEPTOS.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, Conceptos) And (mMCONCEPTOS.TipoConcepto.Trim = "P") And (mMCONCEPTOS.Total <> 0) And mMCONCEPTOS.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & Conceptos) And (mMCONCEPTOS.TipoConcepto.Trim = "P") And (mMCONCEPTOS.Total <> 0) And mMCONCEPTOS.Totaliza Then
                     ' The factor multiplies the total directly, unlike FactorSubcidio, which is
                     ' divided by 100.
                     mCONCEPTOS("2%SN").Total += mMCONCEPTOS.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += mMCONCEPTOS.Total
                 End If
 
-                ' BIETU matches keys without a delimiter and without the type or Totaliza checks
+                ' BIETU matches whole comma-separated keys, without the type or Totaliza checks
                 ' used for 2%SN.
-                If InStr(gPARAMS02.ConceptosIETU, mMCONCEPTOS.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mMCONCEPTOS.Clave.Trim & ",") Then
                     mCONCEPTOS("BIETU").Total += mMCONCEPTOS.Total
                 End If
             Next
@@ -417,9 +417,9 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
             StrFechaInicialAniversario = Dia & "/" & Mes & "/" & DateTime.Now.Year.ToString
         End If
 
-        ' The string is day/month/year, and Convert.ToDateTime reads it with the current culture,
-        ' so this relies on a day-first date format.
-        FechaInicialAniversario = Convert.ToDateTime(StrFechaInicialAniversario)
+        ' The string is day/month/year, and it is read with that exact pattern, independent of
+        ' the current culture.
+        FechaInicialAniversario = DateTime.ParseExact(StrFechaInicialAniversario, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' DateDiff counts whole days from midnight of this year's anniversary. On the anniversary
         ' day itself Dias is 0, so the previous year's date is returned.
@@ -440,7 +440,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                 StrFechaInicialAniversario = Dia & "/" & Mes & "/" & (DateTime.Now.Year - 1).ToString
             End If
 
-            Return Convert.ToDateTime(StrFechaInicialAniversario)
+            Return DateTime.ParseExact(StrFechaInicialAniversario, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
     End Function
 
