@@ -256,10 +256,11 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' Any exception stops this worker's calculation at the failing step and is only
-            ' shown in a message box, never rethrown. Concepts set by earlier steps keep their
-            ' values, and the caller gets no sign that the call failed.
+            ' Any exception stops this worker's calculation at the failing step, is shown in
+            ' a message box and is then rethrown. Concepts set by earlier steps keep their
+            ' values, and the caller receives the exception.
             MessageBox.Show("CLS_CRYSTAL_TALBEVIO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -318,6 +319,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
