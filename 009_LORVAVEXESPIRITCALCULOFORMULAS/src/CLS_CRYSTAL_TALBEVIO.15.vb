@@ -33,9 +33,10 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO : Implements I_FORMULARIO
 
             End If
         Catch ex As Exception
-            ' The exception is shown and not rethrown. Steps after the failing one are skipped for
+            ' The exception is shown and rethrown. Steps after the failing one are skipped for
             ' this employee.
             MessageBox.Show("CLS_CRYSTAL_TALBEVIO.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -70,9 +71,10 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO : Implements I_FORMULARIO
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The exception is shown and not rethrown. Steps after the failing one are skipped for
+            ' The exception is shown and rethrown. Steps after the failing one are skipped for
             ' this employee.
             MessageBox.Show("CLS_CRYSTAL_TALBEVIO.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc,
@@ -134,9 +136,10 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO : Implements I_FORMULARIO
                 c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch exq As Exception
-            ' The exception is shown and not rethrown, so the caller carries on. Steps after the
+            ' The exception is shown and rethrown, so the caller does not carry on. Steps after the
             ' failing one are not run for this employee.
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & exq.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoContingencia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
