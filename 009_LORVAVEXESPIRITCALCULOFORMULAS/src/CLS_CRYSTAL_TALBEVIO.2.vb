@@ -200,11 +200,12 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                             mHorasExtra.HorasExtraAnteriores += mConcepto1.HorasExtraAnteriores
                             mHorasExtra.HorasExtraTotales += mConcepto1.HorasExtraTotales
                             mHorasExtra.HorasExtra_fijas += mConcepto1.HorasExtra_fijas
+                            mHorasExtra.IsSemanaTrunca = mHorasExtra.IsSemanaTrunca Or mConcepto1.IsSemanaTrunca
 
                             mHorasExtra.ClavePeriodo = mConcepto1.ClavePeriodo
                             mHorasExtra.Semana = mConcepto1.Semana
 
-                            mConceptoaux.Add(mHorasExtra)
+                            If mConcepto1.Semana <> Semana1 Then mConceptoaux.Add(mHorasExtra)
 
                             Semana1 = mConcepto1.Semana
 
@@ -230,7 +231,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                             mConcepto1.HorasExtraDobles += IIf(mConcepto1.HorasExtraActuales >= Max_Gravado_HEx, Max_Gravado_HEx, mConcepto1.HorasExtraActuales)
                             mConcepto1.HorasExtraTriples += IIf(mConcepto1.HorasExtraActuales >= Max_Gravado_HEx, mConcepto1.HorasExtraActuales - Max_Gravado_HEx, 0)
 
-                            If Not mHorasExtra.IsSemanaTrunca Then
+                            If Not mConcepto1.IsSemanaTrunca Then
                                 ' Returned slots: 0 is the amount, 1 the exempt part, 2 the
                                 ' taxable part and 3 the exempt accumulator.
                                 mMontox = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mConcepto1.HorasExtraDobles, 0, nExentos, Montoacum, .Item("10").Exento_UMA)
