@@ -234,7 +234,8 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                     ' This only applies when the other three concepts together already exceed
                     ' the five-day cap.
                     If Aux > dExento Then
-                        dCONCEPTOS("10C").Exento = dExento - Aux
+                        dCONCEPTOS("10C").Exento = 0
+                        dCONCEPTOS("10C").Gravado = dCONCEPTOS("10C").Total - dCONCEPTOS("10C").Exento
                     End If
 
                 End If
@@ -344,8 +345,8 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
 
                         If hasCOMP_EJECUTIVA Then
                             'checar condiciones para no ser sujeto  CABECERAS CV
-                            If InStr(gPARAMS02.NoPagaFondoDepto, dTRABAJADOR.ClaveDepartamento.Trim) Then Exit Function
-                            If InStr(gPARAMS02.NoPagaFondoPuesto, dTRABAJADOR.ClavePuesto.Trim) Then Exit Function
+                            If dTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & dTRABAJADOR.ClaveDepartamento.Trim & ",") > 0 Then Exit Function
+                            If dTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & dTRABAJADOR.ClavePuesto.Trim & ",") > 0 Then Exit Function
 
                             AuxVac = dCONCEPTOS("DVIG").Total + dCONCEPTOS("DVAC").Total + dCONCEPTOS("SEPD").Total
 
