@@ -236,7 +236,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                 ' se incluye una modificacion al calculo del aguinaldo de forma proporcional a los dias laborados del empleado
                 ' utilizando la tabla tipos de integracion extrayendo los dias que le corresponden por la antiguedad
 
-                Dim mEXENTO_ACTUAL As Double = CDbl(IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30
+                Dim mEXENTO_ACTUAL As Double = Math.Max(0, CDbl(IIf(.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30 - mANUALES.Item("EX30").AcumuladoAnual)
 
                 ' Days in the month of the period start decide whether the 31-day extra day can
                 ' apply.
