@@ -625,9 +625,9 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                         .Total = 0
                     End If
                 Else
-                    ' Same formula as concept 43, also based on 54. Example: 12000 − 3000 / 2
+                    ' Same formula as concept 43, but based on 54A. Example: 12000 − 3000 / 2
                     ' = 10500.
-                    .Total = mCONCEPTOS("54").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
+                    .Total = mCONCEPTOS("54A").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
                 End If
 
             End With
