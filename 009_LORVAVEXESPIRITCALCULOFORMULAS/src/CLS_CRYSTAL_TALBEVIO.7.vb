@@ -84,7 +84,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                             If mTRABAJADOR.ClaveCompania.Trim = "006" And mPERIODO.IsMesFin Then
                                 ' At month end, the part of 250 not yet paid this month is
                                 ' prorated by month-to-date days.
-                                mVALES_DESPENSA_ = ((250 - mANUALES.Item("45").AcumuladoMensual) / mDiasMes) * mDIAS_ACT_SA + (.Item("DIASO").Total + mANUALES.Item("DIASO").AcumuladoMensual)
+                                mVALES_DESPENSA_ = ((250 - mANUALES.Item("45").AcumuladoMensual) / mDiasMes) * (mDIAS_ACT_SA + .Item("DIASO").Total + mANUALES.Item("DIASO").AcumuladoMensual)
                             End If
                             ' SPA needs at least 21 month-to-date days, while SNA needs more
                             ' than 21. Both pay a flat amount, and only at month end.
