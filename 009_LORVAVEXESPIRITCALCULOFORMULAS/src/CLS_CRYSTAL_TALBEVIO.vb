@@ -666,10 +666,11 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                     .Item("03").Total = .Item("03").Cap2
                 ElseIf .Item("03").Cap3 Then
                     .Item("03").Total = .Item("03").Cap3
+                Else
+                    .Item("03").Total = 0
                 End If
 
-                ' When Cap1, Cap2 and Cap3 are all zero, Total keeps whatever it held before this
-                ' call, and that value is still added to PGR1.
+                ' When Cap1, Cap2 and Cap3 are all zero, Total is 0 and adds nothing to PGR1.
                 .Item("PGR1").Total += .Item("03").Total
 
                 .Item("03").Exento = 0
