@@ -453,9 +453,8 @@ Public Class CLS_CRYSTAL_TALBEVIO_fin
                         Dim mDias As Integer
 
                         ' Day and month are both 1, so the string parses the same under any
-                        ' culture's date order. The year comes from the machine clock, not from
-                        ' FechaBaja.
-                        mFechaAniversario = CDate("01/01/" & Date.Now.Year.ToString)
+                        ' culture's date order. The year comes from FechaBaja.
+                        mFechaAniversario = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                         '
                         If mFINIQUITO.FechaIngreso >= mFechaAniversario Then
                             mFechaAniversario = mFINIQUITO.FechaIngreso
@@ -575,8 +574,8 @@ Public Class CLS_CRYSTAL_TALBEVIO_fin
 
                             ' Months count as 30 days. Example: 3 months at wage 400 give 90 days
                             ' and 36000.
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = mFINIQUITO.AntiguedadMeses * 30 * mTRABAJADOR.SueldoDiario
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30 * mTRABAJADOR.SueldoDiario
                         ElseIf Not mFINIQUITO.IndeminizacionDias = 0 Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias ': Dias de Indemnizacion Por Año (Ley 2023 = 20. Ley 1969 = 90)
                             .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -1073,7 +1072,7 @@ Public Class CLS_CRYSTAL_TALBEVIO_fin
                     Else
                         .Total = 0
                     End If
-                ElseIf Not mSALDOS("49Y") Is Nothing Then
+                ElseIf Not mSALDOS("64") Is Nothing Then
                     .Total = mSALDOS("64").Saldo
                 End If
             End With
@@ -1168,7 +1167,8 @@ Public Class CLS_CRYSTAL_TALBEVIO_fin
                         .Total = 0
                     End If
                 ElseIf Not mSALDOS("54") Is Nothing Then
-                    .Total = mSALDOS("54").Saldo + mSALDOS("54A").Saldo + mCONCEPTOS.Item("42").Total * 2 - mAcumulado
+                    .Total = mSALDOS("54").Saldo + mCONCEPTOS.Item("42").Total * 2 - mAcumulado
+                    If Not mSALDOS("54A") Is Nothing Then .Total += mSALDOS("54A").Saldo
                 End If
             End With
         Catch ex As Exception
