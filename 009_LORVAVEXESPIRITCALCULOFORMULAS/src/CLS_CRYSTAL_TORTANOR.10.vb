@@ -268,10 +268,11 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
             End If 'fin del trabajador para no calcular 
 
         Catch ex As Exception
-            ' The exception is only shown, not rethrown. The remaining steps for this worker are
-            ' skipped, the sub returns normally, and the caller gets no sign of the failure. A
-            ' dialog appears for every worker that fails, and the same holds for each run below.
+            ' The exception is shown and then rethrown. The remaining steps for this worker are
+            ' skipped, and the caller is told of the failure. A dialog appears for every worker
+            ' that fails; the runs below only show the dialog and return normally.
             MessageBox.Show("CLS_CRYSTAL_TORTANOR.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
