@@ -54,6 +54,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                         mTiempoExTmp.HorasExtra_fijas += mTiempoEx.HorasExtra_fijas
                         mTiempoExTmp.ClavePeriodo = mTiempoEx.ClavePeriodo
                         mTiempoExTmp.Semana = mTiempoEx.Semana
+                        mTiempoExTmp.IsSemanaTrunca = mTiempoExTmp.IsSemanaTrunca Or mTiempoEx.IsSemanaTrunca
 
                         mCOlTiempoEx.Add(mTiempoExTmp)
                         mSemanaAct = mTiempoEx.Semana
@@ -85,10 +86,10 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                             mMontoExIniPer_10 = 0
                         End If
 
-                        ' mLista counts input entries, not weeks. SUB_HORAS_EXTRAS_DOBLES_P_ and
+                        ' The multiplier is 1, whatever the number of input entries. SUB_HORAS_EXTRAS_DOBLES_P_ and
                         ' SUB_HORAS_EXTRAS_FIJAS_P_ ignore it and SUB_FESTIVO_ overwrites it. Only
                         ' SUB_DESCANSO_ uses it, as a multiplier of its cap.
-                        mHorasExtras_Dobles_Max = mLista
+                        mHorasExtras_Dobles_Max = 1
 
                         mTopeHorasDobles = IIf(Mid(mP3.Categoria, 1, 1) = "Q", 18, 9)
 
@@ -98,10 +99,9 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                         mTiempoEx.HorasExtraDobles += IIf(mTiempoEx.HorasExtraActuales >= mTopeHorasDobles, mTopeHorasDobles, mTiempoEx.HorasExtraActuales)
                         mTiempoEx.HorasExtraTriples += IIf(mTiempoEx.HorasExtraActuales >= mTopeHorasDobles, mTiempoEx.HorasExtraActuales - mTopeHorasDobles, 0)
 
-                        ' The flag is read from mTiempoExTmp, the last week built by the grouping
-                        ' loop, not from the week being processed. That one value decides, for
-                        ' every week, whether anything below is computed.
-                        If Not mTiempoExTmp.IsSemanaTrunca Then
+                        ' The flag is read from the week being processed, and decides for that
+                        ' week whether anything below is computed.
+                        If Not mTiempoEx.IsSemanaTrunca Then
 
                             Dim mHrsXtras_P_ = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mTiempoEx.HorasExtraDobles, 0, mHorasExtras_Dobles_Max, mMontoExIniPer_10, .Item("10").Exento_UMA)
                             .Item("10").Cap1 += mTiempoEx.HorasExtraDobles
@@ -136,14 +136,14 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                             mMontoExIniPer_10 += mFestivo_(3) 'AcumEx()
 
                             mMontoExe = mFestivo_(1)
-                            ' With budget left and festive days worked, the whole exempt amount
-                            ' from SUB_FESTIVO_ is booked, not cut to the remaining budget, and
+                            ' With budget left and festive days worked, the exempt amount
+                            ' from SUB_FESTIVO_ is booked, cut to the remaining budget, and
                             ' the budget is then spent. When the budget is already 0, nothing is
                             ' exempt and the festive total stays fully taxable.
                             If mMontoExe >= mMontoEX_HORAS_EXTRAS_DOBLES_P_ Or (mMontoEX_HORAS_EXTRAS_DOBLES_P_ > 0 And .Item("17").Total <> 0 And mTiempoEx.FestivoActual > 0) Then
                                 If mMontoEX_HORAS_EXTRAS_DOBLES_P_ > 0 Then
-                                    .Item("EX17").Total += mFestivo_(1)
-                                    .Item("17").Exento += mFestivo_(1)
+                                    .Item("EX17").Total += Min(mFestivo_(1), mMontoEX_HORAS_EXTRAS_DOBLES_P_)
+                                    .Item("17").Exento += Min(mFestivo_(1), mMontoEX_HORAS_EXTRAS_DOBLES_P_)
                                     .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                     mMontoEX_HORAS_EXTRAS_DOBLES_P_ = 0
                                 ElseIf .Item("17").Total <> 0 And mMontoExe > 0 Then
