@@ -286,7 +286,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                 End If
             Else
                 'VACA 1.0
-                If PV_UMA_ANUAL > mC("21").Total And mC("21").Total > 0 Then
+                If PV_UMA_ANUAL > mC("21").Total Then
                     mC("EX21").Total = mC("21").Total
                     PGR_GRAVADOS = mC("PGR1") : PGR_GRAVADOS.Total += mC("21").Total - PV_UMA_ANUAL
                     mC("21").Exento = mC("21").Total
@@ -399,7 +399,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                     End If
                 Else
                     'VACA 1.0
-                    If PV_UMA_ANUAL > mC("21").Total And mC("21").Total > 0 Then
+                    If mC("21").Total > PV_UMA_ANUAL Then
                         mC("EX21").Total = PV_UMA_ANUAL
                         PGR_GRAVADOS = mC("PGR1") : PGR_GRAVADOS.Total += mC("21").Total - PV_UMA_ANUAL
                         mC("21").Exento = PV_UMA_ANUAL
@@ -473,7 +473,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                 End If
 
             Else
-                If PV_UMA_ANUAL > mC("21").Total And mC("21").Total > 0 Then
+                If PV_UMA_ANUAL > mC("21").Total Then
                     mC("EX21").Total = mC("21").Total
                     mC("21").Exento = mC("21").Total
                     mC("21").Gravado = mC("21").Total - mC("21").Exento
