@@ -78,7 +78,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                         Else
                             gFALTAS = mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("SEPD").Total + mCONCEPTOS.Item("DPEND").Total
                         End If
-                        If InStr("CAR, CES, CJM", mTRABAJADOR.TipoTrabajador.Trim) <> 0 Then
+                        If Array.IndexOf(New String() {"CAR", "CES", "CJM"}, mTRABAJADOR.TipoTrabajador.Trim) >= 0 Then
                             ' The bonus is 10% of the daily minimum wage per counted day. Example:
                             ' 0.1 * 100 * 14 = 140. For other worker types, Total keeps its
                             ' previous value and is only capped.
@@ -134,7 +134,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                         End Select
 
 
-                        If InStr("CAR, CES, CJM", mTRABAJADOR.TipoTrabajador.Trim) <> 0 Then
+                        If Array.IndexOf(New String() {"CAR", "CES", "CJM"}, mTRABAJADOR.TipoTrabajador.Trim) >= 0 Then
                             ' The bonus is 10% of the daily minimum wage per counted day, capped
                             ' below at the daily base times DNOM.
                             .Total = gPARAMS02.SalarioMinimoDf * 0.1 * gFALTAS
@@ -404,9 +404,11 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                     ElseIf .Item("44Z").Cap2 <> 0 Then
                         .Item("44Z").Total = .Item("44Z").Cap2
                     ElseIf .Item("44Z").Cap3 <> 0 Then
-                        ' If 44Z is captured but all three Cap fields are zero, Total keeps its
-                        ' previous value rather than being reset to 0.
+                        ' If 44Z is captured but all three Cap fields are zero, Total is reset
+                        ' to 0.
                         .Item("44Z").Total = .Item("44Z").Cap3
+                    Else
+                        .Item("44Z").Total = 0
                     End If
                 Else
                     ' This must run after 44, 44A and 28 are computed, because it sums them and
