@@ -41,10 +41,10 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                     vPercepciones = IIf(vDiasTrabMes > 0, (objANUALES("PGR1").AcumuladoMensual + objCONCEPTOS("PGR1").Total + objANUALES("PSGR").AcumuladoMensual + objCONCEPTOS("PSGR").Total), 0)
                 Else
                     ' Outside month end, the month-to-date plus current taxable income is divided
-                    ' by this period's worked days and scaled to DiasProyecta. Example: 7500 over
-                    ' 15 days with DiasProyecta 30 gives a projected 15000. With zero worked days
-                    ' the base is 0, which also avoids dividing by zero.
-                    vPercepciones = IIf(vDiasTrabMes > 0, (objANUALES("PGR1").AcumuladoMensual + objCONCEPTOS("PGR1").Total + objANUALES("PSGR").AcumuladoMensual + objCONCEPTOS("PSGR").Total) / vDiasTrabMes * vDiasTrabBim, 0)
+                    ' by the month-to-date plus current worked days and scaled to DiasProyecta.
+                    ' Example: 7500 over 15 days with DiasProyecta 30 gives a projected 15000.
+                    ' With zero worked days the base is 0.
+                    vPercepciones = IIf(vDiasTrabMes > 0, (objANUALES("PGR1").AcumuladoMensual + objCONCEPTOS("PGR1").Total + objANUALES("PSGR").AcumuladoMensual + objCONCEPTOS("PSGR").Total) / (vAcuDiasTrabMes + vDiasTrabMes) * vDiasTrabBim, 0)
                 End If
 
                 ' A captured PGR1 replaces the whole base, accumulated amounts included.
