@@ -160,6 +160,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
             End With
         Catch ex As Exception
             MessageBox.Show("d_56_CREDITO_INFONAVIT_ : " & ex.Message)
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -227,7 +228,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                             mCONCEPTOS.Item("59").Total = 0
                         End If
                     Else
-                        If InStr("CAR, CES, CJM", .TipoTrabajador.Trim) <> 0 Then
+                        If Array.IndexOf(New String() {"CAR", "CES", "CJM"}, .TipoTrabajador.Trim) >= 0 Then
                             mCONCEPTOS.Item("59").Total = mCONCEPTOS.Item("40").Total + mCONCEPTOS.Item("41").Total
                         End If
                     End If
