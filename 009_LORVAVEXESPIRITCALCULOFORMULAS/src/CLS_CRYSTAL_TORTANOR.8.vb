@@ -307,11 +307,11 @@ Partial Public Class CLS_CRYSTAL_TORTANOR : Implements I_FORMULARIO
             CONCEPTOS = mCONCEPTOS
 
             For Each CONCEPTO In mCONCEPTOS
-                LISTADO = CONCEPTO.Clave.Trim & ","
-                ' Matching is a substring search on the key plus a comma, so every entry in
+                LISTADO = "," & CONCEPTO.Clave.Trim & ","
+                ' The key must be a whole entry of the list (spaces stripped), so every entry in
                 ' ConceptosPrevisionSocial must end with a comma, the last one included. Only
                 ' perceptions of type "P" are added.
-                If (InStr(gPARAMS02.ConceptosPrevisionSocial, LISTADO) And (CONCEPTO.TipoConcepto.Trim = "P")) Then
+                If (InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), LISTADO) And (CONCEPTO.TipoConcepto.Trim = "P")) Then
                     ' Totals are added onto whatever "49" already holds, and "49" is not reset
                     ' first.
                     CONCEPTOS("49").Total += CONCEPTO.Total
@@ -589,9 +589,9 @@ Partial Public Class CLS_CRYSTAL_TORTANOR : Implements I_FORMULARIO
             If (DIAS_MES_ = 31) And (Mid(P.Categoria, 1, 1) = "Q") And (P.IsMesFin) And (Mid(A.TipoTrabajador.Trim, 1, 1) = "C") And (gPARAMS02.PagoConfianza) Then
                 FACTOR = 1
             End If
-            ' DateDiff by year counts calendar-year boundaries, so someone hired in December
-            ' with a period ending the next January gets 1 + 1 = 2.
-            AÑOS_ = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years plus one, so someone hired in December with a period ending
+            ' the next January gets 0 + 1 = 1.
+            AÑOS_ = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' Seniority is compared as a quoted string. With no matching row the provision is
             ' 0.
             mDATAROW = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & AÑOS_ & "'")
