@@ -29,9 +29,9 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                 dias_confianza = 1
             End If
 
-            ' DateDiff by year counts calendar-year boundaries, not completed years, so someone
-            ' hired in December is in seniority year 2 from the next January.
-            mXAÑO = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO_.FechaFinal) + 1
+            ' The seniority year counts completed years, so someone hired in December stays in
+            ' seniority year 1 until the first anniversary.
+            mXAÑO = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO_.FechaFinal) + 1
             ' If no row matches this worker type and seniority year, mPV stays 0 and PVAC is
             ' written as 0.
             mMESES_VACAS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & mXAÑO & "'")
@@ -122,7 +122,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                     mCONCEPTOS("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += mCONCEPTO.Total
                 End If
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim()) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim() & ",") <> 0 Then
                     mCONCEPTOS("BIETU").Total += mCONCEPTO.Total
                 End If
             Next
@@ -209,6 +209,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
             End If
         Catch mEX As Exception
             MessageBox.Show("c_CHEQ_NOMINA_ELECTRONICA2_ : " & mEX.Message)
+            Throw
         End Try
     End Function
     Public Function c_NO_CALCULADO_INCAPACITADO(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
