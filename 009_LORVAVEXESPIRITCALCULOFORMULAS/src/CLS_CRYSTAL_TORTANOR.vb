@@ -501,16 +501,13 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
             If mCONCEPTO.Capturado Then
                 If mCONCEPTO.Cap1 <> 0 Then
                     mCONCEPTOS.Item("DIASC").Total = mCONCEPTO.Cap1
-                    ' Cap1 days are stored in DIASC and valued at the daily salary with the
-                    ' sign reversed.
-                    mCONCEPTO.Total = mCONCEPTO.Cap1 * mTRABAJADOR.SueldoDiario * -1
+                    ' Cap1 days are stored in DIASC and paid at the daily salary.
+                    mCONCEPTO.Total = mCONCEPTO.Cap1 * mTRABAJADOR.SueldoDiario
                 ElseIf mCONCEPTO.Cap2 <> 0 Then
                     mCONCEPTO.Total = mCONCEPTO.Cap2
                 Else
                     mCONCEPTO.Total = 0
                 End If
-
-                If mCONCEPTO.Total > 0 Then : mCONCEPTO.Total = mCONCEPTO.Total * -1 : End If
             Else
                 ' DIASC must already hold the day count when 02I is not captured.
                 mCONCEPTO.Cap1 = mCONCEPTOS.Item("DIASC").Total
