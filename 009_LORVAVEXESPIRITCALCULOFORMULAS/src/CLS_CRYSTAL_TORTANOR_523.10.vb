@@ -170,9 +170,10 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
             End If
 
         Catch ex As Exception
-            ' The exception is not rethrown, so the caller sees a normal return. Steps that
-            ' ran before the failure are not undone here.
+            ' The exception is rethrown after the message, so the caller does not see a
+            ' normal return. Steps that ran before the failure are not undone here.
             MessageBox.Show("CLS_CRYSTAL_TORTANOR_523.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
