@@ -56,11 +56,12 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
                             mTIEMPoEXNUEVO.HorasExtraTotales = mTIEMPoEXNUEVO.HorasExtraTotales + mTIEMPos.HorasExtraTotales
 
                             mTIEMPoEXNUEVO.HorasExtra_fijas = mTIEMPoEXNUEVO.HorasExtra_fijas + mTIEMPos.HorasExtra_fijas
+                            mTIEMPoEXNUEVO.IsSemanaTrunca = mTIEMPoEXNUEVO.IsSemanaTrunca Or mTIEMPos.IsSemanaTrunca
 
                             mTIEMPoEXNUEVO.ClavePeriodo = mTIEMPos.ClavePeriodo
                             mTIEMPoEXNUEVO.Semana = mTIEMPos.Semana
 
-                            mTIEMPoEXTOTALES.Add(mTIEMPoEXNUEVO)
+                            If mTIEMPos.Semana <> SemAnt Then mTIEMPoEXTOTALES.Add(mTIEMPoEXNUEVO)
                             SemAnt = mTIEMPos.Semana
                         Next
                         SemAnt = 0
@@ -90,10 +91,9 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
                             mTIEMPos.HorasExtraDobles += IIf(mTIEMPos.HorasExtraActuales >= nExentos5, nExentos5, mTIEMPos.HorasExtraActuales)
                             mTIEMPos.HorasExtraTriples += IIf(mTIEMPos.HorasExtraActuales >= nExentos5, mTIEMPos.HorasExtraActuales - nExentos5, 0)
 
-                            ' The flag is read from mTIEMPoEXNUEVO, the last week built by the
-                            ' grouping loop, not from the current week, so one value decides for
-                            ' every week. SemAnt is only updated inside this block.
-                            If Not mTIEMPoEXNUEVO.IsSemanaTrunca Then
+                            ' The flag is read from the current week, so each week decides for
+                            ' itself. SemAnt is only updated inside this block.
+                            If Not mTIEMPos.IsSemanaTrunca Then
                                 arr = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mTIEMPos.HorasExtraDobles, 0, acum, AcumTGrav, .Item("10").Exento_UMA)
                                 .Item("10").Cap1 += mTIEMPos.HorasExtraDobles
                                 .Item("10").Total += arr(0)
@@ -129,14 +129,14 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
 
                                 MontoExSem = arrFest(1)
 
-                                ' While budget remains, the full exempt amount from SUB_FESTIVO_
-                                ' is booked and the budget is then closed. The zero-adding
+                                ' While budget remains, the exempt amount from SUB_FESTIVO_, up to
+                                ' the remaining budget, is booked and the budget is then closed. The zero-adding
                                 ' branches only recompute Gravado and close the budget.
                                 If MontoExSem >= ExTopeMax Or (ExTopeMax > 0 And Not .Item("17").Total = 0 And mTIEMPos.FestivoActual > 0) Then
                                     If ExTopeMax > 0 Then
                                         'exento
-                                        .Item("EX17").Total += arrFest(1)
-                                        .Item("17").Exento += arrFest(1)
+                                        .Item("EX17").Total += Math.Min(arrFest(1), ExTopeMax)
+                                        .Item("17").Exento += Math.Min(arrFest(1), ExTopeMax)
                                         .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                         ExTopeMax = 0
                                     ElseIf Not .Item("17").Total = 0 And MontoExSem > 0 Then
@@ -209,7 +209,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
                                     .Item("EX10").Total += arrExF(1)
                                     .Item("10C").Exento += arrExF(1)
                                     .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
-                                    ExTopeMax = ExTopeMax - arrDesc(1)
+                                    ExTopeMax = ExTopeMax - arrExF(1)
                                     ExTopeMax = IIf(ExTopeMax <= 0, 0, ExTopeMax)
                                 ElseIf Not .Item("10C").Total = 0 And MontoExSem >= 0 Then
                                     .Item("EX10").Total += 0
