@@ -357,7 +357,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523 : Implements I_FORMULARIO
                             End If
                         Else
                             'NO USA CONTROL ANUAL
-                            If mExento > .Item("21").Total And .Item("21").Total > 0 Then
+                            If mExento > .Item("21").Total Then
                                 .Item("EX21").Total = .Item("21").Total
                                 .Item("PGR1").Total += (.Item("21").Total - mExento)
                                 .Item("21").Exento = .Item("21").Total
@@ -486,7 +486,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523 : Implements I_FORMULARIO
                                 End If
                             Else
                                 'NO USA CONTROL
-                                If mExento > .Item("21").Total And .Item("21").Total > 0 Then
+                                If .Item("21").Total > mExento Then
                                     .Item("EX21").Total = mExento
                                     .Item("PGR1").Total += (.Item("21").Total - mExento)
                                     .Item("21").Exento = mExento
@@ -560,7 +560,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523 : Implements I_FORMULARIO
                             End If
                         Else
                             'NO USA CONTROL ANUAL
-                            If mExento > .Item("21").Total And .Item("21").Total > 0 Then
+                            If mExento > .Item("21").Total Then
                                 .Item("EX21").Total = .Item("21").Total
                                 .Item("21").Exento = .Item("21").Total
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
