@@ -73,7 +73,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
                         ' Pays 10% of the daily minimum wage per day. Example: 100 × 0.1 × 15
                         ' = 150. Other worker types keep the Total they already hold and are
                         ' only capped below.
-                        If InStr("CAR, CES, CJM", mTRABAJADOR.TipoTrabajador.Trim) <> 0 Then .Total = gPARAMS02.SalarioMinimoDf * 0.1 * DiasTrabajar
+                        If Array.IndexOf(New String() {"CAR", "CES", "CJM"}, mTRABAJADOR.TipoTrabajador.Trim) >= 0 Then .Total = gPARAMS02.SalarioMinimoDf * 0.1 * DiasTrabajar
                         If .Total >= PTOP20 Then .Total = PTOP20
                     End If
                     ' The whole premium is taxable.
@@ -246,6 +246,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
 
                             ' Payroll type 6 zeroes concept 42 and its exempt mirror.
                             If mPERIODO.TipoNomina = 6 Then
+                                mCONCEPTOS.Item("PSGR").Total -= mCONCEPTOS.Item("42").Total - mCONCEPTOS.Item("EX42").Total
                                 mCONCEPTOS.Item("42").Total = 0
                                 mCONCEPTOS.Item("EX42").Total = 0
                                 mCONCEPTOS.Item("42").Exento = 0
