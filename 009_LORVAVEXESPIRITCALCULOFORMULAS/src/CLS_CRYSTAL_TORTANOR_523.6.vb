@@ -236,7 +236,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
                         Else
                             mCONCEPTOS.Item("59").Total = 0
                         End If
-                    ElseIf InStr("CAR, CES, CJM", .TipoTrabajador.Trim) Then
+                    ElseIf Array.IndexOf(New String() {"CAR", "CES", "CJM"}, .TipoTrabajador.Trim) >= 0 Then
                         mCONCEPTOS.Item("59").Total = mCONCEPTOS.Item("40").Total + mCONCEPTOS.Item("41").Total
                     End If
                 End With
@@ -524,7 +524,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
                         Salario_Promedio = (mTRABAJADOR.SueldoDiario * CANTIDAD_DE_DIAS)
 
                         Impuestos1.CalculoReglamento113SinSubsEmp_(Salario_Promedio)
-                        ISRPromedio = Impuestos1.ISPT / Salario_Promedio
+                        If Salario_Promedio <> 0 Then ISRPromedio = Impuestos1.ISPT / Salario_Promedio
                         montoISR = mCONCEPTOS.Item("PGR3").Total * ISRPromedio
 
                         ' A negative result, for example when PGR3 is negative, is not kept in
