@@ -307,14 +307,14 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
 
 
             ' Adds onto whatever 49's Total already holds, since it is not reset here; only type
-            ' "P" concepts whose key, followed by a comma, appears in ConceptosPrevisionSocial
-            ' count.
+            ' "P" concepts whose key appears as a whole comma-ended entry in
+            ' ConceptosPrevisionSocial count.
             For Each Concepto In mCONCEPTOS
 
-                Clave = Concepto.Clave.Trim & ","
+                Clave = "," & Concepto.Clave.Trim & ","
                 ' InStr returns a position, so any nonzero match counts as true; the list must end
                 ' each key with a comma to be found.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, Clave) And Concepto.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), Clave) And Concepto.TipoConcepto.Trim = "P" Then
 
                     ConceptosTrab("49").Total += Concepto.Total
 
@@ -400,9 +400,9 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
             Dim RetMesQuincenal As Integer = 0
 
             Dim DiasIncapacidad As Integer = 0
-            ' Rates come from the latest row dated no later than now; with no row every rate stays
-            ' 0 and only the work-risk term can be nonzero.
-            Dim Rows() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' Rates come from the latest row dated no later than the period's end; with no row
+            ' every rate stays 0 and only the work-risk term can be nonzero.
+            Dim Rows() As DataRow = dbPORCIMSS.Select("FECHA<='" & Periodo.FechaFinal & "'", "FECHA DESC")
             Dim Fila As DataRow
             Dim DiasPagados As Integer = 0
             Dim DiasFaltas As Integer = 0
@@ -567,10 +567,10 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
                 MesCompleto = 1
             End If
 
-            ' DateDiff by year counts calendar-year boundaries, not full anniversaries: hired in
+            ' Seniority counts full anniversaries reached by the period's end, plus one: hired in
             ' the last month of one year with the period ending in the first month of the next
-            ' gives 2.
-            Antig = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' gives 1.
+            Antig = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' With no factor row for this type and seniority, DiasAgui stays 0 and AGUI is written
             ' as 0.
             Rows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antig & "'")
