@@ -401,6 +401,10 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
                         End If
                     End If
 
+                    If .Total > 0 Then
+                        .Total = .Total * -1
+                    End If
+
                 Else
                     .Cap1 = mCONCEPTOS("DIASS").Total
                     .Total = mCONCEPTOS("DIASS").Total * mTRABAJADOR.SueldoDiario * -1
@@ -425,16 +429,13 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
                         ' Captured days go to DIASC, which is also the source of the count
                         ' when the concept is not captured.
                         mCONCEPTOS("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     Else
                         If .Cap2 <> 0 Then
                             .Total = .Cap2
                         Else
                             .Total = 0
                         End If
-                    End If
-                    If .Total > 0 Then
-                        .Total = .Total * -1
                     End If
                 Else
                     .Cap1 = mCONCEPTOS("DIASC").Total
