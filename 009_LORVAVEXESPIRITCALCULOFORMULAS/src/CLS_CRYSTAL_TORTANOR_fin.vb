@@ -384,12 +384,11 @@ Public Class CLS_CRYSTAL_TORTANOR_fin
                     '
                     Antiguedad = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
 
-                    ' Antiguedad is an Integer, so assigning the quotient rounds to the nearest
-                    ' whole number, with ties to even. Example: 548 days gives 1.501, which
-                    ' becomes 2; 500 days gives 1.37, which becomes 1. The truncate that follows
-                    ' works on a value that is already whole. Less than half a year rounds to 0
+                    ' Integer division drops the fraction. Example: 548 days gives 1.501, which
+                    ' becomes 1; 500 days gives 1.37, which becomes 1. The truncate that follows
+                    ' works on a value that is already whole. Less than a year gives 0
                     ' and is then raised to 1.
-                    Antiguedad /= 365
+                    Antiguedad = Antiguedad \ 365
                     Antiguedad = Convert.ToInt32(Decimal.Truncate(Antiguedad))
                     '
                     Antiguedad = IIf(Antiguedad <= 0, 1, Antiguedad)
@@ -397,7 +396,7 @@ Public Class CLS_CRYSTAL_TORTANOR_fin
                     CoeficienteVacaciones = 0
                     '
                     Dim dt As DataTable
-                    ' The rounded years are the lookup key into the factor table.
+                    ' The whole years are the lookup key into the factor table.
                     dt = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", Antiguedad)
                     If Not (dt Is Nothing) Then
                         '
@@ -564,8 +563,8 @@ Public Class CLS_CRYSTAL_TORTANOR_fin
                 '
                 If (mFINIQUITO.ClaveFiniquito.Trim <> "F09") Then
                     '
-                    Fecha_UltimoIngreso = "01/01/" + Date.Now.Year.ToString
-                    ' The year comes from the machine clock, not from FechaBaja. "01/01" reads the
+                    Fecha_UltimoIngreso = "01/01/" + mFINIQUITO.FechaBaja.Year.ToString
+                    ' The year comes from FechaBaja, not from the machine clock. "01/01" reads the
                     ' same in day-first and month-first cultures. A hire date within this year
                     ' moves the start forward.
                     If mFINIQUITO.FechaIngreso >= Fecha_UltimoIngreso Then
@@ -616,8 +615,8 @@ Public Class CLS_CRYSTAL_TORTANOR_fin
                     '
                     Antiguedad = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
 
-                    ' This rounds the same way as in p_20A: a 1.501-year span counts as 2 years.
-                    Antiguedad /= 365
+                    ' This truncates the same way as in p_20A: a 1.501-year span counts as 1 year.
+                    Antiguedad = Antiguedad \ 365
                     Antiguedad = Convert.ToInt32(Decimal.Truncate(Antiguedad))
                     '
                     Antiguedad = IIf(Antiguedad <= 0, 1, Antiguedad)
@@ -714,8 +713,8 @@ Public Class CLS_CRYSTAL_TORTANOR_fin
                     mCONCEPTOS_.Cap1 = mFINIQUITO_.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                     mCONCEPTOS_.Total = mFINIQUITO_.AntiguedadMonto
                 ElseIf mFINIQUITO_.IndemnizacionMeses <> 0 Then
-                    mCONCEPTOS_.Cap1 = mFINIQUITO_.AntiguedadMeses * 30
-                    mCONCEPTOS_.Total = (mFINIQUITO_.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                    mCONCEPTOS_.Cap1 = mFINIQUITO_.IndemnizacionMeses * 30
+                    mCONCEPTOS_.Total = (mFINIQUITO_.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
                 ElseIf mFINIQUITO_.IndeminizacionDias <> 0 Then
                     mCONCEPTOS_.Cap1 = mFINIQUITO_.IndeminizacionDias
                     mCONCEPTOS_.Total = (mFINIQUITO_.IndeminizacionDias) * mTRABAJADOR.SueldoDiario
@@ -732,8 +731,8 @@ Public Class CLS_CRYSTAL_TORTANOR_fin
                     mCONCEPTOS_.Cap1 = mFINIQUITO_.AntiguedadMonto / mCONCEPTOS_.Cap3
                     mCONCEPTOS_.Total = mFINIQUITO_.AntiguedadMonto
                 ElseIf mFINIQUITO_.IndemnizacionMeses <> 0 Then
-                    mCONCEPTOS_.Cap1 = mFINIQUITO_.AntiguedadMeses * 30
-                    mCONCEPTOS_.Total = (((mFINIQUITO_.AntiguedadMeses * 30) * mCONCEPTOS_.Cap3))
+                    mCONCEPTOS_.Cap1 = mFINIQUITO_.IndemnizacionMeses * 30
+                    mCONCEPTOS_.Total = (((mFINIQUITO_.IndemnizacionMeses * 30) * mCONCEPTOS_.Cap3))
                 ElseIf mFINIQUITO_.IndeminizacionDias <> 0 Then
                     mCONCEPTOS_.Cap1 = mFINIQUITO_.IndeminizacionDias
                     mCONCEPTOS_.Total = ((mFINIQUITO_.IndeminizacionDias) * mCONCEPTOS_.Cap3)
