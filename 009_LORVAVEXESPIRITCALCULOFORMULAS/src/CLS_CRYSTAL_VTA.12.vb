@@ -515,7 +515,7 @@ Partial Public Class CLS_CRYSTAL_VTA
 
     ''' <summary>
     ''' Adds the Total of every perception ("P") concept listed in ConceptosPrevisionSocial into
-    ''' concept 49, then mirrors the sum into EX49.
+    ''' concept 49, then copies the sum into EX49, up to the worked days' minimum-wage or UMA limit.
     ''' </summary>
     Public Function c_49_PREVISION_SOCIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS
@@ -533,18 +533,19 @@ Partial Public Class CLS_CRYSTAL_VTA
 
             For Each Concepto As CLS_CONCEPTO In mCONCEPTOS
                 Dim clave As String
-                ' A trailing comma is added to the key, so the list must end every key with a
-                ' comma, e.g. "P01,P02,".
-                clave = Concepto.Clave.Trim & ","
+                ' Commas are added around the key and a leading comma is added to the list, so
+                ' the list must end every key with a comma, e.g. "P01,P02,".
+                clave = "," & Concepto.Clave.Trim & ","
                 ' InStr returns a position, or 0 when the key is absent. Combined with the Boolean
                 ' by And, a nonzero position passes only when the type is "P".
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, clave) And Concepto.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), clave) And Concepto.TipoConcepto.Trim = "P" Then
                     ' Totals are added onto whatever concept 49 already holds. Nothing here sets
                     ' it to zero first.
                     CONCEPTOS("49").Total += Concepto.Total
                 End If
             Next
             CONCEPTOS("EX49").Total = CONCEPTOS("49").Total
+            If CONCEPTOS("EX49").Total > ArrLimiteSalario Then CONCEPTOS("EX49").Total = ArrLimiteSalario
 
         Catch Ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & Ex.Message)
