@@ -443,10 +443,10 @@ ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
 
             conceptos = mCONCEPTOS
 
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years, so a
-            ' hire in December with a period ending the next January gives 2. The result must
-            ' match an antiguedad row exactly, or the provision stays 0.
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Seniority is completed years plus one, so a hire in December with a period ending
+            ' the next January gives 1. The result must match an antiguedad row exactly, or the
+            ' provision stays 0.
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             drs = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
             If drs.Length > 0 Then
                 ' With 15 aguinaldo days, DNOM 15, DPEND 0 and a daily salary of 365, this gives
@@ -482,7 +482,7 @@ ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                 SumaDiasquinceneApagoo = 1 'AUMENTARLE A LOS CONFIANZAS A LA QUINCENA DE FIN DE MES 
             End If
 
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             drs = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
             If drs.Length > 0 Then
                 ' Unlike PROAG, this adds the month-end day from above. With the same figures, the
@@ -518,7 +518,7 @@ ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                 SumaDiasquinceneApagoo = 1
             End If
 
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             drs = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
             If drs.Length > 0 Then
                 ' Same proportion using vacation days, including the month-end day.
@@ -543,7 +543,7 @@ ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
             Dim dias As Double
 
             conceptos = mCONCEPTOS
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             drs = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
             If drs.Length > 0 Then
                 Dim diasVacaciones_ As Integer = drs(0)("dias_vacaciones")
