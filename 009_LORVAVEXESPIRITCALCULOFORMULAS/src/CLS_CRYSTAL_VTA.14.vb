@@ -198,19 +198,19 @@ Partial Public Class CLS_CRYSTAL_VTA
                 .Item("BIETU").Total = 0
 
                 For Each mConcepto In mCONCEPTOS
-                    Dim mClaveIT As String = mConcepto.Clave.Trim & ","
+                    Dim mClaveIT As String = "," & mConcepto.Clave.Trim & ","
                     ' InStr returns a position, and bitwise And with the Boolean tests (True is
-                    ' -1) stays nonzero only when every test holds. A key matches only when it is
-                    ' followed by a comma in Conceptos2pSn.
-                    If (InStr(gPARAMS02.Conceptos2pSn, mClaveIT) And mConcepto.TipoConcepto.Trim = "P" And mConcepto.Total <> 0 And mConcepto.Totaliza) Then
+                    ' -1) stays nonzero only when every test holds. A key matches only as a whole
+                    ' comma-separated entry of Conceptos2pSn.
+                    If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", "") & ",", mClaveIT) And mConcepto.TipoConcepto.Trim = "P" And mConcepto.Total <> 0 And mConcepto.Totaliza) Then
                         ' The rate is applied as stored. With a rate of 0.02, a 5000 perception
                         ' adds 100 to 2%SN and 5000 to B2%N.
                         .Item("2%SN").Total += mConcepto.Total * gPARAMS02._2PorcientoSobreNomina
                         .Item("B2%N").Total += mConcepto.Total
                     End If
-                    ' BIETU takes any concept type whose key appears anywhere in ConceptosIETU,
-                    ' with no comma, P or Totaliza check.
-                    If InStr(gPARAMS02.ConceptosIETU, mConcepto.Clave.Trim) Then
+                    ' BIETU takes any concept type whose key is a whole comma-separated entry of
+                    ' ConceptosIETU, with no P or Totaliza check.
+                    If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mConcepto.Clave.Trim & ",") Then
                         .Item("BIETU").Total += mConcepto.Total
                     End If
                 Next
@@ -447,9 +447,8 @@ Partial Public Class CLS_CRYSTAL_VTA
         Else
             fecNacimientoString = CStr(Dia) & "/" & Mes & "/" & DateTime.Now.Year.ToString
         End If
-        ' The string is built as day/month/year, and Convert.ToDateTime reads it with the current
-        ' culture.
-        Mfec = Convert.ToDateTime(fecNacimientoString)
+        ' The string is built as day/month/year, and ParseExact reads it in that order.
+        Mfec = DateTime.ParseExact(fecNacimientoString, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         Dim DIAS As Integer
         DIAS = DateDiff(DateInterval.Day, Mfec, DateTime.Now)
 
@@ -467,7 +466,7 @@ Partial Public Class CLS_CRYSTAL_VTA
             Else
                 fecNacimientoString = CStr(Dia) & "/" & Mes & "/" & (DateTime.Now.Year - 1)
             End If
-            Mfec = Convert.ToDateTime(fecNacimientoString)
+            Mfec = DateTime.ParseExact(fecNacimientoString, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             fnUltimoAniversario = Mfec
         End If
 
