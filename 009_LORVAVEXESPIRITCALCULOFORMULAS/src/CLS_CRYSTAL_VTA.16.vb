@@ -46,9 +46,10 @@ Partial Public Class CLS_CRYSTAL_VTA
             End If
 
         Catch ex As Exception
-            ' The error is shown and swallowed. Steps after the failing one are skipped for
-            ' this worker, and the caller is not told.
+            ' The error is shown and passed on to the caller. Steps after the failing one are
+            ' skipped for this worker.
             MessageBox.Show("CLS_CRYSTAL_VTA.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -99,6 +100,7 @@ Partial Public Class CLS_CRYSTAL_VTA
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_VTA.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -158,6 +160,7 @@ Partial Public Class CLS_CRYSTAL_VTA
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
