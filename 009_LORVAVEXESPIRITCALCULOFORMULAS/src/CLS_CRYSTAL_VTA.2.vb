@@ -317,7 +317,8 @@ Partial Public Class CLS_CRYSTAL_VTA
 
                                     .Item("17").Exento += mDescanso(1)
                                     .Item("17").Gravado = (.Item("17").Total - .Item("17").Exento)
-                                    mExTripleD = 0
+                                    mExTripleD -= mDescanso(1)
+                                    mExTripleD = IIf(mExTripleD <= 0, 0, mExTripleD)
                                 ElseIf .Item("17").Total <> 0 And mSumaExentoDobles > 0 Then
                                     .Item("EX17").Total += 0
                                     .Item("17").Exento += 0
@@ -387,7 +388,7 @@ Partial Public Class CLS_CRYSTAL_VTA
                                 .Item("EX10").Total += mDobles(1)
                                 .Item("10C").Exento += mDobles(1)
                                 .Item("10C").Gravado = (.Item("10C").Total - .Item("10C").Exento)
-                                mExTripleD -= mDescanso(1)
+                                mExTripleD -= mDobles(1)
                                 mExTripleD = IIf(mExTripleD <= 0, 0, mExTripleD)
                             ElseIf .Item("10C").Total <> 0 And mSumaExentoDobles >= 0 Then
                                 .Item("EX10").Total += 0
