@@ -170,7 +170,8 @@ Partial Public Class CLS_CRYSTAL_VTA
                             ' comparison to see current values.
                             nEXED = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If nEXED > nGPO_EX Then
-                                .Item("10C").Exento = (nGPO_EX - nEXED)
+                                .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total
                             End If
                         End If
                         ' Adds to EX10 and EXEN, so the concept must be calculated only once per
