@@ -61,10 +61,9 @@ Partial Public Class CLS_CRYSTAL_VTA
                             DiasAgregar = 1
                         End If
                         Dim dar() As Data.DataRow, FactorAntig As Integer, ProPrima As Double
-                        ' DateDiff with DateInterval.Year counts calendar-year boundaries, not
-                        ' completed years. A hire five calendar years before the period's
-                        ' final year gives 6, whatever the months.
-                        FactorAntig = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Completed years of service up to the period's final date, plus one,
+                        ' so the first year is 1.
+                        FactorAntig = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' Seniority is matched as quoted text against antiguedad. With no
                         ' matching row, ProPrima stays 0 and 20A totals 0.
                         dar = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & FactorAntig & "'")
@@ -172,8 +171,7 @@ Partial Public Class CLS_CRYSTAL_VTA
                                             mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
 
                                         End If
-                                    End If
-                                Else
+                                    Else
                                     ' Without annual data, each payment is measured against
                                     ' the full yearly cap alone.
                                     If mCONCEPTOS.Item("21").Total > TopeExentoAnual And mCONCEPTOS.Item("21").Total > 0 Then
@@ -184,6 +182,7 @@ Partial Public Class CLS_CRYSTAL_VTA
                                         mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
                                         mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
                                         mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
+                                    End If
                                     End If
                                 End If
                             ElseIf gPARAMS02.TipoPrimaVacacional = "P" Then
@@ -260,7 +259,7 @@ Partial Public Class CLS_CRYSTAL_VTA
                                     mCONCEPTOS.Item("21").Exento = 0
                                     mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                                 End If
-                            ElseIf TopeExentoAnual > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                            ElseIf TopeExentoAnual > mCONCEPTOS.Item("21").Total Then
                                 mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
                                 mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("21").Total - TopeExentoAnual
                                 mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
@@ -289,9 +288,9 @@ Partial Public Class CLS_CRYSTAL_VTA
     Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim dias_vacaciones As Integer = 0
-            ' porcentaje_prima is an Integer. A fractional percentage from f_pvaca or from the
-            ' table is rounded to a whole number with banker's rounding, so 12.5 becomes 12.
-            Dim porcentaje_prima As Integer = 0
+            ' porcentaje_prima is a Double, so a fractional percentage from f_pvaca or from the
+            ' table is kept as it is.
+            Dim porcentaje_prima As Double = 0
             With mCONCEPTOS
                 With mTRABAJADOR
                     With mPERIODO
@@ -384,7 +383,7 @@ Partial Public Class CLS_CRYSTAL_VTA
                                         mCONCEPTOS.Item("21").Exento = 0
                                         mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                                     End If
-                                ElseIf TopeExentoAnual > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                                ElseIf mCONCEPTOS.Item("21").Total > TopeExentoAnual Then
                                     mCONCEPTOS.Item("EX21").Total = TopeExentoAnual
                                     mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("21").Total - TopeExentoAnual
                                     mCONCEPTOS.Item("21").Exento = TopeExentoAnual
@@ -450,7 +449,7 @@ Partial Public Class CLS_CRYSTAL_VTA
                                     mCONCEPTOS.Item("21").Exento = 0
                                     mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                                 End If
-                            ElseIf TopeExentoAnual > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                            ElseIf TopeExentoAnual > mCONCEPTOS.Item("21").Total Then
                                 mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
                                 mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("21").Total - TopeExentoAnual
                                 mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
