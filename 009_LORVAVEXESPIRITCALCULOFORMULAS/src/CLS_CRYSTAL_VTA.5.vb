@@ -211,10 +211,9 @@ Partial Public Class CLS_CRYSTAL_VTA
                         And Mid(mTRABAJADOR.TipoTrabajador.Trim(), 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then
                         mDOBLE_ANT = 1
                     End If
-                    ' DateDiff by year counts calendar-year boundaries crossed, not full years
-                    ' worked. The +1 makes the first year 1, so a December hire with a period
-                    ' ending the next January already looks up seniority 2.
-                    mANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years of service plus one, so the first year is 1 and a December
+                    ' hire with a period ending the next January looks up seniority 1.
+                    mANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     'Buscando Factor de Antiguedad en TABLA
                     Dim mRowAux() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & mANTIGUEDAD & "'")
                     If mRowAux.Length > 0 Then
