@@ -360,9 +360,10 @@ Partial Public Class CLS_CRYSTAL_VTA
                 ' exempt) of the contribution.
                 wConceptos.Item("PSGR").Total += wConceptos.Item("42").Total - wConceptos.Item("EX42").Total
 
-                ' This runs after PSGR was increased at 307, and that increase is not undone
+                ' This runs after PSGR was increased above, and that increase is undone
                 ' here.
                 If .TipoNomina = 6 Then
+                    wConceptos.Item("PSGR").Total -= wConceptos.Item("42").Total - wConceptos.Item("EX42").Total
                     wConceptos.Item("42").Total = 0
                     wConceptos.Item("EX42").Total = 0
                     wConceptos.Item("42").Exento = 0
@@ -614,9 +615,10 @@ Partial Public Class CLS_CRYSTAL_VTA
                     ElseIf .Item("44Z").Cap2 <> 0 Then
                         .Item("44Z").Total = .Item("44Z").Cap2
                     ElseIf .Item("44Z").Cap3 <> 0 Then
-                        ' If all three captures are 0, Total keeps its previous value rather
-                        ' than becoming 0.
+                        ' If all three captures are 0, Total becomes 0.
                         .Item("44Z").Total = .Item("44Z").Cap3
+                    Else
+                        .Item("44Z").Total = 0
                     End If
 
                 Else
