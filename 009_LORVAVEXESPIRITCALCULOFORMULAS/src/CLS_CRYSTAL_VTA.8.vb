@@ -20,9 +20,8 @@ Partial Public Class CLS_CRYSTAL_VTA
             ' parameter has no effect on this calculation.
             dblDiasProyecKardex = 30.4166
 
-            ' Days paid are the projection divisor. When DNOM plus DPEND is zero, the Double
-            ' division yields NaN or infinity instead of throwing, and that value flows into every
-            ' total below.
+            ' Days paid are the projection divisor. When DNOM plus DPEND is zero, the projected
+            ' income is set to zero, so the prorated totals below come out as zero.
             Dim dblDiasPagados As Double = sbcConceptos("DNOM").Total + sbcConceptos("DPEND").Total
 
             ' Taxable income is scaled from the days paid to a projected month. For example, 5000
@@ -42,6 +41,7 @@ Partial Public Class CLS_CRYSTAL_VTA
                 sbcConceptos.Item("PGR1").Total = sbcConceptos.Item("PGR1").Cap3
                 dblTotalPercepcionesGravadas = (sbcConceptos("PGR1").Total / dblDiasPagados) * dblDiasProyecKardex
             End If
+            If dblDiasPagados = 0 Then dblTotalPercepcionesGravadas = 0
 
             Dim oTablaImpuestos115 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(dblTotalPercepcionesGravadas)
             Dim oTablaImpuestos116 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(dblTotalPercepcionesGravadas)
