@@ -424,7 +424,7 @@ Partial Public Class CLS_CRYSTAL_VTA
             dblDiasPago = IIf(mTRAB.CategoriaFactor.Trim = "C", 30, Date.DaysInMonth(mPER.FechaInicial.Year, mPER.FechaInicial.Month))
             Dim diasadd_p19 As Integer = 0
 
-            If dblDiasPago = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin = True And mTRAB.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+            If Date.DaysInMonth(mPER.FechaInicial.Year, mPER.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin = True And mTRAB.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                 diasadd_p19 = 1
             End If
 
