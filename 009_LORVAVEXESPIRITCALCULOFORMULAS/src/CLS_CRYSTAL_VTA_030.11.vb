@@ -510,12 +510,13 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                 ' The trailing comma means the parameter list must put a comma after every
                 ' key, including the last one.
                 Dim mBuscar As String = mCON.Clave.Trim & ","
-                If (InStr(gPARAMS02.ConceptosPrevisionSocial, mBuscar) And mCON.TipoConcepto.Trim = "P") Then
+                If (InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & mBuscar) And mCON.TipoConcepto.Trim = "P") Then
                     CONCEPTOS.Item("49").Total += mCON.Total
                 End If
             Next
-            ' EX49 gets the same amount as 49, set only after the loop has finished adding.
+            ' EX49 gets the amount of 49 up to the exempt limit, set only after the loop has finished adding.
             CONCEPTOS.Item("EX49").Total = CONCEPTOS.Item("49").Total
+            If CONCEPTOS.Item("EX49").Total > mexentoPS Then CONCEPTOS.Item("EX49").Total = mexentoPS
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
