@@ -219,7 +219,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
                 ' True is -1, so a nonzero position survives the And and counts as true. The
                 ' comma appended to the key means each key in Conceptos2pSn must be followed
                 ' by a comma, the last one included.
-                If InStr(gPARAMS02.Conceptos2pSn, ClavesConceptos) And mC.TipoConcepto.Trim = "P" And mC.Total <> 0 And mC.Totaliza = True Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & ClavesConceptos) And mC.TipoConcepto.Trim = "P" And mC.Total <> 0 And mC.Totaliza = True Then
                     ' The rate is a fraction of one: a rate of 0.02 on a total of 1000 adds
                     ' 20.
                     mCONCEPTOS.Item("2%SN").Total += mC.Total * gPARAMS02._2PorcientoSobreNomina
@@ -228,7 +228,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
 
                 ' BIETU takes any concept listed in ConceptosIETU, whatever its type, Totaliza
                 ' flag or sign.
-                If InStr(gPARAMS02.ConceptosIETU, mC.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mC.Clave.Trim & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += mC.Total
                 End If
             Next
