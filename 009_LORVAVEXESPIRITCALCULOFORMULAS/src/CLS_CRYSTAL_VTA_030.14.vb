@@ -313,10 +313,11 @@ Partial Public Class CLS_CRYSTAL_VTA_030
             End If
 
         Catch ex As Exception
-            ' The exception is only shown to the user and never reaches the caller. Calls after
+            ' The exception is shown to the user and then passed on to the caller. Calls after
             ' the failing one don't run, so the concepts keep whatever values had been set up to
             ' that point.
             MessageBox.Show("CLS_CRYSTAL_VTA_030.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -383,6 +384,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
