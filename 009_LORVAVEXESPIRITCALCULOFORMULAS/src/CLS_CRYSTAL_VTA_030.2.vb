@@ -277,12 +277,13 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
                             .HorasExtraAnteriores += rw.HorasExtraAnteriores
                             .HorasExtraTotales += rw.HorasExtraTotales
                             .HorasExtra_fijas += rw.HorasExtra_fijas
+                            .IsSemanaTrunca = .IsSemanaTrunca Or rw.IsSemanaTrunca
 
                             .ClavePeriodo = rw.ClavePeriodo
                             .Semana = rw.Semana
                         End With
 
-                        ColHrs.Add(pRw)
+                        If rw.Semana <> nFila_Sem Then ColHrs.Add(pRw)
 
                         nFila_Sem = rw.Semana
                     Next
@@ -318,7 +319,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
                         rw.HorasExtraDobles += IIf(rw.HorasExtraActuales >= subTotal, subTotal, rw.HorasExtraActuales)
                         rw.HorasExtraTriples += IIf(rw.HorasExtraActuales >= subTotal, rw.HorasExtraActuales - subTotal, 0)
 
-                        If pRw.IsSemanaTrunca = False Then
+                        If rw.IsSemanaTrunca = False Then
                             ' 3.0 SUBSIDIO DE HORAS EXTRAS DOBLES
                             v_Dobles_Sem = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, rw.HorasExtraDobles, 0, CInt(nFilaExentos), AcumDomYDes, .Item("10").Exento_UMA)
                             .Item("10").Cap1 += rw.HorasExtraDobles
@@ -406,7 +407,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
                             .Item("18").Total += v_Descanso(0)
 
                             AcumDomYDes += v_Descanso(3)
-                            xCantidadExentos = v_Descanso(3)
+                            xCantidadExentos = v_Descanso(1)
                             If xCantidadExentos >= limDobles And limDobles > 0 Then
                                 .Item("EX18").Total += limDobles
                                 .Item("18").Exento += limDobles
