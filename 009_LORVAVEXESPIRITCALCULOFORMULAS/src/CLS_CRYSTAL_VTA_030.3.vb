@@ -193,7 +193,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                             ' formulas must run before this one for the check to use this
                             ' period's values.
                             Dim Exe As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
-                            If Exe > ACUMULADOR Then .Item("10C").Exento = ACUMULADOR - Exe
+                            If Exe > ACUMULADOR Then .Item("10C").Exento = 0
+                            .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                         End If
                         ' The exempt part is added to EX10 and EXEN, and the total is not
                         ' added to PGR1 here. When 10C is not captured, none of its fields are
