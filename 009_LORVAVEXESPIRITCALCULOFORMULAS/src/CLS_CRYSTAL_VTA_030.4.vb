@@ -54,10 +54,9 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
                         ' evaluates every operand, even when an earlier one is False.
                         If DiasMes = 31 And Mid(.Categoria, 1, 1) = "Q" And (.IsMesFin = True) And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then Dias15extra = 1
 
-                        ' DateDiff with Year counts calendar-year boundaries, not full years. A
-                        ' hire on the last day of one year and a period ending the next day gives
-                        ' 1, so 2 here.
-                        Dim AntiguedadXAnios As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' The year of service is the completed years plus 1. A hire on the last
+                        ' day of one year and a period ending the next day give 0 + 1 = 1.
+                        Dim AntiguedadXAnios As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         Dim Dias_Fila() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & AntiguedadXAnios & "'")
 
                         Dim DiasVaca As Integer = 0
@@ -124,7 +123,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
                             Dim EX21 As Double
                             ' When Total is zero or negative, the Else below sets Exento to Total
                             ' and Gravado to 0. When Total is positive and no annual collection is
-                            ' given, 21 gets no exempt split here.
+                            ' given, the cap split below applies.
                             If mCONCEPTOS.Item("21").Total > 0 Then ' 00924
                                 If mCONCEPTOSANUALES Is Nothing = False Then
                                     With mCONCEPTOSANUALES.Item("EX21")
@@ -166,8 +165,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
                                             mCONCEPTOS.Item("21").Gravado = (mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento)
                                         End If
                                     End With '00924
-                                End If
-                            Else
+                                Else
                                 '00924
                                 If mCONCEPTOS.Item("21").Total > EX_21_UMA And mCONCEPTOS.Item("21").Total > 0 Then '00924
                                     mCONCEPTOS.Item("EX21").Total = EX_21_UMA
@@ -178,6 +176,11 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
                                     mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
                                     mCONCEPTOS.Item("21").Gravado = (mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento)
                                 End If '00924
+                                End If
+                            Else
+                                mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
+                                mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
+                                mCONCEPTOS.Item("21").Gravado = 0
                             End If
 
                         ElseIf gPARAMS02.TipoPrimaVacacional = "P" Then
@@ -256,7 +259,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
                         Else
                             ' A premium under the cap is fully exempt. Otherwise the exempt share
                             ' is the cap, so 2000 against a cap of 1500 leaves 500 taxed.
-                            If EX_21_UMA > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                            If EX_21_UMA > mCONCEPTOS.Item("21").Total Then
                                 mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
                                 mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - EX_21_UMA)
                                 mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
@@ -283,9 +286,9 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
     ''' </summary>
     Public Function p_21_PRIMA_VACACIONAL_ANIVERSARIO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Dim dias_vaca As Integer = 0
-        ' Because this is an Integer, fractional percentages from f_pvaca or the table are rounded
-        ' to whole numbers.
-        Dim porc_prima As Integer = 0 '00235
+        ' Because this is a Double, fractional percentages from f_pvaca or the table are kept as
+        ' they are.
+        Dim porc_prima As Double = 0 '00235
         Dim AntigDias As Double = 0 ' dias de acumulacion 00795
         Dim I_Ex_21_Percepcion As Double 'Importe exento tomado de la UMA 00810
         Try
@@ -389,7 +392,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
                                     End If
                                 End With
                             Else
-                                If I_Ex_21_Percepcion > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                                If mCONCEPTOS.Item("21").Total > I_Ex_21_Percepcion Then
                                     mCONCEPTOS.Item("EX21").Total = I_Ex_21_Percepcion
                                     mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - I_Ex_21_Percepcion)
                                     mCONCEPTOS.Item("21").Exento = I_Ex_21_Percepcion
@@ -461,7 +464,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
                                 End If
                             End With
                         Else
-                            If EX_21_UMA > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                            If EX_21_UMA > mCONCEPTOS.Item("21").Total Then
                                 mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
                                 mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - EX_21_UMA)
                                 mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
