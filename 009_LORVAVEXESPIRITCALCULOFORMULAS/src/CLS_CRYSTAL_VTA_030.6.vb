@@ -511,8 +511,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                         .Total = 0
                     End If
                 Else
-                    ' Uses the same 54 and 71 formula as the employee settlement.
-                    .Total = mCONCEPTOS.Item("54").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
+                    ' Uses the company accumulation 54A, less half of 71, like the employee settlement.
+                    .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
                 End If
             End With
         Catch ex As Exception
