@@ -259,10 +259,10 @@ Partial Public Class CLS_CRYSTAL_VTA_030 : Implements I_FORMULARIO
                         aPagoConfianzaQuincenal = 1   'Pago confianza siempre es quincenal y mensual
                     End If
 
-                    ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                    ' years, and the +1 turns the result into the current year of service. Joining
-                    ' in December with a period ending the next January gives 1 + 1 = 2.
-                    aAniosLaborados = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years of service, and the +1 turns the result into the current
+                    ' year of service. Joining in December with a period ending the next January
+                    ' gives 0 + 1 = 1.
+                    aAniosLaborados = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                     ' Single quotes in the worker type are doubled so they cannot break the
                     ' DataTable.Select filter. Seniority is compared as a quoted text value.
