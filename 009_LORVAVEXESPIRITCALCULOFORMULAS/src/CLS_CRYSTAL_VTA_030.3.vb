@@ -293,11 +293,11 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                         If drsDats.Length > 0 Then xsbtcompEjectIndef = IIf(Not IsDBNull(drsDats(0).Item("COMP_EJECUTIVA")), drsDats(0).Item("COMP_EJECUTIVA"), False)
 
                         If xsbtcompEjectIndef Then
-                            ' InStr finds the key anywhere in the parameter string, with no
-                            ' delimiters. Any match leaves the function with Total at the zero
-                            ' set above, and Exento and Gravado are not assigned on this pass.
-                            If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) Then Exit Function
-                            If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) Then Exit Function
+                            ' The key is matched as a whole entry of the comma-separated list; an
+                            ' empty key matches none. Any match leaves the function with Total at the
+                            ' zero set above, and Exento and Gravado are not assigned on this pass.
+                            If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
+                            If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then Exit Function
                             maxFondo = .Item("DVIG").Total + .Item("DVAC").Total + .Item("SEPD").Total
                             DiasDescuento = .Item("DVAC").Total + .Item("DIASC").Total + .Item("DPEND").Total
                             DiasDescuento_US = .Item("DAUS").Total
