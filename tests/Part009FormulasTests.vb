@@ -11290,4 +11290,170 @@ Public Class Part009FormulasTests
         Assert.Equal(730.0, A.Item("41C").Total)
         Assert.Equal(1030.0, A.Item("40B").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_VTA_030 (#86): overtime skips a week whose first row is truncated and pays a week given in two rows once;
+    ''' in that week 8 double hours at 200 exempt 200 of the 5 x 100 cap, and a rest day worked then exempts its own half,
+    ''' 200, not the 300 the cap has left; and fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed,
+    ''' never a negative exempt.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalVta030OvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndExemptsTheRestDaysOwnShare()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_VTA_030
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4, .DescansoActuales = 1})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 200}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        ' Week 2 alone: 8 hours at 200 / 8 x 2 = 400, half exempt; the rest day 200 x 2 = 400, half exempt.
+        Assert.Equal(8.0, C.Item("10").Cap1)
+        Assert.Equal(400.0, C.Item("10").Total)
+        Assert.Equal(200.0, C.Item("EX10").Total)
+        Assert.Equal(400.0, C.Item("18").Total)
+        Assert.Equal(200.0, C.Item("18").Exento)
+        Assert.Equal(200.0, C.Item("EX18").Total)
+
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        X.Item("10").Exento = 600
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 3
+        F.p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.SueldoDiario = 700}, New CLS_PERIODO, X, Nothing)
+        ' 3 units of 700 / 7 x 2, all taxable.
+        Assert.Equal(600.0, X.Item("10C").Total, 6)
+        Assert.Equal(0.0, X.Item("10C").Exento)
+        Assert.Equal(600.0, X.Item("10C").Gravado, 6)
+        Assert.Equal(0.0, X.Item("EX10").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_VTA_030 (#86): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
+    ''' 100) is exempt as it is, one above it only up to the cap, and a 12.5% premium keeps its half; a captured premium of
+    ''' 2000 is split at the cap; a proportional or captured-mode premium of nothing exempts nothing; and a worker hired on
+    ''' 1 December is in his first year in January, so the weekly vacations and aguinaldo take his factor's first row (12
+    ''' and 15 days a year over 15 days at 365).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalVta030PremiumsExemptNoMoreThanTheyPayAndTheWeeklyAccrualsTakeTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_VTA_030
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Antes As Object = gPARAMS02.Frecuencia_PrimaVac
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            gPARAMS02.Frecuencia_PrimaVac = "PA"
+            Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+            For Each Caso As Double() In {New Double() {400, 25, 1200, 1200}, New Double() {1000, 25, 3000, 1500}, New Double() {400, 12.5, 600, 600}}
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                Dim T As New CLS_TRABAJADORc With {.TipoTrabajador = "A", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = Caso(1)}
+                F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+                Assert.Equal(Caso(2), V.Item("21").Total, 6)
+                Assert.Equal(Caso(3), V.Item("21").Exento, 6)
+                Assert.Equal(Caso(2) - Caso(3), V.Item("21").Gravado, 6)
+            Next
+
+            Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            K.Item("21").Capturado = True
+            K.Item("21").Cap2 = 2000
+            F.p_21_PRIMA_VACACIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, K, Nothing)
+            Assert.Equal(1500.0, K.Item("21").Exento)
+            Assert.Equal(500.0, K.Item("21").Gravado)
+
+            Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+            F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+            F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+            Assert.Equal(0.0, Z.Item("21").Total)
+            Assert.Equal(0.0, Z.Item("EX21").Total)
+            Assert.Equal(0.0, Z.Item("21").Exento)
+            Assert.Equal(0.0, Z.Item("EXEN").Total)
+
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 20A 21 30 EX30", "20A 21 30", "")
+            C.Item("DNOM").Total = 15
+            F.p_20A_VacacionesProporcionNom(A, S, C)
+            F.p_30_AGUINALDONOM_(A, S, C, Conceptos("EX30", "", ""))
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
+            Assert.Equal(225.0, C.Item("30").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+            gPARAMS02.Frecuencia_PrimaVac = Antes
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_VTA_030 (#86): the 2% and IETU lists and the social-welfare list take their keys whole, typed with spaces
+    ''' (2 is not 02, 9 is not 19), and the social welfare (49) exempts no more than 15 days of the minimum wage of 100;
+    ''' the executive pay's excluded departments and positions are taken whole, so department 1 is paid beside "10, 11";
+    ''' and the company's fund liquidation (43A) is its own balance 54A less half of 71.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalVta030MatchesWholeKeysCapsTheSocialWelfareAndLiquidatesTheCompanysFund()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_VTA_030
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Extras As Object = Tablas.GetField("gdtDATOsEXTRAS").GetValue(Nothing)
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.ConceptosPrevisionSocial, gPARAMS02.NoPagaFondoDepto, gPARAMS02.NoPagaFondoPuesto}
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .ClaveDepartamento = "1", .ClavePuesto = "1"}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+
+            gPARAMS02.ConceptosPrevisionSocial = "19, 45,"
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 49 EX49 9 45", "9 45", "")
+            V.Item("DNOM").Total = 15
+            V.Item("9").Total = 300
+            V.Item("45").Total = 2000
+            F.c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, V)
+            Assert.Equal(2000.0, V.Item("49").Total)
+            Assert.Equal(1500.0, V.Item("EX49").Total)
+
+            Dim extra As New DataTable
+            extra.Columns.Add("CLAVE_TRABAJADOR")
+            extra.Columns.Add("COMP_EJECUTIVA", GetType(Boolean))
+            extra.Rows.Add("1001", True)
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, extra)
+            gPARAMS02.NoPagaFondoDepto = "10, 11"
+            gPARAMS02.NoPagaFondoPuesto = "10, 11"
+            Dim E As CLS_COLLECTION_CONCEPTOS = Conceptos("13 DVIG DVAC SEPD DIASC DPEND DAUS DIASO", "13", "")
+            E.Item("DVIG").Total = 15
+            F.p_13_COMPENSACION_EJECUTIVA_(T, New CLS_PERIODO, E, Nothing, Nothing, Nothing)
+            ' 365 x 0.13 x 15 days, under the cap of 1.3 wages of 100 a day (1950).
+            Assert.Equal(711.75, E.Item("13").Total, 6)
+        Finally
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, Extras)
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02.ConceptosPrevisionSocial = Antes(2)
+            gPARAMS02.NoPagaFondoDepto = Antes(3)
+            gPARAMS02.NoPagaFondoPuesto = Antes(4)
+        End Try
+
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("43A 54 54A 71", "43A", "")
+        K.Item("54").AcumuladoAnual = 3000
+        K.Item("54A").AcumuladoAnual = 1000
+        K.Item("71").Total = 200
+        F.p_43A_LiquidacionFondoAhorroEmpresa(T, New CLS_PERIODO, K, Nothing, Nothing, Nothing)
+        Assert.Equal(900.0, K.Item("43A").Total)
+    End Sub
 End Class
