@@ -113,12 +113,12 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
             mCONCEPTOS("BIETU").Total = 0
 
             For Each mCONCEPTO In mCONCEPTOS
-                ' The trailing comma keeps a key from matching a longer key in the list that
-                ' starts with it.
+                ' The key must be a whole entry of the list (spaces stripped), followed by a
+                ' comma.
                 mCLAVES = mCONCEPTO.Clave.Trim() + ","
                 ' InStr returns a position, and the bitwise And with True (-1) keeps it non-zero
                 ' only when every other condition holds.
-                If ((InStr(gPARAMS02.Conceptos2pSn, mCLAVES) And (mCONCEPTO.TipoConcepto.Trim() = "P")) And (mCONCEPTO.Total <> 0) And (mCONCEPTO.Totaliza)) Then
+                If ((InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & mCLAVES) And (mCONCEPTO.TipoConcepto.Trim() = "P")) And (mCONCEPTO.Total <> 0) And (mCONCEPTO.Totaliza)) Then
                     mCONCEPTOS("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += mCONCEPTO.Total
                 End If
