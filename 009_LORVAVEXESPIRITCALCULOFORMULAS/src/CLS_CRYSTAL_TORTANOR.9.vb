@@ -88,7 +88,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
             Dim mPV As Double
             Dim mPP As Double
             Dim col As Int32 = IIf(Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0)
-            mXAÑO = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            mXAÑO = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             mMESES_VACAS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & mXAÑO & "'")
             If mMESES_VACAS.Length > 0 Then
                 mDVAC = mMESES_VACAS(0).Item("dias_vacaciones")
