@@ -270,7 +270,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
         Catch ex As Exception
             ' The exception is shown and then rethrown. The remaining steps for this worker are
             ' skipped, and the caller is told of the failure. A dialog appears for every worker
-            ' that fails; the runs below only show the dialog and return normally.
+            ' that fails, and the same holds for each run below.
             MessageBox.Show("CLS_CRYSTAL_TORTANOR.ProcesarCalculo : " & ex.Message)
             Throw
         End Try
@@ -357,6 +357,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -390,6 +391,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_TORTANOR.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -444,6 +446,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_TORTANOR.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -516,6 +519,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
