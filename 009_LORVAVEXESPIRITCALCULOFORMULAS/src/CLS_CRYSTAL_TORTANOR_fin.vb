@@ -661,7 +661,7 @@ Public Class CLS_CRYSTAL_TORTANOR_fin
                 mCONCEPTOS_("EX30").Total = SalarioMinimo
                 mCONCEPTOS_("30").Exento = SalarioMinimo
                 mCONCEPTOS_("30").Gravado = mCONCEPTOS_("30").Total - mCONCEPTOS_("30").Exento
-            ElseIf Aguinaldo < SalarioMinimo And SalarioMinimo > 0 Then
+            ElseIf Aguinaldo <= SalarioMinimo And SalarioMinimo > 0 Then
                 mCONCEPTOS_("EX30").Total = mCONCEPTOS_("30").Total
                 mCONCEPTOS_("30").Exento = mCONCEPTOS_("30").Total
                 mCONCEPTOS_("30").Gravado = mCONCEPTOS_("30").Total - mCONCEPTOS_("30").Exento
@@ -1292,7 +1292,7 @@ Public Class CLS_CRYSTAL_TORTANOR_fin
                 '
                 mCONCEPTOS_.Total = mCONCEPTOS_.Cap1
                 '
-            ElseIf mSALDOS("49Y") IsNot Nothing Then
+            ElseIf mSALDOS("64") IsNot Nothing Then
                 '
                 mCONCEPTOS_.Total = mSALDOS("64").Saldo
                 '
