@@ -1848,7 +1848,7 @@ Public Class CLS_CRYSTAL_TORTANOR_fin
     ''' Runs the whole settlement in a fixed order. First come day counts, then earnings, then
     ''' totals and taxable base, then tax and deductions, then provisions, then final totals. Each
     ''' step reads values written by earlier ones. The outer catch only sees exceptions the inner
-    ''' functions do not catch themselves.
+    ''' functions do not catch themselves or rethrow, and passes them on.
     ''' </summary>
     Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
                           ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
@@ -1994,6 +1994,7 @@ Public Class CLS_CRYSTAL_TORTANOR_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
