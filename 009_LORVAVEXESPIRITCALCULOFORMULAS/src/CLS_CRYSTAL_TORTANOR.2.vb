@@ -56,7 +56,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                         mTiempoExTmp.Semana = mTiempoEx.Semana
                         mTiempoExTmp.IsSemanaTrunca = mTiempoExTmp.IsSemanaTrunca Or mTiempoEx.IsSemanaTrunca
 
-                        mCOlTiempoEx.Add(mTiempoExTmp)
+                        If mTiempoEx.Semana <> mSemanaAct Then mCOlTiempoEx.Add(mTiempoExTmp)
                         mSemanaAct = mTiempoEx.Semana
 
                     Next
