@@ -413,6 +413,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
 
