@@ -29,9 +29,10 @@ Partial Public Class CLS_CRYSTAL_SFO_504
 				c_CHEQ_NOMINA_ELECTRONICA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
 			End If
 		Catch Exc As System.Exception
-			' The exception is shown and not rethrown, so the caller cannot tell the calculation
-			' failed.
+			' The exception is shown and then rethrown, so the caller does not keep a
+			' half-computed worker.
 			MessageBox.Show("CLS_CRYSTAL_SFO_504.ProcesarCalculoFondoAhorro : " & Exc.Message)
+			Throw
 		End Try
 	End Sub
 #End Region
@@ -96,6 +97,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
 			End If
 		Catch Exc As System.Exception
 			MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & Exc.Message)
+			Throw
 		End Try
 	End Sub
 #End Region
