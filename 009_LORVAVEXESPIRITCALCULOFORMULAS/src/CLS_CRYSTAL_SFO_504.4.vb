@@ -389,7 +389,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                         End If
 
                     Else
-                        If _TOPE_EXEN_UMA > .Item("21").Total And .Item("21").Total > 0 Then
+                        If .Item("21").Total > _TOPE_EXEN_UMA Then
                             .Item("EX21").Total = _TOPE_EXEN_UMA
                             .Item("PGR1").Total += .Item("21").Total - _TOPE_EXEN_UMA
                             .Item("21").Exento = _TOPE_EXEN_UMA
