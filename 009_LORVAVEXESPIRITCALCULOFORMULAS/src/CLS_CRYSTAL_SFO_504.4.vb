@@ -250,7 +250,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                     End If
 
                 Else
-                    If TopeEX > .Item("21").Total And .Item("21").Total > 0 Then
+                    If TopeEX > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += .Item("21").Total - TopeEX
                         .Item("21").Exento = .Item("21").Total
@@ -462,7 +462,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
 
                 Else
 
-                    If TopeEX > .Item("21").Total And .Item("21").Total > 0 Then
+                    If TopeEX > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += .Item("21").Total - TopeEX
                         .Item("21").Exento = .Item("21").Total
