@@ -73,7 +73,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                 End If
 
                 ' REalizar el calculo de acuerdo al valor de vacaciones en la tabla de integracion de salario'
-                anio_trab = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                anio_trab = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim Rows_dias() As DataRow
 
                 ' Single quotes are doubled so the worker type cannot break the DataTable filter
