@@ -381,7 +381,7 @@ Inherits CLS_CRYSTAL_SFO_504
                 ' Days of service, counting both ends, turned into whole years for the factor
                 ' lookup.
                 NumAniver = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                NumAniver = NumAniver / 365
+                NumAniver = NumAniver \ 365
                 NumAniver = Convert.ToInt32(Decimal.Truncate(NumAniver))
                 ' Service under one year looks up the row for year 1.
                 NumAniver = IIf(NumAniver <= 0, 1, NumAniver)
@@ -587,7 +587,7 @@ Inherits CLS_CRYSTAL_SFO_504
                         Dim Facto_AG As Integer
 
                         NumAniver = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                        NumAniver = NumAniver / 365
+                        NumAniver = NumAniver \ 365
                         NumAniver = Convert.ToInt32(Decimal.Truncate(NumAniver))
                         NumAniver = IIf(NumAniver <= 0, 1, NumAniver)
 
@@ -1289,7 +1289,7 @@ Inherits CLS_CRYSTAL_SFO_504
                     Else
                         .Total = 0
                     End If
-                ElseIf mSALDOS.Item("49Y") IsNot Nothing Then
+                ElseIf mSALDOS.Item("64") IsNot Nothing Then
                     .Total = mSALDOS.Item("64").Saldo
                 End If
             End With
@@ -1379,7 +1379,7 @@ Inherits CLS_CRYSTAL_SFO_504
     ''' <summary>
     ''' Savings-fund return deduction. When not captured, it is the worker and company balances
     ''' plus twice this period's concept 42 contribution, less the 54B already deducted this
-    ''' year. Only the worker balance is checked for presence.
+    ''' year. A missing company balance counts as 0.
     ''' </summary>
     Public Function d_54B_DevFondoAhorroTrabajador(mTRABAJADOR As CLS_TRABAJADORc, _
                                            mPERIODO As CLS_PERIODO, _
@@ -1405,7 +1405,7 @@ Inherits CLS_CRYSTAL_SFO_504
                     End If
                 Else
                     If mSALDOS.Item("54") IsNot Nothing Then
-                        .Total = ((mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo) + (mCONCEPTOS.Item("42").Total * 2)) - Descuento_Anual
+                        .Total = ((mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0)) + (mCONCEPTOS.Item("42").Total * 2)) - Descuento_Anual
                     End If
                 End If
             End With
