@@ -625,7 +625,7 @@ Inherits CLS_CRYSTAL_SFO_504
                     .Item("EX30").Total = AguinaldoExentoTR
                     .Item("30").Exento = AguinaldoExentoTR
                     .Item("30").Gravado = (.Item("30").Total - .Item("30").Exento)
-                ElseIf (.Item("30").Total < AguinaldoExentoTR And AguinaldoExentoTR > 0) Then
+                ElseIf (.Item("30").Total <= AguinaldoExentoTR And AguinaldoExentoTR > 0) Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = (.Item("30").Total - .Item("30").Exento)
