@@ -512,9 +512,9 @@ Public Class CLS_CRYSTAL_SFO_fin
                         Dim mCondicion As String
                         Dim mConc30A As Double
 
-                        ' The year comes from the machine clock, not from FechaBaja. "01/01/"
+                        ' The year comes from FechaBaja, the leave year. "01/01/"
                         ' reads the same whether the day or the month comes first.
-                        PAGAR_A_PARTIR_DE = CDate("01/01/" & Now.Year.ToString)
+                        PAGAR_A_PARTIR_DE = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                         If mFINIQUITO.FechaIngreso >= PAGAR_A_PARTIR_DE Then
                             PAGAR_A_PARTIR_DE = mFINIQUITO.FechaIngreso
                         End If
@@ -595,7 +595,7 @@ Public Class CLS_CRYSTAL_SFO_fin
                     .Item("30").Exento = Max30
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
 
-                ElseIf .Item("30").Total < Max30 And Max30 > 0 Then
+                ElseIf .Item("30").Total <= Max30 And Max30 > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -1287,7 +1287,7 @@ Public Class CLS_CRYSTAL_SFO_fin
                     End If
 
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Item("49Y").Total = mSALDOS("64").Saldo
                     End If
 
