@@ -356,7 +356,7 @@ Public Class CLS_CRYSTAL_SFO_fin
 
                         'VACACIONES PROPORCIONALES
                         DiasXAnios = (DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja)) + 1
-                        DiasXAnios = DiasXAnios / 365
+                        DiasXAnios = DiasXAnios \ 365
                         DiasXAnios = CInt(Decimal.Truncate(DiasXAnios))
                         ' Years of service, never less than 1, choose the factor row.
                         DiasXAnios = IIf(DiasXAnios <= 0, 1, DiasXAnios)
@@ -554,7 +554,7 @@ Public Class CLS_CRYSTAL_SFO_fin
                             Dim DiasXAnios As Integer
                             'CALCULO DE AGUINALDO
                             DiasXAnios = (DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja)) + 1
-                            DiasXAnios = DiasXAnios / 365
+                            DiasXAnios = DiasXAnios \ 365
                             DiasXAnios = CInt(Decimal.Truncate(DiasXAnios))
                             ' Years of service, never less than 1, choose the factor row.
                             DiasXAnios = IIf(DiasXAnios <= 0, 1, DiasXAnios)
@@ -1404,7 +1404,7 @@ Public Class CLS_CRYSTAL_SFO_fin
                     If mSALDOS.Item("54") IsNot Nothing Then
                         ' Both balances, plus 42 counted twice, minus this year's accumulation.
                         ' 5000 + 5000 + 2 * 200 - 1000 = 9400.
-                        .Total = mSALDOS("54").Saldo + mSALDOS("54A").Saldo + mCONCEPTOS("42").Total * 2 - AcumuladoFondoAhorro
+                        .Total = mSALDOS("54").Saldo + If(mSALDOS("54A") IsNot Nothing, mSALDOS("54A").Saldo, 0) + mCONCEPTOS("42").Total * 2 - AcumuladoFondoAhorro
 
                     End If
                 End If
