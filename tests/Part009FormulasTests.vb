@@ -11611,4 +11611,186 @@ Public Class Part009FormulasTests
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SFO_504 (#86): overtime given as two rows of one week is paid once (2 hours at 400 / 8 x 2, half of it
+    ''' exempt) and a week with a truncated row is not paid; fixed overtime whose exempt room 10 already used up is all
+    ''' taxed; and a PTU of 6,000 over the minimum of 16 wages of 100 tops up no compensation.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfo504OvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndTopsUpNothingPastTheMinimum()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_SFO_504
+        Dim T As New CLS_TRABAJADORc With {.Clave = "9086", .SueldoDiario = 400, .Activo = True, .CategoriaFactor = "S"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(2.0, C.Item("10").Cap1)
+        Assert.Equal(200.0, C.Item("10").Total)
+        Assert.Equal(100.0, C.Item("EX10").Total)
+
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        X.Item("10").Exento = 600
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 7
+        F.p_10C_HORAS_EXTRAS_FIJAS_(T, New CLS_PERIODO, X, Nothing)
+        Assert.Equal(800.0, X.Item("10C").Total, 6)
+        Assert.Equal(0.0, X.Item("10C").Exento)
+        Assert.Equal(800.0, X.Item("10C").Gravado, 6)
+
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("08A 31 PGR2", "08A 31", "")
+        V.Item("31").Total = 6000
+        F.p_08A_CompensacionCCT(T, New CLS_PERIODO, V, Nothing, Nothing, Nothing)
+        Assert.Equal(0.0, V.Item("08A").Total)
+        Assert.Equal(0.0, V.Item("PGR2").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SFO_504 (#86): without the year's accumulations, an anniversary premium under its cap (15 wages of 100)
+    ''' is exempt as it is and one above it only up to the cap, and a proportional or captured-mode premium of nothing
+    ''' exempts nothing; and a worker hired on 1 December is in his first year in January, so the weekly vacations and
+    ''' aguinaldo and the provisions take his factor's first row (15 and 12 days a year over 15 days at 365, 25%).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfo504PremiumsExemptNoMoreThanTheyPayAndTheAccrualsTakeTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Antes As Object = gPARAMS02.Frecuencia_PrimaVac
+        Dim F As New CLS_CRYSTAL_SFO_504
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        Try
+            gPARAMS02.Frecuencia_PrimaVac = "PA"
+            For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = 25}
+                F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+                Assert.Equal(Caso(1), V.Item("21").Total)
+                Assert.Equal(Caso(2), V.Item("21").Exento)
+                Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+            Next
+        Finally
+            gPARAMS02.Frecuencia_PrimaVac = Antes
+        End Try
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, K, Nothing)
+        Assert.Equal(0.0, K.Item("EX21").Total)
+        Assert.Equal(0.0, K.Item("EXEN").Total)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PVAC PROPV 20A 21 30 EX30", "20A 21 30", "")
+            C.Item("DNOM").Total = 15
+            F.p_20A_VacacionesProporcionNom(A, S, C)
+            F.p_30_AGUINALDONOM_(A, S, C, Conceptos("EX30", "", ""))
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
+            Assert.Equal(225.0, C.Item("30").Total, 2)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SFO_504 (#86): company 005's branch 005 pays its union dues at the month's end alone; and a weekly type-6
+    ''' payroll, which pays no savings fund, keeps none of the fund's taxable part (1,950 at 13% of 15 days at 1,000,
+    ''' 900 of it exempt after 3,000 the month exempted) in the taxable base PSGR.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfo504ChargesBranch005AtTheMonthsEndAndTaxesNoUnpaidFund()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_SFO_504
+        Dim Antes As Object() = {gPARAMS02.CuotaSindicalMonto, gPARAMS02.FondoAhorroSp}
+        Try
+            gPARAMS02.CuotaSindicalMonto = 150
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveCompania = "005", .ClaveSucursal = "005", .CategoriaFactor = "S", .TipoTrabajador = "S"}
+            For Each MesFin As Boolean In {False, True}
+                Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM", "", "58")
+                F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = MesFin}, U, Conceptos("58", "", ""))
+                Assert.Equal(If(MesFin, 150.0, 0.0), U.Item("58").Total)
+            Next
+
+            gPARAMS02.FondoAhorroSp = 0.13
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 PSGR DVIG DNOM DVAC SEPD DPEND DIASO DIASC DAUS", "42", "")
+            C.Item("DVIG").Total = 15
+            C.Item("DNOM").Total = 20
+            Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("EX42", "", "")
+            M.Item("EX42").AcumuladoMensual = 3000
+            F.p_42_FondoAhorro(New CLS_TRABAJADORc With {.Clave = "1002", .ClaveCompania = "002", .TipoTrabajador = "S", .SueldoDiario = 1000, .ClaveDepartamento = "", .ClavePuesto = ""},
+                               New CLS_PERIODO With {.TipoNomina = 6}, C, M, Nothing, Nothing, "N")
+            Assert.Equal(0.0, C.Item("42").Total)
+            Assert.Equal(0.0, C.Item("PSGR").Total, 6)
+        Finally
+            gPARAMS02.CuotaSindicalMonto = Antes(0)
+            gPARAMS02.FondoAhorroSp = Antes(1)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SFO_504's and CRYSTAL_SFO's settlements (#86): CRYSTAL_SFO's aguinaldo of a leave on 31 January 2024 runs
+    ''' from 1 January of the leave year (15 / 365 x 31 at 365); in both, one of just the year's cap (30 x 100) is all
+    ''' exempt, the savings box pays the balance of its deduction 64, and a worker with a savings balance 54 and no
+    ''' company balance 54A gets his own balance back with twice this period's contribution, less the year's refunds.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfo504AndSfoSettlementsPayTheLeaveYearsAguinaldoTheSavingsBoxAndTheFund()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7786", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim G As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        Call New CLS_CRYSTAL_SFO_fin().p_30_AguinaldoProporcion(T, New CLS_PERIODO, G, Conceptos("EX30", "", ""),
+                                   New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+        Assert.Equal(465.0, G.Item("30").Total, 6)
+        Assert.Equal(465.0, G.Item("30").Exento, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 5000})
+        Dim Anuales As CLS_COLLECTION_CONCEPTOS = Conceptos("54B", "", "")
+        Anuales.Item("54B").AcumuladoAnual = 1000
+        For Each F As Object In New Object() {New CLS_CRYSTAL_SFO_504_fin, New CLS_CRYSTAL_SFO_fin}
+            Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+            B.Item("30").Capturado = True
+            B.Item("30").Cap1 = 3000
+            F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO)
+            Assert.Equal(3000.0, B.Item("30").Exento)
+            Assert.Equal(3000.0, B.Item("EX30").Total)
+            Assert.Equal(0.0, B.Item("30").Gravado)
+
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y 42 54B", "49Y", "54B")
+            A.Item("42").Total = 200
+            F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+            Assert.Equal(1500.0, A.Item("49Y").Total)
+            ' A failure's message is closed so that it shows as a wrong total.
+            Using Mensajes As New Timer With {.Interval = 200, .Enabled = True}
+                AddHandler Mensajes.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList().ForEach(Sub(M) M.Close())
+                F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Anuales, S)
+            End Using
+            Assert.Equal(4400.0, A.Item("54B").Total)
+        Next
+    End Sub
 End Class
