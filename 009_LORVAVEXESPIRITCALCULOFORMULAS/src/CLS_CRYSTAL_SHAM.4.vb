@@ -215,7 +215,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 End If
                             Else
-                                If UMA_EX_21 > .Item("21").Total And .Item("21").Total > 0 Then
+                                If UMA_EX_21 > .Item("21").Total Then
                                     .Item("EX21").Total = .Item("21").Total
                                     .Item("PGR1").Total += (.Item("21").Total - UMA_EX_21)
                                     .Item("21").Exento = .Item("21").Total
@@ -411,7 +411,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 End If
                             Else
-                                If UMA_EX_21 > .Item("21").Total And .Item("21").Total > 0 Then
+                                If UMA_EX_21 > .Item("21").Total Then
                                     .Item("EX21").Total = .Item("21").Total
                                     .Item("PGR1").Total += (.Item("21").Total - UMA_EX_21)
                                     .Item("21").Exento = .Item("21").Total
