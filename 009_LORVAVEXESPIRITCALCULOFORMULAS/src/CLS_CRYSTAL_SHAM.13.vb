@@ -385,9 +385,7 @@ check:      Try
 
                 Dim antiguedad As Integer
 
-                antiguedad = CInt(DateDiff(DateInterval.Year, _
-                    mTRABAJADOR.FechaIngreso, _
-                    mPERIODO.FechaFinal) + 1)
+                antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                 Dim condicion As String
                 Dim drIntegracion As DataRow
@@ -445,9 +443,7 @@ check:      Try
 
                 Dim antiguedad As Integer
 
-                antiguedad = CInt(DateDiff(DateInterval.Year, _
-                    mTRABAJADOR.FechaIngreso, _
-                    mPERIODO.FechaFinal) + 1)
+                antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                 Dim condicion As String
                 Dim drIntegracion As DataRow
@@ -488,9 +484,7 @@ check:      Try
 
                 Dim antiguedad As Integer
 
-                antiguedad = CInt(DateDiff(DateInterval.Year, _
-                    mTRABAJADOR.FechaIngreso, _
-                    mPERIODO.FechaFinal) + 1)
+                antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                 Dim condicion As String
                 Dim drIntegracion As DataRow
