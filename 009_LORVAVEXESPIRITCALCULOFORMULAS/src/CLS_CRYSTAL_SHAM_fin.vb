@@ -373,11 +373,9 @@ SALIR:
                     mCONCEPTOS.Item("21").Capturado = False
 
                     Dim rNoAños As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    ' rNoAños is an Integer, so the division result is rounded to the nearest
-                    ' whole number, with halves going to even, when it is stored. Truncate then
-                    ' sees a whole number. 547 days gives 1.4986 and stores 1; 548 days gives
-                    ' 1.5014 and stores 2.
-                    rNoAños /= 365
+                    ' rNoAños is an Integer and the division keeps only whole years, so Truncate
+                    ' sees a whole number. 547 days and 548 days both store 1.
+                    rNoAños \= 365
                     rNoAños = Decimal.Truncate(rNoAños)
                     rNoAños = IIf(rNoAños <= 0, 1, rNoAños)
 
@@ -517,10 +515,9 @@ SALIR:
                         '******************************************************************
                         'Vamos a buscar la fecha del primero de enero del Año Actual
                         Dim AguinaldoFechaInicio As DateTime
-                        ' The year comes from the machine clock, not from FechaBaja. Day and month
-                        ' are both 1, so the parsed date does not depend on the order the culture
-                        ' uses.
-                        AguinaldoFechaInicio = CDate(("01/01/" & Date.Now.Year.ToString))
+                        ' The year comes from FechaBaja. Day and month are both 1, so the parsed
+                        ' date does not depend on the order the culture uses.
+                        AguinaldoFechaInicio = CDate(("01/01/" & mFINIQUITO.FechaBaja.Year.ToString))
 
                         'Validamos si la Fecha de ingreso es mayor que el primer dia de enero, 
                         If mFINIQUITO.FechaIngreso >= AguinaldoFechaInicio Then
@@ -552,10 +549,8 @@ SALIR:
                         .Item("30").Total = mImporteAguinaldo
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                         Dim NO_AÑOS As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        ' Same Integer rounding as in p_20A: the quotient is rounded when it is
-                        ' stored, before Truncate. 548 inclusive days already becomes 2 years
-                        ' here.
-                        NO_AÑOS /= 365
+                        ' Whole years as in p_20A: 548 inclusive days is 1 year.
+                        NO_AÑOS \= 365
                         NO_AÑOS = Decimal.Truncate(NO_AÑOS)
                         NO_AÑOS = IIf(CInt(NO_AÑOS) <= 0, 1, NO_AÑOS)
 
@@ -592,8 +587,8 @@ SALIR:
                     .Item("30").Exento = mExentoAguinaldo
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
 
-                ' Below the limit the whole bonus is exempt.
-                ElseIf .Item("30").Total < mExentoAguinaldo And mExentoAguinaldo > 0 Then
+                ' At or below the limit the whole bonus is exempt.
+                ElseIf .Item("30").Total <= mExentoAguinaldo And mExentoAguinaldo > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -1210,7 +1205,7 @@ SALIR:
                         End If
                     End If
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -1325,7 +1320,7 @@ SALIR:
                     If mSALDOS.Item("54") IsNot Nothing Then
                         ' Both fund balances plus twice this period's 42, less what is already
                         ' accumulated this year. 5000 + 5000 + 2 x 200 - 1000 = 9400.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - mExentoAcumulado
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") Is Nothing, 0, mSALDOS.Item("54A").Saldo) + (mCONCEPTOS.Item("42").Total * 2) - mExentoAcumulado
                     End If
                 End If
             End With
