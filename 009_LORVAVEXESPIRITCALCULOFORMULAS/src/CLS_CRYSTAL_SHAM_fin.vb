@@ -1920,9 +1920,10 @@ SALIR:
             '*****************************************************************************
 
         Catch ex As Exception
-            ' An exception that reaches here skips every remaining step, and the concept
-            ' collection stays partly calculated.
+            ' An exception that reaches here skips every remaining step; it is shown and
+            ' passed on, so the caller does not take the partly calculated settlement.
             MessageBox.Show("ProcesarCalculoFiniquito : " + ex.Message)
+            Throw
         End Try
     End Sub
 
