@@ -15,8 +15,8 @@ Partial Public Class CLS_CRYSTAL_SHAM
                                                                   ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                                                   ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
                                                                   ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
-        ' Any exception stops the remaining steps for this worker. It is only shown in a
-        ' message box and not rethrown, so the caller carries on.
+        ' Any exception stops the remaining steps for this worker. It is shown in a message
+        ' box and rethrown, so the caller does not keep a half-computed worker.
         Try
             ' Workers with CalcularNomina false get no concepts in this process.
             If mTRABAJADOR.CalcularNomina Then
@@ -32,6 +32,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -72,6 +73,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO,
@@ -130,6 +132,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
