@@ -11793,4 +11793,171 @@ Public Class Part009FormulasTests
             Assert.Equal(4400.0, A.Item("54B").Total)
         Next
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SHAM (#86): overtime skips a week when any of its rows is marked truncated, pays a week given in two rows
+    ''' once, and takes a holiday's exempt part only up to what the week's budget (5 minimum wages of 100) still holds
+    ''' after the double hours.
+    ''' </summary>
+    <Fact>
+    Public Sub ShamOvertimePaysEachWeekOnceSkipsTruncatedWeeksAndKeepsTheHolidayInTheBudget()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 2, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4, .FestivoActual = 2})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+
+        Call New CLS_CRYSTAL_SHAM().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+
+        ' Week 2 alone: 8 hours at 400 / 8 x 2 = 800, half (400) exempt, leaving 100 of the 500 for the 1600 holiday.
+        Assert.Equal(8.0, C.Item("10").Cap1)
+        Assert.Equal(800.0, C.Item("10").Total)
+        Assert.Equal(400.0, C.Item("10").Exento)
+        Assert.Equal(100.0, C.Item("17").Exento)
+        Assert.Equal(1500.0, C.Item("17").Gravado)
+        Assert.Equal(500.0, C.Item("EXEN").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SHAM (#86): a worker hired on 20 December 2023 is in his first year in January 2024, so the weekly
+    ''' proportional vacation and bonus and the provisions the run calls read the type's first-year row; a captured weekly
+    ''' bonus is exempt only up to what the year's 30 minimum wages still leave.
+    ''' </summary>
+    <Fact>
+    Public Sub ShamTakesCompletedYearsAndTheYearsRemainingBonusExemption()
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.PagoConfianza = False
+        Dim tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            tipos.Columns.Add(columna)
+        Next
+        tipos.Rows.Add("T", "1", "15", "12", "25")
+        tipos.Rows.Add("T", "2", "20", "24", "50")
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION")
+        Dim antes As Object = campo.GetValue(Nothing)
+        campo.SetValue(Nothing, tipos)
+        Try
+            Dim F As New CLS_CRYSTAL_SHAM
+            Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "T", .FechaIngreso = #12/20/2023#}
+            Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/1/2024#, .FechaFinal = #1/7/2024#}
+            Dim anuales As CLS_COLLECTION_CONCEPTOS = Conceptos("EX30", "", "")
+            anuales.Item("EX30").AcumuladoAnual = 1000
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20A 21 30 EX30 DNOM DPEND AGUI PVAC PROPV", "20A 21 30", "")
+            C.Item("DNOM").Total = 7
+
+            ' 7 days at 365 a day by the first year's 15 bonus days, 12 vacation days and 25% premium, over 365.
+            F.p_20A_VacacionesProporcionNom(T, P, C)
+            Assert.Equal(84.0, C.Item("20A").Total, 6)
+            F.p_30_AGUINALDONOM_(T, P, C, anuales)
+            Assert.Equal(105.0, C.Item("30").Total, 6)
+            F.c_AGUI_PROVISION_AGUINALDO_(T, P, C)
+            Assert.Equal(105.0, C.Item("AGUI").Total, 6)
+            F.c_PVAC_PROVISION_VACACIONES_(T, P, C)
+            Assert.Equal(84.0, C.Item("PVAC").Total, 6)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(T, P, C)
+            Assert.Equal(21.0, C.Item("PROPV").Total, 6)
+
+            C.Item("30").Capturado = True
+            C.Item("30").Cap1 = 3000
+            F.p_30_AGUINALDONOM_(T, P, C, anuales)
+            Assert.Equal(2000.0, C.Item("30").Exento)
+            Assert.Equal(1000.0, C.Item("30").Gravado)
+        Finally
+            campo.SetValue(Nothing, antes)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SHAM (#86): the social welfare, 2% payroll tax and IETU lists take a key only as a whole entry (key 1 is
+    ''' not in "21,"), and the social welfare exemption stops at the minimum wage times the days; fixed overtime gets no
+    ''' exemption, never a negative one, once the other overtime has used the week's cap; a vacation premium under its
+    ''' cap is exempt as it is, and no premium exempts nothing; company 009's union charges stop at the month's amount.
+    ''' </summary>
+    <Fact>
+    Public Sub ShamCapsExemptionsAndChargesAndMatchesWholeListedKeys()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.ConceptosPrevisionSocial = "21, 27,"
+        gPARAMS02.Conceptos2pSn = "21,"
+        gPARAMS02.ConceptosIETU = "21"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_CRYSTAL_SHAM
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("1 21 27 49 EX49 DNOM DPEND 2%SN B2%N BIETU", "1 21 27", "")
+        C.Item("1").Total = 100
+        C.Item("21").Total = 1000
+        C.Item("27").Total = 800
+        C.Item("DNOM").Total = 15
+        F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+        F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+        ' 49 sums 21 and 27; 15 days at 100 cap its exemption at 1500.
+        Assert.Equal(1800.0, C.Item("49").Total)
+        Assert.Equal(1500.0, C.Item("EX49").Total)
+        Assert.Equal(1000.0, C.Item("B2%N").Total)
+        Assert.Equal(1000.0, C.Item("BIETU").Total)
+
+        ' 7 captured fixed hours at 700 / 7 x 2 = 1400; double hours already hold 600 of the cap of 500.
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        X.Item("10").Exento = 600
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 7
+        F.p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.SueldoDiario = 700}, New CLS_PERIODO, X, Nothing)
+        Assert.Equal(0.0, X.Item("10C").Exento)
+        Assert.Equal(1400.0, X.Item("10C").Gravado)
+        Assert.Equal(0.0, X.Item("EXEN").Total)
+
+        ' 12 x 400 x 25% = 1200, under 15 x 100.
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = 400, .f_vaca = 12, .f_pvaca = 25}
+        F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}, V, Nothing)
+        Assert.Equal(1200.0, V.Item("21").Exento)
+        Assert.Equal(0.0, V.Item("21").Gravado)
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(T, New CLS_PERIODO, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "")
+        A.Item("58A").AcumuladoMensual = 69
+        A.Item("58B").AcumuladoMensual = 5
+        Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("58A 58B", "", "58A 58B")
+        T.ClaveCompania = "009"
+        F.d_58A_SEGURO_VIDA_CROC_(T, New CLS_PERIODO With {.MesFin = True}, U, A)
+        F.d_58B_OTROS_DESCUENTOS_SINDICAL_(T, New CLS_PERIODO With {.MesFin = True}, U, A)
+        Assert.Equal(0.0, U.Item("58A").Total)
+        Assert.Equal(0.0, U.Item("58B").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SHAM's settlement (CLS_CRYSTAL_SHAM_fin, #86): a settlement run in a later year than the leave pays the
+    ''' aguinaldo of the leave year, from the hire date (20 October) to the leave date (31 December); an aguinaldo equal to
+    ''' the 30 minimum wages is wholly exempt; the savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub ShamSettlementPaysTheLeaveYearsAguinaldoExemptAtTheCapAndTheSavingsBox()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_SHAM_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .PrestacionAguinaldo = 15}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #10/20/2023#, .FechaBaja = #12/31/2023#}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), N)
+        ' 73 days of 15 / 365 = 3 days at 400.
+        Assert.Equal(1200.0, C.Item("30").Total, 6)
+
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        A.Item("30").Capturado = True
+        A.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), N)
+        Assert.Equal(3000.0, A.Item("EX30").Total)
+        Assert.Equal(0.0, A.Item("30").Gravado)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Nothing, S)
+        Assert.Equal(1500.0, C.Item("49Y").Total)
+    End Sub
 End Class
