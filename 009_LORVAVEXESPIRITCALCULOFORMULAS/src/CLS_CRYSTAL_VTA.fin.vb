@@ -269,13 +269,11 @@ TRADICIONAL:
 
                     Dim Dias As Integer
                     Dias = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                    ' Dias is an Integer, so the quotient is rounded to the nearest whole year
-                    ' as it is stored (ties go to even), before Truncate runs. For example,
-                    ' 547 days gives 1.499 and becomes 1, while 548 days gives 1.501 and
-                    ' becomes 2.
-                    Dias /= 365
+                    ' Integer division keeps whole years only. For example, 547 days and
+                    ' 548 days both give 1.
+                    Dias \= 365
                     Dias = Math.Truncate(Dias)
-                    ' A span under half a year rounds to 0 and is raised to 1 here, so the
+                    ' A span under one year gives 0 and is raised to 1 here, so the
                     ' factor table is always looked up with at least one year.
                     Dias = IIf(Dias <= 0, 1, Dias)
 
@@ -419,9 +417,9 @@ TRADICIONAL:
             Else
                 If (mFINIQUITO.ClaveFiniquito.Trim <> "F09") Then
 TRADICIONAL:
-                    ' The year comes from the machine clock, not from the period or the
-                    ' leaving date. A worker hired this year counts from the hire date.
-                    Dim PrimerDiaAguinaldo As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                    ' The year comes from the leaving date. A worker hired that year counts
+                    ' from the hire date.
+                    Dim PrimerDiaAguinaldo As Date = New Date(mFINIQUITO.FechaBaja.Year, 1, 1)
 
                     ' 29/10/2008
                     '  Pago Proporcional 
@@ -503,7 +501,7 @@ TRADICIONAL:
                 CONCEPTOS("EX30").Total = TopeCalcular
                 CONCEPTOS("30").Exento = TopeCalcular
                 CONCEPTOS("30").Gravado = CONCEPTOS("30").Total - CONCEPTOS("30").Exento
-            ElseIf CONCEPTOS("30").Total < TopeCalcular And TopeCalcular > 0 Then
+            ElseIf CONCEPTOS("30").Total <= TopeCalcular And TopeCalcular > 0 Then
                 CONCEPTOS("EX30").Total = CONCEPTOS("30").Total
                 CONCEPTOS("30").Exento = CONCEPTOS("30").Total
                 CONCEPTOS("30").Gravado = CONCEPTOS("30").Total - CONCEPTOS("30").Exento
@@ -1017,7 +1015,7 @@ TRADICIONAL:
                     CONCEPTO.Total = 0
                 End If
             Else
-                If Not mSALDOS("49Y") Is Nothing Then
+                If Not mSALDOS("64") Is Nothing Then
                     CONCEPTO.Total = mSALDOS("64").Saldo
                 End If
             End If
