@@ -11960,4 +11960,220 @@ Public Class Part009FormulasTests
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Nothing, S)
         Assert.Equal(1500.0, C.Item("49Y").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_VTA (#86): a week's holiday of 1 day at 150 exempts its 150 and leaves the rest of the week's cap (5 wages
+    ''' of 100) to the week's fixed overtime (7 hours at 150 / 7 x 2, half of it exempt); fixed overtime whose exempt room
+    ''' 10, 17 and 18 already used up is all taxed, never a negative exempt; paid leave of 2 days at 400 is paid positive
+    ''' whether captured or counted; and company 005's branch 005 pays its union dues of 200 at month end only.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalVtaOvertimeLeavesTheCapAfterAHolidayTaxesSpentFixedOvertimePaysLeaveAndChargesDuesAtTheMonthsEnd()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_VTA
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .FestivoActual = 1, .HorasExtra_fijas = 7})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 150}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(150.0, C.Item("EX17").Total, 6)
+        Assert.Equal(300.0, C.Item("10C").Total, 6)
+        Assert.Equal(150.0, C.Item("10C").Exento, 6)
+        Assert.Equal(150.0, C.Item("EX10").Total, 6)
+
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        X.Item("10").Exento = 600
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 7
+        F.p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, X, Nothing)
+        Assert.Equal(800.0, X.Item("10C").Total, 6)
+        Assert.Equal(0.0, X.Item("10C").Exento)
+        Assert.Equal(800.0, X.Item("10C").Gravado, 6)
+        Assert.Equal(0.0, X.Item("EX10").Total)
+
+        For Each Capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = Capturado
+            L.Item("02I").Cap1 = If(Capturado, 2, 0)
+            L.Item("DIASC").Total = If(Capturado, 0, 2)
+            F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, L.Item("02I").Total)
+        Next
+
+        Dim Antes As Double = gPARAMS02.CuotaSindicalMonto
+        Try
+            gPARAMS02.CuotaSindicalMonto = 200
+            For Each MesFin As Boolean In {False, True}
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "S", .SueldoDiario = 300, .ClaveCompania = "005", .ClaveSucursal = "005", .TipoTrabajador = "S"}
+                Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM DVAC DPEND", "", "58")
+                D.Item("DNOM").Total = 15
+                F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = MesFin}, D, Conceptos("58", "", ""))
+                Assert.Equal(If(MesFin, 200.0, 0.0), D.Item("58").Total)
+            Next
+        Finally
+            gPARAMS02.CuotaSindicalMonto = Antes
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_VTA (#86): without the year's accumulations, an anniversary premium (12 days, 25% or 12.5%) under its cap
+    ''' of 15 wages of 100 is exempt as it is and one above it only up to the cap, a captured premium of 1,000 is exempt
+    ''' as it is, and a proportional or captured-mode premium of nothing exempts nothing; and a worker hired on 1 December
+    ''' is in his first year in January, so the weekly vacations and aguinaldo and the provisions take his factor's first
+    ''' row (15 and 12 days a year over 15 days at 365, 25% premium).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalVtaPremiumsExemptNoMoreThanTheyPayAndTheAccrualsTakeTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_VTA
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim AntesFrecuencia As Object = gPARAMS02.Frecuencia_PrimaVac
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            gPARAMS02.Frecuencia_PrimaVac = "PA"
+            Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+            For Each Caso As Double() In {New Double() {400, 25, 1200, 1200}, New Double() {1000, 25, 3000, 1500}, New Double() {400, 12.5, 600, 600}}
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                Dim T As New CLS_TRABAJADORc With {.TipoTrabajador = "Z", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = Caso(1)}
+                F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+                Assert.Equal(Caso(2), V.Item("21").Total, 6)
+                Assert.Equal(Caso(3), V.Item("21").Exento, 6)
+                Assert.Equal(Caso(2) - Caso(3), V.Item("21").Gravado, 6)
+            Next
+
+            Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            K.Item("21").Capturado = True
+            K.Item("21").Cap2 = 1000
+            F.p_21_PRIMA_VACACIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, K, Nothing)
+            Assert.Equal(1000.0, K.Item("EX21").Total)
+            Assert.Equal(1000.0, K.Item("21").Exento)
+            Assert.Equal(0.0, K.Item("21").Gravado)
+
+            Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+            F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+            F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+            Assert.Equal(0.0, Z.Item("EX21").Total)
+            Assert.Equal(0.0, Z.Item("21").Gravado)
+            Assert.Equal(0.0, Z.Item("EXEN").Total)
+
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PVAC PROPV 20A 21 30 EX30", "20A 21 30", "")
+            C.Item("DNOM").Total = 15
+            F.p_20A_VacacionesProporcionNom(A, S, C)
+            F.p_30_AGUINALDONOM_(A, S, C, Conceptos("EX30", "", ""))
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
+            Assert.Equal(225.0, C.Item("30").Total, 2)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            gPARAMS02.Frecuencia_PrimaVac = AntesFrecuencia
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_VTA (#86): the 2% and IETU lists take their keys whole, typed with spaces and the last without its comma
+    ''' (2 is not 02); a payroll of type 6 pays no savings fund and taxes none; and a trust worker's housing credit takes
+    ''' the 31st day (1500 / 30 x 16).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalVtaMatchesWholeKeysTaxesNoUnpaidFundAndTakesTheMonthsLastDay()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_VTA
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.PagoConfianza, gPARAMS02.FondoAhorroCp}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+
+            gPARAMS02.FondoAhorroCp = 0.13
+            For Each tipo As Integer In {1, 6}
+                Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 PSGR DVIG DNOM DVAC SEPD DPEND DIASO DIASC DAUS 13", "42", "")
+                X.Item("DVIG").Total = 15
+                X.Item("DNOM").Total = 15
+                Dim Y As CLS_COLLECTION_CONCEPTOS = Conceptos("EX42", "", "")
+                Y.Item("EX42").AcumuladoMensual = 3900
+                F.p_42_FondoAhorro(New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "002", .SueldoDiario = 400, .TipoTrabajador = "A", .ClaveDepartamento = "D1", .ClavePuesto = "P1"},
+                                   New CLS_PERIODO With {.TipoNomina = tipo}, X, Y, New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION, "N")
+                ' 15 days at 400 and 13%, none of it left exempt this month.
+                Assert.Equal(If(tipo = 6, 0.0, 780.0), X.Item("42").Total, 6)
+                Assert.Equal(If(tipo = 6, 0.0, 780.0), X.Item("PSGR").Total, 6)
+            Next
+
+            gPARAMS02.PagoConfianza = True
+            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DNOM DVAC DIASC DPEND SEPD", "", "56")
+            N.Item("DNOM").Total = 15
+            F.d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "C", .TipoCredito = 2, .ValorCredito = 1500},
+                                    New CLS_PERIODO With {.Categoria = "QUINCENAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .MesFin = True},
+                                    N, Conceptos("56", "", ""), New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION)
+            Assert.Equal(800.0, N.Item("56").Total, 6)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02.PagoConfianza = Antes(2)
+            gPARAMS02.FondoAhorroCp = Antes(3)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_VTA's settlement (CLS_CRYSTAL_VTA_fin, #86): the aguinaldo of a leave on 31 January 2024 runs from 1 January
+    ''' of the leave year (15 / 365 x 31 at 365); an aguinaldo of exactly the 3,000 the cap leaves is wholly exempt; the
+    ''' savings box pays the balance of its deduction 64; and the vacations' last anniversary of a 15 March hire is a
+    ''' 15 March under a culture that reads the month first.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalVtaSettlementPaysTheLeaveYearsAguinaldoExemptsItAtTheCapPaysTheSavingsBoxAndReadsTheAnniversaryDayFirst()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_VTA_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7786", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim Baja As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(3000.0, B.Item("EX30").Total)
+        Assert.Equal(3000.0, B.Item("30").Exento)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+
+        Dim Cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            Dim Aniversario As Date = F.fnUltimoAniversario(New Date(2000, 3, 15))
+            Assert.Equal(15, Aniversario.Day)
+            Assert.Equal(3, Aniversario.Month)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Cultura
+        End Try
+    End Sub
 End Class
