@@ -263,10 +263,10 @@ Partial Public Class CLS_CRYSTAL_VTA
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The exception is shown here and not rethrown, so the caller carries on as if
-            ' this employee had finished. Any concepts already computed before the failure
-            ' stay as they were, and nothing after the failing step runs.
+            ' The exception is shown and passed on to the caller. Any concepts already computed
+            ' before the failure stay as they were, and nothing after the failing step runs.
             MessageBox.Show("CLS_CRYSTAL_VTA.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -334,6 +334,7 @@ Partial Public Class CLS_CRYSTAL_VTA
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
