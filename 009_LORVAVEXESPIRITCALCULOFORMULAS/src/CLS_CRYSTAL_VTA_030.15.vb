@@ -11,8 +11,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030
 #Region "Calculo de fondo de ahorro"
 
     Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
-        ' Any exception stops the remaining steps for this worker and is only shown in a message
-        ' box. The caller is not told, so later workers keep being processed.
+        ' Any exception stops the remaining steps for this worker, is shown in a message box and
+        ' is passed on to the caller.
         Try
             'esta linea la nom referencia una instancia de la classe trabajador y su propiedad 
             'CalcularNomina  entse como entendi es para variable compulsiva que es el caso del 
@@ -33,6 +33,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_VTA_030.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -65,6 +66,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_VTA_030.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -118,6 +120,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030
         Catch ex As Exception
 
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
