@@ -267,10 +267,9 @@ Partial Public Class CLS_CRYSTAL_VTA_030
             Dim lDiasMes_Feb = Date.DaysInMonth(Year(lfrmPERIODO.FechaInicial), Month(lfrmPERIODO.FechaInicial))
             lPasoDiasMes = 0
 
-            ' Rates come from the newest dbPORCIMSS row dated on or before the current clock, not
-            ' the period dates, so recalculating an old period uses today's rates. With no row,
-            ' every rate stays 0 and those parts come out 0.
-            lTABLE = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' Rates come from the newest dbPORCIMSS row dated on or before the period's final date.
+            ' With no row, every rate stays 0 and those parts come out 0.
+            lTABLE = dbPORCIMSS.Select("FECHA<='" & lfrmPERIODO.FechaFinal & "'", "FECHA DESC")
             If lTABLE.Length > 0 Then
                 lROW = lTABLE(0)
                 lCuotaFija = lROW("cfp")
@@ -411,7 +410,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030
             lfrmCONCEPTOS = mCONCEPTOS
             ' DateDiff by year counts calendar-year boundaries crossed, not full years served, and
             ' 1 is added. Example: joined in December 2020, period ending in January 2021 gives 1
-            ' + 1 = 2. The same rule applies in the other provisions.
+            ' + 1 = 2.
             lAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' The match needs an exact factor key and seniority. With no row, the provision is 0.
             lTABLE = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & lAntiguedad & "'")
@@ -463,7 +462,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                 lPasoDiasMes = 1
             End If
 
-            lAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            lAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             lTABLE = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & lAntiguedad & "'")
             If lTABLE.Length > 0 Then
                 lROW = lTABLE(0)
@@ -510,7 +509,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                 lPasoDiasMes = 1
             End If
 
-            lAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            lAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             lTABLE = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & lAntiguedad & "'")
             If lTABLE.Length > 0 Then
                 lROW = lTABLE(0)
@@ -539,7 +538,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030
             lfrmCONCEPTOS = mCONCEPTOS
 
 
-            lAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            lAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             lTABLE = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & lAntiguedad & "'")
             If lTABLE.Length > 0 Then
                 lROW = lTABLE(0)
