@@ -151,7 +151,7 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                     '////////////////////////////////////////////////////////////////////////////
                     '// Para imss Se necesitan los datos de la Nueva ley(Aplicacion parcial)
                     '///////////////////////////////////////////////////////////////////////////
-                    dRows = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    dRows = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     ' The rates come from the most recent row dated on or before now. If the table
                     ' has no such row, every rate stays 0 and all contributions come out 0.
                     If dRows.Length > 0 Then
