@@ -145,11 +145,10 @@ check:      Try
                 Dim dtPorc As DataRow
                 Dim drPorc() As DataRow
 
-                condicion9 = "FECHA<='" & Now & "'"
+                condicion9 = "FECHA<='" & mPERIODO.FechaFinal & "'"
 
-                ' This uses the newest rate row dated on or before the current clock, not one
-                ' tied to the period, so recalculating a past period applies the rates in
-                ' force today. With no row every rate stays 0 and the provision comes out 0.
+                ' This uses the newest rate row dated on or before the period's final date.
+                ' With no row every rate stays 0 and the provision comes out 0.
                 drPorc = dbPORCIMSS.Select(condicion9, "FECHA DESC")
 
                 Dim CFP As Double 'aportacion filiar
