@@ -446,7 +446,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR : Implements I_FORMULARIO
             DIAS_MES_ = DateTime.DaysInMonth(Year(P.FechaInicial), Month(P.FechaInicial))
             FACTOR_29_DE_FEBRERO = 0
             '21/10/11 TABLA: PORCIMMS
-            mDATAROWS = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            mDATAROWS = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
             If (mDATAROWS.Length > 0) Then
                 mDATAROW = mDATAROWS(0)
