@@ -129,10 +129,10 @@ Partial Public Class CLS_CRYSTAL_VTA
 
                     Dim sdi As Double = mTRAB.SueldoIntegrado
 
-                    ' The newest rate row dated up to the current clock is used, not the
-                    ' period dates. If no row matches, every rate and cap stays 0, so all
+                    ' The newest rate row dated up to the period's final date is used. If no
+                    ' row matches, every rate and cap stays 0, so all
                     ' parts come out 0.
-                    mRows1 = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    mRows1 = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If mRows1.Length > 0 Then
                         oRow1 = mRows1(0)
                         dblCPT = IIf(Not IsDBNull(oRow1("cpt")), oRow1("cpt"), 0)
