@@ -294,9 +294,9 @@ ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
             Dim SumaDiasPagadosPagoooo As Integer = 0
 
 
-            ' Picks the most recent rate row dated up to now. If no row matches, every rate stays
-            ' 0 and all IMSS provisions come out 0.
-            drs = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' Picks the most recent rate row dated up to the period's final date. If no row
+            ' matches, every rate stays 0 and all IMSS provisions come out 0.
+            drs = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If drs.Length > 0 Then
                 dr = drs(0)
                 enfgmv_p = dr("cfp")        'Cuota fija Patrón
