@@ -231,11 +231,12 @@ Partial Public Class CLS_CRYSTAL_VTA
                             .HorasExtraTotales += ITEMx.HorasExtraTotales
 
                             .HorasExtra_fijas += ITEMx.HorasExtra_fijas
+                            .IsSemanaTrunca = .IsSemanaTrunca Or ITEMx.IsSemanaTrunca
 
                             .ClavePeriodo = ITEMx.ClavePeriodo
                             .Semana = ITEMx.Semana
                         End With
-                        mArreglo.Add(ITEMX1)
+                        If ITEMx.Semana <> mSemana_Actual Then mArreglo.Add(ITEMX1)
                         mSemana_Actual = ITEMx.Semana
                     Next
 
@@ -267,10 +268,9 @@ Partial Public Class CLS_CRYSTAL_VTA
                         ITEMx.HorasExtraDobles += IIf(ITEMx.HorasExtraActuales >= nNo_ExeDobles, nNo_ExeDobles, ITEMx.HorasExtraActuales)
                         ITEMx.HorasExtraTriples += IIf(ITEMx.HorasExtraActuales >= nNo_ExeDobles, ITEMx.HorasExtraActuales - nNo_ExeDobles, 0)
 
-                        ' This reads ITEMX1, which after the grouping loop holds the last week
-                        ' built, so the same flag applies to every week. Weeks skipped here also
-                        ' leave mSemana_Actual unchanged.
-                        If ITEMX1.IsSemanaTrunca = False Then
+                        ' A truncated week is skipped; weeks skipped here also leave mSemana_Actual
+                        ' unchanged.
+                        If ITEMx.IsSemanaTrunca = False Then
 
                             mDobles = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, ITEMx.HorasExtraDobles, 0, nExentos, mAcumExDobles, .Item("10").Exento_UMA)
 
