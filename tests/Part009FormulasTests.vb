@@ -11962,7 +11962,8 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_VTA (#86): a week's holiday of 1 day at 150 exempts its 150 and leaves the rest of the week's cap (5 wages
+    ''' CRYSTAL_VTA (#86): a week whose first row is truncated is skipped and a week given in two rows is paid once;
+    ''' a week's holiday of 1 day at 150 exempts its 150 and leaves the rest of the week's cap (5 wages
     ''' of 100) to the week's fixed overtime (7 hours at 150 / 7 x 2, half of it exempt); fixed overtime whose exempt room
     ''' 10, 17 and 18 already used up is all taxed, never a negative exempt; paid leave of 2 days at 400 is paid positive
     ''' whether captured or counted; and company 005's branch 005 pays its union dues of 200 at month end only.
@@ -11980,6 +11981,17 @@ Public Class Part009FormulasTests
         Assert.Equal(300.0, C.Item("10C").Total, 6)
         Assert.Equal(150.0, C.Item("10C").Exento, 6)
         Assert.Equal(150.0, C.Item("EX10").Total, 6)
+        Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim S As New CLS_TIEMPoEXTRA_COLLECTION
+        S.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        S.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        S.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        S.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 200}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, W, S)
+        ' Week 2 alone, once: 8 double hours at 200 / 8 x 2.
+        Assert.Equal(8.0, W.Item("10").Cap1)
+        Assert.Equal(400.0, W.Item("10").Total, 6)
+
 
         Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
         X.Item("10").Exento = 600
