@@ -11333,7 +11333,8 @@ Public Class Part009FormulasTests
     ''' CRYSTAL_VTA_030 (#86): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
     ''' 100) is exempt as it is, one above it only up to the cap, and a 12.5% premium keeps its half; a captured premium of
     ''' 2000 is split at the cap; a proportional or captured-mode premium of nothing exempts nothing; and a worker hired on
-    ''' 1 December is in his first year in January, so the weekly vacations and aguinaldo take his factor's first row (12
+    ''' 1 December is in his first year in January, so the weekly vacations and aguinaldo and their provisions take his
+    ''' factor's first row (12
     ''' and 15 days a year over 15 days at 365).
     ''' </summary>
     <Fact>
@@ -11378,14 +11379,20 @@ Public Class Part009FormulasTests
             Assert.Equal(0.0, Z.Item("21").Exento)
             Assert.Equal(0.0, Z.Item("EXEN").Total)
 
-            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
             Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
-            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 20A 21 30 EX30", "20A 21 30", "")
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PVAC PROPV 20A 21 30 EX30", "20A 21 30", "")
             C.Item("DNOM").Total = 15
             F.p_20A_VacacionesProporcionNom(A, S, C)
             F.p_30_AGUINALDONOM_(A, S, C, Conceptos("EX30", "", ""))
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
             Assert.Equal(180.0, C.Item("20A").Total, 2)
             Assert.Equal(225.0, C.Item("30").Total, 2)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
         Finally
             Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
             gPARAMS02.Frecuencia_PrimaVac = Antes
