@@ -271,10 +271,9 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                     End If
 
                     Dim mANTIGUEDAD As Integer
-                    ' DateDiff by year counts calendar-year boundaries, not completed
-                    ' anniversaries. Someone hired in December whose period ends the next January
-                    ' gets 1 + 1 = 2.
-                    mANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years of service plus one. Someone hired in December whose period
+                    ' ends the next January gets 0 + 1 = 1.
+                    mANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                     Dim mDiasAguinaldo As Double
                     ' Single quotes in the worker type are doubled so the DataTable filter
