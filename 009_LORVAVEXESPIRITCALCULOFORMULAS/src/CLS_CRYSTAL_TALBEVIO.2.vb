@@ -282,8 +282,8 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                                 ' taxable.
                                 If Montox >= MontoExentoHE Or (MontoExentoHE > 0 And Not .Item("17").Total = 0 And mConcepto1.FestivoActual > 0) Then
                                     If MontoExentoHE > 0 Then
-                                        .Item("EX17").Total += mMontox(1)
-                                        .Item("17").Exento += mMontox(1)
+                                        .Item("EX17").Total += Math.Min(mMontox(1), MontoExentoHE)
+                                        .Item("17").Exento += Math.Min(mMontox(1), MontoExentoHE)
                                         .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                         MontoExentoHE = 0
                                     Else
