@@ -305,12 +305,11 @@ Public Class CLS_CRYSTAL_TALBEVIO_fin
                         Dim mAniosTrabajados As Integer
                         Dim mFactoresSA As DataTable
                         Dim mFactorSA As DataRow
-                        ' Days worked are divided by 365 and rounded by CInt to the nearest whole
-                        ' number (halves to even), with a floor of 1. Example: 548 days is 1.50
-                        ' years and becomes 2; 100 days gives 0 and becomes 1. Decimal.Truncate
-                        ' leaves the Integer unchanged.
+                        ' Days worked are divided by 365 in whole years, with a floor of 1.
+                        ' Example: 548 days gives 1; 100 days gives 0 and becomes 1.
+                        ' Decimal.Truncate leaves the Integer unchanged.
                         mAniosTrabajados = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        mAniosTrabajados = CInt(mAniosTrabajados / 365)
+                        mAniosTrabajados = mAniosTrabajados \ 365
                         mAniosTrabajados = Decimal.Truncate(mAniosTrabajados)
                         mAniosTrabajados = IIf(mAniosTrabajados <= 0, 1, mAniosTrabajados)
                         Dim mVacacionesSA As Double = 0
@@ -495,9 +494,9 @@ Public Class CLS_CRYSTAL_TALBEVIO_fin
                         Dim mFactoresSA As DataTable
                         Dim mFactorSA As DataRow
                         Dim mDiasAguinaldo As Integer
-                        ' Same years-worked rule as in p_20A: CInt rounding and a floor of 1.
+                        ' Same years-worked rule as in p_20A: whole years and a floor of 1.
                         mAniosTrabajados = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        mAniosTrabajados = CInt(mAniosTrabajados / 365)
+                        mAniosTrabajados = mAniosTrabajados \ 365
                         mAniosTrabajados = Decimal.Truncate(mAniosTrabajados)
                         mAniosTrabajados = IIf(mAniosTrabajados <= 0, 1, mAniosTrabajados)
                         mDiasAguinaldo = 0
@@ -523,7 +522,7 @@ Public Class CLS_CRYSTAL_TALBEVIO_fin
                     .Item("EX30").Total = mTotal30
                     .Item("30").Exento = mTotal30
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < mTotal30 And mTotal30 > 0 Then
+                ElseIf .Item("30").Total <= mTotal30 And mTotal30 > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -841,9 +840,9 @@ Public Class CLS_CRYSTAL_TALBEVIO_fin
             With mCONCEPTOS
                 If .Item("41C").Capturado Then
                     .Item("41C").Total = .Item("41C").Cap1 * mTRABAJADOR.SueldoDiario
-                    ' When captured, 41C overwrites item 40B with its own amount. PGR1 already
-                    ' received 40B's previous Total when p_40B ran earlier.
-                    .Item("40B").Total = .Item("41C").Total
+                    ' When captured, 41C is added to item 40B, so a captured 40B is kept. PGR1
+                    ' already received 40B's own Total when p_40B ran earlier.
+                    .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
                     .Item("40B").Exento = 0
                     .Item("40B").Gravado = .Item("40B").Total - .Item("40B").Exento
                 End If
