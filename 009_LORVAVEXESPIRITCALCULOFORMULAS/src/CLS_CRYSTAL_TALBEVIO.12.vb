@@ -233,10 +233,10 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
 
             DiasMesAnterior = 0
 
-            Condicion1 = "FECHA<='" & Now & "'"
-            ' Rates come from the latest dbPORCIMSS row dated up to now, and the descending sort
-            ' puts it at index 0. With no such row every rate stays 0, so all parts except dpdbp
-            ' come out 0.
+            Condicion1 = "FECHA<='" & wPERIODO.FechaFinal & "'"
+            ' Rates come from the latest dbPORCIMSS row dated up to the period's final date, and
+            ' the descending sort puts it at index 0. With no such row every rate stays 0, so all
+            ' parts except dpdbp come out 0.
             wPorcIMSS = dbPORCIMSS.Select(Condicion1, "FECHA DESC")
 
             If wPorcIMSS.Length > 0 Then
