@@ -110,9 +110,9 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
 
 
             Dim dr() As DataRow
-            ' The rates in force are taken from the newest row dated no later than the current
-            ' clock time, not the period dates.
-            dr = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' The rates in force are taken from the newest row dated no later than the period's
+            ' final date.
+            dr = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
             ' If no rate row exists, every rate and cap stays 0 and each share works out to 0, so
             ' 52 ends at 0.
