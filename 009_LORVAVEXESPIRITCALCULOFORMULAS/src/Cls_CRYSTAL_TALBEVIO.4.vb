@@ -68,11 +68,8 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
                             Dias_VacJr = 1
                         End If
 
-                        ' DateDiff by year counts calendar-year boundaries, not completed
-                        ' anniversaries. Adding 1 gives the seniority row to look up. Example:
-                        ' a hire in one year and a period ending four years later give 4 + 1 =
-                        ' 5, even before the anniversary date.
-                        AniosDif = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Completed years of service plus 1 give the seniority row to look up.
+                        AniosDif = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         rowsTIPOS = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & AniosDif & "'")
                         ValorF = 0
 
