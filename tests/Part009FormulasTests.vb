@@ -12195,4 +12195,153 @@ Public Class Part009FormulasTests
             Threading.Thread.CurrentThread.CurrentCulture = Cultura
         End Try
     End Sub
+    ''' <summary>
+    ''' CRYSTAL_TALBEVIO (#86): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half exempt) and skips
+    ''' a week whose first row is truncated; a holiday worked exempts only the 100 the week's 5 x 100 budget has left after
+    ''' 8 double hours; the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02); branch 005 of company
+    ''' 005 pays its union dues at month end only; and the company's fund liquidation (43A) is its balance 54A less half of 71.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalTalbevioOvertimePaysAWeekInTwoRowsOnceCapsTheHolidayMatchesWholeKeysAndChargesDuesAtTheMonthsEnd()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_TALBEVIO
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveCompania = "005", .ClaveSucursal = "005", .CategoriaFactor = "S", .TipoTrabajador = "S"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+
+        Dim Y As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim G As New CLS_TIEMPoEXTRA_COLLECTION
+        G.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .HorasExtraActuales = 8, .FestivoActual = 2})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, Y, G)
+        Assert.Equal(400.0, Y.Item("EX10").Total)
+        Assert.Equal(1600.0, Y.Item("17").Total)
+        Assert.Equal(100.0, Y.Item("17").Exento)
+        Assert.Equal(100.0, Y.Item("EX17").Total)
+
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02._2PorcientoSobreNomina, gPARAMS02.CuotaSindicalMonto}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            D.Item("02").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, D)
+            Assert.Equal(1000.0, D.Item("B2%N").Total)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, D.Item("BIETU").Total)
+
+            gPARAMS02.CuotaSindicalMonto = 50
+            For Each fin As Boolean In {False, True}
+                Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM DVAC DPEND", "", "58")
+                F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.FechaInicial = #4/16/2024#, .FechaFinal = #4/30/2024#, .MesFin = fin}, S, Conceptos("58", "", ""))
+                Assert.Equal(If(fin, 50.0, 0.0), S.Item("58").Total)
+            Next
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02._2PorcientoSobreNomina = Antes(2)
+            gPARAMS02.CuotaSindicalMonto = Antes(3)
+        End Try
+
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("43A 54 54A 71", "43A", "")
+        K.Item("54").AcumuladoAnual = 3000
+        K.Item("54A").AcumuladoAnual = 1000
+        K.Item("71").Total = 200
+        F.p_43A_LiquidacionFondoAhorroEmpresa(T, New CLS_PERIODO, K, Nothing, Nothing, Nothing)
+        Assert.Equal(900.0, K.Item("43A").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_TALBEVIO (#86): a worker hired on 1 December is in his first year in January, so the aguinaldo, vacation
+    ''' and premium provisions and the payroll's proportional aguinaldo take his factor's first row (15 / 12 days, 25%) over
+    ''' 15 days at 365; and that aguinaldo exempts only the 100 that the year's 30 minimum wages of 100 have left.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalTalbevioProvisionsAndTheAguinaldoTakeTheYearOfServiceAndTheExemptTheYearLeaves()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim F As New CLS_CRYSTAL_TALBEVIO
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PVAC PROPV 30 EX30", "30", "")
+            C.Item("DNOM").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+            Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("EX30", "", "")
+            M.Item("EX30").AcumuladoAnual = 2900
+            F.p_30_AGUINALDONOM_(A, S, C, M)
+            Assert.Equal(225.0, C.Item("30").Total, 2)
+            Assert.Equal(100.0, C.Item("30").Exento, 2)
+            Assert.Equal(125.0, C.Item("30").Gravado, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_TALBEVIO's settlement (CLS_CRYSTAL_TALBEVIO_fin, #86): the aguinaldo of a leave on 31 January 2024 runs from
+    ''' 1 January of the leave year (15 / 365 x 31 at 365); one equal to the year's exempt (30 x 100) is wholly exempt; the
+    ''' indemnity takes its 3 months (90 days), not the 5 of seniority; the savings box pays the balance of its deduction 64;
+    ''' and a captured 41C (2 days) adds to a captured 40B.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalTalbevioSettlementPaysTheLeaveYearsAguinaldoTheIndemnityMonthsTheSavingsBoxAndBoth40BAnd41C()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_TALBEVIO_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#, .IndemnizacionMeses = 3, .AntiguedadMeses = 5}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32 49Y 40B 41C PGR1", "30 32 49Y 40B 41C", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), N)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        F.p_32_Indemnizacion(T, New CLS_PERIODO, A, N)
+        Assert.Equal(90.0, A.Item("32").Cap1)
+        Assert.Equal(32850.0, A.Item("32").Total, 6)
+
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        K.Item("30").Capturado = True
+        K.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, K, Conceptos("EX30", "", ""), N)
+        Assert.Equal(3000.0, K.Item("30").Exento)
+        Assert.Equal(0.0, K.Item("30").Gravado)
+        Assert.Equal(3000.0, K.Item("EX30").Total)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+
+        A.Item("40B").Capturado = True
+        A.Item("40B").Cap1 = 300
+        A.Item("41C").Capturado = True
+        A.Item("41C").Cap1 = 2
+        F.p_40B_PREMIO_PUNTUALIDAD_A_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+        F.p_41C_PREMIO_ASISTENCIA_CC_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+        Assert.Equal(730.0, A.Item("41C").Total)
+        Assert.Equal(1030.0, A.Item("40B").Total)
+    End Sub
 End Class
