@@ -12263,7 +12263,7 @@ Public Class Part009FormulasTests
 
     ''' <summary>
     ''' CRYSTAL_TALBEVIO (#86): a worker hired on 1 December is in his first year in January, so the aguinaldo, vacation
-    ''' and premium provisions and the payroll's proportional aguinaldo take his factor's first row (15 / 12 days, 25%) over
+    ''' and premium provisions and the payroll's proportional vacation and aguinaldo take his factor's first row (15 / 12 days, 25%) over
     ''' 15 days at 365; and that aguinaldo exempts only the 100 that the year's 30 minimum wages of 100 have left.
     ''' </summary>
     <Fact>
@@ -12283,14 +12283,16 @@ Public Class Part009FormulasTests
         Try
             Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
             Dim F As New CLS_CRYSTAL_TALBEVIO
-            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PVAC PROPV 30 EX30", "30", "")
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PVAC PROPV 20A 21 30 EX30", "20A 21 30", "")
             C.Item("DNOM").Total = 15
             F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
             F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
             F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            F.p_20A_VacacionesProporcionNom(A, S, C)
             Assert.Equal(225.0, C.Item("AGUI").Total, 2)
             Assert.Equal(180.0, C.Item("PVAC").Total, 2)
             Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
             Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("EX30", "", "")
             M.Item("EX30").AcumuladoAnual = 2900
             F.p_30_AGUINALDONOM_(A, S, C, M)
