@@ -109,7 +109,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
                             Case Is = "Q"
                             Case Is = "S"
                         End Select
-                        If InStr("CAR, CES, CJM", mTRABAJADOR.TipoTrabajador.Trim) <> 0 Then .Total = gPARAMS02.SalarioMinimoDf * 0.1 * DiasTrabajar
+                        If Array.IndexOf(New String() {"CAR", "CES", "CJM"}, mTRABAJADOR.TipoTrabajador.Trim) >= 0 Then .Total = gPARAMS02.SalarioMinimoDf * 0.1 * DiasTrabajar
                         If .Total >= PTOP20 Then .Total = PTOP20
                     End If
                     ' The whole premium is taxable.
