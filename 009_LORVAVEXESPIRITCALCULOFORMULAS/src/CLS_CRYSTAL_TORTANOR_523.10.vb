@@ -222,6 +222,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -248,6 +249,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_TORTANOR_523.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -274,6 +276,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_TORTANOR_523.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -316,6 +319,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
