@@ -318,11 +318,9 @@ Public Class CLS_CRYSTAL_TORTANOR_523_fin
                             Dim DIAS_NOMINA As Double = 0    'CALCULOS DE DIAS DE VACACIONES NO GOZADOS
 
                             Dim ANIOS As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                            ' Assigning the Double quotient to an Integer rounds to the nearest
-                            ' whole number instead of truncating. So 548 days gives 2 years and
-                            ' 547 days gives 1, and the Truncate on the next line has nothing left
-                            ' to drop. A quotient of exactly .5 rounds to the even neighbour.
-                            ANIOS = ANIOS / 365
+                            ' Integer division drops the fraction, so 548 days and 547 days both
+                            ' give 1 year.
+                            ANIOS = ANIOS \ 365
                             ANIOS = Decimal.Truncate(ANIOS)
                             ' Fewer than one full year still uses the table row for year 1.
                             ANIOS = IIf(ANIOS <= 0, 1, ANIOS)
@@ -484,7 +482,7 @@ Public Class CLS_CRYSTAL_TORTANOR_523_fin
 
                     If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
                         'DETERMINA LA FECHA DE INICIO DEL AÑO DE FORMA NORMAL
-                        FECHA_CORTE_INICIAL = CDate("01/01/" & Date.Now.Year.ToString)
+                        FECHA_CORTE_INICIAL = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
 
                         '*: VERIFICA SI EL EMPLEADO INGRESE DESPUES DE LA FECHA DE INICIO DEL AÑO
                         If mFINIQUITO.FechaIngreso >= FECHA_CORTE_INICIAL Then
@@ -523,9 +521,9 @@ Public Class CLS_CRYSTAL_TORTANOR_523_fin
                         mCONCEPTOS.Item("30").Total = MontoAguinaldo
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                         Dim ANIOS As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        ' Same conversion as in concept 20A: the Integer assignment rounds to the
-                        ' nearest whole year, so 548 days counts as 2 years.
-                        ANIOS = ANIOS / 365
+                        ' Same conversion as in concept 20A: integer division keeps whole years,
+                        ' so 548 days counts as 1 year.
+                        ANIOS = ANIOS \ 365
                         ANIOS = Decimal.Truncate(ANIOS)
                         ANIOS = IIf(ANIOS <= 0, 1, ANIOS)
 
@@ -557,7 +555,7 @@ Public Class CLS_CRYSTAL_TORTANOR_523_fin
                     .Item("EX30").Total = mEXENTOACUMULA1
                     .Item("30").Exento = mEXENTOACUMULA1
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < mEXENTOACUMULA1 And mEXENTOACUMULA1 > 0 Then
+                ElseIf .Item("30").Total <= mEXENTOACUMULA1 And mEXENTOACUMULA1 > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -1150,7 +1148,7 @@ Public Class CLS_CRYSTAL_TORTANOR_523_fin
                     ' A captured amount replaces any balance. With no capture and no balance,
                     ' Total keeps its value from entry.
                     .Total = .Cap1
-                ElseIf mSALDOS.Item("49Y") IsNot Nothing Then
+                ElseIf mSALDOS.Item("64") IsNot Nothing Then
                     .Total = mSALDOS.Item("64").Saldo
                 End If
             End With
