@@ -12346,4 +12346,183 @@ Public Class Part009FormulasTests
         Assert.Equal(730.0, A.Item("41C").Total)
         Assert.Equal(1030.0, A.Item("40B").Total)
     End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_TORTANOR_523 (#86): a week given in two rows is paid once and a week with a row marked truncated is not
+    ''' paid; a holiday takes as exempt no more than the week's budget leaves (100 after 400 of double hours), not the
+    ''' helper's 600.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalTortanor523OvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndCapsTheHoliday()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_TORTANOR_523
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        ' Week 1 alone, once for its two rows: 2 hours at 400 / 8 x 2, half of it exempt.
+        Assert.Equal(2.0, C.Item("10").Cap1)
+        Assert.Equal(200.0, C.Item("10").Total)
+        Assert.Equal(100.0, C.Item("EX10").Total)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim W As New CLS_TIEMPoEXTRA_COLLECTION
+        W.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .HorasExtraActuales = 8, .FestivoActual = 2})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, D, W)
+        Assert.Equal(400.0, D.Item("EX10").Total)
+        Assert.Equal(1600.0, D.Item("17").Total)
+        Assert.Equal(100.0, D.Item("17").Exento)
+        Assert.Equal(100.0, D.Item("EX17").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_TORTANOR_523 (#86): without the year's accumulations, an anniversary premium under its cap (15 minimum
+    ''' wages of 100) is exempt as it is and one above it only up to the cap, and a premium of nothing, proportional or
+    ''' captured, exempts nothing; and a worker hired on 1 December is in his first year in January, so the aguinaldo
+    ''' provision takes his factor's first row (15 days a year over 15 days at 365).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalTortanor523PremiumsExemptNoMoreThanTheyPayAndTheAguinaldoProvisionTakesTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_CRYSTAL_TORTANOR_523
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            Dim T As New CLS_TRABAJADORc With {.FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = 25}
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+            Assert.Equal(Caso(1), V.Item("21").Total)
+            Assert.Equal(Caso(2), V.Item("21").Exento)
+            Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+        Next
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, K, Nothing)
+        Assert.Equal(0.0, K.Item("EX21").Total)
+        Assert.Equal(0.0, K.Item("21").Gravado)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15)
+        Tipos.Rows.Add("A", "2", 30)
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI", "", "")
+            C.Item("DNOM").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#},
+                                          New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_TORTANOR_523 (#86): paid leave is paid, captured (1 day) or counted (2) at 400; a suspension captured as
+    ''' an amount is deducted; the punctuality and attendance premiums (10% of the wage of 100 a day) and the meal charge
+    ''' go to the listed worker types whole, not to a blank or partial type; the fund of a payroll of type 6 leaves no
+    ''' taxable part in PSGR; and the social-welfare list takes its keys whole, typed with spaces (5 is not 45).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalTortanor523PaysLeaveChargesSuspensionsMatchesWholeTypesAndKeysAndTaxesNoUnpaidFund()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_TORTANOR_523
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .TipoTrabajador = ""}
+        For Each Capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = Capturado
+            L.Item("02I").Cap1 = 1
+            L.Item("DIASC").Total = 2
+            F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(If(Capturado, 400.0, 800.0), L.Item("02I").Total)
+        Next
+        Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("02H DIASS", "02H", "")
+        U.Item("02H").Capturado = True
+        U.Item("02H").Cap2 = 300
+        F.p_02H_Suspendido(T, New CLS_PERIODO, U, Nothing, Nothing, Nothing)
+        Assert.Equal(-300.0, U.Item("02H").Total)
+
+        For Each Tipo As String In {"", "CA", "CES"}
+            T.TipoTrabajador = Tipo
+            Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("40 41 DNOM DVIG SEPD DPEND DAUS", "40 41", "")
+            B.Item("DNOM").Total = 15
+            B.Item("DVIG").Total = 15
+            F.p_40_PremioPuntualidad(T, New CLS_PERIODO, B, Nothing, Nothing, Nothing)
+            F.p_41_PremioAsistencia(T, New CLS_PERIODO, B, Nothing, Nothing, Nothing)
+            Assert.Equal(If(Tipo = "CES", 150.0, 0.0), B.Item("40").Total, 6)
+            Assert.Equal(If(Tipo = "CES", 150.0, 0.0), B.Item("41").Total, 6)
+            Dim G As CLS_COLLECTION_CONCEPTOS = Conceptos("40 41 59", "40 41", "59")
+            G.Item("40").Total = 150
+            G.Item("41").Total = 150
+            F.d_59_COMEDOREMPLEADOS_(T, New CLS_PERIODO, G)
+            Assert.Equal(If(Tipo = "CES", 300.0, 0.0), G.Item("59").Total)
+        Next
+
+        Dim Antes As Object() = {gPARAMS02.FondoAhorroCp, gPARAMS02.ConceptosPrevisionSocial}
+        Try
+            gPARAMS02.FondoAhorroCp = 0.13
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 PSGR DVAC DNOM DVIG SEPD DPEND DIASO DIASC DAUS", "42", "")
+            A.Item("DNOM").Total = 15
+            A.Item("DVIG").Total = 15
+            Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("EX42", "", "")
+            M.Item("EX42").AcumuladoMensual = 3500
+            F.p_42_FondoAhorro(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 1000, .TipoTrabajador = "C", .ClaveCompania = "", .ClaveDepartamento = "", .ClavePuesto = ""},
+                               New CLS_PERIODO With {.TipoNomina = 6}, A, M, Nothing, Nothing, "N")
+            Assert.Equal(0.0, A.Item("42").Total)
+            Assert.Equal(0.0, A.Item("PSGR").Total)
+
+            gPARAMS02.ConceptosPrevisionSocial = "27, 45,"
+            Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 45 5 49 EX49", "45 5", "")
+            W.Item("DNOM").Total = 5
+            W.Item("45").Total = 1000
+            W.Item("5").Total = 300
+            F.c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, W)
+            Assert.Equal(1000.0, W.Item("49").Total)
+        Finally
+            gPARAMS02.FondoAhorroCp = Antes(0)
+            gPARAMS02.ConceptosPrevisionSocial = Antes(1)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_TORTANOR_523's settlement (CLS_CRYSTAL_TORTANOR_523_fin, #86): the aguinaldo of a leave on 31 January 2024
+    ''' runs from 1 January of the leave year (15 / 365 x 31 at 365); an aguinaldo of exactly the 3,000 the cap leaves is
+    ''' wholly exempt; and the savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalTortanor523SettlementPaysTheLeaveYearsAguinaldoExemptsItAtTheCapAndPaysTheSavingsBox()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_TORTANOR_523_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim Baja As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap2 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(3000.0, B.Item("EX30").Total)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
 End Class
