@@ -28,9 +28,8 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
                 DiasMesconfianza = 1
             End If
 
-            ' DateDiff by year counts calendar-year changes, not full years, and the +1 makes the
-            ' first year 1. A hire and period end four calendar years apart look up antiguedad 5.
-            Dim annos As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service, and the +1 makes the first year 1.
+            Dim annos As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' With no matching row for this worker type and seniority, TOTAL_BASE stays 0 and PVAC
             ' is set to 0.
             Dim dr1() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & annos & "'")
@@ -77,7 +76,7 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
             Dim QS As Integer = IIf(Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0) 'PARA CONSIDERAR CATEGORIA 7x30 DIAS 1 SEMANALLA
-            Dim annos As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim annos As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim dr1() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & annos & "'")
 
             If dr1.Length > 0 Then
