@@ -610,9 +610,9 @@ Partial Public Class CLS_CRYSTAL_TORTANOR_523
                                       vDiasPago
           Dim mSB As Double = vTRABAJADOR.SueldoIntegrado
 
-          ' Rows are sorted newest first, so row 0 is the latest rate set dated on or before now.
-          ' With no rows, every rate stays 0 and every contribution is 0.
-          Dim DRows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+          ' Rows are sorted newest first, so row 0 is the latest rate set dated on or before the
+          ' period's final date. With no rows, every rate stays 0 and every contribution is 0.
+          Dim DRows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
           Dim DRow As DataRow
           Dim vCPT, vPDT, vCRPT, vIVT, vCVT As Double
           Dim vCVST, vIVST As Integer
