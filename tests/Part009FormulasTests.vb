@@ -12382,8 +12382,8 @@ Public Class Part009FormulasTests
     ''' <summary>
     ''' CRYSTAL_TORTANOR_523 (#86): without the year's accumulations, an anniversary premium under its cap (15 minimum
     ''' wages of 100) is exempt as it is and one above it only up to the cap, and a premium of nothing, proportional or
-    ''' captured, exempts nothing; and a worker hired on 1 December is in his first year in January, so the aguinaldo
-    ''' provision takes his factor's first row (15 days a year over 15 days at 365).
+    ''' captured, exempts nothing; and a worker hired on 1 December is in his first year in January, so the aguinaldo,
+    ''' vacation and premium provisions take his factor's first row (15 / 12 days, 25%) over 15 days at 365.
     ''' </summary>
     <Fact>
     Public Sub CrystalTortanor523PremiumsExemptNoMoreThanTheyPayAndTheAguinaldoProvisionTakesTheYearOfService()
@@ -12412,18 +12412,23 @@ Public Class Part009FormulasTests
         Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
         Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
         Dim Tipos As New DataTable
-        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo"}
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
             Tipos.Columns.Add(columna)
         Next
-        Tipos.Rows.Add("A", "1", 15)
-        Tipos.Rows.Add("A", "2", 30)
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
         Try
             Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
-            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI", "", "")
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI PVAC PROPV", "", "")
             C.Item("DNOM").Total = 15
-            F.c_AGUI_PROVISION_AGUINALDO_(New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#},
-                                          New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}, C)
+            Dim A As New CLS_TRABAJADORc With {.SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
             Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
         Finally
             Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
         End Try
