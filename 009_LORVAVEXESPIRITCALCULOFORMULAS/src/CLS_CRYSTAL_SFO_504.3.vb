@@ -219,11 +219,11 @@ Partial Public Class CLS_CRYSTAL_SFO_504
                         If row.Length > 0 Then COMP_EJECUTIVA = CType(IIf(Not IsDBNull(row(0).Item("COMP_EJECUTIVA")), row(0).Item("COMP_EJECUTIVA"), False), Boolean)
 
                         If COMP_EJECUTIVA Then
-                            ' InStr returns a position, so the key appearing anywhere in the list
-                            ' counts as a match. Leaving here skips the Exento and Gravado
-                            ' assignments below, while Total is already zero.
-                            If InStr(gPARAMS02.NoPagaFondoDepto, T.ClaveDepartamento.Trim) Then Exit Function
-                            If InStr(gPARAMS02.NoPagaFondoPuesto, T.ClavePuesto.Trim) Then Exit Function
+                            ' The key is matched as a whole entry of the comma-separated list; an empty key
+                            ' matches none. Leaving here skips the Exento and Gravado assignments below,
+                            ' while Total is already zero.
+                            If T.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Strings.Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & T.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
+                            If T.ClavePuesto.Trim <> "" AndAlso InStr("," & Strings.Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & T.ClavePuesto.Trim & ",") <> 0 Then Exit Function
                             DiasT = mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("DVAC").Total + mCONCEPTOS.Item("SEPD").Total
                             DiasC = mCONCEPTOS.Item("DVAC").Total + mCONCEPTOS.Item("DIASC").Total + mCONCEPTOS.Item("DPEND").Total
                             DiasDev = mCONCEPTOS.Item("DAUS").Total
