@@ -277,8 +277,8 @@ Partial Public Class CLS_CRYSTAL_SHAM
                             ' Excluded departments and positions leave Total at 0. They also
                             ' return before Exento and Gravado are set, so those fields keep their
                             ' earlier values.
-                            If InStr(gPARAMS02.NoPagaFondoDepto, TrabajadorX.ClaveDepartamento.Trim()) <> 0 Then Exit Function
-                            If InStr(gPARAMS02.NoPagaFondoPuesto, TrabajadorX.ClavePuesto.Trim()) <> 0 Then Exit Function
+                            If TrabajadorX.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & TrabajadorX.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
+                            If TrabajadorX.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & TrabajadorX.ClavePuesto.Trim & ",") <> 0 Then Exit Function
 
                             agng = 0
                             Dim auseno As Double = 0
