@@ -248,11 +248,11 @@ Partial Public Class CLS_CRYSTAL_VTA
                             v_compensacion_ejecutiva = IIf(Not IsDBNull(coltrab(0)("COMP_EJECUTIVA")), coltrab(0)("COMP_EJECUTIVA"), False)
                         End If
                         If v_compensacion_ejecutiva Then
-                            ' Plain substring search with no comma delimiters. Jumping to
-                            ' SaleFuncion leaves Total at the 0 set above and leaves Exento and
-                            ' Gravado unchanged.
-                            If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim()) <> 0 Then GoTo SaleFuncion
-                            If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim()) <> 0 Then GoTo SaleFuncion
+                            ' The key is matched as a whole entry of the comma-separated list; an empty key
+                            ' matches none. Jumping to SaleFuncion leaves Total at the 0 set above and
+                            ' leaves Exento and Gravado unchanged.
+                            If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then GoTo SaleFuncion
+                            If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then GoTo SaleFuncion
 
                             nBASE = mCONCEPTOS.Item("DVIG").Total + mCONCEPTOS.Item("DVAC").Total + mCONCEPTOS.Item("SEPD").Total
                             nvacaciones = mCONCEPTOS.Item("DVAC").Total + mCONCEPTOS.Item("DIASC").Total + mCONCEPTOS.Item("DPEND").Total
