@@ -12530,4 +12530,43 @@ Public Class Part009FormulasTests
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
+    ''' <summary>
+    ''' CRYSTAL_SFO_504, CRYSTAL_SHAM and CRYSTAL_VTA (#86): the executive pay's excluded departments and positions are
+    ''' taken whole, so department and position 1 are paid beside a list "10, 11".
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfo504ShamAndVtaPayTheExecutivePayToADepartmentThatIsPartOfAnExcludedOne()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Extras As Object = Tablas.GetField("gdtDATOsEXTRAS").GetValue(Nothing)
+        Dim Antes As Object() = {gPARAMS02.NoPagaFondoDepto, gPARAMS02.NoPagaFondoPuesto}
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .ClaveDepartamento = "1", .ClavePuesto = "1"}
+        Try
+            Dim extra As New DataTable
+            extra.Columns.Add("CLAVE_TRABAJADOR")
+            extra.Columns.Add("COMP_EJECUTIVA", GetType(Boolean))
+            extra.Rows.Add("1001", True)
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, extra)
+            gPARAMS02.NoPagaFondoDepto = "10, 11"
+            gPARAMS02.NoPagaFondoPuesto = "10, 11"
+            Dim Pagos As New List(Of Double)
+            For Each Clase As Integer In {1, 2, 3}
+                Dim E As CLS_COLLECTION_CONCEPTOS = Conceptos("13 DVIG DVAC SEPD DIASC DPEND DAUS DIASO", "13", "")
+                E.Item("DVIG").Total = 15
+                Select Case Clase
+                    Case 1 : Call New CLS_CRYSTAL_SFO_504().p_13_COMPENSACION_EJECUTIVA_(T, New CLS_PERIODO, E, Nothing, Nothing, Nothing)
+                    Case 2 : Call New CLS_CRYSTAL_SHAM().p_13_COMPENSACION_EJECUTIVA_(T, New CLS_PERIODO, E, Nothing, Nothing, Nothing)
+                    Case 3 : Call New CLS_CRYSTAL_VTA().p_13_COMPENSACION_EJECUTIVA_(T, New CLS_PERIODO, E, Nothing, Nothing, Nothing)
+                End Select
+                Pagos.Add(E.Item("13").Total)
+            Next
+            Assert.Equal({711.75, 711.75, 711.75}, Pagos.ToArray())
+        Finally
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, Extras)
+            gPARAMS02.NoPagaFondoDepto = Antes(0)
+            gPARAMS02.NoPagaFondoPuesto = Antes(1)
+        End Try
+    End Sub
+
 End Class
