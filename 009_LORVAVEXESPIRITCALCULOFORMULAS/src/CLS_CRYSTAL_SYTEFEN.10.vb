@@ -479,9 +479,10 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                 c_CHEQ_NOMINA_ELECTRONICA2_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The exception is shown and swallowed, so a partial payout may remain in
-            ' mCONCEPTOS.
+            ' The exception is shown and rethrown, so the caller does not keep a partial
+            ' payout.
             MessageBox.Show("CLS_CRYSTAL_SYTEFEN.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -518,8 +519,9 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The exception is shown and not rethrown.
+            ' The exception is shown and rethrown.
             MessageBox.Show("CLS_CRYSTAL_SYTEFEN.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -581,8 +583,9 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
 
             End If
         Catch ex As Exception
-            ' The message carries no class prefix and the exception is not rethrown.
+            ' The message carries no class prefix, and the exception is rethrown.
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
