@@ -274,10 +274,9 @@ eePrimaDominical:
                         'OBTIENE FACTOR (AÑOS TRABAJADOS DE LA PERSONA)
                         Dim mDiasTranscurridos As Integer
                         mDiasTranscurridos = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday) + 1
-                        ' Whole years of service are rounded, not truncated. 1,000 days give
-                        ' 2.74, which becomes 3. Anything under 183 days rounds to 0, and the
-                        ' line below raises it to 1.
-                        mDiasTranscurridos = Math.Round((mDiasTranscurridos / 365))
+                        ' Whole years of service: 1,000 days give 2. Anything under a year
+                        ' gives 0, and the line below raises it to 1.
+                        mDiasTranscurridos = mDiasTranscurridos \ 365
                         mDiasTranscurridos = Convert.ToInt32(Decimal.Truncate(mDiasTranscurridos))
 
                         mDiasTranscurridos = IIf(mDiasTranscurridos <= 0, 1, mDiasTranscurridos)
@@ -440,7 +439,7 @@ eePrimaDominical:
                         'OBTIENE FACTOR (AÑOS TRABAJADOS DE LA PERSONA)
                         Dim mDiasTranscurridos As Integer
                         mDiasTranscurridos = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday) + 1
-                        mDiasTranscurridos = Math.Round((mDiasTranscurridos / 365))
+                        mDiasTranscurridos = mDiasTranscurridos \ 365
                         mDiasTranscurridos = Convert.ToInt32(Decimal.Truncate(mDiasTranscurridos))
                         mDiasTranscurridos = IIf(mDiasTranscurridos <= 0, 1, mDiasTranscurridos)
                         'CAPTURADO
@@ -1315,7 +1314,8 @@ eePrimaDominical:
     ''' The settlement sequence. The day counters go first because every amount below reads
     ''' DVIG, DVAC, DNOM, DAUS, SEPD or DPEND. Each step shown in this class catches its own
     ''' error and shows a message, so a failing step leaves its concepts partly set and the
-    ''' sequence goes on.
+    ''' sequence goes on. An error a step passes on (as p_42_FondoAhorro does) stops the
+    ''' steps that follow and is passed on to CLS_FINIQUITO, which then saves nothing of the run.
     ''' </summary>
     Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As CLS_FINIQUITO, ByVal LiqPrestamos As Boolean)
         Try
@@ -1430,6 +1430,7 @@ eePrimaDominical:
             Call c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 End Class
