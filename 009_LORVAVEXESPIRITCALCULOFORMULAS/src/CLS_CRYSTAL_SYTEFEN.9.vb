@@ -170,9 +170,10 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                 sCadena = mCONCEPTO.Clave.Trim + ","
                 ' Option Strict is Off, so this And is bitwise: the InStr position is ANDed
                 ' with the Booleans (True is -1). The result is non-zero only when the key is
-                ' found and all three tests hold. The trailing comma in sCadena means
-                ' Conceptos2pSn must end every key with a comma, including the last.
-                If (InStr(gPARAMS02.Conceptos2pSn, sCadena) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza = True) <> 0 Then
+                ' found and all three tests hold. The key must be a whole entry of the list
+                ' (spaces stripped), so Conceptos2pSn must end every key with a comma, including
+                ' the last.
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & sCadena) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza = True) <> 0 Then
                     mCONCEPTOS("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += mCONCEPTO.Total
                 End If
