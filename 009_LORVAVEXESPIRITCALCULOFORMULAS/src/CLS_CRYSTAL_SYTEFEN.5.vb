@@ -631,9 +631,9 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                     Dim mCapt_Sal_Pdo, mRiesgo_Sal_Pdo As Integer
                     Dim mAusSbc, mAusImCap, mAusSmCap, mPrimaIVPar, mPrimaRi As Double
 
-                    ' Rates come from the most recent row dated up to now. With no row every rate
-                    ' stays 0, so 52 and 52A come out 0.
-                    mRows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' Rates come from the most recent row dated up to the period's final date, as
+                    ' the provision does. With no row every rate stays 0, so 52 and 52A come out 0.
+                    mRows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If mRows.Length > 0 Then
                         mRow = mRows(0)
                         mCapt_Pdo = IIf(Not IsDBNull(mRow("cpt")), mRow("cpt"), 0)
