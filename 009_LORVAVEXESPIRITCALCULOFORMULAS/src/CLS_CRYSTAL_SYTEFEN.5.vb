@@ -129,12 +129,12 @@ Partial Public Class CLS_CRYSTAL_SYTEFEN
                 '*********************************************************************************
                 mMARGEN = .Item("IMP1").Total - .Item("CRED").Total
 
-                ' A positive net goes to 51 and a negative one to 51A with its sign kept. An exact
-                ' zero writes neither, so both keep the values they held before this call.
+                ' A positive net goes to 51 and any other one to 51A with its sign kept, so an
+                ' exact zero clears both.
                 If mMARGEN > 0 Then
                     .Item("51").Total = mMARGEN
                     .Item("51A").Total = 0
-                ElseIf mMARGEN < 0 Then
+                Else
                     .Item("51").Total = 0
                     .Item("51A").Total = mMARGEN
                 End If
