@@ -12569,4 +12569,214 @@ Public Class Part009FormulasTests
         End Try
     End Sub
 
+
+    ''' <summary>
+    ''' CRYSTAL_SYTEFEN (#86): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt) and
+    ''' skips a week whose first row is truncated; a week with no rest day worked, after one with a rest day, keeps its cap
+    ''' for the fixed overtime (7 hours at 400 / 7 x 2, 400 of it exempt); and paid leave pays its days, captured (1) or
+    ''' counted (2), at 400.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSytefenOvertimePaysAWeekInTwoRowsOnceKeepsTheCapAfterARestDayWeekAndPaysLeave()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_SYTEFEN
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(T, P, C, H)
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim R As New CLS_TIEMPoEXTRA_COLLECTION
+        R.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .DescansoActuales = 1})
+        R.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtra_fijas = 7})
+        F.p_10_HORAS_EXTRAS_(T, P, D, R)
+        Assert.Equal(800.0, D.Item("10C").Total, 6)
+        Assert.Equal(400.0, D.Item("10C").Exento, 6)
+        Assert.Equal(400.0, D.Item("EX10").Total, 6)
+
+        For Each Capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = Capturado
+            L.Item("02I").Cap1 = 1
+            L.Item("DIASC").Total = 2
+            F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(If(Capturado, 400.0, 800.0), L.Item("02I").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SYTEFEN (#86): the punctuality and attendance premiums and the canteen take a worker of type CA or ES as
+    ''' none of CAR, CES, CJM; the 2%, IETU and social-welfare lists take their keys whole, typed with spaces (2 is not 02,
+    ''' 5 is not 45); a fund of payroll type 6, zeroed, leaves nothing of its taxed part (580 over the month's exempt room
+    ''' of 200) in PSGR; and no taxed pay clears 51 and 51A, by the table and by the projection.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSytefenMatchesWholeKeysTakesAZeroedFundOutOfPsgrAndClearsTheTaxAtNoTaxedPay()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_SYTEFEN
+        For Each Tipo As String In {"CA", "ES"}
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .TipoTrabajador = Tipo}
+            Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("40 41 59 DNOM DVIG SEPD DPEND DAUS", "40 41", "59")
+            B.Item("DNOM").Total = 15
+            B.Item("DVIG").Total = 15
+            F.p_40_PremioPuntualidad(T, New CLS_PERIODO, B, Nothing, Nothing, Nothing)
+            F.p_41_PremioAsistencia(T, New CLS_PERIODO, B, Nothing, Nothing, Nothing)
+            Assert.Equal(0.0, B.Item("40").Total)
+            Assert.Equal(0.0, B.Item("41").Total)
+            B.Item("40").Total = 100
+            B.Item("41").Total = 50
+            F.d_59_COMEDOREMPLEADOS_(T, New CLS_PERIODO, B)
+            Assert.Equal(0.0, B.Item("59").Total)
+        Next
+
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.ConceptosPrevisionSocial, gPARAMS02._2PorcientoSobreNomina,
+                                 gPARAMS02.FondoAhorroCp}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02.ConceptosPrevisionSocial = "27, 45,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            D.Item("02").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+            Assert.Equal(1000.0, D.Item("B2%N").Total)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, D.Item("BIETU").Total)
+            Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("45 5 49 EX49", "45 5", "")
+            W.Item("45").Total = 1000
+            W.Item("5").Total = 300
+            F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, W)
+            Assert.Equal(1000.0, W.Item("49").Total)
+
+            gPARAMS02.FondoAhorroCp = 0.13
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "002", .ClaveDepartamento = "10", .ClavePuesto = "20", .TipoTrabajador = "A", .SueldoDiario = 400}
+            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 PSGR DVAC DNOM SEPD DPEND DIASO DVIG DIASC DAUS", "42", "")
+            N.Item("DNOM").Total = 15
+            N.Item("DVIG").Total = 15
+            Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("EX42", "", "")
+            M.Item("EX42").AcumuladoMensual = 3700
+            F.p_42_FondoAhorro(A, New CLS_PERIODO With {.TipoNomina = 6}, N, M, Nothing, Nothing, "N")
+            Assert.Equal(0.0, N.Item("42").Total)
+            Assert.Equal(0.0, N.Item("PSGR").Total, 6)
+
+            For Each Proyecta As Boolean In {False, True}
+                Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 SUBS CRED 51 51A 800 PERC", "", "")
+                Dim Y As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 CRED", "", "")
+                Z.Item("DVIG").Total = 7
+                Z.Item("51").Total = 100
+                Z.Item("51A").Total = -50
+                If Proyecta Then
+                    F.d_51_ISPT_Proyecta(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, Z, Y)
+                Else
+                    F.d_51_ISPT_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, Z, Y)
+                End If
+                Assert.Equal(0.0, Z.Item("51").Total)
+                Assert.Equal(0.0, Z.Item("51A").Total)
+            Next
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02.ConceptosPrevisionSocial = Antes(2)
+            gPARAMS02._2PorcientoSobreNomina = Antes(3)
+            gPARAMS02.FondoAhorroCp = Antes(4)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SYTEFEN (#86): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
+    ''' 100) is exempt as it is and one above it only up to the cap, and no premium, proportional or captured, exempts
+    ''' nothing; and a worker hired on 1 December is in his first year in January, so the aguinaldo, vacation and premium
+    ''' provisions take his factor's first row (15 / 12 days, 25%) over 15 days at 365.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSytefenPremiumsExemptNoMoreThanTheyPayAndProvisionsTakeTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_CRYSTAL_SYTEFEN
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            Dim T As New CLS_TRABAJADORc With {.FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = 25}
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+            Assert.Equal(Caso(1), V.Item("21").Total)
+            Assert.Equal(Caso(2), V.Item("21").Exento)
+            Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+        Next
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, K, Nothing)
+        Assert.Equal(0.0, K.Item("EX21").Total)
+        Assert.Equal(0.0, K.Item("21").Gravado)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI PVAC PROPV", "", "")
+            C.Item("DNOM").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_SYTEFEN's settlement (CLS_CRYSTAL_SYTEFEN_fin, #86): the aguinaldo of a leave on 31 January 2024 runs from
+    ''' 1 January of the leave year (15 / 365 x 31 at 365) and, equal to the 30 minimum wages of 15.50 left, is wholly
+    ''' exempt; the indemnity takes its 3 months (90 days), not the 5 of seniority; the savings box pays the balance of its
+    ''' deduction 64; and the worker's fund refund counts a missing company balance (54A) as 0.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSytefenSettlementPaysTheLeaveYearsAguinaldoTheIndemnityMonthsTheSavingsBoxAndAFundWithout54A()
+        gPARAMS02.UMA_Diario = 15.5
+        gPARAMS02.SalarioMinimoDf = 15.5
+        Dim F As New CLS_CRYSTAL_SYTEFEN_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#, .IndemnizacionMeses = 3, .AntiguedadMeses = 5}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32 49Y 54B 42", "30 32 49Y 54B", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), N)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Assert.Equal(465.0, A.Item("30").Exento, 6)
+        Assert.Equal(0.0, A.Item("30").Gravado, 6)
+        F.p_32_Indemnizacion(T, New CLS_PERIODO, A, N)
+        Assert.Equal(90.0, A.Item("32").Cap1)
+        Assert.Equal(32850.0, A.Item("32").Total, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 5000})
+        A.Item("42").Total = 200
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+        Assert.Equal(5400.0, A.Item("54B").Total)
+    End Sub
 End Class
