@@ -896,8 +896,8 @@ Inherits CLS_CRYSTAL_SFO_504
                     .Item("40B").Total = .Item("40B").Cap1
                 End If
 
-                ' p_41C_PREMIO_ASISTENCIA_CC_FIN_ runs after this and can overwrite 40B's
-                ' Total. That later value is not added to PGR1 here.
+                ' p_41C_PREMIO_ASISTENCIA_CC_FIN_ runs after this and can add to 40B's Total.
+                ' That later amount is not added to PGR1 here.
                 .Item("PGR1").Total += .Item("40B").Total
                 .Item("40B").Exento = 0
                 .Item("40B").Gravado = (.Item("40B").Total - .Item("40B").Exento)
@@ -958,7 +958,7 @@ Inherits CLS_CRYSTAL_SFO_504
                 Dim _cTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
                 If .Item("41C").Capturado Then
                     .Item("41C").Total = .Item("41C").Cap1 * _cTRABAJADOR.SueldoDiario
-                    .Item("40B").Total = .Item("41C").Total
+                    .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
                     .Item("40B").Exento = 0
                     .Item("40B").Gravado = (.Item("40B").Total - .Item("40B").Exento)
                 End If
