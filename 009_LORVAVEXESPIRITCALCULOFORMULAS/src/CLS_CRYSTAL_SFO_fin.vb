@@ -894,7 +894,7 @@ Public Class CLS_CRYSTAL_SFO_fin
                 Dim mConcDR As CLS_CONCEPTO
 
                 ' Adds whatever 40B holds at this point, captured or not. p_41C runs later and may
-                ' overwrite 40B.
+                ' add to 40B.
                 mConcDR = .Item("PGR1")
                 mConcDR.Total += .Item("40B").Total
 
@@ -960,9 +960,9 @@ Public Class CLS_CRYSTAL_SFO_fin
 
                 If .Item("41C").Capturado Then
                     .Item("41C").Total = .Item("41C").Cap1 * mTRABAJADOR.SueldoDiario
-                    ' 40B is overwritten with this total as fully taxable. 40B already added its
-                    ' own value into PGR1 earlier in the sequence.
-                    .Item("40B").Total = .Item("41C").Total
+                    ' This total is added to 40B as fully taxable. 40B already added its own value
+                    ' into PGR1 earlier in the sequence.
+                    .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
                     .Item("40B").Exento = 0
                     .Item("40B").Gravado = .Item("40B").Total - .Item("40B").Exento
                 End If
