@@ -906,10 +906,10 @@ SALIR:
                 '********************************************************
                 ''Obtenemos el Gravado Proporcional
                 If .Item("41C").Capturado Then
-                    ' Cap1 counts days at the daily wage. The amount is mirrored into 40B as fully
+                    ' Cap1 counts days at the daily wage. The amount is added to 40B as fully
                     ' taxable.
                     .Item("41C").Total = .Item("41C").Cap1 * mTRABAJADORh.SueldoDiario
-                    .Item("40B").Total = .Item("41C").Total
+                    .Item("40B").Total = .Item("40B").Total + .Item("41C").Total
                     .Item("40B").Exento = 0
                     .Item("40B").Gravado = .Item("40B").Total - .Item("40B").Exento
                 End If
