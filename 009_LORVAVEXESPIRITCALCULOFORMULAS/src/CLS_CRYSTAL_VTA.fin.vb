@@ -758,11 +758,11 @@ TRADICIONAL:
             Dim miTRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
 
             If CONCEPTOS("41C").Capturado Then
-                ' Cap1 is days at the daily wage. The same amount overwrites 40B, which
+                ' Cap1 is days at the daily wage. The same amount is added to 40B, which
                 ' p_40B_PREMIO_PUNTUALIDAD_A_FIN_ has already added to PGR1, so PGR1 keeps the
                 ' earlier 40B figure.
                 CONCEPTOS("41C").Total = CONCEPTOS("41C").Cap1 * miTRABAJADOR.SueldoDiario
-                CONCEPTOS("40B").Total = CONCEPTOS("41C").Total
+                CONCEPTOS("40B").Total = CONCEPTOS("40B").Total + CONCEPTOS("41C").Total
                 CONCEPTOS("40B").Exento = 0
                 CONCEPTOS("40B").Gravado = CONCEPTOS("40B").Total - CONCEPTOS("40B").Exento
             End If
