@@ -12779,4 +12779,41 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, A.Item("49Y").Total)
         Assert.Equal(5400.0, A.Item("54B").Total)
     End Sub
+    ''' <summary>
+    ''' The settlements of CRYSTAL_SFO_504, CRYSTAL_SFO, CRYSTAL_SHAM and CRYSTAL_VTA (#86): a captured 41C (2 days at 365)
+    ''' adds to a captured 40B of 300.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfo504SfoShamAndVtaSettlementsAddACaptured41CTo40B()
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365}
+        Dim Premios As New List(Of Double)
+        For Each Clase As Integer In {1, 2, 3, 4}
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("40B 41C PGR1", "40B 41C", "")
+            A.Item("40B").Capturado = True
+            A.Item("40B").Cap1 = 300
+            A.Item("41C").Capturado = True
+            A.Item("41C").Cap1 = 2
+            Select Case Clase
+                Case 1
+                    Dim F As New CLS_CRYSTAL_SFO_504_fin
+                    F.p_40B_PREMIO_PUNTUALIDAD_A_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+                    F.p_41C_PREMIO_ASISTENCIA_CC_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+                Case 2
+                    Dim F As New CLS_CRYSTAL_SFO_fin
+                    F.p_40B_PREMIO_PUNTUALIDAD_A_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+                    F.p_41C_PREMIO_ASISTENCIA_CC_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+                Case 3
+                    Dim F As New CLS_CRYSTAL_SHAM_fin
+                    F.p_40B_PREMIO_PUNTUALIDAD_A_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+                    F.p_41C_PREMIO_ASISTENCIA_CC_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+                Case 4
+                    Dim F As New CLS_CRYSTAL_VTA_fin
+                    F.p_40B_PREMIO_PUNTUALIDAD_A_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+                    F.p_41C_PREMIO_ASISTENCIA_CC_FIN_(T, New CLS_PERIODO, A, Nothing, Nothing, Nothing)
+            End Select
+            Premios.Add(A.Item("40B").Total)
+        Next
+        Assert.Equal({1030.0, 1030.0, 1030.0, 1030.0}, Premios.ToArray())
+    End Sub
+
 End Class
