@@ -25,11 +25,8 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                     Dim mTiempoEx As CLS_TIEMPoEXTRA
                     Dim mCOlTiempoEx As New CLS_TIEMPoEXTRA_COLLECTION
                     Dim mSemanaAct As Integer = 0
-                    Dim mLista As Integer = 0
 
                     For Each mTiempoEx In mCONCEPTOSHrs
-                        mLista += 1
-
                         ' Entries for one week must arrive next to each other, because a week that
                         ' reappears after a different week gets a fresh accumulator. Week numbers
                         ' must also be nonzero: an entry for week 0 at the start takes the lookup
@@ -86,8 +83,8 @@ Partial Public Class CLS_CRYSTAL_TORTANOR
                             mMontoExIniPer_10 = 0
                         End If
 
-                        ' The multiplier is 1, whatever the number of input entries. SUB_HORAS_EXTRAS_DOBLES_P_ and
-                        ' SUB_HORAS_EXTRAS_FIJAS_P_ ignore it and SUB_FESTIVO_ overwrites it. Only
+                        ' The multiplier is 1. SUB_HORAS_EXTRAS_DOBLES_P_ and SUB_HORAS_EXTRAS_FIJAS_P_
+                        ' ignore it and SUB_FESTIVO_ overwrites it. Only
                         ' SUB_DESCANSO_ uses it, as a multiplier of its cap.
                         mHorasExtras_Dobles_Max = 1
 
