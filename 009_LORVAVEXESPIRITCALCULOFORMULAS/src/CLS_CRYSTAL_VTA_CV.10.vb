@@ -32,9 +32,9 @@ Partial Public Class CLS_CRYSTAL_VTA_CV : Implements I_FORMULARIO
                 Dim _UMA As Double = IIf(.Item("58").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                 If .Item("58").Capturado Then
                     .Item("58").Total = .Item("58").Cap1
-                ElseIf mTRABAJADOR.CategoriaFactor.Trim = "S" And gPARAMS02.CuotaSindicalMonto <> 0 And (mTRABAJADOR.ClaveCompania.Trim <> "001" And mTRABAJADOR.ClaveCompania.Trim <> "002" And mTRABAJADOR.ClaveCompania.Trim <> "003" And mTRABAJADOR.ClaveCompania.Trim <> "004" And mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") Or (mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005") Then
+                ElseIf mTRABAJADOR.CategoriaFactor.Trim = "S" And gPARAMS02.CuotaSindicalMonto <> 0 And (mTRABAJADOR.ClaveCompania.Trim <> "001" And mTRABAJADOR.ClaveCompania.Trim <> "002" And mTRABAJADOR.ClaveCompania.Trim <> "003" And mTRABAJADOR.ClaveCompania.Trim <> "004" And mTRABAJADOR.ClaveCompania.Trim <> "005" And mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") Or (mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005") Then
                     ' VB's And binds tighter than Or, so this branch takes either an "S" worker
-                    ' outside companies 001-004, 006 and 012 when CuotaSindicalMonto is nonzero,
+                    ' outside companies 001-006 and 012 when CuotaSindicalMonto is nonzero,
                     ' or any company 005 worker outside branch 005, whatever the category or
                     ' amount.
                     .Item("58").Total = gPARAMS02.CuotaSindicalMonto  'viene de ESPIRIT
