@@ -539,14 +539,14 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                 Dim mConceptoIn As String = mConcepto.Clave.Trim + ","
                 ' InStr gives 0 when the key is absent, so only listed concepts of type "P" are
                 ' added.
-                If (InStr(gPARAMS02.ConceptosPrevisionSocial, mConceptoIn) And mConcepto.TipoConcepto.Trim() = "P") Then
+                If (InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & mConceptoIn) And mConcepto.TipoConcepto.Trim() = "P") Then
                     ' Adds onto the existing Total of 49, which is not reset here, so running this
                     ' twice counts the amounts twice.
                     mCONCEPTOSx.Item("49").Total += mConcepto.Total
                 End If
             Next
-            ' EX49 receives the whole accumulated amount of 49.
-            mCONCEPTOSx.Item("EX49").Total = mCONCEPTOSx.Item("49").Total
+            ' EX49 receives the accumulated amount of 49, up to the exempt limit mMONTO.
+            mCONCEPTOSx.Item("EX49").Total = Min(CDbl(mCONCEPTOSx.Item("49").Total), mMONTO)
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
