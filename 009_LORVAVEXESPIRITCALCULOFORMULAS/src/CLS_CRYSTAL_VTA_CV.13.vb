@@ -190,16 +190,16 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
             mCONCEPTOS("BIETU").Total = 0
 
             For Each concepto As CLS_CONCEPTO In mCONCEPTOS
-                ' The key is matched with a trailing comma against Conceptos2pSn, so every
-                ' entry in that list, including the last, needs a comma after it.
+                ' The key is matched between commas against Conceptos2pSn (spaces stripped), so
+                ' every entry in that list, including the last, needs a comma after it.
                 Dim clave_ As String = concepto.Clave.Trim & ","
-                If (InStr(gPARAMS02.Conceptos2pSn, clave_) And concepto.TipoConcepto.Trim = "P") And (concepto.Total <> 0) And (concepto.Totaliza) Then
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & clave_) And concepto.TipoConcepto.Trim = "P") And (concepto.Total <> 0) And (concepto.Totaliza) Then
                     ' The 2% factor is applied as stored, not divided by 100 as FactorSubcidio
                     ' is. B2%N keeps the untaxed base for the same concepts.
                     mCONCEPTOS("2%SN").Total += (concepto.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS("B2%N").Total += concepto.Total
                 End If
-                If (InStr(gPARAMS02.ConceptosIETU, concepto.Clave.Trim)) Then
+                If (InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & concepto.Clave.Trim & ",")) Then
                     mCONCEPTOS("BIETU").Total += concepto.Total
                 End If
             Next
