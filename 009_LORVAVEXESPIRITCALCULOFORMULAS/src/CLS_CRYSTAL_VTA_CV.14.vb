@@ -321,10 +321,11 @@ Partial Public Class CLS_CRYSTAL_VTA_CV : Implements I_FORMULARIO
 
 
         Catch ex As Exception
-            ' Any exception stops the remaining steps for this worker. It is reported only in a
-            ' message box and not rethrown, so concepts computed before the failure stay in the
-            ' collection and the caller is not told.
+            ' Any exception stops the remaining steps for this worker. It is reported in a
+            ' message box and then rethrown, so the caller is told. Concepts computed before the
+            ' failure stay in the collection.
             MessageBox.Show("CLS_CRYSTAL_VTA_CV.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -403,9 +404,10 @@ Partial Public Class CLS_CRYSTAL_VTA_CV : Implements I_FORMULARIO
             End If
 
         Catch ex As Exception
-            ' As in the regular payroll, a failure is only shown in a message box. The steps
+            ' As in the regular payroll, a failure is shown in a message box and rethrown. The steps
             ' already run for this worker keep their results.
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
