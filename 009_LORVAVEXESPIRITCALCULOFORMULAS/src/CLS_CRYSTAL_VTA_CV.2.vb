@@ -174,12 +174,12 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                 ElseIf mTRABAJADOR.Activo And mTRABAJADOR.CategoriaFactor = "S" Then
                     ' The floor is 16 days of the daily base, e.g. 200.00 × 16 = 3,200.00.
                     ' Concept 31 must already be totalled for this run. With 31 at 2,800.00
-                    ' the result is 400.00. If 31 is above the floor the result is negative
-                    ' and is still added to PGR2.
+                    ' the result is 400.00. If 31 is at or above the floor no compensation
+                    ' is paid.
                     Dim SalarioMinimoDF As Double = CDbl(IIf(.Item("08A").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 16
 
                     ' NO EXISTE SUELDO
-                    If .Item("31").Total <> 0 Then
+                    If .Item("31").Total <> 0 And .Item("31").Total < SalarioMinimoDF Then
                         'SI TIENE SUELDO, AL SALARIO MINIMO RESTAR EL SUELDO PERCIBIDO PARA OBTENER EL SUBSIDIO.
                         .Item("08A").Total = SalarioMinimoDF - .Item("31").Total
                     End If
@@ -248,12 +248,13 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                                 .HorasExtraAnteriores += categoria.HorasExtraAnteriores
                                 .HorasExtraTotales += categoria.HorasExtraTotales
                                 .HorasExtra_fijas += categoria.HorasExtra_fijas
+                                .IsSemanaTrunca = .IsSemanaTrunca Or categoria.IsSemanaTrunca
 
                                 .ClavePeriodo = categoria.ClavePeriodo
                                 .Semana = categoria.Semana
                             End With
                             'COLLECTION DEL CONCEPTO.
-                            CatalogoHrs.Add(sCategoria)
+                            If categoria.Semana <> CategoriaIni Then CatalogoHrs.Add(sCategoria)
                             CategoriaIni = categoria.Semana
                         Next
 
@@ -290,7 +291,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                             categoria.HorasExtraTriples += IIf(categoria.HorasExtraActuales >= nDescanso, categoria.HorasExtraActuales - nDescanso, 0)
 
                             '05.- INICIO CALCULO HORAS EXTRAS SEPARADOS POR PROGRAMA TRABAJADO
-                            If Not (sCategoria.IsSemanaTrunca) Then
+                            If Not (categoria.IsSemanaTrunca) Then
                                 '01.- INCIO CALCULO HORAS EXTRAS DOBLES
                                 ' ENVVIO LOS DATOS AL FORMULARIO PARA OBTENER LOS DATOS FACTOR EXENTO, MONTOS TOTALES.())
                                 Dim ArregloDobles() As Double = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, categoria.HorasExtraDobles, 0, nDomingo, AcumEx, .Item("10").Exento_UMA)
