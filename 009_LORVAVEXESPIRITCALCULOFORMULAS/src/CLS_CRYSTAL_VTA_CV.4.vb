@@ -80,11 +80,11 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                             MesCompleto = 1
                         End If
 
-                        ' DateDiff by Year counts calendar-year boundaries crossed, not full years
-                        ' served. A hire in December and a period ending the next January give 1 +
-                        ' 1 = 2. The result is the seniority key for the lookup, not a count of
+                        ' Completed years served up to the period end, plus one. A hire in December
+                        ' and a period ending the next January give 0 + 1 = 1. The result is the
+                        ' seniority key for the lookup, not a count of
                         ' days.
-                        NumeroDias = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        NumeroDias = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         miRows = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & NumeroDias & "'")
                         PorcentajeVacaciones = 0
                         ' With no matching row the fraction stays 0. Then 20A is zero, but 21 is
@@ -151,8 +151,8 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                                     .Item("21").Total = 0
                                 End If
 
-                                ' EX21 is reset first. A zero or negative premium, or a missing
-                                ' annual collection, then leaves no exemption from an earlier run.
+                                ' EX21 is reset first. A zero or negative premium then leaves no
+                                ' exemption from an earlier run.
                                 .Item("EX21").Total = 0
 
                                 If .Item("21").Total > 0 Then
@@ -199,8 +199,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                             End If
                                         End If
-                                    End If
-                                Else
+                                    Else
                                     ' Without an annual collection the cap is applied to this
                                     ' period alone, with no memory of earlier periods.
                                     If .Item("21").Total > LimiteExento And .Item("21").Total > 0 Then
@@ -211,6 +210,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                                         .Item("EX21").Total = .Item("21").Total
                                         .Item("21").Exento = .Item("21").Total
                                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
+                                    End If
                                     End If
                                 End If
                             Else
@@ -450,7 +450,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                     End If
                                 Else
-                                    If LimiteExento > .Item("21").Total And .Item("21").Total > 0 Then
+                                    If .Item("21").Total > LimiteExento Then
                                         .Item("EX21").Total = LimiteExento
                                         .Item("PGR1").Total += (.Item("21").Total - LimiteExento)
                                         .Item("21").Exento = LimiteExento
