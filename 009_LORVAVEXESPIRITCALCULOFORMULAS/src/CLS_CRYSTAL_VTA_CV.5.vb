@@ -219,9 +219,11 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
         Try
             With mCONCEPTOS
 
-                ' The cap here is always 30 daily units, taken from UMA or the minimum wage
-                ' according to Exento_UMA.
+                ' The yearly cap is 30 daily units, taken from UMA or the minimum wage
+                ' according to Exento_UMA, less the exempt amount accumulated this year.
                 Dim Exento_Aguinaldo As Double = CDbl(IIf(mCONCEPTOS.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)) * 30
+                Exento_Aguinaldo = Exento_Aguinaldo - mANUALES.Item("EX30").AcumuladoAnual
+                Exento_Aguinaldo = IIf(Exento_Aguinaldo <= 0, 0, Exento_Aguinaldo)
                 Dim Dias_Mes As Integer = Date.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
 
                 If .Item("30").Capturado Then
@@ -249,10 +251,9 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                         bono = 1
                     End If
 
-                    ' DateDiff by year counts calendar-year boundaries crossed, not full years
-                    ' worked. A worker hired in December whose period ends the next January
-                    ' gets 1 + 1 = 2.
-                    Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years worked plus one. A worker hired in December whose period
+                    ' ends the next January gets 0 + 1 = 1.
+                    Dim Antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                     ' Single quotes are doubled so the worker type stays one literal in the
                     ' DataTable filter. Antiguedad is compared as a quoted value.
