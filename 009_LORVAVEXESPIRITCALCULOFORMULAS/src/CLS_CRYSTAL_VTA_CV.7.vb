@@ -82,14 +82,14 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                         End If
 
                         If mCon.IsMesFin = True Then
-                            ' mCONCEPTOS("45").Total here still holds the value from before this
-                            ' call, because it is assigned further down.
-                            Dim vMonto = cMANUALES("45").AcumuladoMensual + mCONCEPTOS("45").Total
+                            ' ValorTotal holds this call's amount; mCONCEPTOS("45").Total is
+                            ' assigned further down.
+                            Dim vMonto = cMANUALES("45").AcumuladoMensual + ValorTotal
 
-                            If vMonto > vCompara1 Then
+                            If vMonto > ValorReferencia_2 * 30 Then
                                 ' At month end, whatever the month's vouchers exceed the limit by
                                 ' is added to PSGR, on top of the taxable part added below.
-                                mCONCEPTOS("PSGR").Total += vMonto - vCompara1
+                                mCONCEPTOS("PSGR").Total += vMonto - ValorReferencia_2 * 30
                             End If
 
                         End If
