@@ -41,7 +41,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV : Implements I_FORMULARIO
                     DT = 30.4166
 
                     ' With SUELDOS at zero the Double divisions below give NaN or infinity,
-                    ' not an exception.
+                    ' not an exception; PV is then reset to zero before the table lookups.
                     SUELDOS = .Item("DNOM").Total + .Item("DPEND").Total
 
                     ' Example: PGR1 6000 and SUELDOS 15 give PV = 6000 / 15 * 30.4166 =
@@ -66,6 +66,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV : Implements I_FORMULARIO
                         PV = .Item("PGR1").Total / SUELDOS * DT
                     End If
 
+                    If SUELDOS = 0 Then PV = 0
                     Dim TablaISPT As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(PV)
                     Dim TablaSubsidio As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(PV)
                     Dim TablaCredito As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(PV)
@@ -330,9 +331,9 @@ Partial Public Class CLS_CRYSTAL_VTA_CV : Implements I_FORMULARIO
 
                 varIsptSobreISRMEnsual1.CalculoReglamento113SinSubsEmp_(varSueldo)
                 ' Example: SueldoDiario 300 in a 31-day month gives 9300. A tax of 900 gives a
-                ' rate of 0.0968, so PGR3 2000 yields 193.5. A SueldoDiario of zero gives NaN,
-                ' which fails the test below and is stored in 51C.
-                varResultadoAntes1 = varIsptSobreISRMEnsual1.ISPT / varSueldo
+                ' rate of 0.0968, so PGR3 2000 yields 193.5. A SueldoDiario of zero gives a
+                ' rate of zero.
+                varResultadoAntes1 = If(varSueldo <> 0, varIsptSobreISRMEnsual1.ISPT / varSueldo, 0)
 
                 varResultadoAntes2 = mCONCEPTOS("PGR3").Total * varResultadoAntes1
 
