@@ -476,7 +476,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV : Implements I_FORMULARIO
             TotalDiasMes = IIf(pTrabajador.CategoriaFactor.Trim = "C", 30, DateTime.DaysInMonth(pPeriodo.FechaInicial.Year, pPeriodo.FechaInicial.Month))
 
             Dim CV As Integer = 0
-            If TotalDiasMes = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And pTrabajador.CategoriaFactor = "C" And LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.PagoConfianza Then
+            If DateTime.DaysInMonth(pPeriodo.FechaInicial.Year, pPeriodo.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And pTrabajador.CategoriaFactor = "C" And LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.PagoConfianza Then
                 CV = 1
             End If
 
