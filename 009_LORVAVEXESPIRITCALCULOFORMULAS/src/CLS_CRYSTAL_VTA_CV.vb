@@ -607,7 +607,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = -1 * (.Cap1 * mTRABAJADOR.SueldoDiario)
+                        .Total = 1 * (.Cap1 * mTRABAJADOR.SueldoDiario)
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
