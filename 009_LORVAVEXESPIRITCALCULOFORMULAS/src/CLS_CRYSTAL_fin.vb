@@ -293,7 +293,7 @@ Public Class CLS_CRYSTAL_fin
                                                                 mFINIQUITO.FechaIngreso, _
                                                                 mFINIQUITO.FechaBaja) + 1
                     ' Seniority in whole years, at least 1, selects the factor-table row.
-                    AntigUltimosAnios = AntigUltimosAnios / 365
+                    AntigUltimosAnios = AntigUltimosAnios \ 365
                     AntigUltimosAnios = Math.Truncate(AntigUltimosAnios)
                     AntigUltimosAnios = IIf(AntigUltimosAnios <= 0, 1, AntigUltimosAnios)
                     Dim DiasDiferencia As Double = 0
@@ -401,7 +401,7 @@ Public Class CLS_CRYSTAL_fin
                             DiasAusentimos = dtAusentimos.Select(Clausula).Length
                         End If
 
-                        Dim Dias As Integer = DateDiff(DateInterval.Day, FechaInicialAguinaldo, mFINIQUITO.FechaBaja) + 1
+                        Dim Dias As Integer = DateDiff(DateInterval.Day, FechaInicialAguinaldo, mFINIQUITO.FechaBaja)
                         Dias = Dias - DiasAusentimos
                         ' A leave date before the start date gives zero days.
                         If mFINIQUITO.FechaBaja >= FechaInicialAguinaldo Then
@@ -423,7 +423,7 @@ Public Class CLS_CRYSTAL_fin
                         Dim AntigUltimosAnios As Integer = DateDiff(DateInterval.Day, _
                                                                     mFINIQUITO.FechaIngreso, _
                                                                     mFINIQUITO.FechaBaja) + 1
-                        AntigUltimosAnios = AntigUltimosAnios / 365
+                        AntigUltimosAnios = AntigUltimosAnios \ 365
                         AntigUltimosAnios = Math.Truncate(AntigUltimosAnios)
                         AntigUltimosAnios = IIf(AntigUltimosAnios <= 0, 1, AntigUltimosAnios)
                         Dim DiasDiferencia As Integer = 0
@@ -1017,7 +1017,7 @@ Public Class CLS_CRYSTAL_fin
                         .Total = .Cap3
                     Else : .Total = 0
                     End If
-                ElseIf mSALDOS.Item("49Y") Is Nothing = False Then
+                ElseIf mSALDOS.Item("64") Is Nothing = False Then
                     .Total = mSALDOS.Item("64").Saldo
                 End If
 
@@ -1204,7 +1204,7 @@ Public Class CLS_CRYSTAL_fin
                     Else : .Total = 0
                     End If
                 ElseIf mSALDOS.Item("54") Is Nothing = False Then
-                    .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + mCONCEPTOS.Item("42").Total * 2 - MontoAcumuladoAnual
+                    .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") Is Nothing, 0, mSALDOS.Item("54A").Saldo) + mCONCEPTOS.Item("42").Total * 2 - MontoAcumuladoAnual
                 End If
 
             End With
@@ -1418,8 +1418,8 @@ Public Class CLS_CRYSTAL_fin
                     MesAnterior = 12
                     AnioMesAnterior = AnioMesAnterior - 1
                 End If
-                Dim FechaInicialMesAnterior As Date = CDate("23/" & MesAnterior & "/" & AnioMesAnterior)
-                Dim FechaFinalMesAnterior As Date = CDate("22/" & p.FechaCorteFinal.Month.ToString & "/" & p.FechaCorteFinal.Year.ToString)
+                Dim FechaInicialMesAnterior As Date = New Date(AnioMesAnterior, MesAnterior, 23)
+                Dim FechaFinalMesAnterior As Date = New Date(p.FechaCorteFinal.Year, p.FechaCorteFinal.Month, 22)
 
                 Dim DiasAusentimos As Integer = 0
                 Dim dtAusentimos As DataTable = tp.GetAusentismos()
