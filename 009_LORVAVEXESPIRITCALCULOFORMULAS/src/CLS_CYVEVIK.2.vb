@@ -51,12 +51,13 @@ Partial Public Class CLS_CYVEVIK
 
                     oCONCEPTOS_hrs.HorasExtraTotales = oCONCEPTOS_hrs.HorasExtraTotales + sHORA.HorasExtraTotales
                     oCONCEPTOS_hrs.HorasExtra_fijas = oCONCEPTOS_hrs.HorasExtra_fijas + sHORA.HorasExtra_fijas
+                    oCONCEPTOS_hrs.IsSemanaTrunca = oCONCEPTOS_hrs.IsSemanaTrunca Or sHORA.IsSemanaTrunca
 
                     oCONCEPTOS_hrs.ClavePeriodo = sHORA.ClavePeriodo
                     oCONCEPTOS_hrs.Semana = sHORA.Semana
 
 
-                    hACUMULADOR.Add(oCONCEPTOS_hrs)
+                    If sHORA.Semana <> S Then hACUMULADOR.Add(oCONCEPTOS_hrs)
 
                     S = sHORA.Semana
 
@@ -114,7 +115,7 @@ Partial Public Class CLS_CYVEVIK
                         sHORA.HorasExtraTriples += 0
                     End If
                     ''''''HORAS EXTRAS DOBLES--------------------------
-                    If Not oCONCEPTOS_hrs.IsSemanaTrunca Then
+                    If Not sHORA.IsSemanaTrunca Then
                         oRESULT = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, sHORA.HorasExtraDobles, 0, REPARTIDO, AcumEx, oCONCEPTOS.Item("10").Exento_UMA)
 
                         oCONCEPTOS.Item("10").Cap1 += sHORA.HorasExtraDobles
@@ -152,7 +153,7 @@ Partial Public Class CLS_CYVEVIK
                         oCONCEPTOS.Item("17").Cap1 += sHORA.FestivoActual
                         oCONCEPTOS.Item("17").Total += ResFest(0)
 
-                        AcumEx += ResFest(3)
+                        If sHORA.FestivoActual > 0 Then AcumEx = ResFest(3)
                         EXCEDENTE = ResFest(1)
 
                         ' Once the pool is empty, no more holiday pay becomes exempt.
@@ -192,7 +193,7 @@ Partial Public Class CLS_CYVEVIK
                         oCONCEPTOS.Item("18").Cap1 += sHORA.DescansoActuales
                         oCONCEPTOS.Item("18").Total += ResFest(0)
 
-                        AcumEx += ResFest(3)
+                        If sHORA.DescansoActuales > 0 Then AcumEx = ResFest(3)
                         EXCEDENTE = ResFest(1)
 
                         If EXCEDENTE >= HH Then
