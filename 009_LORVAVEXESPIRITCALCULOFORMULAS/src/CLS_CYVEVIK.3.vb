@@ -243,7 +243,7 @@ COMPL19:
                         cPERIODOS.Item("21").Gravado = cPERIODOS.Item("21").Total - cPERIODOS.Item("21").Exento
                     End If
                 Else
-                    If lMontoMinimoT001 > cPERIODOS.Item("21").Total And cPERIODOS.Item("21").Total > 0 Then
+                    If lMontoMinimoT001 > cPERIODOS.Item("21").Total Then
                         cPERIODOS.Item("EX21").Total = cPERIODOS.Item("21").Total
                         cPERIODOS.Item("PGR1").Total += (cPERIODOS.Item("21").Total - lMontoMinimoT001)
                         cPERIODOS.Item("21").Exento = cPERIODOS.Item("21").Total
@@ -362,7 +362,7 @@ COMPL19:
                         cPERIODOS.Item("21").Gravado = cPERIODOS.Item("21").Total - cPERIODOS.Item("21").Exento
                     End If
                 Else
-                    If lMontoMinimoT001 > cPERIODOS.Item("21").Total And cPERIODOS.Item("21").Total > 0 Then
+                    If cPERIODOS.Item("21").Total > lMontoMinimoT001 Then
                         cPERIODOS.Item("EX21").Total = lMontoMinimoT001
                         cPERIODOS.Item("21").Exento = lMontoMinimoT001
                         cPERIODOS.Item("21").Gravado = cPERIODOS.Item("21").Total - cPERIODOS.Item("21").Exento
@@ -428,7 +428,7 @@ COMPL19:
                     cPERIODOS.Item("21").Gravado = cPERIODOS.Item("21").Total - cPERIODOS.Item("21").Exento
                 End If
             Else
-                If lMontoMinimoT001 > cPERIODOS.Item("21").Total And cPERIODOS.Item("21").Total > 0 Then
+                If lMontoMinimoT001 > cPERIODOS.Item("21").Total Then
                     cPERIODOS.Item("EX21").Total = cPERIODOS.Item("21").Total
                     cPERIODOS.Item("21").Exento = cPERIODOS.Item("21").Total
                     cPERIODOS.Item("21").Gravado = cPERIODOS.Item("21").Total - cPERIODOS.Item("21").Exento
