@@ -103,13 +103,15 @@ Partial Public Class CLS_CYVEVIK : Implements I_FORMULARIO
                             mFaltas = mCONCEPTOS("DVIG").Total + mCONCEPTOS("SEPD").Total + mCONCEPTOS("DPEND").Total
                         End If
 
-                        ' Only period categories starting with Q or S set the divisor, to 15
-                        ' or 7. Any other category leaves it at 0 for the fixed-amount
+                        ' Period categories starting with Q or S set the divisor to 15 or 7.
+                        ' Any other category uses the period's days for the fixed-amount
                         ' branches.
                         If Mid(mPERIODO.Categoria, 1, 1) = "Q" Then
                             mQuincenas = 15
                         ElseIf Mid(mPERIODO.Categoria, 1, 1) = "S" Then
                             mQuincenas = 7
+                        Else
+                            mQuincenas = mPERIODO.Dias
                         End If
 
                         If mTRABAJADOR.CategoriaFactor.Trim = "C" Then
@@ -193,6 +195,8 @@ Partial Public Class CLS_CYVEVIK : Implements I_FORMULARIO
                             mQuincenas = 15
                         ElseIf Mid(mPERIODO.Categoria, 1, 1) = "S" Then
                             mQuincenas = 7
+                        Else
+                            mQuincenas = mPERIODO.Dias
                         End If
 
                         If mTRABAJADOR.CategoriaFactor.Trim = "C" Then
