@@ -78,7 +78,9 @@ Partial Public Class CLS_CYVEVIK
                     ' The accumulated taxable amount covers mDiasTotales days and is scaled to a
                     ' mDiasProyecta-day month. For example, 15,000 earned over 15 days with
                     ' DiasProyecta 30 gives a monthly base of 30,000.
-                    mBaseISR = mBaseISR / mDiasTotales * mDiasProyecta
+                    If mDiasTotales > 0 Then
+                        mBaseISR = mBaseISR / mDiasTotales * mDiasProyecta
+                    End If
 
                     '///  DETERMINA TABLAS A  Utilizar POR EL MES O LA PROYECCION
 
@@ -95,13 +97,13 @@ Partial Public Class CLS_CYVEVIK
                     CuotaFija = mTabla.CuotaFija
                     Excedente = mTabla.Excedente / 100
 
-                    ' This is tax on the projected month, minus tax already withheld this month,
-                    ' prorated to this period's days. For example, base 30,000, lower limit
-                    ' 25,000, rate 30% and fixed fee 3,000 give 4,500. Less 1,000 already withheld
-                    ' leaves 3,500, and 3,500 / 30 × 15 = 1,750.
+                    ' This is tax on the projected month, prorated to the days counted so far this
+                    ' month, minus tax already withheld this month. For example, base 30,000, lower
+                    ' limit 25,000, rate 30% and fixed fee 3,000 give 4,500. Over 30 counted days
+                    ' that is 4,500 / 30 × 30 = 4,500, and less 2,250 already withheld leaves 2,250.
                     Impuesto = (mBaseISR - LimiteInferior) * Excedente + CuotaFija
+                    Impuesto = Impuesto / mDiasProyecta * mDiasTotales
                     Impuesto -= mANUALES("IMP1").AcumuladoMensual
-                    Impuesto = Impuesto / mDiasProyecta * mDiasPeriodo
                     mCONCEPTOS("IMP1").Total = Impuesto
                     If mCONCEPTOS("IMP1").Capturado = True Then
                         mCONCEPTOS("IMP1").Total = mCONCEPTOS("IMP1").Cap1
@@ -110,8 +112,7 @@ Partial Public Class CLS_CYVEVIK
                     mCONCEPTOS("SUBS").Total = 0
 
                     ' The credit is table 115's fixed amount for the same base, less credit
-                    ' already given this month, prorated to the period days the same way as the
-                    ' tax.
+                    ' already given this month, prorated to the period days.
                     ISR = mTabla13.CuotaFija
                     ISR -= mANUALES("CRED").AcumuladoMensual
                     ISR = ISR / mDiasProyecta * mDiasPeriodo
