@@ -183,7 +183,7 @@ Public Class CLS_DALVOBEX
                             lHorasExtras = mCONCEPTOSEX("11").Cap1
                         End If
                         Horas_01 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, mCONCEPTOS, lHorasExtras)
-                        mCONCEPTOSEX("11").Cap1 += lHorasExtras
+                        mCONCEPTOSEX("11").Cap1 = lHorasExtras
                         mCONCEPTOSEX("11").Total += Horas_01(0)
                         mCONCEPTOSEX("PGR1").Total += Horas_01(2)
                         mCONCEPTOSEX("11").Exento = 0
@@ -204,7 +204,7 @@ Public Class CLS_DALVOBEX
                         If mCONCEPTOSEX("11").Cap1 <> 0 Then
                             lHorasExtras = mCONCEPTOSEX("11").Cap1
                             Horas_01 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, mCONCEPTOS, lHorasExtras)
-                            mCONCEPTOSEX("11").Cap1 += lHorasExtras
+                            mCONCEPTOSEX("11").Cap1 = lHorasExtras
                             mCONCEPTOSEX("11").Total += Horas_01(0)
                             mCONCEPTOSEX("PGR1").Total += Horas_01(2)
                             mCONCEPTOSEX("11").Exento = 0
@@ -255,6 +255,9 @@ Public Class CLS_DALVOBEX
                         lMontoAnterior2 = Horas_01(0)
                         lExentoAnterior = Horas_01(1)
                         lHorasExtrasAnterior = Horas_01(2)
+                        mCONCEPTOSEX("11").Total += Horas_01(0)
+                        mCONCEPTOSEX("11").Exento = 0
+                        mCONCEPTOSEX("11").Gravado = mCONCEPTOSEX("11").Total - mCONCEPTOSEX("11").Exento
                     Else
                         lHorasExtras = mHE.HorasExtraAnteriores
                         SUB_ = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mCONCEPTOS, lHorasExtras, 0, nExentos, mCONCEPTOSEX("10").Exento_UMA)
@@ -680,7 +683,7 @@ Public Class CLS_DALVOBEX
                         Else
                             lSueldoDiarioIntegrado = 0
                         End If
-                        .Total = .Cap1 * lSueldoDiarioIntegrado * lPrestacion
+                        .Total = mCONCEPTOS("DIAS").Total * lSueldoDiarioIntegrado * lPrestacion
                     Else
                         .Total = 0
                     End If
@@ -727,7 +730,7 @@ Public Class CLS_DALVOBEX
                             .Gravado = .Total - .Exento
                         End If
                     Else
-                        If lTopeExentoAnual > .Total And .Total > 0 Then
+                        If .Total > lTopeExentoAnual Then
                             .Exento = lTopeExentoAnual
                             .Gravado = .Total - .Exento
                         Else
@@ -3162,12 +3165,12 @@ Public Class CLS_DALVOBEX
             If Not mTRABAJADOR.CalcularNomina Then
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             Else
-                c_DAUS_DIAS_AUSENTISMO_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 c_DIAS_DIAS_VACACIONES_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 ' DIAS and DPXP must exist before DVIG, which subtracts them. DINCAP comes
                 ' after DVIG so that its reduction is not overwritten.
                 c_DPXP_DiasPermisoPaternidad(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 c_DVIG_DIAS_TRABAJADOR_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
+                c_DAUS_DIAS_AUSENTISMO_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 c_DDESC_DIAS_DESCANSO_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 c_DINCAP_DIAS_INCAPACIDAD_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 p_01_SUELDO_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
