@@ -280,7 +280,7 @@ Public Class CLS_DALVOBEX_fin
                             If .Cap3 <> 0 Then
                                 Dim Porcentaje As Double = .Cap3
                                 Dim FactorIntegracion As Double = (mCONCEPTOS.Item("01").Total + mCONCEPTOS.Item("40").Total + mCONCEPTOS.Item("41").Total + mCONCEPTOS.Item("23").Total + mCONCEPTOS.Item("24").Total) / mCONCEPTOS.Item("DVIG").Total
-                                .Total = .Cap1 * FactorIntegracion * Porcentaje
+                                .Total = mCONCEPTOS.Item("20A").Total * (Porcentaje / 100)
                             Else
                                 .Total = 0
                             End If
@@ -348,8 +348,8 @@ Public Class CLS_DALVOBEX_fin
                         End If
                     Else
                         Dim dPOSTERGADA As Date
-                        ' The year comes from Date.Now.
-                        Dim fecha As String = "01/01/" & Date.Now.Year.ToString
+                        ' The year comes from the leave date.
+                        Dim fecha As String = "01/01/" & mTRABAJADOR.FechaBaja.Year.ToString
                         dPOSTERGADA = fecha
 
                         If mTRABAJADOR.FechaIngreso >= dPOSTERGADA Then
@@ -395,7 +395,7 @@ Public Class CLS_DALVOBEX_fin
                         .Item("30").Exento = xRLM
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
                     Else
-                        If .Item("30").Total < xRLM And xRLM > 0 Then
+                        If .Item("30").Total <= xRLM And xRLM > 0 Then
                             .Item("EX30").Total = .Item("30").Total
                             .Item("30").Exento = .Item("30").Total
                             .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -445,8 +445,8 @@ Public Class CLS_DALVOBEX_fin
                     Else
                         If mFINIQUITO.IndemnizacionMeses <> 0 Then
                             ' Months count as 30 days each, so 3 months gives 90 days.
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30
-                            .Total = (mFINIQUITO.AntiguedadMeses * 30) * mTRABAJADOR.SueldoDiario
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30
+                            .Total = (mFINIQUITO.IndemnizacionMeses * 30) * mTRABAJADOR.SueldoDiario
 
                         Else
                             If mFINIQUITO.IndeminizacionDias Then
