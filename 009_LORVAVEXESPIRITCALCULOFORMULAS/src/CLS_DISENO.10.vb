@@ -51,9 +51,10 @@ Partial Public Class CLS_DISENO
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' Errors are shown rather than rethrown, so the caller never learns the run failed.
+            ' Errors are shown and then rethrown, so the caller learns the run failed.
             ' Steps after the failing one are skipped for this worker.
             MessageBox.Show("CLS_DISENO.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -80,11 +81,11 @@ Partial Public Class CLS_DISENO
                 p_01C_Sueldo_Contingencia(mTRABAJADOR, mPERIODO, mCONCEPTOS, "N")
 
 
-                c_PGR1_PERCEPCION_GRAVADA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
-
-
                 c_PERC_PERCEPCIONES_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES)
                 c_EXEN_EXENTOS_NOMINA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
+
+
+                c_PGR1_PERCEPCION_GRAVADA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 ' Surrounding spaces are ignored, so a table code of " 99 " also matches. Code
                 ' "99" picks the tax routine from the global projection setting. Any other code
                 ' uses the table-based routine instead.
@@ -124,9 +125,10 @@ Partial Public Class CLS_DISENO
             End If
 
         Catch ex As Exception
-            ' As in the PTU run, the failure is only shown. Steps after the failing one do not run
+            ' As in the PTU run, the failure is shown and then rethrown. Steps after the failing one do not run
             ' for this worker.
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
 
     End Sub
