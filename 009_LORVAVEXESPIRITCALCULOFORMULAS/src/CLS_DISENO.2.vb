@@ -125,8 +125,9 @@ Partial Public Class CLS_DISENO
 
                             cc.ClavePeriodo = conc.ClavePeriodo
                             cc.Semana = conc.Semana
+                            cc.IsSemanaTrunca = cc.IsSemanaTrunca Or conc.IsSemanaTrunca
 
-                            ConcepHrs.Add(cc)
+                            If conc.Semana <> SemanaLast Then ConcepHrs.Add(cc)
                             SemanaLast = conc.Semana
                         Next
 
@@ -167,7 +168,7 @@ Partial Public Class CLS_DISENO
                             conc.HorasExtraDobles += IIf(conc.HorasExtraActuales >= HorasP, HorasP, conc.HorasExtraActuales)
                             conc.HorasExtraTriples += IIf(conc.HorasExtraActuales >= HorasP, conc.HorasExtraActuales - HorasP, 0)
 
-                            If cc.IsSemanaTrunca = False Then
+                            If conc.IsSemanaTrunca = False Then
 
                                 Dim Calculo_HorasExtrasDobles_P As Double()
                                 Calculo_HorasExtrasDobles_P = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, conc.HorasExtraDobles, 0, CuentaExentos, AcumEx, .Item("10").Exento_UMA)
