@@ -209,10 +209,11 @@ Partial Public Class CLS_DISENO
                     Else
                         .Item("21").Total = 0
                     End If
-                    ' EX21 is zeroed first. When Total is zero, or positive with no annual
-                    ' collection, EX21 ends at 0, but Exento and Gravado are not reset on those
-                    ' paths.
+                    ' EX21, Exento and Gravado are reset first. When Total is zero, or positive
+                    ' with no annual collection, EX21 ends at 0 and the whole Total is taxable.
                     .Item("EX21").Total = 0
+                    .Item("21").Exento = 0
+                    .Item("21").Gravado = .Item("21").Total
                     If .Item("21").Total > 0 Then
                         If mCONCEPTOSANUALES IsNot Nothing Then
                             Dim EXE As Double
@@ -427,7 +428,7 @@ Partial Public Class CLS_DISENO
                     .Item("21").Cap1 = NUmeroDias
                     If mTRABAJADOR.ClaveCompania.Trim = "009" Then    'Para esta compañía las prestaciones se calculan en base a los días laborados
                         .Item("21").Cap3 = .Item("21").Total / 365
-                        Dim NumeroDias_ As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(FECHA_REFERENCIA.Day.ToString + "/" + FECHA_REFERENCIA.Month.ToString + "/" & DateTime.Now.Year)) And (mPERIODO.FechaFinal >= CDate(FECHA_REFERENCIA.Day.ToString + "/" + FECHA_REFERENCIA.Month.ToString + "/" & DateTime.Now.Year))
+                        Dim NumeroDias_ As Integer = DateDiff(DateInterval.Day, CDate("16/01/2014"), CDate(FECHA_REFERENCIA.Day.ToString + "/" + FECHA_REFERENCIA.Month.ToString + "/" & mPERIODO.Ejercicio.ToString.Trim)) And (mPERIODO.FechaFinal >= CDate(FECHA_REFERENCIA.Day.ToString + "/" + FECHA_REFERENCIA.Month.ToString + "/" & mPERIODO.Ejercicio.ToString.Trim))
                         .Item("21").Total = .Item("21").Cap3 * NumeroDias_
                     End If
 
@@ -459,7 +460,7 @@ Partial Public Class CLS_DISENO
                             .Item("21").Exento = 0
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
-                    ElseIf SM > .Item("21").Total And .Item("21").Total > 0 Then
+                    ElseIf .Item("21").Total > SM Then
                         .Item("EX21").Total = SM
                         .Item("PGR1").Total += .Item("21").Total - SM
                         .Item("21").Exento = SM
