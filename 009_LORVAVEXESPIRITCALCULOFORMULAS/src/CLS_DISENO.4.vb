@@ -124,11 +124,11 @@ Partial Public Class CLS_DISENO
 
                     xEXENTO = IIf(xEXENTO < 0, 0, xEXENTO)
                     Dim xDIFE As Double
-                    ' Year-to-date basis: this period's amount plus the PTU already accumulated in
-                    ' the year is split, so Exento plus Gravado can exceed this period's Total.
-                    ' Example: cap 1500 with nothing exempt yet, 1000 accumulated and 800 now
-                    ' gives 1800, so Exento 1500, Gravado 300, and 300 added to PGR2.
-                    xDIFE = .Item("31").Total + mANUALES.Item("31").AcumuladoAnual
+                    ' This period's amount is split against the remaining yearly cap, so Exento
+                    ' plus Gravado equals this period's Total.
+                    ' Example: cap 1500 with 1000 already exempt and 800 now leaves 500, so
+                    ' Exento 500, Gravado 300, and 300 added to PGR2.
+                    xDIFE = .Item("31").Total
                     If xDIFE > xEXENTO Then
                         .Item("EX31").Total = xEXENTO
                         .Item("PGR2").Total += (xDIFE - .Item("EX31").Total)
@@ -284,13 +284,14 @@ Partial Public Class CLS_DISENO
 
                         Dim xDIAS_REAL_PERIODO As Double
 
-                        ' Only categories starting with Q (15 days) or S (7 days) set a divisor.
-                        ' For any other category it stays 0, and the fixed-amount formulas divide
-                        ' a Double by it, giving Infinity or NaN instead of raising an error.
+                        ' Categories starting with Q (15 days) or S (7 days) use a fixed divisor.
+                        ' Any other category divides by the period's own days.
                         If Mid(mPERIODO.Categoria, 1, 1) = "Q" Then
                             xDIAS_REAL_PERIODO = 15.0#
                         ElseIf Mid(mPERIODO.Categoria, 1, 1) = "S" Then
                             xDIAS_REAL_PERIODO = 7.0#
+                        Else
+                            xDIAS_REAL_PERIODO = mPERIODO.Dias
                         End If
 
                         Dim xBASE As Double
@@ -373,6 +374,8 @@ Partial Public Class CLS_DISENO
                             xDIAS_REAL_PERIODO = 15.0#
                         ElseIf Mid(mPERIODO.Categoria, 1, 1) = "S" Then
                             xDIAS_REAL_PERIODO = 7.0#
+                        Else
+                            xDIAS_REAL_PERIODO = mPERIODO.Dias
                         End If
 
                         Dim xBASE As Double
@@ -482,6 +485,7 @@ Partial Public Class CLS_DISENO
                                 ' the captured amounts are zeroed and Capturado is cleared.
                                 If MOD_CALCULO = "F" And mCONCEPTOS.Item("42").IsFiniquito = False Then
                                     xCALC = 0
+                                    .Item("42").Exento = xCALC
                                     .Item("42").Cap1 = xCALC
                                     .Item("42").Cap2 = xCALC
                                     .Item("42").Cap3 = xCALC
