@@ -126,11 +126,9 @@ Partial Public Class CLS_DISENO
 
             'mDiasTrabAcumulados_INICIO calculo de components ACUMULADOS PARA CALCULO DIFERENCIA
             Dim mFechaKardexInicio, mFechaKardexFinal As Date
-            ' The date strings are built day first ("01/month/year", then
-            ' "lastday/month/year"), so CDate gives the first and last day of the month only
-            ' when the current culture reads short dates as day/month/year.
-            mFechaKardexInicio = CDate("01/" & mPERIODO.FechaInicial.Month.ToString & "/" & mPERIODO.FechaInicial.Year.ToString)
-            mFechaKardexFinal = CDate(mDiasCalculo.ToString & "/" & mPERIODO.FechaInicial.Month.ToString & "/" & mPERIODO.FechaInicial.Year.ToString)
+            ' The dates are the first and last day of the month where the period begins.
+            mFechaKardexInicio = New Date(mPERIODO.FechaInicial.Year, mPERIODO.FechaInicial.Month, 1)
+            mFechaKardexFinal = New Date(mPERIODO.FechaInicial.Year, mPERIODO.FechaInicial.Month, CInt(mDiasCalculo))
             ' A hire date inside the period replaces days worked with an inclusive count to
             ' period end. Example: hired on the 10th, period ends on the 15th, gives 6.
             If mTRABAJADOR.FechaIngreso >= mPERIODO.FechaInicial And mTRABAJADOR.FechaIngreso <= mPERIODO.FechaFinal Then
@@ -428,8 +426,8 @@ Partial Public Class CLS_DISENO
                     If mCONCEPTOS("PGR1").Capturado Then
                         mCONCEPTOS("PGR1").Total = mCONCEPTOS("PGR1").Cap1
                         mBase = mCONCEPTOS("PGR1").Total
+                        mBase += mCONCEPTOS("PSGR").Total
                     End If
-                    mBase += mCONCEPTOS("PSGR").Total
                     TablaImpuestos113 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(mBase)
                     TablaImpuestos114 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(mBase)
                     TablaImpuestos115 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(mBase)
