@@ -280,7 +280,7 @@ Partial Public Class CLS_DISENO
                 ' Effective rate of the month, tax divided by base. With a base of 15,000 and
                 ' a tax of 1,500 the factor is 0.10, so a PGR3 of 2,000 gives 200 in 51C.
                 ' Unlike 51B, no floor is applied here.
-                factor = impMensual.ISPT / baseGravMensual  'Tasa efectiva aplicada.
+                If baseGravMensual <> 0 Then factor = impMensual.ISPT / baseGravMensual  'Tasa efectiva aplicada.
                 gravadoISPT = mCONCEPTOS.Item("PGR3").Total * factor  'Obtiene el gravado para el ISPT.
 
                 c_51xx.Total = gravadoISPT
