@@ -694,7 +694,7 @@ Partial Public Class CLS_DISENO
             cCONCEPTOS = mCONCEPTOS
             For Each thisCONCEPTO In mCONCEPTOS
                 'Se suman todos los conceptos de percepcion que sean prevision social
-                If ((InStr(gPARAMS02.ConceptosPrevisionSocial, thisCONCEPTO.Clave.Trim & ",")) And (thisCONCEPTO.TipoConcepto.Trim = "P")) Then
+                If ((InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & thisCONCEPTO.Clave.Trim & ",") > 0) And (thisCONCEPTO.TipoConcepto.Trim = "P")) Then
                     ' This adds to the value 49.Total already holds. It must start at 0, or a
                     ' repeated call counts the same amounts again.
                     cCONCEPTOS("49").Total = cCONCEPTOS("49").Total + thisCONCEPTO.Total
