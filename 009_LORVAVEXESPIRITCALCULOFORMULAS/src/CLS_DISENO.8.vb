@@ -65,7 +65,7 @@ Partial Public Class CLS_DISENO
                     Dim mTieneConfianzaVacacionesLegales As Integer = 0
                     Dim mRow As DataRow
                     'buscando las tasas en la tabla
-                    Dim mRows2() As DataRow = dbPORCIMSS.Select("FECHA<='" + CStr(Now) + "'", "FECHA DESC")
+                    Dim mRows2() As DataRow = dbPORCIMSS.Select("FECHA<='" + CStr(mPERIODO.FechaFinal) + "'", "FECHA DESC")
                     If mRows2.Length > 0 Then
                         mRow = mRows2(0)
                         ' These columns are assigned without a DBNull check; a null here throws
@@ -198,9 +198,9 @@ Partial Public Class CLS_DISENO
                         'Buscando Tabla de Tipos de integracion.
                         Dim mantiguedad As Integer
                         Dim mProvision_aguinaldo As Double
-                        ' DateDiff by year counts calendar-year boundaries, not completed years. A
-                        ' December hire with a period ending the next January gets seniority 2.
-                        mantiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Seniority is the completed years up to FechaFinal plus one. A
+                        ' December hire with a period ending the next January gets seniority 1.
+                        mantiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' Seniority is compared as text against the antiguedad column.
                         Dim mRows() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim + "' AND antiguedad = '" & mantiguedad & "'")
                         ' With no row for this type and seniority, the provision stays 0, and AGUI
@@ -238,7 +238,7 @@ Partial Public Class CLS_DISENO
                         'Buscando Tabla de Tipos de integracion.
                         Dim mantiguedad As Integer
                         Dim mProvision_vacaciones As Double
-                        mantiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        mantiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         Dim mRows() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim + "' AND antiguedad = '" & mantiguedad & "'")
                         If mRows.Length > 0 Then
                             Dim mRow As DataRow
@@ -286,7 +286,7 @@ Partial Public Class CLS_DISENO
                 'Buscando Tabla de Tipos de integracion.
                 Dim mantiguedad As Integer
                 Dim mProvision_psione_vacaciones As Double
-                mantiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                mantiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim mRows() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim + "' AND antiguedad = '" & mantiguedad & "'")
                 If mRows.Length > 0 Then
                     Dim mRow As DataRow
@@ -320,9 +320,9 @@ Partial Public Class CLS_DISENO
                         mCONCEPTOS.Item("2%SN").Total += mCONCEPTO.Total * (gPARAMS02._2PorcientoSobreNomina)
                         mCONCEPTOS.Item("B2%N").Total += mCONCEPTO.Total
                     End If
-                    ' This test uses the key without a comma and has no type, Totaliza or zero
-                    ' filter; any concept whose key appears anywhere in ConceptosIETU is added.
-                    If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                    ' This test has no type, Totaliza or zero filter; any concept whose key is
+                    ' one of the comma-separated entries in ConceptosIETU is added.
+                    If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") Then
                         mCONCEPTOS.Item("BIETU").Total += mCONCEPTO.Total
                     End If
                 Next
