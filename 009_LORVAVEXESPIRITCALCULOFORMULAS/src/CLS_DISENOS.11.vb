@@ -414,9 +414,9 @@ Public Class CLS_NOMINA_BASE_SQL
                 cBL.Save(cInfo)
             Next
         Catch ex As Exception
-            ' Shows the last procedure name that was set, not ex.Message. A failure before the
-            ' loop starts shows no procedure name.
-            MessageBox.Show(String.Format("Favor de revisar el calculo del StoreProcedure : {0} ", StoreProcedure))
+            ' Passes the last procedure name that was set and ex.Message on to the caller. A
+            ' failure before the loop starts gives no procedure name.
+            Throw New Exception(String.Format("Favor de revisar el calculo del StoreProcedure : {0} ", StoreProcedure) & ex.Message, ex)
         End Try
     End Sub
 
