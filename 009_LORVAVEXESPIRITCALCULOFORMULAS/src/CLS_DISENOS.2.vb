@@ -205,11 +205,12 @@ Partial Public Class CLS_DISENOS : Implements I_FORMULARIO
                         mTIEMPoEXTRA.HorasExtraAnteriores += mExtras.HorasExtraAnteriores
                         mTIEMPoEXTRA.HorasExtraTotales += mExtras.HorasExtraTotales
                         mTIEMPoEXTRA.HorasExtra_fijas += mExtras.HorasExtra_fijas
+                        mTIEMPoEXTRA.IsSemanaTrunca = mTIEMPoEXTRA.IsSemanaTrunca Or mExtras.IsSemanaTrunca
 
                         mTIEMPoEXTRA.ClavePeriodo = mExtras.ClavePeriodo
                         mTIEMPoEXTRA.Semana = mExtras.Semana
 
-                        mHoras.Add(mTIEMPoEXTRA)
+                        If mExtras.Semana <> mSem_Ant Then mHoras.Add(mTIEMPoEXTRA)
                         mSem_Ant = mExtras.Semana
                     Next
 
@@ -249,7 +250,7 @@ Partial Public Class CLS_DISENOS : Implements I_FORMULARIO
                         mExtras.HorasExtraTriples += IIf(mExtras.HorasExtraActuales >= TopeDobles,
                                     mExtras.HorasExtraActuales - TopeDobles, 0)
 
-                        If mTIEMPoEXTRA.IsSemanaTrunca = False Then
+                        If mExtras.IsSemanaTrunca = False Then
                             'HORAS EXTRAS
                             MontoExtras = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR,
                                                mPERIODO,
