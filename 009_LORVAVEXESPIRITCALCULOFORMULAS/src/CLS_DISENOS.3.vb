@@ -368,7 +368,6 @@ Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(
                 Else
                     If mSALARIO_MINIMO > .Item("21").Total And .Item("21").Total > 0 Then
                         .Item("EX21").Total = .Item("21").Total
-                        .Item("PGR1").Total += .Item("21").Total - mSALARIO_MINIMO
                         .Item("21").Exento = .Item("21").Total
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     Else
@@ -514,7 +513,7 @@ Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(
                             End If
                         End If
                     Else
-                        If mSALARIO_MINIMO > .Item("21").Total And .Item("21").Total > 0 Then
+                        If .Item("21").Total > mSALARIO_MINIMO Then
                             .Item("EX21").Total = mSALARIO_MINIMO
                             .Item("PGR1").Total += .Item("21").Total - mSALARIO_MINIMO
                             .Item("21").Exento = mSALARIO_MINIMO
