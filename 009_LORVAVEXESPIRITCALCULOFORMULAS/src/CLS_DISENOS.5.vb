@@ -256,12 +256,13 @@ Partial Public Class CLS_DISENOS
 
                 If (.Item("PGR1").Total + .Item("PSGR").Total) > 0 Then
 
-                    vBruto1 = mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total
+                    vBruto1 = mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual
 
                     ' Example: 5000 over 15 days with DiasProyecta 30 projects to 10000. A
-                    ' zero vDiasPeriodo gives Infinity or NaN in Double arithmetic rather than
-                    ' an exception, so the Catch does not run.
-                    vBruto1 = vBruto1 / vDiasPeriodo * vDiasProyecta
+                    ' zero vDiasPeriodo leaves the amount without projection.
+                    If vDiasPeriodo <> 0 Then
+                        vBruto1 = vBruto1 / vDiasPeriodo * vDiasProyecta
+                    End If
 
                     ' A captured PGR1 replaces the projected amount as given, without
                     ' projection.
