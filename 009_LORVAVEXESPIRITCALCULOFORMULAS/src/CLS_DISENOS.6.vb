@@ -329,7 +329,7 @@ Partial Public Class CLS_DISENOS
             ' types 2 and 3 then give Infinity or NaN instead of raising an error.
             If Mid(mPERIODOs.Categoria, 1, 1) = "S" Then
                 DiasEnteros = 7
-            ElseIf Mid(mPERIODOs.Categoria, 1, 1) = "Q" Then
+            ElseIf Mid(mPERIODOs.Categoria, 1, 1) = "Q" Or Mid(mPERIODOs.Categoria, 1, 1) = "M" Then
                 DiasEnteros = mPERIODOs.Dias
             End If
 
