@@ -442,10 +442,10 @@ Partial Public Class CLS_DISENOS
             With mCONCEPTOS
                 For Each mCONCEPTO In mCONCEPTOS
                     mCLAVE = mCONCEPTO.Clave.Trim & ","
-                    ' The key is tested with a trailing comma, so the list needs a comma after
+                    ' The key is tested with a comma on each side, so the list needs a comma after
                     ' every key, the last one too. The test is a substring search over the whole
                     ' list, and only perceptions ("P") count.
-                    If InStr(gPARAMS02.ConceptosPrevisionSocial, mCLAVE) And mCONCEPTO.TipoConcepto.Trim = "P" Then
+                    If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & mCLAVE) > 0 And mCONCEPTO.TipoConcepto.Trim = "P" Then
                         ' This adds onto whatever Total concept 49 already holds. It is not reset
                         ' here, so a second run in the same calculation adds again.
                         .Item("49").Total += mCONCEPTO.Total
