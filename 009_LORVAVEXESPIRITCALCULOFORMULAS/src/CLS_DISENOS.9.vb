@@ -77,9 +77,9 @@ Partial Public Class CLS_DISENOS
             ' by the other provisions never enters the IMSS day counts.
             VECES = 0
 
-            ' Rates come from the newest row dated on or before the current clock time, not on the
-            ' period dates. With no such row every rate stays 0 and all parts come out 0.
-            drPORCIMSS = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' Rates come from the newest row dated on or before the period's final date. With no
+            ' such row every rate stays 0 and all parts come out 0.
+            drPORCIMSS = dbPORCIMSS.Select("FECHA<='" & mPERI.FechaFinal & "'", "FECHA DESC")
             If drPORCIMSS.Length > 0 Then
                 dRow = drPORCIMSS(0)
                 mCFPP = dRow.Item("cfp")
@@ -273,9 +273,9 @@ Partial Public Class CLS_DISENOS
             End If
 
 
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years. A
-            ' hire in December with a period ending the next January gives 1, so Antig is 2.
-            Antig = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Antig is the number of completed years of service plus one. A hire in December
+            ' with a period ending the next January gives 0 completed years, so Antig is 1.
+            Antig = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
 
             ' With no row for this worker type and seniority AGUINALDO stays 0, and both AGUI and
@@ -320,7 +320,7 @@ Partial Public Class CLS_DISENOS
                 VECES = 1
             End If
 
-            Antig = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Antig = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             DreTip = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antig & "'")
 
@@ -439,9 +439,9 @@ Partial Public Class CLS_DISENOS
                     mCONCEPTOS.Item("B2%N").Total += cCONCEPTO.Total
                 End If
 
-                ' Here the key is searched without the trailing comma, and Totaliza and type are
-                ' not checked.
-                If InStr(gPARAMS02.ConceptosIETU, cCONCEPTO.Clave.Trim) Then
+                ' Here the key is matched as a whole comma-separated entry, and Totaliza and type
+                ' are not checked.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & cCONCEPTO.Clave.Trim & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += cCONCEPTO.Total
                 End If
 
@@ -592,6 +592,7 @@ Partial Public Class CLS_DISENOS
 
         Catch ex As Exception
             MessageBox.Show("c_CHEQ_NOMINA_ELECTRONICA2_ : " & ex.Message)
+            Throw
         End Try
 
     End Function
