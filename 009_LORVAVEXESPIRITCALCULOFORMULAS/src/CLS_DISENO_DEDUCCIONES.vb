@@ -561,7 +561,7 @@ Partial Public Class CLS_DISENO
 
             If Mid(lPERI.Categoria, 1, 1) = "S" Then
                 vDiasSemana = 7
-            ElseIf Mid(lPERI.Categoria, 1, 1) = "Q" Then
+            ElseIf Mid(lPERI.Categoria, 1, 1) = "Q" Or Mid(lPERI.Categoria, 1, 1) = "M" Then
                 vDiasSemana = lPERI.Dias
             End If
 
