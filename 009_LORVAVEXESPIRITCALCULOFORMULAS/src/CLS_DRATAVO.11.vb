@@ -131,9 +131,8 @@ Partial Public Class CLS_DRATAVO
             sFecha = CStr(Dia) & "/" & CStr(Mes) & "/" & Now.Year.ToString
         End If
 
-        ' The string is built day first, so it parses as intended only under a culture that reads
-        ' day/month/year.
-        mFecha = Convert.ToDateTime(sFecha)
+        ' The string is built day first and is parsed explicitly as day/month/year.
+        mFecha = Date.ParseExact(sFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' A date at midnight against Now gives 0 on the anniversary day itself, so that day falls
         ' through to the previous year.
@@ -147,7 +146,7 @@ Partial Public Class CLS_DRATAVO
             Else
                 sFecha = CStr(Dia) & "/" & CStr(Mes) & "/" & CStr(Now.Year - 1)
             End If
-            mAniversario = Convert.ToDateTime(sFecha)
+            mAniversario = Date.ParseExact(sFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
 
         Return mAniversario
