@@ -36,9 +36,10 @@ Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
             End With
 
         Catch ex As Exception
-            ' The error is shown and not rethrown, so the caller gets a normal return.
+            ' The error is shown and then rethrown, so the caller does not get a normal return.
             ' Concepts written before the failure stay as they are.
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoFondoAhorro : " + ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -79,6 +80,7 @@ Public Sub ProcesarCalculoPTU(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoPTU : " + ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -143,6 +145,7 @@ Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc, 
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " + ex.Message)
+            Throw
         End Try
 
     End Sub
