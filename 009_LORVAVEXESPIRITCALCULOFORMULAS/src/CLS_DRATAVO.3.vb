@@ -75,11 +75,10 @@ Partial Public Class CLS_DRATAVO
                             D31 = 1
                         End If
 
-                        ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                        ' years, and adding one gives the year of service being worked. Someone
-                        ' hired in the last days of one year reaches 2 as soon as the next year
-                        ' starts.
-                        _3mismoemp = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' The completed years of service, plus one, give the year of service being
+                        ' worked. A year counts as completed only once the hire anniversary is
+                        ' reached.
+                        _3mismoemp = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' Only the first row matching worker type and that service year is used.
                         ' With no row the factor stays 0, which makes 20A zero.
                         _dias = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & _3mismoemp & "'")
@@ -154,8 +153,6 @@ Partial Public Class CLS_DRATAVO
                                         'TOTALMENTE EXENTO
 
                                         mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
-
-                                        mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("21").Total - LimiteExentoPV
 
                                         mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
                                         mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
@@ -303,11 +300,9 @@ Partial Public Class CLS_DRATAVO
                                 End With
                             Else
                                 '............................. para el finiquito calculo con la formula siguiente
-                                If LimiteExentoPV > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                                If LimiteExentoPV > mCONCEPTOS.Item("21").Total Then
                                     'TOTALMENTE EXENTO
                                     mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
-
-                                    mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("21").Total - LimiteExentoPV
 
                                     mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
                                     mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
@@ -496,8 +491,6 @@ Partial Public Class CLS_DRATAVO
                                             'TOTALMENTE EXENTO
                                             mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
 
-                                            mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("21").Total - LimiteExentoPV
-
                                             mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
                                             mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
 
@@ -606,11 +599,9 @@ Partial Public Class CLS_DRATAVO
                                 End With
                             Else
                                 '............................. para el finiquito calculo con la formula siguiente
-                                If LimiteExentoPV > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                                If LimiteExentoPV > mCONCEPTOS.Item("21").Total Then
                                     'TOTALMENTE EXENTO
                                     mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
-
-                                    mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("21").Total - LimiteExentoPV
 
                                     mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
                                     mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
