@@ -433,6 +433,7 @@ Partial Public Class CLS_DRATAVO
             End With
         Catch ex As Exception
             MessageBox.Show("d_51_ISR_ (" & pTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
     End Function
 
@@ -589,21 +590,20 @@ Partial Public Class CLS_DRATAVO
                 Dim Tcreditos As CLS_TABLAS_IMPUESTOS
 
 
-                ' If DNOM plus DPEND is zero, the divisions below produce Infinity or NaN instead
-                ' of raising an error.
+                ' If DNOM plus DPEND is zero, the monthly base is taken as zero.
                 DiasMes = .Item("DNOM").Total + .Item("DPEND").Total
                 ' The period's income is scaled to a month. For example, 4500 over 15 days gives
                 ' 4500 / 15 × 30.4166 ≈ 9125.
-                BaseMes = (.Item("PGR1").Total / DiasMes) * dias
+                BaseMes = IIf(DiasMes > 0, (.Item("PGR1").Total / DiasMes) * dias, 0)
                 If .Item("PGR1").Cap1 Then
                     .Item("PGR1").Total = .Item("PGR1").Cap1
-                    BaseMes = (.Item("PGR1").Total / DiasMes) * dias
+                    BaseMes = IIf(DiasMes > 0, (.Item("PGR1").Total / DiasMes) * dias, 0)
                 ElseIf .Item("PGR1").Cap2 Then
                     .Item("PGR1").Total = .Item("PGR1").Cap2
-                    BaseMes = (.Item("PGR1").Total / DiasMes) * dias
+                    BaseMes = IIf(DiasMes > 0, (.Item("PGR1").Total / DiasMes) * dias, 0)
                 ElseIf .Item("PGR1").Cap3 Then
                     .Item("PGR1").Total = .Item("PGR1").Cap3
-                    BaseMes = (.Item("PGR1").Total / DiasMes) * dias
+                    BaseMes = IIf(DiasMes > 0, (.Item("PGR1").Total / DiasMes) * dias, 0)
                 End If
 
                 tISR = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(BaseMes)
