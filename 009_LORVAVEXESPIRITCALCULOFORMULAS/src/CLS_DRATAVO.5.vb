@@ -600,10 +600,10 @@ Partial Public Class CLS_DRATAVO
                     Dim SueldoSbcTrabajador As Double = mTRABAJ.SueldoIntegrado
 
                     ' Calculo de Porcentajes
-                    Dim mFilas() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    Dim mFilas() As DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
-                    ' This takes the most recent rate row dated up to now. With no row, every rate
-                    ' stays 0 and all computed parts come out as zero.
+                    ' This takes the most recent rate row dated up to the period's end. With no row,
+                    ' every rate stays 0 and all computed parts come out as zero.
                     If mFilas.Length > 0 Then
                         Dim mREGISTRO As DataRow = mFilas(0)
                         ' A null rate column counts as 0, which zeroes only that part.
@@ -659,6 +659,7 @@ Partial Public Class CLS_DRATAVO
 
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("d_52_IMSS_ : " & ex.Message)
+            Throw
         End Try
     End Function
 
