@@ -178,7 +178,7 @@ Partial Public Class CLS_DRATAVO
                     ' Stays zero unless every condition on the next line holds; when set, it
                     ' adds one day to the non-proportional day count.
                     PagoConfianza = 0
-                    If FactorFijo = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And .CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+                    If Date.DaysInMonth(mPERIODO.FechaInicial.Year, mPERIODO.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And .CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                         PagoConfianza = 1
                     End If
 
