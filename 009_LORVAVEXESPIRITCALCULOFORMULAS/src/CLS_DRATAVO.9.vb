@@ -161,16 +161,16 @@ Partial Public Class CLS_DRATAVO
             Dim SalarioMinimo As Double = IIf(mCON("49").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             Dim limite As Double = Decimal.Truncate(CDec(SalarioMinimo * DiasPrevision))
             For Each mC As CLS_CONCEPTO In mCONCEPTOS
-                ' The trailing comma matches the comma-separated format of the parameter list.
+                ' The surrounding commas match whole keys in the comma-separated parameter list.
                 ' InStr returns a position, and any nonzero position counts as true.
-                Dim Cve As String = mC.Clave.Trim & ","
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, Cve) And mC.TipoConcepto.Trim = "P" Then
+                Dim Cve As String = "," & mC.Clave.Trim & ","
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), Cve) And mC.TipoConcepto.Trim = "P" Then
                     mCON("49").Total += mC.Total
                 End If
             Next
 
-            ' The exempt part is set to the whole social-welfare total.
-            mCON("EX49").Total = mCON("49").Total
+            ' The exempt part is the social-welfare total, capped at the limit.
+            mCON("EX49").Total = Min(mCON("49").Total, limite)
 
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
@@ -454,9 +454,8 @@ Partial Public Class CLS_DRATAVO
     Public Function c_PROAG_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim mCON As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year boundaries, not full anniversaries. A
-            ' worker hired in December whose period ends the next January gets 1 + 1 = 2.
-            Dim pAntiguedad = CType(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1, Integer)
+            ' The year of service: the years completed by the period end, plus one.
+            Dim pAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim pTipoFac() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & pAntiguedad & "'")
             Dim pAguinaldo As Double
             ' With no factor row for the type and seniority, the provision is 0.
