@@ -11,8 +11,8 @@ Partial Public Class CLS_DRATAVO
     ''' Every formula here reads its concept's capture fields in order: Cap1 (days), then Cap2
     ''' (amount), then Cap3 (percentage), and the first nonzero one wins. Exento is always set to 0,
     ''' so all of Total is taxable. No function assigns a return value. An exception is shown in a
-    ''' message box and swallowed, which leaves the concepts as far as they got, so PGR1 may not
-    ''' include this line.
+    ''' message box and then thrown again to the caller, so the run does not go on with partial
+    ''' totals.
     ''' </summary>
     Public Function p_01_Sueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
                               ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION,
@@ -64,6 +64,7 @@ Partial Public Class CLS_DRATAVO
             End With
         Catch ex As Exception
             MessageBox.Show("p_01_SUELDO_ : " & ex.Message)
+            Throw
         End Try
     End Function
 
@@ -438,7 +439,7 @@ Partial Public Class CLS_DRATAVO
                 If .Capturado Then
                     If .Cap1 <> 0 Then 'ES DIAS
                         mCONCEPTOS("DIASC").Total = .Cap1
-                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario) * (-1)
+                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario)
                     ElseIf .Cap2 <> 0 Then ' ES IMPORTE
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then ' ES PORCENTAJE
@@ -449,9 +450,8 @@ Partial Public Class CLS_DRATAVO
 
                 Else
                     .Cap1 = mCONCEPTOS("DIASC").Total
-                    ' In this branch the total stays positive, while a captured day count above is
-                    ' negated. The same days therefore change sign depending on whether they were
-                    ' captured.
+                    ' In this branch the total stays positive, as with a captured day count above.
+                    ' The same days therefore keep their sign whether or not they were captured.
                     .Total = ((mCONCEPTOS("DIASC").Total * mTRABAJADOR.SueldoDiario)) ' cuando es con sueldo se suma el importe en mov extra
                 End If
                 .Exento = 0
