@@ -202,8 +202,8 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
                 End If
             Next
 
-            ' EX49 mirrors the whole 49 total.
-            conceptos.Item("EX49").Total = conceptos.Item("49").Total
+            ' EX49 takes the 49 total up to TOPE.
+            conceptos.Item("EX49").Total = IIf(conceptos.Item("49").Total > TOPE, TOPE, conceptos.Item("49").Total)
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
@@ -426,10 +426,10 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
             Dim infonavit As Double
             diasm = 0
 
-            ' Takes the newest rate row dated up to the current clock time, not the period
-            ' date, so recalculating an older period uses today's rates. If no row matches,
+            ' Takes the newest rate row dated up to the period's final date, so recalculating
+            ' an older period uses the rates then in force. If no row matches,
             ' every rate stays 0.
-            izr = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            izr = dbPORCIMSS.Select("FECHA<='" & paquete.FechaFinal & "'", "FECHA DESC")
 
             If izr.Length > 0 Then
                 irow = izr(0)
