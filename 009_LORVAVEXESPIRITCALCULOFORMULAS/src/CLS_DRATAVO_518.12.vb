@@ -36,9 +36,9 @@ Partial Public Class CLS_DRATAVO_518
                 lincentealmes = 1
             End If
 
-            ' DateDiff with years counts calendar-year boundaries, not full anniversaries. A hire
-            ' on 31 Dec with a period ending 1 Jan gives 1 + 1 = 2.
-            lANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Seniority counts full anniversaries reached by the end of the period. A hire
+            ' on 31 Dec with a period ending 1 Jan gives 0 + 1 = 1.
+            lANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' The lookup matches the trimmed worker type and the seniority compared as text. When
             ' no row matches, the provision stays 0 and AGUI is still overwritten with 0.
@@ -81,7 +81,7 @@ Partial Public Class CLS_DRATAVO_518
                 lincentealmes = 1
             End If
 
-            lANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            lANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             dr_tipos = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim + "' AND " +
                                                  "antiguedad = '" + CStr(lANTIGUEDAD) + "'")
@@ -107,7 +107,7 @@ Partial Public Class CLS_DRATAVO_518
             Dim lPRIMAVAC As Double
             Dim lANTIGUEDAD As Integer
 
-            lANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            lANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             dr_tipos = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim + "' AND " +
                                                  "antiguedad = '" + CStr(lANTIGUEDAD) + "'")
@@ -433,9 +433,9 @@ Partial Public Class CLS_DRATAVO_518
                     mCONCEPTOS("2%SN").Total += lconCepto.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += lconCepto.Total
                 End If
-                ' IETU membership is checked without the comma and without the type or Totaliza
-                ' tests.
-                If InStr(gPARAMS02.ConceptosIETU, lconCepto.Clave.Trim) Then
+                ' IETU membership is checked as a whole comma-separated entry, without the type
+                ' or Totaliza tests.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & lconCepto.Clave.Trim & ",") Then
                     mCONCEPTOS("BIETU").Total += lconCepto.Total
                 End If
             Next
