@@ -121,10 +121,9 @@ Partial Public Class CLS_DRATAVO_518
             MyBirthDate = CStr(MyDay) & "/" & CStr(MyMonth) & "/" & Date.Now.Year.ToString
         End If
 
-        ' Convert.ToDateTime reads the string with the current culture, so this relies on a
-        ' day/month/year date order. Under a month-first culture the day and month would swap, or
-        ' the parse would throw.
-        Dim dt2 As Date = Convert.ToDateTime(MyBirthDate)
+        ' The string is read with an explicit day/month/year format, so the current culture's
+        ' date order does not matter.
+        Dim dt2 As Date = Date.ParseExact(MyBirthDate, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         ' DateDiff counts day boundaries against midnight of dt2. On the anniversary day itself
         ' the result is 0, so the previous year's date is returned. For example, hired 10/3/2015
         ' and today 10/3/2024 gives 10/3/2023.
@@ -140,7 +139,7 @@ Partial Public Class CLS_DRATAVO_518
             Else
                 MyBirthDate = CStr(MyDay) & "/" & CStr(MyMonth) & "/" & CStr(Date.Now.Year - 1)
             End If
-            MyAniversario = Convert.ToDateTime(MyBirthDate)
+            MyAniversario = Date.ParseExact(MyBirthDate, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
         Return MyAniversario
     End Function
