@@ -269,9 +269,10 @@ Partial Public Class CLS_DRATAVO_518
             End If
         Catch ex As Exception
             ' Any exception ends the run for this worker. Concepts already posted keep their
-            ' values, the remaining steps do not run, and the caller gets no exception, only this
-            ' message box.
+            ' values, the remaining steps do not run, and after this message box the exception is
+            ' passed on to the caller.
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -339,6 +340,7 @@ Partial Public Class CLS_DRATAVO_518
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
