@@ -17,7 +17,7 @@ Partial Public Class CLS_DRATAVO_518
                                           ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
                                           ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
         ' Any exception stops the remaining steps, and concepts already computed stay as they are.
-        ' The error is only shown in a message box, so the caller is not told of the failure.
+        ' The error is shown in a message box and then passed on to the caller.
         Try
             If mTRABAJADOR.CalcularNomina = True Then
 
@@ -34,6 +34,7 @@ Partial Public Class CLS_DRATAVO_518
 
         Catch ex As System.Exception
             System.Windows.Forms.MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoFondoAhorro : " + ex.Message())
+            Throw
         End Try
     End Sub
 
@@ -70,6 +71,7 @@ Partial Public Class CLS_DRATAVO_518
 
         Catch ex As System.Exception
             System.Windows.Forms.MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculoPTU : " + ex.Message())
+            Throw
         End Try
     End Sub
 
@@ -135,6 +137,7 @@ Partial Public Class CLS_DRATAVO_518
 
         Catch ex As System.Exception
             System.Windows.Forms.MessageBox.Show("ProcesarCalculoPeriodoEspecial : " + ex.Message())
+            Throw
         End Try
     End Sub
 
