@@ -204,11 +204,14 @@ Partial Public Class CLS_DRATAVO_518
                 Dim SemAct As Integer
 
                 With mPERIODO : With mCONCEPTOS
-                        ' Only these three totals are reset. Cap1, Exento and the 17, 18, 10C,
+                        ' The 10, EX10 and 11 figures are reset. The 17, 18, 10C,
                         ' EX17 and EX18 figures add onto whatever they already held.
                         .Item("10").Total = 0
+                        .Item("10").Cap1 = 0
+                        .Item("10").Exento = 0
                         .Item("EX10").Total = 0
                         .Item("11").Total = 0
+                        .Item("11").Cap1 = 0
 
                         AcumulaEx = 0
                         mCOLLEC = New CLS_TIEMPoEXTRA_COLLECTION
@@ -233,11 +236,12 @@ Partial Public Class CLS_DRATAVO_518
                             mTIEMPoEXTRA.HorasExtraAnteriores += Tiempo.HorasExtraAnteriores
                             mTIEMPoEXTRA.HorasExtraTotales += Tiempo.HorasExtraTotales
                             mTIEMPoEXTRA.HorasExtra_fijas += Tiempo.HorasExtra_fijas
+                            mTIEMPoEXTRA.IsSemanaTrunca = mTIEMPoEXTRA.IsSemanaTrunca Or Tiempo.IsSemanaTrunca
                             mTIEMPoEXTRA.ClavePeriodo = Tiempo.ClavePeriodo
                             mTIEMPoEXTRA.Semana = Tiempo.Semana
-                            ' Add runs for every record, including when the week object was just
-                            ' taken from mCOLLEC.
-                            mCOLLEC.Add(mTIEMPoEXTRA)
+                            ' A week is added once, when its first record starts it; a week is
+                            ' truncated if any of its records is.
+                            If Tiempo.Semana <> SemAnterior Then mCOLLEC.Add(mTIEMPoEXTRA)
                             SemAnterior = Tiempo.Semana
                         Next
                         SemAnterior = 0
@@ -255,7 +259,7 @@ Partial Public Class CLS_DRATAVO_518
                             If Tiempo.Semana <> SemAnterior Then
                                 AcumulaEx = 0
                             End If
-                            SemAct = Indice
+                            SemAct = 1
                             Dim HEFijos As Double
                             ' The first 36 actual extra hours of a week are double and the rest
                             ' are triple. Example: 40 hours gives 36 double and 4 triple. The
@@ -265,7 +269,7 @@ Partial Public Class CLS_DRATAVO_518
                             Tiempo.HorasExtraTriples += IIf(Tiempo.HorasExtraActuales >= HEFijos, Tiempo.HorasExtraActuales - HEFijos, 0)
 
 
-                            If mTIEMPoEXTRA.IsSemanaTrunca = False Then
+                            If Tiempo.IsSemanaTrunca = False Then
                                 ' Mapeo holds 0 = amount paid, 1 = exempt part, 2 = taxable part
                                 ' and 3 = running exempt total returned by the helper.
                                 Mapeo = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, Tiempo.HorasExtraDobles, 0, SemAct, AcumulaEx, .Item("10").Exento_UMA)
