@@ -153,6 +153,8 @@ SALIDA:
                             eXTRASfIJAS = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If eXTRASfIJAS > EXENTO5 Then
                                 .Item("10C").Exento = EXENTO5 - eXTRASfIJAS
+                                If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
 
                         End If
@@ -254,10 +256,10 @@ SALIDA:
                     End If
 
                     If Aplicar Then
-                        ' InStr does a plain substring match and any nonzero position counts as
-                        ' True. The routine exits with Total still zero and the split not set.
-                        If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) Then Exit Function
-                        If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) Then Exit Function
+                        ' A nonblank key must match a whole entry of the list (spaces ignored).
+                        ' The routine exits with Total still zero and the split not set.
+                        If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
+                        If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then Exit Function
 
                         dvigS = gCONCEPTOS("DVIG").Total + gCONCEPTOS("DVAC").Total + gCONCEPTOS("SEPD").Total
 
