@@ -251,10 +251,9 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
                         mCONFIANZA = 1
                     End If
 
-                    ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                    ' years. A hire in December and a period ending the next January already
-                    ' give 1 + 1 = 2.
-                    Dim mYEARS As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' The year of service is the completed years plus one. A hire in December and
+                    ' a period ending the next January give 0 + 1 = 1.
+                    Dim mYEARS As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                     ' Quotes in the worker type are doubled so the DataTable filter stays well
                     ' formed. antiguedad is matched as quoted text against mYEARS.
