@@ -290,7 +290,6 @@ Partial Public Class CLS_DRATAVO_518
                 ' a second call in the same run adds again.
                 .Item("42").Total = MontoDiario
                 .Item("EX42").Total = .Item("42").Exento
-                .Item("PSGR").Total += (.Item("42").Total - .Item("EX42").Total)
                 'NO APLICA CUANDO ES LIQ AGUINALDO ENE
                 If mESTE_PERIODO.TipoNomina = 6 Then
                     mCONCEPTOS("42").Total = 0
@@ -298,6 +297,7 @@ Partial Public Class CLS_DRATAVO_518
                     mCONCEPTOS("42").Exento = 0
                     mCONCEPTOS("42").Gravado = 0
                 End If
+                .Item("PSGR").Total += (.Item("42").Total - .Item("EX42").Total)
 
                 If mTRABAJADOR.ClaveCompania.Trim = "001" Then
                     ' Quotes in the key are doubled so the DataTable.Select filter stays one
@@ -523,9 +523,9 @@ Partial Public Class CLS_DRATAVO_518
                         .Total = 0
                     End If
                 Else
-                    ' It uses the same formula and the same concept 54 as the worker liquidation,
-                    ' so both give the same amount when not captured.
-                    .Total = mCONCEPTOS("54").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
+                    ' It uses the same formula as the worker liquidation, but on the company
+                    ' concept 54A.
+                    .Total = mCONCEPTOS("54A").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
                 End If
             End With
         Catch ex As Exception
