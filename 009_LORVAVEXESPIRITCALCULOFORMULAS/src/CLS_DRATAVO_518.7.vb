@@ -393,12 +393,13 @@ Partial Public Class CLS_DRATAVO_518
 
                                 Else
                                     ' Between month ends, the month's taxable income so far is
-                                    ' scaled to a full month. It is divided by this period's
-                                    ' days only and multiplied by DiasProyecta. Example: 7,500
+                                    ' scaled to a full month. It is divided by the month's
+                                    ' days so far (this period's plus the accumulated ones) and
+                                    ' multiplied by DiasProyecta. Example: 7,500
                                     ' over 15 days with DiasProyecta 30.4 gives 7,500 / 15 *
                                     ' 30.4 = 15,200. IIf evaluates both branches, so the
                                     ' division runs even when the days are zero.
-                                    TotalgravableMensual = IIf(DiasTrabMensual > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / DiasTrabMensual * DiasProyecta, 0)
+                                    TotalgravableMensual = IIf(DiasTrabMensual > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / (DiasTrabMensual + DiasTrabMenA) * DiasProyecta, 0)
                                     '***QUINCENAL**
 
                                 End If
@@ -717,19 +718,19 @@ Partial Public Class CLS_DRATAVO_518
                     DiasTrabMensual = .Item("DNOM").Total + .Item("DPEND").Total
                     '_________________________________________________________
 
-                    Totalgravable = (.Item("PGR1").Total / DiasTrabMensual) * DiasProyecta
+                    Totalgravable = IIf(DiasTrabMensual > 0, (.Item("PGR1").Total / DiasTrabMensual) * DiasProyecta, 0)
                     ' Every path projects PGR1 from DNOM plus DPEND days to a 30.4166-day
                     ' month, including a captured PGR1 (first nonzero of Cap1, Cap2, Cap3).
                     ' Example: 6,000 over 15 days gives 6,000 / 15 * 30.4166 ≈ 12,166.64.
                     If .Item("PGR1").Cap1 <> 0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap1
-                        Totalgravable = (.Item("PGR1").Total / DiasTrabMensual) * DiasProyecta
+                        Totalgravable = IIf(DiasTrabMensual > 0, (.Item("PGR1").Total / DiasTrabMensual) * DiasProyecta, 0)
                     ElseIf .Item("PGR1").Cap2 <> 0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap2
-                        Totalgravable = (.Item("PGR1").Total / DiasTrabMensual) * DiasProyecta
+                        Totalgravable = IIf(DiasTrabMensual > 0, (.Item("PGR1").Total / DiasTrabMensual) * DiasProyecta, 0)
                     ElseIf .Item("PGR1").Cap3 <> 0 Then
                         .Item("PGR1").Total = .Item("PGR1").Cap3
-                        Totalgravable = (.Item("PGR1").Total / DiasTrabMensual) * DiasProyecta
+                        Totalgravable = IIf(DiasTrabMensual > 0, (.Item("PGR1").Total / DiasTrabMensual) * DiasProyecta, 0)
                     End If
 
                     '=======DE ACUERDO AL DATO ANTERIOR BSCAR EN LA TABLA DAU
