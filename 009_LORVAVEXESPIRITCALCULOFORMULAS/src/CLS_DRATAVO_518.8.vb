@@ -54,9 +54,9 @@ Partial Public Class CLS_DRATAVO_518                                            
             Dim SM As Double = mTRABAJADOR.SueldoDiario * daysOfMonth
             mImpu.CalculoReglamento113SinSubsEmp_(SM)
             ' Example: SueldoDiario 500 in a 30-day month gives SM 15000. If ISPT is 1500, mPorc
-            ' is 0.10, and a PGR3 total of 2000 gives 200. If SueldoDiario is 0, SM is 0 and this
-            ' Double division yields NaN or Infinity instead of throwing.
-            Dim mPorc As Double = mImpu.ISPT / SM
+            ' is 0.10, and a PGR3 total of 2000 gives 200. If SueldoDiario is 0, SM is 0 and the
+            ' rate is taken as 0.
+            Dim mPorc As Double = If(SM <> 0, mImpu.ISPT / SM, 0)
 
             Dim mISRMIXTO As Double = mCONCEPTOS("PGR3").Total * mPorc
             ' A negative result never lands on 51C. Its absolute value goes to concept 800 and 51C
@@ -449,9 +449,9 @@ Partial Public Class CLS_DRATAVO_518                                            
                 Dim cvst As Integer = 0
                 Dim ivst As Integer = 0
 
-                ' Takes the rate row with the latest FECHA on or before the current clock, not the
-                ' period date. Recalculating an old period therefore uses today's rates.
-                Dim primeror As DataRow() = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                ' Takes the rate row with the latest FECHA on or before the period's final date, so
+                ' recalculating an old period uses the rates in force for that period.
+                Dim primeror As DataRow() = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                 ' With no matching row, every rate stays 0 and so do all contributions. A null
                 ' column counts as 0.
