@@ -340,7 +340,7 @@ Public Class CLS_DRATAVO_518_fin
                             Dim DiasProp As Integer
                             DiasProp = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
 
-                            DiasProp = DiasProp / 365
+                            DiasProp = DiasProp \ 365
 
                             DiasProp = Int(DiasProp)
 
@@ -593,7 +593,7 @@ Public Class CLS_DRATAVO_518_fin
                         .Item("EX30").Total = CantidadUMA
                         .Item("30").Exento = CantidadUMA
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                    ElseIf .Item("30").Total < CantidadUMA And CantidadUMA > 0.0# Then
+                    ElseIf .Item("30").Total <= CantidadUMA And CantidadUMA > 0.0# Then
                         .Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = .Item("30").Total
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -647,8 +647,8 @@ Public Class CLS_DRATAVO_518_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / mTRABAJADOR.SueldoDiario
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0.0# Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30.0#
-                            .Total = mFINIQUITO.AntiguedadMeses * 30.0# * mTRABAJADOR.SueldoDiario
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30.0#
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30.0# * mTRABAJADOR.SueldoDiario
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0.0# Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * mTRABAJADOR.SueldoDiario
@@ -661,8 +661,8 @@ Public Class CLS_DRATAVO_518_fin
                             .Cap1 = mFINIQUITO.AntiguedadMonto / .Cap3
                             .Total = mFINIQUITO.AntiguedadMonto
                         ElseIf mFINIQUITO.IndemnizacionMeses <> 0.0# Then
-                            .Cap1 = mFINIQUITO.AntiguedadMeses * 30.0#
-                            .Total = mFINIQUITO.AntiguedadMeses * 30.0# * .Cap3
+                            .Cap1 = mFINIQUITO.IndemnizacionMeses * 30.0#
+                            .Total = mFINIQUITO.IndemnizacionMeses * 30.0# * .Cap3
                         ElseIf mFINIQUITO.IndeminizacionDias <> 0.0# Then
                             .Cap1 = mFINIQUITO.IndeminizacionDias
                             .Total = mFINIQUITO.IndeminizacionDias * .Cap3
@@ -1191,7 +1191,7 @@ Public Class CLS_DRATAVO_518_fin
                         .Total = 0.0#
                     End If
                 Else
-                    If Not mSALDOS("49Y") Is Nothing Then
+                    If Not mSALDOS("64") Is Nothing Then
                         .Total = mSALDOS("64").Saldo
                     End If
                 End If
@@ -1282,7 +1282,7 @@ Public Class CLS_DRATAVO_518_fin
                             ' Payout = both fund balances + twice this period's contribution −
                             ' what was already paid this year. Example: 5000 + 5000 + 2 × 200
                             ' − 400 = 10000.
-                            .Total = mSALDOS("54").Saldo + mSALDOS("54A").Saldo + (mCONCEPTOS("42").Total * 2.0#) - AcumAnualFO
+                            .Total = mSALDOS("54").Saldo + If(mSALDOS("54A") Is Nothing, 0.0#, mSALDOS("54A").Saldo) + (mCONCEPTOS("42").Total * 2.0#) - AcumAnualFO
                         End If
 
                     End If
