@@ -296,7 +296,7 @@ Partial Public Class CLS_DRATAVO
 
                     ' With no matching row, mDIASAG stays 0, so the bonus and its exemption
                     ' are 0.
-                    If FOUND.Length > 0 Then
+                    If FOUND.Length > 0 AndAlso Not IsDBNull(FOUND(0)("dias_aguinaldo")) AndAlso Trim(CStr(FOUND(0)("dias_aguinaldo"))) <> "" Then
                         ' A daily accrual factor. For example, 15 days a year gives 15 / 365 ≈
                         ' 0.0411.
                         mDIASAG = CInt(FOUND(0)("dias_aguinaldo")) / 365
