@@ -431,18 +431,20 @@ Partial Public Class CLS_DRATEREL
 
             For Each concepto In mCONCEPTOS
                 ' Every key in the list, the last one included, must be followed by a comma,
-                ' since the search is for the key plus ",".
-                nCAMPO = concepto.Clave.Trim & ","
+                ' since the search is for a comma, the key and a comma in the list with a
+                ' comma put in front and spaces left out.
+                nCAMPO = "," & Replace(concepto.Clave.Trim, " ", "") & ","
 
                 ' InStr gives the 1-based position or 0. The Boolean converts to -1 or 0, so
                 ' the bitwise And is nonzero only when the key is found and the type is "P".
-                If (InStr(gPARAMS02.ConceptosPrevisionSocial, nCAMPO) And concepto.TipoConcepto.Trim = "P") Then
+                If (InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), nCAMPO) And concepto.TipoConcepto.Trim = "P") Then
                     dtCONCEPTOS("49").Total += concepto.Total
                 End If
             Next
 
-            ' EX49 is set to the full amount of 49.
+            ' EX49 is set to the amount of 49, up to the PrevSocial limit.
             dtCONCEPTOS("EX49").Total = dtCONCEPTOS("49").Total
+            If dtCONCEPTOS("EX49").Total > PrevSocial Then dtCONCEPTOS("EX49").Total = PrevSocial
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
