@@ -100,10 +100,9 @@ Partial Public Class CLS_DRATEREL
             Dim dia As Integer = 0
 
             Dim dfm As DataRow() 'dfm = DataFilasMostradas
-            ' Rates come from the newest row dated no later than the current clock, not the
-            ' period dates, so recalculating an old period uses today's rates. With no row,
-            ' every rate stays 0 and only a44 can be non-zero.
-            dfm = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' Rates come from the newest row dated no later than the end of the period. With
+            ' no row, every rate stays 0 and only a44 can be non-zero.
+            dfm = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
             Dim fila As DataRow
             Dim cfp#                'CUOTA FIJA PATRONAL
@@ -252,9 +251,9 @@ Partial Public Class CLS_DRATEREL
         Try
             Dim mCONCEPTOS1 As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
 
-            ' DateDiff by year counts calendar-year boundaries crossed, not full years worked.
-            ' Hired in December with the period ending the next January gives 1 + 1 = 2.
-            Dim ANT As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Seniority counts full years worked up to the end of the period. Hired in
+            ' December with the period ending the next January gives 0 + 1 = 1.
+            Dim ANT As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim FilaTINTEGRACION As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANT & "'")
 
             Dim DIAS_AGUINALDO As Integer
@@ -293,7 +292,7 @@ Partial Public Class CLS_DRATEREL
                 aumento_febrero = 1
             End If
 
-            Dim ANT As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim ANT As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim FilaTINTEGRACION As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANT & "'")
 
             Dim DIAS_AGUINALDO As Integer
@@ -331,7 +330,7 @@ Partial Public Class CLS_DRATEREL
             End If
 
 
-            Dim ANT As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim ANT As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim FilaTINTEGRACION As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANT & "'")
 
 
@@ -360,7 +359,7 @@ Partial Public Class CLS_DRATEREL
         Try
             Dim mCONCEPTOS1 As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             'DIAS DE VACACIONES
-            Dim ANT As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim ANT As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim FilaTINTEGRACION As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANT & "'")
 
             Dim PRI_VAC As Double
