@@ -110,20 +110,20 @@ Partial Public Class CLS_DRATEREL
             Dim objConcepto As CLS_CONCEPTO
             Dim strClaveCon As String
             For Each objConcepto In mCONCEPTOS
-                ' The trailing comma means a key matches only where the list has it followed by a
-                ' comma. So "5" does not match "50,".
-                strClaveCon = objConcepto.Clave.Trim & ","
+                ' The commas around the key mean it matches only a whole entry of the list, spaces
+                ' left out. So "5" matches neither "50," nor "15,".
+                strClaveCon = "," & objConcepto.Clave.Trim & ","
                 ' InStr returns a position, and any nonzero position counts as true. All four
                 ' tests are evaluated, because And does not short-circuit.
-                If InStr(gPARAMS02.Conceptos2pSn, strClaveCon) And objConcepto.TipoConcepto.Trim = "P" And objConcepto.Total <> 0 And objConcepto.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), strClaveCon) And objConcepto.TipoConcepto.Trim = "P" And objConcepto.Total <> 0 And objConcepto.Totaliza Then
                     ' 2%SN adds each total times the parameter, and B2%N adds the untouched total
                     ' as the base.
                     mCONCEPTOS.Item("2%SN").Total += (objConcepto.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS.Item("B2%N").Total += objConcepto.Total
                 End If
-                ' BIETU has no comma check and no type filter. Any concept whose key appears
-                ' anywhere in the list is added, deductions included.
-                If InStr(gPARAMS02.ConceptosIETU, objConcepto.Clave.Trim) Then
+                ' BIETU has no type filter. Any concept whose key is a whole entry of the list
+                ' is added, deductions included.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & objConcepto.Clave.Trim & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += objConcepto.Total
                 End If
             Next
@@ -163,10 +163,12 @@ Partial Public Class CLS_DRATEREL
                     ' Nothing changes unless 01A has at least one capture.
                     If .Item("01A").Cap1 <> 0 Or .Item("01A").Cap2 <> 0 Or .Item("01A").Cap3 <> 0 Then
                         ' Cap1 is taken as a foreign amount and converted: 100 at a rate of 20
-                        ' gives 2000, and dblAcum01 gets 1000. Cap3 is used as is. If only Cap2 is
-                        ' set, 01A keeps its total and dblAcum01 stays 0.
+                        ' gives 2000, and dblAcum01 gets 1000. Cap2 and Cap3 are used as is.
                         If .Item("01A").Cap1 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                            dblAcum01 = (.Item("01A").Total / 2)
+                        ElseIf .Item("01A").Cap2 <> 0 Then
+                            .Item("01A").Total = .Item("01A").Cap2
                             dblAcum01 = (.Item("01A").Total / 2)
                         ElseIf .Item("01A").Cap3 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap3
