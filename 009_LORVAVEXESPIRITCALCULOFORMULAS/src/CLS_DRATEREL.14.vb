@@ -263,9 +263,10 @@ Partial Public Class CLS_DRATEREL
 
         Catch ex As Exception
             ' Any exception ends the run for this worker at the failing step. Concepts set before
-            ' it keep their values and later steps are skipped. The message box is the only
-            ' report, and nothing is rethrown to the caller.
+            ' it keep their values and later steps are skipped. The message box reports it, and
+            ' the exception is then passed on to the caller.
             MessageBox.Show("CLS_DRATEREL.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
