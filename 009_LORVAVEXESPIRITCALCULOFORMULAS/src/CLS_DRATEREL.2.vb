@@ -120,7 +120,7 @@ Partial Public Class CLS_DRATEREL
 
                     ' Pays the difference from concept 31, so 31 must be calculated before
                     ' this. Example: a 1600 cap with 31 at 1200 gives 400.
-                    If .Item("31").Total <> 0 Then
+                    If .Item("31").Total <> 0 And .Item("31").Total < SalMinDia Then
                         .Item("08A").Total = SalMinDia - .Item("31").Total
                     End If
 
@@ -172,9 +172,9 @@ Partial Public Class CLS_DRATEREL
                 LimiteAnterior = 0
                 ccHorasExtras = New CLS_TIEMPoEXTRA_COLLECTION
                 IndexSemana = 0
-                ' Folds the rows into one record per week, keyed by the week number as text.
-                ' Only consecutive rows with the same week are merged, so rows must arrive
-                ' ordered by week.
+                ' Folds the rows into one record per week, keyed by the week number as text; a
+                ' week is truncated if any of its rows is. Only consecutive rows with the same
+                ' week are merged, so rows must arrive ordered by week.
                 For Each Horas_XTRA In mCONCEPTOSHrs
                     IndexSemana = IndexSemana + 1
                     If Horas_XTRA.Semana <> SemanaAnterior Then
@@ -194,10 +194,11 @@ Partial Public Class CLS_DRATEREL
                     rsHorasExt.HorasExtraTotales += Horas_XTRA.HorasExtraTotales
 
                     rsHorasExt.HorasExtra_fijas += Horas_XTRA.HorasExtra_fijas
+                    rsHorasExt.IsSemanaTrunca = rsHorasExt.IsSemanaTrunca Or Horas_XTRA.IsSemanaTrunca
 
                     rsHorasExt.ClavePeriodo = Horas_XTRA.ClavePeriodo
                     rsHorasExt.Semana = Horas_XTRA.Semana
-                    ccHorasExtras.Add(rsHorasExt)
+                    If Horas_XTRA.Semana <> SemanaAnterior Then ccHorasExtras.Add(rsHorasExt)
 
                     SemanaAnterior = Horas_XTRA.Semana
                 Next
@@ -235,10 +236,9 @@ Partial Public Class CLS_DRATEREL
                     ' already on it are kept.
                     Horas_XTRA.HorasExtraDobles += IIf(Horas_XTRA.HorasExtraActuales >= indexHrs, indexHrs, Horas_XTRA.HorasExtraActuales)
                     Horas_XTRA.HorasExtraTriples += IIf(Horas_XTRA.HorasExtraActuales >= indexHrs, Horas_XTRA.HorasExtraActuales - indexHrs, 0)
-                    ' This reads rsHorasExt, the last record built by the grouping loop, not
-                    ' the current week, so the same truncated-week value decides for every
-                    ' week.
-                    If Not rsHorasExt.IsSemanaTrunca Then
+                    ' Each grouped week's own truncated-week value decides whether that
+                    ' week is calculated.
+                    If Not Horas_XTRA.IsSemanaTrunca Then
                         '-------------------------------------------------------------------------------
                         ' DOBLES
                         '-------------------------------------------------------------------------------
@@ -298,13 +298,13 @@ Partial Public Class CLS_DRATEREL
                         ' ImporteXHora, or else a pool above zero with a nonzero holiday total
                         ' and holiday hours this week.
                         If DoblesRest >= ImporteXHora Or ImporteXHora > 0 And Periodos("17").Total <> 0 And Horas_XTRA.FestivoActual > 0 Then
-                            ' When any pool is left, the whole holiday exempt amount is taken,
-                            ' even if it is larger than the pool, and the pool is then closed
-                            ' for the rest of this week.
+                            ' When any pool is left, the holiday exempt amount is taken up to
+                            ' what is left of the pool, and the pool is then closed for the
+                            ' rest of this week.
                             If ImporteXHora > 0 Then
 
-                                Periodos("EX17").Total += FestivosSub(1)
-                                Periodos("17").Exento += FestivosSub(1)
+                                Periodos("EX17").Total += Math.Min(FestivosSub(1), ImporteXHora)
+                                Periodos("17").Exento += Math.Min(FestivosSub(1), ImporteXHora)
                                 Periodos("17").Gravado = Periodos("17").Total - Periodos("17").Exento
                                 ImporteXHora = 0
                             ElseIf Periodos("17").Total <> 0 And DoblesRest > 0 Then
