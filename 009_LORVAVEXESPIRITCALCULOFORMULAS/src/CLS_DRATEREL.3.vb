@@ -217,7 +217,8 @@ Partial Public Class CLS_DRATEREL
                                 Dim mEXENTO As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
 
                                 If mEXENTO > UMA Then
-                                    .Item("10C").Exento = UMA - mEXENTO
+                                    .Item("10C").Exento = 0
+                                    .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                                 End If
                             End If
 
@@ -306,11 +307,13 @@ Partial Public Class CLS_DRATEREL
 
                                 If aCalcula Then
 
-                                    ' InStr returns a position, so any nonzero result exits with
-                                    ' Total at 0. This is a plain substring match without the
-                                    ' comma delimiters used for concept 19, so a key found inside
-                                    ' a longer entry also excludes.
-                                    If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) Then Exit Function
+                                    ' A listed department exits with Total at 0. The department
+                                    ' key must equal a whole comma-separated entry, and a blank
+                                    ' key is never listed. The position check is a plain
+                                    ' substring match without the comma delimiters used for
+                                    ' concept 19, so a key found inside a longer entry also
+                                    ' excludes.
+                                    If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
                                     If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) Then Exit Function
 
 
