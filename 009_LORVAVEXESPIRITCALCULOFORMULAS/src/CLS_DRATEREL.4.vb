@@ -83,9 +83,9 @@ Partial Public Class CLS_DRATEREL
                     BisiesFM = 1
                 End If
 
-                ' DateDiff by year counts calendar-year boundaries, not full anniversaries. A hire
-                ' late in one year and a period ending early the next give 1, so Ant is 2.
-                Ant = CInt(DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1) 'SUMAR ANTIGUEDAD
+                ' The year of service: completed years up to the period end, plus one. A hire late
+                ' in one year and a period ending early the next give 0, so Ant is 1.
+                Ant = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1 'SUMAR ANTIGUEDAD
                 ' Single quotes in the worker type are doubled so the DataTable filter expression
                 ' stays valid. Antiguedad is matched as a quoted literal.
                 DrAntig = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & Ant & "'")
@@ -269,7 +269,7 @@ Partial Public Class CLS_DRATEREL
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If M_EXENTO > .Item("21").Total And .Item("21").Total > 0 Then
+                    If M_EXENTO > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += .Item("21").Total - M_EXENTO
                         .Item("21").Exento = .Item("21").Total
@@ -390,14 +390,14 @@ Partial Public Class CLS_DRATEREL
                             End If
 
                         Else
-                            If M_EXENTO > .Item("21").Total And .Item("21").Total > 0 Then
-                                .Item("EX21").Total = M_EXENTO
+                            If M_EXENTO > .Item("21").Total Then
+                                .Item("EX21").Total = .Item("21").Total
                                 .Item("PGR1").Total += .Item("21").Total - M_EXENTO
-                                .Item("21").Exento = M_EXENTO
+                                .Item("21").Exento = .Item("21").Total
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             Else
-                                .Item("EX21").Total = .Item("21").Total
-                                .Item("21").Exento = .Item("21").Total
+                                .Item("EX21").Total = M_EXENTO
+                                .Item("21").Exento = M_EXENTO
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                             End If
                         End If
