@@ -204,7 +204,7 @@ Partial Public Class CLS_DRATEREL
     End Function
     ''' <summary>
     ''' Year-end bonus paid through payroll. The exempt cap here is a flat 30 days of UMA or
-    ''' minimum wage, and what was already exempt this year is not subtracted.
+    ''' minimum wage, less what was already exempt this year in EX30.
     ''' </summary>
     Public Overridable Function p_30_AGUINALDONOM_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) As Object
         Try
@@ -212,6 +212,8 @@ Partial Public Class CLS_DRATEREL
                 With mPERIODO
                     With mCONCEPTOS
                         Dim cMONTO_EXENTO As Double = CDbl(IIf(mCONCEPTOS("30").Exento_UMA = True, gPARAMS02.UMA_Diario(), gPARAMS02.SalarioMinimoDf())) * 30
+                        cMONTO_EXENTO -= mANUALES("EX30").AcumuladoAnual
+                        If cMONTO_EXENTO < 0 Then cMONTO_EXENTO = 0
 
                         Dim cDIAS_MES As Integer = Date.DaysInMonth(Year(mPERIODO.FechaInicial), Month(mPERIODO.FechaInicial))
 
@@ -235,10 +237,9 @@ Partial Public Class CLS_DRATEREL
                             ' PagoConfianza is on.
                             If cDIAS_MES = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin = True And Mid(mTRABAJADOR.TipoTrabajador.Trim(), 1, 1) = "C" And gPARAMS02.PagoConfianza = True Then lIND = 1
 
-                            ' DateDiff by year counts calendar-year boundaries crossed, so a
-                            ' worker hired in any month of last year is looked up at seniority
-                            ' 2.
-                            Dim cANTIGUEDAD As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                            ' The year of service: completed years up to the period end, plus
+                            ' one, so a worker hired late last year is looked up at 1.
+                            Dim cANTIGUEDAD As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                             ' Single quotes in the worker type are doubled so the
                             ' DataTable.Select filter string stays well formed.
                             Dim lDiasAguin As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & cANTIGUEDAD & "'")
