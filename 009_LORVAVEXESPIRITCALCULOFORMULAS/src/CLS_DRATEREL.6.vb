@@ -567,7 +567,7 @@ Partial Public Class CLS_DRATEREL
                         End If
 
                     Else
-                        .Total = mCONCEPTOS.Item("54").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
+                        .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
                     End If
 
                 End With
