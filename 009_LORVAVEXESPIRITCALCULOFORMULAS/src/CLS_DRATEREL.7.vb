@@ -127,9 +127,9 @@ Partial Public Class CLS_DRATEREL
                                     If mTRABAJADOR.ClaveCompania.Trim = "006" And mPERIODO.IsMesFin = True Then
                                         ' On month end, this pays the fixed monthly amount minus
                                         ' what 45 has already paid, spread over current plus
-                                        ' accumulated days. The DIASO days are then added as
-                                        ' currency, not multiplied by a rate.
-                                        mCONCEPTO = ((250 - mANUALES.Item("45").AcumuladoMensual) / mDIAS * mTOTAL_DIAS_G) + (mCONCEPTOS.Item("DIASO").Total + mANUALES.Item("DIASO").AcumuladoMensual)
+                                        ' accumulated days. The DIASO days are paid at the same
+                                        ' daily rate.
+                                        mCONCEPTO = ((250 - mANUALES.Item("45").AcumuladoMensual) / mDIAS * (mTOTAL_DIAS_G + mCONCEPTOS.Item("DIASO").Total + mANUALES.Item("DIASO").AcumuladoMensual))
                                     End If
 
                                     'COMPANIA 002
