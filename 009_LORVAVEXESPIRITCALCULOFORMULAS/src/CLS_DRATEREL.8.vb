@@ -187,6 +187,9 @@ Partial Public Class CLS_DRATEREL : Implements I_FORMULARIO
                     End If
 
 
+                    ' With no days worked there is nothing to project.
+                    If diasTrabajados = 0 Then BaseGravableProyecta = 0
+
                     ISR_NOMINA = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(BaseGravableProyecta)
                     SUBCIDIO_NOMINA = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(BaseGravableProyecta)
                     CREDITO_SALARIO = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos115(BaseGravableProyecta)
