@@ -401,7 +401,7 @@ Partial Public Class CLS_DRATEREL
             DiasDelMes = IIf(Trab.CategoriaFactor.Trim = "C", 30, DateTime.DaysInMonth(Periodos.FechaInicial.Year, Periodos.FechaInicial.Month))
             Dim PDomi As Integer = 0
 
-            If DiasDelMes = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And mTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+            If DateTime.DaysInMonth(Periodos.FechaInicial.Year, Periodos.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And mTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                 PDomi = 1
             End If
 
@@ -468,7 +468,7 @@ Partial Public Class CLS_DRATEREL
 
                             ' Credits granted up to the literal cutoff take their percentage from
                             ' the table. Later credits use ValorCredito directly.
-                            If Trab.FechaOtorgamiento <= "30/1/1998" Then
+                            If Trab.FechaOtorgamiento <= New Date(1998, 1, 30) Then
                                 UMA = IIf(mCONCEPTOS("56").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                                 ' The table row is chosen by salary in UMA multiples, with lower <
                                 ' value <= upper. If no row matches, PorDes stays 0 and the
