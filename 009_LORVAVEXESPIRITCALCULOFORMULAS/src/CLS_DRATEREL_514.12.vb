@@ -482,20 +482,20 @@ Partial Public Class CLS_DRATEREL_514
 
                 Dim mBUSCAR As String
                 For Each _CLS_CONCEPTOc As CLS_CONCEPTO In mCONCEPTOS
-                    mBUSCAR = _CLS_CONCEPTOc.Clave.Trim & ","
-                    ' The list is matched by substring on key plus comma, so every entry, the last
-                    ' one too, needs a trailing comma. A short key also matches inside a longer
+                    mBUSCAR = "," & _CLS_CONCEPTOc.Clave.Trim & ","
+                    ' The list is matched on the key between commas, so every entry, the last
+                    ' one too, needs a trailing comma. A short key does not match inside a longer
                     ' one that ends the same way, e.g. "9," inside "49,". Only concepts whose
                     ' TipoConcepto is "P" are added.
-                    If Not InStr(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.ConceptosPrevisionSocial, mBUSCAR) = 0 And _CLS_CONCEPTOc.TipoConcepto.Trim = "P" Then
+                    If Not InStr("," & Replace(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.ConceptosPrevisionSocial, " ", ""), mBUSCAR) = 0 And _CLS_CONCEPTOc.TipoConcepto.Trim = "P" Then
                         ' Adds onto whatever 49 already holds; nothing here resets it, so its
                         ' starting Total is part of the sum.
                         .Item("49").Total += _CLS_CONCEPTOc.Total
                     End If
                 Next
 
-            ' EX49 always mirrors the full 49 total computed above.
-            .Item("EX49").Total = .Item("49").Total
+            ' EX49 is the 49 total computed above, capped at the limit for the paid days.
+            .Item("EX49").Total = IIf(.Item("49").Total > lsueldominimoMES, lsueldominimoMES, .Item("49").Total)
             End With
 
 
