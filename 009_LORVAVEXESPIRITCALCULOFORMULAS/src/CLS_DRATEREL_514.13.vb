@@ -488,10 +488,11 @@ Partial Public Class CLS_DRATEREL_514 : Implements I_FORMULARIO
             If oCONCEPTOS.Item("DEDU").Total <> 0 Then
                 CLS_CONCEPTO.CreaSobreGiro(oTRABAJADOR.Clave.Trim, oPERIODO.SecuenciaActual, dTotal, oPERIODO.Clave.Trim)
                 ' A negative net is stored as a positive shortfall. Example: PERC 1000 and DEDU
-                ' 1200 give SGIRO 200, and the payment channel still receives -200.
+                ' 1200 give SGIRO 200, and the payment channel receives 0.
                 If dTotal < 0 Then
                     Dim nImporteFaltante As Double = dTotal * -1
                     oCONCEPTOS.Item("SGIRO").Total = nImporteFaltante
+                    dTotal = 0
                 Else
                     oCONCEPTOS.Item("SGIRO").Total = 0
                 End If
