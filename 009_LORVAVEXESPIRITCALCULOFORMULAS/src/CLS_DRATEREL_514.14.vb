@@ -120,16 +120,16 @@ Partial Public Class CLS_DRATEREL_514
             For Each mCON In mCONCEPTOS
                 ' Keys in the list are expected to end in a comma, so key "5" matches "5," but not
                 ' "50,".
-                mToken = mCON.Clave.Trim & ","
+                mToken = "," & mCON.Clave.Trim & ","
                 ' Booleans convert to -1 or 0, so the bitwise And keeps the InStr position only
                 ' when every condition is true.
-                If (InStr(gPARAMS02.Conceptos2pSn, mToken) And (mCON.TipoConcepto.Trim = "P") And (mCON.Total <> 0) And (mCON.Totaliza)) <> 0 Then
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), mToken) And (mCON.TipoConcepto.Trim = "P") And (mCON.Total <> 0) And (mCON.Totaliza)) <> 0 Then
                     ' If the rate parameter holds 0.02, a perception of 10000 adds 200 to 2%SN and
                     ' 10000 to B2%N.
                     mCONCEPTOS.Item("2%SN").Total += (mCON.Total * gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS.Item("B2%N").Total += mCON.Total
                 End If
-                If InStr(gPARAMS02.ConceptosIETU, mCON.Clave.Trim) <> 0 Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCON.Clave.Trim & ",") <> 0 Then
                     mCONCEPTOS.Item("BIETU").Total += mCON.Total
                 End If
             Next
@@ -175,6 +175,9 @@ Partial Public Class CLS_DRATEREL_514
                     ' as already converted. For example, 1000 at a rate of 20 gives 01A 20000 and
                     ' SueldoBase 10000.
                     mCON.Item("01A").Total = mCON.Item("01A").Cap1 * gPARAMS02.TipoCambio
+                    SueldoBase = mCON.Item("01A").Total / 2
+                ElseIf mCON.Item("01A").Cap2 <> 0 Then
+                    mCON.Item("01A").Total = mCON.Item("01A").Cap2
                     SueldoBase = mCON.Item("01A").Total / 2
                 ElseIf mCON.Item("01A").Cap3 <> 0 Then
                     mCON.Item("01A").Total = mCON.Item("01A").Cap3
@@ -366,9 +369,8 @@ Partial Public Class CLS_DRATEREL_514
             FechaConcepto = Dia & "/" & Mes & "/" & Date.Now.Year.ToString
         End If
 
-        ' The d/M/yyyy text is parsed under the current culture, so it depends on that culture
-        ' reading the day first.
-        AnualidadDate = Convert.ToDateTime(FechaConcepto)
+        ' The d/M/yyyy text is parsed with that exact pattern, whatever the current culture.
+        AnualidadDate = DateTime.ParseExact(FechaConcepto, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' The day count compares calendar dates only, so it is 0 on the anniversary itself and
         ' that case falls back to the previous year. Example: for a 15/3/2010 hire, both 10/1/2024
@@ -385,7 +387,7 @@ Partial Public Class CLS_DRATEREL_514
             Else
                 FechaConcepto = Dia & "/" & Mes & "/" & (Date.Now.Year - 1).ToString
             End If
-            FechaCom = Convert.ToDateTime(FechaConcepto)
+            FechaCom = DateTime.ParseExact(FechaConcepto, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
         Return FechaCom
     End Function
