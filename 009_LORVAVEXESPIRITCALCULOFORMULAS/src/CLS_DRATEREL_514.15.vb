@@ -278,10 +278,11 @@ Partial Public Class CLS_DRATEREL_514
             End If
 
         Catch ex As Exception
-            ' The exception is not rethrown. The caller carries on with the next employee, and
-            ' this employee's concepts keep whatever the completed steps had set. In a batch run,
+            ' The exception is rethrown after the message, so the caller does not take this
+            ' employee's partially set concepts as a finished result. In a batch run,
             ' every failing employee raises its own message box.
             MessageBox.Show("CLS_DRATEREL_514.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
