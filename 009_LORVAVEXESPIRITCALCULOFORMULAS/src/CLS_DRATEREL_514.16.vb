@@ -27,9 +27,10 @@ Partial Public Class CLS_DRATEREL_514
                 Call c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The error is shown and swallowed, so the steps after the failing one are not run
-            ' for this worker.
+            ' The error is shown and passed on to the caller; the steps after the failing one
+            ' are not run for this worker.
             MessageBox.Show("CLS_DRATEREL_514.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -75,6 +76,7 @@ Partial Public Class CLS_DRATEREL_514
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
