@@ -241,10 +241,11 @@ Partial Public Class CLS_DRATEREL_514
                                 .HorasExtraAnteriores += clsTiempos.HorasExtraAnteriores
                                 .HorasExtraTotales += clsTiempos.HorasExtraTotales
                                 .HorasExtra_fijas += clsTiempos.HorasExtra_fijas
+                                .IsSemanaTrunca = .IsSemanaTrunca Or clsTiempos.IsSemanaTrunca
                                 .ClavePeriodo = clsTiempos.ClavePeriodo
                                 .Semana = clsTiempos.Semana
                             End With
-                            Histo2.Add(Upd)
+                            If clsTiempos.Semana <> sem Then Histo2.Add(Upd)
                             sem = clsTiempos.Semana
                         Next
                         sem = 0
@@ -268,7 +269,7 @@ Partial Public Class CLS_DRATEREL_514
                             nTopeDobles = 36
                             clsTiempos.HorasExtraDobles += IIf(clsTiempos.HorasExtraActuales >= nTopeDobles, nTopeDobles, clsTiempos.HorasExtraActuales)
                             clsTiempos.HorasExtraTriples += IIf(clsTiempos.HorasExtraActuales >= nTopeDobles, clsTiempos.HorasExtraActuales - nTopeDobles, 0)
-                            If Not Upd.IsSemanaTrunca Then
+                            If Not clsTiempos.IsSemanaTrunca Then
                                 lhoras = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, clsTiempos.HorasExtraDobles, 0, CInt(nExcedente), AcumEx, .Item("10").Exento_UMA)
                                 .Item("10").Cap1 += clsTiempos.HorasExtraDobles
                                 .Item("10").Total += lhoras(0)
