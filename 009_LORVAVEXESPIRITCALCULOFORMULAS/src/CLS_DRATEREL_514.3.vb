@@ -157,6 +157,8 @@ Partial Public Class CLS_DRATEREL_514 : Implements I_FORMULARIO
                             GrabadoAnterior = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If GrabadoAnterior > Exento Then
                                 .Item("10C").Exento = Exento - GrabadoAnterior
+                                If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
                         End If
                         ' The exempt part is added to the running totals of both EX10 and
