@@ -425,9 +425,9 @@ Partial Public Class CLS_DRATAVO_518
             For Each lconCepto In mCONCEPTOS
                 li = lconCepto.Clave.Trim & ","
                 ' InStr returns a position, and any nonzero position counts as true. Each key is
-                ' searched with a trailing comma, so every entry in Conceptos2pSn, the last one
-                ' included, must end with a comma.
-                If InStr(gPARAMS02.Conceptos2pSn, li) And lconCepto.TipoConcepto.Trim = "P" And lconCepto.Total <> 0 And lconCepto.Totaliza Then
+                ' searched as a whole entry (spaces stripped), so every entry in Conceptos2pSn,
+                ' the last one included, must end with a comma.
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & li) And lconCepto.TipoConcepto.Trim = "P" And lconCepto.Total <> 0 And lconCepto.Totaliza Then
                     ' The parameter is used as a multiplier, so a 2% rate has to be stored as
                     ' 0.02. A base of 10000 then gives 200.
                     mCONCEPTOS("2%SN").Total += lconCepto.Total * gPARAMS02._2PorcientoSobreNomina
