@@ -213,13 +213,12 @@ Public Class CLS_DRATAVO_518_fin
                         Else
 
                             If .Item("19").Cap1 <> 0.0# Then
-                                ' InStr tests whether the worker's trimmed code appears
-                                ' anywhere in the parameter string. A code that is part of a
-                                ' longer listed code also matches. A match clears the captured
-                                ' flag and leaves through Exit Try with no amount computed.
-                                If InStr(gPARAMS02.NoPagaPrimaDominicalTT, mTRABAJADOR.TipoTrabajador.Trim) <> 0 Then .Item("19").Capturado = False : Exit Try
-                                If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, mTRABAJADOR.ClaveDepartamento.Trim) <> 0 Then .Item("19").Capturado = False : Exit Try
-                                If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, mTRABAJADOR.ClavePuesto.Trim) <> 0 Then .Item("19").Capturado = False : Exit Try
+                                ' As in the payroll, the worker's trimmed code matches only as
+                                ' a whole comma-wrapped entry of the list. A match clears the
+                                ' captured flag and leaves through Exit Try with no amount computed.
+                                If InStr(gPARAMS02.NoPagaPrimaDominicalTT, "," & mTRABAJADOR.TipoTrabajador.Trim & ",") <> 0 Then .Item("19").Capturado = False : Exit Try
+                                If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then .Item("19").Capturado = False : Exit Try
+                                If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then .Item("19").Capturado = False : Exit Try
 
                                 ' Workers whose first or second rest day is Sunday get no
                                 ' premium.
@@ -511,10 +510,10 @@ Public Class CLS_DRATAVO_518_fin
                             Dim vFiltro As String
                             Dim vCont As Integer
 
-                            ' The year comes from the system clock, not from the termination
-                            ' date. Day and month are both 01, so the text converts to 1
-                            ' January under either day-month order.
-                            FechaInicio = "01/01/" & Date.Now.Year.ToString
+                            ' The year comes from the termination date. Day and month are
+                            ' both 01, so the text converts to 1 January under either
+                            ' day-month order.
+                            FechaInicio = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
 
                             ' Workers hired during the current year accrue from their hiring
                             ' date instead of 1 January.
@@ -547,7 +546,7 @@ Public Class CLS_DRATAVO_518_fin
                             Dim DiasProp As Integer
                             DiasProp = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
 
-                            DiasProp = DiasProp / 365
+                            DiasProp = DiasProp \ 365
 
                             DiasProp = Int(DiasProp)
 
