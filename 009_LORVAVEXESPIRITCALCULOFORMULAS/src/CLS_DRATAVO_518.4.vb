@@ -23,12 +23,10 @@ Partial Public Class CLS_DRATAVO_518 : Implements I_FORMULARIO
                         ' month-end period, a worker type starting with C, and PagoConfianza on.
                         If intDiasMes = 31 And Mid(.Categoria, 1, 1) = "Q" And .IsMesFin And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then intDiasPagoInvert = 1
                         Dim drTipoIntegracion As Data.DataRow()
-                        ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                        ' years; a hire on the last day of one year and a period ending the next
-                        ' day gives 1 + 1 = 2. The +1 makes the first year of service 1.
-                        Dim intAntiguedad As Integer = DateDiff(DateInterval.Year,
-                                                mTRABAJADOR.FechaIngreso,
-                                               mPERIODO.FechaFinal, vbSunday, FirstWeekOfYear.Jan1) + 1
+                        ' Completed years of service; a hire on the last day of one year and a
+                        ' period ending the next day gives 0 + 1 = 1. The +1 makes the first year
+                        ' of service 1.
+                        Dim intAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' Seniority is compared as quoted text in the filter; when no row matches,
                         ' the proportion stays 0 and 20A totals 0.
                         drTipoIntegracion = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & intAntiguedad & "'")
