@@ -12816,4 +12816,120 @@ Public Class Part009FormulasTests
         Assert.Equal({1030.0, 1030.0, 1030.0, 1030.0}, Premios.ToArray())
     End Sub
 
+    ''' <summary>
+    ''' DRATAVO_518 (#88): a week given in two rows is paid once and a week with a row marked truncated is not paid, and
+    ''' running the overtime again on the same concepts gives the same hours and exempt part; the 2% and IETU lists take
+    ''' their keys whole (2 is not 02); a captured paid leave (02I, 2 days at 300) is paid positive; and a worker hired
+    ''' on 1 December is in his first year in January, so the provisions, the proportional vacation and the weekly
+    ''' aguinaldo take his factor's first row (15 / 12 days, 25%) over 15 days at 365.
+    ''' </summary>
+    <Fact>
+    Public Sub Dratavo518OvertimePaysAWeekInTwoRowsOnceMatchesWholeKeysPaysCapturedLeaveAndTakesTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_DRATAVO_518
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveCompania = "001", .TipoTrabajador = "S"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        For vez As Integer = 1 To 2
+            F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+            Assert.Equal(6.0, C.Item("10").Cap1)
+            Assert.Equal(600.0, C.Item("10").Total)
+            Assert.Equal(300.0, C.Item("10").Exento)
+            Assert.Equal(300.0, C.Item("EX10").Total)
+        Next
+
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02._2PorcientoSobreNomina}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            D.Item("02").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, D)
+            Assert.Equal(1000.0, D.Item("B2%N").Total)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, D.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02._2PorcientoSobreNomina = Antes(2)
+        End Try
+
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 300}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(600.0, L.Item("02I").Total)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim P As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PVAC PROPV 20A 21 30 EX30", "20A 21 30", "")
+            P.Item("DNOM").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, P)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, P)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, P)
+            F.p_20A_VacacionesProporcionNom(A, S, P)
+            Assert.Equal(225.0, P.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, P.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, P.Item("PROPV").Total, 2)
+            Assert.Equal(180.0, P.Item("20A").Total, 2)
+            F.p_30_AGUINALDONOM_(A, S, P, Conceptos("EX30", "", ""))
+            Assert.Equal(225.0, P.Item("30").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' DRATAVO_518's settlement (CLS_DRATAVO_518_fin, #88): the aguinaldo of a leave on 31 January 2024 runs from
+    ''' 1 January of the leave year (15 / 365 x 31 at 365); one equal to the year's exempt (30 x 100) is wholly exempt; the
+    ''' indemnity takes its 3 months (90 days), not the 5 of seniority; the savings box pays the balance of its deduction 64;
+    ''' and the fund refund counts a missing balance 54A as 0.
+    ''' </summary>
+    <Fact>
+    Public Sub Dratavo518SettlementPaysTheLeaveYearsAguinaldoTheIndemnityMonthsTheSavingsBoxAndAFundWithout54A()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_DRATAVO_518_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#, .IndemnizacionMeses = 3, .AntiguedadMeses = 5}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 32 49Y 54B 42", "30 32 49Y", "54B")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), N)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        F.p_32_Indemnizacion(T, New CLS_PERIODO, A, N)
+        Assert.Equal(90.0, A.Item("32").Cap1)
+        Assert.Equal(32850.0, A.Item("32").Total, 6)
+
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        K.Item("30").Capturado = True
+        K.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, K, Conceptos("EX30", "", ""), N)
+        Assert.Equal(3000.0, K.Item("30").Exento)
+        Assert.Equal(0.0, K.Item("30").Gravado)
+        Assert.Equal(3000.0, K.Item("EX30").Total)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 5000})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+        F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
+        Assert.Equal(5000.0, A.Item("54B").Total)
+    End Sub
 End Class
