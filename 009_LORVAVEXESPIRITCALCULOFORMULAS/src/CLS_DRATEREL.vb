@@ -523,8 +523,8 @@ Partial Public Class CLS_DRATEREL
     End Function
 
     ''' <summary>
-    ''' Captured days give a negative Total, but days taken from DIASC give a positive one. For
-    ''' example, 2 days at SueldoDiario 300 give -600 when captured and +600 when computed.
+    ''' Captured days and days taken from DIASC both give a positive Total. For example,
+    ''' 2 days at SueldoDiario 300 give +600 whether captured or computed.
     ''' </summary>
     Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc,
                                ByVal mPERIODO As CLS_PERIODO,
@@ -540,7 +540,7 @@ Partial Public Class CLS_DRATEREL
             If CONCEPTO.Capturado = True Then
                 If CONCEPTO.Cap1 <> 0 Then
                     mCONCEPTOS.Item("DIASC").Total = CONCEPTO.Cap1
-                    CONCEPTO.Total = (CONCEPTO.Cap1 * mTRABAJADOR.SueldoDiario) * -1
+                    CONCEPTO.Total = (CONCEPTO.Cap1 * mTRABAJADOR.SueldoDiario)
                 ElseIf CONCEPTO.Cap2 <> 0 Then
                     CONCEPTO.Total = CONCEPTO.Cap2
                 ElseIf CONCEPTO.Cap3 <> 0 Then
