@@ -131,9 +131,9 @@ Partial Public Class CLS_DRATEREL
             EDesproporcionI = (Conceptos("10").Total + Conceptos("19").Total + Conceptos("18").Total + Conceptos("17").Total + Conceptos("45").Total) / DiasIMSSGravados
 
             SalarioIMSS = mTRABAJADOR.SueldoIntegrado
-            dtTasa = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            dtTasa = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
-            ' With no rate row dated up to the moment of the run, every rate and cap stays 0, so
+            ' With no rate row dated up to the end of the period, every rate and cap stays 0, so
             ' 52 and 52A both end as 0.
             If dtTasa.Length > 0 Then
                 drTasa = dtTasa(0)
