@@ -326,6 +326,7 @@ Partial Public Class CLS_DRATEREL
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -354,6 +355,7 @@ Partial Public Class CLS_DRATEREL
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_DRATEREL.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 End Class
