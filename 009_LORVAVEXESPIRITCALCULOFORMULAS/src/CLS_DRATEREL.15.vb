@@ -24,8 +24,9 @@ Partial Public Class CLS_DRATEREL
             End If
         Catch ex As Exception
             ' An exception ends the worker's calculation at the failing step, and the steps after
-            ' it are skipped. It is reported in a message box and not rethrown.
+            ' it are skipped. It is reported in a message box and rethrown.
             System.Windows.Forms.MessageBox.Show("CLS_DRATEREL.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -69,6 +70,7 @@ Partial Public Class CLS_DRATEREL
             End If
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoContingencia(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoContingencia
