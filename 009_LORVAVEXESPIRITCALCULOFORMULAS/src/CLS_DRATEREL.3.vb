@@ -307,14 +307,11 @@ Partial Public Class CLS_DRATEREL
 
                                 If aCalcula Then
 
-                                    ' A listed department exits with Total at 0. The department
+                                    ' A listed department or position exits with Total at 0. The
                                     ' key must equal a whole comma-separated entry, and a blank
-                                    ' key is never listed. The position check is a plain
-                                    ' substring match without the comma delimiters used for
-                                    ' concept 19, so a key found inside a longer entry also
-                                    ' excludes.
+                                    ' key is never listed.
                                     If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
-                                    If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) Then Exit Function
+                                    If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then Exit Function
 
 
                                     mDiasBase = .Item("DVIG").Total + .Item("DVAC").Total + .Item("SEPD").Total
