@@ -466,7 +466,7 @@ Partial Public Class CLS_DRATEREL
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If M_EXENTO > .Item("21").Total And .Item("21").Total > 0 Then
+                    If M_EXENTO > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += .Item("21").Total - M_EXENTO
                         .Item("21").Exento = .Item("21").Total
