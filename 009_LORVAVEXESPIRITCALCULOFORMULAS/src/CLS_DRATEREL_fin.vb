@@ -269,11 +269,10 @@ Partial Public Class CLS_DRATEREL_fin
                             mCONCEPTOS("21").Cap1 = 0
                             mCONCEPTOS("21").Capturado = False
                             ' This counts days of service including both ends, then turns them
-                            ' into whole years by assignment to Integer. A result of zero
-                            ' becomes one, so the factor lookup always asks for year 1 or
-                            ' more.
+                            ' into whole years by integer division. A result of zero becomes
+                            ' one, so the factor lookup always asks for year 1 or more.
                             Dim iAntiguedadAños As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                            iAntiguedadAños = iAntiguedadAños / 365
+                            iAntiguedadAños = iAntiguedadAños \ 365
                             iAntiguedadAños = Convert.ToInt32(Decimal.Truncate(iAntiguedadAños))
                             iAntiguedadAños = IIf(iAntiguedadAños <= 0, 1, iAntiguedadAños)
                             Dim dDiasVacaciones As Double = 0
@@ -403,10 +402,9 @@ Partial Public Class CLS_DRATEREL_fin
                         Dim dAguinaldoDiasTasa As Double
                         Dim dAguinaldoDias As Integer
                         Dim dAguinaldoImporte As Double
-                        ' The span starts on the first of January of the current clock year,
-                        ' or on the hire date if that is later. Day and month are both 1, so
-                        ' the culture's date order does not change the result.
-                        Dim dFechaInicialCalculo As Date = CDate("01/01/" + Date.Now.Year.ToString)
+                        ' The span starts on the first of January of the leave date's year,
+                        ' or on the hire date if that is later.
+                        Dim dFechaInicialCalculo As Date = New Date(mFINIQUITO.FechaBaja.Year, 1, 1)
                         If mFINIQUITO.FechaIngreso >= dFechaInicialCalculo Then dFechaInicialCalculo = mFINIQUITO.FechaIngreso
                         Dim dt_Ausentismos As DataTable = mTRABAJADOR.GetAusentismos()
                         Dim sSQL As String
@@ -433,7 +431,7 @@ Partial Public Class CLS_DRATEREL_fin
                         .Item("30").Total = dAguinaldoImporte
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                         Dim iAntiguedadAños As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        iAntiguedadAños = iAntiguedadAños / 365
+                        iAntiguedadAños = iAntiguedadAños \ 365
                         iAntiguedadAños = Convert.ToInt32(Decimal.Truncate(iAntiguedadAños))
                         iAntiguedadAños = IIf(iAntiguedadAños <= 0, 1, iAntiguedadAños)
                         Dim iAguinaldoDias As Integer = 0
@@ -457,7 +455,7 @@ Partial Public Class CLS_DRATEREL_fin
                     .Item("30").Exento = UMA
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
                 Else
-                    If .Item("30").Total < UMA And UMA > 0 Then
+                    If .Item("30").Total <= UMA And UMA > 0 Then
                         .Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = .Item("30").Total
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -957,7 +955,7 @@ Partial Public Class CLS_DRATEREL_fin
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS("49Y") Is Nothing Then
+                    If Not mSALDOS("64") Is Nothing Then
                         .Total = mSALDOS("64").Saldo
                     End If
                 End If
