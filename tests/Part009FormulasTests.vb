@@ -12932,4 +12932,177 @@ Public Class Part009FormulasTests
         F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
         Assert.Equal(5000.0, A.Item("54B").Total)
     End Sub
+    ''' <summary>
+    ''' DRATEREL (#88): overtime pays a week given in two rows once (2 hours at 400 / 8 x 2, half of it exempt) and skips a
+    ''' week with a row marked truncated; a holiday takes as exempt no more than the week's budget leaves (100 after 400 of
+    ''' double hours), not the helper's 600; and paid leave pays its days, captured (1) or counted (2), at 400.
+    ''' </summary>
+    <Fact>
+    Public Sub DraterelOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekCapsTheHolidayAndPaysLeave()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_DRATEREL
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(T, P, C, H)
+        Assert.Equal(2.0, C.Item("10").Cap1)
+        Assert.Equal(200.0, C.Item("10").Total)
+        Assert.Equal(100.0, C.Item("EX10").Total)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim W As New CLS_TIEMPoEXTRA_COLLECTION
+        W.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .HorasExtraActuales = 8, .FestivoActual = 2})
+        F.p_10_HORAS_EXTRAS_(T, P, D, W)
+        Assert.Equal(400.0, D.Item("EX10").Total)
+        Assert.Equal(1600.0, D.Item("17").Total)
+        Assert.Equal(100.0, D.Item("17").Exento)
+        Assert.Equal(100.0, D.Item("EX17").Total)
+
+        For Each Capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = Capturado
+            L.Item("02I").Cap1 = 1
+            L.Item("DIASC").Total = 2
+            F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(If(Capturado, 400.0, 800.0), L.Item("02I").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' DRATEREL (#88): the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02), and the executive
+    ''' pay's excluded departments and positions too, so department and position 1 are paid (13% of 365 for 15 days)
+    ''' beside a list "10, 11".
+    ''' </summary>
+    <Fact>
+    Public Sub DraterelMatchesWholeKeysInThePayrollTaxListsAndTheExecutivePaysExclusions()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_DRATEREL
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Extras As Object = Tablas.GetField("gdtDATOsEXTRAS").GetValue(Nothing)
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02._2PorcientoSobreNomina, gPARAMS02.NoPagaFondoDepto, gPARAMS02.NoPagaFondoPuesto}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            D.Item("02").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+            Assert.Equal(1000.0, D.Item("B2%N").Total)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, D.Item("BIETU").Total)
+
+            Dim extra As New DataTable
+            extra.Columns.Add("CLAVE_TRABAJADOR")
+            extra.Columns.Add("COMP_EJECUTIVA", GetType(Boolean))
+            extra.Rows.Add("1001", True)
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, extra)
+            gPARAMS02.NoPagaFondoDepto = "10, 11"
+            gPARAMS02.NoPagaFondoPuesto = "10, 11"
+            Dim E As CLS_COLLECTION_CONCEPTOS = Conceptos("13 DVIG DVAC SEPD DIASC DPEND DAUS DIASO", "13", "")
+            E.Item("DVIG").Total = 15
+            F.p_13_COMPENSACION_EJECUTIVA_(New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .ClaveDepartamento = "1", .ClavePuesto = "1"},
+                                           New CLS_PERIODO, E, Nothing, Nothing, Nothing)
+            Assert.Equal(711.75, E.Item("13").Total, 6)
+        Finally
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, Extras)
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02._2PorcientoSobreNomina = Antes(2)
+            gPARAMS02.NoPagaFondoDepto = Antes(3)
+            gPARAMS02.NoPagaFondoPuesto = Antes(4)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' DRATEREL (#88): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of 100)
+    ''' is exempt as it is and one above it only up to the cap, and no premium, proportional or captured, exempts nothing;
+    ''' and a worker hired on 1 December is in his first year in January, so the aguinaldo, vacation and premium provisions
+    ''' take his factor's first row (15 / 12 days, 25%) over 15 days at 365.
+    ''' </summary>
+    <Fact>
+    Public Sub DraterelPremiumsExemptNoMoreThanTheyPayAndProvisionsTakeTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_DRATEREL
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = 25}
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+            Assert.Equal(Caso(1), V.Item("21").Total)
+            Assert.Equal(Caso(2), V.Item("21").Exento)
+            Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+        Next
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, K, Nothing)
+        Assert.Equal(0.0, K.Item("EX21").Total)
+        Assert.Equal(0.0, K.Item("21").Gravado)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI PVAC PROPV", "", "")
+            C.Item("DNOM").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' DRATEREL's settlement (CLS_DRATEREL_fin, #88): the aguinaldo of a leave on 31 January 2024 runs from 1 January of
+    ''' the leave year (15 / 365 x 31 at 365); an aguinaldo of exactly the 3,000 the cap leaves is wholly exempt; and the
+    ''' savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub DraterelSettlementPaysTheLeaveYearsAguinaldoExemptsItAtTheCapAndPaysTheSavingsBox()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_DRATEREL_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim Baja As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap2 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(3000.0, B.Item("EX30").Total)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
+
 End Class
