@@ -364,8 +364,8 @@ Partial Public Class CLS_DRATAVO
             Dim mCDIAS As Integer = 0
             Dim rex As DataRow()
             ' Sorting by FECHA descending makes the first row the newest rate set in effect up
-            ' to now. With no row, every rate stays 0 and the provision comes out 0.
-            rex = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            ' to the period's end. With no row, every rate stays 0 and the provision comes out 0.
+            rex = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If rex.Length > 0 Then
                 mRow = rex(0)
                 mCFP = CType(mRow("cfp"), Double)
