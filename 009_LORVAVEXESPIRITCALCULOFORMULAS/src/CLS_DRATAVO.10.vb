@@ -26,10 +26,9 @@ Partial Public Class CLS_DRATAVO
             If dias_mes = 31 And Mid(PERIODO.Categoria, 1, 1) = "Q" And PERIODO.IsMesFin And Mid(TRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
                 MesTiene31Dias = 1
             End If
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years.
-            ' Hired 31 December with the period ending 15 January of the next year gives 1, so
-            ' antiguedad is 2. The +1 makes the first year 1.
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' The year of service: the years completed by the period end, plus one. Hired 31
+            ' December with the period ending 15 January of the next year gives 0 + 1 = 1.
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             rowsTABLA = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
             ' With no row for this worker type and seniority, AGUI stays 0, and that 0 still
             ' overwrites the AGUI concept.
@@ -66,7 +65,7 @@ Partial Public Class CLS_DRATAVO
             If dias_mes = 31 And Mid(PERIODO.Categoria, 1, 1) = "Q" And PERIODO.IsMesFin And Mid(TRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
                 MesTiene31Dias = 1
             End If
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             rowsTABLA = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
             If rowsTABLA.Length > 0 Then
                 PVAC = (CInt(rowsTABLA(0).Item("dias_vacaciones")) / 365) * (CONCEPTOS("DNOM").Total + CONCEPTOS("DPEND").Total + MesTiene31Dias) * mTRABAJADOR.SueldoDiario
@@ -86,7 +85,7 @@ Partial Public Class CLS_DRATAVO
         Try
             'SE INICIALIZA LA FUNCION
             CONCEPTOS = mCONCEPTOS
-            antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             rowsTABLA = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
             If rowsTABLA.Length > 0 Then
                 Dim dias_vac As Integer = rowsTABLA(0).Item("dias_vacaciones")
