@@ -288,9 +288,9 @@ Partial Public Class CLS_DRATAVO
                     If m = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
                         bonofinmes = 1
                     End If
-                    ' DateDiff by year counts calendar-year changes, not full anniversaries. A
-                    ' hire in December with a period ending the next January gives 1 + 1 = 2.
-                    mANT = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' The year of service: completed years plus one. A hire in December with a
+                    ' period ending the next January gives 0 + 1 = 1.
+                    mANT = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     'aguinaldo
                     FOUND = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & mANT & "'")
 
