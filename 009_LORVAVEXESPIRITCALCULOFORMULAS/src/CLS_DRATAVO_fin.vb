@@ -279,10 +279,10 @@ Partial Public Class CLS_DRATAVO_fin
 
 						Dim mOperacion As String = ""
 						Dim mAntiguedadDiasFactor As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-						' Assigning the quotient to an Integer rounds it to even, so the
-						' truncation below never changes the value. Example: 548 days / 365 =
-						' 1.50 gives 2 years. Anything under one year becomes 1.
-						mAntiguedadDiasFactor = mAntiguedadDiasFactor / 365
+						' Integer division keeps whole years, so the truncation below never
+						' changes the value. Example: 548 days give 1 year. Anything under one
+						' year becomes 1.
+						mAntiguedadDiasFactor = mAntiguedadDiasFactor \ 365
 						mAntiguedadDiasFactor = Decimal.Truncate(mAntiguedadDiasFactor)
 						mAntiguedadDiasFactor = IIf(mAntiguedadDiasFactor <= 0, 1, mAntiguedadDiasFactor)
 
@@ -406,9 +406,8 @@ Partial Public Class CLS_DRATAVO_fin
 					If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
 
 						' Day and month are both 01, so this string reads the same whether the
-						' culture puts day or month first. It uses the year from the system
-						' clock, not the year of FechaBaja.
-						Dim mOrigen As Date = "01/01/" & Date.Now.Year.ToString
+						' culture puts day or month first. It uses the year of FechaBaja.
+						Dim mOrigen As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
 
 						If mFINIQUITO.FechaIngreso >= mOrigen Then
 							mOrigen = mFINIQUITO.FechaIngreso
@@ -442,7 +441,7 @@ Partial Public Class CLS_DRATAVO_fin
 
 						Dim mOperacion As String = ""
 						Dim mAntiguedadDiasFactor As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-						mAntiguedadDiasFactor = mAntiguedadDiasFactor / 365
+						mAntiguedadDiasFactor = mAntiguedadDiasFactor \ 365
 						mAntiguedadDiasFactor = Decimal.Truncate(mAntiguedadDiasFactor)
 						mAntiguedadDiasFactor = IIf(mAntiguedadDiasFactor <= 0, 1, mAntiguedadDiasFactor)
 
@@ -467,13 +466,12 @@ Partial Public Class CLS_DRATAVO_fin
 				mCantidadExenta = mCantidadExenta - mANUALES.Item("EX30").AcumuladoAnual
 				mCantidadExenta = IIf(mCantidadExenta < 0, 0, mCantidadExenta)
 
-				' If Total equals the remaining limit exactly, no branch runs and EX30, Exento
-				' and Gravado keep their prior values.
+				' If Total equals the remaining limit exactly, all of it is exempt.
 				If .Item("30").Total > mCantidadExenta And mCantidadExenta > 0 Then
 					.Item("EX30").Total = mCantidadExenta
 					.Item("30").Exento = mCantidadExenta
 					.Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-				ElseIf .Item("30").Total < mCantidadExenta And mCantidadExenta > 0 Then
+				ElseIf .Item("30").Total <= mCantidadExenta And mCantidadExenta > 0 Then
 					.Item("EX30").Total = .Item("30").Total
 					.Item("30").Exento = .Item("30").Total
 					.Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -928,7 +926,7 @@ Partial Public Class CLS_DRATAVO_fin
 					mPrestamoFA.Total = 0
 				End If
 			Else
-				If mSALDOS.Item("49Y") IsNot Nothing Then
+				If mSALDOS.Item("64") IsNot Nothing Then
 					mPrestamoFA.Total = mSALDOS.Item("64").Saldo
 				End If
 			End If
@@ -1013,7 +1011,7 @@ Partial Public Class CLS_DRATAVO_fin
 					' Both fund balances plus twice this period's contribution, less what was
 					' already returned this year. Example: 5000 + 5000 + 200 × 2 − 1000 =
 					' 9400.
-					mPrestamoFA.Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - mAcumulado
+					mPrestamoFA.Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + (mCONCEPTOS.Item("42").Total * 2) - mAcumulado
 				End If
 			End If
 		Catch ex As Exception
