@@ -14,8 +14,8 @@ Partial Class CLS_DRATAVO
                                      mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
 
 
-        ' Any exception stops the remaining steps for this worker. It is only shown in a message
-        ' box, and the sub then returns normally.
+        ' Any exception stops the remaining steps for this worker. It is shown in a message box
+        ' and passed on to the caller.
         Try
             ' When CalcularNomina is False, no concept is computed and only
             ' c_NO_CALCULADO_INCAPACITADO runs.
@@ -311,6 +311,7 @@ Partial Class CLS_DRATAVO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_CIS.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -378,6 +379,7 @@ Partial Class CLS_DRATAVO
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
