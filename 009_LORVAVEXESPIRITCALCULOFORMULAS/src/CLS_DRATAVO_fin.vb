@@ -1322,9 +1322,10 @@ Partial Public Class CLS_DRATAVO_fin
 	''' <summary>
 	''' Runs one settlement in a fixed order. Day counters come first, because the amounts read
 	''' DVIG, DVAC, DNOM and DAUS. Perceptions come next, then the gross and taxable totals,
-	''' then taxes and deductions, then the final totals. Each called method catches its own
+	''' then taxes and deductions, then the final totals. Most called methods catch their own
 	''' exceptions, so a failing step leaves its concept as it was and the rest of the sequence
-	''' still runs.
+	''' still runs. An error a step passes on (p_01_Sueldo, d_52_Imss) stops the steps that
+	''' follow, is shown and is passed on to the caller.
 	''' </summary>
 	Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As FINIQUITOS.CLS_FINIQUITO, ByVal LiqPrestamos As Boolean)
 
@@ -1466,6 +1467,7 @@ Partial Public Class CLS_DRATAVO_fin
 			c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
 		Catch ex As Exception
 			MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+			Throw
 		End Try
 	End Sub
 #End Region
