@@ -342,18 +342,19 @@ Partial Public Class CLS_DRATAVO
             mCONCEPTOS("B2%N").Total = 0
             mCONCEPTOS("BIETU").Total = 0
             For Each CONCEPTO In mCONCEPTOS
-                ' The trailing comma means every key in Conceptos2pSn must be followed by a
-                ' comma, including the last one, or that key is never matched.
+                ' The key must be a whole entry of the list (spaces stripped). The trailing comma
+                ' means every key in Conceptos2pSn must be followed by a comma, including the
+                ' last one, or that key is never matched.
                 BuscarConceptoDelPeriodo = CONCEPTO.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, BuscarConceptoDelPeriodo) And CONCEPTO.TipoConcepto.Trim = "P" And Not (CONCEPTO.Total = 0) And CONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & BuscarConceptoDelPeriodo) And CONCEPTO.TipoConcepto.Trim = "P" And Not (CONCEPTO.Total = 0) And CONCEPTO.Totaliza Then
                     ' The rate is multiplied directly, so it must be stored as a fraction. A
                     ' stored 0.02 turns 1000 into 20.
                     mCONCEPTOS("2%SN").Total += CONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += CONCEPTO.Total
                 End If
-                ' The IETU base matches keys without a comma and ignores type and Totaliza, so
-                ' any listed concept, deductions included, is added.
-                If InStr(gPARAMS02.ConceptosIETU, CONCEPTO.Clave.Trim) Then
+                ' The IETU base matches whole keys and ignores type and Totaliza, so any listed
+                ' concept, deductions included, is added.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & CONCEPTO.Clave.Trim & ",") Then
                     mCONCEPTOS("BIETU").Total += CONCEPTO.Total
                 End If
             Next
