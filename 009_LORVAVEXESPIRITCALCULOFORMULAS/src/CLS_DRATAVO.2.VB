@@ -169,10 +169,11 @@ Partial Public Class CLS_DRATAVO
                             xHORANUEVA.HorasExtraTotales += xHORA.HorasExtraTotales
 
                             xHORANUEVA.HorasExtra_fijas += xHORA.HorasExtra_fijas
+                            xHORANUEVA.IsSemanaTrunca = xHORANUEVA.IsSemanaTrunca Or xHORA.IsSemanaTrunca
 
                             xHORANUEVA.ClavePeriodo = xHORA.ClavePeriodo
                             xHORANUEVA.Semana = xHORA.Semana
-                            xHORASOLD.Add(xHORANUEVA)
+                            If Not xHORA.Semana = AcumSemana Then xHORASOLD.Add(xHORANUEVA)
                             AcumSemana = xHORA.Semana
 
                         Next
@@ -191,7 +192,7 @@ Partial Public Class CLS_DRATAVO
                             xHORA.HorasExtraDobles += IIf(xHORA.HorasExtraActuales >= LimiteDobles, LimiteDobles, xHORA.HorasExtraActuales)
                             xHORA.HorasExtraTriples += IIf(xHORA.HorasExtraActuales >= LimiteDobles, xHORA.HorasExtraActuales - LimiteDobles, 0)
 
-                            If Not xHORANUEVA.IsSemanaTrunca Then
+                            If Not xHORA.IsSemanaTrunca Then
                                 'Sub_horas_extras_dobles
                                 nTriples = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, xHORA.HorasExtraDobles, 0, nExentos, AcumEx, .item("10").Exento_UMA)
                                 .item("10").Cap1 += xHORA.HorasExtraDobles
@@ -228,8 +229,8 @@ Partial Public Class CLS_DRATAVO
                                 isExento = Festivo(1)
                                 If isExento >= Monto Or (Monto > 0 And Not .item("17").Total = 0 And xHORA.FestivoActual > 0) Then
                                     If Monto > 0 Then
-                                        .item("EX17").Total += Festivo(1)
-                                        .item("17").Exento += Festivo(1)
+                                        .item("EX17").Total += Math.Min(Festivo(1), Monto)
+                                        .item("17").Exento += Math.Min(Festivo(1), Monto)
                                         .item("17").Gravado = .item("17").Total - .item("17").Exento
                                         Monto = 0
                                     ElseIf (Not .item("17").Total = 0 And isExento > 0) Then
