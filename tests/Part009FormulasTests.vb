@@ -13105,4 +13105,121 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
 
+    ''' <summary>
+    ''' DRATAVO (#88): without the year's accumulations, no proportional or captured vacation premium exempts nothing;
+    ''' and a worker hired on 1 December is in his first year in January, so the proportional vacation (20A), the
+    ''' payroll aguinaldo and the aguinaldo, vacation and premium provisions take his factor's first row (15 / 12 days,
+    ''' 25%) over 15 days at 365.
+    ''' </summary>
+    <Fact>
+    Public Sub DratavoPremiumsExemptNoMoreThanTheyPayAndTheYearOfServiceIsCompletedYears()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_DRATAVO
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024}
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, K, Nothing)
+        Assert.Equal(0.0, K.Item("EX21").Total)
+        Assert.Equal(0.0, K.Item("21").Gravado)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+        Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI PVAC PROPV 20A 21 30 EX30", "20A 21 30", "")
+            C.Item("DNOM").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            F.p_20A_VacacionesProporcionNom(A, S, C)
+            F.p_30_AGUINALDONOM_(A, S, C, Nothing)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
+            Assert.Equal(225.0, C.Item("30").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' DRATAVO (#88): a week of overtime given in two rows is paid once and a week with a row marked truncated is not
+    ''' paid, whichever of its rows comes last; and the 2% payroll tax and IETU lists, holding 15, take 15 but not 5.
+    ''' </summary>
+    <Fact>
+    Public Sub DratavoPaysAnOvertimeWeekInTwoRowsOnceSkipsATruncatedWeekAndMatchesWholeKeys()
+        ConTablas(
+            Sub()
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2, .IsSemanaTrunca = True})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+                Call New CLS_DRATAVO().p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+                Assert.Equal(6.0, C.Item("10").Cap1)
+                Assert.Equal(600.0, C.Item("10").Total)
+            End Sub)
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02._2PorcientoSobreNomina}
+        Try
+            gPARAMS02.Conceptos2pSn = "15,"
+            gPARAMS02.ConceptosIETU = "15"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("5 15 2%SN B2%N BIETU", "5 15", "")
+            D.Item("5").Total = 100
+            D.Item("15").Total = 100
+            Call New CLS_DRATAVO().c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+            Assert.Equal(100.0, D.Item("B2%N").Total)
+            Assert.Equal(2.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(100.0, D.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02._2PorcientoSobreNomina = Antes(2)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' DRATAVO's settlement (CLS_DRATAVO_fin, #88): the aguinaldo of a leave on 31 January 2024 runs from 1 January of
+    ''' the leave year (15 / 365 x 31 at 365) and, equal to the 30 minimum wages of 15.50 left, is wholly exempt; the
+    ''' savings box pays the balance of its deduction 64; and the worker's fund refund counts a missing company balance
+    ''' (54A) as 0.
+    ''' </summary>
+    <Fact>
+    Public Sub DratavoSettlementPaysTheLeaveYearsAguinaldoExemptsItAtTheCapAndPaysTheSavingsBoxAndAFundWithout54A()
+        gPARAMS02.UMA_Diario = 15.5
+        gPARAMS02.SalarioMinimoDf = 15.5
+        Dim F As New CLS_DRATAVO_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y 54B 42", "30 49Y 54B", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), N)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Assert.Equal(465.0, A.Item("30").Exento, 6)
+        Assert.Equal(0.0, A.Item("30").Gravado, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 5000})
+        A.Item("42").Total = 200
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+        Assert.Equal(5400.0, A.Item("54B").Total)
+    End Sub
+
 End Class
