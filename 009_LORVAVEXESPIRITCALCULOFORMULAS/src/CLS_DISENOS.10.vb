@@ -422,9 +422,10 @@ Partial Public Class CLS_DISENOS
                 Call c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' An exception skips every remaining step for this worker. Concepts keep whatever
-            ' values were set before the failure.
+            ' An exception skips every remaining step for this worker and is passed on to the
+            ' caller. Concepts keep whatever values were set before the failure.
             MessageBox.Show("CLS_DISENOS.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -485,6 +486,7 @@ Partial Public Class CLS_DISENOS
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_DISENOS.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -517,6 +519,7 @@ Partial Public Class CLS_DISENOS
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_DISENOS.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -554,6 +557,7 @@ Partial Public Class CLS_DISENOS
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_DISENOS.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
