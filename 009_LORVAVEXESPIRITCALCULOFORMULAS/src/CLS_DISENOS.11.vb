@@ -64,9 +64,10 @@ Partial Public Class CLS_DISENOS
 
             End If
         Catch ex As Exception
-            ' An exception stops the remaining steps. Values already written to mCONCEPTOS by
-            ' earlier steps stay in place.
+            ' An exception stops the remaining steps and is passed on to the caller. Values
+            ' already written to mCONCEPTOS by earlier steps stay in place.
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -120,6 +121,7 @@ Public Class CLS_NOMINA_BASE_SQL
             ProcesarCalculo(ConceptosCalculoInfo, mTRABAJADOR, mPERIODO, mCONCEPTOS, mSALDOS, mHORAsEXTRAS, mANUALES)
         Catch ex As Exception
             MessageBox.Show("CLS_NOMINA_BASE_SQL.ProcesarCalculoNomina : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>A worker whose payroll is not calculated gets no pay (the engine calls this), as in CLS_NOMINA_BASE.</summary>
@@ -136,6 +138,7 @@ Public Class CLS_NOMINA_BASE_SQL
             ProcesarCalculo(ConceptosCalculoInfo, mTRABAJADOR, mPERIODO, mCONCEPTOS, mSALDOS, mHORAsEXTRAS, mANUALES)
         Catch ex As Exception
             MessageBox.Show("CLS_NOMINA_BASE_SQL.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoFondoAhorro(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
@@ -148,6 +151,7 @@ Public Class CLS_NOMINA_BASE_SQL
             ProcesarCalculo(ConceptosCalculoInfo, mTRABAJADOR, mPERIODO, mCONCEPTOS, mSALDOS, mHORAsEXTRAS, mANUALES)
         Catch ex As Exception
             MessageBox.Show("CLS_NOMINA_BASE_SQL.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPeriodoEspecial(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoPeriodoEspecial
@@ -162,6 +166,7 @@ Public Class CLS_NOMINA_BASE_SQL
 
         Catch ex As Exception
             MessageBox.Show("CLS_NOMINA_BASE_SQL.ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -175,6 +180,7 @@ Public Class CLS_NOMINA_BASE_SQL
             ProcesarCalculo(ConceptosCalculoInfo, mTRABAJADOR, mPERIODO, mCONCEPTOS, mSALDOS, mHORAsEXTRAS, mANUALES)
         Catch ex As Exception
             MessageBox.Show("CLS_NOMINA_BASE_SQL.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
