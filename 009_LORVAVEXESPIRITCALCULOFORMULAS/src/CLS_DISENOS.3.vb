@@ -366,7 +366,7 @@ Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(
                         End If
                     End If
                 Else
-                    If mSALARIO_MINIMO > .Item("21").Total And .Item("21").Total > 0 Then
+                    If mSALARIO_MINIMO > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("21").Exento = .Item("21").Total
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
@@ -585,7 +585,7 @@ Public Function p_21_PRIMA_VACACIONAL_PROPORCIONAL_(
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If mSALARIO_MINIMO > .Item("21").Total And .Item("21").Total > 0 Then
+                    If mSALARIO_MINIMO > .Item("21").Total Then
 
                         .Item("EX21").Total = .Item("21").Total
                         .Item("21").Exento = .Item("21").Total
