@@ -379,7 +379,7 @@ Partial Public Class CLS_DISENOS
             Dim dblVALOR As Double
 
             INFONA = IIf(Mid(mPERIODO.Categoria, 1, 1) = "S", 1, 0)
-            Antig = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Antig = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             drPROP = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & Antig & "'")
 
