@@ -424,12 +424,12 @@ Partial Public Class CLS_DISENOS
 
             For Each cCONCEPTO In mCONCEPTOS
 
-                ' The trailing comma makes the key match only where it is followed by a comma in
-                ' Conceptos2pSn, so every key in that list must end with one, the last included.
+                ' The key must be a whole entry of Conceptos2pSn (spaces stripped), followed by a
+                ' comma, so every key in that list must end with one, the last included.
                 strCONCEPTO = cCONCEPTO.Clave.Trim & ","
 
                 ' InStr returns a position, and any nonzero position counts as a match.
-                If (InStr(gPARAMS02.Conceptos2pSn, strCONCEPTO) And _
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & strCONCEPTO) And _
                         cCONCEPTO.TipoConcepto.Trim = "P" And _
                         Not (cCONCEPTO.Total = 0) And _
                         cCONCEPTO.Totaliza) Then
