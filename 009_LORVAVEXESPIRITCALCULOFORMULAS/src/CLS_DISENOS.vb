@@ -465,17 +465,13 @@ Partial Public Class CLS_DISENOS
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     Else
                         .Total = 0
                     End If
 
-                    ' Captured amounts are forced negative here, as in the other absence concepts.
-                    If .Total > 0 Then
-                        .Total = .Total * -1
-                    End If
                 Else
                     .Cap1 = mCONCEPTOS.Item("DIASC").Total
                     .Total = mCONCEPTOS.Item("DIASC").Total * mTRABAJADOR.SueldoDiario
