@@ -308,14 +308,13 @@ Partial Public Class CLS_DISENOS_fin
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                         mDiasTrabajados = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
 
-                        ' The quotient is stored in an Int32, so it is rounded to the nearest
-                        ' whole year before Decimal.Truncate sees it, and the truncate has
-                        ' nothing left to cut. For example, 547 days gives 1.4986 and becomes
-                        ' 1, while 548 days gives 1.5014 and becomes 2.
-                        mDiasTrabajados = mDiasTrabajados / 365
+                        ' Integer division keeps only the whole years, so the truncate has
+                        ' nothing left to cut. For example, 547 days and 548 days both give
+                        ' 1.
+                        mDiasTrabajados = mDiasTrabajados \ 365
                         ' The value is already whole here. The next line forces at least one
-                        ' year, so a settlement shorter than half a year still looks up the
-                        ' row for year 1.
+                        ' year, so a settlement shorter than a year still looks up the row
+                        ' for year 1.
                         mDiasTrabajados = Convert.ToInt32(Decimal.Truncate(mDiasTrabajados))
                         mDiasTrabajados = IIf(mDiasTrabajados <= 0, 1, mDiasTrabajados)
 
@@ -495,7 +494,7 @@ Partial Public Class CLS_DISENOS_fin
 
                         End If
 
-                        mDiasTrabajados = DateDiff(DateInterval.Day, mInicioAnio, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+                        mDiasTrabajados = DateDiff(DateInterval.Day, mInicioAnio, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
                         mDiasTrabajados = mDiasTrabajados - mDiasAusentismos
 
                         ' A leaving date before the start of the period gives 0 days, and so
@@ -518,10 +517,10 @@ Partial Public Class CLS_DISENOS_fin
 
                         mDiasTrabajados = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
 
-                        ' This works like the vacation year count: the Int32 assignment rounds
-                        ' to the nearest year (548 days gives 2), and any result of 0 is
-                        ' raised to 1 below.
-                        mDiasTrabajados = mDiasTrabajados / 365
+                        ' This works like the vacation year count: integer division keeps
+                        ' whole years (548 days gives 1), and any result of 0 is raised to 1
+                        ' below.
+                        mDiasTrabajados = mDiasTrabajados \ 365
                         mDiasTrabajados = Convert.ToInt32(Decimal.Truncate(mDiasTrabajados))
                         mDiasTrabajados = IIf(mDiasTrabajados <= 0, 1, mDiasTrabajados)
 
@@ -557,7 +556,7 @@ Partial Public Class CLS_DISENOS_fin
                     .Item("EX30").Total = mTope
                     .Item("30").Exento = mTope
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < mTope And mTope > 0 Then
+                ElseIf .Item("30").Total <= mTope And mTope > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -1061,7 +1060,7 @@ Partial Public Class CLS_DISENOS_fin
                 If .Capturado = True Then
                     .Total = .Cap1
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
