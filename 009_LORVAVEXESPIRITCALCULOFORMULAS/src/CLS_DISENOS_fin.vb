@@ -470,7 +470,7 @@ Partial Public Class CLS_DISENOS_fin
                     End If
                 Else
                     If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
-                        Dim mInicioAnio As DateTime = CDate("01/01/" + Date.Now.Year.ToString)
+                        Dim mInicioAnio As DateTime = New Date(mFINIQUITO.FechaBaja.Year, 1, 1)
 
                         ' The period runs from the start of the year, or from the hire date if
                         ' the worker joined during that year.
