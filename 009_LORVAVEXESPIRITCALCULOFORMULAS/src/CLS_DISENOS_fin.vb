@@ -1515,9 +1515,9 @@ Partial Public Class CLS_DISENOS_fin
 #End Region
     ''' <summary>
     ''' This runs the whole settlement in a fixed order. Day counts come first, then earnings,
-    ''' then totals and tax, then deductions, then provisions and the final totals. Each shown
-    ''' step catches its own errors, so a failing step shows a message and the remaining steps
-    ''' still run.
+    ''' then totals and tax, then deductions, then provisions and the final totals. Most steps
+    ''' catch their own errors, so a failing step shows a message and the remaining steps still
+    ''' run; an error that reaches this sub is shown and passed on to the caller.
     ''' </summary>
     Public Sub ProcesarCalculoFiniquito(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As CLS_FINIQUITO, LiqPrestamos As Boolean)
         Try
@@ -1620,6 +1620,7 @@ Partial Public Class CLS_DISENOS_fin
         Catch ex As Exception
 
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
 
         End Try
 
