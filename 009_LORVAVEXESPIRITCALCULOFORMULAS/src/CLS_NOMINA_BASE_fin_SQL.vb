@@ -11,8 +11,7 @@ Partial Public Class CLS_NOMINA_BASE_fin_SQL
 
 
     ''' <summary>
-    ''' Errors never reach the caller: any exception is shown in a message box and the sub returns
-    ''' normally.
+    ''' Any exception is shown in a message box and passed on to the caller.
     ''' </summary>
     Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, mANUALES As CLS_COLLECTION_CONCEPTOS, mFINIQUITO As CLS_FINIQUITO, LiqPrestamos As Boolean)
         Try
@@ -24,6 +23,7 @@ Partial Public Class CLS_NOMINA_BASE_fin_SQL
             ProcesarCalculo(pConceptosCalculo, mTRABAJADOR, mPERIODO, mCONCEPTOS, mSALDOS, mHORAsEXTRAS, mANUALES)
         Catch ex As Exception
             MessageBox.Show("CLS_NOMINA_BASE_SQL.ProcesarCalculoNomina : " + ex.Message)
+            Throw
         End Try
 
     End Sub
