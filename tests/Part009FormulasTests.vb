@@ -13222,4 +13222,169 @@ Public Class Part009FormulasTests
         Assert.Equal(5400.0, A.Item("54B").Total)
     End Sub
 
+    ''' <summary>
+    ''' DISENOS (#88): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt) and skips a
+    ''' week whose first row is truncated; and paid leave pays its days, captured (1) or counted (2), at 400.
+    ''' </summary>
+    <Fact>
+    Public Sub DisenosOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndPaysLeave()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_DISENOS
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+
+        For Each Capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = Capturado
+            L.Item("02I").Cap1 = 1
+            L.Item("DIASC").Total = 2
+            F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(If(Capturado, 400.0, 800.0), L.Item("02I").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' DISENOS (#88): the 2%, IETU and social-welfare lists take their keys whole, typed with spaces (2 is not 02, 5 is not
+    ''' 45); the projected tax counts this period's PSGR once (2000 + 800 taxes as 2800 over a 30-day month); and a monthly
+    ''' period charges a fixed INFONAVIT credit of 3000 over its 30 days.
+    ''' </summary>
+    <Fact>
+    Public Sub DisenosMatchesWholeKeysTaxesPsgrOnceAndChargesAMonthlyCredit()
+        Dim F As New CLS_DISENOS
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.ConceptosPrevisionSocial, gPARAMS02._2PorcientoSobreNomina,
+                                 gPARAMS02.DiasProyecta}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02.ConceptosPrevisionSocial = "27, 45,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            D.Item("02").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+            Assert.Equal(1000.0, D.Item("B2%N").Total)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, D.Item("BIETU").Total)
+            Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("45 5 49 EX49", "45 5", "")
+            W.Item("45").Total = 1000
+            W.Item("5").Total = 300
+            F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, W)
+            Assert.Equal(1000.0, W.Item("49").Total)
+
+            gPARAMS02.DiasProyecta = 30
+            Dim Impuesto As New List(Of Double)
+            For Each Psgr As Double In {800, 0}
+                Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 SUBS CRED 51 51A 800 PERC", "", "")
+                Z.Item("DVIG").Total = 30
+                Z.Item("PGR1").Total = 2800 - Psgr
+                Z.Item("PSGR").Total = Psgr
+                F.d_51_ISPT_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, Z, Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 CRED", "", ""))
+                Impuesto.Add(Z.Item("IMP1").Total)
+            Next
+            Assert.NotEqual(0.0, Impuesto(1))
+            Assert.Equal(Impuesto(1), Impuesto(0), 6)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02.ConceptosPrevisionSocial = Antes(2)
+            gPARAMS02._2PorcientoSobreNomina = Antes(3)
+            gPARAMS02.DiasProyecta = Antes(4)
+        End Try
+
+        Dim M As New CLS_PERIODO With {.Categoria = "MENSUAL", .FechaInicial = New Date(2024, 1, 1), .FechaFinal = New Date(2024, 1, 31), .Dias = 30, .SecuenciasMes = 1}
+        Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DNOM DVAC DIASC DPEND SEPD", "", "56")
+        I.Item("DNOM").Total = 30
+        F.d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.Clave = "1001", .TipoCredito = 2, .ValorCredito = 3000}, M, I, Nothing, Nothing, Nothing)
+        Assert.Equal(3000.0, I.Item("56").Total, 6)
+    End Sub
+
+    ''' <summary>
+    ''' DISENOS (#88): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of 100) is
+    ''' exempt as it is and one above it only up to the cap, and no premium, proportional or captured, exempts nothing; and
+    ''' a worker hired on 1 December is in his first year in January, so the aguinaldo, vacation and premium provisions take
+    ''' his factor's first row (15 / 12 days, 25%) over 15 days at 365.
+    ''' </summary>
+    <Fact>
+    Public Sub DisenosPremiumsExemptNoMoreThanTheyPayAndProvisionsTakeTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_DISENOS
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Tipos.Rows.Add("A", "4", 15, 12, 25)
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(New CLS_TRABAJADORc With {.FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .TipoTrabajador = "A"}, P, V, Nothing)
+                Assert.Equal(Caso(1), V.Item("21").Total)
+                Assert.Equal(Caso(2), V.Item("21").Exento)
+                Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+            Next
+            Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+            F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+            Assert.Equal(0.0, Z.Item("EX21").Total)
+            Assert.Equal(0.0, Z.Item("21").Gravado)
+            Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, K, Nothing)
+            Assert.Equal(0.0, K.Item("EX21").Total)
+            Assert.Equal(0.0, K.Item("21").Gravado)
+
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI PROCN PVAC PROPV", "", "")
+            C.Item("DNOM").Total = 15
+            Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' DISENOS's settlement (CLS_DISENOS_fin, #88): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' leave year, its 31 days counted once (15 / 365 x 31 at 365), and, equal to the 30 minimum wages of 15.50 left, is
+    ''' wholly exempt; and the savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub DisenosSettlementPaysTheLeaveYearsAguinaldoOnceExemptsItAtTheCapAndPaysTheSavingsBox()
+        gPARAMS02.UMA_Diario = 15.5
+        gPARAMS02.SalarioMinimoDf = 15.5
+        Dim F As New CLS_DISENOS_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), N)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Assert.Equal(465.0, A.Item("30").Exento, 6)
+        Assert.Equal(0.0, A.Item("30").Gravado, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
+
 End Class
