@@ -377,13 +377,12 @@ Partial Public Class CLS_CYVEVIK
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     Else
                         .Total = 0
                     End If
-                    If .Total > 0 Then .Total = .Total * -1
                 Else
                     .Cap1 = mCONCEPTOS.Item("DIASC").Total
                     .Total = mCONCEPTOS.Item("DIASC").Total * mTRABAJADOR.SueldoDiario
