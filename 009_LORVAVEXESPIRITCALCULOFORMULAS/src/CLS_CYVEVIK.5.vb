@@ -111,11 +111,11 @@ Partial Public Class CLS_CYVEVIK
 
                     mCONCEPTOS("SUBS").Total = 0
 
-                    ' The credit is table 115's fixed amount for the same base, less credit
-                    ' already given this month, prorated to the period days.
+                    ' The credit is table 115's fixed amount for the same base, prorated the same
+                    ' way as the tax, less credit already given this month.
                     ISR = mTabla13.CuotaFija
+                    ISR = ISR / mDiasProyecta * mDiasTotales
                     ISR -= mANUALES("CRED").AcumuladoMensual
-                    ISR = ISR / mDiasProyecta * mDiasPeriodo
                     mCONCEPTOS("CRED").Total = ISR
 
                     If (mCONCEPTOS("CRED").Capturado = True) Then
