@@ -277,10 +277,9 @@ Partial Public Class CLS_CRYSTAL_VTA_030_fin
 
                     Dim LocAntiguedad As Integer
                     LocAntiguedad = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                    ' Assigning the Double quotient to an Integer rounds to the nearest whole
-                    ' number: 547 days gives 1.499 and becomes 1, while 548 days gives 1.501
-                    ' and becomes 2. Truncate then receives a number that is already whole.
-                    LocAntiguedad = LocAntiguedad / 365
+                    ' Integer division drops the fraction: 547 days and 548 days both give 1.
+                    ' Truncate then receives a number that is already whole.
+                    LocAntiguedad = LocAntiguedad \ 365
                     LocAntiguedad = Convert.ToInt32(Decimal.Truncate(LocAntiguedad))
                     LocAntiguedad = IIf(LocAntiguedad <= 0, 1, LocAntiguedad)
                     Dim NumeroDiasCalculados As Double = 0
@@ -453,10 +452,9 @@ Partial Public Class CLS_CRYSTAL_VTA_030_fin
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                         Dim LocAntiguedad As Integer
                         LocAntiguedad = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                        ' Same rounding as in the vacation branch. The quotient is rounded
-                        ' when stored in the Integer, so 548 days becomes 2 years before
-                        ' Truncate runs.
-                        LocAntiguedad = LocAntiguedad / 365
+                        ' Same as in the vacation branch. Integer division drops the
+                        ' fraction, so 548 days gives 1 year before Truncate runs.
+                        LocAntiguedad = LocAntiguedad \ 365
                         LocAntiguedad = Convert.ToInt32(Decimal.Truncate(LocAntiguedad))
                         LocAntiguedad = IIf(LocAntiguedad <= 0, 1, LocAntiguedad)
                         Dim NumeroDiasCalculados As Integer = 0
@@ -477,13 +475,13 @@ Partial Public Class CLS_CRYSTAL_VTA_030_fin
                 LocExento = LocExento - mANUALES.Item("EX30").AcumuladoAnual
                 LocExento = IIf(LocExento < 0, 0, LocExento)
 
-                ' Above the remaining cap only the cap is exempt; below it the whole amount is
+                ' Above the remaining cap only the cap is exempt; at or below it the whole amount is
                 ' exempt; with no cap left everything is taxable.
                 If .Item("30").Total > LocExento And LocExento > 0 Then
                     .Item("EX30").Total = LocExento
                     .Item("30").Exento = LocExento
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < LocExento And LocExento > 0 Then
+                ElseIf .Item("30").Total <= LocExento And LocExento > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -1000,7 +998,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030_fin
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         ' Without capture, the payout is the balance of saldo 64.
                         .Total = mSALDOS.Item("64").Saldo
                     End If
@@ -1390,8 +1388,8 @@ ByVal mSALDOS As CLS_SALDOS_COLLECTION)
                     ejer = ejer - 1
                 End If
 
-                Dim FecIni As Date = CDate("23" & "/" & mes & "/" & ejer)
-                Dim FecFin As Date = CDate("22" & "/" & (xPERIODO.FechaCorteFinal.Month.ToString) & "/" & (xPERIODO.FechaCorteFinal.Year.ToString))
+                Dim FecIni As Date = New Date(ejer, mes, 23)
+                Dim FecFin As Date = New Date(xPERIODO.FechaCorteFinal.Year, xPERIODO.FechaCorteFinal.Month, 22)
 
 
                 Dim LocFechaInicial As Date = xPERIODO.FechaCorteInicial
