@@ -320,7 +320,7 @@ Public Class CLS_CYVEVIK_fin
                        Dim pDias As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
                        Dim pAniversario As Integer
 
-                       pAniversario = pDias / 365
+                       pAniversario = pDias \ 365
                        pAniversario = Decimal.Truncate(pAniversario)
                        ' Service of under one year still looks up the first-year row.
                        pAniversario = IIf(pAniversario <= 0, 1, pAniversario)
@@ -480,9 +480,9 @@ Public Class CLS_CYVEVIK_fin
                                Dim pVariableRegreso As Double
                                Dim pDiasAusencias As Integer
 
-                               ' The year comes from the system clock, not from FechaBaja. A
+                               ' The year comes from FechaBaja. A
                                ' later hire date replaces January 1.
-                               pFechaInicial = CDate("01/01/" & Now.Year.ToString)
+                               pFechaInicial = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
 
                                If mFINIQUITO.FechaIngreso >= pFechaInicial Then
                                    pFechaInicial = mFINIQUITO.FechaIngreso
@@ -526,7 +526,7 @@ Public Class CLS_CYVEVIK_fin
                                Dim pDias As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
                                Dim pAniversario As Integer
 
-                               pAniversario = pDias / 365
+                               pAniversario = pDias \ 365
                                pAniversario = Decimal.Truncate(pAniversario)
                                pAniversario = IIf(pAniversario <= 0, 1, pAniversario)
 
@@ -565,7 +565,7 @@ Public Class CLS_CYVEVIK_fin
                            mCONCEPTOS.Item("EX30").Total = pUMA
                            mCONCEPTOS.Item("30").Exento = pUMA
                            mCONCEPTOS.Item("30").Gravado = mCONCEPTOS.Item("30").Total - mCONCEPTOS.Item("30").Exento
-                       ElseIf (mCONCEPTOS.Item("30").Total < pUMA) And (pUMA > 0) Then
+                       ElseIf (mCONCEPTOS.Item("30").Total <= pUMA) And (pUMA > 0) Then
                            mCONCEPTOS.Item("EX30").Total = mCONCEPTOS.Item("30").Total
                            mCONCEPTOS.Item("30").Exento = mCONCEPTOS.Item("30").Total
                            mCONCEPTOS.Item("30").Gravado = mCONCEPTOS.Item("30").Total - mCONCEPTOS.Item("30").Exento
@@ -1060,6 +1060,8 @@ Public Class CLS_CYVEVIK_fin
                                        pImporte = Decimal.Truncate(pImporte)
                                    End If
 
+                                   mCONCEPTOS.Item("45").Total = pImporte
+
                                    'NOMINA ANTERIOR PAGO
                                    Dim pTotAcum As Double = IIf(mCONCEPTOS.Item("45").Total + mANUALES.Item("45").AcumuladoMensual <= pGMAVales, mCONCEPTOS.Item("45").Total, pGMAVales)
                                    mCONCEPTOS.Item("EX49").Total = pTotAcum
@@ -1164,7 +1166,7 @@ Public Class CLS_CYVEVIK_fin
 
                        .Total = .Cap1
 
-                   ElseIf mSALDOS.Item("49Y") IsNot Nothing Then
+                   ElseIf mSALDOS.Item("64") IsNot Nothing Then
 
                        .Total = mSALDOS.Item("64").Saldo
 
@@ -1265,7 +1267,7 @@ Public Class CLS_CYVEVIK_fin
                        ' Example: 5000 + 5000 + 2 × 200 - 1000 = 9400. 42 counts twice because 44
                        ' and 44A each add it. When not captured and no 54 balance exists, Total
                        ' keeps its entry value.
-                       .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - pAcumuladoAguinaldo
+                       .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + (mCONCEPTOS.Item("42").Total * 2) - pAcumuladoAguinaldo
 
                    End If
 
