@@ -354,10 +354,10 @@ Partial Public Class CLS_CYVEVIK
 
             For Each CONCEPTO In mCONCEPTOS
                 NUEVA_CLAVE = CONCEPTO.Clave.Trim & ","
-                ' The key is matched with a trailing comma against the configured list, for
+                ' The key is matched whole, between commas, against the configured list, for
                 ' example "01,02,". Only perception-type ("P") concepts add. The sum adds to
                 ' whatever 49.Total holds on entry.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, NUEVA_CLAVE) And CONCEPTO.TipoConcepto.Trim = "P" Then
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & NUEVA_CLAVE) And CONCEPTO.TipoConcepto.Trim = "P" Then
                     CONCEPTOS("49").Total += CONCEPTO.Total
                 End If
             Next CONCEPTO
