@@ -2953,8 +2953,8 @@ Public Class CLS_DALVOBEX
     End Function
     '=============2%SN============================
     Public Function c_DOS_POR_CIENTO_SN_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        ' Payroll tax (2%SN). The key plus a comma is searched inside Conceptos2pSn. A key
-        ' that is a suffix of a listed key also matches: "1," is found in "01,".
+        ' Payroll tax (2%SN). The key is searched whole, between commas, inside
+        ' Conceptos2pSn.
         Dim mCONCEPTO As CLS_CONCEPTO
         Dim lIdentificaConc As String
         Try
@@ -2962,7 +2962,7 @@ Public Class CLS_DALVOBEX
                 .Item("2%SN").Total = 0
                 For Each mCONCEPTO In mCONCEPTOS
                     lIdentificaConc = mCONCEPTO.Clave.Trim() & ","
-                    If InStr(gPARAMS02.Conceptos2pSn, lIdentificaConc) And mCONCEPTO.TipoConcepto.Trim() = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
+                    If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & lIdentificaConc) And mCONCEPTO.TipoConcepto.Trim() = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
                         .Item("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     End If
                 Next
