@@ -749,10 +749,9 @@ Partial Public Class CLS_CYVEVIK
 
                 Dim SUELDOORIGINAL As Double = mTrab.SueldoIntegrado
 
-                ' The rate row used is the latest one with FECHA no later than the current clock,
-                ' not the period date. When no row matches, every rate stays 0, and so does the
-                ' contribution.
-                Dim mValoresIMS = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                ' The rate row used is the latest one with FECHA no later than the period's end.
+                ' When no row matches, every rate stays 0, and so does the contribution.
+                Dim mValoresIMS = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                 Dim PRow As DataRow
                 If (mValoresIMS.Length > 0) Then
