@@ -500,9 +500,9 @@ Partial Public Class CLS_CYVEVIK
 
             DiasResta = 0
 
-            ' Takes the newest rate row dated no later than now. With no rows, every rate
-            ' stays 0 and the provision is 0.
-            SqlStr = "FECHA<='" & Now & "'"
+            ' Takes the newest rate row dated no later than the period's end. With no rows,
+            ' every rate stays 0 and the provision is 0.
+            SqlStr = "FECHA<='" & PERIODO.FechaFinal & "'"
             Drs = dbPORCIMSS.Select(SqlStr, "FECHA DESC")
             If Drs.Length > 0 Then
                 Dr = Drs(0)
