@@ -1747,7 +1747,7 @@ Public Class CLS_DALVOBEX
                         Dim lcp, lcp7, lgup As Double
                         Dim lFactorIntegracion As Double
                         lSueldoBase = mTRABAJADOR.SueldoIntegrado
-                        mPorciIMss = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                        mPorciIMss = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                         If mPorciIMss.Length > 0 Then
                             mPorciIMssDR = mPorciIMss(0)
                             lcpt = IIf(Not IsDBNull(mPorciIMssDR("cpt")), mPorciIMssDR("cpt"), 0)
@@ -2647,7 +2647,7 @@ Public Class CLS_DALVOBEX
             lSmdf = IIf(mCONCEPTOS1("PIMSP").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             lSmdf25 = lSmdf * 25
             lSmdf3 = lSmdf * 3
-            mPorciIMss = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            mPorciIMss = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If mPorciIMss.Length > 0 Then
                 mPorciIMssDR = mPorciIMss(0)
                 ' These columns are read without a DBNull check. A null in any of them raises,
