@@ -2732,8 +2732,8 @@ Public Class CLS_DALVOBEX
     End Function
     '=============PROAG============================
     Public Function c_PROAG_PROVISION_AGUINALDO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
-        ' Aguinaldo provision. Seniority is the count of calendar-year changes plus 1. A hire
-        ' on the last day of one year and a period end on the next day give 2.
+        ' Aguinaldo provision. Seniority is the year of service: completed years plus 1. A hire
+        ' on the last day of one year and a period end on the next day give 1.
         Dim mCONCEPTOS1 As CLS_COLLECTION_CONCEPTOS
         Dim mAntiguedad() As DataRow
         Dim mAntiguedadDR As DataRow
@@ -2741,7 +2741,7 @@ Public Class CLS_DALVOBEX
         Dim lPROAG As Double
         Try
             mCONCEPTOS1 = mCONCEPTOS
-            lAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            lAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             mAntiguedad = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & lAntiguedad & "'")
             If mAntiguedad.Length > 0 Then
                 mAntiguedadDR = mAntiguedad(0)
@@ -2768,7 +2768,7 @@ Public Class CLS_DALVOBEX
         Dim lPorcentajePrima, lPROPV As Double
         Try
             mCONCEPTOS1 = mCONCEPTOS
-            lAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            lAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             mAntiguedad = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & lAntiguedad & "'")
             If mAntiguedad.Length > 0 Then
                 mAntiguedadDR = mAntiguedad(0)
@@ -2793,7 +2793,7 @@ Public Class CLS_DALVOBEX
         Dim lPROVAC As Double
         Try
             mCONCEPTOS1 = mCONCEPTOS
-            lAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            lAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             mAntiguedad = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & lAntiguedad & "'")
             If mAntiguedad.Length > 0 Then
                 mAntiguedadDR = mAntiguedad(0)
