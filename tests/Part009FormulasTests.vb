@@ -13387,4 +13387,232 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
 
+    ''' <summary>
+    ''' CYVEVIK (#88): overtime skips a week whose first row is truncated and pays a week given in two rows once (8 double
+    ''' hours at 200 / 8 x 2); a week's 4 double hours, holiday and rest day at 200 exempt 100, 200 and 200, the whole
+    ''' 5 x 100 cap; and paid leave of 2 days at 400 is paid positive whether captured or counted, as the days in force
+    ''' leave DIASC out.
+    ''' </summary>
+    <Fact>
+    Public Sub CyvevikOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekKeepsTheCapAndPaysLeave()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CYVEVIK
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 200}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(8.0, C.Item("10").Cap1)
+        Assert.Equal(400.0, C.Item("10").Total, 6)
+
+        Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim S As New CLS_TIEMPoEXTRA_COLLECTION
+        S.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 4, .FestivoActual = 1, .DescansoActuales = 1})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 200}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, W, S)
+        Assert.Equal(100.0, W.Item("EX10").Total, 6)
+        Assert.Equal(200.0, W.Item("EX17").Total, 6)
+        Assert.Equal(200.0, W.Item("18").Exento, 6)
+
+        For Each Capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = Capturado
+            L.Item("02I").Cap1 = If(Capturado, 2, 0)
+            L.Item("DIASC").Total = If(Capturado, 0, 2)
+            F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, L.Item("02I").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' CYVEVIK (#88): without the year's accumulations, an anniversary premium (12 days at 25%) under its cap of 15 wages
+    ''' of 100 is exempt as it is and one above it only up to the cap, and a proportional or captured-mode premium of
+    ''' nothing exempts nothing; and a monthly period prorates a fixed punctuality bonus of 600 over its 30 days.
+    ''' </summary>
+    <Fact>
+    Public Sub CyvevikPremiumsExemptNoMoreThanTheyPayAndAMonthlyBonusIsProrated()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CYVEVIK
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Antes As Object = gPARAMS02.Frecuencia_PrimaVac
+        Dim Cp As Double = gPARAMS02.PremioPuntualidadCp
+        Dim Cc As Double = gPARAMS02.PremioPuntualidadCc
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "4", 12, 25)
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            gPARAMS02.Frecuencia_PrimaVac = "PA"
+            Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+            For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                Dim T As New CLS_TRABAJADORc With {.TipoTrabajador = "A", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0)}
+                F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+                Assert.Equal(Caso(1), V.Item("21").Total, 6)
+                Assert.Equal(Caso(2), V.Item("21").Exento, 6)
+                Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado, 6)
+            Next
+
+            Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+            F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+            F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+            Assert.Equal(0.0, Z.Item("EX21").Total)
+            Assert.Equal(0.0, Z.Item("21").Exento)
+
+            gPARAMS02.PremioPuntualidadCp = 0
+            gPARAMS02.PremioPuntualidadCc = 600
+            Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("40 DNOM DVIG SEPD DPEND DAUS", "40", "")
+            B.Item("DNOM").Total = 30
+            B.Item("DVIG").Total = 30
+            F.p_40_PremioPuntualidad(New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "C", .SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "MENSUAL", .Dias = 30}, B, Nothing, Nothing, Nothing)
+            Assert.Equal(600.0, B.Item("40").Total, 6)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+            gPARAMS02.Frecuencia_PrimaVac = Antes
+            gPARAMS02.PremioPuntualidadCp = Cp
+            gPARAMS02.PremioPuntualidadCc = Cc
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CYVEVIK_fin and CRYSTAL_VTA_030_fin (#88): an aguinaldo of 3,000, exactly the 30 wages of 100 the cap leaves, is
+    ''' wholly exempt; and CYVEVIK's savings-box payout is the balance kept on 64.
+    ''' </summary>
+    <Fact>
+    Public Sub CyvevikAndCrystalVta030SettlementsExemptAnAguinaldoAtTheCapAndPayTheSavingsBox()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 300}
+        Dim Q As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01"}
+        Dim Y As New CLS_CYVEVIK_fin
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        C.Item("30").Capturado = True
+        C.Item("30").Cap1 = 10
+        Y.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), Q)
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        Y.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Nothing, S)
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        V.Item("30").Capturado = True
+        V.Item("30").Cap1 = 3000
+        Call New CLS_CRYSTAL_VTA_030_fin().p_30_AguinaldoProporcion(T, New CLS_PERIODO, V, Conceptos("EX30", "", ""), Q)
+        For Each A As CLS_COLLECTION_CONCEPTOS In {C, V}
+            Assert.Equal(3000.0, A.Item("30").Exento, 6)
+            Assert.Equal(0.0, A.Item("30").Gravado, 6)
+        Next
+        Assert.Equal(1500.0, C.Item("49Y").Total)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_VTA_030 (#88): paid leave of 2 days at 400 is paid positive whether captured or counted, as the days in
+    ''' force leave DIASC out; and company 005's branch 005 pays its union dues of 200 at month end only.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalVta030PaysLeaveAndChargesDuesAtTheMonthsEnd()
+        Dim F As New CLS_CRYSTAL_VTA_030
+        For Each Capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = Capturado
+            L.Item("02I").Cap1 = If(Capturado, 2, 0)
+            L.Item("DIASC").Total = If(Capturado, 0, 2)
+            F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, L.Item("02I").Total)
+        Next
+
+        Dim Antes As Double = gPARAMS02.CuotaSindicalMonto
+        Try
+            gPARAMS02.CuotaSindicalMonto = 200
+            For Each MesFin As Boolean In {False, True}
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "S", .SueldoDiario = 300, .ClaveCompania = "005", .ClaveSucursal = "005", .TipoTrabajador = "S"}
+                Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM DVAC DPEND", "", "58")
+                D.Item("DNOM").Total = 15
+                F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = MesFin}, D, Conceptos("58", "", ""))
+                Assert.Equal(If(MesFin, 200.0, 0.0), D.Item("58").Total)
+            Next
+        Finally
+            gPARAMS02.CuotaSindicalMonto = Antes
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' DALVOBEX (#88): 2 captured triple hours at 400 / 8 x 3 are paid and kept as 2, not doubled; a premium captured as
+    ''' 0.25 or 0.5 of 10 vacation days at the integrated 400 pays 1,000 or 2,000, exempt as it is under the cap of 15
+    ''' wages of 100 and only up to it above; and the 2% list takes its keys whole (1 is not 01).
+    ''' </summary>
+    <Fact>
+    Public Sub DalvobexKeepsCapturedTripleHoursPaysACapturedPremiumExemptUpToTheCapAndMatchesWholeKeys()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_DALVOBEX
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("01 40 41 DVIG 10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "01 40 41 10 11 17 18", "")
+        C.Item("11").Cap1 = 2
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 4})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(2.0, C.Item("11").Cap1)
+        Assert.Equal(300.0, C.Item("11").Total, 6)
+
+        For Each Caso As Double() In {New Double() {0.25, 1000, 1000}, New Double() {0.5, 2000, 1500}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("01 40 41 DVIG DIAS 20 21", "01 20 21", "")
+            V.Item("01").Total = 6000
+            V.Item("DVIG").Total = 15
+            V.Item("DIAS").Total = 10
+            V.Item("21").Capturado = True
+            V.Item("21").Cap3 = Caso(0)
+            F.p_21_PRIMA_VACACIONAL_(T, New CLS_PERIODO, V, Nothing)
+            Assert.Equal(Caso(1), V.Item("21").Total, 6)
+            Assert.Equal(Caso(2), V.Item("21").Exento, 6)
+            Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado, 6)
+        Next
+
+        Dim Lista As String = gPARAMS02.Conceptos2pSn
+        Dim Tasa As Double = gPARAMS02._2PorcientoSobreNomina
+        Try
+            gPARAMS02.Conceptos2pSn = "01,02,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("01 1 2%SN", "01 1", "")
+            N.Item("01").Total = 1000
+            N.Item("1").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, N)
+            Assert.Equal(20.0, N.Item("2%SN").Total, 6)
+        Finally
+            gPARAMS02.Conceptos2pSn = Lista
+            gPARAMS02._2PorcientoSobreNomina = Tasa
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' DALVOBEX_fin (#88): a premium captured as 25% of the settlement's vacation pay of 4,000 pays 1,000; an aguinaldo of
+    ''' 3,000, exactly the 30 wages of 100 the cap leaves, is wholly exempt; and indemnity given as 3 months pays 90 days
+    ''' at 400.
+    ''' </summary>
+    <Fact>
+    Public Sub DalvobexSettlementPaysTheCapturedPremiumExemptsTheAguinaldoAtTheCapAndPaysTheIndemnityMonths()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_DALVOBEX_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("01 40 41 23 24 DVIG 20A 21 EX21 30 EX30 32", "01 20A 21 30 32", "")
+        C.Item("20A").Total = 4000
+        C.Item("21").Capturado = True
+        C.Item("21").Cap3 = 25
+        F.p_21_PRIMA_VACACIONAL_FIN_(T, New CLS_PERIODO, C, Nothing)
+        Assert.Equal(1000.0, C.Item("21").Total, 6)
+        C.Item("30").Capturado = True
+        C.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""))
+        Assert.Equal(3000.0, C.Item("30").Exento, 6)
+        Assert.Equal(0.0, C.Item("30").Gravado, 6)
+        F.p_32_Indemnizacion(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.IndemnizacionMeses = 3})
+        Assert.Equal(90.0, C.Item("32").Cap1)
+        Assert.Equal(36000.0, C.Item("32").Total)
+    End Sub
+
 End Class
