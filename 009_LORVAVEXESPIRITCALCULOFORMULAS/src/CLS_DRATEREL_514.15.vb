@@ -346,6 +346,7 @@ Partial Public Class CLS_DRATEREL_514
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -375,6 +376,7 @@ Partial Public Class CLS_DRATEREL_514
 
         Catch ex As Exception
             MessageBox.Show("CLS_DRATEREL_514.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
