@@ -263,7 +263,7 @@ Partial Public Class CLS_DRATEREL_514
                             If clsTiempos.Semana <> sem Then
                                 AcumEx = 0
                             End If
-                            nExcedente = x
+                            nExcedente = 1
                             ' Hours up to 36 are double and the rest are triple. For example, 40
                             ' actual hours gives 36 double and 4 triple, and 30 gives 30 and 0.
                             nTopeDobles = 36
