@@ -246,11 +246,11 @@ Partial Public Class CLS_DRATEREL_514 : Implements I_FORMULARIO
 
                             If bCompEjecutiva Then
                                 'Los departamentos indicadas en GRPPAGOS no paga el Fondo de Ahorro.
-                                If InStr(gPARAMS02.NoPagaFondoDepto, mTRABAJADOR.ClaveDepartamento.Trim) <> 0 Then
+                                If mTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then
                                     Exit Function
                                 End If
                                 'Los Puestos indicadas en GRPPAGOS no paga el Fondo de Ahorro.
-                                If InStr(gPARAMS02.NoPagaFondoPuesto, mTRABAJADOR.ClavePuesto.Trim) <> 0 Then Exit Function
+                                If mTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then Exit Function
 
                                 DiasP = .Item("DVIG").Total + .Item("DVAC").Total + .Item("SEPD").Total
                                 mDiasVac = .Item("DVAC").Total + .Item("DIASC").Total + .Item("DPEND").Total
