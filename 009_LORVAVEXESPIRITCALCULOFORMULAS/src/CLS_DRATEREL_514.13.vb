@@ -116,9 +116,9 @@ Partial Public Class CLS_DRATEREL_514 : Implements I_FORMULARIO
 
                 Dim foundRows As DataRow()
 
-                ' Takes the newest rate row dated on or before now. If no row matches, every rate
+                ' Takes the newest rate row dated on or before the period's end. If no row matches, every rate
                 ' read here stays zero.
-                foundRows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                foundRows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                 If foundRows.Length > 0 Then
                     Dim nRow As DataRow = foundRows(0)
                     DP = nRow("cfp")
