@@ -104,10 +104,10 @@ Partial Public Class CLS_DRATEREL_514
                         ''10 patronal cuota fija
                         Dim SDtemp As Double
                         SDtemp = mTRABAJADOR.SueldoIntegrado
-                        ' The newest rate row dated at or before now is used. If there is none,
+                        ' The newest rate row dated at or before the period's end is used. If there is none,
                         ' every rate stays 0, so all five components are 0 and concept 52 ends at
                         ' 0.
-                        mROW = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                        mROW = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                         If mROW.Length > 0 Then
                             rDatos = mROW(0)
