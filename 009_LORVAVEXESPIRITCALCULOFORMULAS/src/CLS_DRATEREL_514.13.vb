@@ -228,9 +228,9 @@ Partial Public Class CLS_DRATEREL_514 : Implements I_FORMULARIO
         ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year boundaries, not full years. Example: hired in
-            ' December with the period ending in January of the next year gives 1 + 1 = 2.
-            Dim nAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' The year of service: completed years plus one. Example: hired in December with the
+            ' period ending in January of the next year gives 0 + 1 = 1.
+            Dim nAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim row As DataRow(), iDiasAguinaldo As Integer
             Dim dSolutionMathMultiple As Double
             Dim nTotal As Double
@@ -268,7 +268,7 @@ Partial Public Class CLS_DRATEREL_514 : Implements I_FORMULARIO
             End If
 
 
-            Dim nAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim nAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim row As DataRow(), iDiasAguinaldo As Integer
             Dim dSolutionMathMultiple As Double
             Dim nTotal As Double
@@ -302,7 +302,7 @@ Partial Public Class CLS_DRATEREL_514 : Implements I_FORMULARIO
             End If
 
 
-            Dim nAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim nAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim row As DataRow(), iDiasVacaciones As Integer
             Dim dSolutionMathMultiple As Double
             Dim nTotal As Double
@@ -325,7 +325,7 @@ Partial Public Class CLS_DRATEREL_514 : Implements I_FORMULARIO
 
         Try
             Dim oCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim nAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim nAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim row As DataRow(), iDiasVacaciones As Integer, dPorcentajePrima As Double
             Dim dSolutionMathMultiple As Double
             Dim nTotal As Double
