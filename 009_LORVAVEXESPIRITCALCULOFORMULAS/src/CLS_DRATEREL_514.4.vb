@@ -63,10 +63,9 @@ Partial Public Class CLS_DRATEREL_514 : Implements I_FORMULARIO
                             vDiasPrimaVacacional = 1
                         End If
                         Dim VANTIGUEDAD As Integer
-                        ' DateDiff by year counts calendar-year boundaries, not completed years,
-                        ' and one is added so the first year counts as 1. Example: hired 15/3/2019
-                        ' with a period ending 30/6/2023 gives 5.
-                        VANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Completed years, plus one so the first year counts as 1. Example: hired
+                        ' 15/3/2019 with a period ending 30/6/2023 gives 5.
+                        VANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' Single quotes are doubled so that a worker type containing one still
                         ' forms a valid Select filter.
                         Dim rsTINTEGRACION As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & (mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''")) & "' AND antiguedad = '" & VANTIGUEDAD & "'")
