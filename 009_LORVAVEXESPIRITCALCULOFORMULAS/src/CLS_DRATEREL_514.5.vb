@@ -221,10 +221,9 @@ Partial Public Class CLS_DRATEREL_514
                     ' type starts with "C", and PagoConfianza is set.
                     If LastDay = 31 And Mid(mPR.Categoria, 1, 1) = "Q" And mPR.IsMesFin And Mid(mTR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then mAdicional = 1
 
-                    ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                    ' years. A hire in December with a period ending the following January gives
-                    ' 1, so the table is looked up with 2.
-                    mANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years plus one. A hire in December with a period ending the
+                    ' following January gives 0, so the table is looked up with 1.
+                    mANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     Dim arrFILTRO_1 = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & mANTIGUEDAD & "'")
                     ' If no row matches the worker type and seniority, mDIAS_AGUI stays 0 and the
                     ' computed bonus is 0.
