@@ -520,7 +520,7 @@ Partial Public Class CLS_DRATEREL_514
             If C.Capturado = True Then
                 If C.Cap1 <> 0 Then
                     mCONCEPTOS("DIASC").Total = C.Cap1
-                    C.Total = C.Cap1 * mTRABAJADOR.SueldoDiario * -1
+                    C.Total = C.Cap1 * mTRABAJADOR.SueldoDiario
                 ElseIf C.Cap2 <> 0 Then
                     C.Total = C.Cap2
                 ElseIf C.Cap3 <> 0 Then
