@@ -13615,4 +13615,84 @@ Public Class Part009FormulasTests
         Assert.Equal(36000.0, C.Item("32").Total)
     End Sub
 
+    ''' <summary>
+    ''' DRATEREL_514 (#88): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half exempt) and skips a
+    ''' week whose first row is truncated; a rest day worked in a fortnight exempts one week's 5 x 100, however many rows
+    ''' the week has; fixed overtime exempts nothing once 10 and 17 hold the 5 x 100; the social welfare, 2% and IETU lists
+    ''' take their keys whole, typed with spaces (47 is not 147), and EX49 stops at the minimum wage of the paid day; and
+    ''' captured paid leave (2 days at 300) is paid.
+    ''' </summary>
+    <Fact>
+    Public Sub Draterel514OvertimePaysAWeekInTwoRowsOnceExemptsOneWeeksRestMatchesWholeKeysAndPaysCapturedLeave()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_DRATEREL_514
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim Claves As String = "10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN"
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos(Claves, "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("EX10").Total)
+
+        Dim R As CLS_COLLECTION_CONCEPTOS = Conceptos(Claves, "10 10C 11 17 18", "")
+        Dim G As New CLS_TIEMPoEXTRA_COLLECTION
+        G.Add(New CLS_TIEMPoEXTRA With {.Semana = 7, .DescansoActuales = 1})
+        G.Add(New CLS_TIEMPoEXTRA With {.Semana = 7})
+        G.Add(New CLS_TIEMPoEXTRA With {.Semana = 7})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 1200}, New CLS_PERIODO With {.Categoria = "Q"}, R, G)
+        Assert.Equal(2400.0, R.Item("18").Total)
+        Assert.Equal(500.0, R.Item("EX18").Total)
+
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos(Claves, "10 10C 11 17 18", "")
+        X.Item("10").Exento = 400
+        X.Item("17").Exento = 200
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 3
+        F.p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 700}, New CLS_PERIODO, X, Nothing)
+        Assert.Equal(0.0, X.Item("10C").Exento)
+        Assert.Equal(600.0, X.Item("10C").Gravado)
+        Assert.Equal(0.0, X.Item("EX10").Total)
+
+        Dim Antes As Object() = {gPARAMS02.ConceptosPrevisionSocial, gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02._2PorcientoSobreNomina}
+        Try
+            gPARAMS02.ConceptosPrevisionSocial = "147, 45,"
+            Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("49 EX49 DNOM DPEND 45 47", "45 47", "")
+            S.Item("DNOM").Total = 1
+            S.Item("45").Total = 300
+            S.Item("47").Total = 200
+            F.c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, S)
+            Assert.Equal(300.0, S.Item("49").Total)
+            Assert.Equal(100.0, S.Item("EX49").Total)
+
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            D.Item("02").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, D)
+            Assert.Equal(1000.0, D.Item("B2%N").Total)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, D.Item("BIETU").Total)
+        Finally
+            gPARAMS02.ConceptosPrevisionSocial = Antes(0)
+            gPARAMS02.Conceptos2pSn = Antes(1)
+            gPARAMS02.ConceptosIETU = Antes(2)
+            gPARAMS02._2PorcientoSobreNomina = Antes(3)
+        End Try
+
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 300}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(600.0, L.Item("02I").Total)
+        Assert.Equal(2.0, L.Item("DIASC").Total)
+    End Sub
+
 End Class
