@@ -313,12 +313,11 @@ Public Class CLS_DRATEREL_514_fin
                         ElseIf mFINIQUITO.ClaveFiniquito.Trim() = "F09" Then
                             mCONCEPTOS.Item("21").Cap1 = 0
                             mCONCEPTOS.Item("21").Capturado = False
-                            ' For F09, full years are days / 365 passed through CInt, which
-                            ' rounds to nearest, so 547 days is 1 year and 548 days is 2.
-                            ' Truncate leaves an integer unchanged. Zero becomes 1, so the
-                            ' factor lookup always gets at least one year.
+                            ' For F09, full years are days \ 365, so 547 and 548 days are
+                            ' both 1 year. Zero becomes 1, so the factor lookup always gets
+                            ' at least one year.
                             Dim mAniosComplet As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                            mAniosComplet = CInt(mAniosComplet / 365)
+                            mAniosComplet = mAniosComplet \ 365
                             mAniosComplet = Convert.ToInt32(Decimal.Truncate(mAniosComplet))
                             mAniosComplet = IIf(mAniosComplet <= 0, 1, mAniosComplet)
                             Dim DiasVacaGanados As Double = 0
@@ -455,10 +454,9 @@ Public Class CLS_DRATEREL_514_fin
                         Dim fechaAniversario As DateTime
                         If mFINIQUITO.ClaveFiniquito.Trim() <> "F09" Then
 
-                            ' The year comes from the machine clock, not from the period or
-                            ' the leave date. "01/01/" reads the same whether the culture puts
-                            ' the day or the month first.
-                            fechaAniversario = "01/01/" + DateTime.Now.Year.ToString()
+                            ' The year comes from the leave date. "01/01/" reads the same
+                            ' whether the culture puts the day or the month first.
+                            fechaAniversario = "01/01/" + mFINIQUITO.FechaBaja.Year.ToString()
                             ' When the worker was hired this year, the bonus accrues from the
                             ' hire date instead of January 1.
                             If mFINIQUITO.FechaIngreso >= fechaAniversario Then
@@ -495,7 +493,7 @@ Public Class CLS_DRATEREL_514_fin
                         ElseIf mFINIQUITO.ClaveFiniquito.Trim() = "F09" Then
 
                             Dim mAniosComplet As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                            mAniosComplet = CInt(mAniosComplet / 365)
+                            mAniosComplet = mAniosComplet \ 365
                             mAniosComplet = Convert.ToInt32(Decimal.Truncate(mAniosComplet))
                             mAniosComplet = IIf(mAniosComplet <= 0, 1, mAniosComplet)
                             DiasAguinaldo = 0
@@ -523,7 +521,7 @@ Public Class CLS_DRATEREL_514_fin
                         .Item("EX30").Total = ExcentoUMA_G_Monto
                         .Item("30").Exento = ExcentoUMA_G_Monto
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                    ElseIf (.Item("30").Total < ExcentoUMA_G_Monto) And ExcentoUMA_G_Monto > 0 Then
+                    ElseIf (.Item("30").Total <= ExcentoUMA_G_Monto) And ExcentoUMA_G_Monto > 0 Then
                         .Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = .Item("30").Total
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -1030,7 +1028,7 @@ Public Class CLS_DRATEREL_514_fin
                             .Total = 0
                         End If
                     Else
-                        If mSALDOS("49Y") IsNot Nothing Then
+                        If mSALDOS("64") IsNot Nothing Then
                             .Total = mSALDOS("64").Saldo
                         End If
                     End If
