@@ -13695,4 +13695,28 @@ Public Class Part009FormulasTests
         Assert.Equal(2.0, L.Item("DIASC").Total)
     End Sub
 
+    ''' <summary>
+    ''' DRATEREL_514's settlement (CLS_DRATEREL_514_fin, #88): the aguinaldo of a leave on 31 January 2024 runs from
+    ''' 1 January of the leave year (15 / 365 x 31 at 365) and, equal to the 30 minimum wages of 15.50 left, is wholly
+    ''' exempt; the savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub Draterel514SettlementPaysTheLeaveYearsAguinaldoExemptsItAtTheCapAndPaysTheSavingsBox()
+        gPARAMS02.UMA_Diario = 15.5
+        gPARAMS02.SalarioMinimoDf = 15.5
+        Dim F As New CLS_DRATEREL_514_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim Baja As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Assert.Equal(465.0, A.Item("EX30").Total, 6)
+        Assert.Equal(0.0, A.Item("30").Gravado, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
+
 End Class
