@@ -308,7 +308,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 End If
                             Else
-                                If LimiteExento > .Item("21").Total And .Item("21").Total > 0 Then
+                                If LimiteExento > .Item("21").Total Then
                                     .Item("EX21").Total = .Item("21").Total
                                     .Item("PGR1").Total += (.Item("21").Total - LimiteExento)
                                     .Item("21").Exento = .Item("21").Total
@@ -531,7 +531,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 End If
                             Else
-                                If LimiteExento > .Item("21").Total And .Item("21").Total > 0 Then
+                                If LimiteExento > .Item("21").Total Then
                                     .Item("EX21").Total = .Item("21").Total
                                     .Item("PGR1").Total += (.Item("21").Total - LimiteExento)
                                     .Item("21").Exento = .Item("21").Total
