@@ -21,7 +21,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                                         ) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
 
         ' An exception stops the remaining steps for this worker. The user sees the message, and
-        ' the run goes on without rethrowing.
+        ' it is rethrown, so the caller does not keep a half-computed worker.
         Try
             If mTRABAJADOR.CalcularNomina Then
                 Call p_44_DevolucionFondoAhorroTrabajador(mTRABAJADOR, mPERIODO, mCONCEPTOS, mANUALES, mSALDOS, mHORAsEXTRAS)
@@ -43,6 +43,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_VTA_CV.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -85,6 +86,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
 
         Catch ex As Exception
             MessageBox.Show("CLS_CRYSTAL_VTA_CV.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -156,7 +158,7 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial: " & ex.Message)
-
+            Throw
         End Try
     End Sub
 
