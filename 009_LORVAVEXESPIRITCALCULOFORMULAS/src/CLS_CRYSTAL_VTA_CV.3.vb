@@ -279,11 +279,11 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                         End If
 
                         If COMEJECUTIVA Then
-                            ' InStr matches the key anywhere in the list as a substring, with
-                            ' no comma delimiters. The jump lands after End Try, so Exento and
+                            ' The key is matched as a whole entry of the comma-separated list; an
+                            ' empty key matches none. The jump lands after End Try, so Exento and
                             ' Gravado keep their previous values while Total stays 0.
-                            If InStr(gPARAMS02.NoPagaFondoDepto, TRABAJADOR.ClaveDepartamento.Trim) Then GoTo SALTAR_CALCULO_COMPENSACION
-                            If InStr(gPARAMS02.NoPagaFondoPuesto, TRABAJADOR.ClavePuesto.Trim) Then GoTo SALTAR_CALCULO_COMPENSACION
+                            If TRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & TRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then GoTo SALTAR_CALCULO_COMPENSACION
+                            If TRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & TRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then GoTo SALTAR_CALCULO_COMPENSACION
 
                             DiasVigencia = .Item("DVIG").Total + .Item("DVAC").Total + .Item("SEPD").Total
                             DiasAcumulados = .Item("DVAC").Total + .Item("DIASC").Total + .Item("DPEND").Total
