@@ -191,7 +191,8 @@ Partial Public Class CLS_CRYSTAL_VTA_CV
                             ' account for them.
                             Dim Acum As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If Acum > ExentoHoras Then
-                                .Item("10C").Exento = ExentoHoras - Acum
+                                .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total
                             End If
                         End If
                         ' EX10 and EXEN are accumulated with +=, so each run adds to them.
