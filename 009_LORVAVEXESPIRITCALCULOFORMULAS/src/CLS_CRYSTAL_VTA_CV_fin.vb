@@ -273,12 +273,11 @@ Public Class CLS_CRYSTAL_VTA_CV_fin
                     mCONCEPTOS("21").Cap1 = 0
                     mCONCEPTOS("21").Capturado = False
                     Dim iAños As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1 ''Validamos desde la Fecha de ingreso hasta la fecha de salida
-                    ' iAños is an Integer, so assigning iAños / 365 rounds to nearest with ties to
-                    ' even rather than truncating: 547 days gives 1 year, but 548 days (1.501)
-                    ' gives 2. Truncate on the next line only ever receives a whole number.
-                    iAños = iAños / 365
+                    ' Integer division truncates to whole years: 547 and 548 days both give 1
+                    ' year. Truncate on the next line only ever receives a whole number.
+                    iAños = iAños \ 365
                     iAños = Convert.ToInt32(Decimal.Truncate(iAños))
-                    ' Fewer than 183 days round to 0 years, so at least one year is always looked
+                    ' Fewer than 365 days give 0 years, so at least one year is always looked
                     ' up.
                     iAños = IIf(iAños <= 0, 1, iAños)
                     Dim dblDias As Double = 0
@@ -407,10 +406,10 @@ Public Class CLS_CRYSTAL_VTA_CV_fin
 
             Else
                 If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
-                    ' The year comes from the system clock, not from FechaBaja. Day and month are
+                    ' The year comes from FechaBaja, not from the system clock. Day and month are
                     ' both 01, so the string parses the same under day-first and month-first
                     ' cultures.
-                    Dim dtInicioCalculoAguinaldoPro As Date = "01/01/" & Now.Year.ToString
+                    Dim dtInicioCalculoAguinaldoPro As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                     If (CDate(mFINIQUITO.FechaIngreso) >= CDate(dtInicioCalculoAguinaldoPro)) Then '' la fecha de ingreso es mayor que el 1 de enero de este año
                         dtInicioCalculoAguinaldoPro = mFINIQUITO.FechaIngreso
                     End If
@@ -437,8 +436,8 @@ Public Class CLS_CRYSTAL_VTA_CV_fin
                 ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then ''-> CALCULO ANUAL POR FACTORES
 
                     Dim iAños As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1 ''Validamos desde la Fecha de ingreso hasta la fecha de salida
-                    ' Same Integer rounding as in p_20A: 548 days become 2 years, not 1.
-                    iAños = iAños / 365
+                    ' Same whole-year truncation as in p_20A: 548 days give 1 year.
+                    iAños = iAños \ 365
                     iAños = Convert.ToInt32(Decimal.Truncate(iAños))
                     iAños = IIf(iAños <= 0, 1, iAños)
                     ' dblDias is an Integer, so a fractional AGUINALDO_DIF is rounded to a whole
@@ -465,15 +464,13 @@ Public Class CLS_CRYSTAL_VTA_CV_fin
             dblAguinaldoExento = IIf(dblAguinaldoExento < 0, 0, dblAguinaldoExento)
 
 
-            ' Total above the cap gets the cap as exempt, Total below it is fully exempt, and a
-            ' zero cap leaves everything taxable. A Total exactly equal to a positive cap matches
-            ' none of the three branches, so EX30, Exento and Gravado keep the values they held
-            ' before this call.
+            ' Total above the cap gets the cap as exempt, Total at or below it is fully exempt,
+            ' and a zero cap leaves everything taxable.
             If oCONCEPTOS.Item("30").Total > dblAguinaldoExento And dblAguinaldoExento > 0 Then
                 oCONCEPTOS.Item("EX30").Total = dblAguinaldoExento
                 oCONCEPTOS.Item("30").Exento = dblAguinaldoExento
                 oCONCEPTOS.Item("30").Gravado = oCONCEPTOS.Item("30").Total - oCONCEPTOS.Item("30").Exento
-            ElseIf oCONCEPTOS.Item("30").Total < dblAguinaldoExento And dblAguinaldoExento > 0 Then
+            ElseIf oCONCEPTOS.Item("30").Total <= dblAguinaldoExento And dblAguinaldoExento > 0 Then
                 oCONCEPTOS.Item("EX30").Total = oCONCEPTOS.Item("30").Total
                 oCONCEPTOS.Item("30").Exento = oCONCEPTOS.Item("30").Total
                 oCONCEPTOS.Item("30").Gravado = oCONCEPTOS.Item("30").Total - oCONCEPTOS.Item("30").Exento
@@ -981,7 +978,7 @@ Public Class CLS_CRYSTAL_VTA_CV_fin
                         .Total = 0
                     End If
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
@@ -1073,8 +1070,8 @@ Public Class CLS_CRYSTAL_VTA_CV_fin
 
                         ' Both balances, plus the period's 42 amount counted twice, less what 54B
                         ' already took this year. Example: 5,000 + 5,000 + 2 × 200 − 0 = 10,400.
-                        ' 54A is read without the Nothing check made for 54.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - dblIncluidoEnLiquidacion
+                        ' A missing 54A balance counts as 0.
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") Is Nothing, 0.0, mSALDOS.Item("54A").Saldo) + (mCONCEPTOS.Item("42").Total * 2) - dblIncluidoEnLiquidacion
                     End If
                 End If
 
