@@ -380,10 +380,9 @@ Public Class CLS_CRYSTAL_fin
 
                     If Trim(mFINIQUITO.ClaveFiniquito) <> "F09" Then
                         Dim FechaInicialAguinaldo As Date
-                        ' The year comes from the system clock, not from the period. Day and month
-                        ' are both 1, so the string converts the same under day-first and
-                        ' month-first cultures.
-                        FechaInicialAguinaldo = "01/01/" & Date.Now.Year.ToString
+                        ' The year comes from the leave date. Day and month are both 1, so the
+                        ' string converts the same under day-first and month-first cultures.
+                        FechaInicialAguinaldo = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                         ' A worker hired this year is counted from the hire date.
                         If mFINIQUITO.FechaIngreso >= FechaInicialAguinaldo Then
                             FechaInicialAguinaldo = mFINIQUITO.FechaIngreso
@@ -454,7 +453,7 @@ Public Class CLS_CRYSTAL_fin
                     .Item("EX30").Total = Tope
                     .Item("30").Exento = Tope
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < Tope And Tope > 0 Then
+                ElseIf .Item("30").Total <= Tope And Tope > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
