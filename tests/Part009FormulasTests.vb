@@ -13719,4 +13719,220 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
 
+    ''' <summary>
+    ''' CRYSTAL_VTA_CV (#88): a week whose first row is truncated is skipped and a week given in two rows is paid once (8
+    ''' double hours at 200 / 8 x 2); fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed, never a
+    ''' negative exempt; captured paid leave of 2 days at 400 is paid positive; and company 005's branch 005 pays its union
+    ''' dues of 200 at month end only.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalVtaCvOvertimePaysAWeekInTwoRowsOnceTaxesSpentFixedOvertimePaysLeaveAndChargesDuesAtTheMonthsEnd()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_VTA_CV
+        Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 200}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, W, H)
+        Assert.Equal(8.0, W.Item("10").Cap1)
+        Assert.Equal(400.0, W.Item("10").Total, 6)
+
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        X.Item("10").Exento = 600
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 7
+        F.p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, X, Nothing)
+        Assert.Equal(0.0, X.Item("10C").Exento)
+        Assert.Equal(800.0, X.Item("10C").Gravado, 6)
+        Assert.Equal(0.0, X.Item("EX10").Total)
+
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(800.0, L.Item("02I").Total)
+
+        Dim Antes As Double = gPARAMS02.CuotaSindicalMonto
+        Try
+            gPARAMS02.CuotaSindicalMonto = 200
+            For Each MesFin As Boolean In {False, True}
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "S", .SueldoDiario = 300, .ClaveCompania = "005", .ClaveSucursal = "005", .TipoTrabajador = "S"}
+                Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM DVAC DPEND", "", "58")
+                D.Item("DNOM").Total = 15
+                F.d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = MesFin}, D, Conceptos("58", "", ""))
+                Assert.Equal(If(MesFin, 200.0, 0.0), D.Item("58").Total)
+            Next
+        Finally
+            gPARAMS02.CuotaSindicalMonto = Antes
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_VTA_CV (#88): without the year's accumulations, an anniversary premium (12 days at 25%) under its
+    ''' cap of 15 wages of 100 is exempt as it is and one above it only up to the cap, a captured premium of 2,000 is split
+    ''' at the cap, and a proportional or captured-mode premium of nothing exempts nothing; a worker hired on 1 December is
+    ''' in his first year in January, so the weekly vacations and aguinaldo take his factor's first row (12 and 15 days a
+    ''' year over 15 days at 365); and the aguinaldo exempts only the 50 the year's 3,000 has left.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalVtaCvPremiumsExemptNoMoreThanTheyPayAndTheWeeklyAccrualsTakeTheYearOfServiceAndTheExemptTheYearLeaves()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_VTA_CV
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Dim AntesFrecuencia As Object = gPARAMS02.Frecuencia_PrimaVac
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            gPARAMS02.Frecuencia_PrimaVac = "PA"
+            Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+            For Each Caso As Double() In {New Double() {400, 25, 1200, 1200}, New Double() {1000, 25, 3000, 1500}}
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                Dim T As New CLS_TRABAJADORc With {.TipoTrabajador = "Z", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0), .f_vaca = 12, .f_pvaca = Caso(1)}
+                F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+                Assert.Equal(Caso(2), V.Item("21").Total, 6)
+                Assert.Equal(Caso(3), V.Item("21").Exento, 6)
+                Assert.Equal(Caso(2) - Caso(3), V.Item("21").Gravado, 6)
+            Next
+
+            Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            K.Item("21").Capturado = True
+            K.Item("21").Cap2 = 2000
+            F.p_21_PRIMA_VACACIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, K, Nothing)
+            Assert.Equal(1500.0, K.Item("21").Exento)
+            Assert.Equal(500.0, K.Item("21").Gravado)
+
+            Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+            F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+            F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+            Assert.Equal(0.0, Z.Item("EX21").Total)
+            Assert.Equal(0.0, Z.Item("21").Gravado)
+            Assert.Equal(0.0, Z.Item("EXEN").Total)
+
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND 20A 21 30 EX30", "20A 21 30", "")
+            C.Item("DNOM").Total = 15
+            Dim Y As CLS_COLLECTION_CONCEPTOS = Conceptos("EX30", "", "")
+            Y.Item("EX30").AcumuladoAnual = 2950
+            F.p_20A_VacacionesProporcionNom(A, S, C)
+            F.p_30_AGUINALDONOM_(A, S, C, Y)
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
+            Assert.Equal(225.0, C.Item("30").Total, 2)
+            Assert.Equal(50.0, C.Item("30").Exento, 6)
+            Assert.Equal(175.0, C.Item("30").Gravado, 2)
+        Finally
+            gPARAMS02.Frecuencia_PrimaVac = AntesFrecuencia
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_VTA_CV (#88): the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02); the executive
+    ''' pay's excluded departments and positions are taken whole, so department 1 is paid beside "10, 11"; month-end
+    ''' vouchers of 350 on a month of 2,000, all exempt, add no excess over the 3,000 limit; and a trust worker's housing
+    ''' credit takes the 31st day (1500 / 30 x 16).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalVtaCvMatchesWholeKeysTaxesNoVoucherExcessTwiceAndTakesTheMonthsLastDay()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_VTA_CV
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Extras As Object = Tablas.GetField("gdtDATOsEXTRAS").GetValue(Nothing)
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.NoPagaFondoDepto, gPARAMS02.NoPagaFondoPuesto, gPARAMS02.ValesDespensaSc, gPARAMS02.PagoConfianza}
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "001", .SueldoDiario = 365, .ClaveDepartamento = "1", .ClavePuesto = "1", .CategoriaFactor = "S"}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            C.Item("02").Total = 1000
+            C.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, C)
+            Assert.Equal(1000.0, C.Item("B2%N").Total)
+            Assert.Equal(20.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, C.Item("BIETU").Total)
+
+            Dim extra As New DataTable
+            extra.Columns.Add("CLAVE_TRABAJADOR")
+            extra.Columns.Add("COMP_EJECUTIVA", GetType(Boolean))
+            extra.Rows.Add("1001", True)
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, extra)
+            gPARAMS02.NoPagaFondoDepto = "10, 11"
+            gPARAMS02.NoPagaFondoPuesto = "10, 11"
+            Dim E As CLS_COLLECTION_CONCEPTOS = Conceptos("13 DVIG DVAC SEPD DIASC DPEND DAUS DIASO", "13", "")
+            E.Item("DVIG").Total = 15
+            F.p_13_COMPENSACION_EJECUTIVA_(T, New CLS_PERIODO, E, Nothing, Nothing, Nothing)
+            Assert.Equal(711.75, E.Item("13").Total, 6)
+
+            gPARAMS02.ValesDespensaSc = 1500
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("45 49 EX49 PSGR", "45", "")
+            Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("45 EX49", "", "")
+            M.Item("45").AcumuladoMensual = 2000
+            M.Item("EX49").AcumuladoMensual = 2000
+            F.p_45_ValesDespensa(T, New CLS_PERIODO With {.Categoria = "SEMANAL", .MesFin = True}, V, M, Nothing, Nothing)
+            Assert.Equal(350.0, V.Item("45").Total, 6)
+            Assert.Equal(350.0, V.Item("EX49").Total, 6)
+            Assert.Equal(0.0, V.Item("PSGR").Total, 6)
+
+            gPARAMS02.PagoConfianza = True
+            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DNOM DVAC DIASC DPEND SEPD", "", "56")
+            N.Item("DNOM").Total = 15
+            F.d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "C", .TipoCredito = 2, .ValorCredito = 1500},
+                                    New CLS_PERIODO With {.Categoria = "QUINCENAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .MesFin = True},
+                                    N, Conceptos("56", "", ""), New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION)
+            Assert.Equal(800.0, N.Item("56").Total, 6)
+        Finally
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, Extras)
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02.NoPagaFondoDepto = Antes(2)
+            gPARAMS02.NoPagaFondoPuesto = Antes(3)
+            gPARAMS02.ValesDespensaSc = Antes(4)
+            gPARAMS02.PagoConfianza = Antes(5)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_VTA_CV's settlement (CLS_CRYSTAL_VTA_CV_fin, #88): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the leave
+    ''' year (15 / 365 x 31 at 365), and one of exactly the 3,000 the cap leaves is wholly exempt; and the savings box pays
+    ''' the balance of its deduction 64 there and in CLS_CRYSTAL_fin.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalVtaCvAndCrystalSettlementsPayTheLeaveYearsAguinaldoExemptItAtTheCapAndPayTheSavingsBox()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_CRYSTAL_VTA_CV_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7786", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim Baja As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(3000.0, B.Item("EX30").Total)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+        Dim G As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y", "49Y", "")
+        Call New CLS_CRYSTAL_fin().p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, G, Nothing, S)
+        Assert.Equal(1500.0, G.Item("49Y").Total)
+    End Sub
+
 End Class
