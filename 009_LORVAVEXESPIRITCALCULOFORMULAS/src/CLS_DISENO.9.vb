@@ -144,8 +144,8 @@ DTC_1:
     '                       PROCESO DE CALCULO DE LA NOMINA                                  '
     '----------------------------------------------------------------------------------------'
     Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
-        ' Any exception is shown in a message box and swallowed, so the remaining steps are
-        ' skipped and the concepts keep whatever totals were written up to that point.
+        ' Any exception is shown in a message box and passed on to the caller; the remaining
+        ' steps are skipped.
         Try
             If (mTRABAJADOR.CalcularNomina) Then
                 ' Only the first character of the operating mode matters: "A" runs salaried
@@ -302,6 +302,7 @@ DTC_1:
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_DISENO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -356,6 +357,7 @@ DTC_1:
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_DISENO.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -387,6 +389,7 @@ DTC_1:
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_DISENO.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
 
     End Sub
