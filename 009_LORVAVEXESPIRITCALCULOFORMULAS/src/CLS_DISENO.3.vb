@@ -340,7 +340,7 @@ Partial Public Class CLS_DISENO
                         .Item("21").Exento = 0
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
-                ElseIf SM > .Item("21").Total And .Item("21").Total > 0 Then
+                ElseIf SM > .Item("21").Total Then
                     .Item("EX21").Total = .Item("21").Total
                     .Item("PGR1").Total += .Item("21").Total - SM
                     .Item("21").Exento = .Item("21").Total
@@ -519,7 +519,7 @@ Partial Public Class CLS_DISENO
                         .Item("21").Exento = EXE
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
-                ElseIf SM > .Item("21").Total And .Item("21").Total > 0 Then
+                ElseIf SM > .Item("21").Total Then
                     .Item("EX21").Total = .Item("21").Total
                     .Item("21").Exento = .Item("21").Total
                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
