@@ -312,10 +312,10 @@ Partial Public Class CLS_DISENO
                 mCONCEPTOS.Item("BIETU").Total = 0
                 For Each mCONCEPTO As CLS_CONCEPTO In mCONCEPTOS
                     Dim cadena As String
-                    ' The key is searched with a trailing comma, so Conceptos2pSn needs a comma
-                    ' after every key, including the last.
+                    ' The key must be a whole entry of the list (spaces stripped), so
+                    ' Conceptos2pSn needs a comma after every key, including the last.
                     cadena = mCONCEPTO.Clave.Trim + ","
-                    If (InStr(gPARAMS02.Conceptos2pSn, cadena)) And (mCONCEPTO.TipoConcepto.Trim = "P") And (mCONCEPTO.Total <> 0) And mCONCEPTO.Totaliza Then
+                    If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & cadena)) And (mCONCEPTO.TipoConcepto.Trim = "P") And (mCONCEPTO.Total <> 0) And mCONCEPTO.Totaliza Then
                         ' The parameter is applied as a plain multiplier, not divided by 100.
                         mCONCEPTOS.Item("2%SN").Total += mCONCEPTO.Total * (gPARAMS02._2PorcientoSobreNomina)
                         mCONCEPTOS.Item("B2%N").Total += mCONCEPTO.Total
