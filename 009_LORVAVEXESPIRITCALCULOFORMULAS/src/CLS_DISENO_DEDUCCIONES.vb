@@ -378,9 +378,9 @@ Partial Public Class CLS_DISENO
 
                 cBDPORCIMSS = dbPORCIMSS
 
-                ' The rate row is chosen by the current clock date, not by the period dates. If no
-                ' row matches, every rate stays 0 and the calculated parts are 0.
-                lDATA = cBDPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                ' The rate row is the latest dated up to the period's final date. If no row
+                ' matches, every rate stays 0 and the calculated parts are 0.
+                lDATA = cBDPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                 If lDATA.Length > 0 Then
 
