@@ -579,14 +579,11 @@ Partial Public Class CLS_DISENO
                     If .Cap1 <> 0 Then
                         ' A captured day count is written back to DIASC.
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     Else
                         .Total = 0
-                    End If
-                    If .Total > 0 Then
-                        .Total = .Total * -1
                     End If
                 Else
                     .Cap1 = mCONCEPTOS.Item("DIASC").Total
