@@ -389,6 +389,7 @@ Partial Public Class CLS_DISENO
                             If mNeto < 0 Then
                                 Dim msobreGiroMonto As Double = mNeto * -1
                                 mCONCEPTOS.Item("SGIRO").Total = msobreGiroMonto
+                                mNeto = 0
                             Else
                                 mCONCEPTOS.Item("SGIRO").Total = 0
                             End If
@@ -400,8 +401,8 @@ Partial Public Class CLS_DISENO
                         mCONCEPTOS.Item("CHEQ").Total = 0
                         mCONCEPTOS.Item("TOTA").Total = 0
                         mCONCEPTOS.Item("TARJ").Total = 0
-                        ' The full net, even a negative one, goes to exactly one payment concept.
-                        ' The match ignores case. Any other TipoPago leaves all three at 0.
+                        ' The net, 0 once a shortfall went to SGIRO, goes to exactly one payment
+                        ' concept. The match ignores case. Any other TipoPago leaves all three at 0.
                         If UCase(mTRABAJADOR.TipoPago.Trim) = "TARJETA" Then
                             mCONCEPTOS.Item("TARJ").Total = mNeto
                         ElseIf UCase(mTRABAJADOR.TipoPago.Trim) = "CHEQUE" Then
