@@ -361,11 +361,9 @@ Inherits CLS_DISENO
                             Dim mDiasVac As Double
 
                             anticipoMeses = (DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja)) + 1
-                            ' anticipoMeses is an Integer, so this quotient is rounded to the
-                            ' nearest whole number before the Decimal.Truncate below runs, with
-                            ' halves going to the even number. 547 days / 365 = 1.499 becomes 1,
-                            ' and 548 days / 365 = 1.501 becomes 2.
-                            anticipoMeses = anticipoMeses / 365
+                            ' Integer division keeps whole years only, so the Decimal.Truncate
+                            ' below has nothing left to cut. 547 and 548 days both give 1.
+                            anticipoMeses = anticipoMeses \ 365
                             anticipoMeses = Convert.ToInt32(Decimal.Truncate(anticipoMeses))
                             ' Fewer than one completed year is treated as one, so the lookup
                             ' always gets at least 1.
@@ -534,10 +532,9 @@ Inherits CLS_DISENO
                         '=== si es ingreso AÑO ACTUAL
                         If mFINIQUITO.ClaveFiniquito.Trim <> "F09" Then
 
-                            ' The year start comes from the system clock, not from FechaBaja or
-                            ' the period. Day and month are both 01, so the culture's date order
-                            ' does not matter.
-                            DateIniEjer = CDate("01/01/" & Date.Now.Year.ToString)
+                            ' The year start comes from FechaBaja. Day and month are both 01, so
+                            ' the culture's date order does not matter.
+                            DateIniEjer = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                             If mFINIQUITO.FechaIngreso >= DateIniEjer Then
                                 DateIniEjer = mFINIQUITO.FechaIngreso
                             End If
@@ -594,10 +591,9 @@ Inherits CLS_DISENO
                             Dim mDiasAgui As Integer
 
                             anticipoMeses = (DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja)) + 1
-                            ' The same Integer rounding as in p_20A_VacacionesProporcion applies
-                            ' here. 548 days gives 2 completed years, not 1, so both concepts look
-                            ' up the same FactoresDiferentes row.
-                            anticipoMeses = anticipoMeses / 365
+                            ' Whole years as in p_20A_VacacionesProporcion: 548 days gives 1
+                            ' completed year, so both concepts look up the same FactoresDiferentes row.
+                            anticipoMeses = anticipoMeses \ 365
                             anticipoMeses = Convert.ToInt32(Decimal.Truncate(anticipoMeses))
                             anticipoMeses = IIf(anticipoMeses <= 0, 1, anticipoMeses)
 
@@ -631,7 +627,7 @@ Inherits CLS_DISENO
                         mCONCEPTOS.Item("EX30").Total = uma
                         .Item("30").Exento = uma
                         .Item("30").Gravado = (.Item("30").Total - .Item("30").Exento)
-                    ElseIf .Item("30").Total < uma And uma > 0 Then
+                    ElseIf .Item("30").Total <= uma And uma > 0 Then
                         mCONCEPTOS.Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = (.Item("30").Total)
                         .Item("30").Gravado = (.Item("30").Total - .Item("30").Exento)
@@ -1201,7 +1197,7 @@ Inherits CLS_DISENO
                     '=== PUDIERAN CAPTURARSE APORTACION EMPLEADOR EN OTRO CONCEPTO
                     mC.Total = mC.Cap1
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         mC.Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
