@@ -13935,4 +13935,195 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, G.Item("49Y").Total)
     End Sub
 
+    ''' <summary>
+    ''' DISENO (#88): overtime skips a week whose first row is truncated and pays a week given in two rows once (8 double
+    ''' hours); and paid leave 02I pays the captured day and the two counted days of DIASC back, positive, at 400.
+    ''' </summary>
+    <Fact>
+    Public Sub DisenoOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndPaysLeave()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_DISENO
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 17 EX17 18 EX18 PGR1 EXEN", "10 10C 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(8.0, C.Item("10").Cap1)
+
+        For Each Capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            L.Item("02I").Capturado = Capturado
+            L.Item("02I").Cap1 = 1
+            L.Item("DIASC").Total = 2
+            F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Assert.Equal(If(Capturado, 400.0, 800.0), L.Item("02I").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' DISENO (#88): without the year's accumulations, an anniversary premium (the fourth year's 12 days at 25%) under its
+    ''' cap of 15 minimum wages of 100 is exempt as it is and one above it only up to the cap; a proportional or captured-mode
+    ''' premium of nothing exempts nothing, and a captured 1000 is wholly taxed, its stale parts cleared; a second PTU of 800
+    ''' takes only the 500 of the cap left, taxing 300; and a worker hired on 1 December is in his first year in January,
+    ''' so the aguinaldo, vacation and premium provisions take his factor's first row over 15 days at 365.
+    ''' </summary>
+    <Fact>
+    Public Sub DisenoPremiumsExemptNoMoreThanTheyPayPtuTakesThisPaymentAndProvisionsTakeTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_DISENO
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Tipos.Rows.Add("A", "4", 15, 12, 25)
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            For Each Caso As Double() In {New Double() {400, 1200, 1200}, New Double() {1000, 3000, 1500}}
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .TipoTrabajador = "A", .FechaIngreso = #3/3/2020#, .SueldoDiario = Caso(0)}
+                F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, P, V, Nothing)
+                Assert.Equal(Caso(1), V.Item("21").Total)
+                Assert.Equal(Caso(2), V.Item("21").Exento)
+                Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado)
+            Next
+
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI PROCN PVAC PROPV", "", "")
+            C.Item("DNOM").Total = 15
+            Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, P, K, Nothing)
+        Assert.Equal(0.0, K.Item("EX21").Total)
+        Assert.Equal(0.0, K.Item("21").Gravado)
+        Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        W.Item("21").Capturado = True
+        W.Item("21").Cap2 = 1000
+        W.Item("21").Exento = 500
+        F.p_21_PRIMA_VACACIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, P, W, Nothing)
+        Assert.Equal(0.0, W.Item("21").Exento)
+        Assert.Equal(1000.0, W.Item("21").Gravado)
+
+        Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("31 EX31 PGR2", "31", "")
+        U.Item("31").Capturado = True
+        U.Item("31").Cap1 = 800
+        Dim Y As CLS_COLLECTION_CONCEPTOS = Conceptos("31 EX31", "", "")
+        Y.Item("31").AcumuladoAnual = 1000
+        Y.Item("EX31").AcumuladoAnual = 1000
+        F.p_31_PTU_PAGO_(New CLS_TRABAJADORc, P, U, Y)
+        Assert.Equal(500.0, U.Item("31").Exento)
+        Assert.Equal(300.0, U.Item("31").Gravado)
+    End Sub
+
+    ''' <summary>
+    ''' DISENO (#88): the 2%, IETU and social-welfare lists take their keys whole, typed with spaces (2 is not 02, 5 is not
+    ''' 45); a card worker whose deductions (1200) exceed his pay (1000) books the 200 short to SGIRO and is paid 0, not
+    ''' -200; and in a monthly period of 30 days the fixed punctuality (300) and attendance (200) premiums and a housing
+    ''' credit at a rate (3000 a month) are spread over those days, not divided by nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub DisenoMatchesWholeKeysPaysNoNegativeNetAndSpreadsMonthlyAmountsOverTheMonthsDays()
+        Dim F As New CLS_DISENO
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02.ConceptosPrevisionSocial, gPARAMS02._2PorcientoSobreNomina,
+                                 gPARAMS02.PremioPuntualidadSp, gPARAMS02.PremioPuntualidadSc, gPARAMS02.PremioAsistenciaSp, gPARAMS02.PremioAsistenciaSc}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02.ConceptosPrevisionSocial = "27, 45,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            D.Item("02").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+            Assert.Equal(1000.0, D.Item("B2%N").Total)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, D.Item("BIETU").Total)
+            Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("45 5 49 EX49", "45 5", "")
+            W.Item("45").Total = 1000
+            W.Item("5").Total = 300
+            F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, W)
+            Assert.Equal(1000.0, W.Item("49").Total)
+
+            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("PERC DEDU SGIRO CHEQ TOTA TARJ", "", "")
+            N.Item("PERC").Total = 1000
+            N.Item("DEDU").Total = 1200
+            F.c_CHEQ_NOMINA_ELECTRONICA2_(New CLS_TRABAJADORc With {.Clave = "1001", .TipoPago = "TARJETA"}, New CLS_PERIODO With {.Clave = "01"}, N)
+            Assert.Equal(200.0, N.Item("SGIRO").Total)
+            Assert.Equal(0.0, N.Item("TARJ").Total)
+
+            gPARAMS02.PremioPuntualidadSp = 0
+            gPARAMS02.PremioPuntualidadSc = 300
+            gPARAMS02.PremioAsistenciaSp = 0
+            gPARAMS02.PremioAsistenciaSc = 200
+            Dim M As New CLS_PERIODO With {.Categoria = "MENSUAL", .Dias = 30, .SecuenciasMes = 1, .FechaInicial = #4/1/2024#, .FechaFinal = #4/30/2024#}
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .CategoriaFactor = "S", .ClaveTipoNomina = "1", .TipoCredito = 2, .ValorCredito = 3000}
+            Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("40 EX40 41 EX41 56 DINCAP DIAST DIASM DIASF DIASO DIASP DIASR DIASS DNOM DVIG SEPD DPEND DAUS DVAC DIASC 21 02G 02R 02Q", "40 41 21 02G 02R 02Q", "56")
+            B.Item("DNOM").Total = 30
+            B.Item("DVIG").Total = 30
+            F.p_40_PremioPuntualidad(T, M, B, Nothing, Nothing, Nothing)
+            F.p_41_PremioAsistencia(T, M, B, Nothing, Nothing, Nothing)
+            F.d_56_CreditoInfonavit(T, M, B, Nothing, Nothing, Nothing)
+            Assert.Equal(300.0, B.Item("40").Total, 6)
+            Assert.Equal(200.0, B.Item("41").Total, 6)
+            Assert.Equal(3000.0, B.Item("56").Total, 6)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02.ConceptosPrevisionSocial = Antes(2)
+            gPARAMS02._2PorcientoSobreNomina = Antes(3)
+            gPARAMS02.PremioPuntualidadSp = Antes(4)
+            gPARAMS02.PremioPuntualidadSc = Antes(5)
+            gPARAMS02.PremioAsistenciaSp = Antes(6)
+            gPARAMS02.PremioAsistenciaSc = Antes(7)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' DISENO's settlement (CLS_DISENO_fin, #88): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' leave year (15 / 365 x 31 at 365, the leave day counted once) and, equal to the 30 minimum wages of 15.50 left, is
+    ''' wholly exempt; and the savings box pays the balance of its deduction 64.
+    ''' </summary>
+    <Fact>
+    Public Sub DisenoSettlementPaysTheLeaveYearsAguinaldoExemptsItAtTheCapAndPaysTheSavingsBox()
+        gPARAMS02.UMA_Diario = 15.5
+        gPARAMS02.SalarioMinimoDf = 15.5
+        Dim F As New CLS_DISENO_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), N)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Assert.Equal(465.0, A.Item("30").Exento, 6)
+        Assert.Equal(0.0, A.Item("30").Gravado, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
+
 End Class
