@@ -557,11 +557,10 @@ Inherits CLS_DISENO
 
                             End If
 
-                            ' Both ends count, and one more day is added below when FechaBaja is
-                            ' on or after the start. Jan 1 to Jun 30 gives 180 + 1 = 181, minus
-                            ' absences, then 182. With PrestacionAguinaldo 15, that is 15 / 365 ×
-                            ' 182 = 7.48 days.
-                            DiasAusentismo = (DateDiff(DateInterval.Day, DateIniEjer, mFINIQUITO.FechaBaja)) + 1
+                            ' Both ends count: one day is added below when FechaBaja is on or
+                            ' after the start. Jan 1 to Jun 30 gives 180, minus absences, then
+                            ' 181. With PrestacionAguinaldo 15, that is 15 / 365 × 181 = 7.44 days.
+                            DiasAusentismo = (DateDiff(DateInterval.Day, DateIniEjer, mFINIQUITO.FechaBaja))
                             DiasAusentismo = DiasAusentismo - NumFaltas
 
                             '=== Devengado Vigencia +   Antigüedad
