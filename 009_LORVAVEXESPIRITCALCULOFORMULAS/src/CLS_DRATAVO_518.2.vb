@@ -215,9 +215,7 @@ Partial Public Class CLS_DRATAVO_518
 
                         AcumulaEx = 0
                         mCOLLEC = New CLS_TIEMPoEXTRA_COLLECTION
-                        Dim Indice As Integer = 0
                         For Each Tiempo In mCONCEPTOSHrs
-                            Indice += 1
                             ' Records of one week must arrive one after another. A new week object
                             ' is started only when Semana differs from the previous record's.
                             If Tiempo.Semana <> SemAnterior Then

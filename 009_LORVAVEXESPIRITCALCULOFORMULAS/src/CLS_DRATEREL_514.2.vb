@@ -220,9 +220,7 @@ Partial Public Class CLS_DRATEREL_514
                         Dim cnExentos As Integer
                         Dim salariominimo As Double
                         Dim Exentopesos As Double
-                        Dim x As Integer
                         For Each clsTiempos As CLS_TIEMPoEXTRA In mCONCEPTOSHrs
-                            x = x + 1
 
                             If clsTiempos.Semana <> sem Then
                                 Upd = New CLS_TIEMPoEXTRA
