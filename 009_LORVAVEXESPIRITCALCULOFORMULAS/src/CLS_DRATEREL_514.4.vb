@@ -241,7 +241,7 @@ Partial Public Class CLS_DRATEREL_514 : Implements I_FORMULARIO
                                     mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                                 End If
                             Else
-                                If vExento > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                                If vExento > mCONCEPTOS.Item("21").Total Then
                                     mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
                                     mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("21").Total - vExento
                                     mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
@@ -362,7 +362,7 @@ Partial Public Class CLS_DRATEREL_514 : Implements I_FORMULARIO
                                         mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                                     End If
                                 Else
-                                    If vExento > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                                    If vExento > mCONCEPTOS.Item("21").Total Then
                                         mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
                                         mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("21").Total - vExento
                                         mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
@@ -432,7 +432,7 @@ Partial Public Class CLS_DRATEREL_514 : Implements I_FORMULARIO
                                     mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                                 End If
                             Else
-                                If vExento > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                                If vExento > mCONCEPTOS.Item("21").Total Then
                                     mCONCEPTOS.Item("EX21").Total = mCONCEPTOS.Item("21").Total
                                     mCONCEPTOS.Item("PGR1").Total += mCONCEPTOS.Item("21").Total - vExento
                                     mCONCEPTOS.Item("21").Exento = mCONCEPTOS.Item("21").Total
