@@ -90,7 +90,7 @@ Partial Public Class CLS_DRATEREL_514
                                 ' monthly 250 is reduced by what concept 45 already paid this
                                 ' month and prorated over the month's days using current plus
                                 ' accumulated days.
-                                mImporteVales = ((250 - mxANUALES("45").AcumuladoMensual) / mDiasMes) * mAcumuladoTotal + (mxCONCEPTOS("DIASO").Total + mxANUALES("DIASO").AcumuladoMensual)
+                                mImporteVales = ((250 - mxANUALES("45").AcumuladoMensual) / mDiasMes) * (mAcumuladoTotal + (mxCONCEPTOS("DIASO").Total + mxANUALES("DIASO").AcumuladoMensual))
                             End If
                             ' For 002, the SPA type qualifies at 21 or more accumulated days,
                             ' while SNA below needs more than 21. A listed company that matches
@@ -516,13 +516,13 @@ Partial Public Class CLS_DRATEREL_514
                 If mxCONCEPTOS("PGR1").Total + mxCONCEPTOS("PSGR").Total > 0 Then
                     If (mPERIODO.IsMesFin = True) Then
                         ' At month end, the base is the whole month's taxable income. In other
-                        ' periods, the taxable income is divided by the current period's days and
+                        ' periods, the taxable income is divided by the month's paid days so far and
                         ' projected to DiasProyecta. Example: 7500 over 15 days projected to 30.4
                         ' gives 15200. Zero or negative days give a base of 0.
                         MontoGravado113 = IIf(mCANTIDAD_DIAS_PAGO_TRAB > 0, mxANUALES("PGR1").AcumuladoMensual + mxCONCEPTOS("PGR1").Total + mxANUALES("PSGR").AcumuladoMensual + mxCONCEPTOS("PSGR").Total, 0)
 
                     Else
-                        MontoGravado113 = IIf(mCANTIDAD_DIAS_PAGO_TRAB > 0, (mxANUALES("PGR1").AcumuladoMensual + mxCONCEPTOS("PGR1").Total + mxANUALES("PSGR").AcumuladoMensual + mxCONCEPTOS("PSGR").Total) / mCANTIDAD_DIAS_PAGO_TRAB * mDiasProyecta, 0)
+                        MontoGravado113 = IIf(mCANTIDAD_DIAS_PAGO_TRAB > 0, (mxANUALES("PGR1").AcumuladoMensual + mxCONCEPTOS("PGR1").Total + mxANUALES("PSGR").AcumuladoMensual + mxCONCEPTOS("PSGR").Total) / (mCANTIDAD_DIAS_PAGO_TRAB + mACUMU_DIAS_PAGO_TRAB) * mDiasProyecta, 0)
                     End If
 
                     ' A captured PGR1 replaces both the income and the base directly, with no
