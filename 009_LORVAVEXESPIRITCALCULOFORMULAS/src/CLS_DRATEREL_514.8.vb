@@ -15,8 +15,8 @@ Partial Public Class CLS_DRATEREL_514
 
     ''' <summary>
     ''' Projects monthly ISR and credit from the period's taxable pay. Results go only into
-    ''' mCONCEPTOS; the function's return value is never set. Errors are shown and swallowed,
-    ''' leaving the concepts partly updated.
+    ''' mCONCEPTOS; the function's return value is never set. Errors are shown and then passed
+    ''' on to the caller, so the run does not go on with partly updated concepts.
     ''' </summary>
     Public Overridable Function d_51_ISPT_Proyecta(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS)
         Dim Total As Double
@@ -149,6 +149,7 @@ Partial Public Class CLS_DRATEREL_514
 
         Catch ex As Exception
             MessageBox.Show("d_51_ISPT_Proyecta (" & oTRABAJADOR.Clave.Trim & "): " & ex.Message)
+            Throw
         End Try
 
     End Function
