@@ -343,7 +343,7 @@ Partial Public Class CLS_DRATEREL_514
 
             Dim AdicionDias As Integer = 0
             ' Same extra-day rule as d_52_Imss, but without the operacion check.
-            If DiasMes = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And mTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+            If DateTime.DaysInMonth(mPeriodotemp.FechaInicial.Year, mPeriodotemp.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And mTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                 AdicionDias = 1
             End If
 
