@@ -170,11 +170,9 @@ Partial Public Class CLS_DRYCLEAN
             Dim PROAG As Double
 
             Dim antiguedad As Integer
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed
-            ' anniversaries, and then adds 1. Hired 31 Dec with a period ending 1 Jan, antiguedad
-            ' is 2. This value must match the antiguedad column in dbTIPOSINTEGRACION.
-            antiguedad = DateDiff(DateInterval.Year,
-                                  mTRABAJADOR.FechaIngreso,
+            ' Completed anniversaries plus 1. Hired 31 Dec with a period ending 1 Jan, antiguedad
+            ' is 1. This value must match the antiguedad column in dbTIPOSINTEGRACION.
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso,
                                   mPERIODO.FechaFinal) + 1
 
             ' With no row for this factor and seniority, the provision stays 0 and overwrites the
@@ -203,8 +201,7 @@ Partial Public Class CLS_DRYCLEAN
             Dim AGUINALDO As Double
 
             Dim antiguedad As Integer
-            antiguedad = DateDiff(DateInterval.Year,
-                                  mTRABAJADOR.FechaIngreso,
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso,
                                   mPERIODO.FechaFinal) + 1
 
             rows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
@@ -230,8 +227,7 @@ Partial Public Class CLS_DRYCLEAN
             Dim vacaciones As Double
 
             Dim antiguedad As Integer
-            antiguedad = DateDiff(DateInterval.Year,
-                                  mTRABAJADOR.FechaIngreso,
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso,
                                   mPERIODO.FechaFinal) + 1
 
             rows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
@@ -258,8 +254,7 @@ Partial Public Class CLS_DRYCLEAN
             Dim PROPV As Double
 
             Dim antiguedad As Integer
-            antiguedad = DateDiff(DateInterval.Year,
-                                  mTRABAJADOR.FechaIngreso,
+            antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso,
                                   mPERIODO.FechaFinal) + 1
 
             rows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & antiguedad & "'")
@@ -510,15 +505,15 @@ Partial Public Class CLS_DRYCLEAN
                 targeta = csp.Clave.Trim & ","
                 ' Keys are matched with a trailing comma, so Conceptos2pSn is read as a
                 ' comma-terminated list. Any non-zero InStr position counts as found.
-                If InStr(gPARAMS02.Conceptos2pSn, targeta) And csp.TipoConcepto.Trim = "P" And csp.Total <> 0 And csp.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & targeta) > 0 And csp.TipoConcepto.Trim = "P" And csp.Total <> 0 And csp.Totaliza Then
                     ' _2PorcientoSobreNomina is used as a direct multiplier. Unlike the other
                     ' rates in this class, it is not divided by 100.
                     mCONCEPTOS("2%SN").Total += csp.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += csp.Total
                 End If
 
-                ' The IETU list is matched on the bare key, with no type, Totaliza or zero filter.
-                If InStr(gPARAMS02.ConceptosIETU, csp.Clave.Trim) Then
+                ' The IETU list is matched on whole entries, with no type, Totaliza or zero filter.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & csp.Clave.Trim & ",") > 0 Then
                     mCONCEPTOS("BIETU").Total += csp.Total
                 End If
             Next
