@@ -4,7 +4,7 @@ Partial Public Class CLS_DRYCLEAN : Implements I_FORMULARIO
 
     ''' <summary>
     ''' Handles a wage captured in foreign currency on concept 01A. Cap1 holds the foreign
-    ''' amount and is converted at gPARAMS02.TipoCambio. Cap3 is taken as a local amount. Half
+    ''' amount and is converted at gPARAMS02.TipoCambio. Cap2 and Cap3 are taken as local amounts. Half
     ''' of the result then sets concepts 61 and 50 when they have no captured value.
     ''' </summary>
     Public Function c_01A_DIVISAS_EXTRANJERAS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
@@ -25,6 +25,9 @@ Partial Public Class CLS_DRYCLEAN : Implements I_FORMULARIO
                         ' DiasDivisaMes of 1000. With 65A at 150, concept 61 becomes 850, and
                         ' with CHEQ at 300, concept 50 becomes 550.
                         .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                        DiasDivisaMes = .Item("01A").Total / 2
+                    ElseIf .Item("01A").Cap2 <> 0 Then
+                        .Item("01A").Total = .Item("01A").Cap2
                         DiasDivisaMes = .Item("01A").Total / 2
                     ElseIf .Item("01A").Cap3 <> 0 Then
                         .Item("01A").Total = .Item("01A").Cap3
@@ -195,9 +198,9 @@ Partial Public Class CLS_DRYCLEAN : Implements I_FORMULARIO
 
         FechaEvaluacion = NuevaFecha
 
-        ' The string is built day/month/year and parsed with the current culture. The result
-        ' is only right when that culture reads the day first.
-        Fecha = Convert.ToDateTime(FechaEvaluacion)
+        ' The string is built day/month/year and parsed with that exact pattern, whatever
+        ' the current culture.
+        Fecha = Date.ParseExact(FechaEvaluacion, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' DateDiff by day counts calendar-day boundaries, so the time of day plays no part. An
         ' anniversary falling today gives 0 and is not yet counted, so the previous year's
@@ -218,7 +221,7 @@ Partial Public Class CLS_DRYCLEAN : Implements I_FORMULARIO
             End If
 
             FechaEvaluacion = NuevaFecha
-            FechaAniversario = Convert.ToDateTime(FechaEvaluacion)
+            FechaAniversario = Date.ParseExact(FechaEvaluacion, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
 
         Return FechaAniversario
