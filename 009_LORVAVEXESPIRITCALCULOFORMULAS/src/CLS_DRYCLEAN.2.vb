@@ -28,9 +28,8 @@ Partial Public Class CLS_DRYCLEAN
                     mTRABAJADOR.GetTrabajadorDatosInfonavit()
 
                     If mTRABAJADOR.TipoContratacion.Trim() = "EVENTUAL" Then
-                        ' This is a substring test against one comma-joined string, so a key that
-                        ' matches only part of an entry also passes.
-                        If InStr("0627,0627A,0627B,0627C,0627D,0627E,0627F,0636,0636A,0636B,0636C,0636D,0636E,0636F,0636G,0617,0617A,0617B,0617C,0617D,0617E,0617F,0617G,0617H", mTRABAJADOR.ClavePuesto.Trim()) <> 0 Then
+                        ' The key must equal one whole entry of the comma-joined string.
+                        If Array.IndexOf(Split("0627,0627A,0627B,0627C,0627D,0627E,0627F,0636,0636A,0636B,0636C,0636D,0636E,0636F,0636G,0617,0617A,0617B,0617C,0617D,0617E,0617F,0617G,0617H", ","), mTRABAJADOR.ClavePuesto.Trim()) >= 0 Then
                             ' Depends on DVIG and SEPD being computed before this concept. With
                             ' DVIG + SEPD = 7, the amount is about 69.04.
                             .Item("04A").Total = 9.863013698630137 * (.Item("DVIG").Total + .Item("SEPD").Total)
@@ -257,10 +256,11 @@ Partial Public Class CLS_DRYCLEAN
                         HorasEXTRAMAX.HorasExtraActuales += HE.HorasExtraActuales
                         HorasEXTRAMAX.HorasExtraAnteriores += HE.HorasExtraAnteriores
                         HorasEXTRAMAX.HorasExtraTotales += HE.HorasExtraTotales
+                        HorasEXTRAMAX.IsSemanaTrunca = HorasEXTRAMAX.IsSemanaTrunca Or HE.IsSemanaTrunca
                         HorasEXTRAMAX.ClavePeriodo = HE.ClavePeriodo
                         HorasEXTRAMAX.Semana = HE.Semana
 
-                        HORAS_EXTRA_COL.Add(HorasEXTRAMAX)
+                        If HE.Semana <> SEMANA_ANT Then HORAS_EXTRA_COL.Add(HorasEXTRAMAX)
                         SEMANA_ANT = HE.Semana
                     Next
 
@@ -274,9 +274,8 @@ Partial Public Class CLS_DRYCLEAN
                         ' Only current-period hours are paid as doubles; HorasExtraAnteriores and
                         ' HorasExtraTotales are summed above but not paid here.
                         HE.HorasExtraDobles = HE.HorasExtraActuales
-                        ' IsSemanaTrunca is read from HorasEXTRAMAX, the last week built by the
-                        ' first loop, not from HE, so a single flag gates every week alike.
-                        If Not HorasEXTRAMAX.IsSemanaTrunca Then
+                        ' IsSemanaTrunca is read from HE, so each week is gated by its own flag.
+                        If Not HE.IsSemanaTrunca Then
 
                             ' MontoAnterior carries the exempt amount already granted into each
                             ' next call as AcumEx, across weeks and across doubles, holidays and
@@ -378,9 +377,9 @@ Partial Public Class CLS_DRYCLEAN
                 If Horas > 0 Then
                     SalarioMinimo = GetSalarioMinimo_(mTRABAJADOR, mPERIODO)
                     SalarioMinimoAcum = (SalarioMinimo * 5 * nExentos)
-                    ' Pay is the hourly rate (daily wage over 8) times the hours: SueldoDiario 400
-                    ' and 3 hours give 150.
-                    rr(0) = ((.SueldoDiario / 8) * 1) * Horas
+                    ' Pay is double the hourly rate (daily wage over 8) times the hours: SueldoDiario 400
+                    ' and 3 hours give 300.
+                    rr(0) = ((.SueldoDiario / 8) * 2) * Horas
 
                     ' At or below minimum wage the whole amount is exempt and rr(2) stays 0.
                     If .SueldoDiario <= SalarioMinimo Then
