@@ -416,7 +416,7 @@ Partial Public Class CLS_DRYCLEAN
                     ' Total is cleared first so that a worker outside the factor list ends with
                     ' zero.
                     .Item("20B").Total = 0
-                    If InStr("SA,SE", mTRABAJADOR.TipoFactor.Trim) Then
+                    If InStr(",SA,SE,", "," & mTRABAJADOR.TipoFactor.Trim & ",") <> 0 Then
                         If .Item("20B").Capturado Then
                             .Item("20B").Total = .Item("20B").Cap1
                         Else
