@@ -52,7 +52,7 @@ Partial Public Class CLS_DRYCLEAN
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If mInestable > .Item("21").Total And .Item("21").Total > 0 Then
+                    If .Item("21").Total > mInestable Then
                         .Item("EX21").Total = mInestable
                         .Item("PGR1").Total += (.Item("21").Total - mInestable)
                         .Item("21").Exento = mInestable
@@ -94,7 +94,9 @@ Partial Public Class CLS_DRYCLEAN
                 mProVacaciones = mTRABAJADOR.f_pvaca
 
                 'AQUI SE CALCULA CUANDO LA PRIMA VACACIONAL 
-                If mFechaIngreso < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= CDate(mFechaIngreso.Day.ToString + "/" + mFechaIngreso.Month.ToString + "/" + Date.Now.Year.ToString) And mPERIODO.FechaFinal >= CDate(mFechaIngreso.Day.ToString + "/" + mFechaIngreso.Month.ToString + "/" + Date.Now.Year.ToString) Then
+                Dim mAniversario As Date = mFechaIngreso.AddYears(mPERIODO.FechaInicial.Year - mFechaIngreso.Year)
+                If mAniversario < mPERIODO.FechaInicial Then mAniversario = mFechaIngreso.AddYears(mPERIODO.FechaInicial.Year + 1 - mFechaIngreso.Year)
+                If mFechaIngreso < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= mAniversario And mPERIODO.FechaFinal >= mAniversario Then
 
                     Dim anios As Double
                     anios = Math.Truncate(CDec(DateDiff(DateInterval.Day, mFechaIngreso, mPERIODO.FechaInicial.AddMonths(-2)) / 365))
@@ -123,7 +125,7 @@ Partial Public Class CLS_DRYCLEAN
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
                     Else
-                        If mInestable > .Item("21").Total And .Item("21").Total > 0 Then
+                        If .Item("21").Total > mInestable Then
                             .Item("EX21").Total = mInestable
                             .Item("PGR1").Total += (.Item("21").Total - mInestable)
                             .Item("21").Exento = mInestable
@@ -174,7 +176,7 @@ Partial Public Class CLS_DRYCLEAN
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If mInestable > .Item("21").Total And .Item("21").Total > 0 Then
+                    If .Item("21").Total > mInestable Then
                         .Item("EX21").Total = mInestable
                         .Item("PGR1").Total += (.Item("21").Total - mInestable)
                         .Item("21").Exento = mInestable
