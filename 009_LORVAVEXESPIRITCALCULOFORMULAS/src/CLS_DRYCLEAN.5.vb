@@ -367,9 +367,9 @@ Partial Public Class CLS_DRYCLEAN
 
                     End If
                 Else
-                    ' This uses the same formula as the worker settlement, from concept 54 and
+                    ' This uses the same formula as the worker settlement, from concept 54A and
                     ' half of 71.
-                    .Total = mCONCEPTOS("54").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
+                    .Total = mCONCEPTOS("54A").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
 
                 End If
             End With
@@ -579,7 +579,7 @@ Partial Public Class CLS_DRYCLEAN
                             ' Listed factor types pay "EG" at 40% and 60% of SueldoDiario. All
                             ' others pay "EG" at 60% of SueldoIntegrado only. With 300 over 4
                             ' days, the listed types get 480 and 720.
-                            If InStr("CB,CC,CD,CE,SA", mTRABAJADOR.TipoFactor.Trim) Then 'trabajadores sindicalizados
+                            If Array.IndexOf(New String() {"CB", "CC", "CD", "CE", "SA"}, mTRABAJADOR.TipoFactor.Trim) >= 0 Then 'trabajadores sindicalizados
                                 If tipo_incap.Trim = "EG" Then
                                     'SALARIO DIARIO
                                     sub_enfermedad_al_40 = mTRABAJADOR.SueldoDiario * duracion_incap * 0.4
