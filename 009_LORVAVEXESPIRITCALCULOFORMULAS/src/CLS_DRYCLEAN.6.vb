@@ -625,8 +625,8 @@ Partial Public Class CLS_DRYCLEAN
                         Else
                             ' For payroll type 6 the subsidy is scaled by the share of this
                             ' period's days not absent. Example: −300 over 10 days with 2 absent
-                            ' gives −240.
-                            LvCtos.Item("51A").Total = (LvIsrGravado / DiasTotal) * (DiasTotal - LvCtos.Item("DAUS").Total)
+                            ' gives −240. With no days counted the net is kept whole.
+                            LvCtos.Item("51A").Total = If(DiasTotal > 0, (LvIsrGravado / DiasTotal) * (DiasTotal - LvCtos.Item("DAUS").Total), LvIsrGravado)
                         End If
                     Else
                         LvCtos.Item("51A").Total = (LvIsrGravado / DiasBaseMax) * (DiasTotalP - LvCtos.Item("DAUS").Total)
