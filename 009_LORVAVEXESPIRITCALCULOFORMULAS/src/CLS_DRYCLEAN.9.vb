@@ -394,7 +394,7 @@ Partial Public Class CLS_DRYCLEAN
                         CONCEPTOS("02I").Cap1 = Septimo
                         CONCEPTOS("02I").Total = Septimo * mTRABAJADOR.SueldoDiario
                         CONCEPTOS("02I").Exento = 0
-                        CONCEPTOS("02I").Gravado = Septimo * mTRABAJADOR.SueldoDiario * -1
+                        CONCEPTOS("02I").Gravado = Septimo * mTRABAJADOR.SueldoDiario
                         CONCEPTOS("DIASC").Total = Septimo
                     End If
 
@@ -405,7 +405,7 @@ Partial Public Class CLS_DRYCLEAN
                         CONCEPTOS("02J").Cap1 = Septimo
                         CONCEPTOS("02J").Total = Septimo * mTRABAJADOR.SueldoDiario
                         CONCEPTOS("02J").Exento = 0
-                        CONCEPTOS("02J").Gravado = Septimo * mTRABAJADOR.SueldoDiario * -1
+                        CONCEPTOS("02J").Gravado = Septimo * mTRABAJADOR.SueldoDiario
                         CONCEPTOS("DIASX").Total = Septimo
                     End If
 
@@ -448,7 +448,7 @@ Partial Public Class CLS_DRYCLEAN
             Dim TRABAJADOR As CLS_TRABAJADORc = mTRABAJADOR
             Dim CONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
             Dim PERIODO As CLS_PERIODO = mPERIODO
-            MessageBox.Show("FechaInicial : " & PERIODO.FechaInicial & "   FechaFinal : " & PERIODO.FechaFinal)
+            System.Diagnostics.Debug.WriteLine("FechaInicial : " & PERIODO.FechaInicial & "   FechaFinal : " & PERIODO.FechaFinal)
 
             Dim dt As DataTable = TRABAJADOR.GetAusentismos
             Dim total As Integer
@@ -461,7 +461,7 @@ Partial Public Class CLS_DRYCLEAN
                 where = "(fecha_ausentismo>=#" & Format(PERIODO.FechaInicial, "MM/dd/yyyy") & "#) AND (fecha_ausentismo<=#" & Format(PERIODO.FechaFinal, "MM/dd/yyyy") & "#) AND (tipo_ausentismo IN ('PE'))"
                 total = dt.Select(where).Length
             End If
-            MessageBox.Show("FechaInicial : " & PERIODO.FechaInicial & "   FechaFinal : " & PERIODO.FechaFinal & "  total: " & total)
+            System.Diagnostics.Debug.WriteLine("FechaInicial : " & PERIODO.FechaInicial & "   FechaFinal : " & PERIODO.FechaFinal & "  total: " & total)
 
             CONCEPTOS("DPE").Total = total
         Catch ex As Exception
