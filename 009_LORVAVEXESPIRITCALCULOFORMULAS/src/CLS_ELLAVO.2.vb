@@ -304,10 +304,11 @@ Partial Public Class CLS_ELLAVO
         Try
             With mCONCEPTOS
                 If .Item("21").Capturado Then
-                    .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * _
-                                        (mTRABAJADOR.f_pvaca / 100)
-
-                    .Item("EX21").Total = .Item("21").Total
+                    If gPARAMS02.TipoPrimaVacacional = "C" Then
+                        p_21_PRIMA_VACACIONAL_CAPTURADA_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mCONCEPTOSANUALES)
+                    Else
+                        p_21_PRIMA_VACACIONAL_PROPORCIONAL_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mCONCEPTOSANUALES)
+                    End If
                 Else
                     ' Reached only when 21 is not captured, so the called methods run their
                     ' non-captured paths. Any type other than "P", "A" or "C" computes nothing.
@@ -437,15 +438,15 @@ Partial Public Class CLS_ELLAVO
                 fv_porc = mTRABAJADOR.f_pvaca
 
                 ' Pays only when the hire date is before the period start and this year's
-                ' anniversary falls inside the period. The year comes from Date.Now, not from the
-                ' period. The date string is built day first, so it parses as meant only under a
+                ' anniversary falls inside the period. The year comes from the period start date.
+                ' The date string is built day first, so it parses as meant only under a
                 ' culture that reads day before month. A 29 February hire date in a non-leap year
                 ' makes CDate throw, which ends in the Catch.
                 If fecha_ing_base < mPERIODO.FechaInicial And _
                     mPERIODO.FechaInicial <= _
-                    CDate(fecha_ing_base.Day.ToString & "/" & fecha_ing_base.Month.ToString & "/" & Date.Now.Year) And _
+                    CDate(fecha_ing_base.Day.ToString & "/" & fecha_ing_base.Month.ToString & "/" & mPERIODO.FechaInicial.Year) And _
                     mPERIODO.FechaFinal >= _
-                    CDate(fecha_ing_base.Day.ToString & "/" & fecha_ing_base.Month.ToString & "/" & Date.Now.Year) Then
+                    CDate(fecha_ing_base.Day.ToString & "/" & fecha_ing_base.Month.ToString & "/" & mPERIODO.FechaInicial.Year) Then
 
                     Dim años_ant As Double = Fix(CDec(DateDiff(DateInterval.Day, fecha_ing_base, mPERIODO.FechaInicial.AddMonths(-2)) / 365))
 
