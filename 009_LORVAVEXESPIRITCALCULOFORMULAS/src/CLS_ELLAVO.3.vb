@@ -132,8 +132,8 @@ Partial Public Class CLS_ELLAVO
             mColl.Item("EXEN").Total += mColl("EX49").Total
             mColl.Item("PGR1").Total += mColl("45").Total - mColl("EX49").Total
 
-            mColl.Item("49").Exento = mExe
-            mColl.Item("49").Gravado = mColl.Item("49").Total - mColl.Item("49").Exento
+            mColl.Item("45").Exento = mExe
+            mColl.Item("45").Gravado = mColl.Item("45").Total - mColl.Item("45").Exento
 
 
         Catch ex As Exception
