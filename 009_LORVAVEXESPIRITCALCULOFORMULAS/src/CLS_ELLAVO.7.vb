@@ -154,10 +154,9 @@ Partial Public Class CLS_ELLAVO
 
                         strConceptos = gPARAMS02.ConceptosPrevisionSocial
 
-                        ' Iterating a String yields one Char at a time, so each single
-                        ' character of ConceptosPrevisionSocial is looked up as its own
-                        ' concept key.
-                        For Each oConcepto In strConceptos
+                        ' ConceptosPrevisionSocial is split on commas, spaces dropped, and
+                        ' each entry is looked up as its own concept key.
+                        For Each oConcepto In Replace(strConceptos, " ", "").Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
                             ' Adds onto whatever 49 already holds. Running this formula twice
                             ' on the same collection adds the listed concepts again, and EXEN
                             ' and PGR1 below accumulate the same way.
@@ -231,12 +230,12 @@ Partial Public Class CLS_ELLAVO
                 If gPARAMS02.PagoVigencia = "NO" Then
 
                     ' With 6 or more absences in an "S" period, or 15 or more in a "Q" period,
-                    ' DVIG is set to 6 or 15 rather than reduced. Otherwise absences are
+                    ' DVIG is set to 0. Otherwise absences are
                     ' subtracted. Example: 6 - 2 = 4.
                     If Mid(P.Categoria, 1, 1) = "S" And Faltas >= 6.0 And P.IsAnioFin = False Then
-                        C.Item("DVIG").Total = 6.0
+                        C.Item("DVIG").Total = 0.0
                     ElseIf Mid(P.Categoria, 1, 1) = "Q" And Faltas >= 15.0 Then
-                        C.Item("DVIG").Total = 15.0
+                        C.Item("DVIG").Total = 0.0
                     Else
                         C.Item("DVIG").Total = C.Item("DVIG").Total - Faltas
                     End If
@@ -300,9 +299,8 @@ ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
                     .Item("DAUS").Total = .Item("DIASF").Total + .Item("DINCAP").Total + .Item("DIASM").Total + .Item("DIAST").Total + .Item("DIASO").Total + .Item("DIASP").Total + .Item("DIASR").Total + .Item("DIASS").Total
 
 
-                Else
-                    ' Every other case, including any PagoVigencia other than "NO", sets DAUS
-                    ' to 7 whatever absences were recorded. The provisions that subtract DAUS
+                ElseIf .Item("DAUS").Total >= 7.0 Then
+                    ' A DAUS of 7 or more is set to 7. The provisions that subtract DAUS
                     ' read this value.
                     .Item("DAUS").Total = 7.0
                 End If
@@ -514,10 +512,9 @@ ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim nProv As Double, nAntiguedad As Integer, dr() As DataRow
             With mCONCEPTOS
-                ' DateDiff by year counts calendar-year boundaries crossed, not completed
-                ' years, and 1 is added. Example: hired in December, a period ending the next
-                ' January gives 2.
-                nAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' Completed years are counted, and 1 is added. Example: hired in December, a
+                ' period ending the next January gives 1.
+                nAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 ' With no matching seniority row, nProv stays 0 and PROAG is set to 0.
                 dr = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & nAntiguedad & "'")
                 If dr.Length > 0 Then
