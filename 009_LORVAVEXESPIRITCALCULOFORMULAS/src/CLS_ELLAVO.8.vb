@@ -31,9 +31,9 @@ Partial Public Class CLS_ELLAVO
             mCONCEPTOSc = mCONCEPTOS
 
             'Calcular MI ANTIGUEDAD EN AŃOS
-            mANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years.
-            ' Hiring in December with a period ending the next January gives 1 + 1 = 2.
+            mANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years are counted, so hiring in December with a period ending the
+            ' next January gives 0 + 1 = 1.
             ' Apostrophes are doubled so the worker type fits the filter expression. With no
             ' matching row the provision is written as 0.
             dr = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") + "' AND antiguedad = '" & mANTIGUEDAD & "'")
@@ -65,7 +65,7 @@ Partial Public Class CLS_ELLAVO
             mCONCEPTOSc = mCONCEPTOS
 
             'Calcular MI ANTIGUEDAD EN AŃOS
-            mANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            mANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' Same seniority and table lookup as the year-end bonus provision.
             dr = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") + "' AND antiguedad = '" & mANTIGUEDAD & "'")
 
@@ -102,7 +102,7 @@ Partial Public Class CLS_ELLAVO
             mCONCEPTOSc = mCONCEPTOS
 
             'Calcular MI ANTIGUEDAD EN AŃOS
-            mANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            mANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             dr = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" + mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") + "' AND antiguedad = '" & mANTIGUEDAD & "'")
 
             Dim nDIAS As Integer
@@ -349,13 +349,13 @@ Partial Public Class CLS_ELLAVO
                 sCONCEPTO = mCONCEPTO.Clave.Trim & ","
                 ' B2%N collects the base and 2%SN the base times the parameter. Example: a
                 ' total of 1000 with a parameter of 0.02 adds 1000 and 20.
-                If InStr(gPARAMS02.Conceptos2pSn, sCONCEPTO) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & sCONCEPTO) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
                     mCONCEPTOS("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS("B2%N").Total += mCONCEPTO.Total
                 End If
 
                 'CALCULO ESPECIALE PARA IETU -> FUENTE UTILIDADES
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") Then
                     ' The IETU base applies no type, Totaliza or non-zero filter, so any
                     ' listed concept, deductions included, adds its total.
                     mCONCEPTOS("BIETU").Total += mCONCEPTO.Total
@@ -393,13 +393,15 @@ Partial Public Class CLS_ELLAVO
                 With mCONCEPTOS
                     mDIAS = DateTime.DaysInMonth(DateAndTime.Year(mPERIODO.FechaInicial), DateAndTime.Month(mPERIODO.FechaInicial))
                     mFALTAS = .Item("50").Total
-                    ' Cap1 is multiplied by the exchange rate and Cap3 is taken as is. If only
-                    ' Cap2 is set, 01A keeps its previous total and the cash half stays 0.
+                    ' Cap1 is multiplied by the exchange rate, and Cap2 or Cap3 is taken as is.
                     ' Example: Cap1 of 500 at a rate of 17 gives 8500, and the cash half is
                     ' 4250.
                     If .Item("01A").Cap1 <> 0 Or .Item("01A").Cap2 <> 0 Or .Item("01A").Cap3 <> 0 Then
                         If .Item("01A").Cap1 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                            mEFECTIVO = .Item("01A").Total / 2
+                        ElseIf .Item("01A").Cap2 <> 0 Then
+                            .Item("01A").Total = .Item("01A").Cap2
                             mEFECTIVO = .Item("01A").Total / 2
                         ElseIf .Item("01A").Cap3 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap3
