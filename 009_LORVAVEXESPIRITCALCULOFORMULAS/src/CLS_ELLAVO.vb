@@ -90,7 +90,8 @@ Partial Public Class CLS_ELLAVO
                         oHoras0.HorasExtra_fijas += oHoras.HorasExtra_fijas
                         oHoras0.ClavePeriodo = oHoras.ClavePeriodo
                         oHoras0.Semana = oHoras.Semana
-                        ColHorasExtra.Add(oHoras0)
+                        oHoras0.IsSemanaTrunca = oHoras0.IsSemanaTrunca Or oHoras.IsSemanaTrunca
+                        If oHoras.Semana <> nSemana Then ColHorasExtra.Add(oHoras0)
                         nSemana = oHoras.Semana
                     Next
 
@@ -117,7 +118,7 @@ Partial Public Class CLS_ELLAVO
                         Dim lnHorasPrima As Integer = 200
                         oHoras.HorasExtraDobles += IIf(oHoras.HorasExtraActuales >= lnHorasPrima, lnHorasPrima, oHoras.HorasExtraActuales)
                         oHoras.HorasExtraTriples += IIf(oHoras.HorasExtraActuales >= lnHorasPrima, oHoras.HorasExtraActuales - lnHorasPrima, 0)
-                        If (Not oHoras0.IsSemanaTrunca) Then
+                        If (Not oHoras.IsSemanaTrunca) Then
                             'DOBLES
                             Dim mSngxHorasDo = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, oHoras.HorasExtraDobles, 0, lnNautica, AcumExentos)
                             .Item("10").Cap1 += oHoras.HorasExtraDobles
