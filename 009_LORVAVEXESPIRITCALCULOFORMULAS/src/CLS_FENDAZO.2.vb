@@ -501,7 +501,7 @@ Partial Public Class CLS_FENDAZO : Implements I_FORMULARIO
                                 ' For example, with a ceiling of 3,000 and 1,800 accumulated,
                                 ' 1,200 remains. A premium of 1,000 is fully exempt; one of
                                 ' 2,000 splits into 1,200 exempt and 800 taxable.
-                                If dblEXENTO_Raya > .Item("21").Total Then
+                                If dblEXENTO_Raya >= .Item("21").Total Then
 
                                     .Item("EX21").Total = .Item("21").Total
                                     .Item("21").Exento = .Item("21").Total
@@ -517,10 +517,10 @@ Partial Public Class CLS_FENDAZO : Implements I_FORMULARIO
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 Else
                                     ' With no allowance left, a token 0.01 is recorded as
-                                    ' exempt while the whole total stays taxable.
+                                    ' exempt and the rest of the total is taxable.
                                     .Item("EX21").Total = 0.01
                                     .Item("21").Exento = 0.01
-                                    .Item("21").Gravado = .Item("21").Total
+                                    .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 End If
 
                             Else
@@ -570,10 +570,12 @@ Partial Public Class CLS_FENDAZO : Implements I_FORMULARIO
                             Dim dtFechaAniversario As Date = IIf(mTRABAJADOR.FechaIngreso = Nothing, mTRABAJADOR.FechaAlta, mTRABAJADOR.FechaIngreso)
 
                             ' The anniversary counts only when the start date is before the
-                            ' period start and its day and month, set in the clock's current
-                            ' year, fall within the period. Otherwise concept 21 is left
+                            ' period start and its day and month, set in the period's year,
+                            ' fall within the period. Otherwise concept 21 is left
                             ' unchanged.
-                            If dtFechaAniversario < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= CDate(dtFechaAniversario.Day.ToString & "/" & dtFechaAniversario.Month.ToString & "/" & Date.Now.Year) And CDate(dtFechaAniversario.Day.ToString & "/" & dtFechaAniversario.Month.ToString & "/" & Date.Now.Year) <= mPERIODO.FechaFinal Then
+                            Dim dtAniversarioPeriodo As Date = dtFechaAniversario.AddYears(mPERIODO.FechaInicial.Year - dtFechaAniversario.Year)
+                            If dtAniversarioPeriodo < mPERIODO.FechaInicial Then dtAniversarioPeriodo = dtFechaAniversario.AddYears(mPERIODO.FechaFinal.Year - dtFechaAniversario.Year)
+                            If dtFechaAniversario < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= dtAniversarioPeriodo And dtAniversarioPeriodo <= mPERIODO.FechaFinal Then
                                 Dim Antiguedad As Double = 0
 
                                 ' Seniority counts days up to two months before the period
