@@ -410,13 +410,13 @@ Partial Public Class CLS_FENDAZO
                 ' A captured salary replaces PGR1. The base then uses only this period's days,
                 ' even after the month start, and ignores the monthly accumulation.
                 oCONCEPTOS("PGR1").Total = oCONCEPTOS("PGR1").Cap1
-                vISPTBase = (oCONCEPTOS("PGR1").Total / vDIAS_ANUALES_base) * 30.4166
+                vISPTBase = If(vDIAS_ANUALES_base > 0, (oCONCEPTOS("PGR1").Total / vDIAS_ANUALES_base) * 30.4166, 0)
             ElseIf oCONCEPTOS("PGR1").Cap2 <> 0 Then
                 oCONCEPTOS("PGR1").Total = oCONCEPTOS("PGR1").Cap2
-                vISPTBase = (oCONCEPTOS("PGR1").Total / vDIAS_ANUALES_base) * 30.4166
+                vISPTBase = If(vDIAS_ANUALES_base > 0, (oCONCEPTOS("PGR1").Total / vDIAS_ANUALES_base) * 30.4166, 0)
             ElseIf oCONCEPTOS("PGR1").Cap3 <> 0 Then
                 oCONCEPTOS("PGR1").Total = oCONCEPTOS("PGR1").Cap3
-                vISPTBase = (oCONCEPTOS("PGR1").Total / vDIAS_ANUALES_base) * 30.4166
+                vISPTBase = If(vDIAS_ANUALES_base > 0, (oCONCEPTOS("PGR1").Total / vDIAS_ANUALES_base) * 30.4166, 0)
             End If
 
             'Calcular el ISPT
