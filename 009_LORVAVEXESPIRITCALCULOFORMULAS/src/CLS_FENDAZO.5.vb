@@ -71,7 +71,7 @@ Partial Public Class CLS_FENDAZO
         Try
             ' Total is cleared to 0 whenever Cap1 of 62 is zero.
             If mCONCEPTOS.Item("62").Cap1 <> 0 Then
-                mCONCEPTOS.Item("62").Total = mCONCEPTOS.Item("63").Cap1
+                mCONCEPTOS.Item("62").Total = mCONCEPTOS.Item("62").Cap1
             Else
                 mCONCEPTOS.Item("62").Total = 0
             End If
