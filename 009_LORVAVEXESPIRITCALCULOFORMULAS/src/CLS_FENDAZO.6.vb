@@ -134,9 +134,10 @@ Partial Public Class CLS_FENDAZO
             With mCONCEPTOS
                 If Not .Item("DAUS").Cap1 = 0 Or .Item("DAUS").Capturado = True Then
                     .Item("DAUS").Total = .Item("DAUS").Cap1 + vTrabajador.DiasAusentismo
-                    ' DVIG is not clamped again after this subtraction, so it can end up below
+                    ' DVIG is clamped again after this subtraction, so it does not end up below
                     ' zero.
                     .Item("DVIG").Total -= .Item("DAUS").Cap1
+                    If .Item("DVIG").Total < 0 Then .Item("DVIG").Total = 0
                 Else
                     .Item("DAUS").Total = vTrabajador.DiasAusentismo
                 End If
@@ -336,10 +337,9 @@ Partial Public Class CLS_FENDAZO
                   , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim pCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year boundaries crossed, not full years served.
-            ' Someone hired in December whose period ends the next January gets 1 + 1 = 2, which
-            ' is the antiguedad looked up below.
-            Dim annos As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' The year of service is the completed years plus 1, so someone hired in December
+            ' whose period ends the next January gets 1, the antiguedad looked up below.
+            Dim annos As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' With no row for the worker type and seniority, the amount stays 0 and PROAG is
             ' written as 0.
@@ -362,7 +362,7 @@ Partial Public Class CLS_FENDAZO
                   , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim pCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim annos As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim annos As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim rw As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & annos & "'")
             Dim DiasAguinaldos As Double
@@ -379,7 +379,7 @@ Partial Public Class CLS_FENDAZO
                   , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim pCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim annos As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim annos As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim rw As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & annos & "'")
             Dim DiasAguinaldos As Double
@@ -397,7 +397,7 @@ Partial Public Class CLS_FENDAZO
                   , ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             Dim pCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim annos As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim annos As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             Dim rw As DataRow() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & annos & "'")
             Dim DiasAguinaldos As Double
