@@ -138,10 +138,11 @@ Partial Public Class CLS_FENDAZO
 			mCONCEPTOS.Item("DINCAP").Total = mTRABAJADOR.DiasIncapacidad
 			mCONCEPTOS.Item("DVAC").Total = mTRABAJADOR.DiasVacaciones
 			mCONCEPTOS.Item("DAUS").Total = mTRABAJADOR.DiasAusentismo
-			' For employees not calculated, card and cheque both clear CHEQ, and any other type
-			' clears TOTA.
+			' For employees not calculated, card and cheque both clear CHEQ and TARJ, and any
+			' other type clears TOTA.
 			If UCase(mTRABAJADOR.TipoPago.Trim) = "TARJETA" Or UCase(mTRABAJADOR.TipoPago.Trim) = "CHEQUE" Then
 				mCONCEPTOS.Item("CHEQ").Total = 0
+				mCONCEPTOS.Item("TARJ").Total = 0
 			Else
 				mCONCEPTOS.Item("TOTA").Total = 0
 			End If
