@@ -73,6 +73,10 @@ Partial Public Class CLS_FENDAZO
 
                 p_34_BONO_ANUAL_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
 
+                c_PERC_PERCEPCIONES_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
+                c_EXEN_EXENTOS_NOMINA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
+                c_PGR1_PERCEPCION_GRAVADA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
+
                 ' Table code "99", after trimming spaces, uses the tax step that also receives the
                 ' annual concepts. Any other code uses the table-based tax.
                 If mPERIODO.Tabla_Ispt.Trim = "99" Then
@@ -80,10 +84,6 @@ Partial Public Class CLS_FENDAZO
                 Else
                     d_51_ISPT_SegunTabla(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 End If
-
-                c_PERC_PERCEPCIONES_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
-                c_EXEN_EXENTOS_NOMINA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
-                c_PGR1_PERCEPCION_GRAVADA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
 
                 c_DEDU_DEDUCCIONES_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 c_CHEQ_NOMINA_ELECTRONICA2_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
