@@ -233,8 +233,8 @@ Partial Public Class CLS_FENDAZO
         If mCONCEPTOSHrs IsNot Nothing Then
             Try
                 With mCONCEPTOS
-                    ' Only these totals are cleared. Cap1 of 10, 11, 17 and 18, and the totals of
-                    ' 17, 18, EX17 and EX18, are added onto whatever they already hold.
+                    ' Only these totals are cleared. Cap1 of 10, 17 and 18, and the totals of 17,
+                    ' 18, EX17 and EX18, are added onto whatever they already hold.
                     .Item("10").Total = 0
                     .Item("EX10").Total = 0
 
@@ -303,7 +303,7 @@ Partial Public Class CLS_FENDAZO
                                 End If
                                 Montos2 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, MHorasExtra)
                                 With mCONCEPTOS
-                                    .Item("11").Cap1 += MHorasExtra
+                                    .Item("11").Cap1 = MHorasExtra
                                     .Item("11").Total += Montos2(0)
                                     .Item("PGR1").Total += Montos2(2)
                                     .Item("11").Exento = 0
@@ -327,7 +327,7 @@ Partial Public Class CLS_FENDAZO
                                     MHorasExtra = mCONCEPTOS("11").Cap1
                                     Montos2 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, MHorasExtra)
                                     With mCONCEPTOS
-                                        .Item("11").Cap1 += MHorasExtra
+                                        .Item("11").Cap1 = MHorasExtra
                                         .Item("11").Total += Montos2(0)
                                         .Item("PGR1").Total += Montos2(2)
                                         .Item("11").Exento = 0
@@ -399,6 +399,12 @@ Partial Public Class CLS_FENDAZO
                                 Dim monto2x1 As Double = Montos2(0)
                                 Dim monto2x2 As Double = Montos2(1)
                                 Dim monto2x3 As Double = Montos2(2)
+                                With mCONCEPTOS
+                                    .Item("11").Cap1 = NumeroHorasExtras
+                                    .Item("11").Total += Montos2(0)
+                                    .Item("11").Exento = 0
+                                    .Item("11").Gravado = .Item("11").Total - .Item("11").Exento
+                                End With
                             Else
                                 NumeroHorasExtras = .HorasExtraAnteriores
                                 Montos = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, NumeroHorasExtras, 0, exentos)
@@ -415,7 +421,10 @@ Partial Public Class CLS_FENDAZO
                             End If
 
                             If mCONCEPTOS("17").Cap2 <> 0 Then
+                                NumeroHorasExtras = .FestivoAnteriores
+                                Montos3 = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, NumeroHorasExtras, Montos(1), exentos)
                                 mCONCEPTOS("17").Total = mCONCEPTOS("17").Cap2
+                                mCONCEPTOS("EX17").Total += Montos3(1)
                             Else
 
 
