@@ -193,7 +193,7 @@ Partial Public Class CLS_FLAMENCO
         Dim No_Primas As Double
 
         Try
-            Dim cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Using cn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
             cn.Open()
 
             Dim cmd As New SqlCommand
@@ -214,6 +214,7 @@ Partial Public Class CLS_FLAMENCO
             End If
 
             Return No_Primas
+            End Using
 
         Catch ex As Exception
             ' On failure a message is shown and no number is returned.
