@@ -148,9 +148,10 @@ Partial Public Class CLS_FLAMENCO
                 Conceptos("EXEN").Total += Conceptos("EX21").Total
             End With
         Catch ex As Exception
-            ' Errors are shown and swallowed, so totals keep whatever had been set before the
-            ' failure.
+            ' Errors are shown and then passed on to the caller, so the calculation does not go on
+            ' with totals left part set.
             MessageBox.Show("p_21_PRIMA_VACACIONAL_ANIVERSARIO_: " & ex.Message)
+            Throw
         End Try
     End Function
 
