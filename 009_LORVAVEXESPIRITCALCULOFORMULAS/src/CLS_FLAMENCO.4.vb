@@ -90,7 +90,7 @@ Partial Public Class CLS_FLAMENCO : Implements I_FORMULARIO
         Try
             With mCONCEPTOS
                 ' A captured flag or any nonzero Cap1, Cap2 or Cap3 skips the calculation, and
-                ' every such branch takes Total from Cap1.
+                ' each such branch takes Total from the capture field it tested.
                 If .Item("41").Cap1 <> 0 Or .Item("41").Capturado Then
                     .Item("41").Total = .Item("41").Cap1
                     .Item("PGR1").Total += .Item("41").Total
@@ -98,13 +98,13 @@ Partial Public Class CLS_FLAMENCO : Implements I_FORMULARIO
                     .Item("41").Exento = 0
                     .Item("41").Gravado = .Item("41").Total - .Item("41").Exento
                 ElseIf .Item("41").Cap2 <> 0 Then
-                    .Item("41").Total = .Item("41").Cap1
+                    .Item("41").Total = .Item("41").Cap2
                     .Item("PGR1").Total += .Item("41").Total
                     .Item("PERC").Total += .Item("41").Total
                     .Item("41").Exento = 0
                     .Item("41").Gravado = .Item("41").Total - .Item("41").Exento
                 ElseIf .Item("41").Cap3 <> 0 Then
-                    .Item("41").Total = .Item("41").Cap1
+                    .Item("41").Total = .Item("41").Cap3
                     .Item("PGR1").Total += .Item("41").Total
                     .Item("PERC").Total += .Item("41").Total
                     .Item("41").Exento = 0
