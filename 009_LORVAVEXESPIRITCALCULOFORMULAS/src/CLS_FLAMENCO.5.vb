@@ -445,6 +445,7 @@ Partial Public Class CLS_FLAMENCO
 
         Catch ex As Exception
             MessageBox.Show("d_56_CREDITO_INFONAVIT_ : " & ex.Message)
+            Throw
         End Try
     End Function
 
