@@ -737,6 +737,7 @@ Partial Public Class CLS_FLAMENCO
         Dim oCnxA As SqlConnection
         Dim oCmd As SqlCommand
         Dim tabpl As New DataTable
+        Dim adpt As SqlDataAdapter
 
         Try
 
@@ -775,7 +776,7 @@ Partial Public Class CLS_FLAMENCO
                             oCmd.CommandText = sSQL
                             oCmd.Parameters.AddWithValue("@clave", mTRABAJADOR.Clave.Trim)
 
-                            Dim adpt As New SqlDataAdapter(oCmd)
+                            adpt = New SqlDataAdapter(oCmd)
                             adpt.Fill(tabpl)
 
                             ' Exactly one 'NO' row sends the net to TOTA and leaves CHEQ as it
@@ -804,6 +805,11 @@ Partial Public Class CLS_FLAMENCO
         Catch ex As Exception
 
             MessageBox.Show("c_CHEQ_NOMINA_ELECTRONICA_ : " & ex.Message)
+
+        Finally
+            If adpt IsNot Nothing Then adpt.Dispose()
+            If oCmd IsNot Nothing Then oCmd.Dispose()
+            If oCnxA IsNot Nothing Then oCnxA.Dispose()
 
         End Try
 
