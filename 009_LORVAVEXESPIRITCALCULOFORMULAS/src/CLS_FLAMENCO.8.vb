@@ -119,9 +119,10 @@ Partial Public Class CLS_FLAMENCO
                 Conc = concepto.Clave.Trim & ","
 
                 ' InStr returns a position, and And with the Booleans treats any nonzero position
-                ' as a match. Every key in Conceptos2pSn needs a trailing comma. The rate
+                ' as a match. The key must be a whole entry of the list (spaces stripped), and
+                ' every key in Conceptos2pSn needs a trailing comma. The rate
                 ' multiplies the total: a rate of 0.02 on 1000 adds 20.
-                If (InStr(gPARAMS02.Conceptos2pSn, Conc) And concepto.TipoConcepto.Trim = "P") _
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & Conc) And concepto.TipoConcepto.Trim = "P") _
                     And concepto.Total <> 0 _
                     And concepto.Totaliza _
                     Then mCONCEPTOS.Item("2%SN").Total += concepto.Total * gPARAMS02._2PorcientoSobreNomina
