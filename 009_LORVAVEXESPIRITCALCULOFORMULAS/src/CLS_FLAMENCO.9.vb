@@ -17,8 +17,7 @@ Partial Public Class CLS_FLAMENCO
     Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
 
         ' Any exception ends the run for this employee at the failing step. Later steps are
-        ' skipped, a message box is shown and the exception is not rethrown, so the caller gets a
-        ' normal return.
+        ' skipped, a message box is shown and the exception is rethrown to the caller.
         Try
 
             ' An employee not marked for calculation gets only c_NO_CALCULADO_INCAPACITADO below.
@@ -206,6 +205,7 @@ Partial Public Class CLS_FLAMENCO
             ' MessageBox.Show is modal, so each failing employee blocks the calling thread until
             ' the box is closed.
             MessageBox.Show("CLS_FLAMENCO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -255,6 +255,7 @@ Partial Public Class CLS_FLAMENCO
 
         Catch ex As Exception
             MessageBox.Show("CLS_FLAMENCO.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -326,6 +327,7 @@ Partial Public Class CLS_FLAMENCO
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
 
     End Sub
