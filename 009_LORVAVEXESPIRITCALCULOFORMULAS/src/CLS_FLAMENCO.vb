@@ -280,6 +280,7 @@ Partial Public Class CLS_FLAMENCO
         Dim HE As Double
         Dim Exentos_01 As Integer
         Dim Factor As Double
+        Dim HrsCap11 As Double
 
         ' With no overtime collection the method returns before the resets below, so 10, 11, EX10
         ' and BIMS keep their previous values.
@@ -296,6 +297,7 @@ Partial Public Class CLS_FLAMENCO
 
                 .Item("EX10").Total = 0
 
+                If .Item("11").Capturado Then HrsCap11 = .Item("11").Cap1
                 .Item("11").Cap1 = 0
                 .Item("11").Total = 0
 
@@ -364,8 +366,8 @@ Partial Public Class CLS_FLAMENCO
 
                         Hrs = TOTALES_CONSULTA.HorasExtraActuales - Exentos_01
                         ' A captured 11.Cap1 replaces the hours above 18 as the triple-time hours.
-                        If .Item("11").Cap1 <> 0 Then
-                            Hrs = .Item("11").Cap1
+                        If HrsCap11 <> 0 Then
+                            Hrs = HrsCap11
                         End If
                         arrSUB_Horas01 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, Hrs)
                         .Item("11").Cap1 += Hrs
@@ -391,8 +393,8 @@ Partial Public Class CLS_FLAMENCO
                         .Item("10").Exento += arrSUB_Horas00(1)
                         .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
 
-                        If .Item("11").Cap1 <> 0 Then
-                            Hrs = .Item("11").Cap1
+                        If HrsCap11 <> 0 Then
+                            Hrs = HrsCap11
                             arrSUB_Horas01 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, Hrs)
                             .Item("11").Cap1 += Hrs
                             .Item("11").Total += arrSUB_Horas01(0)
@@ -465,12 +467,18 @@ Partial Public Class CLS_FLAMENCO
                         .Item("10").Total += arrSUB_Horas00(0)
                         .Item("EX10").Total += arrSUB_Horas00(1)
                         .Item("PGR1").Total += arrSUB_Horas00(2)
+                        .Item("10").Exento += arrSUB_Horas00(1)
+                        .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
                         Hrs = TOTALES_CONSULTA.HorasExtraAnteriores - Exentos_01
                         '**OT 364
                         arrSUB_Horas01 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, Hrs)
                         Dim monto01 = arrSUB_Horas01(0)
                         Dim monto02 = arrSUB_Horas01(1)
                         Dim monto03 = arrSUB_Horas01(2)
+                        .Item("11").Cap1 += Hrs
+                        .Item("11").Total += arrSUB_Horas01(0)
+                        .Item("11").Exento = 0
+                        .Item("11").Gravado = .Item("11").Total - .Item("11").Exento
                     Else
                         Hrs = TOTALES_CONSULTA.HorasExtraAnteriores
                         arrSUB_Horas00 = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, Hrs,
@@ -486,6 +494,8 @@ Partial Public Class CLS_FLAMENCO
                         .Item("10").Total += arrSUB_Horas00(0)
                         .Item("EX10").Total += arrSUB_Horas00(1)
                         .Item("PGR1").Total += arrSUB_Horas00(2)
+                        .Item("10").Exento += arrSUB_Horas00(1)
+                        .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
                     End If
 
                     If .Item("17").Cap2 <> 0 Then ' * Verifica si se capturo en el formulario
@@ -510,6 +520,8 @@ Partial Public Class CLS_FLAMENCO
                         .Item("PGR1").Total += arrSUB_Festivo(2)
 
                     End If
+                    .Item("17").Exento += arrSUB_Festivo(1)
+                    .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
 
                     Hrs = TOTALES_CONSULTA.DescansoAnteriores
                     arrSUB_Descanso = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, Hrs,
@@ -525,6 +537,8 @@ Partial Public Class CLS_FLAMENCO
                     .Item("18").Total += arrSUB_Descanso(0)
                     .Item("EX18").Total += arrSUB_Descanso(1)
                     .Item("PGR1").Total += arrSUB_Descanso(2)
+                    .Item("18").Exento += arrSUB_Descanso(1)
+                    .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                 End If
 
                 ' EXEN receives the full EX10, EX17 and EX18 totals. EX17 and EX18 are not reset
