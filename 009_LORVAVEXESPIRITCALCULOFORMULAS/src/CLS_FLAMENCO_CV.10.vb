@@ -268,10 +268,11 @@ Partial Public Class CLS_FLAMENCO_CV
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The error is shown and swallowed, never rethrown. Concepts written before the
+            ' The error is shown and then rethrown to the caller. Concepts written before the
             ' failing step stay in mCONCEPTOS and later steps are skipped, so this worker's
             ' payroll can be left partly calculated.
             MessageBox.Show("CLS_FLAMENCO_CV.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -330,8 +331,9 @@ Partial Public Class CLS_FLAMENCO_CV
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' The error is shown and swallowed, so earlier concepts stay written.
+            ' The error is shown and then rethrown to the caller; earlier concepts stay written.
             MessageBox.Show("CLS_FLAMENCO_CV.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
