@@ -184,7 +184,7 @@ Partial Public Class CLS_FLAMENCO_CV
         Dim miDAT As New DataTable
         Dim No_Prima As Double
         Try
-            Dim miCON As New SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Using miCON As New SqlConnection(gCONFIG.CONN_STRING_SIST)
             miCON.Open()
             Dim miCMD As New SqlCommand
             miCMD.Connection = miCON
@@ -201,6 +201,7 @@ Partial Public Class CLS_FLAMENCO_CV
                 No_Prima = CDbl(miDAT.Rows(0).Item("cap1"))
             End If
             Get_No_Primas_ = No_Prima
+            End Using
         Catch ex As Exception
             MessageBox.Show("Get_No_Primas_: " & ex.Message)
         End Try
