@@ -128,7 +128,7 @@ Partial Public Class CLS_FLAMENCO_CV
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
                     Else
-                        If (Exen > .Item("21").Total) And (.Item("21").Total > 0) Then
+                        If .Item("21").Total > Exen Then
                             .Item("EX21").Total = Exen
                             .Item("21").Exento = Exen
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
