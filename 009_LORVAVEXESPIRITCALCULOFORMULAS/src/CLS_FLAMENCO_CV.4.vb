@@ -33,9 +33,9 @@ Partial Public Class CLS_FLAMENCO_CV
                     ' and PERC.
                     If mTRABAJADOR.TipoTrabajador.Trim = "SA" Or mTRABAJADOR.TipoTrabajador.Trim = "SB" Then
                         If fnGetFaltasPremioPuntualidadAsistencia(mTRABAJADOR.Clave, mPERIODO.FechaCorteInicial, mPERIODO.FechaCorteFinal) = 0 Then
-                            ' A containment test on the list text, so the trimmed position key
-                            ' matches when it appears anywhere in "0605,0626".
-                            If InStr("0605,0626", mTRABAJADOR.ClavePuesto.Trim) Then
+                            ' The trimmed position key must equal one of the two listed
+                            ' positions, "0605" or "0626".
+                            If mTRABAJADOR.ClavePuesto.Trim = "0605" Or mTRABAJADOR.ClavePuesto.Trim = "0626" Then
                                 ' Per-day amount, e.g. 15 days gives 11 * 15 = 165; other
                                 ' positions get 8.33333 * 15 = 124.99995.
                                 .Item("40").Total = 11 * (.Item("DVIG").Total + .Item("DIAS").Total + .Item("DPXP").Total)
@@ -67,13 +67,13 @@ Partial Public Class CLS_FLAMENCO_CV
                     .Item("41").Exento = 0.0
                     .Item("41").Gravado = .Item("41").Total - .Item("41").Exento
                 ElseIf (.Item("41").Cap2 <> 0) Then
-                    .Item("41").Total = .Item("41").Cap1
+                    .Item("41").Total = .Item("41").Cap2
                     .Item("PGR1").Total += .Item("41").Total
                     .Item("PERC").Total += .Item("41").Total
                     .Item("41").Exento = 0.0
                     .Item("41").Gravado = .Item("41").Total - .Item("41").Exento
                 ElseIf (.Item("41").Cap3 <> 0) Then
-                    .Item("41").Total = .Item("41").Cap1
+                    .Item("41").Total = .Item("41").Cap3
                     .Item("PGR1").Total += .Item("41").Total
                     .Item("PERC").Total += .Item("41").Total
                     .Item("41").Exento = 0.0
