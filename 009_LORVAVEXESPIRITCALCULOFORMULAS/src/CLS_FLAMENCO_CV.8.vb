@@ -461,6 +461,7 @@ Partial Public Class CLS_FLAMENCO_CV : Implements I_FORMULARIO
                         If mPERIODO.IsPtu Then
                             Dim vSelect As String = "SELECT RTRIM(T.cve343) FROM dbENC77 T WHERE(T.cve107 = @Clave) and (T.cve343 = 'NO')"
                             Dim m_OConn As New SqlConnection(gCONFIG.CONN_STRING_SIST)
+                            Try
                             m_OConn.Open()
                             Dim command As New SqlCommand
                             command.Connection = m_OConn
@@ -485,6 +486,9 @@ Partial Public Class CLS_FLAMENCO_CV : Implements I_FORMULARIO
                             ODT.Dispose()
                             aOdata2.Dispose()
                             m_OConn.Dispose()
+                            Finally
+                                m_OConn.Dispose()
+                            End Try
 
                         Else
                             .Item("CHEQ").Total = .Item("PERC").Total - .Item("DEDU").Total
