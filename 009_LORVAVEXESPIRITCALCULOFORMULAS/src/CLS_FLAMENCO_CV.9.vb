@@ -150,10 +150,10 @@ Partial Public Class CLS_FLAMENCO_CV
             mCONCEPTOS.Item("2%SN").Total = 0
 
             For Each vCONCEPTO In mCONCEPTOS
-                ' The trailing comma matches the comma-separated Conceptos2pSn list, so key
-                ' "10" does not hit an entry "100,".
-                vClave = vCONCEPTO.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, vClave) And vCONCEPTO.TipoConcepto.Trim = "P" And vCONCEPTO.Total <> 0 And vCONCEPTO.Totaliza Then
+                ' The surrounding commas match whole entries of the comma-separated
+                ' Conceptos2pSn list, so key "10" does not hit an entry "100," or "110,".
+                vClave = "," & vCONCEPTO.Clave.Trim & ","
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), vClave) And vCONCEPTO.TipoConcepto.Trim = "P" And vCONCEPTO.Total <> 0 And vCONCEPTO.Totaliza Then
                     ' _2PorcientoSobreNomina is used directly as a multiplier, not divided by
                     ' 100 as FactorSubcidio is.
                     mCONCEPTOS.Item("2%SN").Total += (vCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
@@ -205,6 +205,10 @@ Partial Public Class CLS_FLAMENCO_CV
                             gTotDiv = (.Item("01A").Total / 2)
                         ElseIf .Item("01A").Cap3 <> 0 Then
                             .Item("01A").Total = (.Item("01A").Cap3)
+
+                            gTotDiv = (.Item("01A").Total / 2)
+                        ElseIf .Item("01A").Cap2 <> 0 Then
+                            .Item("01A").Total = (.Item("01A").Cap2)
 
                             gTotDiv = (.Item("01A").Total / 2)
                         End If
