@@ -236,8 +236,18 @@ Partial Public Class CLS_FLAMENCO_CV
                     .Item("10").Total = 0
                     .Item("EX10").Total = 0
 
+                    Dim TriplesCapturados As Double = IIf(.Item("11").Capturado, .Item("11").Cap1, 0)
+                    .Item("10").Exento = 0
                     .Item("11").Cap1 = 0
                     .Item("11").Total = 0
+                    .Item("17").Cap1 = 0
+                    .Item("17").Total = 0
+                    .Item("17").Exento = 0
+                    .Item("EX17").Total = 0
+                    .Item("18").Cap1 = 0
+                    .Item("18").Total = 0
+                    .Item("18").Exento = 0
+                    .Item("EX18").Total = 0
 
 
                     .Item("BIMS").Total = 0
@@ -304,8 +314,8 @@ Partial Public Class CLS_FLAMENCO_CV
                             HorasExtra = HorasVIP.HorasExtraActuales - nTriples
 
                             'buscamos si se capturo manualmente triples
-                            If .Item("11").Cap1 <> 0 Then
-                                HorasExtra = .Item("11").Cap1
+                            If TriplesCapturados <> 0 Then
+                                HorasExtra = TriplesCapturados
                             End If
 
                             RetornoTriplesVIP = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, HorasExtra)
@@ -328,8 +338,8 @@ Partial Public Class CLS_FLAMENCO_CV
                             .Item("10").Exento = .Item("10").Exento + RetornoDoblesVIP(1)
                             .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
 
-                            If .Item("11").Cap1 <> 0 Then
-                                HorasExtra = .Item("11").Cap1
+                            If TriplesCapturados <> 0 Then
+                                HorasExtra = TriplesCapturados
                                 RetornoTriplesVIP = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, HorasExtra)
                                 .Item("11").Cap1 = .Item("11").Cap1 + HorasExtra
                                 .Item("11").Total = .Item("11").Total + RetornoTriplesVIP(0)
@@ -398,6 +408,10 @@ Partial Public Class CLS_FLAMENCO_CV
                             DobleVIP = RetornoTriplesVIP(0)
                             TriplesVIP = RetornoTriplesVIP(1)
                             MontoAnterior = RetornoTriplesVIP(2)
+                            .Item("11").Cap1 = .Item("11").Cap1 + HorasExtra
+                            .Item("11").Total = .Item("11").Total + RetornoTriplesVIP(0)
+                            .Item("11").Exento = 0
+                            .Item("11").Gravado = .Item("11").Total - .Item("11").Exento
 
                         Else
                             HorasExtra = HorasVIP.HorasExtraAnteriores
@@ -415,8 +429,12 @@ Partial Public Class CLS_FLAMENCO_CV
                             .Item("PGR1").Total = .Item("PGR1").Total + RetornoDoblesVIP(2)
 
                         End If
+                        .Item("10").Exento = .Item("10").Exento + RetornoDoblesVIP(1)
+                        .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
                         'FESTIVOS
                         If .Item("17").Cap2 <> 0 Then
+                            HorasExtra = HorasVIP.FestivoAnteriores
+                            RetornoFestivosVIP = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, HorasExtra, RetornoDoblesVIP(1), nExentos, .Item("17").Exento_UMA)
                             .Item("17").Total = .Item("17").Cap2
                         Else
                             HorasExtra = HorasVIP.FestivoAnteriores
@@ -433,7 +451,9 @@ Partial Public Class CLS_FLAMENCO_CV
                             .Item("17").Total = .Item("17").Total + RetornoFestivosVIP(0)
                             .Item("EX17").Total = .Item("EX17").Total + RetornoFestivosVIP(1)
                             .Item("PGR1").Total = .Item("PGR1").Total + RetornoFestivosVIP(2)
+                            .Item("17").Exento = .Item("17").Exento + RetornoFestivosVIP(1)
                         End If
+                        .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                         'DESCANSOS
                         HorasExtra = HorasVIP.DescansoAnteriores
                         RetornoDescansosVIP = SUB_DESCANSO_(mTRABAJADOR, mPERIODO, HorasExtra, RetornoDoblesVIP(1) + RetornoFestivosVIP(1), nExentos, .Item("18").Exento_UMA)
@@ -447,6 +467,8 @@ Partial Public Class CLS_FLAMENCO_CV
                         .Item("18").Total = .Item("18").Total + RetornoDescansosVIP(0)
                         .Item("EX18").Total = .Item("EX18").Total + RetornoDescansosVIP(1)
                         .Item("PGR1").Total = .Item("PGR1").Total + RetornoDescansosVIP(2)
+                        .Item("18").Exento = .Item("18").Exento + RetornoDescansosVIP(1)
+                        .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
 
                     End If
                     ' EXEN is not cleared here, so the exempt totals of 10, 17 and 18 are added
