@@ -279,9 +279,8 @@ Public Class CLS_FLAMENCO_CV_fin
                 Else
                     Dim mFechaInicial As Date
                     ' "01/01" reads the same day-first or month-first, so this parse does not
-                    ' depend on culture. The year is the current calendar year, not the leave
-                    ' date's year.
-                    mFechaInicial = CDate("01/01/" & Date.Now.Year.ToString)
+                    ' depend on culture. The year is the leave date's year.
+                    mFechaInicial = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                     ' A hire date later in the year replaces 1 January as the start.
                     If mFINIQUITO.FechaIngreso >= mFechaInicial Then
                         mFechaInicial = mFINIQUITO.FechaIngreso
@@ -335,7 +334,7 @@ Public Class CLS_FLAMENCO_CV_fin
                     .Item("EX30").Total = Db_AguiTopeExen
                     .Item("30").Exento = Db_AguiTopeExen
                     .Item("30").Gravado = (.Item("30").Total - .Item("30").Exento)
-                ElseIf .Item("30").Total < Db_AguiTopeExen And Db_AguiTopeExen > 0 Then
+                ElseIf .Item("30").Total <= Db_AguiTopeExen And Db_AguiTopeExen > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = (.Item("30").Total - .Item("30").Exento)
@@ -450,9 +449,8 @@ Public Class CLS_FLAMENCO_CV_fin
             Dim mFactorPrimaAntig As Double = IIf(mCONCEPTOS.Item("33").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
             If mCONCEPTOS.Item("33").Capturado = True Then
                 If mCONCEPTOS.Item("33").Cap1 <> 0 Then
-                    ' The cap test reads SueldoDiario even when F99 has made mSueldoDiario the
-                    ' integrated wage.
-                    If mTRABAJADOR.SueldoDiario > (mFactorPrimaAntig * 2) Then
+                    ' The cap test reads mSueldoDiario, which F99 makes the integrated wage.
+                    If mSueldoDiario > (mFactorPrimaAntig * 2) Then
                         mCONCEPTOS.Item("33").Total = mCONCEPTOS.Item("33").Cap1 * (mFactorPrimaAntig * 2)
                     Else
                         mCONCEPTOS.Item("33").Total = mCONCEPTOS.Item("33").Cap1 * mSueldoDiario
@@ -466,7 +464,7 @@ Public Class CLS_FLAMENCO_CV_fin
                     mCONCEPTOS.Item("33").Total = (mSueldoDiario * mFINIQUITO.PrimaAntiguedad * mTRABAJADOR.Antiguedad)
                 End If
             Else
-                If mTRABAJADOR.SueldoDiario > (mFactorPrimaAntig * 2) Then
+                If mSueldoDiario > (mFactorPrimaAntig * 2) Then
                     mCONCEPTOS.Item("33").Cap1 = mFINIQUITO.PrimaAntiguedad
                     ' Total = capped base × PrimaAntiguedad × Antiguedad. Example: cap 200, wage
                     ' 400, 12 and 5 → 200 × 12 × 5 = 12000.
@@ -549,13 +547,13 @@ Public Class CLS_FLAMENCO_CV_fin
                     .Item("41").Exento = 0
                     .Item("41").Gravado = (.Item("41").Total - .Item("41").Exento)
                 ElseIf .Item("41").Cap2 <> 0 Then
-                    .Item("41").Total = .Item("41").Cap1
+                    .Item("41").Total = .Item("41").Cap2
                     .Item("PGR1").Total += .Item("41").Total
                     .Item("PERC").Total += .Item("41").Total
                     .Item("41").Exento = 0
                     .Item("41").Gravado = (.Item("41").Total - .Item("41").Exento)
                 ElseIf .Item("41").Cap3 <> 0 Then
-                    .Item("41").Total = .Item("41").Cap1
+                    .Item("41").Total = .Item("41").Cap3
                     .Item("PGR1").Total += .Item("41").Total
                     .Item("PERC").Total += .Item("41").Total
                     .Item("41").Exento = 0
@@ -709,8 +707,9 @@ Public Class CLS_FLAMENCO_CV_fin
                 End If
                 .Item("45").Total = mValor
                 ' Everything is exempt while this total plus the month's accumulated 45 stays
-                ' within the cap. Otherwise the exempt part is the full cap.
-                mValDespensa2 = IIf(.Item("45").Total + mAnuales.Item("45").AcumuladoMensual <= TopeDespensa, .Item("45").Total, TopeDespensa)
+                ' within the cap. Otherwise the exempt part is what the month's accumulated 45
+                ' left of the cap.
+                mValDespensa2 = IIf(.Item("45").Total + mAnuales.Item("45").AcumuladoMensual <= TopeDespensa, .Item("45").Total, Math.Max(TopeDespensa - mAnuales.Item("45").AcumuladoMensual, 0))
                 .Item("EX49").Total = mValDespensa2
                 ' EXEN and PGR1 are assigned here, not added to, so anything earlier steps such as
                 ' 10, 20 or 40 put into them is replaced by this concept's exempt and taxable
