@@ -455,11 +455,12 @@ Partial Public Class CLS_GARDARIO
             ' A hire date left at Date.MinValue falls back to FechaAlta.
             fecAniv = IIf(mTRABAJADORc.FechaIngreso = Date.MinValue, mTRABAJADORc.FechaAlta, mTRABAJADORc.FechaIngreso)
 
-            ' The anniversary is rebuilt as a day/month/year string in the current calendar
-            ' year (Now.Year, not the period's year). This relies on the current culture
-            ' reading dates day first. A leap-day anniversary fails to parse in other years,
-            ' so the call ends in the message box with nothing set.
-            If fecAniv < mPERIODOC.FechaInicial And mPERIODOC.FechaInicial <= CDate(fecAniv.Day.ToString & "/" & fecAniv.Month.ToString & "/" & Now.Year) And CDate(mPERIODOC.FechaFinal) >= CDate(fecAniv.Day.ToString & "/" & fecAniv.Month.ToString & "/" & Now.Year) Then
+            ' The anniversary is placed in the period's starting year, or in its ending year
+            ' when the period crosses the new year. A leap-day anniversary falls on
+            ' 28 February in other years.
+            Dim fecAnivPeriodo As Date = DateAdd(DateInterval.Year, mPERIODOC.FechaInicial.Year - fecAniv.Year, fecAniv)
+            If fecAnivPeriodo < mPERIODOC.FechaInicial Then fecAnivPeriodo = DateAdd(DateInterval.Year, CDate(mPERIODOC.FechaFinal).Year - fecAniv.Year, fecAniv)
+            If fecAniv < mPERIODOC.FechaInicial And mPERIODOC.FechaInicial <= fecAnivPeriodo And CDate(mPERIODOC.FechaFinal) >= fecAnivPeriodo Then
                 ' Seniority is the whole years from the anniversary base to two months before
                 ' the period start, plus one. Example: 1,000 days gives Truncate(2.74) = 2, so
                 ' antig = 3.
