@@ -747,7 +747,6 @@ Partial Public Class CLS_GARDARIO
                         If mC.Capturado Then
                             If mC.Cap1 <> 0 Then
                                 mC.Total = mC.Cap1
-                                mCONCEPTOS.ITEM("DVIG").Total += mC.Cap1
                             ElseIf mC.Cap2 <> 0 Then
                                 mC.Total = mC.Cap2
                             ElseIf mC.Cap3 <> 0 Then
