@@ -197,12 +197,12 @@ Partial Public Class CLS_GARDARIO : Implements I_FORMULARIO
                         mBuscar = "(cve146='" & mTRAB.Clave.Trim & "') and (fha194>='" & Format(mTRAB.FechaIniciaCredito, "dd/MM/yyyy") & "' and fha194<='" & Format(mPERIOD.FechaFinal, "dd/MM/yyyy") & "') and (tipo IN ('F','O','P','R','S'))"
 
                         mFALTAS = gdtFALTAS.Select(mBuscar)
-                        Dim mFALT As Integer = 0
+                        Dim mFALT As Integer = mFALTAS.Length
 
                         mBuscar = "(CLAVE_TRABAJADOR='" & mTRAB.Clave.Trim & "') and (FECHA>='" & Format(mTRAB.FechaIniciaCredito, "dd/MM/yyyy") & "' and FECHA<='" & Format(mPERIOD.FechaFinal, "dd/MM/yyyy") & "') and (tipo in ('I','M','T'))"
 
                         mINCAP = gdtINCAPACIDADES.Select(mBuscar)
-                        mFALT = 0
+                        mFALT += mINCAP.Length
 
                         mDIASPERIOC -= mFALT
                         ' The day count is floored at zero so the deduction can never turn
