@@ -31,10 +31,10 @@ Partial Public Class CLS_GARDARIO
         Try
             qCONCEPTOS = mCONCEPTOS
             Dim nValor As Double
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years.
+            ' Completed years of service are counted, not calendar-year boundaries crossed.
             ' Adding 1 gives the current service year, so a December hire with a period ending the
-            ' next January looks up seniority 2.
-            Dim nDias As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' next January looks up seniority 1.
+            Dim nDias As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' Quotes in the worker type are doubled so the DataTable filter expression stays
             ' valid. If no row matches this type and seniority, the value stays 0 and the
             ' provision is written as 0.
@@ -60,7 +60,7 @@ Partial Public Class CLS_GARDARIO
         Try
             qCONCEPTOS = mCONCEPTOS
             Dim nValor As Double
-            Dim nDias As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim nDias As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim dRows() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & nDias & "'")
             If dRows.Length > 0 Then
                 nValor = (CInt(dRows(0)("dias_aguinaldo")) / 365) * (qCONCEPTOS("DVIG").Total + qCONCEPTOS("DVAC").Total + qCONCEPTOS("DPEND").Total) * mTRABAJADOR.SueldoDiario
@@ -76,7 +76,7 @@ Partial Public Class CLS_GARDARIO
         Try
             qCONCEPTOS = mCONCEPTOS
             Dim nValor As Double
-            Dim nDias As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim nDias As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim dRows() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & nDias & "'")
             If dRows.Length > 0 Then
                 ' This is the same proration as the bonus, using the vacation days for the
@@ -94,7 +94,7 @@ Partial Public Class CLS_GARDARIO
         Try
             qCONCEPTOS = mCONCEPTOS
             Dim nValor As Double
-            Dim nDias As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim nDias As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim dRows() = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim().Replace("'", "''") & "' AND antiguedad = '" & nDias & "'")
             If dRows.Length > 0 Then
                 Dim nDiasVacaciones As Integer = CInt(dRows(0)("dias_vacaciones"))
@@ -272,10 +272,11 @@ Partial Public Class CLS_GARDARIO
             Dim mCLAVE As String
             mCONCEPTOS("2%SN").Total = 0
             For Each oCONCEPTO In mCONCEPTOS
-                ' A comma is appended so the key is matched as an entry of the comma-separated
-                ' parameter list. A non-zero InStr position counts as a match.
-                mCLAVE = oCONCEPTO.Clave.Trim & ","
-                If InStr(gPARAMS02.Conceptos2pSn, mCLAVE) And oCONCEPTO.TipoConcepto.Trim() = "P" And oCONCEPTO.Total <> 0 And oCONCEPTO.Totaliza Then
+                ' Commas are placed around the key and the list so the key is matched only as a
+                ' whole entry of the comma-separated parameter list, spaces ignored. A non-zero
+                ' InStr position counts as a match.
+                mCLAVE = "," & oCONCEPTO.Clave.Trim & ","
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", "") & ",", mCLAVE) And oCONCEPTO.TipoConcepto.Trim() = "P" And oCONCEPTO.Total <> 0 And oCONCEPTO.Totaliza Then
                     ' The rate is multiplied as stored, so it is expected as a fraction. For
                     ' example, 0.02 on 5000 gives 100.
                     mCONCEPTOS("2%SN").Total = mCONCEPTOS("2%SN").Total + (oCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina)
@@ -316,15 +317,17 @@ Partial Public Class CLS_GARDARIO
 
             Dim nCVD61 As Double = 0
 
-            ' Nothing happens unless something was captured on 01A. Cap2 alone enters this block
-            ' but leaves the 01A total and the half share at their existing or zero values.
+            ' Nothing happens unless something was captured on 01A.
             If qCONCEPTOS("01A").Cap1 <> 0 Or qCONCEPTOS("01A").Cap2 <> 0 Or qCONCEPTOS("01A").Cap3 <> 0 Then
                 'ya que se capturo alguno de los conceptos
                 If qCONCEPTOS("01A").Cap1 <> 0 Then
                     ' Cap1 is an amount in foreign currency. For example, 100 at an exchange rate
-                    ' of 20 gives 2000, and half of it (1000) becomes the default for 61. Cap3 is
-                    ' taken as an amount already in local currency.
+                    ' of 20 gives 2000, and half of it (1000) becomes the default for 61. Cap2 and
+                    ' Cap3 are taken as amounts already in local currency.
                     qCONCEPTOS("01A").Total = (qCONCEPTOS("01A").Cap1 * gPARAMS02.TipoCambio)
+                    nCVD61 = qCONCEPTOS("01A").Total / 2
+                ElseIf qCONCEPTOS("01A").Cap2 <> 0 Then
+                    qCONCEPTOS("01A").Total = qCONCEPTOS("01A").Cap2
                     nCVD61 = qCONCEPTOS("01A").Total / 2
                 ElseIf qCONCEPTOS("01A").Cap3 <> 0 Then
                     qCONCEPTOS("01A").Total = qCONCEPTOS("01A").Cap3
