@@ -216,10 +216,10 @@ Partial Public Class CLS_GARDARIO
                         End If
                     Else
                         Dim DiaDeInicioDelAnio As Date
-                        ' The year comes from the current clock, not from the period, so a run
-                        ' after the year has turned starts counting from the new year. Day and
-                        ' month are both 01, so the parse does not depend on date order.
-                        DiaDeInicioDelAnio = CDate("01/01/" & Now.Year.ToString)
+                        ' The year comes from the leave date, so counting starts on Jan 1 of
+                        ' the year the worker left. Day and month are both 01, so the parse
+                        ' does not depend on date order.
+                        DiaDeInicioDelAnio = CDate("01/01/" & .FechaBaja.Year.ToString)
                         ' Someone hired this year is counted from the hire date, not from Jan
                         ' 1.
                         If .FechaIngreso >= DiaDeInicioDelAnio Then
