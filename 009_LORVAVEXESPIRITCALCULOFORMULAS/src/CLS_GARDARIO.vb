@@ -275,7 +275,7 @@ Partial Public Class CLS_GARDARIO
                 Dim monto_01 As Double = 0
                 Dim mTIEMPoEXTRA As CLS_TIEMPoEXTRA
                 With (mCONCEPTOS)
-                    ' Only these totals are reset. Cap1 of 10, 11, 17 and 18, and the totals
+                    ' Only these totals are reset. Cap1 of 10, 17 and 18, and the totals
                     ' of 17, 18, EX17 and EX18, are not, so the += below adds onto whatever
                     ' they already hold.
                     .Item("10").Total = 0.0
@@ -284,6 +284,7 @@ Partial Public Class CLS_GARDARIO
                     .Item("BIMS").Total = 0.0
 
                     mTIEMPoEXTRA = New CLS_TIEMPoEXTRA
+                    Dim bPrimero As Boolean = True
                     '1
                     For Each Tex As CLS_TIEMPoEXTRA In mCONCEPTOSHrs
                         With (mTIEMPoEXTRA)
@@ -299,9 +300,9 @@ Partial Public Class CLS_GARDARIO
                             mTIEMPoEXTRA.ClavePeriodo = Tex.ClavePeriodo
                             ' Total is borrowed as a counter here. It goes up by one for each
                             ' row whose Semana differs from the row before it. The first row
-                            ' is compared against the Semana of the fresh object. The count
-                            ' only decides nExentos below.
-                            .Total += IIf(mTIEMPoEXTRA.Semana <> Tex.Semana, 1, 0)
+                            ' is not counted. The count only decides nExentos below.
+                            .Total += IIf(Not bPrimero AndAlso mTIEMPoEXTRA.Semana <> Tex.Semana, 1, 0)
+                            bPrimero = False
                             mTIEMPoEXTRA.Semana = Tex.Semana
                         End With
                     Next
@@ -343,7 +344,7 @@ Partial Public Class CLS_GARDARIO
                                 End If
 
                                 MontoTriples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, cant)
-                                .Item("11").Cap1 += cant
+                                .Item("11").Cap1 = cant
                                 .Item("11").Total += MontoTriples(0)
                                 .Item("PGR1").Total += MontoTriples(2)
                                 .Item("11").Exento = 0.0
@@ -363,7 +364,7 @@ Partial Public Class CLS_GARDARIO
                                 If .Item("11").Cap1 <> 0 Then
                                     cant = .Item("11").Cap1
                                     MontoTriples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, cant)
-                                    .Item("11").Cap1 += cant
+                                    .Item("11").Cap1 = cant
                                     .Item("11").Total += MontoTriples(0)
                                     .Item("PGR1").Total += MontoTriples(2)
                                     .Item("11").Exento = 0.0
@@ -414,12 +415,18 @@ Partial Public Class CLS_GARDARIO
                                 .Item("10").Total += Monto(0)
                                 .Item("EX10").Total += Monto(1)
                                 .Item("PGR1").Total += Monto(2)
+                                .Item("10").Exento += Monto(1)
+                                .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
 
                                 cant = mTIEMPoEXTRA.HorasExtraAnteriores - nHORAS
                                 MontoTriples = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, cant)
                                 Dim ac3 As Double = MontoTriples(0)
                                 Dim ac4 As Double = MontoTriples(1)
                                 Dim ac5 As Double = MontoTriples(2)
+                                .Item("11").Cap1 = cant
+                                .Item("11").Total += MontoTriples(0)
+                                .Item("11").Exento = 0.0
+                                .Item("11").Gravado = .Item("11").Total - .Item("11").Exento
                             Else
                                 cant = mTIEMPoEXTRA.HorasExtraAnteriores
                                 Monto = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, cant, 0, nExentos)
@@ -431,10 +438,13 @@ Partial Public Class CLS_GARDARIO
                                 .Item("10").Total += Monto(0)
                                 .Item("EX10").Total += Monto(1)
                                 .Item("PGR1").Total += Monto(2)
+                                .Item("10").Exento += Monto(1)
+                                .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
                             End If
 
                             If .Item("17").Cap2 <> 0 Then
                                 .Item("17").Total = .Item("17").Cap2
+                                .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                             Else
                                 cant = mTIEMPoEXTRA.FestivoAnteriores
                                 MontoFestivo = SUB_FESTIVO_(mTRABAJADOR, mPERIODO, cant, Monto(1), nExentos)
@@ -448,6 +458,8 @@ Partial Public Class CLS_GARDARIO
                                 .Item("17").Total += MontoFestivo(0)
                                 .Item("EX17").Total += MontoFestivo(1)
                                 .Item("PGR1").Total += MontoFestivo(2)
+                                .Item("17").Exento += MontoFestivo(1)
+                                .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                             End If
 
                             cant = mTIEMPoEXTRA.DescansoAnteriores
@@ -461,6 +473,8 @@ Partial Public Class CLS_GARDARIO
                             .Item("18").Total += MontoDescanso(0)
                             .Item("EX18").Total += MontoDescanso(1)
                             .Item("PGR1").Total += MontoDescanso(2)
+                            .Item("18").Exento += MontoDescanso(1)
+                            .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                     End Select
                     ' The exempt parts of double hours, holidays and rest days are added to
                     ' the overall EXEN total.
@@ -554,7 +568,8 @@ Partial Public Class CLS_GARDARIO
                 Dim MontoExento As Double
                 If Dias > 0 Then
                     salarioMin = MOD_FUNCIONES.GetSalarioMinimo_(mTRABAJADOR, mPERIODO)
-                    MontoExento = salarioMin * 5 * nExentos
+                    MontoExento = salarioMin * 5 * nExentos - MontoAnterior
+                    If MontoExento < 0 Then MontoExento = 0
                     ' Each rest day worked is paid at twice the daily salary. A daily 400 and
                     ' one day gives 800, split by the same exempt rule as double overtime.
                     Monto(0) = (.SueldoDiario * 2) * Dias
