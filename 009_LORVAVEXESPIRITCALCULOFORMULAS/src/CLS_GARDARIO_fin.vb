@@ -408,11 +408,11 @@ Public Class CLS_GARDARIO_fin
                     .Item("51").Total = 0
                     .Item("51A").Total = 0
                 End If
-                ' Both overrides depend on Capturado of 51; 51A takes its own Cap1.
+                ' Each override depends on its own Capturado and takes its own Cap1.
                 If .Item("51").Capturado = True Then
                     .Item("51").Total = .Item("51").Cap1
                 End If
-                If .Item("51").Capturado = True Then
+                If .Item("51A").Capturado = True Then
                     .Item("51A").Total = .Item("51A").Cap1
                 End If
 
