@@ -48,13 +48,17 @@ Partial Public Class CLS_GARDAZO
             If TRABAJADOR.MovimientoEnPeriodoActual(TRABAJADOR, PERIODO.FechaInicial, PERIODO.FechaFinal) Then
                 If gdtFESTIVOS IsNot Nothing AndAlso gdtFESTIVOS.Rows.Count > 0 Then
                     ' Holidays are matched by month and day from the start cut-off to the end
-                    ' cut-off. The built date takes the year of the start cut-off.
-                    Filtro = "(mes = " & PERIODO.FechaCorteInicial.Month & " AND dia >= " & PERIODO.FechaCorteInicial.Day & ") OR (mes = " & PERIODO.FechaCorteFinal.Month & " AND dia <= " & PERIODO.FechaCorteFinal.Day & ")"
+                    ' cut-off. The built date takes the year of the cut-off whose month it matches.
+                    If PERIODO.FechaCorteInicial.Month = PERIODO.FechaCorteFinal.Month Then
+                        Filtro = "mes = " & PERIODO.FechaCorteInicial.Month & " AND dia >= " & PERIODO.FechaCorteInicial.Day & " AND dia <= " & PERIODO.FechaCorteFinal.Day
+                    Else
+                        Filtro = "(mes = " & PERIODO.FechaCorteInicial.Month & " AND dia >= " & PERIODO.FechaCorteInicial.Day & ") OR (mes = " & PERIODO.FechaCorteFinal.Month & " AND dia <= " & PERIODO.FechaCorteFinal.Day & ")"
+                    End If
                     RowsCambiosSD = gdtFESTIVOS.Select(Filtro)
                     If RowsCambiosSD.Length > 0 Then
                         ' If the first matching holiday falls on or before the salary change date,
                         ' the holiday is paid at the previous salary.
-                        If CDate(RowsCambiosSD(0)("dia").ToString & "/" & RowsCambiosSD(0)("mes").ToString & "/" & PERIODO.FechaCorteInicial.Year) <= TRABAJADOR.FechaModificacion Then
+                        If CDate(RowsCambiosSD(0)("dia").ToString & "/" & RowsCambiosSD(0)("mes").ToString & "/" & If(CInt(RowsCambiosSD(0)("mes")) = PERIODO.FechaCorteInicial.Month, PERIODO.FechaCorteInicial.Year, PERIODO.FechaCorteFinal.Year)) <= TRABAJADOR.FechaModificacion Then
                             sDiarioFestivo = TRABAJADOR.SalarioAnterior
                         End If
                     End If
@@ -145,6 +149,7 @@ Partial Public Class CLS_GARDAZO
             ' de lo contrario se debe validar hasta las 5 UMA
             If mTRABAJADOR.SueldoDiario <= MontoUMA Then
                 CONCEPTO17.Exento = CONCEPTO17.Total
+                CONCEPTO17.Gravado = CONCEPTO17.Total - CONCEPTO17.Exento
             Else
                 ' Half the amount is exempt, up to 5 × MontoUMA. For example, 1,500 with a base of
                 ' 100 gives 500 exempt and 1,000 taxable.
