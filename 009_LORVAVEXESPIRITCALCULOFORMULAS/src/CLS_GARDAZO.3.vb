@@ -196,10 +196,10 @@ Partial Public Class CLS_GARDAZO
                     End If
                 Else
                     Dim FECHAINICIO_VALIDO_AGUINALDO As Date
-                    FECHAINICIO_VALIDO_AGUINALDO = "01/01/" & Date.Now.Year.ToString
+                    FECHAINICIO_VALIDO_AGUINALDO = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
 
-                    ' The count starts on 1 January of the clock's current year, not the
-                    ' period's year. The hire date is used instead when it falls later.
+                    ' The count starts on 1 January of the leaving date's year. The hire
+                    ' date is used instead when it falls later.
                     If mFINIQUITO.FechaIngreso >= FECHAINICIO_VALIDO_AGUINALDO Then
                         FECHAINICIO_VALIDO_AGUINALDO = mFINIQUITO.FechaIngreso
                     End If
@@ -256,7 +256,7 @@ Partial Public Class CLS_GARDAZO
                     .Item("EX30").Total = EXENTO
                     .Item("30").Exento = EXENTO
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < EXENTO And EXENTO > 0 Then
+                ElseIf .Item("30").Total <= EXENTO And EXENTO > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
