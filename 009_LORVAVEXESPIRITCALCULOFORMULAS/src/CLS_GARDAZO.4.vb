@@ -507,7 +507,11 @@ Partial Public Class CLS_GARDAZO
                             ElseIf .Item("PGR1").Cap3 <> 0 Then
                                 .Item("PGR1").Total = .Item("PGR1").Cap3
                             End If
-                            PercepcionesBase = .Item("PGR1").Total / SUMDIAS * 30
+                            If SUMDIAS > 0 Then
+                                PercepcionesBase = .Item("PGR1").Total / SUMDIAS * 30
+                            Else
+                                PercepcionesBase = 0
+                            End If
 
                         End If
 
