@@ -156,7 +156,7 @@ Partial Public Class CLS_GARDAZO
             ' the period before this runs. When the three incapacity totals reach DVIG and DVIG is
             ' positive, DAUS, DIPE and DICG are zeroed. Every provision below adds DICG to its day
             ' base, so a provision run after this step counts fewer days.
-            If CInt(mCONCEPTOS.Item("DIAST").Total + mCONCEPTOS.Item("DINCAP").Total + mCONCEPTOS.Item("DIASM").Total) >= mCONCEPTOS.Item("DVIG").Total And mCONCEPTOS.Item("DVIG").Total > 0.0# Then
+            If CInt(Math.Abs(mCONCEPTOS.Item("DIAST").Total) + Math.Abs(mCONCEPTOS.Item("DINCAP").Total) + Math.Abs(mCONCEPTOS.Item("DIASM").Total)) >= mCONCEPTOS.Item("DVIG").Total And mCONCEPTOS.Item("DVIG").Total > 0.0# Then
                 'Si Incapacidad cubre el periodo completo no debe calcular prima dominical ni dias pendientes ni incapacidad general 
                 mCONCEPTOS.Item("DAUS").Total = 0.0#
                 mCONCEPTOS.Item("DIPE").Total = 0.0#
@@ -331,10 +331,9 @@ Partial Public Class CLS_GARDAZO
             Else
                 Dim rs() As DataRow
                 Dim dr As DataRow
-                ' DateDiff by year counts the calendar-year boundaries crossed, not full
-                ' anniversaries. A worker hired in December with a period ending the next January
-                ' gets seniority 2.
-                Dim li_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' Seniority counts full anniversaries reached by the period end, plus one. A worker
+                ' hired in December with a period ending the next January gets seniority 1.
+                Dim li_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 ' If there is no row for this worker type and seniority, the provision stays at 0.
                 rs = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & li_antiguedad & "'")
                 If rs.Length > 0 Then
@@ -382,7 +381,7 @@ Partial Public Class CLS_GARDAZO
             Else
                 Dim rs() As DataRow
                 Dim dr As DataRow
-                Dim li_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim li_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 rs = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & li_antiguedad & "'")
                 If rs.Length > 0 Then
                     dr = rs(0)
@@ -426,7 +425,7 @@ Partial Public Class CLS_GARDAZO
 
                 Dim rs() As DataRow
                 Dim dr As DataRow
-                Dim li_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim li_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                 rs = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & li_antiguedad & "'")
 
@@ -472,7 +471,7 @@ Partial Public Class CLS_GARDAZO
 
                 Dim rs() As DataRow
                 Dim dr As DataRow
-                Dim li_antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim li_antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                 rs = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & li_antiguedad & "'")
 
