@@ -22,8 +22,8 @@ Partial Public Class CLS_GARDAZO
                                      mSALDOS As CLS_SALDOS_COLLECTION,
                                      ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION,
                                      mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
-        ' Any exception stops the remaining steps, is shown in a message box and is not rethrown.
-        ' The caller carries on with whatever concepts were filled before the failure.
+        ' Any exception stops the remaining steps, is shown in a message box and is rethrown.
+        ' The caller is told that the concepts filled before the failure are incomplete.
         Try
             'DIAS
             If mTRABAJADOR.CalcularNomina = True Or mTRABAJADOR.DiasIncapacidad >= mTRABAJADOR.DiasTrabajados Then
@@ -158,6 +158,7 @@ Partial Public Class CLS_GARDAZO
         Catch ex As Exception
 
             MessageBox.Show("CLS_GARDAZO.ProcesarCalculo : " & ex.Message)
+            Throw
 
         End Try
 
