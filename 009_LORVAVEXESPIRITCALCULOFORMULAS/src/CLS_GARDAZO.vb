@@ -462,7 +462,8 @@ Partial Public Class CLS_GARDAZO
                         End With
                         mHORASEXTRAS.ClavePeriodo = Reg.ClavePeriodo
                         mHORASEXTRAS.Semana = Reg.Semana
-                        mHORASEXTRASCString.Add(mHORASEXTRAS)
+                        mHORASEXTRAS.IsSemanaTrunca = mHORASEXTRAS.IsSemanaTrunca Or Reg.IsSemanaTrunca
+                        If Reg.Semana <> Semana Then mHORASEXTRASCString.Add(mHORASEXTRAS)
                         Semana = Reg.Semana
                     Next
 
@@ -475,7 +476,7 @@ Partial Public Class CLS_GARDAZO
                             .HorasExtraDobles += IIf(Reg.HorasExtraActuales >= 9, 9, Reg.HorasExtraActuales)
                             .HorasExtraTriples += IIf(Reg.HorasExtraActuales >= 9, Reg.HorasExtraActuales - 9, 0)
                         End With
-                        If mHORASEXTRAS.IsSemanaTrunca Then
+                        If Reg.IsSemanaTrunca Then
 
                         Else
                             ' The returned array holds the full amount in index 0, the exempt part
