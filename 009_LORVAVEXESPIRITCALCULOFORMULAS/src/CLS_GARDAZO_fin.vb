@@ -18,7 +18,7 @@ Partial Public Class CLS_GARDAZO_fin
                 Dim REGS() As DataRow
                 With mCONCEPTOS
 
-                    Dim DiasVac As Integer = 0
+                    Dim DiasVac As Double = 0
                     Dim DiasPrest As Integer = 0
                     Dim Duracion As Integer = 0
 
@@ -250,10 +250,11 @@ Partial Public Class CLS_GARDAZO_fin
                             .HorasExtraAnteriores += ConceptoT.HorasExtraAnteriores
                             .HorasExtraTotales += ConceptoT.HorasExtraTotales
                             .ClavePeriodo = ConceptoT.ClavePeriodo
+                            .IsSemanaTrunca = .IsSemanaTrunca Or ConceptoT.IsSemanaTrunca
                         End With
                         With ConceptoE
                             .Semana = ConceptoT.Semana
-                            ColArreglada.Add(ConceptoE)
+                            If Not ConceptoT.Semana = Sem Then ColArreglada.Add(ConceptoE)
                         End With
                         Sem = ConceptoT.Semana
                     Next
@@ -272,7 +273,7 @@ Partial Public Class CLS_GARDAZO_fin
                         End With
 
                         'DOBLES
-                        If ConceptoE.IsSemanaTrunca = False Then
+                        If ConceptoT.IsSemanaTrunca = False Then
                             ' The result array holds the amount at index 0, the exempt part at
                             ' 1 and the taxable part at 2. Nothing is carried over from an
                             ' earlier week.
@@ -521,6 +522,10 @@ Partial Public Class CLS_GARDAZO_fin
                     ' is used.
                     Dim str As String = "(mes = " & mPERIODO.FechaCorteInicial.Month & " AND dia >= " & mPERIODO.FechaCorteInicial.Day & ") OR" &
                         " (mes = " & mPERIODO.FechaCorteFinal.Month & " AND dia <= " & mPERIODO.FechaCorteFinal.Day & ")"
+                    If mPERIODO.FechaCorteInicial.Month = mPERIODO.FechaCorteFinal.Month Then
+                        str = "(mes = " & mPERIODO.FechaCorteInicial.Month & " AND dia >= " & mPERIODO.FechaCorteInicial.Day &
+                            " AND dia <= " & mPERIODO.FechaCorteFinal.Day & ")"
+                    End If
 
                     Dim FechaTmp As Date
 
@@ -628,7 +633,7 @@ Partial Public Class CLS_GARDAZO_fin
                     mCONCEPTOS.Item("EX17").Total = .Exento
                 Else
                     mCONCEPTOS.Item("EX17").Total = 0
-                    .Exento = ExentoMaximo
+                    .Exento = 0
                     .Gravado = .Total - .Exento
                 End If
             End With
@@ -680,7 +685,7 @@ Partial Public Class CLS_GARDAZO_fin
                     mCONCEPTOS.Item("EX18").Total = .Exento
                 Else
                     mCONCEPTOS.Item("EX18").Total = 0
-                    .Exento = ExentoMaximo
+                    .Exento = 0
                     .Gravado = .Total - .Exento
                 End If
 
@@ -845,7 +850,11 @@ Partial Public Class CLS_GARDAZO_fin
                         ElseIf .Item("PGR1").Cap3 <> 0 Then
                             .Item("PGR1").Total = .Item("PGR1").Cap3
                         End If
-                        BaseMensual2 = .Item("PGR1").Total / DiasTrab * 30
+                        If DiasTrab > 0 Then
+                            BaseMensual2 = .Item("PGR1").Total / DiasTrab * 30
+                        Else
+                            BaseMensual2 = 0
+                        End If
                     End If
 
                     ResctablasImpuestos = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(BaseMensual2)
