@@ -288,9 +288,10 @@ Public Class CLS_HYATTrm
                         mHorasExtra.HorasExtraActuales += mHorasExtraAux.HorasExtraActuales
                         mHorasExtra.HorasExtraAnteriores += mHorasExtraAux.HorasExtraAnteriores
                         mHorasExtra.HorasExtraTotales += mHorasExtraAux.HorasExtraTotales
+                        mHorasExtra.IsSemanaTrunca = mHorasExtra.IsSemanaTrunca Or mHorasExtraAux.IsSemanaTrunca
                         mHorasExtra.ClavePeriodo = mHorasExtraAux.ClavePeriodo
                         mHorasExtra.Semana = mHorasExtraAux.Semana
-                        mHorasExtraColl.Add(mHorasExtra)
+                        If mHorasExtraAux.Semana <> lSemana Then mHorasExtraColl.Add(mHorasExtra)
                         lSemana = mHorasExtraAux.Semana
                     Next
 
@@ -308,7 +309,7 @@ Public Class CLS_HYATTrm
                         ' Example: 12 hours gives 9 double and 3 triple.
                         mHorasExtraAux.HorasExtraDobles += IIf(mHorasExtraAux.HorasExtraActuales >= 9, 9, mHorasExtraAux.HorasExtraActuales)
                         mHorasExtraAux.HorasExtraTriples += IIf(mHorasExtraAux.HorasExtraActuales >= 9, (mHorasExtraAux.HorasExtraActuales - 9), 0)
-                        If Not mHorasExtra.IsSemanaTrunca Then
+                        If Not mHorasExtraAux.IsSemanaTrunca Then
 
                             ' Every helper returns an array: (0) amount, (1) exempt part, (2)
                             ' taxable part.
@@ -820,7 +821,7 @@ Public Class CLS_HYATTrm
                                     .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                 End If
                             Else
-                                If SalarioMin > .Item("21").Total And .Item("21").Total > 0 Then
+                                If .Item("21").Total > SalarioMin Then
                                     .Item("EX21").Total = SalarioMin
                                     .Item("PGR1").Total += (.Item("21").Total - SalarioMin)
                                     .Item("21").Exento = SalarioMin
@@ -857,12 +858,12 @@ Public Class CLS_HYATTrm
                             Dim PorcentajePrima As Integer = 0
                             Dim SalarioMin As Double = GetSalarioMinimo_(mTRABAJADOR, mPERIODO) * 15
                             Dim fechaAlta As DateTime = IIf(mTRABAJADOR.FechaIngreso = Nothing, mTRABAJADOR.FechaAlta, mTRABAJADOR.FechaIngreso)
-                            ' The anniversary is built with the year of the system clock, not of
-                            ' the period. CDate parses it day-first in the current culture, and a
+                            ' The anniversary is built with the year of the period start date.
+                            ' CDate parses it day-first in the current culture, and a
                             ' hire date of 29 February cannot be built in a non-leap year, so the
                             ' conversion throws.
-                            If fechaAlta < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= CDate(fechaAlta.Day.ToString() & "/" & fechaAlta.Month.ToString() & "/" & DateTime.Now.Year) And
-                        mPERIODO.FechaFinal >= CDate(fechaAlta.Day.ToString() & "/" & fechaAlta.Month.ToString() & "/" & DateTime.Now.Year) Then
+                            If fechaAlta < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= CDate(fechaAlta.Day.ToString() & "/" & fechaAlta.Month.ToString() & "/" & mPERIODO.FechaInicial.Year) And
+                        mPERIODO.FechaFinal >= CDate(fechaAlta.Day.ToString() & "/" & fechaAlta.Month.ToString() & "/" & mPERIODO.FechaInicial.Year) Then
                                 ' Seniority is whole years of 365 days counted up to two months
                                 ' before the period starts, plus one. Example: 1000 days gives
                                 ' 2.74, truncated to 2, so seniority is 3.
@@ -900,7 +901,7 @@ Public Class CLS_HYATTrm
                                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                     End If
                                 Else
-                                    If SalarioMin > .Item("21").Total And .Item("21").Total > 0 Then
+                                    If .Item("21").Total > SalarioMin Then
                                         .Item("EX21").Total = SalarioMin
                                         .Item("PGR1").Total += (.Item("21").Total - SalarioMin)
                                         .Item("21").Exento = SalarioMin
@@ -1119,7 +1120,6 @@ Public Class CLS_HYATTrm
                         End If
                     End If
                 End If
-                mCONCEPTOS.Item("41").Total = 0
                 .Exento = 0.0
                 .Gravado = .Total - .Exento
             End With
@@ -1701,8 +1701,8 @@ Public Class CLS_HYATTrm
                             Aj80 = Delta80
                             ' IMP1 and CRED are replaced by the differences between the two
                             ' calculations.
-                            mCol.Item("IMP1").Total = ISPT - ISPT_ImpSalMasCuota
-                            mCol.Item("CRED").Total = CSAL - CSAL_ImpSalMasCuota
+                            mCol.Item("IMP1").Total = ISPT_ImpSalMasCuota - ISPT
+                            mCol.Item("CRED").Total = CSAL_ImpSalMasCuota - CSAL
                         Else
                             Aj80 = 0
                         End If
@@ -3190,7 +3190,7 @@ Public Class CLS_HYATTrm
     Public Function Get_No_Primas_(ByVal clave_trabajador As String)
         Dim dt As DataTable = New DataTable()
         Try
-            Dim cnx As New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
+            Using cnx As New SqlClient.SqlConnection(gCONFIG.CONN_STRING_SIST)
             cnx.Open()
             Dim _command As New SqlClient.SqlCommand
             With _command
@@ -3211,6 +3211,7 @@ Public Class CLS_HYATTrm
                 cap = dt.Rows(0)("cap1")
             End If
             Return cap
+            End Using
 
         Catch ex As Exception
             MessageBox.Show("Get_No_Primas_: " & ex.Message)
