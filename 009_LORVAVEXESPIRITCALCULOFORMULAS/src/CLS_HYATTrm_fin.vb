@@ -340,7 +340,7 @@ Public Class CLS_HYATTrm_fin
 
                 Else
 
-                    If mSalarioMinimo15dias > .Item("21").Total And (.Item("21").Total > 0) Then
+                    If .Item("21").Total > mSalarioMinimo15dias Then
 
                         .Item("EX21").Total = mSalarioMinimo15dias
                         .Item("PGR1").Total += (.Item("21").Total - mSalarioMinimo15dias)
@@ -397,9 +397,9 @@ Public Class CLS_HYATTrm_fin
                         End If
                     Else
 
-                        ' Counting starts on 1 January of the current system year, or on the hire
+                        ' Counting starts on 1 January of the termination year, or on the hire
                         ' date if that is later.
-                        FechaInicial = "01/01/" & Date.Now.Year.ToString
+                        FechaInicial = "01/01/" & mTRABAJADOR.FechaBaja.Year.ToString
 
                         If mTRABAJADOR.FechaIngreso >= FechaInicial Then
                             FechaInicial = mTRABAJADOR.FechaIngreso
@@ -569,10 +569,10 @@ Public Class CLS_HYATTrm_fin
                         If mFiniquito_.AntiguedadMonto <> 0 Then
                             .Item("32A").Cap1 = mFiniquito_.AntiguedadMonto / mTrabajador_.SueldoDiario
                             .Item("32A").Total = mFiniquito_.AntiguedadMonto
-                        ElseIf mFiniquito_.IndemnizacionMeses <> 0 Then
-                            .Item("32A").Cap1 = mFiniquito_.AntiguedadMonto * 30
-                            .Item("32A").Total = mFiniquito_.AntiguedadMonto * 30 * mTrabajador_.SueldoDiario
-                        ElseIf mFiniquito_.IndeminizacionDias <> 0 Then
+                        ElseIf mFiniquito_.AntiguedadMeses <> 0 Then
+                            .Item("32A").Cap1 = mFiniquito_.AntiguedadMeses * 30
+                            .Item("32A").Total = mFiniquito_.AntiguedadMeses * 30 * mTrabajador_.SueldoDiario
+                        ElseIf mFiniquito_.AntiguedadDias <> 0 Then
                             .Item("32A").Cap1 = mFiniquito_.AntiguedadDias
                             .Item("32A").Total = mFiniquito_.AntiguedadDias * mTrabajador_.SueldoDiario * mTrabajador_.Antiguedad
                         End If
@@ -734,7 +734,7 @@ Public Class CLS_HYATTrm_fin
 
                         'SI DESEA APLICAR EL CONCEPTO MANUALMENTE
 
-                        If .Item("41").Cap1 <> 0 Or .Item("41").Capturado Then
+                        If .Item("41").Cap1 <> 0 Or (.Item("41").Capturado And .Item("41").Cap2 = 0 And .Item("41").Cap3 = 0) Then
 
                             .Item("41").Total = .Item("41").Cap1
                             .Item("PGR1").Total += .Item("41").Total
@@ -744,14 +744,14 @@ Public Class CLS_HYATTrm_fin
 
                             'SI APLICA EN VEZ DE UNA PROPORCION
                         ElseIf .Item("41").Cap2 <> 0 Then
-                            .Item("41").Total = .Item("41").Cap1
+                            .Item("41").Total = .Item("41").Cap2
                             .Item("PGR1").Total += .Item("41").Total
                             .Item("PERC").Total += .Item("41").Total
                             .Item("41").Exento = 0
                             .Item("41").Gravado = .Item("41").Total - .Item("41").Exento
 
                         ElseIf .Item("41").Cap3 <> 0 Then
-                            .Item("41").Total = .Item("41").Cap1
+                            .Item("41").Total = .Item("41").Cap3
                             .Item("PGR1").Total += .Item("41").Total
                             .Item("PERC").Total += .Item("41").Total
                             .Item("41").Exento = 0
@@ -1074,12 +1074,12 @@ Public Class CLS_HYATTrm_fin
                             mFechaBusqueda = "1" & "/" & mTRABAJADOR.FechaBaja.Month & "/" & mTRABAJADOR.FechaBaja.Year
 
                             ' Days paid are the termination day of the month when hired before
-                            ' that month, otherwise the difference between the two day numbers.
-                            ' Example: left on the 20th gives 20, and hired on the 5th gives 15.
+                            ' that month, otherwise the days from hire to termination, both included.
+                            ' Example: left on the 20th gives 20, and hired on the 5th gives 16.
                             If mTRABAJADOR.FechaIngreso < mFechaBusqueda Then
                                 mDiasPago = mTRABAJADOR.FechaBaja.Day
                             Else
-                                mDiasPago = mTRABAJADOR.FechaBaja.Day - mTRABAJADOR.FechaIngreso.Day
+                                mDiasPago = mTRABAJADOR.FechaBaja.Day - mTRABAJADOR.FechaIngreso.Day + 1
                             End If
 
                             ' The amount is prorated over a 30-day month and rounded to a whole
@@ -1108,8 +1108,8 @@ Public Class CLS_HYATTrm_fin
                             .Item("EXEN").Total += .Item("EX49").Total
                             .Item("PGR1").Total += (.Item("45").Total - .Item("EX49").Total)
 
-                            .Item("49").Exento = Exento
-                            .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                            .Item("45").Exento = Exento
+                            .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
 
                         Else
                             .Item("45").Total = 0
