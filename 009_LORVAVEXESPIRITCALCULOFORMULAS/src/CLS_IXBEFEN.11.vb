@@ -496,16 +496,16 @@ Partial Public Class CLS_IXBEFEN
 
             For Each mC In mCONCEPTOS
                 sConcept = mC.Clave.Trim & ","
-                ' The concept key plus a comma is looked for anywhere in the list, so every key in
-                ' ConceptosPrevisionSocial must be followed by a comma, including the last one.
-                ' Only perceptions (type "P") are added.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, sConcept) And (mC.TipoConcepto.Trim = "P") Then
-                    ' Amounts are added onto whatever 49 already holds, and EX49 is given the same
-                    ' value.
+                ' The concept key, between commas, is looked for as a whole entry in the list, so
+                ' every key in ConceptosPrevisionSocial must be followed by a comma, including the
+                ' last one. Only perceptions (type "P") are added.
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & sConcept) And (mC.TipoConcepto.Trim = "P") Then
+                    ' Amounts are added onto whatever 49 already holds, and EX49 is given that
+                    ' value, up to the minimum-wage limit.
                     mCON("49").Total += mC.Total
                 End If
             Next
-            mCON("EX49").Total = mCON("49").Total
+            mCON("EX49").Total = Min(CDbl(mCON("49").Total), vMontoXSalarioMinimo)
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
@@ -577,11 +577,11 @@ Partial Public Class CLS_IXBEFEN
                 If gPARAMS02.PagoVigencia = "NO" Then
                     'caso la nómina sea semanal y no se vaya a pagar dias de vacaciones de un periodo anterior para la proxima nómina el máximo de dias vigentes son 6 ; lo mismo para nóminas quincenales se limitará a 15 dias vigentes
                     If Mid(mPER.Categoria.Trim, 1, 1) = "S" And sDiasAusentismoSinSueldo >= 6 And mPER.Clave.Trim <> "6" Then
-                        mCON("DVIG").Total = 6
+                        mCON("DVIG").Total -= sDiasAusentismoSinSueldo
                     ElseIf Mid(mPER.Categoria.Trim, 1, 1) = "S" And CDbl(mCON("DVIG").Total) > 6 And mPER.Clave.Trim = "6" And (mCONCEPTOS("DDESC").Total) Then
                         mCON("DVIG").Total = 6
                     ElseIf Mid(mPER.Categoria.Trim, 1, 1) = "Q" And sDiasAusentismoSinSueldo >= 15 Then
-                        mCON("DVIG").Total = 15
+                        mCON("DVIG").Total -= sDiasAusentismoSinSueldo
                     Else
                         ' Example: a weekly worker has 7 days worked and 1 vacation day, so DVIG
                         ' is 6. With 2 unpaid absence days it becomes 4, before the V/X rows below
@@ -606,9 +606,10 @@ Partial Public Class CLS_IXBEFEN
                     vFechaInicialPeriodo = mTRAB.FechaUltimoMov
                 End If
 
-                ' The same window and V/X filter run against two tables, gdtVACACIONES and
-                ' gdtVACACIONESPERANT, and both counts are added together.
-                sFecha = "(CLAVE_TRABAJADOR = '" & mTRAB.Clave.Trim & "') and (fecha >= '" & Format(vFechaInicialPeriodo, "dd/MM/yyyy") & "' and fecha <='" & Format(vFechaFinalPeriodo, "dd/MM/yyyy") & "') and (CLAVE_AUSENTISMO IN ('V','X'))"
+                ' The same window runs against two tables: gdtVACACIONES for X rows only, since its
+                ' V rows are already in DVAC.Cap1, and gdtVACACIONESPERANT for V/X rows. Both
+                ' counts are added together.
+                sFecha = "(CLAVE_TRABAJADOR = '" & mTRAB.Clave.Trim & "') and (fecha >= '" & Format(vFechaInicialPeriodo, "dd/MM/yyyy") & "' and fecha <='" & Format(vFechaFinalPeriodo, "dd/MM/yyyy") & "') and (CLAVE_AUSENTISMO IN ('X'))"
                 vDVACPeriodosAnterior = gdtVACACIONES.Select(sFecha).Length
                 sFecha = "(CLAVE_TRABAJADOR = '" & mTRAB.Clave.Trim & "') and (fecha >= '" & Format(vFechaInicialPeriodo, "dd/MM/yyyy") & "' and fecha <='" & Format(vFechaFinalPeriodo, "dd/MM/yyyy") & "') and (CLAVE_AUSENTISMO IN ('V','X'))"
                 vDVACPeriodosAnterior += gdtVACACIONESPERANT.Select(sFecha).Length
