@@ -371,10 +371,9 @@ Partial Public Class CLS_IXBEFEN
             With mTRABAJADOR
                 With mCONCEPTOS
                     Dim iRows() As Data.DataRow
-                    ' DateDiff by year counts calendar-year boundaries crossed, not full years
-                    ' served. Hired in one December with the period ending the next January gives
-                    ' 1, so antiguedad is 2.
-                    Dim iAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' antiguedad counts full years served plus one. Hired in one December with the
+                    ' period ending the next January gives 0 full years, so antiguedad is 1.
+                    Dim iAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     ' antiguedad is compared as a quoted string. If no row matches, mTotal stays 0
                     ' and PROAG is written as 0.
                     iRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & iAntiguedad & "'")
@@ -404,7 +403,7 @@ Partial Public Class CLS_IXBEFEN
             With mTRABAJADOR
                 With mCONCEPTOS
                     Dim iRows() As Data.DataRow
-                    Dim iAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    Dim iAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     iRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & iAntiguedad & "'")
                     If iRows.Length > 0 Then
                         Dim iRow As Data.DataRow = iRows(0)
@@ -429,7 +428,7 @@ Partial Public Class CLS_IXBEFEN
             With mTRABAJADOR
                 With mCONCEPTOS
                     Dim iRows() As Data.DataRow
-                    Dim iAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    Dim iAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     iRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & iAntiguedad & "'")
                     If iRows.Length > 0 Then
                         Dim iRow As Data.DataRow = iRows(0)
@@ -452,7 +451,7 @@ Partial Public Class CLS_IXBEFEN
             With mTRABAJADOR
                 With mCONCEPTOS
                     Dim iRows() As Data.DataRow
-                    Dim iAntiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    Dim iAntiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     iRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & iAntiguedad & "'")
                     If iRows.Length > 0 Then
                         Dim iRow As Data.DataRow = iRows(0)
