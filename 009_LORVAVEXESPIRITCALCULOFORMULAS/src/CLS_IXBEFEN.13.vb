@@ -181,7 +181,7 @@ Partial Public Class CLS_IXBEFEN
                 ' InStr gives a position (0 when absent). And is not short-circuiting here: all
                 ' four tests are evaluated, and a found position combined with True (-1) stays
                 ' non-zero.
-                If (InStr(gPARAMS02.Conceptos2pSn, Cpto_CHAR) _
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & Cpto_CHAR) _
                     And cpto.TipoConcepto.Trim = "P" _
                     And cpto.Total <> 0 _
                     And cpto.Totaliza) Then
@@ -194,9 +194,9 @@ Partial Public Class CLS_IXBEFEN
                     mCONCEPTOS.Item("B2%N").Total += cpto.Total
                 End If
 
-                ' No comma is appended and there is no type, total or Totaliza test, so any
-                ' concept whose key appears anywhere in the list string adds to BIETU.
-                If InStr(gPARAMS02.ConceptosIETU, cpto.Clave.Trim) Then
+                ' The key must match a whole entry between commas, spaces ignored. There is no
+                ' type, total or Totaliza test.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & cpto.Clave.Trim & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += cpto.Total
                 End If
 
