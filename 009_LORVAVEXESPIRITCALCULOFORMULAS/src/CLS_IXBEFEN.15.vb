@@ -69,9 +69,10 @@ Partial Public Class CLS_IXBEFEN
 
         Catch ex As System.Exception
             ' Any exception from a step skips every later step, but results from earlier steps
-            ' stay. It shows only a message box and is not rethrown, so the caller carries on with
-            ' the next worker.
+            ' stay. It shows a message box and then rethrows, so the caller learns that this
+            ' worker's calculation did not finish.
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " + ex.Message)
+            Throw
         End Try
 
     End Sub
