@@ -30,9 +30,9 @@ Partial Public Class CLS_IXBEFEN
                         ' so keep it ahead of those checks.
                         mTRABAJADOR.GetTrabajadorDatosInfonavit()
                         If mTRABAJADOR.TipoContratacion.Trim = "EVENTUAL" Then
-                            ' InStr returns the position of ClavePuesto inside the comma-separated
-                            ' text, and any non-zero position counts as a match.
-                            If InStr("0627,0627A,0627B,0627C,0627D,0627E,0627F,0636,0636A,0636B,0636C,0636D,0636E,0636F,0636G,0617,0617A,0617B,0617C,0617D,0617E,0617F,0617G,0617H", mTRABAJADOR.ClavePuesto.Trim) Then
+                            ' InStr returns the position of ClavePuesto, framed by commas, inside the
+                            ' comma-framed list, so only a whole entry gives a non-zero position.
+                            If InStr("," & "0627,0627A,0627B,0627C,0627D,0627E,0627F,0636,0636A,0636B,0636C,0636D,0636E,0636F,0636G,0617,0617A,0617B,0617C,0617D,0617E,0617F,0617G,0617H" & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") Then
                                 ' A fixed factor is applied to the sum of the DVIG and SEPD
                                 ' totals, so those concepts must be computed before this one.
                                 .Item("04A").Total = 9.863013698630137 * (.Item("DVIG").Total + .Item("SEPD").Total)
@@ -289,10 +289,11 @@ Partial Public Class CLS_IXBEFEN
                         mHORAS01.HorasExtraActuales += mHORAS.HorasExtraActuales
                         mHORAS01.HorasExtraAnteriores += mHORAS.HorasExtraAnteriores
                         mHORAS01.HorasExtraTotales += mHORAS.HorasExtraTotales
+                        mHORAS01.IsSemanaTrunca = mHORAS01.IsSemanaTrunca Or mHORAS.IsSemanaTrunca
 
                         mHORAS01.ClavePeriodo = mHORAS.ClavePeriodo
                         mHORAS01.Semana = mHORAS.Semana
-                        mHORASCOL.Add(mHORAS01)
+                        If mHORAS.Semana <> mSemanaAnterior Then mHORASCOL.Add(mHORAS01)
                         mSemanaAnterior = mHORAS.Semana
                     Next
 
@@ -309,7 +310,7 @@ Partial Public Class CLS_IXBEFEN
                         mHORAS.HorasExtraDobles += IIf(mHORAS.HorasExtraActuales >= vDOBLES, vDOBLES, mHORAS.HorasExtraActuales)
                         mHORAS.HorasExtraTriples += IIf(mHORAS.HorasExtraActuales >= vDOBLES, mHORAS.HorasExtraActuales - vDOBLES, 0)
                         'EN PAGOS NO SE DEBEN CALCULAR PARA NO REAPLICAR
-                        If Not mHORAS01.IsSemanaTrunca Then
+                        If Not mHORAS.IsSemanaTrunca Then
                             'AL TOP SOLO ENVIAMOS LAS HRS EXT ACTUALES
                             DOBLES = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mHORAS.HorasExtraDobles, 0, FolioExentos, vExentoAcum, .Item("10").Exento_UMA)
                             ' Element (0) of the result goes to Total, (1) to the exempt side, (2)
@@ -635,11 +636,12 @@ Partial Public Class CLS_IXBEFEN
         Try
 
             With mCONCEPTOS
+                .Item("12").Total = 0
                 If .Item("12").Cap1 <> 0 Then
                     .Item("12").Total = .Item("12").Cap1 * mTRABAJADOR.SueldoDiario
                 End If
-                ' Total is not reset here, so when Cap1 is 0 the Cap2 amount is added to whatever
-                ' Total already holds. For example, Cap1 of 2, a daily wage of 300 and Cap2 of 100
+                ' Total is reset first so that the Cap2 amount does not pile onto an earlier
+                ' Total. For example, Cap1 of 2, a daily wage of 300 and Cap2 of 100
                 ' give 700.
                 .Item("12").Total += .Item("12").Cap2
                 .Item("PGR1").Total += .Item("12").Total
