@@ -421,11 +421,10 @@ Partial Public Class CLS_IXBEFEN : Implements I_FORMULARIO
                 If .Item("19A").Capturado Then
                     .Item("19A").Total = .Item("19A").Cap1
                     .Item("19A").Exento = 0
-                    .Item("19A").Gravado = 0
+                    .Item("19A").Gravado = .Item("19A").Total
 
                     ' Total is Cap1 as an amount, and Cap2 is a day count used only to cap the
-                    ' exemption. With Cap2 zero, Exento and Gravado both stay 0 whatever the
-                    ' total.
+                    ' exemption. With Cap2 zero, Exento stays 0 and the whole total is taxable.
                     If .Item("19A").Cap2 <> 0 Then
                         Dim mBASEEXENTO As Double = IIf(.Item("19A").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                         If .Item("19A").Total > mBASEEXENTO * .Item("19A").Cap2 Then
@@ -543,9 +542,8 @@ Partial Public Class CLS_IXBEFEN : Implements I_FORMULARIO
                     ' When TipoFactor does not qualify, Total is zeroed but Exento and Gravado
                     ' keep their previous values.
                     .Item("20B").Total = 0
-                    ' InStr matches substrings, so any piece of "SA,SE", such as "S" or "A", also
-                    ' qualifies.
-                    If InStr("SA,SE", mTRABAJADOR.TipoFactor.Trim) <> 0 Then 'Según tokenes de nómina
+                    ' The list is searched for ",key,", so only a whole entry of "SA,SE" qualifies.
+                    If InStr(",SA,SE,", "," & mTRABAJADOR.TipoFactor.Trim & ",") <> 0 Then 'Según tokenes de nómina
                         If .Item("20B").Capturado Then
                             .Item("20B").Total = .Item("20B").Cap1
                         Else
