@@ -174,7 +174,7 @@ Partial Public Class CLS_IXBEFEN
                         .Item("21").Gravado = 0
                     End If
                 Else
-                    If dbSDM_EXENTO > .Item("21").Total And .Item("21").Total > 0 Then
+                    If .Item("21").Total > dbSDM_EXENTO Then
                         .Item("EX21").Total = dbSDM_EXENTO
                         .Item("PGR1").Total += (.Item("21").Total - dbSDM_EXENTO)
                         .Item("21").Exento = dbSDM_EXENTO
@@ -303,7 +303,7 @@ Partial Public Class CLS_IXBEFEN
 
                         End If
                     Else
-                        If dbSDM_EXENTO > .Item("21").Total And .Item("21").Total > 0 Then
+                        If .Item("21").Total > dbSDM_EXENTO Then
                             .Item("EX21").Total = dbSDM_EXENTO
                             .Item("PGR1").Total += (.Item("21").Total - dbSDM_EXENTO)
                             .Item("21").Exento = dbSDM_EXENTO
@@ -357,7 +357,7 @@ Partial Public Class CLS_IXBEFEN
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If dbSDM_EXENTO > .Item("21").Total And .Item("21").Total > 0 Then
+                    If .Item("21").Total > dbSDM_EXENTO Then
                         .Item("EX21").Total = dbSDM_EXENTO
                         .Item("PGR1").Total += (.Item("21").Total - dbSDM_EXENTO)
                         .Item("21").Exento = dbSDM_EXENTO
