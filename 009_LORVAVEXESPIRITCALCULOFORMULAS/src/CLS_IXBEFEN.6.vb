@@ -289,7 +289,7 @@ Partial Public Class CLS_IXBEFEN
                     End If
 
                     '    ' Buscar si el Trabajador esta en Base Sindical
-                    If InStr("CB,CC,CD,CE,SA", mTRABAJADOR_.TipoFactor.Trim) Then
+                    If InStr(",CB,CC,CD,CE,SA,", "," & mTRABAJADOR_.TipoFactor.Trim & ",") Then
                         ' El trabajador está dentro del sindicato
                         If vTIPO.Trim = "EG" Then
 
