@@ -59,10 +59,10 @@ Partial Public Class CLS_IXBEFEN
                 'PARA PERCEPCIONES DEL AÑO
                 If .Item("21").Reglamento = 86 Then
 
-                    ' A non-zero 51B Cap1 skips the 21 projection, and mISRCorrespondiente stays
-                    ' 0.
+                    ' A non-zero 51B Cap1 skips the 21 projection and is used as
+                    ' mISRCorrespondiente.
                     If .Item("51B").Cap1 <> 0 Then
-                        .Item("5B").Total = .Item("5B").Cap1
+                        mISRCorrespondiente = .Item("51B").Cap1
                     Else
 
                         mPercepciones_Y = .Item("21").Total - .Item("EX21").Total
