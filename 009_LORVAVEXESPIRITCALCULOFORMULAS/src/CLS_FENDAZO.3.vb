@@ -195,7 +195,7 @@ Partial Public Class CLS_FENDAZO
                     End If
                 Else
                     'INICIO DEL CALCULO
-                    Dim mFECHA_INICIO As Date = "01/01/" & Date.Now.Year.ToString
+                    Dim mFECHA_INICIO As Date = New Date(mTRABAJADOR.FechaBaja.Year, 1, 1)
                     Dim mFechaIngreso As Date = mTRABAJADOR.FechaIngreso
                     If mFechaIngreso >= mFECHA_INICIO Then
                         mFECHA_INICIO = mFechaIngreso
