@@ -321,7 +321,7 @@ Partial Public Class CLS_FENDAZO
 			mFechaCadena2 = DiaDeIngreso.ToString + "/" + MesDeIngreso.ToString + "/" + Date.Now.Year.ToString
 		End If
 		' - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - 
-		FechaInc = Convert.ToDateTime(mFechaCadena2)
+		FechaInc = DateTime.ParseExact(mFechaCadena2, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
 		DiasDelAniversario = DateDiff(DateInterval.Day, FechaInc, Date.Now)
 
@@ -339,7 +339,7 @@ Partial Public Class CLS_FENDAZO
 			Else
 				mFechaCadena2 = DiaDeIngreso.ToString + "/" + MesDeIngreso.ToString + "/" + (Date.Now.Year - 1).ToString
 			End If
-			FechaUltimoAniv = Convert.ToDateTime(mFechaCadena2)
+			FechaUltimoAniv = DateTime.ParseExact(mFechaCadena2, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 		End If
 		ValorDeReturn = FechaUltimoAniv
 		Return ValorDeReturn
