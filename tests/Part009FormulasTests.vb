@@ -14126,4 +14126,163 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
 
+    ''' <summary>
+    ''' FENDAZO (#90): 2 captured triple hours at 400 / 8 x 3 are paid and kept as 2, not added to themselves, whether the
+    ''' week has 4 double hours or 20 (18 double and the rest triple).
+    ''' </summary>
+    <Fact>
+    Public Sub FendazoOvertimeKeepsCapturedTripleHoursWhateverTheDoubleHours()
+        ConTablas(
+            Sub()
+                Dim F As New CLS_FENDAZO
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+                For Each Horas As Double In {4, 20}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 BIMS PGR1 EXEN", "10 11 17 18", "")
+                    C.Item("11").Cap1 = 2
+                    Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                    H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = Horas})
+                    F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+                    Assert.Equal(2.0, C.Item("11").Cap1)
+                    Assert.Equal(300.0, C.Item("11").Total, 6)
+                Next
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' FENDAZO (#90): once the year's cap of 15 minimum wages of 100 is used up, a premium of 1,000 is taxed but for the
+    ''' 0.01 marked exempt, and a premium of nothing marks nothing; the anniversary premium (the fourth year's 12 days at
+    ''' 25% of 400) is paid when the anniversary of the period's year falls in it, whatever the clock's year; and a worker
+    ''' hired on 1 December is in his first year in January, so the provisions take his factor's first row over 15 days
+    ''' at 365, while absences captured beyond the days in force leave no days, not negative ones.
+    ''' </summary>
+    <Fact>
+    Public Sub FendazoPremiumsExemptNoMoreThanTheyPayTheAnniversaryTakesThePeriodsYearAndProvisionsTakeTheYearOfService()
+        ConTablas(
+            Sub()
+                Dim F As New CLS_FENDAZO
+                Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#}
+                Dim Anuales As CLS_COLLECTION_CONCEPTOS = Conceptos("EX21", "", "")
+                Anuales.Item("EX21").AcumuladoAnual = 1500
+                For Each Prima As Double In {1000, 0}
+                    Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+                    V.Item("21").Capturado = Prima <> 0
+                    V.Item("21").Cap2 = Prima
+                    F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .ClaveSucursal = "1"}, P, V, Anuales)
+                    Assert.Equal(If(Prima = 0, 0.0, 0.01), V.Item("21").Exento, 6)
+                    Assert.Equal(Prima - V.Item("21").Exento, V.Item("21").Gravado, 6)
+                Next
+
+                Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+                Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+                Dim Tipos As New DataTable
+                For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+                    Tipos.Columns.Add(columna)
+                Next
+                Tipos.Rows.Add("A", "1", 15, 12, 25)
+                Tipos.Rows.Add("A", "2", 30, 14, 50)
+                Tipos.Rows.Add("A", "4", 15, 12, 25)
+                Try
+                    Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+                    Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                    F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(New CLS_TRABAJADORc With {.TipoTrabajador = "A", .FechaIngreso = #3/3/2020#, .SueldoDiario = 400, .ClaveSucursal = "1"}, P, W, Nothing)
+                    Assert.Equal(1200.0, W.Item("21").Total)
+                    Assert.Equal(1200.0, W.Item("21").Exento)
+
+                    Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND DAUS PROAG AGUI PVAC PROPV", "", "")
+                    C.Item("DVIG").Total = 15
+                    Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+                    F.c_PROAG_PROVISION_AGUINALDO_(A, S, C)
+                    F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+                    F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+                    Assert.Equal(225.0, C.Item("PROAG").Total, 2)
+                    Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+                    Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+                    C.Item("DAUS").Capturado = True
+                    C.Item("DAUS").Cap1 = 20
+                    F.c_DAUS_DiasAusentismos(A, S, C, Nothing, Nothing, Nothing)
+                    F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+                    Assert.Equal(0.0, C.Item("DVIG").Total)
+                    Assert.Equal(0.0, C.Item("AGUI").Total)
+                Finally
+                    Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+                End Try
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' FENDAZO (#90): a salary of 5,000 captured in a period without days taxes nothing rather than an endless base; a
+    ''' special period run twice on the same concepts taxes its bonus of 5,000 the same both times, the tax reading this
+    ''' run's taxable total; the fund loan deduction takes its own captured 300; and a card-paid worker whose payroll is
+    ''' not calculated keeps no card pay.
+    ''' </summary>
+    <Fact>
+    Public Sub FendazoTaxesACapturedSalaryWithoutDaysAsNothingTaxesARerunSpecialPeriodAlikeAndPaysNoUncalculatedCard()
+        Dim F As New CLS_FENDAZO
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .CalcularNomina = True, .TipoPago = "TARJETA"}
+        Dim Claves As String = "34 PGR1 PGR2 PGR3 PERC EXEN DEDU CHEQ TOTA TARJ DVIG DVAC DPEND IMP1 SUBS SUBN CRED 51 51A 800"
+        Dim Anuales As CLS_COLLECTION_CONCEPTOS = Conceptos(Claves, "", "")
+        Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos(Claves, "34", "51")
+        I.Item("PGR1").Cap1 = 5000
+        F.d_51_ISPT_(T, New CLS_PERIODO With {.MesInicio = True}, I, Anuales)
+        Assert.Equal(0.0, I.Item("IMP1").Total)
+        Assert.Equal(0.0, I.Item("51").Total)
+
+        Dim E As CLS_COLLECTION_CONCEPTOS = Conceptos(Claves, "34", "51")
+        E.Item("34").Reglamento = 80
+        E.Item("34").Capturado = True
+        E.Item("34").Cap1 = 5000
+        E.Item("DVIG").Total = 15
+        Dim Especial As New CLS_PERIODO With {.MesInicio = True, .Tabla_Ispt = "99"}
+        Dim Impuesto As New List(Of Double)
+        For Each vez As Integer In {1, 2}
+            F.ProcesarCalculoPeriodoEspecial(T, Especial, E, New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION, Anuales)
+            Impuesto.Add(E.Item("IMP1").Total)
+        Next
+        Assert.NotEqual(0.0, Impuesto(0))
+        Assert.Equal(Impuesto(0), Impuesto(1), 6)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("62 63", "", "62 63")
+        D.Item("62").Cap1 = 300
+        F.d_62_DESCUENTO_PRESTAMO_FONDO_AHORRO_(T, New CLS_PERIODO, D, New CLS_SALDOS_COLLECTION)
+        Assert.Equal(300.0, D.Item("62").Total)
+
+        Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("DINCAP DVAC DAUS CHEQ TOTA TARJ", "", "")
+        N.Item("TARJ").Total = 500
+        F.ProcesarCalculoNomina(New CLS_TRABAJADORc With {.Clave = "1001", .CalcularNomina = False, .TipoPago = "TARJETA"},
+                                New CLS_PERIODO, N, New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION, Conceptos("01", "", ""))
+        Assert.Equal(0.0, N.Item("TARJ").Total)
+    End Sub
+
+    ''' <summary>
+    ''' FENDAZO's settlement (CLS_FENDAZO_fin, #90): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' leave year (15 / 365 x 31 at 365), whatever the clock's year; and under a culture that reads the month first, the
+    ''' proportional vacations of a worker hired on 3 May count from the last 3 May, not from a 5 March.
+    ''' </summary>
+    <Fact>
+    Public Sub FendazoSettlementPaysTheLeaveYearsAguinaldoAndCountsVacationsFromTheAnniversaryReadDayFirst()
+        ConTablas(
+            Sub()
+                Dim F As New CLS_FENDAZO_fin
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15, .ClaveSucursal = "1",
+                                                   .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2", "30", "")
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""))
+                Assert.Equal(465.0, A.Item("30").Total, 6)
+
+                Dim Cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+                Try
+                    Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+                    Dim Aniversario As New Date(Date.Today.Year, 5, 3)
+                    If Aniversario >= Date.Today Then Aniversario = Aniversario.AddYears(-1)
+                    Dim V As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 400, .PrestacionVacaciones = 365, .FechaIngreso = #5/3/2015#, .FechaBaja = Date.Today}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20A PGR1", "20A", "")
+                    F.p_20A_VacacionesProporcion(V, New CLS_PERIODO, C)
+                    Assert.Equal(CDbl((Date.Today - Aniversario).Days + 1), C.Item("20A").Cap1, 6)
+                Finally
+                    Threading.Thread.CurrentThread.CurrentCulture = Cultura
+                End Try
+            End Sub)
+    End Sub
+
 End Class
