@@ -372,6 +372,7 @@ Partial Public Class CLS_FLAMENCO
             End With
         Catch ex As Exception
             MessageBox.Show("p_21_PRIMA_VACACIONAL_: " & ex.Message)
+            Throw
         End Try
 
     End Function
