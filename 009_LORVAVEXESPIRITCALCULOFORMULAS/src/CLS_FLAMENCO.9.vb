@@ -289,6 +289,7 @@ Partial Public Class CLS_FLAMENCO
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -353,6 +354,7 @@ Partial Public Class CLS_FLAMENCO
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
