@@ -423,10 +423,10 @@ Public Class CLS_FLAMENCO_fin
                        If mFINIQUITO.AntiguedadMonto <> 0 Then
                            mCONCEPTOS("32A").Cap1 = mFINIQUITO.AntiguedadMonto / SueldoDiario
                            mCONCEPTOS("32A").Total = mFINIQUITO.AntiguedadMonto
-                       ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                           mCONCEPTOS("32A").Cap1 = mFINIQUITO.IndemnizacionMeses * 30
-                           mCONCEPTOS("32A").Total = mFINIQUITO.IndemnizacionMeses * 30 * SueldoDiario
-                       ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
+                       ElseIf mFINIQUITO.AntiguedadMeses <> 0 Then
+                           mCONCEPTOS("32A").Cap1 = mFINIQUITO.AntiguedadMeses * 30
+                           mCONCEPTOS("32A").Total = mFINIQUITO.AntiguedadMeses * 30 * SueldoDiario
+                       ElseIf mFINIQUITO.AntiguedadDias <> 0 Then
                            mCONCEPTOS("32A").Cap1 = mFINIQUITO.AntiguedadDias
                            mCONCEPTOS("32A").Total = mFINIQUITO.AntiguedadDias * SueldoDiario
                        End If
@@ -437,10 +437,10 @@ Public Class CLS_FLAMENCO_fin
                    If mFINIQUITO.AntiguedadMonto <> 0 Then
                        mCONCEPTOS("32A").Cap1 = mFINIQUITO.AntiguedadMonto / SueldoDiario
                        mCONCEPTOS("32A").Total = mFINIQUITO.AntiguedadMonto
-                   ElseIf mFINIQUITO.IndemnizacionMeses <> 0 Then
-                       mCONCEPTOS("32A").Cap1 = mFINIQUITO.IndemnizacionMeses * 30
-                       mCONCEPTOS("32A").Total = mFINIQUITO.IndemnizacionMeses * 30 * SueldoDiario
-                   ElseIf mFINIQUITO.IndeminizacionDias <> 0 Then
+                   ElseIf mFINIQUITO.AntiguedadMeses <> 0 Then
+                       mCONCEPTOS("32A").Cap1 = mFINIQUITO.AntiguedadMeses * 30
+                       mCONCEPTOS("32A").Total = mFINIQUITO.AntiguedadMeses * 30 * SueldoDiario
+                   ElseIf mFINIQUITO.AntiguedadDias <> 0 Then
                        mCONCEPTOS("32A").Cap1 = mFINIQUITO.AntiguedadDias
                        mCONCEPTOS("32A").Total = mFINIQUITO.AntiguedadDias * SueldoDiario
                    End If
@@ -454,7 +454,7 @@ Public Class CLS_FLAMENCO_fin
            Try
                Dim Exento As Double
                ' The seniority premium pays days per year of service. The wage is capped at twice
-               ' the daily base when the employee's daily wage is above that cap.
+               ' the daily base when the wage it uses is above that cap.
                Dim SueldoDiario As Double = IIf(mFINIQUITO.ClaveFiniquito.Trim = "F99", mTRABAJADOR.SueldoIntegrado, mTRABAJADOR.SueldoDiario)
 
                ' Exento
@@ -462,7 +462,7 @@ Public Class CLS_FLAMENCO_fin
 
                If mCONCEPTOS("33").Capturado Then
                    If mCONCEPTOS("33").Cap1 <> 0 Then
-                       If mTRABAJADOR.SueldoDiario > Exento * 2 Then
+                       If SueldoDiario > Exento * 2 Then
                            mCONCEPTOS("33").Total = mCONCEPTOS("33").Cap1 * (Exento * 2)
                        Else
                            mCONCEPTOS("33").Total = mCONCEPTOS("33").Cap1 * SueldoDiario
@@ -477,7 +477,7 @@ Public Class CLS_FLAMENCO_fin
 
                Else
 
-                   If mTRABAJADOR.SueldoDiario > Exento * 2 Then
+                   If SueldoDiario > Exento * 2 Then
                        mCONCEPTOS("33").Cap1 = mFINIQUITO.PrimaAntiguedad
                        ' Example: a base of 100 caps the wage at 200. With 12 days and 5 years
                        ' the premium is 200 * 12 * 5 = 12000.
@@ -745,8 +745,9 @@ Public Class CLS_FLAMENCO_fin
 
                    .Item("45").Total = ValesDespensa
                    ' The whole amount is exempt only if it fits under the cap together with the
-                   ' month's accumulated vouchers. Otherwise the cap itself is exempt.
-                   ExentoVales = IIf(.Item("45").Total + ANUALES("45").AcumuladoMensual <= ExentoSueldo, .Item("45").Total, ExentoSueldo)
+                   ' month's accumulated vouchers. Otherwise only the part of the cap still unused
+                   ' this month is exempt.
+                   ExentoVales = IIf(.Item("45").Total + ANUALES("45").AcumuladoMensual <= ExentoSueldo, .Item("45").Total, IIf(ExentoSueldo - ANUALES("45").AcumuladoMensual > 0, ExentoSueldo - ANUALES("45").AcumuladoMensual, 0))
 
                    .Item("EX49").Total = ExentoVales
                    .Item("EXEN").Total = .Item("EX49").Total
