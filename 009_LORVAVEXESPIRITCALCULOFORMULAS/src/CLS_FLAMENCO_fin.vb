@@ -287,10 +287,10 @@ Public Class CLS_FLAMENCO_fin
 
                        End If
                    Else
-                       ' The year-end bonus accrues from 1 January of the current calendar year,
-                       ' or from the hire date if it is later. "01/01" reads the same in either
-                       ' day-month order.
-                       Ifechaingreso = "01/01/" & Now.Year.ToString
+                       ' The year-end bonus accrues from 1 January of the leave year, or from the
+                       ' hire date if it is later. "01/01" reads the same in either day-month
+                       ' order.
+                       Ifechaingreso = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                        Dim FechaInicial As Date = Ifechaingreso
                        If mFINIQUITO.FechaIngreso >= FechaInicial Then
                            FechaInicial = mFINIQUITO.FechaIngreso
@@ -1061,9 +1061,9 @@ Public Class CLS_FLAMENCO_fin
        ''' <summary>
        ''' Runs the whole settlement in a fixed order: day counters, perceptions, then the PERC,
        ''' EXEN and PGR1 totals. After that come balances and deductions, tax, and finally a
-       ''' recount of PERC and DEDU for the net amount. Each step catches its own errors and shows
+       ''' recount of PERC and DEDU for the net amount. Most steps catch their own errors and show
        ''' a message, so a failing step leaves its concept partial and the remaining steps still
-       ''' run.
+       ''' run; an error a step passes on is shown and passed on to the caller.
        ''' </summary>
        Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As CLS_FINIQUITO, ByVal LiqPrestamos As Boolean)
            Try
@@ -1193,6 +1193,7 @@ Public Class CLS_FLAMENCO_fin
 
            Catch ex As Exception
                MessageBox.Show("CLS_FLAMENCO_fin.ProcesarCalculoFiniquito : " & ex.Message)
+               Throw
            End Try
        End Sub
 
