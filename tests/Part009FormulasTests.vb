@@ -14285,4 +14285,83 @@ Public Class Part009FormulasTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' FLAMENCO (#90): triple hours captured in 11 (4 above 20 hours worked, 2 with 6 worked) are paid at 400 / 8 x 3, not the
+    ''' hours above 18 nor nothing; and the 2% list, typed with spaces, takes its keys whole (2 is not 02).
+    ''' </summary>
+    <Fact>
+    Public Sub FlamencoPaysCapturedTripleHoursAndTheTwoPercentListTakesWholeKeys()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_FLAMENCO
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        For Each Caso As Double() In {New Double() {20, 4, 600}, New Double() {6, 2, 300}}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 BIMS 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+            C.Item("11").Capturado = True
+            C.Item("11").Cap1 = Caso(1)
+            Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = Caso(0)})
+            F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+            Assert.Equal(Caso(1), C.Item("11").Cap1)
+            Assert.Equal(Caso(2), C.Item("11").Total, 6)
+            Assert.Equal(Caso(2), C.Item("11").Gravado, 6)
+        Next
+
+        Dim Lista As String = gPARAMS02.Conceptos2pSn
+        Dim Tasa As Double = gPARAMS02._2PorcientoSobreNomina
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("02 2 2%SN", "02 2", "")
+            N.Item("02").Total = 1000
+            N.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, N)
+            Assert.Equal(20.0, N.Item("2%SN").Total, 6)
+        Finally
+            gPARAMS02.Conceptos2pSn = Lista
+            gPARAMS02._2PorcientoSobreNomina = Tasa
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' FLAMENCO's settlement (CLS_FLAMENCO_fin, #90): DESPIDO (3 indemnity months, 20 seniority days) pays the months in 32 and
+    ''' the 20 days in 32A, not the months twice, and a type of 2 seniority months pays 60 days in 32A; an F99 premium on an
+    ''' integrated 250 above twice the base of 100 is paid at 200 (12 days, 5 years); vouchers of 500 after 2,900 this month
+    ''' exempt the 100 the cap of 3,000 leaves; and a leave on 31 December 2023 pays that year's aguinaldo (15 days at 365).
+    ''' </summary>
+    <Fact>
+    Public Sub FlamencoSettlementPaysTheSeniorityDaysCapsTheF99PremiumExemptsTheVouchersLeftAndPaysTheLeaveYearsAguinaldo()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_FLAMENCO_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("32 32A 33 45 EX49 EXEN PGR1 DVIG DIAS DPEND", "32 32A 33 45", "")
+        Dim Despido As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "02", .IndemnizacionMeses = 3, .AntiguedadDias = 20}
+        F.p_32_GRATIFICACION_RETIRO_(T, New CLS_PERIODO, C, Despido)
+        F.p_32A_INDEMNIZACION_(T, New CLS_PERIODO, C, Despido)
+        Assert.Equal(36000.0, C.Item("32").Total, 6)
+        Assert.Equal(20.0, C.Item("32A").Cap1)
+        Assert.Equal(8000.0, C.Item("32A").Total, 6)
+        F.p_32A_INDEMNIZACION_(T, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "03", .AntiguedadMeses = 2})
+        Assert.Equal(24000.0, C.Item("32A").Total, 6)
+
+        Dim I As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 150, .SueldoIntegrado = 250, .Antiguedad = 5}
+        F.p_33_PRIMA_ANTIGUEDAD_(I, New CLS_PERIODO, C, New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F99", .PrimaAntiguedad = 12})
+        Assert.Equal(12000.0, C.Item("33").Total, 6)
+
+        C.Item("45").Capturado = True
+        C.Item("45").Cap1 = 500
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("45", "", "")
+        A.Item("45").AcumuladoMensual = 2900
+        F.p_45_VALES_DESPENSA_fin_(T, New CLS_PERIODO, C, A)
+        Assert.Equal(100.0, C.Item("45").Exento, 6)
+        Assert.Equal(400.0, C.Item("45").Gravado, 6)
+
+        Dim G As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        Dim Aguinaldo As New CLS_TRABAJADORc With {.Clave = "7779", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        F.p_30_AGUINALDO_(Aguinaldo, New CLS_PERIODO, G, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "01", .FechaIngreso = #1/1/2015#, .FechaBaja = #12/31/2023#})
+        Assert.Equal(5475.0, G.Item("30").Total, 6)
+        Assert.Equal(3000.0, G.Item("30").Exento, 6)
+    End Sub
+
 End Class
