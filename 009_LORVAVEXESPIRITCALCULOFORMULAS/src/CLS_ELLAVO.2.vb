@@ -439,14 +439,14 @@ Partial Public Class CLS_ELLAVO
 
                 ' Pays only when the hire date is before the period start and this year's
                 ' anniversary falls inside the period. The year comes from the period start date.
-                ' The date string is built day first, so it parses as meant only under a
-                ' culture that reads day before month. A 29 February hire date in a non-leap year
-                ' makes CDate throw, which ends in the Catch.
+                ' The date string is built day first and read with that exact pattern, whatever
+                ' the culture. A 29 February hire date in a non-leap year makes the parse throw,
+                ' which ends in the Catch.
                 If fecha_ing_base < mPERIODO.FechaInicial And _
                     mPERIODO.FechaInicial <= _
-                    CDate(fecha_ing_base.Day.ToString & "/" & fecha_ing_base.Month.ToString & "/" & mPERIODO.FechaInicial.Year) And _
+                    Date.ParseExact(fecha_ing_base.Day.ToString & "/" & fecha_ing_base.Month.ToString & "/" & mPERIODO.FechaInicial.Year, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture) And _
                     mPERIODO.FechaFinal >= _
-                    CDate(fecha_ing_base.Day.ToString & "/" & fecha_ing_base.Month.ToString & "/" & mPERIODO.FechaInicial.Year) Then
+                    Date.ParseExact(fecha_ing_base.Day.ToString & "/" & fecha_ing_base.Month.ToString & "/" & mPERIODO.FechaInicial.Year, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture) Then
 
                     Dim años_ant As Double = Fix(CDec(DateDiff(DateInterval.Day, fecha_ing_base, mPERIODO.FechaInicial.AddMonths(-2)) / 365))
 
