@@ -29,10 +29,9 @@ Partial Public Class CLS_ELLAVO : Implements I_FORMULARIO
             mFecha = CStr(mDia) & "/" & CStr(mMes) & "/" & Date.Now.Year.ToString()
         End If
 
-        ' Convert.ToDateTime parses with the current culture, so that culture must read day before
-        ' month. Under a month-first culture, "5/3/2024" becomes 3 May, and a day above 12 fails
-        ' to parse.
-        mfechaAniversario = Convert.ToDateTime(mFecha)
+        ' The string is parsed with the exact day/month/year pattern and the invariant culture, so
+        ' the machine culture does not change how it is read.
+        mfechaAniversario = Date.ParseExact(mFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         ' Only an anniversary already past counts. When today is the anniversary itself, the day
         ' difference is 0, so the previous year's date is returned instead.
         If CInt(DateDiff(DateInterval.Day, mfechaAniversario, Date.Now)) > 0 Then
@@ -50,7 +49,7 @@ Partial Public Class CLS_ELLAVO : Implements I_FORMULARIO
             Else
                 mFecha = CStr(mDia) & "/" & CStr(mMes) & "/" & CStr(Date.Now.Year - 1)
             End If
-            mResultado = Convert.ToDateTime(mFecha)
+            mResultado = Date.ParseExact(mFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
 
         Return mResultado
@@ -444,6 +443,7 @@ Partial Public Class CLS_ELLAVO : Implements I_FORMULARIO
 
         Catch ex As Exception
             Windows.Forms.MessageBox.Show("CLS_ELLAVO.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -484,6 +484,7 @@ Partial Public Class CLS_ELLAVO : Implements I_FORMULARIO
 
         Catch ex As Exception
             Windows.Forms.MessageBox.Show("CLS_ELLAVO.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -528,6 +529,7 @@ Partial Public Class CLS_ELLAVO : Implements I_FORMULARIO
 
         Catch ex As Exception
             Windows.Forms.MessageBox.Show("CLS_ELLAVO.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
