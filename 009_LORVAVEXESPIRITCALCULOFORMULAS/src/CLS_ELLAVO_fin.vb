@@ -216,7 +216,7 @@ Public Class CLS_ELLAVO_fin
                         If mFINIQUITO.ClaveFiniquito.Trim() = "F09" Then
                             'RESTA LOS DIAS NATURALES
                             Dim Ddiffente As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, , ) + 1
-                            Ddiffente = Ddiffente / 365
+                            Ddiffente = Ddiffente \ 365
                             Ddiffente = Convert.ToInt32(Decimal.Truncate(Ddiffente))
                             ' Under a full year counts as 1, so the factor lookup never
                             ' receives 0 years.
@@ -356,7 +356,7 @@ Public Class CLS_ELLAVO_fin
                         If mFINIQUITO.ClaveFiniquito.Trim() = "F09" Then
                             'RESTA LOS DIAS NATURALES
                             Dim Ddiffente As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, , ) + 1
-                            Ddiffente = Ddiffente / 365
+                            Ddiffente = Ddiffente \ 365
                             Ddiffente = Convert.ToInt32(Decimal.Truncate(Ddiffente))
                             Ddiffente = IIf(Ddiffente <= 0, 1, Ddiffente)
                             ' Days are an Integer here, so a fractional AGUINALDO_DIF rounds;
@@ -684,8 +684,8 @@ Public Class CLS_ELLAVO_fin
                         .Item("EX49").Total = DMontoExentoX
                         .Item("EXEN").Total += .Item("EX49").Total
                         .Item("PGR1").Total += (.Item("45").Total - .Item("EX49").Total)
-                        .Item("49").Exento = DMontoExentoX
-                        .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                        .Item("45").Exento = DMontoExentoX
+                        .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
                     End If
                 End With
             End With
@@ -710,7 +710,7 @@ Public Class CLS_ELLAVO_fin
                     End If
                 Else
                     'OBTENER SALDO
-                    If mSALDOS.Item("49Y") IsNot Nothing Then .Total = mSALDOS.Item("64").Saldo
+                    If mSALDOS.Item("64") IsNot Nothing Then .Total = mSALDOS.Item("64").Saldo
                 End If
             End With
         Catch ex As Exception
@@ -910,7 +910,7 @@ Public Class CLS_ELLAVO_fin
                         ' Concept 42 counts twice, matching the worker and company
                         ' liquidations that each add it. The year's accumulated 54B is
                         ' subtracted.
-                        .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + mCONCEPTOS.Item("42").Total * 2 - totalFonacot
+                        .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + mCONCEPTOS.Item("42").Total * 2 - totalFonacot
 
                     End If
                 End If
