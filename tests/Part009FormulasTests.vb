@@ -14364,4 +14364,117 @@ Public Class Part009FormulasTests
         Assert.Equal(3000.0, G.Item("30").Exento, 6)
     End Sub
 
+    ''' <summary>
+    ''' ELLAVO (#90): a week given in two rows of 2 hours is paid once, 4 hours at 400 / 8 x 2, and a truncated week
+    ''' is skipped.
+    ''' </summary>
+    <Fact>
+    Public Sub EllavoOvertimePaysAWeekInTwoRowsOnceAndSkipsATruncatedWeek()
+        ConTablas(
+            Sub()
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 2})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 2})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+                Call New CLS_ELLAVO().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}, New CLS_PERIODO, C, H)
+                Assert.Equal(4.0, C.Item("10").Cap1)
+                Assert.Equal(400.0, C.Item("10").Total, 6)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' ELLAVO (#90): a captured premium of 12 days at 1000 by 25% (3000) is exempt only up to 15 minimum wages of 100
+    ''' and taxed above; and the anniversary premium is paid when the anniversary falls in the period of an earlier
+    ''' year (6 days at 1000 by 25%).
+    ''' </summary>
+    <Fact>
+    Public Sub EllavoCapsACapturedPremiumsExemptAndPaysTheAnniversaryInThePeriodsYear()
+        ConTablas(
+            Sub()
+                Dim tipo As String = gPARAMS02.TipoPrimaVacacional
+                Try
+                    gPARAMS02.TipoPrimaVacacional = "P"
+                    Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 1000, .f_pvaca = 25, .f_vaca = 6, .ClaveSucursal = "1"}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 EXEN PGR1", "20 20A 21", "")
+                    C.Item("21").Capturado = True
+                    C.Item("21").Cap1 = 12
+                    Call New CLS_ELLAVO().p_21_PRIMA_VACACIONAL_(T, New CLS_PERIODO, C, Nothing)
+                    Assert.Equal(3000.0, C.Item("21").Total, 6)
+                    Assert.Equal(1500.0, C.Item("EX21").Total, 6)
+                    Assert.Equal(1500.0, C.Item("21").Gravado, 6)
+
+                    gPARAMS02.TipoPrimaVacacional = "A"
+                    Dim anio As Integer = Date.Today.Year - 3
+                    T.FechaIngreso = New Date(anio - 5, 5, 5)
+                    Dim P As New CLS_PERIODO With {.FechaInicial = New Date(anio, 5, 1), .FechaFinal = New Date(anio, 5, 15)}
+                    Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 EXEN PGR1", "20 20A 21", "")
+                    Call New CLS_ELLAVO().p_21_PRIMA_VACACIONAL_(T, P, A, Nothing)
+                    Assert.Equal(1500.0, A.Item("21").Total, 6)
+                Finally
+                    gPARAMS02.TipoPrimaVacacional = tipo
+                End Try
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' ELLAVO (#90): the 2% payroll tax and the IETU base take a listed key only as a whole entry, spaces after the
+    ''' commas allowed (01 listed, 1 not); six absences in a week leave no days in force, and with pay by vigency
+    ''' a week without absences keeps 0 absence days.
+    ''' </summary>
+    <Fact>
+    Public Sub EllavoMatchesWholeListedKeysAndCountsAWeeksAbsences()
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02._2PorcientoSobreNomina, gPARAMS02.PagoVigencia}
+        gPARAMS02.Conceptos2pSn = "10, 01,"
+        gPARAMS02.ConceptosIETU = "10, 01,"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Try
+            Dim F As New CLS_ELLAVO
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("1 01 2%SN B2%N BIETU", "1 01", "")
+            C.Item("1").Total = 1000
+            C.Item("01").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+            Assert.Equal(10.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(500.0, C.Item("BIETU").Total, 6)
+
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .DiasTrabajados = 7}
+            Dim P As New CLS_PERIODO With {.Categoria = "SEMANAL"}
+            gPARAMS02.PagoVigencia = "NO"
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DIASC DDESC DPXP DIASF DINCAP DIASM DIAST DIASO DIASP DIASR DIASS", "", "")
+            D.Item("DIASF").Total = 6
+            F.c_DVIG_DiasTrabajados(T, P, D)
+            Assert.Equal(0.0, D.Item("DVIG").Total)
+
+            gPARAMS02.PagoVigencia = "SI"
+            Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DVIG SEPD DAUS", "", "")
+            S.Item("DVIG").Total = 6
+            F.c_SEPD_SeptimoDia(T, P, S)
+            Assert.Equal(0.0, S.Item("DAUS").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02._2PorcientoSobreNomina = Antes(2)
+            gPARAMS02.PagoVigencia = Antes(3)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' ELLAVO's settlement (#90): the savings box pays the balance of its deduction 64, and the worker's fund refund
+    ''' counts a missing company balance 54A as 0 (1000 and twice the 42 of 100).
+    ''' </summary>
+    <Fact>
+    Public Sub EllavoSettlementPaysTheSavingsBoxAndAFundWithout54A()
+        Dim F As New CLS_ELLAVO_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y 54B 42", "49Y 42", "54B")
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 1000})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+        A.Item("42").Total = 100
+        F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
+        Assert.Equal(1200.0, A.Item("54B").Total, 6)
+    End Sub
+
 End Class
