@@ -375,6 +375,7 @@ Partial Public Class CLS_FLAMENCO_CV
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -434,6 +435,7 @@ Partial Public Class CLS_FLAMENCO_CV
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -473,6 +475,7 @@ Partial Public Class CLS_FLAMENCO_CV
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
