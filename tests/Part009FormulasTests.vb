@@ -14477,4 +14477,144 @@ Public Class Part009FormulasTests
         Assert.Equal(1200.0, A.Item("54B").Total, 6)
     End Sub
 
+    ''' <summary>
+    ''' FLAMENCO_CV (#90): 2 triple hours captured on 11 are paid (400 / 8 x 3 x 2) and kept as 2; and a second run of the
+    ''' overtime over 4 double hours, a holiday and a rest day pays and exempts them once, not twice.
+    ''' </summary>
+    <Fact>
+    Public Sub FlamencoCvOvertimeKeepsCapturedTripleHoursAndARerunPaysHolidaysAndRestDaysOnce()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_FLAMENCO_CV
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN BIMS", "10 11 17 18", "")
+        C.Item("11").Capturado = True
+        C.Item("11").Cap1 = 2
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 4, .FestivoActual = 1, .DescansoActuales = 1})
+        For Each Vez As Integer In {1, 2}
+            F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO, C, H)
+            Assert.Equal(2.0, C.Item("11").Cap1)
+            Assert.Equal(300.0, C.Item("11").Total, 6)
+            Assert.Equal(400.0, C.Item("10").Total, 6)
+            Assert.Equal(200.0, C.Item("10").Exento, 6)
+            Assert.Equal(800.0, C.Item("17").Total, 6)
+            Assert.Equal(400.0, C.Item("17").Exento, 6)
+            Assert.Equal(800.0, C.Item("18").Total, 6)
+            Assert.Equal(400.0, C.Item("18").Exento, 6)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' FLAMENCO_CV (#90): without the year's accumulations, a captured anniversary premium of 900 under the cap of 15
+    ''' wages of 100 is exempt as it is and one of 2,000 only up to the cap; and an attendance premium entered only in
+    ''' Cap2 or Cap3 is paid.
+    ''' </summary>
+    <Fact>
+    Public Sub FlamencoCvPremiumsExemptNoMoreThanTheyPayAndAttendanceEnteredInCap2OrCap3IsPaid()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_FLAMENCO_CV
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .FechaIngreso = #3/3/2020#}
+        Dim AntesFrecuencia As Object = gPARAMS02.Frecuencia_PrimaVac
+        Try
+            gPARAMS02.Frecuencia_PrimaVac = "PA"
+            For Each Caso As Double() In {New Double() {900, 900}, New Double() {2000, 1500}}
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                V.Item("21").Capturado = True
+                V.Item("21").Cap2 = Caso(0)
+                F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024}, V, Nothing)
+                Assert.Equal(Caso(1), V.Item("21").Exento, 6)
+                Assert.Equal(Caso(0) - Caso(1), V.Item("21").Gravado, 6)
+            Next
+        Finally
+            gPARAMS02.Frecuencia_PrimaVac = AntesFrecuencia
+        End Try
+
+        For Each Cap As Integer In {2, 3}
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("41 PGR1 PERC", "41", "")
+            If Cap = 2 Then A.Item("41").Cap2 = 250 Else A.Item("41").Cap3 = 250
+            F.p_41_PREMIO_ASISTENCIA_(T, New CLS_PERIODO, A)
+            Assert.Equal(250.0, A.Item("41").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' FLAMENCO_CV (#90): the 2% list takes its keys whole, typed with spaces (2 is not 02); and an SA worker of position
+    ''' 06, a fragment of the listed 0605 and 0626, with no absence is paid punctuality at 8.33333 a day (125 over 15),
+    ''' not 11.
+    ''' </summary>
+    <Fact>
+    Public Sub FlamencoCvMatchesWholeKeysInThe2PercentListAndThePunctualityPositions()
+        Dim F As New CLS_FLAMENCO_CV
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .TipoTrabajador = "SA", .ClavePuesto = "06"}
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02._2PorcientoSobreNomina, Tablas.GetField("gdtFALTAS").GetValue(Nothing)}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN 02 2", "02 2", "")
+            N.Item("02").Total = 1000
+            N.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, N)
+            Assert.Equal(20.0, N.Item("2%SN").Total, 6)
+
+            Dim Faltas As New DataTable
+            For Each columna As String In {"cve146", "fha194", "tipo"}
+                Faltas.Columns.Add(columna)
+            Next
+            Tablas.GetField("gdtFALTAS").SetValue(Nothing, Faltas)
+            Dim P As CLS_COLLECTION_CONCEPTOS = Conceptos("40 01 02P 05 20 DVIG DIAS DPXP PGR1 PERC", "40 01 02P 05 20", "")
+            P.Item("DVIG").Total = 15
+            F.p_40_PREMIO_PUNTUALIDAD_(T, New CLS_PERIODO, P)
+            Assert.Equal(125.0, P.Item("40").Total, 6)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02._2PorcientoSobreNomina = Antes(1)
+            Tablas.GetField("gdtFALTAS").SetValue(Nothing, Antes(2))
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' FLAMENCO_CV's settlement (CLS_FLAMENCO_CV_fin, #90): the aguinaldo of a leave on 31 January 2024 runs from 1 January
+    ''' of the leave year (15 / 365 x 31 at 365), and one of exactly the 3,000 the cap leaves is wholly exempt; an F99
+    ''' seniority premium takes the integrated 300 capped at twice the wage of 100 (200 x 12 x 5); attendance entered in
+    ''' Cap2 is paid; and vouchers of 500 after 2,800 in the month exempt only the 200 left of the 3,000 cap.
+    ''' </summary>
+    <Fact>
+    Public Sub FlamencoCvSettlementPaysTheLeaveYearsAguinaldoCapsTheSeniorityBaseAndExemptsWhatTheMonthLeavesOfTheVouchers()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_FLAMENCO_CV_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7790", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim Baja As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        F.p_30_AGUINALDO_(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+
+        Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        B.Item("30").Capturado = True
+        B.Item("30").Cap1 = 3000
+        F.p_30_AGUINALDO_(T, New CLS_PERIODO, B, Conceptos("EX30", "", ""), Baja)
+        Assert.Equal(3000.0, B.Item("EX30").Total)
+        Assert.Equal(0.0, B.Item("30").Gravado)
+
+        Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("33 41 PGR1 PERC", "33 41", "")
+        F.p_33_PRIMA_ANTIGUEDAD_(New CLS_TRABAJADORc With {.SueldoDiario = 150, .SueldoIntegrado = 300, .Antiguedad = 5}, New CLS_PERIODO, S,
+                                 New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F99", .PrimaAntiguedad = 12})
+        Assert.Equal(12000.0, S.Item("33").Total)
+        S.Item("41").Cap2 = 250
+        F.p_41_PREMIO_ASISTENCIA_FIN_(T, New CLS_PERIODO, S)
+        Assert.Equal(250.0, S.Item("41").Total)
+
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("45 EX49 EXEN PGR1 DVIG DIAS DPEND", "45", "")
+        V.Item("45").Capturado = True
+        V.Item("45").Cap1 = 500
+        Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("45", "", "")
+        M.Item("45").AcumuladoMensual = 2800
+        F.p_45_VALES_DESPENSA_fin_(T, New CLS_PERIODO, V, M)
+        Assert.Equal(200.0, V.Item("45").Exento)
+        Assert.Equal(300.0, V.Item("45").Gravado)
+    End Sub
+
 End Class
