@@ -12,8 +12,8 @@ Partial Public Class CLS_IXBEFEN : Implements I_FORMULARIO
     ''' <summary>
     ''' Regular payroll for one worker. Order matters: absence and day counts first, then earnings,
     ''' then totals and the exempt/taxable split, then tax, deductions, provisions and the net. An
-    ''' exception stops the remaining steps and is shown in a message box, not rethrown, so the
-    ''' concepts keep whatever was written before the failure.
+    ''' exception stops the remaining steps and is shown in a message box, then rethrown, so the
+    ''' caller learns that this worker's calculation did not finish.
     ''' </summary>
     Public Sub ProcesarCalculoNomina(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoNomina
         Try
@@ -247,6 +247,7 @@ Partial Public Class CLS_IXBEFEN : Implements I_FORMULARIO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_IXBEFEN.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -313,6 +314,7 @@ Partial Public Class CLS_IXBEFEN : Implements I_FORMULARIO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_IXBEFEN.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -342,6 +344,7 @@ Partial Public Class CLS_IXBEFEN : Implements I_FORMULARIO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_IXBEFEN.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -372,6 +375,7 @@ Partial Public Class CLS_IXBEFEN : Implements I_FORMULARIO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_IXBEFEN.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
