@@ -14617,4 +14617,169 @@ Public Class Part009FormulasTests
         Assert.Equal(300.0, V.Item("45").Gravado)
     End Sub
 
+    ''' <summary>
+    ''' IXBEFEN (#90): overtime skips a week whose first row is truncated and pays a week given in two rows once (8
+    ''' double hours at 400 / 8 x 2, half of it exempt under the 5 x 100 cap); and a pay advance of 100 reloaded with its
+    ''' stored total, as the settlement reloads its captured lines, is paid 100, not 200.
+    ''' </summary>
+    <Fact>
+    Public Sub IxbefenOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndPaysAReloadedAdvanceOnce()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_IXBEFEN
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(8.0, C.Item("10").Cap1)
+        Assert.Equal(800.0, C.Item("10").Total, 6)
+        Assert.Equal(400.0, C.Item("EX10").Total, 6)
+
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("12 PGR1", "12", "")
+        A.Item("12").Capturado = True
+        A.Item("12").Cap2 = 100
+        A.Item("12").Total = 100
+        F.p_12_ANTICIPO_SUELDO_(T, New CLS_PERIODO, A)
+        Assert.Equal(100.0, A.Item("12").Total)
+    End Sub
+
+    ''' <summary>
+    ''' IXBEFEN (#90): without the year's accumulations, a proportional premium (6 days at 25%) under its cap of 15
+    ''' minimum wages of 100 is exempt as it is and one above it only up to the cap, as is a captured-mode premium of 900;
+    ''' a Sunday premium 19A captured as an amount with no Sundays counted is taxed whole; and a worker hired on 1
+    ''' December is in his first year in January, so the aguinaldo, vacation and premium provisions take his factor's
+    ''' first row over 15 days at 365.
+    ''' </summary>
+    <Fact>
+    Public Sub IxbefenPremiumsExemptNoMoreThanTheyPayTaxAnUncountedSundayPremiumAndProvisionsTakeTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_IXBEFEN
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#}
+        For Each Caso As Double() In {New Double() {600, 900, 900}, New Double() {2000, 3000, 1500}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+            V.Item("20").Cap1 = 6
+            F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = Caso(0), .f_pvaca = 25}, P, V, Nothing)
+            Assert.Equal(Caso(1), V.Item("21").Total, 6)
+            Assert.Equal(Caso(2), V.Item("21").Exento, 6)
+            Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado, 6)
+        Next
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        K.Item("21").Total = 900
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, P, K, Nothing)
+        Assert.Equal(900.0, K.Item("EX21").Total)
+        Assert.Equal(0.0, K.Item("21").Gravado)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("19A EX19 EXEN", "19A", "")
+        D.Item("19A").Capturado = True
+        D.Item("19A").Cap1 = 500
+        F.p_19A_PRIMA_DOMINICAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, P, D)
+        Assert.Equal(0.0, D.Item("19A").Exento)
+        Assert.Equal(500.0, D.Item("19A").Gravado)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PROAG PVAC PROPV", "", "")
+            C.Item("DNOM").Total = 15
+            Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+            F.c_PROAG_PROVISION_AGUINALDO_(A, S, C)
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(225.0, C.Item("PROAG").Total, 2)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' IXBEFEN (#90): the 2%, IETU and social-welfare lists take their keys whole, typed with spaces (2 is not 02, 5 is
+    ''' not 45), and EX49 stops at the minimum wage of the paid day; factor S is not one of the vacation gratification's
+    ''' SA and SE; and in a week with no vacation carried from earlier periods, the vacation days already counted in
+    ''' DVAC are taken off the days in force once (7 - 2 = 5), and six unpaid absences leave none.
+    ''' </summary>
+    <Fact>
+    Public Sub IxbefenMatchesWholeKeysCapsTheSocialWelfareAndCountsAbsencesAndVacationDaysOnce()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_IXBEFEN
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .TipoFactor = "S", .DiasTrabajados = 7}
+        Dim Antes As Object() = {gPARAMS02.ConceptosPrevisionSocial, gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02._2PorcientoSobreNomina,
+                                 gPARAMS02.PagoVigencia, gPARAMS02.TipoCorteVacaciones}
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previas As Object() = {Tablas.GetField("gdtVACACIONES").GetValue(Nothing), Tablas.GetField("gdtVACACIONESPERANT").GetValue(Nothing)}
+        Try
+            gPARAMS02.ConceptosPrevisionSocial = "01, 45,"
+            Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("45 5 49 EX49 DNOM DPEND", "45 5", "")
+            W.Item("DNOM").Total = 1
+            W.Item("45").Total = 300
+            W.Item("5").Total = 200
+            F.c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, W)
+            Assert.Equal(300.0, W.Item("49").Total)
+            Assert.Equal(100.0, W.Item("EX49").Total)
+
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            D.Item("02").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, D)
+            Assert.Equal(1000.0, D.Item("B2%N").Total)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, D.Item("BIETU").Total)
+
+            Dim G As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 20B", "20 20A 20B", "")
+            G.Item("20").Cap1 = 5
+            F.p_20B_GRATIF_X_VACACIONES(T, New CLS_PERIODO, G, Nothing, Nothing, Nothing)
+            Assert.Equal(0.0, G.Item("20B").Total)
+
+            gPARAMS02.PagoVigencia = "NO"
+            gPARAMS02.TipoCorteVacaciones = ""
+            Dim Vacaciones As New DataTable
+            For Each columna As String In {"CLAVE_TRABAJADOR", "fecha", "CLAVE_AUSENTISMO"}
+                Vacaciones.Columns.Add(columna)
+            Next
+            Vacaciones.Rows.Add("1001", "09/01/2024", "V")
+            Vacaciones.Rows.Add("1001", "10/01/2024", "V")
+            Tablas.GetField("gdtVACACIONES").SetValue(Nothing, Vacaciones)
+            Tablas.GetField("gdtVACACIONESPERANT").SetValue(Nothing, Vacaciones.Clone())
+            Dim Semana As New CLS_PERIODO With {.Clave = "01", .Categoria = "SEMANAL", .FechaInicial = #1/8/2024#, .FechaFinal = #1/14/2024#}
+            Dim Dias As String = "DVIG DVAC DIASC DIASX DPXP DIASF DINCAP DIASM DIAST DIASO DIASP DIASR DIASS DDESC"
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos(Dias, "", "")
+            V.Item("DVAC").Cap1 = 2
+            F.c_DVIG_DiasTrabajados(T, Semana, V)
+            Assert.Equal(5.0, V.Item("DVIG").Total)
+            Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos(Dias, "", "")
+            U.Item("DIASF").Total = 6
+            F.c_DVIG_DiasTrabajados(New CLS_TRABAJADORc With {.Clave = "1002", .DiasTrabajados = 7}, Semana, U)
+            Assert.Equal(0.0, U.Item("DVIG").Total)
+        Finally
+            gPARAMS02.ConceptosPrevisionSocial = Antes(0)
+            gPARAMS02.Conceptos2pSn = Antes(1)
+            gPARAMS02.ConceptosIETU = Antes(2)
+            gPARAMS02._2PorcientoSobreNomina = Antes(3)
+            gPARAMS02.PagoVigencia = Antes(4)
+            gPARAMS02.TipoCorteVacaciones = Antes(5)
+            Tablas.GetField("gdtVACACIONES").SetValue(Nothing, Previas(0))
+            Tablas.GetField("gdtVACACIONESPERANT").SetValue(Nothing, Previas(1))
+        End Try
+    End Sub
+
 End Class
