@@ -623,6 +623,7 @@ Partial Public Class CLS_GARDAZO_fin
                     ' the minimum wage alone.
                     If mTRABAJADOR.SueldoDiario <= MaxExento Then
                         .Exento = .Total
+                        .Gravado = .Total - .Exento
                     ElseIf (.Total * 0.5) <= ExentoMaximo Then
                         .Exento = (.Total * 0.5)
                         .Gravado = .Total - .Exento
@@ -675,6 +676,7 @@ Partial Public Class CLS_GARDAZO_fin
 
                     If mTRABAJADOR.SueldoDiario <= MaxExento Then
                         .Exento = .Total
+                        .Gravado = .Total - .Exento
                     ElseIf (.Total * 0.5) <= ExentoMaximo Then
                         .Exento = (.Total * 0.5)
                         .Gravado = .Total - .Exento
