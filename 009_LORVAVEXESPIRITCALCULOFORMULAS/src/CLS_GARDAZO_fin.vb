@@ -533,7 +533,7 @@ Partial Public Class CLS_GARDAZO_fin
                     If REGS.Length > 0 Then
                         ' CDate parses with the current culture, so this text is read as day
                         ' then month only under a day-month-year setting.
-                        FechaTmp = CDate(REGS(0)("dia").ToString & "/" & REGS(0)("mes").ToString & "/" & mPERIODO.FechaCorteInicial.Year)
+                        FechaTmp = CDate(REGS(0)("dia").ToString & "/" & REGS(0)("mes").ToString & "/" & If(CInt(REGS(0)("mes")) = mPERIODO.FechaCorteInicial.Month, mPERIODO.FechaCorteInicial.Year, mPERIODO.FechaCorteFinal.Year))
 
                         If FechaTmp <= .FechaModificacion Then
                             SBD = .SalarioAnterior
