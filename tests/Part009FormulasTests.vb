@@ -14782,4 +14782,118 @@ Public Class Part009FormulasTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' GARDAZO (#90): a week given in two rows, one of them truncated, is skipped, and a week in two rows of 4 hours is paid
+    ''' once as 8 double hours; a holiday of a worker at the base is wholly exempt with nothing taxed, a stale taxable part
+    ''' cleared; and an incapacity stored negated (-7) that covers the 7 days of the period clears the absences.
+    ''' </summary>
+    <Fact>
+    Public Sub GardazoOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndAFullIncapacityClearsTheAbsences()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_GARDAZO
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim Kardex As New DataTable
+        Kardex.Columns.Add("fecha_movimiento", GetType(Date))
+        Kardex.Columns.Add("tipo_movimiento")
+        GetType(CLS_TRABAJADOR).GetField("_kardex", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(T, Kardex)
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        F.p_10_HorasExtras(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(8.0, C.Item("10").Cap1)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("17", "17", "")
+        D.Item("17").Capturado = True
+        D.Item("17").Cap2 = 500
+        D.Item("17").Gravado = 300
+        F.p_17_TiempoExtraFestivoTrabajado(New CLS_TRABAJADORc With {.SueldoDiario = 100}, New CLS_PERIODO, D, Nothing, Nothing, Nothing)
+        Assert.Equal(500.0, D.Item("17").Exento)
+        Assert.Equal(0.0, D.Item("17").Gravado)
+
+        Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("DIAST DINCAP DIASM DVIG DAUS DIPE DICG", "", "")
+        I.Item("DIAST").Capturado = True
+        I.Item("DINCAP").Total = -7
+        I.Item("DVIG").Total = 7
+        I.Item("DAUS").Total = -1
+        F.c_DIRT_DiasIncapacidadRiesgo(T, New CLS_PERIODO, I)
+        Assert.Equal(0.0, I.Item("DAUS").Total)
+    End Sub
+
+    ''' <summary>
+    ''' GARDAZO (#90): the provisions of a worker hired on 1 December take his first year in January (15 days of 365 over
+    ''' 15 days), not the second; and the punctuality premium takes the absences, stored negated, off the days (7 less 2).
+    ''' </summary>
+    <Fact>
+    Public Sub GardazoProvisionsTakeTheYearOfServiceAndThePunctualityPremiumTakesTheAbsencesOff()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.PremioPuntualidadSp = 0.1
+        Dim F As New CLS_GARDAZO
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DICG DVAC DPEND DINCAP DIASM DIAST DAUS AGUI", "", "")
+            C.Item("DVIG").Total = 15
+            F.c_AGUI_ProvisionAguinaldo(A, New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+
+        Dim P As CLS_COLLECTION_CONCEPTOS = Conceptos("DAUS DIPE DINCAP DIAST DVIG DICG DPEND 40", "40", "")
+        P.Item("DVIG").Total = 7
+        P.Item("DAUS").Total = -2
+        F.p_40_PREMIO_PUNTUALIDAD_(New CLS_TRABAJADORc With {.CategoriaFactor = "S"}, New CLS_PERIODO, P)
+        Assert.Equal(50.0, P.Item("40").Total, 6)
+    End Sub
+
+    ''' <summary>
+    ''' GARDAZO's settlement (CLS_GARDAZO_fin, #90): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' leave year (31 days of 15/365 at 365 = 465) and, at its cap of 30 wages of 15.5, is wholly exempt; a captured
+    ''' balance of 2.5 vacation days is paid whole; and a week in two rows is paid once, a truncated one not at all.
+    ''' </summary>
+    <Fact>
+    Public Sub GardazoSettlementPaysTheLeaveYearsAguinaldoExemptAtTheCapAFractionalBalanceAndAWeekInTwoRowsOnce()
+        gPARAMS02.UMA_Diario = 15.5
+        gPARAMS02.SalarioMinimoDf = 15.5
+        Dim F As New CLS_GARDAZO_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 20B", "30 20B", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), N)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Assert.Equal(465.0, A.Item("30").Exento, 6)
+        Assert.Equal(0.0, A.Item("30").Gravado, 6)
+
+        A.Item("20B").Capturado = True
+        A.Item("20B").Cap1 = 2.5
+        F.p_20B_LiqSaldoVacaciones(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, A, N)
+        Assert.Equal(1000.0, A.Item("20B").Total)
+
+        T = New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim Kardex As New DataTable
+        Kardex.Columns.Add("fecha_movimiento", GetType(Date))
+        Kardex.Columns.Add("tipo_movimiento")
+        GetType(CLS_TRABAJADOR).GetField("_kardex", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(T, Kardex)
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        F.p_10_HorasExtras(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(8.0, C.Item("10").Cap1)
+    End Sub
+
 End Class
