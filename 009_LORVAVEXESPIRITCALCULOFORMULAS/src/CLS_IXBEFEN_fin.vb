@@ -237,7 +237,7 @@ Public Class CLS_IXBEFEN_fin
             'TABLA DE VACACIONES
             '---------------------------------------
 
-            Dim mFecha As Date = "01/01/" & Date.Now.Year.ToString()
+            Dim mFecha As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString()
 
             ' Someone hired this year is counted from the hire date instead.
             If mFINIQUITO.FechaIngreso >= mFecha Then
@@ -574,9 +574,9 @@ Public Class CLS_IXBEFEN_fin
 
                     If mFINIQUITO.ClaveFiniquito.Trim <> "EXTRA" Then
 
-                        ' The count starts on 1 January of the current year, or on the hire date
+                        ' The count starts on 1 January of the leave year, or on the hire date
                         ' if that is later.
-                        Dim mFecha As Date = "01/01/" & Date.Now.Year.ToString()
+                        Dim mFecha As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString()
 
                         If mFINIQUITO.FechaIngreso >= mFecha Then
                             mFecha = mFINIQUITO.FechaIngreso
@@ -628,13 +628,12 @@ Public Class CLS_IXBEFEN_fin
 
                 AGUI = IIf(AGUI < 0, 0, AGUI)
 
-                ' Exento and Gravado are written only in the listed cases. A Total exactly equal
-                ' to a positive cap leaves both unchanged.
+                ' A Total up to a positive cap is wholly exempt.
                 If .Item("30").Total > AGUI And AGUI > 0 Then
                     .Item("EX30").Total = AGUI
                     .Item("30").Exento = AGUI
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < AGUI And AGUI > 0 Then
+                ElseIf .Item("30").Total <= AGUI And AGUI > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -975,7 +974,7 @@ Public Class CLS_IXBEFEN_fin
                     Else
                         .Total = 0
                     End If
-                ElseIf Not mSALDOS.Item("49Y") Is Nothing Then
+                ElseIf Not mSALDOS.Item("64") Is Nothing Then
                     .Total = mSALDOS.Item("64").Saldo
                 End If
             End With
@@ -1203,7 +1202,7 @@ Public Class CLS_IXBEFEN_fin
                     End If
                 ElseIf Not mSALDOS.Item("54") Is Nothing Then
 
-                    .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - oFondoAnua
+                    .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + (mCONCEPTOS.Item("42").Total * 2) - oFondoAnua
 
                 End If
             End With
