@@ -14896,4 +14896,28 @@ Public Class Part009FormulasTests
         Assert.Equal(8.0, C.Item("10").Cap1)
     End Sub
 
+    ''' <summary>
+    ''' IXBEFEN's settlement (CLS_IXBEFEN_fin, #90): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' leave year (31 days of 15/365 at 365 = 465) and, at its cap of 30 wages of 15.5, is wholly exempt; the savings box
+    ''' pays balance 64, which it checks for.
+    ''' </summary>
+    <Fact>
+    Public Sub IxbefenSettlementPaysTheLeaveYearsAguinaldoExemptAtTheCapAndPaysTheSavingsBox()
+        gPARAMS02.UMA_Diario = 15.5
+        gPARAMS02.SalarioMinimoDf = 15.5
+        Dim F As New CLS_IXBEFEN_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), N)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Assert.Equal(465.0, A.Item("30").Exento, 6)
+        Assert.Equal(0.0, A.Item("30").Gravado, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
+
 End Class
