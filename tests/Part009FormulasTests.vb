@@ -14920,4 +14920,137 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
 
+    ''' <summary>
+    ''' DRYCLEAN (#90): overtime skips a week whose first row is truncated and pays a week given in two rows once, its 4
+    ''' double hours at twice the hourly rate of 400 / 8 (400, half of it exempt under the 5 minimum wages of 100).
+    ''' </summary>
+    <Fact>
+    Public Sub DrycleanOvertimePaysDoubleHoursAtTwiceTheRateAWeekInTwoRowsOnceAndSkipsATruncatedWeek()
+        ConTablas(
+            Sub()
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+                Call New CLS_DRYCLEAN().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .ClaveSucursal = "1"}, New CLS_PERIODO, C, H)
+                Assert.Equal(4.0, C.Item("10").Cap1)
+                Assert.Equal(400.0, C.Item("10").Total)
+                Assert.Equal(200.0, C.Item("10").Exento)
+                Assert.Equal(200.0, C.Item("10").Gravado)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' DRYCLEAN (#90): without the year's accumulations, a proportional vacation premium under its cap of 15 minimum wages
+    ''' of 100 (6 days at 400 and 25%, 600) is exempt as paid and one above it (20 days, 2000) only up to the cap; the
+    ''' anniversary premium of a period in an earlier year than today's pays that year's anniversary (12 days, 1200); and a
+    ''' worker hired on 1 December is in his first year in January, so the aguinaldo, vacation and premium provisions take
+    ''' his factor's first row over 15 days at 365.
+    ''' </summary>
+    <Fact>
+    Public Sub DrycleanPremiumsExemptNoMoreThanTheyPayAPastYearsAnniversaryPaysAndProvisionsTakeTheYearOfService()
+        Dim F As New CLS_DRYCLEAN
+        ConTablas(
+            Sub()
+                For Each Caso As Double() In {New Double() {6, 600, 600}, New Double() {20, 2000, 1500}}
+                    Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+                    Z.Item("20").Cap1 = Caso(0)
+                    F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25, .ClaveSucursal = "1"}, New CLS_PERIODO, Z, Nothing)
+                    Assert.Equal(Caso(1), Z.Item("21").Total)
+                    Assert.Equal(Caso(2), Z.Item("21").Exento)
+                    Assert.Equal(Caso(1) - Caso(2), Z.Item("21").Gravado)
+                Next
+
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+                Dim T As New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_vaca = 12, .f_pvaca = 25, .FechaIngreso = #3/3/2015#, .ClaveSucursal = "1"}
+                F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, New CLS_PERIODO With {.FechaInicial = #3/1/2021#, .FechaFinal = #3/15/2021#}, V, Nothing)
+                Assert.Equal(1200.0, V.Item("21").Total)
+                Assert.Equal(1200.0, V.Item("21").Exento)
+            End Sub)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PVAC PROPV", "", "")
+            C.Item("DNOM").Total = 15
+            Dim S As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' DRYCLEAN (#90): the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02); the vacation bonus
+    ''' (6 a day) is paid to factor types SA and SE, not to S; a sickness leave of a factor type C, not a unionized CB to
+    ''' SA, pays 60% of the integrated wage of 400 for 4 days (960), not 40% and 60% of the daily wage; and a type 6 payroll with no
+    ''' days in the period refunds its negative net tax whole, not a non-finite amount (income 1000: 30.57 less 407.02).
+    ''' </summary>
+    <Fact>
+    Public Sub DrycleanMatchesWholeKeysAndFactorTypesAndRefundsATypeSixTaxWithNoDays()
+        Dim F As New CLS_DRYCLEAN
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02._2PorcientoSobreNomina}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            D.Item("02").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+            Assert.Equal(1000.0, D.Item("B2%N").Total)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, D.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02._2PorcientoSobreNomina = Antes(2)
+        End Try
+
+        For Each Caso As Object() In {New Object() {"S", 0.0}, New Object() {"SE", 36.0}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 20B PGR1", "20 20A 20B", "")
+            V.Item("20").Cap1 = 6
+            F.p_20B_GRATIF_X_VACACIONES(New CLS_TRABAJADORc With {.TipoFactor = CStr(Caso(0))}, New CLS_PERIODO, V, Nothing, Nothing, Nothing)
+            Assert.Equal(CDbl(Caso(1)), V.Item("20B").Total)
+        Next
+
+        Dim Incapacidades As Reflection.FieldInfo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("gdtINCAPACIDADESANTI")
+        Dim Previa As Object = Incapacidades.GetValue(Nothing)
+        Dim R As New DataTable
+        R.Columns.Add("CLAVE_TRABAJADOR")
+        R.Columns.Add("duracion", GetType(Integer))
+        R.Columns.Add("tipo")
+        R.Columns.Add("clasificacion")
+        R.Rows.Add("1001", 4, "EG", "1")
+        Try
+            Incapacidades.SetValue(Nothing, R)
+            Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("46A 46B 46C 46D PGR1", "46A 46B 46C 46D", "")
+            F.p_46A_INCAPACIDAD_AL_40(New CLS_TRABAJADORc With {.Clave = "1001", .TipoFactor = "C", .SueldoDiario = 300, .SueldoIntegrado = 400}, New CLS_PERIODO, I, Nothing, Nothing, Nothing)
+            Assert.Equal(0.0, I.Item("46A").Total)
+            Assert.Equal(960.0, I.Item("46B").Total)
+        Finally
+            Incapacidades.SetValue(Nothing, Previa)
+        End Try
+
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("PGR1 IMP1 CRED SUBS 51 51A DVIG SEPD DVAC DAUS", "", "51")
+        C.Item("PGR1").Total = 1000
+        F.d_51_ISPT_Proyecta(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO With {.TipoNomina = 6}, C, Conceptos("PGR1 IMP1 CRED 51A DVIG SEPD DVAC", "", ""))
+        Assert.Equal(-376.45, C.Item("51A").Total, 2)
+    End Sub
+
 End Class
