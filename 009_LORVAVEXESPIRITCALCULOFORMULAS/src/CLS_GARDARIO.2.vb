@@ -28,9 +28,11 @@ Partial Public Class CLS_GARDARIO
                 ' Exempt days are Dias rounded up, so 2.5 counts as 3.
                 nExentos = IIf(Dias - ToDouble(Truncate(CDec(Dias))) > 0, Truncate(CDec(Dias)) + 1, Truncate(CDec(Dias)))
                 ' Example: a minimum wage of 200 and Dias of 2.5 give a cap of 200 * 5 * 3 =
-                ' 3,000. At a daily wage of 300 the pay is 1,500; half of it, 750, is under
-                ' the cap, so 750 is exempt and 750 taxable.
-                maxExento1S = cExento10D * 5 * nExentos
+                ' 3,000, less the exempt amount already given (MontoAnterior). At a daily wage
+                ' of 300 the pay is 1,500; half of it, 750, is under the cap, so 750 is exempt
+                ' and 750 taxable.
+                maxExento1S = cExento10D * 5 * nExentos - MontoAnterior
+                If maxExento1S < 0 Then maxExento1S = 0
 
                 mMontoReturn(0) = mTRAB.SueldoDiario * 2 * Dias
                 ' At or below the minimum wage the whole amount is exempt and the taxable slot
