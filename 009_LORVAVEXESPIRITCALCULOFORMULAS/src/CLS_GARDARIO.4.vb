@@ -230,7 +230,7 @@ Partial Public Class CLS_GARDARIO : Implements I_FORMULARIO
                     If mTRABAJADOR.TipoCredito = 1 Or mTRABAJADOR.TipoCredito = 4 Then
 
                         'Sólo se tomarán estos descuentos para CU anterior a 30/1/1998
-                        If DateTime.Compare(mTRAB.FechaOtorgamiento, CDate("30/1/1998")) <= 0 Then
+                        If DateTime.Compare(mTRAB.FechaOtorgamiento, New Date(1998, 1, 30)) <= 0 Then
                             Dim mSALMIN As Double = GetSalarioMinimo_(mTRAB, mPERIOD)
                             ' This is the integrated wage expressed as a number of minimum
                             ' wages, and it picks the row from the discount table. For
