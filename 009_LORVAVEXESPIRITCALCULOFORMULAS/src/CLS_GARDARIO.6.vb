@@ -23,8 +23,7 @@ Partial Public Class CLS_GARDARIO : Implements I_FORMULARIO
         ' exists.
         If (mesAniversario = 2 And diaAniversario = 29) Then
             If Not Date.IsLeapYear(Date.Now.Year) Then
-                ' The string is built day first, so Convert.ToDateTime only reads it correctly
-                ' when the current culture expects day/month/year.
+                ' The string is built day first and read as d/M/yyyy, whatever the culture.
                 sFechaAniversario = CStr(diaAniversario - 1) & "/" & CStr(mesAniversario) & "/" & Date.Now.Year.ToString
             Else
                 sFechaAniversario = CStr(diaAniversario) & "/" & CStr(mesAniversario) & "/" & Date.Now.Year.ToString
@@ -32,7 +31,7 @@ Partial Public Class CLS_GARDARIO : Implements I_FORMULARIO
         Else
             sFechaAniversario = CStr(diaAniversario) & "/" & CStr(mesAniversario) & "/" & Date.Now.Year.ToString
         End If
-        fechaAniversarioANNO = Convert.ToDateTime(sFechaAniversario)
+        fechaAniversarioANNO = DateTime.ParseExact(sFechaAniversario, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         Dim difEnYears As Integer
         ' This counts days, not years. Zero or less means this year's anniversary is today or
         ' still ahead, so it falls back to last year. An anniversary that falls today is therefore
@@ -51,7 +50,7 @@ Partial Public Class CLS_GARDARIO : Implements I_FORMULARIO
             Else
                     sFechaAniversario = CStr(diaAniversario) & "/" & CStr(mesAniversario) & "/" & CStr(Date.Now.Year - 1)
             End If
-            NewFecha = Convert.ToDateTime(sFechaAniversario)
+            NewFecha = DateTime.ParseExact(sFechaAniversario, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             fnUltimoAniversario = NewFecha
         End If
 
