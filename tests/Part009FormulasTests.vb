@@ -15053,4 +15053,131 @@ Public Class Part009FormulasTests
         Assert.Equal(-376.45, C.Item("51A").Total, 2)
     End Sub
 
+    ''' <summary>
+    ''' GARDARIO (#90): one week of 18 double hours at a daily 400 exempts half of its 1800 only up to the one week's cap of
+    ''' 5 minimum wages of 100 (500), not two weeks' cap; two captured triple hours stay 2 and pay 300; and a holiday and a
+    ''' rest day worked in that week exempt nothing, as the double hours took the whole cap.
+    ''' </summary>
+    <Fact>
+    Public Sub GardarioOvertimeCountsOneWeekOnceKeepsCapturedTripleHoursAndExemptsTheHolidayAndRestDayOnlyWhatTheCapLeaves()
+        Dim F As New CLS_GARDARIO
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveSucursal = "1", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN BIMS", "10 11 17 18", "")
+        C.Item("11").Capturado = True
+        C.Item("11").Cap1 = 2
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 18, .FestivoActual = 1, .DescansoActuales = 1})
+        ConTablas(Sub() F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H))
+        Assert.Equal(1800.0, C.Item("10").Total)
+        Assert.Equal(500.0, C.Item("10").Exento)
+        Assert.Equal(2.0, C.Item("11").Cap1)
+        Assert.Equal(300.0, C.Item("11").Total)
+        Assert.Equal(800.0, C.Item("17").Total)
+        Assert.Equal(0.0, C.Item("17").Exento)
+        Assert.Equal(800.0, C.Item("18").Total)
+        Assert.Equal(0.0, C.Item("18").Exento)
+    End Sub
+
+    ''' <summary>
+    ''' GARDARIO (#90): the anniversary premium of a 3 March 2020 hire is paid in the period of 1-15 March 2024 (the fourth
+    ''' year's 12 days at 25% of 400, exempt under the cap), whatever today's year; and a worker hired on 1 December is in
+    ''' his first year in January, so the aguinaldo, vacation and premium provisions take his factor's first row over 15 days.
+    ''' </summary>
+    <Fact>
+    Public Sub GardarioAnniversaryPremiumTakesThePeriodsYearAndTheProvisionsTakeTheYearOfService()
+        Dim F As New CLS_GARDARIO
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Tipos.Rows.Add("A", "4", 12, 12, 25)
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            Dim T As New CLS_TRABAJADORc With {.ClaveSucursal = "1", .TipoTrabajador = "A", .FechaIngreso = #3/3/2020#, .SueldoDiario = 400}
+            ConTablas(Sub() F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#}, V, Nothing))
+            Assert.Equal(1200.0, V.Item("21").Total)
+            Assert.Equal(1200.0, V.Item("21").Exento)
+
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND AGUI PVAC PROPV", "", "")
+            C.Item("DVIG").Total = 15
+            Dim S As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' GARDARIO (#90): the 2% list, typed with spaces, takes its keys whole (2 is not 02), so 1000 on 02 gives 20; and a
+    ''' captured IMSS deduction of 250 is taken as it is, leaving the 15 days worked as they were.
+    ''' </summary>
+    <Fact>
+    Public Sub GardarioMatchesWholeKeysInThePayrollTaxListAndACapturedImssLeavesTheDaysWorked()
+        Dim F As New CLS_GARDARIO
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02._2PorcientoSobreNomina}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN 02 2", "02 2", "")
+            D.Item("02").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02._2PorcientoSobreNomina = Antes(1)
+        End Try
+
+        Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("52 DVIG", "", "52")
+        I.Item("52").Capturado = True
+        I.Item("52").Cap1 = 250
+        I.Item("DVIG").Total = 15
+        ConTablas(Sub() F.d_52_Imss(New CLS_TRABAJADORc With {.Clave = "1001", .ClaveSucursal = "1", .SueldoDiario = 400}, New CLS_PERIODO, I, Nothing, Nothing, Nothing))
+        Assert.Equal(250.0, I.Item("52").Total)
+        Assert.Equal(15.0, I.Item("DVIG").Total)
+    End Sub
+
+    ''' <summary>
+    ''' GARDARIO's settlement (CLS_GARDARIO_fin, #90): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' leave year (15 / 365 x 31 at 365), whatever today's year; the proportional vacation of a 5 March hire counts from
+    ''' his last 5 March under a culture that reads the month first; and a captured 51A of 50 is kept with 51 not captured.
+    ''' </summary>
+    <Fact>
+    Public Sub GardarioSettlementPaysTheLeaveYearsAguinaldoCountsTheVacationFromTheAnniversaryDayFirstAndTakesACaptured51A()
+        Dim F As New CLS_GARDARIO_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .ClaveSucursal = "1", .SueldoDiario = 365, .PrestacionAguinaldo = 15, .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2", "30", "")
+        ConTablas(Sub() F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", "")))
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+
+        Dim Cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20A PGR1", "20A", "")
+            F.p_20A_VacacionesProporcion(New CLS_TRABAJADORc With {.SueldoDiario = 1, .PrestacionVacaciones = 365, .FechaIngreso = #3/5/2015#, .FechaBaja = Date.Today}, New CLS_PERIODO, V)
+            Dim Aniversario As New Date(Date.Today.Year, 3, 5)
+            If Aniversario >= Date.Today Then Aniversario = Aniversario.AddYears(-1)
+            Assert.Equal(CDbl((Date.Today - Aniversario).Days + 1), V.Item("20A").Cap1, 6)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Cultura
+        End Try
+
+        Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("PGR1 IMP1 CRED SUBS SUBN 51 51A 800", "", "51 51A")
+        I.Item("51A").Capturado = True
+        I.Item("51A").Cap1 = 50
+        F.d_51_ISPT_FIN_(T, New CLS_PERIODO, I, Conceptos("PGR1 IMP1 CRED", "", ""))
+        Assert.Equal(50.0, I.Item("51A").Total)
+    End Sub
+
 End Class
