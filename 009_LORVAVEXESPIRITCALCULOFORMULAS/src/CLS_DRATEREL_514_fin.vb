@@ -321,10 +321,10 @@ Public Class CLS_DRATEREL_514_fin
                             mAniosComplet = Convert.ToInt32(Decimal.Truncate(mAniosComplet))
                             mAniosComplet = IIf(mAniosComplet <= 0, 1, mAniosComplet)
                             Dim DiasVacaGanados As Double = 0
-                            ' Only the first row is read, and a table with no rows ends in the
-                            ' message box below. A null VACACIONES_DIF counts as 0 days.
+                            ' Only the first row is read, and a table with no rows counts as 0
+                            ' days. A null VACACIONES_DIF counts as 0 days.
                             Dim DATFINIQDIF As DataTable = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", mAniosComplet)
-                            If Not DATFINIQDIF Is Nothing Then
+                            If Not DATFINIQDIF Is Nothing AndAlso DATFINIQDIF.Rows.Count > 0 Then
                                 Dim DATFILA As DataRow = DATFINIQDIF.Rows(0)
                                 DiasVacaGanados = IIf(Not IsDBNull(DATFILA("VACACIONES_DIF")), DATFILA("VACACIONES_DIF"), 0)
                             End If
@@ -498,7 +498,7 @@ Public Class CLS_DRATEREL_514_fin
                             mAniosComplet = IIf(mAniosComplet <= 0, 1, mAniosComplet)
                             DiasAguinaldo = 0
                             Dim DATFINIQDIF As DataTable = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", mAniosComplet)
-                            If Not DATFINIQDIF Is Nothing Then
+                            If Not DATFINIQDIF Is Nothing AndAlso DATFINIQDIF.Rows.Count > 0 Then
                                 Dim DATFILA As DataRow = DATFINIQDIF.Rows(0)
                                 DiasAguinaldo = IIf(Not IsDBNull(DATFILA("AGUINALDO_DIF")), DATFILA("AGUINALDO_DIF"), 0)
                             End If
@@ -1125,7 +1125,7 @@ Public Class CLS_DRATEREL_514_fin
                             ' contribution counted twice, matching 44 and 44A, minus what was
                             ' already returned this year. For example, 5000 + 5000 + 2 × 200 −
                             ' 0 = 10400.
-                            .Total = mSALDOS("54").Saldo + mSALDOS("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - TotAcumDev
+                            .Total = mSALDOS("54").Saldo + If(mSALDOS("54A") Is Nothing, 0, mSALDOS("54A").Saldo) + (mCONCEPTOS.Item("42").Total * 2) - TotAcumDev
                         End If
                     End If
                 End With
