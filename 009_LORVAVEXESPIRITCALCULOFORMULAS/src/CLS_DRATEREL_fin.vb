@@ -277,11 +277,9 @@ Partial Public Class CLS_DRATEREL_fin
                             iAntiguedadAños = IIf(iAntiguedadAños <= 0, 1, iAntiguedadAños)
                             Dim dDiasVacaciones As Double = 0
                             Dim dt_DiferentesFactores As DataTable = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", iAntiguedadAños)
-                            If Not dt_DiferentesFactores Is Nothing Then
-                                ' Only the first row is read, and a DBNull factor counts as
-                                ' zero days. A table with no rows makes Rows(0) throw; the
-                                ' Catch shows the message and skips the rest of this step,
-                                ' including the DVAC and 21 updates.
+                            If Not dt_DiferentesFactores Is Nothing AndAlso dt_DiferentesFactores.Rows.Count > 0 Then
+                                ' Only the first row is read, and a DBNull factor or a table
+                                ' with no rows counts as zero days.
                                 Dim dr_DiferentesFactores As DataRow = dt_DiferentesFactores.Rows(0)
                                 dDiasVacaciones = IIf(Not IsDBNull(dr_DiferentesFactores("VACACIONES_DIF")), dr_DiferentesFactores("VACACIONES_DIF"), 0)
                             End If
@@ -436,7 +434,7 @@ Partial Public Class CLS_DRATEREL_fin
                         iAntiguedadAños = IIf(iAntiguedadAños <= 0, 1, iAntiguedadAños)
                         Dim iAguinaldoDias As Integer = 0
                         Dim dt_DiferentesFactores As DataTable = mFINIQUITO.FactoresDiferentes(mFINIQUITO.ClaveCompania, "SAE", "SA", iAntiguedadAños)
-                        If Not dt_DiferentesFactores Is Nothing Then
+                        If Not dt_DiferentesFactores Is Nothing AndAlso dt_DiferentesFactores.Rows.Count > 0 Then
                             Dim dr_DiferentesFactores As DataRow = dt_DiferentesFactores.Rows(0)
                             iAguinaldoDias = IIf(Not IsDBNull(dr_DiferentesFactores("AGUINALDO_DIF")), dr_DiferentesFactores("AGUINALDO_DIF"), 0)
                         End If
@@ -1066,7 +1064,7 @@ Partial Public Class CLS_DRATEREL_fin
                     End If
                 Else
                     If Not mSALDOS("54") Is Nothing Then
-                        .Total = mSALDOS("54").Saldo + mSALDOS("54A").Saldo + (mCONCEPTOS("42").Total * 2) - dTemporal
+                        .Total = mSALDOS("54").Saldo + If(mSALDOS("54A") Is Nothing, 0, mSALDOS("54A").Saldo) + (mCONCEPTOS("42").Total * 2) - dTemporal
                     End If
                 End If
             End With
