@@ -15180,4 +15180,183 @@ Public Class Part009FormulasTests
         Assert.Equal(50.0, I.Item("51A").Total)
     End Sub
 
+    ''' <summary>
+    ''' DRATEREL_514 (#90): without annual totals a proportional premium of 0 (no vacation paid) and a captured-rule
+    ''' premium of 0 (nothing captured) exempt nothing, where the cap of 15 x 100 was booked with a taxable part of -1500.
+    ''' </summary>
+    <Fact>
+    Public Sub Draterel514ZeroPremiumsWithoutAnnualTotalsBookNoCap()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_DRATEREL_514
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .f_pvaca = 25}
+        Dim P As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(T, New CLS_PERIODO, P, Nothing)
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(T, New CLS_PERIODO, K, Nothing)
+        For Each C As CLS_COLLECTION_CONCEPTOS In {P, K}
+            Assert.Equal(0.0, C.Item("21").Total)
+            Assert.Equal(0.0, C.Item("EX21").Total)
+            Assert.Equal(0.0, C.Item("21").Exento)
+            Assert.Equal(0.0, C.Item("21").Gravado)
+            Assert.Equal(0.0, C.Item("EXEN").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' DRATEREL_514 (#90): a week's taxable pay in the month's second week is taxed as the first week's, the month's
+    ''' pay so far being divided by the month's days so far (14), not by the week's 7; and a trust worker's fixed housing
+    ''' credit of 3000 a month counts the 31st day at the fortnight that closes a 31-day month (16 days, 1600).
+    ''' </summary>
+    <Fact>
+    Public Sub Draterel514ProjectsTheMonthOverItsDaysSoFarAndCountsATrustWorkersHousingDay()
+        Dim F As New CLS_DRATEREL_514
+        Dim dias As Double = gPARAMS02.DiasProyecta
+        Dim confianza As Boolean = gPARAMS02.PagoConfianza
+        Try
+            gPARAMS02.DiasProyecta = 30.4
+            Dim Impuesto As New List(Of Double)
+            Using Mensajes As New Timer With {.Interval = 200, .Enabled = True}
+                AddHandler Mensajes.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList().ForEach(Sub(M) M.Close())
+                For Each acumulado As Double In {0, 2800}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 SUBS CRED 51 51A 800 PERC", "", "")
+                    Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS DINCAP PGR1 PSGR IMP1 CRED", "", "")
+                    C.Item("DVIG").Total = 7
+                    C.Item("PGR1").Total = 2800
+                    A.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+                    A.Item("PGR1").AcumuladoMensual = acumulado
+                    F.d_51_ISPT_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C, A)
+                    Impuesto.Add(C.Item("IMP1").Total)
+                Next
+            End Using
+            Assert.NotEqual(0.0, Impuesto(0))
+            Assert.Equal(Impuesto(0), Impuesto(1), 6)
+
+            gPARAMS02.PagoConfianza = True
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DNOM DVAC DIASC DPEND SEPD", "", "56")
+            D.Item("DNOM").Total = 15
+            F.d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "C", .TipoCredito = 2, .ValorCredito = 3000},
+                                    New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "QUINCENAL", .MesFin = True},
+                                    D, Conceptos("56", "", ""), New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION)
+            Assert.Equal(1600.0, D.Item("56").Total, 6)
+        Finally
+            gPARAMS02.DiasProyecta = dias
+            gPARAMS02.PagoConfianza = confianza
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' DRATEREL_514's and DRATEREL's settlements (#90): an F09 whose company has no former-benefits row counts 0
+    ''' vacation days, so DVAC takes them and concept 21 is seeded for the premium, and its aguinaldo is 0; the fund
+    ''' refund of a worker with a 54 balance of 5000 and no 54A balance is 5000 plus 42 twice.
+    ''' </summary>
+    <Fact>
+    Public Sub Draterel514AndDraterelSettlementsTakeAnF09WithoutFactorRowsAndReturnAFundWithout54A()
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F09", .ClaveCompania = "999", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 5000})
+        Dim Resultados As New List(Of CLS_COLLECTION_CONCEPTOS)
+        ' A failure's message is closed so that it shows as a wrong total.
+        Using Mensajes As New Timer With {.Interval = 200, .Enabled = True}
+            AddHandler Mensajes.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList().ForEach(Sub(M) M.Close())
+            For Each F As Object In {New CLS_DRATEREL_514_fin, New CLS_DRATEREL_fin}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20A 21 DVAC PGR1 30 EX30 42 54B", "20A 21 30", "54B")
+                C.Item("DVAC").Total = 5
+                C.Item("30").Total = 900
+                C.Item("42").Total = 200
+                F.p_20A_VacacionesProporcion(T, New CLS_PERIODO, C, N)
+                F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, C, Conceptos("EX30", "", ""), N)
+                F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, C, Conceptos("54B", "", ""), S)
+                Resultados.Add(C)
+            Next
+        End Using
+        For Each C As CLS_COLLECTION_CONCEPTOS In Resultados
+            Assert.Equal(0.0, C.Item("DVAC").Total)
+            Assert.True(C.Item("21").Capturado)
+            Assert.Equal(0.0, C.Item("30").Total)
+            Assert.Equal(5400.0, C.Item("54B").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' HYATTrm (#90): overtime pays a week given in two rows once (6 double hours at 400 / 8 x 2, half of it exempt)
+    ''' and skips a week with a row marked truncated; without annual totals a premium of 900 under the cap of 15 x 100
+    ''' is wholly exempt; a captured attendance bonus of 300 is paid; and the clause 26 payment's tax is charged positive,
+    ''' IMP1 less CRED being what 51 withholds.
+    ''' </summary>
+    <Fact>
+    Public Sub HyattPaysAnOvertimeWeekOnceExemptsAPremiumUnderTheCapPaysTheBonusAndChargesThePaymentsTax()
+        ConTablas(
+            Sub()
+                Dim F As New CLS_HYATTrm
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1", .TipoTrabajador = "A"}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+                Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+                H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+                F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+                Assert.Equal(6.0, C.Item("10").Cap1)
+                Assert.Equal(600.0, C.Item("10").Total, 6)
+                Assert.Equal(300.0, C.Item("EX10").Total, 6)
+
+                Dim tabla As New DataTable
+                For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima"}
+                    tabla.Columns.Add(columna)
+                Next
+                GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+                V.Item("21").Capturado = True
+                V.Item("21").Cap2 = 900
+                F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(T, New CLS_PERIODO With {.FechaInicial = #3/1/2024#}, V, Nothing)
+                Assert.Equal(900.0, V.Item("EX21").Total)
+                Assert.Equal(900.0, V.Item("21").Exento)
+                Assert.Equal(0.0, V.Item("21").Gravado)
+
+                Dim B As CLS_COLLECTION_CONCEPTOS = Conceptos("41", "41", "")
+                B.Item("41").Capturado = True
+                B.Item("41").Cap1 = 300
+                F.p_41_PREMIO_ASISTENCIA_(T, New CLS_PERIODO, B)
+                Assert.Equal(300.0, B.Item("41").Total)
+
+                Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("04 IMP1 CRED 51", "04", "51")
+                I.Item("04").Reglamento = 80
+                I.Item("04").Total = 6000
+                F.d_51B_REGLAMENTO_86_ESPECIAL_(T, New CLS_PERIODO, I, New CLS_SALDOS_COLLECTION)
+                Assert.True(I.Item("IMP1").Total > 0)
+                Assert.True(I.Item("51").Total > 0)
+                Assert.Equal(I.Item("51").Total, I.Item("IMP1").Total - I.Item("CRED").Total, 6)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' HYATTrm's settlement (CLS_HYATTrm_fin, #90): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' leave year (15 / 365 x 31 at 365); a dismissal whose type gives 3 indemnity months (paid in 32) and 20 days a year
+    ''' pays 32A at 20 days for each of 2 years, not the months again; and an attendance bonus captured in its second
+    ''' field (250) is paid.
+    ''' </summary>
+    <Fact>
+    Public Sub HyattSettlementPaysTheLeaveYearsAguinaldoTwentyDaysAYearAndABonusCapturedInItsSecondField()
+        ConTablas(
+            Sub()
+                Dim F As New CLS_HYATTrm_fin
+                Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15, .ClaveSucursal = "1",
+                                                   .Antiguedad = 2, .FechaBaja = #1/31/2024#, .TipoTrabajador = "A"}
+                Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "02", .IndemnizacionMeses = 3, .AntiguedadDias = 20}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2 DVIG 32 32A 41 PGR1 PERC", "30 32 32A 41", "")
+                F.p_30_AGUINALDO_(T, New CLS_PERIODO, C, N, Conceptos("EX30", "", ""))
+                Assert.Equal(465.0, C.Item("30").Total, 6)
+
+                F.p_32A_INDEMNIZACION_(T, New CLS_PERIODO, C, N)
+                Assert.Equal(14600.0, C.Item("32A").Total, 6)
+
+                C.Item("41").Capturado = True
+                C.Item("41").Cap2 = 250
+                F.p_41_PREMIO_ASISTENCIA_(T, New CLS_PERIODO, C, N)
+                Assert.Equal(250.0, C.Item("41").Total)
+            End Sub)
+    End Sub
+
 End Class
