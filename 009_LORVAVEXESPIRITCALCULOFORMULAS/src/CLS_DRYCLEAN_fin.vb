@@ -269,9 +269,9 @@ Public Class CLS_DRYCLEAN_fin
         Dim FechaInicio As Date
 
         Try
-            ' The year comes from the system clock, not the period. 01/01 reads the same
-            ' whether the culture puts the day or the month first.
-            FechaInicio = "01/01/" & Date.Now.Year.ToString()
+            ' The year is the leave date's. 01/01 reads the same whether the culture puts
+            ' the day or the month first.
+            FechaInicio = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString()
             If mFINIQUITO.FechaIngreso >= FechaInicio Then
                 FechaInicio = mFINIQUITO.FechaIngreso
             End If
@@ -523,12 +523,12 @@ Public Class CLS_DRYCLEAN_fin
                     End If
                 Else
                     ' The automatic calculation runs only when the key isn't EXTRA. Days run
-                    ' from January 1 of the current calendar year, or the hire date if later,
+                    ' from January 1 of the leave year, or the hire date if later,
                     ' to the leaving date inclusive, minus F, P, X and S absences. A positive
                     ' Dias_AntiguedadVig replaces the day count before absences are
                     ' subtracted.
                     If mFINIQUITO.ClaveFiniquito.Trim() <> "EXTRA" Then
-                        Dim FechaInicio As Date = "01/01/" & Date.Now.Year.ToString()
+                        Dim FechaInicio As Date = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString()
                         Dim _DIAS_PROPORCIONALES As Integer
                         If mFINIQUITO.FechaIngreso >= FechaInicio Then
                             FechaInicio = mFINIQUITO.FechaIngreso
@@ -951,7 +951,7 @@ Public Class CLS_DRYCLEAN_fin
 
                 Else ' liquidacion en automatico
                     ' LIQUIDACION CAJA AHORRO
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         .Total = mSALDOS.Item("64").Saldo()
                     End If
 
@@ -1314,7 +1314,7 @@ Public Class CLS_DRYCLEAN_fin
                     End If
                 Else
                     If Not mSALDOS.Item("54") Is Nothing Then
-                        .Total = mSALDOS.Item("54").Saldo() + mSALDOS.Item("54A").Saldo() + COnceptos.Item("42").Total * 2 - _DEVOLUCION_AF
+                        .Total = mSALDOS.Item("54").Saldo() + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo(), 0) + COnceptos.Item("42").Total * 2 - _DEVOLUCION_AF
                     End If
                 End If
             End With
