@@ -15359,4 +15359,31 @@ Public Class Part009FormulasTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' DRYCLEAN's settlement (CLS_DRYCLEAN_fin, #90): the aguinaldo of a leave on 31 January 2024 runs from 1 January of
+    ''' the leave year (31 days of 15/365 at 365 = 465); the savings box pays balance 64, which it checks for; and the fund
+    ''' returns the worker's 5000 and twice the 200 of 42 when the company's 54A balance is missing.
+    ''' </summary>
+    <Fact>
+    Public Sub DrycleanSettlementPaysTheLeaveYearsAguinaldoTheSavingsBoxAndAFundWithout54A()
+        Dim F As New CLS_DRYCLEAN_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15, .ClaveSucursal = "1"}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim sucursales As New DataTable
+        sucursales.Columns.Add("CLAVE_SUCURSAL")
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTRAHISSUjoindbSUCURSALjoindbREGIPATR").SetValue(Nothing, sucursales)
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2 49Y 42 54B", "30 49Y", "54B")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), N)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 5000})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+        A.Item("42").Total = 200
+        F.d_54B_DevFondoAhorroTrabajador(T, New CLS_PERIODO, A, Conceptos("54B", "", ""), S)
+        Assert.Equal(5400.0, A.Item("54B").Total)
+    End Sub
+
 End Class
