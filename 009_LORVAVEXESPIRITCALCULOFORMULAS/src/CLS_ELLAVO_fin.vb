@@ -304,10 +304,9 @@ Public Class CLS_ELLAVO_fin
                     'CALCULO POR FECHAS Y SALDOS DE VACACIONES 11/JUN/2015 
                     'VALIDACION PARA EL CASO FINIQUITO POR REEMPLAZO####
                     If mFINIQUITO.ClaveFiniquito.Trim() <> "F09" Then
-                        ' The year comes from the system clock, not from FechaBaja. The string
-                        ' converts through the current culture, and 01/01 reads the same
-                        ' day-first or month-first.
-                        fecha_cal = "01/01/" + Date.Now.Year.ToString()
+                        ' The year is FechaBaja's. The string converts through the current
+                        ' culture, and 01/01 reads the same day-first or month-first.
+                        fecha_cal = "01/01/" + mFINIQUITO.FechaBaja.Year.ToString()
                         'Si la fecha de Ingreso es mayor a la fecha calculada (1/Enero/año)
                         'Utilizar la fecha de ingreso para calcular el aguinaldo proporcional
                         If Trabajador.FechaIngreso >= fecha_cal Then
