@@ -14459,14 +14459,17 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' ELLAVO's settlement (#90): the savings box pays the balance of its deduction 64, and the worker's fund refund
+    ''' ELLAVO's settlement (#90): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the leave year (31
+    ''' days of 15/365 at 365 = 465); the savings box pays the balance of its deduction 64, and the worker's fund refund
     ''' counts a missing company balance 54A as 0 (1000 and twice the 42 of 100).
     ''' </summary>
     <Fact>
-    Public Sub EllavoSettlementPaysTheSavingsBoxAndAFundWithout54A()
+    Public Sub EllavoSettlementPaysTheLeaveYearsAguinaldoTheSavingsBoxAndAFundWithout54A()
         Dim F As New CLS_ELLAVO_fin
-        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365}
-        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y 54B 42", "49Y 42", "54B")
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15, .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2 49Y 54B 42", "30 49Y 42", "54B")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#})
+        Assert.Equal(465.0, A.Item("30").Total, 6)
         Dim S As New CLS_SALDOS_COLLECTION
         S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
         S.Add(New CLS_SALDOS With {.ClaveConcepto = "54", .Saldo = 1000})
