@@ -159,7 +159,7 @@ Partial Public Class CLS_IXBEFEN
             Dim vPrima16Prop As Double
             Dim vEuvProp As Double
 
-            Dim vIsptProp, vIsptPropIsptExtra, vIsptEuvProp As Double
+            Dim vIsptProp, vIsptPropIsptExtra, vIsptPropIsptExtra16A, vIsptEuvProp As Double
             '30 DIAS PARA EL CALCULO DE IMPUESTOS DIARIO PROPORCIONAL MENSUAL NEGATIVO
 
             'CALCULO ISPT DIARIO----------------------------------------------------------------------------------
@@ -246,12 +246,12 @@ Partial Public Class CLS_IXBEFEN
                 'calculo de Factor ISPT
                 If vImporteProporcional <> 0 Then
                     vImporteUnitarioIsptDiferente = vIsptDifImporteExtra / vImporteProporcional 'Calculo de factor 
-                    vIsptPropIsptExtra = vPrima16Prop * vImporteUnitarioIsptDiferente
+                    vIsptPropIsptExtra16A = vPrima16Prop * vImporteUnitarioIsptDiferente
                 Else
-                    vIsptPropIsptExtra = 0
+                    vIsptPropIsptExtra16A = 0
                 End If
             Else
-                vIsptPropIsptExtra = 0
+                vIsptPropIsptExtra16A = 0
             End If
 
 
@@ -277,7 +277,7 @@ Partial Public Class CLS_IXBEFEN
             If moCONCEPTOS("51B").Capturado Then
                 moCONCEPTOS("51B").Total = moCONCEPTOS("51B").Cap1
             Else
-                moCONCEPTOS("51B").Total = vIsptDifImporte + vIsptProp + vIsptPropIsptExtra + vIsptEuvProp
+                moCONCEPTOS("51B").Total = vIsptDifImporte + vIsptProp + vIsptPropIsptExtra + vIsptPropIsptExtra16A + vIsptEuvProp
                 ' The sum of the proportional taxes is floored at 0.
                 If moCONCEPTOS("51B").Total < 0 Then
                     moCONCEPTOS("51B").Total = 0
@@ -496,7 +496,7 @@ Partial Public Class CLS_IXBEFEN
             '1 EXTRAER AUSENTISMOS ACUMULADOS
             vAusentismosAcumulado = moANUALES("DAUS").AcumuladoMensual
             vAusentismosAcumulado = vAusentismosAcumulado - (moANUALES("DINCAP").AcumuladoMensual + moANUALES("DIASM").AcumuladoMensual + moANUALES("DIAST").AcumuladoMensual)
-            If vDiasProporcionales >= 7 Then
+            If vAusentismosAcumulado >= 7 Then
                 vAusentismosAcumulado = vAusentismosAcumulado - 7
             Else
                 vAusentismosAcumulado = 0
@@ -574,6 +574,10 @@ Partial Public Class CLS_IXBEFEN
                 If vDiasCuotasTotal < vFaltas + vDiasInvalidezVAusentismos Then
                     vFaltas = 0
                 End If
+                vDiasProporcionalesEMP25 = vDiasCuotasTotal
+                vDiasProporcionalesEMP3 = vDiasCuotasTotal
+                vDiasProporcionalesEMP9 = vDiasCuotasTotal
+                vDiasProporcionalesEMP6 = vDiasCuotasTotal
 
                 ' Only the part of the integrated salary above three times the base wage is
                 ' charged. Example: 500 over 3 × 100 leaves 200; at 0.4 over 15 days that gives
