@@ -445,11 +445,11 @@ Partial Public Class CLS_IXBEFEN
                     If gPARAMS02.DescuentoComedor And Mid(mObservaciones.Trim.ToUpper, 1, 1) <> "N" Then
 
                         If Mid(mTRA.CategoriaFactor, 1, 1) = "C" Then
-                            ' These are the literal amounts charged: 0.05 for category C and
-                            ' 0.01 for all others.
-                            mCON("59").Total = 0.05
+                            ' The charge is a fraction of the daily UMA or minimum wage: 0.05
+                            ' for category C and 0.01 for all others.
+                            mCON("59").Total = mSalario * 0.05
                         Else
-                            mCON("59").Total = 0.01
+                            mCON("59").Total = mSalario * 0.01
 
                         End If
 
