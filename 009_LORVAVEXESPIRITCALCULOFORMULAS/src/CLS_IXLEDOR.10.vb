@@ -90,6 +90,8 @@ Partial Public Class CLS_IXLEDOR
                         .Item("58A").total = .Item("58A").Cap1
                     ElseIf mPERIODO.IsMesFin And mANUALES.Item("58A").AcumuladoMensual < 69 Then
                         .Item("58A").total = 69 - mANUALES.Item("58A").AcumuladoMensual
+                    ElseIf mPERIODO.IsMesFin Then
+                        .Item("58A").total = 0
                     Else
                         ' In every other case 69 / 2 = 34.5 is charged.
                         .Item("58A").total = 69 / 2
@@ -110,6 +112,8 @@ Partial Public Class CLS_IXLEDOR
                         .Item("58B").total = .Item("58B").Cap1
                     ElseIf mPERIODO.IsMesFin And mANUALES.Item("58B").AcumuladoMensual < 5 Then
                         .Item("58B").total = 5 - mANUALES.Item("58B").AcumuladoMensual
+                    ElseIf mPERIODO.IsMesFin Then
+                        .Item("58B").total = 0
                     Else
                         .Item("58B").total = 5 / 2
                     End If
