@@ -283,10 +283,9 @@ Partial Public Class CLS_IXLEDOR : Implements I_FORMULARIO
 	Public Function c_PROAG_PROVISION_AGUINALDO_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 		Try
 			Dim cCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-			' DateDiff by year counts calendar-year boundaries crossed, not completed
-			' anniversaries, and the +1 makes the first year 1. A hire in December with a
-			' period ending the next January gives 2.
-			Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+			' Seniority counts completed anniversaries, and the +1 makes the first year 1. A
+			' hire in December with a period ending the next January gives 1.
+			Dim Antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 			Dim rows() As DataRow
 			Dim row As DataRow
 			Dim aguinaldo As Double
@@ -315,7 +314,7 @@ Partial Public Class CLS_IXLEDOR : Implements I_FORMULARIO
 			If totdias = 31 And Mid(cPERIODO.Categoria, 1, 1) = "Q" And cPERIODO.IsMesFin And Mid(cTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
 				DiasAgregarDeMesAnterior = 1
 			End If
-			Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+			Dim Antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 			Dim rows() As DataRow
 			Dim row As DataRow
 			Dim aguinaldo As Double
@@ -342,7 +341,7 @@ Partial Public Class CLS_IXLEDOR : Implements I_FORMULARIO
 			If totdias = 31 And Mid(cPERIODO.Categoria, 1, 1) = "Q" And cPERIODO.IsMesFin And Mid(cTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
 				DiasAgregarDeMesAnterior = 1
 			End If
-			Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+			Dim Antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 			Dim rows() As DataRow
 			Dim row As DataRow
 			Dim vacaciones As Double
@@ -360,7 +359,7 @@ Partial Public Class CLS_IXLEDOR : Implements I_FORMULARIO
 	Public Function c_PROPV_PROVISION_PRIMA_VACACIONES_(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
 		Try
 			Dim cCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-			Dim Antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+			Dim Antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 			Dim rows() As DataRow
 			Dim row As DataRow
 			Dim PvaC As Double
