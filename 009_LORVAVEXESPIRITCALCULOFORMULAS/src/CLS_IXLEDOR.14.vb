@@ -267,7 +267,7 @@ Partial Public Class CLS_IXLEDOR
 					mCONCEPTOS.Item("B2%N").Total += mCONCEPTO.Total
 				End If
 								
-				If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) Then
+				If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") <> 0 Then
 					mCONCEPTOS.Item("BIETU").Total += mCONCEPTO.Total
 				End If
 				
