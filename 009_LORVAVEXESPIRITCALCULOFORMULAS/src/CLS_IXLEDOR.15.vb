@@ -288,10 +288,11 @@ Partial Public Class CLS_IXLEDOR
 
 
         Catch ex As Exception
-            ' The exception is shown and not rethrown, so the caller cannot tell the run
+            ' The exception is shown and then rethrown, so the caller can tell the run
             ' failed. Concepts written before the failing step stay in mCONCEPTOS, and each
             ' failing employee raises its own message box.
             MessageBox.Show("CLS_IXLEDOR.ProcesarCalculo : " + ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -356,9 +357,10 @@ Partial Public Class CLS_IXLEDOR
 
             End If
         Catch ex As Exception
-            ' Same handling as the ordinary payroll: the message is shown, the error is not
+            ' Same handling as the ordinary payroll: the message is shown, the error is
             ' rethrown, and partial results stay in mCONCEPTOS.
             MessageBox.Show("ProcesarCalculoAguinaldo : " + ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
