@@ -242,10 +242,11 @@ Partial Public Class CLS_IXLEDOR
                             mSEMANAACTUAL.HorasExtraTotales += mTIEMPOEXTRA.HorasExtraTotales
 
                             mSEMANAACTUAL.HorasExtra_fijas += mTIEMPOEXTRA.HorasExtra_fijas
+                            mSEMANAACTUAL.IsSemanaTrunca = mSEMANAACTUAL.IsSemanaTrunca Or mTIEMPOEXTRA.IsSemanaTrunca
 
                             mSEMANAACTUAL.ClavePeriodo = mTIEMPOEXTRA.ClavePeriodo
                             mSEMANAACTUAL.Semana = mTIEMPOEXTRA.Semana
-                            mTIEMPOSEXTRAS.Add(mSEMANAACTUAL)
+                            If mTIEMPOEXTRA.Semana <> nSemana Then mTIEMPOSEXTRAS.Add(mSEMANAACTUAL)
                             nSemana = mTIEMPOEXTRA.Semana
 
                         Next
@@ -292,7 +293,7 @@ Partial Public Class CLS_IXLEDOR
                             mTIEMPOEXTRA.HorasExtraTriples += IIf(mTIEMPOEXTRA.HorasExtraActuales >= mResidualFestivo, mTIEMPOEXTRA.HorasExtraActuales - mResidualFestivo, 0)
 
                             ' EXCENTO EL RESIDUAL
-                            If mSEMANAACTUAL.IsSemanaTrunca = False Then
+                            If mTIEMPOEXTRA.IsSemanaTrunca = False Then
                                 mReturn = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mTIEMPOEXTRA.HorasExtraDobles, 0, mExentos, nAcumuladoExentos, .Item("10").Exento_UMA)
 
                                 .Item("10").Cap1 += mTIEMPOEXTRA.HorasExtraDobles
@@ -334,15 +335,15 @@ Partial Public Class CLS_IXLEDOR
 
                                 nAcumuladoExentos += mReturn(3)
                                 mResidual = mReturn(1)
-                                ' Holiday pay takes its whole returned exempt amount whenever
-                                ' some cap remains and holiday pay exists. It then closes the
-                                ' week's cap, even when that amount was smaller than what
-                                ' remained.
+                                ' Holiday pay takes its returned exempt amount, up to the
+                                ' remaining cap, whenever some cap remains and holiday pay
+                                ' exists. It then closes the week's cap, even when that amount
+                                ' was smaller than what remained.
                                 If mResidual >= mRESIDUAL_UMA_ACTUAL Or (mRESIDUAL_UMA_ACTUAL > 0 And .Item("17").Total <> 0 And mTIEMPOEXTRA.FestivoActual > 0) Then
 
                                     If mRESIDUAL_UMA_ACTUAL > 0 Then
-                                        .Item("EX17").Total += mReturn(1)
-                                        .Item("17").Exento += mReturn(1)
+                                        .Item("EX17").Total += Math.Min(mReturn(1), mRESIDUAL_UMA_ACTUAL)
+                                        .Item("17").Exento += Math.Min(mReturn(1), mRESIDUAL_UMA_ACTUAL)
                                         .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
                                         mRESIDUAL_UMA_ACTUAL = 0
                                     ' This branch adds no exemption. It only recomputes
