@@ -152,7 +152,8 @@ Partial Public Class CLS_IXLEDOR
                                 ' Concepts 10, 17 and 18 must be calculated before this runs,
                                 ' or their exempt parts read whatever they held before.
                                 Dim SumExentos As Double = mCONCEPTOS.Item("10").Exento + mCONCEPTOS.Item("17").Exento + mCONCEPTOS.Item("18").Exento
-                                If SumExentos > ExentoMax Then mCONCEPTOS.Item("10C").Exento = ExentoMax - SumExentos
+                                If SumExentos > ExentoMax Then mCONCEPTOS.Item("10C").Exento = 0
+                                mCONCEPTOS.Item("10C").Gravado = mCONCEPTOS.Item("10C").Total - mCONCEPTOS.Item("10C").Exento
                             End If
 
                             ' EX10 and EXEN accumulate, so running this twice in one pay run
