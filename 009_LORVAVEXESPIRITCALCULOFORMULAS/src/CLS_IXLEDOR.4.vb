@@ -59,10 +59,9 @@ Partial Public Class CLS_IXLEDOR
                         If dias_mes = 31 And Mid(mPERIODO.Categoria, 1, 1) = "Q" And mPERIODO.IsMesFin And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
                             proporcionnomina = 1
                         End If
-                        ' DateDiff by year counts year boundaries crossed, not full anniversaries,
-                        ' and then adds 1. For example, hired in December 2020 with the period
-                        ' ending in January 2021, this gives 1 + 1 = 2.
-                        antiguedad = DateAndTime.DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Completed years of service, plus 1. For example, hired in December 2020
+                        ' with the period ending in January 2021, this gives 0 + 1 = 1.
+                        antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' The worker type has its single quotes doubled so it stays a valid
                         ' DataTable.Select string literal. Seniority is matched as a quoted value.
                         integracionRows = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim.Replace("'", "''") & "' AND antiguedad = '" & antiguedad & "'")
@@ -240,7 +239,7 @@ Partial Public Class CLS_IXLEDOR
                                 End If
 
                             Else 'Calculo sin ingrsos anuales
-                                If (dbSALARIOMINIMODF > .Item("21").Total) And (.Item("21").Total > 0) Then
+                                If dbSALARIOMINIMODF > .Item("21").Total Then
                                     .Item("EX21").Total = .Item("21").Total
                                     .Item("PGR1").Total += (.Item("21").Total - dbSALARIOMINIMODF)
                                     .Item("21").Exento = .Item("21").Total
@@ -367,7 +366,7 @@ Partial Public Class CLS_IXLEDOR
                                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                                     End If
                                 Else
-                                    If (dbSALARIOMINIMODF > .Item("21").Total) And (.Item("21").Total > 0) Then
+                                    If .Item("21").Total > dbSALARIOMINIMODF Then
                                         .Item("EX21").Total = dbSALARIOMINIMODF
                                         .Item("PGR1").Total += (.Item("21").Total - dbSALARIOMINIMODF)
                                         .Item("21").Exento = dbSALARIOMINIMODF
@@ -446,7 +445,7 @@ Partial Public Class CLS_IXLEDOR
 
                         Else
                             'PRIMA VACACIONAL EXENTA SIN ACUMULADOS'
-                            If (dbSALARIOMINIMODF > .Item("21").Total) And (.Item("21").Total > 0) Then
+                            If dbSALARIOMINIMODF > .Item("21").Total Then
                                 .Item("EX21").Total = .Item("21").Total
                                 .Item("PGR1").Total += (.Item("21").Total - dbSALARIOMINIMODF)
                                 .Item("21").Exento = .Item("21").Total
