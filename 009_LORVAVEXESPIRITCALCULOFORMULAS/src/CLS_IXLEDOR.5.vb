@@ -10,6 +10,7 @@ Partial Public Class CLS_IXLEDOR
         Try
             With mCONCEPTOS
 
+                .Item("27B").Total = 0
                 If .Item("27B").Capturado Then
                     .Item("27B").Total = .Item("27B").Cap1
                 End If
@@ -331,6 +332,7 @@ Partial Public Class CLS_IXLEDOR
     Public Function p_31A_GRATIFICACION_ESPECIAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
+                .Item("31A").Total = 0
                 If .Item("31A").Capturado Then
                     .Item("31A").Total = .Item("31A").Cap1
 
