@@ -520,8 +520,8 @@ Partial Public Class CLS_IXLEDOR
                     End If
                 Else
                     ' This uses the same formula as the worker share: the annual accumulation
-                    ' of 54 less half of concept 71.
-                    .Total = mCONCEPTOS.Item("54").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
+                    ' of 54A less half of concept 71.
+                    .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
                 End If
             End With
 
