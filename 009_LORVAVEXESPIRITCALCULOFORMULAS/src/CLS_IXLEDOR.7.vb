@@ -84,7 +84,7 @@ Partial Public Class CLS_IXLEDOR
                             If mTRABAJADOR.ClaveCompania.Trim = "006" And mPERIODO.IsMesFin Then
                                 ' For company 006 at month end, the part of 250 not yet paid this
                                 ' month is prorated over days worked in the month.
-                                lImporteTotal = (250 - mANUALES.Item("45").AcumuladoMensual) / lDiasMes * lDiasTot + (mCONCEPTOS.Item("DIASO").Total() + mANUALES.Item("DIASO").AcumuladoMensual())
+                                lImporteTotal = (250 - mANUALES.Item("45").AcumuladoMensual) / lDiasMes * (lDiasTot + mCONCEPTOS.Item("DIASO").Total() + mANUALES.Item("DIASO").AcumuladoMensual())
                             End If
                             ' SPA qualifies from 21 days, while SNA below needs more than 21.
                             If mTRABAJADOR.ClaveCompania.Trim = "002" And mPERIODO.IsMesFin And mTRABAJADOR.TipoFactor.Trim = "SPA" And lDiasTot >= 21 Then lImporteTotal = 440
@@ -505,7 +505,7 @@ Partial Public Class CLS_IXLEDOR
                                                mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total, 0)
                     Else
                         lBase = IIf(lDias > 0, (mANUALES.Item("PGR1").AcumuladoMensual + .Item("PGR1").Total + _
-                                             mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / lDias * lDiasProyecta, 0)
+                                             mANUALES.Item("PSGR").AcumuladoMensual + .Item("PSGR").Total) / (lDias + lDiasAc) * lDiasProyecta, 0)
                     End If
                     ' The first non-zero capture replaces both PGR1 and the base.
                     If .Item("PGR1").Cap1 <> 0 Then
