@@ -162,21 +162,21 @@ Partial Public Class CLS_IXLEDOR
                 mSUELDO_PERCIBIDO = .Item("DNOM").Total + .Item("DPEND").Total
 
                 ' Turns the period amount into a monthly equivalent through a daily rate. Example:
-                ' 5000 / 15 × 30.4166 ≈ 10138.87. If DNOM + DPEND is zero, this Double division
-                ' gives Infinity or NaN rather than an exception.
-                Dim mSUELDO_DIARIO = .Item("PGR1").Total / mSUELDO_PERCIBIDO * mDIASAJUSTE
+                ' 5000 / 15 × 30.4166 ≈ 10138.87. If DNOM + DPEND is zero, the monthly
+                ' equivalent is taken as 0.
+                Dim mSUELDO_DIARIO As Double = If(mSUELDO_PERCIBIDO <> 0, .Item("PGR1").Total / mSUELDO_PERCIBIDO * mDIASAJUSTE, 0.0)
 
                 ' The first nonzero capture replaces PGR1 and the monthly base, whether or not
                 ' Capturado is set.
                 If .Item("PGR1").Cap1 <> 0 Then
                     .Item("PGR1").Total = .Item("PGR1").Cap1
-                    mSUELDO_DIARIO = .Item("PGR1").Total / mSUELDO_PERCIBIDO * mDIASAJUSTE
+                    mSUELDO_DIARIO = If(mSUELDO_PERCIBIDO <> 0, .Item("PGR1").Total / mSUELDO_PERCIBIDO * mDIASAJUSTE, 0.0)
                 ElseIf .Item("PGR1").Cap2 <> 0 Then
                     .Item("PGR1").Total = .Item("PGR1").Cap2
-                    mSUELDO_DIARIO = .Item("PGR1").Total / mSUELDO_PERCIBIDO * mDIASAJUSTE
+                    mSUELDO_DIARIO = If(mSUELDO_PERCIBIDO <> 0, .Item("PGR1").Total / mSUELDO_PERCIBIDO * mDIASAJUSTE, 0.0)
                 ElseIf .Item("PGR1").Cap3 <> 0 Then
                     .Item("PGR1").Total = .Item("PGR1").Cap3
-                    mSUELDO_DIARIO = .Item("PGR1").Total / mSUELDO_PERCIBIDO * mDIASAJUSTE
+                    mSUELDO_DIARIO = If(mSUELDO_PERCIBIDO <> 0, .Item("PGR1").Total / mSUELDO_PERCIBIDO * mDIASAJUSTE, 0.0)
                 End If
 
                 ' All three tables are looked up by the monthly equivalent, not by the period
