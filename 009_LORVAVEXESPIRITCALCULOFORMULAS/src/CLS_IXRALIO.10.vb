@@ -421,9 +421,10 @@ Partial Public Class CLS_IXRALIO
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' An exception stops the remaining steps and is only shown, not rethrown. The concepts
-            ' stay partly computed, and the caller sees a normal return.
+            ' An exception stops the remaining steps. It is shown and then rethrown, so the caller
+            ' does not see a normal return with partly computed concepts.
             MessageBox.Show("CLS_IXRALIO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
