@@ -13,9 +13,10 @@ Partial Public Class CLS_IXRALIO
             Dim NOMINA As Boolean = mTRABAJADOR.CalcularNomina
 
         Catch ex As Exception
-            ' Errors never reach the caller: the message is shown in a modal box, blocking until
-            ' dismissed, and the method then returns normally.
+            ' The message is shown in a modal box, blocking until dismissed, and the error is
+            ' then passed on to the caller.
             MessageBox.Show("ProcesarCalculoEspecial2 : " & ex.Message)
+            Throw
         End Try
     End Sub
 
