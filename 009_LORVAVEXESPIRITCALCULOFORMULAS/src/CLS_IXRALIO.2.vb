@@ -90,10 +90,11 @@ Partial Public Class CLS_IXRALIO
                 mSumaTiempoExtra.HorasExtraActuales += mTiempoExtra.HorasExtraActuales
                 mSumaTiempoExtra.HorasExtraAnteriores += mTiempoExtra.HorasExtraAnteriores
                 mSumaTiempoExtra.HorasExtraTotales += mTiempoExtra.HorasExtraTotales
+                mSumaTiempoExtra.IsSemanaTrunca = mSumaTiempoExtra.IsSemanaTrunca Or mTiempoExtra.IsSemanaTrunca
                 mSumaTiempoExtra.ClavePeriodo = mTiempoExtra.ClavePeriodo
                 mSumaTiempoExtra.Semana = mTiempoExtra.Semana
 
-                mLista.Add(mSumaTiempoExtra)
+                If mTiempoExtra.Semana <> iCALC Then mLista.Add(mSumaTiempoExtra)
                 iCALC = mTiempoExtra.Semana
             Next
 
@@ -118,7 +119,7 @@ Partial Public Class CLS_IXRALIO
                     mTiempoExtra.HorasExtraTriples += IIf(mTiempoExtra.HorasExtraActuales >= nGravados, mTiempoExtra.HorasExtraActuales - nGravados, 0)
 
 
-                    If Not mSumaTiempoExtra.IsSemanaTrunca Then
+                    If Not mTiempoExtra.IsSemanaTrunca Then
                         'CONCEPTO 10 
                         'MODULO DE CALCULO DE  HORAS EXTRAS 
                         nFestivos = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, mTiempoExtra.HorasExtraDobles, 0, mDOS, mSUMAPERCEPCIONES, .Item("10").Exento_UMA)
@@ -128,7 +129,7 @@ Partial Public Class CLS_IXRALIO
                         .Item("PGR1").Total += nFestivos(2)
                         .Item("10").Exento += nFestivos(1)
                         .Item("10").Gravado = .Item("10").Total - .Item("10").Exento
-                        mSUMAPERCEPCIONES += nFestivos(3)
+                        mSUMAPERCEPCIONES += nFestivos(1)
 
                         'CONCEPTO 11
                         'MODULO DE CALCULO DE  HORAS EXTRAS 
@@ -149,7 +150,7 @@ Partial Public Class CLS_IXRALIO
                         .Item("PGR1").Total += xDescanso(2)
                         .Item("17").Exento += xDescanso(1)
                         .Item("17").Gravado = .Item("17").Total - .Item("17").Exento
-                        mSUMAPERCEPCIONES += xDescanso(3)
+                        mSUMAPERCEPCIONES += xDescanso(1)
 
                         'CONCEPTO 18
                         'MODULO DE CALCULO DE  HORAS EXTRAS 
@@ -160,7 +161,7 @@ Partial Public Class CLS_IXRALIO
                         .Item("PGR1").Total += xDescansoL(2)
                         .Item("18").Exento += xDescansoL(1)
                         .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
-                        mSUMAPERCEPCIONES += xDescansoL(3)
+                        mSUMAPERCEPCIONES += xDescansoL(1)
                     End If
                 Next
                 ' EXEN receives the EX10, EX17 and EX18 totals once, after all weeks have been
