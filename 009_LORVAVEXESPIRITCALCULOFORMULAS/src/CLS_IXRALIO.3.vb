@@ -242,7 +242,7 @@ Partial Public Class CLS_IXRALIO
 
 
                     Else
-                        If SMGDF > .Item("21").Total And .Item("21").Total > 0 Then
+                        If .Item("21").Total > SMGDF Then
                             .Item("EX21").Total = SMGDF
                             .Item("21").Exento = SMGDF
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
@@ -353,7 +353,7 @@ Partial Public Class CLS_IXRALIO
                             End If
 
                         Else
-                            If SMGDF > .Item("21").Total And .Item("21").Total > 0 Then
+                            If .Item("21").Total > SMGDF Then
                                 .Item("EX21").Total = SMGDF
                                 .Item("21").Exento = SMGDF
                                 .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
@@ -426,7 +426,7 @@ Partial Public Class CLS_IXRALIO
                         End If
 
                     Else
-                        If SMGDF > .Item("21").Total And .Item("21").Total > 0 Then
+                        If .Item("21").Total > SMGDF Then
                             .Item("EX21").Total = SMGDF
                             .Item("PGR1").Total += .Item("21").Total - SMGDF
                             .Item("21").Exento = SMGDF
