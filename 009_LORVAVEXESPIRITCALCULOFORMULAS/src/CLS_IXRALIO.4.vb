@@ -604,7 +604,7 @@ Partial Public Class CLS_IXRALIO
                     End If
                 Else
                     ' obtiene la liquidacion de la empresa 
-                    .Total = mCONCEPTOS("54").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
+                    .Total = mCONCEPTOS("54A").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
                 End If
             End With
         Catch ex As Exception
