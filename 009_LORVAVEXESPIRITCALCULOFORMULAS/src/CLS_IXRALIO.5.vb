@@ -389,11 +389,11 @@ Partial Public Class CLS_IXRALIO
                 If gPERIODO.IsMesFin Then
                     pSUELDO = IIf(pDIAS > 0, ANUALES.Item("PGR1").AcumuladoMensual + gCONCEPTOS.Item("PGR1").Total, 0)
                 Else
-                    ' Not month end: current plus accumulated pay is divided by this period's
-                    ' days only, then scaled to DiasProyecta. Example: nothing accumulated,
+                    ' Not month end: current plus accumulated pay is divided by current plus
+                    ' accumulated days, then scaled to DiasProyecta. Example: nothing accumulated,
                     ' 7,000 for 7 days, DiasProyecta 30.4 gives 30,400. A pDIAS of zero gives
                     ' a base of 0.
-                    pSUELDO = IIf(pDIAS > 0, (((ANUALES.Item("PGR1").AcumuladoMensual) + (gCONCEPTOS.Item("PGR1").Total)) / pDIAS * tmpDiasProyecta), 0)
+                    pSUELDO = IIf(pDIAS > 0, (((ANUALES.Item("PGR1").AcumuladoMensual) + (gCONCEPTOS.Item("PGR1").Total)) / pSGDAC * tmpDiasProyecta), 0)
                 End If
 
                 ' A nonzero capture replaces both PGR1 and the projected base, so it is used
