@@ -13,8 +13,8 @@ Partial Public Class CLS_IXRALIO
             DiasMensual = 30.4166
 
             Dim dnom_dpend As Double
-            ' If DNOM + DPEND is zero, this Double division does not throw. It yields an infinite
-            ' or NaN projection.
+            ' If DNOM + DPEND is zero, the projection is taken as 0 so no infinite or NaN value
+            ' reaches the tax concepts.
             dnom_dpend = CONC("DNOM").Total + CONC("DPEND").Total
             Dim TOTAL_ANUAL = CONC("PGR1").Total / dnom_dpend * DiasMensual
             ' For PGR1 the first nonzero of Cap1, Cap2, Cap3 wins even when Capturado is not set.
@@ -29,6 +29,7 @@ Partial Public Class CLS_IXRALIO
                 CONC("PGR1").Total = CONC("PGR1").Cap3
                 TOTAL_ANUAL = CONC("PGR1").Total / dnom_dpend * DiasMensual
             End If
+            If dnom_dpend = 0 Then TOTAL_ANUAL = 0
 
             Dim TablaIsptMensual As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(TOTAL_ANUAL)
             Dim TablaSubsidioMensual As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(TOTAL_ANUAL)
