@@ -417,6 +417,7 @@ Partial Public Class CLS_IXBEFEN
                             If MOD_CALCULO = "F" And mCONCEPTOS.Item("42").IsFiniquito = False Then
                                 'CAPTURADO
                                 gravado = 0
+                                mCONCEPTOS.Item("42").Exento = gravado
                                 mCONCEPTOS.Item("42").Cap1 = gravado
                                 mCONCEPTOS.Item("42").Cap2 = gravado
                                 mCONCEPTOS.Item("42").Cap3 = gravado
@@ -480,7 +481,8 @@ Partial Public Class CLS_IXBEFEN
                         End If
 
                         .Item("42").Total = gravado
-                        .Item("EX42").Total = gravado
+                        .Item("42").Gravado = .Item("42").Total - .Item("42").Exento
+                        .Item("EX42").Total = .Item("42").Exento
                         .Item("PSGR").Total += .Item("42").Total - .Item("EX42").Total
                     End With
                 End With
