@@ -495,8 +495,9 @@ Partial Public Class CLS_JALDETRO
                 Dim vConcepto As String = vTmpConcepto.Clave.Trim & ","
                 ' InStr gives the 1-based position of the key, or 0. Under late binding, And with
                 ' the Boolean (True is -1) keeps that position only when the type is "P", so any
-                ' nonzero result means the key is listed and the concept is a perception.
-                If (InStr(gPARAMS02.ConceptosPrevisionSocial, vConcepto) And vTmpConcepto.TipoConcepto.Trim = "P") Then
+                ' nonzero result means the key is listed and the concept is a perception. A comma
+                ' is put in front of both the list and the key so only whole keys match.
+                If (InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & vConcepto) And vTmpConcepto.TipoConcepto.Trim = "P") Then
                     vCONCEPTOS("49").Total += vTmpConcepto.Total
                 End If
             Next
