@@ -202,7 +202,6 @@ Partial Public Class CLS_JALDETRO
             With mTRABAJADOR
                 With mCONCEPTOS
                     With mPERIODO
-                        MessageBox.Show("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal)
 
                         Dim dtAusentismos As DataTable = mTRABAJADOR.GetAusentismos
                         Dim condicion As String
@@ -216,7 +215,6 @@ Partial Public Class CLS_JALDETRO
                             condicion = "(fecha_ausentismo>=#" & Format(.FechaInicial, "MM/dd/yyyy") & "#) AND (fecha_ausentismo<=#" & Format(.FechaFinal, "MM/dd/yyyy") & "#) AND (tipo_ausentismo IN ('PE'))"
                             total = dtAusentismos.Select(condicion).Length
                         End If
-                        MessageBox.Show("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal & "  total: " & total)
                         mCONCEPTOS.Item("DPE").Total = total
                     End With
                 End With
