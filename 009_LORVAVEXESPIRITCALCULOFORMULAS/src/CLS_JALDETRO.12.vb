@@ -179,7 +179,7 @@ Partial Public Class CLS_JALDETRO
                     mCONCEPTOS.Item("B2%N").Total += mCONCEPTO.Total
                 End If
 
-                If InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim()) Then
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim() & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += mCONCEPTO.Total
                 End If
             Next
@@ -413,9 +413,9 @@ Partial Public Class CLS_JALDETRO
             fechaText = (FechaIngresoDia) & "/" & FechaIngresoMes & "/" & System.DateTime.Now.Year.ToString
         End If
 
-        ' The string is parsed with the current culture, so its day/month/year order must match
-        ' that culture's short date order or the day and month swap.
-        fechaConvertida = Convert.ToDateTime(fechaText)
+        ' The string is parsed with an explicit day/month/year format, independent of the
+        ' current culture.
+        fechaConvertida = Date.ParseExact(fechaText, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         ' The anniversary date has no time part. An anniversary falling on today therefore gives a
         ' difference of 0, and the previous year's date is returned.
         If CInt(DateDiff(DateInterval.Day, fechaConvertida, Date.Now)) > 0 Then
@@ -431,7 +431,7 @@ Partial Public Class CLS_JALDETRO
             Else                '<-- Todos son Trabajadores que no ingresaron un 29 de Febrero
                 fechaText = (FechaIngresoDia) & "/" & FechaIngresoMes & "/" & (System.DateTime.Now.Year - 1).ToString
             End If
-            fnUltimoAniversario = Convert.ToDateTime(fechaText)
+            fnUltimoAniversario = Date.ParseExact(fechaText, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
         '
     End Function
