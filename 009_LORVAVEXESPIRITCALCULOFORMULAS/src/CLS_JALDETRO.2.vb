@@ -315,9 +315,10 @@ ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
                         TeAcum.HorasExtraAnteriores += TE.HorasExtraAnteriores
                         TeAcum.HorasExtraTotales += TE.HorasExtraTotales
                         TeAcum.HorasExtra_fijas += TE.HorasExtra_fijas
+                        TeAcum.IsSemanaTrunca = TeAcum.IsSemanaTrunca Or TE.IsSemanaTrunca
                         TeAcum.ClavePeriodo = TE.ClavePeriodo
                         TeAcum.Semana = TE.Semana
-                        ColConcepTe.Add(TeAcum)
+                        If Not (TE.Semana = SemanaCompara) Then ColConcepTe.Add(TeAcum)
                         SemanaCompara = TE.Semana
                     Next
 
@@ -354,7 +355,7 @@ ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
                         HE.HorasExtraTriples += IIf(HE.HorasExtraActuales >= Se, HE.HorasExtraActuales - Se, 0)
                         '------------------- CALCULO CORRESPONDIENTE PARA LAS DOS CEROS / PARA NOMINAS 01 y 02---------------------------------
                         'no se calcula el ciclo si es semana truncada
-                        If Not TeAcum.IsSemanaTrunca Then
+                        If Not HE.IsSemanaTrunca Then
                             ' The result is used as follows: element 0 is the amount, 1 its exempt
                             ' part, 2 what goes to PGR1, and 3 what ExDoblesAnt carries into the
                             ' later calls for the same week.
@@ -445,7 +446,7 @@ ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
                                 .Item("18").Exento += 0
                                 .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
 
-                                valHoraExTrunc = 0
+                                valHoraExTrunc = IIf(rExento > 0, 0, valHoraExTrunc)
                             End If
 
                             rFijas = SUB_HORAS_EXTRAS_FIJAS_P_(mTRABAJADOR, mPERIODO, HE.HorasExtra_fijas, 0, CInt(S), ExDoblesAnt, .Item("10C").Exento_UMA)
@@ -466,13 +467,13 @@ ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
                                 .Item("10C").Exento += rFijas(1)
                                 .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
 
-                                valHoraExTrunc -= rDescanso(1)
+                                valHoraExTrunc -= rFijas(1)
                                 valHoraExTrunc = IIf(valHoraExTrunc <= 0, 0, valHoraExTrunc)
-                            ' Unlike holiday and rest day, this branch still exempts the whole
-                            ' rExento when the cap is used up.
+                            ' As with holiday and rest day, fixed overtime becomes entirely
+                            ' taxable once the cap is used up.
                             ElseIf .Item("10C").Total <> 0 And rExento >= 0 Then
-                                .Item("EX10").Total += rExento
-                                .Item("10C").Exento += rExento
+                                .Item("EX10").Total += 0
+                                .Item("10C").Exento += 0
                                 .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
 
                                 valHoraExTrunc = 0
