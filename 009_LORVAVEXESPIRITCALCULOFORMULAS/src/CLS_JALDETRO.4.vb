@@ -337,8 +337,8 @@ Partial Public Class CLS_JALDETRO
                 ' Cleared first, so worker factor types outside the list end with a zero total and
                 ' nothing is added to PGR1.
                 .Item("20B").Total = 0
-                ' This is a substring match against "SA,SE", not a comparison with each code.
-                If InStr("SA,SE", mTRABAJADOR.TipoFactor.Trim) <> 0 Then
+                ' The factor type is matched as ",code," against the list, so only SA and SE pass.
+                If InStr(",SA,SE,", "," & mTRABAJADOR.TipoFactor.Trim & ",") <> 0 Then
                     If .Item("20B").Capturado Then
                         .Item("20B").Total = .Item("20B").Cap1
                     Else
