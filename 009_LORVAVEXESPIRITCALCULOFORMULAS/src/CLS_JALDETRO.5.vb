@@ -113,7 +113,7 @@ Partial Public Class CLS_JALDETRO
                     Else
                         ' Without annual accumulations the full 15-day cap is compared against
                         ' this payment alone.
-                        If mEXENTO > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                        If mCONCEPTOS.Item("21").Total > mEXENTO Then
                             mCONCEPTOS.Item("EX21").Total = mEXENTO
                             mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - mEXENTO)
                             mCONCEPTOS.Item("21").Exento = mEXENTO
@@ -169,7 +169,7 @@ Partial Public Class CLS_JALDETRO
                         mCONCEPTOS.Item("21").Gravado = mCONCEPTOS.Item("21").Total - mCONCEPTOS.Item("21").Exento
                     End If
                 Else
-                    If mEXENTO > mCONCEPTOS.Item("21").Total And mCONCEPTOS.Item("21").Total > 0 Then
+                    If mCONCEPTOS.Item("21").Total > mEXENTO Then
                         mCONCEPTOS.Item("EX21").Total = mEXENTO
                         mCONCEPTOS.Item("PGR1").Total += (mCONCEPTOS.Item("21").Total - mEXENTO)
                         mCONCEPTOS.Item("21").Exento = mEXENTO
