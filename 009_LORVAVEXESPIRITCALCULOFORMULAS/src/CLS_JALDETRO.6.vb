@@ -531,8 +531,8 @@ Partial Public Class CLS_JALDETRO
                         .Total = 0
                     End If
                 Else
-                    ' Same formula as the worker side, reading 54 and 71 as well.
-                    .Total = mCONCEPTOS("54").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
+                    ' Same formula as the worker side, reading the company's 54A and 71.
+                    .Total = mCONCEPTOS("54A").AcumuladoAnual - (mCONCEPTOS("71").Total / 2)
                 End If
             End With
 
