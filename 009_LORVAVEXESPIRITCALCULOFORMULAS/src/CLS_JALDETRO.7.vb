@@ -74,9 +74,8 @@ Partial Public Class CLS_JALDETRO
                                     mDIAS -= 3
                                 End If
                             End If
-                            ' InStr returns a position, so any nonzero result counts as a match
-                            ' against the listed factor types.
-                            If InStr("CB,CC,CD,CE,SA", mTRABAJADOR.TipoFactor.Trim) Then
+                            ' The factor type must equal one of the listed factor types exactly.
+                            If InStr(",CB,CC,CD,CE,SA,", "," & mTRABAJADOR.TipoFactor.Trim & ",") Then
                                 If mTIPO_INCAP.Trim = "EG" Then
                                     ' For these factor types, EG is split on the daily wage into a
                                     ' 40% part and a 60% part. For example, 400 × 5 days gives 800
