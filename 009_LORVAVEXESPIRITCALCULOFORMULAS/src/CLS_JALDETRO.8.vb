@@ -127,14 +127,15 @@ Partial Public Class CLS_JALDETRO
                     mvalorCreditoAPagar = mTRAB.ValorCredito
                     'verificamos si el trabajador tiene un credito reciproco y esta en el mes de alta en infonavit
                     If mTRAB.FechaIniciaCredito >= mPeriodoActual.FechaInicial And mTRAB.FechaIniciaCredito <= mPeriodoActual.FechaFinal Then
-                        nDiasReciproco = DateDiff(DateInterval.Day, mTRAB.FechaIniciaCredito, mPeriodoActual.FechaFinal)
+                        nDiasReciproco = DateDiff(DateInterval.Day, mTRAB.FechaIniciaCredito, mPeriodoActual.FechaFinal) + 1
                         mvalorCreditoAPagar = ((mvalorCreditoAPagar * 2) / mPeriodoActual.Dias_Bim) * nDiasReciproco
+                        mCONCEPTO.Total = mvalorCreditoAPagar
+                    Else
+                        ' Dias_Bim divides in floating point, so a zero value gives Infinity or NaN
+                        ' instead of an exception, and the Catch below never sees it. With value 1000,
+                        ' Dias_Bim 61 and 15 days: 2000 / 61 × 15 ≈ 491.80.
+                        mCONCEPTO.Total = (((mvalorCreditoAPagar * 2) / mPeriodoActual.Dias_Bim) * Dias_Emp)
                     End If
-
-                    ' Dias_Bim divides in floating point, so a zero value gives Infinity or NaN
-                    ' instead of an exception, and the Catch below never sees it. With value 1000,
-                    ' Dias_Bim 61 and 15 days: 2000 / 61 × 15 ≈ 491.80.
-                    mCONCEPTO.Total = (((mvalorCreditoAPagar * 2) / mPeriodoActual.Dias_Bim) * Dias_Emp)
 
                     Dim mValorCreditoAnterior2 As Double = mTRAB.ValorCredito / 30
 
