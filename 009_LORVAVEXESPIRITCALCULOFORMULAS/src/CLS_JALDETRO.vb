@@ -85,9 +85,10 @@ Partial Public Class CLS_JALDETRO
                 End With
             End With
         Catch ex As Exception
-            ' Any error is only shown in a message box, and the function returns Nothing. Values
+            ' Any error is shown in a message box and then raised again to the caller. Values
             ' written before the failing line stay in the concepts.
             MessageBox.Show("p_01_SUELDO_ : " + ex.Message)
+            Throw
         End Try
     End Function
 
