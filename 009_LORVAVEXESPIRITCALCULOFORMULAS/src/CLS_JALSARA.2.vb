@@ -354,7 +354,7 @@ Partial Public Class CLS_JALSARA
                     myCONCEPTOS.Item("21").Gravado = myCONCEPTOS.Item("21").Total - myCONCEPTOS.Item("21").Exento
                 End If
             Else
-                If mValorSalarioMinimoAnual > myCONCEPTOS.Item("21").Total And myCONCEPTOS.Item("21").Total > 0 Then
+                If myCONCEPTOS.Item("21").Total > mValorSalarioMinimoAnual Then
                     ' calculo del exento
                     myCONCEPTOS.Item("EX21").Total = mValorSalarioMinimoAnual
                     myCONCEPTOS.Item("PGR1").Total += ((myCONCEPTOS.Item("21").Total) - mValorSalarioMinimoAnual)      ' Acumula el concepto
@@ -390,7 +390,9 @@ Partial Public Class CLS_JALSARA
             ' 2.- CALCULO DE LA FECHA DE INGRESO
             Dim mTRABAJADORFECHAINGRESO As Date = IIf(myTRABAJADOR.FechaIngreso = #12:00:00 AM#, myTRABAJADOR.FechaAlta, myTRABAJADOR.FechaIngreso)
             ' 3.- calculo de la Antiguedad
-            If mTRABAJADORFECHAINGRESO < myPERIODO.FechaInicial And myPERIODO.FechaInicial <= CDate(mTRABAJADORFECHAINGRESO.Day.ToString + "/" + mTRABAJADORFECHAINGRESO.Month.ToString + "/" + CStr(Date.Now.Year)) And myPERIODO.FechaFinal >= CDate(mTRABAJADORFECHAINGRESO.Day.ToString + "/" + mTRABAJADORFECHAINGRESO.Month.ToString + "/" + CStr(Date.Now.Year)) Then
+            Dim mANIVERSARIO As Date = mTRABAJADORFECHAINGRESO.AddYears(myPERIODO.FechaInicial.Year - mTRABAJADORFECHAINGRESO.Year)
+            If mANIVERSARIO < myPERIODO.FechaInicial Then mANIVERSARIO = mTRABAJADORFECHAINGRESO.AddYears(myPERIODO.FechaInicial.Year - mTRABAJADORFECHAINGRESO.Year + 1)
+            If mTRABAJADORFECHAINGRESO < myPERIODO.FechaInicial And myPERIODO.FechaInicial <= mANIVERSARIO And myPERIODO.FechaFinal >= mANIVERSARIO Then
                 ' A).- Calculo de la antiguedad a aplicar
                 ' años cumplidos a la fecha  
                 mANTIGUEDAD = DateDiff(DateInterval.Day, mTRABAJADORFECHAINGRESO, myPERIODO.FechaInicial.AddMonths(-2)) / 365
@@ -433,7 +435,7 @@ Partial Public Class CLS_JALSARA
                         myCONCEPTOS.Item("21").Gravado = myCONCEPTOS.Item("21").Total - myCONCEPTOS.Item("21").Exento
                     End If
                 Else
-                    If mValorSalarioMinimoAnual > myCONCEPTOS.Item("21").Total And myCONCEPTOS.Item("21").Total > 0 Then
+                    If myCONCEPTOS.Item("21").Total > mValorSalarioMinimoAnual Then
                         ' calculo del exento
                         myCONCEPTOS.Item("EX21").Total = mValorSalarioMinimoAnual
                         myCONCEPTOS.Item("PGR1").Total += ((myCONCEPTOS.Item("21").Total) - mValorSalarioMinimoAnual)      ' Acumula el concepto
