@@ -526,7 +526,7 @@ Partial Public Class CLS_JALSARA
                             'calcula el monto total
                             '15 días del salario minimo general, bimestrales 
                             Dim diasGenerales As Double = (CDbl(GetSalarioMinimo_(mTRABAJADOR, mPERIODO)) * 30.4166 * 10 * 0.13)   '10% 
-                            diasGenerales /= 2 'se divide a la mitad 
+                            diasGenerales = diasGenerales / 30.4166 * mPERIODO.Dias 'se proporciona a los dias del periodo 
 
                             ' Both values are Integers, so a fractional Dias or day total is
                             ' rounded on assignment. A zero maxDias raises no error in the capped
@@ -545,9 +545,9 @@ Partial Public Class CLS_JALSARA
                             End If
 
                             ' Example: wage 500, 15 days, rate 0.13 gives 975, which is under the
-                            ' cap and is kept. Wage 3000 gives 5850, which is over 3954.16, so
-                            ' 3954.16 / 15 × 15 = 3954.16 is paid. With only 7 paid days it would
-                            ' be ≈ 1845.27.
+                            ' cap and is kept. Wage 3000 gives 5850, which is over 3900, so
+                            ' 3900 / 15 × 15 = 3900 is paid. With only 7 paid days it would
+                            ' be 1820.
                             ToTal = (mTRABAJADOR.SueldoDiario * cantidadDiasPagar) * cPORCENTAJE
 
                             ' The test compares against the whole-period cap. Only the capped
