@@ -536,7 +536,7 @@ Partial Public Class CLS_JALSARA : Implements I_FORMULARIO
         Try
             With mCONCEPTOS
                 If .Item("62").Cap1 <> 0 Then
-                    .Item("62").Total = .Item("63").Cap1
+                    .Item("62").Total = .Item("62").Cap1
                 Else
                     .Item("62").Total = 0
                 End If
