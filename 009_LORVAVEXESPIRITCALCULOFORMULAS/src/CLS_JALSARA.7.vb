@@ -170,10 +170,9 @@ Partial Public Class CLS_JALSARA
         Try
 
             Dim fConceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            ' DateDiff by year counts calendar-year boundaries, not completed years, and 1 is
-            ' added. Example: hired in December, with the period ending the next January, gives 1
-            ' + 1 = 2.
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Seniority counts completed years, and 1 is added. Example: hired in December, with
+            ' the period ending the next January, gives 0 + 1 = 1.
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim rowS() As DataRow
             Dim row As DataRow
             Dim cpagui As Double
@@ -200,7 +199,7 @@ Partial Public Class CLS_JALSARA
         Try
 
             Dim fConceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim rowS() As DataRow
             Dim row As DataRow
             Dim cpagui As Double
@@ -225,7 +224,7 @@ Partial Public Class CLS_JALSARA
         Try
 
             Dim fConceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim rowS() As DataRow
             Dim row As DataRow
             Dim cpagui As Double
@@ -251,7 +250,7 @@ Partial Public Class CLS_JALSARA
         Try
 
             Dim fConceptos As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
-            Dim antiguedad As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dim antiguedad As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim rowS() As DataRow
             Dim row As DataRow
             Dim ppv As Double
@@ -436,7 +435,7 @@ Partial Public Class CLS_JALSARA
                 strConcepto = fConcepto.Clave.Trim & ","
                 ' Under Option Strict Off, InStr's position becomes True when nonzero and False
                 ' when it is 0 (not found).
-                If (InStr(gPARAMS02.Conceptos2pSn, strConcepto)) And (fConcepto.TipoConcepto.Trim = "P") And (fConcepto.Total <> 0) And (fConcepto.Totaliza) Then
+                If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & strConcepto)) And (fConcepto.TipoConcepto.Trim = "P") And (fConcepto.Total <> 0) And (fConcepto.Totaliza) Then
                     ' The factor is multiplied directly, so it is stored as a fraction. Example:
                     ' 1000 * 0.02 = 20.
                     mCONCEPTOS.Item("2%SN").Total += fConcepto.Total * gPARAMS02._2PorcientoSobreNomina
