@@ -377,7 +377,7 @@ Partial Public Class CLS_JALSARA
                             End If
                             Resultado3 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, Horas)
 
-                            .Item("11").Cap1 += Horas
+                            .Item("11").Cap1 = Horas
                             .Item("11").Total += Resultado3(0)
                             .Item("PGR1").Total += Resultado3(2)
                             .Item("11").Exento = 0
@@ -396,7 +396,7 @@ Partial Public Class CLS_JALSARA
                             If .Item("11").Cap1 <> 0 Then
                                 Horas = .Item("11").Cap1
                                 Resultado3 = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, Horas)
-                                .Item("11").Cap1 += Horas
+                                .Item("11").Cap1 = Horas
                                 .Item("11").Total += Resultado3(0)
                                 .Item("PGR1").Total += Resultado3(2)
                                 .Item("11").Exento = 0
