@@ -34,12 +34,12 @@ Public Class CLS_JALSARA_fin
                                 .Item("19").Gravado = .Item("19").Total - .Item("19").Exento
                             End If
                         ElseIf .Item("19").Cap1 <> 0 Then
-                            ' Any trimmed code found by InStr inside the parameter list clears
-                            ' Capturado and jumps to L000. In that case Total, Exento and Gravado
-                            ' are left as they were.
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalTT, mTRABAJADOR.TipoTrabajador.Trim) <> 0 Then .Item("19").Capturado = False : GoTo L000
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalDepto, mTRABAJADOR.ClaveDepartamento.Trim) <> 0 Then .Item("19").Capturado = False : GoTo L000
-                            If InStr(gPARAMS02.NoPagaPrimaDominicalPuesto, mTRABAJADOR.ClavePuesto.Trim) <> 0 Then .Item("19").Capturado = False : GoTo L000
+                            ' Any trimmed, non-blank code found as a whole entry of the parameter
+                            ' list, spaces ignored, clears Capturado and jumps to L000. In that case
+                            ' Total, Exento and Gravado are left as they were.
+                            If mTRABAJADOR.TipoTrabajador.Trim <> "" And InStr("," & Replace(gPARAMS02.NoPagaPrimaDominicalTT, " ", "") & ",", "," & mTRABAJADOR.TipoTrabajador.Trim & ",") <> 0 Then .Item("19").Capturado = False : GoTo L000
+                            If mTRABAJADOR.ClaveDepartamento.Trim <> "" And InStr("," & Replace(gPARAMS02.NoPagaPrimaDominicalDepto, " ", "") & ",", "," & mTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then .Item("19").Capturado = False : GoTo L000
+                            If mTRABAJADOR.ClavePuesto.Trim <> "" And InStr("," & Replace(gPARAMS02.NoPagaPrimaDominicalPuesto, " ", "") & ",", "," & mTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then .Item("19").Capturado = False : GoTo L000
                             If mTRABAJADOR.Descanso1.Trim = "DOMINGO" Or mTRABAJADOR.Descanso2.Trim = "DOMINGO" Then .Item("19").Capturado = False : GoTo L000
 
                             ' Example: 2 Sundays, daily wage 500 and premium factor 0.25 give 250.
