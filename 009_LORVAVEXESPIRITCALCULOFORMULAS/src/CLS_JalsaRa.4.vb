@@ -684,7 +684,6 @@ Partial Public Class CLS_JALSARA
                         If .Capturado Then
                             If .Cap1 <> 0 Then
                                 .Total = .Cap1
-                                mCONCEPTOS("DVIG").Total += .Cap1
                             ElseIf .Cap2 <> 0 Then
                                 .Total = .Cap2
                             ElseIf .Cap3 <> 0 Then
