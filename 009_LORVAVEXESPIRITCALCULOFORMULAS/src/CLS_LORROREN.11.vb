@@ -92,18 +92,18 @@ Implements I_FORMULARIO
             For Each xCONCEPTO As CLS_CONCEPTO In mCONCEPTOS
                 xsQl = xCONCEPTO.Clave.Trim & ","
                 ' The key plus a comma is searched as text, so every key in
-                ' ConceptosPrevisionSocial, the last one included, must end with a comma. Matching
-                ' is by substring, so "9," is also found inside "49,". Only concepts of type "P"
-                ' are added.
-                If InStr(gPARAMS02.ConceptosPrevisionSocial, xsQl) > 0 And xCONCEPTO.TipoConcepto.Trim = "P" Then
+                ' ConceptosPrevisionSocial, the last one included, must end with a comma. A comma
+                ' is put before the list and before the key, so "9," is not found inside "49,".
+                ' Only concepts of type "P" are added.
+                If InStr("," & Replace(gPARAMS02.ConceptosPrevisionSocial, " ", ""), "," & xsQl) > 0 And xCONCEPTO.TipoConcepto.Trim = "P" Then
                     ' Adds onto whatever 49 already holds; nothing in this method resets it first,
                     ' and 49 itself is added if it is listed.
                     xCONCEPTOS("49").Total += xCONCEPTO.Total
                 End If
             Next
 
-            ' EX49 mirrors the full 49 total.
-            xCONCEPTOS("EX49").Total = xCONCEPTOS("49").Total
+            ' EX49 is the 49 total, capped at xTotal.
+            xCONCEPTOS("EX49").Total = Math.Min(xCONCEPTOS("49").Total, xTotal)
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
@@ -200,13 +200,9 @@ Implements I_FORMULARIO
                 xCONCEPTOS("SEPD").Total = 0
             End If
             ' This overwrites whatever DAUS held, so DAUS ends with the value from whichever
-            ' calculation runs last. Only the exact text "NO" gives the sum; any other
-            ' PagoVigencia value sets DAUS to a flat 7.
-            If gPARAMS02.PagoVigencia = "NO" Then
-                xCONCEPTOS("DAUS").Total = xCONCEPTOS("DIASF").Total + xCONCEPTOS("DINCAP").Total + xCONCEPTOS("DIASM").Total + xCONCEPTOS("DIAST").Total + xCONCEPTOS("DIASO").Total + xCONCEPTOS("DIASP").Total + xCONCEPTOS("DIASR").Total + xCONCEPTOS("DIASS").Total
-            Else
-                xCONCEPTOS("DAUS").Total = 7
-            End If
+            ' calculation runs last. Every PagoVigencia value gives the same sum of absence
+            ' days.
+            xCONCEPTOS("DAUS").Total = xCONCEPTOS("DIASF").Total + xCONCEPTOS("DINCAP").Total + xCONCEPTOS("DIASM").Total + xCONCEPTOS("DIAST").Total + xCONCEPTOS("DIASO").Total + xCONCEPTOS("DIASP").Total + xCONCEPTOS("DIASR").Total + xCONCEPTOS("DIASS").Total
         Catch ex As Exception
             MessageBox.Show("c_SEPD_SeptimoDia (" & xTRABAJADOR.Clave.Trim & "): " & ex.Message)
         End Try
@@ -478,10 +474,8 @@ Implements I_FORMULARIO
             Dim xAntiguedad As Integer
             xCONCEPTOS = mCONCEPTOS
 
-            ' DateDiff by year counts calendar-year changes, not full anniversaries, so a worker
-            ' hired late in one year and measured early in the next already gets 2. The +1 makes
-            ' the first year 1.
-            xAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service, and the +1 makes the first year 1.
+            xAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             xSQL = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & xAntiguedad & "'"
             xRows = dbTIPOSINTEGRACION.Select(xSQL)
             If xRows.Length > 0 Then
