@@ -25,10 +25,9 @@ Partial Public Class CLS_LORROREN
                             DIA_EXTRAS = 1
                         End If
 
-                        ' DateDiff with DateInterval.Year counts calendar-year boundaries crossed,
-                        ' not completed years, and the +1 makes the first year 1. Someone hired in
-                        ' December whose period ends the next January gets 1 + 1 = 2.
-                        Dim AF_AUX As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Completed years of service, and the +1 makes the first year 1. Someone
+                        ' hired in December whose period ends the next January gets 0 + 1 = 1.
+                        Dim AF_AUX As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                         Dim dias As Double
 
@@ -60,7 +59,7 @@ Partial Public Class CLS_LORROREN
     Public Function c_PROPV_PROVISION_PRIMA_VACACIONES_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
-                Dim AF_AUX As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                Dim AF_AUX As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 Dim IMPORTE As Double
 
 
@@ -340,9 +339,9 @@ Partial Public Class CLS_LORROREN
                         mCONCEPTOS.Item("2%SN").Total += .Total * gPARAMS02._2PorcientoSobreNomina
                         mCONCEPTOS.Item("B2%N").Total += .Total
                     End If
-                    ' This is a plain substring match with no separator, so any key contained
-                    ' anywhere in the ConceptosIETU text counts.
-                    If (InStr(gPARAMS02.ConceptosIETU, mCONCEPTO.Clave.Trim) <> 0) Then
+                    ' ConceptosIETU is a comma-separated list, and a key counts only when it
+                    ' equals a whole entry.
+                    If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & mCONCEPTO.Clave.Trim & ",") <> 0 Then
                         mCONCEPTOS.Item("BIETU").Total += .Total
                     End If
                 End With
@@ -378,13 +377,15 @@ Partial Public Class CLS_LORROREN
                     Dim IMPORTE_01A As Double
                     Dim IMPORTE_50_PESOS As Double = .Item("50").Total
 
-                    ' Cap1 is a foreign amount converted at TipoCambio, while Cap3 is taken as is.
-                    ' Example: 100 × 20 = 2000, and half of that is 1000. If only Cap2 is set,
-                    ' IMPORTE_01A stays 0 and the 01A Total is not changed.
+                    ' Cap1 is a foreign amount converted at TipoCambio, while Cap2 and Cap3 are
+                    ' taken as is. Example: 100 × 20 = 2000, and half of that is 1000.
                     If .Item("01A").Cap1 <> 0 Or .Item("01A").Cap2 <> 0 Or .Item("01A").Cap3 <> 0 Then
                         If .Item("01A").Cap1 <> 0 Then
 
                             .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                            IMPORTE_01A = (.Item("01A").Total / 2)
+                        ElseIf .Item("01A").Cap2 <> 0 Then
+                            .Item("01A").Total = .Item("01A").Cap2
                             IMPORTE_01A = (.Item("01A").Total / 2)
                         ElseIf .Item("01A").Cap3 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap3
@@ -472,9 +473,9 @@ Partial Public Class CLS_LORROREN
                     End If
                     mCONCEPTO.Exento = 0
 
-                    ' The comparison is exact, with no Trim and case-sensitive, so a padded
-                    ' "NORMAL" yields Gravado 0. Exento is always reset to 0 here.
-                    mCONCEPTO.Gravado = IIf(mCONCEPTO.ClaseCon = "NORMAL", mCONCEPTO.Total, 0)
+                    ' The comparison trims ClaseCon and is case-sensitive. Exento is always
+                    ' reset to 0 here.
+                    mCONCEPTO.Gravado = IIf(mCONCEPTO.ClaseCon.Trim = "NORMAL", mCONCEPTO.Total, 0)
                 End If
             Next
 
