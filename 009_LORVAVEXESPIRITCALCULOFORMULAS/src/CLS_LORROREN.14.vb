@@ -63,8 +63,9 @@ Partial Public Class CLS_LORROREN
             End If
         Catch ex As Exception
             ' A failure in any step skips the rest of the steps for this worker. The message
-            ' is shown and control returns to the caller.
+            ' is shown and the exception is passed on to the caller.
             System.Windows.Forms.MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -125,6 +126,7 @@ Partial Public Class CLS_LORROREN
 
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("CLS_LORROREN.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
