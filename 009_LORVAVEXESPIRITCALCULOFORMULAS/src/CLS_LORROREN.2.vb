@@ -244,7 +244,8 @@ Partial Public Class CLS_LORROREN
                             ReftHr.HorasExtra_fijas += miHr.HorasExtra_fijas
                             ReftHr.ClavePeriodo = miHr.ClavePeriodo
                             ReftHr.Semana = miHr.Semana
-                            mcolHrs.Add(ReftHr)
+                            ReftHr.IsSemanaTrunca = ReftHr.IsSemanaTrunca Or miHr.IsSemanaTrunca
+                            If miHr.Semana <> modsem Then mcolHrs.Add(ReftHr)
                             modsem = miHr.Semana
                         Next
                         modsem = 0
@@ -274,7 +275,7 @@ Partial Public Class CLS_LORROREN
                             miHr.HorasExtraDobles += IIf(miHr.HorasExtraActuales >= hfnd, hfnd, miHr.HorasExtraActuales)
                             miHr.HorasExtraTriples += IIf(miHr.HorasExtraActuales >= hfnd, miHr.HorasExtraActuales - hfnd, 0)
 
-                            If ReftHr.IsSemanaTrunca = False Then
+                            If miHr.IsSemanaTrunca = False Then
 
                                 Arraydob = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO, miHr.HorasExtraDobles, 0, CInt(numhrs), cumex, .Item("10").Exento_UMA)
                                 .Item("10").Cap1 += miHr.HorasExtraDobles
@@ -338,9 +339,8 @@ Partial Public Class CLS_LORROREN
                                 .Item("18").Cap1 += miHr.DescansoActuales
                                 .Item("18").Total += arrdesc(0)
                                 cumex += arrdesc(3)
-                                ga = arrdesc(3)
-                                ' This comparison uses index 3, the week's running exempt total,
-                                ' rather than the rest-day exempt part alone.
+                                ga = arrdesc(1)
+                                ' This comparison uses index 1, the rest-day exempt part alone.
                                 If ga >= tExento And tExento > 0 Then
                                     .Item("EX18").Total += tExento
                                     .Item("18").Exento += tExento : .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
