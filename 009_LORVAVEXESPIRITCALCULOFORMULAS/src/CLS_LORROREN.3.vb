@@ -221,9 +221,10 @@ Partial Public Class CLS_LORROREN
                             ' TotalEx, the difference is negative and is clamped to zero below, so
                             ' 10C then has no exempt part.
                             Dim sumaHorasExtras As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
-                            If sumaHorasExtras > TotalEx Then
+                            If sumaHorasExtras + .Item("10C").Exento > TotalEx Then
                                 .Item("10C").Exento = TotalEx - sumaHorasExtras
                                 If .Item("10C").Exento < 0 Then .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                             End If
                         End If
 
@@ -307,9 +308,10 @@ Partial Public Class CLS_LORROREN
 
                 If CompEjec = True Then
                     ' Exit Function leaves concept 13 untouched. InStr checks whether the trimmed
-                    ' key appears anywhere in the parameter string, with no delimiters added.
-                    If InStr(gPARAMS02.NoPagaFondoDepto, elTRABAJADOR.ClaveDepartamento.Trim) <> 0 Then Exit Function
-                    If InStr(gPARAMS02.NoPagaFondoPuesto, elTRABAJADOR.ClavePuesto.Trim) <> 0 Then Exit Function
+                    ' key appears as a whole comma-separated entry of the parameter string, spaces
+                    ' ignored; an empty key never matches.
+                    If elTRABAJADOR.ClaveDepartamento.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoDepto, " ", "") & ",", "," & elTRABAJADOR.ClaveDepartamento.Trim & ",") <> 0 Then Exit Function
+                    If elTRABAJADOR.ClavePuesto.Trim <> "" AndAlso InStr("," & Replace(gPARAMS02.NoPagaFondoPuesto, " ", "") & ",", "," & elTRABAJADOR.ClavePuesto.Trim & ",") <> 0 Then Exit Function
 
                     ' Mid on an empty TipoTrabajador returns an empty string, so such a worker
                     ' takes FondoAhorroCp.
