@@ -206,7 +206,8 @@ Partial Public Class CLS_LORROREN
 
                         ' Concept 13 is filled only when it is still zero. It tops up to the lower
                         ' of 01*0.13 and nBaseIsn, minus the contribution. For example, 01 = 5000
-                        ' gives 650; with nBaseIsn 1950 and a contribution of 910, 13 = 650 - 910.
+                        ' gives 650; with nBaseIsn 1950 and a contribution of 910, 650 - 910 is
+                        ' below zero, so 13 = 0.
                         ' The result is fully taxable.
                         If nComEjecutiva = True And mCONCEPTOS.Item("13").Total = 0 Then
                             If mCONCEPTOS.Item("01").Total * 0.13 < nBaseIsn Then
@@ -214,6 +215,7 @@ Partial Public Class CLS_LORROREN
                             Else
                                 mCONCEPTOS.Item("13").Total = nBaseIsn - nImporte
                             End If
+                            If mCONCEPTOS.Item("13").Total < 0 Then mCONCEPTOS.Item("13").Total = 0
                             mCONCEPTOS.Item("13").Gravado = mCONCEPTOS.Item("13").Total
                             mCONCEPTOS.Item("13").Exento = 0
 
