@@ -468,7 +468,7 @@ Partial Public Class CLS_LORROREN
 
             DiasNom = mCles.Item("DNOM").Total + mCles.Item("DPEND").Total
             ' Projects the period's income to a month from days paid plus pending days. When
-            ' DiasNom is 0, the Double division yields Infinity or NaN instead of throwing.
+            ' DiasNom is 0 the projected income is set to 0 below.
             PGR1DET = (mCles.Item("PGR1").Total / DiasNom) * DiasProyecta
 
             If mCles.Item("PGR1").Cap1 <> 0 Then
@@ -481,6 +481,8 @@ Partial Public Class CLS_LORROREN
                 mCles.Item("PGR1").Total = mCles.Item("PGR1").Cap3
                 PGR1DET = (mCles.Item("PGR1").Total / DiasNom) * DiasProyecta
             End If
+
+            If DiasNom = 0 Then PGR1DET = 0
 
             TABLA1 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(PGR1DET)
             TABLA2 = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos114(PGR1DET)
