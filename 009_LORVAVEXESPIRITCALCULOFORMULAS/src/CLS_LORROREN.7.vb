@@ -226,6 +226,7 @@ Partial Public Class CLS_LORROREN : Implements I_FORMULARIO
 
             Dim mDiasAusentismos As Integer = mANUALES2.Item("DAUS").AcumuladoMensual
             mDiasAusentismos = mDiasAusentismos - (mANUALES2.Item("DINCAP").AcumuladoMensual + mANUALES2.Item("DIASM").AcumuladoMensual + mANUALES2.Item("DIAST").AcumuladoMensual)
+            LosDiasPagar = mDiasAusentismos
             If LosDiasPagar >= 7 Then
                 mDiasAusentismos = mDiasAusentismos - 7
             Else
