@@ -54,7 +54,7 @@ Partial Public Class CLS_LORROREN
             ' start.
             dblDivisor = IIf(oTrabajador.CategoriaFactor.Trim = "C", 30, System.DateTime.DaysInMonth(oPeriodo.FechaInicial.Year, oPeriodo.FechaInicial.Month))
             Dim resFDI As Integer = 0
-            If dblDivisor = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And oTrabajador.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+            If System.DateTime.DaysInMonth(oPeriodo.FechaInicial.Year, oPeriodo.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And oTrabajador.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
 
                 resFDI = 1
 
@@ -289,7 +289,7 @@ Partial Public Class CLS_LORROREN
             With mCONCEPTOS
                 If .Item("58A").Capturado Then
                     .Item("58A").Total = .Item("58A").Cap1
-                ElseIf InStr("SAK", mTRABAJADOR.TipoTrabajador.Trim) Then
+                ElseIf mTRABAJADOR.TipoTrabajador.Trim.Length = 1 AndAlso InStr("SAK", mTRABAJADOR.TipoTrabajador.Trim) > 0 Then
                     .Item("58A").Total = 34.5
                 End If
             End With
@@ -349,9 +349,8 @@ Partial Public Class CLS_LORROREN
                         .Item("59").Total = 0
                     End If
                 Else
-                    ' This is a substring test against the whole text, commas included, not a
-                    ' lookup in a list.
-                    If InStr("CEN,CJH,CAM", mTRABAJADOR.TipoTrabajador.Trim) Then
+                    ' This matches whole codes in the comma-separated list.
+                    If InStr(",CEN,CJH,CAM,", "," & mTRABAJADOR.TipoTrabajador.Trim & ",") > 0 Then
                         ' Concepts 40 and 41 must already be totalled before this runs.
                         .Item("59").Total = .Item("40").Total + .Item("41").Total
                     End If
