@@ -63,9 +63,10 @@ Partial Public Class CLS_LORROREN : Implements I_FORMULARIO
                 End With
             End With
         Catch Ex As Exception
-            ' Errors are shown and swallowed. Totals keep whatever was set before the failure,
-            ' and the function returns Nothing in every case.
+            ' Errors are shown and then passed on to the caller. Totals keep whatever was set
+            ' before the failure, and the function returns Nothing when it completes.
             MessageBox.Show("p_01_SUELDO_ : " & Ex.Message)
+            Throw
         End Try
 
     End Function
@@ -394,12 +395,12 @@ Partial Public Class CLS_LORROREN : Implements I_FORMULARIO
     Public Function p_02I_PermisoCSueldo(mTRABAJADOR As CLS_TRABAJADORc, mPERIODO As CLS_PERIODO, mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, mANUALES As CLS_COLLECTION_CONCEPTOS, mSALDOS As CLS_SALDOS_COLLECTION, mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
         Try
-            ' Captured days in Cap1 give a negative total, as in 02A.
+            ' Captured days in Cap1 are paid positive, as the days counted in DIASC are.
             With mCONCEPTOS.Item("02I")
                 If .Capturado Then
                     If CDbl(CDbl(.Cap1)) <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf CDbl(CDbl(.Cap2)) <> 0 Then
                         .Total = .Cap2
                     ElseIf CDbl(CDbl(.Cap3)) <> 0 Then
