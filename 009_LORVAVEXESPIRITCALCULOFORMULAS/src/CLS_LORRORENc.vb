@@ -172,9 +172,11 @@ Partial Public Class CLS_LORROREN : Implements I_FORMULARIO
             Dim mTRAB As CLS_TRABAJADORc = mTRABAJADOR
             Dim mPER As CLS_PERIODO = mPERIODO
             With mATS
-                ' This version applies a flat 30-day exemption per run. It does not subtract the
-                ' yearly EX30 accumulation and does not add to PGR2.
+                ' This version limits the 30-day exemption by the yearly EX30 accumulation,
+                ' never below zero, and does not add to PGR2.
                 Dim dAgui As Double = IIf(mCONCEPTOS.Item("30").Exento_UMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 30
+                dAgui -= mANUALES.Item("EX30").AcumuladoAnual
+                dAgui = IIf(dAgui <= 0, 0, dAgui)
                 Dim iANTIGUEDAD As Integer
                 Dim iDIASMES As Integer
                 Dim aux_pago_conf As Integer
@@ -202,10 +204,9 @@ Partial Public Class CLS_LORROREN : Implements I_FORMULARIO
                         aux_pago_conf = 1
                     End If
 
-                    ' DateDiff by year counts calendar year boundaries crossed, not full years,
-                    ' and 1 is added. A worker hired in December whose period ends the next
-                    ' January gets 2.
-                    iANTIGUEDAD = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years of service are counted and 1 is added. A worker hired in
+                    ' December whose period ends the next January gets 1.
+                    iANTIGUEDAD = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
                     ' Single quotes in the worker type are doubled so the DataTable filter stays
                     ' valid. Seniority is compared as text.
@@ -348,9 +349,8 @@ Partial Public Class CLS_LORROREN : Implements I_FORMULARIO
                             .Total = 0
                         End If
                     Else
-                        ' InStr matches any substring of the list, so types such as "C" or "CJ"
-                        ' match, and so does an empty type.
-                        If InStr("CEN,CJH,CAM", mTRABAJADOR.TipoTrabajador.Trim) Then
+                        ' Only the whole codes CEN, CJH and CAM of the list match.
+                        If InStr(",CEN,CJH,CAM,", "," & mTRABAJADOR.TipoTrabajador.Trim & ",") > 0 Then
                             'Es un trabajador de confianza, es decir, que lleva control de hora de llegada y salida
                             If gPARAMS02.PremioPuntualidadCp > 0 Then
                                 ' UMA × daily rate × (days in force − absences). For example, 100
@@ -428,7 +428,7 @@ Partial Public Class CLS_LORROREN : Implements I_FORMULARIO
                             .Total = 0
                         End If
                     Else
-                        If InStr("CEN,CJH,CAM", mTRABAJADOR.TipoTrabajador.Trim) Then
+                        If InStr(",CEN,CJH,CAM,", "," & mTRABAJADOR.TipoTrabajador.Trim & ",") > 0 Then
                             'Es un trabajador de confianza, es decir, que lleva control de hora de llegada y salida
                             If gPARAMS02.PremioAsistenciaCp > 0 Then
                                 ' Same formula as punctuality, with the attendance rate. For
