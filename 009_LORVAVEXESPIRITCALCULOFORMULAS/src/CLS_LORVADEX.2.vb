@@ -290,10 +290,11 @@ Partial Public Class CLS_LORVADEX : Implements I_FORMULARIO
 
                 Else
 
-                    ' The exempt part is half the total, capped at 5 rates when Cap1 is below 2
+                    ' The exempt part is half the total, capped at 5 rates when Cap1 (or, when Cap1 is
+                    ' not set, the days in Cap2) is below 2
                     ' and at 10 rates otherwise. With a rate of 250 and a total of 4000 under the
                     ' 5-rate cap, half is 2000 > 1250, so exempt is 1250 and taxable is 2750.
-                    If mCONCEPTOS_P.Item("17B").Cap1 < 2 Then
+                    If IIf(mCONCEPTOS_P.Item("17B").Cap1 > 0, mCONCEPTOS_P.Item("17B").Cap1, mCONCEPTOS_P.Item("17B").Cap2) < 2 Then
 
                         If mCONCEPTOS_P.Item("17B").Total / 2 > mPorsentaje * 5 Then
                             mCONCEPTOS_P.Item("17B").Exento = mPorsentaje * 5
