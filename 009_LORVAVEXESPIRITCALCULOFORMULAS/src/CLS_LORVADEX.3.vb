@@ -150,7 +150,7 @@ Partial Public Class CLS_LORVADEX
                     End If
                 Else
 
-                    If vExentoTotal > Conceptos("21").Total And Conceptos("21").Total > 0 Then
+                    If Conceptos("21").Total > vExentoTotal Then
                         Conceptos("EX21").Total = vExentoTotal
                         Conceptos("21").Exento = vExentoTotal
                         Conceptos("21").Gravado = Conceptos("21").Total - Conceptos("21").Exento
@@ -236,7 +236,7 @@ Partial Public Class CLS_LORVADEX
                     End If
                 Else
 
-                    If vExentoTotal > Conceptos("21").Total And Conceptos("21").Total > 0 Then
+                    If Conceptos("21").Total > vExentoTotal Then
                         Conceptos("EX21").Total = vExentoTotal
                         Conceptos("21").Exento = vExentoTotal
                         Conceptos("21").Gravado = Conceptos("21").Total - Conceptos("21").Exento
