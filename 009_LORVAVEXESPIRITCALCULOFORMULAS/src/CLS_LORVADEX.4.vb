@@ -173,10 +173,10 @@ Partial Public Class CLS_LORVADEX
                                 .Item("41").Total = (.Item("01").Total + .Item("02P").Total + .Item("05").Total + .Item("20").Total) * gPARAMS02.PremioAsistenciaCp
                             End If
                         End If
-                        ' Proration runs whenever either fixed amount Sc or Cc is set, whichever
-                        ' branch chose the amount. Example: fixed 300, Dias 15, 12 days counted
+                        ' Proration runs only when the worker's branch chose its fixed amount Sc
+                        ' or Cc. Example: fixed 300, Dias 15, 12 days counted
                         ' gives 300 / 15 * 12 = 240.
-                        If gPARAMS02.PremioAsistenciaSc <> 0 Or gPARAMS02.PremioAsistenciaCc <> 0 Then ' proporcional
+                        If (Mid(cTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "S" And gPARAMS02.PremioAsistenciaSc <> 0) Or (Mid(cTRABAJADOR.TipoTrabajador.Trim, 1, 1) <> "S" And gPARAMS02.PremioAsistenciaCc <> 0) Then ' proporcional
                             .Item("41").Total = .Item("41").Total / cPERIODO.Dias * (.Item("DVIG").Total + .Item("DVAC").Total + .Item("DPXP").Total)
                         End If
                     End If
