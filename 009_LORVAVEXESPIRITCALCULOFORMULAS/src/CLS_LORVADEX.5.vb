@@ -291,15 +291,15 @@ Partial Public Class CLS_LORVADEX
                             '21/ENE/2019 SE AGREGO EL PGR1 CON CAPTURA POR EL BONO 
                             If .Item("PGR1").Cap1 <> 0.0R Then
                                 .Item("PGR1").Total = .Item("PGR1").Cap1
-                                PercGravada = (.Item("PGR1").Total / DiasTotales) * 30.4166
+                                PercGravada = If(DiasTotales > 0.0R, (.Item("PGR1").Total / DiasTotales) * 30.4166, 0.0R)
                                 BaseIMSS = 0
                             ElseIf .Item("PGR1").Cap2 <> 0.0R Then
                                 .Item("PGR1").Total = .Item("PGR1").Cap2
-                                PercGravada = (.Item("PGR1").Total / DiasTotales) * 30.4166
+                                PercGravada = If(DiasTotales > 0.0R, (.Item("PGR1").Total / DiasTotales) * 30.4166, 0.0R)
                                 BaseIMSS = 0
                             ElseIf .Item("PGR1").Cap3 <> 0.0R Then
                                 .Item("PGR1").Total = .Item("PGR1").Cap3
-                                PercGravada = (.Item("PGR1").Total / DiasTotales) * 30.4166
+                                PercGravada = If(DiasTotales > 0.0R, (.Item("PGR1").Total / DiasTotales) * 30.4166, 0.0R)
                                 BaseIMSS = 0
                             End If
 
