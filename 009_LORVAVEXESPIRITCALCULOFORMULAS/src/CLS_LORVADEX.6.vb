@@ -250,7 +250,7 @@ Partial Public Class CLS_LORVADEX
                                     mCONCEPTOS("52").Total = 0
                                     mCONCEPTOS("52A").Total = 0
 
-                                    mCONCEPTOS("PCOSM").Total = xExcedente + xAccionRT + xAccionGV + xPrestacionesSim + xPrestacionesPag
+                                    mCONCEPTOS("PCOSM").Total = xCuotaAnterior + xExcedente + xAccionRT + xAccionGV + xPrestacionesSim + xPrestacionesPag
                                 Else
                                     xCuotaActual = xExcedente + xAccionRT + xAccionGV + xPrestacionesSim + xPrestacionesPag
 
