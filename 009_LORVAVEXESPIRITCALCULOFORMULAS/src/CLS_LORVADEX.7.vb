@@ -71,7 +71,7 @@ Partial Public Class CLS_LORVADEX
                 Dim xInconsistencia As Boolean = False
                 xInconsistencia = (TRABAJADOR.UltimoMovimiento = "A" Or TRABAJADOR.UltimoMovimiento = "R") And (TRABAJADOR.FechaUltimoMov >= PERIODO.FechaInicial And TRABAJADOR.FechaUltimoMov <= PERIODO.FechaFinal)
                 If TRABAJADOR.TipoCredito = 1 Or TRABAJADOR.TipoCredito = 4 Then
-                    If TRABAJADOR.FechaOtorgamiento <= "30/1/1998" Then
+                    If TRABAJADOR.FechaOtorgamiento <= #1/30/1998# Then
                         Dim SALARIO_DIARIO As Double
                         SALARIO_DIARIO = IIf(CONCEPTOS.Item("56").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
 
