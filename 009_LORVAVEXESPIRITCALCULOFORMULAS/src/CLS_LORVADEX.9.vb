@@ -632,9 +632,9 @@ Partial Public Class CLS_LORVADEX
                     If mPERIODO.IsPtu Then
                         Dim cvar_cadsql = "SELECT RTRIM(T.cve343) FROM dbENC77 T WHERE(T.cve107 = @clave) and (T.cve343 = 'NO')"
 
-                        Dim cvar_ConHuma As New SqlConnection(gCONFIG.CONN_STRING_SIST)
+                        Using cvar_ConHuma As New SqlConnection(gCONFIG.CONN_STRING_SIST)
                         cvar_ConHuma.Open()
-                        Dim cvar_CmdSql As New SqlCommand
+                        Using cvar_CmdSql As New SqlCommand
                         cvar_CmdSql.Connection = cvar_ConHuma
                         cvar_CmdSql.CommandTimeout = 180
                         cvar_CmdSql.CommandType = CommandType.Text
@@ -642,7 +642,7 @@ Partial Public Class CLS_LORVADEX
                         ' The employee key is passed as a parameter, not concatenated into the
                         ' query text.
                         cvar_CmdSql.Parameters.AddWithValue("@clave", mTRABAJADOR.Clave.Trim)
-                        Dim cvar_DaHumano As New SqlDataAdapter(cvar_CmdSql)
+                        Using cvar_DaHumano As New SqlDataAdapter(cvar_CmdSql)
                         Dim cvar_DtHumano As New DataTable
                         cvar_DaHumano.Fill(cvar_DtHumano)
                         If cvar_DtHumano.Rows.Count = 1 Then
@@ -657,6 +657,9 @@ Partial Public Class CLS_LORVADEX
                         cvar_DtHumano.Dispose()
                         cvar_DaHumano.Dispose()
                         cvar_ConHuma.Dispose()
+                        End Using
+                        End Using
+                        End Using
                     Else
                         ColConceptos("CHEQ").Total = ColConceptos("PERC").Total - ColConceptos("DEDU").Total
                     End If
