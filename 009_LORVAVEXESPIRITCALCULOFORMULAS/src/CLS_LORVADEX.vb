@@ -284,15 +284,23 @@ Partial Public Class CLS_LORVADEX
                 'correccion para prevenir valores residuales
                 conceptos.Item("10").Cap1 = 0
                 conceptos.Item("10").Total = 0
+                conceptos.Item("10").Exento = 0
 
 
                 conceptos.Item("EX10").Total = 0
+                conceptos.Item("EX17").Total = 0
+                conceptos.Item("EX18").Total = 0
+                conceptos.Item("17").Total = 0
+                conceptos.Item("17").Exento = 0
+                conceptos.Item("18").Total = 0
+                conceptos.Item("18").Exento = 0
 
-                conceptos.Item("11").Cap1 = 0
+                If Not conceptos.Item("11").Capturado Then conceptos.Item("11").Cap1 = 0
                 conceptos.Item("11").Total = 0
                 conceptos.Item("BIMS").Total = 0
 
                 ConceptosHrsFiltrado = New CLS_TIEMPoEXTRA
+                Dim nRegistros As Integer = 0
                 ' Sums every overtime record into one. ClavePeriodo and Semana end up holding the
                 ' last record's values. Total is borrowed as a counter of week-number changes
                 ' between consecutive records.
@@ -308,8 +316,9 @@ Partial Public Class CLS_LORVADEX
                         .HorasExtraAnteriores += ConceptosHrs.HorasExtraAnteriores
                         .HorasExtraTotales += ConceptosHrs.HorasExtraTotales
                         .ClavePeriodo = ConceptosHrs.ClavePeriodo
-                        .Total += IIf(.Semana <> ConceptosHrs.Semana, 1, 0)
+                        .Total += IIf(nRegistros > 0 AndAlso .Semana <> ConceptosHrs.Semana, 1, 0)
                         .Semana = ConceptosHrs.Semana
+                        nRegistros += 1
                     End With
                 Next ConceptosHrs
 
@@ -343,7 +352,7 @@ Partial Public Class CLS_LORVADEX
                             nHET = conceptos.Item("11").Cap1
                         End If
                         Triple = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, nHET)
-                        conceptos.Item("11").Cap1 += nHET
+                        conceptos.Item("11").Cap1 = nHET
                         conceptos.Item("11").Total += Triple(0)
                         conceptos.Item("PGR1").Total += Triple(2)
                         conceptos.Item("11").Exento = 0
@@ -362,7 +371,7 @@ Partial Public Class CLS_LORVADEX
                         If conceptos.Item("11").Cap1 <> 0 Then
                             nHET = conceptos.Item("11").Cap1
                             Triple = SUB_HORAS_EXTRAS_TRIPLES_01_(mTRABAJADOR, nHET)
-                            conceptos.Item("11").Cap1 += nHET
+                            conceptos.Item("11").Cap1 = nHET
                             conceptos.Item("11").Total += Triple(0)
                             conceptos.Item("PGR1").Total += Triple(2)
                             conceptos.Item("11").Exento = 0
@@ -564,7 +573,8 @@ Partial Public Class CLS_LORVADEX
                 Dim MontoMaximoExento As Double
                 If Dias > 0 Then
                     'SE CALCULA CON FRACCIEONS_IMSS
-                    MontoMaximoExento = IIf(ExentoUMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 5 * nExentos ''pormaximo de las 5 fracciones del IMSS
+                    MontoMaximoExento = IIf(ExentoUMA, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf) * 5 * nExentos - MontoAnterior ''pormaximo de las 5 fracciones del IMSS
+                    If MontoMaximoExento < 0 Then MontoMaximoExento = 0
                     Trabajadas(0) = (.SueldoDiario) * 2 * Dias
 
                     If .SueldoDiario <= gPARAMS02.SalarioMinimoDf Then
