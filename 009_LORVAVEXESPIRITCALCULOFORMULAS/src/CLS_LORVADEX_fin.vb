@@ -144,9 +144,9 @@ Partial Public Class CLS_LORVADEX_fin
                             .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
 
                         Else
-                            .Item("EX18").Total = xExento - .Item("EX10").Total - .Item("EX17").Total
+                            .Item("EX18").Total = System.Math.Max(0.0, xExento - .Item("EX10").Total - .Item("EX17").Total)
                             .Item("PGR1").Total += (.Item("18").Total - .Item("EX18").Total)
-                            .Item("18").Exento = xExento - .Item("EX10").Total - .Item("EX17").Total
+                            .Item("18").Exento = .Item("EX18").Total
                             .Item("18").Gravado = .Item("18").Total - .Item("18").Exento
                         End If
 
@@ -437,7 +437,7 @@ Salir:
                     .Item("EX30").Total = xMontoAnual
                     .Item("30").Exento = xMontoAnual
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                ElseIf .Item("30").Total < xMontoAnual And xMontoAnual > 0 Then
+                ElseIf .Item("30").Total <= xMontoAnual And xMontoAnual > 0 Then
                     .Item("EX30").Total = .Item("30").Total
                     .Item("30").Exento = .Item("30").Total
                     .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -682,8 +682,9 @@ Salir:
                 .Item("45").Total = xImporteVales
 
                 ' The whole amount is exempt while it and the month's accumulated vouchers
-                ' stay within the limit. Otherwise the exempt part is xImporteTotal.
-                xTIMBRADO = IIf(.Item("45").Total + mAnuales.Item("45").AcumuladoMensual <= xImporteTotal, .Item("45").Total, xImporteTotal)
+                ' stay within the limit. Otherwise the exempt part is what remains of
+                ' xImporteTotal after the month's accumulated vouchers, never below 0.
+                xTIMBRADO = IIf(.Item("45").Total + mAnuales.Item("45").AcumuladoMensual <= xImporteTotal, .Item("45").Total, System.Math.Max(0.0, xImporteTotal - mAnuales.Item("45").AcumuladoMensual))
 
                 .Item("EX49").Total = xTIMBRADO
                 .Item("EXEN").Total = .Item("EX49").Total
@@ -1205,7 +1206,7 @@ Salir:
         Dim xCONCEPTOS As CLS_COLLECTION_CONCEPTOS = mCONCEPTOS
         Try
 
-            If xCONCEPTOS.Item("DVIG").Capturado Or xCONCEPTOS.Item("DVIG").Cap1 <> 0 Or xCONCEPTOS.Item("DVIG").Cap1 = 0 Then
+            If xCONCEPTOS.Item("DVIG").Capturado Or xCONCEPTOS.Item("DVIG").Cap1 <> 0 Then
                 If xCONCEPTOS.Item("DVIG").Cap1 <> 0 Then
                     xCONCEPTOS.Item("DVIG").Total = xCONCEPTOS.Item("DVIG").Cap1
                 ElseIf xCONCEPTOS.Item("DVIG").Cap2 <> 0 Then
@@ -1234,7 +1235,7 @@ Salir:
     Public Overrides Function c_DAUS_DIAS_AUSENTISMO_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
-                If .Item("DAUS").Capturado Or .Item("DAUS").Cap1 <> 0 Or .Item("DAUS").Cap1 = 0 Then
+                If .Item("DAUS").Capturado Or .Item("DAUS").Cap1 <> 0 Then
                     If .Item("DAUS").Cap1 <> 0 Then
                         .Item("DAUS").Total = .Item("DAUS").Cap1
                     ElseIf .Item("DAUS").Cap2 <> 0 Then
@@ -1346,9 +1347,9 @@ Salir:
 
 
 
-        ' The string is day/month/year, and Convert.ToDateTime reads it with the current
-        ' culture, so this expects a day-first date format.
-        xANIVERSARIO = Convert.ToDateTime(xAniversarioStr)
+        ' The string is day/month/year and is read with that exact pattern, whatever the
+        ' current culture.
+        xANIVERSARIO = DateTime.ParseExact(xAniversarioStr, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' If this year's anniversary has not yet passed, the previous year's is returned. The
         ' result depends on today's date, not on any date of the settlement.
@@ -1366,7 +1367,7 @@ Salir:
                 xAniversarioStr = CStr(xDIA) & "/" & CStr(xMES) & "/" & CStr(Date.Now.Year - 1)
             End If
 
-            xCALCULADO = Convert.ToDateTime(xAniversarioStr)
+            xCALCULADO = DateTime.ParseExact(xAniversarioStr, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
         Return xCALCULADO
 
