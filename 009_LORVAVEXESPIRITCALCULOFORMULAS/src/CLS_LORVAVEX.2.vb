@@ -352,7 +352,7 @@ Partial Public Class CLS_LORVAVEX
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If SM_Anual > .Item("21").Total And .Item("21").Total > 0 Then
+                    If SM_Anual > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += .Item("21").Total - SM_Anual
                         .Item("21").Exento = .Item("21").Total
@@ -495,7 +495,7 @@ Partial Public Class CLS_LORVAVEX
                             .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                         End If
                     Else
-                        If SM_Anual > .Item("21").Total And .Item("21").Total > 0 Then
+                        If .Item("21").Total >= SM_Anual Then
                             .Item("EX21").Total = SM_Anual
                             .Item("PGR1").Total += .Item("21").Total - SM_Anual
                             .Item("21").Exento = SM_Anual
@@ -565,7 +565,7 @@ Partial Public Class CLS_LORVAVEX
                         .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
                     End If
                 Else
-                    If SM_Anual > .Item("21").Total And .Item("21").Total > 0 Then
+                    If SM_Anual > .Item("21").Total Then
                         .Item("EX21").Total = .Item("21").Total
                         .Item("PGR1").Total += .Item("21").Total - SM_Anual
                         .Item("21").Exento = .Item("21").Total
