@@ -464,8 +464,8 @@ Partial Public Class CLS_LORVAVEX
                         .Total = 0
                     End If
                     .Exento = .Total
-                    ' A captured amount replaces EX44 instead of adding to it.
-                    mCONCEPTOS.Item("EX44").Total = .Exento
+                    ' A captured amount is added to EX44, as on the calculated path.
+                    mCONCEPTOS.Item("EX44").Total += .Exento
                 Else
 
                     ' This uses balance 54A plus this run's 42 contribution, with the same
