@@ -567,18 +567,18 @@ Partial Public Class CLS_LORVAVEX
                                                            LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.SalarioMinimoDf)) * SalarioDiario))
             Dim mClaveConcepto As String
             For Each Concepto As CLS_CONCEPTO In mCONCEPTOS
-                mClaveConcepto = Concepto.Clave.Trim & ","
+                mClaveConcepto = "," & Concepto.Clave.Trim & ","
                 ' *********************   VERSION BASE DATOS NUEVA ******************************
                 ' ******************************************************************************
-                If InStr(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.ConceptosPrevisionSocial, mClaveConcepto) And _
+                If InStr("," & Replace(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.ConceptosPrevisionSocial, " ", "") & ",", mClaveConcepto) And _
                    Concepto.TipoConcepto.Trim() = "P" Then
                     ' This adds onto the current 49 total and does not reset it first, so the
                     ' starting value is whatever 49 held before this call.
                     mCONCEPTOS1.Item("49").Total += Concepto.Total
                 End If
             Next
-            ' EX49 is set to the full accumulated 49 total.
-            mCONCEPTOS1("EX49").Total = mCONCEPTOS1.Item("49").Total
+            ' EX49 is set to the accumulated 49 total, limited to TopePrevision.
+            mCONCEPTOS1("EX49").Total = If(mCONCEPTOS1.Item("49").Total > TopePrevision, TopePrevision, mCONCEPTOS1.Item("49").Total)
         Catch ex As Exception
             MessageBox.Show("c_49_PREVISION_SOCIAL_ : " & ex.Message)
         End Try
