@@ -183,10 +183,9 @@ Partial Public Class CLS_LORVAVEX
             Dim dFACT As DataRow
             Dim ANT As Integer
             Dim DiasAguinaldo As Double
-            ' DateDiff by year counts calendar-year boundaries crossed, not completed years, so
-            ' ANT can run ahead of real service. A worker hired on the last day of a year gets ANT
-            ' = 2 for a period ending the next day.
-            ANT = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' ANT is the completed years of service up to the period end, plus one. A worker hired
+            ' on the last day of a year gets ANT = 1 for a period ending the next day.
+            ANT = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
 
             ' With no row for this worker type and seniority, the provision stays 0 and that 0
             ' overwrites AGUI.
@@ -219,7 +218,7 @@ Partial Public Class CLS_LORVAVEX
             Dim dFACT As DataRow
             Dim ANT As Integer
             Dim DiasVacas As Double
-            ANT = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ANT = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             dbFACT = MOD_TABLAS.dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & ANT & "'")
             If dbFACT.Length > 0 Then
                 ' This uses the same day base as AGUI. For example, 12 / 365 * 15 * 300 = 147.95.
@@ -267,7 +266,7 @@ Partial Public Class CLS_LORVAVEX
             Dim isTQ As Integer = IIf(Mid(oPERIODO.Categoria, 1, 1) = "S", 1, 0)
             Dim ANT As Integer
             Dim Prima As Double
-            ANT = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ANT = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             Dim DiasVactas As Double
             Dim PctPrima As Double
             Dim dbFACT() As DataRow
