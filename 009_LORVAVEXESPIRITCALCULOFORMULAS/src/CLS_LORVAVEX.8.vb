@@ -75,14 +75,13 @@ Partial Public Class CLS_LORVAVEX
             cFecha = lDia & "/" & lMes & "/" & Date.Now.Year.ToString
         End If
 
-        ' The text is built day/month/year, and Convert.ToDateTime reads it with the current
-        ' culture's date order, so the result depends on that culture putting the day first.
-        FechaAniversario = Convert.ToDateTime(cFecha)
+        ' The text is built day/month/year and is read back in that same order, whatever the
+        ' current culture.
+        FechaAniversario = DateTime.ParseExact(cFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         ' DateDiff by days truncates the time span. On the anniversary day itself the count is 0,
-        ' so the previous year's date is returned. The current year's date is returned only from
-        ' the next day on. A date still ahead this year gives a negative count and also falls back
-        ' to last year.
-        If CInt(DateDiff(DateInterval.Day, FechaAniversario, DateTime.Now)) > 0 Then ' ya pasó su aniversario este año
+        ' so the current year's date is returned from that day on. A date still ahead this year
+        ' gives a negative count and falls back to last year.
+        If CInt(DateDiff(DateInterval.Day, FechaAniversario, DateTime.Now)) >= 0 Then ' ya pasó su aniversario este año
             Return FechaAniversario
         Else
             If lMes = 2 And lDia = 29 Then
@@ -96,7 +95,7 @@ Partial Public Class CLS_LORVAVEX
             Else
                 cFecha = lDia & "/" & lMes & "/" & Date.Now.Year - 1
             End If
-            FechaAniversario = Convert.ToDateTime(cFecha)
+            FechaAniversario = DateTime.ParseExact(cFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             Return FechaAniversario
         End If
 
