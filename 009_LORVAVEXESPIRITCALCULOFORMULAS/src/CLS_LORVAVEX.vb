@@ -78,10 +78,10 @@ Partial Public Class CLS_LORVAVEX : Implements I_FORMULARIO
 
                             Horas.ClavePeriodo = mCONCEPTO.ClavePeriodo
                             Horas.Semana = mCONCEPTO.Semana
+                            Horas.IsSemanaTrunca = Horas.IsSemanaTrunca Or mCONCEPTO.IsSemanaTrunca
 
-                            ' This runs for every row, including rows merged into a group that
-                            ' was already added.
-                            HorasAcum.Add(Horas)
+                            ' A group is added once, with the row that opens it.
+                            If mCONCEPTO.Semana <> Semana Then HorasAcum.Add(Horas)
 
                             Semana = mCONCEPTO.Semana
 
@@ -125,9 +125,9 @@ Partial Public Class CLS_LORVAVEX : Implements I_FORMULARIO
 
 
                             ''Calcular Dobles:
-                            If Horas.IsSemanaTrunca = False Then
-                                ' The truncated-week check reads Horas, the last group built
-                                ' by the first loop, so every group gets the same outcome.
+                            If mCONCEPTO.IsSemanaTrunca = False Then
+                                ' The truncated-week check reads the current group, so each
+                                ' week gets its own outcome.
                                 MyHorasExtras = SUB_HORAS_EXTRAS_DOBLES_P_(mTRABAJADOR, mPERIODO,
                                                                                mCONCEPTO.HorasExtraDobles, 0, DiasTrabajados, Acumulado, .Item("10").Exento_UMA)
 
@@ -137,7 +137,7 @@ Partial Public Class CLS_LORVAVEX : Implements I_FORMULARIO
                                 ' Acumulado carries the exempt amount already granted this
                                 ' week into the next helper, which lowers that helper's
                                 ' remaining cap.
-                                Acumulado += MyHorasExtras(3)
+                                If MyHorasExtras(3) > 0 Then Acumulado = MyHorasExtras(3)
 
                                 Dim nRestantes As Double = MyHorasExtras(1) ''monto que se pudo exentar
 
@@ -188,7 +188,7 @@ Partial Public Class CLS_LORVAVEX : Implements I_FORMULARIO
                                 .Item("17").Cap1 += mCONCEPTO.FestivoActual
                                 .Item("17").Total += MyHorasExtras(0)
 
-                                Acumulado += MyHorasExtras(3)
+                                If MyHorasExtras(3) > 0 Then Acumulado = MyHorasExtras(3)
 
                                 ' Once the budget is spent, holiday pay gets no further
                                 ' exemption, but Gravado is still recomputed from the running
@@ -251,7 +251,7 @@ Partial Public Class CLS_LORVAVEX : Implements I_FORMULARIO
                                 .Item("18").Cap1 += mCONCEPTO.DescansoActuales
                                 .Item("18").Total += MyHorasExtras(0)
 
-                                Acumulado += MyHorasExtras(3)
+                                If MyHorasExtras(3) > 0 Then Acumulado = MyHorasExtras(3)
 
                                 Dim nRestantes2 As Double = MyHorasExtras(1) ''monto que se pudo exentar
 
@@ -746,7 +746,8 @@ Partial Public Class CLS_LORVAVEX : Implements I_FORMULARIO
                                 Dim SumaExtras As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
 
                                 If SumaExtras > ExentoDia Then
-                                    .Item("10C").Exento = ExentoDia - SumaExtras
+                                    .Item("10C").Exento = 0
+                                    .Item("10C").Gravado = .Item("10C").Total - .Item("10C").Exento
                                 End If
 
                             End If
