@@ -311,10 +311,10 @@ Partial Public Class CLS_LORVEZA
                             End If
                         End If
 
-                        ' This runs whenever either fixed amount is set, whatever the worker type.
+                        ' This runs only when the fixed amount for the worker's type is set.
                         ' It prorates the amount to paid days: 300 over a 15-day period with 12
                         ' paid days gives 240.
-                        If gPARAMS02.PremioPuntualidadSc <> 0 Or gPARAMS02.PremioPuntualidadCc <> 0 Then
+                        If (Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "S" And gPARAMS02.PremioPuntualidadSc <> 0) Or (Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) <> "S" And gPARAMS02.PremioPuntualidadCc <> 0) Then
                             ' A period of zero days makes this Double division give infinity or
                             ' NaN rather than raise an error.
                             .Item("40").Total = .Item("40").Total / mPERIODO.Dias * (.Item("DVIG").Total + .Item("DVAC").Total + .Item("DPEND").Total + .Item("05A").Cap1)
@@ -385,8 +385,8 @@ Partial Public Class CLS_LORVEZA
                             End If
 
                             ' The same proration applies as for the punctuality award, and it also
-                            ' runs whenever either fixed amount is set.
-                            If gPARAMS02.PremioAsistenciaSc <> 0 Or gPARAMS02.PremioAsistenciaCc <> 0 Then
+                            ' runs only when the fixed amount for the worker's type is set.
+                            If (Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "S" And gPARAMS02.PremioAsistenciaSc <> 0) Or (Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) <> "S" And gPARAMS02.PremioAsistenciaCc <> 0) Then
                                 .Item("41").Total = .Item("41").Total / mPERIODO.Dias * (.Item("DVIG").Total + .Item("DVAC").Total + .Item("DPEND").Total + .Item("05A").Cap1)
                             End If
                         End If
