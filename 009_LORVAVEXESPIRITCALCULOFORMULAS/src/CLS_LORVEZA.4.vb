@@ -453,13 +453,13 @@ Partial Public Class CLS_LORVEZA : Implements I_FORMULARIO
                     ' A captured PGR1 replaces the taxable amount and is projected over this
                     ' period's days only, even outside the first period of the month.
                     .Item("PGR1").Total = .Item("PGR1").Cap1
-                    PGR1ACTUAL = ((.Item("PGR1").Total / VSUIDO) * 30.4166)
+                    PGR1ACTUAL = If(VSUIDO <> 0, ((.Item("PGR1").Total / VSUIDO) * 30.4166), 0)
                 ElseIf .Item("PGR1").Cap2 <> 0 Then
                     .Item("PGR1").Total = .Item("PGR1").Cap2
-                    PGR1ACTUAL = ((.Item("PGR1").Total / VSUIDO) * 30.4166)
+                    PGR1ACTUAL = If(VSUIDO <> 0, ((.Item("PGR1").Total / VSUIDO) * 30.4166), 0)
                 ElseIf .Item("PGR1").Cap3 <> 0 Then
                     .Item("PGR1").Total = .Item("PGR1").Cap3
-                    PGR1ACTUAL = ((.Item("PGR1").Total / VSUIDO) * 30.4166)
+                    PGR1ACTUAL = If(VSUIDO <> 0, ((.Item("PGR1").Total / VSUIDO) * 30.4166), 0)
                 End If
 
 
