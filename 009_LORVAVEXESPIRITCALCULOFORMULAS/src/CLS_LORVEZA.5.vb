@@ -84,9 +84,9 @@ Partial Public Class CLS_LORVEZA
                 Dim uSI As Double = mTRABAJADOR.SalarioIntegradoAnterior
 
                 'obtener el setup de los porcentajes para deducir al trabajador
-                mRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
-                ' The row taken is the newest one with FECHA at or before the clock time of
-                ' the run, not the period's dates. With no such row the rates keep their
+                mRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
+                ' The row taken is the newest one with FECHA at or before the period end
+                ' date. With no such row the rates keep their
                 ' previous values, which are 0 before any load, so every part of 52 comes out
                 ' 0.
                 If mRow.Length > 0 Then
@@ -149,7 +149,7 @@ Partial Public Class CLS_LORVEZA
                 mSueldoIntegrado = mTRABAJADOR.SueldoIntegrado
 
 
-                mRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                mRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                 If mRow.Length > 0 Then
                     mRowPorcImss = mRow(0)
                     mPccuota = IIf(Not IsDBNull(mRowPorcImss.Item("cpt")), mRowPorcImss.Item("cpt"), 0)
@@ -203,7 +203,7 @@ Partial Public Class CLS_LORVEZA
                     mSueldoIntegrado = mTRABAJADOR.SueldoIntegrado
 
                     'obtener el setup de los porcentajes para deducir al trabajador
-                    mRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    mRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If mRow.Length > 0 Then
                         mRowPorcImss = mRow(0)
                         mPccuota = IIf(Not IsDBNull(mRowPorcImss.Item("cpt")), mRowPorcImss.Item("cpt"), 0)
@@ -254,7 +254,7 @@ Partial Public Class CLS_LORVEZA
                     mSueldoIntegrado = mTRABAJADOR.SueldoIntegrado
 
                     'obtener el setup de los porcentajes para deducir al trabajador
-                    mRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    mRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If mRow.Length > 0 Then
                         mRowPorcImss = mRow(0)
                         mPccuota = IIf(Not IsDBNull(mRowPorcImss.Item("cpt")), mRowPorcImss.Item("cpt"), 0)
@@ -302,7 +302,7 @@ Partial Public Class CLS_LORVEZA
                     mSueldoIntegrado = mTRABAJADOR.SueldoIntegrado
 
                     'obtener el setup de los porcentajes para deducir al trabajador
-                    mRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    mRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If mRow.Length > 0 Then
                         mRowPorcImss = mRow(0)
                         mPccuota = IIf(Not IsDBNull(mRowPorcImss.Item("cpt")), mRowPorcImss.Item("cpt"), 0)
@@ -347,7 +347,7 @@ Partial Public Class CLS_LORVEZA
                     mSueldoIntegrado = mTRABAJADOR.SueldoIntegrado
 
                     'obtener el setup de los porcentajes para deducir al trabajador
-                    mRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    mRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If mRow.Length > 0 Then
                         mRowPorcImss = mRow(0)
                         mPccuota = IIf(Not IsDBNull(mRowPorcImss.Item("cpt")), mRowPorcImss.Item("cpt"), 0)
@@ -393,7 +393,7 @@ Partial Public Class CLS_LORVEZA
                 mSueldoIntegrado = mTRABAJADOR.SueldoIntegrado
 
                 'obtener el setup de los porcentajes para deducir al trabajador
-                mRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                mRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                 If mRow.Length > 0 Then
                     mRowPorcImss = mRow(0)
                     mPccuota = IIf(Not IsDBNull(mRowPorcImss.Item("cpt")), mRowPorcImss.Item("cpt"), 0)
