@@ -33,9 +33,10 @@ Partial Public Class CLS_LORVEZA
                     mCONCEPTOS("63").Total = 0
                 End If
             Else
-                ' Reset to zero first because the loop below adds to Total with +=. Without it, a
-                ' value left from an earlier run would be charged again.
+                ' Reset to zero first because the loop below adds to Total and Saldo with +=.
+                ' Without it, a value left from an earlier run would be charged again.
                 mCONCEPTOS("63").Total = 0
+                mCONCEPTOS("63").Saldo = 0
 
                 ' With no balance collection, the loan charge stays at 0 for this period.
                 If Not mSALDOS Is Nothing Then
@@ -50,10 +51,9 @@ Partial Public Class CLS_LORVEZA
                             Diferencia = oReg.Saldo - oReg.Descuento
                             'tambien solo funciona con un solo prestamo
                             mCONCEPTOS("63").Total += IIf(Diferencia > 0, oReg.Descuento, oReg.Saldo)
-                            ' Total adds up every matching record, while Saldo is replaced on each
-                            ' pass. With several 63 records, only the last record's remainder is
-                            ' kept.
-                            mCONCEPTOS("63").Saldo = IIf(Diferencia > 0, Diferencia, 0)
+                            ' Total and Saldo both add up every matching record, so with several
+                            ' 63 records each record's remainder is kept.
+                            mCONCEPTOS("63").Saldo += IIf(Diferencia > 0, Diferencia, 0)
 
                         End If
                     Next
