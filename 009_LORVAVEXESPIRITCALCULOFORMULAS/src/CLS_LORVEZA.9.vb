@@ -44,11 +44,10 @@ Partial Public Class CLS_LORVEZA
             mCONCEPTOS("2%SN").Total = 0
             For Each CONCEPTO In mCONCEPTOS
                 Clave = CONCEPTO.Clave.Trim & ","
-                ' The trailing comma means a key matches only where a comma follows it in the
-                ' list, so every entry of Conceptos2pSn, the last one included, must end with
-                ' a comma. InStr returns a position, and And with the Boolean tests keeps it
+                ' The key must match a whole entry of Conceptos2pSn between commas, spaces
+                ' ignored. InStr returns a position, and And with the Boolean tests keeps it
                 ' nonzero only when all of them hold.
-                If InStr(gPARAMS02.Conceptos2pSn, Clave) And (CONCEPTO.TipoConcepto.Trim = "P") And (CONCEPTO.Total <> 0) And CONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", "") & ",", "," & Clave) And (CONCEPTO.TipoConcepto.Trim = "P") And (CONCEPTO.Total <> 0) And CONCEPTO.Totaliza Then
                     ' The parameter is a factor applied directly, so 2% is stored as 0.02. For
                     ' example, eligible perceptions of 5,000 give 100.
                     mCONCEPTOS("2%SN").Total += CONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
