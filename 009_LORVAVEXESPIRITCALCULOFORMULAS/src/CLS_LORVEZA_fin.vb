@@ -51,7 +51,7 @@ Public Class CLS_LORVEZA_fin
                                 ' DVIG days at SalarioAnterior. With DVIG 15, DiasMovimiento 5,
                                 ' SueldoDiario 500 and SalarioAnterior 400, the pay is 5 × 500 +
                                 ' 10 × 400 = 6,500. Cap1, Cap2 and Cap3 keep 5, 500 and 10.
-                                If mTRABAJADOR.MovimientoEnPeriodoActual(mTRABAJADOR, .FechaFinal, mTRABAJADOR.FechaBaja) = True Then 'no_sueldo
+                                If mTRABAJADOR.MovimientoEnPeriodoActual(mTRABAJADOR, .FechaInicial, mTRABAJADOR.FechaBaja) = True Then 'no_sueldo
                                     ''*********** MODIFICACION SEGUN SALARIO ANTERIOR **********************************************************
                                     Dim salarioDiarioFinal = mTRABAJADOR.SueldoDiario * mTRABAJADOR.DiasMovimiento
                                     Dim salarioDiarioAnterior = (mTRABAJADOR.SalarioAnterior * (mCONCEPTOS.Item("DVIG").Total - mTRABAJADOR.DiasMovimiento))
@@ -549,8 +549,8 @@ Public Class CLS_LORVEZA_fin
                     ' EXEN is accumulated with +=.
                     .Item("EXEN").Total += .Item("EX49").Total ' Total de las percepciones exentas.
                     .Item("PGR1").Total += (.Item("45").Total - .Item("EX49").Total)
-                    .Item("49").Exento = ValeDespensaTotalExento
-                    .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                    .Item("45").Exento = ValeDespensaTotalExento
+                    .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
                 End With
             End With
         Catch ex As Exception
