@@ -153,13 +153,25 @@ Partial Public Class CLS_LORVINOR
     Public Function p_21_PRIMA_VACACIONAL_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mCONCEPTOSANUALES As CLS_COLLECTION_CONCEPTOS)
         Try
             With mCONCEPTOS
-                ' A captured amount goes wholly to EX21 with no 15-day limit. Exento, Gravado
-                ' and EXEN are not updated on this path.
+                ' A captured amount is split against the same 15-day exempt limit as the other
+                ' paths, and Exento, Gravado and EXEN are updated.
                 If .Item("21").Capturado Then
                     ' f_pvaca is a percentage, hence the division by 100. Example: 6 × 400 ×
                     ' 25 / 100 = 600.
                     .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (mTRABAJADOR.f_pvaca / 100)
-                    .Item("EX21").Total = .Item("21").Total
+                    Dim mTOPE21 As Double = GetSalarioMinimo_(mTRABAJADOR, mPERIODO) * 15
+                    If IsNothing(mCONCEPTOSANUALES) = False AndAlso mPERIODO.IsAnioInicio = False Then
+                        mTOPE21 -= mCONCEPTOSANUALES("EX21").AcumuladoAnual
+                    End If
+                    If mTOPE21 < 0 Then mTOPE21 = 0
+                    If .Item("21").Total > mTOPE21 Then
+                        .Item("EX21").Total = mTOPE21
+                    Else
+                        .Item("EX21").Total = .Item("21").Total
+                    End If
+                    .Item("21").Exento = .Item("EX21").Total
+                    .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
+                    .Item("EXEN").Total += .Item("EX21").Total
 
                 Else
 
@@ -294,11 +306,13 @@ Partial Public Class CLS_LORVINOR
                 mPINTA_VACA = mTRABAJADOR.f_vaca
                 mPINTA_PVACA = mTRABAJADOR.f_pvaca
 
-                ' The anniversary is rebuilt from the hire day and month, but the year comes
-                ' from the system clock, not from the period. Payment happens only when the
+                ' The anniversary is the latest one on or before the period end. Payment
+                ' happens only when the
                 ' hire date is before the period start and that anniversary falls between
                 ' FechaInicial and FechaFinal inclusive.
-                If mFECHA_INGRESO < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= CDate(mFECHA_INGRESO.Day.ToString() + "/" + mFECHA_INGRESO.Month.ToString() + "/" & Date.Now.Year) And mPERIODO.FechaFinal >= CDate(mFECHA_INGRESO.Day.ToString() + "/" + mFECHA_INGRESO.Month.ToString() + "/" & Date.Now.Year) Then
+                Dim mANIV As Date = mFECHA_INGRESO.AddYears(mPERIODO.FechaFinal.Year - mFECHA_INGRESO.Year)
+                If mANIV > mPERIODO.FechaFinal Then mANIV = mFECHA_INGRESO.AddYears(mPERIODO.FechaFinal.Year - mFECHA_INGRESO.Year - 1)
+                If mFECHA_INGRESO < mPERIODO.FechaInicial And mPERIODO.FechaInicial <= mANIV And mPERIODO.FechaFinal >= mANIV Then
                     mCANTIDAD_PAGO = Int(DateDiff(DateInterval.Day, mFECHA_INGRESO, mPERIODO.FechaInicial.AddMonths(-2)) / 365)
 
 
