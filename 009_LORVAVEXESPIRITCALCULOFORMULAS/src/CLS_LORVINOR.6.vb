@@ -360,9 +360,9 @@ Partial Public Class CLS_LORVINOR
 
                 mSalario = pTRABAJADOR.SueldoIntegrado
 
-                ' Takes the latest rate row dated on or before now. With no row, every rate and
+                ' Takes the latest rate row dated on or before the period's end. With no row, every rate and
                 ' cap stays 0 and 52 comes out as 0.
-                mRows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                mRows = dbPORCIMSS.Select("FECHA<='" & mPERIODOS.FechaFinal & "'", "FECHA DESC")
 
                 If mRows.Length > 0 Then
                     mRow = mRows(0)
