@@ -196,7 +196,7 @@ Partial Public Class CLS_LORVINOR
             With mTRABAJADOR
                 With mCONCEPTOS
                     With mPERIODO
-                        MessageBox.Show("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal)
+                        System.Diagnostics.Debug.WriteLine("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal)
                         Dim dataAUS As DataTable = mTRABAJADOR.GetAusentismos
                         Dim sSQL As String
                         Dim Numero_Dias As Integer
@@ -204,7 +204,7 @@ Partial Public Class CLS_LORVINOR
                             sSQL = "(fecha_ausentismo>=#" + Format(.FechaInicial, "MM/dd/yyyy") + "#) AND (fecha_ausentismo<=#" + Format(.FechaFinal, "MM/dd/yyyy") + "#) AND (tipo_ausentismo IN ('PE'))"
                             Numero_Dias = dataAUS.Select(sSQL).Length
                         End If
-                        MessageBox.Show("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal & "  total: " & Numero_Dias)
+                        System.Diagnostics.Debug.WriteLine("FechaInicial : " & .FechaInicial & "   FechaFinal : " & .FechaFinal & "  total: " & Numero_Dias)
                         mCONCEPTOS.Item("DPE").Total = Numero_Dias
 
                     End With
