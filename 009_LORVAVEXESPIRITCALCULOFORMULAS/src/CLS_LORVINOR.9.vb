@@ -221,11 +221,11 @@ Partial Public Class CLS_LORVINOR
             mCONCEPTOS.Item("B2%N").Total = 0
             mCONCEPTOS.Item("BIETU").Total = 0
             For Each mELEMENTO In mCONCEPTOS
-                Conceptos = mELEMENTO.Clave.Trim + ","
-                ' The key is searched with a trailing comma in the Conceptos2pSn list. InStr
+                Conceptos = "," + mELEMENTO.Clave.Trim + ","
+                ' The key is searched whole, between commas, in the Conceptos2pSn list. InStr
                 ' returns a position, and And with the Boolean tests keeps it nonzero only when
                 ' every test is True.
-                If (InStr(gPARAMS02.Conceptos2pSn, Conceptos) And _
+                If (InStr("," + Replace(gPARAMS02.Conceptos2pSn, " ", ""), Conceptos) And _
                     (mELEMENTO.TipoConcepto.Trim = "P") And _
                     (mELEMENTO.Total <> 0) And _
                      (mELEMENTO.Totaliza)) <> 0 Then
@@ -235,9 +235,9 @@ Partial Public Class CLS_LORVINOR
                     mCONCEPTOS.Item("B2%N").Total += mELEMENTO.Total
                 End If
 
-                ' The IETU base matches the key without a comma and takes any concept type,
+                ' The IETU base matches the key between commas and takes any concept type,
                 ' whether or not it totals.
-                If InStr(gPARAMS02.ConceptosIETU, mELEMENTO.Clave.Trim) <> 0 Then
+                If InStr("," + Replace(gPARAMS02.ConceptosIETU, " ", "") + ",", "," + mELEMENTO.Clave.Trim + ",") <> 0 Then
                     mCONCEPTOS.Item("BIETU").Total += mELEMENTO.Total
                 End If
             Next
