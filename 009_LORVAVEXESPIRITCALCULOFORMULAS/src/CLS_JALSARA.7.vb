@@ -441,9 +441,9 @@ Partial Public Class CLS_JALSARA
                     mCONCEPTOS.Item("2%SN").Total += fConcepto.Total * gPARAMS02._2PorcientoSobreNomina
                     mCONCEPTOS.Item("B2%N").Total += fConcepto.Total
                 End If
-                ' The IETU base takes every matching concept, whatever its type, total or Totaliza
-                ' flag.
-                If InStr(gPARAMS02.ConceptosIETU, fConcepto.Clave.Trim) Then
+                ' The IETU base takes every concept whose key is a whole entry of the list, spaces
+                ' ignored, whatever its type, total or Totaliza flag.
+                If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & fConcepto.Clave.Trim & ",") Then
                     mCONCEPTOS.Item("BIETU").Total += fConcepto.Total
                 End If
             Next
