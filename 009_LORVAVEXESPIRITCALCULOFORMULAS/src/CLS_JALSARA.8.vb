@@ -209,8 +209,8 @@ Partial Public Class CLS_JALSARA
             Fecha1 = CStr(dia) & "/" & CStr(mes) & "/" & Date.Now.Year.ToString
         End If
 
-        ' The day/month/year text is parsed with the current culture of the thread.
-        FechaAnt = Convert.ToDateTime(Fecha1)
+        ' The day/month/year text is read as d/M/yyyy, whatever the culture.
+        FechaAnt = DateTime.ParseExact(Fecha1, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         dif = DateDiff(DateInterval.Day, FechaAnt, Date.Now)
         If dif > 0 Then
             fnUltimoAniversario = FechaAnt
@@ -224,7 +224,7 @@ Partial Public Class CLS_JALSARA
             Else
                 Fecha2 = CStr(dia) & "/" & CStr(mes) & "/" & CStr(Date.Now.Year - 1)
             End If
-            fnUltimoAniversario = Convert.ToDateTime(Fecha2)
+            fnUltimoAniversario = DateTime.ParseExact(Fecha2, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
     End Function
 
