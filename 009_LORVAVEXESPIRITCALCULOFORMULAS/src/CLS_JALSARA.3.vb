@@ -215,7 +215,7 @@ Partial Public Class CLS_JALSARA
                     Else
 
                         'si inicio el año se acumulo el aguinaldo desde el primero de enero
-                        Dim fechaInicioCalculoAguinaldo As Date = CDate("01/01/" & Date.Now.Year.ToString) 'trabajo desde primero de enero
+                        Dim fechaInicioCalculoAguinaldo As Date = CDate("01/01/" & .FechaBaja.Year.ToString) 'trabajo desde primero de enero
 
                         'si no termino el año fue renunciando, se le paga aguinaldo proporcional
                         If .FechaIngreso >= fechaInicioCalculoAguinaldo Then
