@@ -15389,4 +15389,166 @@ Public Class Part009FormulasTests
         Assert.Equal(5400.0, A.Item("54B").Total)
     End Sub
 
+    ''' <summary>
+    ''' JALSARA (#92): 20 overtime hours with 2 triple hours captured on 11, and 10 hours with the same capture, keep 11's
+    ''' Cap1 at 2 and pay 2 triple hours at a daily 400 (300), where the capture was doubled.
+    ''' </summary>
+    <Fact>
+    Public Sub JalsaraOvertimeKeepsCapturedTripleHours()
+        Dim F As New CLS_JALSARA
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveSucursal = "1", .SueldoDiario = 400}
+        For Each horas As Double In {20, 10}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN BIMS", "10 11 17 18", "")
+            C.Item("11").Capturado = True
+            C.Item("11").Cap1 = 2
+            Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+            H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = horas})
+            ConTablas(Sub() F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H))
+            Assert.Equal(2.0, C.Item("11").Cap1)
+            Assert.Equal(300.0, C.Item("11").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' JALSARA (#92): without annual totals a proportional premium of 250 under the cap of 15 x 100 is exempt whole, with
+    ''' nothing taken off the taxable pay; the anniversary premium of a 3 March 2020 hire is paid in the period of 1-15
+    ''' March 2024 (12 days at 25% of 400), whatever today's year; a week's savings fund at a daily 3000 is capped at 1.3
+    ''' minimum wages a day of the week (910), not at half a month's; and a worker hired on 1 December is in his first
+    ''' year in January, so the aguinaldo, vacation and premium provisions take his factor's first row over 15 days.
+    ''' </summary>
+    <Fact>
+    Public Sub JalsaraPremiumsExemptNoMoreThanTheyPayAPastYearsAnniversaryPaysTheFundTakesAWeeksCapAndProvisionsTakeTheYearOfService()
+        Dim F As New CLS_JALSARA
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Fondo As Double = gPARAMS02.FondoAhorroCp
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Tipos.Rows.Add("A", "4", 12, 12, 25)
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            gPARAMS02.FondoAhorroCp = 0.13
+            Dim T As New CLS_TRABAJADORc With {.ClaveSucursal = "1", .TipoTrabajador = "A", .FechaIngreso = #3/3/2020#, .SueldoDiario = 400}
+            Dim P As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+            P.Item("20").Total = 1000
+            ConTablas(Sub() F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(T, New CLS_PERIODO, P, Nothing))
+            Assert.Equal(250.0, P.Item("EX21").Total)
+            Assert.Equal(0.0, P.Item("21").Gravado)
+            Assert.Equal(0.0, P.Item("PGR1").Total)
+
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            ConTablas(Sub() F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#}, V, Nothing))
+            Assert.Equal(1200.0, V.Item("21").Total)
+            Assert.Equal(1200.0, V.Item("21").Exento)
+
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 EXEN DVIG DVAC", "42", "")
+            D.Item("DVIG").Total = 7
+            ConTablas(Sub() F.p_42_FondoAhorro(New CLS_TRABAJADORc With {.ClaveSucursal = "1", .TipoTrabajador = "A", .SueldoDiario = 3000}, New CLS_PERIODO With {.Dias = 7}, D, Nothing, Nothing, Nothing))
+            Assert.Equal(910.0, D.Item("42").Total, 6)
+
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND AGUI PVAC PROPV", "", "")
+            C.Item("DVIG").Total = 15
+            Dim S As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+            gPARAMS02.FondoAhorroCp = Fondo
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' JALSARA (#92): the 2% and IETU lists, typed with spaces, take their keys whole (2 is not 02), so 1000 on 02 gives
+    ''' 20 and an IETU base of 1000; a captured IMSS deduction of 250 leaves the 15 days worked as they were; and a fund
+    ''' loan captured on 62 charges its own 500.
+    ''' </summary>
+    <Fact>
+    Public Sub JalsaraMatchesWholeKeysACapturedImssLeavesTheDaysWorkedAndTheFundLoanTakesItsCapture()
+        Dim F As New CLS_JALSARA
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02._2PorcientoSobreNomina, gPARAMS02.ConceptosIETU}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            gPARAMS02.ConceptosIETU = "01, 02"
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            D.Item("02").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, D.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02._2PorcientoSobreNomina = Antes(1)
+            gPARAMS02.ConceptosIETU = Antes(2)
+        End Try
+
+        Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("52 52A DVIG 62 63", "", "52 62 63")
+        I.Item("52").Capturado = True
+        I.Item("52").Cap1 = 250
+        I.Item("DVIG").Total = 15
+        I.Item("62").Cap1 = 500
+        ConTablas(Sub() F.d_52_Imss(New CLS_TRABAJADORc With {.Clave = "1001", .ClaveSucursal = "1", .SueldoDiario = 400}, New CLS_PERIODO, I, Nothing, Nothing, Nothing))
+        F.d_62_DESCUENTO_PRESTAMO_FONDO_AHORRO_(New CLS_TRABAJADORc, New CLS_PERIODO, I, Nothing)
+        Assert.Equal(250.0, I.Item("52").Total)
+        Assert.Equal(15.0, I.Item("DVIG").Total)
+        Assert.Equal(500.0, I.Item("62").Total)
+    End Sub
+
+    ''' <summary>
+    ''' JALSARA's settlement (CLS_JALSARA_fin, #92): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' leave year (15 / 365 x 31 at 365), whatever today's year; the proportional vacation of a 5 March hire counts from
+    ''' his last 5 March under a culture that reads the month first; and 2 Sundays at 400 x 25% (200) are paid to a worker
+    ''' of type B with no department, where the lists name type AB and department D1.
+    ''' </summary>
+    <Fact>
+    Public Sub JalsaraSettlementPaysTheLeaveYearsAguinaldoCountsTheVacationFromTheAnniversaryDayFirstAndMatchesWholeSundayCodes()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_JALSARA_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .ClaveSucursal = "1", .SueldoDiario = 365, .PrestacionAguinaldo = 15, .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR2", "30", "")
+        ConTablas(Sub() F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", "")))
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+
+        Dim Cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20A PGR1", "20A", "")
+            F.p_20A_VacacionesProporcion(New CLS_TRABAJADORc With {.SueldoDiario = 1, .PrestacionVacaciones = 365, .FechaIngreso = #3/5/2015#, .FechaBaja = Date.Today}, New CLS_PERIODO, V)
+            Dim Aniversario As New Date(Date.Today.Year, 3, 5)
+            If Aniversario >= Date.Today Then Aniversario = Aniversario.AddYears(-1)
+            Assert.Equal(CDbl((Date.Today - Aniversario).Days + 1), V.Item("20A").Cap1, 6)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Cultura
+        End Try
+
+        Dim Antes As Object() = {gPARAMS02.NoPagaPrimaDominicalTT, gPARAMS02.NoPagaPrimaDominicalDepto, gPARAMS02.NoPagaPrimaDominicalPuesto, gPARAMS02.PrimaDominical}
+        Try
+            gPARAMS02.NoPagaPrimaDominicalTT = "AB,"
+            gPARAMS02.NoPagaPrimaDominicalDepto = "D1,"
+            gPARAMS02.NoPagaPrimaDominicalPuesto = ""
+            gPARAMS02.PrimaDominical = 0.25
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("19 EX19 PGR1", "19", "")
+            D.Item("19").Cap1 = 2
+            F.p_19_PRIMA_DOMINICAL_FIN_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoTrabajador = "B", .ClaveDepartamento = "", .ClavePuesto = "P1",
+                                                               .Descanso1 = "LUNES", .Descanso2 = ""}, New CLS_PERIODO, D)
+            Assert.Equal(200.0, D.Item("19").Total)
+            Assert.Equal(200.0, D.Item("19").Exento)
+        Finally
+            gPARAMS02.NoPagaPrimaDominicalTT = Antes(0)
+            gPARAMS02.NoPagaPrimaDominicalDepto = Antes(1)
+            gPARAMS02.NoPagaPrimaDominicalPuesto = Antes(2)
+            gPARAMS02.PrimaDominical = Antes(3)
+        End Try
+    End Sub
+
 End Class
