@@ -169,10 +169,10 @@ Partial Public Class CLS_JALDETRO
 
             For Each mCONCEPTO In mCONCEPTOS
                 cadenaConcepto = mCONCEPTO.Clave.Trim & ","
-                ' InStr returns 0 when nothing is found, which is False. The trailing comma means
-                ' each code in the parameter list must be followed by a comma. And does not
-                ' short-circuit, so every condition is evaluated.
-                If InStr(gPARAMS02.Conceptos2pSn, cadenaConcepto) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
+                ' InStr returns 0 when nothing is found, which is False. The key must be a whole
+                ' entry of the list (spaces stripped), so each code in the parameter list must be
+                ' followed by a comma. And does not short-circuit, so every condition is evaluated.
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", ""), "," & cadenaConcepto) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza Then
                     ' The parameter is applied as a plain multiplier. If it holds 0.02, a concept
                     ' of 1000 adds 20 here and 1000 to B2%N.
                     mCONCEPTOS.Item("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
