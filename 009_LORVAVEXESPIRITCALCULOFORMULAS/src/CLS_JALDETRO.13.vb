@@ -275,10 +275,11 @@ Partial Public Class CLS_JALDETRO
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' Any exception stops the remaining steps for this worker and is only shown in a
-            ' message box, not rethrown, so the caller goes on to the next worker. The prefix
+            ' Any exception stops the remaining steps for this worker, is shown in a message box
+            ' and is passed on, so the caller does not keep a half-computed payroll. The prefix
             ' reads "ProcesarCalculo", not the full method name.
             MessageBox.Show("CLS_JALDETRO.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -336,9 +337,10 @@ Partial Public Class CLS_JALDETRO
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' As in the regular payroll, an exception ends this worker's bonus calculation and is
-            ' only displayed.
+            ' As in the regular payroll, an exception ends this worker's bonus calculation, is
+            ' displayed and is passed on.
             MessageBox.Show("CLS_JALDETRO.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -378,6 +380,7 @@ Partial Public Class CLS_JALDETRO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_JALDETRO.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 End Class
