@@ -52,9 +52,10 @@ Partial Public Class CLS_JALDETRO
 
             End If
         Catch ex As Exception
-            ' A failure is only shown, not rethrown. The steps after the failing one are skipped
-            ' for this worker, and results already written are not undone here.
+            ' A failure is shown and passed on. The steps after the failing one are skipped for
+            ' this worker, and results already written are not undone here.
             MessageBox.Show("CLS_JALDETRO.ProcesarCalculoPTU : " + ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPeriodoEspecial(ByVal mTRABAJADOR As CLS_TRABAJADORc, _
@@ -78,9 +79,10 @@ Partial Public Class CLS_JALDETRO
                 c_CHEQ_NOMINA_ELECTRONICA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' This is handled as in the profit-sharing run: a message only, with the later steps
-            ' skipped for this worker.
+            ' This is handled as in the profit-sharing run: a message, then the error is passed
+            ' on, with the later steps skipped for this worker.
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " + ex.Message)
+            Throw
         End Try
     End Sub
 
