@@ -1833,6 +1833,7 @@ Public Class CLS_JALDETRO_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
 
     End Sub
