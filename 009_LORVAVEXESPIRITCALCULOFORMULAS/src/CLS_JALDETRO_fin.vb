@@ -168,9 +168,9 @@ Public Class CLS_JALDETRO_fin
                             Dim d1 As Date
                             Dim mDiasVacPorAño As Double
                             ' Day and month are both 01, so the date reads the same in any
-                            ' culture. Counting starts on 1 January of the current calendar year,
-                            ' not the period's year, or on the hire date if that is later.
-                            d1 = CDate("01/01/" & Date.Now.Year.ToString)
+                            ' culture. Counting starts on 1 January of the leaving year, or on the
+                            ' hire date if that is later.
+                            d1 = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                             If mFINIQUITO.FechaIngreso >= d1 Then d1 = mFINIQUITO.FechaIngreso
                             Dim dtAUSENTISMOS As DataTable
                             Dim vlSql As String
@@ -260,7 +260,7 @@ Public Class CLS_JALDETRO_fin
                                             .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (mTRABAJADOR.f_pvaca / 100)
                                             .Item("21").Cap2 = mTRABAJADOR.f_pvaca
                                         ElseIf .Item("21").Cap2 <> 0 Then
-                                            .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (.Item("21").Cap2 / 100)
+                                            .Item("21").Total = mDiasVac * mTRABAJADOR.SueldoDiario * (.Item("21").Cap2 / 100)
                                         ElseIf .Item("21").Cap3 <> 0 Then
                                             .Item("21").Total = .Item("21").Cap3
                                         End If
@@ -390,7 +390,7 @@ Public Class CLS_JALDETRO_fin
                                     .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (mTRABAJADOR.f_pvaca / 100)
                                     .Item("21").Cap2 = mTRABAJADOR.f_pvaca
                                 ElseIf .Item("21").Cap2 <> 0 Then
-                                    .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (.Item("21").Cap2 / 100)
+                                    .Item("21").Total = (.Item("20").Total + .Item("20A").Total) * (.Item("21").Cap2 / 100)
                                 End If
                                 Dim mImporteEXENTO As Double
                                 mImporteEXENTO = IIf(mCONCEPTOS.Item("21").Exento_UMA, gPARAMS02.UMA_Diario * 15, gPARAMS02.SalarioMinimoDf * 15)
@@ -516,7 +516,7 @@ Public Class CLS_JALDETRO_fin
                             Dim d1 As Date
                             Dim mdblAguinaldoDiario, mdblAguinaldo As Double
                             Dim mintDias As Integer
-                            d1 = CDate("01/01/" & Date.Now.Year.ToString)
+                            d1 = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                             If mFINIQUITO.FechaIngreso >= d1 Then d1 = mFINIQUITO.FechaIngreso
 
                             Dim dtAUSENTISMOS As DataTable
@@ -561,7 +561,7 @@ Public Class CLS_JALDETRO_fin
                         .Item("EX30").Total = mImporteEXENTO
                         .Item("30").Exento = mImporteEXENTO
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                    ElseIf .Item("30").Total < mImporteEXENTO And mImporteEXENTO > 0 Then
+                    ElseIf .Item("30").Total <= mImporteEXENTO And mImporteEXENTO > 0 Then
                         .Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = .Item("30").Total
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -978,7 +978,7 @@ Public Class CLS_JALDETRO_fin
                         .Total = 0
                     End If
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
 
@@ -1295,7 +1295,7 @@ Public Class CLS_JALDETRO_fin
                             ' The refund is both fund balances plus 42 once for each side, less
                             ' what 54B has already returned this year. Example: 5000 + 5000 + 2 *
                             ' 200 - 1000 = 9400. This step runs only when a 54 balance exists.
-                            .Total = mSALDOS.Item("54").Saldo + mSALDOS.Item("54A").Saldo + (mCONCEPTOS.Item("42").Total * 2) - mSaldoPrestamoLiq
+                            .Total = mSALDOS.Item("54").Saldo + If(mSALDOS.Item("54A") IsNot Nothing, mSALDOS.Item("54A").Saldo, 0) + (mCONCEPTOS.Item("42").Total * 2) - mSaldoPrestamoLiq
                         End If
                     End If
                 End With
