@@ -31,8 +31,8 @@ Partial Public Class CLS_JALDETRO
                     'si quiere decir que si tiene dia 29 de febrero pero el periodo no lo tiene le restamos un dia
                     mFECHAALTA = mFECHAALTA.AddDays(-1)
                 End If
-                ' This is the anniversary date in the period's year, built as a "d/m/yyyy" string.
-                Dim mFECHACALCULO As String = mFECHAALTA.Day.ToString & "/" & mFECHAALTA.Month.ToString & "/" & mPERIODO.Ejercicio.ToString.Trim
+                ' This is the anniversary date in the period's year.
+                Dim mFECHACALCULO As Date = New Date(mPERIODO.Ejercicio, mFECHAALTA.Month, mFECHAALTA.Day)
                 Dim mREGLAFORMULA As Boolean = False
                 Dim mFECHAAUX As Date
                 Dim mFECHAFINAUX As Date
@@ -46,16 +46,14 @@ Partial Public Class CLS_JALDETRO
                 ' in the first period of that month (IM) or the last one (FM). Any other frequency
                 ' value leaves mREGLAFORMULA False, and nothing is computed.
                 If gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Or gPARAMS02.Frecuencia_PrimaVac.Trim = "FM" Then
-                    mFECHAAUX = "1" & "/" & mPERIODO.MesAcumula & "/" & mPERIODO.Ejercicio
-                    mFECHAFINAUX = mPERIODO.Dias_Mes & "/" & mPERIODO.MesAcumula & "/" & mPERIODO.Ejercicio
+                    mFECHAAUX = New Date(mPERIODO.Ejercicio, mPERIODO.MesAcumula, 1)
+                    mFECHAFINAUX = New Date(mPERIODO.Ejercicio, mPERIODO.MesAcumula, mPERIODO.Dias_Mes)
                     If mPERIODO.IsMesInicio = True And gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Then mREGLAFORMULA = True
                     If mPERIODO.IsMesFin = True And gPARAMS02.Frecuencia_PrimaVac.Trim = "FM" Then mREGLAFORMULA = True
                 End If
                 ' The premium is only computed when the frequency rule fired, the hire date is
                 ' before the window start, and this year's anniversary falls inside the window.
-                ' The string date is converted to Date here using the current culture, so
-                ' day/month order depends on it. If any test fails, Total keeps whatever value it
-                ' already had.
+                ' If any test fails, Total keeps whatever value it already had.
                 If mREGLAFORMULA = True And mFECHAALTA < mFECHAAUX And (mFECHAAUX <= mFECHACALCULO And mFECHAFINAUX >= mFECHACALCULO) Then
                     '"Este es el mes en que cumple el aniversario" 
                     '                        Validamos si el periodo de quincena termina o inicia
