@@ -405,7 +405,7 @@ Partial Public Class CLS_JALDETRO
                                 .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (mTRABAJADOR.f_pvaca / 100)
                             Else
                                 If (.Item("21").Cap2 <> 0) Then
-                                    .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (.Item("21").Cap2 / 100)
+                                    .Item("21").Total = (.Item("20").Total + .Item("20A").Total) * (.Item("21").Cap2 / 100)
                                 Else
                                     .Item("21").Total = .Item("21").Cap3
                                 End If
