@@ -15551,4 +15551,148 @@ Public Class Part009FormulasTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' JALDETRO (#92): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, 300 exempt) and skips a
+    ''' truncated week; a rest day paid in an earlier week leaves this week's cap (5 minimum wages of 100) open, so the
+    ''' fixed hours (7 at 400 / 7 x 2) take the 200 the double hours left and no more; and a fixed INFONAVIT credit of
+    ''' 1000 a bimester starting on the period's last day charges that one day (2000 / 61 = 32.79), prorated once.
+    ''' </summary>
+    <Fact>
+    Public Sub JaldetroOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekKeepsTheCapAndChargesAStartingCreditItsDays()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_JALDETRO
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .DescansoActuales = 1})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3, .HorasExtra_fijas = 7})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(6.0, C.Item("10").Cap1)
+        Assert.Equal(600.0, C.Item("10").Total)
+        Assert.Equal(300.0, C.Item("10").Exento)
+        Assert.Equal(800.0, C.Item("10C").Total, 6)
+        Assert.Equal(200.0, C.Item("10C").Exento, 6)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DVIG DVAC DIASC DPEND SEPD DFXV DIASZ", "", "56")
+        D.Item("DVIG").Total = 15
+        F.d_56_CreditoInfonavit(New CLS_TRABAJADORc With {.Clave = "1001", .TipoCredito = 2, .ValorCredito = 1000, .FechaIniciaCredito = #3/15/2024#},
+                                New CLS_PERIODO With {.Categoria = "QUINCENAL", .FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Dias_Bim = 61}, D, Nothing, Nothing, Nothing)
+        Assert.Equal(32.79, D.Item("56").Total, 2)
+    End Sub
+
+    ''' <summary>
+    ''' JALDETRO (#92): a captured premium of 1000 under the 15-day cap of 1500 (minimum wage 100) exempts the 1000 it
+    ''' pays, not the cap; a premium captured as 25% alone pays a quarter of the vacation pay 20 (2000); and under a
+    ''' culture that reads the month first the anniversary premium of a 5 March hire is paid in the period of 1 to 15
+    ''' March 2024 (12 days at 400 x 25%).
+    ''' </summary>
+    <Fact>
+    Public Sub JaldetroPremiumsExemptNoMoreThanTheyPayAPercentagePremiumPaysAndTheAnniversaryIsReadDayFirst()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_JALDETRO
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .TipoTrabajador = "A", .FechaIngreso = #3/5/2020#}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN DPVA", "20 20A 21", "")
+        C.Item("21").Total = 1000
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(T, New CLS_PERIODO, C, Nothing)
+        Assert.Equal(1000.0, C.Item("21").Exento)
+        Assert.Equal(0.0, C.Item("21").Gravado)
+
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN DPVA", "20 20A 21", "")
+        K.Item("20").Total = 2000
+        K.Item("21").Capturado = True
+        K.Item("21").Cap2 = 25
+        F.p_21_PRIMA_VACACIONAL_(T, New CLS_PERIODO, K, Nothing)
+        Assert.Equal(500.0, K.Item("21").Total)
+
+        Dim tabla As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            tabla.Columns.Add(columna)
+        Next
+        tabla.Rows.Add("A", "4", 15, 12, 25)
+        GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbTIPOSINTEGRACION").SetValue(Nothing, tabla)
+        Dim frecuencia As String = gPARAMS02.Frecuencia_PrimaVac
+        Dim Antes As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        Try
+            gPARAMS02.Frecuencia_PrimaVac = "PA"
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, New CLS_PERIODO With {.Ejercicio = 2024, .FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#}, A, Nothing)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Antes
+            gPARAMS02.Frecuencia_PrimaVac = frecuencia
+        End Try
+        Assert.Equal(1200.0, A.Item("21").Total)
+    End Sub
+
+    ''' <summary>
+    ''' JALDETRO (#92): a concept 01 is in neither the social welfare total, the 2% payroll tax base nor the IETU base
+    ''' when only 101 is listed; and a worker of no factor type is paid his general illness incapacity at 60% of the
+    ''' integrated wage (420 x 5 days), not split 40/60 on the daily wage as the listed factor types are.
+    ''' </summary>
+    <Fact>
+    Public Sub JaldetroMatchesWholeKeysAndWholeFactorTypes()
+        Dim F As New CLS_JALDETRO
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("01 45 49 EX49 DNOM DPEND 2%SN B2%N BIETU", "01", "")
+        C.Item("01").Total = 100
+        Dim social As String = gPARAMS02.ConceptosPrevisionSocial, dosPorCiento As String = gPARAMS02.Conceptos2pSn, ietu As String = gPARAMS02.ConceptosIETU
+        gPARAMS02.ConceptosPrevisionSocial = "101,"
+        gPARAMS02.Conceptos2pSn = "101,"
+        gPARAMS02.ConceptosIETU = "101"
+        F.c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+        F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+        gPARAMS02.ConceptosPrevisionSocial = social
+        gPARAMS02.Conceptos2pSn = dosPorCiento
+        gPARAMS02.ConceptosIETU = ietu
+        Assert.Equal(0.0, C.Item("49").Total)
+        Assert.Equal(0.0, C.Item("B2%N").Total)
+        Assert.Equal(0.0, C.Item("BIETU").Total)
+
+        Dim incapacidades As New DataTable
+        For Each columna As String In {"CLAVE_TRABAJADOR", "duracion", "tipo", "clasificacion"}
+            incapacidades.Columns.Add(columna)
+        Next
+        incapacidades.Rows.Add("1001", 5, "EG", "1")
+        Dim campo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("gdtINCAPACIDADESANTI")
+        Dim anteriores As Object = campo.GetValue(Nothing)
+        campo.SetValue(Nothing, incapacidades)
+        Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("46A 46B 46C 46D EX46", "46A 46B 46C 46D", "")
+        F.p_46A_INCAPACIDAD_AL_40(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .SueldoIntegrado = 420, .TipoFactor = ""}, New CLS_PERIODO, I, Nothing, Nothing, Nothing)
+        campo.SetValue(Nothing, anteriores)
+        Assert.Equal(0.0, I.Item("46A").Total)
+        Assert.Equal(1260.0, I.Item("46B").Total, 6)
+    End Sub
+
+    ''' <summary>
+    ''' JALDETRO's settlement (CLS_JALDETRO_fin, #92): the aguinaldo of a leave on 30 January 2024 runs from 1 January of
+    ''' the leave year (30 days of 365/365 at 10 = 300) and is wholly exempt when it equals the 30 minimum wages of 10
+    ''' left; a premium captured as 25% alone pays a quarter of the vacation pay 20A (1000); and the savings box pays
+    ''' balance 64, which it checks for.
+    ''' </summary>
+    <Fact>
+    Public Sub JaldetroSettlementPaysTheLeaveYearsAguinaldoExemptAtTheCapAPercentagePremiumAndTheSavingsBox()
+        gPARAMS02.SalarioMinimoDf = 10
+        Dim F As New CLS_JALDETRO_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 10, .PrestacionAguinaldo = 365}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/30/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 PGR1 PGR2 EXEN 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), N)
+        Assert.Equal(300.0, A.Item("30").Total, 6)
+        Assert.Equal(300.0, A.Item("30").Exento, 6)
+
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        V.Item("20A").Total = 1000
+        V.Item("21").Capturado = True
+        V.Item("21").Cap2 = 25
+        F.p_21_PRIMA_VACACIONAL_FIN_(T, New CLS_PERIODO, V, Conceptos("EX21", "", ""), N)
+        Assert.Equal(250.0, V.Item("21").Total)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
+
 End Class
