@@ -57,12 +57,12 @@ Partial Public Class CLS_LORVADEX
             vExentoTotal = IIf(Conceptos("21").Exento_UMA, gPARAMS02.UMA_Diario * 15, gPARAMS02.SalarioMinimoDf * 15)
             dFechaAlta = IIf(Trabajador.FechaIngreso = Nothing, Trabajador.FechaAlta, Trabajador.FechaIngreso)
             ' In a period year that is not leap, a 29 February hire date becomes 28 February so
-            ' the date string built next can be parsed by CDate.
+            ' the date string built next can be parsed.
             If Not Periodo.IsBisiesto And dFechaAlta.Day.ToString = "29" And dFechaAlta.Month.ToString = "2" Then
                 dFechaAlta = dFechaAlta.AddDays(-1)
             End If
-            ' The anniversary is built as day/month/year text, and CDate parses it with the
-            ' current culture, so the later comparisons assume a culture that reads the day first.
+            ' The anniversary is built as day/month/year text and read with that exact pattern,
+            ' whatever the culture.
             vFechaPago = dFechaAlta.Day.ToString & "/" & dFechaAlta.Month.ToString & "/" & Periodo.Ejercicio.ToString.Trim
 
             ' se agrego la validacion del periodo
@@ -77,8 +77,8 @@ Partial Public Class CLS_LORVADEX
             ' one that ends it. Any other frequency value leaves vValido False and skips the
             ' calculation.
             If gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Or gPARAMS02.Frecuencia_PrimaVac.Trim = "FM" Then
-                vFechaIP = CDate("1/" & Periodo.MesAcumula & "/" & Periodo.Ejercicio)
-                vFechaFP = CDate(Periodo.Dias_Mes & "/" & Periodo.MesAcumula & "/" & Periodo.Ejercicio)
+                vFechaIP = Date.ParseExact("1/" & Periodo.MesAcumula & "/" & Periodo.Ejercicio, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
+                vFechaFP = Date.ParseExact(Periodo.Dias_Mes & "/" & Periodo.MesAcumula & "/" & Periodo.Ejercicio, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                 If Periodo.IsMesInicio And gPARAMS02.Frecuencia_PrimaVac.Trim = "IM" Then
                     vValido = True
                 End If
@@ -90,7 +90,7 @@ Partial Public Class CLS_LORVADEX
             ' Pays only when the hire date is strictly before the window start and this year's
             ' anniversary falls inside the window. Example: hired 15/3/2018, window 1/3/2024 to
             ' 15/3/2024, anniversary 15/3/2024 is inside, so the premium is computed.
-            If vValido And dFechaAlta < vFechaIP And vFechaIP <= CDate(vFechaPago) And vFechaFP >= CDate(vFechaPago) Then
+            If vValido And dFechaAlta < vFechaIP And vFechaIP <= Date.ParseExact(vFechaPago, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture) And vFechaFP >= Date.ParseExact(vFechaPago, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture) Then
                 ' Seniority is counted up to two months before the period starts, then truncated
                 ' and raised by one, so the table row is for the year in progress. Example: hired
                 ' 15/3/2018, period starting 1/3/2024, count to 1/1/2024 = 2117 days, 2117 / 365 =
