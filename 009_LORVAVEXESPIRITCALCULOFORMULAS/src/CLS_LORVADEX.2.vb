@@ -27,9 +27,11 @@ Partial Public Class CLS_LORVADEX : Implements I_FORMULARIO
                 ' Fractional days round up for the exemption cap, so 2.5 days counts as 3. The
                 ' nExentos argument is always overwritten here.
                 nExentos = IIf(Dias - Decimal.Truncate(Dias) > 0, Decimal.Truncate(Dias) + 1, Decimal.Truncate(Dias))
-                ' The cap is five daily rates per rounded day. With a rate of 200 and 2.5 days the
-                ' cap is 200 * 5 * 3 = 3000.
-                mMontomax = mPorsentaje * 5 * nExentos
+                ' The cap is five daily rates per rounded day, less the exempt amount already given
+                ' (MontoAnterior). With a rate of 200, 2.5 days and nothing given, the cap is
+                ' 200 * 5 * 3 = 3000.
+                mMontomax = mPorsentaje * 5 * nExentos - MontoAnterior
+                If mMontomax < 0 Then mMontomax = 0
 
                 'Pago Normal + Pago Policial
                 Resultado_Monto(0) = (oTrabajador.SueldoDiario * 2) * (Dias)
