@@ -374,10 +374,9 @@ Salir:
                         .Item("30").Total = 0
                     End If
                 Else
-                    ' The year runs from 1 January of the current calendar year, taken from
-                    ' the system clock rather than the leaving date. Day and month are both
+                    ' The year runs from 1 January of the leaving year. Day and month are both
                     ' 01, so the parse does not depend on date order.
-                    Dim xFECHaINICIO As Date = CDate("01/01/" & Date.Now.Year.ToString)
+                    Dim xFECHaINICIO As Date = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                     ' A worker hired this year counts from the hire date.
                     If mFINIQUITO.FechaIngreso >= xFECHaINICIO Then xFECHaINICIO = mFINIQUITO.FechaIngreso
 
