@@ -385,6 +385,7 @@ Partial Public Class CLS_LORVADEX
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -415,6 +416,7 @@ Partial Public Class CLS_LORVADEX
             c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
