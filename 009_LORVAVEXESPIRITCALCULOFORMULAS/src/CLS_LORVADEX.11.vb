@@ -14,7 +14,7 @@ Partial Public Class CLS_LORVADEX
     ''' <summary>
     ''' Runs the savings fund refund for one employee. Steps run in order and later ones read what
     ''' earlier ones stored in mCONCEPTOS. If any step throws, the steps after it are skipped, the
-    ''' message is shown, and the exception is not rethrown.
+    ''' message is shown, and the exception is passed on to the caller.
     ''' </summary>
     Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS) Implements I_FORMULARIO.ProcesarCalculoFondoAhorro
         Try
@@ -37,6 +37,7 @@ Partial Public Class CLS_LORVADEX
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -71,6 +72,7 @@ Partial Public Class CLS_LORVADEX
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -114,6 +116,7 @@ Partial Public Class CLS_LORVADEX
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
