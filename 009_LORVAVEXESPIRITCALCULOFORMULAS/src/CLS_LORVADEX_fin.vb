@@ -1378,7 +1378,7 @@ Salir:
     ''' read DVIG, DVAC and DPEND. Perceptions feed PGR1 before the totals and ISR, and 44 sets
     ''' EX44 before 44A adds to it. ISR comes after the perception, exempt and taxable totals.
     ''' The steps in this file catch and report their own errors, so a failing step shows a
-    ''' message and the rest still run.
+    ''' message and the rest still run. An error that reaches this run is shown and passed on.
     ''' </summary>
     Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As CLS_FINIQUITO, ByVal LiqPrestamos As Boolean)
 
@@ -1501,6 +1501,7 @@ Salir:
 
         Catch ex As Exception
             MessageBox.Show("CLS_LORVADEX_fin.ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
 
         End Try
 
