@@ -88,12 +88,12 @@ Partial Public Class CLS_LORVADEX
             Dim CONCEPTO As CLS_CONCEPTO
             Dim Existe As String
             For Each CONCEPTO In mCONCEPTOS
-                ' The trailing comma matches the comma-separated list in Conceptos2pSn, so key
-                ' P01 is looked up as "P01,".
-                Existe = CONCEPTO.Clave.Trim & ","
+                ' The key must match a whole entry of the comma-separated list in Conceptos2pSn,
+                ' spaces ignored, so key P01 is looked up as ",P01,".
+                Existe = "," & CONCEPTO.Clave.Trim & ","
                 ' VB And does not short-circuit, so every test runs for each concept. InStr
                 ' gives a position, and any nonzero position counts as found.
-                If InStr(gPARAMS02.Conceptos2pSn, Existe) And CONCEPTO.TipoConcepto.Trim = "P" And CONCEPTO.Total <> 0 And CONCEPTO.Totaliza Then
+                If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", "") & ",", Existe) And CONCEPTO.TipoConcepto.Trim = "P" And CONCEPTO.Total <> 0 And CONCEPTO.Totaliza Then
                     mCONCEPTOS("2%SN").Total += CONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
                 End If
             Next
