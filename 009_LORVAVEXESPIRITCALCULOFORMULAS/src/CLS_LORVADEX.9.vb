@@ -322,10 +322,9 @@ Partial Public Class CLS_LORVADEX
             Dim row() As DataRow
             Dim ultimo_dato_insertado As DataRow
 
-            ' DateDiff by year counts year boundaries crossed, not completed years. The +1 makes
-            ' the first year 1. Someone hired in December with a period ending the next January
-            ' gets 2.
-            Dias_antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            ' Completed years of service; the +1 makes the first year 1. Someone hired in December
+            ' with a period ending the next January gets 1.
+            Dias_antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             ' The row is matched on the trimmed worker type and that seniority value. When no row
             ' matches, the provision stays 0.
             row = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & Dias_antiguedad & "'")
@@ -377,7 +376,7 @@ Partial Public Class CLS_LORVADEX
             Dim ultimo_dato_insertado As DataRow
 
 
-            Dias_antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dias_antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             row = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & Dias_antiguedad & "'")
             If row.Length > 0 Then
                 ultimo_dato_insertado = row(0)
@@ -436,9 +435,9 @@ Partial Public Class CLS_LORVADEX
                     ColConceptos("PVAC").Total = 0
                 End If
             Else
-                ' Seniority here is counted the same way as for the year-end bonus: year
-                ' boundaries crossed plus one.
-                Dias_antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                ' Seniority here is counted the same way as for the year-end bonus: completed
+                ' years plus one.
+                Dias_antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                 row = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & Dias_antiguedad & "'")
                 If row.Length > 0 Then
                     ultimo_dato_insertado = row(0)
@@ -486,7 +485,7 @@ Partial Public Class CLS_LORVADEX
 
             ' This formula has no captured override, so it is always recalculated from the
             ' seniority table.
-            Dias_antiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            Dias_antiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             row = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim() & "' AND antiguedad = '" & Dias_antiguedad & "'")
             Dim porcentaje_prima As Double
             If row.Length > 0 Then
