@@ -15695,4 +15695,148 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
 
+    ''' <summary>
+    ''' LORVADEX (#92): one week of 18 double hours at a daily 400 exempts half of its 1800 only up to one week's cap of
+    ''' 5 minimum wages of 100 (500); two captured triple hours stay 2 and pay 300; a holiday and a rest day worked in that
+    ''' week exempt nothing, as the double hours took the whole cap; and a second run pays the same, not twice.
+    ''' </summary>
+    <Fact>
+    Public Sub LorvadexOvertimeTakesOneWeeksCapKeepsCapturedTripleHoursAndExemptsTheHolidayAndRestDayOnlyWhatTheCapLeaves()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_LORVADEX
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN BIMS", "10 11 17 18", "")
+        C.Item("11").Capturado = True
+        C.Item("11").Cap1 = 2
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 18, .FestivoActual = 1, .DescansoActuales = 1})
+        For corrida As Integer = 1 To 2
+            F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+            Assert.Equal(1800.0, C.Item("10").Total)
+            Assert.Equal(500.0, C.Item("10").Exento)
+            Assert.Equal(2.0, C.Item("11").Cap1)
+            Assert.Equal(300.0, C.Item("11").Total)
+            Assert.Equal(800.0, C.Item("17").Total)
+            Assert.Equal(0.0, C.Item("17").Exento)
+            Assert.Equal(800.0, C.Item("18").Total)
+            Assert.Equal(0.0, C.Item("18").Exento)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' LORVADEX (#92): without the year's accumulations a captured premium of 900 is exempt whole and one of 2000 up to
+    ''' the cap of 15 minimum wages of 100; a holiday captured as 3 days (2400 at a daily 400) takes the 10-wage cap, not
+    ''' the 5 of a single day; and under a month-first culture an anniversary on 5 March falls in the period of 1 to 15
+    ''' March, so its premium (12 days at 25% of 100) is paid.
+    ''' </summary>
+    <Fact>
+    Public Sub LorvadexPremiumsExemptNoMoreThanTheCapAHolidayInDaysTakesItsDaysCapAndTheAnniversaryIsReadDayFirst()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_LORVADEX
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .TipoTrabajador = "A", .FechaIngreso = #3/5/2018#}
+        For Each Caso As Double() In {New Double() {900, 900}, New Double() {2000, 1500}}
+            Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            K.Item("21").Capturado = True
+            K.Item("21").Cap2 = Caso(0)
+            F.p_21_PRIMA_VACACIONAL_CAPTURADA_(T, New CLS_PERIODO, K, Nothing)
+            Assert.Equal(Caso(1), K.Item("21").Exento)
+            Assert.Equal(Caso(0) - Caso(1), K.Item("21").Gravado)
+        Next
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("17B EX17 PGR1", "17B", "")
+        D.Item("17B").Capturado = True
+        D.Item("17B").Cap2 = 3
+        F.p_17B_FESTIVOTRABAJADOCAPTURADO_(T, New CLS_PERIODO, D)
+        Assert.Equal(2400.0, D.Item("17B").Total)
+        Assert.Equal(1000.0, D.Item("17B").Exento)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Frecuencia As String = gPARAMS02.Frecuencia_PrimaVac
+        Dim Cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "6", 12, 25)
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            gPARAMS02.Frecuencia_PrimaVac = "PA"
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(New CLS_TRABAJADORc With {.SueldoDiario = 100, .TipoTrabajador = "A", .FechaIngreso = #3/5/2018#}, P, A, Nothing)
+            Assert.Equal(300.0, A.Item("21").Total, 6)
+            Assert.Equal(300.0, A.Item("21").Exento, 6)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Cultura
+            gPARAMS02.Frecuencia_PrimaVac = Frecuencia
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' LORVADEX (#92): the 2% payroll tax list takes its keys whole, typed with spaces (2 is not 02); and a worker hired
+    ''' on 1 December is in his first year in January, so the aguinaldo provision takes his factor's first row (15 days
+    ''' of 365 over 15 days).
+    ''' </summary>
+    <Fact>
+    Public Sub LorvadexMatchesWholeKeysInThe2PercentListAndProvisionsTakeTheYearOfService()
+        Dim F As New CLS_LORVADEX
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02._2PorcientoSobreNomina}
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15)
+        Tipos.Rows.Add("A", "2", 30)
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN 02 2", "02 2", "")
+            D.Item("02").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND AGUI", "", "")
+            C.Item("DVIG").Total = 15
+            F.c_AGUI_PROVISION_AGUINALDO_(A, New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02._2PorcientoSobreNomina = Antes(1)
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' LORVADEX's settlement (CLS_LORVADEX_fin, #92): the aguinaldo of a leave on 31 January 2024 runs from 1 January of
+    ''' the leave year (31 days of 15/365 at 365 = 465) and, at its cap of 30 wages of 15.5, is wholly exempt; and the
+    ''' days worked that nobody captured are the worker's own (10), not 0.
+    ''' </summary>
+    <Fact>
+    Public Sub LorvadexSettlementPaysTheLeaveYearsAguinaldoExemptAtTheCapAndTheWorkersDays()
+        gPARAMS02.UMA_Diario = 15.5
+        gPARAMS02.SalarioMinimoDf = 15.5
+        Dim F As New CLS_LORVADEX_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15, .DiasTrabajados = 10}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30", "30", "")
+        F.p_30_AGUINALDO_(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), N)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Assert.Equal(465.0, A.Item("30").Exento, 6)
+        Assert.Equal(0.0, A.Item("30").Gravado, 6)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC", "", "")
+        F.c_DVIG_DIAS_TRABAJADOR_(T, New CLS_PERIODO, D)
+        Assert.Equal(10.0, D.Item("DVIG").Total)
+    End Sub
+
 End Class
