@@ -522,8 +522,8 @@ Partial Public Class CLS_LORVINOR
     End Function
 
     ''' <summary>
-    ''' Paid permit (02I), with DIASC as the day counter. Captured Cap1 days are negated as in 02A.
-    ''' The read branch multiplies days by the wage with no sign change.
+    ''' Paid permit (02I), with DIASC as the day counter. Captured Cap1 days and the read branch
+    ''' multiply days by the wage with no sign change.
     ''' </summary>
     Public Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, _
                                          ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, _
@@ -539,7 +539,7 @@ Partial Public Class CLS_LORVINOR
                         If .Cap1 <> 0 Then
 
                             mCONCEPTOS("DIASC").Total = .Cap1
-                            .Total = .Cap1 * mTRABAJADOR.SueldoDiario * (-1)
+                            .Total = .Cap1 * mTRABAJADOR.SueldoDiario
 
                         ElseIf .Cap2 <> 0 Then
                             .Total = .Cap2
