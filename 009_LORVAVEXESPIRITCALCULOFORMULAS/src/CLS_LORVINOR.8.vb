@@ -275,7 +275,7 @@ Partial Public Class CLS_LORVINOR
                     mSalarioMinimo3 = mSalarioMinimo * 3
 
                     'Se obtiene el primer registro de porcentajesimss
-                    mFechasHastaFecha = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    mFechasHastaFecha = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                     If mFechasHastaFecha.Length > 0 Then
                         mDR = mFechasHastaFecha(0)
                         mCuotaFija = mDR("cfp")
