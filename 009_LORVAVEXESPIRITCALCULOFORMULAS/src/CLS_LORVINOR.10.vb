@@ -222,6 +222,7 @@ Partial Public Class CLS_LORVINOR
             End If
         Catch ex As Exception
             Windows.Forms.MessageBox.Show("CLS_ZENRANOR.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -256,6 +257,7 @@ Partial Public Class CLS_LORVINOR
             End If
         Catch ex As Exception
             Windows.Forms.MessageBox.Show("CLS_ZENRANOR.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -290,6 +292,7 @@ Partial Public Class CLS_LORVINOR
             End If
         Catch ex As Exception
             Windows.Forms.MessageBox.Show("CLS_ZENRANOR.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -316,6 +319,7 @@ Partial Public Class CLS_LORVINOR
             End If
         Catch ex As Exception
             Windows.Forms.MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
