@@ -234,10 +234,11 @@ Partial Public Class CLS_LORVINOR
                 Dim mNUM_AREA As Double = mRETARDOS / 4
                 If mCONCEPTOS("DIASR").Total >= 4 Or mFALTAS > 0 Then 'Mas de 4 Retardos
                     .Total = 0
-                    ' This also clears the Total of concept 40, so it must run after
-                    ' p_40_PremioPuntualidad. Only the Total is cleared; the Exento and Gravado of
-                    ' 40 keep the values p_40 set.
+                    ' This also clears concept 40, so it must run after
+                    ' p_40_PremioPuntualidad. Its Total, Exento and Gravado are all cleared.
                     mCONCEPTOS("40").Total = 0
+                    mCONCEPTOS("40").Exento = 0
+                    mCONCEPTOS("40").Gravado = 0
                 End If
                 .Exento = 0
                 .Gravado = .Total - .Exento
