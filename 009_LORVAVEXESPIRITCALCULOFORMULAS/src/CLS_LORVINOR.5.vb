@@ -212,7 +212,7 @@ Partial Public Class CLS_LORVINOR
                     Else
                         ' Example with nothing accumulated: PGR1 7000, DN 7 and DiasProyecta 30.4
                         ' give 7000 / 7 * 30.4 = 30400.
-                        ImpuestoACalcular = IIf(DN > 0, (DATA.Item("PGR1").AcumuladoMensual + CONCEPTOS.Item("PGR1").Total) / DN * DiasProyecta, 0)
+                        ImpuestoACalcular = IIf(DN > 0, (DATA.Item("PGR1").AcumuladoMensual + CONCEPTOS.Item("PGR1").Total) / DIAS_PEND * DiasProyecta, 0)
                     End If
 
 
@@ -683,7 +683,7 @@ Partial Public Class CLS_LORVINOR
                 ' incidence over the month's period days. Example: weekly, 4 periods,
                 ' DiasTrabajados 28. A -80 balance with 21 days becomes -80 / 28 * 21 = -60.
                 If PERIODO.IsMesFin And CONCEPTOS.Item("51A").Total < 0 Then
-                    CONCEPTOS.Item("51A").Total = (CONCEPTOS.Item("51A").Total / DiasTrabajados * (DATA.Item("DVIG").AcumuladoMensual + DATA.Item("SEPD").AcumuladoMensual + DiasIncidencia))
+                    CONCEPTOS.Item("51A").Total = (CONCEPTOS.Item("51A").Total / DiasTrabajados * (DATA.Item("DVIG").AcumuladoMensual + DATA.Item("SEPD").AcumuladoMensual + DATA.Item("DVAC").AcumuladoMensual + DiasIncidencia))
                 End If
 
                 If CONCEPTOS.Item("51").Capturado Then
