@@ -15839,4 +15839,95 @@ Public Class Part009FormulasTests
         Assert.Equal(10.0, D.Item("DVIG").Total)
     End Sub
 
+    ''' <summary>
+    ''' LORVINOR (#92): captured paid leave (02I) is paid, not charged, as the days p_01 leaves out; a captured vacation
+    ''' premium is exempt up to 15 minimum wages and taxed above; the anniversary premium is paid in a past year's
+    ''' period that holds the anniversary; and a punctuality premium cancelled with the attendance premium keeps no
+    ''' taxable part.
+    ''' </summary>
+    <Fact>
+    Public Sub LorvinorPaysCapturedLeaveCapsACapturedPremiumPaysAPastYearsAnniversaryAndTaxesNoCancelledPunctuality()
+        Dim tipo As String = gPARAMS02.TipoPrimaVacacional
+        Try
+            ConTablas(
+                Sub()
+                    Dim F As New CLS_LORVINOR
+                    Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1", .f_vaca = 12, .f_pvaca = 25,
+                                                       .FechaIngreso = #3/10/2015#}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC 21 EX21 PGR1 EXEN 20 20A 40 41 DIASR", "02I 21 20 20A 40 41", "")
+                    C.Item("02I").Capturado = True
+                    C.Item("02I").Cap1 = 2
+                    F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+                    Assert.Equal(800.0, C.Item("02I").Total)
+
+                    C.Item("21").Capturado = True
+                    C.Item("21").Cap1 = 20
+                    F.p_21_PRIMA_VACACIONAL_(T, New CLS_PERIODO, C, Nothing)
+                    Assert.Equal(2000.0, C.Item("21").Total)
+                    Assert.Equal(1500.0, C.Item("21").Exento)
+                    Assert.Equal(500.0, C.Item("21").Gravado)
+
+                    gPARAMS02.TipoPrimaVacacional = "A"
+                    C.Item("21").Capturado = False
+                    F.p_21_PRIMA_VACACIONAL_(T, New CLS_PERIODO With {.FechaInicial = #3/4/2024#, .FechaFinal = #3/17/2024#}, C, Nothing)
+                    ' 12 days at 400 and 25%.
+                    Assert.Equal(1200.0, C.Item("21").Total)
+
+                    C.Item("40").Total = 300
+                    C.Item("40").Gravado = 300
+                    C.Item("41").Capturado = True
+                    C.Item("41").Cap1 = 200
+                    C.Item("DIASR").Total = 4
+                    F.p_41_PremioAsistencia(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+                    Assert.Equal(0.0, C.Item("41").Total)
+                    Assert.Equal(0.0, C.Item("40").Gravado)
+                End Sub)
+        Finally
+            gPARAMS02.TipoPrimaVacacional = tipo
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' LORVINOR (#92): a weekly payroll in the month's second week projects the month's base from the month's pay
+    ''' over the month's days, so a week paid at the same rate as the week before is taxed as that week alone; and the
+    ''' 2% payroll tax and the IETU base take a listed key only as a whole entry, spaces after the commas allowed.
+    ''' </summary>
+    <Fact>
+    Public Sub LorvinorProjectsTheMonthOverItsDaysSoFarAndMatchesWholeKeysInThePayrollTaxLists()
+        Dim dias As Double = gPARAMS02.DiasProyecta
+        gPARAMS02.DiasProyecta = 30.4
+        gPARAMS02.Conceptos2pSn = "01, 15,"
+        gPARAMS02.ConceptosIETU = "01, 15"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Try
+            Dim Impuesto As New List(Of Double)
+            For Each acumulado As Double In {0, 2800}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC DAUS PGR1 IMP1 SUBS CRED 51 51A 800", "", "")
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DPEND DVAC PGR1 IMP1 CRED", "", "")
+                C.Item("DVIG").Total = 7
+                C.Item("PGR1").Total = 2800
+                A.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+                A.Item("PGR1").AcumuladoMensual = acumulado
+                Call New CLS_LORVINOR().d_51_ISPT_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C, A)
+                Impuesto.Add(C.Item("IMP1").Total)
+            Next
+            Assert.NotEqual(0.0, Impuesto(0))
+            Assert.Equal(Impuesto(0), Impuesto(1), 6)
+
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("1 15 2%SN B2%N BIETU", "1 15", "")
+            L.Item("1").Total = 1000
+            L.Item("15").Total = 500
+            Call New CLS_LORVINOR().c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, L)
+            Assert.Equal(500.0, L.Item("B2%N").Total)
+            Assert.Equal(10.0, L.Item("2%SN").Total, 2)
+            Assert.Equal(500.0, L.Item("BIETU").Total)
+        Finally
+            gPARAMS02.DiasProyecta = dias
+            ' No stored parameter resets these, so the runs in mode A must not see them.
+            gPARAMS02.Conceptos2pSn = ""
+            gPARAMS02.ConceptosIETU = ""
+            gPARAMS02._2PorcientoSobreNomina = 0
+        End Try
+    End Sub
+
 End Class
