@@ -298,18 +298,17 @@ Partial Public Class CLS_LORVAVEX
             mCONCEPTOS.Item("B2%N").Total = 0
             mCONCEPTOS.Item("BIETU").Total = 0
             For Each oCON In mCONCEPTOS
-                ' The appended comma means the key only matches when it is followed by a comma in
-                ' Conceptos2pSn, so every entry there, including the last, needs a trailing comma.
-                clave = oCON.Clave.Trim & ","
-                If InStr(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.Conceptos2pSn, clave) And oCON.TipoConcepto.Trim = "P" And oCON.Total <> 0 And oCON.Totaliza Then
+                ' The key matches only a whole entry of Conceptos2pSn, spaces stripped.
+                clave = "," & oCON.Clave.Trim & ","
+                If InStr("," & Replace(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.Conceptos2pSn, " ", "") & ",", clave) And oCON.TipoConcepto.Trim = "P" And oCON.Total <> 0 And oCON.Totaliza Then
                     ' _2PorcientoSobreNomina is multiplied as stored, so it must be a fraction.
                     ' With 0.02 and a total of 1000 the result is 20.
                     mCONCEPTOS.Item("2%SN").Total += oCON.Total * (LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02._2PorcientoSobreNomina)
                     mCONCEPTOS.Item("B2%N").Total += oCON.Total
                 End If
-                ' This test has no comma guard, so any key found as a substring of ConceptosIETU
-                ' is added. Type, Totaliza and zero totals are not checked.
-                If InStr(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.ConceptosIETU, oCON.Clave.Trim) Then
+                ' The key matches only a whole entry of ConceptosIETU too. Type, Totaliza and zero
+                ' totals are not checked.
+                If InStr("," & Replace(LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.ConceptosIETU, " ", "") & ",", clave) Then
                     mCONCEPTOS.Item("BIETU").Total += oCON.Total
                 End If
             Next
