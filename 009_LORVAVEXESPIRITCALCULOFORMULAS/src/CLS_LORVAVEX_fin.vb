@@ -327,11 +327,10 @@ Public Class CLS_LORVAVEX_fin
                 mCONCEPTOS.Item("21").Capturado = False
 
             ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
-                ' VB converts the Double quotient back to Integer with round-half-to-even, so 548
-                ' days (1.501 years) becomes 2 and 547 days becomes 1. The Truncate below then
-                ' sees a whole number.
+                ' Integer division drops the fraction, so 548 days (1.501 years) gives 1 and 730
+                ' days gives 2. The Truncate below then sees a whole number.
                 Dim vDiferenciaAnos As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday) + 1
-                vDiferenciaAnos /= 365
+                vDiferenciaAnos \= 365
                 vDiferenciaAnos = Math.Truncate(vDiferenciaAnos)
                 ' Anything under one year is looked up as year 1.
                 vDiferenciaAnos = IIf(vDiferenciaAnos <= 0, 1, vDiferenciaAnos)
@@ -491,7 +490,7 @@ Public Class CLS_LORVAVEX_fin
                     Dim vAusentismos As Integer
 
                     'Fecha de ingreso
-                    Dim c_Fecha As DateTime = CDate("01/01/" & Now.Year.ToString)
+                    Dim c_Fecha As DateTime = CDate("01/01/" & mFINIQUITO.FechaBaja.Year.ToString)
                     ' The period starts at the later of 1 January and the hire date.
                     If mFINIQUITO.FechaIngreso >= c_Fecha Then c_Fecha = mFINIQUITO.FechaIngreso
 
@@ -506,9 +505,10 @@ Public Class CLS_LORVAVEX_fin
                         vAusentismos = c_Table.Select(c_Where).Length
                     End If
 
-                    ' The count includes both ends. Example: 1 Jan to 31 Mar in a non-leap year is
-                    ' 90 days; with 2 absences that leaves 88, and the step below makes it 89.
-                    Dim vDiferenciaAnos As Integer = DateDiff(DateInterval.Day, c_Fecha, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday) + 1
+                    ' The step below adds the end day, so the count includes both ends. Example: 1
+                    ' Jan to 31 Mar in a non-leap year gives 89 here; with 1 absence that leaves 88,
+                    ' and the step below makes it 89.
+                    Dim vDiferenciaAnos As Integer = DateDiff(DateInterval.Day, c_Fecha, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday)
                     vDiferenciaAnos = vDiferenciaAnos - vAusentismos
 
                     ' A leave date before the start date gives 0 days.
@@ -529,7 +529,7 @@ Public Class CLS_LORVAVEX_fin
 
                 ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then
                     Dim vDiferenciaAnos As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday) + 1
-                    vDiferenciaAnos /= 365
+                    vDiferenciaAnos \= 365
                     vDiferenciaAnos = Math.Truncate(vDiferenciaAnos)
                     vDiferenciaAnos = IIf(vDiferenciaAnos <= 0, 1, vDiferenciaAnos)
 
@@ -558,7 +558,7 @@ Public Class CLS_LORVAVEX_fin
                 c_COL.Item("EX30").Total = mSalarioMinimo
                 c_COL.Item("30").Exento = mSalarioMinimo
                 c_COL.Item("30").Gravado = c_COL.Item("30").Total - c_COL.Item("30").Exento
-            ElseIf c_COL.Item("30").Total < mSalarioMinimo And mSalarioMinimo > 0 Then
+            ElseIf c_COL.Item("30").Total <= mSalarioMinimo And mSalarioMinimo > 0 Then
                 c_COL.Item("EX30").Total = c_COL.Item("30").Total
                 c_COL.Item("30").Exento = c_COL.Item("30").Total
                 c_COL.Item("30").Gravado = c_COL.Item("30").Total - c_COL.Item("30").Exento
@@ -1202,7 +1202,7 @@ Public Class CLS_LORVAVEX_fin
                     c_CONC.Total = 0
                 End If
 
-            ElseIf c_SALD.Item("49Y") IsNot Nothing Then
+            ElseIf c_SALD.Item("64") IsNot Nothing Then
                 c_CONC.Total = mSALDOS.Item("64").Saldo
             End If
 
