@@ -15930,4 +15930,165 @@ Public Class Part009FormulasTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' LORVAVEX (#92): overtime skips a week whose first row is truncated and pays a week given in two rows of 4 hours once,
+    ''' as 8 double hours at 400 / 8 x 2 (800, half of it exempt under the 5 minimum wages of 100).
+    ''' </summary>
+    <Fact>
+    Public Sub LorvavexOvertimePaysAWeekInTwoRowsOnceAndSkipsATruncatedWeek()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        Call New CLS_LORVAVEX().p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(8.0, C.Item("10").Cap1)
+        Assert.Equal(800.0, C.Item("10").Total, 6)
+        Assert.Equal(400.0, C.Item("10").Exento, 6)
+        Assert.Equal(400.0, C.Item("EX10").Total, 6)
+    End Sub
+
+    ''' <summary>
+    ''' LORVAVEX (#92): without the year's accumulations, a vacation premium of nothing books no exemption, proportional or
+    ''' captured-mode, and an anniversary premium under its cap of 15 minimum wages of 100 (12 days at 400 and 25%, 1200) is
+    ''' exempt as paid; a company fund share captured after the worker's adds to EX44; and a worker hired on 1 December is in
+    ''' his first year in January, so the aguinaldo, vacation and premium provisions take his factor's first row.
+    ''' </summary>
+    <Fact>
+    Public Sub LorvavexPremiumsExemptNoMoreThanTheyPayTheFundAddsItsSharesAndProvisionsTakeTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_LORVAVEX
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}
+        Dim Z As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+        F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, Z, Nothing)
+        Assert.Equal(0.0, Z.Item("EX21").Total)
+        Assert.Equal(0.0, Z.Item("21").Gravado)
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, P, K, Nothing)
+        Assert.Equal(0.0, K.Item("EX21").Total)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Frecuencia As String = gPARAMS02.Frecuencia_PrimaVac
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Tipos.Rows.Add("A", "9", 15, 12, 25)
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            gPARAMS02.Frecuencia_PrimaVac = "PA"
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .TipoTrabajador = "A", .ClaveCompania = "01", .FechaIngreso = #3/3/2015#}, P, V, Nothing)
+            Assert.Equal(1200.0, V.Item("21").Total, 6)
+            Assert.Equal(1200.0, V.Item("21").Exento, 6)
+            Assert.Equal(0.0, V.Item("21").Gravado, 6)
+
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM SEPD DPEND AGUI PVAC PROPV", "", "")
+            C.Item("DNOM").Total = 15
+            Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+            gPARAMS02.Frecuencia_PrimaVac = Frecuencia
+        End Try
+
+        Dim G As CLS_COLLECTION_CONCEPTOS = Conceptos("42 44 44A EX44", "42 44 44A", "")
+        G.Item("42").Total = 100
+        G.Item("44A").Capturado = True
+        G.Item("44A").Cap1 = 50
+        F.p_44_DevolucionFondoAhorroTrabajador(New CLS_TRABAJADORc, P, G, Nothing, New CLS_SALDOS_COLLECTION, Nothing)
+        F.p_44A_DevolucionFondoAhorroEmpresa(New CLS_TRABAJADORc, P, G, Nothing, New CLS_SALDOS_COLLECTION, Nothing)
+        Assert.Equal(150.0, G.Item("EX44").Total)
+    End Sub
+
+    ''' <summary>
+    ''' LORVAVEX (#92): the social-welfare, 2% and IETU lists, typed with spaces, take their keys whole (5 is not 45, 2 is
+    ''' not 02), and EX49 stops at the minimum wage of the paid day.
+    ''' </summary>
+    <Fact>
+    Public Sub LorvavexMatchesWholeKeysAndCapsTheSocialWelfare()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_LORVAVEX
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim Antes As Object() = {gPARAMS02.ConceptosPrevisionSocial, gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02._2PorcientoSobreNomina}
+        Try
+            gPARAMS02.ConceptosPrevisionSocial = "01, 45,"
+            Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("45 5 49 EX49 DNOM DPEND", "45 5", "")
+            W.Item("DNOM").Total = 1
+            W.Item("45").Total = 300
+            W.Item("5").Total = 200
+            F.c_49_PREVISION_SOCIAL_(T, New CLS_PERIODO, W)
+            Assert.Equal(300.0, W.Item("49").Total)
+            Assert.Equal(100.0, W.Item("EX49").Total)
+
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            D.Item("02").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, D)
+            Assert.Equal(1000.0, D.Item("B2%N").Total)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, D.Item("BIETU").Total)
+        Finally
+            gPARAMS02.ConceptosPrevisionSocial = Antes(0)
+            gPARAMS02.Conceptos2pSn = Antes(1)
+            gPARAMS02.ConceptosIETU = Antes(2)
+            gPARAMS02._2PorcientoSobreNomina = Antes(3)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' LORVAVEX's settlement (CLS_LORVAVEX_fin, #92): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' leave year, whatever the clock's year, with the leave day counted once (31 days of 15/365 at 365 = 465), and at its cap
+    ''' of 30 wages of 15.5 is wholly exempt; the savings box pays balance 64, which it checks for; and under a culture that
+    ''' reads the month first, the proportional vacations of a worker hired on 3 May count from the last 3 May.
+    ''' </summary>
+    <Fact>
+    Public Sub LorvavexSettlementPaysTheLeaveYearsAguinaldoExemptAtTheCapTheSavingsBoxAndCountsVacationsFromTheAnniversary()
+        gPARAMS02.UMA_Diario = 15.5
+        gPARAMS02.SalarioMinimoDf = 15.5
+        Dim F As New CLS_LORVAVEX_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), N)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Assert.Equal(465.0, A.Item("30").Exento, 6)
+        Assert.Equal(0.0, A.Item("30").Gravado, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+
+        Dim Cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            Dim Aniversario As New Date(Date.Today.Year, 5, 3)
+            If Aniversario > Date.Today Then Aniversario = Aniversario.AddYears(-1)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20A 21 DVAC PGR1", "20A 21", "")
+            F.p_20A_VacacionesProporcion(New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 400, .PrestacionVacaciones = 365}, New CLS_PERIODO, C,
+                                         New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #5/3/2015#, .FechaBaja = Date.Today})
+            Assert.Equal(CDbl((Date.Today - Aniversario).Days + 1), C.Item("20A").Cap1, 6)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Cultura
+        End Try
+    End Sub
+
 End Class
