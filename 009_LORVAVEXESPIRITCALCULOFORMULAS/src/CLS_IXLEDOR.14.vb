@@ -260,7 +260,7 @@ Partial Public Class CLS_IXLEDOR
 				
 				' InStr gives a position, so any nonzero result counts as found; And evaluates
 				' every operand.
-				If InStr(gPARAMS02.Conceptos2pSn, mCLAVE) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza = True Then
+				If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", "") & ",", "," & mCLAVE) And mCONCEPTO.TipoConcepto.Trim = "P" And mCONCEPTO.Total <> 0 And mCONCEPTO.Totaliza = True Then
 					' Unlike FactorSubcidio, this rate is multiplied as stored, not divided by
 					' 100.
 					mCONCEPTOS.Item("2%SN").Total += mCONCEPTO.Total * gPARAMS02._2PorcientoSobreNomina
