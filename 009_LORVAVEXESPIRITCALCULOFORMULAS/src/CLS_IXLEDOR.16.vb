@@ -36,9 +36,10 @@ Partial Public Class CLS_IXLEDOR
             c_CHEQ_NOMINA_ELECTRONICA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
 
         Catch ex As Exception
-            ' Any error stops the remaining steps for this worker and is only shown on screen,
-            ' so totals computed before it stay as they were.
+            ' Any error stops the remaining steps for this worker, is shown on screen and is
+            ' then passed on, so the caller learns that the worker did not finish.
             MessageBox.Show("CLS_IXLEDOR.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
@@ -74,6 +75,7 @@ Partial Public Class CLS_IXLEDOR
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_IXLEDOR.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -126,6 +128,7 @@ Partial Public Class CLS_IXLEDOR
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 #End Region
