@@ -253,10 +253,9 @@ Partial Public Class CLS_IXLEDOR
                         Conf = 1
                     End If
 
-                    ' DateDiff with DateInterval.Year counts calendar-year boundaries crossed, not
-                    ' completed years. A worker hired in December with the period ending the next
-                    ' January gets 1 + 1 = 2.
-                    intantiguead = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                    ' Completed years of service, plus 1. A worker hired in December with the
+                    ' period ending the next January gets 0 + 1 = 1.
+                    intantiguead = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                     ' Apostrophes in the worker type are doubled so the DataTable.Select filter
                     ' stays a valid string literal. Antiguedad is compared as quoted text, so the
                     ' column value must match the integer's string form exactly.
