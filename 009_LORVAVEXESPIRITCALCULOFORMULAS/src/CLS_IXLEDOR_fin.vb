@@ -295,10 +295,10 @@ Public Class CLS_IXLEDOR_fin
                             mCONCEPTOS.Item("21").Capturado = False
 
                             ' Whole years of service from hire to leave, with a minimum of 1.
-                            ' Assigning the quotient to an Integer rounds it to the nearest whole.
-                            ' 1000 days is 2.74 years and becomes 3.
+                            ' The quotient is truncated to whole years. 1000 days is 2.74 years and
+                            ' becomes 2.
                             Dim DiasLaboradosAniv As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1) + 1
-                            DiasLaboradosAniv = DiasLaboradosAniv / 365
+                            DiasLaboradosAniv = DiasLaboradosAniv \ 365
                             DiasLaboradosAniv = Convert.ToInt32(Decimal.Truncate(DiasLaboradosAniv))
                             DiasLaboradosAniv = IIf(DiasLaboradosAniv <= 0, 1, DiasLaboradosAniv)
                             Dim AnivActual As Integer = DiasLaboradosAniv
@@ -442,10 +442,9 @@ Public Class CLS_IXLEDOR_fin
 
                         If mFINIQUITO.ClaveFiniquito.Trim() <> "F09" Then
 
-                            ' The start is January 1 of the current clock year, not the year of
-                            ' the leave date. "01/01" reads the same whatever the culture's
-                            ' day/month order.
-                            InicioRelLab_Aniv = "01/01/" & Date.Now.Year.ToString
+                            ' The start is January 1 of the year of the leave date. "01/01" reads
+                            ' the same whatever the culture's day/month order.
+                            InicioRelLab_Aniv = "01/01/" & mFINIQUITO.FechaBaja.Year.ToString
                             ' Someone hired during the year counts from the hire date.
                             If mFINIQUITO.FechaIngreso >= InicioRelLab_Aniv Then
                                 InicioRelLab_Aniv = mFINIQUITO.FechaIngreso
@@ -481,7 +480,7 @@ Public Class CLS_IXLEDOR_fin
                         ElseIf mFINIQUITO.ClaveFiniquito.Trim() = "F09" Then
 
                             Dim DiasLaboradosAniv As Integer = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja, FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1) + 1
-                            DiasLaboradosAniv = DiasLaboradosAniv / 365
+                            DiasLaboradosAniv = DiasLaboradosAniv \ 365
                             DiasLaboradosAniv = Convert.ToInt32(Decimal.Truncate(DiasLaboradosAniv))
                             DiasLaboradosAniv = IIf(DiasLaboradosAniv <= 0, 1, DiasLaboradosAniv)
                             Dim AnivActual As Integer = DiasLaboradosAniv
@@ -518,7 +517,7 @@ Public Class CLS_IXLEDOR_fin
                         .Item("EX30").Total = UMA_Aguinaldo_Exento
                         .Item("30").Exento = UMA_Aguinaldo_Exento
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
-                    ElseIf .Item("30").Total < (UMA_Aguinaldo_Exento) And UMA_Aguinaldo_Exento > 0 Then
+                    ElseIf .Item("30").Total <= (UMA_Aguinaldo_Exento) And UMA_Aguinaldo_Exento > 0 Then
                         .Item("EX30").Total = .Item("30").Total
                         .Item("30").Exento = .Item("30").Total
                         .Item("30").Gravado = .Item("30").Total - .Item("30").Exento
@@ -1033,7 +1032,7 @@ Public Class CLS_IXLEDOR_fin
                         .Total = 0
                     End If
                 Else
-                    If mSALDOS.Item("49Y") IsNot Nothing Then
+                    If mSALDOS.Item("64") IsNot Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
                     End If
                 End If
