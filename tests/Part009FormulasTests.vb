@@ -16091,4 +16091,140 @@ Public Class Part009FormulasTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' IXLEDOR (#92): overtime skips a week whose first row is truncated and pays a week given in two rows once (8 double
+    ''' hours at 400 / 8 x 2, half of it exempt under the 5 x 100 cap); and paid leave captured as 2 days at 400 is paid
+    ''' 800, positive, as the counted days are.
+    ''' </summary>
+    <Fact>
+    Public Sub IxledorOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndPaysCapturedLeave()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_IXLEDOR
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        F.p_10_HORAS_EXTRAS_(T, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        Assert.Equal(8.0, C.Item("10").Cap1)
+        Assert.Equal(800.0, C.Item("10").Total, 6)
+        Assert.Equal(400.0, C.Item("EX10").Total, 6)
+
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 2
+        F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(800.0, L.Item("02I").Total)
+    End Sub
+
+    ''' <summary>
+    ''' IXLEDOR (#92): without the year's accumulations, an anniversary premium under its cap of 15 minimum wages of 100
+    ''' (12 x 400 x 25% = 1200) is exempt as it is and a zero premium exempts nothing; and a worker hired on 1 December is
+    ''' in his first year in January, so the weekly aguinaldo and its provision take his factor's first row (15 days of
+    ''' 365 over 15 days at 365).
+    ''' </summary>
+    <Fact>
+    Public Sub IxledorPremiumsExemptNoMoreThanTheyPayAndTheAguinaldoTakesTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Frecuencia As String = gPARAMS02.Frecuencia_PrimaVac
+        gPARAMS02.Frecuencia_PrimaVac = "PA"
+        Dim F As New CLS_IXLEDOR
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        Dim T As New CLS_TRABAJADORc With {.ClaveCompania = "001", .CategoriaFactor = "S", .FechaIngreso = #3/3/2020#, .SueldoDiario = 400, .f_vaca = 12, .f_pvaca = 25}
+        Try
+            F.p_21_PRIMA_VACACIONAL_ANIVERSARIO_(T, New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#, .Ejercicio = 2024, .IsBisiesto = True}, V, Nothing)
+        Finally
+            gPARAMS02.Frecuencia_PrimaVac = Frecuencia
+        End Try
+        Assert.Equal(1200.0, V.Item("21").Total)
+        Assert.Equal(1200.0, V.Item("21").Exento)
+        Assert.Equal(0.0, V.Item("21").Gravado)
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(T, New CLS_PERIODO, K, Nothing)
+        Assert.Equal(0.0, K.Item("21").Exento)
+        Assert.Equal(0.0, K.Item("21").Gravado)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 DNOM DPEND AGUI", "30", "")
+            C.Item("DNOM").Total = 15
+            Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+            F.p_30_AGUINALDONOM_(A, S, C, Nothing)
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            Assert.Equal(225.0, C.Item("30").Total, 2)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' IXLEDOR (#92): the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02); and at month end, once
+    ''' the month's 69 of life insurance 58A is deducted, nothing more is.
+    ''' </summary>
+    <Fact>
+    Public Sub IxledorMatchesWholeKeysAndChargesNoLifeInsurancePastTheMonth()
+        Dim F As New CLS_IXLEDOR
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02._2PorcientoSobreNomina}
+        Try
+            gPARAMS02.Conceptos2pSn = "01, 02,"
+            gPARAMS02.ConceptosIETU = "01, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 02 2", "02 2", "")
+            D.Item("02").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+            Assert.Equal(1000.0, D.Item("B2%N").Total)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, D.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02._2PorcientoSobreNomina = Antes(2)
+        End Try
+
+        Dim S As CLS_COLLECTION_CONCEPTOS = Conceptos("58A", "", "58A")
+        Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("58A", "", "")
+        M.Item("58A").AcumuladoMensual = 69
+        F.d_58A_SEGURO_VIDA_CROC_(New CLS_TRABAJADORc With {.ClaveCompania = "009", .CategoriaFactor = "S"}, New CLS_PERIODO With {.MesFin = True}, S, M)
+        Assert.Equal(0.0, S.Item("58A").Total)
+    End Sub
+
+    ''' <summary>
+    ''' IXLEDOR's settlement (CLS_IXLEDOR_fin, #92): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' leave year (31 days of 15/365 at 365 = 465) and, at its cap of 30 wages of 15.5, is wholly exempt; the savings box
+    ''' pays balance 64, which it checks for.
+    ''' </summary>
+    <Fact>
+    Public Sub IxledorSettlementPaysTheLeaveYearsAguinaldoExemptAtTheCapAndPaysTheSavingsBox()
+        gPARAMS02.UMA_Diario = 15.5
+        gPARAMS02.SalarioMinimoDf = 15.5
+        Dim F As New CLS_IXLEDOR_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "7778", .SueldoDiario = 365, .PrestacionAguinaldo = 15}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("30 EX30 49Y", "30 49Y", "")
+        F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, A, Conceptos("EX30", "", ""), N)
+        Assert.Equal(465.0, A.Item("30").Total, 6)
+        Assert.Equal(465.0, A.Item("30").Exento, 6)
+        Assert.Equal(0.0, A.Item("30").Gravado, 6)
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
+        Assert.Equal(1500.0, A.Item("49Y").Total)
+    End Sub
+
 End Class
