@@ -331,11 +331,11 @@ Partial Public Class CLS_LORROREN
             Dim mCONCEPTO As CLS_CONCEPTO = Nothing
             Dim BUSCA As String
             For Each mCONCEPTO In mCONCEPTOS
-                ' The trailing comma means Conceptos2pSn must list every key followed by a comma,
-                ' including the last one, and it keeps "5" from matching "50,".
-                BUSCA = mCONCEPTO.Clave.Trim & ","
+                ' The key must match a whole entry of Conceptos2pSn between commas, spaces
+                ' ignored, so "5" matches neither "50," nor "15,".
+                BUSCA = "," & mCONCEPTO.Clave.Trim & ","
                 With mCONCEPTO
-                    If (InStr(gPARAMS02.Conceptos2pSn, BUSCA) And .TipoConcepto.Trim = "P") And (.Total <> 0) And .Totaliza = True Then
+                    If (InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", "") & ",", BUSCA) And .TipoConcepto.Trim = "P") And (.Total <> 0) And .Totaliza = True Then
                         mCONCEPTOS.Item("2%SN").Total += .Total * gPARAMS02._2PorcientoSobreNomina
                         mCONCEPTOS.Item("B2%N").Total += .Total
                     End If
