@@ -512,7 +512,7 @@ Implements I_FORMULARIO
             If xDiasMes = 31 And Mid(xPERIODO.Categoria, 1, 1) = "Q" And xPERIODO.IsMesFin And Mid(xTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
                 xDiasImssAusentismoDesc = 1 'gentileza por 31 días
             End If
-            xAntiguedad = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+            xAntiguedad = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
             xSQL = "CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & xAntiguedad & "'"
             xRows = dbTIPOSINTEGRACION.Select(xSQL)
             If xRows.Length > 0 Then
