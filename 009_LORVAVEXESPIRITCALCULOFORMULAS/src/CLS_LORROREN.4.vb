@@ -24,10 +24,9 @@ Partial Public Class CLS_LORROREN
                             Bono_Seguridad = 1
                         End If
 
-                        ' DateDiff by year counts calendar year changes, not full anniversaries,
-                        ' and then adds 1. A hire in December 2020 with a period ending in January
-                        ' 2023 gives 3 + 1 = 4.
-                        Dim anos_laborados_completos As Integer = DateDiff(DateInterval.Year, mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
+                        ' Completed years of service, and then adds 1. A hire in December 2020
+                        ' with a period ending in January 2023 gives 2 + 1 = 3.
+                        Dim anos_laborados_completos As Integer = AniosCumplidos(mTRABAJADOR.FechaIngreso, mPERIODO.FechaFinal) + 1
                         ' Only the first matching row of the integration table is used. With no
                         ' row, the ratio stays 0 and 20A totals 0.
                         Dim drTipoIntegracion() As DataRow = dbTIPOSINTEGRACION.Select("CLAVE_FACTOR = '" & mTRABAJADOR.TipoTrabajador.Trim & "' AND antiguedad = '" & anos_laborados_completos & "'")
