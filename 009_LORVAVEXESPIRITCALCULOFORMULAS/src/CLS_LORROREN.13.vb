@@ -464,8 +464,9 @@ Partial Public Class CLS_LORROREN
 
         Catch ex As Exception
             ' Any exception ends the calculation where it happens. Concepts already written keep
-            ' their values, and the error is only shown, not passed on.
+            ' their values, and the error is shown, then passed on to the caller.
             MessageBox.Show("CLS_LORROREN.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
