@@ -92,6 +92,7 @@ Partial Public Class CLS_LORROREN
             End If
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("CLS_LORROREN.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -171,6 +172,7 @@ Partial Public Class CLS_LORROREN
             End If
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
 
     End Sub
