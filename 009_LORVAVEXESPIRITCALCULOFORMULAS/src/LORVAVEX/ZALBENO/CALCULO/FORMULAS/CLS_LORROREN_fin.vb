@@ -1583,7 +1583,8 @@ Public Class CLS_LORROREN_fin
     ''' Runs the whole settlement in a fixed order: day counts, earnings, the exempt indemnity
     ''' split, earnings totals, deductions including tax and social security, provisions, then final
     ''' totals. Each step catches its own errors and shows a message, so a failing step leaves its
-    ''' concepts as they were and the later steps still run.
+    ''' concepts as they were and the later steps still run. A step that passes its error on (the
+    ''' salary) ends the settlement, and the error is shown, then passed on to the caller.
     ''' </summary>
     Public Sub ProcesarCalculoFiniquito(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mHORAsEXTRAS As CLS_TIEMPoEXTRA_COLLECTION, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mFINIQUITO As CLS_FINIQUITO, ByVal LiqPrestamos As Boolean)
         Try
@@ -1749,6 +1750,7 @@ Public Class CLS_LORROREN_fin
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFiniquito : " & ex.Message)
+            Throw
         End Try
     End Sub
 
