@@ -94,10 +94,8 @@ Partial Public Class CLS_LORROREN
             CadenaFecha = dia & "/" & mes & "/" & Date.Now.Year.ToString
         End If
 
-        ' Convert.ToDateTime reads the string with the current culture, and the string is built
-        ' day first. The intended day and month come back only where that culture reads
-        ' day/month/year.
-        FechaAniv = Convert.ToDateTime(CadenaFecha)
+        ' The string is built day first and read day first, whatever the current culture.
+        FechaAniv = Date.ParseExact(CadenaFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' DateDiff in days truncates, and the parsed anniversary is at midnight, so an anniversary
         ' falling today gives 0 and the previous year's date is returned. Only an anniversary
@@ -116,7 +114,7 @@ Partial Public Class CLS_LORROREN
             Else
                 CadenaFecha = dia & "/" & mes & "/" & CStr(Date.Now.Year - 1)
             End If
-            UltimoAniv = Convert.ToDateTime(CadenaFecha)
+            UltimoAniv = Date.ParseExact(CadenaFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
 
         Return UltimoAniv
