@@ -16227,4 +16227,172 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
 
+    ''' <summary>
+    ''' LORROREN (#92): overtime skips a week whose first row is truncated and pays a week given in two rows once (8
+    ''' double hours at 400 / 8 x 2, half of it exempt under the 5 x 100 cap); a rest day after doubles that used 200 of
+    ''' the cap is exempt by its own half (200), not by the 300 left; and fixed hours 10C share the cap with the exempt
+    ''' overtime already paid (300 + 200 = 500), the rest taxed.
+    ''' </summary>
+    <Fact>
+    Public Sub LorrorenOvertimePaysAWeekInTwoRowsOnceSkipsATruncatedWeekAndSharesTheExemptCap()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_LORROREN
+        Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL"}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 4})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}, S, C, H)
+        Assert.Equal(8.0, C.Item("10").Cap1)
+        Assert.Equal(800.0, C.Item("10").Total, 6)
+        Assert.Equal(400.0, C.Item("EX10").Total, 6)
+
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 10C PGR1 EXEN", "10 11 17 18 10C", "")
+        Dim R As New CLS_TIEMPoEXTRA_COLLECTION
+        R.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 8, .DescansoActuales = 1})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 200}, S, D, R)
+        Assert.Equal(200.0, D.Item("10").Exento, 6)
+        Assert.Equal(400.0, D.Item("18").Total, 6)
+        Assert.Equal(200.0, D.Item("18").Exento, 6)
+        Assert.Equal(200.0, D.Item("EX18").Total, 6)
+
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        X.Item("10").Exento = 300
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 7
+        F.p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.SueldoDiario = 350}, S, X, Nothing)
+        Assert.Equal(700.0, X.Item("10C").Total, 6)
+        Assert.Equal(200.0, X.Item("10C").Exento, 6)
+        Assert.Equal(500.0, X.Item("10C").Gravado, 6)
+    End Sub
+
+    ''' <summary>
+    ''' LORROREN (#92): paid leave 02I is paid positive, 3 captured days at 350 as the 2 days counted in DIASC; with
+    ''' PagoVigencia SI a week's absence days are the day counts (1), not a flat 7; and a worker hired on 1 December is
+    ''' in his first year in January, so the aguinaldo and vacation provisions, the proportional vacations and the weekly
+    ''' aguinaldo take his factor's first row over 15 days at 365, the aguinaldo exempt only by the 100 that the year's
+    ''' EX30 left of the 30 x 100 cap.
+    ''' </summary>
+    <Fact>
+    Public Sub LorrorenPaysLeavePositiveCountsAbsencesAndTakesTheYearOfService()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_LORROREN
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 350}
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        L.Item("02I").Capturado = True
+        L.Item("02I").Cap1 = 3
+        F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Assert.Equal(1050.0, L.Item("02I").Total)
+        Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+        U.Item("DIASC").Total = 2
+        F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, U, Nothing, Nothing, Nothing)
+        Assert.Equal(700.0, U.Item("02I").Total)
+
+        Dim Vigencia As String = gPARAMS02.PagoVigencia
+        Try
+            gPARAMS02.PagoVigencia = "SI"
+            Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DVIG SEPD DAUS DIASF DINCAP DIASM DIAST DIASO DIASP DIASR DIASS", "", "")
+            W.Item("DVIG").Total = 6
+            W.Item("DNOM").Total = 6
+            W.Item("DIASF").Total = 1
+            F.c_SEPD_SeptimoDia(T, New CLS_PERIODO With {.Dias = 7}, W)
+            Assert.Equal(1.0, W.Item("DAUS").Total)
+        Finally
+            gPARAMS02.PagoVigencia = Vigencia
+        End Try
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("dbTIPOSINTEGRACION").GetValue(Nothing)
+        Dim Tipos As New DataTable
+        For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
+            Tipos.Columns.Add(columna)
+        Next
+        Tipos.Rows.Add("A", "1", 15, 12, 25)
+        Tipos.Rows.Add("A", "2", 30, 14, 50)
+        Try
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Tipos)
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 365, .TipoTrabajador = "A", .FechaIngreso = #12/1/2023#}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND AGUI PVAC PROPV 20A 21 30 EX30", "20A 21 30", "")
+            C.Item("DNOM").Total = 15
+            Dim S As New CLS_PERIODO With {.Categoria = "SEMANAL", .FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}
+            F.c_AGUI_PROVISION_AGUINALDO_(A, S, C)
+            F.c_PVAC_PROVISION_VACACIONES_(A, S, C)
+            F.c_PROPV_PROVISION_PRIMA_VACACIONES_(A, S, C)
+            F.p_20A_VacacionesProporcionNom(A, S, C)
+            Dim Anuales As CLS_COLLECTION_CONCEPTOS = Conceptos("EX30", "", "")
+            Anuales.Item("EX30").AcumuladoAnual = 2900
+            F.p_30_AGUINALDONOM_(A, S, C, Anuales)
+            Assert.Equal(225.0, C.Item("AGUI").Total, 2)
+            Assert.Equal(180.0, C.Item("PVAC").Total, 2)
+            Assert.Equal(45.0, C.Item("PROPV").Total, 2)
+            Assert.Equal(180.0, C.Item("20A").Total, 2)
+            Assert.Equal(225.0, C.Item("30").Total, 2)
+            Assert.Equal(100.0, C.Item("30").Exento, 2)
+            Assert.Equal(125.0, C.Item("30").Gravado, 2)
+        Finally
+            Tablas.GetField("dbTIPOSINTEGRACION").SetValue(Nothing, Previa)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' LORROREN (#92): the 2% and IETU lists take their keys whole, typed with spaces (5 is not 15, 2 is not 02); the
+    ''' punctuality and attendance premiums and the canteen go to the whole types CEN, CJH and CAM, not to a type C that
+    ''' only starts one; and the CROC life insurance goes to the one-letter types S, A and K, not to a worker with none.
+    ''' </summary>
+    <Fact>
+    Public Sub LorrorenMatchesWholeKeysAndWholeWorkerTypes()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_LORROREN
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU, gPARAMS02._2PorcientoSobreNomina,
+                                 gPARAMS02.PremioPuntualidadCp, gPARAMS02.PremioAsistenciaCp}
+        Try
+            gPARAMS02.Conceptos2pSn = "15, 02,"
+            gPARAMS02.ConceptosIETU = "15, 02"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN B2%N BIETU 15 5 2", "15 5 2", "")
+            D.Item("15").Total = 1000
+            D.Item("5").Total = 500
+            D.Item("2").Total = 300
+            F.c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, D)
+            Assert.Equal(1000.0, D.Item("B2%N").Total)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+            Assert.Equal(1000.0, D.Item("BIETU").Total)
+
+            gPARAMS02.PremioPuntualidadCp = 0.1
+            gPARAMS02.PremioAsistenciaCp = 0.1
+            For Each Tipo As String In {"C", "CJH"}
+                Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .TipoTrabajador = Tipo}
+                Dim P As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DVIG DAUS DPEND 40 41", "40 41", "")
+                P.Item("DNOM").Total = 15
+                P.Item("DVIG").Total = 15
+                F.p_40_PremioPuntualidad(T, New CLS_PERIODO, P, Nothing, Nothing, Nothing)
+                F.p_41_PremioAsistencia(T, New CLS_PERIODO, P, Nothing, Nothing, Nothing)
+                Assert.Equal(If(Tipo = "C", 0.0, 150.0), P.Item("40").Total, 6)
+                Assert.Equal(If(Tipo = "C", 0.0, 150.0), P.Item("41").Total, 6)
+                Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("40 41 59", "40 41", "59")
+                M.Item("40").Total = 150
+                M.Item("41").Total = 150
+                F.d_59_COMEDOREMPLEADOS_(T, New CLS_PERIODO, M)
+                Assert.Equal(If(Tipo = "C", 0.0, 300.0), M.Item("59").Total, 6)
+            Next
+
+            For Each Tipo As String In {"", "A"}
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("58A", "", "58A")
+                F.d_58A_SEGURO_VIDA_CROC_(New CLS_TRABAJADORc With {.TipoTrabajador = Tipo}, New CLS_PERIODO, V, Nothing)
+                Assert.Equal(If(Tipo = "", 0.0, 34.5), V.Item("58A").Total)
+            Next
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02.ConceptosIETU = Antes(1)
+            gPARAMS02._2PorcientoSobreNomina = Antes(2)
+            gPARAMS02.PremioPuntualidadCp = Antes(3)
+            gPARAMS02.PremioAsistenciaCp = Antes(4)
+        End Try
+    End Sub
+
 End Class
