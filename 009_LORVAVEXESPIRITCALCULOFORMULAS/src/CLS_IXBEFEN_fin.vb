@@ -351,7 +351,7 @@ Public Class CLS_IXBEFEN_fin
                                 .Item("21").Total = (.Item("21").Cap1 * oTRABAJADOR.SueldoDiario) * (oTRABAJADOR.f_pvaca / 100)
                                 .Item("21").Cap2 = oTRABAJADOR.f_pvaca
                             ElseIf .Item("21").Cap2 <> 0 Then
-                                .Item("21").Total = (.Item("21").Cap1 * oTRABAJADOR.SueldoDiario) * (.Item("21").Cap2 / 100)
+                                .Item("21").Total = .Item("20A").Total * (.Item("21").Cap2 / 100)
                             ElseIf .Item("21").Cap3 <> 0 Then
                                 .Item("21").Total = .Item("21").Cap3
                             End If
@@ -443,7 +443,7 @@ Public Class CLS_IXBEFEN_fin
                 oFINIQUITO = mFINIQUITO
 
                 Dim rsVacSALDOS As Data.DataRow()
-                Dim Saldo As Integer = 0
+                Dim Saldo As Double = 0
                 Dim Prestacion As Integer = 0
                 Dim Duracion As Integer = 0
 
@@ -496,13 +496,13 @@ Public Class CLS_IXBEFEN_fin
             With mCONCEPTOS
 
                 ' Cap1 holds days, priced at f_pvaca percent. Cap2 holds a percentage applied to
-                ' Cap1 days. Cap3 holds a fixed amount.
+                ' the vacation amount 20A. Cap3 holds a fixed amount.
                 If .Item("21").Capturado Then
                     If .Item("21").Cap1 <> 0 Then
                         .Item("21").Total = (.Item("21").Cap1 * oTRABAJADOR.SueldoDiario) * (oTRABAJADOR.f_pvaca / 100)
                         .Item("21").Cap2 = oTRABAJADOR.f_pvaca
                     ElseIf .Item("21").Cap2 <> 0 Then
-                        .Item("21").Total = (.Item("21").Cap1 * oTRABAJADOR.SueldoDiario) * (.Item("21").Cap2 / 100)
+                        .Item("21").Total = .Item("20A").Total * (.Item("21").Cap2 / 100)
                     ElseIf .Item("21").Cap3 <> 0 Then
                         .Item("21").Total = .Item("21").Cap3
                     End If
@@ -952,8 +952,8 @@ Public Class CLS_IXBEFEN_fin
                 .Item("EX49").Total = ExentoDespensa
                 .Item("EXEN").Total += .Item("EX49").Total
                 .Item("PGR1").Total += (.Item("45").Total - .Item("EX49").Total)
-                .Item("49").Exento = ExentoDespensa
-                .Item("49").Gravado = .Item("49").Total - .Item("49").Exento
+                .Item("45").Exento = ExentoDespensa
+                .Item("45").Gravado = .Item("45").Total - .Item("45").Exento
 
             End With
         Catch ex As Exception
