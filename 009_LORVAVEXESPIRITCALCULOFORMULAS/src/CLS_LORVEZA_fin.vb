@@ -305,9 +305,8 @@ Public Class CLS_LORVEZA_fin
                         End If
 
                     Else  '********* INICIO DE =========== CALCULO DE AGUINALDO PROPORCIONAL AL TIEMPO LABORADO. ====== 
-                        ' The start year comes from the machine clock, not from the period or
-                        ' FechaBaja.
-                        Dim FechaIngreso As DateTime = CDate(("01" & "/" & "01" & "/" & DateTime.Now.Year.ToString))
+                        ' The start year is the year of FechaBaja.
+                        Dim FechaIngreso As DateTime = CDate(("01" & "/" & "01" & "/" & mTRABAJADOR.FechaBaja.Year.ToString))
                         If mRs.FechaIngreso >= FechaIngreso Then FechaIngreso = mRs.FechaIngreso ' Fecha de ingreso.
 
                         ' With no absence table nothing is deducted.
@@ -770,10 +769,10 @@ Public Class CLS_LORVEZA_fin
                             Dim AguinaldoDiarioVig As Double = (.Item("10").Total + .Item("19").Total + .Item("18").Total + .Item("17").Total + .Item("45").Total) / mTRABAJADOR.DiasTrabajados
                             SBCAnterior = mTRABAJADOR.SalarioIntegradoAnterior
 
-                            ' Takes the most recent rates row with FECHA up to now. When no row
+                            ' Takes the most recent rates row with FECHA up to the period's end. When no row
                             ' matches, the rates keep their earlier values, which are zero on the
                             ' first read.
-                            SalarioDF = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & DateAndTime.Now & "'", "FECHA DESC")
+                            SalarioDF = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                             If SalarioDF.Length > 0 Then
                                 Dim row As DataRow = SalarioDF(0)
@@ -827,7 +826,7 @@ Public Class CLS_LORVEZA_fin
                             AguinaldoDiarioVig = (.Item("10").Total + .Item("19").Total + .Item("18").Total + .Item("17").Total + .Item("45").Total) / mTRABAJADOR.DiasTrabajados
                             SBCAnterior = mTRABAJADOR.SueldoIntegrado
 
-                            SalarioDF = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & DateAndTime.Now & "'", "FECHA DESC")
+                            SalarioDF = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                             If SalarioDF.Length > 0 Then
                                 Dim row As DataRow = SalarioDF(0)
@@ -878,7 +877,7 @@ Public Class CLS_LORVEZA_fin
                                     Dim AguinaldoDiarioNormal As Double = (.Item("10").Total + .Item("19").Total + .Item("18").Total + .Item("17").Total + .Item("45").Total) / mTRABAJADOR.DiasTrabajados
                                     SBCAnterior = mTRABAJADOR.SueldoIntegrado
 
-                                    SalarioDF = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & DateAndTime.Now & "'", "FECHA DESC")
+                                    SalarioDF = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                                     If SalarioDF.Length > 0 Then
                                         Dim row As DataRow = SalarioDF(0)
                                         CotPatron = IIf(Not IsDBNull(row!cpt), row!cpt, 0)
@@ -930,7 +929,7 @@ Public Class CLS_LORVEZA_fin
                                     Dim AguinaldoDiarioNormal As Double = (.Item("10").Total + .Item("19").Total + .Item("18").Total + .Item("17").Total + .Item("45").Total) / mTRABAJADOR.DiasTrabajados
                                     SBCAnterior = mTRABAJADOR.SueldoIntegrado
 
-                                    SalarioDF = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & DateAndTime.Now & "'", "FECHA DESC")
+                                    SalarioDF = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                                     If SalarioDF.Length > 0 Then
                                         Dim row As DataRow = SalarioDF(0)
@@ -980,7 +979,7 @@ Public Class CLS_LORVEZA_fin
                                     Dim AguinaldoDiarioNormal As Double = (.Item("10").Total + .Item("19").Total + .Item("18").Total + .Item("17").Total + .Item("45").Total) / mTRABAJADOR.DiasTrabajados
                                     SBCAnterior = mTRABAJADOR.SueldoIntegrado
 
-                                    SalarioDF = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & DateAndTime.Now & "'", "FECHA DESC")
+                                    SalarioDF = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                                     If SalarioDF.Length > 0 Then
                                         Dim row As DataRow = SalarioDF(0)
@@ -1024,7 +1023,7 @@ Public Class CLS_LORVEZA_fin
                                     Dim AguinaldoDiarioNormal As Double = (.Item("10").Total + .Item("19").Total + .Item("18").Total + .Item("17").Total + .Item("45").Total) / mTRABAJADOR.DiasTrabajados
                                     SBCAnterior = mTRABAJADOR.SueldoIntegrado
 
-                                    SalarioDF = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & DateAndTime.Now & "'", "FECHA DESC")
+                                    SalarioDF = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                                     If SalarioDF.Length > 0 Then
                                         Dim row As DataRow = SalarioDF(0)
@@ -1070,7 +1069,7 @@ Public Class CLS_LORVEZA_fin
                                 Dim AguinaldoDiarioNormal As Double = (.Item("10").Total + .Item("19").Total + .Item("18").Total + .Item("17").Total + .Item("45").Total) / mTRABAJADOR.DiasTrabajados
                                 SBCAnterior = mTRABAJADOR.SueldoIntegrado
 
-                                SalarioDF = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & DateAndTime.Now & "'", "FECHA DESC")
+                                SalarioDF = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                                 If SalarioDF.Length > 0 Then
                                     Dim row As DataRow = SalarioDF(0)
