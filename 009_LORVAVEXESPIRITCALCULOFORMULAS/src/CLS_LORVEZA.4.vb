@@ -159,8 +159,8 @@ Partial Public Class CLS_LORVEZA : Implements I_FORMULARIO
             Conceptos("EXEN").Total += Conceptos("EX49").Total
             Conceptos("PGR1").Total += Conceptos("45").Total - Conceptos("EX49").Total
 
-            Conceptos("49").Exento = VALORA_26
-            Conceptos("49").Gravado = Conceptos("49").Total - Conceptos("49").Exento
+            Conceptos("45").Exento = VALORA_26
+            Conceptos("45").Gravado = Conceptos("45").Total - Conceptos("45").Exento
 
         Catch ex As Exception
             MessageBox.Show("p_45_VALES_DESPENSA_ (" & trabajador.Clave.Trim & "): " & ex.Message)
@@ -816,11 +816,10 @@ Partial Public Class CLS_LORVEZA : Implements I_FORMULARIO
                         ' and leaves 700. A balance of 200 deducts 200 and leaves 0.
                         mRestaTemp = mSaldo.Saldo - mSaldo.Descuento
 
-                        ' Amounts from several 51C balances add up, but Saldo keeps only the
-                        ' last balance's remainder. When mSALDOS is Nothing, 51C is left as
-                        ' is.
+                        ' Amounts and remainders from several 51C balances add up. When
+                        ' mSALDOS is Nothing, 51C is left as is.
                         mCONCEPTOS("51C").Total += IIf(mRestaTemp > 0, mSaldo.Descuento, mSaldo.Saldo)
-                        mCONCEPTOS("51C").Saldo = IIf(mRestaTemp > 0, mRestaTemp, 0)
+                        mCONCEPTOS("51C").Saldo += IIf(mRestaTemp > 0, mRestaTemp, 0)
                     End If
                 Next
             End If
