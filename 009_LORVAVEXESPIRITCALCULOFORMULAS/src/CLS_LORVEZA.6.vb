@@ -264,12 +264,11 @@ Partial Public Class CLS_LORVEZA
                                 ' Each balance gives its regular Descuento while more than that
                                 ' remains. Otherwise it gives the whole remainder, e.g. Saldo 500
                                 ' and Descuento 200 charge 200 and leave 300, while Saldo 150
-                                ' charges 150 and leaves 0. Saldo is overwritten per matching
-                                ' record, so with several 57 balances only the last remainder is
-                                ' kept.
+                                ' charges 150 and leaves 0. With several 57 balances the
+                                ' remainders add up in Saldo.
                                 Dim mDIFERENCIA As Double = mSALDO.Saldo - mSALDO.Descuento
                                 .Item("57").Total += IIf(mDIFERENCIA > 0, mSALDO.Descuento, mSALDO.Saldo)
-                                .Item("57").Saldo = IIf(mDIFERENCIA > 0, mDIFERENCIA, 0)
+                                .Item("57").Saldo += IIf(mDIFERENCIA > 0, mDIFERENCIA, 0)
                             End If
                         Next
                     End If
@@ -559,11 +558,11 @@ Partial Public Class CLS_LORVEZA
                     For Each mSALDO As CLS_SALDOS In mSALDOS
                         If mSALDO.ClaveConcepto = "62" Then
                             ' Same rule as FONACOT: Saldo 500 with Descuento 200 charges 200 and
-                            ' leaves 300. Saldo 150 charges 150 and leaves 0. Only the last
-                            ' matching balance's remainder stays in Saldo.
+                            ' leaves 300. Saldo 150 charges 150 and leaves 0. The matching
+                            ' balances' remainders add up in Saldo.
                             Dim mDIFERENCIA As Double = mSALDO.Saldo - mSALDO.Descuento
                             mCONCEPTOS.Item("62").Total += IIf(mDIFERENCIA > 0, mSALDO.Descuento, mSALDO.Saldo)
-                            mCONCEPTOS.Item("62").Saldo = IIf(mDIFERENCIA > 0, mDIFERENCIA, 0)
+                            mCONCEPTOS.Item("62").Saldo += IIf(mDIFERENCIA > 0, mDIFERENCIA, 0)
                         End If
                     Next
                 End If
