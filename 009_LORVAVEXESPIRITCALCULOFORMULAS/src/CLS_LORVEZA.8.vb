@@ -78,7 +78,7 @@ Partial Public Class CLS_LORVEZA
         End Try
     End Function
     ''' <summary>
-    ''' Rates come from the newest dbPORCIMSS row dated up to now. With no such row every rate stays
+    ''' Rates come from the newest dbPORCIMSS row dated up to the period's end. With no such row every rate stays
     ''' 0, but the work-risk part still uses the worker's RIESGO_TRABAJO.
     ''' </summary>
     Public Function c_PIMSP_PROVISION_IMSS_(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS)
@@ -91,7 +91,7 @@ Partial Public Class CLS_LORVEZA
             Dim vLimite_Tabular As Double = vSalarioMinimo * 3
             Dim vTasasIMSS As Double
             Dim vRowTemp As DataRow
-            Dim vstrWHERE = "FECHA<='" & Now & "'"
+            Dim vstrWHERE = "FECHA<='" & mPERIODO.FechaFinal & "'"
             Dim vstrSORT = "FECHA DESC"
             Dim vrowsTEMP = dbPORCIMSS.Select(vstrWHERE, vstrSORT)
             Dim vCFP As Double
