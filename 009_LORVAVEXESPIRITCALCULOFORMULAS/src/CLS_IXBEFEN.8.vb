@@ -417,11 +417,10 @@ Partial Public Class CLS_IXBEFEN
                             ' Each 51C balance gives up its Descuento while it exceeds it,
                             ' otherwise the whole remaining Saldo. Example: 1000 with 300 gives
                             ' 300 and leaves 700; 200 with 300 gives 200 and leaves 0. With
-                            ' several 51C balances, Total accumulates but Saldo keeps only the
-                            ' last one.
+                            ' several 51C balances, Total and Saldo both accumulate.
                             vSaldoTmp = moSaldo.Saldo - moSaldo.Descuento
                             mCONCEPTOS("51C").Total += IIf(vSaldoTmp > 0, moSaldo.Descuento, moSaldo.Saldo)
-                            mCONCEPTOS("51C").Saldo = IIf(vSaldoTmp > 0, vSaldoTmp, 0)
+                            mCONCEPTOS("51C").Saldo += IIf(vSaldoTmp > 0, vSaldoTmp, 0)
                         End If
                     Next
                 End If
@@ -539,9 +538,9 @@ Partial Public Class CLS_IXBEFEN
 
                 Dim vSueldoBaseIntegrado As Double = mTRABAJADOR.SueldoIntegrado
 
-                ' The newest rate row dated on or before now is used. With no row, every rate
+                ' The newest rate row dated on or before the period's end is used. With no row, every rate
                 ' stays 0 and 52 comes out 0.
-                Dim vFilas() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now() & "'", "FECHA DESC")
+                Dim vFilas() As DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                 Dim vCasillero As Double
                 Dim vPatronPorcExcedentes As Double
                 Dim vPatronPorcPrestDinero As Double
