@@ -237,10 +237,9 @@ Partial Public Class CLS_IXBEFEN
                 ' base 100 gives 2500 and 300.
                 Dim dSalarioMinimo3 As Double = dSalarioMinimo * 25
                 Dim dsalarioMinimo5 As Double = dSalarioMinimo * 3
-                ' Takes the newest rate row dated up to the current time, not up to the period
-                ' date. With no row every rate stays 0, and only the work-risk part can be
-                ' non-zero.
-                Dim iRows() As Data.DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                ' Takes the newest rate row dated up to the period's end. With no row every rate
+                ' stays 0, and only the work-risk part can be non-zero.
+                Dim iRows() As Data.DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                 Dim iRow As Data.DataRow
                 Dim nPorcentajeRiesgo As Double
                 Dim nPorcentajeCuotaFija As Double
