@@ -21,7 +21,7 @@ Partial Public Class CLS_IXBEFEN
                         ' rate. For example, 6 days × 200 × 25% gives 300.
                         .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (mTRABAJADOR.f_pvaca / 100)
                     ElseIf .Item("21").Cap2 <> 0 Then
-                        .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (.Item("21").Cap2 / 100)
+                        .Item("21").Total = .Item("20").Total * (.Item("21").Cap2 / 100)
                     Else
                         ' With both Cap1 and Cap2 at zero, Cap3 is taken as the finished amount.
                         .Item("21").Total = .Item("21").Cap3
