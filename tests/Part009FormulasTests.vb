@@ -16395,4 +16395,159 @@ Public Class Part009FormulasTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' LORVEZA (#92): the 2% list takes its keys whole (2 is not the tail of 12); two company loans of 500 and 300 at 200
+    ''' and 100 charge 300 and leave 500 between them; and captured vouchers of 500 over 1 day keep their exempt part (the
+    ''' minimum wage of 100) and their taxable part on concept 45.
+    ''' </summary>
+    <Fact>
+    Public Sub LorvezaMatchesWholeKeysAddsTheLoansRemaindersAndSplitsTheVouchers()
+        Dim F As New CLS_LORVEZA
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveSucursal = "1"}
+        Dim Antes As Object() = {gPARAMS02.Conceptos2pSn, gPARAMS02._2PorcientoSobreNomina}
+        Try
+            gPARAMS02.Conceptos2pSn = "12, 01"
+            gPARAMS02._2PorcientoSobreNomina = 0.02
+            Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("2%SN 12 2", "12 2", "")
+            D.Item("12").Total = 1000
+            D.Item("2").Total = 500
+            F.c_DOS_POR_CIENTO_SN_(T, New CLS_PERIODO, D)
+            Assert.Equal(20.0, D.Item("2%SN").Total, 6)
+        Finally
+            gPARAMS02.Conceptos2pSn = Antes(0)
+            gPARAMS02._2PorcientoSobreNomina = Antes(1)
+        End Try
+
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "63", .Saldo = 500, .Descuento = 200})
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "63", .Saldo = 300, .Descuento = 100})
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("63", "", "63")
+        F.d_63_PRESTAMO_EMPRESA_(T, New CLS_PERIODO, L, S)
+        Assert.Equal(300.0, L.Item("63").Total)
+        Assert.Equal(500.0, L.Item("63").Saldo)
+
+        ConTablas(
+            Sub()
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND 05A 45 49 EX49 EXEN PGR1", "45 49", "")
+                V.Item("DVIG").Total = 1
+                V.Item("45").Capturado = True
+                V.Item("45").Cap1 = 500
+                F.p_45_VALES_DESPENSA_(T, New CLS_PERIODO, V)
+                Assert.Equal(100.0, V.Item("45").Exento)
+                Assert.Equal(400.0, V.Item("45").Gravado)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' LORVEZA's settlement (CLS_LORVEZA_fin, #92): a wage raised from 400 to 500 on 20 January, with the leave on 25
+    ''' January, pays the 10 days of the period 16-31 January as 6 at the new wage and 4 at the old (4600); and captured
+    ''' vouchers of 500 over 1 day keep their exempt part (the minimum wage of 100) and their taxable part on concept 45.
+    ''' </summary>
+    <Fact>
+    Public Sub LorvezaSettlementSplitsTheSalaryAtAWageMovementBeforeTheLeaveAndSplitsTheVouchers()
+        Dim F As New CLS_LORVEZA_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 500, .SueldoIntegrado = 520, .ClaveSucursal = "1",
+                                           .FechaIngreso = #1/1/2020#, .FechaAlta = #1/1/2020#, .FechaBaja = #1/25/2024#}
+        Dim Kardex As New DataTable
+        Kardex.Columns.Add("fecha_movimiento", GetType(Date))
+        Kardex.Columns.Add("tipo_movimiento")
+        For Each columna As String In {"salario_diario", "salario_integrado", "salario_variable"}
+            Kardex.Columns.Add(columna, GetType(Double))
+        Next
+        Kardex.Rows.Add(#1/1/2020#, "A", 400, 420, 0)
+        Kardex.Rows.Add(#1/20/2024#, "M", 500, 520, 0)
+        GetType(CLS_TRABAJADOR).GetField("_kardex", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(T, Kardex)
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("01 DVIG PGR1", "01", "")
+        C.Item("DVIG").Total = 10
+        F.p_01_SUELDO_FIN_(T, New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#}, C)
+        Assert.Equal(4600.0, C.Item("01").Total, 6)
+
+        ConTablas(
+            Sub()
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND 45 49 EX49 EXEN PGR1", "45 49", "")
+                V.Item("DVIG").Total = 1
+                V.Item("45").Capturado = True
+                V.Item("45").Cap1 = 500
+                F.p_45_VALES_DESPENSA_(T, New CLS_PERIODO, V, Conceptos("DVIG DVAC", "", ""))
+                Assert.Equal(100.0, V.Item("45").Exento)
+                Assert.Equal(400.0, V.Item("45").Gravado)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' IXBEFEN (#92): a vacation premium captured as 25% with no days pays a quarter of the vacation pay (1000, so 250);
+    ''' a fund contribution captured at 1000, with 400 of the month's exempt room left (3900 less 3500 used), books 400
+    ''' exempt and 600 taxable; and the cafeteria charges a category C worker 5% of the minimum wage of 100.
+    ''' </summary>
+    <Fact>
+    Public Sub IxbefenPaysAPremiumCapturedAsAPercentageKeepsTheFundsTaxablePartAndChargesTheCafeteriaOnTheWage()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_IXBEFEN
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .CategoriaFactor = "C"}
+        Dim P As CLS_COLLECTION_CONCEPTOS = Conceptos("20 21 EX21 PGR1 EXEN", "20 21", "")
+        P.Item("20").Total = 1000
+        P.Item("21").Capturado = True
+        P.Item("21").Cap2 = 25
+        F.p_21_PRIMA_VACACIONAL_(T, New CLS_PERIODO, P, Nothing)
+        Assert.Equal(250.0, P.Item("21").Total, 6)
+
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 PSGR", "42", "")
+        A.Item("42").Capturado = True
+        A.Item("42").Cap1 = 1000
+        Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("EX42", "", "")
+        M.Item("EX42").AcumuladoMensual = 3500
+        F.p_42_FondoAhorro(T, New CLS_PERIODO, A, M, Nothing, Nothing, "N")
+        Assert.Equal(400.0, A.Item("EX42").Total, 6)
+        Assert.Equal(600.0, A.Item("42").Gravado, 6)
+        Assert.Equal(600.0, A.Item("PSGR").Total, 6)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Previa As Object = Tablas.GetField("gdtDATOsEXTRAS").GetValue(Nothing)
+        Dim Comedor As Boolean = gPARAMS02.DescuentoComedor
+        Dim Extras As New DataTable
+        Extras.Columns.Add("CLAVE_TRABAJADOR")
+        Extras.Columns.Add("uso_comedor")
+        Try
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, Extras)
+            gPARAMS02.DescuentoComedor = True
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("39 59 59A", "39", "59 59A")
+            F.d_59_COMEDOREMPLEADOS_(T, New CLS_PERIODO, C)
+            Assert.Equal(5.0, C.Item("59").Total, 6)
+        Finally
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, Previa)
+            gPARAMS02.DescuentoComedor = Comedor
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' IXBEFEN's settlement (CLS_IXBEFEN_fin, #92): a premium captured as 25% with no days pays a quarter of the vacation
+    ''' amount 20A (2000, so 500); a captured balance of 2.5 vacation days at 400 pays 1000, not 2 days; and captured
+    ''' vouchers of 500, under the cap of 30 minimum wages, keep their exempt part on concept 45.
+    ''' </summary>
+    <Fact>
+    Public Sub IxbefenSettlementPaysAPremiumCapturedAsAPercentageAFractionalBalanceAndSplitsTheVouchers()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_IXBEFEN_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim N As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F01", .FechaIngreso = #1/1/2015#, .FechaBaja = #1/31/2024#}
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("20A 20B 21 EX21 PGR1 45 49 EX49 EXEN DVIG DVAC", "20A 20B 21 45 49", "")
+        C.Item("20A").Total = 2000
+        C.Item("21").Capturado = True
+        C.Item("21").Cap2 = 25
+        F.p_21_PRIMA_VACACIONAL_FIN_(T, New CLS_PERIODO, C, Nothing, N)
+        Assert.Equal(500.0, C.Item("21").Total, 6)
+
+        C.Item("20B").Capturado = True
+        C.Item("20B").Cap1 = 2.5
+        F.p_20B_LiqSaldoVacaciones(T, New CLS_PERIODO, C, N)
+        Assert.Equal(1000.0, C.Item("20B").Total)
+
+        C.Item("45").Capturado = True
+        C.Item("45").Cap1 = 500
+        F.p_45_ValesDespensa_FIN(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+        Assert.Equal(500.0, C.Item("45").Exento)
+    End Sub
+
 End Class
