@@ -409,8 +409,8 @@ Partial Public Class CLS_IXRALIO
     End Function
 
     ''' <summary>
-    ''' 02I permit. A captured Cap1 is charged as a negative amount, and the day count is kept
-    ''' in DIASC.
+    ''' 02I permit. A captured Cap1 is paid as days at the daily wage, as the counted path pays
+    ''' DIASC, and the day count is kept in DIASC.
     ''' </summary>
     Public Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
 
@@ -422,7 +422,7 @@ Partial Public Class CLS_IXRALIO
                 If .Capturado = True Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf Not .Cap2 = 0 Then
                         .Total = .Cap2
                     ElseIf Not .Cap3 = 0 Then
