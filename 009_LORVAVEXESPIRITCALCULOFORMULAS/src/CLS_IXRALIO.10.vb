@@ -479,6 +479,7 @@ Partial Public Class CLS_IXRALIO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_IXRALIO.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -519,6 +520,7 @@ Partial Public Class CLS_IXRALIO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_IXRALIO.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -554,6 +556,7 @@ Partial Public Class CLS_IXRALIO
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_IXRALIO.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -581,6 +584,7 @@ Partial Public Class CLS_IXRALIO
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
 
     End Sub
