@@ -348,12 +348,12 @@ Partial Public Class CLS_IXRALIO
             mCONCEPTOS("BIETU").Total = 0
             For Each cCONCEPTO In mCONCEPTOS
                 With cCONCEPTO
-                    ' The trailing comma makes the key match only when followed by a comma in the
-                    ' list, so every listed key, including the last, needs one.
+                    ' The key matches only a whole entry between commas of the list, spaces
+                    ' ignored.
                     hCADENA = .Clave.Trim & ","
                     ' InStr returns a position. Under And with the Booleans it stays nonzero only
                     ' when found and all conditions hold.
-                    If InStr(gPARAMS02.Conceptos2pSn, hCADENA) And _
+                    If InStr("," & Replace(gPARAMS02.Conceptos2pSn, " ", "") & ",", "," & hCADENA) And _
                        .TipoConcepto.Trim = "P" And _
                        .Total() <> 0 And _
                        .Totaliza Then
@@ -363,8 +363,9 @@ Partial Public Class CLS_IXRALIO
                         mCONCEPTOS("B2%N").Total += .Total
                     End If
 
-                    ' This test has no comma delimiter and ignores type, total and Totaliza.
-                    If InStr(gPARAMS02.ConceptosIETU, .Clave.Trim) Then
+                    ' The key must match a whole entry between commas, spaces ignored. This test
+                    ' ignores type, total and Totaliza.
+                    If InStr("," & Replace(gPARAMS02.ConceptosIETU, " ", "") & ",", "," & .Clave.Trim & ",") Then
                         mCONCEPTOS("BIETU").Total += .Total
                     End If
 
