@@ -213,7 +213,7 @@ Public Class CLS_IXRALIO_fin
                     '---------------------------------------------------------
                     dias_Proporcion = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
 
-                    Dim periodo_trabajador As Integer = dias_Proporcion / 365
+                    Dim periodo_trabajador As Integer = dias_Proporcion \ 365
                     periodo_trabajador = Convert.ToInt32(Decimal.Truncate(CType(periodo_trabajador, Decimal)))
 
                     ' Less than a full year still looks up the factor row for year 1.
@@ -353,7 +353,7 @@ Public Class CLS_IXRALIO_fin
                     ElseIf mFINIQUITO.ClaveFiniquito.Trim = "F09" Then ' UNICAMENTE DE VACACIONES
                         '---------------------------------------------------------
                         years_ = DateDiff(DateInterval.Day, mFINIQUITO.FechaIngreso, mFINIQUITO.FechaBaja) + 1
-                        years_ = years_ / 365
+                        years_ = years_ \ 365
                         years_ = Convert.ToInt32(Decimal.Truncate(CType(years_, Decimal)))
                         years_ = IIf(years_ <= 0, 1, years_)
 
@@ -728,8 +728,8 @@ Public Class CLS_IXRALIO_fin
                 mCONCEPTOS_.Item("EXEN").Total += mCONCEPTOS_.Item("EX49").Total
                 mCONCEPTOS_.Item("PGR1").Total += mCONCEPTOS_.Item("45").Total - mCONCEPTOS_.Item("EX49").Total
 
-                mCONCEPTOS_.Item("49").Exento = exento
-                mCONCEPTOS_.Item("49").Gravado = mCONCEPTOS_.Item("49").Total - mCONCEPTOS_.Item("49").Exento
+                mCONCEPTOS_.Item("45").Exento = exento
+                mCONCEPTOS_.Item("45").Gravado = mCONCEPTOS_.Item("45").Total - mCONCEPTOS_.Item("45").Exento
 
             End If
 
@@ -758,7 +758,7 @@ Public Class CLS_IXRALIO_fin
 
                     End If
                 Else
-                    If Not mSALDOS.Item("49Y") Is Nothing Then
+                    If Not mSALDOS.Item("64") Is Nothing Then
                         .Total = mSALDOS.Item("64").Saldo
 
                     End If
