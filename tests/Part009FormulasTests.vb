@@ -16550,4 +16550,145 @@ Public Class Part009FormulasTests
         Assert.Equal(500.0, C.Item("45").Exento)
     End Sub
 
+    ''' <summary>
+    ''' IXRALIO (#92): overtime pays a week given in two rows once and skips a week with a row marked truncated, and
+    ''' the doubles' exempt sum adds what each week exempts (200, 200, then the 100 left of 5 x 100); a weekly payroll
+    ''' in the month's second week projects the month's base from the month's pay over the month's days, so a week paid
+    ''' at the same daily rate as the week before is taxed as that week alone.
+    ''' </summary>
+    <Fact>
+    Public Sub IxralioPaysAnOvertimeWeekOnceSkipsATruncatedWeekAndProjectsTheMonthFromItsPayAndDaysSoFar()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_IXRALIO
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 11 17 EX17 18 EX18 PGR1 EXEN", "10 11 17 18", "")
+        Dim H As New CLS_TIEMPoEXTRA_COLLECTION
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 2, .HorasExtraActuales = 2})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 3, .HorasExtraActuales = 4})
+        H.Add(New CLS_TIEMPoEXTRA With {.Semana = 4, .HorasExtraActuales = 2})
+        F.p_10_HORAS_EXTRAS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}, New CLS_PERIODO With {.Categoria = "SEMANAL"}, C, H)
+        ' 10 double hours at 400 / 8 x 2.
+        Assert.Equal(10.0, C.Item("10").Cap1)
+        Assert.Equal(1000.0, C.Item("10").Total, 6)
+        Assert.Equal(500.0, C.Item("EX10").Total, 6)
+
+        Dim dias As Double = gPARAMS02.DiasProyecta
+        gPARAMS02.DiasProyecta = 30.4
+        Dim Impuesto As New List(Of Double)
+        Try
+            For Each acumulado As Double In {0, 2800}
+                Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG SEPD DPEND DVAC DIASC PGR1 IMP1 SUBS CRED 51 51A 800", "", "")
+                Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DPEND DVAC PGR1 IMP1 CRED", "", "")
+                I.Item("DVIG").Total = 7
+                I.Item("PGR1").Total = 2800
+                A.Item("DVIG").AcumuladoMensual = If(acumulado = 0, 0, 7)
+                A.Item("PGR1").AcumuladoMensual = acumulado
+                F.d_51_ISPT_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, I, A)
+                Impuesto.Add(I.Item("IMP1").Total)
+            Next
+        Finally
+            gPARAMS02.DiasProyecta = dias
+        End Try
+        Assert.NotEqual(0.0, Impuesto(0))
+        Assert.Equal(Impuesto(0), Impuesto(1), 6)
+    End Sub
+
+    ''' <summary>
+    ''' IXRALIO (#92): without the year's accumulations, a proportional premium of 900 (3600 of vacations at 25%) under
+    ''' its cap of 15 minimum wages of 100 is exempt as it is and one of 3000 only up to the cap, and a captured-mode
+    ''' premium of 900 is exempt whole with nothing taxed.
+    ''' </summary>
+    <Fact>
+    Public Sub IxralioPremiumsExemptNoMoreThanTheyPay()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_IXRALIO
+        Dim P As New CLS_PERIODO With {.FechaInicial = #3/1/2024#, .FechaFinal = #3/15/2024#}
+        For Each Caso As Double() In {New Double() {3600, 900, 900}, New Double() {12000, 3000, 1500}}
+            Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20 20A 21 EX21 PGR1 EXEN", "20 20A 21", "")
+            V.Item("20").Total = Caso(0)
+            F.p_21_PRIMA_VACACIONAL_PROPORCIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, V, Nothing)
+            Assert.Equal(Caso(1), V.Item("21").Total, 6)
+            Assert.Equal(Caso(2), V.Item("21").Exento, 6)
+            Assert.Equal(Caso(1) - Caso(2), V.Item("21").Gravado, 6)
+        Next
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        K.Item("21").Capturado = True
+        K.Item("21").Cap3 = 900
+        F.p_21_PRIMA_VACACIONAL_CAPTURADA_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, P, K, Nothing)
+        Assert.Equal(900.0, K.Item("EX21").Total)
+        Assert.Equal(0.0, K.Item("21").Gravado)
+        Assert.Equal(0.0, K.Item("PGR1").Total)
+    End Sub
+
+    ''' <summary>
+    ''' IXRALIO (#92): the 2% payroll tax and the IETU bases take a concept only when its key is a whole entry of their
+    ''' lists: of "11, 21" concept 21 counts and concept 1 does not.
+    ''' </summary>
+    <Fact>
+    Public Sub IxralioTaxesWholeListedKeysOnly()
+        Dim Listas As String() = {gPARAMS02.Conceptos2pSn, gPARAMS02.ConceptosIETU}
+        Dim Tasa As Double = gPARAMS02._2PorcientoSobreNomina
+        gPARAMS02.Conceptos2pSn = "11, 21,"
+        gPARAMS02.ConceptosIETU = "11, 21"
+        gPARAMS02._2PorcientoSobreNomina = 0.02
+        Try
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("1 21 2%SN B2%N BIETU", "1 21", "")
+            C.Item("1").Total = 100
+            C.Item("21").Total = 50
+            Call New CLS_IXRALIO().c_DOS_POR_CIENTO_SN_(New CLS_TRABAJADORc, New CLS_PERIODO, C)
+            Assert.Equal(50.0, C.Item("B2%N").Total)
+            Assert.Equal(1.0, C.Item("2%SN").Total, 6)
+            Assert.Equal(50.0, C.Item("BIETU").Total)
+        Finally
+            gPARAMS02.Conceptos2pSn = Listas(0)
+            gPARAMS02.ConceptosIETU = Listas(1)
+            gPARAMS02._2PorcientoSobreNomina = Tasa
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' IXRALIO's settlement (#92): the savings box pays the balance of its deduction 64; captured vouchers of 1000
+    ''' under the cap of 30 minimum wages of 100 keep their exempt part on concept 45, none of it taxed; and an F09 of
+    ''' a worker with one year and eight months takes the first year's row of the former benefits (4 more vacation and
+    ''' 5 more aguinaldo days), not the second's.
+    ''' </summary>
+    <Fact>
+    Public Sub IxralioSettlementPaysTheSavingsBoxKeepsTheVouchersExemptOn45AndTakesAnF09InWholeYears()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim F As New CLS_IXRALIO_fin
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim S As New CLS_SALDOS_COLLECTION
+        S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y 45 49 EX49 EXEN PGR1", "49Y 45 49", "")
+        F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Nothing, S)
+        Assert.Equal(1500.0, C.Item("49Y").Total)
+        C.Item("45").Capturado = True
+        C.Item("45").Cap1 = 1000
+        F.p_45_ValesDespensa_FIN(T, New CLS_PERIODO With {.Ejercicio = 2024, .MesAcumula = 1}, C, Nothing, S, Nothing)
+        Assert.Equal(1000.0, C.Item("45").Total)
+        Assert.Equal(1000.0, C.Item("45").Exento)
+        Assert.Equal(0.0, C.Item("45").Gravado)
+        Assert.Equal(0.0, C.Item("49").Gravado)
+
+        Dim Filas As String = "INSERT INTO dbENC4 (NUM_DOC, cve6, CLAVE_EMPRESA) VALUES (9201, 'SAE', '921'), (9202, 'SA', '921'); " &
+            "INSERT INTO dbDET4 (NUM_DOC, cve9, num2, num3) VALUES (9201, 1, 20, 10), (9201, 2, 25, 14), (9202, 1, 15, 6), (9202, 2, 15, 8)"
+        Dim Baja As New FINIQUITOS.CLS_FINIQUITO With {.ClaveFiniquito = "F09", .ClaveCompania = "921", .FechaIngreso = #1/1/2022#, .FechaBaja = #8/31/2023#}
+        Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("20A 21 DVAC PGR1 PGR2 30 EX30 32", "20A 21 30 32", "")
+        Try
+            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery(Filas, LORVAVEX.PROCNASA.gCONFIG.CONN_STRING_SIST)
+            F.p_20A_VacacionesProporcion(T, New CLS_PERIODO, V, Baja)
+            F.p_30_AguinaldoProporcion(T, New CLS_PERIODO, V, Conceptos("EX30", "", ""), Baja)
+        Finally
+            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbDET4 WHERE NUM_DOC IN (9201, 9202); DELETE FROM dbENC4 WHERE NUM_DOC IN (9201, 9202)", LORVAVEX.PROCNASA.gCONFIG.CONN_STRING_SIST)
+        End Try
+        Assert.Equal(4.0, V.Item("20A").Cap1)
+        Assert.Equal(1600.0, V.Item("20A").Total)
+        Assert.Equal(5.0, V.Item("30").Cap1)
+    End Sub
+
 End Class
