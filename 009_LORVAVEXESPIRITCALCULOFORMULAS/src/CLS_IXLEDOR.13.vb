@@ -168,9 +168,9 @@ Partial Public Class CLS_IXLEDOR : Implements I_FORMULARIO
 
 			Dim dDiasMesAnterior As Integer = 0
 
-			' The newest rate row dated up to now is used. With no row every rate stays 0, so
+			' The newest rate row dated up to the period's end is used. With no row every rate stays 0, so
 			' only the work-risk part can be non-zero.
-			rows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+			rows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
 			If rows.Length > 0 Then
 				row = rows(0)
