@@ -153,9 +153,9 @@ Partial Public Class CLS_IXLEDOR
 
                     sdm = trabajador.SueldoIntegrado
 
-                    ' The rates come from the newest dbPORCIMSS row dated on or before the current
-                    ' clock time, not the period dates.
-                    drs = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' The rates come from the newest dbPORCIMSS row dated on or before the period's
+                    ' end.
+                    drs = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                     ' With no matching row every percentage stays 0, so all five parts come out 0.
                     If drs.Length > 0 Then
