@@ -415,10 +415,10 @@ Partial Public Class CLS_IXRALIO
                 Dim TopeCVST As Integer = 0
                 Dim TopeIVST As Integer = 0
 
-                ' The newest rate row dated no later than now is used. With no row every
+                ' The newest rate row dated no later than the period's end is used. With no row every
                 ' percentage and cap is 0, so the contribution comes out 0. Null columns also read
                 ' as 0.
-                Dim RowsPorcImss As DataRow() = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                Dim RowsPorcImss As DataRow() = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                 If RowsPorcImss.Length > 0 Then
                     Dim R2 As DataRow = RowsPorcImss(0)
