@@ -279,10 +279,10 @@ Partial Public Class CLS_JALDETRO
                 Dim uma As Double = IIf(.Item("PIMSP").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                 Dim unoUMAS As Double = CDbl(uma * 25)
                 Dim tresUMAS As Double = CDbl(uma * 3)
-                ' The rate row is the most recent one with FECHA on or before the current clock,
-                ' not the period's dates. If no row matches, every rate stays 0 and only the
+                ' The rate row is the most recent one with FECHA on or before the period's end.
+                ' If no row matches, every rate stays 0 and only the
                 ' work-risk part can be nonzero.
-                foundRows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                foundRows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                 Dim Patronal As Double
                 Dim Obrero As Double
                 Dim mImporte As Double
