@@ -1198,10 +1198,10 @@ Public Class CLS_JALDETRO_fin
                         Else
                             Dim sd As Double
                             sd = mTRABAJADOR.SueldoIntegrado
-                            ' The latest rate row dated on or before now is used. A missing column
+                            ' The latest rate row dated on or before the period's end is used. A missing column
                             ' value counts as 0, and if no row matches, every rate stays 0.
                             Dim drPorcImss() As DataRow =
-                            dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                            dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                             If drPorcImss.Length > 0 Then
                                 Dim Reg As DataRow = drPorcImss(0)
 
