@@ -55,9 +55,9 @@ Partial Public Class CLS_JALSARA
             Dim invalidez_vida_salario_trabajadores As Double, guarderia_patronal_por As Double
             Dim invalidez_vida_pat_pasivo_por As Double, cesantia_vejez_pat_pasivo_por As Double, retiro As Double, cuota_vivienda_patronal_por As Double
 
-            ' Takes the newest rate row dated on or before now. With no row, every rate stays 0
+            ' Takes the newest rate row dated on or before the period's end. With no row, every rate stays 0
             ' and every contribution below comes out 0.
-            Dim rowS() As DataRow = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            Dim rowS() As DataRow = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             Dim rowSs As DataRow
             If rowS.Length > 0 Then
                 rowSs = rowS(0)
