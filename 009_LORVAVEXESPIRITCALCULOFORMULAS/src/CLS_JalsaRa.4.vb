@@ -658,7 +658,7 @@ Partial Public Class CLS_JALSARA
 
     ''' <summary>
     ''' A captured amount overrides everything. Otherwise no fee is charged below UMA * 1.0452.
-    ''' Rates come from the newest dbPORCIMSS row dated no later than now. With no row, every rate
+    ''' Rates come from the newest dbPORCIMSS row dated no later than the period's end. With no row, every rate
     ''' and limit stays 0 and the total is 0.
     ''' </summary>
     Public Function d_52_Imss(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
@@ -708,7 +708,7 @@ Partial Public Class CLS_JALSARA
                                 Dim mSBCxlimites As Double = mTRABAJADOR.SueldoIntegrado
                                 'OBTENER LOS PORCENTAJES PARA EL CALCULO DEL IMSS
                                 Dim mPORCIMSS As DataRow()
-                                mPORCIMSS = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                                mPORCIMSS = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
                                 If mPORCIMSS.Length > 0 Then
                                     With mPORCIMSS(0)
                                         PdtCPT = CDbl(IIf(Not IsDBNull(.Item("cpt")), .Item("cpt"), 0))
