@@ -349,9 +349,8 @@ Implements I_FORMULARIO
             xDiasMes = DateTime.DaysInMonth(Year(xPERIODO.FechaInicial), Month(xPERIODO.FechaInicial))
 
             '/************************************************Obteniendo los Porcentajes de IMSS************************************************
-            xRows = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
-            ' Rates come from the newest dbPORCIMSS row dated on or before the current clock, not
-            ' the period dates, so recalculating a past period uses today's rates. With no row
+            xRows = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
+            ' Rates come from the newest dbPORCIMSS row dated on or before the period's end. With no row
             ' every rate stays 0, and only the xImporte5 part, whose rate comes from the worker's
             ' registration row, can be nonzero.
             If xRows.Length > 0 Then
