@@ -330,9 +330,9 @@ Partial Public Class CLS_LORROREN : Implements I_FORMULARIO
                 '********************************************************
                 '* LEEMOS EL PORCENTAJE DE CALCULO                      
                 '********************************************************        
-                Dim rowsKIMSS As DataRow() = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                Dim rowsKIMSS As DataRow() = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
-                ' The rates come from the newest dbPORCIMSS row dated no later than now. With
+                ' The rates come from the newest dbPORCIMSS row dated no later than the period's end. With
                 ' no such row every rate stays 0, so all five parts and the 52 total come out
                 ' as 0.
                 If rowsKIMSS.Length > 0 Then
