@@ -124,11 +124,10 @@ Partial Public Class CLS_LORVADEX
                                 Dim cpt As Double, pdt As Double, crpt As Double, ivt As Double, cvt As Double, cvst As Integer, ivst As Integer
 
                                 Dim drArray1() As DataRow
-                                ' The rate row is the newest one dated on or before the current
-                                ' clock time, not the period dates. Recalculating an old period
-                                ' therefore uses today's table. With no such row, every rate stays
+                                ' The rate row is the newest one dated on or before the period's
+                                ' end. With no such row, every rate stays
                                 ' 0 and the fee comes out 0.
-                                drArray1 = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                                drArray1 = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                                 If drArray1.Length > 0 Then
 
@@ -198,7 +197,7 @@ Partial Public Class CLS_LORVADEX
 
                                 xSueldoIntegrado = .SueldoIntegrado
 
-                                drArray1 = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                                drArray1 = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                                 If drArray1.Length > 0 Then
 
@@ -274,7 +273,7 @@ Partial Public Class CLS_LORVADEX
                                 Dim cpt As Double, pdt As Double, crpt As Double, ivt As Double, cvt As Double, cvst As Integer, ivst As Integer
 
                                 Dim drArray1() As DataRow
-                                drArray1 = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                                drArray1 = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                                 If drArray1.Length > 0 Then
 
