@@ -177,9 +177,9 @@ Partial Public Class CLS_LORVADEX
             UMA_3 = UMA * 3
 
             Dim row() As DataRow
-            ' This takes the most recent rate row whose date is not after now. With no such row
+            ' This takes the most recent rate row whose date is not after the period's end. With no such row
             ' every rate stays 0, and only work risk can produce an amount.
-            row = dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            row = dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If row.Length > 0 Then
                 ultimo_dato_insertado = row(0)
                 cfp = ultimo_dato_insertado("cfp")
