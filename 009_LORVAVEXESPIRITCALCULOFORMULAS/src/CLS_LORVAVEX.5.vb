@@ -187,10 +187,9 @@ ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION _
 
                     Dim tablaPriv As System.Data.DataRow()
 
-                    ' Rows dated up to the current clock come newest first, so row 0 is the rate
-                    ' set in force today. The cutoff is Now, not the period dates, so
-                    ' recalculating an older period uses today's rates.
-                    tablaPriv = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+                    ' Rows dated up to the period's end come newest first, so row 0 is the rate
+                    ' set in force then.
+                    tablaPriv = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
 
                     Dim d_CPT As Double
                     Dim d_PDT As Double
