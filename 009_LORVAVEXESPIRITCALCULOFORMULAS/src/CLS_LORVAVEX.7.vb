@@ -47,10 +47,9 @@ Partial Public Class CLS_LORVAVEX
             Dim IVST As Double
 
 
-            ' Rates come from the newest row dated on or before the moment of calculation, not the
-            ' period dates, so recalculating an old period uses today's rates. With no row, every
+            ' Rates come from the newest row dated on or before the period's end. With no row, every
             ' rate stays 0 and PIMSP ends as 0.
-            dREG = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & Now & "'", "FECHA DESC")
+            dREG = MOD_TABLAS.dbPORCIMSS.Select("FECHA<='" & mPERIODO.FechaFinal & "'", "FECHA DESC")
             If dREG.Length > 0 Then
                 Reg = dREG(0)
                 CFP = Reg.Item("cfp")
