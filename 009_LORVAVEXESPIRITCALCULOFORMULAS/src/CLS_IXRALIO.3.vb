@@ -149,12 +149,20 @@ Partial Public Class CLS_IXRALIO
             With mTRABAJADOR
                 With mCONCEPTOS
                     ' A captured premium bypasses the configured mode: days × daily wage × f_pvaca
-                    ' percent, all marked exempt. A TipoPrimaVacacional other than P, A or C
-                    ' computes nothing.
+                    ' percent, exempt up to the 15-day ceiling the other paths use. A
+                    ' TipoPrimaVacacional other than P, A or C computes nothing.
                     If .Item("21").Capturado = True Then
                         .Item("21").Total = .Item("21").Cap1 * mTRABAJADOR.SueldoDiario * (mTRABAJADOR.f_pvaca / 100)
-                        .Item("21").Exento = .Item("21").Total
-                        .Item("EX21").Total = .Item("21").Total
+                        Dim mTOPE21 As Double = IIf(.Item("21").Exento_UMA, gPARAMS02.UMA_Diario * 15, gPARAMS02.SalarioMinimoDf * 15)
+                        If Not mCONCEPTOSANUALES Is Nothing AndAlso Not mPERIODO.IsAnioInicio Then mTOPE21 -= mCONCEPTOSANUALES.Item("EX21").AcumuladoAnual
+                        If mTOPE21 < 0 Then mTOPE21 = 0
+                        If .Item("21").Total > mTOPE21 Then
+                            .Item("21").Exento = mTOPE21
+                        Else
+                            .Item("21").Exento = .Item("21").Total
+                        End If
+                        .Item("21").Gravado = .Item("21").Total - .Item("21").Exento
+                        .Item("EX21").Total = .Item("21").Exento
                     Else
                         If gPARAMS02.TipoPrimaVacacional = "P" Then
                             p_21_PRIMA_VACACIONAL_PROPORCIONAL_(mTRABAJADOR, mPERIODO, mCONCEPTOS, mCONCEPTOSANUALES)
