@@ -343,6 +343,7 @@ Partial Public Class CLS_JALSARA
 
         Catch ex As Exception
             MessageBox.Show("CLS_JALSARA.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -376,6 +377,7 @@ Partial Public Class CLS_JALSARA
 
         Catch ex As Exception
             MessageBox.Show("CLS_JALSARA.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -405,6 +407,7 @@ Partial Public Class CLS_JALSARA
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -437,6 +440,7 @@ Partial Public Class CLS_JALSARA
 
         Catch ex As Exception
             MessageBox.Show("CLS_HYATTcc.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -461,6 +465,7 @@ Partial Public Class CLS_JALSARA
 
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
