@@ -276,10 +276,10 @@ Partial Public Class CLS_LORVAVEX
                 c_NO_CALCULADO_INCAPACITADO(mTRABAJADOR, mPERIODO, mCONCEPTOS)
             End If
         Catch ex As Exception
-            ' Any error shows a message and is swallowed. Steps already run keep their results and
-            ' later ones never run, so this worker's concepts can be left partly computed with no
-            ' error reaching the caller. The same holds for the other Procesar routines.
+            ' Any error shows a message and is passed on to the caller, so a worker left partly
+            ' computed is not taken as done. The same holds for the other Procesar routines.
             MessageBox.Show("CLS_LORVAVEX.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoAguinaldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
@@ -331,6 +331,7 @@ Partial Public Class CLS_LORVAVEX
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_LORVAVEX.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoFondoAhorro(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
@@ -359,6 +360,7 @@ Partial Public Class CLS_LORVAVEX
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_LORVAVEX.ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
     Public Sub ProcesarCalculoPTU(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS,
@@ -381,6 +383,7 @@ Partial Public Class CLS_LORVAVEX
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_LORVAVEX.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -424,6 +427,7 @@ Partial Public Class CLS_LORVAVEX
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
