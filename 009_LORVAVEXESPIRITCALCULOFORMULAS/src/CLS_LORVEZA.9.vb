@@ -290,6 +290,7 @@ Partial Public Class CLS_LORVEZA
             ' An exception that reaches this point skips all remaining steps for this worker.
             ' The message blocks until the user closes it.
             MessageBox.Show("CLS_LORVEZA.ProcesarCalculo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -317,6 +318,7 @@ Partial Public Class CLS_LORVEZA
 
 
             MessageBox.Show("CLS_LORVEZA.ProcesarCalculoAguinaldo : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -339,6 +341,7 @@ Partial Public Class CLS_LORVEZA
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoFondoAhorro : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -365,6 +368,7 @@ Partial Public Class CLS_LORVEZA
             End If
         Catch ex As Exception
             MessageBox.Show("CLS_HYATTcc.ProcesarCalculoPTU : " & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -383,6 +387,7 @@ Partial Public Class CLS_LORVEZA
             End If
         Catch ex As Exception
             MessageBox.Show("ProcesarCalculoPeriodoEspecial : " & ex.Message)
+            Throw
         End Try
     End Sub
 
