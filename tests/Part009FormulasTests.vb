@@ -16599,7 +16599,8 @@ Public Class Part009FormulasTests
     ''' <summary>
     ''' IXRALIO (#92): without the year's accumulations, a proportional premium of 900 (3600 of vacations at 25%) under
     ''' its cap of 15 minimum wages of 100 is exempt as it is and one of 3000 only up to the cap, and a captured-mode
-    ''' premium of 900 is exempt whole with nothing taxed.
+    ''' premium of 900 is exempt whole with nothing taxed; a premium captured on the payroll in days (20 at 400 and 25%)
+    ''' is exempt only up to the cap.
     ''' </summary>
     <Fact>
     Public Sub IxralioPremiumsExemptNoMoreThanTheyPay()
@@ -16622,6 +16623,13 @@ Public Class Part009FormulasTests
         Assert.Equal(900.0, K.Item("EX21").Total)
         Assert.Equal(0.0, K.Item("21").Gravado)
         Assert.Equal(0.0, K.Item("PGR1").Total)
+        Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("21 EX21 PGR1 EXEN", "21", "")
+        D.Item("21").Capturado = True
+        D.Item("21").Cap1 = 20
+        F.p_21_PRIMA_VACACIONAL_(New CLS_TRABAJADORc With {.SueldoDiario = 400, .f_pvaca = 25}, P, D, Nothing)
+        Assert.Equal(2000.0, D.Item("21").Total, 6)
+        Assert.Equal(1500.0, D.Item("21").Exento, 6)
+        Assert.Equal(500.0, D.Item("21").Gravado, 6)
     End Sub
 
     ''' <summary>
@@ -16689,6 +16697,40 @@ Public Class Part009FormulasTests
         Assert.Equal(4.0, V.Item("20A").Cap1)
         Assert.Equal(1600.0, V.Item("20A").Total)
         Assert.Equal(5.0, V.Item("30").Cap1)
+    End Sub
+
+    ''' <summary>
+    ''' LORVAVEX (#92): a January 2024 run's IMSS provision takes the rates in force at the period's end (1% of the
+    ''' integrated wage a day for 15 days), not today's (3%), as its fee and the other classes of the round do.
+    ''' </summary>
+    <Fact>
+    Public Sub LorvavexImssProvisionTakesTheRatesInForceAtThePeriodsEnd()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Campos As Reflection.FieldInfo() = {Tablas.GetField("dbPORCIMSS"), Tablas.GetField("gdtREgPATRONALES")}
+        Dim Antes As Object() = Campos.Select(Function(c) c.GetValue(Nothing)).ToArray()
+        Dim Tasas As New DataTable
+        Tasas.Columns.Add("FECHA", GetType(Date))
+        For Each columna As String In "cfp cpp pdp crpp ivp guard ivst retiro cvp APINF".Split(" "c)
+            Tasas.Columns.Add(columna, GetType(Double))
+        Next
+        Tasas.Rows.Add(#1/1/2024#, 0, 0, 1, 0, 0, 0, 0, 0, 0, 0)
+        Tasas.Rows.Add(#6/1/2025#, 0, 0, 3, 0, 0, 0, 0, 0, 0, 0)
+        Dim Registros As New DataTable
+        Registros.Columns.Add("CLAVE_TRABAJADOR")
+        Registros.Columns.Add("RIESGO_TRABAJO", GetType(Double))
+        gPARAMS02.SalarioMinimoDf = 100
+        Campos(0).SetValue(Nothing, Tasas)
+        Campos(1).SetValue(Nothing, Registros)
+        Try
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("PIMSP PROIV PROCV DAUS DINCAP DNOM SEPD DPEND", "", "")
+            Call New CLS_LORVAVEX().c_PIMSP_PROVISION_IMSS_(New CLS_TRABAJADORc With {.Clave = "1001", .SueldoIntegrado = 500},
+                                                           New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#, .Dias = 15}, C)
+            Assert.Equal(75.0, C.Item("PIMSP").Total, 6)
+        Finally
+            For i As Integer = 0 To Campos.Length - 1
+                Campos(i).SetValue(Nothing, Antes(i))
+            Next
+        End Try
     End Sub
 
 End Class
