@@ -444,16 +444,15 @@ Partial Public Class CLS_IXBEFEN
             Fecha = Dia & "/" & Mes & "/" & DateTime.Now.Year.ToString
         End If
 
-        ' The string is day/month/year and is parsed with the current culture, so it assumes
-        ' day-first date order.
-        Dim FechaAniversario As Date = Convert.ToDateTime(Fecha)
+        ' The string is day/month/year and is parsed in that same order, whatever the culture.
+        Dim FechaAniversario As Date = DateTime.ParseExact(Fecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         Dim DiffD As Integer = DateDiff(DateInterval.Day, FechaAniversario, Date.Now)
 
         ' DateDiff counts whole days from midnight, so an anniversary falling today gives 0 and
-        ' returns last year's date. For a hire date of 15/3 checked on 10/1, this year's date is
+        ' returns this year's date. For a hire date of 15/3 checked on 10/1, this year's date is
         ' ahead and last year's 15/3 is returned.
-        If DiffD > 0 Then
+        If DiffD >= 0 Then
             fnUltimoAniversario = FechaAniversario
         Else
 
@@ -468,7 +467,7 @@ Partial Public Class CLS_IXBEFEN
                 Fecha = Dia & "/" & Mes & "/" & (DateTime.Now.Year - 1).ToString
             End If
 
-            fnUltimoAniversario = Convert.ToDateTime(Fecha)
+            fnUltimoAniversario = DateTime.ParseExact(Fecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         End If
 
