@@ -509,9 +509,8 @@ Partial Public Class CLS_IXLEDOR
 	End Sub
 
 	''' <summary>
-	''' Returns this year's anniversary if it is already past, otherwise last year's; an
-	''' anniversary falling today counts as not yet past, because DateDiff in days from midnight
-	''' to now gives 0 and the year before is used.
+	''' Returns this year's anniversary if it is already past or falls today, otherwise last
+	''' year's.
 	''' </summary>
 	Public Function fnUltimoAniversario(ByVal FechaIngreso As DateTime) As DateTime
 		Dim mdate As New DateTime
@@ -535,10 +534,9 @@ Partial Public Class CLS_IXLEDOR
 			mdatestring = mday & "/" & mmonth & "/" & Date.Now.Year.ToString
 		End If
 
-		' The string is built as day/month/year, so parsing depends on the current culture
-		' reading it in that order.
-		mdate = Convert.ToDateTime(mdatestring)
-		If CInt(DateDiff(DateInterval.Day, mdate, Date.Now)) > 0 Then
+		' The string is built as day/month/year and is parsed in that order, whatever the culture.
+		mdate = Date.ParseExact(mdatestring, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
+		If CInt(DateDiff(DateInterval.Day, mdate, Date.Now)) >= 0 Then
 			Return mdate
 		Else
 			If mmonth = 2 And mday = 29 Then
@@ -551,7 +549,7 @@ Partial Public Class CLS_IXLEDOR
 			Else
 				mdatestring = mday & "/" & mmonth & "/" & (Date.Now.Year - 1)
 			End If
-			mdate = Convert.ToDateTime(mdatestring)
+			mdate = Date.ParseExact(mdatestring, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 			Return mdate
 		End If
 	End Function
