@@ -91,7 +91,7 @@ Partial Public Class CLS_IXRALIO
 #Region " fnULTIMO_ANIVERSARIO "
 
     ''' <summary>
-    ''' Returns the most recent anniversary of FechaIngreso that lies strictly before today. Only
+    ''' Returns the most recent anniversary of FechaIngreso that falls on or before today. Only
     ''' the hire day and month are used; the hire year is ignored.
     ''' </summary>
     Public Function fnUltimoAniversario(ByVal FechaIngreso As DateTime) As DateTime
@@ -121,12 +121,12 @@ Partial Public Class CLS_IXRALIO
         ' current culture.
         mFecha = DateTime.ParseExact(mCadena, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         Dim dias As Integer
-        ' DateDiff counts day boundaries. If the anniversary is today, dias is 0 and the previous
-        ' year's date is returned. Example: for a hire on 15 March, a run on 10 June returns 15
+        ' DateDiff counts day boundaries. If the anniversary is today, dias is 0 and this year's
+        ' date is returned. Example: for a hire on 15 March, a run on 10 June returns 15
         ' March of this year, and a run on 1 February returns 15 March of last year.
         dias = DateDiff(DateInterval.Day, mFecha, DateTime.Now)
 
-        If dias > 0 Then
+        If dias >= 0 Then
             mFechaCorte = mFecha
 
         Else
