@@ -390,8 +390,8 @@ Partial Public Class CLS_JALDETRO
         End Try
     End Sub
     ''' <summary>
-    ''' Returns this year's anniversary of the hire date if it is already past, otherwise last
-    ''' year's. For example, hired 15/3 and today is 10/3: 15/3 of this year is ahead, so 15/3 of
+    ''' Returns this year's anniversary of the hire date if it is already past or today, otherwise
+    ''' last year's. For example, hired 15/3 and today is 10/3: 15/3 of this year is ahead, so 15/3 of
     ''' the previous year is returned.
     ''' </summary>
     Public Function fnUltimoAniversario(ByVal FechaIngreso As Date) As Date
@@ -417,8 +417,8 @@ Partial Public Class CLS_JALDETRO
         ' current culture.
         fechaConvertida = Date.ParseExact(fechaText, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         ' The anniversary date has no time part. An anniversary falling on today therefore gives a
-        ' difference of 0, and the previous year's date is returned.
-        If CInt(DateDiff(DateInterval.Day, fechaConvertida, Date.Now)) > 0 Then
+        ' difference of 0, and this year's date is returned.
+        If CInt(DateDiff(DateInterval.Day, fechaConvertida, Date.Now)) >= 0 Then
             fnUltimoAniversario = fechaConvertida
         Else
             If FechaIngresoMes = 2 And FechaIngresoDia = 29 Then '<--Trabajador que ingresó el 29 de Febrero de un Año Bisiesto
