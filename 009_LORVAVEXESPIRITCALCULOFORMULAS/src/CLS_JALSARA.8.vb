@@ -186,8 +186,8 @@ Partial Public Class CLS_JALSARA
     End Sub
 
     ''' <summary>
-    ''' Returns the most recent anniversary of FechaIngreso that falls strictly before today. On
-    ''' the anniversary day itself the difference is 0, so the previous year's date is returned.
+    ''' Returns the most recent anniversary of FechaIngreso that falls on or before today. On
+    ''' the anniversary day itself the difference is 0, so this year's date is returned.
     ''' A 29 February hire date maps to 28 February in non-leap years.
     ''' </summary>
     Private Function fnUltimoAniversario(ByVal FechaIngreso As Date) As Date
@@ -212,7 +212,7 @@ Partial Public Class CLS_JALSARA
         ' The day/month/year text is read as d/M/yyyy, whatever the culture.
         FechaAnt = DateTime.ParseExact(Fecha1, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         dif = DateDiff(DateInterval.Day, FechaAnt, Date.Now)
-        If dif > 0 Then
+        If dif >= 0 Then
             fnUltimoAniversario = FechaAnt
         Else
             If mes = 2 And dia = 29 Then
