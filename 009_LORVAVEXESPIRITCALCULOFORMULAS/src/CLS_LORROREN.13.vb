@@ -69,7 +69,7 @@ Partial Public Class CLS_LORROREN
     End Sub 'ok
 
     ''' <summary>
-    ''' Returns the latest anniversary of the hire date strictly before today, built from its day
+    ''' Returns the latest anniversary of the hire date on or before today, built from its day
     ''' and month in the current year or the year before.
     ''' </summary>
     Public Function fnUltimoAniversario(ByVal FechaIngreso As Date) As Date
@@ -98,9 +98,8 @@ Partial Public Class CLS_LORROREN
         FechaAniv = Date.ParseExact(CadenaFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' DateDiff in days truncates, and the parsed anniversary is at midnight, so an anniversary
-        ' falling today gives 0 and the previous year's date is returned. Only an anniversary
-        ' already past today is kept from the current year.
-        If CInt(DateDiff(DateInterval.Day, FechaAniv, Date.Now)) > 0 Then
+        ' falling today gives 0 and this year's date is returned.
+        If CInt(DateDiff(DateInterval.Day, FechaAniv, Date.Now)) >= 0 Then
             UltimoAniv = FechaAniv
         Else
             If mes = 2 And dia = 29 Then
