@@ -1350,9 +1350,9 @@ Salir:
         ' current culture.
         xANIVERSARIO = DateTime.ParseExact(xAniversarioStr, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
-        ' If this year's anniversary has not yet passed, the previous year's is returned. The
+        ' If this year's anniversary is still ahead of today, the previous year's is returned. The
         ' result depends on today's date, not on any date of the settlement.
-        If DateDiff(DateInterval.Day, xANIVERSARIO, Date.Now) > 0 Then
+        If DateDiff(DateInterval.Day, xANIVERSARIO, Date.Now) >= 0 Then
             xCALCULADO = xANIVERSARIO
         Else
 
