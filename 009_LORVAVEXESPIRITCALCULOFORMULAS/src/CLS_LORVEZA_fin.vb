@@ -1382,8 +1382,6 @@ Public Class CLS_LORVEZA_fin
         If Mes = 2 And Dia = 29 Then
             'Desvalorar a 28 de febrero si el año no es bisiesto.
             If Date.IsLeapYear(Date.Now.Year) = False Then
-                ' The string is day/month/year, and Convert.ToDateTime parses it with the current
-                ' culture, so that culture must read the day first.
                 strFecha = CStr(Dia - 1) & "/" & CStr(Mes) & "/" & Date.Now.Year.ToString
             Else
                 strFecha = CStr(Dia) & "/" & CStr(Mes) & "/" & Date.Now.Year.ToString
@@ -1392,11 +1390,11 @@ Public Class CLS_LORVEZA_fin
             strFecha = CStr(Dia) & "/" & CStr(Mes) & "/" & Date.Now.Year.ToString
         End If
 
-        Dim Ani As Date = Convert.ToDateTime(strFecha)
+        Dim Ani As Date = DateTime.ParseExact(strFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         Dim nDias As Integer
         nDias = DateDiff(DateInterval.Day, Ani, Date.Now)
-        ' An anniversary falling today gives 0 days, so last year's date is returned.
-        If nDias > 0 Then
+        ' An anniversary falling today gives 0 days, so this year's date is returned.
+        If nDias >= 0 Then
             Aniversario = Ani
         Else
             'Ya pasó el aniversario desde hace un año.
@@ -1410,7 +1408,7 @@ Public Class CLS_LORVEZA_fin
             Else
                 strFecha = CStr(Dia) & "/" & CStr(Mes) & "/" & CStr(Date.Now.Year - 1)
             End If
-            Aniversario = Convert.ToDateTime(strFecha)
+            Aniversario = DateTime.ParseExact(strFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
         Return Aniversario
     End Function
