@@ -429,7 +429,7 @@ Partial Public Class CLS_LORVINOR
 
 #Region "VACACIONES"
     ''' <summary>
-    ''' Returns the most recent anniversary of FechaIngreso that is already past. Dia holds the
+    ''' Returns the most recent anniversary of FechaIngreso that is past or today. Dia holds the
     ''' month and Mes the day, so every date string below is built as day/month/year.
     ''' </summary>
     Function fnUltimoAniversario(ByVal FechaIngreso As Date) As Date
@@ -450,12 +450,11 @@ Partial Public Class CLS_LORVINOR
             mStrFecha = Mes & "/" & Dia & "/" & Date.Now.Year.ToString
         End If
 
-        ' Convert.ToDateTime reads the string with the current culture, so that culture must put
-        ' the day first.
-        mFECHA = Convert.ToDateTime(mStrFecha)
-        ' This year's date counts only if it is already behind now; otherwise the anniversary is
+        ' The string is read day first, whatever the current culture.
+        mFECHA = DateTime.ParseExact(mStrFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
+        ' This year's date counts if it is today or behind; otherwise the anniversary is
         ' taken from the previous year, again with the 29 February adjustment.
-        If CInt(DateDiff(DateInterval.Day, mFECHA, Date.Now)) > 0 Then
+        If CInt(DateDiff(DateInterval.Day, mFECHA, Date.Now)) >= 0 Then
             Return mFECHA
         Else
             If Dia = 2 And Mes = 29 Then
@@ -467,7 +466,7 @@ Partial Public Class CLS_LORVINOR
             Else
                 mStrFecha = Mes & "/" & Dia & "/" & (Date.Now.Year - 1)
             End If
-            Return Convert.ToDateTime(mStrFecha)
+            Return DateTime.ParseExact(mStrFecha, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
     End Function
 #End Region
