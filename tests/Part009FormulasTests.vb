@@ -16733,4 +16733,27 @@ Public Class Part009FormulasTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' IXBEFEN, LORVINOR and LORVEZA's settlement (CLS_IXBEFEN, CLS_LORVINOR, CLS_LORVEZA_fin, #92): a hire date whose day
+    ''' and month are today's gives today as the last anniversary, and a 25 March hire gives a 25 March under a culture
+    ''' that reads the month first.
+    ''' </summary>
+    <Fact>
+    Public Sub IxbefenLorvinorAndLorvezaSettlementTakeTodaysAnniversaryAndReadItDayFirst()
+        Dim Antes As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            For Each F As Object In {New CLS_IXBEFEN(), New CLS_LORVINOR(), New CLS_LORVEZA_fin()}
+                Dim Metodo = F.GetType().GetMethod("fnUltimoAniversario", Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
+                Assert.Equal(Date.Today, CDate(Metodo.Invoke(F, New Object() {Date.Today.AddYears(-4)})))
+                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+                Dim Aniversario As Date = CDate(Metodo.Invoke(F, New Object() {New Date(2000, 3, 25)}))
+                Assert.Equal(25, Aniversario.Day)
+                Assert.Equal(3, Aniversario.Month)
+            Next
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Antes
+        End Try
+    End Sub
+
 End Class
