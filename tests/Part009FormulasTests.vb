@@ -23,7 +23,7 @@ Public Class Part009FormulasTests
     End Function
 
     ''' <summary>
-    ''' ALDEVIA (#8): the salary is the daily wage by the days worked, the administrative cost a
+    ''' ALDEVIA: the salary is the daily wage by the days worked, the administrative cost a
     ''' percentage of it, the insurance a fixed amount by plan and size, and the card takes the
     ''' net pay. Captured absence counts keep the day counts off the absence tables.
     ''' </summary>
@@ -61,7 +61,7 @@ Public Class Part009FormulasTests
 
     ''' <summary>
     ''' A worker whose payroll is not calculated (on incapacity) gets only the day counts: CRYSTAL_INS
-    ''' (#7) and REEF28 (#9) write his incapacity and absence days (REEF28 his vacation days too) and
+    ''' and REEF28 write his incapacity and absence days (REEF28 his vacation days too) and
     ''' clear the pay of his payment kind, card or cheque in CHEQ, cash in TOTA.
     ''' </summary>
     <Fact>
@@ -88,7 +88,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' NOMINA_BASE_SQL (#9) keeps the worker in dbTRABAJADORESCALCULO (with PagoVigencia SI his absence
+    ''' NOMINA_BASE_SQL keeps the worker in dbTRABAJADORESCALCULO (with PagoVigencia SI his absence
     ''' counts stay as his row held them), then runs each concept of the payroll's list by its
     ''' registered procedure, keeping each result before the next: the salary (usp_SUELDO) pays the
     ''' days less the unjustified absences, and the perceptions (usp_PERCEPCIONES) add up what the
@@ -151,7 +151,7 @@ Public Class Part009FormulasTests
     End Function
 
     ''' <summary>
-    ''' SYVILIA (#9): the salary is the days in force (16) by the daily wage (400), the seventh day a sixth of them (days
+    ''' SYVILIA: the salary is the days in force (16) by the daily wage (400), the seventh day a sixth of them (days
     ''' kept to two decimals) by the same wage, and both count in the days in force and the perceptions; taxed as ordinary
     ''' pay (rule 80, as the sample's concept capture keeps it), the fortnight's table gives the income tax.
     ''' </summary>
@@ -167,7 +167,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_INS (#7): the salary is the days in force by the daily wage, the fees the monthly wage whatever the days;
+    ''' CRYSTAL_INS: the salary is the days in force by the daily wage, the fees the monthly wage whatever the days;
     ''' the social security quota is the one deduction, and the net, kept as the period's, leaves no overdraft.
     ''' </summary>
     <Fact>
@@ -198,7 +198,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' ALMEVEL (#62): two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
+    ''' ALMEVEL: two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
     ''' </summary>
     <Fact>
     Public Sub AlmevelOvertimePaysEachWeekOnceAndSkipsTruncatedWeeks()
@@ -222,7 +222,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' BAHIA (#62): a week of overtime marked truncated is not paid, and the exempt share used by double hours and
+    ''' BAHIA: a week of overtime marked truncated is not paid, and the exempt share used by double hours and
     ''' holidays is counted once, so the rest day still finds its exempt half under the weekly ceiling (5 minimum wages).
     ''' </summary>
     <Fact>
@@ -246,7 +246,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' BAHIA (#62): with PagoVigencia NO, a weekly worker absent the whole week has no days in force.
+    ''' BAHIA: with PagoVigencia NO, a weekly worker absent the whole week has no days in force.
     ''' </summary>
     <Fact>
     Public Sub BahiaWorkerAbsentAllWeekHasNoDaysInForce()
@@ -261,7 +261,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' BELRETRO (#62): paid-leave days, left out of the days in force that the salary pays, are paid by 02I at the
+    ''' BELRETRO: paid-leave days, left out of the days in force that the salary pays, are paid by 02I at the
     ''' daily wage, whether captured as days or taken from DIASC.
     ''' </summary>
     <Fact>
@@ -281,7 +281,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' BRIDANIA (#62): overtime pays only the weeks that are not truncated, and half of the double hours, up to five
+    ''' BRIDANIA: overtime pays only the weeks that are not truncated, and half of the double hours, up to five
     ''' units a week, is exempt in EX10, concept 10 and EXEN.
     ''' </summary>
     <Fact>
@@ -303,7 +303,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' BRIDANIA (#62): the year-end bonus is exempt up to 30 days of UMA, kept in its Exento and in EX30, and the rest is
+    ''' BRIDANIA: the year-end bonus is exempt up to 30 days of UMA, kept in its Exento and in EX30, and the rest is
     ''' taxable.
     ''' </summary>
     <Fact>
@@ -323,7 +323,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' BRIDANIA settlements (#62): a dismissal with three fixed months of indemnity pays 90 days, and the F03 indemnity
+    ''' BRIDANIA settlements: a dismissal with three fixed months of indemnity pays 90 days, and the F03 indemnity
     ''' pays 20 days a year of seniority.
     ''' </summary>
     <Fact>
@@ -346,7 +346,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' BRISATIX (#62): the seventh day counts a sixth of the payroll days, and paid leave (DIASC) is paid with its
+    ''' BRISATIX: the seventh day counts a sixth of the payroll days, and paid leave (DIASC) is paid with its
     ''' seventh-day share, taxed by the same amount.
     ''' </summary>
     <Fact>
@@ -365,7 +365,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TORLERA's settlement (CLS_TORLERA_fin, #62): the indemnity of 20 days a year pays 20 days for each year of an
+    ''' TORLERA's settlement (CLS_TORLERA_fin): the indemnity of 20 days a year pays 20 days for each year of an
     ''' F03 settlement (5 years at 400 a day), the indemnity of an F01 settlement with its months set pays those months
     ''' of 30 days, and an aguinaldo equal to the year's exempt cap (30 minimum wages of 100) is wholly exempt.
     ''' </summary>
@@ -421,7 +421,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORVINOR (#64): a settlement run in a later year than the leave pays the aguinaldo of the leave year, from
+    ''' LORVINOR: a settlement run in a later year than the leave pays the aguinaldo of the leave year, from
     ''' the hire date (20 October) to the leave date (31 December), both counted once; an indemnity given in months
     ''' pays 30 days a month; and the payroll's grocery vouchers keep their exempt part on concept 45.
     ''' </summary>
@@ -453,7 +453,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' MELRIVAN (#64): overtime of one week, even in two rows, is exempt under one week's ceiling (5 UMA of 50);
+    ''' MELRIVAN: overtime of one week, even in two rows, is exempt under one week's ceiling (5 UMA of 50);
     ''' the seventh day captured as days is paid at the daily wage; the savings fund loan takes its own capture.
     ''' </summary>
     <Fact>
@@ -484,7 +484,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' MELVIZO (#64): one week of overtime is exempt under one week's ceiling; the settlement's aguinaldo runs
+    ''' MELVIZO: one week of overtime is exempt under one week's ceiling; the settlement's aguinaldo runs
     ''' over the leave year, and an aguinaldo equal to the exempt cap (30 UMA of 100) is wholly exempt.
     ''' </summary>
     <Fact>
@@ -520,7 +520,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' NASAF and NOMINA_BASE settlements (CLS_NASAF_fin, CLS_NOMINA_BASE_fin, #64): the 20-days-a-year indemnity of an F03
+    ''' NASAF and NOMINA_BASE settlements (CLS_NASAF_fin, CLS_NOMINA_BASE_fin): the 20-days-a-year indemnity of an F03
     ''' settlement pays 20 days for each year (5 years at 400 a day), an aguinaldo equal to the year's exempt cap (30 minimum
     ''' wages of 100) is wholly exempt, and the savings-box payout is the balance kept on its deduction 64; NASAF's F05
     ''' indemnity in months pays those months of 30 days at the rate in Cap3.
@@ -555,7 +555,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' NASAF and NOMINA_BASE (#64): paid-leave days, left out of the days in force that the salary pays, are paid by 02I at
+    ''' NASAF and NOMINA_BASE: paid-leave days, left out of the days in force that the salary pays, are paid by 02I at
     ''' the daily wage (NASAF whether captured as days or taken from DIASC); and the company's captured fund refund 44A adds
     ''' its exempt part to the worker's in EX44, while a 44Z captured with no amount pays nothing.
     ''' </summary>
@@ -590,7 +590,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' NOMINA_BASE, OBMEVAN and PELRELIA (#64): a week of overtime marked truncated is not paid, each week judged by its
+    ''' NOMINA_BASE, OBMEVAN and PELRELIA: a week of overtime marked truncated is not paid, each week judged by its
     ''' own flag, and a week given in two rows is paid once.
     ''' </summary>
     <Fact>
@@ -614,7 +614,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' NASAF (#64): the aguinaldo and vacation provisions take the table row of the year of service in progress, so a
+    ''' NASAF: the aguinaldo and vacation provisions take the table row of the year of service in progress, so a
     ''' worker hired in June 2019 is in his fifth year at the end of March 2024 (6 of 15 days of the period at 365 a year).
     ''' </summary>
     <Fact>
@@ -643,7 +643,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' NORBEREX and PALLADIUM (#64): a listed key counts only as a whole entry of its list, spaces after the commas
+    ''' NORBEREX and PALLADIUM: a listed key counts only as a whole entry of its list, spaces after the commas
     ''' allowed, so concept 1 is not taken for the listed 01, in the 2% payroll tax and in social welfare (49).
     ''' </summary>
     <Fact>
@@ -676,7 +676,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' NORBEREX (#64): with no yearly concepts the vacation premium is exempt up to 15 minimum wages and taxable above:
+    ''' NORBEREX: with no yearly concepts the vacation premium is exempt up to 15 minimum wages and taxable above:
     ''' 3000 splits 1500 and 1500, and 1000 is wholly exempt, adding nothing to PGR1.
     ''' </summary>
     <Fact>
@@ -697,7 +697,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' NORBEREX's settlement (CLS_NORBEREX_fin, #64): overtime (10, cap 5 UMA) and Sunday and rest-day work (17, 18, cap 5
+    ''' NORBEREX's settlement (CLS_NORBEREX_fin): overtime (10, cap 5 UMA) and Sunday and rest-day work (17, 18, cap 5
     ''' minimum wages) share one exempt cap, and once 10 has used it 17 and 18 are wholly taxable, never negative; EX17
     ''' and EX18 are cleared when 17 and 18 are not captured; at or below the base wage 17 and 18 are wholly exempt.
     ''' </summary>
@@ -749,7 +749,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' NORBEREX's settlement (CLS_NORBEREX_fin, #64): seniority given in months pays 30 days a month and given in days
+    ''' NORBEREX's settlement (CLS_NORBEREX_fin): seniority given in months pays 30 days a month and given in days
     ''' pays the days by the years; with no savings balance the worker's and company's fund payouts are this period's 42
     ''' alone, however often the settlement is worked out; a captured cash grocery amount is paid.
     ''' </summary>
@@ -783,7 +783,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' NORBEREX (#64): a week of overtime marked truncated is not paid, whichever week it is; the other week's 6 double
+    ''' NORBEREX: a week of overtime marked truncated is not paid, whichever week it is; the other week's 6 double
     ''' hours at 400 / 8 x 2 are, once for its two rows, half exempt under 5 minimum wages.
     ''' </summary>
     <Fact>
@@ -810,7 +810,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PALLADIUM (#64): captured triple hours are paid as captured, not doubled; other perceptions (29) are taxable;
+    ''' PALLADIUM: captured triple hours are paid as captured, not doubled; other perceptions (29) are taxable;
     ''' a worker of a type starting with C pays the life insurance of 30.
     ''' </summary>
     <Fact>
@@ -839,7 +839,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' OBMEVAN (#64): captures are taken from their own concept and kept: 51E takes its Cap2 whatever 56C holds, and a
+    ''' OBMEVAN: captures are taken from their own concept and kept: 51E takes its Cap2 whatever 56C holds, and a
     ''' captured savings fund (42) pays the same amount when the payroll is calculated again.
     ''' </summary>
     <Fact>
@@ -862,7 +862,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' OBMEVAN (#64): the fixed punctuality premium of a fortnight is paid by the 15 days of the fortnight, and a vacation
+    ''' OBMEVAN: the fixed punctuality premium of a fortnight is paid by the 15 days of the fortnight, and a vacation
     ''' premium captured as nothing exempts nothing.
     ''' </summary>
     <Fact>
@@ -892,7 +892,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' OBMEVAN (#64): the aguinaldo and its provision take the seniority row of the completed years: a worker hired in
+    ''' OBMEVAN: the aguinaldo and its provision take the seniority row of the completed years: a worker hired in
     ''' December is in his first year in the next January (15 days a year, not the second year's 30).
     ''' </summary>
     <Fact>
@@ -921,7 +921,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' OBMEVAN's settlement (CLS_OBMEVAN_fin, #64): the indemnity of an F03 settlement pays 20 days for each year (5
+    ''' OBMEVAN's settlement (CLS_OBMEVAN_fin): the indemnity of an F03 settlement pays 20 days for each year (5
     ''' years at 400 a day), an aguinaldo equal to the year's exempt cap (30 minimum wages of 100) is wholly exempt, and
     ''' the savings box pays the balance of its deduction (64).
     ''' </summary>
@@ -948,7 +948,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELDADOR (#64): captured leave, suspension and incapacity days reduce pay as the calculated ones do (2 days at
+    ''' PELDADOR: captured leave, suspension and incapacity days reduce pay as the calculated ones do (2 days at
     ''' 400 are -800), and the overpaid salary is written to its own concept 73, leaving transport (72) as it was.
     ''' </summary>
     <Fact>
@@ -977,7 +977,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELDADOR and PELRIRIO (#64): two overtime rows of the same week are paid once, as one week, and a week marked
+    ''' PELDADOR and PELRIRIO: two overtime rows of the same week are paid once, as one week, and a week marked
     ''' truncated is not paid.
     ''' </summary>
     <Fact>
@@ -1008,7 +1008,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELDADOR's settlement (#64): an indemnity given in months pays 30 days a month whatever the seniority months
+    ''' PELDADOR's settlement: an indemnity given in months pays 30 days a month whatever the seniority months
     ''' hold, one given as an amount records its days at the daily wage, and an aguinaldo equal to the year's exempt cap
     ''' (30 minimum wages of 100) is wholly exempt.
     ''' </summary>
@@ -1035,7 +1035,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELDADOR and PELRIRIO (#64): a concept counts in the 2% payroll tax, the IETU base and social welfare only when
+    ''' PELDADOR and PELRIRIO: a concept counts in the 2% payroll tax, the IETU base and social welfare only when
     ''' its whole key is in the parameter's list: with "11" listed, concept 1 is left out.
     ''' </summary>
     <Fact>
@@ -1065,7 +1065,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELDADOR and PELRIRIO (#64): the vacation provision looks up the completed years of service plus one, so a
+    ''' PELDADOR and PELRIRIO: the vacation provision looks up the completed years of service plus one, so a
     ''' worker hired in December is still in year 1 the next January: 12 days a year, not 14, by 15 days at 400.
     ''' </summary>
     <Fact>
@@ -1097,7 +1097,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELRELIA (#64): the concept lists of social welfare, the 2% payroll tax and IETU take a key only as a whole
+    ''' PELRELIA: the concept lists of social welfare, the 2% payroll tax and IETU take a key only as a whole
     ''' entry (key 1 is not in "21,"), and the social welfare exemption stops at the minimum wage times the days.
     ''' </summary>
     <Fact>
@@ -1126,7 +1126,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELRELIA (#64): an exemption is never negative nor more than is paid. A vacation premium under the cap of 15
+    ''' PELRELIA: an exemption is never negative nor more than is paid. A vacation premium under the cap of 15
     ''' minimum wages is wholly exempt and takes nothing off the taxed income, no premium exempts nothing, and fixed
     ''' overtime gets no exemption once the other overtime has used the week's cap.
     ''' </summary>
@@ -1170,7 +1170,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELRELIA (#64): with PagoVigencia NO the seventh day is a sixth of the payroll days, not of the days in force.
+    ''' PELRELIA: with PagoVigencia NO the seventh day is a sixth of the payroll days, not of the days in force.
     ''' </summary>
     <Fact>
     Public Sub PelreliaSeventhDayFollowsThePayrollDaysWithoutPayByValidity()
@@ -1185,7 +1185,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELRELIA_033 (#64): overtime pays only the weeks that are not truncated, and a holiday's exempt part is taken
+    ''' PELRELIA_033: overtime pays only the weeks that are not truncated, and a holiday's exempt part is taken
     ''' only up to what the week's budget (5 minimum wages of 100) still holds after the double hours.
     ''' </summary>
     <Fact>
@@ -1210,7 +1210,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELRELIA_033's settlement (CLS_PELRELIA_033_fin, #64): an indemnity given in months pays 30 days a month at the
+    ''' PELRELIA_033's settlement (CLS_PELRELIA_033_fin): an indemnity given in months pays 30 days a month at the
     ''' wage (F01) or at the rate in Cap3 (F05), the F03 indemnity pays 20 days a year, and the bonus of a leave in an
     ''' earlier year counts from 1 January of the leave's year.
     ''' </summary>
@@ -1241,7 +1241,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELRELIA_033 (#64): the weekly bonus of payroll type 6 takes its days factor by completed years (a December hire
+    ''' PELRELIA_033: the weekly bonus of payroll type 6 takes its days factor by completed years (a December hire
     ''' is in his first year in January), and a captured bonus is exempt only up to what the year's 30 minimum wages
     ''' still leave.
     ''' </summary>
@@ -1277,7 +1277,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELRELIA_033 (#64): fixed overtime is exempt only up to what concepts 10, 17 and 18 leave of the 5 minimum wages,
+    ''' PELRELIA_033: fixed overtime is exempt only up to what concepts 10, 17 and 18 leave of the 5 minimum wages,
     ''' and an anniversary vacation premium under its cap (15 minimum wages) is exempt as it is, with nothing taxable.
     ''' </summary>
     <Fact>
@@ -1311,7 +1311,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELRELIA_033 (#64): the payroll-tax, IETU and social-welfare lists name whole keys, so concept 10 does not count
+    ''' PELRELIA_033: the payroll-tax, IETU and social-welfare lists name whole keys, so concept 10 does not count
     ''' where only 110 is listed.
     ''' </summary>
     <Fact>
@@ -1335,7 +1335,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' NORBEREX, PALLADIUM, PELBENEX, PELRELIA and PELRIRIO (#64): a settlement's proportional aguinaldo runs from 1 January of
+    ''' NORBEREX, PALLADIUM, PELBENEX, PELRELIA and PELRIRIO: a settlement's proportional aguinaldo runs from 1 January of
     ''' the leave year, whatever today's year, and counts the leave day once.
     ''' </summary>
     <Fact>
@@ -1362,7 +1362,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELBENEX's settlement (CLS_PELBENEX_fin, #64): an indemnity given in months pays 30 days a month, at the daily wage
+    ''' PELBENEX's settlement (CLS_PELBENEX_fin): an indemnity given in months pays 30 days a month, at the daily wage
     ''' or, for F05, at the rate in Cap3; the savings box pays the balance of its deduction 64; a premium captured as a
     ''' percentage alone applies it to the vacation days accrued in 20A; uncaptured vouchers are the wage by the net days
     ''' by the voucher factor, under the month's exempt cap.
@@ -1406,7 +1406,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELBENEX (#64): overtime skips a week marked truncated, and a week with no rest day keeps its exempt budget for
+    ''' PELBENEX: overtime skips a week marked truncated, and a week with no rest day keeps its exempt budget for
     ''' fixed overtime though an earlier week paid a rest day.
     ''' </summary>
     <Fact>
@@ -1431,7 +1431,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELBENEX (#64): a vacation amount captured without days is paid, and so is a premium amount; with the year's
+    ''' PELBENEX: a vacation amount captured without days is paid, and so is a premium amount; with the year's
     ''' exempt cap spent, the whole premium is taxable in PGR1.
     ''' </summary>
     <Fact>
@@ -1458,7 +1458,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELBENEX (#64): keys are looked up whole. A blank position key earns no productivity incentive, and a perception
+    ''' PELBENEX: keys are looked up whole. A blank position key earns no productivity incentive, and a perception
     ''' with key 1 is neither social welfare nor in the 2% payroll tax when only 51 is listed.
     ''' </summary>
     <Fact>
@@ -1484,7 +1484,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELBENEX (#64): a fixed-quota INFONAVIT credit starting inside the period charges twice the quota over the
+    ''' PELBENEX: a fixed-quota INFONAVIT credit starting inside the period charges twice the quota over the
     ''' bimester's days for the days from its start, once.
     ''' </summary>
     <Fact>
@@ -1500,7 +1500,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PM_BAQ (#66): overtime skips a week marked truncated, pays a week given in two rows once, and a week with no
+    ''' PM_BAQ: overtime skips a week marked truncated, pays a week given in two rows once, and a week with no
     ''' rest day keeps its exempt budget (5 minimum wages of 100) for fixed overtime though an earlier week paid one.
     ''' </summary>
     <Fact>
@@ -1524,7 +1524,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PM_BAQ (#66): paid leave (02I) is paid at the daily wage whether captured as days or taken from DIASC; social
+    ''' PM_BAQ: paid leave (02I) is paid at the daily wage whether captured as days or taken from DIASC; social
     ''' welfare 45P above its cap (15 months of UMA 100) is exempt up to the cap; and the 2% payroll tax, IETU and
     ''' social welfare lists, typed with spaces, take a key only as a whole entry (key 1 is not in "5, 11,").
     ''' </summary>
@@ -1568,7 +1568,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PM_BAQ (#66): the vacation and aguinaldo provisions look up the year of service in progress, so a worker hired
+    ''' PM_BAQ: the vacation and aguinaldo provisions look up the year of service in progress, so a worker hired
     ''' in December is still in year 1 the next January; and an anniversary vacation premium under its cap (15 minimum
     ''' wages of 100) is exempt as it is, with nothing taxable.
     ''' </summary>
@@ -1612,7 +1612,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PELRIRIO (#66): a weekly payroll in the month's second week projects the month's base from the month's pay over
+    ''' PELRIRIO: a weekly payroll in the month's second week projects the month's base from the month's pay over
     ''' the month's days, so a week paid at the same daily rate as the week before is taxed as that week alone.
     ''' </summary>
     <Fact>
@@ -1637,7 +1637,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PM_BAQ's and PELRIRIO's settlements (#66): the F03 indemnity pays the type's 20 days a year for 2 years, the
+    ''' PM_BAQ's and PELRIRIO's settlements: the F03 indemnity pays the type's 20 days a year for 2 years, the
     ''' savings box pays the balance of its deduction 64, and vouchers are exempt only for what the month's accumulated
     ''' vouchers leave of the cap (100 a day for 15 days); PM_BAQ's aguinaldo equal to the year's cap (30 minimum
     ''' wages) is wholly exempt and a rest day's exempt part takes no stale holiday exemption.
@@ -1692,7 +1692,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PM_NF and PM_PELRIRIO (#66): two overtime rows of the same week are paid once, as one week, and a week marked
+    ''' PM_NF and PM_PELRIRIO: two overtime rows of the same week are paid once, as one week, and a week marked
     ''' truncated is not paid, whichever row of the week carries the mark.
     ''' </summary>
     <Fact>
@@ -1721,7 +1721,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PM_NF and PM_PELRIRIO (#66): paid leave days are paid (2 days at 400 are +800) whether captured or taken from
+    ''' PM_NF and PM_PELRIRIO: paid leave days are paid (2 days at 400 are +800) whether captured or taken from
     ''' DIASC, as the days in force leave them out; social welfare above the cap (45000 at a UMA of 100) exempts the
     ''' cap; a captured company fund refund adds its exemption to the worker's in EX44; and a proportional vacation
     ''' premium of nothing exempts nothing.
@@ -1772,7 +1772,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PM_NF and PM_PELRIRIO (#66): social welfare, the 2% payroll tax and the IETU base take a concept only when its
+    ''' PM_NF and PM_PELRIRIO: social welfare, the 2% payroll tax and the IETU base take a concept only when its
     ''' whole key is in the parameter's list, typed with spaces or not: with "11" listed, concept 1 is left out.
     ''' </summary>
     <Fact>
@@ -1804,7 +1804,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PM_PELRIRIO's and PM_NF's settlements (#66): the indemnity of F03 and of 15 years or more is 20 days a year
+    ''' PM_PELRIRIO's and PM_NF's settlements: the indemnity of F03 and of 15 years or more is 20 days a year
     ''' (5 and 15 years at 400 a day), an aguinaldo equal to the year's exempt cap (30 minimum wages of 100) is wholly
     ''' exempt, and the savings box pays the balance of its deduction (64).
     ''' </summary>
@@ -1850,7 +1850,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' QRMTY (#66): triple hours captured on concept 11 stay as captured (2 hours, 300 at 400 a day); the uncaptured
+    ''' QRMTY: triple hours captured on concept 11 stay as captured (2 hours, 300 at 400 a day); the uncaptured
     ''' savings fund payout is paid on concept 71 (twice the year's 42 less what 71 paid); captured vouchers above the
     ''' days' exempt cap (10 days of 100) keep their taxable part on concept 45; and social welfare (49) is counted
     ''' afresh from the whole listed keys.
@@ -1891,7 +1891,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RALMEDOR (#66): overtime of one week, even in two rows, is exempt under one week's ceiling (5 x 100); triple hours
+    ''' RALMEDOR: overtime of one week, even in two rows, is exempt under one week's ceiling (5 x 100); triple hours
     ''' captured in 11 are paid as captured and not doubled; a captured IMSS amount leaves the days in force alone; the
     ''' savings fund loan takes its own capture.
     ''' </summary>
@@ -1928,7 +1928,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RALMEDOR and REEF (#66): the anniversary premium of a 2024 period is paid when the hire date's anniversary falls
+    ''' RALMEDOR and REEF: the anniversary premium of a 2024 period is paid when the hire date's anniversary falls
     ''' in it, whatever the clock's year (fourth year: 16 days at 400 at 25%, 1500 of it exempt); the aguinaldo provision
     ''' of a worker hired in December 2023 takes the first year's row in January 2024 (15 days of 15 / 365 at 365).
     ''' </summary>
@@ -1967,7 +1967,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' REEF (#66): overtime skips a week marked truncated and pays a week given in two rows once; a seventh day captured
+    ''' REEF: overtime skips a week marked truncated and pays a week given in two rows once; a seventh day captured
     ''' as days is paid at the daily wage.
     ''' </summary>
     <Fact>
@@ -1995,7 +1995,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' REEF's settlement (CLS_REEF_fin, #66): an indemnity given in months pays 30 days a month; a settlement run in a
+    ''' REEF's settlement (CLS_REEF_fin): an indemnity given in months pays 30 days a month; a settlement run in a
     ''' later year than the leave pays the aguinaldo of the leave year, from the hire date (20 October) to the leave date
     ''' (31 December); the savings box pays the balance of its deduction 64.
     ''' </summary>
@@ -2025,7 +2025,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' REEF28 (#66): a week of overtime given in two rows is paid once, and a week is left unpaid when any of its rows
+    ''' REEF28: a week of overtime given in two rows is paid once, and a week is left unpaid when any of its rows
     ''' is marked truncated; the 2% payroll tax takes the listed keys whole, in a list typed with spaces.
     ''' </summary>
     <Fact>
@@ -2060,7 +2060,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' REEF28 (#66): a credit in times the minimum wage (type 3) with no subsidy factor charges the base by the
+    ''' REEF28: a credit in times the minimum wage (type 3) with no subsidy factor charges the base by the
     ''' credit; a credit starting late in the period with more absences since than days charges nothing.
     ''' </summary>
     <Fact>
@@ -2101,7 +2101,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' REEF28's settlement (CLS_REEF28_fin, #66): overtime exempt parts never go below zero when the hours' exempt
+    ''' REEF28's settlement (CLS_REEF28_fin): overtime exempt parts never go below zero when the hours' exempt
     ''' takes a larger base than the holiday's and rest day's; a settlement run in a later year pays the aguinaldo of
     ''' the leave year, all exempt when it equals the cap; an indemnity given in months pays 30 days a month; the
     ''' savings box pays the balance of its deduction 64.
@@ -2150,7 +2150,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENBERO_031 (#66): a week of overtime marked truncated is not paid and a week given in two rows is paid once;
+    ''' RENBERO_031: a week of overtime marked truncated is not paid and a week given in two rows is paid once;
     ''' fixed overtime is exempt only up to what concepts 10, 17 and 18 leave of the 5 minimum wages; a vacation premium
     ''' of nothing exempts nothing; and the social-welfare, payroll-tax and IETU lists take a key only as a whole entry,
     ''' spaces after the commas aside (key 9 is not in "29, 45,").
@@ -2206,7 +2206,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENBERO_031's settlement (CLS_RENBERO_031_fin, #66): the proportional aguinaldo runs from 1 January of the leave
+    ''' RENBERO_031's settlement (CLS_RENBERO_031_fin): the proportional aguinaldo runs from 1 January of the leave
     ''' year, whatever today's year; an aguinaldo equal to the exempt cap (30 minimum wages of 100) is wholly exempt; an
     ''' indemnity given in months pays 30 days a month; the F03 indemnity pays 20 days for each year (5 years at 400 a
     ''' day); and the savings-box payout is the balance kept on its deduction 64.
@@ -2250,7 +2250,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENBERO_CV (#66): the payroll-tax, IETU and social-welfare lists name whole keys, typed with spaces or not, so
+    ''' RENBERO_CV: the payroll-tax, IETU and social-welfare lists name whole keys, typed with spaces or not, so
     ''' concept 1 does not count where 51 is listed; social welfare is exempt up to the paid days by the minimum wage.
     ''' </summary>
     <Fact>
@@ -2282,7 +2282,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENBERO_CV (#66): paid leave is paid whether its days are captured or counted; overtime skips a week marked
+    ''' RENBERO_CV: paid leave is paid whether its days are captured or counted; overtime skips a week marked
     ''' truncated and pays a week given in two rows once.
     ''' </summary>
     <Fact>
@@ -2318,7 +2318,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENBERO_CV's settlement (CLS_RENBERO_CV_fin, #66): an indemnity given in months pays 30 days a month, at the daily
+    ''' RENBERO_CV's settlement (CLS_RENBERO_CV_fin): an indemnity given in months pays 30 days a month, at the daily
     ''' wage or, for F05, at the rate in Cap3; F03's indemnity is 20 days a year of service; the proportional aguinaldo
     ''' runs from 1 January of the leave year, whatever today's year; the savings box pays the balance of its deduction 64.
     ''' </summary>
@@ -2357,7 +2357,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENVOTIX and RESIDENCIAL settlements (CLS_RENVOTIX_fin, CLS_RESIDENCIAL_fin, #66): a settlement run in a later
+    ''' RENVOTIX and RESIDENCIAL settlements (CLS_RENVOTIX_fin, CLS_RESIDENCIAL_fin): a settlement run in a later
     ''' year than the leave pays the aguinaldo of the leave year (20 October to 31 December, 73 days of 15 / 365 at 400);
     ''' an aguinaldo equal to the year's exempt cap (30 minimum wages of 100) is wholly exempt; an indemnity given in
     ''' months pays those months of 30 days; the 20-days-a-year indemnity pays 20 days for each of 5 years; and the
@@ -2398,7 +2398,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENVOTIX and RESIDENCIAL (#66): paid-leave days, left out of the days in force, are paid by 02I at the daily wage
+    ''' RENVOTIX and RESIDENCIAL: paid-leave days, left out of the days in force, are paid by 02I at the daily wage
     ''' whether captured as days or taken from DIASC; a week of overtime marked truncated is not paid, each week judged by
     ''' its own flag, and a week given in two rows is paid once.
     ''' </summary>
@@ -2436,7 +2436,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENVOTIX and RESIDENCIAL (#66): the aguinaldo, vacation and premium provisions take the table row of the year of
+    ''' RENVOTIX and RESIDENCIAL: the aguinaldo, vacation and premium provisions take the table row of the year of
     ''' service in progress (a worker hired in June 2019 is in his fifth year at the end of March 2024); and a listed key
     ''' counts only as a whole entry of its list, spaces after the commas allowed, so concept 1 is not taken for the
     ''' listed 01 in the 2% payroll tax, the IETU base or social welfare (49).
@@ -2492,7 +2492,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENBERO's settlement (CLS_RENBERO_fin, #66): an indemnity given in months pays 30 days a month, at the daily wage
+    ''' RENBERO's settlement (CLS_RENBERO_fin): an indemnity given in months pays 30 days a month, at the daily wage
     ''' or, for F05, at the rate in Cap3; an F03 indemnity pays 20 days a year; the aguinaldo runs over the leave year;
     ''' the savings box pays the balance of its deduction 64.
     ''' </summary>
@@ -2528,7 +2528,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENBERO (#66): paid leave days captured are paid as when counted; fixed overtime takes no negative exemption when
+    ''' RENBERO: paid leave days captured are paid as when counted; fixed overtime takes no negative exemption when
     ''' concepts 10, 17 and 18 already spent the five-day cap; a premium of 0 takes no exemption.
     ''' </summary>
     <Fact>
@@ -2558,7 +2558,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENBERO (#66): key 1 is not in the 2% payroll tax or IETU lists "21,"; the vacation provision looks up the
+    ''' RENBERO: key 1 is not in the 2% payroll tax or IETU lists "21,"; the vacation provision looks up the
     ''' completed years plus one (a December hire is in year 1 the next January: 12 days, not 14, by 15 days at 400);
     ''' the anniversary falls on its own day.
     ''' </summary>
@@ -2598,7 +2598,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENBERO, RENBERO_CV and RENBERO_031 (#66): company 005's branch 005 takes its category S union dues once a month,
+    ''' RENBERO, RENBERO_CV and RENBERO_031: company 005's branch 005 takes its category S union dues once a month,
     ''' in the period that closes it, while its other branches take them every period.
     ''' </summary>
     <Fact>
@@ -2618,7 +2618,7 @@ Public Class Part009FormulasTests
         End Try
     End Sub
     ''' <summary>
-    ''' RESIDENCIAL (#68): each week of overtime has its own exempt cap (5 minimum wages of 100), so a second week of 9
+    ''' RESIDENCIAL: each week of overtime has its own exempt cap (5 minimum wages of 100), so a second week of 9
     ''' double hours is as exempt as the first; and with PagoVigencia NO the seventh day is a sixth of the payroll days,
     ''' not of the days in force.
     ''' </summary>
@@ -2650,7 +2650,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RESIDENCIAL (#68): with proportional premiums a captured premium of 20 days (20 x 400 x 25% = 2000) is exempt
+    ''' RESIDENCIAL: with proportional premiums a captured premium of 20 days (20 x 400 x 25% = 2000) is exempt
     ''' only up to 15 minimum wages of 100; and a weekly payroll in the month's second week projects the month's base from
     ''' the month's pay over the month's days, so a week paid as the week before is taxed as that week alone.
     ''' </summary>
@@ -2692,7 +2692,7 @@ Public Class Part009FormulasTests
         End Try
     End Sub
     ''' <summary>
-    ''' ROYAL (#68): triple hours captured in 11 are paid once over two weeks; a week marked truncated pays its earlier
+    ''' ROYAL: triple hours captured in 11 are paid once over two weeks; a week marked truncated pays its earlier
     ''' hours (nine double with their exempt half, three triple) and its earlier rest day; a holiday amount captured in
     ''' 17 is taxed once, whatever the weeks.
     ''' </summary>
@@ -2723,7 +2723,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' ROYAL (#68): a fixed Infonavit credit granted late in the period with more absences since than days charges
+    ''' ROYAL: a fixed Infonavit credit granted late in the period with more absences since than days charges
     ''' nothing; the savings box loan keeps what is left of each of its loans; the 2% payroll tax list, typed with
     ''' spaces, takes a key only as a whole entry; and the provisions of a worker hired in December take year 1 the
     ''' next January.
@@ -2788,7 +2788,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' ROYAL's settlement (CLS_ROYAL_fin, #68): a settlement run in a later year pays the aguinaldo of the leave year,
+    ''' ROYAL's settlement (CLS_ROYAL_fin): a settlement run in a later year pays the aguinaldo of the leave year,
     ''' all exempt when it equals what is left of the cap (30 UMA of 100); a rest day's exempt part takes no stale
     ''' holiday exemption; the Sunday premium excludes a worker type only when it is a whole entry of the list.
     ''' </summary>
@@ -2842,7 +2842,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' SYTETIX (#68): a January 2024 run takes the IMSS rates in force at the period's end, not today's (worker's pdt 1%
+    ''' SYTETIX: a January 2024 run takes the IMSS rates in force at the period's end, not today's (worker's pdt 1%
     ''' of 500 for 15 days, employer's pdp 2%), and a worker hired in December 2023 is in his first year of service for the
     ''' aguinaldo, vacation and premium provisions (15 days of 15, 12 and 12 at 25% over 365, at 365).
     ''' </summary>
@@ -2895,7 +2895,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' SYTETIX (#68): at month end a negative tax balance (51A) is kept for the month's days, accumulated vacation days
+    ''' SYTETIX: at month end a negative tax balance (51A) is kept for the month's days, accumulated vacation days
     ''' included (10 days worked now, 10 worked and 10 of vacation before: 30 of 30); only the whole listed key 01 pays the
     ''' 2% payroll tax; and a card-paid worker whose payroll is not calculated keeps no card pay.
     ''' </summary>
@@ -2937,7 +2937,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TALVIVEL (#68): a weekly tax in the month's second week projects the month from the month's pay over the month's
+    ''' TALVIVEL: a weekly tax in the month's second week projects the month from the month's pay over the month's
     ''' days; captured paid-leave days are paid, not charged; a weekly worker absent six days has no days in force; the
     ''' anniversary premium is paid when the anniversary of the period's year falls in it, and exempts no more than
     ''' itself; key 1 is not in the 2% payroll tax list "31,"; this year's anniversary counts on its own day.
@@ -2997,7 +2997,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TALVIVEL's and TELBEREN's settlements (#68): the proportional aguinaldo runs over the leave year (all of 2023 gives
+    ''' TALVIVEL's and TELBEREN's settlements: the proportional aguinaldo runs over the leave year (all of 2023 gives
     ''' the 15 days, 3000 of them exempt); TALVIVEL's indemnity given in months pays 30 days a month, at the daily wage or,
     ''' for F05, at the rate in Cap3, and its savings box pays the balance of deduction 64.
     ''' </summary>
@@ -3033,7 +3033,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TELBEREN (#68): the vouchers' exempt and taxable split sits on 45 (1000 of vouchers under the 100 a day for 15 days
+    ''' TELBEREN: the vouchers' exempt and taxable split sits on 45 (1000 of vouchers under the 100 a day for 15 days
     ''' are all exempt); key 1 is not in the 2% payroll tax list "21,"; the anniversary premium is paid when the anniversary
     ''' of the period's year falls in it (the fifth year: 12 days at 400 and 25%).
     ''' </summary>
@@ -3077,7 +3077,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' SYVILIA (#68): overtime given in two rows of one week is one week, so its exempt ceiling is 5 minimum wages once
+    ''' SYVILIA: overtime given in two rows of one week is one week, so its exempt ceiling is 5 minimum wages once
     ''' (500 of 100), and the rest day only gets what double hours left of it; captured triple hours stay as captured;
     ''' vacations add their own sixth to the seventh day once; the fund loan deduction takes its own capture; the
     ''' aguinaldo provisions take the year of service in progress; and a settlement's rest day is not cut by an EX17 left
@@ -3150,7 +3150,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TALVITIA (#68): captured paid-leave days are paid at the daily wage, as the DIASC days are; a proportional
+    ''' TALVITIA: captured paid-leave days are paid at the daily wage, as the DIASC days are; a proportional
     ''' vacation premium of nothing exempts nothing; the company's fund refund adds its exempt part to the worker's in EX44;
     ''' and social welfare (49) takes a key only as a whole entry of its list, so 4 is not taken for the listed 14.
     ''' </summary>
@@ -3192,7 +3192,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TALVITIA's settlement (CLS_TALVITIA_fin, #68): run in a later year than the leave it pays the aguinaldo of the leave
+    ''' TALVITIA's settlement (CLS_TALVITIA_fin): run in a later year than the leave it pays the aguinaldo of the leave
     ''' year (20 October to 31 December, 73 days of 15 / 365 at 400); an aguinaldo equal to the exempt cap (30 minimum
     ''' wages of 100) is wholly exempt; F03 pays 20 days for each of 5 years; the savings box pays the balance of 64.
     ''' </summary>
@@ -3227,7 +3227,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' SOLBENO and SOLRADOR (#68): paid-leave days, left out of the days in force, are paid by 02I at the daily wage
+    ''' SOLBENO and SOLRADOR: paid-leave days, left out of the days in force, are paid by 02I at the daily wage
     ''' whether captured as days or taken from DIASC; a week of overtime marked truncated is not paid, each week judged by
     ''' its own flag, and a week given in two rows is paid once; a week's running exempt counts each kind once, so the
     ''' rest day still finds its share of the five-day cap after the doubles and the holiday.
@@ -3276,7 +3276,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' SOLBENO and SOLRADOR (#68): a proportional vacation premium of 0 takes no exemption; a captured premium under the
+    ''' SOLBENO and SOLRADOR: a proportional vacation premium of 0 takes no exemption; a captured premium under the
     ''' proportional method is paid as captured and exempt up to 15 minimum wages; the aguinaldo, vacation and premium
     ''' provisions take the table row of the year of service in progress (hired in June 2019, fifth year at the end of
     ''' March 2024); and a listed key counts only as a whole entry, spaces allowed, so concept 1 is not taken for 01.
@@ -3348,7 +3348,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' SOLRADOR (#68): a settlement's indemnity given in months pays 30 days a month, at the daily wage or, for F05, at
+    ''' SOLRADOR: a settlement's indemnity given in months pays 30 days a month, at the daily wage or, for F05, at
     ''' the rate in Cap3; the savings box pays the balance of its deduction 64; and the payroll's grocery vouchers keep
     ''' their exempt part on concept 45.
     ''' </summary>
@@ -3384,7 +3384,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RSA's settlement (CLS_RSA_fin, #68): the proportional aguinaldo runs from 1 January of the leave year, whatever
+    ''' RSA's settlement (CLS_RSA_fin): the proportional aguinaldo runs from 1 January of the leave year, whatever
     ''' today's year; an indemnity given in months pays 30 days a month; the savings box pays the balance of its deduction
     ''' 64.
     ''' </summary>
@@ -3413,7 +3413,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' SELTERA's settlement (CLS_SELTERA_fin, #68): the aguinaldo runs from 1 January of the leave year and one equal to
+    ''' SELTERA's settlement (CLS_SELTERA_fin): the aguinaldo runs from 1 January of the leave year and one equal to
     ''' the exempt cap (30 minimum wages of 100) is wholly exempt; an indemnity given in months pays 30 days a month; the
     ''' savings box pays the balance of 64; a captured vacation premium under the cap of 15 minimum wages is all exempt.
     ''' </summary>
@@ -3454,7 +3454,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RSA and SELTERA (#68): the payroll-tax list names whole keys, typed with spaces or not, so concept 1 does not
+    ''' RSA and SELTERA: the payroll-tax list names whole keys, typed with spaces or not, so concept 1 does not
     ''' count where 51 is listed; overtime skips a week marked truncated and pays a week given in two rows once.
     ''' </summary>
     <Fact>
@@ -3487,7 +3487,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' SOLTANEX's settlement (CLS_SOLTANEX_fin, #68): run in a later year than the leave, the aguinaldo is that of the
+    ''' SOLTANEX's settlement (CLS_SOLTANEX_fin): run in a later year than the leave, the aguinaldo is that of the
     ''' leave year (20 October to 31 December, 73 days of 15 / 365 at 400); an aguinaldo equal to the year's exempt cap
     ''' (30 minimum wages of 100) is wholly exempt; an indemnity given in months pays those months of 30 days; the
     ''' 20-days-a-year indemnity pays 20 days for each of 5 years; the savings box pays the balance of its deduction 64;
@@ -3533,7 +3533,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' SOLTANEX (#68): a week of overtime marked truncated is not paid, each week judged by its own flag, and a week
+    ''' SOLTANEX: a week of overtime marked truncated is not paid, each week judged by its own flag, and a week
     ''' given in two rows is paid once; a premium captured as a percent alone is that percent of the vacation pay, and
     ''' a premium under the 15-wage cap is wholly exempt; the provisions take the table row of the year of service in
     ''' progress (hired June 2019, fifth year at the end of March 2024); and the 2% payroll tax and IETU lists, typed
@@ -3606,7 +3606,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' SOLVER (#68): captured triple hours keep their count and are paid once; a captured seventh day is its days at the
+    ''' SOLVER: captured triple hours keep their count and are paid once; a captured seventh day is its days at the
     ''' daily wage; captured vouchers split into exempt and taxable on 45 itself; a captured social-security amount adds
     ''' no days in force; a premium under the 15-wage cap is wholly exempt; and the premium provision takes the year of
     ''' service in progress.
@@ -3667,7 +3667,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VALRERO (#70): its bonuses' position lists take a code only as a whole entry, so a blank position or a code inside
+    ''' VALRERO: its bonuses' position lists take a code only as a whole entry, so a blank position or a code inside
     ''' a longer one ("1307" in "01307") gets no incentive, department bonus, gratification nor compensation; and the
     ''' lists of social welfare, the 2% payroll tax and IETU take whole keys (9 is not in "19, 29,"), the social welfare
     ''' exemption stopping at the minimum wage times the days.
@@ -3711,7 +3711,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VALRERO (#70): a week of overtime in two rows is paid once (8 double hours, half exempt up to 5 minimum wages of
+    ''' VALRERO: a week of overtime in two rows is paid once (8 double hours, half exempt up to 5 minimum wages of
     ''' 100), a truncated week is left out and fixed hours get no exemption once the week's cap is used; a captured
     ''' vacation amount, premium percentage or premium amount is paid; a type 2 credit starting inside the period is
     ''' prorated once; and the provisions look up the year of service in progress.
@@ -3783,7 +3783,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VALRERO's settlement (CLS_VALRERO_fin, #70): the aguinaldo runs from 1 January of the leave year and one equal to
+    ''' VALRERO's settlement (CLS_VALRERO_fin): the aguinaldo runs from 1 January of the leave year and one equal to
     ''' the exempt cap (30 minimum wages of 100) is wholly exempt; an indemnity given in months pays 30 days a month; the
     ''' savings box pays the balance of 64; a premium captured as a percentage is paid
     ''' on the vacations; and vouchers not captured are paid at the daily wage's factor.
@@ -3837,7 +3837,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TORLERA (#70): captured paid-leave days are paid, not charged; tardiness rows in the period count as days of DIASR
+    ''' TORLERA: captured paid-leave days are paid, not charged; tardiness rows in the period count as days of DIASR
     ''' (PagoVigencia NO); and a weekly tax in the month's second week projects the month from the month's pay over the
     ''' month's days, so a week paid at the same rate as the week before is taxed as that week alone.
     ''' </summary>
@@ -3891,7 +3891,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TORLERA (#70): overtime skips a week marked truncated and pays a week given in two rows once (6 hours at 400 / 8
+    ''' TORLERA: overtime skips a week marked truncated and pays a week given in two rows once (6 hours at 400 / 8
     ''' x 2, half exempt under 5 minimum wages of 100); fixed overtime exempts only what the week's budget leaves after
     ''' 10, 17 and 18, and nothing below zero once they have used it up.
     ''' </summary>
@@ -3924,7 +3924,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TORLERA (#70): the provisions of a worker hired in December take year 1 the next January; the 2% payroll tax and
+    ''' TORLERA: the provisions of a worker hired in December take year 1 the next January; the 2% payroll tax and
     ''' IETU lists, typed with spaces, take concept 01 but not concept 1; and a settlement's savings fund, cleared on a
     ''' settlement payroll, leaves no taxable part in PSGR.
     ''' </summary>
@@ -3982,7 +3982,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TORVAVEX (#70): overtime skips a week marked truncated, each week judged by its own flag, and pays a week given
+    ''' TORVAVEX: overtime skips a week marked truncated, each week judged by its own flag, and pays a week given
     ''' in two rows once; fixed hours get no exemption once the week's budget (5 UMA of 100) is spent, though their own
     ''' cap (5 minimum wages of 200) has room; a premium captured as a percent alone is that percent of the vacation
     ''' pay; a fixed-quota INFONAVIT credit starting inside the period charges its days from the start once.
@@ -4032,7 +4032,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TORVAVEX (#70): the social-welfare, 2% payroll tax and IETU lists, typed with spaces, name whole keys (10 is not
+    ''' TORVAVEX: the social-welfare, 2% payroll tax and IETU lists, typed with spaces, name whole keys (10 is not
     ''' in "110,", 1 not in "51,"), and the exempt social welfare stops at the UMA of the payroll days (10 x 100); the
     ''' provisions take the table row of the year of service in progress (hired June 2019, fifth year at the end of
     ''' March 2024).
@@ -4087,7 +4087,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TORVAVEX's settlement (CLS_TORVAVEX_fin, #70): run in a later year than the leave, the aguinaldo is that of the
+    ''' TORVAVEX's settlement (CLS_TORVAVEX_fin): run in a later year than the leave, the aguinaldo is that of the
     ''' leave year (20 October to 31 December, 73 days of 15 / 365 at 400); an indemnity given in months pays those
     ''' months of 30 days; the savings box pays the balance
     '''  of its deduction 64; vouchers not captured are computed (400 x 10 days x 10%); a premium under the
@@ -4139,7 +4139,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VELNENEX and VELNENEX_CV (#70): triple hours captured in 11 are paid (2 at 800 / 8 x 3), and a single week of
+    ''' VELNENEX and VELNENEX_CV: triple hours captured in 11 are paid (2 at 800 / 8 x 3), and a single week of
     ''' overtime keeps one week's exempt cap (9 double hours pay 1800, half of it over 5 minimum wages of 100: 500 exempt).
     ''' </summary>
     <Fact>
@@ -4163,7 +4163,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VELNENEX and VELNENEX_CV (#70): a January 2024 run takes the IMSS rates in force at the period's end, not today's;
+    ''' VELNENEX and VELNENEX_CV: a January 2024 run takes the IMSS rates in force at the period's end, not today's;
     ''' with a salary change on the 11th the quota charges the two absences once (1% of 400 for 10 + 2 days, of 500 for
     ''' 5 days); a worker hired in December 2023 takes the aguinaldo provision of his first year (15 days of 15 at 365
     ''' over 365); and the 2% payroll tax list, typed with spaces, takes 11 and not 1.
@@ -4227,7 +4227,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VELNENEX and VELNENEX_CV (#70): a worker of type S paid the punctuality premium at 10% of his pay keeps it whole
+    ''' VELNENEX and VELNENEX_CV: a worker of type S paid the punctuality premium at 10% of his pay keeps it whole
     ''' (400 of 4000, not prorated by 12 of 15 days) though the other type's fixed amount is set; a projection with no
     ''' taxable pay leaves no earlier tax balance in 51A; and with the last movement on the 18th, before the cutoff's
     ''' start on the 20th, absences are counted from the 20th, so the 19th's, of the previous cutoff, is not counted again.
@@ -4275,7 +4275,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TORMEVIO (#70): a week of overtime marked truncated is not paid, each week judged by its own flag, and a week
+    ''' TORMEVIO: a week of overtime marked truncated is not paid, each week judged by its own flag, and a week
     ''' given in two rows is paid once, its holidays exempt only up to what the doubles left of the week's cap; paid-leave
     ''' days are paid, captured or taken from DIASC; and the voucher top-up is 0, not negative, once 31 passes 16 wages.
     ''' </summary>
@@ -4316,7 +4316,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TORMEVIO (#70): the weekly payroll's proportional vacation takes the table row of the year of service in progress
+    ''' TORMEVIO: the weekly payroll's proportional vacation takes the table row of the year of service in progress
     ''' (hired June 2019, fifth year at the end of March 2024) and its premium is the premium percent of those days, as
     ''' do the aguinaldo, vacation and premium provisions; a proportional premium of 0 takes no exemption; and an
     ''' anniversary premium under the 15-wage cap is wholly exempt.
@@ -4372,7 +4372,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TORMEVIO's settlement (#70): the proportional aguinaldo runs over the leave year (all of 2023 gives the 15 days,
+    ''' TORMEVIO's settlement: the proportional aguinaldo runs over the leave year (all of 2023 gives the 15 days,
     ''' 3000 of them exempt) and one just at the allowance is wholly exempt; an indemnity given in months pays 30 days a
     ''' month, at the daily wage or, for F05, at the rate in Cap3; the savings box pays balance 64.
     ''' </summary>
@@ -4409,7 +4409,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VALVOVIA (#70): a premium under the 15 minimum wages (1500 of 100) is exempt only for what it pays, the 21R
+    ''' VALVOVIA: a premium under the 15 minimum wages (1500 of 100) is exempt only for what it pays, the 21R
     ''' anniversary premium is paid in a period of an earlier year than today's (12 days at 400 and 25%), the IMSS
     ''' provision takes the rates in force at the period's end (pdp 2% of 500 for 15 days), and a December hire is in his
     ''' first year of service in January for the aguinaldo and premium provisions (15 and 12 days at 25% over 365).
@@ -4472,7 +4472,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VALVOVIA (#70): key 1 is not in the social-welfare, 2% payroll tax and IETU lists "101"; paid leave captured as
+    ''' VALVOVIA: key 1 is not in the social-welfare, 2% payroll tax and IETU lists "101"; paid leave captured as
     ''' 3 days is paid (1200 at 400); captured vouchers keep their exempt split on 45; other deductions (65) never go
     ''' below zero when deductions leave less than the remainder; and food aid over the gross limit is at least 250.
     ''' </summary>
@@ -4528,7 +4528,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VALVOVIA's settlement (CLS_VALVOVIA_fin, #70): the aguinaldo of a 2023 leave runs from 1 January 2023 (15 days at
+    ''' VALVOVIA's settlement (CLS_VALVOVIA_fin): the aguinaldo of a 2023 leave runs from 1 January 2023 (15 days at
     ''' 365, 3000 of them exempt); an indemnity given in months pays 30 days a month, for F05 at the rate in Cap3; the savings
     ''' box pays the balance of its deduction 64.
     ''' </summary>
@@ -4562,7 +4562,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TELVEDEX (#70): a week given in two rows is paid once (9 double hours at 800 / 8 x 2, 500 of them exempt, the
+    ''' TELVEDEX: a week given in two rows is paid once (9 double hours at 800 / 8 x 2, 500 of them exempt, the
     ''' week's cap of 5 minimum wages of 100), a truncated week is not paid, and fixed double hours get no exemption once
     ''' the week's cap is used up.
     ''' </summary>
@@ -4587,7 +4587,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TELVEDEX (#70): a January 2024 run takes the IMSS rates in force at the period's end, not today's (worker's pdt 1%
+    ''' TELVEDEX: a January 2024 run takes the IMSS rates in force at the period's end, not today's (worker's pdt 1%
     ''' of 500 for 15 days, employer's pdp 2%), and a worker hired in December 2023 is in his first year of service for the
     ''' aguinaldo, vacation and premium provisions (15 days of 15, 12 and 12 at 25% over 365, at 365).
     ''' </summary>
@@ -4640,7 +4640,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TELVEDEX (#70): the position gratuity counts pending days once (148.5 / 15 x (10 + 2)); 02302 takes the 750
+    ''' TELVEDEX: the position gratuity counts pending days once (148.5 / 15 x (10 + 2)); 02302 takes the 750
     ''' compensation and 06302 the 500 one over the same 12 days, a blank position key neither; key 1 is not in the
     ''' social welfare, 2% payroll tax or IETU list "21,"; and a fixed-amount credit starting on the 10th is charged
     ''' for its 5 days (1000 x 2 / 61 x 5), prorated once.
@@ -4686,7 +4686,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TELVEDEX's settlement (#70): the proportional aguinaldo runs over the leave year (all of 2023 gives the 15 days at
+    ''' TELVEDEX's settlement: the proportional aguinaldo runs over the leave year (all of 2023 gives the 15 days at
     ''' 200, 3000, exactly the cap of 30 minimum wages, so all exempt); an indemnity given in months pays 30 days a month,
     ''' at the daily wage or, for F05, at the rate in Cap3; a premium
     ''' captured as 25% alone takes it of the vacation pay (2000); and the savings box pays the balance of deduction 64.
@@ -4728,7 +4728,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TELBEREN (#70): overtime of one week has one week's exempt ceiling (5 minimum wages of 100, not 10), the rest
+    ''' TELBEREN: overtime of one week has one week's exempt ceiling (5 minimum wages of 100, not 10), the rest
     ''' day gets only what the double hours left of it, and captured triple hours stay as captured.
     ''' </summary>
     <Fact>
@@ -4751,7 +4751,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TELBEREN's and VALMEVEL's provisions (#70): a worker hired in December is in his first year of service in the
+    ''' TELBEREN's and VALMEVEL's provisions: a worker hired in December is in his first year of service in the
     ''' next January, so the aguinaldo, vacation and premium provisions read the factor row of year 1.
     ''' </summary>
     <Fact>
@@ -4786,7 +4786,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VALMEVEL (#70): overtime of a week given in two rows is priced once, a truncated week is not priced, and the
+    ''' VALMEVEL: overtime of a week given in two rows is priced once, a truncated week is not priced, and the
     ''' exempt ceiling (5 minimum wages of 100) is shared once: 200 and 100 to the double hours of two weeks leave 200 to
     ''' the rest day.
     ''' </summary>
@@ -4812,7 +4812,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VALMEVEL (#70): captured paid leave is paid; a weekly worker absent 6 days works none; the anniversary premium is
+    ''' VALMEVEL: captured paid leave is paid; a weekly worker absent 6 days works none; the anniversary premium is
     ''' paid when the anniversary of the period's year falls in it (12 days at 400 and 25%); the vouchers' split sits on
     ''' 45; the 2% and IETU lists take whole keys (1 is not in "21,"); and a zero projected tax clears 51 and 51A.
     ''' </summary>
@@ -4867,7 +4867,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VALMEVEL's settlement (#70): the proportional aguinaldo runs over the leave year (all of 2023 gives the 15 days,
+    ''' VALMEVEL's settlement: the proportional aguinaldo runs over the leave year (all of 2023 gives the 15 days,
     ''' 3000 of them exempt); an indemnity given in months pays 30 days a month, at the daily wage or, for F05, at the
     ''' rate in Cap3; the vouchers' split sits on 45; and the savings box pays the balance of deduction 64.
     ''' </summary>
@@ -4906,7 +4906,7 @@ Public Class Part009FormulasTests
             End Sub)
     End Sub
     ''' <summary>
-    ''' ZENRANOR (#72): overtime of a week given in two rows is priced once, a truncated week is not priced, and the
+    ''' ZENRANOR: overtime of a week given in two rows is priced once, a truncated week is not priced, and the
     ''' exempt ceiling (5 minimum wages of 100) is shared once: 150 and 150 to the double hours of two weeks leave 200
     ''' to the rest day.
     ''' </summary>
@@ -4934,7 +4934,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' ZENRANOR (#72): paid leave is paid whether captured or taken from DIASC; a worker hired in December is in his
+    ''' ZENRANOR: paid leave is paid whether captured or taken from DIASC; a worker hired in December is in his
     ''' first year of service in the next January, so the provisions read the factor row of year 1; the 2% and IETU
     ''' lists take whole keys (1 is not in "21,"); and the savings fund keeps a captured amount and pays a worker whose
     ''' department (1) is only part of an excluded one (10).
@@ -5010,7 +5010,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' ZENRANOR's and BAHIA's settlements (#72): the proportional aguinaldo runs over the leave year (all of 2023 gives
+    ''' ZENRANOR's and BAHIA's settlements: the proportional aguinaldo runs over the leave year (all of 2023 gives
     ''' the 15 days, 3000 of them exempt), and after a bonus already paid this year Cap1 keeps the days still due; an
     ''' indemnity given in months pays 30 days a month, at the daily wage or, for F05, at the rate in Cap3; and the
     ''' savings box pays the balance of deduction 64.
@@ -5056,7 +5056,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' WELREVO's settlement (CLS_WELREVO_fin, #72): a dismissal whose type gives 3 indemnity months and 20 days a year
+    ''' WELREVO's settlement (CLS_WELREVO_fin): a dismissal whose type gives 3 indemnity months and 20 days a year
     ''' of seniority pays 32A the 20 days a year (3 years at 400); a settlement run in a later year pays the aguinaldo of
     ''' the leave year (20 October to 31 December, 73 days of 15 / 365 at 400); captured vacation days keep their
     ''' fraction; and the vouchers exempt only what this month's earlier 2500 left of the cap (30 minimum wages of 100).
@@ -5092,7 +5092,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' WELREVO (#72): triple hours captured on 11 are paid as captured (2 hours at 400 / 8 x 3); an attendance premium
+    ''' WELREVO: triple hours captured on 11 are paid as captured (2 hours at 400 / 8 x 3); an attendance premium
     ''' captured in its second field alone is paid; and key 1 is not in the 2% payroll tax list "21,".
     ''' </summary>
     <Fact>
@@ -5125,7 +5125,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SFO_504 (#72): paid-leave days, left out of the days in force, are paid by 02I at the daily wage, counted
+    ''' CRYSTAL_SFO_504: paid-leave days, left out of the days in force, are paid by 02I at the daily wage, counted
     ''' (3 days) or captured (2 days), as 02P pays the paternity leave.
     ''' </summary>
     <Fact>
@@ -5143,7 +5143,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' WELDETEC_CV (#72): a captured vacation premium of 1000 with more than the year's 15 UMA of 100 already exempt is
+    ''' WELDETEC_CV: a captured vacation premium of 1000 with more than the year's 15 UMA of 100 already exempt is
     ''' all taxable, not exempt below zero; in its settlement, vouchers of 500 with 2800 paid this month exempt only the 200
     ''' left of the month's 30 minimum wages, and the proportional aguinaldo of a leave on 31 December 2023 runs over 2023
     ''' (15 days at 200, 3000, exactly the cap of 30 minimum wages, so all exempt).
@@ -5180,7 +5180,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' WELDETEC_CV (#72): a worker hired in December is in his first year of service in the next January, so the
+    ''' WELDETEC_CV: a worker hired in December is in his first year of service in the next January, so the
     ''' aguinaldo, vacation and premium provisions read the factor row of year 1; and the 2% payroll tax list, typed with
     ''' spaces, takes 11 and not 1.
     ''' </summary>
@@ -5233,9 +5233,9 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENVOTIX (#72): at the end of January a trust worker (category C) of a fortnightly payroll, with the trust payment
+    ''' RENVOTIX: at the end of January a trust worker (category C) of a fortnightly payroll, with the trust payment
     ''' on, is charged his fixed Infonavit credit for the month's 31st day too (3000 / 30 x 16), and life insurance 58A
-    ''' charges nothing at month end once the month's 69 is reached; PM_PELRIRIO (#72) pays paid-leave days positive,
+    ''' charges nothing at month end once the month's 69 is reached; PM_PELRIRIO pays paid-leave days positive,
     ''' captured or counted in DIASC (2 days at 400).
     ''' </summary>
     <Fact>
@@ -5271,7 +5271,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VELNOTRO (#72): on a fortnight (5 minimum wages of 100 a week, 10 a fortnight) overtime skips a week marked
+    ''' VELNOTRO: on a fortnight (5 minimum wages of 100 a week, 10 a fortnight) overtime skips a week marked
     ''' truncated and pays a week given in two rows once (4 hours at 400 / 8 x 2, half exempt); the holiday's exemption
     ''' (300 of its 500 cap, after the hours' 200) counts once in the week's budget, so the rest day keeps 400 exempt.
     ''' </summary>
@@ -5303,7 +5303,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VELNOTRO (#72): lateness rows of the period are counted (2 R rows); a subsidy complement captured in its second
+    ''' VELNOTRO: lateness rows of the period are counted (2 R rows); a subsidy complement captured in its second
     ''' field is paid; fixed hours exempt only what 10, 17 and 18 leave of the week's 500 (100 after 400, none after
     ''' 600); and a week paid at the rate of the week before is taxed as that week alone (the month over its days).
     ''' </summary>
@@ -5368,7 +5368,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VELNENEX_CV's settlement (#72): a settlement run in a later year pays the aguinaldo of the leave year (all of 2023
+    ''' VELNENEX_CV's settlement: a settlement run in a later year pays the aguinaldo of the leave year (all of 2023
     ''' gives the 15 days, 3000 of them exempt); an aguinaldo equal to the year's cap (30 minimum wages of 100) is wholly
     ''' exempt; a captured balance of four and a half vacation days pays them all; and a captured taxable income is taxed
     ''' as the same income worked out, over the month's days.
@@ -5416,7 +5416,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' WELMEDEX (#72): a week of overtime given in two rows is paid once (6 hours at 400 / 8 x 2, half exempt under 5
+    ''' WELMEDEX: a week of overtime given in two rows is paid once (6 hours at 400 / 8 x 2, half exempt under 5
     ''' minimum wages of 100), and a week with a row marked truncated is not paid, whichever of its rows comes last.
     ''' </summary>
     <Fact>
@@ -5441,10 +5441,10 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' WELMEDEX (#72): paid leave captured as days is paid positive (2 x 400); the vouchers' exempt split sits on 45,
+    ''' WELMEDEX: paid leave captured as days is paid positive (2 x 400); the vouchers' exempt split sits on 45,
     ''' not on 49; a second period whose month already holds the same pay over the same days projects the same month,
     ''' so it withholds the same tax; and the 2% payroll tax and IETU lists, typed with spaces, take 01 and 10 but not
-    ''' concept 1. SOLTANEX (#72): the social welfare exemption EX49 stops at the minimum wage by the days (7 x 100).
+    ''' concept 1. SOLTANEX: the social welfare exemption EX49 stops at the minimum wage by the days (7 x 100).
     ''' </summary>
     <Fact>
     Public Sub WelmedexAndSoltanexPayLeavePositiveSplitTheVouchersProjectTheMonthMatchWholeKeysAndCapSocialWelfare()
@@ -5520,7 +5520,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' WELMEDEX's settlement and RALMEDOR's (#72): run in a later year than the leave, the proportional aguinaldo is that
+    ''' WELMEDEX's settlement and RALMEDOR's: run in a later year than the leave, the proportional aguinaldo is that
     ''' of the leave year (20 October to 31 December, 73 days of 15 / 365 at 400); an indemnity given in months pays 30
     ''' days a month, at the daily wage or, for F05, at the rate in Cap3; and the savings box pays the balance of 64.
     ''' </summary>
@@ -5558,7 +5558,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VELNOTRO's settlement (#72): the proportional aguinaldo runs over the leave year (all of 2023 gives the 15 days,
+    ''' VELNOTRO's settlement: the proportional aguinaldo runs over the leave year (all of 2023 gives the 15 days,
     ''' 3000 of them exempt); an indemnity given in months pays 30 days a month, at the daily wage or, for F05, at the
     ''' rate in Cap3; and the savings box pays the balance of deduction 64.
     ''' </summary>
@@ -5594,7 +5594,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' WELDETEC (#72): triple hours captured as 3 are paid once (3 x 150) over two weekly rows; a holiday captured as an
+    ''' WELDETEC: triple hours captured as 3 are paid once (3 x 150) over two weekly rows; a holiday captured as an
     ''' amount (1000) keeps its taxable part at the amount less the exempt part of its one worked day (400); and a credit
     ''' in times the minimum wage (type 3) with no subsidy factor charges the base by the credit (100 x 3 x 2 / 60 x 15).
     ''' </summary>
@@ -5645,7 +5645,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VELNOTRO and WELDETEC (#72): a worker hired in December is in his first year of service in the next January, so
+    ''' VELNOTRO and WELDETEC: a worker hired in December is in his first year of service in the next January, so
     ''' both classes' aguinaldo, vacation and premium provisions read the factor row of year 1; VELNOTRO pays paid leave
     ''' positive whether its days are captured or counted (2 days at 400), and its 2% payroll tax and IETU lists take a
     ''' key only as a whole entry (1 is not in "21,").
@@ -5713,7 +5713,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' ZENROZO's settlement (CLS_ZENROZO_fin, #72): run in a later year than the leave, the aguinaldo is that of the
+    ''' ZENROZO's settlement (CLS_ZENROZO_fin): run in a later year than the leave, the aguinaldo is that of the
     ''' leave year with no day added (all of it: 15 days at 200, 3000, exactly the cap of 30 minimum wages, so all
     ''' exempt); vouchers over the cap of their days (400 x 10 days x 50% against 100 x 10) pay the cap; and an
     ''' indemnity given in months pays those months of 30 days, at the daily wage or, for F05, at the rate in Cap3.
@@ -5755,7 +5755,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' ZENROZO (#72): the social welfare, 2% payroll tax and IETU lists, typed with spaces, name whole keys (9 is not in
+    ''' ZENROZO: the social welfare, 2% payroll tax and IETU lists, typed with spaces, name whole keys (9 is not in
     ''' "19,"); paid leave is paid, captured or not (2 days at 400); a fixed attendance bonus in a 14-day period is
     ''' prorated over its own days (280 / 14 x 14); and the premium provision of a worker hired in December reads the
     ''' row of his first year in January (12 days x 15 / 365 x 365 x 25%).
@@ -5823,7 +5823,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' ZENROZO and CBMAESTROS (#72), the exempt parts of the vacation premium and the aguinaldo: ZENROZO's anniversary
+    ''' ZENROZO and CBMAESTROS, the exempt parts of the vacation premium and the aguinaldo: ZENROZO's anniversary
     ''' premium over the 15-wage cap (20 days x 400 x 25%, 2000) is exempt up to the cap, and a proportional premium of
     ''' zero books no exempt; CBMAESTROS exempts a premium under the cap wholly (500) and an aguinaldo up to the 30
     ''' wages left (6000, 3000 exempt, kept in EX30).
@@ -5874,7 +5874,7 @@ Public Class Part009FormulasTests
         Assert.Equal(3000.0, V.Item("EX30").Total)
     End Sub
     ''' <summary>
-    ''' ZENROZO (#72): a week of overtime given in two rows is paid once (6 hours at 400 / 8 x 2), and a week with a
+    ''' ZENROZO: a week of overtime given in two rows is paid once (6 hours at 400 / 8 x 2), and a week with a
     ''' row marked truncated is not paid, whichever of its rows comes last.
     ''' </summary>
     <Fact>
@@ -5897,7 +5897,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' WELNOMEX (#72): overtime of a week given in two rows is priced once (4 double hours at 100 an hour, half exempt),
+    ''' WELNOMEX: overtime of a week given in two rows is priced once (4 double hours at 100 an hour, half exempt),
     ''' and the 2% payroll tax takes the whole keys of its list, written with spaces (1 is not in "21, 45,").
     ''' </summary>
     <Fact>
@@ -5933,7 +5933,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' WELNOMEX's settlement (#72): the proportional aguinaldo runs over the leave year with each day counted once (all of
+    ''' WELNOMEX's settlement: the proportional aguinaldo runs over the leave year with each day counted once (all of
     ''' 2023 gives the 15 days, 3000 of them exempt); an indemnity given in months pays 30 days a month; and a captured
     ''' IMSS amount leaves the days in force as they are.
     ''' </summary>
@@ -5965,7 +5965,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_INS's settlement (CLS_CRYSTAL_INS_fin, #74): an indemnity given in months pays 30 days a month, at the
+    ''' CRYSTAL_INS's settlement (CLS_CRYSTAL_INS_fin): an indemnity given in months pays 30 days a month, at the
     ''' daily wage or, for F05, at the rate in Cap3; the aguinaldo runs from 1 January of the leave year; a bonus equal to
     ''' the exempt left is wholly exempt; the savings box pays the balance of its deduction 64, and the fund refund is paid
     ''' when the worker has no company balance 54A.
@@ -6008,7 +6008,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN_CV (#74): two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
+    ''' CRYSTAL_CUN_CV: two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
     ''' </summary>
     <Fact>
     Public Sub CrystalCunCvOvertimePaysAWeekInTwoRowsOnceAndSkipsTheTruncatedWeek()
@@ -6029,7 +6029,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_B2B_513 and CRYSTAL_COL (#74): fixed overtime takes no negative exemption when concepts 10, 17 and 18
+    ''' CRYSTAL_B2B_513 and CRYSTAL_COL: fixed overtime takes no negative exemption when concepts 10, 17 and 18
     ''' already spent the five-day cap; COL's proportional vacations look up the completed years plus one (a December
     ''' hire is in year 1 the next January: 6 days, not 8).
     ''' </summary>
@@ -6064,7 +6064,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN2_029 (#74): the union life insurance (58A) and other union charges (58B) of companies 009 and 012 are
+    ''' CRYSTAL_CUN2_029: the union life insurance (58A) and other union charges (58B) of companies 009 and 012 are
     ''' charged to union workers (category S) alone.
     ''' </summary>
     <Fact>
@@ -6081,7 +6081,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CYVEVIK and IXRALIO (#74): a worker hired in December, in a period ending the next January, is in his first year
+    ''' CYVEVIK and IXRALIO: a worker hired in December, in a period ending the next January, is in his first year
     ''' of service, so the aguinaldo, vacation and premium provisions take the first row of his factor.
     ''' </summary>
     <Fact>
@@ -6115,7 +6115,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRATAVO and ELLAVO (#74): fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed, never a
+    ''' DRATAVO and ELLAVO: fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed, never a
     ''' negative exempt; the savings fund leaves out only a department or position that is a whole entry of its list
     ''' ("100, 200" holds 200 but not 10), and a worker left out pays no fund.
     ''' </summary>
@@ -6160,7 +6160,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' Deductions (#74): at month end DRATEREL, DRATAVO and DRATAVO_518 charge the union's 58A and 58B only up to their
+    ''' Deductions: at month end DRATEREL, DRATAVO and DRATAVO_518 charge the union's 58A and 58B only up to their
     ''' monthly 69 and 5, nothing once the month holds them; DRYCLEAN's cafeteria charge is 5% (category C) or 1% of
     ''' the minimum wage; and DRATAVO_518's fixed monthly Infonavit credit takes the 31st day of a confidence worker's
     ''' month.
@@ -6216,7 +6216,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORROREN's settlement (CLS_LORROREN_fin, #74): a settlement run in a later year than the leave pays the aguinaldo
+    ''' LORROREN's settlement (CLS_LORROREN_fin): a settlement run in a later year than the leave pays the aguinaldo
     ''' of the leave year (20 October to 31 December, 73 days of 15 / 365 at 400); an indemnity given in months pays 30
     ''' days a month, at the daily wage or, for F05, at the rate in Cap3; and the savings box pays the balance of its
     ''' deduction 64.
@@ -6247,7 +6247,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' PM_NF (#74): with no annual totals, an anniversary premium under its exempt cap (15 minimum wages) is wholly exempt,
+    ''' PM_NF: with no annual totals, an anniversary premium under its exempt cap (15 minimum wages) is wholly exempt,
     ''' one above it exempts the cap only, and a premium of zero exempts nothing; the settlement's vouchers above the
     ''' month's cap exempt only what the month left of it (1500 less 600 already paid).
     ''' </summary>
@@ -6288,7 +6288,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' JALDETRO (#74): a payroll of type 6 with no days in the period refunds its negative net tax whole, not a
+    ''' JALDETRO: a payroll of type 6 with no days in the period refunds its negative net tax whole, not a
     ''' non-finite amount (income 1000: tax 30.57 less a credit of 407.02); and an ISR captured in Cap2 stays as the
     ''' period's ISR.
     ''' </summary>
@@ -6312,7 +6312,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' NOMINA_BASE and PELBENEX (#74): NOMINA_BASE's aguinaldo provision takes the seniority row of the completed years (a
+    ''' NOMINA_BASE and PELBENEX: NOMINA_BASE's aguinaldo provision takes the seniority row of the completed years (a
     ''' worker hired in December is in his first year in the next January), and a concept 01 is in neither the 2% payroll
     ''' tax nor the IETU base when only 101 is listed; PELBENEX's compensation pays a position 1308 nothing from lists
     ''' that hold 01308.
@@ -6352,7 +6352,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENBERO (#74): overtime judges each week by its own truncated flag and pays a week given in two rows once (4
+    ''' RENBERO: overtime judges each week by its own truncated flag and pays a week given in two rows once (4
     ''' hours at 400 / 8 x 2, 200 of them exempt); a rest day paid in an earlier week leaves this week's cap (5 minimum
     ''' wages of 100) open, so the fixed hours (7 at 400 / 7 x 2) take the 300 the double hours left.
     ''' </summary>
@@ -6376,7 +6376,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TALVIVEL (#74): overtime judges each week by its own truncated flag and pays a week given in two rows once (4
+    ''' TALVIVEL: overtime judges each week by its own truncated flag and pays a week given in two rows once (4
     ''' hours at 400 / 8 x 2, half exempt); in one week, 4 double hours and half a holiday exempt 200 each of the cap of
     ''' 5 minimum wages of 100, counted once, so a rest day (800) takes the last 100 and the rest is taxable.
     ''' </summary>
@@ -6408,7 +6408,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENBERO_CV, SELTERA, SOLTANEX, SYTETIX and TORVAVEX (#74): captured vouchers of 1000 are paid, exempt up to the
+    ''' RENBERO_CV, SELTERA, SOLTANEX, SYTETIX and TORVAVEX: captured vouchers of 1000 are paid, exempt up to the
     ''' month's room (30 minimum wages of 100 less 2500 already exempt); a captured IMSS amount leaves the days in force
     ''' as they are; a fixed-amount credit starting on the 5th charges its 10 days once (900 x 2 / 60 x 10); a captured
     ''' overpaid salary goes to 73 (2 days at 400) and leaves the transport 72 alone; and the company's savings fund
@@ -6460,7 +6460,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TELVEDEX, TORMEVIO and TORVAVEX (#74): the last anniversary of a 25 March hire is a 25 March under a culture that
+    ''' TELVEDEX, TORMEVIO and TORVAVEX: the last anniversary of a 25 March hire is a 25 March under a culture that
     ''' reads the month first.
     ''' </summary>
     <Fact>
@@ -6480,7 +6480,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VALVOVIA (#74): a week given in two rows is paid once and a week with a row marked truncated is not paid,
+    ''' VALVOVIA: a week given in two rows is paid once and a week with a row marked truncated is not paid,
     ''' whichever of its rows comes last; the week's exempt budget (5 minimum wages of 100) counts each helper's share
     ''' once, also past a helper with nothing to pay; and fixed overtime never gets a negative exempt part.
     ''' </summary>
@@ -6525,7 +6525,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' VELNENEX's and WELDETEC's settlements (#74): a settlement run in a later year pays the aguinaldo of the leave year
+    ''' VELNENEX's and WELDETEC's settlements: a settlement run in a later year pays the aguinaldo of the leave year
     ''' (all of 2023 gives the 15 days, 3000 of them exempt); an aguinaldo equal to the year's cap is wholly exempt; and a
     ''' captured balance of four and a half vacation days pays them all.
     ''' </summary>
@@ -6562,7 +6562,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' WELDETEC_CV (#74): captured triple hours are paid once in a run of two weeks, and a holiday captured as an amount
+    ''' WELDETEC_CV: captured triple hours are paid once in a run of two weeks, and a holiday captured as an amount
     ''' is taxed on what its exempt part leaves, once.
     ''' </summary>
     <Fact>
@@ -6587,7 +6587,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' The provisions' absence days (#74): a pay never takes the month past 7, and with none before, a pay of exactly 7
+    ''' The provisions' absence days: a pay never takes the month past 7, and with none before, a pay of exactly 7
     ''' takes all 7.
     ''' </summary>
     <Fact>
@@ -6598,7 +6598,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' The CRYSTAL clients' monthly tax (#74): a weekly payroll in the month's second week projects the month's base from
+    ''' The CRYSTAL clients' monthly tax: a weekly payroll in the month's second week projects the month's base from
     ''' the month's pay over the month's days, so a week paid at the same daily rate as the week before is taxed as that
     ''' week alone.
     ''' </summary>
@@ -6628,7 +6628,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' The CRYSTAL housing credits (#74): a trust worker (category C) with a fixed credit of 3000 a month is charged the
+    ''' The CRYSTAL housing credits: a trust worker (category C) with a fixed credit of 3000 a month is charged the
     ''' 31st day in the fortnight that closes a 31-day month when trust pay is on, 3000 / 30 x 16.
     ''' </summary>
     <Fact>
@@ -6650,7 +6650,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' The CRYSTAL aguinaldo (#74): paid in each payroll, with 2500 of the year's 30 UMA of 100 already exempt, a captured
+    ''' The CRYSTAL aguinaldo: paid in each payroll, with 2500 of the year's 30 UMA of 100 already exempt, a captured
     ''' 1000 is exempt only for the 500 left, and the rest is taxable; in a settlement it runs over the leave's own year.
     ''' </summary>
     <Fact>
@@ -6678,7 +6678,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_LORRITOR_505 (#74): without the year's accumulations, an anniversary premium under its cap (15 UMA of 100)
+    ''' CRYSTAL_LORRITOR_505: without the year's accumulations, an anniversary premium under its cap (15 UMA of 100)
     ''' is exempt as it is and one above it only up to the cap; no premium exempts nothing; and company 009's premium is
     ''' its daily share by the days from 16 January 2014 to the anniversary in the period's own year.
     ''' </summary>
@@ -6710,7 +6710,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CIS (#78): two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
+    ''' CRYSTAL_CIS: two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
     ''' </summary>
     <Fact>
     Public Sub CrystalCisOvertimePaysAWeekInTwoRowsOnceAndSkipsTheTruncatedWeek()
@@ -6731,7 +6731,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CIS (#78): company 005's branch 005 takes its category S union dues once a month, in the period that
+    ''' CRYSTAL_CIS: company 005's branch 005 takes its category S union dues once a month, in the period that
     ''' closes it, while its other branches take them every period; and a month end charges no union life insurance
     ''' (58A, 69 a month) nor other union charges (58B, 5 a month) once the month already holds them.
     ''' </summary>
@@ -6762,7 +6762,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CIS (#78): the concept lists of social welfare, the 2% payroll tax and IETU take a key only as a whole
+    ''' CRYSTAL_CIS: the concept lists of social welfare, the 2% payroll tax and IETU take a key only as a whole
     ''' entry (key 1 is not in "21, 27,").
     ''' </summary>
     <Fact>
@@ -6786,7 +6786,7 @@ Public Class Part009FormulasTests
         Assert.Equal(1800.0, C.Item("BIETU").Total)
     End Sub
     ''' <summary>
-    ''' CBMAESTROS (#78): overtime pays a week given in two rows once and skips a week with a truncated row; each week's
+    ''' CBMAESTROS: overtime pays a week given in two rows once and skips a week with a truncated row; each week's
     ''' double hours (1 at 400 / 8 x 2), holiday (a quarter day) and rest day (one) share one weekly cap of 5 wages of 100,
     ''' taken once by each (50, then 100, then the 350 left), and keep their exempt and taxable parts.
     ''' </summary>
@@ -6815,7 +6815,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CBMAESTROS (#78), the settlement: a leave on 31 December settled the next year pays the aguinaldo of the leave
+    ''' CBMAESTROS, the settlement: a leave on 31 December settled the next year pays the aguinaldo of the leave
     ''' year from the hire date (20 October), both days counted once (73 days, 1200); indemnity months pay 30 days a
     ''' month; the savings box pays balance 64; vouchers above the month's cap exempt what the month left (1500 less 600).
     ''' </summary>
@@ -6855,7 +6855,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CBMAESTROS (#78): two days of paid leave pay 800 whether captured or counted; and a week paid at the same daily
+    ''' CBMAESTROS: two days of paid leave pay 800 whether captured or counted; and a week paid at the same daily
     ''' rate as the week before it in the month is taxed as that week alone (the month projected over its days so far).
     ''' </summary>
     <Fact>
@@ -6892,7 +6892,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CBMAESTROS (#78): the 2%, IETU and social welfare lists take whole keys, typed with spaces or not, so 9 is not
+    ''' CBMAESTROS: the 2%, IETU and social welfare lists take whole keys, typed with spaces or not, so 9 is not
     ''' 49 or 19; social welfare is exempt up to a wage of 100 a day; and the provisions of a worker hired on 20 December
     ''' take his first year in a period ending on 15 January (aguinaldo 15 days, vacations 6 and their 25% premium).
     ''' </summary>
@@ -6950,7 +6950,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' BRISATIX (#78): overtime pays a week given in two rows once (4 hours at 400 / 8 x 2) and skips a week marked
+    ''' BRISATIX: overtime pays a week given in two rows once (4 hours at 400 / 8 x 2) and skips a week marked
     ''' truncated; a week whose rest day (2 days at 800) takes its whole cap (5 minimum wages of 100) exempts none of its
     ''' fixed hours (3.5 at 400 / 7 x 2).
     ''' </summary>
@@ -6975,7 +6975,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' BRISATIX (#78): the 2% payroll tax, IETU and social welfare lists, typed with spaces, take a key only as a whole
+    ''' BRISATIX: the 2% payroll tax, IETU and social welfare lists, typed with spaces, take a key only as a whole
     ''' entry (5 is not in "15, 20,"), and social welfare is exempt only up to its cap (a minimum wage of 100 a day, one
     ''' day); a blank position code earns neither the efficiency premium nor the compensation.
     ''' </summary>
@@ -7016,7 +7016,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' BRISATIX (#78): a fixed credit of 900 that starts on the 5th is charged once for the 10 days left, 900 x 2 / 60 x
+    ''' BRISATIX: a fixed credit of 900 that starts on the 5th is charged once for the 10 days left, 900 x 2 / 60 x
     ''' 10; the premium provision of a worker hired in December 2020 takes his fourth year in January 2024 (16 days at
     ''' 25%); and a vacation or premium captured as an amount alone is paid.
     ''' </summary>
@@ -7060,7 +7060,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' BRISATIX's settlement (#78): a leave of 31 January 2024 pays the aguinaldo of its own year's 31 days (15 / 365 x 31
+    ''' BRISATIX's settlement: a leave of 31 January 2024 pays the aguinaldo of its own year's 31 days (15 / 365 x 31
     ''' at 365); a premium captured as 25% alone is that share of the vacation pay (1000 + 600); with no yearly totals a
     ''' premium under the cap (15 minimum wages of 100) is exempt as it is; and uncaptured vouchers are paid at 10% of the
     ''' wage for the days (400 x 15 x 0.1).
@@ -7106,7 +7106,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_B2B's settlement (CLS_CRYSTAL_B2B_fin, #78): the aguinaldo runs from 1 January of the leave year, a bonus
+    ''' CRYSTAL_B2B's settlement (CLS_CRYSTAL_B2B_fin): the aguinaldo runs from 1 January of the leave year, a bonus
     ''' equal to the exempt left is wholly exempt, the savings box pays the balance of its deduction 64, and the fund refund
     ''' is paid when the worker has no company balance 54A.
     ''' </summary>
@@ -7138,7 +7138,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_B2B (#78): two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
+    ''' CRYSTAL_B2B: two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
     ''' </summary>
     <Fact>
     Public Sub CrystalB2bOvertimePaysAWeekInTwoRowsOnceAndSkipsTheTruncatedWeek()
@@ -7159,7 +7159,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_B2B (#78): proportional vacations, the payroll aguinaldo and its provision look up the completed years plus
+    ''' CRYSTAL_B2B: proportional vacations, the payroll aguinaldo and its provision look up the completed years plus
     ''' one (a December hire is in year 1 the next January); the aguinaldo exempts only what the year has left; a vacation
     ''' premium exempts no more than it pays and nothing when there is none; company 009's premium counts to the
     ''' anniversary in the period's own year.
@@ -7210,7 +7210,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_B2B (#78): the month-end period charges no union insurance (58A, 58B) past the month's amount; captured
+    ''' CRYSTAL_B2B: the month-end period charges no union insurance (58A, 58B) past the month's amount; captured
     ''' paid leave pays its days; the 2% and IETU lists take whole keys ("11" leaves concept 1 out); and a second week of
     ''' the month at the same daily pay is taxed as the first.
     ''' </summary>
@@ -7263,7 +7263,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_BELVOTRA's settlement (#78): the indemnity months pay 30 days a month (F05 at its Cap3 rate), the
+    ''' CRYSTAL_BELVOTRA's settlement: the indemnity months pay 30 days a month (F05 at its Cap3 rate), the
     ''' aguinaldo runs over the leave's own year, the savings box pays balance 64 and the fund refund goes on without a
     ''' company balance; a worker type that is part of a longer listed one still gets the Sunday premium.
     ''' </summary>
@@ -7314,7 +7314,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_BELVOTRA (#78): fixed overtime exempts only what 10, 17 and 18 left of the five-day cap (5 x 100), never
+    ''' CRYSTAL_BELVOTRA: fixed overtime exempts only what 10, 17 and 18 left of the five-day cap (5 x 100), never
     ''' below zero; an anniversary premium without the year's accumulations is exempt up to its cap (15 x 100) and a zero
     ''' one exempts nothing, and company 009's premium counts its days from 16 January 2014 to the anniversary in the
     ''' period's own year; a type-6 payroll, which clears the savings fund, sends none of it to the taxed base PSGR.
@@ -7370,7 +7370,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_BELVOTRA (#78): the social-welfare and 2% lists take a key whole (5 is not 15); at month end the union
+    ''' CRYSTAL_BELVOTRA: the social-welfare and 2% lists take a key whole (5 is not 15); at month end the union
     ''' life insurance (69) and other union charges (5) already charged this month charge nothing more; and a 51C
     ''' credit in two balances keeps what both have left.
     ''' </summary>
@@ -7414,7 +7414,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_BELVOTRA (#78): a worker hired in March is in his first year of service the next January, so the
+    ''' CRYSTAL_BELVOTRA: a worker hired in March is in his first year of service the next January, so the
     ''' provisions the run calls and the weekly accruals of type 6 take year 1's days (12 of vacation, 15 of aguinaldo),
     ''' not year 2's.
     ''' </summary>
@@ -7452,7 +7452,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_B2B_513 (#78): a settlement's aguinaldo runs over the leave year (a leave on 31 December of last year pays
+    ''' CRYSTAL_B2B_513: a settlement's aguinaldo runs over the leave year (a leave on 31 December of last year pays
     ''' the whole year, 15 days at 400, 3000 of it exempt), and an aguinaldo of exactly the 30-day cap is all exempt.
     ''' </summary>
     <Fact>
@@ -7477,7 +7477,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_B2B_513 (#78): overtime of a week given in two rows is paid once and a truncated week is not paid; the
+    ''' CRYSTAL_B2B_513: overtime of a week given in two rows is paid once and a truncated week is not paid; the
     ''' week's exempt budget (5 x 100) left after the double hours (400 of 800) is all a holiday gets (100, not 600).
     ''' </summary>
     <Fact>
@@ -7502,7 +7502,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_B2B_513 (#78): paid leave pays its days positive, counted (3) or captured (2), as c_DVIG takes them out of
+    ''' CRYSTAL_B2B_513: paid leave pays its days positive, counted (3) or captured (2), as c_DVIG takes them out of
     ''' the days in force; an anniversary premium below the 15-day cap (1500) is exempt as it is, one above it only up to
     ''' the cap, and no premium exempts nothing.
     ''' </summary>
@@ -7533,7 +7533,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_B2B_513 (#78): a worker hired in December, in a period ending the next January, is in his first year of
+    ''' CRYSTAL_B2B_513: a worker hired in December, in a period ending the next January, is in his first year of
     ''' service, so the provisions, the weekly aguinaldo and the weekly vacations take the first row of his factor (15,
     ''' 12 and 12 x 25% days a year over 15 days at 365); the payroll-tax list "11," leaves concept 1 out.
     ''' </summary>
@@ -7587,7 +7587,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' BRISAVAN (#78): overtime of a single week is exempt under one week's cap (5 minimum wages of 100), so 18 double
+    ''' BRISAVAN: overtime of a single week is exempt under one week's cap (5 minimum wages of 100), so 18 double
     ''' hours at 400 pay 1800 of which 500 is exempt; triple hours captured in 11 are paid once and kept as captured,
     ''' at 18 hours and over them.
     ''' </summary>
@@ -7613,7 +7613,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' BRISAVAN (#78): a worker hired on 15 December 2015 is in his 8th year on a period from 10 December 2023, whose
+    ''' BRISAVAN: a worker hired on 15 December 2015 is in his 8th year on a period from 10 December 2023, whose
     ''' table row (25%) prices the vacation premium; without the year's accumulations a premium under its cap (15
     ''' minimum wages of 100) is exempt as it is. The anniversary premium is paid in the period that holds the
     ''' anniversary of its own year, and a captured one at the table's percentage. The vouchers, the payroll's and the
@@ -7671,7 +7671,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' BRISAVAN's settlement (#78): a dismissal of 3 fixed months and 20 days a year pays the 90 days as 32 and 20 days
+    ''' BRISAVAN's settlement: a dismissal of 3 fixed months and 20 days a year pays the 90 days as 32 and 20 days
     ''' for each of the 5 years as 32A, and a settlement run in a later year pays the aguinaldo of the leave year's 31
     ''' days.
     ''' </summary>
@@ -7696,7 +7696,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL (#78): a week given in two rows is paid once and a week with a row marked truncated is not paid, whichever
+    ''' CRYSTAL: a week given in two rows is paid once and a week with a row marked truncated is not paid, whichever
     ''' of its rows comes last; and in a week of one row, 2 hours (200, 100 exempt) and half a holiday (400, 200 exempt)
     ''' leave the rest day (800) the 200 of the week's 5 minimum wages of 100, counting each exemption once.
     ''' </summary>
@@ -7731,7 +7731,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL (#78): a premium captured as 6 days at 400 and 25% (600) is exempt only for the 300 that the year's 15
+    ''' CRYSTAL: a premium captured as 6 days at 400 and 25% (600) is exempt only for the 300 that the year's 15
     ''' minimum wages of 100 leave after 1200, and wholly below the cap with no annual totals; the anniversary premium
     ''' of a 3 March hire is paid in the period of the anniversary of its own year, exempt as it is under the cap and
     ''' only up to it above; captured vouchers keep their exempt part (10 days at 50) on 45; company 006's month-end
@@ -7799,7 +7799,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL (#78): the 2% payroll tax and the IETU base take the listed keys whole, typed with spaces, so concept 2
+    ''' CRYSTAL: the 2% payroll tax and the IETU base take the listed keys whole, typed with spaces, so concept 2
     ''' is not taken for 02; a worker hired on 1 December takes the first year's row in January for the weekly
     ''' proportional vacations and the vacation provision (6 days a year, 15 days at 365); and the company's savings
     ''' fund pays from the company's balance 54A, less half of 71.
@@ -7850,7 +7850,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CIS (#80): a worker hired on 1 December takes the first year's row the next January for the proportional
+    ''' CRYSTAL_CIS: a worker hired on 1 December takes the first year's row the next January for the proportional
     ''' vacations, the payroll aguinaldo and the vacation provision (6 and 15 days a year at 365, 15 days); a company whose
     ''' premium is captured exempts nothing when none is paid; and fixed overtime exempts nothing, not less than nothing,
     ''' once 10, 17 and 18 have used the five wages of 100.
@@ -7903,7 +7903,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CIS and CRYSTAL_DRANORO (#80): a trust worker's fixed housing credit of 3000 a month is charged for the
+    ''' CRYSTAL_CIS and CRYSTAL_DRANORO: a trust worker's fixed housing credit of 3000 a month is charged for the
     ''' 31st day of January too (3000 / 30 x 16); a worker not calculated and paid by card keeps no net on TARJ; and
     ''' DRANORO's 2% payroll tax and IETU base take the listed keys whole, so concept 1 is not taken for 21.
     ''' </summary>
@@ -7947,7 +7947,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CIS's settlement (CLS_CRYSTAL_CIS_fin, #80): the aguinaldo of a leave on 31 January 2024 runs from 1 January
+    ''' CRYSTAL_CIS's settlement (CLS_CRYSTAL_CIS_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January
     ''' of the leave year (15 / 365 x 31 at 365), the savings box pays the balance of its deduction 64, and the fund refund
     ''' is paid when the worker has no company balance 54A.
     ''' </summary>
@@ -7972,7 +7972,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_COL (#80): a week given in two rows (4 and 5 hours, 2 holidays) is paid once, 9 double hours (900,
+    ''' CRYSTAL_COL: a week given in two rows (4 and 5 hours, 2 holidays) is paid once, 9 double hours (900,
     ''' 450 exempt); its holidays (1600) are exempt only for the 50 left of the week's 5 minimum wages of 100; and a
     ''' week whose first row is truncated is not paid.
     ''' </summary>
@@ -7996,7 +7996,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_COL (#80): paid leave is paid, 3 counted days or 2 captured at 400 (the days in force leave them out);
+    ''' CRYSTAL_COL: paid leave is paid, 3 counted days or 2 captured at 400 (the days in force leave them out);
     ''' and the 2% payroll tax and the IETU base take the listed keys whole, typed with spaces, so concept 2 is not
     ''' taken for 02.
     ''' </summary>
@@ -8032,7 +8032,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_COL's settlement (#80): run in a later year than the leave, it pays the aguinaldo of the leave year, from
+    ''' CRYSTAL_COL's settlement: run in a later year than the leave, it pays the aguinaldo of the leave year, from
     ''' the hire date (20 October) to the leave date (31 December): 73 days of 15 / 365 = 3 days at 400.
     ''' </summary>
     <Fact>
@@ -8050,7 +8050,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN2_029 (#80): a week given in two rows is paid once (2 double hours at 400 / 8 x 2) and a week with a row
+    ''' CRYSTAL_CUN2_029: a week given in two rows is paid once (2 double hours at 400 / 8 x 2) and a week with a row
     ''' marked truncated is not paid, whichever of its rows comes last.
     ''' </summary>
     <Fact>
@@ -8071,7 +8071,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN2_029 (#80): paid leave is paid, counted or captured; the 2% payroll tax, the IETU base and the social
+    ''' CRYSTAL_CUN2_029: paid leave is paid, counted or captured; the 2% payroll tax, the IETU base and the social
     ''' welfare list take the listed keys whole, typed with spaces (2 is not 02, 9 is not 19), and the welfare's exempt
     ''' part stops at 15 days of the minimum wage of 10; a worker hired on 1 December takes the first year's row in
     ''' January for the weekly aguinaldo and vacations and the vacation provision (15 and 6 days a year, 15 days at 365);
@@ -8149,7 +8149,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN2_029's settlement (#80): a settlement run in a later year pays the aguinaldo of the leave year's 31
+    ''' CRYSTAL_CUN2_029's settlement: a settlement run in a later year pays the aguinaldo of the leave year's 31
     ''' days; an aguinaldo equal to what the year's exempt cap (30 minimum wages of 100) leaves is all exempt; a captured
     ''' vacation balance of seven and a half days is paid as such; and a worker with no company balance 54A gets his own
     ''' balance back with twice this period's contribution.
@@ -8193,7 +8193,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN2 (#80): a week given in two rows is paid once and a week with a row marked truncated is not paid,
+    ''' CRYSTAL_CUN2: a week given in two rows is paid once and a week with a row marked truncated is not paid,
     ''' whichever of its rows comes last; and 7 captured fixed hours (800, half 400) exempt only the 100 that the week's 5
     ''' minimum wages of 100 leave after 400 already exempt on 10.
     ''' </summary>
@@ -8227,7 +8227,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN2 (#80): union dues of 200 a month. Company 005's branch 005 pays them at month end only, company 004's
+    ''' CRYSTAL_CUN2: union dues of 200 a month. Company 005's branch 005 pays them at month end only, company 004's
     ''' SMA workers at month start and its other workers not then, and company 006's SM workers pay no 2%.
     ''' </summary>
     <Fact>
@@ -8250,7 +8250,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN2 (#80): the anniversary premium (12 days at 25%) of a 3 March hire is exempt as it is under the cap
+    ''' CRYSTAL_CUN2: the anniversary premium (12 days at 25%) of a 3 March hire is exempt as it is under the cap
     ''' of 15 minimum wages of 100 and only up to it above; a worker hired on 1 December takes the first year's row in
     ''' January for the weekly aguinaldo and its provision (15 days a year), and the aguinaldo exempts only the 100 left of
     ''' the year's 30 minimum wages.
@@ -8305,7 +8305,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN2's settlement (#80): run in a later year than the leave, it pays the aguinaldo of the leave year from
+    ''' CRYSTAL_CUN2's settlement: run in a later year than the leave, it pays the aguinaldo of the leave year from
     ''' the hire date (20 October) to the leave date (31 December), 73 days; and the social welfare takes the listed
     ''' keys whole, typed with spaces (41 and 42, not 1), and exempts no more than 15 days of 100.
     ''' </summary>
@@ -8341,7 +8341,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN_034 (#80): two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
+    ''' CRYSTAL_CUN_034: two rows of the same week are paid once, as one week, and a week marked truncated is not paid.
     ''' </summary>
     <Fact>
     Public Sub CrystalCun034OvertimePaysAWeekInTwoRowsOnceAndSkipsTheTruncatedWeek()
@@ -8363,7 +8363,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN_034 (#80): company 005's branch 005 takes its category S union dues only in the period that closes
+    ''' CRYSTAL_CUN_034: company 005's branch 005 takes its category S union dues only in the period that closes
     ''' the month; the 2%, IETU and social welfare lists take their keys whole, so concept 2 is not taken for 02 nor 1
     ''' for 21; the welfare exemption stops at the days' minimum wages (2 x 100); and captured paid leave is paid.
     ''' </summary>
@@ -8415,7 +8415,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN_034 and CRYSTAL_DRANORO (#80): a worker hired on 1 December takes the first year's row in January
+    ''' CRYSTAL_CUN_034 and CRYSTAL_DRANORO: a worker hired on 1 December takes the first year's row in January
     ''' (6 vacation days and 15 of aguinaldo a year, against 8 and 20 in the second) for the weekly proportional
     ''' vacations and the aguinaldo and vacation provisions, 15 days at 365.
     ''' </summary>
@@ -8449,7 +8449,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_DRANORO (#80): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
+    ''' CRYSTAL_DRANORO: without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
     ''' 100) is exempt as it is and one above it only up to the cap, and no premium exempts nothing; company 009's premium
     ''' is its daily share by the days from 16 January 2014 to the anniversary in the period's own year; and company 006's
     ''' month-end vouchers prorate the days and the DIASO days with the month's days.
@@ -8494,7 +8494,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN_CV (#80): without the year's accumulations, an anniversary premium under its cap (15 UMA of 100) is
+    ''' CRYSTAL_CUN_CV: without the year's accumulations, an anniversary premium under its cap (15 UMA of 100) is
     ''' exempt as it is and one above it only up to the cap, and no premium exempts nothing; company 009's premium runs to
     ''' the anniversary of the period's own year; and a worker hired in December, in a weekly period ending the next
     ''' January, is in his first year, so the provisions, the weekly aguinaldo and the weekly vacations take the first row
@@ -8554,7 +8554,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN_CV (#80): captured vouchers are paid, exempt only for the 500 that the month's cap (30 x 100) leaves
+    ''' CRYSTAL_CUN_CV: captured vouchers are paid, exempt only for the 500 that the month's cap (30 x 100) leaves
     ''' after 2500, the rest taxed; the month's second week, paid at the rate of the first, is taxed as that week alone;
     ''' the 2%, IETU and social-welfare lists take their keys whole, typed with spaces, and the welfare is exempt only up
     ''' to 5 days of 100; and company 005's branch 005 pays its union dues at the month's end alone.
@@ -8628,7 +8628,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN_CV's settlement (#80): a settlement run in a later year than the leave pays the aguinaldo of the leave
+    ''' CRYSTAL_CUN_CV's settlement: a settlement run in a later year than the leave pays the aguinaldo of the leave
     ''' year (15 days at 400), exempt up to 30 x 100; an aguinaldo of just the cap is all exempt; and a worker with a
     ''' savings balance 54 and no company balance 54A gets his own balance back.
     ''' </summary>
@@ -8659,7 +8659,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN (#80): a week given in two rows is paid once and a week with a row marked truncated is not paid, and
+    ''' CRYSTAL_CUN: a week given in two rows is paid once and a week with a row marked truncated is not paid, and
     ''' fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed, never a negative exempt.
     ''' </summary>
     <Fact>
@@ -8692,7 +8692,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN (#80): the 2% payroll tax, the IETU base and social welfare take the listed keys whole, typed with
+    ''' CRYSTAL_CUN: the 2% payroll tax, the IETU base and social welfare take the listed keys whole, typed with
     ''' spaces (2 is not 02, 5 is not 45), and welfare is exempt up to 5 days of 100; a worker hired on 1 December takes
     ''' the first year's row in January for the proportional vacations, the payroll aguinaldo and the provisions (15 and
     ''' 12 days a year, 15 days at 365); and the company's savings fund pays from the company's balance 54A.
@@ -8766,7 +8766,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN (#80): the anniversary premium of a 3 March hire is exempt as it is under the cap of 15 days of 100 and
+    ''' CRYSTAL_CUN: the anniversary premium of a 3 March hire is exempt as it is under the cap of 15 days of 100 and
     ''' only up to it above; a proportional premium of nothing exempts nothing; paid leave captured as 2 days is paid; and
     ''' at month end the union life insurance and other union charges stop at their monthly 69 and 5.
     ''' </summary>
@@ -8811,7 +8811,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CUN's settlement (CLS_CRYSTAL_CUN_fin, #80): the aguinaldo runs from 1 January of the leave year, a bonus
+    ''' CRYSTAL_CUN's settlement (CLS_CRYSTAL_CUN_fin): the aguinaldo runs from 1 January of the leave year, a bonus
     ''' equal to the exempt left is wholly exempt, and the savings box pays the balance of its deduction 64.
     ''' </summary>
     <Fact>
@@ -8839,7 +8839,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CIS_506 and CRYSTAL_DRANORO (#80): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half
+    ''' CRYSTAL_CIS_506 and CRYSTAL_DRANORO: overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half
     ''' of it exempt) and skips a week marked truncated; a week's holiday of 2 days at 400 (half of 1600 exempt) exempts no
     ''' more than the week's cap of 5 wages of 100.
     ''' </summary>
@@ -8867,7 +8867,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CIS_506 (#80): paid leave pays its days, captured (1) or counted (2), at 400; a captured IMSS amount adds
+    ''' CRYSTAL_CIS_506: paid leave pays its days, captured (1) or counted (2), at 400; a captured IMSS amount adds
     ''' nothing to the payroll days; a category C worker's fixed Infonavit credit of 1500 a month takes the 31st day in
     ''' the fortnight that closes a 31-day month (16 days at 1500 / 30); a month end charges no union insurance past the
     ''' month's 69 and 5; and the company's savings fund pays from its balance 54A.
@@ -8923,7 +8923,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CIS_506 (#80): a worker hired on 20 December takes his first year's row in a period ending on 15 January,
+    ''' CRYSTAL_CIS_506: a worker hired on 20 December takes his first year's row in a period ending on 15 January,
     ''' in the provisions (aguinaldo 15 days, vacations 6 and their 25% premium, 15 days at 365) and in the weekly
     ''' aguinaldo; and the executive pay's excluded departments are taken whole, so department 1 is paid beside "10, 11".
     ''' </summary>
@@ -8979,7 +8979,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_CIS_506's settlement (CLS_CRYSTAL_CIS_506_fin, #80): the aguinaldo runs from 1 January of the leave year, a
+    ''' CRYSTAL_CIS_506's settlement (CLS_CRYSTAL_CIS_506_fin): the aguinaldo runs from 1 January of the leave year, a
     ''' bonus equal to the exempt left is wholly exempt, the savings box pays the balance of its deduction 64, and the fund
     ''' refund is paid when the worker has no company balance 54A.
     ''' </summary>
@@ -9011,7 +9011,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_DRANORO and CRYSTAL_DRANORO_027 (#82): paid leave pays its days at 400, captured (2) or counted in DIASC
+    ''' CRYSTAL_DRANORO and CRYSTAL_DRANORO_027: paid leave pays its days at 400, captured (2) or counted in DIASC
     ''' (2), for c_DVIG already takes the DIASC days out of the days in force; DRANORO_027's weekly aguinaldo gives a worker
     ''' hired in December, in a period ending the next January, the first year's 15 days, not the second's 20.
     ''' </summary>
@@ -9045,7 +9045,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_DRANORO's settlement (CLS_CRYSTAL_DRANORO_fin, #82): the aguinaldo runs from 1 January of the leave year,
+    ''' CRYSTAL_DRANORO's settlement (CLS_CRYSTAL_DRANORO_fin): the aguinaldo runs from 1 January of the leave year,
     ''' and the savings box pays the balance of its deduction 64.
     ''' </summary>
     <Fact>
@@ -9068,7 +9068,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_LANRANIA (#82): a week given in two rows is paid once and a week with a row marked truncated is not paid,
+    ''' CRYSTAL_LANRANIA: a week given in two rows is paid once and a week with a row marked truncated is not paid,
     ''' and fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed, never a negative exempt.
     ''' </summary>
     <Fact>
@@ -9101,7 +9101,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_LANRANIA (#82): paid leave captured as 2 days is paid, as the counted one is; the 2% payroll tax and the
+    ''' CRYSTAL_LANRANIA: paid leave captured as 2 days is paid, as the counted one is; the 2% payroll tax and the
     ''' IETU base take the listed keys whole, typed with spaces (2 is not 02); and a worker hired on 1 December takes the
     ''' first year's row in January for the weekly vacation accrual, the payroll aguinaldo and the provisions (15 and 12
     ''' days a year, 15 days at 365).
@@ -9162,7 +9162,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_LANRANIA's settlement (CLS_CRYSTAL_LANRANIA_fin, #82): the aguinaldo runs from 1 January of the leave
+    ''' CRYSTAL_LANRANIA's settlement (CLS_CRYSTAL_LANRANIA_fin): the aguinaldo runs from 1 January of the leave
     ''' year, a bonus equal to the exempt left is wholly exempt, and the savings box pays the balance of its deduction 64.
     ''' </summary>
     <Fact>
@@ -9190,7 +9190,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_LANRANIA_512 (#82): a week given in two rows is paid once and a week with a row marked truncated is not
+    ''' CRYSTAL_LANRANIA_512: a week given in two rows is paid once and a week with a row marked truncated is not
     ''' paid; fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed, never a negative exempt; and a
     ''' concept 31 above the 50 daily bases leaves compensation 08A at 0, not negative.
     ''' </summary>
@@ -9231,7 +9231,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_LANRANIA_512 (#82): paid leave of 2 days at 250 is paid, captured or counted; the 2% payroll tax and the
+    ''' CRYSTAL_LANRANIA_512: paid leave of 2 days at 250 is paid, captured or counted; the 2% payroll tax and the
     ''' IETU base take the listed keys whole, typed with spaces (2 is not 02); and a worker hired on 1 December takes the
     ''' first year's row in January for the proportional vacations, the payroll aguinaldo and the provisions (15 and 12
     ''' days a year, 15 days at 365).
@@ -9297,7 +9297,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_LANRANIA_512's settlement (#82): an aguinaldo of just the year's exempt cap (30 x 100) is all exempt; and
+    ''' CRYSTAL_LANRANIA_512's settlement: an aguinaldo of just the year's exempt cap (30 x 100) is all exempt; and
     ''' a worker with a savings balance 54 and no company balance 54A gets his own balance back with twice this period's
     ''' contribution.
     ''' </summary>
@@ -9328,7 +9328,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_MELTANIA (#82): a week given in two rows is paid once and a week with a row marked truncated is not paid;
+    ''' CRYSTAL_MELTANIA: a week given in two rows is paid once and a week with a row marked truncated is not paid;
     ''' fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed; the 2% payroll tax and the IETU base
     ''' take the listed keys whole; and a worker hired on 1 December takes the first year's row in January for the
     ''' aguinaldo, vacation and premium provisions.
@@ -9400,7 +9400,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_INS (#82): overtime given as two rows of one week is paid once (2 hours at 400 / 8 x 2, half of it
+    ''' CRYSTAL_INS: overtime given as two rows of one week is paid once (2 hours at 400 / 8 x 2, half of it
     ''' exempt), and a week with a truncated row is not paid.
     ''' </summary>
     <Fact>
@@ -9420,7 +9420,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_INS (#82): with no annual totals, an anniversary premium of 1200 under the cap of 15 days of 100 is exempt
+    ''' CRYSTAL_INS: with no annual totals, an anniversary premium of 1200 under the cap of 15 days of 100 is exempt
     ''' as it is, and one of 2000 only up to the cap; a premium of nothing exempts nothing; a worker hired on 1 December
     ''' takes the first year's row in January for the proportional vacations, the payroll aguinaldo and the provisions
     ''' (15 and 12 days a year, 15 days at 365), and the aguinaldo is exempt only for the 100 the year has left.
@@ -9487,7 +9487,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_INS (#82): the 2% payroll tax and the IETU base take the listed keys whole, typed with spaces (2 is not
+    ''' CRYSTAL_INS: the 2% payroll tax and the IETU base take the listed keys whole, typed with spaces (2 is not
     ''' 02); a week paid at the same daily rate as the month's week before is taxed as that week alone; a trust worker's
     ''' fixed housing credit of 3000 is charged the 31st day of January (3000 / 30 x 16); and payroll type 6, which pays
     ''' no savings fund, taxes none of it.
@@ -9554,7 +9554,7 @@ Public Class Part009FormulasTests
         End Try
     End Sub
     ''' <summary>
-    ''' CRYSTAL_DRANORO_550 (#82): overtime skips a week marked truncated and pays a week given in two rows once (6 hours
+    ''' CRYSTAL_DRANORO_550: overtime skips a week marked truncated and pays a week given in two rows once (6 hours
     ''' at 400 / 8 x 2) beside a week of 4 hours; a week's holiday of 2 days at 400 (half of 1600) exempts no more than
     ''' the week's 5 wages of 100; and a half rest day (400, 200 exempt) after 4 double hours (200 exempt) exempts its own
     ''' 200, not the 300 left of the week's budget.
@@ -9580,7 +9580,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_DRANORO_550 (#82): a worker hired on 20 December takes his first year's row in a period ending on 15
+    ''' CRYSTAL_DRANORO_550: a worker hired on 20 December takes his first year's row in a period ending on 15
     ''' January (aguinaldo 15 days, vacations 6 and their 25% premium, 15 days at 365) in the provisions, the weekly
     ''' aguinaldo and the weekly vacations; the 2% payroll tax and the IETU base take the listed keys whole, so 5 is not
     ''' taken for 15; the executive pay's excluded departments are taken whole, so department 1 is paid beside "10, 11";
@@ -9662,7 +9662,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_DRANORO_550 (#82): company 005's branch 005 pays its union dues (200) at the month's end only; a period
+    ''' CRYSTAL_DRANORO_550: company 005's branch 005 pays its union dues (200) at the month's end only; a period
     ''' charges no union insurance past the month's 69 and 5; the company's savings fund pays from its balance 54A; a
     ''' captured IMSS amount adds nothing to the payroll days; a category C worker's fixed Infonavit credit of 1500 a
     ''' month takes the 31st day in the fortnight that closes January (16 days at 1500 / 30); and company 006's month-end
@@ -9730,7 +9730,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_DRANORO_550's settlement (CLS_CRYSTAL_DRANORO_550_fin, #82): the aguinaldo of a leave on 31 January 2024
+    ''' CRYSTAL_DRANORO_550's settlement (CLS_CRYSTAL_DRANORO_550_fin): the aguinaldo of a leave on 31 January 2024
     ''' runs from 1 January of the leave year (15 / 365 x 31 at 365), and the savings box pays the balance of its
     ''' deduction 64.
     ''' </summary>
@@ -9751,7 +9751,7 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
     ''' <summary>
-    ''' CRYSTAL_DRANORO_027 (#82): without the year's accumulations, an anniversary premium under its cap (15 minimum wages
+    ''' CRYSTAL_DRANORO_027: without the year's accumulations, an anniversary premium under its cap (15 minimum wages
     ''' of 100) is exempt as it is and one above it only up to the cap, and no premium, proportional or of the captured
     ''' mode, exempts nothing; and a worker hired in December, in a period ending the next January, is in his first year,
     ''' so the weekly vacations and the provisions take the first row of his factor (12 and 15 days a year, 25%).
@@ -9807,7 +9807,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_DRANORO_027 (#82): a trust worker's fixed housing credit of 3000 a month is charged for the 31st day of
+    ''' CRYSTAL_DRANORO_027: a trust worker's fixed housing credit of 3000 a month is charged for the 31st day of
     ''' January too (3000 / 30 x 16); a captured social security amount adds no days; a worker not calculated and paid by
     ''' card keeps no net on TARJ; the 2% payroll tax and IETU base take the listed keys whole, so concept 1 is not taken
     ''' for 21; and the month's second week, paid at the rate of the first, is taxed as that week alone.
@@ -9876,7 +9876,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_DRANORO_027's settlement (CLS_CRYSTAL_DRANORO_027_fin, #82): the aguinaldo of a leave on 31 January 2024 runs
+    ''' CRYSTAL_DRANORO_027's settlement (CLS_CRYSTAL_DRANORO_027_fin): the aguinaldo of a leave on 31 January 2024 runs
     ''' from 1 January of the leave year (15 / 365 x 31 at 365); an aguinaldo of just the cap (30 x 100) is all exempt; a
     ''' captured punctuality premium is kept beside the attendance bonus written to it; the savings box pays the balance of
     ''' its deduction 64; and the fund refund is paid when the worker has no company balance 54A.
@@ -9919,7 +9919,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_LORRITOR_505 (#82): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it
+    ''' CRYSTAL_LORRITOR_505: overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it
     ''' exempt) and skips a week marked truncated; a week's holiday of 2 days (half of 1600 exempt) exempts no more than
     ''' the week's cap of 5 wages of 100; a rest day exempts its own half (200), not the week's running 400, within the
     ''' 300 left after 200 on the doubles; and captured fixed hours exempt nothing, never less, once 10, 17 and 18 have
@@ -9959,7 +9959,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_LORRITOR_505 (#82): paid leave pays its days, counted (3) or captured (2), at 400; the 2% payroll tax and
+    ''' CRYSTAL_LORRITOR_505: paid leave pays its days, counted (3) or captured (2), at 400; the 2% payroll tax and
     ''' the IETU base take the listed keys whole, typed with spaces, so concept 2 is not taken for 02; company 005's
     ''' branch 005 pays its union dues at the month's end only; and company 006's month-end vouchers prorate the DIASO
     ''' days among the days.
@@ -10018,7 +10018,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_LORRITOR_505's settlement (CLS_CRYSTAL_LORRITOR_505_fin, #82): an aguinaldo equal to what the year's
+    ''' CRYSTAL_LORRITOR_505's settlement (CLS_CRYSTAL_LORRITOR_505_fin): an aguinaldo equal to what the year's
     ''' exempt cap (30 wages of 100) leaves is all exempt, and the savings box pays the balance of its deduction 64.
     ''' </summary>
     <Fact>
@@ -10042,7 +10042,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_LORRITOR (#82): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt)
+    ''' CRYSTAL_LORRITOR: overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt)
     ''' and skips a week whose first row is truncated; a week's holiday of 2 days at 400 exempts no more than the week's
     ''' cap of 5 wages of 100; and captured fixed hours (7 at 350 / 7 x 2) exempt only what the 400 already exempt on
     ''' 10 leaves of that cap.
@@ -10078,7 +10078,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_LORRITOR (#82): paid leave pays its days, captured (1) or counted (2), at 400; company 005's branch 005
+    ''' CRYSTAL_LORRITOR: paid leave pays its days, captured (1) or counted (2), at 400; company 005's branch 005
     ''' pays its union dues at the month's end alone; a month end charges no union insurance past the month's 69 and 5; and the social-welfare, 2% and IETU
     ''' lists take their keys whole, typed with spaces (5 is not 45, 2 is not 02), the welfare exempt up to 5 days of 100.
     ''' </summary>
@@ -10142,7 +10142,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_LORRITOR (#82): without the year's accumulations, an anniversary premium under its cap (15 minimum wages
+    ''' CRYSTAL_LORRITOR: without the year's accumulations, an anniversary premium under its cap (15 minimum wages
     ''' of 100) is exempt as it is and one above it only up to the cap, and no premium, proportional or captured, exempts
     ''' nothing; and a worker hired on 1 December is in his first year in January, so the weekly vacations (12 days a year
     ''' over 15 days at 365, with their 25% premium), the weekly aguinaldo and the provisions take his factor's first row.
@@ -10204,7 +10204,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_LORRITOR's settlement (CLS_CRYSTAL_LORRITOR_fin, #82): the aguinaldo of a leave on 31 January 2024 runs from
+    ''' CRYSTAL_LORRITOR's settlement (CLS_CRYSTAL_LORRITOR_fin): the aguinaldo of a leave on 31 January 2024 runs from
     ''' 1 January of the leave year (15 / 365 x 31 at 365), the savings box pays the balance of its deduction 64, and the
     ''' fund refund is paid when the worker has no company balance 54A.
     ''' </summary>
@@ -10229,7 +10229,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_MOS (#84): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2) and skips a week whose
+    ''' CRYSTAL_MOS: overtime pays a week given in two rows once (6 hours at 400 / 8 x 2) and skips a week whose
     ''' first row is truncated; captured paid leave pays its day at 400; company 005's branch 005 pays its union dues at
     ''' the month's end alone; and the welfare list takes its keys whole, typed with spaces (5 is not 45).
     ''' </summary>
@@ -10278,7 +10278,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_MOS (#84): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
+    ''' CRYSTAL_MOS: without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
     ''' 100) is exempt as it is and one above it only up to the cap, and no captured premium exempts nothing; and a worker
     ''' hired on 1 December is in his first year in January, so the weekly vacations (12 days a year over 15 days at 365),
     ''' their 25% premium on those days, the weekly aguinaldo and the provisions take his first row.
@@ -10336,7 +10336,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_MOS's settlement (CLS_CRYSTAL_MOS_fin, #84): the aguinaldo of a leave on 31 January 2024 runs from 1 January
+    ''' CRYSTAL_MOS's settlement (CLS_CRYSTAL_MOS_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January
     ''' of the leave year (15 / 365 x 31 at 365), indemnity months pay 30 days a month, a captured 41C adds to 40B, and the
     ''' savings box pays the balance of its deduction 64.
     ''' </summary>
@@ -10365,7 +10365,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_MELTANIA (#84): a vacation premium captured for the period is exempt only by what the year's cap (15
+    ''' CRYSTAL_MELTANIA: a vacation premium captured for the period is exempt only by what the year's cap (15
     ''' minimum wages of 100) leaves after the EX21 already exempted; an anniversary premium above the cap is exempt by
     ''' the cap alone; and a captured premium of zero exempts nothing.
     ''' </summary>
@@ -10400,7 +10400,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_MELTANIA (#84): captured paid leave is paid, not deducted; company 005's branch 005 takes its union dues
+    ''' CRYSTAL_MELTANIA: captured paid leave is paid, not deducted; company 005's branch 005 takes its union dues
     ''' only in the period that closes the month, its other branches every period; the life insurance (58A) charges
     ''' nothing at month end once the month's 69 is reached; and company 006's month-end vouchers prorate the rest of 250
     ''' over the month's days with the DIASO days.
@@ -10449,7 +10449,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_MELTANIA_507 (#84): a week given in two rows is paid once and a week with a row marked truncated is not
+    ''' CRYSTAL_MELTANIA_507: a week given in two rows is paid once and a week with a row marked truncated is not
     ''' paid; a holiday takes as exempt no more than the week's budget leaves (100 after 400 of double hours), not the
     ''' helper's 600.
     ''' </summary>
@@ -10481,7 +10481,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_MELTANIA_507 (#84): paid leave is paid, captured or counted; the 2% payroll tax and the IETU base take the
+    ''' CRYSTAL_MELTANIA_507: paid leave is paid, captured or counted; the 2% payroll tax and the IETU base take the
     ''' listed keys whole (2 is not 02); at the month's end the union's life insurance and other charges stop once the
     ''' month has its 69 and 5; a zero proportional or captured premium books no exemption; and a worker hired on 1
     ''' December takes the first year's row in January for the provisions (15 and 12 days a year, 15 days at 365).
@@ -10563,7 +10563,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_MELTANIA_507's settlement (#84): the aguinaldo runs from 1 January of the leave year, a bonus equal to
+    ''' CRYSTAL_MELTANIA_507's settlement: the aguinaldo runs from 1 January of the leave year, a bonus equal to
     ''' the exempt left is wholly exempt, and the savings box pays the balance of its deduction 64.
     ''' </summary>
     <Fact>
@@ -10591,7 +10591,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SFO (#84): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt) and
+    ''' CRYSTAL_SFO: overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt) and
     ''' skips a week whose first row is truncated; and a week's holiday of 2 days at 400 exempts no more than the week's
     ''' cap of 5 wages of 100.
     ''' </summary>
@@ -10616,7 +10616,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SFO (#84): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
+    ''' CRYSTAL_SFO: without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
     ''' 100) is exempt as it is and one above it only up to the cap, and a proportional premium of nothing exempts
     ''' nothing; and a worker hired on 1 December is in his first year in January, so the weekly vacations and aguinaldo
     ''' and the provisions take his factor's first row (15 and 12 days a year over 15 days at 365, 25% premium).
@@ -10676,7 +10676,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SFO (#84): the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02); company 005's
+    ''' CRYSTAL_SFO: the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02); company 005's
     ''' branch 005 pays its union dues at the month's end alone; and company 006's month-end vouchers prorate what is
     ''' left of 250 (150 after 100 paid) over the month's 30 days, the leave days DIASO among them.
     ''' </summary>
@@ -10723,7 +10723,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_PELTENO (#84): overtime pays a week given in two rows once and skips the truncated week; in that week 8
+    ''' CRYSTAL_PELTENO: overtime pays a week given in two rows once and skips the truncated week; in that week 8
     ''' double hours at 200 exempt 200 of the 5 x 100 cap, and a rest day worked then exempts its own half, 200, not the
     ''' 300 the cap has left.
     ''' </summary>
@@ -10749,7 +10749,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_PELTENO (#84): a worker hired in December, in a period ending the next January, is in his first year of
+    ''' CRYSTAL_PELTENO: a worker hired in December, in a period ending the next January, is in his first year of
     ''' service, so the aguinaldo provision, the weekly proportional vacations and the weekly aguinaldo take the first
     ''' row of his factor (15 and 12 days a year, not 30 and 14).
     ''' </summary>
@@ -10785,7 +10785,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_PELTENO (#84): paid leave (02I) is paid, 2 days at 400, whether captured or counted; branch 005 of company
+    ''' CRYSTAL_PELTENO: paid leave (02I) is paid, 2 days at 400, whether captured or counted; branch 005 of company
     ''' 005 pays its union dues at month end only; and the company's fund liquidation (43A) is its own balance 54A less
     ''' half of 71.
     ''' </summary>
@@ -10823,7 +10823,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_PELTENO's settlement (CLS_CRYSTAL_PELTENO_fin, #84): an aguinaldo equal to the year's exempt (30 UMA of
+    ''' CRYSTAL_PELTENO's settlement (CLS_CRYSTAL_PELTENO_fin): an aguinaldo equal to the year's exempt (30 UMA of
     ''' 100) is wholly exempt, the savings box pays the balance of its deduction 64, and a captured 41C of 2 days at 400
     ''' adds to the 100 already in 40B.
     ''' </summary>
@@ -10854,7 +10854,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SFO_028 (#84): a week given in two rows is paid once and a week with a row marked truncated is not paid;
+    ''' CRYSTAL_SFO_028: a week given in two rows is paid once and a week with a row marked truncated is not paid;
     ''' fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed, never a negative exempt; and a concept
     ''' 31 above the 16 daily bases leaves compensation 08A at 0, not negative.
     ''' </summary>
@@ -10895,7 +10895,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SFO_028 (#84): without the year's accumulations, no premium, proportional or of the captured mode, exempts
+    ''' CRYSTAL_SFO_028: without the year's accumulations, no premium, proportional or of the captured mode, exempts
     ''' nothing; a worker hired on 1 December takes the first year's row in January for the weekly vacations, the payroll
     ''' aguinaldo and the provisions (15 and 12 days a year, 25%, 15 days at 365); and the payroll aguinaldo exempts only
     ''' what the year's cap of 30 x 100 has left after 2,900 already exempt.
@@ -10948,7 +10948,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SFO_028 (#84): company 005's branch 005 pays its union dues at the month's end only; a captured IMSS amount
+    ''' CRYSTAL_SFO_028: company 005's branch 005 pays its union dues at the month's end only; a captured IMSS amount
     ''' keeps out of the paid days; a trust worker's housing credit takes the 31st day (1500 / 30 x 16); company 006's
     ''' month-end vouchers prorate the DIASO days within (150 / 30 x 24); and the 2% payroll tax and the IETU base take
     ''' the listed keys whole, typed with spaces (2 is not 02).
@@ -11013,7 +11013,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SFO_028's settlement (CLS_CRYSTAL_SFO_028_fin, #84): the aguinaldo of a leave on 31 January 2024 runs
+    ''' CRYSTAL_SFO_028's settlement (CLS_CRYSTAL_SFO_028_fin): the aguinaldo of a leave on 31 January 2024 runs
     ''' from 1 January of the leave year (15 / 365 x 31 at 365); one of just the year's cap (30 x 100) is all exempt; the
     ''' savings box pays the balance of its deduction 64; and a captured attendance bonus 41C (2 days at 365) adds to a
     ''' captured punctuality premium 40B of 300.
@@ -11055,7 +11055,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_MELTANIA_CV (#84): overtime given as two rows of one week is paid once (2 hours at 400 / 8 x 2, half of it
+    ''' CRYSTAL_MELTANIA_CV: overtime given as two rows of one week is paid once (2 hours at 400 / 8 x 2, half of it
     ''' exempt) and a week with a truncated row is not paid; paid leave of 2 days at 400 is paid positive whether captured
     ''' or counted; a zero proportional premium exempts nothing; and company 005's branch 005 pays its union dues of 200
     ''' at month end only.
@@ -11106,7 +11106,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_MELTANIA_CV's settlement (CLS_CRYSTAL_MELTANIA_CV_fin, #84): the aguinaldo of a leave on 31 January 2024
+    ''' CRYSTAL_MELTANIA_CV's settlement (CLS_CRYSTAL_MELTANIA_CV_fin): the aguinaldo of a leave on 31 January 2024
     ''' runs from 1 January of the leave year (15 / 365 x 31 at 365); an aguinaldo of exactly the 3,000 the cap leaves is
     ''' wholly exempt; a captured 41C adds to a captured 40B; and the savings box pays the balance of its deduction 64.
     ''' </summary>
@@ -11143,7 +11143,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_NORVALIX_032 (#84): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it
+    ''' CRYSTAL_NORVALIX_032: overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it
     ''' exempt) and skips a week whose first row is truncated; paid leave pays its days, captured (1) or counted (2), at
     ''' 400; and the 2%, IETU and social-welfare lists take their keys whole, typed with spaces (2 is not 02, 5 is not 45).
     ''' </summary>
@@ -11201,7 +11201,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_NORVALIX_032 (#84): without the year's accumulations, an anniversary premium under its cap (15 minimum
+    ''' CRYSTAL_NORVALIX_032: without the year's accumulations, an anniversary premium under its cap (15 minimum
     ''' wages of 100) is exempt as it is and one above it only up to the cap, and no premium, proportional or captured,
     ''' exempts nothing; and a worker hired on 1 December is in his first year in January, so the proportional vacations
     ''' and the aguinaldo, vacation and premium provisions take his factor's first row (15 / 12 days, 25%) over 15 days at 365.
@@ -11258,7 +11258,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_NORVALIX_032's settlement (CLS_CRYSTAL_NORVALIX_032_fin, #84): the aguinaldo of a leave on 31 January 2024
+    ''' CRYSTAL_NORVALIX_032's settlement (CLS_CRYSTAL_NORVALIX_032_fin): the aguinaldo of a leave on 31 January 2024
     ''' runs from 1 January of the leave year (15 / 365 x 31 at 365); the indemnity takes its 3 months (90 days), not the 5
     ''' of seniority; the savings box pays the balance of its deduction 64; and a captured 41C (2 days) adds to a captured 40B.
     ''' </summary>
@@ -11292,7 +11292,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_VTA_030 (#86): overtime skips a week whose first row is truncated and pays a week given in two rows once;
+    ''' CRYSTAL_VTA_030: overtime skips a week whose first row is truncated and pays a week given in two rows once;
     ''' in that week 8 double hours at 200 exempt 200 of the 5 x 100 cap, and a rest day worked then exempts its own half,
     ''' 200, not the 300 the cap has left; and fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed,
     ''' never a negative exempt.
@@ -11330,7 +11330,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_VTA_030 (#86): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
+    ''' CRYSTAL_VTA_030: without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
     ''' 100) is exempt as it is, one above it only up to the cap, and a 12.5% premium keeps its half; a captured premium of
     ''' 2000 is split at the cap; a proportional or captured-mode premium of nothing exempts nothing; and a worker hired on
     ''' 1 December is in his first year in January, so the weekly vacations and aguinaldo and their provisions take his
@@ -11400,7 +11400,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_VTA_030 (#86): the 2% and IETU lists and the social-welfare list take their keys whole, typed with spaces
+    ''' CRYSTAL_VTA_030: the 2% and IETU lists and the social-welfare list take their keys whole, typed with spaces
     ''' (2 is not 02, 9 is not 19), and the social welfare (49) exempts no more than 15 days of the minimum wage of 100;
     ''' the executive pay's excluded departments and positions are taken whole, so department 1 is paid beside "10, 11";
     ''' and the company's fund liquidation (43A) is its own balance 54A less half of 71.
@@ -11465,7 +11465,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_TORTANOR (#86): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt) and
+    ''' CRYSTAL_TORTANOR: overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt) and
     ''' skips a week whose first row is truncated; in a fortnight's week 2 rest days worked exempt the 5 x 100 cap once, not
     ''' once per row; paid leave pays its days, captured (1) or counted (2), at 400; and the 2%, IETU and social-welfare
     ''' lists take their keys whole, typed with spaces (2 is not 12 or 02, 5 is not 45).
@@ -11527,7 +11527,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_TORTANOR (#86): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
+    ''' CRYSTAL_TORTANOR: without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
     ''' 100) is exempt as it is and one above it only up to the cap, and no premium, proportional or captured, exempts
     ''' nothing; and a worker hired on 1 December is in his first year in January, so the aguinaldo, vacation and premium
     ''' provisions take his factor's first row (15 / 12 days, 25%) over 15 days at 365.
@@ -11582,7 +11582,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_TORTANOR's settlement (CLS_CRYSTAL_TORTANOR_fin, #86): the aguinaldo of a leave on 31 January 2024 runs
+    ''' CRYSTAL_TORTANOR's settlement (CLS_CRYSTAL_TORTANOR_fin): the aguinaldo of a leave on 31 January 2024 runs
     ''' from 1 January of the leave year (15 / 365 x 31 at 365), and one equal to the year's exempt (30 minimum wages of
     ''' 100) is wholly exempt; the indemnity takes its 3 months (90 days), not the 5 of seniority, at the wage or, for F05,
     ''' at Cap3; and the savings box pays the balance of its deduction 64.
@@ -11620,7 +11620,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SFO_504 (#86): overtime given as two rows of one week is paid once (2 hours at 400 / 8 x 2, half of it
+    ''' CRYSTAL_SFO_504: overtime given as two rows of one week is paid once (2 hours at 400 / 8 x 2, half of it
     ''' exempt) and a week with a truncated row is not paid; fixed overtime whose exempt room 10 already used up is all
     ''' taxed; and a PTU of 6,000 over the minimum of 16 wages of 100 tops up no compensation.
     ''' </summary>
@@ -11658,7 +11658,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SFO_504 (#86): without the year's accumulations, an anniversary premium under its cap (15 wages of 100)
+    ''' CRYSTAL_SFO_504: without the year's accumulations, an anniversary premium under its cap (15 wages of 100)
     ''' is exempt as it is and one above it only up to the cap, and a proportional or captured-mode premium of nothing
     ''' exempts nothing; and a worker hired on 1 December is in his first year in January, so the weekly vacations and
     ''' aguinaldo and the provisions take his factor's first row (15 and 12 days a year over 15 days at 365, 25%).
@@ -11722,7 +11722,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SFO_504 (#86): company 005's branch 005 pays its union dues at the month's end alone; and a weekly type-6
+    ''' CRYSTAL_SFO_504: company 005's branch 005 pays its union dues at the month's end alone; and a weekly type-6
     ''' payroll, which pays no savings fund, keeps none of the fund's taxable part (1,950 at 13% of 15 days at 1,000,
     ''' 900 of it exempt after 3,000 the month exempted) in the taxable base PSGR.
     ''' </summary>
@@ -11758,7 +11758,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SFO_504's and CRYSTAL_SFO's settlements (#86): CRYSTAL_SFO's aguinaldo of a leave on 31 January 2024 runs
+    ''' CRYSTAL_SFO_504's and CRYSTAL_SFO's settlements: CRYSTAL_SFO's aguinaldo of a leave on 31 January 2024 runs
     ''' from 1 January of the leave year (15 / 365 x 31 at 365); in both, one of just the year's cap (30 x 100) is all
     ''' exempt, the savings box pays the balance of its deduction 64, and a worker with a savings balance 54 and no
     ''' company balance 54A gets his own balance back with twice this period's contribution, less the year's refunds.
@@ -11802,7 +11802,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SHAM (#86): overtime skips a week when any of its rows is marked truncated, pays a week given in two rows
+    ''' CRYSTAL_SHAM: overtime skips a week when any of its rows is marked truncated, pays a week given in two rows
     ''' once, and takes a holiday's exempt part only up to what the week's budget (5 minimum wages of 100) still holds
     ''' after the double hours.
     ''' </summary>
@@ -11829,7 +11829,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SHAM (#86): a worker hired on 20 December 2023 is in his first year in January 2024, so the weekly
+    ''' CRYSTAL_SHAM: a worker hired on 20 December 2023 is in his first year in January 2024, so the weekly
     ''' proportional vacation and bonus and the provisions the run calls read the type's first-year row; a captured weekly
     ''' bonus is exempt only up to what the year's 30 minimum wages still leave.
     ''' </summary>
@@ -11878,7 +11878,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SHAM (#86): the social welfare, 2% payroll tax and IETU lists take a key only as a whole entry (key 1 is
+    ''' CRYSTAL_SHAM: the social welfare, 2% payroll tax and IETU lists take a key only as a whole entry (key 1 is
     ''' not in "21,"), and the social welfare exemption stops at the minimum wage times the days; fixed overtime gets no
     ''' exemption, never a negative one, once the other overtime has used the week's cap; a vacation premium under its
     ''' cap is exempt as it is, and no premium exempts nothing; company 009's union charges stop at the month's amount.
@@ -11939,7 +11939,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SHAM's settlement (CLS_CRYSTAL_SHAM_fin, #86): a settlement run in a later year than the leave pays the
+    ''' CRYSTAL_SHAM's settlement (CLS_CRYSTAL_SHAM_fin): a settlement run in a later year than the leave pays the
     ''' aguinaldo of the leave year, from the hire date (20 October) to the leave date (31 December); an aguinaldo equal to
     ''' the 30 minimum wages is wholly exempt; the savings box pays the balance of its deduction 64.
     ''' </summary>
@@ -11969,7 +11969,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_VTA (#86): a week whose first row is truncated is skipped and a week given in two rows is paid once;
+    ''' CRYSTAL_VTA: a week whose first row is truncated is skipped and a week given in two rows is paid once;
     ''' a week's holiday of 1 day at 150 exempts its 150 and leaves the rest of the week's cap (5 wages
     ''' of 100) to the week's fixed overtime (7 hours at 150 / 7 x 2, half of it exempt); fixed overtime whose exempt room
     ''' 10, 17 and 18 already used up is all taxed, never a negative exempt; paid leave of 2 days at 400 is paid positive
@@ -12035,7 +12035,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_VTA (#86): without the year's accumulations, an anniversary premium (12 days, 25% or 12.5%) under its cap
+    ''' CRYSTAL_VTA: without the year's accumulations, an anniversary premium (12 days, 25% or 12.5%) under its cap
     ''' of 15 wages of 100 is exempt as it is and one above it only up to the cap, a captured premium of 1,000 is exempt
     ''' as it is, and a proportional or captured-mode premium of nothing exempts nothing; and a worker hired on 1 December
     ''' is in his first year in January, so the weekly vacations and aguinaldo and the provisions take his factor's first
@@ -12104,7 +12104,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_VTA (#86): the 2% and IETU lists take their keys whole, typed with spaces and the last without its comma
+    ''' CRYSTAL_VTA: the 2% and IETU lists take their keys whole, typed with spaces and the last without its comma
     ''' (2 is not 02); a payroll of type 6 pays no savings fund and taxes none; and a trust worker's housing credit takes
     ''' the 31st day (1500 / 30 x 16).
     ''' </summary>
@@ -12156,7 +12156,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_VTA's settlement (CLS_CRYSTAL_VTA_fin, #86): the aguinaldo of a leave on 31 January 2024 runs from 1 January
+    ''' CRYSTAL_VTA's settlement (CLS_CRYSTAL_VTA_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January
     ''' of the leave year (15 / 365 x 31 at 365); an aguinaldo of exactly the 3,000 the cap leaves is wholly exempt; the
     ''' savings box pays the balance of its deduction 64; and the vacations' last anniversary of a 15 March hire is a
     ''' 15 March under a culture that reads the month first.
@@ -12196,7 +12196,7 @@ Public Class Part009FormulasTests
         End Try
     End Sub
     ''' <summary>
-    ''' CRYSTAL_TALBEVIO (#86): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half exempt) and skips
+    ''' CRYSTAL_TALBEVIO: overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half exempt) and skips
     ''' a week whose first row is truncated; a holiday worked exempts only the 100 the week's 5 x 100 budget has left after
     ''' 8 double hours; the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02); branch 005 of company
     ''' 005 pays its union dues at month end only; and the company's fund liquidation (43A) is its balance 54A less half of 71.
@@ -12262,7 +12262,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_TALBEVIO (#86): a worker hired on 1 December is in his first year in January, so the aguinaldo, vacation
+    ''' CRYSTAL_TALBEVIO: a worker hired on 1 December is in his first year in January, so the aguinaldo, vacation
     ''' and premium provisions and the payroll's proportional vacation and aguinaldo take his factor's first row (15 / 12 days, 25%) over
     ''' 15 days at 365; and that aguinaldo exempts only the 100 that the year's 30 minimum wages of 100 have left.
     ''' </summary>
@@ -12305,7 +12305,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_TALBEVIO's settlement (CLS_CRYSTAL_TALBEVIO_fin, #86): the aguinaldo of a leave on 31 January 2024 runs from
+    ''' CRYSTAL_TALBEVIO's settlement (CLS_CRYSTAL_TALBEVIO_fin): the aguinaldo of a leave on 31 January 2024 runs from
     ''' 1 January of the leave year (15 / 365 x 31 at 365); one equal to the year's exempt (30 x 100) is wholly exempt; the
     ''' indemnity takes its 3 months (90 days), not the 5 of seniority; the savings box pays the balance of its deduction 64;
     ''' and a captured 41C (2 days) adds to a captured 40B.
@@ -12348,7 +12348,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_TORTANOR_523 (#86): a week given in two rows is paid once and a week with a row marked truncated is not
+    ''' CRYSTAL_TORTANOR_523: a week given in two rows is paid once and a week with a row marked truncated is not
     ''' paid; a holiday takes as exempt no more than the week's budget leaves (100 after 400 of double hours), not the
     ''' helper's 600.
     ''' </summary>
@@ -12380,7 +12380,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_TORTANOR_523 (#86): without the year's accumulations, an anniversary premium under its cap (15 minimum
+    ''' CRYSTAL_TORTANOR_523: without the year's accumulations, an anniversary premium under its cap (15 minimum
     ''' wages of 100) is exempt as it is and one above it only up to the cap, and a premium of nothing, proportional or
     ''' captured, exempts nothing; and a worker hired on 1 December is in his first year in January, so the aguinaldo,
     ''' vacation and premium provisions take his factor's first row (15 / 12 days, 25%) over 15 days at 365.
@@ -12435,7 +12435,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_TORTANOR_523 (#86): paid leave is paid, captured (1 day) or counted (2) at 400; a suspension captured as
+    ''' CRYSTAL_TORTANOR_523: paid leave is paid, captured (1 day) or counted (2) at 400; a suspension captured as
     ''' an amount is deducted; the punctuality and attendance premiums (10% of the wage of 100 a day) and the meal charge
     ''' go to the listed worker types whole, not to a blank or partial type; the fund of a payroll of type 6 leaves no
     ''' taxable part in PSGR; and the social-welfare list takes its keys whole, typed with spaces (5 is not 45).
@@ -12503,7 +12503,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_TORTANOR_523's settlement (CLS_CRYSTAL_TORTANOR_523_fin, #86): the aguinaldo of a leave on 31 January 2024
+    ''' CRYSTAL_TORTANOR_523's settlement (CLS_CRYSTAL_TORTANOR_523_fin): the aguinaldo of a leave on 31 January 2024
     ''' runs from 1 January of the leave year (15 / 365 x 31 at 365); an aguinaldo of exactly the 3,000 the cap leaves is
     ''' wholly exempt; and the savings box pays the balance of its deduction 64.
     ''' </summary>
@@ -12531,7 +12531,7 @@ Public Class Part009FormulasTests
         Assert.Equal(1500.0, A.Item("49Y").Total)
     End Sub
     ''' <summary>
-    ''' CRYSTAL_SFO_504, CRYSTAL_SHAM and CRYSTAL_VTA (#86): the executive pay's excluded departments and positions are
+    ''' CRYSTAL_SFO_504, CRYSTAL_SHAM and CRYSTAL_VTA: the executive pay's excluded departments and positions are
     ''' taken whole, so department and position 1 are paid beside a list "10, 11".
     ''' </summary>
     <Fact>
@@ -12571,7 +12571,7 @@ Public Class Part009FormulasTests
 
 
     ''' <summary>
-    ''' CRYSTAL_SYTEFEN (#86): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt) and
+    ''' CRYSTAL_SYTEFEN: overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt) and
     ''' skips a week whose first row is truncated; a week with no rest day worked, after one with a rest day, keeps its cap
     ''' for the fixed overtime (7 hours at 400 / 7 x 2, 400 of it exempt); and paid leave pays its days, captured (1) or
     ''' counted (2), at 400.
@@ -12614,7 +12614,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SYTEFEN (#86): the punctuality and attendance premiums and the canteen take a worker of type CA or ES as
+    ''' CRYSTAL_SYTEFEN: the punctuality and attendance premiums and the canteen take a worker of type CA or ES as
     ''' none of CAR, CES, CJM; the 2%, IETU and social-welfare lists take their keys whole, typed with spaces (2 is not 02,
     ''' 5 is not 45); a fund of payroll type 6, zeroed, leaves nothing of its taxed part (580 over the month's exempt room
     ''' of 200) in PSGR; and no taxed pay clears 51 and 51A, by the table and by the projection.
@@ -12694,7 +12694,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SYTEFEN (#86): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
+    ''' CRYSTAL_SYTEFEN: without the year's accumulations, an anniversary premium under its cap (15 minimum wages of
     ''' 100) is exempt as it is and one above it only up to the cap, and no premium, proportional or captured, exempts
     ''' nothing; and a worker hired on 1 December is in his first year in January, so the aguinaldo, vacation and premium
     ''' provisions take his factor's first row (15 / 12 days, 25%) over 15 days at 365.
@@ -12749,7 +12749,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SYTEFEN's settlement (CLS_CRYSTAL_SYTEFEN_fin, #86): the aguinaldo of a leave on 31 January 2024 runs from
+    ''' CRYSTAL_SYTEFEN's settlement (CLS_CRYSTAL_SYTEFEN_fin): the aguinaldo of a leave on 31 January 2024 runs from
     ''' 1 January of the leave year (15 / 365 x 31 at 365) and, equal to the 30 minimum wages of 15.50 left, is wholly
     ''' exempt; the indemnity takes its 3 months (90 days), not the 5 of seniority; the savings box pays the balance of its
     ''' deduction 64; and the worker's fund refund counts a missing company balance (54A) as 0.
@@ -12780,7 +12780,7 @@ Public Class Part009FormulasTests
         Assert.Equal(5400.0, A.Item("54B").Total)
     End Sub
     ''' <summary>
-    ''' The settlements of CRYSTAL_SFO_504, CRYSTAL_SFO, CRYSTAL_SHAM and CRYSTAL_VTA (#86): a captured 41C (2 days at 365)
+    ''' The settlements of CRYSTAL_SFO_504, CRYSTAL_SFO, CRYSTAL_SHAM and CRYSTAL_VTA: a captured 41C (2 days at 365)
     ''' adds to a captured 40B of 300.
     ''' </summary>
     <Fact>
@@ -12817,7 +12817,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRATAVO_518 (#88): a week given in two rows is paid once and a week with a row marked truncated is not paid, and
+    ''' DRATAVO_518: a week given in two rows is paid once and a week with a row marked truncated is not paid, and
     ''' running the overtime again on the same concepts gives the same hours and exempt part; the 2% and IETU lists take
     ''' their keys whole (2 is not 02); a captured paid leave (02I, 2 days at 300) is paid positive; and a worker hired
     ''' on 1 December is in his first year in January, so the provisions, the proportional vacation and the weekly
@@ -12897,7 +12897,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRATAVO_518's settlement (CLS_DRATAVO_518_fin, #88): the aguinaldo of a leave on 31 January 2024 runs from
+    ''' DRATAVO_518's settlement (CLS_DRATAVO_518_fin): the aguinaldo of a leave on 31 January 2024 runs from
     ''' 1 January of the leave year (15 / 365 x 31 at 365); one equal to the year's exempt (30 x 100) is wholly exempt; the
     ''' indemnity takes its 3 months (90 days), not the 5 of seniority; the savings box pays the balance of its deduction 64;
     ''' and the fund refund counts a missing balance 54A as 0.
@@ -12933,7 +12933,7 @@ Public Class Part009FormulasTests
         Assert.Equal(5000.0, A.Item("54B").Total)
     End Sub
     ''' <summary>
-    ''' DRATEREL (#88): overtime pays a week given in two rows once (2 hours at 400 / 8 x 2, half of it exempt) and skips a
+    ''' DRATEREL: overtime pays a week given in two rows once (2 hours at 400 / 8 x 2, half of it exempt) and skips a
     ''' week with a row marked truncated; a holiday takes as exempt no more than the week's budget leaves (100 after 400 of
     ''' double hours), not the helper's 600; and paid leave pays its days, captured (1) or counted (2), at 400.
     ''' </summary>
@@ -12975,7 +12975,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRATEREL (#88): the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02), and the executive
+    ''' DRATEREL: the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02), and the executive
     ''' pay's excluded departments and positions too, so department and position 1 are paid (13% of 365 for 15 days)
     ''' beside a list "10, 11".
     ''' </summary>
@@ -13022,7 +13022,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRATEREL (#88): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of 100)
+    ''' DRATEREL: without the year's accumulations, an anniversary premium under its cap (15 minimum wages of 100)
     ''' is exempt as it is and one above it only up to the cap, and no premium, proportional or captured, exempts nothing;
     ''' and a worker hired on 1 December is in his first year in January, so the aguinaldo, vacation and premium provisions
     ''' take his factor's first row (15 / 12 days, 25%) over 15 days at 365.
@@ -13077,7 +13077,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRATEREL's settlement (CLS_DRATEREL_fin, #88): the aguinaldo of a leave on 31 January 2024 runs from 1 January of
+    ''' DRATEREL's settlement (CLS_DRATEREL_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of
     ''' the leave year (15 / 365 x 31 at 365); an aguinaldo of exactly the 3,000 the cap leaves is wholly exempt; and the
     ''' savings box pays the balance of its deduction 64.
     ''' </summary>
@@ -13106,7 +13106,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRATAVO (#88): without the year's accumulations, no proportional or captured vacation premium exempts nothing;
+    ''' DRATAVO: without the year's accumulations, no proportional or captured vacation premium exempts nothing;
     ''' and a worker hired on 1 December is in his first year in January, so the proportional vacation (20A), the
     ''' payroll aguinaldo and the aguinaldo, vacation and premium provisions take his factor's first row (15 / 12 days,
     ''' 25%) over 15 days at 365.
@@ -13156,7 +13156,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRATAVO (#88): a week of overtime given in two rows is paid once and a week with a row marked truncated is not
+    ''' DRATAVO: a week of overtime given in two rows is paid once and a week with a row marked truncated is not
     ''' paid, whichever of its rows comes last; and the 2% payroll tax and IETU lists, holding 15, take 15 but not 5.
     ''' </summary>
     <Fact>
@@ -13194,7 +13194,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRATAVO's settlement (CLS_DRATAVO_fin, #88): the aguinaldo of a leave on 31 January 2024 runs from 1 January of
+    ''' DRATAVO's settlement (CLS_DRATAVO_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of
     ''' the leave year (15 / 365 x 31 at 365) and, equal to the 30 minimum wages of 15.50 left, is wholly exempt; the
     ''' savings box pays the balance of its deduction 64; and the worker's fund refund counts a missing company balance
     ''' (54A) as 0.
@@ -13223,7 +13223,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DISENOS (#88): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt) and skips a
+    ''' DISENOS: overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt) and skips a
     ''' week whose first row is truncated; and paid leave pays its days, captured (1) or counted (2), at 400.
     ''' </summary>
     <Fact>
@@ -13254,7 +13254,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DISENOS (#88): the 2%, IETU and social-welfare lists take their keys whole, typed with spaces (2 is not 02, 5 is not
+    ''' DISENOS: the 2%, IETU and social-welfare lists take their keys whole, typed with spaces (2 is not 02, 5 is not
     ''' 45); the projected tax counts this period's PSGR once (2000 + 800 taxes as 2800 over a 30-day month); and a monthly
     ''' period charges a fixed INFONAVIT credit of 3000 over its 30 days.
     ''' </summary>
@@ -13309,7 +13309,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DISENOS (#88): without the year's accumulations, an anniversary premium under its cap (15 minimum wages of 100) is
+    ''' DISENOS: without the year's accumulations, an anniversary premium under its cap (15 minimum wages of 100) is
     ''' exempt as it is and one above it only up to the cap, and no premium, proportional or captured, exempts nothing; and
     ''' a worker hired on 1 December is in his first year in January, so the aguinaldo, vacation and premium provisions take
     ''' his factor's first row (15 / 12 days, 25%) over 15 days at 365.
@@ -13364,7 +13364,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DISENOS's settlement (CLS_DISENOS_fin, #88): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' DISENOS's settlement (CLS_DISENOS_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
     ''' leave year, its 31 days counted once (15 / 365 x 31 at 365), and, equal to the 30 minimum wages of 15.50 left, is
     ''' wholly exempt; and the savings box pays the balance of its deduction 64.
     ''' </summary>
@@ -13388,7 +13388,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CYVEVIK (#88): overtime skips a week whose first row is truncated and pays a week given in two rows once (8 double
+    ''' CYVEVIK: overtime skips a week whose first row is truncated and pays a week given in two rows once (8 double
     ''' hours at 200 / 8 x 2); a week's 4 double hours, holiday and rest day at 200 exempt 100, 200 and 200, the whole
     ''' 5 x 100 cap; and paid leave of 2 days at 400 is paid positive whether captured or counted, as the days in force
     ''' leave DIASC out.
@@ -13427,7 +13427,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CYVEVIK (#88): without the year's accumulations, an anniversary premium (12 days at 25%) under its cap of 15 wages
+    ''' CYVEVIK: without the year's accumulations, an anniversary premium (12 days at 25%) under its cap of 15 wages
     ''' of 100 is exempt as it is and one above it only up to the cap, and a proportional or captured-mode premium of
     ''' nothing exempts nothing; and a monthly period prorates a fixed punctuality bonus of 600 over its 30 days.
     ''' </summary>
@@ -13481,7 +13481,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CYVEVIK_fin and CRYSTAL_VTA_030_fin (#88): an aguinaldo of 3,000, exactly the 30 wages of 100 the cap leaves, is
+    ''' CYVEVIK_fin and CRYSTAL_VTA_030_fin: an aguinaldo of 3,000, exactly the 30 wages of 100 the cap leaves, is
     ''' wholly exempt; and CYVEVIK's savings-box payout is the balance kept on 64.
     ''' </summary>
     <Fact>
@@ -13510,7 +13510,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_VTA_030 (#88): paid leave of 2 days at 400 is paid positive whether captured or counted, as the days in
+    ''' CRYSTAL_VTA_030: paid leave of 2 days at 400 is paid positive whether captured or counted, as the days in
     ''' force leave DIASC out; and company 005's branch 005 pays its union dues of 200 at month end only.
     ''' </summary>
     <Fact>
@@ -13541,7 +13541,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DALVOBEX (#88): 2 captured triple hours at 400 / 8 x 3 are paid and kept as 2, not doubled; a premium captured as
+    ''' DALVOBEX: 2 captured triple hours at 400 / 8 x 3 are paid and kept as 2, not doubled; a premium captured as
     ''' 0.25 or 0.5 of 10 vacation days at the integrated 400 pays 1,000 or 2,000, exempt as it is under the cap of 15
     ''' wages of 100 and only up to it above; and the 2% list takes its keys whole (1 is not 01).
     ''' </summary>
@@ -13589,7 +13589,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DALVOBEX_fin (#88): a premium captured as 25% of the settlement's vacation pay of 4,000 pays 1,000; an aguinaldo of
+    ''' DALVOBEX_fin: a premium captured as 25% of the settlement's vacation pay of 4,000 pays 1,000; an aguinaldo of
     ''' 3,000, exactly the 30 wages of 100 the cap leaves, is wholly exempt; and indemnity given as 3 months pays 90 days
     ''' at 400.
     ''' </summary>
@@ -13616,7 +13616,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRATEREL_514 (#88): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half exempt) and skips a
+    ''' DRATEREL_514: overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half exempt) and skips a
     ''' week whose first row is truncated; a rest day worked in a fortnight exempts one week's 5 x 100, however many rows
     ''' the week has; fixed overtime exempts nothing once 10 and 17 hold the 5 x 100; the social welfare, 2% and IETU lists
     ''' take their keys whole, typed with spaces (47 is not 147), and EX49 stops at the minimum wage of the paid day; and
@@ -13696,7 +13696,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRATEREL_514's settlement (CLS_DRATEREL_514_fin, #88): the aguinaldo of a leave on 31 January 2024 runs from
+    ''' DRATEREL_514's settlement (CLS_DRATEREL_514_fin): the aguinaldo of a leave on 31 January 2024 runs from
     ''' 1 January of the leave year (15 / 365 x 31 at 365) and, equal to the 30 minimum wages of 15.50 left, is wholly
     ''' exempt; the savings box pays the balance of its deduction 64.
     ''' </summary>
@@ -13720,7 +13720,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_VTA_CV (#88): a week whose first row is truncated is skipped and a week given in two rows is paid once (8
+    ''' CRYSTAL_VTA_CV: a week whose first row is truncated is skipped and a week given in two rows is paid once (8
     ''' double hours at 200 / 8 x 2); fixed overtime whose exempt room 10, 17 and 18 already used up is all taxed, never a
     ''' negative exempt; captured paid leave of 2 days at 400 is paid positive; and company 005's branch 005 pays its union
     ''' dues of 200 at month end only.
@@ -13771,7 +13771,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_VTA_CV (#88): without the year's accumulations, an anniversary premium (12 days at 25%) under its
+    ''' CRYSTAL_VTA_CV: without the year's accumulations, an anniversary premium (12 days at 25%) under its
     ''' cap of 15 wages of 100 is exempt as it is and one above it only up to the cap, a captured premium of 2,000 is split
     ''' at the cap, and a proportional or captured-mode premium of nothing exempts nothing; a worker hired on 1 December is
     ''' in his first year in January, so the weekly vacations and aguinaldo take his factor's first row (12 and 15 days a
@@ -13837,7 +13837,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_VTA_CV (#88): the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02); the executive
+    ''' CRYSTAL_VTA_CV: the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02); the executive
     ''' pay's excluded departments and positions are taken whole, so department 1 is paid beside "10, 11"; month-end
     ''' vouchers of 350 on a month of 2,000, all exempt, add no excess over the 3,000 limit; and a trust worker's housing
     ''' credit takes the 31st day (1500 / 30 x 16).
@@ -13904,7 +13904,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_VTA_CV's settlement (CLS_CRYSTAL_VTA_CV_fin, #88): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the leave
+    ''' CRYSTAL_VTA_CV's settlement (CLS_CRYSTAL_VTA_CV_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the leave
     ''' year (15 / 365 x 31 at 365), and one of exactly the 3,000 the cap leaves is wholly exempt; and the savings box pays
     ''' the balance of its deduction 64 there and in CLS_CRYSTAL_fin.
     ''' </summary>
@@ -13936,7 +13936,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DISENO (#88): overtime skips a week whose first row is truncated and pays a week given in two rows once (8 double
+    ''' DISENO: overtime skips a week whose first row is truncated and pays a week given in two rows once (8 double
     ''' hours); and paid leave 02I pays the captured day and the two counted days of DIASC back, positive, at 400.
     ''' </summary>
     <Fact>
@@ -13965,7 +13965,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DISENO (#88): without the year's accumulations, an anniversary premium (the fourth year's 12 days at 25%) under its
+    ''' DISENO: without the year's accumulations, an anniversary premium (the fourth year's 12 days at 25%) under its
     ''' cap of 15 minimum wages of 100 is exempt as it is and one above it only up to the cap; a proportional or captured-mode
     ''' premium of nothing exempts nothing, and a captured 1000 is wholly taxed, its stale parts cleared; a second PTU of 800
     ''' takes only the 500 of the cap left, taxing 300; and a worker hired on 1 December is in his first year in January,
@@ -14040,7 +14040,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DISENO (#88): the 2%, IETU and social-welfare lists take their keys whole, typed with spaces (2 is not 02, 5 is not
+    ''' DISENO: the 2%, IETU and social-welfare lists take their keys whole, typed with spaces (2 is not 02, 5 is not
     ''' 45); a card worker whose deductions (1200) exceed his pay (1000) books the 200 short to SGIRO and is paid 0, not
     ''' -200; and in a monthly period of 30 days the fixed punctuality (300) and attendance (200) premiums and a housing
     ''' credit at a rate (3000 a month) are spread over those days, not divided by nothing.
@@ -14103,7 +14103,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DISENO's settlement (CLS_DISENO_fin, #88): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' DISENO's settlement (CLS_DISENO_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
     ''' leave year (15 / 365 x 31 at 365, the leave day counted once) and, equal to the 30 minimum wages of 15.50 left, is
     ''' wholly exempt; and the savings box pays the balance of its deduction 64.
     ''' </summary>
@@ -14127,7 +14127,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' FENDAZO (#90): 2 captured triple hours at 400 / 8 x 3 are paid and kept as 2, not added to themselves, whether the
+    ''' FENDAZO: 2 captured triple hours at 400 / 8 x 3 are paid and kept as 2, not added to themselves, whether the
     ''' week has 4 double hours or 20 (18 double and the rest triple).
     ''' </summary>
     <Fact>
@@ -14149,7 +14149,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' FENDAZO (#90): once the year's cap of 15 minimum wages of 100 is used up, a premium of 1,000 is taxed but for the
+    ''' FENDAZO: once the year's cap of 15 minimum wages of 100 is used up, a premium of 1,000 is taxed but for the
     ''' 0.01 marked exempt, and a premium of nothing marks nothing; the anniversary premium (the fourth year's 12 days at
     ''' 25% of 400) is paid when the anniversary of the period's year falls in it, whatever the clock's year; and a worker
     ''' hired on 1 December is in his first year in January, so the provisions take his factor's first row over 15 days
@@ -14211,7 +14211,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' FENDAZO (#90): a salary of 5,000 captured in a period without days taxes nothing rather than an endless base; a
+    ''' FENDAZO: a salary of 5,000 captured in a period without days taxes nothing rather than an endless base; a
     ''' special period run twice on the same concepts taxes its bonus of 5,000 the same both times, the tax reading this
     ''' run's taxable total; the fund loan deduction takes its own captured 300; and a card-paid worker whose payroll is
     ''' not calculated keeps no card pay.
@@ -14255,7 +14255,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' FENDAZO's settlement (CLS_FENDAZO_fin, #90): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' FENDAZO's settlement (CLS_FENDAZO_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
     ''' leave year (15 / 365 x 31 at 365), whatever the clock's year; and under a culture that reads the month first, the
     ''' proportional vacations of a worker hired on 3 May count from the last 3 May, not from a 5 March.
     ''' </summary>
@@ -14286,7 +14286,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' FLAMENCO (#90): triple hours captured in 11 (4 above 20 hours worked, 2 with 6 worked) are paid at 400 / 8 x 3, not the
+    ''' FLAMENCO: triple hours captured in 11 (4 above 20 hours worked, 2 with 6 worked) are paid at 400 / 8 x 3, not the
     ''' hours above 18 nor nothing; and the 2% list, typed with spaces, takes its keys whole (2 is not 02).
     ''' </summary>
     <Fact>
@@ -14324,7 +14324,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' FLAMENCO's settlement (CLS_FLAMENCO_fin, #90): DESPIDO (3 indemnity months, 20 seniority days) pays the months in 32 and
+    ''' FLAMENCO's settlement (CLS_FLAMENCO_fin): DESPIDO (3 indemnity months, 20 seniority days) pays the months in 32 and
     ''' the 20 days in 32A, not the months twice, and a type of 2 seniority months pays 60 days in 32A; an F99 premium on an
     ''' integrated 250 above twice the base of 100 is paid at 200 (12 days, 5 years); vouchers of 500 after 2,900 this month
     ''' exempt the 100 the cap of 3,000 leaves; and a leave on 31 December 2023 pays that year's aguinaldo (15 days at 365).
@@ -14365,7 +14365,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' ELLAVO (#90): a week given in two rows of 2 hours is paid once, 4 hours at 400 / 8 x 2, and a truncated week
+    ''' ELLAVO: a week given in two rows of 2 hours is paid once, 4 hours at 400 / 8 x 2, and a truncated week
     ''' is skipped.
     ''' </summary>
     <Fact>
@@ -14384,7 +14384,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' ELLAVO (#90): a captured premium of 12 days at 1000 by 25% (3000) is exempt only up to 15 minimum wages of 100
+    ''' ELLAVO: a captured premium of 12 days at 1000 by 25% (3000) is exempt only up to 15 minimum wages of 100
     ''' and taxed above; and the anniversary premium is paid when the anniversary falls in the period of an earlier
     ''' year (6 days at 1000 by 25%).
     ''' </summary>
@@ -14418,7 +14418,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' ELLAVO (#90): the 2% payroll tax and the IETU base take a listed key only as a whole entry, spaces after the
+    ''' ELLAVO: the 2% payroll tax and the IETU base take a listed key only as a whole entry, spaces after the
     ''' commas allowed (01 listed, 1 not); six absences in a week leave no days in force, and with pay by vigency
     ''' a week without absences keeps 0 absence days.
     ''' </summary>
@@ -14459,7 +14459,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' ELLAVO's settlement (#90): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the leave year (31
+    ''' ELLAVO's settlement: the aguinaldo of a leave on 31 January 2024 runs from 1 January of the leave year (31
     ''' days of 15/365 at 365 = 465); the savings box pays the balance of its deduction 64, and the worker's fund refund
     ''' counts a missing company balance 54A as 0 (1000 and twice the 42 of 100).
     ''' </summary>
@@ -14481,7 +14481,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' FLAMENCO_CV (#90): 2 triple hours captured on 11 are paid (400 / 8 x 3 x 2) and kept as 2; and a second run of the
+    ''' FLAMENCO_CV: 2 triple hours captured on 11 are paid (400 / 8 x 3 x 2) and kept as 2; and a second run of the
     ''' overtime over 4 double hours, a holiday and a rest day pays and exempts them once, not twice.
     ''' </summary>
     <Fact>
@@ -14509,7 +14509,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' FLAMENCO_CV (#90): without the year's accumulations, a captured anniversary premium of 900 under the cap of 15
+    ''' FLAMENCO_CV: without the year's accumulations, a captured anniversary premium of 900 under the cap of 15
     ''' wages of 100 is exempt as it is and one of 2,000 only up to the cap; and an attendance premium entered only in
     ''' Cap2 or Cap3 is paid.
     ''' </summary>
@@ -14543,7 +14543,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' FLAMENCO_CV (#90): the 2% list takes its keys whole, typed with spaces (2 is not 02); and an SA worker of position
+    ''' FLAMENCO_CV: the 2% list takes its keys whole, typed with spaces (2 is not 02); and an SA worker of position
     ''' 06, a fragment of the listed 0605 and 0626, with no absence is paid punctuality at 8.33333 a day (125 over 15),
     ''' not 11.
     ''' </summary>
@@ -14579,7 +14579,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' FLAMENCO_CV's settlement (CLS_FLAMENCO_CV_fin, #90): the aguinaldo of a leave on 31 January 2024 runs from 1 January
+    ''' FLAMENCO_CV's settlement (CLS_FLAMENCO_CV_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January
     ''' of the leave year (15 / 365 x 31 at 365), and one of exactly the 3,000 the cap leaves is wholly exempt; an F99
     ''' seniority premium takes the integrated 300 capped at twice the wage of 100 (200 x 12 x 5); attendance entered in
     ''' Cap2 is paid; and vouchers of 500 after 2,800 in the month exempt only the 200 left of the 3,000 cap.
@@ -14621,7 +14621,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXBEFEN (#90): overtime skips a week whose first row is truncated and pays a week given in two rows once (8
+    ''' IXBEFEN: overtime skips a week whose first row is truncated and pays a week given in two rows once (8
     ''' double hours at 400 / 8 x 2, half of it exempt under the 5 x 100 cap); and a pay advance of 100 reloaded with its
     ''' stored total, as the settlement reloads its captured lines, is paid 100, not 200.
     ''' </summary>
@@ -14651,7 +14651,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXBEFEN (#90): without the year's accumulations, a proportional premium (6 days at 25%) under its cap of 15
+    ''' IXBEFEN: without the year's accumulations, a proportional premium (6 days at 25%) under its cap of 15
     ''' minimum wages of 100 is exempt as it is and one above it only up to the cap, as is a captured-mode premium of 900;
     ''' a Sunday premium 19A captured as an amount with no Sundays counted is taxed whole; and a worker hired on 1
     ''' December is in his first year in January, so the aguinaldo, vacation and premium provisions take his factor's
@@ -14712,7 +14712,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXBEFEN (#90): the 2%, IETU and social-welfare lists take their keys whole, typed with spaces (2 is not 02, 5 is
+    ''' IXBEFEN: the 2%, IETU and social-welfare lists take their keys whole, typed with spaces (2 is not 02, 5 is
     ''' not 45), and EX49 stops at the minimum wage of the paid day; factor S is not one of the vacation gratification's
     ''' SA and SE; and in a week with no vacation carried from earlier periods, the vacation days already counted in
     ''' DVAC are taken off the days in force once (7 - 2 = 5), and six unpaid absences leave none.
@@ -14786,7 +14786,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' GARDAZO (#90): a week given in two rows, one of them truncated, is skipped, and a week in two rows of 4 hours is paid
+    ''' GARDAZO: a week given in two rows, one of them truncated, is skipped, and a week in two rows of 4 hours is paid
     ''' once as 8 double hours; a holiday of a worker at the base is wholly exempt with nothing taxed, a stale taxable part
     ''' cleared; and an incapacity stored negated (-7) that covers the 7 days of the period clears the absences.
     ''' </summary>
@@ -14827,7 +14827,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' GARDAZO (#90): the provisions of a worker hired on 1 December take his first year in January (15 days of 365 over
+    ''' GARDAZO: the provisions of a worker hired on 1 December take his first year in January (15 days of 365 over
     ''' 15 days), not the second; and the punctuality premium takes the absences, stored negated, off the days (7 less 2).
     ''' </summary>
     <Fact>
@@ -14862,7 +14862,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' GARDAZO's settlement (CLS_GARDAZO_fin, #90): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' GARDAZO's settlement (CLS_GARDAZO_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
     ''' leave year (31 days of 15/365 at 365 = 465) and, at its cap of 30 wages of 15.5, is wholly exempt; a captured
     ''' balance of 2.5 vacation days is paid whole; and a week in two rows is paid once, a truncated one not at all.
     ''' </summary>
@@ -14900,7 +14900,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXBEFEN's settlement (CLS_IXBEFEN_fin, #90): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' IXBEFEN's settlement (CLS_IXBEFEN_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
     ''' leave year (31 days of 15/365 at 365 = 465) and, at its cap of 30 wages of 15.5, is wholly exempt; the savings box
     ''' pays balance 64, which it checks for.
     ''' </summary>
@@ -14924,7 +14924,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRYCLEAN (#90): overtime skips a week whose first row is truncated and pays a week given in two rows once, its 4
+    ''' DRYCLEAN: overtime skips a week whose first row is truncated and pays a week given in two rows once, its 4
     ''' double hours at twice the hourly rate of 400 / 8 (400, half of it exempt under the 5 minimum wages of 100).
     ''' </summary>
     <Fact>
@@ -14946,7 +14946,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRYCLEAN (#90): without the year's accumulations, a proportional vacation premium under its cap of 15 minimum wages
+    ''' DRYCLEAN: without the year's accumulations, a proportional vacation premium under its cap of 15 minimum wages
     ''' of 100 (6 days at 400 and 25%, 600) is exempt as paid and one above it (20 days, 2000) only up to the cap; the
     ''' anniversary premium of a period in an earlier year than today's pays that year's anniversary (12 days, 1200); and a
     ''' worker hired on 1 December is in his first year in January, so the aguinaldo, vacation and premium provisions take
@@ -14999,7 +14999,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRYCLEAN (#90): the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02); the vacation bonus
+    ''' DRYCLEAN: the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02); the vacation bonus
     ''' (6 a day) is paid to factor types SA and SE, not to S; a sickness leave of a factor type C, not a unionized CB to
     ''' SA, pays 60% of the integrated wage of 400 for 4 days (960), not 40% and 60% of the daily wage; and a type 6 payroll with no
     ''' days in the period refunds its negative net tax whole, not a non-finite amount (income 1000: 30.57 less 407.02).
@@ -15057,7 +15057,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' GARDARIO (#90): one week of 18 double hours at a daily 400 exempts half of its 1800 only up to the one week's cap of
+    ''' GARDARIO: one week of 18 double hours at a daily 400 exempts half of its 1800 only up to the one week's cap of
     ''' 5 minimum wages of 100 (500), not two weeks' cap; two captured triple hours stay 2 and pay 300; and a holiday and a
     ''' rest day worked in that week exempt nothing, as the double hours took the whole cap.
     ''' </summary>
@@ -15082,7 +15082,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' GARDARIO (#90): the anniversary premium of a 3 March 2020 hire is paid in the period of 1-15 March 2024 (the fourth
+    ''' GARDARIO: the anniversary premium of a 3 March 2020 hire is paid in the period of 1-15 March 2024 (the fourth
     ''' year's 12 days at 25% of 400, exempt under the cap), whatever today's year; and a worker hired on 1 December is in
     ''' his first year in January, so the aguinaldo, vacation and premium provisions take his factor's first row over 15 days.
     ''' </summary>
@@ -15122,7 +15122,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' GARDARIO (#90): the 2% list, typed with spaces, takes its keys whole (2 is not 02), so 1000 on 02 gives 20; and a
+    ''' GARDARIO: the 2% list, typed with spaces, takes its keys whole (2 is not 02), so 1000 on 02 gives 20; and a
     ''' captured IMSS deduction of 250 is taken as it is, leaving the 15 days worked as they were.
     ''' </summary>
     <Fact>
@@ -15152,7 +15152,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' GARDARIO's settlement (CLS_GARDARIO_fin, #90): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' GARDARIO's settlement (CLS_GARDARIO_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
     ''' leave year (15 / 365 x 31 at 365), whatever today's year; the proportional vacation of a 5 March hire counts from
     ''' his last 5 March under a culture that reads the month first; and a captured 51A of 50 is kept with 51 not captured.
     ''' </summary>
@@ -15184,7 +15184,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRATEREL_514 (#90): without annual totals a proportional premium of 0 (no vacation paid) and a captured-rule
+    ''' DRATEREL_514: without annual totals a proportional premium of 0 (no vacation paid) and a captured-rule
     ''' premium of 0 (nothing captured) exempt nothing, where the cap of 15 x 100 was booked with a taxable part of -1500.
     ''' </summary>
     <Fact>
@@ -15207,7 +15207,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRATEREL_514 (#90): a week's taxable pay in the month's second week is taxed as the first week's, the month's
+    ''' DRATEREL_514: a week's taxable pay in the month's second week is taxed as the first week's, the month's
     ''' pay so far being divided by the month's days so far (14), not by the week's 7; and a trust worker's fixed housing
     ''' credit of 3000 a month counts the 31st day at the fortnight that closes a 31-day month (16 days, 1600).
     ''' </summary>
@@ -15249,7 +15249,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRATEREL_514's and DRATEREL's settlements (#90): an F09 whose company has no former-benefits row counts 0
+    ''' DRATEREL_514's and DRATEREL's settlements: an F09 whose company has no former-benefits row counts 0
     ''' vacation days, so DVAC takes them and concept 21 is seeded for the premium, and its aguinaldo is 0; the fund
     ''' refund of a worker with a 54 balance of 5000 and no 54A balance is 5000 plus 42 twice.
     ''' </summary>
@@ -15283,7 +15283,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' HYATTrm (#90): overtime pays a week given in two rows once (6 double hours at 400 / 8 x 2, half of it exempt)
+    ''' HYATTrm: overtime pays a week given in two rows once (6 double hours at 400 / 8 x 2, half of it exempt)
     ''' and skips a week with a row marked truncated; without annual totals a premium of 900 under the cap of 15 x 100
     ''' is wholly exempt; a captured attendance bonus of 300 is paid; and the clause 26 payment's tax is charged positive,
     ''' IMP1 less CRED being what 51 withholds.
@@ -15335,7 +15335,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' HYATTrm's settlement (CLS_HYATTrm_fin, #90): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' HYATTrm's settlement (CLS_HYATTrm_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
     ''' leave year (15 / 365 x 31 at 365); a dismissal whose type gives 3 indemnity months (paid in 32) and 20 days a year
     ''' pays 32A at 20 days for each of 2 years, not the months again; and an attendance bonus captured in its second
     ''' field (250) is paid.
@@ -15363,7 +15363,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' DRYCLEAN's settlement (CLS_DRYCLEAN_fin, #90): the aguinaldo of a leave on 31 January 2024 runs from 1 January of
+    ''' DRYCLEAN's settlement (CLS_DRYCLEAN_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of
     ''' the leave year (31 days of 15/365 at 365 = 465); the savings box pays balance 64, which it checks for; and the fund
     ''' returns the worker's 5000 and twice the 200 of 42 when the company's 54A balance is missing.
     ''' </summary>
@@ -15390,7 +15390,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' JALSARA (#92): 20 overtime hours with 2 triple hours captured on 11, and 10 hours with the same capture, keep 11's
+    ''' JALSARA: 20 overtime hours with 2 triple hours captured on 11, and 10 hours with the same capture, keep 11's
     ''' Cap1 at 2 and pay 2 triple hours at a daily 400 (300), where the capture was doubled.
     ''' </summary>
     <Fact>
@@ -15410,7 +15410,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' JALSARA (#92): without annual totals a proportional premium of 250 under the cap of 15 x 100 is exempt whole, with
+    ''' JALSARA: without annual totals a proportional premium of 250 under the cap of 15 x 100 is exempt whole, with
     ''' nothing taken off the taxable pay; the anniversary premium of a 3 March 2020 hire is paid in the period of 1-15
     ''' March 2024 (12 days at 25% of 400), whatever today's year; a week's savings fund at a daily 3000 is capped at 1.3
     ''' minimum wages a day of the week (910), not at half a month's; and a worker hired on 1 December is in his first
@@ -15467,7 +15467,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' JALSARA (#92): the 2% and IETU lists, typed with spaces, take their keys whole (2 is not 02), so 1000 on 02 gives
+    ''' JALSARA: the 2% and IETU lists, typed with spaces, take their keys whole (2 is not 02), so 1000 on 02 gives
     ''' 20 and an IETU base of 1000; a captured IMSS deduction of 250 leaves the 15 days worked as they were; and a fund
     ''' loan captured on 62 charges its own 500.
     ''' </summary>
@@ -15504,7 +15504,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' JALSARA's settlement (CLS_JALSARA_fin, #92): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' JALSARA's settlement (CLS_JALSARA_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
     ''' leave year (15 / 365 x 31 at 365), whatever today's year; the proportional vacation of a 5 March hire counts from
     ''' his last 5 March under a culture that reads the month first; and 2 Sundays at 400 x 25% (200) are paid to a worker
     ''' of type B with no department, where the lists name type AB and department D1.
@@ -15552,7 +15552,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' JALDETRO (#92): overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, 300 exempt) and skips a
+    ''' JALDETRO: overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, 300 exempt) and skips a
     ''' truncated week; a rest day paid in an earlier week leaves this week's cap (5 minimum wages of 100) open, so the
     ''' fixed hours (7 at 400 / 7 x 2) take the 200 the double hours left and no more; and a fixed INFONAVIT credit of
     ''' 1000 a bimester starting on the period's last day charges that one day (2000 / 61 = 32.79), prorated once.
@@ -15583,7 +15583,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' JALDETRO (#92): a captured premium of 1000 under the 15-day cap of 1500 (minimum wage 100) exempts the 1000 it
+    ''' JALDETRO: a captured premium of 1000 under the 15-day cap of 1500 (minimum wage 100) exempts the 1000 it
     ''' pays, not the cap; a premium captured as 25% alone pays a quarter of the vacation pay 20 (2000); and under a
     ''' culture that reads the month first the anniversary premium of a 5 March hire is paid in the period of 1 to 15
     ''' March 2024 (12 days at 400 x 25%).
@@ -15628,7 +15628,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' JALDETRO (#92): a concept 01 is in neither the social welfare total, the 2% payroll tax base nor the IETU base
+    ''' JALDETRO: a concept 01 is in neither the social welfare total, the 2% payroll tax base nor the IETU base
     ''' when only 101 is listed; and a worker of no factor type is paid his general illness incapacity at 60% of the
     ''' integrated wage (420 x 5 days), not split 40/60 on the daily wage as the listed factor types are.
     ''' </summary>
@@ -15666,7 +15666,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' JALDETRO's settlement (CLS_JALDETRO_fin, #92): the aguinaldo of a leave on 30 January 2024 runs from 1 January of
+    ''' JALDETRO's settlement (CLS_JALDETRO_fin): the aguinaldo of a leave on 30 January 2024 runs from 1 January of
     ''' the leave year (30 days of 365/365 at 10 = 300) and is wholly exempt when it equals the 30 minimum wages of 10
     ''' left; a premium captured as 25% alone pays a quarter of the vacation pay 20A (1000); and the savings box pays
     ''' balance 64, which it checks for.
@@ -15696,7 +15696,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORVADEX (#92): one week of 18 double hours at a daily 400 exempts half of its 1800 only up to one week's cap of
+    ''' LORVADEX: one week of 18 double hours at a daily 400 exempts half of its 1800 only up to one week's cap of
     ''' 5 minimum wages of 100 (500); two captured triple hours stay 2 and pay 300; a holiday and a rest day worked in that
     ''' week exempt nothing, as the double hours took the whole cap; and a second run pays the same, not twice.
     ''' </summary>
@@ -15725,7 +15725,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORVADEX (#92): without the year's accumulations a captured premium of 900 is exempt whole and one of 2000 up to
+    ''' LORVADEX: without the year's accumulations a captured premium of 900 is exempt whole and one of 2000 up to
     ''' the cap of 15 minimum wages of 100; a holiday captured as 3 days (2400 at a daily 400) takes the 10-wage cap, not
     ''' the 5 of a single day; and under a month-first culture an anniversary on 5 March falls in the period of 1 to 15
     ''' March, so its premium (12 days at 25% of 100) is paid.
@@ -15778,7 +15778,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORVADEX (#92): the 2% payroll tax list takes its keys whole, typed with spaces (2 is not 02); and a worker hired
+    ''' LORVADEX: the 2% payroll tax list takes its keys whole, typed with spaces (2 is not 02); and a worker hired
     ''' on 1 December is in his first year in January, so the aguinaldo provision takes his factor's first row (15 days
     ''' of 365 over 15 days).
     ''' </summary>
@@ -15817,7 +15817,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORVADEX's settlement (CLS_LORVADEX_fin, #92): the aguinaldo of a leave on 31 January 2024 runs from 1 January of
+    ''' LORVADEX's settlement (CLS_LORVADEX_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of
     ''' the leave year (31 days of 15/365 at 365 = 465) and, at its cap of 30 wages of 15.5, is wholly exempt; and the
     ''' days worked that nobody captured are the worker's own (10), not 0.
     ''' </summary>
@@ -15840,7 +15840,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORVINOR (#92): captured paid leave (02I) is paid, not charged, as the days p_01 leaves out; a captured vacation
+    ''' LORVINOR: captured paid leave (02I) is paid, not charged, as the days p_01 leaves out; a captured vacation
     ''' premium is exempt up to 15 minimum wages and taxed above; the anniversary premium is paid in a past year's
     ''' period that holds the anniversary; and a punctuality premium cancelled with the attendance premium keeps no
     ''' taxable part.
@@ -15888,7 +15888,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORVINOR (#92): a weekly payroll in the month's second week projects the month's base from the month's pay
+    ''' LORVINOR: a weekly payroll in the month's second week projects the month's base from the month's pay
     ''' over the month's days, so a week paid at the same rate as the week before is taxed as that week alone; and the
     ''' 2% payroll tax and the IETU base take a listed key only as a whole entry, spaces after the commas allowed.
     ''' </summary>
@@ -15931,7 +15931,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORVAVEX (#92): overtime skips a week whose first row is truncated and pays a week given in two rows of 4 hours once,
+    ''' LORVAVEX: overtime skips a week whose first row is truncated and pays a week given in two rows of 4 hours once,
     ''' as 8 double hours at 400 / 8 x 2 (800, half of it exempt under the 5 minimum wages of 100).
     ''' </summary>
     <Fact>
@@ -15952,7 +15952,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORVAVEX (#92): without the year's accumulations, a vacation premium of nothing books no exemption, proportional or
+    ''' LORVAVEX: without the year's accumulations, a vacation premium of nothing books no exemption, proportional or
     ''' captured-mode, and an anniversary premium under its cap of 15 minimum wages of 100 (12 days at 400 and 25%, 1200) is
     ''' exempt as paid; a company fund share captured after the worker's adds to EX44; and a worker hired on 1 December is in
     ''' his first year in January, so the aguinaldo, vacation and premium provisions take his factor's first row.
@@ -16015,7 +16015,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORVAVEX (#92): the social-welfare, 2% and IETU lists, typed with spaces, take their keys whole (5 is not 45, 2 is
+    ''' LORVAVEX: the social-welfare, 2% and IETU lists, typed with spaces, take their keys whole (5 is not 45, 2 is
     ''' not 02), and EX49 stops at the minimum wage of the paid day.
     ''' </summary>
     <Fact>
@@ -16054,7 +16054,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORVAVEX's settlement (CLS_LORVAVEX_fin, #92): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' LORVAVEX's settlement (CLS_LORVAVEX_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
     ''' leave year, whatever the clock's year, with the leave day counted once (31 days of 15/365 at 365 = 465), and at its cap
     ''' of 30 wages of 15.5 is wholly exempt; the savings box pays balance 64, which it checks for; and under a culture that
     ''' reads the month first, the proportional vacations of a worker hired on 3 May count from the last 3 May.
@@ -16092,7 +16092,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXLEDOR (#92): overtime skips a week whose first row is truncated and pays a week given in two rows once (8 double
+    ''' IXLEDOR: overtime skips a week whose first row is truncated and pays a week given in two rows once (8 double
     ''' hours at 400 / 8 x 2, half of it exempt under the 5 x 100 cap); and paid leave captured as 2 days at 400 is paid
     ''' 800, positive, as the counted days are.
     ''' </summary>
@@ -16121,7 +16121,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXLEDOR (#92): without the year's accumulations, an anniversary premium under its cap of 15 minimum wages of 100
+    ''' IXLEDOR: without the year's accumulations, an anniversary premium under its cap of 15 minimum wages of 100
     ''' (12 x 400 x 25% = 1200) is exempt as it is and a zero premium exempts nothing; and a worker hired on 1 December is
     ''' in his first year in January, so the weekly aguinaldo and its provision take his factor's first row (15 days of
     ''' 365 over 15 days at 365).
@@ -16172,7 +16172,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXLEDOR (#92): the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02); and at month end, once
+    ''' IXLEDOR: the 2% and IETU lists take their keys whole, typed with spaces (2 is not 02); and at month end, once
     ''' the month's 69 of life insurance 58A is deducted, nothing more is.
     ''' </summary>
     <Fact>
@@ -16204,7 +16204,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXLEDOR's settlement (CLS_IXLEDOR_fin, #92): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
+    ''' IXLEDOR's settlement (CLS_IXLEDOR_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
     ''' leave year (31 days of 15/365 at 365 = 465) and, at its cap of 30 wages of 15.5, is wholly exempt; the savings box
     ''' pays balance 64, which it checks for.
     ''' </summary>
@@ -16228,7 +16228,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORROREN (#92): overtime skips a week whose first row is truncated and pays a week given in two rows once (8
+    ''' LORROREN: overtime skips a week whose first row is truncated and pays a week given in two rows once (8
     ''' double hours at 400 / 8 x 2, half of it exempt under the 5 x 100 cap); a rest day after doubles that used 200 of
     ''' the cap is exempt by its own half (200), not by the 300 left; and fixed hours 10C share the cap with the exempt
     ''' overtime already paid (300 + 200 = 500), the rest taxed.
@@ -16270,7 +16270,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORROREN (#92): paid leave 02I is paid positive, 3 captured days at 350 as the 2 days counted in DIASC; with
+    ''' LORROREN: paid leave 02I is paid positive, 3 captured days at 350 as the 2 days counted in DIASC; with
     ''' PagoVigencia SI a week's absence days are the day counts (1), not a flat 7; and a worker hired on 1 December is
     ''' in his first year in January, so the aguinaldo and vacation provisions, the proportional vacations and the weekly
     ''' aguinaldo take his factor's first row over 15 days at 365, the aguinaldo exempt only by the 100 that the year's
@@ -16339,7 +16339,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORROREN (#92): the 2% and IETU lists take their keys whole, typed with spaces (5 is not 15, 2 is not 02); the
+    ''' LORROREN: the 2% and IETU lists take their keys whole, typed with spaces (5 is not 15, 2 is not 02); the
     ''' punctuality and attendance premiums and the canteen go to the whole types CEN, CJH and CAM, not to a type C that
     ''' only starts one; and the CROC life insurance goes to the one-letter types S, A and K, not to a worker with none.
     ''' </summary>
@@ -16396,7 +16396,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORVEZA (#92): the 2% list takes its keys whole (2 is not the tail of 12); two company loans of 500 and 300 at 200
+    ''' LORVEZA: the 2% list takes its keys whole (2 is not the tail of 12); two company loans of 500 and 300 at 200
     ''' and 100 charge 300 and leave 500 between them; and captured vouchers of 500 over 1 day keep their exempt part (the
     ''' minimum wage of 100) and their taxable part on concept 45.
     ''' </summary>
@@ -16439,7 +16439,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORVEZA's settlement (CLS_LORVEZA_fin, #92): a wage raised from 400 to 500 on 20 January, with the leave on 25
+    ''' LORVEZA's settlement (CLS_LORVEZA_fin): a wage raised from 400 to 500 on 20 January, with the leave on 25
     ''' January, pays the 10 days of the period 16-31 January as 6 at the new wage and 4 at the old (4600); and captured
     ''' vouchers of 500 over 1 day keep their exempt part (the minimum wage of 100) and their taxable part on concept 45.
     ''' </summary>
@@ -16475,7 +16475,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXBEFEN (#92): a vacation premium captured as 25% with no days pays a quarter of the vacation pay (1000, so 250);
+    ''' IXBEFEN: a vacation premium captured as 25% with no days pays a quarter of the vacation pay (1000, so 250);
     ''' a fund contribution captured at 1000, with 400 of the month's exempt room left (3900 less 3500 used), books 400
     ''' exempt and 600 taxable; and the cafeteria charges a category C worker 5% of the minimum wage of 100.
     ''' </summary>
@@ -16521,7 +16521,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXBEFEN's settlement (CLS_IXBEFEN_fin, #92): a premium captured as 25% with no days pays a quarter of the vacation
+    ''' IXBEFEN's settlement (CLS_IXBEFEN_fin): a premium captured as 25% with no days pays a quarter of the vacation
     ''' amount 20A (2000, so 500); a captured balance of 2.5 vacation days at 400 pays 1000, not 2 days; and captured
     ''' vouchers of 500, under the cap of 30 minimum wages, keep their exempt part on concept 45.
     ''' </summary>
@@ -16551,7 +16551,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXRALIO (#92): overtime pays a week given in two rows once and skips a week with a row marked truncated, and
+    ''' IXRALIO: overtime pays a week given in two rows once and skips a week with a row marked truncated, and
     ''' the doubles' exempt sum adds what each week exempts (200, 200, then the 100 left of 5 x 100); a weekly payroll
     ''' in the month's second week projects the month's base from the month's pay over the month's days, so a week paid
     ''' at the same daily rate as the week before is taxed as that week alone.
@@ -16597,7 +16597,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXRALIO (#92): without the year's accumulations, a proportional premium of 900 (3600 of vacations at 25%) under
+    ''' IXRALIO: without the year's accumulations, a proportional premium of 900 (3600 of vacations at 25%) under
     ''' its cap of 15 minimum wages of 100 is exempt as it is and one of 3000 only up to the cap, and a captured-mode
     ''' premium of 900 is exempt whole with nothing taxed; a premium captured on the payroll in days (20 at 400 and 25%)
     ''' is exempt only up to the cap.
@@ -16633,7 +16633,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXRALIO (#92): the 2% payroll tax and the IETU bases take a concept only when its key is a whole entry of their
+    ''' IXRALIO: the 2% payroll tax and the IETU bases take a concept only when its key is a whole entry of their
     ''' lists: of "11, 21" concept 21 counts and concept 1 does not.
     ''' </summary>
     <Fact>
@@ -16659,7 +16659,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXRALIO's settlement (#92): the savings box pays the balance of its deduction 64; captured vouchers of 1000
+    ''' IXRALIO's settlement: the savings box pays the balance of its deduction 64; captured vouchers of 1000
     ''' under the cap of 30 minimum wages of 100 keep their exempt part on concept 45, none of it taxed; and an F09 of
     ''' a worker with one year and eight months takes the first year's row of the former benefits (4 more vacation and
     ''' 5 more aguinaldo days), not the second's.
@@ -16700,7 +16700,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' LORVAVEX (#92): a January 2024 run's IMSS provision takes the rates in force at the period's end (1% of the
+    ''' LORVAVEX: a January 2024 run's IMSS provision takes the rates in force at the period's end (1% of the
     ''' integrated wage a day for 15 days), not today's (3%), as its fee and the other classes of the round do.
     ''' </summary>
     <Fact>
@@ -16734,7 +16734,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' IXBEFEN, LORVINOR and LORVEZA's settlement (CLS_IXBEFEN, CLS_LORVINOR, CLS_LORVEZA_fin, #92): a hire date whose day
+    ''' IXBEFEN, LORVINOR and LORVEZA's settlement (CLS_IXBEFEN, CLS_LORVINOR, CLS_LORVEZA_fin): a hire date whose day
     ''' and month are today's gives today as the last anniversary, and a 25 March hire gives a 25 March under a culture
     ''' that reads the month first.
     ''' </summary>

@@ -274,7 +274,7 @@ Public Class Part009Tests
     End Sub
 
     ''' <summary>
-    ''' CLS_CALCULO.AfectaRemanenteExtras (#72): an amount applied to a worker's remainder of extras changes it once, and the
+    ''' CLS_CALCULO.AfectaRemanenteExtras: an amount applied to a worker's remainder of extras changes it once, and the
     ''' remainder it gives back is the one kept.
     ''' </summary>
     <Fact>

@@ -7,7 +7,7 @@ Imports LORVAVEX.PROCNASA.BackgroundTask
 
 Namespace InvertNomina.Forms
     ''' <summary>
-    ''' The layout that the menu's plainer screens (issue 16) share: their buttons on the ribbon, a
+    ''' The layout that the menu's plainer screens share: their buttons on the ribbon, a
     ''' row of captioned fields over a grid in the client panel, the company, year and month they
     ''' ask for, and the grid bound to the table that a business class reports.
     ''' </summary>
