@@ -91,12 +91,13 @@ Public Class NR850015
 
                 Dim strFiltro As String = CadenaFiltro
                 ' Only the first clause of CadenaFiltro survives here, renamed to the column names
-                ' the procedure expects. T.cve342 and T.cve110 (Centro Costo, Puesto) have no
-                ' replacement and pass through as they are.
+                ' the procedure expects.
                 strFiltro = strFiltro.Replace("T.cve340", "CLAVE_COMPANIA")
                 strFiltro = strFiltro.Replace("T.cve111", "CLAVE_SUCURSAL")
                 strFiltro = strFiltro.Replace("T.cve329", "CLAVE_FACTOR")
                 strFiltro = strFiltro.Replace("T.cve109", "CLAVE_DEPTO")
+                strFiltro = strFiltro.Replace("T.cve342", "CLAVE_CENTRO")
+                strFiltro = strFiltro.Replace("T.cve110", "CLAVE_PUESTO")
                 strFiltro = strFiltro.Replace("N.cve118", "/")
                 strFiltro = Mid(strFiltro, 1, InStr(strFiltro, "/") - 6)
 
