@@ -184,6 +184,8 @@ Public Class NR850018
                 CadenaFiltro = CadenaFiltro.Replace("T.cve111", "CLAVE_SUCURSAL")
                 CadenaFiltro = CadenaFiltro.Replace("T.cve329", "CLAVE_FACTOR")
                 CadenaFiltro = CadenaFiltro.Replace("T.cve109", "CLAVE_DEPTO")
+                CadenaFiltro = CadenaFiltro.Replace("T.cve342", "CLAVE_CENTRO")
+                CadenaFiltro = CadenaFiltro.Replace("T.cve110", "CLAVE_PUESTO")
                 CadenaFiltro = CadenaFiltro.Replace("DV.CLAVE", "CLAVE_DIVISION")
                 CadenaFiltro = CadenaFiltro.Replace("u.clave_jefe", "CLAVE_SUPERVISOR")
 
