@@ -203,6 +203,25 @@ Public Class Part003Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The payroll receipts (850016, 850018, 86B) of a calculated period, grouped by cost center or by position: Aceptar sends the procedure
+    ''' the filter (@FILTRORT) on its column names, CLAVE_CENTRO and CLAVE_PUESTO, as for the other groupings, not on the workers' query's aliases.
+    ''' </summary>
+    <Fact>
+    Public Sub TheReceiptsByCostCenterOrPositionFilterOnTheProceduresColumns()
+        gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        For Each codigo In {"850016", "850018", "86B"}
+            For Each agrupacion In {New With {.Indice = 3, .Columna = "(CLAVE_CENTRO in ("}, New With {.Indice = 5, .Columna = "(CLAVE_PUESTO in ("}}
+                Dim F As Form = LORVAVEX.ESPIRIT.REPNOM.SUB_MAIN.GetForma(codigo)
+                Part010ReportTests.Imprime(F, Sub(x)
+                                                  Control(Of ComboBox)(x, "cmbPeriodos").Text = "202401"
+                                                  Control(Of ComboBox)(x, "cmbAgrupacion").SelectedIndex = agrupacion.Indice
+                                              End Sub, "btnAceptar")
+                Assert.StartsWith(agrupacion.Columna, CStr(F.GetType().GetField("CadenaFiltro", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F)))
+            Next
+        Next
+    End Sub
+
     ''' <summary>The receipt screens take a payroll type with no periods yet: the period list is left empty, and the screen stays.</summary>
     <Theory>
     <InlineData("850015")>
