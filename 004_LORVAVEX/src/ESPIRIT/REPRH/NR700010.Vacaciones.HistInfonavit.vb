@@ -178,7 +178,7 @@ Partial Public Class NR700010
                     .anio_inicio = IIf(Not IsDBNull(dr("periodo_ini")), dr("periodo_ini"), "")
                     .anio_fin = IIf(Not IsDBNull(dr("periodo_fin")), dr("periodo_fin"), "")
                     .fecha_inicio = IIf(Not IsDBNull(dr("fecha_ini")), dr("fecha_ini"), "")
-                    .dias = IIf(Not IsDBNull(dr("duracion")), dr("duracion"), "0")
+                    .duracion = IIf(Not IsDBNull(dr("duracion")), dr("duracion"), "0")
                     .fecha_final = IIf(Not IsDBNull(dr("fecha_fin")), dr("fecha_fin"), "")
                     .Numero = IIf(Not IsDBNull(dr("saldo")), dr("saldo"), "0")
                     .diasbim = IIf(Not IsDBNull(dr("antiguedad")), dr("antiguedad"), "0")

@@ -108,6 +108,7 @@ Partial Public Class CLS_CATALOGOS
     Public Property diasbim As Object
     Public Property diciembre As Object
     Public Property Dirigido As Object
+    Public Property duracion As Object
     Public Property edo_civil As Object
     Public Property ejercicio As Object
     Public Property enero As Object
