@@ -143,6 +143,26 @@ Public Class Part004Tests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' 70 imports a vacations sheet (Hist_Vacaciones, as 72 writes it) whose row takes 7 days from 04/03/2024 to 11/03/2024, over a rest
+    ''' day: the vacation keeps its 7 days (duracion), not the 8 that its dates span.
+    ''' </summary>
+    <Fact>
+    Public Sub AnImportedVacationKeepsItsDuration()
+        Directory.CreateDirectory(Path.Combine(Application.StartupPath, "exportar"))
+        File.WriteAllText(Path.Combine(Application.StartupPath, "exportar", "Hist_Vacaciones.xls"),
+            "clave_trabajador,anio,periodo_ini,periodo_fin,fecha_ini,duracion,fecha_fin,saldo,antiguedad,dias_vacaciones,empresa" & vbLf &
+            "1001,1,2023,2024,04/03/2024,7,11/03/2024,5,1,12,01" & vbLf)
+        Try
+            Assert.DoesNotContain(Importa(Nothing, 16, "Hist_Vacaciones.xls"), Function(v) v.StartsWith("NR700011"))
+            Assert.Equal(7L, CLng(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT duracion FROM dbVACACIONES WHERE CLAVE_TRABAJADOR = '1001' " &
+                "AND fecha_inicial = '2024-03-04 00:00:00'", gCONFIG.SystemConnectionString)))
+        Finally
+            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM dbVACACIONES WHERE CLAVE_TRABAJADOR = '1001' AND fecha_inicial = '2024-03-04 00:00:00'; " &
+                "DELETE FROM dbAUSENTISMOS WHERE cve146 = '1001' AND tipo = 'V' AND fha194 BETWEEN '2024-03-04' AND '2024-03-12'; DELETE FROM dbVACACIONES_SALDOS WHERE CLAVE_TRABAJADOR = '1001' AND ANIO = 1", gCONFIG.SystemConnectionString)
+        End Try
+    End Sub
+
     ''' <summary>Revisar of a Carga Inicial over a catalog that holds rows (the departments), answered No: Abrir is enabled again, to open another sheet.</summary>
     <Fact>
     Public Sub ACargaInicialNotConfirmedGivesAbrirBack()
