@@ -23,13 +23,15 @@ Public Class Part005Tests
 
     <Fact>
     Public Sub WorkerIsReadAndOnlyAVigenteOneIsActive()
-        Exec("INSERT INTO dbENC77 (NUM_DOC, cve107, txt91, txt92, txt93, fha90, cve343) VALUES (501, '501', 'PEREZ', 'LOPEZ', 'ANA', '2020-01-15 00:00:00', 'SI')")
+        Exec("INSERT INTO dbENC76 (NUM_DOC, fha146) VALUES (501, '1990-04-02 00:00:00')")
+        Exec("INSERT INTO dbENC77 (NUM_DOC, cve107, txt91, txt92, txt93, fha90, cve343, num76) VALUES (501, '501', 'PEREZ', 'LOPEZ', 'ANA', '2020-01-15 00:00:00', 'SI', 501)")
         Exec("INSERT INTO dbENC77 (NUM_DOC, cve107, txt91, txt92, txt93, fha90, cve343) VALUES (502, '502', 'RUIZ', 'SOTO', 'EVA', '2021-03-01 00:00:00', 'NO')")
         Dim bo As New CLS_TrabajadorBusinessObject
 
         Dim activo As CLS_TrabajadorInfo = bo.GetTrabajadorActivo(501)
         Assert.Equal("ANA", activo.Nombre)
         Assert.Equal(#1/15/2020#, activo.FechaIngreso)
+        Assert.Equal(#4/2/1990#, activo.FechaNacimiento)
         Assert.Null(bo.GetTrabajadorActivo(502))
         Assert.False(bo.GetTrabajador(502).Activo)
         Assert.Null(bo.GetTrabajador(503))

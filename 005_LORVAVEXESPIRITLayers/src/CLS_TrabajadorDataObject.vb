@@ -27,7 +27,7 @@ Public Class CLS_TrabajadorDataObject
             ' digits and a sign. cve107 is converted to nvarchar(10), the same form
             ' GetTrabajadoresActivosTable returns as CLAVE_TRABAJADOR.
             Dim cmdText As String = _
-                String.Format("select kdx.* from dbENC77 kdx where (convert(nvarchar(10), kdx.cve107)={0});", _
+                String.Format("select kdx.*, rh.fha146 from dbENC77 kdx left join dbENC76 rh on (kdx.num76 = rh.num_doc) where (convert(nvarchar(10), kdx.cve107)={0});", _
                           ClaveTrabajador)
 
             Dim t As DataTable = ExecuteDatatable(cmdText, Nothing, Nothing)
@@ -44,7 +44,7 @@ Public Class CLS_TrabajadorDataObject
                 Result.Materno = Convert.ToString(t.Rows(0)("txt92"))
                 Result.Nombre = Convert.ToString(t.Rows(0)("txt93"))
                 Result.FechaIngreso = CType(t.Rows(0)("fha90"), Date)
-                Result.FechaNacimiento = CType(t.Rows(0)("fha90"), Date)
+                Result.FechaNacimiento = IIf(Not IsDBNull(t.Rows(0)("fha146")), t.Rows(0)("fha146"), Nothing)
                 ' ClaveTurno is always a single space here and is never read from the row.
                 Result.ClaveTurno = " "
 
