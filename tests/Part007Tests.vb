@@ -185,11 +185,14 @@ Public Class Part007Tests
         Dim chk As New CLS_CHKInvertNominaBAL
         Dim percents As New List(Of Short)
         AddHandler chk.ProgressPercent, Sub(p) percents.Add(p)
+        SqlHelper.ExecuteNonQuery("INSERT INTO dbREPORTS (Id, Name, ReportType, SQLStatement, ActualizarPorChk) VALUES (7001, 'IMPORTNOMINAMAX', 1, 'usp_RPT_IMPORTNOMINAMAX', 1)", CONFIG.SystemConnectionString)
 
         Assert.Equal(2, chk.ExecuteAssemblyBookStructure())
         Assert.Equal(100S, percents.Last)
         Assert.Equal("ReciboNomina_INV", Scalar("SELECT HeaderTableName FROM dbBOOKS WHERE Name = 'ReciboNomina_INV'"))
         Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM dbREPORTS WHERE Name = 'NOMIEXCELRECIBO'")))
+        Assert.Equal("IMPORTNOMINAMAX", Scalar("SELECT Name FROM dbREPORTS WHERE Id = 7001"))
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM dbREPORTS WHERE Name = 'REPDETALLEVISOR'")))
         Dim options As Integer = CInt(Scalar("SELECT COUNT(*) FROM dbMENU WHERE ProgramCode = 'InvertNomina'"))
         Assert.Equal(135, options)
         Assert.Equal("&USR &PASS CHK_INVERT", Scalar("SELECT Arguments FROM dbMENU WHERE Code = '2802010002'"))

@@ -774,9 +774,10 @@ Public Class CLS_VisorSatNomina_DAL
             Dim lcConsultaDetVisor As String = My.Resources.DETALLE_VISOR
             Dim cBALReports As New LORVAVEX.CONSOFT.CoreFoundation.eBook.BusinessLayer.CLS_ReportBAL()
             Dim lrReportInfos As LORVAVEX.CONSOFT.CoreFoundation.eBook.EntityObjects.CLS_ReportInfo =
-                cBALReports.GetReport("IMPORTNOMINAMAX")
+                cBALReports.GetReport("REPDETALLEVISOR")
             If lrReportInfos Is Nothing Then
                 lrReportInfos = New LORVAVEX.CONSOFT.CoreFoundation.eBook.EntityObjects.CLS_ReportInfo
+                lrReportInfos.ActualizarPorChk = True
             End If
             lrReportInfos.Name = "REPDETALLEVISOR"
             lrReportInfos.Description = "Reporte detalle visor"
@@ -808,8 +809,8 @@ Public Class CLS_VisorSatNomina_DAL
             qInfo.Obligatorio = True
             lstFil.Add(qInfo)
             Dim lnAfectados As Integer = 0
-            ' Save runs only when the loaded or new object has ActualizarPorChk set. Otherwise the
-            ' report catalogue is left unchanged.
+            ' A missing report is created; an existing one is saved only when its stored
+            ' ActualizarPorChk is set. Otherwise the report catalogue is left unchanged.
             If lrReportInfos.ActualizarPorChk Then
                 lnAfectados = cBALReports.Save(lrReportInfos, lstFil)
             End If
