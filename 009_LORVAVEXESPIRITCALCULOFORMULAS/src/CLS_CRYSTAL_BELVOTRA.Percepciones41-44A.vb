@@ -793,9 +793,9 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
                     End If
 
                 Else
-                    ' This uses the same 54 and 71 figures and precedence as the worker's
-                    ' settlement, so with equal inputs both settlements come out equal.
-                    .Total = mCONCEPTOS.Item("54").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
+                    ' This uses the worker's settlement formula and precedence, on the company's
+                    ' 54A and 71.
+                    .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
 
                 End If
 
