@@ -597,7 +597,7 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                     mc43A.Total = 0
                 End If
             Else
-                mc43A.Total = mCONCEPTOS.Item("54").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
+                mc43A.Total = mCONCEPTOS.Item("54A").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
             End If
         Catch ex As Exception
             MessageBox.Show("p_43A_LiquidacionFondoAhorroEmpresa : " & ex.Message)
