@@ -430,10 +430,10 @@ Partial Public Class CLS_CRYSTAL_BELVOTRA
 
             With mCONCEPTOS.Item("02I")
                 If .Capturado = True Then
-                    ' Captured days go to DIASC and are negated.
+                    ' Captured days go to DIASC and are paid, as the counted ones are.
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario) * -1
+                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario)
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
