@@ -532,7 +532,7 @@ Partial Public Class CLS_CRYSTAL_CUN2
             If concepto.Capturado = True Then
                 If concepto.Cap1 <> 0 Then
                     mCONCEPTOS.Item("DIASC").Total = concepto.Cap1
-                    concepto.Total = concepto.Cap1 * mTRABAJADOR.SueldoDiario * -1
+                    concepto.Total = concepto.Cap1 * mTRABAJADOR.SueldoDiario
                 Else
                     If concepto.Cap2 <> 0 Then
                         concepto.Total = concepto.Cap2
