@@ -443,12 +443,12 @@ Partial Public Class CLS_CRYSTAL_INS : Implements I_FORMULARIO
                                          ByVal mSALDOS As CLS_SALDOS_COLLECTION,
                                          ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
         Try
-            ' The captured branch follows 02A, with DIASC as the day count.
+            ' The captured branch follows 02A, with DIASC as the day count, but pays the days.
             With mCONCEPTOS.Item("02I")
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = .Cap1
-                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario) * (-1)
+                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario)
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
