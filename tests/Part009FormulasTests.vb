@@ -7452,6 +7452,52 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
+    ''' CRYSTAL_BELVOTRA, CRYSTAL_CUN2 and CRYSTAL_INS: paid-leave days, left out of the days in force that the salary
+    ''' pays, are paid by 02I at the daily wage (2 days at 400), whether captured as days or taken from DIASC.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalBelvotraCun2AndInsPayPaidLeaveDaysCapturedOrNot()
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        For Each capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            For Each C As CLS_COLLECTION_CONCEPTOS In {L, M, N}
+                C.Item("02I").Capturado = capturado
+                C.Item("02I").Cap1 = If(capturado, 2, 0)
+                C.Item("DIASC").Total = If(capturado, 0, 2)
+            Next
+            Call New CLS_CRYSTAL_BELVOTRA().p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Call New CLS_CRYSTAL_CUN2().p_02I_PermisoCSueldo(T, New CLS_PERIODO, M, Nothing, Nothing, Nothing)
+            Call New CLS_CRYSTAL_INS().p_02I_PermisoCSueldo(T, New CLS_PERIODO, N, Nothing, Nothing, Nothing)
+            For Each C As CLS_COLLECTION_CONCEPTOS In {L, M, N}
+                Assert.Equal(800.0, C.Item("02I").Total)
+                Assert.Equal(800.0, C.Item("02I").Gravado)
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_BELVOTRA and CRYSTAL_CUN_034: the company's savings fund settlement 43A, not captured, is the company's
+    ''' own accumulation 54A (1200) less half of 71 (200), not the worker's 54 (1000).
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalBelvotraAndCun034SettleTheCompanyFundFromTheCompanyBalance()
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("43A 54 54A 71", "43A", "54 54A 71")
+        Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("43A 54 54A 71", "43A", "54 54A 71")
+        For Each C As CLS_COLLECTION_CONCEPTOS In {L, M}
+            C.Item("54").AcumuladoAnual = 1000
+            C.Item("54A").AcumuladoAnual = 1200
+            C.Item("71").Total = 200
+        Next
+        Call New CLS_CRYSTAL_BELVOTRA().p_43A_LiquidacionFondoAhorroEmpresa(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+        Call New CLS_CRYSTAL_CUN_034().p_43A_LiquidacionFondoAhorroEmpresa(T, New CLS_PERIODO, M, Nothing, Nothing, Nothing)
+        Assert.Equal(1100.0, L.Item("43A").Total)
+        Assert.Equal(1100.0, M.Item("43A").Total)
+    End Sub
+
+    ''' <summary>
     ''' CRYSTAL_B2B_513: a settlement's aguinaldo runs over the leave year (a leave on 31 December of last year pays
     ''' the whole year, 15 days at 400, 3000 of it exempt), and an aguinaldo of exactly the 30-day cap is all exempt.
     ''' </summary>
