@@ -276,9 +276,7 @@ Partial Public Class CLS_CRYSTAL_CIS_506
                         End If
 
                         If .Item("50").Cap1 <> 0 Then
-                            ' Cap1 itself is overwritten with the net of CHEQ, so CHEQ must
-                            ' already hold this run's value.
-                            .Item("50").Cap1 = .Item("50").Cap1 - .Item("CHEQ").Total
+                            ' Cap1 already holds the amount net of CHEQ, so it is used as it is.
                             .Item("50").Total = .Item("50").Cap1
                             .Item("50").Capturado = True
                             .Item("50").InsertIncidencia(mTRABAJADOR.Clave)
