@@ -318,9 +318,8 @@ Partial Public Class CLS_CRYSTAL_CUN2 : Implements I_FORMULARIO
 
 
                     If mCONCEPTOS.Item("50").Cap1 <> 0 Then
-                        ' Cap1 is reduced in place and recorded as an incidence, so every call
-                        ' subtracts the current CHEQ total from it again.
-                        mCONCEPTOS.Item("50").Cap1 -= .Item("CHEQ").Total
+                        ' Cap1 already holds the amount net of CHEQ, so it is used as it is and
+                        ' recorded as an incidence.
                         .Item("50").Total = mCONCEPTOS.Item("50").Cap1
                         mCONCEPTOS.Item("50").Capturado = True
                         mCONCEPTOS.Item("50").InsertIncidencia(mTRABAJADOR.Clave)
