@@ -225,10 +225,8 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                         .Item("61").InsertIncidencia(mTRABAJADOR.Clave)
                     End If
                     If .Item("50").Cap1 <> 0 Then
-                        ' Each run subtracts CHEQ again from the stored Cap1 and saves the result
-                        ' as an incidence. For example, Cap1 500 and CHEQ 100 become 400, and a
-                        ' second run gives 300.
-                        .Item("50").Cap1 = .Item("50").Cap1 - .Item("CHEQ").Total
+                        ' Cap1 already holds the amount net of CHEQ, so it is used as it is and
+                        ' saved as an incidence. For example, Cap1 400 gives 400 on every run.
                         .Item("50").Total = .Item("50").Cap1
                         .Item("50").Capturado = True
                         .Item("50").InsertIncidencia(mTRABAJADOR.Clave)
