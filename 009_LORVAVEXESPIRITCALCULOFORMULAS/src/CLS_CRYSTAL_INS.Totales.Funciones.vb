@@ -321,9 +321,7 @@ Partial Public Class CLS_CRYSTAL_INS
 
                 'OBJETOS PARA CALCULAR MONEDA EXTRANJERA
                 If OBJETO_CONCEPTOS("50").Cap1 <> 0 Then
-                    ' Cap1 is overwritten with the reduced amount, so CHEQ must already hold this
-                    ' period's value.
-                    OBJETO_CONCEPTOS("50").Cap1 = OBJETO_CONCEPTOS("50").Cap1 - OBJETO_CONCEPTOS("CHEQ").Total
+                    ' Cap1 already holds the amount net of CHEQ, so it is used as it is.
                     OBJETO_CONCEPTOS("50").Total = OBJETO_CONCEPTOS("50").Cap1
                     OBJETO_CONCEPTOS("50").Capturado = True
                     OBJETO_CONCEPTOS("50").InsertIncidencia(mTRABAJADOR.Clave)
