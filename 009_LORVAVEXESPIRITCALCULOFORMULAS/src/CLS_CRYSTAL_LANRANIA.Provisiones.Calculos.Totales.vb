@@ -440,9 +440,8 @@ Partial Public Class CLS_CRYSTAL_LANRANIA
                 End If
 
                 If mc_dnom("50").Cap1 <> 0 Then
-                    ' The stored capture is overwritten with itself minus CHEQ and saved as an
-                    ' incidence. CHEQ must already hold this run's amount.
-                    mc_dnom("50").Cap1 = mc_dnom("50").Cap1 - mc_dnom("CHEQ").Total
+                    ' The stored capture already holds the amount net of CHEQ, so it is used as
+                    ' it is and saved as an incidence.
                     mc_dnom("50").Total = mc_dnom("50").Cap1
                     mc_dnom("50").Capturado = True
                     mc_dnom("50").InsertIncidencia(mTRABAJADOR.Clave)
