@@ -549,8 +549,7 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
 
                         ' 50
                         If mCONCEPTOS("50").Cap1 <> 0 Then
-                            ' CHEQ must already be calculated before this runs.
-                            mCONCEPTOS("50").Cap1 = mCONCEPTOS("50").Cap1 - mCONCEPTOS("CHEQ").Total
+                            ' Cap1 already holds the amount net of CHEQ, so it is used as it is.
                             mCONCEPTOS("50").Total = mCONCEPTOS("50").Cap1
                             mCONCEPTOS("50").Capturado = True
                             mCONCEPTOS("50").InsertIncidencia(mTRABAJADOR.Clave)
