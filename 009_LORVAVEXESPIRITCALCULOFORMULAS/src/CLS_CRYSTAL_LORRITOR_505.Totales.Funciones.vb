@@ -242,9 +242,8 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
                         .Item("61").InsertIncidencia(mTRABAJADOR.Clave)
                     End If
                     If .Item("50").Cap1 <> 0 Then
-                        ' Cap1 is overwritten with the amount less CHEQ and saved as an incidence,
-                        ' so the captured value itself changes on each pass through here.
-                        .Item("50").Cap1 = .Item("50").Cap1 - .Item("CHEQ").Total
+                        ' Cap1 already holds the amount net of CHEQ, so it is used as it is and
+                        ' saved as an incidence.
                         .Item("50").Total = .Item("50").Cap1
                         .Item("50").Capturado = True
                         .Item("50").InsertIncidencia(mTRABAJADOR.Clave)
