@@ -6678,6 +6678,38 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
+    ''' The CRYSTAL clients' pay in foreign currency, run again on what the first run kept, as a recalculation of the
+    ''' period runs it: 100 dollars at 20 make 01A 2000, whose half, 1000, goes to 61, and the cash in 50 is the 900
+    ''' captured, or else 61 less the cheque's 700, kept as its capture; the second run gives the same 900 or 300.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalForeignPayLeavesTheSameCashWhenRunAgain()
+        Dim cambio As Double = gPARAMS02.TipoCambio
+        gPARAMS02.TipoCambio = 20
+        Try
+            ' The messages of the captures that the stand-in doesn't keep are closed.
+            Using Mensajes As New Timer With {.Interval = 50, .Enabled = True}
+                AddHandler Mensajes.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList().ForEach(Sub(M) M.Close())
+                For Each F As Object In {New CLS_CRYSTAL_CIS_506, New CLS_CRYSTAL_CUN2, New CLS_CRYSTAL_CUN_034, New CLS_CRYSTAL_INS, New CLS_CRYSTAL_LANRANIA, New CLS_CRYSTAL_LANRANIA_512, New CLS_CRYSTAL_LORRITOR_505}
+                    For Each Caso As Double() In {New Double() {900, 900}, New Double() {0, 300}}
+                        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("01A 61 65A 50 CHEQ", "01A 50", "61 65A")
+                        C.Item("01A").Cap1 = 100
+                        C.Item("50").Cap1 = Caso(0)
+                        C.Item("CHEQ").Total = 700
+                        For corrida As Integer = 1 To 2
+                            F.c_01A_DIVISAS_EXTRANJERAS_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+                            Assert.Equal(1000.0, C.Item("61").Total)
+                            Assert.Equal(Caso(1), C.Item("50").Total)
+                        Next
+                    Next
+                Next
+            End Using
+        Finally
+            gPARAMS02.TipoCambio = cambio
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' CRYSTAL_LORRITOR_505: without the year's accumulations, an anniversary premium under its cap (15 UMA of 100)
     ''' is exempt as it is and one above it only up to the cap; no premium exempts nothing; and company 009's premium is
     ''' its daily share by the days from 16 January 2014 to the anniversary in the period's own year.
