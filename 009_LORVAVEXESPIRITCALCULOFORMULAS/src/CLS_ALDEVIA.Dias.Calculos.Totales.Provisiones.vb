@@ -171,7 +171,9 @@ Partial Public Class CLS_ALDEVIA : Implements I_FORMULARIO
                 Dim xConceptot As String
                 xConceptot = gPARAMS02.ConceptosPrevisionSocial
 
-                For Each ii In xConceptot
+                ' The list is split on commas, spaces dropped, and each entry is looked up as
+                ' its own concept key.
+                For Each ii In Replace(xConceptot, " ", "").Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
                     .Item("49").Total += .Item(ii).Total
                 Next
 
