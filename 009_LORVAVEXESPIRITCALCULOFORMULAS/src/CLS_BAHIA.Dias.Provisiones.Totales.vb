@@ -26,10 +26,10 @@ Partial Public Class CLS_BAHIA : Implements I_FORMULARIO
                 septimo = oCONCEPTOS("DVIG").Total / 6
             End If
 
-            ' These two assignments run whatever PagoVigencia holds. Cap1 gets DNOM / 6 and Total
-            ' gets DVIG / 6. Example: with DVIG = 12, SEPD.Total = 2.
+            ' Cap1 gets DNOM / 6 whatever PagoVigencia holds, and Total the sixth of the days
+            ' PagoVigencia picks. Example: with PagoVigencia "SI" and DVIG = 12, SEPD.Total = 2.
             oCONCEPTOS("SEPD").Cap1 = oCONCEPTOS("DNOM").Total / 6
-            oCONCEPTOS("SEPD").Total = oCONCEPTOS("DVIG").Total / 6
+            oCONCEPTOS("SEPD").Total = septimo
 
             If gPARAMS02.PagoVigencia = "NO" Then
 
