@@ -178,6 +178,9 @@ Partial Public Class CLS_CRYSTAL_B2B_513 : Implements I_FORMULARIO
                         ' gives 10,000, and the daily figure is half of that, 5,000.
                         mCONCEPTOS("01A").Total = mCONCEPTOS("01A").Cap1 * gPARAMS02.TipoCambio
                         mSUELDO_INTEGRADO_DIARIO = mCONCEPTOS("01A").Total / 2
+                    ElseIf mCONCEPTOS("01A").Cap2 <> 0 Then
+                        mCONCEPTOS("01A").Total = mCONCEPTOS("01A").Cap2
+                        mSUELDO_INTEGRADO_DIARIO = mCONCEPTOS("01A").Total / 2
                     ElseIf mCONCEPTOS("01A").Cap3 <> 0 Then
                         mCONCEPTOS("01A").Total = mCONCEPTOS("01A").Cap3
                         mSUELDO_INTEGRADO_DIARIO = mCONCEPTOS("01A").Total / 2
