@@ -321,10 +321,11 @@ Partial Public Class CLS_CRYSTAL_DRANORO
 
                             mCONCEPTOS.Item("EX42").Total = mCONCEPTOS.Item("42").Exento
 
-                            ' The taxable part is added to PSGR before the payroll-type-6 reset,
-                            ' so that reset does not take it back out of PSGR.
+                            ' The taxable part is added to PSGR, and the payroll-type-6 reset takes
+                            ' it back out with the fund it clears.
                             mCONCEPTOS.Item("PSGR").Total += (mCONCEPTOS.Item("42").Total - mCONCEPTOS.Item("EX42").Total)
                             If mPERIODO.TipoNomina = 6 Then
+                                mCONCEPTOS.Item("PSGR").Total -= (mCONCEPTOS.Item("42").Total - mCONCEPTOS.Item("EX42").Total)
                                 mCONCEPTOS.Item("42").Total = 0
                                 mCONCEPTOS.Item("EX42").Total = 0
                                 mCONCEPTOS.Item("42").Exento = 0
