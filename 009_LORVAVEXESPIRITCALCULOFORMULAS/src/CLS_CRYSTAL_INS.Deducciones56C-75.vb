@@ -56,13 +56,13 @@ Partial Public Class CLS_CRYSTAL_INS
 
                             ' And binds tighter than Or, so this reads as two groups joined by
                             ' Or. The first is category S with a nonzero CuotaSindicalMonto
-                            ' and a company outside 001, 002, 003, 004, 006 and 012. The
+                            ' and a company outside 001, 002, 003, 004, 005, 006 and 012. The
                             ' second is company 005 with a branch other than 005, and that
                             ' group gets the flat amount with no category or amount check.
                             If .CategoriaFactor.Trim = "S" And gPARAMS02.CuotaSindicalMonto <> 0 And
                                 (mTRABAJADOR.ClaveCompania.Trim <> "001" And mTRABAJADOR.ClaveCompania.Trim <> "002" And
                                 mTRABAJADOR.ClaveCompania.Trim <> "003" And mTRABAJADOR.ClaveCompania.Trim <> "004" And
-                                 mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") Or
+                                 mTRABAJADOR.ClaveCompania.Trim <> "005" And mTRABAJADOR.ClaveCompania.Trim <> "006" And mTRABAJADOR.ClaveCompania.Trim <> "012") Or
                                  (mTRABAJADOR.ClaveCompania.Trim = "005" And mTRABAJADOR.ClaveSucursal.Trim <> "005") Then
 
                                 mCONCEPTOS.Item("58").Total = gPARAMS02.CuotaSindicalMonto
