@@ -60,6 +60,35 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
+    ''' ALDEVIA: the social-welfare list "27, 45," adds its two keys into 49 (200 and 1000), exempt up to 7 days of the
+    ''' minimum wage of 100 and taxed above it.
+    ''' </summary>
+    <Fact>
+    Public Sub AldeviaAddsEachKeyOfTheSocialWelfareList()
+        Dim Antes As Object() = {gPARAMS02.ConceptosPrevisionSocial, gPARAMS02.SalarioMinimoDf}
+        gPARAMS02.ConceptosPrevisionSocial = "27, 45,"
+        gPARAMS02.SalarioMinimoDf = 100
+        ' A key the list does not hold shows its message modally: closed, so that the test fails rather than waits.
+        Using mensajes As New Timer With {.Interval = 200}
+            AddHandler mensajes.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList().ForEach(Sub(x) x.Close())
+            mensajes.Start()
+            Try
+                Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC DPEND 27 45 49 EX49 EXEN PGR1", "27 45", "")
+                W.Item("DVIG").Total = 7
+                W.Item("27").Total = 200
+                W.Item("45").Total = 1000
+                Call New CLS_ALDEVIA().c_49_PREVISION_SOCIAL_(New CLS_TRABAJADORc, New CLS_PERIODO, W)
+                Assert.Equal(1200.0, W.Item("49").Total)
+                Assert.Equal(700.0, W.Item("EX49").Total)
+                Assert.Equal(500.0, W.Item("PGR1").Total)
+            Finally
+                gPARAMS02.ConceptosPrevisionSocial = Antes(0)
+                gPARAMS02.SalarioMinimoDf = Antes(1)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' A worker whose payroll is not calculated (on incapacity) gets only the day counts: CRYSTAL_INS
     ''' and REEF28 write his incapacity and absence days (REEF28 his vacation days too) and
     ''' clear the pay of his payment kind, card or cheque in CHEQ, cash in TOTA.
@@ -182,6 +211,26 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
+    ''' CRYSTAL_INS: a union worker (category S) of company 005's branch 005 pays the union dues (150) at the month's end
+    ''' alone.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalInsChargesBranch005sDuesAtTheMonthsEnd()
+        Dim Antes As Double = gPARAMS02.CuotaSindicalMonto
+        gPARAMS02.CuotaSindicalMonto = 150
+        Try
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400, .ClaveCompania = "005", .ClaveSucursal = "005", .CategoriaFactor = "S", .TipoTrabajador = "S"}
+            For Each MesFin As Boolean In {False, True}
+                Dim U As CLS_COLLECTION_CONCEPTOS = Conceptos("58 DNOM", "", "58")
+                Call New CLS_CRYSTAL_INS().d_58_CUOTA_SINDICAL_(T, New CLS_PERIODO With {.MesFin = MesFin}, U, Conceptos("58", "", ""))
+                Assert.Equal(If(MesFin, 150.0, 0.0), U.Item("58").Total)
+            Next
+        Finally
+            gPARAMS02.CuotaSindicalMonto = Antes
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' ALMEVEL's settlement (CLS_ALMEVEL_fin): an indemnity given in months pays 30 days a month at the daily wage, at the
     ''' worker's wage or, for F05, at the rate in Cap3, whatever the seniority months hold.
     ''' </summary>
@@ -258,6 +307,24 @@ Public Class Part009FormulasTests
         Call New CLS_BAHIA().c_DVIG_DiasTrabajados(T, New CLS_PERIODO, C)
 
         Assert.Equal(0.0, C.Item("DVIG").Total)
+    End Sub
+
+    ''' <summary>
+    ''' BAHIA: with PagoVigencia NO the seventh day is a sixth of the payroll days (12 give 2), not of the days in force.
+    ''' </summary>
+    <Fact>
+    Public Sub BahiaSeventhDayTakesThePayrollDaysWithPagoVigenciaNo()
+        Dim Antes As String = gPARAMS02.PagoVigencia
+        gPARAMS02.PagoVigencia = "NO"
+        Try
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DVIG SEPD DAUS DINCAP DIASF DIASM DIAST DIASO DIASP DIASR DIASS DIASC DDESC DIASX DVAC", "", "")
+            C.Item("DNOM").Total = 12
+            C.Item("DVIG").Total = 15
+            Call New CLS_BAHIA().c_SEPD_SeptimoDia(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+            Assert.Equal(2.0, C.Item("SEPD").Total)
+        Finally
+            gPARAMS02.PagoVigencia = Antes
+        End Try
     End Sub
 
     ''' <summary>
@@ -7665,6 +7732,19 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
+    ''' CRYSTAL_B2B_513: 01A captured in its second field alone (8000) is paid as it stands, like the third.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalB2b513PaysA01ACapturedInItsSecondField()
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("01A 50 61 65A CHEQ", "01A", "50 61")
+        C.Item("01A").Cap2 = 8000
+        C.Item("61").Cap1 = 100
+        C.Item("50").Cap2 = 100
+        Call New CLS_CRYSTAL_B2B_513().c_01A_DIVISAS_EXTRANJERAS_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO With {.FechaInicial = #3/1/2024#}, C)
+        Assert.Equal(8000.0, C.Item("01A").Total)
+    End Sub
+
+    ''' <summary>
     ''' BRISAVAN: overtime of a single week is exempt under one week's cap (5 minimum wages of 100), so 18 double
     ''' hours at 400 pay 1800 of which 500 is exempt; triple hours captured in 11 are paid once and kept as captured,
     ''' at 18 hours and over them.
@@ -8569,6 +8649,33 @@ Public Class Part009FormulasTests
         F.p_45_ValesDespensa(New CLS_TRABAJADORc With {.Clave = "1006", .ClaveCompania = "006", .CategoriaFactor = "S", .TipoFactor = ""}, Q, S, M, Nothing, Nothing)
         ' (250 - 100) / 30 x (22 days + 2 of DIASO).
         Assert.Equal(120.0, S.Item("45").Total, 6)
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_DRANORO: a fund of payroll type 6, zeroed, leaves nothing of its taxed part (580 over the month's exempt
+    ''' room of 200) in PSGR.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalDranoroTakesAZeroedFundOutOfPsgr()
+        Dim Antes As Object() = {gPARAMS02.FondoAhorroCp, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf}
+        gPARAMS02.FondoAhorroCp = 0.13
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Try
+            Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "002", .ClaveDepartamento = "10", .ClavePuesto = "20", .TipoTrabajador = "A", .SueldoDiario = 400}
+            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 PSGR DVAC DNOM SEPD DPEND DIASO DVIG DIASC DAUS", "42", "")
+            N.Item("DNOM").Total = 15
+            N.Item("DVIG").Total = 15
+            Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("EX42", "", "")
+            M.Item("EX42").AcumuladoMensual = 3700
+            Call New CLS_CRYSTAL_DRANORO().p_42_FondoAhorro(A, New CLS_PERIODO With {.TipoNomina = 6}, N, M, Nothing, Nothing, "N")
+            Assert.Equal(0.0, N.Item("42").Total)
+            Assert.Equal(0.0, N.Item("PSGR").Total, 6)
+        Finally
+            gPARAMS02.FondoAhorroCp = Antes(0)
+            gPARAMS02.UMA_Diario = Antes(1)
+            gPARAMS02.SalarioMinimoDf = Antes(2)
+        End Try
     End Sub
 
     ''' <summary>
