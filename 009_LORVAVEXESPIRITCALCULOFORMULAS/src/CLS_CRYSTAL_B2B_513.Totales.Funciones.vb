@@ -202,9 +202,8 @@ Partial Public Class CLS_CRYSTAL_B2B_513 : Implements I_FORMULARIO
 
                     End If
                     If mCONCEPTOS("50").Cap1 <> 0 Then
-                        ' Cap1 keeps the captured amount that is saved, and 50 takes it net of
-                        ' CHEQ. CHEQ must be computed before this formula runs.
-                        mCONCEPTOS("50").Total = mCONCEPTOS("50").Cap1 - mCONCEPTOS("CHEQ").Total
+                        ' Cap1 already holds the amount net of CHEQ and is taken as is.
+                        mCONCEPTOS("50").Total = mCONCEPTOS("50").Cap1
                         mCONCEPTOS("50").Capturado = True
                         mCONCEPTOS("50").InsertIncidencia(mTRABAJADOR.Clave)
                     ElseIf mCONCEPTOS("50").Cap2 <> 0 Then
@@ -214,8 +213,8 @@ Partial Public Class CLS_CRYSTAL_B2B_513 : Implements I_FORMULARIO
                     Else
 
                         ' With 61 at 5,000 and CHEQ at 3,000, concept 50 becomes 2,000.
-                        mCONCEPTOS("50").Cap1 = mCONCEPTOS("61").Total
-                        mCONCEPTOS("50").Total = mCONCEPTOS("50").Cap1 - mCONCEPTOS("CHEQ").Total
+                        mCONCEPTOS("50").Cap1 = mCONCEPTOS("61").Total - mCONCEPTOS("CHEQ").Total
+                        mCONCEPTOS("50").Total = mCONCEPTOS("50").Cap1
                         mCONCEPTOS("50").Capturado = True
                         mCONCEPTOS("50").InsertIncidencia(mTRABAJADOR.Clave)
 
