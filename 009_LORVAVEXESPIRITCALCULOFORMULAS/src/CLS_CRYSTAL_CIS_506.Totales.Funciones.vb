@@ -250,9 +250,11 @@ Partial Public Class CLS_CRYSTAL_CIS_506
                         If .Item("01A").Cap1 <> 0 Then
                             ' Cap1 is a foreign-currency amount converted at the global rate,
                             ' while Cap3 is taken as already converted. For example, 100 × 20 =
-                            ' 2000 with 1000 in cash. If only Cap2 is set, 01A.Total is left as it
-                            ' was and Efectivo stays 0.
+                            ' 2000 with 1000 in cash. Cap2 is taken as already converted too.
                             .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                            Efectivo = .Item("01A").Total / 2
+                        ElseIf .Item("01A").Cap2 <> 0 Then
+                            .Item("01A").Total = .Item("01A").Cap2
                             Efectivo = .Item("01A").Total / 2
                         ElseIf .Item("01A").Cap3 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap3
