@@ -280,17 +280,19 @@ Partial Public Class CLS_CRYSTAL_CUN2 : Implements I_FORMULARIO
                     Dim lAguinaldoCap1 As Double
                     Dim lAguinaldoCalc As Double
 
-                    ' When 01A has nothing captured, nothing is changed. With only Cap2 set, 01A
-                    ' keeps its total and the half used for 61 stays zero.
+                    ' When 01A has nothing captured, nothing is changed.
                     If mCONCEPTOS.Item("01A").Cap1 = 0 And mCONCEPTOS.Item("01A").Cap2 = 0 And mCONCEPTOS.Item("01A").Cap3 = 0 Then
                         Exit Function
                     End If
 
                     If mCONCEPTOS.Item("01A").Cap1 <> 0 Then
-                        ' Cap1 is converted with the exchange rate while Cap3 is taken as it is.
+                        ' Cap1 is converted with the exchange rate while Cap2 and Cap3 are taken as they are.
                         ' For example, Cap1 500 at a rate of 20 gives 10000, and half of that,
                         ' 5000, is kept for 61.
                         .Item("01A").Total = mCONCEPTOS.Item("01A").Cap1 * gPARAMS02.TipoCambio
+                        lAguinaldoCap1 = .Item("01A").Total / 2
+                    ElseIf mCONCEPTOS.Item("01A").Cap2 <> 0 Then
+                        .Item("01A").Total = mCONCEPTOS.Item("01A").Cap2
                         lAguinaldoCap1 = .Item("01A").Total / 2
                     ElseIf mCONCEPTOS.Item("01A").Cap3 <> 0 Then
                         .Item("01A").Total = mCONCEPTOS.Item("01A").Cap3
