@@ -201,10 +201,13 @@ Partial Public Class CLS_CRYSTAL_CUN_034
                 'LA REGLA DERIVA EN UNA INCIDENCIA, SOLO EN CASO DE QUE SE HAYA CAPTURADO 
                 If .Item("01A").Cap1 <> 0 Or .Item("01A").Cap2 <> 0 Or .Item("01A").Cap3 <> 0 Then
                     If .Item("01A").Cap1 <> 0 Then
-                        ' Cap1 holds foreign currency and is converted here; Cap3 is taken as
+                        ' Cap1 holds foreign currency and is converted here; Cap2 and Cap3 are taken as
                         ' already converted. For example, 100 at TipoCambio 20 gives 2000, and
                         ' SALDO_ING is 1000.
                         .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                        SALDO_ING = .Item("01A").Total / 2
+                    ElseIf .Item("01A").Cap2 <> 0 Then
+                        .Item("01A").Total = .Item("01A").Cap2
                         SALDO_ING = .Item("01A").Total / 2
                     ElseIf .Item("01A").Cap3 <> 0 Then
                         .Item("01A").Total = .Item("01A").Cap3
