@@ -520,10 +520,12 @@ Partial Public Class CLS_CRYSTAL_LANRANIA_512
                         ' 01A capturada en la primera columna
                         ' 01A captura
                         If mCONCEPTOS("01A").Cap1 <> 0 Then
-                            ' Cap1 is converted with TipoCambio and Cap3 is taken as-is. Cap1 100
-                            ' at rate 20 gives 2000 and _50 = 1000. With only Cap2 set, Total is
-                            ' not assigned and _50 stays 0.
+                            ' Cap1 is converted with TipoCambio and Cap2 or Cap3 is taken as-is. Cap1 100
+                            ' at rate 20 gives 2000 and _50 = 1000.
                             mCONCEPTOS("01A").Total = mCONCEPTOS("01A").Cap1 * gPARAMS02.TipoCambio
+                            _50 = mCONCEPTOS("01A").Total / 2
+                        ElseIf mCONCEPTOS("01A").Cap2 <> 0 Then
+                            mCONCEPTOS("01A").Total = mCONCEPTOS("01A").Cap2
                             _50 = mCONCEPTOS("01A").Total / 2
                         ElseIf mCONCEPTOS("01A").Cap3 <> 0 Then
                             mCONCEPTOS("01A").Total = mCONCEPTOS("01A").Cap3
