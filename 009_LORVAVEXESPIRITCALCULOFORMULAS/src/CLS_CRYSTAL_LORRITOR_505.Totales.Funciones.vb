@@ -219,8 +219,10 @@ Partial Public Class CLS_CRYSTAL_LORRITOR_505
                     If .Item("01A").Cap1 <> 0 Then
                         .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
                         ' NominaMaximo is half the converted amount. For example, Cap1 100 at
-                        ' TipoCambio 20 gives 01A 2000 and NominaMaximo 1000. If only Cap2 is set,
-                        ' 01A keeps its total and NominaMaximo stays 0.
+                        ' TipoCambio 20 gives 01A 2000 and NominaMaximo 1000.
+                        NominaMaximo = .Item("01A").Total / 2
+                    ElseIf .Item("01A").Cap2 <> 0 Then
+                        .Item("01A").Total = .Item("01A").Cap2
                         NominaMaximo = .Item("01A").Total / 2
                     ElseIf .Item("01A").Cap3 <> 0 Then
                         .Item("01A").Total = .Item("01A").Cap3
