@@ -7732,25 +7732,27 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_B2B_513: 01A captured in its second field alone (8000) is paid as it stands, like the third, and its half,
-    ''' 4000, goes to 61; the cash in 50, a captured 900 or else 61, less the cheque's 700, is the same 200 or 3300 when
-    ''' run again on what the first run kept, as a recalculation of the period runs it.
+    ''' The CRYSTAL clients' 01A captured in its second field alone (8000) is paid as it stands, like the third, and its
+    ''' half, 4000, goes to 61; the cash in 50, a captured 900 or else 61 less the cheque's 700, is the same 900 or 3300
+    ''' when run again on what the first run kept, as a recalculation of the period runs it.
     ''' </summary>
     <Fact>
-    Public Sub CrystalB2b513PaysA01ACapturedInItsSecondFieldAndLeavesTheSameCashWhenRunAgain()
+    Public Sub CrystalForeignPayCapturedInItsSecondFieldIsPaidAndLeavesTheSameCashWhenRunAgain()
         ' The messages of the captures that the stand-in doesn't keep are closed.
         Using Mensajes As New Timer With {.Interval = 50, .Enabled = True}
             AddHandler Mensajes.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList().ForEach(Sub(M) M.Close())
-            For Each Caso As Double() In {New Double() {900, 200}, New Double() {0, 3300}}
-                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("01A 50 61 65A CHEQ", "01A 50", "61 65A")
-                C.Item("01A").Cap2 = 8000
-                C.Item("50").Cap1 = Caso(0)
-                C.Item("CHEQ").Total = 700
-                For corrida As Integer = 1 To 2
-                    Call New CLS_CRYSTAL_B2B_513().c_01A_DIVISAS_EXTRANJERAS_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO With {.FechaInicial = #3/1/2024#}, C)
-                    Assert.Equal(8000.0, C.Item("01A").Total)
-                    Assert.Equal(4000.0, C.Item("61").Total)
-                    Assert.Equal(Caso(1), C.Item("50").Total)
+            For Each F As Object In {New CLS_CRYSTAL_B2B_513, New CLS_CRYSTAL_CIS_506, New CLS_CRYSTAL_CUN2, New CLS_CRYSTAL_CUN_034, New CLS_CRYSTAL_LANRANIA_512, New CLS_CRYSTAL_LORRITOR_505}
+                For Each Caso As Double() In {New Double() {900, 900}, New Double() {0, 3300}}
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("01A 50 61 65A CHEQ", "01A 50", "61 65A")
+                    C.Item("01A").Cap2 = 8000
+                    C.Item("50").Cap1 = Caso(0)
+                    C.Item("CHEQ").Total = 700
+                    For corrida As Integer = 1 To 2
+                        F.c_01A_DIVISAS_EXTRANJERAS_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO With {.FechaInicial = #3/1/2024#}, C)
+                        Assert.Equal(8000.0, C.Item("01A").Total)
+                        Assert.Equal(4000.0, C.Item("61").Total)
+                        Assert.Equal(Caso(1), C.Item("50").Total)
+                    Next
                 Next
             Next
         End Using
