@@ -6746,8 +6746,9 @@ Public Class Part009FormulasTests
 
     ''' <summary>
     ''' The CRYSTAL clients' pay in foreign currency, run again on what the first run kept, as a recalculation of the
-    ''' period runs it: 100 dollars at 20 make 01A 2000, whose half, 1000, goes to 61, and the cash in 50 is the 900
-    ''' captured, or else 61 less the cheque's 700, kept as its capture; the second run gives the same 900 or 300.
+    ''' period runs it: 100 dollars at 20 in 01A's first field make 2000, and 8000 in its second field alone is paid as
+    ''' it stands, like the third; the half, 1000 or 4000, goes to 61, and the cash in 50 is the 900 captured, or else 61
+    ''' less the cheque's 700, kept as its capture; the second run gives the same.
     ''' </summary>
     <Fact>
     Public Sub CrystalForeignPayLeavesTheSameCashWhenRunAgain()
@@ -6757,16 +6758,19 @@ Public Class Part009FormulasTests
             ' The messages of the captures that the stand-in doesn't keep are closed.
             Using Mensajes As New Timer With {.Interval = 50, .Enabled = True}
                 AddHandler Mensajes.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList().ForEach(Sub(M) M.Close())
-                For Each F As Object In {New CLS_CRYSTAL_CIS_506, New CLS_CRYSTAL_CUN2, New CLS_CRYSTAL_CUN_034, New CLS_CRYSTAL_INS, New CLS_CRYSTAL_LANRANIA, New CLS_CRYSTAL_LANRANIA_512, New CLS_CRYSTAL_LORRITOR_505}
-                    For Each Caso As Double() In {New Double() {900, 900}, New Double() {0, 300}}
-                        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("01A 61 65A 50 CHEQ", "01A 50", "61 65A")
-                        C.Item("01A").Cap1 = 100
-                        C.Item("50").Cap1 = Caso(0)
-                        C.Item("CHEQ").Total = 700
-                        For corrida As Integer = 1 To 2
-                            F.c_01A_DIVISAS_EXTRANJERAS_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
-                            Assert.Equal(1000.0, C.Item("61").Total)
-                            Assert.Equal(Caso(1), C.Item("50").Total)
+                For Each F As Object In {New CLS_CRYSTAL_B2B_513, New CLS_CRYSTAL_CIS_506, New CLS_CRYSTAL_CUN2, New CLS_CRYSTAL_CUN_034, New CLS_CRYSTAL_INS, New CLS_CRYSTAL_LANRANIA, New CLS_CRYSTAL_LANRANIA_512, New CLS_CRYSTAL_LORRITOR_505}
+                    For Each EnSegundo As Boolean In {False, True}
+                        For Each Caso As Double() In {New Double() {900, 900}, New Double() {0, If(EnSegundo, 3300, 300)}}
+                            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("01A 61 65A 50 CHEQ", "01A 50", "61 65A")
+                            If EnSegundo Then C.Item("01A").Cap2 = 8000 Else C.Item("01A").Cap1 = 100
+                            C.Item("50").Cap1 = Caso(0)
+                            C.Item("CHEQ").Total = 700
+                            For corrida As Integer = 1 To 2
+                                F.c_01A_DIVISAS_EXTRANJERAS_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO With {.FechaInicial = #3/1/2024#}, C)
+                                Assert.Equal(If(EnSegundo, 8000.0, 2000.0), C.Item("01A").Total)
+                                Assert.Equal(If(EnSegundo, 4000.0, 1000.0), C.Item("61").Total)
+                                Assert.Equal(Caso(1), C.Item("50").Total)
+                            Next
                         Next
                     Next
                 Next
@@ -7729,33 +7733,6 @@ Public Class Part009FormulasTests
             gPARAMS02.ConceptosIETU = ""
             gPARAMS02._2PorcientoSobreNomina = 0
         End Try
-    End Sub
-
-    ''' <summary>
-    ''' The CRYSTAL clients' 01A captured in its second field alone (8000) is paid as it stands, like the third, and its
-    ''' half, 4000, goes to 61; the cash in 50, a captured 900 or else 61 less the cheque's 700, is the same 900 or 3300
-    ''' when run again on what the first run kept, as a recalculation of the period runs it.
-    ''' </summary>
-    <Fact>
-    Public Sub CrystalForeignPayCapturedInItsSecondFieldIsPaidAndLeavesTheSameCashWhenRunAgain()
-        ' The messages of the captures that the stand-in doesn't keep are closed.
-        Using Mensajes As New Timer With {.Interval = 50, .Enabled = True}
-            AddHandler Mensajes.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList().ForEach(Sub(M) M.Close())
-            For Each F As Object In {New CLS_CRYSTAL_B2B_513, New CLS_CRYSTAL_CIS_506, New CLS_CRYSTAL_CUN2, New CLS_CRYSTAL_CUN_034, New CLS_CRYSTAL_LANRANIA_512, New CLS_CRYSTAL_LORRITOR_505}
-                For Each Caso As Double() In {New Double() {900, 900}, New Double() {0, 3300}}
-                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("01A 50 61 65A CHEQ", "01A 50", "61 65A")
-                    C.Item("01A").Cap2 = 8000
-                    C.Item("50").Cap1 = Caso(0)
-                    C.Item("CHEQ").Total = 700
-                    For corrida As Integer = 1 To 2
-                        F.c_01A_DIVISAS_EXTRANJERAS_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO With {.FechaInicial = #3/1/2024#}, C)
-                        Assert.Equal(8000.0, C.Item("01A").Total)
-                        Assert.Equal(4000.0, C.Item("61").Total)
-                        Assert.Equal(Caso(1), C.Item("50").Total)
-                    Next
-                Next
-            Next
-        End Using
     End Sub
 
     ''' <summary>
