@@ -328,9 +328,7 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                 End If
 
                 If otmp("50").Cap1 <> 0 Then
-                    ' Cap1 is reduced by CHEQ in place and saved as an incidence, so every
-                    ' call lowers it by CHEQ again. CHEQ must already hold this run's value.
-                    otmp("50").Cap1 = otmp("50").Cap1 - otmp("CHEQ").Total
+                    ' Cap1 already holds the amount net of CHEQ, so it is used as it is.
                     otmp("50").Total = otmp("50").Cap1
                     otmp("50").Capturado = True
                     otmp("50").InsertIncidencia(mTRABAJADOR.Clave)
