@@ -273,10 +273,9 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                         .Item("61").InsertIncidencia(mTRABAJADOR.Clave)
                     End If
 
-                    ' Concept 50 subtracts CHEQ, so CHEQ must already hold this run's amount. The
-                    ' Cap1 branch overwrites Cap1 with Cap1 minus CHEQ and saves it.
+                    ' Without a capture, 50 is 61 less CHEQ, so CHEQ must already hold this run's
+                    ' amount. A captured Cap1 already holds the amount net of CHEQ and is used as it is.
                     If .Item("50").Cap1 <> 0 Then
-                        .Item("50").Cap1 = .Item("50").Cap1 - .Item("CHEQ").Total
                         .Item("50").Total = .Item("50").Cap1
                         .Item("50").Capturado = True
                         .Item("50").InsertIncidencia(mTRABAJADOR.Clave)
