@@ -281,9 +281,7 @@ Partial Public Class CLS_CRYSTAL_SFO
 
 
                 If mCONCEPTOSTMP.Item("50").Cap1 <> 0 Then
-                    ' CHEQ must already hold its total for this run, because it is subtracted
-                    ' from the captured amount and the result is written back to Cap1.
-                    mCONCEPTOSTMP.Item("50").Cap1 = mCONCEPTOSTMP.Item("50").Cap1 - mCONCEPTOSTMP.Item("CHEQ").Total
+                    ' Cap1 already holds the amount net of CHEQ, so it is used as it is.
                     mCONCEPTOSTMP.Item("50").Total = mCONCEPTOSTMP.Item("50").Cap1
                     mCONCEPTOSTMP.Item("50").Capturado = True
                     mCONCEPTOSTMP.Item("50").InsertIncidencia(mTRABAJADOR.Clave)
