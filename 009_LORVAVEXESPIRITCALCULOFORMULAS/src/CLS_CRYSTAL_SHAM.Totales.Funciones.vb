@@ -178,9 +178,7 @@ Partial Public Class CLS_CRYSTAL_SHAM
                         End If
 
                         If .Item("50").Cap1 <> 0 Then
-                            ' Cap1 is reduced by CHEQ and stored back, so each run lowers the
-                            ' carried balance by that run's CHEQ.
-                            .Item("50").Cap1 = .Item("50").Cap1 - .Item("CHEQ").Total
+                            ' Cap1 already holds the balance net of CHEQ, so it is used as it is.
                             .Item("50").Total = .Item("50").Cap1
                             .Item("50").Capturado = True
                             .Item("50").InsertIncidencia(mTRABAJADOR.Clave)
