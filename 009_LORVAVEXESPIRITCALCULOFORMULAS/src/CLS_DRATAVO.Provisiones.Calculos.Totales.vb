@@ -425,12 +425,8 @@ Partial Public Class CLS_DRATAVO
                         CONCEPTOS("61").InsertIncidencia(mTRABAJADOR.Clave)
                     End If
 
-                    ' Each call subtracts CHEQ from the stored Cap1 itself, not from a copy,
-                    ' so running this again subtracts CHEQ a second time. For example, Cap1
-                    ' 1500 with CHEQ 400 becomes 1100. CHEQ must already hold this period's
-                    ' value.
+                    ' A captured Cap1 already holds the amount net of CHEQ and is used as it is.
                     If CONCEPTOS("50").Cap1 <> 0 Then
-                        CONCEPTOS("50").Cap1 -= CONCEPTOS("CHEQ").Total
                         CONCEPTOS("50").Total = CONCEPTOS("50").Cap1
                         CONCEPTOS("50").Capturado = True
                         CONCEPTOS("50").InsertIncidencia(mTRABAJADOR.Clave)
@@ -441,9 +437,9 @@ Partial Public Class CLS_DRATAVO
                         CONCEPTOS("50").Total = CONCEPTOS("50").Cap3
 
                     Else
-                        ' The computed amount is written into Cap1 and marked captured. On any
-                        ' later call with this same concept, the Cap1 branch above takes over
-                        ' and subtracts CHEQ from it again.
+                        ' The amount net of CHEQ is written into Cap1 and marked captured, so
+                        ' a later call takes it as it is in the Cap1 branch above. CHEQ must
+                        ' already hold this period's value.
                         CONCEPTOS("50").Cap1 = (CONCEPTOS("61").Total - CONCEPTOS("CHEQ").Total)
                         CONCEPTOS("50").Total = CONCEPTOS("50").Cap1
                         CONCEPTOS("50").Capturado = True
