@@ -274,9 +274,7 @@ Partial Public Class CLS_PELBENEX : Implements I_FORMULARIO
         End If
         If CONCEPTOS("50").Cap1 <> 0 Then
 
-          ' The capture itself is reduced by CHEQ and saved back, so the reduced value is what any
-          ' later run reads as Cap1.
-          CONCEPTOS("50").Cap1 = CONCEPTOS("50").Cap1 - CONCEPTOS("CHEQ").Total
+          ' Cap1 already holds the amount net of CHEQ, so it is used as it is.
           CONCEPTOS("50").Total = CONCEPTOS("50").Cap1
           CONCEPTOS("50").Capturado() = True
           CONCEPTOS("50").InsertIncidencia(mTRABAJADOR.Clave)
