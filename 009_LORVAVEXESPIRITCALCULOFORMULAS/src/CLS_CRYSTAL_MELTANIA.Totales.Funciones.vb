@@ -302,9 +302,12 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
 
                 If otmp("01A").Cap1 <> 0 Then
                     ' Cap1 holds the foreign-currency amount and is converted with the
-                    ' exchange rate. Cap3 is taken as already converted. For example, Cap1
+                    ' exchange rate. Cap2 and Cap3 are taken as already converted. For example, Cap1
                     ' 1000 at rate 20 gives a Total of 20000 and a half of 10000.
                     otmp("01A").Total = otmp("01A").Cap1 * gPARAMS02.TipoCambio
+                    mTotalSept = otmp("01A").Total / 2
+                ElseIf otmp("01A").Cap2 <> 0 Then
+                    otmp("01A").Total = otmp("01A").Cap2
                     mTotalSept = otmp("01A").Total / 2
                 ElseIf otmp("01A").Cap3 <> 0 Then
                     otmp("01A").Total = otmp("01A").Cap3
