@@ -255,6 +255,9 @@ Partial Public Class CLS_CRYSTAL_PELTENO
                     If .Item("01A").Cap1 <> 0 Then
                         .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
                         MedioTotal = .Item("01A").Total / 2
+                    ElseIf .Item("01A").Cap2 <> 0 Then
+                        .Item("01A").Total = .Item("01A").Cap2
+                        MedioTotal = .Item("01A").Total / 2
                     ElseIf .Item("01A").Cap3 <> 0 Then
                         .Item("01A").Total = .Item("01A").Cap3
                         MedioTotal = .Item("01A").Total / 2
