@@ -154,9 +154,11 @@ Partial Public Class CLS_CRYSTAL_SHAM
                         Dim tc As Double
                         If .Item("01A").Cap1 <> 0 Then
                             ' Cap1 is in foreign currency. With Cap1 100 and TipoCambio 20, the
-                            ' total is 2000 and tc is 1000. Cap3 is taken as already converted. A
-                            ' capture in Cap2 alone leaves the total as it was and tc at 0.
+                            ' total is 2000 and tc is 1000. Cap2 and Cap3 are taken as already converted.
                             .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                            tc = .Item("01A").Total / 2
+                        ElseIf .Item("01A").Cap2 <> 0 Then
+                            .Item("01A").Total = .Item("01A").Cap2
                             tc = .Item("01A").Total / 2
                         ElseIf .Item("01A").Cap3 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap3
