@@ -393,14 +393,16 @@ Partial Public Class CLS_DRATAVO
             dias_mes = Date.DaysInMonth(Year(PERIODO.FechaInicial), Month(PERIODO.FechaInicial))
             AlgoEncontrado01A = mCONCEPTOS("50").Total
             With CONCEPTOS
-                ' Runs only when 01A has some captured value. If only Cap2 is set, neither
-                ' branch below assigns 01A or MITAD_DIVISAS, so MITAD_DIVISAS stays 0.
+                ' Runs only when 01A has some captured value.
                 If CONCEPTOS("01A").Cap1 <> 0 Or CONCEPTOS("01A").Cap2 <> 0 Or CONCEPTOS("01A").Cap3 <> 0 Then
                     If CONCEPTOS("01A").Cap1 <> 0 Then
                         ' Cap1 is an amount in foreign currency and is converted with the
-                        ' global exchange rate. Cap3 is taken as already converted. For
+                        ' global exchange rate. Cap2 and Cap3 are taken as already converted. For
                         ' example, Cap1 100 at rate 20 gives 2000, and MITAD_DIVISAS 1000.
                         CONCEPTOS("01A").Total = CONCEPTOS("01A").Cap1 * gPARAMS02.TipoCambio
+                        MITAD_DIVISAS = CONCEPTOS("01A").Total / 2
+                    ElseIf CONCEPTOS("01A").Cap2 <> 0 Then
+                        CONCEPTOS("01A").Total = CONCEPTOS("01A").Cap2
                         MITAD_DIVISAS = CONCEPTOS("01A").Total / 2
                     ElseIf CONCEPTOS("01A").Cap3 <> 0 Then
                         CONCEPTOS("01A").Total = CONCEPTOS("01A").Cap3
