@@ -248,11 +248,13 @@ Partial Public Class CLS_PELBENEX : Implements I_FORMULARIO
       Dim DIAS As Double = CONCEPTOS("50").Total
       Dim IMPORTE As Double = 0
       If (CONCEPTOS("01A").Cap1 <> 0 Or CONCEPTOS("01A").Cap2 <> 0 Or CONCEPTOS("01A").Cap3 <> 0) Then
-        ' Cap1 is an amount in foreign currency converted at TipoCambio, while Cap3 is used as it
-        ' is. If only Cap2 is set, 01A.Total is not changed and IMPORTE stays 0. Example: Cap1 500
-        ' at 20 gives 10000, and IMPORTE is 5000.
+        ' Cap1 is an amount in foreign currency converted at TipoCambio, while Cap2 or Cap3 is used as it
+        ' is. Example: Cap1 500 at 20 gives 10000, and IMPORTE is 5000.
         If CONCEPTOS("01A").Cap1 <> 0 Then
           CONCEPTOS("01A").Total = CONCEPTOS("01A").Cap1 * gPARAMS02.TipoCambio
+          IMPORTE = CONCEPTOS("01A").Total / 2
+        ElseIf CONCEPTOS("01A").Cap2 <> 0 Then
+          CONCEPTOS("01A").Total = CONCEPTOS("01A").Cap2
           IMPORTE = CONCEPTOS("01A").Total / 2
         ElseIf CONCEPTOS("01A").Cap3 <> 0 Then
           CONCEPTOS("01A").Total = CONCEPTOS("01A").Cap3
