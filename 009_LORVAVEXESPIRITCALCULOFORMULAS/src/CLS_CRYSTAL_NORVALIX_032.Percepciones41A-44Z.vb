@@ -285,9 +285,10 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
                         .Item("EX42").Total = .Item("42").Exento
                         ' PSGR receives only the taxable remainder of 42.
                         .Item("PSGR").Total += .Item("42").Total - .Item("EX42").Total
-                        ' Payroll type 6 pays no savings fund. This clearing happens after
-                        ' PSGR has already been increased.
+                        ' Payroll type 6 pays no savings fund, so the taxable part added to
+                        ' PSGR is taken back out with the fund it clears.
                         If mPERIODO.TipoNomina = 6 Then
+                            .Item("PSGR").Total -= .Item("42").Total - .Item("EX42").Total
                             .Item("42").Total = 0.0#
                             .Item("EX42").Total = 0.0#
                             .Item("42").Exento = 0.0#
@@ -502,8 +503,8 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
                     End If
 
                 Else
-                    ' Reads the same 54 and 71 figures as the worker settlement.
-                    .Total = mCONCEPTOS.Item("54").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
+                    ' The worker settlement's formula, on the company's 54A and 71.
+                    .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - mCONCEPTOS.Item("71").Total / 2
 
                 End If
             End With
