@@ -471,7 +471,7 @@ Partial Public Class CLS_CRYSTAL_NORVALIX_032
 
             Dim DobleCredito_Default As Integer = 0
 
-            If DiasTrabajados = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And
+            If DateTime.DaysInMonth(tmpPERIODO.FechaInicial.Year, tmpPERIODO.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And
                 mPERIODO.IsMesFin = True And tmpTRABAJADOR.CategoriaFactor = "C" And gPARAMS02.PagoConfianza = True Then
 
                 DobleCredito_Default = 1
