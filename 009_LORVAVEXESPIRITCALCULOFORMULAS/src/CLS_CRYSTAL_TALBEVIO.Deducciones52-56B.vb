@@ -350,7 +350,7 @@ Partial Public Class CLS_CRYSTAL_TALBEVIO
             Dim tDias As Double = IIf(mTRABAJADORS.CategoriaFactor.Trim = "C", 30, Date.DaysInMonth(mPERIODOS.FechaInicial.Year, mPERIODOS.FechaInicial.Month))
 
             Dim DiaConfianza = 0
-            If (tDias = 31) And (Mid$(mPERIODO.Categoria, 1, 1) = "Q" Or Mid$(mPERIODO.Categoria, 1, 1) = "M") And (mPERIODO.IsMesFin) And (mTRABAJADORS.CategoriaFactor = "C") And (gPARAMS02.PagoConfianza = True) Then
+            If (Date.DaysInMonth(mPERIODOS.FechaInicial.Year, mPERIODOS.FechaInicial.Month) = 31) And (Mid$(mPERIODO.Categoria, 1, 1) = "Q" Or Mid$(mPERIODO.Categoria, 1, 1) = "M") And (mPERIODO.IsMesFin) And (mTRABAJADORS.CategoriaFactor = "C") And (gPARAMS02.PagoConfianza = True) Then
                 DiaConfianza = 1
             End If
 
