@@ -499,9 +499,9 @@ Partial Public Class CLS_CRYSTAL_SFO_028
                         .Total = 0
                     End If
                 Else
-                    ' Uses the same 54 and 71 values as p_43_LiquidacionFondoAhorroTrabajador, so
-                    ' both concepts get the same amount when not captured.
-                    .Total = mCONCEPTOS.Item("54").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
+                    ' The formula of p_43_LiquidacionFondoAhorroTrabajador, on the company's 54A
+                    ' and 71.
+                    .Total = mCONCEPTOS.Item("54A").AcumuladoAnual - (mCONCEPTOS.Item("71").Total / 2)
                 End If
 
             End With
