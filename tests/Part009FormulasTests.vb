@@ -6703,7 +6703,7 @@ Public Class Part009FormulasTests
         Dim antes As Boolean = gPARAMS02.PagoConfianza
         gPARAMS02.PagoConfianza = True
         Try
-            For Each F As Object In {New CLS_CRYSTAL_MELTANIA, New CLS_CRYSTAL_VTA_030, New CLS_CRYSTAL_LANRANIA_512, New CLS_CRYSTAL_SFO_504, New CLS_CRYSTAL_LORRITOR_505}
+            For Each F As Object In {New CLS_CRYSTAL_MELTANIA, New CLS_CRYSTAL_VTA_030, New CLS_CRYSTAL_LANRANIA_512, New CLS_CRYSTAL_SFO_504, New CLS_CRYSTAL_LORRITOR_505, New CLS_CRYSTAL_NORVALIX_032, New CLS_CRYSTAL_TALBEVIO}
                 Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "C", .TipoCredito = 2, .ValorCredito = 3000}
                 Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "QUINCENAL", .MesFin = True}
                 Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DNOM DVAC DIASC DPEND SEPD", "", "56")
@@ -7582,23 +7582,20 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_BELVOTRA and CRYSTAL_CUN_034: the company's savings fund settlement 43A, not captured, is the company's
-    ''' own accumulation 54A (1200) less half of 71 (200), not the worker's 54 (1000).
+    ''' CRYSTAL_BELVOTRA, CRYSTAL_CUN_034, CRYSTAL_SFO_028 and CRYSTAL_NORVALIX_032: the company's savings fund settlement
+    ''' 43A, not captured, is the company's own accumulation 54A (1200) less half of 71 (200), not the worker's 54 (1000).
     ''' </summary>
     <Fact>
-    Public Sub CrystalBelvotraAndCun034SettleTheCompanyFundFromTheCompanyBalance()
+    Public Sub CrystalClientsSettleTheCompanyFundFromTheCompanyBalance()
         Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
-        Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("43A 54 54A 71", "43A", "54 54A 71")
-        Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("43A 54 54A 71", "43A", "54 54A 71")
-        For Each C As CLS_COLLECTION_CONCEPTOS In {L, M}
+        For Each F As Object In {New CLS_CRYSTAL_BELVOTRA, New CLS_CRYSTAL_CUN_034, New CLS_CRYSTAL_SFO_028, New CLS_CRYSTAL_NORVALIX_032}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("43A 54 54A 71", "43A", "54 54A 71")
             C.Item("54").AcumuladoAnual = 1000
             C.Item("54A").AcumuladoAnual = 1200
             C.Item("71").Total = 200
+            F.p_43A_LiquidacionFondoAhorroEmpresa(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
+            Assert.Equal(1100.0, C.Item("43A").Total)
         Next
-        Call New CLS_CRYSTAL_BELVOTRA().p_43A_LiquidacionFondoAhorroEmpresa(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
-        Call New CLS_CRYSTAL_CUN_034().p_43A_LiquidacionFondoAhorroEmpresa(T, New CLS_PERIODO, M, Nothing, Nothing, Nothing)
-        Assert.Equal(1100.0, L.Item("43A").Total)
-        Assert.Equal(1100.0, M.Item("43A").Total)
     End Sub
 
     ''' <summary>
@@ -8644,25 +8641,27 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_DRANORO: a fund of payroll type 6, zeroed, leaves nothing of its taxed part (580 over the month's exempt
-    ''' room of 200) in PSGR.
+    ''' CRYSTAL_DRANORO and CRYSTAL_NORVALIX_032: a fund of payroll type 6, zeroed, leaves nothing of its taxed part (580
+    ''' over the month's exempt room of 200) in PSGR.
     ''' </summary>
     <Fact>
-    Public Sub CrystalDranoroTakesAZeroedFundOutOfPsgr()
+    Public Sub CrystalDranoroAndNorvalix032TakeAZeroedFundOutOfPsgr()
         Dim Antes As Object() = {gPARAMS02.FondoAhorroCp, gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf}
         gPARAMS02.FondoAhorroCp = 0.13
         gPARAMS02.UMA_Diario = 100
         gPARAMS02.SalarioMinimoDf = 100
         Try
             Dim A As New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "002", .ClaveDepartamento = "10", .ClavePuesto = "20", .TipoTrabajador = "A", .SueldoDiario = 400}
-            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 PSGR DVAC DNOM SEPD DPEND DIASO DVIG DIASC DAUS", "42", "")
-            N.Item("DNOM").Total = 15
-            N.Item("DVIG").Total = 15
-            Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("EX42", "", "")
-            M.Item("EX42").AcumuladoMensual = 3700
-            Call New CLS_CRYSTAL_DRANORO().p_42_FondoAhorro(A, New CLS_PERIODO With {.TipoNomina = 6}, N, M, Nothing, Nothing, "N")
-            Assert.Equal(0.0, N.Item("42").Total)
-            Assert.Equal(0.0, N.Item("PSGR").Total, 6)
+            For Each F As Object In {New CLS_CRYSTAL_DRANORO, New CLS_CRYSTAL_NORVALIX_032}
+                Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 PSGR DVAC DNOM SEPD DPEND DIASO DVIG DIASC DAUS", "42", "")
+                N.Item("DNOM").Total = 15
+                N.Item("DVIG").Total = 15
+                Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("EX42", "", "")
+                M.Item("EX42").AcumuladoMensual = 3700
+                F.p_42_FondoAhorro(A, New CLS_PERIODO With {.TipoNomina = 6}, N, M, Nothing, Nothing, "N")
+                Assert.Equal(0.0, N.Item("42").Total)
+                Assert.Equal(0.0, N.Item("PSGR").Total, 6)
+            Next
         Finally
             gPARAMS02.FondoAhorroCp = Antes(0)
             gPARAMS02.UMA_Diario = Antes(1)
