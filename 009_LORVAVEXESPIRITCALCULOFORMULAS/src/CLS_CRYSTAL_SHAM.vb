@@ -486,10 +486,9 @@ Partial Public Class CLS_CRYSTAL_SHAM
 
                 If .Capturado Then
                     If .Cap1 <> 0 Then
-                        ' Captured days go to DIASC and, on this path, are deducted as a
-                        ' negative amount.
+                        ' Captured days go to DIASC and are paid, as the counted ones are.
                         mCONCEPTOS("DIASC").Total = .Cap1
-                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario) * -1
+                        .Total = (.Cap1 * mTRABAJADOR.SueldoDiario)
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
@@ -499,8 +498,8 @@ Partial Public Class CLS_CRYSTAL_SHAM
                     End If
                 Else
                     .Cap1 = mCONCEPTOS("DIASC").Total
-                    ' When not captured, the total is positive (days times SueldoDiario). A
-                    ' captured day count in Cap1 gives a negative total.
+                    ' When not captured, the total is positive (days times SueldoDiario), as a
+                    ' captured day count in Cap1 gives.
                     .Total = (mCONCEPTOS("DIASC").Total * mTRABAJADOR.SueldoDiario)
                 End If
                 .Exento = 0
