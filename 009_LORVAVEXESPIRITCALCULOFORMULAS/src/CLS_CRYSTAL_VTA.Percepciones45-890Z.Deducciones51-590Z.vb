@@ -89,6 +89,7 @@ Partial Public Class CLS_CRYSTAL_VTA
                             Else
                                 'Se aplica el Proporcional
                                 If mTRABAJADOR.CategoriaFactor.Trim = "S" Then
+                                    dblTotalPeriodo = (gPARAMS02.ValesDespensaSc / TotDias) * dblDIAS_TRABAJADOR
                                     If mPERIODO.IsMesFin Then
                                         'En Meses diferentes se calcula al final, porque la antigüedad no siempre es constante
                                         dblTotalPeriodo = 0
