@@ -113,6 +113,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                     mExentoTotal = mDiasPeriodoLibre
                 End If
             Else
+                If mTrabajadorCalc.CategoriaFactor.Trim = "S" Then mDiasPeriodoLibre = (gPARAMS02.ValesDespensaSc / DiasMes) * mDiasDelPeriodo
                 If mTrabajadorCalc.CategoriaFactor.Trim = "S" AndAlso mPeriodoPago.IsMesFin Then
                     mDiasPeriodoLibre = 0
                 End If
