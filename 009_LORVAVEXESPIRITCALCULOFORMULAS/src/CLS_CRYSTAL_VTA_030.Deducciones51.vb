@@ -17,8 +17,8 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                 ''---Inicio--------------
                 Dim DiasTrab As Double = .Item("DNOM").Total + .Item("DPEND").Total
                 ' This projects the period's taxable pay to a month. For example, 1500 over 15
-                ' days gives 1500 / 15 * 30.4166 = 3041.66. With DiasTrab at zero, Double division
-                ' gives Infinity or NaN rather than an exception.
+                ' days gives 1500 / 15 * 30.4166 = 3041.66. With DiasTrab at zero the base is set to
+                ' zero below.
                 Dim base As Double = ((.Item("PGR1").Total / DiasTrab) * DiasMes)
 
                 ' The first nonzero capture wins, in the order Cap1, Cap2, Cap3, and the Capturado
@@ -34,6 +34,7 @@ Partial Public Class CLS_CRYSTAL_VTA_030
                     .Item("PGR1").Total = .Item("PGR1").Cap3
                     base = ((.Item("PGR1").Total / DiasTrab) * DiasMes)
                 End If
+                If DiasTrab = 0 Then base = 0
 
 
                 '***************************************************************
