@@ -5210,6 +5210,28 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
+    ''' CRYSTAL_SFO and CRYSTAL_SHAM: paid-leave days, left out of the payroll days that the salary pays, are paid by 02I
+    ''' at the daily wage (2 days at 400), whether captured as days or taken from DIASC.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalSfoAndShamPayPaidLeaveDaysCapturedOrNot()
+        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
+        For Each capturado As Boolean In {True, False}
+            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
+            For Each C As CLS_COLLECTION_CONCEPTOS In {L, M}
+                C.Item("02I").Capturado = capturado
+                C.Item("02I").Cap1 = If(capturado, 2, 0)
+                C.Item("DIASC").Total = If(capturado, 0, 2)
+            Next
+            Call New CLS_CRYSTAL_SFO().p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
+            Call New CLS_CRYSTAL_SHAM().p_02I_PermisoCSueldo(T, New CLS_PERIODO, M, Nothing, Nothing, Nothing)
+            Assert.Equal(800.0, L.Item("02I").Total)
+            Assert.Equal(800.0, M.Item("02I").Total)
+        Next
+    End Sub
+
+    ''' <summary>
     ''' WELDETEC_CV: a captured vacation premium of 1000 with more than the year's 15 UMA of 100 already exempt is
     ''' all taxable, not exempt below zero; in its settlement, vouchers of 500 with 2800 paid this month exempt only the 200
     ''' left of the month's 30 minimum wages, and the proportional aguinaldo of a leave on 31 December 2023 runs over 2023
@@ -11641,6 +11663,20 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
+    ''' CRYSTAL_VTA_030: a worker with no payroll days in the period is withheld no tax, subsidy or credit, not a
+    ''' figure that is not a number.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalVta030WithholdsNothingForNoDays()
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DPEND PGR1 IMP1 SUBS SUBN CRED 51 51A", "", "51")
+        C.Item("PGR1").Total = 1000
+        Call New CLS_CRYSTAL_VTA_030().d_51_ISPT_SA_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C)
+        For Each clave As String In {"IMP1", "SUBS", "CRED", "51", "51A"}
+            Assert.Equal(0.0, C.Item(clave).Total)
+        Next
+    End Sub
+
+    ''' <summary>
     ''' CRYSTAL_TORTANOR: overtime pays a week given in two rows once (6 hours at 400 / 8 x 2, half of it exempt) and
     ''' skips a week whose first row is truncated; in a fortnight's week 2 rest days worked exempt the 5 x 100 cap once, not
     ''' once per row; paid leave pays its days, captured (1) or counted (2), at 400; and the 2%, IETU and social-welfare
@@ -12328,6 +12364,35 @@ Public Class Part009FormulasTests
             gPARAMS02.ConceptosIETU = Antes(1)
             gPARAMS02.PagoConfianza = Antes(2)
             gPARAMS02.FondoAhorroCp = Antes(3)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRYSTAL_VTA and CRYSTAL_VTA_030: vouchers not captured pay a category S worker the month's amount of 1550
+    ''' over January's 31 days for his 15 days (750), exempt only for the 500 that the month's 30 wages of 100 leave
+    ''' after 2500, the rest taxable.
+    ''' </summary>
+    <Fact>
+    Public Sub CrystalVtaAndVta030PayVouchersNotCapturedByTheDaysWorked()
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.SalarioMinimoDf = 100
+        Dim Antes As Double = gPARAMS02.ValesDespensaSc
+        gPARAMS02.ValesDespensaSc = 1550
+        Try
+            For Each F As Object In {New CLS_CRYSTAL_VTA, New CLS_CRYSTAL_VTA_030}
+                Dim Claves As String = "DVIG DVAC SEPD DPEND DIASO DAUS 45 49 EX49 PSGR"
+                Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos(Claves, "45", "")
+                V.Item("DVIG").Total = 15
+                Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos(Claves, "45", "")
+                M.Item("EX49").AcumuladoMensual = 2500
+                F.p_45_ValesDespensa(New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "S"},
+                                     New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#}, V, M, Nothing, Nothing)
+                Assert.Equal(750.0, V.Item("45").Total, 6)
+                Assert.Equal(500.0, V.Item("EX49").Total, 6)
+                Assert.Equal(250.0, V.Item("PSGR").Total, 6)
+            Next
+        Finally
+            gPARAMS02.ValesDespensaSc = Antes
         End Try
     End Sub
 
