@@ -16058,6 +16058,38 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
+    ''' LORVADEX: a credit in times the minimum wage (type 3) with no subsidy factor charges the UMA by the credit
+    ''' (100 x 3 x 2 / 60 x 15 days), not nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub LorvadexChargesATypeThreeCreditWithoutASubsidyFactor()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Antes As Object() = {Tablas.GetField("gdtFALTAS").GetValue(Nothing), Tablas.GetField("gdtINCAPACIDADES").GetValue(Nothing)}
+        Dim Faltas As New DataTable
+        For Each columna As String In {"cve146", "fha194", "tipo"}
+            Faltas.Columns.Add(columna)
+        Next
+        Dim Incapacidades As New DataTable
+        Incapacidades.Columns.Add("CLAVE_TRABAJADOR")
+        Incapacidades.Columns.Add("fecha")
+        gPARAMS02.UMA_Diario = 100
+        gPARAMS02.FactorSubcidio = 0
+        Try
+            Tablas.GetField("gdtFALTAS").SetValue(Nothing, Faltas)
+            Tablas.GetField("gdtINCAPACIDADES").SetValue(Nothing, Incapacidades)
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DVIG DPEND DVAC DPXP", "", "56")
+            C.Item("56").AplicaUma = "SI"
+            C.Item("DVIG").Total = 15
+            Call New CLS_LORVADEX().d_56_CREDITO_INFONAVIT_(New CLS_TRABAJADORc With {.Clave = "1001", .TipoCredito = 3, .ValorCredito = 3},
+                                                            New CLS_PERIODO With {.Dias = 15, .Dias_Bim = 60}, C, Nothing)
+            Assert.Equal(150.0, C.Item("56").Total, 6)
+        Finally
+            Tablas.GetField("gdtFALTAS").SetValue(Nothing, Antes(0))
+            Tablas.GetField("gdtINCAPACIDADES").SetValue(Nothing, Antes(1))
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' LORVADEX's settlement (CLS_LORVADEX_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of
     ''' the leave year (31 days of 15/365 at 365 = 465) and, at its cap of 30 wages of 15.5, is wholly exempt; and the
     ''' days worked that nobody captured are the worker's own (10), not 0.

@@ -149,7 +149,7 @@ Partial Public Class CLS_LORVADEX
                         Dim SALARIO_DIARIO As Double
                         SALARIO_DIARIO = IIf(CONCEPTOS.Item("56").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
 
-                        Dim Factor As Double
+                        Dim Factor As Double = SALARIO_DIARIO
                         Dim XSalario_min, Subsidio_bimestre As Double
                         XSalario_min = mTRABAJADOR.ValorCredito * 2
                         Subsidio_bimestre = Factor * XSalario_min / PERIODO.Dias_Bim
