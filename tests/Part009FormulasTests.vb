@@ -1163,6 +1163,49 @@ Public Class Part009FormulasTests
         End Try
     End Sub
 
+    ''' <summary>PELDADOR without its production premium (24), which reads the period after the current one, which the sample data lacks.</summary>
+    Private Class PeldadorSinPremioProduccion
+        Inherits CLS_PELDADOR
+        Public Overrides Function p_24_PremioProduccion(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS)
+            Return Nothing
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' PELDADOR: worker 1001 in category C has his net target (SUNE) met by the adjustment 50; run again with
+    ''' the 50 read back as the engine keeps it (the amount in Cap1, the target in Cap3), he is paid the same 50
+    ''' and meets the same target, not a 50 of nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub PeldadorPaysTheSolvedNetAdjustmentAgainWhenRunAgain()
+        Dim P As CLS_PERIODO = CLS_PERIODO.GetPeriodoByClave("202402")
+        g_PERIODO_ACTUAL = P.Clave
+        LORVAVEX.PROCNASA.GLOBAL.gUSUARIO = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("user")
+        gPARAMS02.LoadParametrosByTrabajador("1001", "01")
+        SetVariablesDeEntorno(P)
+        Using L As New Label
+            GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetMethod("SetTablasCalculoGeneral").Invoke(Nothing, New Object() {"", "", "", L, "user", "01", "NO", P})
+        End Using
+        gPARAMS02.Modo_Operacion = "A"
+        Dim T As CLS_TRABAJADORc = CLS_TRABAJADORc.GetTrabajadorToCalculo("1001", "01", P)
+        T.CategoriaFactor = "C"
+        T.SueldoMensual = 600
+        Dim Ajustes As New List(Of Double)
+        Dim C As CLS_COLLECTION_CONCEPTOS = CLS_CONCEPTO.GetCatalogoConceptosToCalculo2("1001")
+        For corrida As Integer = 1 To 2
+            Call New PeldadorSinPremioProduccion().ProcesarCalculoNomina(T, P, C, New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION, CLS_CONCEPTO.GetCatalogoConceptosToCalculo2("1001"))
+            ' His 600 by his 16 net days, on his card.
+            Assert.Equal(9600.0, C.Item("TARJ").Total, 2)
+            Ajustes.Add(C.Item("50").Total)
+            Dim Leido As CLS_CONCEPTO = C.Item("50")
+            C = CLS_CONCEPTO.GetCatalogoConceptosToCalculo2("1001")
+            C.Item("50").Cap1 = Leido.Cap1
+            C.Item("50").Cap3 = Leido.Cap3
+            C.Item("50").Capturado = Leido.Capturado
+        Next
+        Assert.Equal(Ajustes(0), Ajustes(1), 2)
+    End Sub
+
     ''' <summary>
     ''' PELRELIA: the concept lists of social welfare, the 2% payroll tax and IETU take a key only as a whole
     ''' entry (key 1 is not in "21,"), and the social welfare exemption stops at the minimum wage times the days.

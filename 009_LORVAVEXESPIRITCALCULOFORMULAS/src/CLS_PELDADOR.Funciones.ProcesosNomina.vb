@@ -228,8 +228,9 @@ fnUltimoAniversario001:
                 c_CHEQ_NOMINA_ELECTRONICA2_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 c_DOS_POR_CIENTO_SN_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                 ' Re-solve concept 50 only when the SUNE target is positive and differs from the
-                ' target stored in 50.Cap3 by the last solve. Otherwise the Else branch clears 50
-                ' and recomputes totals and tax without it.
+                ' target stored in 50.Cap3 by the last solve. Otherwise the Else branch keeps the
+                ' amount solved for that target, or clears 50 when there is no target, and
+                ' recomputes totals and tax.
                 If mCONCEPTOS("SUNE").Total > 0 And Not mCONCEPTOS("50").Cap3 = mCONCEPTOS("SUNE").Total Then
                     Dim mCONCEPTO As CLS_CONCEPTO
                     Dim mTotalPercepciones As Double = 0
@@ -384,13 +385,16 @@ fnUltimoAniversario001:
                         mCONCEPTOS("50").Gravado = mAjusteNeto
                     End If
                 Else
-                    ' The captured values and the flag are cleared here, so a stale adjustment
-                    ' cannot survive into the totals below.
-                    mCONCEPTOS("50").Cap1 = 0
-                    mCONCEPTOS("50").Cap3 = 0
-                    mCONCEPTOS("50").Total = 0
-                    mCONCEPTOS("50").Gravado = 0
-                    mCONCEPTOS("50").Capturado = False
+                    ' A target already solved (SUNE equal to Cap3) pays its solved amount, Cap1,
+                    ' again. Without a target the captured values and the flag are cleared, so a
+                    ' stale adjustment cannot survive into the totals below.
+                    If mCONCEPTOS("SUNE").Total <= 0 Then
+                        mCONCEPTOS("50").Cap1 = 0
+                        mCONCEPTOS("50").Cap3 = 0
+                        mCONCEPTOS("50").Capturado = False
+                    End If
+                    mCONCEPTOS("50").Total = mCONCEPTOS("50").Cap1
+                    mCONCEPTOS("50").Gravado = mCONCEPTOS("50").Cap1
                     c_PERC_PERCEPCIONES_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                     c_EXEN_EXENTOS_NOMINA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
                     c_PGR1_PERCEPCION_GRAVADA_(mTRABAJADOR, mPERIODO, mCONCEPTOS)
