@@ -416,6 +416,9 @@ Partial Public Class CLS_LORVEZA
                         If .Item("17").Cap2 <> 0 Then
                             '*HORAS FESTIVO
                             .Item("17").Total = .Item("17").Cap2
+                            ' No exempt part is taken here; the rest-day call below still reads
+                            ' slot 1.
+                            MontoD = New Double(3) {}
                         Else
 
                             MontoActual = OHoras.FestivoAnteriores
