@@ -161,7 +161,8 @@ Partial Public Class CLS_CRYSTAL_MELTANIA_CV
                             ' must be calculated before this one.
                             Dim Exd As Double = .Item("10").Exento + .Item("17").Exento + .Item("18").Exento
                             If Exd > TopeDiasHrExtra Then
-                                .Item("10C").Exento = TopeDiasHrExtra - Exd
+                                .Item("10C").Exento = 0
+                                .Item("10C").Gravado = .Item("10C").Total
                             End If
                         End If
                         ' EX10 and EXEN are accumulated with +=, so a second call in the same
