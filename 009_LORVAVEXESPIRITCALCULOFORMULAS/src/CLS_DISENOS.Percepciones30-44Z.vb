@@ -309,6 +309,7 @@ Partial Public Class CLS_DISENOS
                                 End If
                                 If MOD_CALCULO = "F" And .Item("42").IsFiniquito = False Then
                                     mFONDO_TOTAL = 0.0
+                                    .Item("42").Exento = mFONDO_TOTAL
                                     .Item("42").Cap1 = mFONDO_TOTAL
                                     .Item("42").Cap2 = mFONDO_TOTAL
                                     .Item("42").Cap3 = mFONDO_TOTAL
