@@ -373,6 +373,7 @@ Public Class CLS_FENDAZO_fin
 
             Dim Conceptos As CLS_COLLECTION_CONCEPTOS
             Conceptos = mCONCEPTOS
+            DiasImp = Conceptos.Item("DVIG").Total + Conceptos.Item("DVAC").Total + Conceptos.Item("DPEND").Total
 
             Dim ConceptosManuales As CLS_COLLECTION_CONCEPTOS
             ConceptosManuales = mANUALES
@@ -385,13 +386,13 @@ Public Class CLS_FENDAZO_fin
             ' checked in that order.
             If (Conceptos.Item("PGR1").Cap1 <> 0) Then
                 Conceptos.Item("PGR1").Total = Conceptos.Item("PGR1").Cap1
-                miIngresoGravadoChase = (Conceptos.Item("PGR1").Total / DiasImp) * 30.4166
+                miIngresoGravadoChase = If(DiasImp > 0, (Conceptos.Item("PGR1").Total / DiasImp) * 30.4166, 0)
             ElseIf (Conceptos.Item("PGR1").Cap2 <> 0) Then
                 Conceptos.Item("PGR1").Total = Conceptos.Item("PGR1").Cap2
-                miIngresoGravadoChase = (Conceptos.Item("PGR1").Total / DiasImp) * 30.4166
+                miIngresoGravadoChase = If(DiasImp > 0, (Conceptos.Item("PGR1").Total / DiasImp) * 30.4166, 0)
             ElseIf (Conceptos.Item("PGR1").Cap3 <> 0) Then
                 Conceptos.Item("PGR1").Total = Conceptos.Item("PGR1").Cap3
-                miIngresoGravadoChase = (Conceptos.Item("PGR1").Total / DiasImp) * 30.4166
+                miIngresoGravadoChase = If(DiasImp > 0, (Conceptos.Item("PGR1").Total / DiasImp) * 30.4166, 0)
             End If
 
             Dim oTabla113 As CLS_TABLAS_IMPUESTOS = CLS_TABLAS_IMPUESTOS.GetTablaImpuestos113(miIngresoGravadoChase)
