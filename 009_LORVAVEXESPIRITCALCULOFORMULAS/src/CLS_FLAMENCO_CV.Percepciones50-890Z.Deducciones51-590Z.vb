@@ -346,9 +346,9 @@ Partial Public Class CLS_FLAMENCO_CV
                     .Item("CRED").Total = Credito - mANUALES.Item("CRED").AcumuladoMensual
                 End If
 
-                ' When IMP1 is captured, it ends as Cap1 here, after the Cap1/Cap2/Cap3 choice
-                ' made above.
-                If .Item("IMP1").Capturado = True Then .Item("IMP1").Total = .Item("IMP1").Cap1
+                ' When IMP1 is captured in Cap1 alone, it ends as Cap1 here, so a captured zero
+                ' charges no tax; a Cap2 or Cap3 keeps the Cap1/Cap2/Cap3 choice made above.
+                If .Item("IMP1").Capturado = True And .Item("IMP1").Cap2 = 0 And .Item("IMP1").Cap3 = 0 Then .Item("IMP1").Total = .Item("IMP1").Cap1
 
                 If .Item("CRED").Capturado = True Then .Item("CRED").Total = .Item("CRED").Cap1
 
