@@ -337,6 +337,7 @@ Partial Public Class CLS_LORROREN
 
                     ' 10 * 30 * 0.13 / 30 reduces to 1.3, so the ceiling is 1.3 × nBase for each
                     ' counted day.
+                    nBase = IIf(mCONCEPTOS.Item("13").AplicaUma = "SI", gPARAMS02.UMA_Diario, gPARAMS02.SalarioMinimoDf)
                     nTope = nBase * 10 * 30 * 0.13 / 30 * nDias
 
                     nComp = elTRABAJADOR.SueldoDiario * nFaltas * nDias
