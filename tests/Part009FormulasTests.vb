@@ -6350,8 +6350,8 @@ Public Class Part009FormulasTests
     ''' <summary>
     ''' LORROREN's settlement (CLS_LORROREN_fin): a settlement run in a later year than the leave pays the aguinaldo
     ''' of the leave year (20 October to 31 December, 73 days of 15 / 365 at 400); an indemnity given in months pays 30
-    ''' days a month, at the daily wage or, for F05, at the rate in Cap3; and the savings box pays the balance of its
-    ''' deduction 64.
+    ''' days a month, at the daily wage or, for F05, at the rate in Cap3; the savings box pays the balance of its
+    ''' deduction 64; and executive pay tops a 5% fund of 15 days at 400 (300) up to 1.3 minimum wages of 100 a day (1950).
     ''' </summary>
     <Fact>
     Public Sub LorrorenSettlementPaysTheLeaveYearsAguinaldoTheIndemnityMonthsAndTheSavingsBox()
@@ -6376,6 +6376,26 @@ Public Class Part009FormulasTests
         S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, C, Nothing, S)
         Assert.Equal(1500.0, C.Item("49Y").Total)
+
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Extras As Object = Tablas.GetField("gdtDATOsEXTRAS").GetValue(Nothing)
+        Dim Fondo As Double = gPARAMS02.FondoAhorroCp
+        Try
+            Dim extra As New DataTable
+            extra.Columns.Add("CLAVE_TRABAJADOR")
+            extra.Columns.Add("COMP_EJECUTIVA", GetType(Boolean))
+            extra.Rows.Add("7777", True)
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, extra)
+            gPARAMS02.FondoAhorroCp = 0.05
+            Dim E As CLS_COLLECTION_CONCEPTOS = Conceptos("13 DVIG DVAC SEPD DIASC DPEND DAUS DIASO", "13", "")
+            E.Item("DVIG").Total = 15
+            F.p_13_COMPENSACION_EJECUTIVA_(New CLS_TRABAJADORc With {.Clave = "7777", .SueldoDiario = 400, .TipoTrabajador = "A", .ClaveDepartamento = "", .ClavePuesto = ""},
+                                           New CLS_PERIODO, E, Nothing, Nothing, Nothing)
+            Assert.Equal(1650.0, E.Item("13").Total, 6)
+        Finally
+            Tablas.GetField("gdtDATOsEXTRAS").SetValue(Nothing, Extras)
+            gPARAMS02.FondoAhorroCp = Fondo
+        End Try
     End Sub
 
     ''' <summary>
@@ -11297,9 +11317,9 @@ Public Class Part009FormulasTests
 
     ''' <summary>
     ''' CRYSTAL_MELTANIA_CV: overtime given as two rows of one week is paid once (2 hours at 400 / 8 x 2, half of it
-    ''' exempt) and a week with a truncated row is not paid; paid leave of 2 days at 400 is paid positive whether captured
-    ''' or counted; a zero proportional premium exempts nothing; and company 005's branch 005 pays its union dues of 200
-    ''' at month end only.
+    ''' exempt) and a week with a truncated row is not paid; fixed overtime exempts nothing once 10, 17 and 18 hold the cap;
+    ''' paid leave of 2 days at 400 is paid positive whether captured or counted; a zero proportional premium exempts
+    ''' nothing; and company 005's branch 005 pays its union dues of 200 at month end only.
     ''' </summary>
     <Fact>
     Public Sub CrystalMeltaniaCvOvertimePaysAWeekInTwoRowsOncePaysLeaveExemptsNoPremiumAndChargesDuesAtTheMonthsEnd()
@@ -11316,6 +11336,16 @@ Public Class Part009FormulasTests
         Assert.Equal(2.0, C.Item("10").Cap1)
         Assert.Equal(200.0, C.Item("10").Total)
         Assert.Equal(100.0, C.Item("EX10").Total)
+
+        ' 7 captured fixed hours at 400 / 7 x 2 = 800; double hours already hold 600 of the cap of 500.
+        Dim X As CLS_COLLECTION_CONCEPTOS = Conceptos("10 17 18 10C EX10 EXEN", "10 17 18 10C", "")
+        X.Item("10").Exento = 600
+        X.Item("10C").Capturado = True
+        X.Item("10C").Cap1 = 7
+        F.p_10C_HORAS_EXTRAS_FIJAS_(New CLS_TRABAJADORc With {.SueldoDiario = 400}, New CLS_PERIODO, X, Nothing)
+        Assert.Equal(0.0, X.Item("10C").Exento)
+        Assert.Equal(800.0, X.Item("10C").Gravado, 6)
+        Assert.Equal(0.0, X.Item("EXEN").Total)
 
         For Each Capturado As Boolean In {True, False}
             Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
@@ -13650,7 +13680,8 @@ Public Class Part009FormulasTests
     ''' <summary>
     ''' DISENOS's settlement (CLS_DISENOS_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
     ''' leave year, its 31 days counted once (15 / 365 x 31 at 365), and, equal to the 30 minimum wages of 15.50 left, is
-    ''' wholly exempt; and the savings box pays the balance of its deduction 64.
+    ''' wholly exempt; the savings box pays the balance of its deduction 64; and a captured fund not marked for the
+    ''' settlement is dropped with its exempt part.
     ''' </summary>
     <Fact>
     Public Sub DisenosSettlementPaysTheLeaveYearsAguinaldoOnceExemptsItAtTheCapAndPaysTheSavingsBox()
@@ -13669,6 +13700,14 @@ Public Class Part009FormulasTests
         S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
         F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, A, Nothing, S)
         Assert.Equal(1500.0, A.Item("49Y").Total)
+
+        Dim K As CLS_COLLECTION_CONCEPTOS = Conceptos("42 EX42 PSGR DINCAP DIAST DIASM DVAC DNOM SEPD DPEND DIASO", "42", "")
+        K.Item("42").Capturado = True
+        K.Item("42").Cap1 = 500
+        F.p_42_FondoAhorro(T, New CLS_PERIODO, K, Conceptos("EX42", "", ""), S, Nothing, "F")
+        Assert.Equal(0.0, K.Item("42").Total)
+        Assert.Equal(0.0, K.Item("EX42").Total)
+        Assert.Equal(0.0, K.Item("PSGR").Total)
     End Sub
 
     ''' <summary>
@@ -14540,8 +14579,9 @@ Public Class Part009FormulasTests
 
     ''' <summary>
     ''' FENDAZO's settlement (CLS_FENDAZO_fin): the aguinaldo of a leave on 31 January 2024 runs from 1 January of the
-    ''' leave year (15 / 365 x 31 at 365), whatever the clock's year; and under a culture that reads the month first, the
-    ''' proportional vacations of a worker hired on 3 May count from the last 3 May, not from a 5 March.
+    ''' leave year (15 / 365 x 31 at 365), whatever the clock's year; under a culture that reads the month first, the
+    ''' proportional vacations of a worker hired on 3 May count from the last 3 May, not from a 5 March; and a taxable
+    ''' 3,000 captured for 15 days is taxed as 6,083.32 a month, and without days taxes nothing.
     ''' </summary>
     <Fact>
     Public Sub FendazoSettlementPaysTheLeaveYearsAguinaldoAndCountsVacationsFromTheAnniversaryReadDayFirst()
@@ -14566,6 +14606,16 @@ Public Class Part009FormulasTests
                 Finally
                     Threading.Thread.CurrentThread.CurrentCulture = Cultura
                 End Try
+
+                ' (6083.32 - 746.05) x 6.40% + 14.32, less the credit of 294.63; without days, nothing.
+                For Each Caso As Double() In {New Double() {15, 355.91, 61.28}, New Double() {0, 0, 0}}
+                    Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("PGR1 DVIG DVAC DPEND IMP1 CRED SUBS SUBN 51 51A 800", "", "51 51A")
+                    I.Item("PGR1").Cap1 = 3000
+                    I.Item("DVIG").Total = Caso(0)
+                    F.d_51_ISPT_FIN(T, New CLS_PERIODO, I, Conceptos("PGR1", "", ""))
+                    Assert.Equal(Caso(1), I.Item("IMP1").Total, 2)
+                    Assert.Equal(Caso(2), I.Item("51").Total, 2)
+                Next
             End Sub)
     End Sub
 
@@ -14823,6 +14873,21 @@ Public Class Part009FormulasTests
             If Cap = 2 Then A.Item("41").Cap2 = 250 Else A.Item("41").Cap3 = 250
             F.p_41_PREMIO_ASISTENCIA_(T, New CLS_PERIODO, A)
             Assert.Equal(250.0, A.Item("41").Total)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' FLAMENCO_CV: a tax captured only in Cap2 or Cap3 is the tax withheld.
+    ''' </summary>
+    <Fact>
+    Public Sub FlamencoCvWithholdsATaxCapturedInCap2OrCap3()
+        For Each Cap As Integer In {2, 3}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DIAS DPEND DPXP PGR1 PSGR IMP1 SUBS SUBN CRED 51 51A 800 PERC", "", "51 51A")
+            C.Item("IMP1").Capturado = True
+            If Cap = 2 Then C.Item("IMP1").Cap2 = 250 Else C.Item("IMP1").Cap3 = 250
+            Call New CLS_FLAMENCO_CV().d_51_ISPT_(New CLS_TRABAJADORc With {.Clave = "1001"}, New CLS_PERIODO, C, Conceptos("DVIG DIAS DPEND DPXP PGR1 PSGR IMP1 CRED", "", ""))
+            Assert.Equal(250.0, C.Item("IMP1").Total)
+            Assert.Equal(250.0, C.Item("51").Total)
         Next
     End Sub
 
