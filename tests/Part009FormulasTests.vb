@@ -5253,28 +5253,6 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_SFO and CRYSTAL_SHAM: paid-leave days, left out of the payroll days that the salary pays, are paid by 02I
-    ''' at the daily wage (2 days at 400), whether captured as days or taken from DIASC.
-    ''' </summary>
-    <Fact>
-    Public Sub CrystalSfoAndShamPayPaidLeaveDaysCapturedOrNot()
-        Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
-        For Each capturado As Boolean In {True, False}
-            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
-            Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
-            For Each C As CLS_COLLECTION_CONCEPTOS In {L, M}
-                C.Item("02I").Capturado = capturado
-                C.Item("02I").Cap1 = If(capturado, 2, 0)
-                C.Item("DIASC").Total = If(capturado, 0, 2)
-            Next
-            Call New CLS_CRYSTAL_SFO().p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
-            Call New CLS_CRYSTAL_SHAM().p_02I_PermisoCSueldo(T, New CLS_PERIODO, M, Nothing, Nothing, Nothing)
-            Assert.Equal(800.0, L.Item("02I").Total)
-            Assert.Equal(800.0, M.Item("02I").Total)
-        Next
-    End Sub
-
-    ''' <summary>
     ''' WELDETEC_CV: a captured vacation premium of 1000 with more than the year's 15 UMA of 100 already exempt is
     ''' all taxable, not exempt below zero; in its settlement, vouchers of 500 with 2800 paid this month exempt only the 200
     ''' left of the month's 30 minimum wages, and the proportional aguinaldo of a leave on 31 December 2023 runs over 2023
@@ -7641,25 +7619,19 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_BELVOTRA, CRYSTAL_CUN2 and CRYSTAL_INS: paid-leave days, left out of the days in force that the salary
-    ''' pays, are paid by 02I at the daily wage (2 days at 400), whether captured as days or taken from DIASC.
+    ''' CRYSTAL_BELVOTRA, CRYSTAL_CUN2, CRYSTAL_INS, CRYSTAL_SFO and CRYSTAL_SHAM: paid-leave days, left out of the days
+    ''' that the salary pays, are paid by 02I at the daily wage (2 days at 400), whether captured as days or taken from DIASC.
     ''' </summary>
     <Fact>
-    Public Sub CrystalBelvotraCun2AndInsPayPaidLeaveDaysCapturedOrNot()
+    Public Sub CrystalClientsPayPaidLeaveDaysCapturedOrNot()
         Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
         For Each capturado As Boolean In {True, False}
-            Dim L As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
-            Dim M As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
-            Dim N As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
-            For Each C As CLS_COLLECTION_CONCEPTOS In {L, M, N}
+            For Each F As Object In {New CLS_CRYSTAL_BELVOTRA, New CLS_CRYSTAL_CUN2, New CLS_CRYSTAL_INS, New CLS_CRYSTAL_SFO, New CLS_CRYSTAL_SHAM}
+                Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
                 C.Item("02I").Capturado = capturado
                 C.Item("02I").Cap1 = If(capturado, 2, 0)
                 C.Item("DIASC").Total = If(capturado, 0, 2)
-            Next
-            Call New CLS_CRYSTAL_BELVOTRA().p_02I_PermisoCSueldo(T, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
-            Call New CLS_CRYSTAL_CUN2().p_02I_PermisoCSueldo(T, New CLS_PERIODO, M, Nothing, Nothing, Nothing)
-            Call New CLS_CRYSTAL_INS().p_02I_PermisoCSueldo(T, New CLS_PERIODO, N, Nothing, Nothing, Nothing)
-            For Each C As CLS_COLLECTION_CONCEPTOS In {L, M, N}
+                F.p_02I_PermisoCSueldo(T, New CLS_PERIODO, C, Nothing, Nothing, Nothing)
                 Assert.Equal(800.0, C.Item("02I").Total)
                 Assert.Equal(800.0, C.Item("02I").Gravado)
             Next
