@@ -361,7 +361,7 @@ Partial Public Class CLS_RENBERO_031
             mES_problema = IIf(oPrestamo.CategoriaFactor.Trim = "C", 30, DateTime.DaysInMonth(mPERIODO.FechaInicial.Year, mPERIODO.FechaInicial.Month))
             MesActual = 0
             ' The same extra-day rule as in d_52, but without the operacion check.
-            If mES_problema = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And oPrestamo.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
+            If DateTime.DaysInMonth(mPERIODO.FechaInicial.Year, mPERIODO.FechaInicial.Month) = 31 And (Mid(mPERIODO.Categoria, 1, 1) = "Q" Or Mid(mPERIODO.Categoria, 1, 1) = "M") And mPERIODO.IsMesFin And oPrestamo.CategoriaFactor = "C" And gPARAMS02.PagoConfianza Then
                 MesActual = 1
             End If
             miConcepto = mCONCEPTOS("56")
