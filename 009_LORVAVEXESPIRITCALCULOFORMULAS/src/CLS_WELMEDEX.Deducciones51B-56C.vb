@@ -320,6 +320,8 @@ Partial Public Class CLS_WELMEDEX
             If _diastotal = 31 And mPERIODO.TipoNomina = 2 And mPERIODO.IsMesFin And Mid(mTRABAJADOR.TipoTrabajador.Trim, 1, 1) = "C" And gPARAMS02.PagoConfianza Then
                 pagoConfianza = 1
             End If
+            ' The contribution days below take that day, but for a fortnight of 15 or more incapacity days.
+            If Not (mPERIODO.Categoria = "QUINCENAL" And mCALC("DINCAP").Total + mCALC("DIASM").Total + mCALC("DIAST").Total >= 15) Then diasCalculosVigentes += pagoConfianza
 
 
             C52 = mCONCEPTOS("52")
