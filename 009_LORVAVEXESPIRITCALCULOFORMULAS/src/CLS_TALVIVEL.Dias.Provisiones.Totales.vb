@@ -297,10 +297,12 @@ Partial Public Class CLS_TALVIVEL
 
 
                     ' CInt rounds half to even, so 2.5 days becomes 2 and 3.5 becomes 4.
-                    ' Scaled counts from c_SEPD_SeptimoDia are rounded here.
-                    Dim diasaus As Integer = CInt(mCONCEPTOS("DAUS").Total)
+                    ' Scaled counts from c_SEPD_SeptimoDia are rounded here. DAUS holds the
+                    ' disability days too (c_DNOM_DiasDeNomina, c_SEPD_SeptimoDia), so only the
+                    ' rest of it counts here.
+                    Dim diasaus As Integer = CInt(IIf(mCONCEPTOS("DAUS").Total > mCONCEPTOS("DINCAP").Total, mCONCEPTOS("DAUS").Total - mCONCEPTOS("DINCAP").Total, 0))
                     ' Parts 1 to 4 subtract only disability days. Work risk, invalidity,
-                    ' childcare and the retirement-age part subtract disability plus DAUS.
+                    ' childcare and the retirement-age part subtract disability plus the rest of DAUS.
                     Dim dias_incapacidad As Integer = CInt(mCONCEPTOS("DINCAP").Total)
                     mRowTabla = gdtREgPATRONALES.Select("CLAVE_TRABAJADOR = '" + mTRABAJADOR.Clave + "'")
                     If mRowTabla.Length > 0 Then
