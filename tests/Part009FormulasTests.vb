@@ -3107,6 +3107,43 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
+    ''' TALVIVEL: with PagoVigencia NO the payroll days put the disability days into DAUS, and the IMSS provision
+    ''' takes them off once: 2 days of disability and 1 absence leave 12 of 15 days for childcare, 500 x 1% x 12.
+    ''' </summary>
+    <Fact>
+    Public Sub TalvivelImssProvisionTakesTheDisabilityDaysOnce()
+        Dim Tablas As Type = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS")
+        Dim Campos As Reflection.FieldInfo() = {Tablas.GetField("dbPORCIMSS"), Tablas.GetField("gdtREgPATRONALES")}
+        Dim Antes As Object() = {Campos(0).GetValue(Nothing), Campos(1).GetValue(Nothing), gPARAMS02.PagoVigencia}
+        Dim Tasas As New DataTable
+        Tasas.Columns.Add("FECHA", GetType(Date))
+        For Each columna As String In "cfp cpp pdp crpp ivp guard ivst retiro cvp APINF".Split(" "c)
+            Tasas.Columns.Add(columna, GetType(Double))
+        Next
+        Tasas.Rows.Add(#1/1/2024#, 0, 0, 0, 0, 0, 1, 0, 0, 0, 0)
+        Dim Registros As New DataTable
+        Registros.Columns.Add("CLAVE_TRABAJADOR")
+        Campos(0).SetValue(Nothing, Tasas)
+        Campos(1).SetValue(Nothing, Registros)
+        gPARAMS02.PagoVigencia = "NO"
+        Try
+            Dim F As New CLS_TALVIVEL
+            Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoIntegrado = 500, .ClaveTipoNomina = "2", .DiasTrabajados = 15}
+            Dim P As New CLS_PERIODO With {.FechaInicial = #1/1/2024#, .FechaFinal = #1/15/2024#, .Dias = 15}
+            Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("DNOM DVIG DVAC DIASC SEPD DPEND DIASF DINCAP DIASM DIAST DIASO DIASP DIASR DIASS DAUS PIMSP PROIV PROCV", "", "")
+            C.Item("DIASF").Total = 1
+            C.Item("DINCAP").Total = 2
+            F.c_DNOM_DiasDeNomina(T, P, C)
+            F.c_PIMSP_PROVISION_IMSS_(T, P, C)
+            Assert.Equal(60.0, C.Item("PIMSP").Total, 6)
+        Finally
+            Campos(0).SetValue(Nothing, Antes(0))
+            Campos(1).SetValue(Nothing, Antes(1))
+            gPARAMS02.PagoVigencia = Antes(2)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' TALVIVEL's and TELBEREN's settlements: the proportional aguinaldo runs over the leave year (all of 2023 gives
     ''' the 15 days, 3000 of them exempt); TALVIVEL's indemnity given in months pays 30 days a month, at the daily wage or,
     ''' for F05, at the rate in Cap3, and its savings box pays the balance of deduction 64.
@@ -5630,6 +5667,39 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
+    ''' WELMEDEX: a trust worker (type C) of payroll type 2 pays his IMSS share on the 31st day too in the fortnight
+    ''' that closes a 31-day month when trust pay is on, 500 x 1% x 16.
+    ''' </summary>
+    <Fact>
+    Public Sub WelmedexChargesATrustWorkersThirtyFirstDayInTheImss()
+        Dim Campo As Reflection.FieldInfo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("dbPORCIMSS")
+        Dim Antes As Object() = {Campo.GetValue(Nothing), gPARAMS02.PagoConfianza}
+        Dim Tasas As New DataTable
+        Tasas.Columns.Add("FECHA", GetType(Date))
+        For Each columna As String In "cpt pdt crpt ivt cvt cvst ivst".Split(" "c)
+            Tasas.Columns.Add(columna, GetType(Double))
+        Next
+        Tasas.Rows.Add(#1/1/2024#, 0, 1, 0, 0, 0, 0, 0)
+        ConTablas(
+            Sub()
+                Campo.SetValue(Nothing, Tasas)
+                gPARAMS02.PagoConfianza = True
+                gPARAMS02.SalarioMinimoDf = 100
+                Try
+                    Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("52 52A DNOM DVIG DVAC DPEND DIASC SEPD DPXP DINCAP DIASM DIAST DAUS 10 17 18 19 21 30 45", "", "52 52A")
+                    C.Item("DVIG").Total = 15
+                    Call New CLS_WELMEDEX().d_52_Imss(New CLS_TRABAJADORc With {.Clave = "1001", .ClaveSucursal = "1", .TipoTrabajador = "C", .SueldoIntegrado = 500},
+                                                     New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "QUINCENAL", .MesFin = True, .TipoNomina = 2},
+                                                     C, Conceptos("DAUS DINCAP DIASM DIAST", "", ""), Nothing, Nothing)
+                    Assert.Equal(80.0, C.Item("52").Total, 6)
+                Finally
+                    Campo.SetValue(Nothing, Antes(0))
+                    gPARAMS02.PagoConfianza = Antes(1)
+                End Try
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' WELMEDEX's settlement and RALMEDOR's: run in a later year than the leave, the proportional aguinaldo is that
     ''' of the leave year (20 October to 31 December, 73 days of 15 / 365 at 400); an indemnity given in months pays 30
     ''' days a month, at the daily wage or, for F05, at the rate in Cap3; and the savings box pays the balance of 64.
@@ -6758,7 +6828,7 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' The CRYSTAL housing credits: a trust worker (category C) with a fixed credit of 3000 a month is charged the
+    ''' The CRYSTAL housing credits and RENBERO_031's: a trust worker (category C) with a fixed credit of 3000 a month is charged the
     ''' 31st day in the fortnight that closes a 31-day month when trust pay is on, 3000 / 30 x 16.
     ''' </summary>
     <Fact>
@@ -6766,7 +6836,7 @@ Public Class Part009FormulasTests
         Dim antes As Boolean = gPARAMS02.PagoConfianza
         gPARAMS02.PagoConfianza = True
         Try
-            For Each F As Object In {New CLS_CRYSTAL_MELTANIA, New CLS_CRYSTAL_VTA_030, New CLS_CRYSTAL_LANRANIA_512, New CLS_CRYSTAL_SFO_504, New CLS_CRYSTAL_LORRITOR_505, New CLS_CRYSTAL_NORVALIX_032, New CLS_CRYSTAL_TALBEVIO}
+            For Each F As Object In {New CLS_CRYSTAL_MELTANIA, New CLS_CRYSTAL_VTA_030, New CLS_CRYSTAL_LANRANIA_512, New CLS_CRYSTAL_SFO_504, New CLS_CRYSTAL_LORRITOR_505, New CLS_CRYSTAL_NORVALIX_032, New CLS_CRYSTAL_TALBEVIO, New CLS_RENBERO_031}
                 Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .CategoriaFactor = "C", .TipoCredito = 2, .ValorCredito = 3000}
                 Dim P As New CLS_PERIODO With {.FechaInicial = #1/16/2024#, .FechaFinal = #1/31/2024#, .Categoria = "QUINCENAL", .MesFin = True}
                 Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("56 DNOM DVAC DIASC DPEND SEPD", "", "56")
