@@ -181,9 +181,8 @@ Partial Public Class CLS_TORLERA
             Buscar = mDIA & "/" & mMES & "/" & Date.Now.Year.ToString
         End If
 
-        ' The text is built as day/month/year and parsed with the current culture's date
-        ' settings.
-        FechaUltimo = Convert.ToDateTime(Buscar)
+        ' The text is built as day/month/year and read as d/M/yyyy, whatever the culture.
+        FechaUltimo = DateTime.ParseExact(Buscar, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         ' DateDiff counts day boundaries, so on the anniversary day itself the result is 0 and
         ' the previous year's date is returned; only dates strictly before today count as
         ' reached.
@@ -200,7 +199,7 @@ Partial Public Class CLS_TORLERA
             Else
                 Buscar = mDIA & "/" & mMES & "/" & (Date.Now.Year - 1).ToString
             End If
-            fnUltimoAniversario = Convert.ToDateTime(Buscar)
+            fnUltimoAniversario = DateTime.ParseExact(Buscar, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End If
     End Function
 
