@@ -470,11 +470,11 @@ Partial Public Class CLS_SOLBENO
                             Dim Importe As Double = 0
                             Dim mPORC As Double
 
-                            If mCONCEPTOS.Item("45").Capturado Then
+                            If mCONCEPTOS.Item("45").Capturado Or mCONCEPTOS.Item("53").Capturado Then
 
                                 ' A captured amount is not capped by sTOPE. Only its exempt part
-                                ' is limited.
-                                Importe = mCONCEPTOS.Item("45").Cap1
+                                ' is limited. A captured deduction 53 is the amount d_53 pays on 45.
+                                Importe = IIf(mCONCEPTOS.Item("53").Capturado, mCONCEPTOS.Item("53").Cap1, mCONCEPTOS.Item("45").Cap1)
 
                                 ' Controla limite de Exencion
                                 If Importe > xTOPE Then
@@ -603,7 +603,7 @@ Partial Public Class CLS_SOLBENO
                 If .Item("53").Capturado Then
                     .Item("53").Total = .Item("53").Cap1
                     ' A captured deduction also overwrites the voucher earning so the two match.
-                    ' Exento and EX49 of concept 45 are not recomputed.
+                    ' p_45_ValesDespensa has already split this amount.
                     .Item("45").Total = .Item("53").Cap1
                 Else
                     ' This mirrors the voucher earning, so it must run after p_45_ValesDespensa.
