@@ -6608,8 +6608,9 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' RENBERO_CV, SELTERA, SOLTANEX, SYTETIX and TORVAVEX: captured vouchers of 1000 are paid, exempt up to the
-    ''' month's room (30 minimum wages of 100 less 2500 already exempt); a captured IMSS amount leaves the days in force
+    ''' RENBERO_CV, SELTERA, SOLBENO, SOLTANEX, SYTETIX and TORVAVEX: captured vouchers of 1000 (SOLBENO's captured on
+    ''' the deduction 53) are paid, exempt up to the month's room (30 minimum wages of 100 less 2500 already exempt), the
+    ''' rest taxed; a captured IMSS amount leaves the days in force
     ''' as they are; a fixed-amount credit starting on the 5th charges its 10 days once (900 x 2 / 60 x 10); a captured
     ''' overpaid salary goes to 73 (2 days at 400) and leaves the transport 72 alone; and the company's savings fund
     ''' pays from the company's balance 54A, less half of 71.
@@ -6622,13 +6623,23 @@ Public Class Part009FormulasTests
         Dim V As CLS_COLLECTION_CONCEPTOS = Conceptos("45 49 EX49 PSGR", "45 49", "")
         V.Item("45").Capturado = True
         V.Item("45").Cap1 = 1000
-        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("EX49", "", "")
+        Dim A As CLS_COLLECTION_CONCEPTOS = Conceptos("EX49 DVIG DVAC SEPD DPEND DAUS DIASO", "", "")
         A.Item("EX49").AcumuladoMensual = 2500
         Call New CLS_RENBERO_CV().p_45_ValesDespensa(T, New CLS_PERIODO, V, A, Nothing, Nothing)
         Assert.Equal(1000.0, V.Item("45").Total)
         Assert.Equal(500.0, V.Item("45").Exento)
         Assert.Equal(500.0, V.Item("EX49").Total)
         Assert.Equal(500.0, V.Item("PSGR").Total)
+        Dim W As CLS_COLLECTION_CONCEPTOS = Conceptos("DVIG DVAC SEPD DPEND DAUS DIASO 45 53 EX49 PSGR", "45", "53")
+        W.Item("53").Capturado = True
+        W.Item("53").Cap1 = 1000
+        Dim Solbeno As New CLS_SOLBENO
+        Solbeno.p_45_ValesDespensa(T, New CLS_PERIODO, W, A, Nothing, Nothing)
+        Solbeno.d_53_VALES_DESPENSA_(T, New CLS_PERIODO, W)
+        Assert.Equal(1000.0, W.Item("45").Total)
+        Assert.Equal(500.0, W.Item("45").Exento)
+        Assert.Equal(500.0, W.Item("EX49").Total)
+        Assert.Equal(500.0, W.Item("PSGR").Total)
 
         Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("52 DVIG DPXP", "", "52")
         I.Item("DVIG").Total = 15
@@ -6660,15 +6671,16 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' TELVEDEX, TORMEVIO and TORVAVEX: the last anniversary of a 25 March hire is a 25 March under a culture that
-    ''' reads the month first.
+    ''' TELVEDEX, TORLERA, TORMEVIO and TORVAVEX: the last anniversary of a 25 March hire is a 25 March under a
+    ''' culture that reads the month first.
     ''' </summary>
     <Fact>
-    Public Sub TelvedexTormevioAndTorvavexReadTheAnniversaryDayFirst()
+    Public Sub TelvedexTorleraTormevioAndTorvavexReadTheAnniversaryDayFirst()
         Dim Antes As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         Try
             Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
             For Each Aniversario As Date In {New CLS_TELVEDEX().fnUltimoAniversario(New Date(2000, 3, 25)),
+                                             New CLS_TORLERA().fnUltimoAniversario(New Date(2000, 3, 25)),
                                              New CLS_TORMEVIO().fnUltimoAniversario(New Date(2000, 3, 25)),
                                              New CLS_TORVAVEX().fnUltimoAniversario(New Date(2000, 3, 25))}
                 Assert.Equal(25, Aniversario.Day)
