@@ -6672,7 +6672,7 @@ Public Class Part009FormulasTests
 
     ''' <summary>
     ''' TELVEDEX, TORLERA, TORMEVIO and TORVAVEX: the last anniversary of a 25 March hire is a 25 March under a
-    ''' culture that reads the month first.
+    ''' culture that reads the month first; TORLERA's is today on the anniversary day itself.
     ''' </summary>
     <Fact>
     Public Sub TelvedexTorleraTormevioAndTorvavexReadTheAnniversaryDayFirst()
@@ -6686,6 +6686,7 @@ Public Class Part009FormulasTests
                 Assert.Equal(25, Aniversario.Day)
                 Assert.Equal(3, Aniversario.Month)
             Next
+            Assert.Equal(Date.Today, New CLS_TORLERA().fnUltimoAniversario(Date.Today.AddYears(-4)))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = Antes
         End Try

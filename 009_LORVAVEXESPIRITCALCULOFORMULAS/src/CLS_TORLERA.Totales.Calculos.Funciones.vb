@@ -183,10 +183,9 @@ Partial Public Class CLS_TORLERA
 
         ' The text is built as day/month/year and read as d/M/yyyy, whatever the culture.
         FechaUltimo = DateTime.ParseExact(Buscar, "d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture)
-        ' DateDiff counts day boundaries, so on the anniversary day itself the result is 0 and
-        ' the previous year's date is returned; only dates strictly before today count as
-        ' reached.
-        If DateDiff(DateInterval.Day, FechaUltimo, Date.Now) > 0 Then
+        ' DateDiff counts day boundaries: this year's anniversary counts as reached from the
+        ' anniversary day itself; before it, the previous year's date is returned.
+        If DateDiff(DateInterval.Day, FechaUltimo, Date.Now) >= 0 Then
             fnUltimoAniversario = FechaUltimo
         Else
             ' Same leap-day rule as above, but checked against the previous year.
