@@ -76,8 +76,9 @@ Partial Public Class CLS_TALVITIA
 
                         .ClavePeriodo = mTIEMPOEXTRA_NEG.ClavePeriodo
                         .Semana = mTIEMPOEXTRA_NEG.Semana
+                        .IsSemanaTrunca = .IsSemanaTrunca Or mTIEMPOEXTRA_NEG.IsSemanaTrunca
 
-                        mTIEMPOEXTRA_COLL.Add(mTIEMPOEXTRA)
+                        If mTIEMPOEXTRA_NEG.Semana <> SemActualCon Then mTIEMPOEXTRA_COLL.Add(mTIEMPOEXTRA)
                     End With
 
                     SemActualCon = mTIEMPOEXTRA_NEG.Semana
@@ -116,7 +117,7 @@ Partial Public Class CLS_TALVITIA
                     HED = 9
                     mTIEMPOEXTRA_NEG.HorasExtraDobles += IIf(mTIEMPOEXTRA_NEG.HorasExtraActuales >= HED, HED, mTIEMPOEXTRA_NEG.HorasExtraActuales)
                     mTIEMPOEXTRA_NEG.HorasExtraTriples += IIf(mTIEMPOEXTRA_NEG.HorasExtraActuales >= HED, mTIEMPOEXTRA_NEG.HorasExtraActuales - HED, 0)
-                    If mTIEMPOEXTRA.IsSemanaTrunca = False Then
+                    If mTIEMPOEXTRA_NEG.IsSemanaTrunca = False Then
 
                         ' HRSDIAS(0) is the amount, (1) the exempt part and (3) the running
                         ' weekly exempt.
