@@ -35,7 +35,7 @@ Partial Public Class CLS_ZENRANOR
                 fechaInicial = TRABAJADOR.FechaUltimoMov
             End If
             'Buscando vacaciones en el sistema NUEVO
-            condicion = "(clave_trabajador='" & TRABAJADOR.Clave.Trim() & "')"
+            condicion = "(clave_trabajador='" & TRABAJADOR.Clave.Trim() & "') and (FECHA>='" & Format(fechaInicial, "dd/MM/yyyy") & "' and FECHA<='" & Format(fechaFinal, "dd/MM/yyyy") & "')"
 
             ' Each matching row counts as one day. No matching row gives 0, and the count
             ' replaces DVAC.Total.
