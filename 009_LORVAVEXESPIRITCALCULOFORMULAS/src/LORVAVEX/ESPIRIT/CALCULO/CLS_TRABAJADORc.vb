@@ -263,9 +263,9 @@ Public NotInheritable Class CLS_TRABAJADORc
             MessageBox.Show("GetTotalPagoReversa : " & ex.Message)
         Finally
             cn.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             cn.Dispose()
         End Try
     End Function
@@ -315,9 +315,9 @@ Public NotInheritable Class CLS_TRABAJADORc
             MessageBox.Show("GetFAEspecial : " & ex.Message)
         Finally
             cn.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             cn.Dispose()
         End Try
     End Function
@@ -358,9 +358,9 @@ Public NotInheritable Class CLS_TRABAJADORc
             MessageBox.Show("ValidaBloqueo : " & ex.Message)
         Finally
             cn.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             cn.Dispose()
         End Try
     End Function
@@ -395,9 +395,9 @@ Public NotInheritable Class CLS_TRABAJADORc
             MessageBox.Show("BloqueaOperacion : " & ex.Message)
         Finally
             cn.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             cn.Dispose()
         End Try
     End Function
@@ -449,9 +449,9 @@ Public NotInheritable Class CLS_TRABAJADORc
             MessageBox.Show("CLS_TRABAJADORc.EmpCalc  : " & ex.Message)
         Finally
             cn.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             cn.Dispose()
         End Try
     End Function
@@ -481,9 +481,9 @@ Public NotInheritable Class CLS_TRABAJADORc
             MessageBox.Show("CLS_TRABAJADORc.ValidaParametros  : " & ex.Message)
         Finally
             cn.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             cn.Dispose()
         End Try
     End Function
@@ -515,9 +515,9 @@ Public NotInheritable Class CLS_TRABAJADORc
             MessageBox.Show("CLS_TRABAJADORc.ValidaCapturas45  : " & ex.Message)
         Finally
             cn.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             cn.Dispose()
         End Try
     End Function
@@ -550,9 +550,9 @@ Public NotInheritable Class CLS_TRABAJADORc
             MessageBox.Show("CLS_TRABAJADORc.CargaCapturasFijasNomiAct  : " & ex.Message)
         Finally
             cn.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             cn.Dispose()
         End Try
     End Function
@@ -582,9 +582,9 @@ Public NotInheritable Class CLS_TRABAJADORc
             MessageBox.Show("CLS_TRABAJADORc.CargaCapturasFijasFiniquitos  : " & ex.Message)
         Finally
             cn.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             cn.Dispose()
         End Try
     End Function
@@ -619,9 +619,9 @@ Public NotInheritable Class CLS_TRABAJADORc
             MessageBox.Show("ValidaCalEmpleadosNegativos  : " & ex.Message)
         Finally
             cn.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             cn.Dispose()
         End Try
     End Function
@@ -664,7 +664,7 @@ Public NotInheritable Class CLS_TRABAJADORc
             MessageBox.Show("ExecutaAvisoAusentismos : " & ex.Message)
         Finally
             cn1.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             cn1.Dispose()
         End Try
     End Function
@@ -703,9 +703,9 @@ Public NotInheritable Class CLS_TRABAJADORc
             MessageBox.Show("CLS_FINIQUITO.FiniquitoBorraCalculoNomina  : " & ex.Message)
         Finally
             cn.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             cn.Dispose()
         End Try
     End Function
@@ -751,9 +751,9 @@ Public NotInheritable Class CLS_TRABAJADORc
             MessageBox.Show("CLS_FINIQUITO.GetSaldoDiasVacaciones  : " & ex.Message)
         Finally
             cn.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             cn.Dispose()
         End Try
 
@@ -804,9 +804,9 @@ Public NotInheritable Class CLS_TRABAJADORc
             MessageBox.Show("CLS_FINIQUITO.GetSaldoDiasVacaciones  : " & ex.Message)
         Finally
             cn.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dt.Dispose()
-            da.Dispose()
+            If da IsNot Nothing Then da.Dispose()
             cn.Dispose()
         End Try
 
@@ -2046,8 +2046,8 @@ Public NotInheritable Class CLS_TRABAJADORc
         Finally
             cn.Close()
             dt.Dispose()
-            da.Dispose()
-            cmd.Dispose()
+            If da IsNot Nothing Then da.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             cn.Dispose()
         End Try
     End Function
@@ -2081,8 +2081,8 @@ Public NotInheritable Class CLS_TRABAJADORc
         Finally
             cn.Close()
             dt.Dispose()
-            da.Dispose()
-            cmd.Dispose()
+            If da IsNot Nothing Then da.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
             cn.Dispose()
         End Try
     End Function
