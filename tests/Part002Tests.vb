@@ -172,6 +172,7 @@ Public Class Part002Tests
     ''' Calcular's deletion of the worker's payroll in the open periods, after its two Yes (CLS_TRABAJADORc.FiniquitoBorraCalculoNomina):
     ''' the engine's lines (CAPTURADO 0) go, also one holding a CAP1 (the salary's days), and his capture (DIAS) stays.
     ''' Before it, a settlement that carries all captures (CONFIJOS 1) takes his capture alone (CargaCapturasFijasFiniquitos).
+    ''' With the database gone, the deletion shows its error and returns.
     ''' </summary>
     <Fact>
     Public Sub TheWorkersPayrollIsDeletedButHisCaptures()
@@ -186,6 +187,13 @@ Public Class Part002Tests
             Assert.Equal({"DIAS"}, DataAccess.SqlHelper.ExecuteDatatable("SELECT CLAVE_CONCEPTO " & Lineas, gCONFIG.SystemConnectionString).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
         Finally
             DataAccess.SqlHelper.ExecuteNonQuery("DELETE " & Lineas & " AND CAPTURADO = 0", gCONFIG.SystemConnectionString)
+        End Try
+        Dim conexion As String = gCONFIG.CONN_STRING_SIST
+        gCONFIG.CONN_STRING_SIST = New SqlClient.SqlConnectionStringBuilder(conexion) With {.DataSource = "127.0.0.1,1", .ConnectTimeout = 1}.ConnectionString
+        Try
+            Assert.Contains(Part010ReportTests.Mensajes(Sub() LORVAVEX.ESPIRIT.CALCULO.CLS_TRABAJADORc.FiniquitoBorraCalculoNomina("1002")), Function(m) m.Contains("FiniquitoBorraCalculoNomina"))
+        Finally
+            gCONFIG.CONN_STRING_SIST = conexion
         End Try
     End Sub
 

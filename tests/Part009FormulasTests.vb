@@ -657,14 +657,14 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' NOMINA_BASE, OBMEVAN and PELRELIA: a week of overtime marked truncated is not paid, each week judged by its
-    ''' own flag, and a week given in two rows is paid once.
+    ''' NOMINA_BASE, OBMEVAN, PELRELIA and TALVITIA: a week of overtime marked truncated is not paid, each week judged by
+    ''' its own flag, and a week given in two rows is paid once.
     ''' </summary>
     <Fact>
     Public Sub OvertimeSkipsTruncatedWeeksAndPaysAWeekInTwoRowsOnce()
         gPARAMS02.UMA_Diario = 100
         gPARAMS02.SalarioMinimoDf = 100
-        For Each Formula As Object In {New CLS_NOMINA_BASE, New CLS_OBMEVAN, New CLS_PELRELIA}
+        For Each Formula As Object In {New CLS_NOMINA_BASE, New CLS_OBMEVAN, New CLS_PELRELIA, New CLS_TALVITIA}
             Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("10 EX10 10C 11 15 17 EX17 18 EX18 HRSEX HRSTR PGR1 EXEN", "10 10C 11 17 18", "")
             Dim H As New CLS_TIEMPoEXTRA_COLLECTION
             H.Add(New CLS_TIEMPoEXTRA With {.Semana = 1, .HorasExtraActuales = 3, .IsSemanaTrunca = True})
@@ -5084,7 +5084,7 @@ Public Class Part009FormulasTests
     ''' ZENRANOR: paid leave is paid whether captured or taken from DIASC; a worker hired in December is in his
     ''' first year of service in the next January, so the provisions read the factor row of year 1; the 2% and IETU
     ''' lists take whole keys (1 is not in "21,"); and the savings fund keeps a captured amount and pays a worker whose
-    ''' department (1) is only part of an excluded one (10).
+    ''' department (1) is only part of an excluded one (10); the vacation days are those of the period's dates.
     ''' </summary>
     <Fact>
     Public Sub ZenranorPaysLeaveTakesTheYearOfServiceMatchesWholeKeysAndKeepsACapturedFund()
@@ -5102,6 +5102,24 @@ Public Class Part009FormulasTests
                     F.p_02I_PermisoCSueldo(T, P, L, Nothing, Nothing, Nothing)
                     Assert.Equal(730.0, L.Item("02I").Total)
                 Next
+
+                Dim Vacaciones As New DataTable With {.Locale = New Globalization.CultureInfo("es-MX")}
+                Vacaciones.Columns.Add("CLAVE_TRABAJADOR")
+                Vacaciones.Columns.Add("FECHA", GetType(Date))
+                Vacaciones.Rows.Add("1001", #1/5/2024#)
+                Vacaciones.Rows.Add("1001", #1/20/2024#)
+                Dim Guardadas As Reflection.FieldInfo = GetType(MOD_GLOBAL).Assembly.GetType("LORVAVEX.ESPIRIT.MOD_TABLAS").GetField("gdtVACACIONES")
+                Dim Previa As Object = Guardadas.GetValue(Nothing), Corte As String = gPARAMS02.TipoCorteVacaciones
+                Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("DVAC", "", "")
+                Try
+                    Guardadas.SetValue(Nothing, Vacaciones)
+                    gPARAMS02.TipoCorteVacaciones = ""
+                    F.c_DVAC_DiasDeVacaciones(T, P, D)
+                Finally
+                    Guardadas.SetValue(Nothing, Previa)
+                    gPARAMS02.TipoCorteVacaciones = Corte
+                End Try
+                Assert.Equal(1.0, D.Item("DVAC").Total)
 
                 Dim tabla As New DataTable
                 For Each columna As String In {"CLAVE_FACTOR", "antiguedad", "dias_aguinaldo", "dias_vacaciones", "porcentaje_prima"}
