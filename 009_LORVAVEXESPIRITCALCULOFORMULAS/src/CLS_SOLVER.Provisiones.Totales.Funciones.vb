@@ -277,9 +277,7 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
 
 
                         If .Item("50").Cap1 <> 0 Then
-                            ' Cap1 is overwritten with the reduced value, so every call subtracts
-                            ' CHEQ from the previous result again. CHEQ must already be computed.
-                            .Item("50").Cap1 = .Item("50").Cap1 - .Item("CHEQ").Total
+                            ' Cap1 already holds the amount net of CHEQ, so it is used as it is.
                             .Item("50").Total = .Item("50").Cap1
                             .Item("50").Capturado = True
                             .Item("50").InsertIncidencia(mTRABAJADOR.Clave)
