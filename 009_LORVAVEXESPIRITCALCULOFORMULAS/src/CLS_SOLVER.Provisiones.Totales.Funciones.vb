@@ -244,11 +244,13 @@ Partial Public Class CLS_SOLVER : Implements I_FORMULARIO
 
 
                         ' Cap1 is in foreign currency and is converted at TipoCambio, for example
-                        ' 100 * 20 = 2000, giving a half of 1000. Cap3 is taken as already
-                        ' converted. If only Cap2 is set, 01A.Total is left as it was and p_61_20
-                        ' stays 0, so a derived 61 is just -65A.
+                        ' 100 * 20 = 2000, giving a half of 1000. Cap2 and Cap3 are taken as already
+                        ' converted.
                         If .Item("01A").Cap1 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap1 * gPARAMS02.TipoCambio
+                            p_61_20 = .Item("01A").Total / 2
+                        ElseIf .Item("01A").Cap2 <> 0 Then
+                            .Item("01A").Total = .Item("01A").Cap2
                             p_61_20 = .Item("01A").Total / 2
                         ElseIf .Item("01A").Cap3 <> 0 Then
                             .Item("01A").Total = .Item("01A").Cap3
