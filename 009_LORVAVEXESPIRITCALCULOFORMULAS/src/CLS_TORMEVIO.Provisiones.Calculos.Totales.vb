@@ -665,10 +665,7 @@ Partial Public Class CLS_TORMEVIO
 
                 ' para pagar en efectivo
                 If Not (CONC.Item("50").Cap1 = 0&) Then
-                    ' Cap1 is overwritten with the amount after CHEQ is taken off and saved as an
-                    ' incidence. The stored capture then already excludes the check payment, and
-                    ' later runs take this branch with that reduced value.
-                    CONC.Item("50").Cap1 = CONC.Item("50").Cap1 - CONC.Item("CHEQ").Total
+                    ' Cap1 already holds the amount net of CHEQ, so it is used as it is.
                     CONC.Item("50").Total = CONC.Item("50").Cap1
 
                     CONC.Item("50").Capturado = True
