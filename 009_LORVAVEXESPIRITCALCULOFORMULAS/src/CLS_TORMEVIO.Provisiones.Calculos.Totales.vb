@@ -633,9 +633,12 @@ Partial Public Class CLS_TORMEVIO
 
                 If Not (CONC.Item("01A").Cap1 = 0&) Then
                     ' Cap1 is a foreign-currency amount converted with TipoCambio, e.g. 100 * 18 =
-                    ' 1800, of which half (900) is kept. Cap3 is taken as already converted. If
-                    ' only Cap2 is set, 01A keeps its total and the half stays 0.
+                    ' 1800, of which half (900) is kept. Cap2 and Cap3 are taken as already converted.
                     CONC.Item("01A").Total = CONC.Item("01A").Cap1 * gPARAMS02.TipoCambio
+                    MONEDA_EXTRANJERA = CONC.Item("01A").Total / 2
+
+                ElseIf Not (CONC.Item("01A").Cap2 = 0&) Then
+                    CONC.Item("01A").Total = CONC.Item("01A").Cap2
                     MONEDA_EXTRANJERA = CONC.Item("01A").Total / 2
 
                 ElseIf Not (CONC.Item("01A").Cap3 = 0&) Then
