@@ -198,8 +198,7 @@ Partial Public Class CLS_VALMEVEL
                 End If
 
                 If Not xConceptos("50").Cap1 = 0 Then     'Realmente paga
-                    ' Cap1 is rewritten net of CHEQ and stored as the captured value.
-                    xConceptos("50").Cap1 = xConceptos("50").Cap1 - xConceptos("CHEQ").Total
+                    ' Cap1 already holds the amount net of CHEQ, so it is used as it is.
                     xConceptos("50").Total = xConceptos("50").Cap1
                     xConceptos("50").Capturado = True
                     xConceptos("50").InsertIncidencia(mTRABAJADOR.Clave)
