@@ -446,10 +446,7 @@ Partial Public Class CLS_VELNOTRO
                     End If
 
                     If mCONCEPTOS("50").Cap1 <> 0 Then
-                        ' Each run subtracts CHEQ from the stored Cap1 of 50 and saves the result
-                        ' back as a captured incidence. A second run of this formula therefore
-                        ' subtracts CHEQ again from the already reduced amount.
-                        mCONCEPTOS("50").Cap1 = mCONCEPTOS("50").Cap1 - mCONCEPTOS("CHEQ").Total
+                        ' Cap1 already holds the amount net of CHEQ, so it is used as it is.
                         mCONCEPTOS("50").Total = mCONCEPTOS("50").Cap1
                         mCONCEPTOS("50").Capturado = True
                         mCONCEPTOS("50").InsertIncidencia(mTRABAJADOR.Clave)
