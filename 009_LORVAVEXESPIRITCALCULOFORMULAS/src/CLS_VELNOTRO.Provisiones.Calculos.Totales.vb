@@ -416,12 +416,13 @@ Partial Public Class CLS_VELNOTRO
                 Dim _50 As Double = mCONCEPTOS("50").Total
 
 
-                ' When only Cap2 is set, 01A.Total is left as it was and the half used for 61
-                ' stays 0.
                 If mCONCEPTOS("01A").Cap1 <> 0 Or mCONCEPTOS("01A").Cap2 <> 0 Or mCONCEPTOS("01A").Cap3 <> 0 Then
                     Dim _01a_total As Double
                     If mCONCEPTOS("01A").Cap1 <> 0 Then
                         mCONCEPTOS("01A").Total = mCONCEPTOS("01A").Cap1 * LORVAVEX.ESPIRIT.MOD_GLOBAL.gPARAMS02.TipoCambio
+                        _01a_total = mCONCEPTOS("01A").Total / 2
+                    ElseIf mCONCEPTOS("01A").Cap2 <> 0 Then
+                        mCONCEPTOS("01A").Total = mCONCEPTOS("01A").Cap2
                         _01a_total = mCONCEPTOS("01A").Total / 2
                     ElseIf mCONCEPTOS("01A").Cap3 <> 0 Then
                         mCONCEPTOS("01A").Total = mCONCEPTOS("01A").Cap3
