@@ -59,10 +59,7 @@ Partial Public Class CLS_WELNOMEX
                 End If
 
                 If lCONCEPTOS("50").Cap1 <> 0 Then
-                    ' Cap1 is reduced by the CHEQ total in place and the result is kept. Each
-                    ' run of this branch subtracts CHEQ from the value left by the previous
-                    ' run.
-                    lCONCEPTOS("50").Cap1 = lCONCEPTOS("50").Cap1 - lCONCEPTOS("CHEQ").Total
+                    ' Cap1 already holds the amount net of CHEQ, so it is used as it is.
                     lCONCEPTOS("50").Total = lCONCEPTOS("50").Cap1
                     lCONCEPTOS("50").Capturado = True
                     lCONCEPTOS("50").InsertIncidencia(mTRABAJADOR.Clave)
