@@ -24,15 +24,16 @@ Partial Public Class CLS_WELNOMEX
             Dim IMSS As Double
             IMSS = lCONCEPTOS("50").Total
 
-            ' Cap2 on its own enters this block, but neither branch below sets lBase, so the
-            ' fallbacks for 61 see a base of 0.
             If lCONCEPTOS("01A").Cap1 <> 0 Or lCONCEPTOS("01A").Cap2 <> 0 Or lCONCEPTOS("01A").Cap3 <> 0 Then
 
                 If lCONCEPTOS("01A").Cap1 <> 0 Then
-                    ' Cap1 is taken as a foreign amount and Cap3 as an amount already in local
+                    ' Cap1 is taken as a foreign amount and Cap2 or Cap3 as an amount already in local
                     ' currency. With Cap1 = 100 and TipoCambio = 20.5, Total = 2050 and lBase
                     ' = 1025.
                     lCONCEPTOS("01A").Total = lCONCEPTOS("01A").Cap1 * gPARAMS02.TipoCambio
+                    lBase = lCONCEPTOS("01A").Total / 2
+                ElseIf lCONCEPTOS("01A").Cap2 <> 0 Then
+                    lCONCEPTOS("01A").Total = lCONCEPTOS("01A").Cap2
                     lBase = lCONCEPTOS("01A").Total / 2
                 ElseIf lCONCEPTOS("01A").Cap3 <> 0 Then
                     lCONCEPTOS("01A").Total = lCONCEPTOS("01A").Cap3
