@@ -4519,6 +4519,27 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
+    ''' TORMEVIO's special period: the alimony of a worker whose pension is 10% of his pay takes this run's perceptions,
+    ''' a bonus of 5,000 captured in 29, and withholds 500.
+    ''' </summary>
+    <Fact>
+    Public Sub TormevioSpecialPeriodWithholdsTheAlimonyOfThisRunsBonus()
+        Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("29 08A 08B 31 EX31 31A PERC NOGR EXEN PGR1 PGR2 PGR3 51 51A 51B 51C 52 55 DEDU CHEQ TARJ TOTA 2%SN B2%N BIETU",
+                                                      "29 08A 08B 31 31A", "51 51A 51B 51C 52 55")
+        For Each K As CLS_CONCEPTO In C : K.ClaseCon = "NORMAL" : Next
+        C.Item("29").Capturado = True
+        C.Item("29").Cap1 = 5000
+        Try
+            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("UPDATE dbENC73 SET TIPO_PENSION = 1, VALOR_PENSION = 10 WHERE NUM_DOC = 1", LORVAVEX.PROCNASA.gCONFIG.CONN_STRING_SIST)
+            Call New CLS_TORMEVIO().ProcesarCalculoPeriodoEspecial(New CLS_TRABAJADORc With {.Clave = "1001", .ClaveCompania = "01", .CalcularNomina = True, .TipoPago = "TARJETA"}, New CLS_PERIODO With {.Clave = "202402", .TipoNomina = 1},
+                                                                   C, New CLS_SALDOS_COLLECTION, New CLS_TIEMPoEXTRA_COLLECTION, Conceptos("29", "", ""))
+        Finally
+            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("UPDATE dbENC73 SET TIPO_PENSION = NULL, VALOR_PENSION = NULL WHERE NUM_DOC = 1", LORVAVEX.PROCNASA.gCONFIG.CONN_STRING_SIST)
+        End Try
+        Assert.Equal(500.0, C.Item("55").Total)
+    End Sub
+
+    ''' <summary>
     ''' TORMEVIO's settlement: the proportional aguinaldo runs over the leave year (all of 2023 gives the 15 days,
     ''' 3000 of them exempt) and one just at the allowance is wholly exempt; an indemnity given in months pays 30 days a
     ''' month, at the daily wage or, for F05, at the rate in Cap3; the savings box pays balance 64.
