@@ -152,7 +152,7 @@ Partial Public Class CLS_PELRELIA_033 : Implements I_FORMULARIO
     End Function
 
     ''' <summary>
-    ''' Absence deductions 02A to 02J share one pattern. A captured Cap1 is a day count, is copied
+    ''' Absence deductions 02A to 02J, but the paid leave 02I, share one pattern. A captured Cap1 is a day count, is copied
     ''' into the day counter (DIASF here) and is charged at the daily salary as a negative amount.
     ''' Example: 2 days at a SueldoDiario of 300 gives -600. Cap2 and Cap3 are used with their sign
     ''' as entered; they are not negated.
@@ -395,7 +395,8 @@ Partial Public Class CLS_PELRELIA_033 : Implements I_FORMULARIO
     End Function
 
     ''' <summary>
-    ''' The counter for this concept is DIASC. Captured days follow the 02A pattern.
+    ''' The counter for this concept is DIASC. Captured days are paid at the daily salary, as the
+    ''' counted DIASC days are.
     ''' </summary>
     Public Function p_02I_PermisoCSueldo(ByVal mTRABAJADOR As CLS_TRABAJADORc, ByVal mPERIODO As CLS_PERIODO, ByVal mCONCEPTOS As CLS_COLLECTION_CONCEPTOS, ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, ByVal mSALDOS As CLS_SALDOS_COLLECTION, ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION)
         Try
@@ -403,7 +404,7 @@ Partial Public Class CLS_PELRELIA_033 : Implements I_FORMULARIO
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
