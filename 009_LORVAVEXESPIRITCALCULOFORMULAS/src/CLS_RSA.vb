@@ -328,7 +328,7 @@ Partial Public Class CLS_RSA : Implements I_FORMULARIO
                 If .Capturado Then
                     If .Cap1 <> 0 Then
                         mCONCEPTOS("DIASC").Total = .Cap1
-                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        .Total = .Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf .Cap2 <> 0 Then
                         .Total = .Cap2
                     ElseIf .Cap3 <> 0 Then
@@ -338,8 +338,8 @@ Partial Public Class CLS_RSA : Implements I_FORMULARIO
                     End If
                 Else
                     .Cap1 = mCONCEPTOS("DIASC").Total
-                    ' On this path the total is positive: 2 days at a daily wage of 300 give 600.
-                    ' A captured Cap1 of 2 gives -600.
+                    ' On this path the total is positive: 2 days at a daily wage of 300 give 600,
+                    ' as a captured Cap1 of 2 does.
                     .Total = mCONCEPTOS("DIASC").Total * mTRABAJADOR.SueldoDiario
                 End If
                 .Exento = 0
