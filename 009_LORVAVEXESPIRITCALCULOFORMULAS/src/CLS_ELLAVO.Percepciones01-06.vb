@@ -418,13 +418,13 @@ Partial Public Class CLS_ELLAVO
                                 ByVal mANUALES As CLS_COLLECTION_CONCEPTOS, _
                                 ByVal mSALDOS As CLS_SALDOS_COLLECTION, _
                                 ByVal mTIEMPoEXTRA As CLS_TIEMPoEXTRA_COLLECTION) As Object
-        ' The captured path follows p_02A. The day counter is DIASC.
+        ' Captured days are paid at the daily wage, as the counted path pays DIASC, the day counter.
         Try
             With mCONCEPTOS.Item("02I")
                 If mCONCEPTOS.Item("02I").Capturado Then
                     If mCONCEPTOS.Item("02I").Cap1 <> 0 Then
                         mCONCEPTOS.Item("DIASC").Total = mCONCEPTOS.Item("02I").Cap1
-                        mCONCEPTOS.Item("02I").Total = mCONCEPTOS.Item("02I").Cap1 * mTRABAJADOR.SueldoDiario * -1
+                        mCONCEPTOS.Item("02I").Total = mCONCEPTOS.Item("02I").Cap1 * mTRABAJADOR.SueldoDiario
                     ElseIf mCONCEPTOS.Item("02I").Cap2 <> 0 Then
                         mCONCEPTOS.Item("02I").Total = mCONCEPTOS.Item("02I").Cap2
                     ElseIf mCONCEPTOS.Item("02I").Cap3 <> 0 Then
