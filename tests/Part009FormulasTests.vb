@@ -7743,14 +7743,16 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_BELVOTRA, CRYSTAL_CUN2, CRYSTAL_INS, CRYSTAL_SFO and CRYSTAL_SHAM: paid-leave days, left out of the days
-    ''' that the salary pays, are paid by 02I at the daily wage (2 days at 400), whether captured as days or taken from DIASC.
+    ''' CRYSTAL_BELVOTRA, CRYSTAL_CUN2, CRYSTAL_INS, CRYSTAL_SFO, CRYSTAL_SHAM, ELLAVO, PELRELIA_033 and RSA: paid-leave
+    ''' days, left out of the days that the salary pays, are paid by 02I at the daily wage (2 days at 400), whether
+    ''' captured as days or taken from DIASC.
     ''' </summary>
     <Fact>
     Public Sub CrystalClientsPayPaidLeaveDaysCapturedOrNot()
         Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
         For Each capturado As Boolean In {True, False}
-            For Each F As Object In {New CLS_CRYSTAL_BELVOTRA, New CLS_CRYSTAL_CUN2, New CLS_CRYSTAL_INS, New CLS_CRYSTAL_SFO, New CLS_CRYSTAL_SHAM}
+            For Each F As Object In {New CLS_CRYSTAL_BELVOTRA, New CLS_CRYSTAL_CUN2, New CLS_CRYSTAL_INS, New CLS_CRYSTAL_SFO, New CLS_CRYSTAL_SHAM,
+                                     New CLS_ELLAVO, New CLS_PELRELIA_033, New CLS_RSA}
                 Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("02I DIASC", "02I", "")
                 C.Item("02I").Capturado = capturado
                 C.Item("02I").Cap1 = If(capturado, 2, 0)
