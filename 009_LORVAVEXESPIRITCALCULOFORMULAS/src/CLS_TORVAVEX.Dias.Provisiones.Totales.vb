@@ -147,7 +147,7 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
                     conc.Item("02I").Cap1 = conc.Item("DIASC").Total
                     conc.Item("02I").Total = SC * mTRABAJADOR.SueldoDiario
                     conc.Item("02I").Exento = 0
-                    conc.Item("02I").Gravado = SC * mTRABAJADOR.SueldoDiario * -1
+                    conc.Item("02I").Gravado = SC * mTRABAJADOR.SueldoDiario
                 End If
                 If conc.Item("DIASX").Total >= 1 Then
                     SX = conc.Item("DIASX").Total * factor
