@@ -5233,11 +5233,13 @@ Public Class Part009FormulasTests
                         Assert.Equal(36000.0, C.Item("32").Total)
                     Next
                 Next
-                Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y", "49Y", "")
                 Dim S As New CLS_SALDOS_COLLECTION
                 S.Add(New CLS_SALDOS With {.ClaveConcepto = "64", .Saldo = 1500})
-                Z.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, D, Nothing, S)
-                Assert.Equal(1500.0, D.Item("49Y").Total)
+                For Each F As Object In New Object() {Z, B}
+                    Dim D As CLS_COLLECTION_CONCEPTOS = Conceptos("49Y", "49Y", "")
+                    F.p_49Y_LiquidacionCajaAhorro(T, New CLS_PERIODO, D, Nothing, S)
+                    Assert.Equal(1500.0, D.Item("49Y").Total)
+                Next
             End Sub)
     End Sub
 

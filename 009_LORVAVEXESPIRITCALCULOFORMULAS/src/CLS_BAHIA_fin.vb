@@ -732,8 +732,8 @@ Public Class CLS_BAHIA_fin
                     End If
                 Else
                     'Verificar si tom el concepto 49Y o si ya ha sido cubiertos sus ahorros
-                    If mSALDOS("49Y") IsNot Nothing Then
-                        ' When no 49Y balance exists, Total is left unchanged.
+                    If mSALDOS("64") IsNot Nothing Then
+                        ' When no 64 balance exists, Total is left unchanged.
                         mCONCEPTO.Total = mSALDOS("64").Saldo
                     End If
                 End If
