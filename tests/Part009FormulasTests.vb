@@ -7750,7 +7750,7 @@ Public Class Part009FormulasTests
     ''' captured as days or taken from DIASC.
     ''' </summary>
     <Fact>
-    Public Sub CrystalClientsPayPaidLeaveDaysCapturedOrNot()
+    Public Sub ClientsPayPaidLeaveDaysCapturedOrNot()
         Dim T As New CLS_TRABAJADORc With {.Clave = "1001", .SueldoDiario = 400}
         For Each capturado As Boolean In {True, False}
             For Each F As Object In {New CLS_CRYSTAL_BELVOTRA, New CLS_CRYSTAL_CUN2, New CLS_CRYSTAL_INS, New CLS_CRYSTAL_SFO, New CLS_CRYSTAL_SHAM,
