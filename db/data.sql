@@ -49,8 +49,8 @@ INSERT INTO dbTRABNOMI_ACT (CLAVE_TRABAJADOR, CLAVE_CONCEPTO, CLAVE_PERIODO, CLA
   ('1003', '1', '202401', '01', 15, 4500.00, 0, 0), ('1003', '51', '202401', '01', 0, 301.67, 0, 0), ('1003', 'DIAS', '202401', '01', 15, 15, 0, 0);
 INSERT INTO dbTRABACUM_M (CLAVE_TRABAJADOR, CLAVE_CONCEPTO, CLAVE_EMPRESA, ANIO, enero) VALUES
   ('1001', '51', '01', 2024, 512.40), ('1001', 'DIAS', '01', 2024, 15), ('1002', '51', '01', 2024, 830.15), ('1002', 'DIAS', '01', 2024, 15), ('1003', '51', '01', 2024, 301.67), ('1003', 'DIAS', '01', 2024, 15);
--- 011: the book "Acumulados Anual" and the stamped receipts report.
-INSERT INTO dbBOOKS (Id, Name, Description, ModuleName, HeaderTableName, DetailTableName, Version) VALUES (164, 'Acumulados Anual', 'Acumulados Anual', 'Espirit', 'dbENC164', 'dbDET164', '1');
+-- 011: the books "Acumulados Anual" and "Frecuencia", and the stamped receipts report.
+INSERT INTO dbBOOKS (Id, Name, Description, ModuleName, HeaderTableName, DetailTableName, Version) VALUES (164, 'Acumulados Anual', 'Acumulados Anual', 'Espirit', 'dbENC164', 'dbDET164', '1'), (60, 'Frecuencia', 'Frecuencia', 'Espirit', 'dbENC60', 'dbDET60', '1');
 INSERT INTO dbREPORTS (Id, Name, Description, ReportType, SQLStatement, ActualizarPorChk) VALUES (1, 'GetRecibosTimbrados', 'Recibos timbrados', 1, 'usp_GetRecibosTimbrados', 0);
 -- 007: the books of the master ledgers that the project's receipts are imported from (CLS_gMaestra_DAL).
 INSERT INTO dbBOOKS (Id, Name, Description, ModuleName, HeaderTableName, DetailTableName, Version) VALUES (165, 'gmaestra', 'Libro maestro', 'GUARDATA', 'GMAESTRA', NULL, '1'), (166, 'gmaestraSAT', 'Libro maestro SAT', 'AUDITANET', 'GMAESTRASAT', NULL, '1');

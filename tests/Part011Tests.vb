@@ -57,6 +57,14 @@ Public Class Part011Tests
         Assert.Equal(2026D, CDec(reescrito.Ano))
         Assert.Equal("1", reescrito.Detalle.Single().ClaveConcepto)
         Assert.NotEqual(id, dal.Insert(acumulado))
+
+        ' A header-only book: Update rewrites the same document.
+        Dim frecuencias As New CLS_FrecuenciaDAL
+        Dim frecuencia As New CLS_FrecuenciaInfo With {.Clave = "Q", .Descripcion = "QUINCENAL"}
+        frecuencia.Id = frecuencias.Insert(frecuencia)
+        frecuencia.Descripcion = "CATORCENAL"
+        Assert.Equal(frecuencia.Id, frecuencias.Update(frecuencia))
+        Assert.Equal("CATORCENAL", frecuencias.GetEntityObject(frecuencia.Id).Descripcion)
     End Sub
 
 End Class

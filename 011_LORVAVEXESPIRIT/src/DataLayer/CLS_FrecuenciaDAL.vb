@@ -92,7 +92,7 @@ Namespace DataLayer
                     HFields.Add(New CLS_FieldValues("txt86", HEntity.Descripcion, ModEnums.FieldType.Texto))
                     HFields.Add(New CLS_FieldValues("cve104", HEntity.Clave, ModEnums.FieldType.Clave))
                     HEntity = Nothing
-                    Return Functions.InsertinBook(BookName, HFields, Nothing, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                    Return Functions.UpdateinBook(BookName, HFields, Nothing, EntityObject.Id, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                 Else
                     Throw New Exception("No recibí al menos un parámetro valido para actualizar en Frecuencia.")
                 End If
