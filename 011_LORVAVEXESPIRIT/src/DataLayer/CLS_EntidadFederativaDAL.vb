@@ -102,7 +102,7 @@ Namespace DataLayer
         Public Function Update(ByVal EntityObject As ESPIRIT.EntityObjects.CLS_EntidadFederativaInfo) As Integer
             Try
 
-                'Insertar registro.
+                'Actualizar registro.
                 If EntityObject Is Nothing Then Throw New Exception("No recibí el parámetro de EntidadFederativa.")
 
                 ''Encabezado
@@ -119,7 +119,7 @@ Namespace DataLayer
                     Header.Add(New CLS_FieldValues("PAIS_SAT", .PaisSAT, CONSOFT.CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.String))
                 End With
 
-                Return CONSOFT.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(BookName, Header, Nothing, Global.LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                Return CONSOFT.CoreFoundation.eBOOK.DataLayer.Functions.UpdateinBook(BookName, Header, Nothing, EntityObject.Id, Global.LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
 
             Catch ex As Exception
                 Dim Message As String = String.Format("CLS_EntidadFederativaDAL.Insert: {0}", ex.Message)
