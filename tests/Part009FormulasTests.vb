@@ -10761,7 +10761,8 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' CRYSTAL_MELTANIA: captured paid leave is paid, not deducted; company 005's branch 005 takes its union dues
+    ''' CRYSTAL_MELTANIA: captured paid leave is paid, not deducted; a captured IMSS amount adds nothing to the payroll
+    ''' days; company 005's branch 005 takes its union dues
     ''' only in the period that closes the month, its other branches every period; the life insurance (58A) charges
     ''' nothing at month end once the month's 69 is reached; and company 006's month-end vouchers prorate the rest of 250
     ''' over the month's days with the DIASO days.
@@ -10776,6 +10777,14 @@ Public Class Part009FormulasTests
         L.Item("02I").Cap1 = 2
         F.p_02I_PermisoCSueldo(New CLS_TRABAJADORc With {.SueldoDiario = 350}, New CLS_PERIODO, L, Nothing, Nothing, Nothing)
         Assert.Equal(700.0, L.Item("02I").Total)
+
+        Dim I As CLS_COLLECTION_CONCEPTOS = Conceptos("52 DAUS DINCAP DIASM DIAST DVIG DPEND DNOM", "", "52")
+        I.Item("52").Capturado = True
+        I.Item("52").Cap1 = 250
+        I.Item("DNOM").Total = 15
+        F.d_52_Imss(New CLS_TRABAJADORc With {.SueldoDiario = 350}, New CLS_PERIODO, I, Conceptos("DAUS DINCAP DIASM DIAST", "", ""), Nothing, Nothing, "N")
+        Assert.Equal(250.0, I.Item("52").Total)
+        Assert.Equal(15.0, I.Item("DNOM").Total)
 
         gPARAMS02.CuotaSindicalMonto = 100
         Try

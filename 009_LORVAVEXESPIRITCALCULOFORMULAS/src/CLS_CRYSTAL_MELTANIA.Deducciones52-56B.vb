@@ -76,12 +76,10 @@ Partial Public Class CLS_CRYSTAL_MELTANIA
                     DiasGrupo22 = IIf(DiasGrupo22 < 0, 0, DiasGrupo22)
 
                     ' Captured amounts are tried in order Cap1, Cap2, Cap3, and the first nonzero
-                    ' one is used. Only Cap1 is also added to the DNOM total. If all are zero, the
-                    ' total is 0.
+                    ' one is used. If all are zero, the total is 0.
                     If concepto.Capturado Then
                         If concepto.Cap1 <> 0 Then
                             concepto.Total = concepto.Cap1
-                            mCONCEPTOS("DNOM").Total += concepto.Cap1
                         ElseIf concepto.Cap2 <> 0 Then
                             concepto.Total = concepto.Cap2
                         ElseIf concepto.Cap3 <> 0 Then
