@@ -6932,9 +6932,10 @@ Public Class Part009FormulasTests
     End Sub
 
     ''' <summary>
-    ''' The CRYSTAL clients', DRATAVO's, PELBENEX's, SOLVER's, TORMEVIO's, VALMEVEL's, VELNOTRO's and WELNOMEX's pay in foreign currency, run
+    ''' The CRYSTAL clients', DRATAVO's, PELBENEX's, SOLVER's, TORMEVIO's, TORVAVEX's, VALMEVEL's, VELNOTRO's and WELNOMEX's pay in foreign currency, run
     ''' again on what the first run kept, as a recalculation of the period runs it: 100 dollars at 20 in 01A's first field make
-    ''' 2000, and 8000 in its second field alone is paid as it stands, like the third (VALMEVEL, which converts it, runs the first alone); the half, 1000 or
+    ''' 2000, and 8000 in its second field alone is paid as it stands, like the third (VALMEVEL, which converts it, and TORVAVEX, which pays
+    ''' the first or third, run the first alone); the half, 1000 or
     ''' 4000, goes to 61, and the cash in 50 is the 900 captured, or else 61 less the cheque's 700, kept as its capture; the
     ''' second run gives the same.
     ''' </summary>
@@ -6948,8 +6949,8 @@ Public Class Part009FormulasTests
                 AddHandler Mensajes.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList().ForEach(Sub(M) M.Close())
                 For Each F As Object In {New CLS_CRYSTAL_B2B_513, New CLS_CRYSTAL_CIS_506, New CLS_CRYSTAL_CUN2, New CLS_CRYSTAL_CUN_034, New CLS_CRYSTAL_INS, New CLS_CRYSTAL_LANRANIA, New CLS_CRYSTAL_LANRANIA_512, New CLS_CRYSTAL_LORRITOR_505,
                                          New CLS_CRYSTAL_MELTANIA, New CLS_CRYSTAL_PELTENO, New CLS_CRYSTAL_SFO, New CLS_CRYSTAL_SHAM, New CLS_DRATAVO, New CLS_PELBENEX,
-                                         New CLS_SOLVER, New CLS_TORMEVIO, New CLS_VALMEVEL, New CLS_VELNOTRO, New CLS_WELNOMEX}
-                    For Each EnSegundo As Boolean In If(TypeOf F Is CLS_VALMEVEL, {False}, {False, True})
+                                         New CLS_SOLVER, New CLS_TORMEVIO, New CLS_TORVAVEX, New CLS_VALMEVEL, New CLS_VELNOTRO, New CLS_WELNOMEX}
+                    For Each EnSegundo As Boolean In If(TypeOf F Is CLS_VALMEVEL OrElse TypeOf F Is CLS_TORVAVEX, {False}, {False, True})
                         For Each Caso As Double() In {New Double() {900, 900}, New Double() {0, If(EnSegundo, 3300, 300)}}
                             Dim C As CLS_COLLECTION_CONCEPTOS = Conceptos("01A 61 65A 50 CHEQ", "01A 50", "61 65A")
                             If EnSegundo Then C.Item("01A").Cap2 = 8000 Else C.Item("01A").Cap1 = 100

@@ -248,8 +248,7 @@ Partial Public Class CLS_TORVAVEX : Implements I_FORMULARIO
                         End If
 
                         If .ITEM("50").Cap1 <> 0 Then
-                            ' Cap1 is overwritten with the amount net of CHEQ.
-                            .ITEM("50").Cap1 = .ITEM("50").Cap1 - .ITEM("CHEQ").Total
+                            ' Cap1 already holds the amount net of CHEQ, so it is used as it is.
                             .ITEM("50").Total = .ITEM("50").Cap1
                             .ITEM("50").Capturado = True
                             .ITEM("50").InsertIncidencia(mTRABAJADOR.Clave)
