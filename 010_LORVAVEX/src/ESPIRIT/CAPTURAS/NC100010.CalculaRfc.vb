@@ -200,11 +200,11 @@ Partial Public Class NC100010
         Next
         'CALCULA CRYPTIC CODE
         mContHm = 0
-        ' Each step adds ten times one digit plus the square of the digit after it, and the pairs
-        ' overlap. Example: a start of "011" gives 0*10+1*1 = 1 and then 1*10+1*1 = 11. Digits 1
+        ' Each step adds the two-digit number at one digit times the digit after it, and the pairs
+        ' overlap. Example: a start of "011" gives 01*1 = 1 and then 11*1 = 11. Digits 1
         ' to 100 are read, all within the 105 that were built.
         For mff = 1 To 99
-            mContHm = mContHm + CInt(Mid(mHomo, mff, 1)) * 10 + CInt(Mid(mHomo, mff + 1, 1)) * CInt(Mid(mHomo, mff + 1, 1))
+            mContHm = mContHm + (CInt(Mid(mHomo, mff, 1)) * 10 + CInt(Mid(mHomo, mff + 1, 1))) * CInt(Mid(mHomo, mff + 1, 1))
         Next
         'CALCULA HOMONIMO
         mff = 0
