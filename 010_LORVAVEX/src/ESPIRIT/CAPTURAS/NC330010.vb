@@ -759,8 +759,8 @@ Public Class NC330010
 
     ''' <summary>
     ''' Clears the Activo check on grid rows 0 to VisibleRowCount - 1 and leaves lContinua2 False;
-    ''' dgContratos_CurrentCellChanged restores it at its end. Returns the ID read from the current
-    ''' row, or 0 when no row was checked.
+    ''' dgContratos_CurrentCellChanged restores it at its end. Returns the ID of the row it
+    ''' unchecked, or 0 when no row was checked.
     ''' </summary>
     Function UnCheckDataGrid() As Integer
         Me.lContinua2 = False
@@ -769,7 +769,7 @@ Public Class NC330010
         For cont As Integer = 0 To Me.dgContratos.VisibleRowCount - 1
             If Me.dgContratos(cont, 9) = True Then
                 Me.dgContratos(cont, 9) = False
-                aux_id = dgContratos.Item(dgContratos.CurrentRowIndex, 0)
+                aux_id = dgContratos.Item(cont, 0)
             End If
         Next
         UnCheckDataGrid = aux_id
