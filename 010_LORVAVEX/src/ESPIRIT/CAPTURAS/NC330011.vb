@@ -815,7 +815,7 @@ Public Class NC330011
             If dgContratos.Item(count, 9) = True Then
                 dgContratos.Item(count, 9) = False
 
-                UnCheckDataGrid = dgContratos.Item(dgContratos.CurrentRowIndex, 0)
+                UnCheckDataGrid = dgContratos.Item(count, 0)
             End If
         Next
     End Function
