@@ -799,7 +799,7 @@ Public Class NC330012
         For i = 0 To dgContratos.VisibleRowCount - 1
             If dgContratos.Item(i, 9) = True Then
                 dgContratos.Item(i, 9) = False
-                UnCheckDataGrid = CInt(dgContratos.Item(dgContratos.CurrentRowIndex, 0))
+                UnCheckDataGrid = CInt(dgContratos.Item(i, 0))
             End If
         Next
     End Function
