@@ -63,6 +63,7 @@ Public Class NC440010
                     If (dtrCompania.Length > 0) Then
                         lblNombreCompania.Text = dtrCompania(0).Item("nombre_compania")
                         picLogo.Image = mGENERAL.GetLogo(txtClaveCompania.Text.Trim, "")
+                        picLogo.Tag = Nothing
                         picLogo.SizeMode = PictureBoxSizeMode.StretchImage
                         btnLogo.Enabled = True
                         btnGrabar.Enabled = True
@@ -88,7 +89,7 @@ Public Class NC440010
     Private Sub btnGrabar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGrabar.Click
         If (ValidaCampos() = True) Then
             ' Tag holds the chosen file path. It is Nothing until a file is picked, and
-            ' LimpiaCampos resets it.
+            ' LimpiaCampos and loading a company's logo reset it.
             If Not (picLogo.Tag = Nothing) Then
                 picLogo.Tag = FormatPicture(picLogo.Tag)
                 mGENERAL.InsertLogo(picLogo.Tag, txtClaveCompania.Text.Trim, lblNombreCompania.Text.Trim, "", "")
