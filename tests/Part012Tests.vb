@@ -237,6 +237,35 @@ Public Class Part012Tests
                    End Sub)
     End Sub
 
+    ''' <summary>
+    ''' The monitor (AAB 1) with the ledger's origin, its latest log entry last year's December, cancelled: the run takes
+    ''' that month again and logs it done, in whatever month of this year it runs.
+    ''' </summary>
+    <Fact>
+    Public Sub LastYearsDecemberIsImportedAgainThisYear()
+        Dim cn As String = [GLOBAL].CONFIG.SystemConnectionString
+        Part007Tests.LibroMaestro({Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper, Guid.NewGuid.ToString.ToUpper})
+        LORVAVEX.PROCNASA.GLOBAL.gUSUARIO = New CLS_USUARIO With {.Login = "user"}
+        SqlHelper.ExecuteNonQuery("UPDATE dbINVERTCONFIG SET ProcessAutomatic = 1", cn)
+        SqlHelper.ExecuteNonQuery(String.Format("INSERT INTO BitacoraImportacion (NUM_DOC, OrigenDato, IdProyecto, anio, Meses, TipoImportacion, Estatus) VALUES (9901, 'AUDITANET', 1, {0}, 12, 'CI', 'Proceso cancelado por el usuario')", Now.Year - 1), cn)
+        Try
+            Using F As New InvertNomina.Forms.xINC300010 With {.RowsPerPage = 1500}
+                Part010ReportTests.Mensajes(Sub()
+                                                F.Show()
+                                                F.InitData()
+                                            End Sub, Pantalla:=F)
+            End Using
+            Dim entrada As DataRow = SqlHelper.ExecuteDatatable("SELECT anio, Meses, Estatus FROM BitacoraImportacion WHERE NUM_DOC = 9901", cn).Rows(0)
+            Assert.Equal({CStr(Now.Year - 1), "12", "OK"}, {CStr(entrada("anio")), CStr(entrada("Meses")), CStr(entrada("Estatus"))})
+        Finally
+            File.Delete(LORVAVEX.CONSOFT.CoreFoundation.Chk_Net.BusinessLayer.CLS_Project.FileName)
+            SqlHelper.ExecuteNonQuery("DELETE FROM dbINVERTCONFIG", cn)
+            Dim dal As New InvertNominaCore.DataLayer.CLS_ImportINomina_DAL
+            dal.TrucateBooks()
+            dal.ReiniciarMonitor()
+        End Try
+    End Sub
+
     ''' <summary>Runs the monitor with the XML origin on a folder holding one receipt: the receipt is staged and the run logged OK.</summary>
     Private Shared Sub CorridaXML(ByVal Corre As Action(Of InvertNomina.Forms.xINC300010))
         Dim cn As String = [GLOBAL].CONFIG.SystemConnectionString

@@ -163,7 +163,7 @@ Public Class xINC300010
                         BitacoraINFO.Proceso = "Automatico"
                         BitacoraINFO.Fecha = Date.Now
                         If BitacoraINFO.Anio <= Now.Year Then
-                            If BitacoraINFO.Meses <= Now.Month Then
+                            If BitacoraINFO.Anio < Now.Year OrElse BitacoraINFO.Meses <= Now.Month Then
                                 If Not ConfigInvertINFO.ProcessYear = Now.Year Then
                                     ' ValidateFecha is set only when neither the configured year
                                     ' nor the logged year is the current year.
@@ -212,7 +212,8 @@ Public Class xINC300010
                                 End If
 
                             Else
-                                ' Reached when the logged month lies after the current month.
+                                ' Reached when the logged month of the current year lies after
+                                ' the current month.
                                 CallBack.Abort()
                             End If
                         Else
@@ -308,7 +309,7 @@ Public Class xINC300010
 
                 If Not ConfigInvertINFO.Origin.Equals("XML") Then
                     If BitacoraINFO.Anio <= Now.Year Then
-                        If BitacoraINFO.Meses <= Now.Month Then
+                        If BitacoraINFO.Anio < Now.Year OrElse BitacoraINFO.Meses <= Now.Month Then
 
                             BitacoraINFO.Id = BitacoraBAL.Save(BitacoraINFO)
                             ' Kept so that progress, totals and the final status are saved onto
