@@ -622,12 +622,12 @@ Public Class NC390011
             dgDatos.DataSource = dtTRABAJADOR_CONCEPTOS
             HabilitaDesa2(True)
             dgDatos.Select(0)
-            CurrentCellChanged()
 
-            ' For an inactive employee every row action is disabled again; only the account
-            ' statement stays available.
+            ' For an active employee the first row's own rules decide Editar and Borrar; for an
+            ' inactive employee every row action is disabled again; only the account statement
+            ' stays available.
             If mTRABAJADOR.Activo = True Then
-                HabilitaDesa2(True)
+                CurrentCellChanged()
             Else
                 HabilitaDesa2(False)
                 btnEdoCta.Enabled = True
