@@ -438,9 +438,9 @@ Public Class NC510010
             MessageBox.Show("btnBorrar_Click  : " & ex.Message)
         Finally
             tcnn.Close()
-            tsdtcommand.Dispose()
+            If Not tsdtcommand Is Nothing Then tsdtcommand.Dispose()
             n_year.Dispose()
-            tdad.Dispose()
+            If Not tdad Is Nothing Then tdad.Dispose()
             tcnn.Dispose()
         End Try
     End Sub
