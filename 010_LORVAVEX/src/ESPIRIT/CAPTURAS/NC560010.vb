@@ -272,7 +272,11 @@ Public Class NC560010
         Catch ex As Exception
             MessageBox.Show("btnBorrar_Click  : " & ex.Message)
         Finally
-            cn.Close() : cmd.Dispose() : dt.Dispose() : da.Dispose() : cn.Dispose()
+            cn.Close()
+            If Not cmd Is Nothing Then cmd.Dispose()
+            dt.Dispose()
+            If Not da Is Nothing Then da.Dispose()
+            cn.Dispose()
         End Try
         ' Puts the combo back on the group that was active when the delete started.
         cmbGrupos.SelectedValue = _ValorSelec.Trim
