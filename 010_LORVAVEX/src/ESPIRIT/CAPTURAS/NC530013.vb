@@ -631,6 +631,7 @@ Public Class NC530013
         ' Close.
         frm.ShowDialog()
         If frm.CalculoAplicado Then
+            _CalcularFactores = False
             btnCalcular.Enabled = False
             btnCancelar.Enabled = True
             Label10.Visible = False
