@@ -421,20 +421,25 @@ Public Class NC800010
     End Sub
 
     Private Sub btnAceptar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAceptar.Click
-        ' The new percentage is sent first. SUMA_PORC in the first returned row is the total that
-        ' is then compared with 100.
-        Dim suma As Double = CDbl(CLS_CATALOGOS.ActualizaPorcConfigTrabajadoresProrrateo(_cveTrabSel.Trim, FiltroEmpresaPRO.Trim, FiltroSucursalPRO.Trim, CDbl(txtPorcentaje.Text), _ID).Rows(0)("SUMA_PORC"))
-        ' For example, a total of 112.5 shows an excess of 12.5.
-        Dim diferencia As Double = suma - 100
+        Try
+            ' The new percentage is sent first. SUMA_PORC in the first returned row is the total that
+            ' is then compared with 100. An empty or malformed percentage makes CDbl throw; the Catch
+            ' reports it and nothing is sent.
+            Dim suma As Double = CDbl(CLS_CATALOGOS.ActualizaPorcConfigTrabajadoresProrrateo(_cveTrabSel.Trim, FiltroEmpresaPRO.Trim, FiltroSucursalPRO.Trim, CDbl(txtPorcentaje.Text), _ID).Rows(0)("SUMA_PORC"))
+            ' For example, a total of 112.5 shows an excess of 12.5.
+            Dim diferencia As Double = suma - 100
 
-        ' A total of exactly 100 is accepted and closes the panel.
-        If suma > 100 Then
-            MessageBox.Show("El porcentaje total del empleado se excede por : " & CStr(diferencia), "Presione el boton para continuar", MessageBoxButtons.OK, MessageBoxIcon.Hand)
-            txtPorcentaje.Focus()
-        Else
-            filtraTrabajadoresPRO()
-            pnlCaptura.Visible = False
-        End If
+            ' A total of exactly 100 is accepted and closes the panel.
+            If suma > 100 Then
+                MessageBox.Show("El porcentaje total del empleado se excede por : " & CStr(diferencia), "Presione el boton para continuar", MessageBoxButtons.OK, MessageBoxIcon.Hand)
+                txtPorcentaje.Focus()
+            Else
+                filtraTrabajadoresPRO()
+                pnlCaptura.Visible = False
+            End If
+        Catch ex As Exception
+            MessageBox.Show("btnAceptar_Click : " & ex.Message)
+        End Try
     End Sub
 
 #End Region
