@@ -515,6 +515,9 @@ Public Class NC540010
                         txtClave.Text = ""
                         DevuelveFoco(txtClave)
                     End If
+                    SqlConn.Close()
+                    SqlCmd.Dispose()
+                    SqlConn.Dispose()
                 End If
             Catch ex As System.Exception
                 MessageBox.Show("txtClave_LostFocus : " + ex.Message)
